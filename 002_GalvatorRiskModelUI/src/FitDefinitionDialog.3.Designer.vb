@@ -1,0 +1,5 @@
+Partial Class FitDefinitionDialog
+    Inherits DT.CoreUI.GalvatorDialog
+    Implements MainUI.IFitDefinitionDialog
+
+End Class

@@ -1,0 +1,170 @@
+Imports Galvator.DT.Core
+Imports Galvator.DT.Reporting
+Imports Galvator.DT.XLUtil
+Imports Galvator.DT.CoreUI
+Imports Galvator.Risk.Main
+
+Partial Public Class DXOptimizationReport
+    Inherits DXReportObject
+
+    ''' <summary>
+    ''' Builds the results table for a standard optimization run. The progress window is
+    ''' advanced three times per call: after the original-value rows, after the best-value rows,
+    ''' and after the table is finished. Callers that size the progress count must allow for
+    ''' this.
+    ''' </summary>
+    Private Function BuildOptimizationSummaryTable(p_ProgressWindow As ISimpleProgressWindow) As DXTable
+
+        Dim lTable = New DXTable(True)
+        Dim lOptResults = ModelInMemory.Results
+        Dim lOptReportInfo = lOptResults.ReportInformation
+
+        With lTable
+            ' All rows are added between BeginInit and EndInit, so the table is laid out once
+            ' when EndInit runs, not after every added row.
+            .BeginInit()
+
+            Dim lDefaultNumberFormatter As OptimizationNumberFormatter = lOptReportInfo.TargetCellNumberFormatter
+            ' Scaling factor and units are suppressed in the header, and percentFormat
+            ' replaces the default format code. This formatter is used only when the statistic
+            ' is a probability target.
+            Dim lPercentageNumberFormatter As New OptimizationNumberFormatter(Context, OptQuantityType.Percentage, fShowScalingFactorInColumnHeader:=False, fShowUnitsInColumnHeader:=False, fOverrideDefaultFormatCode:=percentFormat)
+
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableTitle_Results")}, {CellType.CTMainHorizontalTitle}))
+
+            ' Valid and total trial counts use the "#,##0" pattern, with a thousands
+            ' separator. For example, 12345 shows as 12,345.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ValidTrials"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.NumValidTrials, fUseFormattingComma:=False, Context, "#,##0", False, True)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalTrials"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.NumTrials, fUseFormattingComma:=False, Context, "#,##0", False, True)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            ' For a probability target the objective is a fraction, so it is shown with the
+            ' percentage formatter. For example, 0.253 shows as 25.3%. Any other statistic
+            ' uses the target cell's own formatter. The same test is repeated for each value
+            ' row below, so all four value rows always share one formatter.
+            If ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.probabilityTarget Then
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_OriginalValue"), ModelInMemory.Results.OriginalValueWithoutPenalties}, {Nothing, lDefaultNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            Else
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_OriginalValue"), ModelInMemory.Results.OriginalValueWithoutPenalties}, {Nothing, lPercentageNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            End If
+
+
+            ' The penalty row is the difference between the penalized and unpenalized values,
+            ' always shown with "0.00" and never as a percentage. For example, 105.5 - 100
+            ' gives 5.50, even when the value rows around it are percentages.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_SoftConstraintsPenalties"), FormatUtil.FormatSimpleValue((ModelInMemory.Results.OriginalValueWithPenalties - ModelInMemory.Results.OriginalValueWithoutPenalties), fUseFormattingComma:=False, Context, "0.00", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            If ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.probabilityTarget Then
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_Result"), ModelInMemory.Results.OriginalValueWithPenalties}, {Nothing, lDefaultNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            Else
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_Result"), ModelInMemory.Results.OriginalValueWithPenalties}, {Nothing, lPercentageNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            End If
+            ' This is the first of three progress steps. Moving or removing any of them
+            ' changes the count a caller has to expect.
+            Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
+
+            If ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.probabilityTarget Then
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_BestValueFound"), ModelInMemory.Results.BestValueWithoutPenalties}, {Nothing, lDefaultNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            Else
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_BestValueFound"), ModelInMemory.Results.BestValueWithoutPenalties}, {Nothing, lPercentageNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            End If
+            ' Same derivation as the original-value penalty row, but for the best value. For
+            ' example, 42.75 - 40 gives 2.75.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_SoftConstraintsPenalties"), FormatUtil.FormatSimpleValue((ModelInMemory.Results.BestValueWithPenalties - ModelInMemory.Results.BestValueWithoutPenalties), fUseFormattingComma:=False, Context, "0.00", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            If ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.probabilityTarget Then
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_Result"), ModelInMemory.Results.BestValueWithPenalties}, {Nothing, lDefaultNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            Else
+                .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_Result"), ModelInMemory.Results.BestValueWithPenalties}, {Nothing, lPercentageNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            End If
+            Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
+
+            ' An empty format code is passed here, unlike the "#,##0" used for the trial
+            ' counts.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_BestTrialNumber"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.BestTrialNumber, fUseFormattingComma:=False, Context, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            ' TimeSpan's "hh" is the hours component only, so days are dropped. For example,
+            ' 90,000 seconds (1 day 1 hour) shows as 01:00:00. The same applies to every other
+            ' elapsed-time row built with this format.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeBestValue"), (TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet)).ToString("hh\:mm\:ss")}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ReasonOptimizationStopped"), OptUtilsGeneral.StopReasonToDisplayString(Context, ModelInMemory.Results.StopReason)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            ' Timestamps are passed as OLE Automation dates and formatted with
+            ' Language.English rather than Context, so they render the same whatever the
+            ' report language is.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationStarted"), FormatUtil.FormatSimpleValue(lOptResults.StartTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationFinished"), FormatUtil.FormatSimpleValue(lOptResults.FinishTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            ' The total time comes from OptimizationTimeInSeconds, not from FinishTime minus
+            ' StartTime, so the two timestamp rows above need not differ by exactly this
+            ' amount.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), (TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds)).ToString("hh\:mm\:ss")}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .EndInit()
+        End With
+        Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
+        Return lTable
+    End Function
+
+    ''' <summary>
+    ''' Builds the results table for a constraint-solving run. It has no valid-trial or penalty
+    ''' rows, and the progress window is advanced twice: once inside the init block and once
+    ''' after it.
+    ''' </summary>
+    Private Function BuildConstraintSolverSummaryTable(p_ProgressWindow As ISimpleProgressWindow) As DevExpress.XtraReports.UI.XRTable
+
+        Dim lTable = New DXTable(True)
+        Dim lOptResults = ModelInMemory.Results
+        Dim lOptReportInfo = lOptResults.ReportInformation
+
+        With lTable
+            .BeginInit()
+
+            Dim lDefaultNumberFormatter As OptimizationNumberFormatter = lOptReportInfo.TargetCellNumberFormatter
+
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableTitle_Results")}, {CellType.CTMainHorizontalTitle}))
+
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalTrials"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.NumTrials, fUseFormattingComma:=False, Context, "#,##0", False, True)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+
+            ' The objective value is converted to a display string before it reaches the row,
+            ' so the conversion chooses the text and not the raw number.
+            .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_OriginalValue"), OptUtilsGeneral.ConstraintSolver_ObjFuncValToDisplayString(Context, ModelInMemory.Results.OriginalValueWithoutPenalties, True)}, {Nothing, lDefaultNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+
+            .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_BestValueFound"), OptUtilsGeneral.ConstraintSolver_ObjFuncValToDisplayString(Context, ModelInMemory.Results.BestValueWithoutPenalties, True)}, {Nothing, lDefaultNumberFormatter}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_BestTrialNumber"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.BestTrialNumber, fUseFormattingComma:=False, Context, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeBestValue"), (TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet)).ToString("hh\:mm\:ss")}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ReasonOptimizationStopped"), OptUtilsGeneral.StopReasonToDisplayString(Context, ModelInMemory.Results.StopReason)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationStarted"), FormatUtil.FormatSimpleValue(lOptResults.StartTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationFinished"), FormatUtil.FormatSimpleValue(lOptResults.FinishTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), (TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds)).ToString("hh\:mm\:ss")}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            ' This is the first of this method's two progress steps. It happens before
+            ' EndInit, unlike the optimization table where the final step follows EndInit.
+            Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
+            .EndInit()
+        End With
+        Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
+        Return lTable
+    End Function
+
+    ''' <summary>
+    ''' Builds the summary for an efficient-frontier run. It takes no progress window and never
+    ''' advances one, so callers must not count a progress step for it.
+    ''' </summary>
+    Private Function BuildEFSummaryTable() As DevExpress.XtraReports.UI.XRTable
+
+        Dim lTable = New DXTable(True)
+        Dim lOptResults = ModelInMemory.Results
+        Dim lOptReportInfo = lOptResults.ReportInformation
+
+        With lTable
+            .BeginInit()
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_Summary")}, {CellType.CTMainHorizontalTitle}))
+
+            ' A header-only row groups the two trial counts that follow; unlike the other
+            ' tables, the counts are indented under it.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_Trials")}, {CellType.CTMainHorizontalHead}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ValidSomeConstraining"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.NumValidTrials, fUseFormattingComma:=False, Context, "#,##0", False, True)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalTrials"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.NumTrials, fUseFormattingComma:=False, Context, "#,##0", False, True)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}, 1))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ReasonOptimizationStopped"), OptUtilsGeneral.StopReasonToDisplayString(Context, ModelInMemory.Results.StopReason)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationStarted"), FormatUtil.FormatSimpleValue(lOptResults.StartTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationFinished"), FormatUtil.FormatSimpleValue(lOptResults.FinishTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), (TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds)).ToString("hh\:mm\:ss")}, {CellType.CTMainHorizontalHead, CellType.CTMainHorizontalData}))
+            .EndInit()
+        End With
+        Return lTable
+    End Function
+
+End Class

@@ -1,0 +1,10 @@
+Imports Galvator.Risk.Main
+
+''' <summary>
+''' Field list used to build the function swap-in preview grid.
+''' </summary>
+Public Class FunctionSwapInPreviewDialogConfiguration
+
+  Public Property Fields As RiskFieldInfoCollection
+
+End Class

@@ -1,0 +1,15 @@
+Option Explicit On
+Option Strict On
+
+Imports Galvator.Risk.Main
+
+Public Interface IPredictLoginDialog
+
+    Sub SetDialogState(p_LoginData As PredictLoginData)
+
+    ''' <summary>
+    ''' ByRef lets the dialog return a different PredictLoginData object from the one passed in.
+    ''' </summary>
+    Sub GetDialogState(ByRef p_LoginData As PredictLoginData)
+
+End Interface

@@ -1,0 +1,202 @@
+Partial Public Class OptEngineSettingsInWorkbook
+    Inherits OptEngineSettings
+
+    Sub New(p_Model As OptModelInWorkbook)
+        MyBase.New(CType(p_Model, OptModelInWorkbook))
+        m_ModelInWorkbook = p_Model
+    End Sub
+
+    Overrides Property OptimizationEngine As OptimizerEngine
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().Engine_OptimizationEngine
+        End Get
+        Set(value As OptimizerEngine)
+            m_ModelInWorkbook.HiddenSheet().Engine_OptimizationEngine = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Reading can write. If the stored rate fails validation or cannot be read, 0.5 is written
+    ''' back to the sheet, and that is what gets returned.
+    ''' </summary>
+    Overrides Property GACrossoverRate As Double
+        Get
+            Try
+                Dim v As Double = m_ModelInWorkbook.HiddenSheet().Engine_GACrossoverRate
+                CrossoverRate_Validate(v)
+            Catch ex As Exception
+                m_ModelInWorkbook.HiddenSheet().Engine_GACrossoverRate = 0.5
+            End Try
+            ' Read again so the repaired value is the one returned.
+            Return m_ModelInWorkbook.HiddenSheet().Engine_GACrossoverRate
+        End Get
+        Set(value As Double)
+            ' Validate first, so a rejected rate never reaches the sheet and the pre-V6 copy stays
+            ' as it was.
+            CrossoverRate_Validate(value)
+            With m_ModelInWorkbook.HiddenSheet()
+                .Engine_GACrossoverRate = value
+                ' Must follow the write: the pre-V6 copy is brought in line with the value just
+                ' stored. Mutation rate, auto mode and operator changes each call their own
+                ' replicate step.
+                .GAReplicateSharedCrossoverRateForPreV6UsersIfDifferent()
+            End With
+        End Set
+    End Property
+
+    Overrides Property GAMutationRate As Double
+        Get
+            ' This getter has no validate-and-repair step; the crossover getter does.
+            Return m_ModelInWorkbook.HiddenSheet().Engine_GAMutationRate
+        End Get
+        Set(value As Double)
+            MutationRate_Validate(value)
+            With m_ModelInWorkbook.HiddenSheet()
+                .Engine_GAMutationRate = value
+                .GAReplicateSharedMutationRateForPreV6UsersIfDifferent()
+            End With
+        End Set
+    End Property
+
+    Overrides ReadOnly Property GAMutationRateIsAuto As Boolean
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().Engine_GAMutationRateIsAuto()
+        End Get
+    End Property
+
+    Overrides Sub GAMutationRateSelectAuto()
+        With m_ModelInWorkbook.HiddenSheet()
+            .Engine_GAMutationRateSelectAuto()
+            .GAReplicateSharedMutationRateForPreV6UsersIfDifferent()
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Stored under the Settings_ fields of the hidden sheet, not the Engine_ ones.
+    ''' </summary>
+    Overrides Property GAPopulationSize As Integer
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().Settings_PopulationSize
+        End Get
+        Set(value As Integer)
+            m_ModelInWorkbook.HiddenSheet().Settings_PopulationSize = value
+        End Set
+    End Property
+
+    Overrides Sub GAOperatorSelect(p_Operator As OptimizerOperator)
+        With m_ModelInWorkbook.HiddenSheet()
+            .Engine_GAOperatorSelect(p_Operator)
+            .GAReplicateSharedOperatorSelectionsForPreV6UsersIfDifferent()
+        End With
+    End Sub
+
+    Overrides Sub GAOperatorDeselect(p_Operator As OptimizerOperator)
+        With m_ModelInWorkbook.HiddenSheet()
+            .Engine_GAOperatorDeselect(p_Operator)
+            .GAReplicateSharedOperatorSelectionsForPreV6UsersIfDifferent()
+        End With
+    End Sub
+
+    Overrides Function GAOperatorIsSelected(p_Operator As OptimizerOperator) As Boolean
+        Return m_ModelInWorkbook.HiddenSheet().Engine_GAOperatorIsSelected(p_Operator)
+    End Function
+
+End Class
+Partial Public Class OptEngineSettingsInMemory
+    Inherits OptEngineSettings
+
+    ''' <summary>
+    ''' The list starts empty, so no operator is selected until GAOperatorSelect is called.
+    ''' </summary>
+    Sub New(p_Model As OptModelInMemory)
+        MyBase.New(CType(p_Model, OptModelInMemory))
+        m_Operators = New List(Of OptimizerOperator)
+    End Sub
+
+    Overrides Property OptimizationEngine As OptimizerEngine
+        Get
+            Return m_OptimizationEngine
+        End Get
+        Set(value As OptimizerEngine)
+            m_OptimizationEngine = value
+        End Set
+    End Property
+
+    Overrides Property GACrossoverRate As Double
+        Get
+            Return m_GACrossoverRate
+        End Get
+        Set(value As Double)
+            CrossoverRate_Validate(value)
+            m_GACrossoverRate = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' While auto is on, the rate reads as NaN. Setting a rate turns auto off. Selecting auto keeps
+    ''' the old rate hidden until the next set.
+    ''' </summary>
+    Overrides Property GAMutationRate As Double
+        Get
+            If m_GAMutationRateIsAuto Then
+                Return Double.NaN
+            Else
+                Return m_GAMutationRate
+            End If
+        End Get
+        Set(value As Double)
+            MutationRate_Validate(value)
+            m_GAMutationRateIsAuto = False
+            m_GAMutationRate = value
+        End Set
+    End Property
+
+    Overrides ReadOnly Property GAMutationRateIsAuto As Boolean
+        Get
+            Return m_GAMutationRateIsAuto
+        End Get
+    End Property
+
+    Overrides Sub GAMutationRateSelectAuto()
+        m_GAMutationRateIsAuto = True
+    End Sub
+
+    Overrides Property GAPopulationSize As Integer
+        Get
+            Return m_GAPopulationSize
+        End Get
+        Set(value As Integer)
+            PopulationSize_Validate(value)
+            m_GAPopulationSize = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Duplicates are kept. An operator selected twice needs two deselects before
+    ''' GAOperatorIsSelected returns False.
+    ''' </summary>
+    Overrides Sub GAOperatorSelect(p_Operator As OptimizerOperator)
+        Try
+            m_Operators.Add(p_Operator)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Deselecting an operator that is not selected changes nothing; List.Remove just returns
+    ''' False.
+    ''' </summary>
+    Overrides Sub GAOperatorDeselect(p_Operator As OptimizerOperator)
+        Try
+            m_Operators.Remove(p_Operator)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Overrides Function GAOperatorIsSelected(p_Operator As OptimizerOperator) As Boolean
+        Return m_Operators.Contains(p_Operator)
+    End Function
+
+End Class

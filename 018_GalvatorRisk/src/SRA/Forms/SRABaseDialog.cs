@@ -1,0 +1,78 @@
+#region "Using directives"
+
+using System.ComponentModel;
+using System.Drawing;
+using System.Windows.Forms;
+
+using Galvator.Risk.Main;
+using Galvator.DT.CoreUI;
+
+#endregion
+
+namespace Galvator.Risk.SRA.Forms
+{
+	public class SRABaseDialog : GalvatorDialog
+	{
+		#region "Construction/destruction routines"
+
+		/// <summary>
+		/// Parameterless form, used without a risk context; Context stays unassigned here.
+		/// </summary>
+		public SRABaseDialog() : base()
+		{
+			this.InitializeControls();
+		}
+		/// <summary>
+		/// Stores the context here as well as passing it to the base, so Context is set before
+		/// derived constructors use it.
+		/// </summary>
+		public SRABaseDialog(RiskContext p_Context) : base(p_Context)
+		{
+			this.Context = p_Context;
+			this.InitializeControls();
+		}
+
+		/// <summary>
+		/// Shared by both constructors so designer setup runs once whichever one is used.
+		/// </summary>
+		private void InitializeControls()
+		{
+			InitializeComponent();
+
+		}
+
+		#endregion
+
+		#region "Component Designer generated code"
+
+		private System.ComponentModel.IContainer components;
+
+		/// <summary>
+		/// Clean up any resources being used.
+		/// </summary>
+		protected override void Dispose( bool disposing )
+		{
+			if( disposing )
+			{
+				if(components != null)
+				{
+					components.Dispose();
+				}
+			}
+			base.Dispose( disposing );
+		}
+
+		/// <summary>
+		/// Required method for Designer support - do not modify
+		/// the contents of this method with the code editor.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			this.components = new System.ComponentModel.Container();
+			this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;			
+			this.Text = "SRABaseDialog";
+		}
+
+		#endregion
+	}
+}

@@ -1,0 +1,8 @@
+Public Enum ReportColorScheme
+    ''' <summary>
+    ''' None is 0 and is the default when no scheme is chosen.
+    ''' </summary>
+    None
+    OfficeTheme
+    ActualColors
+End Enum

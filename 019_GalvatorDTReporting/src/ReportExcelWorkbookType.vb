@@ -1,0 +1,8 @@
+Public Enum ReportExcelWorkbookType
+    ''' <summary>
+    ''' The dialog maps None to ActiveWorkbook and never returns None.
+    ''' </summary>
+    None
+    ActiveWorkbook
+    NewWorkbook
+End Enum

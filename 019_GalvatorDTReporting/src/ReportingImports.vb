@@ -1,0 +1,1 @@
+Imports Excel = Microsoft.Office.Interop.Excel

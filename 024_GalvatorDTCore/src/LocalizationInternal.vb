@@ -1,0 +1,180 @@
+Option Strict On
+Option Explicit On
+Option Infer Off
+
+
+''' <summary>
+''' DO NOT use the following code in other projects.  It is ONLY intended
+''' for use in Galvator.DT.Core projects.
+''' </summary>
+Friend Module LocalizationInternal
+
+    Private s_DebugMode As Boolean = False
+
+#Region "Functions for Retrieving Language-Sensitive Strings"
+
+    Public Function GetCommonString(ByVal p_WhichString As CommonString, ByVal p_Language As Language, _
+                      Optional ByVal arg0 As Object = Nothing, Optional ByVal arg1 As Object = Nothing, _
+                      Optional ByVal arg2 As Object = Nothing) As String
+        Return GetResourceString(LocalizedStringCategory.Common, p_WhichString.ToString, _
+            p_Language, arg0, arg1, arg2)
+    End Function
+
+    Public Function GetEnumString(ByVal p_EnumValue As Object, ByVal p_Language As Language, _
+            ByVal p_IncludeAcceleratorKeysIfAvailable As Boolean, _
+            Optional ByVal p_ExtraContext As String = Nothing, Optional ByVal arg0 As Object = Nothing, _
+            Optional ByVal arg1 As Object = Nothing, Optional ByVal arg2 As Object = Nothing, _
+            Optional ByVal arg3 As Object = Nothing) As String
+
+        Dim p_EnumType As Type = p_EnumValue.GetType()
+
+        ' The key is the enum's full type name without a leading "Galvator.", with nested-type "+"
+        ' turned into ".", then "_" and the value name. For example, Galvator.DT.Core.Outer+Inner
+        ' with value Item gives "DT.Core.Outer.Inner_Item". A Nothing value throws on GetType.
+        Dim p_EnumValueKey As String = _
+            Replace(StringUtil.RemoveLeadingString(p_EnumType.ToString(), "Galvator."), "+", ".") _
+            & "_" & p_EnumType.GetEnumName(p_EnumValue)
+
+        If Not String.IsNullOrEmpty(p_ExtraContext) Then
+            p_EnumValueKey &= "_" & p_ExtraContext
+        End If
+
+        Dim p_Str As String = GetResourceString(LocalizedStringCategory.EnumText, p_EnumValueKey, p_Language, arg0, arg1, arg2, arg3)
+        If Not p_IncludeAcceleratorKeysIfAvailable Then
+            ' "&&" is a literal ampersand. It is parked as ChrW(7) while single "&" markers are
+            ' removed, so "&Save && Exit" becomes "Save & Exit". Resource text must not contain
+            ' ChrW(7).
+            p_Str = Replace(p_Str, "&&", ChrW(7))
+            p_Str = Replace(p_Str, "&", "")
+            p_Str = Replace(p_Str, ChrW(7), "&")
+        End If
+
+        Return p_Str
+
+    End Function
+
+    Public Function GetResourceString(ByVal p_Category As LocalizedStringCategory, ByVal p_Key As String, _
+            ByVal p_Language As Language, Optional ByVal arg0 As Object = Nothing, _
+            Optional ByVal arg1 As Object = Nothing, _
+            Optional ByVal arg2 As Object = Nothing, Optional ByVal arg3 As Object = Nothing) As String
+
+        Dim p_StringServer As OldStringServer
+
+        Dim p_CategoryPrefix As String = LocalizedStringCategoryKeyPrefix(p_Category)
+
+        ' With no prefix (category None) the key is used unchanged; otherwise it becomes
+        ' "Prefix_Key".
+        Dim p_KeyWithCategoryPrefix As String = If(p_CategoryPrefix Is Nothing, p_Key, _
+                p_CategoryPrefix & "_" & p_Key)
+
+        p_StringServer = GetCoreLibraryStringServerForLanguage(p_Language)
+
+        Dim p_PrimaryResult As String = p_StringServer.GetString(p_KeyWithCategoryPrefix, arg0, arg1, arg2, arg3)
+
+        ' In development mode only, Spanish text lacking an accelerator borrows the English one:
+        ' the first case-insensitive match of the English key character is wrapped in "&" on both
+        ' sides. With no English accelerator or no match, the Spanish text is returned unchanged.
+        If p_Language = Language.Spanish AndAlso ProductContext.s_DevelopmentMode Then
+            Dim p_Result As String = p_PrimaryResult
+            Dim p_AcceleratorKeyPosition As Integer = StringUtil.GetAcceleratorKeyPosition(p_Result, 0)
+            If p_AcceleratorKeyPosition < 0 Then
+                ' Takes the same arguments as the Spanish lookup, so both texts are formatted
+                ' alike.
+                Dim p_English As String = GetCoreLibraryStringServerForLanguage(Language.English).GetString(p_KeyWithCategoryPrefix, arg0, arg1, arg2, arg3)
+                Dim p_EnglishKey As Integer = StringUtil.GetAcceleratorKeyPosition(p_English, 0)
+                If p_EnglishKey >= 0 Then
+                    Dim p_KeyChar As Char = p_English.Chars(p_EnglishKey)
+                    Dim p_KeyIx As Integer = p_Result.IndexOf(p_KeyChar.ToString, System.StringComparison.OrdinalIgnoreCase)
+                    If p_KeyIx >= 0 Then
+                        Dim p_NewChar As Char = p_Result.Chars(p_KeyIx)
+                        Dim p_Replace As String = "&" & p_NewChar & "&"
+                        Return p_Result.Remove(p_KeyIx, 1).Insert(p_KeyIx, p_Replace)
+                    End If
+                End If
+            End If
+        End If
+
+        Return p_PrimaryResult
+
+    End Function
+
+    Friend Function LocalizedStringCategoryKeyPrefix(ByVal p_Category As LocalizedStringCategory) As String
+        ' Every category needs a case here; an unlisted value throws ArgumentOutOfRangeException.
+        Select Case p_Category
+            Case LocalizedStringCategory.None
+                Return Nothing
+            Case LocalizedStringCategory.EnumText
+                Return "EnumText"
+            Case LocalizedStringCategory.Common
+                Return "CommonString"
+            Case LocalizedStringCategory.NumberFormatting
+                Return "NumberFormatting"
+            Case LocalizedStringCategory.InvalidValueDescription
+                Return "InvalidValueDescription"
+            Case LocalizedStringCategory.DisplayTextManager
+                Return "DisplayTextManager"
+            Case LocalizedStringCategory.ProductInfo
+                Return "ProductInfo"
+            Case LocalizedStringCategory.XLUtil
+                Return "XLUtil"
+            Case LocalizedStringCategory.Reporting
+                Return "Reporting"
+            Case LocalizedStringCategory.DevExpress
+                Return "DevExpress"
+            Case LocalizedStringCategory.SoftwareUpdater
+                Return "SoftwareUpdater"
+            Case LocalizedStringCategory.Risk
+                Return "Risk"
+            Case LocalizedStringCategory.Launcher
+                Return "Launcher"
+            Case LocalizedStringCategory.Evolver
+                Return "Evolver"
+            Case Else
+                Throw New System.ArgumentOutOfRangeException("Category")
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Holds one lazily created server per supported language: index 0 for English and 1 for
+    ''' Spanish.
+    ''' </summary>
+    Private s_StringServers(1) As OldStringServer
+
+    Private Function GetCoreLibraryStringServerForLanguage(ByVal p_Language As Language) As OldStringServer
+
+        Dim p_SSIndex As Integer
+        Dim p_StringServer As OldStringServer
+
+        ' Only English and Spanish have a slot; any other language throws ArgumentException.
+        Select Case p_Language
+            Case Language.English
+                p_SSIndex = 0
+            Case Language.Spanish
+                p_SSIndex = 1
+            Case Else
+                Throw New System.ArgumentException("Language")
+        End Select
+
+        p_StringServer = s_StringServers(p_SSIndex)
+        If p_StringServer Is Nothing Then
+            p_StringServer = New OldStringServer("Galvator.DT.Core.StringResources", p_Language, _
+                                              GetType(OldStringServer).Assembly, "", "", False)
+            s_StringServers(p_SSIndex) = p_StringServer
+        End If
+        Return p_StringServer
+
+    End Function
+
+#End Region
+
+    Public Property DebugMode() As Boolean
+        Get
+            Return s_DebugMode
+        End Get
+        Set(ByVal Value As Boolean)
+            s_DebugMode = Value
+        End Set
+    End Property
+
+
+End Module

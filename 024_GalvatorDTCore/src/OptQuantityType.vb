@@ -1,0 +1,13 @@
+Imports System.Drawing.Design
+
+''' <summary>
+''' Kind of cell in an optimization; distributed formatting rejects adjustable cells.
+''' </summary>
+Public Enum OptQuantityType
+    ''' <summary>An adjustable cell</summary>
+    AdjustableCell
+    ''' <summary>A Target cell</summary>
+    TargetCell
+    ''' <summary>A constrained cell</summary>
+    ConstrainedCell
+End Enum

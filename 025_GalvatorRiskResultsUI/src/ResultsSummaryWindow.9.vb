@@ -1,0 +1,101 @@
+Imports Galvator.Risk.Main
+Imports Galvator.DT.CoreUI
+
+Partial Class ResultsSummaryWindow
+    Inherits Galvator.Risk.ResultsUI.ResultGridWindow
+    Implements Galvator.Risk.MainUI.IResultsSummaryWindow
+
+    ''' <summary>
+    ''' This window only raises requests; the graphs are drawn by whatever handles these events.
+    ''' </summary>
+    Public Event DisplayDistributionGraph As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayDistributionGraphEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayDistributionGraph
+    Public Event DisplaySensitivityGraph As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySensitivityGraphEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySensitivityGraph
+    Public Event DisplaySummaryGraph As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySummaryGraphEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySummaryGraph
+    Public Event DisplayScatterPlot As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayScatterPlotEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayScatterPlot
+
+    Private Sub ShowRelativeFrequencyGraph()
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.RelativeFrequency, DistSecondaryAxisOverlay.None, False)
+    End Sub
+
+    ''' <summary>
+    ''' Cumulative ascending is the main format here, with no overlay.
+    ''' </summary>
+    Private Sub ShowCumulativeAscendingGraph()
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.CumulativeAscending, DistSecondaryAxisOverlay.None, False)
+    End Sub
+
+    Private Sub ShowCumulativeDescendingGraph()
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.CumulativeDescending, DistSecondaryAxisOverlay.None, False)
+    End Sub
+
+    ''' <summary>
+    ''' Unlike the plain cumulative graphs, this keeps the main format Automatic and draws the
+    ''' cumulative ascending curve on the secondary axis, over the distribution.
+    ''' </summary>
+    Private Sub ShowCumulativeAscendingOverlayGraph()
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.CumulativeAscending, False)
+    End Sub
+
+    ''' <summary>
+    ''' Same as the ascending overlay, with the descending curve on the secondary axis.
+    ''' </summary>
+    Private Sub ShowCumulativeDescendingOverlayGraph()
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.CumulativeDescending, False)
+    End Sub
+
+    Private Sub ShowChangeInOutputMeanGraph()
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.ChangeInOutputMean, False)
+    End Sub
+
+    Private Sub ShowRegressionCoefficientsGraph()
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.RegressionCoefficients, False)
+    End Sub
+
+    Private Sub ShowRegressionMappedValuesGraph()
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.RegressionMappedValues, False)
+    End Sub
+
+    Private Sub ShowCorrelationCoefficientsGraph()
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.CorrelationCoefficients, False)
+    End Sub
+
+    Private Sub ShowContributionToVarianceGraph()
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.ContributionToVariance, False)
+    End Sub
+
+    Private Sub ShowSpiderGraph()
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.Spider, False)
+    End Sub
+
+    Private Sub ShowScatterPlot()
+        RaiseEvent DisplayScatterPlot()
+    End Sub
+
+    Private Sub ShowBoxPlotSummaryGraph()
+        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.BoxPlot)
+    End Sub
+
+    Private Sub ShowSummaryTrendGraph()
+        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.SummaryTrend)
+    End Sub
+
+    Private Sub ShowLetterValueSummaryGraph()
+        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.LetterValue)
+    End Sub
+
+    ''' <summary>
+    ''' Acts only on the grid for the current display mode, so one menu command serves all three
+    ''' layouts. A mode outside these three leaves the selection unchanged.
+    ''' </summary>
+    Private Sub SelectAllRows()
+        Select Case WindowConfiguration.DisplayMode
+            Case ResultsSummaryWindowDisplayMode.Inputs
+                m_InputsSelectionHelper.SelectAll()
+            Case ResultsSummaryWindowDisplayMode.Outputs
+                m_OutputsSelectionHelper.SelectAll()
+            Case ResultsSummaryWindowDisplayMode.StatFunctions
+                m_StatFuncsSelectionHelper.SelectAll()
+        End Select
+    End Sub
+
+End Class

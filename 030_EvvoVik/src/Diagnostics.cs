@@ -1,0 +1,192 @@
+using System;
+using System.IO;
+using Microsoft.Win32;
+
+namespace EvvoVik
+{
+    /// <summary>
+    /// Runs every diagnostic check in a fixed order and writes the results to one log file for
+    /// support.
+    /// </summary>
+    static class Diagnostics
+    {
+        /// <summary>
+        /// Returns "" unless creating the log or writing its first line throws, in which case the
+        /// result is a message starting "Diagnostics Failed:". A failing test never produces that
+        /// message.
+        /// </summary>
+        public static string RunDiagnostics()
+        {
+            string p_ErrorMessage = "";
+            try
+            {
+                // A new log is created on every run. All tests write through this shared field, so
+                // it has to be set before any of them start.
+                Program.g_Log = new PDLogFile();
+                Program.g_Log.WriteToLogFile("Starting Galvator Diagnostics: " + DateTime.Now.ToString(), false);
+
+                // The first exception from any test ends the rest of the run but is swallowed, so
+                // the run still counts as a success and the partial log is closed normally.
+                try
+                {
+                    //We have to use a try/catch because these tests can cause the program to crash on some Windows installations
+                    //But I want to continue on even if those fail, to get the maximum benefit of the tests
+
+                    string p_AppVersion = Utilities.GetFileVersion(System.Windows.Forms.Application.ExecutablePath);
+                    Program.g_Log.WriteToLogFile("Diagnostic Utility Version: " + p_AppVersion, false);
+                    Program.g_Log.WriteToLogFile("Log File Path = " + Program.g_Log.LogFilePath, false);
+
+                    SoftwareInfo.WriteWindowsOSInformationToLog();
+                    PerformWindowsTests();
+
+                    // The 32-bit framework is always checked; Framework64 exists only on a 64-bit
+                    // OS.
+                    NET40FrameworkTests(false);
+                    if (Environment.Is64BitOperatingSystem)
+                        NET40FrameworkTests(true);
+
+                    WindowsTests.RunWindowsTests();
+                    VB6Tests.RunVB6Tests();
+                    VCTests.RunVC2013Tests();
+
+                    PDExcelInfo pdei = new PDExcelInfo();
+                    pdei.WriteToLog(Program.g_Log);
+
+                    WriteGalvatorDirectoryLocationsToLog();
+                    ComponentTests.RunDTSSystemTests();
+                    AtRiskTests.RunAtRiskTest();
+
+                	LicenseInfo.LicenseLocations();
+                    LicenseInfo.WriteLicensesToLog();
+
+                    SoftwareInfo.OfficeOptions();
+                    OfficeTests.ExcelCOMTypeLibraryRegistrations();
+                    OfficeTests.OfficeCOMTypeLibraryRegistrations();
+                    OfficeTests.ExcelAPIVersionConsistencyTest();
+                    OfficeTests.ExcelAPITestForEmptyRegistryKeys();
+                    OfficeTests.IsExcelRunningTest();
+                    OfficeTests.TestOfRegisteredExcelTypeLibraryLocations();
+
+                    OfficeTests.RunRegistrySecurityTests();
+
+                    SoftwareInfo.OfficeSecuritySettings();
+
+                    SoftwareInfo.OfficeGroupPolicies();
+
+                    SoftwareInfo.GalvatorRegistryEntries();
+
+                    SoftwareInfo.GalvatorDirectoryContents();
+                }
+                catch
+                {
+                }
+            }
+            catch (Exception ex)
+            {
+                p_ErrorMessage = "Diagnostics Failed: " + ex.Message;
+            }
+            finally
+            {
+                Program.g_Log.CloseLogFile(p_ErrorMessage == "");
+            }
+                
+            return p_ErrorMessage;
+        }
+
+        /// <summary>
+        /// Log and dialog are each updated only when set. Refresh repaints the status at once,
+        /// because the tests run synchronously from the button handler and the label would
+        /// otherwise not change until they finish.
+        /// </summary>
+        public static void StartTestingBlock(string p_Text)
+		{
+            if (Program.g_Log != null)
+            	Program.g_Log.WriteToLogFile(p_Text, true);
+            if (Program.g_Dialog != null)
+            {
+                Program.g_Dialog.StatusText = "Running Diagnostic Test\r\n" + p_Text;
+                Program.g_Dialog.Refresh();
+            }
+		}
+
+        internal static void PerformWindowsTests()
+        {
+            Diagnostics.StartTestingBlock("Windows OS Tests");
+
+            //When breaking a path into it's directories, Galvator code has traditionally assumed
+            //that all really will be complete paths.  If this directory exists it will cause us to not even
+            //recognize it as a path.
+            Program.g_Log.WriteToLogFile("'C:\\Program' File Bug Test: " + (File.Exists(@"C:\Program") ? "Failed" : "Passed"), false);
+
+            // Read from the 32-bit view. A missing value reads as 0, so it is logged as 0 with no
+            // warning.
+            int p_Value = Utilities.ReadRegistryLong(Microsoft.Win32.RegistryHive.LocalMachine, @"System\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy", "Enabled", 0, Microsoft.Win32.RegistryView.Registry32);
+            Program.g_Log.WriteToLogFile(@"HKLM\System\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy Enabled Setting = " + p_Value.ToString(), false);
+            if (p_Value != 0)
+                Program.g_Log.WriteToLogFile("  - A non-zero value here was the source of a problem that has been addressed since DTS 5.7.1", false);
+        }
+
+        /// <summary>
+        /// Checks the directory, then mscorlib.dll, then RegAsm.exe, and logs only the first one
+        /// missing, or "Passed".
+        /// </summary>
+        internal static void NET40FrameworkTests(bool p_64Bit)
+        {
+            string p_Status = "";
+            string p_FrameworkDirectory = "";
+            string p_Filename = "";
+
+            Diagnostics.StartTestingBlock(".NET 4.0 Framework" + (p_64Bit ? " x64" : " x86"));
+
+            try
+            {
+                p_FrameworkDirectory = Utilities.WindowsDirectory + "\\Microsoft.NET\\Framework" + (p_64Bit ? "64" : "") + "\\v4.0.30319";
+                Program.g_Log.WriteToLogFile("Framework Directory = " + p_FrameworkDirectory, false);
+                if (!Directory.Exists(p_FrameworkDirectory))
+                {
+                    p_Status = "Directory does not exist.";
+                }
+                else
+                {
+                    p_Filename = "mscorlib.dll";
+                    if (!File.Exists(p_FrameworkDirectory + "\\" + p_Filename))
+                    {
+                        p_Status = "File " + p_Filename + " not found.";
+                    }
+                    else
+                    {
+                        p_Filename = "RegAsm.exe";
+                        if (!File.Exists(p_FrameworkDirectory + "\\" + p_Filename))
+                            p_Status = "File " + p_Filename + " not found.";
+                        else
+                            p_Status = "Passed";
+                    }
+                }
+            }
+            catch (Exception ex)
+            {
+                // Appended to any status already set, so an exception before the first check logs
+                // only " (Exception: ...)".
+                p_Status = p_Status + " (Exception: " + ex.ToString() + ")";
+            }
+
+            Program.g_Log.WriteToLogFile("Status: " + p_Status, false);
+        }
+
+        public static void WriteGalvatorDirectoryLocationsToLog()
+        {
+            Diagnostics.StartTestingBlock("Galvator Directory Locations");
+
+            // "Program not found" is logged only when both are empty; if one is set, both lines
+            // are written.
+            if (Utilities.GalvatorMainDirectory == "" && Utilities.GalvatorSystemDirectory == "")
+            {
+                Program.g_Log.WriteToLogFile("Program not found", false);
+                return;
+            }
+
+            Program.g_Log.WriteToLogFile("Galvator Main Directory = " + Utilities.GalvatorMainDirectory, false);
+            Program.g_Log.WriteToLogFile("Galvator System Directory = " + Utilities.GalvatorSystemDirectory, false);
+        }    
+    }
+}

@@ -1,0 +1,4 @@
+Friend Enum AnimationDirection
+    OnScreen
+    OffScreen
+End Enum

@@ -1,0 +1,6 @@
+Public Enum InstallStatus
+    None
+    WaitingForExcel
+    Complete
+    Failed
+End Enum
