@@ -9,7 +9,7 @@ namespace Galvator.DT.Simulation {
         public void WriteFileIntoStorage(object Workbook, string FullyQualifiedFileName, string DataName, bool DeleteAfterCopying) {
             // Copy data into DataName
             DTOOLS_Funcs.ExcelInternalDataStorageNet((object)Workbook, FullyQualifiedFileName, DataName,
-                                                     ExcelInternalStorageOperation.Write);
+                                                     (short)ExcelInternalStorageOperation.Write);
 
             if (DeleteAfterCopying) {
                 // Now delete source file
@@ -24,7 +24,7 @@ namespace Galvator.DT.Simulation {
         public void CreateFileFromStorage(object Workbook, string FullyQualifiedFileName, string DataName, bool DeleteAfterReading) {
             // Copy data into FullyQualifiedFileName
             DTOOLS_Funcs.ExcelInternalDataStorageNet((object)Workbook, FullyQualifiedFileName, DataName,
-                                                     ExcelInternalStorageOperation.Read);
+                                                     (short)ExcelInternalStorageOperation.Read);
 
             if (DeleteAfterReading) {
                 DeleteStorage(Workbook, DataName);
@@ -36,7 +36,7 @@ namespace Galvator.DT.Simulation {
         /// </summary>
         public void DeleteStorage(object Workbook, string DataName) {
             DTOOLS_Funcs.ExcelInternalDataStorageNet((object)Workbook, null, DataName,
-                                                     ExcelInternalStorageOperation.Delete);
+                                                     (short)ExcelInternalStorageOperation.Delete);
         }
 
         /// <summary>

@@ -95,7 +95,7 @@ namespace Galvator.DT.Simulation {
                                                      this.Index,
                                                      0,
                                                      this.NumIters,
-                                                     (short)TriBool.Unknown, // TriBool.Unknown means that the corresponding sim channel data is evaluated to decide
+                                                     (short)TriBool.unspecified, // TriBool.Unknown means that the corresponding sim channel data is evaluated to decide
                                                      0, // what = XtoP
                                                      (short)0,
                                                      x);
@@ -112,7 +112,7 @@ namespace Galvator.DT.Simulation {
                                                      this.Index,
                                                      0,
                                                      this.NumIters,
-                                                     (short)TriBool.Unknown, // TriBool.Unknown means that the corresponding sim channel data is evaluated to decide
+                                                     (short)TriBool.unspecified, // TriBool.Unknown means that the corresponding sim channel data is evaluated to decide
                                                      1, // what = PtoX
                                                      (short)percentileMethod,
                                                      p);

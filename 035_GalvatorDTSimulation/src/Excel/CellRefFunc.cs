@@ -35,7 +35,7 @@ namespace Galvator.DT.Simulation.Excel
         public int InputOrOutputIndexInCell { get { return cellRefFuncIndexInCell;} }
         public FormulaLocation LocationInFormula { get { return locationInFormula; } }
         public bool UseDefaultName { get { return false; } }
-        public TriBool DiscreteFlag { get { return TriBool.DontCare; } }
+        public TriBool DiscreteFlag { get { return TriBool.unspecified; } }
         /// <summary>
         /// Builds a fresh parse on every read, limited to this function's own span of the cell
         /// formula rather than the whole formula.
@@ -73,7 +73,7 @@ namespace Galvator.DT.Simulation.Excel
             locationInFormula = new FormulaLocation(location_1_start, location_1_len);
             // Reads Cell, which needs the workbook, sheet and cell indices already assigned above,
             // so this must stay after them.
-            DateFlag_ = this.Cell.IsFormattedAsDate ? TriBool.True : TriBool.False;
+            DateFlag_ = this.Cell.IsFormattedAsDate ? TriBool.yes : TriBool.no;
             // A function may come back with no names, in which case the inherited name is left
             // unset.
             if (names.Length > 0)
@@ -102,7 +102,7 @@ namespace Galvator.DT.Simulation.Excel
             this.tokenType = (ParsedExcelFormula.Token.TokenTypes)tokenType;
             locationInFormula = new FormulaLocation(location_1_start, location_1_len);
             // Runs after the native call because Cell depends on the position indices it fills in.
-            DateFlag_ = this.Cell.IsFormattedAsDate ? TriBool.True : TriBool.False;
+            DateFlag_ = this.Cell.IsFormattedAsDate ? TriBool.yes : TriBool.no;
             if (names.Length > 0)
                 Name_ = names[0];
             targetTypes = new SampleDataType[target_types.Length];

@@ -74,7 +74,7 @@ namespace Galvator.DT.Simulation.Excel
         /// <summary>
         /// Construction
         /// </summary>
-        public StatisticFuncSimResults(SingleSimResults singleSimResults, int _statisticFuncIndex) : base(singleSimResults, singleSimResults.OwnerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParsedExcelFormula.Token.TokenTypes.FunctionCell, _statisticFuncIndex))
+        public StatisticFuncSimResults(SingleSimResults singleSimResults, int _statisticFuncIndex) : base(singleSimResults, singleSimResults.OwnerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, _statisticFuncIndex))
         {
             statisticFuncIndex = _statisticFuncIndex;
         }
@@ -116,7 +116,7 @@ namespace Galvator.DT.Simulation.Excel
         /// <summary>
         /// Construction
         /// </summary>
-        public SixSigmaFuncSimResults(SingleSimResults singleSimResults, int _sixSigmaFuncIndex) : base(singleSimResults, singleSimResults.OwnerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParsedExcelFormula.Token.TokenTypes.SixSigmaFuncs, _sixSigmaFuncIndex))
+        public SixSigmaFuncSimResults(SingleSimResults singleSimResults, int _sixSigmaFuncIndex) : base(singleSimResults, singleSimResults.OwnerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, _sixSigmaFuncIndex))
         {
             sixSigmaFuncIndex = _sixSigmaFuncIndex;
         }

@@ -23,7 +23,7 @@ namespace Galvator.DT.Simulation.Excel
             Cell = OwnerModelData.Workbooks[workbook_index].Worksheets[worksheet_index].Cells[cell_index];
             // A target takes its cell's default name, since the native call supplies none for it.
             Name_ = Cell.DefaultName;
-            DateFlag_ = Cell.IsFormattedAsDate ? TriBool.True : TriBool.False;
+            DateFlag_ = Cell.IsFormattedAsDate ? TriBool.yes : TriBool.no;
         }
 
         public string CellAddress { get { return Cell.FullyQualifiedAddress; } }

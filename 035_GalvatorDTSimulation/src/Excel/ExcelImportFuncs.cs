@@ -21,7 +21,7 @@ namespace Galvator.DT.Simulation.Excel
         /// must accept what SpecificToGeneralIndex on a cell returns.
         /// </summary>
         internal StatisticFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StatFunc, statFuncIndexInCell))
+            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, statFuncIndexInCell))
         {
         }
 
@@ -30,7 +30,7 @@ namespace Galvator.DT.Simulation.Excel
         /// with the StatFunc token type first. Passing a general index here would convert it twice.
         /// </summary>
         internal StatisticFunc(ExcelModelData ownerModelData, int statFuncIndexInModel) :
-            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StatFunc, statFuncIndexInModel))
+            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, statFuncIndexInModel))
         {
         }
 
@@ -48,7 +48,7 @@ namespace Galvator.DT.Simulation.Excel
                 // Reverses the conversion done in the constructor, so Index counts only statistic
                 // functions in the model. This hides base.Index, so code that reaches this object
                 // through a CellRefFunc reference gets the general index instead.
-                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StatFunc, base.Index);
+                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, base.Index);
             }
         }
 
@@ -61,7 +61,7 @@ namespace Galvator.DT.Simulation.Excel
             {
                 // Hides the base member in the same way. The value counts only statistic functions
                 // in the cell, not every cell-reference function in its formula.
-                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StatFunc, base.InputOrOutputIndexInCell);
+                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, base.InputOrOutputIndexInCell);
             }
         }
 
@@ -97,12 +97,12 @@ namespace Galvator.DT.Simulation.Excel
             // Index here resolves to the statistic-only property declared in StatisticFunc. The
             // base constructor has already run, so the conversion it depends on is available.
             sims = new ResultsIndexer<StatisticFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new StatisticFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new StatisticFuncSimResults((SingleSimResults)singleSimResults, index));
 
             // The same StatisticFuncSimResults objects are built here, but this indexer is typed
             // to the base results class for callers that use the interface.
             cellRefFuncSims = new ResultsIndexer<CellRefFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new StatisticFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new StatisticFuncSimResults((SingleSimResults)singleSimResults, index));
         }
 
         public StatisticFuncWithRunResults(RunResults ownerRunResults, int statFuncIndex) :
@@ -113,10 +113,10 @@ namespace Galvator.DT.Simulation.Excel
             // The same setup as the per-cell constructor. Any change to how sims are built must be
             // made in both constructors.
             sims = new ResultsIndexer<StatisticFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new StatisticFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new StatisticFuncSimResults((SingleSimResults)singleSimResults, index));
 
             cellRefFuncSims = new ResultsIndexer<CellRefFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new StatisticFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new StatisticFuncSimResults((SingleSimResults)singleSimResults, index));
         }
 
         #endregion
@@ -181,12 +181,12 @@ namespace Galvator.DT.Simulation.Excel
         /// six-sigma functions in the cell.
         /// </summary>
         internal SixSigmaFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.SixSigmaFunc, statFuncIndexInCell))
+            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, statFuncIndexInCell))
         {
         }
 
         internal SixSigmaFunc(ExcelModelData ownerModelData, int sixSigmaFuncIndexInModel) :
-            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.SixSigmaFunc, sixSigmaFuncIndexInModel))
+            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, sixSigmaFuncIndexInModel))
         {
         }
 
@@ -203,7 +203,7 @@ namespace Galvator.DT.Simulation.Excel
             get
             {
                 // Counts only six-sigma functions in the model. This hides base.Index.
-                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.SixSigmaFunc, base.Index);
+                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, base.Index);
             }
         }
 
@@ -214,7 +214,7 @@ namespace Galvator.DT.Simulation.Excel
         {
             get
             {
-                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.SixSigmaFunc, base.InputOrOutputIndexInCell);
+                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, base.InputOrOutputIndexInCell);
             }
         }
 
@@ -243,12 +243,12 @@ namespace Galvator.DT.Simulation.Excel
             OwnerRunResults = ownerRunResults;
 
             sims = new ResultsIndexer<SixSigmaFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new SixSigmaFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new SixSigmaFuncSimResults((SingleSimResults)singleSimResults, index));
 
             // This indexer exposes SixSigmaFuncSimResults through the base result type for
             // interface callers.
             cellRefFuncSims = new ResultsIndexer<CellRefFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new SixSigmaFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new SixSigmaFuncSimResults((SingleSimResults)singleSimResults, index));
         }
 
         public SixSigmaFuncWithRunResults(RunResults ownerRunResults, int sixSigmaFuncIndex) :
@@ -259,10 +259,10 @@ namespace Galvator.DT.Simulation.Excel
             // The same setup as the per-cell constructor. The two constructors must be kept in
             // step.
             sims = new ResultsIndexer<SixSigmaFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new SixSigmaFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new SixSigmaFuncSimResults((SingleSimResults)singleSimResults, index));
 
             cellRefFuncSims = new ResultsIndexer<CellRefFuncSimResults>(OwnerRunResults.Sims, Index,
-                (singleSimResults, index) => new SixSigmaFuncSimResults(singleSimResults, index));
+                (singleSimResults, index) => new SixSigmaFuncSimResults((SingleSimResults)singleSimResults, index));
         }
 
         #endregion
@@ -316,12 +316,12 @@ namespace Galvator.DT.Simulation.Excel
         #region Constructors
 
         internal RiskResultsGraphFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.CellRefFunc_RRGF, statFuncIndexInCell))
+            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction, statFuncIndexInCell))
         {
         }
 
         internal RiskResultsGraphFunc(ExcelModelData ownerModelData, int rrgFuncIndexInModel) :
-            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.CellRefFunc_RRGF, rrgFuncIndexInModel))
+            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction, rrgFuncIndexInModel))
         {
         }
 
@@ -338,7 +338,7 @@ namespace Galvator.DT.Simulation.Excel
             get
             {
                 // Counts only results-graph functions in the model.
-                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.CellRefFunc_RRGF, base.Index);
+                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction, base.Index);
             }
         }
 
@@ -349,7 +349,7 @@ namespace Galvator.DT.Simulation.Excel
         {
             get
             {
-                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.CellRefFunc_RRGF, base.InputOrOutputIndexInCell);
+                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction, base.InputOrOutputIndexInCell);
             }
         }
 
@@ -369,12 +369,12 @@ namespace Galvator.DT.Simulation.Excel
         #region Constructors
 
         internal TheoStatisticFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.TheoStatFunc, statFuncIndexInCell))
+            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, statFuncIndexInCell))
         {
         }
 
         internal TheoStatisticFunc(ExcelModelData ownerModelData, int theoStatFuncIndexInModel) :
-            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.TheoStatFunc, theoStatFuncIndexInModel))
+            base(ownerModelData, ownerModelData.cellRefFuncIndexConverter.SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, theoStatFuncIndexInModel))
         {
         }
 
@@ -390,7 +390,7 @@ namespace Galvator.DT.Simulation.Excel
             get
             {
                 // Counts only theoretical-statistic functions in the model.
-                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.TheoStatFunc, base.Index);
+                return OwnerModelData.cellRefFuncIndexConverter.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, base.Index);
             }
         }
 
@@ -401,7 +401,7 @@ namespace Galvator.DT.Simulation.Excel
         {
             get
             {
-                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.TheoStatFunc, base.InputOrOutputIndexInCell);
+                return Cell.GeneralToSpecificIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, base.InputOrOutputIndexInCell);
             }
         }
 

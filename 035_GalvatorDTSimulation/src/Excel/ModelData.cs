@@ -59,25 +59,25 @@ namespace Galvator.DT.Simulation.Excel
             // Statistic, theoretical statistic, results graph and six sigma functions are subsets
             // of the cell-referenced functions. Each subset is sized by counting its token type in
             // the map.
-            int numStatisticFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.StatisticFunc);
+            int numStatisticFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction);
             StatisticFuncs = new IndexedNamedChannelDataIndexer<StatisticFunc>(this, numStatisticFuncs,
                                                                                index => new StatisticFunc(this, index),
                                                                                (workbookIndex, worksheetIndex, cellIndex, statisticFuncIndexInCell) => new StatisticFunc(this, workbookIndex, worksheetIndex, cellIndex, statisticFuncIndexInCell),
                                                                                index => new StatisticFunc(this, index).Name
                                                                               );
-            int numTheoStatisticFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.TheoStatisticFunc);
+            int numTheoStatisticFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction);
             TheoStatisticFuncs = new IndexedNamedChannelDataIndexer<TheoStatisticFunc>(this, numTheoStatisticFuncs,
                                                                                        index => new TheoStatisticFunc(this, index),
                                                                                        (workbookIndex, worksheetIndex, cellIndex, theoStatisticFuncIndexInCell) => new TheoStatisticFunc(this, workbookIndex, worksheetIndex, cellIndex, theoStatisticFuncIndexInCell),
                                                                                        index => new TheoStatisticFunc(this, index).Name
             );
-            int numRiskResultsGraphFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunc);
+            int numRiskResultsGraphFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction);
             RiskResultsGraphFuncs = new IndexedNamedChannelDataIndexer<RiskResultsGraphFunc>(this, numRiskResultsGraphFuncs,
                                                                                              index => new RiskResultsGraphFunc(this, index),
                                                                                              (workbookIndex, worksheetIndex, cellIndex, riskResultsGraphFuncIndexInCell) => new RiskResultsGraphFunc(this, workbookIndex, worksheetIndex, cellIndex, riskResultsGraphFuncIndexInCell),
                                                                                              index => new RiskResultsGraphFunc(this, index).Name
             );
-            int numSixSigmaFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.SixSigmaFunc);
+            int numSixSigmaFuncs = cellRefFuncIndexConverter.Count(ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction);
             SixSigmaFuncs = new IndexedNamedChannelDataIndexer<SixSigmaFunc>(this, numSixSigmaFuncs,
                                                                              index => new SixSigmaFunc(this, index),
                                                                              (workbookIndex, worksheetIndex, cellIndex, sixSigmaFuncIndexInCell) => new SixSigmaFunc(this, workbookIndex, worksheetIndex, cellIndex, sixSigmaFuncIndexInCell),

@@ -40,11 +40,11 @@ namespace Galvator.DT.Simulation.Excel
 				{
 					// Only the first simulation (index 0) of the saved results is read.
 					int simNumber = 0;
-					SimulationDataSnapshot dataFrame = new SimulationDataSnapshot(ExcelSimLibContext, SampleDataType.CellRefFuncTarget, inputOrOutputIndex, simNumber);
+					SimulationDataSnapshot dataFrame = new SimulationDataSnapshot(ExcelSimLibContext, SampleDataType.CellRefFuncTarget, inputOrOutputIndex, simNumber, 0, RSKLIB_Funcs.GetNumItersWithDataForSimNetH(ExcelSimLibContext, simNumber));
 					double[] data = dataFrame.RawData();
 					// The discrete flag is mapped to TriBool True or False only, never to the
 					// third state.
-					dataSnapshot = new DataSnapshot(ExcelSimLibContext, data, dataFrame.ValuesAreDiscrete ? TriBool.True : TriBool.False, dataFrame.ValuesAreDates);
+					dataSnapshot = new DataSnapshot(ExcelSimLibContext, data, dataFrame.ValuesAreDiscrete ? TriBool.yes : TriBool.no, dataFrame.ValuesAreDates);
 				}
 				else
 					throw new InvalidCellReferenceFunctionTarget(SourceCell);
