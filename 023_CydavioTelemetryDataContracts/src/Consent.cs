@@ -33,5 +33,31 @@ namespace Cydavio.Telemetry.DataContracts
         ///     Not included yet, client IP address will be sent to the telemetry service. This also enables geo ip service.
         /// </summary>
         Location = 1 << 2, //4
+
+        /// <summary>
+        ///     The user has not answered yet (the sign bit, so stored values below zero read as this);
+        ///     nothing can be sent until they do.
+        /// </summary>
+        NotYetAsked = int.MinValue,
+
+        /// <summary>
+        ///     Product data (<see cref="ProductData" />); any other consent includes it.
+        /// </summary>
+        Product = 1 << 3, //8
+
+        /// <summary>
+        ///     Environment data beyond the basic values.
+        /// </summary>
+        OptionalEnvironment = 1 << 4, //16
+
+        /// <summary>
+        ///     Error reports (exceptions and crashes).
+        /// </summary>
+        OptionalExceptions = 1 << 5, //32
+
+        /// <summary>
+        ///     Feature usage events.
+        /// </summary>
+        Usage = 1 << 6, //64
     }
 }

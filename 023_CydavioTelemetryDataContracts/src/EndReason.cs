@@ -10,5 +10,8 @@ namespace Cydavio.Telemetry.DataContracts
         UnhandledException,
         Crash,
         Error,
+        Unspecified,
+        SessionTerminated,
+        Normal,
     }
 }

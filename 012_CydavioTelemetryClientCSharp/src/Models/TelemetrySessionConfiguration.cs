@@ -8,13 +8,14 @@ namespace Cydavio.Telemetry.Client.CSharp.Models
     private Consent _consent;
 
     /// <summary>
-    /// Any non-empty consent always includes Product; None stays None.
+    /// Any non-empty consent always includes Product; None stays None, and NotYetAsked becomes None.
     /// </summary>
     public Consent Consent
     {
       get => _consent;
       set
       {
+        if (value.HasFlag(Consent.NotYetAsked)) value = Consent.None; // unanswered is no consent
         if (value.Any() && !value.HasFlag(Consent.Product)) value = value | Consent.Product;
         _consent = value;
       }
