@@ -87,7 +87,7 @@ namespace EvvoVik
             }
             finally
             {
-                Program.g_Log.CloseLogFile(p_ErrorMessage == "");
+                Program.g_Log?.CloseLogFile(p_ErrorMessage == "");
             }
                 
             return p_ErrorMessage;

@@ -232,7 +232,7 @@ namespace EvvoVik
 
 			if (p_VersionString != "")
 			{
-				Utilities.ParseVersionString(p_VersionString, out lMajorVersion, out lMinorVersion, out lBuild, out lMinorBuild);
+				Utilities.ParseVersionString(p_VersionString, ref lMajorVersion, ref lMinorVersion, ref lBuild, ref lMinorBuild);
 				// The registry key uses only major.minor, so "16.0.1234.1000" gives "16.0".
 				lVersionPath = lMajorVersion.ToString() + "." + lMinorVersion.ToString();
 				lResult = Utilities.ReadRegistryString(RegistryHive.CurrentUser, @"Software\Microsoft\Office\" + lVersionPath + @"\Excel\Options", "AltStartup", "", RegistryView.Registry32);

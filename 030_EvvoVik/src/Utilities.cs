@@ -172,7 +172,7 @@ namespace EvvoVik
         // Microsoft is deprecating use of the Registry class and using this type of class for this purpose, so this code may work
         // differently (fail when Microsoft doesn't defensively fail and doesn't throw an exception) in future versions.
         // We should be diligent that coding standards are maintained if we discover this interface suffers defects.
-        public static bool PermissionCheck(RegistryHive hive, string regPath, RegistryView view)
+        public static bool PermissionCheck(RegistryHive hive, string regPath, RegistryView view = RegistryView.Registry32)
         {
             bool pass = false;
             try
@@ -198,7 +198,7 @@ namespace EvvoVik
             return pass;
         }
 
-        public static RegistryKey GetRegKey(RegistryHive hive, string regPath, RegistryView view)
+        public static RegistryKey GetRegKey(RegistryHive hive, string regPath, RegistryView view = RegistryView.Registry32)
         {
             RegistryKey rk;
 

@@ -50,7 +50,7 @@ namespace EvvoVik
 
             // RegKeyValue stays empty when the value is absent, so the log shows "()" in that
             // case.
-            Program.g_Log.WriteToLogFile("Skype Test: " + (TestResult ? "Passed" : "Failed") + " (" + RegKeyValue + ")", forceLog: false);
+            Program.g_Log.WriteToLogFile("Skype Test: " + (TestResult ? "Passed" : "Failed") + " (" + RegKeyValue + ")", p_NewHeading: false);
         }
 
         private static void MSVBVM60Testx86()
@@ -73,7 +73,7 @@ namespace EvvoVik
             {
             }
 
-            Program.g_Log.WriteToLogFile("MSVBVM60Testx86: " + (TestResult ? "Passed" : "Failed") + " (" + (RegKeyTarget == "" ? "Registry value not found." : RegKeyTarget) + ")", forceLog: false);
+            Program.g_Log.WriteToLogFile("MSVBVM60Testx86: " + (TestResult ? "Passed" : "Failed") + " (" + (RegKeyTarget == "" ? "Registry value not found." : RegKeyTarget) + ")", p_NewHeading: false);
         }
 
         private static void MSVBVM60Testx64()
@@ -93,11 +93,11 @@ namespace EvvoVik
                     // view read by the x86 check.
                     RegKeyTarget = Utilities.ReadRegistryString(RegistryHive.ClassesRoot, RegKeyPath, "", "", RegistryView.Registry64);
                     TestResult = (File.Exists(RegKeyTarget));
-                    Program.g_Log.WriteToLogFile("MSVBVM60Testx64: " + (TestResult ? "Passed" : "Failed") + " (" + (RegKeyTarget == "" ? "Registry value not found." : RegKeyTarget) + ")", forceLog: false);
+                    Program.g_Log.WriteToLogFile("MSVBVM60Testx64: " + (TestResult ? "Passed" : "Failed") + " (" + (RegKeyTarget == "" ? "Registry value not found." : RegKeyTarget) + ")", p_NewHeading: false);
                 }
                 else
                 {
-                    Program.g_Log.WriteToLogFile("MSVBVM60Testx64: Not running the test, because this is a 32-bit machine.", forceLog: false);
+                    Program.g_Log.WriteToLogFile("MSVBVM60Testx64: Not running the test, because this is a 32-bit machine.", p_NewHeading: false);
                 }
             }
             catch

@@ -61,7 +61,7 @@ namespace EvvoVik
             }
 
             // If reading the registry throws, TestResult stays false, so the log reads Failed.
-            Program.g_Log.WriteToLogFile("Existence Test: " + (TestResult ? "Passed" : "Failed"), forceLog: false);
+            Program.g_Log.WriteToLogFile("Existence Test: " + (TestResult ? "Passed" : "Failed"), p_NewHeading: false);
         }
     }
 }

@@ -52,12 +52,12 @@ namespace EvvoVik
 
             // The raw policy number is logged so that a failure can be traced to the exact value
             // returned.
-            Program.g_Log.WriteToLogFile("Test of Data Execution Prevention (System Setting): " + (TestResult ? "Passed" : "Failed") + " (" + systemDepPolicy + ")", forceLog: false);
+            Program.g_Log.WriteToLogFile("Test of Data Execution Prevention (System Setting): " + (TestResult ? "Passed" : "Failed") + " (" + systemDepPolicy + ")", p_NewHeading: false);
         }
 
         private static void DataExecutionPreventionTest_ProcessSetting()
         {
-            Program.g_Log.WriteToLogFile("Test of Data Execution Prevention (Process Settings): This test is no longer needed.", forceLog: false);
+            Program.g_Log.WriteToLogFile("Test of Data Execution Prevention (Process Settings): This test is no longer needed.", p_NewHeading: false);
         }
 
         // Tests whether WMS is responding, but more importantly, is the WMI Provider Host service running for our DLLs.
@@ -93,7 +93,7 @@ namespace EvvoVik
             {
             }
 
-            Program.g_Log.WriteToLogFile("Test of Windows Management Instrumentation Service: " + (TestResult ? "Passed" : "Failed"), forceLog: false);
+            Program.g_Log.WriteToLogFile("Test of Windows Management Instrumentation Service: " + (TestResult ? "Passed" : "Failed"), p_NewHeading: false);
         }
     }
 }
