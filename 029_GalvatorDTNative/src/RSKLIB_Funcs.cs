@@ -23,6 +23,22 @@ namespace Galvator.DT.Native
         }
 
         [SuppressUnmanagedCodeSecurity]
+        internal delegate int _RsklibInitLibrary2Net();
+        internal static _RsklibInitLibrary2Net RsklibInitLibrary2Net;
+
+        [SuppressUnmanagedCodeSecurity]
+        internal delegate int _RsklibFreeLibrary2Net();
+        internal static _RsklibFreeLibrary2Net RsklibFreeLibrary2Net;
+
+        [SuppressUnmanagedCodeSecurity]
+        internal delegate int _RSK8_GetOptQuestUsageCountNet();
+        internal static _RSK8_GetOptQuestUsageCountNet RSK8_GetOptQuestUsageCountNet;
+
+        [SuppressUnmanagedCodeSecurity]
+        internal delegate void _WriteLogLineNet(bool onlyIfDetailed, string line);
+        internal static _WriteLogLineNet WriteLogLineNet;
+
+        [SuppressUnmanagedCodeSecurity]
         internal delegate IntPtr _InitVarsNetH(int hVars);
         internal static _InitVarsNetH InitVarsNetH;
 

@@ -32,7 +32,7 @@ namespace Galvator.DT.Simulation {
         }
 
         public void WriteLogLine(bool onlyIfDetailed, string line) {
-            RSKLIB_Funcs.WriteLogLineNet(onlyIfDetailed, line);
+            Library.WriteLogLine(onlyIfDetailed, line);
         }
     }
 }
