@@ -19,11 +19,13 @@ namespace Galvator.DecisionTools.NeuralNets
 		
 		public BestNetSearchOutput Search(BestNetSearchInput theInput)
 		{
+			NeuralGate.CheckPermission();
 			return Search_Internal(theInput, null);
 		}
 		
 		public BestNetSearchOutput Search(BestNetSearchInput theInput, string customUserSessionID)
 		{
+			NeuralGate.CheckPermission();
 			return Search_Internal(theInput, customUserSessionID);
 		}
 		
@@ -38,11 +40,9 @@ namespace Galvator.DecisionTools.NeuralNets
 		[MethodImpl(MethodImplOptions.Synchronized)]
 		internal BestNetSearchOutput Search_Internal(BestNetSearchInput theInput, string customUserSessionID)
 		{
-			// The permission check comes before the input is checked, so an unpermitted caller
+			// The permission check (in Search) comes before the input is checked, so an unpermitted caller
 			// never starts the trial training that Check performs.
-			NeuralGate.CheckPermission();
-
-            CheckingOutput checkOut = theInput.Check();
+            CheckingOutput checkOut = theInput.CheckInternal();
 			if (!checkOut.Checks)
 			{
 				throw new Exception("The following problem encountered in Best Net Search input: "+checkOut.ErrorReport);
@@ -130,7 +130,7 @@ namespace Galvator.DecisionTools.NeuralNets
 			// training or the search.
 			theNet.TrainingProgressEvent += new TrainingProgressEventHandler(OnNetRaisedEventCheck);
 
-			trainOut = theNet.Train(theInput.TrainingInput);
+			trainOut = theNet.TrainInternal(theInput.TrainingInput);
 			
 			// A net stopped early, including by StopSearch, is never compared, so an unfinished
 			// net can never become the best.
@@ -151,7 +151,7 @@ namespace Galvator.DecisionTools.NeuralNets
 			}
 			testInput.IndependentVariables = theInput.TrainingInput.IndependentVariables;
 			testInput.DependentVariable = theInput.TrainingInput.DependentVariable;
-			testOut = theNet.Test(testInput, customUserSessionID);
+			testOut = theNet.TestInternal(testInput, customUserSessionID);
 			
 			if (theOutput.BestNet == null)
 			{

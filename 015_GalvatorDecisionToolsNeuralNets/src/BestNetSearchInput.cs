@@ -73,8 +73,15 @@ namespace Galvator.DecisionTools.NeuralNets
 		/// Check tests the rules in order and reports only the first one that fails. The _checks
 		/// flag stays false unless every test passes.
 		/// </summary>
-		[MethodImpl(MethodImplOptions.Synchronized)]
 		public CheckingOutput Check()
+		{
+			NeuralGate.CheckPermission();
+			return CheckInternal();
+		}
+
+		// The check behind the permission check of Check and BestNetFinder.Search.
+		[MethodImpl(MethodImplOptions.Synchronized)]
+		internal CheckingOutput CheckInternal()
 		{
 			CheckingOutput output = new CheckingOutput();
 			if (_trainingInput == null)
@@ -126,7 +133,7 @@ namespace Galvator.DecisionTools.NeuralNets
 						dummyTrainInput.StoppingConditions.StopAfterTrials = true;
 						dummyTrainInput.StoppingConditions.StopAfterTrialsNumber = 2.0;
 						net.Information.MlfnNumberOfNodesLayer1 = 2;
-						net.Train(dummyTrainInput);
+						net.TrainInternal(dummyTrainInput);
 						
 						TestingInput testInput;
 						if (_trainingInput.DependentCategoryVariable == null)

@@ -1,5 +1,5 @@
 using System;
-using Galvator.DecisionTools.Utilities.Logging;
+using Galvator.DecisionTools.NeuralNets; // the logger (NeuralLogger) lives in this library
 
 namespace Galvator.DecisionTools.NeuralNets 
 {

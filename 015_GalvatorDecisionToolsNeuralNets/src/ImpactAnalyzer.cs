@@ -35,6 +35,7 @@ namespace Galvator.DecisionTools.NeuralNets
 		/// This is a soft exception, the text of which implies how to fix the illegal input.</exception>
 		public ImpactAnalysisOutput Analyze (ImpactAnalysisInput input)
 		{
+			NeuralGate.CheckPermission ();
 			return Analyze_Internal (input, null);
 		}
 
@@ -42,6 +43,7 @@ namespace Galvator.DecisionTools.NeuralNets
 		/// <param name="customUserSessionID">String to use for inter-process communications (for developer purposes).</param>
 		public ImpactAnalysisOutput Analyze (ImpactAnalysisInput input, string customUserSessionID)
 		{
+			NeuralGate.CheckPermission ();
 			return Analyze_Internal (input, customUserSessionID);
 		}
 
@@ -49,9 +51,8 @@ namespace Galvator.DecisionTools.NeuralNets
 		[MethodImpl(MethodImplOptions.Synchronized)]
 		internal ImpactAnalysisOutput Analyze_Internal (ImpactAnalysisInput input, string customUserSessionID)
 		{
-			// The permission check runs before any input is touched, so an unauthorized caller
+			// The permission check (in Analyze) runs before any input is touched, so an unauthorized caller
 			// gets no prediction work done.
-			NeuralGate.CheckPermission ();
 			ImpactAnalysisOutput impactAnalysisOutput = null;
 
 			// Input is validated against the net before any prediction; on failure the check's
@@ -64,7 +65,7 @@ namespace Galvator.DecisionTools.NeuralNets
 			// See which cases are usable and get all predictions for
 			// the base numbers (any variable passed through the net)
 			Galvator.DecisionTools.NeuralNets.PredictionOutput basePredictionOutput =
-				input.Net.Predict (input.DataForAnalysis, customUserSessionID);
+				input.Net.PredictInternal (input.DataForAnalysis, customUserSessionID);
 			// Cases the net cannot predict are not counted here, so this limit applies to usable
 			// cases, not to all supplied rows.
 			if (basePredictionOutput.CasesProcessed < 2)
@@ -313,7 +314,7 @@ namespace Galvator.DecisionTools.NeuralNets
 				nvToChange.Data = sameDoubleArray;
 
 				// Perform the prediction
-				NumericVariable dependent = (NumericVariable)net.Predict (smallerDataSet, customUserSessionID).DependentVariable;
+				NumericVariable dependent = (NumericVariable)net.PredictInternal (smallerDataSet, customUserSessionID).DependentVariable;
 				dependentVarValues = null;
 				dependentVarValues = (double[])(dependent.Data);
 				for (int j = 0; j < smallerDataSetSize; j++)
@@ -384,7 +385,7 @@ namespace Galvator.DecisionTools.NeuralNets
 				cvToChange.Data = sameStringArray;
 
 				// Perform the prediction with a temporary set of data
-				NumericVariable dependent = (NumericVariable)net.Predict (smallerDataSet, customUserSessionID).DependentVariable;
+				NumericVariable dependent = (NumericVariable)net.PredictInternal (smallerDataSet, customUserSessionID).DependentVariable;
 				dependentVarValues = null;
 				dependentVarValues = (double[])(dependent.Data);
 				for (int i = 0; i < smallerDataSetSize; i++)
@@ -587,7 +588,7 @@ namespace Galvator.DecisionTools.NeuralNets
 			PredictionInput input, NeuralNet net, string customUserSessionID)
 		{
 			// An extra full prediction is made only to learn which cases yield a missing output.
-			PredictionOutput output = net.Predict (input, customUserSessionID);
+			PredictionOutput output = net.PredictInternal (input, customUserSessionID);
 			CategoryVariable dependentCategory = null;
 			NumericVariable dependentNumeric = null;
 			int count = output.CasesAll;

@@ -1,4 +1,4 @@
-namespace Galvator.DecisionTools.NeuralNets
+namespace Galvator.DecisionTools.NeuralNets.Types
 {
 	using System;
 	using System.Diagnostics;

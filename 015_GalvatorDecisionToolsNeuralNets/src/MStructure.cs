@@ -138,7 +138,7 @@ internal class MStructure
 internal class MStructures
 {
   //version stuff for this structure
-  internal const int MFORMAT_CODE = 0x037152;
+  internal const int MFORMAT_CODE = 225522; // the code CheckFile and earlier files use
   const int MFORMAT_VERSION_MAJOR = 1;
   const int MFORMAT_VERSION_MINOR = 0;
 

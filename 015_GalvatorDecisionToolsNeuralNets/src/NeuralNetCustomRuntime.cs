@@ -13,7 +13,16 @@ namespace Galvator.DecisionTools.NeuralNets
 		{
 			// The flag is set before the call, so it is already true while LibraryInitialize runs.
 			GlobalItems._initializedForPCR = true;
-			GlobalItems.LibraryInitialize(true);
+			try
+			{
+				GlobalItems.LibraryInitialize(true);
+			}
+			catch
+			{
+				// A failed start must not leave the permission check open (NeuralGate passes PCR callers).
+				GlobalItems._initializedForPCR = false;
+				throw;
+			}
 		}
 
 		public static void PCRLibraryDispose()

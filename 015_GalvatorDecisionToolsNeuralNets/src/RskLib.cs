@@ -377,7 +377,7 @@ namespace Galvator.DecisionTools.NeuralNets
             // Example: in a 64-bit process this builds "<system dir>\RSKLIB8_x64.DLL". This must
             // stay the same file name as rsklibDllNameX64, or the DllImport calls would load a
             // different module.
-            libraryFullName = DecisionTools.Utilities.GetGalvatorSystemDirectory() + "\\" + "RSKLIB8_x" + (Environment.Is64BitProcess ? "64" : "86") + ".DLL";
+            libraryFullName = NeuralNets.Utilities.GetGalvatorSystemDirectory() + "\\" + "RSKLIB8_x" + (Environment.Is64BitProcess ? "64" : "86") + ".DLL";
 
             // Checking first gives a clear error for a missing file. A failed load below is
             // reported separately.

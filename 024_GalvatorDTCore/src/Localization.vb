@@ -139,7 +139,10 @@ Public Class OldStringServer
         ' The base name is the given name plus "_" plus the language abbreviation, for example
         ' "App.Strings" with English becomes "App.Strings_EN". An unmapped language makes
         ' LanguageAbbreviation throw, so construction fails.
-        m_ResourceManager = New System.Resources.ResourceManager(p_ResourceFileFullyQualifiedName & "_" & Localization.LanguageAbbreviation(p_LanguageID), p_Assembly)
+        Dim l_BaseName As String = p_ResourceFileFullyQualifiedName & "_" & Localization.LanguageAbbreviation(p_LanguageID)
+        ' A language without its own embedded strings falls back to the English ones.
+        If p_Assembly.GetManifestResourceInfo(l_BaseName & ".resources") Is Nothing Then l_BaseName = p_ResourceFileFullyQualifiedName & "_EN"
+        m_ResourceManager = New System.Resources.ResourceManager(l_BaseName, p_Assembly)
         ' Keys match regardless of case, so "Title" and "TITLE" find the same resource.
         m_ResourceManager.IgnoreCase = True
 

@@ -28,7 +28,7 @@ Public Class OptimizationNumberFormatter
         m_DistributedRange = p_DistributedRange
         ' A NaN range falls back to 100 for the inner formatter, while the stored range stays
         ' NaN.
-        m_DistributionNumberFormatter = New DistributionNumberFormatter(p_Context, If(Double.IsNaN(m_DistributedRange), 100, m_DistributedRange), CType(If(p_IsDate, NumberFormatCategory.DateTime, NumberFormatCategory.Default), NumberFormatCategory), "", False)
+        m_DistributionNumberFormatter = New DistributionNumberFormatter(p_Context, If(Double.IsNaN(m_DistributedRange), 100, m_DistributedRange), CType(If(p_IsDate, NumberFormatCategory.DateValue, NumberFormatCategory.Number), NumberFormatCategory), "", False)
     End Sub
 
     Public Sub New(p_Context As ProductContext, p_QuantityType As OptQuantityType, p_IsDate As Boolean, _
@@ -81,7 +81,7 @@ Public Class OptimizationNumberFormatter
 
     Public Function ExcelNumberFormatEquivalent(p_Value As Double) As String
         If m_IsDistributed Then
-            Return m_DistributionNumberFormatter.FormatExcel(p_Value, m_Statistic)
+            Return m_DistributionNumberFormatter.ExcelNumberFormatEquivalent(p_Value, m_Statistic)
         Else
             ' Without a known format, dates and numbers get defaults; "0.0000" matches the
             ' plain display format.

@@ -258,8 +258,8 @@ Public Class ProductContext
 
         'If the language is not specifically stored in the current user area, then
         'check if it is stored for this computer only.
-        Dim languageStr As String = RegistryUtil.ReadValue(m_RootCurrentUserRegistryKey, "Language", Nothing)
-        If languageStr Is Nothing Then languageStr = RegistryUtil.ReadValue(m_RootLocalMachineRegistryKey, "Language", Nothing)
+        Dim languageStr As String = RegistryUtil.ReadValue(m_RootCurrentUserRegistryKey, "Language", CStr(Nothing))
+        If languageStr Is Nothing Then languageStr = RegistryUtil.ReadValue(m_RootLocalMachineRegistryKey, "Language", CStr(Nothing))
 
         'If the language is still not set, then set it to English and return.
         If languageStr Is Nothing Then Return Language.English

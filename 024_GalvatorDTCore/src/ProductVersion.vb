@@ -183,6 +183,15 @@ Public Class ProductVersion
   ' === Indexed Properties
 
   ''' <summary>
+  ''' The version string as the default member, so that Version(True) reads VersionString(True).
+  ''' </summary>
+  Default Public ReadOnly Property Item(p_IncludeBuildNumber As Boolean) As String
+    Get
+      Return VersionString(p_IncludeBuildNumber)
+    End Get
+  End Property
+
+  ''' <summary>
   ''' The product version string, e.g. "4.6.3" or "4.6.3.12".
   ''' </summary>
   ''' <param name="p_IncludeBuildNumber">Indicates whether the version string contains the build number.</param>

@@ -72,112 +72,100 @@ internal unsafe partial class Module1
     [global::System.Security.SecurityCriticalAttribute]
     public static extern void* EncodePointer(void* Ptr);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern double tanh(double p0);
+    internal static double tanh(double p0) => System.Math.Tanh(p0); // libm, not libc, holds tanh
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "malloc", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void* @new(uint p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "free", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void delete(void* p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "fclose", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int fclose(_iobuf* p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "fwrite", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern uint fwrite(void* p0, uint p1, uint p2, _iobuf* p3);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "ferror", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int ferror(_iobuf* p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "fread", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern uint fread(void* p0, uint p1, uint p2, _iobuf* p3);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "fopen", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern _iobuf* fopen(sbyte* p0, sbyte* p1);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "toupper", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int toupper(int p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "strncmp", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int strncmp(sbyte* p0, sbyte* p1, uint p2);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "atoi", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int atoi(sbyte* p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "exit", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void exit(int p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "realloc", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void* realloc(void* p0, uint p1);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "malloc", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void* malloc(uint p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "free", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void free(void* p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern void _fpreset();
+    internal static void _fpreset() => fesetenv((void*)(-1)); // FE_DFL_ENV: the default floating-point state
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "atof", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern double atof(sbyte* p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern sbyte* _fullpath(sbyte* p0, sbyte* p1, uint p2);
+    internal static sbyte* _fullpath(sbyte* p0, sbyte* p1, uint p2) { byte[] b = System.Text.Encoding.Default.GetBytes(System.IO.Path.GetFullPath(new string(p1)) + "\0"); if (b.Length > p2) return null; if (p0 == null) p0 = (sbyte*)malloc((uint)b.Length); System.Runtime.InteropServices.Marshal.Copy(b, 0, (System.IntPtr)p0, b.Length); return p0; }
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "fgets", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern sbyte* fgets(sbyte* p0, int p1, _iobuf* p2);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "getchar", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int _getch();
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern int _kbhit();
+    internal static int _kbhit() { try { return !System.Console.IsInputRedirected && System.Console.KeyAvailable ? 1 : 0; } catch (System.InvalidOperationException) { return 0; } }
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "feof", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern int feof(_iobuf* p0);
@@ -186,7 +174,13 @@ internal unsafe partial class Module1
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void* _getFiberPtrId();
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "fflush")]
+    private static extern int fflush(_iobuf* p0);
+
+    [global::System.Runtime.InteropServices.DllImportAttribute("libm", EntryPoint = "fesetenv")]
+    private static extern int fesetenv(void* p0);
+
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "exit", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void _amsg_exit(int p0);
@@ -195,22 +189,13 @@ internal unsafe partial class Module1
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void __security_init_cookie();
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.StdCall, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern void Sleep(uint p0);
+    internal static void Sleep(uint p0) => System.Threading.Thread.Sleep((int)p0);
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern void _cexit();
+    internal static void _cexit() { System.Console.Out.Flush(); fflush(null); }
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
-    [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
-    [global::System.Security.SuppressUnmanagedCodeSecurity]
-    internal static extern int __FrameUnwindFilter(_EXCEPTION_POINTERS* p0);
+    internal static int __FrameUnwindFilter(_EXCEPTION_POINTERS* p0) => p0 == null ? 0 : 0; // EXCEPTION_CONTINUE_SEARCH: no C++ frames to unwind here
 
-    [global::System.Runtime.InteropServices.DllImportAttribute("", EntryPoint = "", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
+    [global::System.Runtime.InteropServices.DllImportAttribute("libc", EntryPoint = "abort", CallingConvention = global::System.Runtime.InteropServices.CallingConvention.Cdecl, SetLastError = true)]
     [global::System.Runtime.CompilerServices.MethodImplAttribute(global::System.Runtime.CompilerServices.MethodImplOptions.Unmanaged)]
     [global::System.Security.SuppressUnmanagedCodeSecurity]
     internal static extern void terminate();
@@ -462,7 +447,7 @@ internal unsafe partial class Module1
             i = n;
             // Byte distance between the two arrays, so that one pointer walks both. The cast
             // limits that distance to the int range.
-            int grad_delta = (int)((byte*)grad - (byte*)g);
+            long grad_delta = (byte*)grad - (byte*)g; // a 64-bit distance
             for (; ; )
             {
                 double gr = *((double*)((byte*)p + grad_delta));
@@ -597,7 +582,7 @@ internal unsafe partial class Module1
         {
             p = g;
             i = n;
-            int grad_delta = (int)((byte*)grad - (byte*)g);
+            long grad_delta = (byte*)grad - (byte*)g; // a 64-bit distance
             for (; ; )
             {
                 double gr = *((double*)((byte*)p + grad_delta));
@@ -652,7 +637,7 @@ internal unsafe partial class Module1
         {
             // Only vec2 advances here. vec1's element is reached through the fixed byte distance
             // rpd.
-            int rpd = (int)((byte*)vec1 - (byte*)vec2);
+            long rpd = (byte*)vec1 - (byte*)vec2; // a 64-bit distance: the arrays may lie more than 2 GB apart
             do
             {
                 sum += *((double*)((byte*)vec2 + rpd)) * *vec2;
@@ -697,7 +682,7 @@ internal unsafe partial class Module1
         if (j != 0)
         {
             // The +8 byte offset reaches the imaginary half of vec1's current element.
-            int rpd = (int)((byte*)vec1 - (byte*)vec2);
+            long rpd = (byte*)vec1 - (byte*)vec2; // a 64-bit distance: the arrays may lie more than 2 GB apart
             do
             {
                 j--;
@@ -737,7 +722,7 @@ internal unsafe partial class Module1
         }
         if (j != 0)
         {
-            int rpd = (int)((byte*)vec1 - (byte*)vec2);
+            long rpd = (byte*)vec1 - (byte*)vec2; // a 64-bit distance: the arrays may lie more than 2 GB apart
             do
             {
                 j--;
@@ -2092,7 +2077,7 @@ internal unsafe partial class Module1
             if (dens == 1)
             {
                 CauchyRandom(glob, nvars, temp, x);
-                int center_delta = (int)((byte*)center - (byte*)x);
+                long center_delta = (byte*)center - (byte*)x; // a 64-bit distance
                 while (nvars != 0)
                 {
                     nvars--;

@@ -403,12 +403,19 @@ namespace Galvator.DecisionTools.NeuralNets
       [MethodImplAttribute(MethodImplOptions.Synchronized)]
       public TrainingOutput Train(TrainingInput input)
       {
+          NeuralGate.CheckPermission();
+          return TrainInternal(input);
+      }
+
+      // Training behind the permission check of the public entry (Train, BestNetFinder.Search).
+      [MethodImplAttribute(MethodImplOptions.Synchronized)]
+      internal TrainingOutput TrainInternal(TrainingInput input)
+      {
           TrainingOutput trainingOutput = null;
 
           System.IO.FileInfo fileinfo = null;
           System.IO.FileStream fstr = null;
           
-          NeuralGate.CheckPermission();
           this._BNSStoppedDuringTraining = false; // Might not go through repeated training, so make sure it gets initialized
 
           try
@@ -972,6 +979,13 @@ namespace Galvator.DecisionTools.NeuralNets
       public TestingOutput Test(TestingInput input)
       {
             NeuralGate.CheckPermission();
+            return TestInternal(input);
+      }
+
+      // Testing behind the permission check of the public entry (Test, BestNetFinder.Search).
+      [MethodImplAttribute(MethodImplOptions.Synchronized)]
+      internal TestingOutput TestInternal(TestingInput input)
+      {
             TestingOutput testingOutput = null;
 
             if (_disposedOf)
@@ -1006,7 +1020,7 @@ namespace Galvator.DecisionTools.NeuralNets
 
                 p.IndependentVariables.TagVariable.TagPrediction = p.IndependentVariables.TagVariable.TagTesting;
             }
-            PredictionOutput predictionForCV = this.Predict(p);
+            PredictionOutput predictionForCV = this.PredictInternal(p);
 
             // Calculate statistics
             if (Utilities.IsCategoryPredictor(this.Information.NetType))
@@ -1311,6 +1325,42 @@ namespace Galvator.DecisionTools.NeuralNets
           return p;
       }
       
+      ///<summary>Predict for a custom-runtime user session: the session must hold a licence.</summary>
+      public PredictionOutput Predict(PredictionInput input, string customUserSessionID)
+      {
+          CheckUserSessionLicense(customUserSessionID);
+          return Predict(input);
+      }
+
+      ///<summary>Test for a custom-runtime user session: the session must hold a licence.</summary>
+      public TestingOutput Test(TestingInput input, string customUserSessionID)
+      {
+          CheckUserSessionLicense(customUserSessionID);
+          return Test(input);
+      }
+
+      internal TestingOutput TestInternal(TestingInput input, string customUserSessionID)
+      {
+          CheckUserSessionLicense(customUserSessionID);
+          return TestInternal(input);
+      }
+
+      internal PredictionOutput PredictInternal(PredictionInput input, string customUserSessionID)
+      {
+          CheckUserSessionLicense(customUserSessionID);
+          return PredictInternal(input);
+      }
+
+      // Under the custom runtime each user session must have checked out a licence (RSKLIB8).
+      private static void CheckUserSessionLicense(string customUserSessionID)
+      {
+          if (!GlobalItems._initializedForPCR)
+              return;
+          string userSessionID = Utilities.UserSessionID(customUserSessionID);
+          if (!RskLib.PCR7_SessionHasLicenseWrapper(userSessionID))
+              throw new PalNeuralExceptionUserSessionIsNotLicensed(userSessionID);
+      }
+
       internal PredictionOutput PredictInternal(PredictionInput input)
       {
          if (_disposedOf)

@@ -87,7 +87,7 @@ namespace Galvator.DecisionTools.NeuralEngine
         public void bgi()
         {
             System.GC.SuppressFinalize(this);
-            Finalize();
+            Dispose(false);
         }
     }
     public delegate void StopCheckCallback(Object sender, StopCheckEventArgs args);
