@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 
 using Galvator.DT.Core;
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Native.TimesSeries;
 
 namespace Galvator.DT.TimeSeries
 {
@@ -404,7 +404,7 @@ namespace Galvator.DT.TimeSeries
         {
             // A statistic counts only when neither the ERROR nor the N_A flag is set; otherwise
             // the default is used.
-            return ((s.Flag & (Statistics.Statistic.StatFlag.ERROR | Statistics.Statistic.StatFlag.N_A)) == 0)
+            return ((s.Flag & (Statistics.Statistic.FlagValues.Error | Statistics.Statistic.FlagValues.None)) == 0)
                     ? s.Value
                     : defaultValue;
         }

@@ -3,7 +3,7 @@ using System.Reflection;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Native.TimesSeries;
 using TimesSeries = Galvator.DT.Native.TimesSeries;
 
 namespace Galvator.DT.TimeSeries
@@ -30,8 +30,8 @@ namespace Galvator.DT.TimeSeries
 
         public abstract ParameterInfo[] AtRiskParametersInfo();
         public abstract string FunctionNameAtRisk { get; }
-        internal abstract TimesSeries.GenerateData.GeneratedData GenerateData(StartParameters.ModelSpecificStartUpValues startValues, int numPoints, int seed, DataTransformations dataTransformations, int numPathsToGenerate, bool calculateStats, double[] xValues, double[] pValues);
-        internal abstract TimesSeries.GenerateData.GeneratedData GenerateDataWithAtRiskParameters(double[] pars, int numPoints, int seed, DataTransformations dataTransformations, int numPathsToGenerate, bool calculateStats, double[] xValues, double[] pValues);
+        internal abstract TimesSeries.GenerateData.GeneratedData GenerateData(StartParameters.ModelSpecificStartUpValues startValues, int numPoints, int seed, DataTransformations dataTransformations, int numPathsToGenerate, bool onlySummary, double[] xValues = null, double[] pValues = null);
+        internal abstract TimesSeries.GenerateData.GeneratedData GenerateDataWithAtRiskParameters(double[] pars, int numPoints, int seed, DataTransformations dataTransformations, int numPathsToGenerate, bool onlySummary, double[] xValues = null, double[] pValues = null);
         internal abstract StartParameters.ModelSpecificStartUpValues ExtractStartValues(double[] synchronizationData);
         public abstract int MinimumSyncLength { get; }
         public abstract double[] GenerateTimeSeriesBackward(double[] input, int N);

@@ -1,9 +1,9 @@
 using System;
 using System.Collections.Generic;
 using Galvator.DT.Core;
-using Galvator.DT.Core.FitLib;
+using static Galvator.DT.Core.FitLib;
 using Galvator.DT.Native;
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Native.TimesSeries;
 
 namespace Galvator.DT.TimeSeries
 {
@@ -37,6 +37,49 @@ namespace Galvator.DT.TimeSeries
         public override string ToString()
         {
             return "APARCH(1,1)";
+        }
+
+        /// <summary>
+        /// Conditional maximum likelihood, started from a GARCH(1,1) fit (APARCH with δ = 2 and
+        /// γ = 0 is GARCH).
+        /// </summary>
+        internal override FitResult FitModel(FitInput input, FitDefinition.FitMethod method)
+        {
+            string[] names = { c_ParameterNameMu, c_ParameterNameOmega, c_ParameterNameDelta, c_ParameterNameGamma, c_ParameterNameA, c_ParameterNameB };
+            if (input.IsConstantSequence)
+            {
+                return ConditionalVolatilityFit.Invalid(this, names, input, FitResult.FitStatus.ConstantSequence);
+            }
+
+            double[] data = input.DataTransformed;
+            double[] g = ConditionalVolatilityFit.GarchSeed(data);
+            double[] initial = { g[0], g[1], 2.0, 0.1, g[2], g[3] };
+            if (Variances(data, initial) == null)
+            {
+                double variance = ConditionalVolatilityFit.SampleVariance(data);
+                initial = new[] { System.Linq.Enumerable.Average(data), 0.1 * variance, 2.0, 0.1, 0.1, 0.8 };
+            }
+
+            return ConditionalVolatilityFit.Fit(this, names, input, initial, p => Variances(data, p));
+        }
+
+        /// <summary>
+        /// σ² for each point from the previous ones (index 0 unused), by the same recursion as the
+        /// start values, begun at the sample variance. Null outside ω &gt; 0, δ &gt; 0, |γ| &lt; 1,
+        /// a1, b1 &gt;= 0 and a1 + b1 &lt; 1.
+        /// </summary>
+        private static double[] Variances(double[] data, double[] p)
+        {
+            if (!(p[1] > 0 && p[2] > 0 && Math.Abs(p[3]) < 1 && p[4] >= 0 && p[5] >= 0 && p[4] + p[5] < 1)) return null;
+            double[] h = new double[data.Length];
+            double sigmaDelta = Math.Pow(ConditionalVolatilityFit.SampleVariance(data), p[2] / 2);
+            for (int t = 1; t < data.Length; t++)
+            {
+                double e = data[t - 1] - p[0];
+                sigmaDelta = p[1] + p[4] * Math.Pow(Math.Abs(e) - p[3] * e, p[2]) + p[5] * sigmaDelta;
+                h[t] = Math.Pow(sigmaDelta, 2 / p[2]);
+            }
+            return h;
         }
 
         internal override void SetParameters(List<Parameter> parameters)

@@ -1,5 +1,5 @@
-using Galvator.DT.Core.FitLib;
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Core.FitLib;
+using static Galvator.DT.Native.TimesSeries;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

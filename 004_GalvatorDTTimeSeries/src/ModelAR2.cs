@@ -3,8 +3,8 @@ using System.Linq;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 
-using Galvator.DT.Core.FitLib;
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Core.FitLib;
+using static Galvator.DT.Native.TimesSeries;
 using TimesSeries = Galvator.DT.Native.TimesSeries;
 
 namespace Galvator.DT.TimeSeries

@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
-using Galvator.DT.Core.FitLib;
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Core.FitLib;
+using static Galvator.DT.Native.TimesSeries;
 
 namespace Galvator.DT.TimeSeries
 {

@@ -1,9 +1,9 @@
 using System;
 using System.Collections.Generic;
 using Galvator.DT.Core;
-using Galvator.DT.Core.FitLib;
+using static Galvator.DT.Core.FitLib;
 using Galvator.DT.Native;
-using Galvator.DT.Native.TimesSeries;
+using static Galvator.DT.Native.TimesSeries;
 
 namespace Galvator.DT.TimeSeries
 {
@@ -38,6 +38,51 @@ namespace Galvator.DT.TimeSeries
         public override string ToString()
         {
             return "EGARCH(1,1)";
+        }
+
+        /// <summary>
+        /// Conditional maximum likelihood, started from a GARCH(1,1) fit: b1 takes its
+        /// persistence and ω the matching level of log σ².
+        /// </summary>
+        internal override FitResult FitModel(FitInput input, FitDefinition.FitMethod method)
+        {
+            string[] names = { c_ParameterNameMu, c_ParameterNameOmega, c_ParameterNameTheta, c_ParameterNameGamma, c_ParameterNameA, c_ParameterNameB };
+            if (input.IsConstantSequence)
+            {
+                return ConditionalVolatilityFit.Invalid(this, names, input, FitResult.FitStatus.ConstantSequence);
+            }
+
+            double[] data = input.DataTransformed;
+            double[] g = ConditionalVolatilityFit.GarchSeed(data);
+            double persistence = g[2] + g[3];
+            double variance = g[1] / (1 - persistence);
+            if (!(persistence > 0 && persistence < 1 && variance > 0))
+            {
+                persistence = 0.9;
+                variance = ConditionalVolatilityFit.SampleVariance(data);
+            }
+            double[] initial = { g[0], (1 - persistence) * Math.Log(variance), -0.1, 1.0, 0.15, persistence };
+
+            return ConditionalVolatilityFit.Fit(this, names, input, initial, p => Variances(data, p));
+        }
+
+        /// <summary>
+        /// σ² for each point from the previous ones (index 0 unused), by the same recursion as the
+        /// start values, begun at the sample variance; null where |b1| &gt;= 1.
+        /// </summary>
+        private static double[] Variances(double[] data, double[] p)
+        {
+            if (!(Math.Abs(p[5]) < 1.0)) return null;
+            var eAbsZ = Math.Sqrt(2 / Math.PI);
+            double[] h = new double[data.Length];
+            double logH = Math.Log(ConditionalVolatilityFit.SampleVariance(data));
+            for (int t = 1; t < data.Length; t++)
+            {
+                double z = (data[t - 1] - p[0]) / Math.Exp(0.5 * logH);
+                logH = p[1] + p[4] * (p[2] * z + p[3] * (Math.Abs(z) - eAbsZ)) + p[5] * logH;
+                h[t] = Math.Exp(logH);
+            }
+            return h;
         }
 
         internal override void SetParameters(List<Parameter> parameters)

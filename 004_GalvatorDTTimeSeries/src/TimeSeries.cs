@@ -2,8 +2,8 @@ namespace Galvator.DT.TimeSeries
 {
     using Galvator.DT.Core;
 
-    using Galvator.DT.Native.TimesSeries;
-    using Galvator.DT.Native.TimesSeries.GenerateData;
+    using static Galvator.DT.Native.TimesSeries;
+    using static Galvator.DT.Native.TimesSeries.GenerateData;
 
     using System.Collections.Generic;
     using System.Linq;
@@ -74,9 +74,9 @@ namespace Galvator.DT.TimeSeries
 
             // Only the log (shift) transform reports its shift as the first visible point; every
             // other transformation uses negative infinity, which places no lower bound.
-            double firstVisiblePoint = (transformationNative.FunctionalType == FunctionalType.TS_DAT_TRANS_SHIFT) ? transformationNative.FunctionalShift : double.NegativeInfinity;
+            double firstVisiblePoint = (transformationNative.FunctionalType == FunctionalType.ln) ? transformationNative.FunctionalShift : double.NegativeInfinity;
 
-            return new Forecast(res, pValues, null, firstVisiblePoint: firstVisiblePoint);
+            return new Forecast(res, pValues, null, defaultMin: firstVisiblePoint);
         }
 
         /// <summary>
@@ -129,9 +129,9 @@ namespace Galvator.DT.TimeSeries
             // Null when no sample was requested; callers must check Item2 before use.
             double[]  sample = (generateSample) ? res.Paths.Cast<double>().ToArray() : null;
 
-            double firstVisiblePoint = (transformationNative.FunctionalType == FunctionalType.TS_DAT_TRANS_SHIFT) ? transformationNative.FunctionalShift : double.NegativeInfinity;
+            double firstVisiblePoint = (transformationNative.FunctionalType == FunctionalType.ln) ? transformationNative.FunctionalShift : double.NegativeInfinity;
 
-            return new System.Tuple<Forecast,double[]>(new Forecast(res, pValues, xValues, firstVisiblePoint: firstVisiblePoint), sample);
+            return new System.Tuple<Forecast,double[]>(new Forecast(res, pValues, xValues, defaultMin: firstVisiblePoint), sample);
         }
 
         #region Generate part of time series
@@ -229,7 +229,7 @@ namespace Galvator.DT.TimeSeries
                         modifiedSyncData.Skip(modifiedSyncData.Length - transformationNative.YValues.Length).ToArray(),
                         transformationNative.SeasonalityType,
                         transformationNative.SeasonalityStartIndex,
-                        transformationNative.SeasonalityType == SeasonalityType.TS_DAT_TRANS_SEASONALITY_ADITIVE
+                        transformationNative.SeasonalityType == SeasonalityType.additive
                             ? transformationNative.SeasonalityAdjustments
                             : modifiedSyncData.Take(transformationNative.SeasonalityAdjustments.Length).ToArray()
                             ),

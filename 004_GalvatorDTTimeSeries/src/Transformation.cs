@@ -1,6 +1,6 @@
 namespace Galvator.DT.TimeSeries
 {
-    using Galvator.DT.Native.TimesSeries;
+    using static Galvator.DT.Native.TimesSeries;
 
     using System;
     using System.Collections.Generic;
@@ -106,10 +106,10 @@ namespace Galvator.DT.TimeSeries
             {
                 // The native "shift" type means the log transform, so it maps to lambda 0. The
                 // no-function type adds no Box-Cox step.
-                case FunctionalType.TS_DAT_TRANS_SHIFT:
+                case FunctionalType.ln:
                     SingleTransformations.Add(new TransformBoxCox(0, trNative.FunctionalShift));
                     break;
-                case FunctionalType.TS_DAT_TRANS_SQUARE_ROOT:
+                case FunctionalType.sqrt:
                     SingleTransformations.Add(new TransformBoxCox(0.5, trNative.FunctionalShift));
                     break;
             }
@@ -126,18 +126,18 @@ namespace Galvator.DT.TimeSeries
             // Deseasonalize: Non Additive - differencing, additive - deseasonalize
             switch (trNative.SeasonalityType)
             {
-                case SeasonalityType.TS_DAT_TRANS_SEASONALITY_NON_ADITIVE:
+                case SeasonalityType.differenced:
                     // For non-additive seasonality, the adjustments array holds one period of
                     // start values, so its length is the period.
                     SingleTransformations.Add(
                         new TransformDiff(1, trNative.SeasonalityAdjustments.Length));
                     break;
-                case SeasonalityType.TS_DAT_TRANS_SEASONALITY_NON_ADITIVE_DIFF:
+                case SeasonalityType.doubly_differenced:
                     SingleTransformations.Add(
                         new TransformDiff(2, trNative.SeasonalityAdjustments.Length / 2));
                     break;
 
-                case SeasonalityType.TS_DAT_TRANS_SEASONALITY_ADITIVE:
+                case SeasonalityType.additive:
 
                     int seasonalityPeriod = trNative.SeasonalityAdjustments.Length;
                     // For additive seasonality, the adjustments are the seasonal effects
@@ -667,13 +667,13 @@ namespace Galvator.DT.TimeSeries
             {
                 if (trBoxCox.Lambda == 0)
                 {
-                    functionalType = FunctionalType.TS_DAT_TRANS_SHIFT;
+                    functionalType = FunctionalType.ln;
                 }
                 else
                 {
                     // Validation has already limited lambda to 0 or 0.5, so any nonzero value
                     // means square root.
-                    functionalType = FunctionalType.TS_DAT_TRANS_SQUARE_ROOT;
+                    functionalType = FunctionalType.sqrt;
                 }
 
                 functionalShift = trBoxCox.Shift;
@@ -681,7 +681,7 @@ namespace Galvator.DT.TimeSeries
             else
             {
                 // No Box-Cox transformation
-                functionalType = FunctionalType.TS_DAT_TRANS_NO_FUNCTION;
+                functionalType = FunctionalType.none;
                 functionalShift = 0;
             }
 
@@ -710,7 +710,7 @@ namespace Galvator.DT.TimeSeries
                 }
                 offset = offset % trDiffSeason.Period;
 
-                seasonalityType = (trDiffSeason.Order == 1) ? SeasonalityType.TS_DAT_TRANS_SEASONALITY_NON_ADITIVE : SeasonalityType.TS_DAT_TRANS_SEASONALITY_NON_ADITIVE_DIFF;
+                seasonalityType = (trDiffSeason.Order == 1) ? SeasonalityType.differenced : SeasonalityType.doubly_differenced;
                 seasonalityStartIndex = offset + 1;
                 seasonalityAdjustments = startValues.Take(startOffsetDiff).ToArray();
             }
@@ -722,14 +722,14 @@ namespace Galvator.DT.TimeSeries
                 }
                 offset = offset % trDeseasonAdd.Period;
 
-                seasonalityType = SeasonalityType.TS_DAT_TRANS_SEASONALITY_ADITIVE;
+                seasonalityType = SeasonalityType.additive;
                 seasonalityStartIndex = offset + 1;
                 // Additive seasonality passes its fitted effects, not the start values.
                 seasonalityAdjustments = trDeseasonAdd.InternalParameters.ToArray();
             }
             else
             {
-                seasonalityType = SeasonalityType.TS_DAT_TRANS_SEASONALITY_NONE;
+                seasonalityType = SeasonalityType.none;
                 // With no seasonality, the index is 1, matching the dummy object.
                 seasonalityStartIndex = 1;
                 seasonalityAdjustments = new double[0];
@@ -744,10 +744,10 @@ namespace Galvator.DT.TimeSeries
         /// <returns></returns>
         internal static DataTransformations GetTransformationNativeDummyObject()
         {
-            return new DataTransformations(FunctionalType.TS_DAT_TRANS_NO_FUNCTION,
+            return new DataTransformations(FunctionalType.none,
                     0,
                     new double[0],
-                    SeasonalityType.TS_DAT_TRANS_SEASONALITY_NONE,
+                    SeasonalityType.none,
                     1,
                     new double[0]
                     );

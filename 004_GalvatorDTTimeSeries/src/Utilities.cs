@@ -36,7 +36,7 @@ namespace Galvator.DT.TimeSeries
                 // Each differencing order removes that many leading values from the output, so the
                 // result is shorter than the source.
                 case Transformations_autodetect.AutoTransformer.DetrendingMethodEnum.FirstOrderDifferencing:
-                    elems.Add(new TransformDiff());
+                    elems.Add(new TransformDiff(1));
                     break;
                 case Transformations_autodetect.AutoTransformer.DetrendingMethodEnum.SecondOrderDifferencing:
                     elems.Add(new TransformDiff(2));
@@ -389,7 +389,7 @@ namespace Galvator.DT.TimeSeries
         public static string FormatDouble(double x, IFormatProvider format, bool shortNumbers)
         {
             if (!shortNumbers)
-                return format != null ? x.ToString(format) : FormatUtil.FormatSimpleValue(x);
+                return format != null ? x.ToString(format) : FormatUtil.FormatSimpleValue(x, false);
             return FormatDoubleShort(x, format);
         }
 
@@ -411,7 +411,7 @@ namespace Galvator.DT.TimeSeries
                 // Keeps about four significant digits. If OrderOfMagnitude returns the base-10
                 // exponent, then 123.456 has exponent 2, giving 2 decimals and "123.46". Values of
                 // 1E4 and above get no decimals.
-                var rightDigits = -x.OrderOfMagnitude() + 4;
+                var rightDigits = -DoubleUtil.OrderOfMagnitude(x) + 4;
                 if (rightDigits > 0)
                     formatString = "0." + new string('#', rightDigits);
                 else

@@ -1,6 +1,6 @@
 using System;
 using Galvator.DT.Core;
-using Galvator.DT.Core.FitLib;
+using static Galvator.DT.Core.FitLib;
 using System.Collections.Generic;
 
 namespace Galvator.DT.TimeSeries.Transformations_autodetect
@@ -122,7 +122,7 @@ namespace Galvator.DT.TimeSeries.Transformations_autodetect
             Distribution tDistribution;
             try
             {
-                tDistribution = new Distribution(DistributionType.T, new double[0, 0], new List<double>() { numDegreesOfFreedom });
+                tDistribution = new Distribution(DistributionType.Student, new double[0, 0], new List<double>() { numDegreesOfFreedom });
             }
             catch (Exception ex)
             {

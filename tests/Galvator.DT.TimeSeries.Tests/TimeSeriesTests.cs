@@ -1,0 +1,142 @@
+using System;
+using System.Collections.ObjectModel;
+using System.Linq;
+using Galvator.DT.TimeSeries;
+using Galvator.DT.TimeSeries.Transformations_autodetect;
+using Xunit;
+
+namespace Galvator.DT.TimeSeries.Tests
+{
+    public class TimeSeriesTests
+    {
+        /// <summary>Normal shocks from a fixed seed.</summary>
+        private static double[] Shocks(int n, int seed)
+        {
+            var rnd = new Random(seed);
+            return Enumerable.Range(0, n).Select(_ => Math.Sqrt(-2 * Math.Log(1 - rnd.NextDouble())) * Math.Cos(2 * Math.PI * rnd.NextDouble())).ToArray();
+        }
+
+        /// <summary>AR(1) around 10: y = 10 + a1·(y' - 10) + σ·z.</summary>
+        private static double[] AR1Series(int n, double a1, double sigma, int seed = 1)
+        {
+            var z = Shocks(n, seed);
+            var y = new double[n];
+            double prev = 10;
+            for (int t = 0; t < n; t++) prev = y[t] = 10 + a1 * (prev - 10) + sigma * z[t];
+            return y;
+        }
+
+        /// <summary>Prices whose log returns follow GARCH(1,1) with ω=2e-5, a=0.1, b=0.85.</summary>
+        private static double[] GarchPrices(int n, int seed = 2)
+        {
+            var z = Shocks(n, seed);
+            var p = new double[n + 1];
+            p[0] = 100;
+            double h = 4e-4, r = 0;
+            for (int t = 0; t < n; t++)
+            {
+                h = 2e-5 + 0.1 * r * r + 0.85 * h;
+                r = Math.Sqrt(h) * z[t];
+                p[t + 1] = p[t] * Math.Exp(0.0005 + r);
+            }
+            return p;
+        }
+
+        private static FitResult Fit(Model model, double[] data, Transformation transformation = null)
+        {
+            return new FitDefinition(new FitInput(data, transformation), FitDefinition.FitMethod.MLE, model).FitSingleModel();
+        }
+
+        // Job: fit a price series (as log returns) with each model family.
+        [Theory]
+        [InlineData("AR1")] [InlineData("AR2")] [InlineData("MA1")] [InlineData("MA2")] [InlineData("ARMA11")]
+        [InlineData("GBM")] [InlineData("BMMR")] [InlineData("GBMJD")] [InlineData("BMMRJD")]
+        [InlineData("ARCH1")] [InlineData("GARCH11")] [InlineData("EGARCH11")] [InlineData("APARCH11")]
+        public void FitsEachModelFamily(string name)
+        {
+            var result = Fit(Model.ModelByFunctionName(name), GarchPrices(400), new Transformation(1, 0, 1, 0.0, 0.0));
+
+            Assert.True(result.Valid);
+            Assert.All(result.Series.Parameters, p => Assert.False(double.IsNaN(p.Value) || double.IsInfinity(p.Value)));
+            Assert.False(double.IsNaN(result.GetStatistic(Statistic.StatisticType.AIC).Value));
+        }
+
+        // Job: a fitted series is carried forward as its @Risk function, started at the end of the data.
+        [Fact]
+        public void FittedSeriesGivesItsRiskFunctionFromTheLastValue()
+        {
+            double[] data = AR1Series(500, 0.6, 1.0);
+            FitResult result = Fit(new ModelAR1(), data);
+
+            string[] args = result.FunctionStringAtRisk(result.GetStartParametersEnd(), ";", null, System.Globalization.CultureInfo.InvariantCulture)
+                .Replace("RiskAR1(", "").TrimEnd(')').Split(';');
+            double[] values = args.Select(double.Parse).ToArray();
+            Assert.Equal(4, values.Length);
+            Assert.InRange(values[0], 9.5, 10.5);   // μ
+            Assert.InRange(values[1], 0.9, 1.1);    // σ
+            Assert.InRange(values[2], 0.5, 0.7);    // a1
+            Assert.Equal(data.Last(), values[3], 10);   // Y0
+        }
+
+        // Job: the transformation that makes a series stationary is detected.
+        [Fact]
+        public void AutoDetectsDifferencingOfARandomWalk()
+        {
+            double level = 100;
+            double[] walk = Shocks(200, 3).Select(z => level += 0.5 + z).ToArray();
+
+            var detector = new AutoTransformer(walk);
+
+            Assert.Equal(AutoTransformer.StationarityStatus.OK, detector.Status);
+            Assert.Equal(AutoTransformer.DetrendingMethodEnum.FirstOrderDifferencing, detector.DetrendingMethod);
+        }
+
+        [Fact]
+        public void BestFitRanksByCriterionAndPutsFailedFitsLast()
+        {
+            // GBM refuses data that are not log returns; its statistics are NaN.
+            var models = new Collection<Model> { new ModelGBM(), new ModelMA1(), new ModelAR1() };
+            FitResults results = new FitDefinition(new FitInput(AR1Series(300, 0.8, 1.0)), FitDefinition.FitMethod.MLE, models).Fit();
+
+            Assert.Equal(FitResult.FitStatus.RequiresLogReturn, results[0].Status);
+            Assert.IsType<ModelAR1>(results.BestFit(Statistic.StatisticType.AIC).Series.Model);
+            Assert.IsType<ModelAR1>(results.BestFit(Statistic.StatisticType.LogLikelihood).Series.Model);
+            Assert.Null(new FitResults(new FitResult[0]).BestFit(Statistic.StatisticType.BIC));
+        }
+
+        [Fact]
+        public void ConstantDataAreRefusedByEveryFamily()
+        {
+            double[] constant = Enumerable.Repeat(5.0, 50).ToArray();
+            foreach (var model in new Model[] { new ModelAR1(), new ModelMA2(), new ModelGARCH11(), new ModelEGARCH11(), new ModelAPARCH11() })
+            {
+                FitResult result = Fit(model, constant);
+                Assert.Equal(FitResult.FitStatus.ConstantSequence, result.Status);
+                Assert.True(double.IsNaN(result.GetStatistic(Statistic.StatisticType.BIC).Value));
+                Assert.Equal(0, result.LengthOfSynchronization);
+            }
+        }
+
+        [Fact]
+        public void StartParametersNeedEnoughSynchronizationData()
+        {
+            FitResult result = Fit(new ModelAR2(), AR1Series(30, 0.5, 1.0));
+
+            Assert.Throws<ArgumentOutOfRangeException>(() => result.GetStartParametersEnd(-1));
+            Assert.Throws<ErrorSyncDataTooShort>(() => result.GetStartParametersEnd(29));   // AR(2) needs 2 points
+            Assert.Equal(28, result.GetStartParametersEnd(2).Offset);
+        }
+
+        [Fact]
+        public void StationarityTestFlagsShiftsInMeanAndVariance()
+        {
+            double[] noise = Shocks(100, 4);
+            Assert.Equal(AutoTransformer.StationarityStatus.OK, AutoTransformer.StationarityTest(noise));
+            Assert.Equal(AutoTransformer.StationarityStatus.MeanNotStationary,
+                AutoTransformer.StationarityTest(noise.Select((z, i) => i < 50 ? z : z + 5).ToArray()));
+            Assert.Equal(AutoTransformer.StationarityStatus.VarianceNotStationary,
+                AutoTransformer.StationarityTest(noise.Select((z, i) => i < 50 ? z : z * 6).ToArray()));
+            Assert.Equal(AutoTransformer.StationarityStatus.NotEnoughData, AutoTransformer.StationarityTest(noise.Take(13).ToArray()));
+        }
+    }
+}
