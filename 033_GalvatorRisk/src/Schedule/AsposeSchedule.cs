@@ -640,7 +640,7 @@ namespace Galvator.Risk.Schedule
                                     IssueType = AuditIssueType.InProgressNonFlat,
                                     Name = task.Get<string>(Tsk.Name),
                                     Value = string.Format("{0}%", task.Get<int>(Tsk.PercentComplete)),
-                                    FieldContents = m_LocalizeWorkContourDelegate.Invoke(m_Context, Utility.ConvertWorkContourTypeFromAspose(resourceAssignment.Get<WorkContourType>(Asn.WorkContour)))
+                                    FieldContents = m_LocalizeWorkContourDelegate.Invoke(m_Context, Utility.ConvertWorkContourTypeFromAspose(resourceAssignment.Get<Aspose.Tasks.WorkContourType>(Asn.WorkContour)))
                                 });
                                 break;
                             }

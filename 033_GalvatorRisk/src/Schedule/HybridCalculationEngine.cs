@@ -366,7 +366,7 @@ namespace Galvator.Risk.Schedule
             DateTime EarliestStartDate = CalculationUtility.GetEarliestTaskStartDate(m_TaskNodeList);
             // Manual mode stops Aspose.Tasks from recalculating on each edit while the tree walk
             // sets task values one by one.
-            m_CalcProject.CalculationMode = CalculationMode.Manual;
+            m_CalcProject.CalculationMode = Aspose.Tasks.CalculationMode.Manual;
             CalculationUtility.NavigateTaskTree(m_CalcProject, m_UniqueIDList, m_TaskNodeList, m_SettingsDelegate(SettingsAttribute.UsePercentComplete), EarliestStartDate, null);
 
             // Update p_CurrentCountDelegate on detailed status window
@@ -434,7 +434,7 @@ namespace Galvator.Risk.Schedule
             // CREATE A SPECIAL COPY OF THE PROJECT
             // create a preloaded, empty copy of the project from the ms project file
             m_CalcProject = new Project(strDestFilePath, new LoadOptions { PrimaveraReadOptions = new PrimaveraReadOptions { PreserveUids = true } });
-            m_CalcProject.CalculationMode = CalculationMode.Automatic;
+            m_CalcProject.CalculationMode = Aspose.Tasks.CalculationMode.Automatic;
 
             // remove assignments
             m_CalcProject.RemoveInvalidResourceAssignments();
@@ -461,7 +461,7 @@ namespace Galvator.Risk.Schedule
                 listtasks[i].Delete();
             }
 
-            m_CalcProject.CalculationMode = CalculationMode.Manual;
+            m_CalcProject.CalculationMode = Aspose.Tasks.CalculationMode.Manual;
 
             // add a dummy calc task
             m_CalcTask = m_CalcProject.RootTask.Children.Add("InitialTask");
@@ -496,7 +496,7 @@ namespace Galvator.Risk.Schedule
                 ATimer.Interval = 100;
                 ATimer.Enabled = true;
 
-                m_CalcProject.CalculationMode = CalculationMode.Automatic;
+                m_CalcProject.CalculationMode = Aspose.Tasks.CalculationMode.Automatic;
                 var i = 0;
                 var columnIndex = 0;
 
@@ -573,7 +573,7 @@ namespace Galvator.Risk.Schedule
                 // both outputs null.
                 if (p_InvalidIteration == false)
                 {
-                    m_CalcProject.CalculationMode = CalculationMode.Manual;
+                    m_CalcProject.CalculationMode = Aspose.Tasks.CalculationMode.Manual;
                     DateTime EarliestStartDate = CalculationUtility.GetEarliestTaskStartDate(m_TaskNodeList);
                     CalculationUtility.NavigateTaskTree(m_CalcProject, m_UniqueIDList, m_TaskNodeList,
                                                         m_SettingsDelegate(SettingsAttribute.UsePercentComplete), EarliestStartDate, null);
