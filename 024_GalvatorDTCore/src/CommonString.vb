@@ -111,4 +111,10 @@ Public Enum CommonString
     UnableToSetThumbnailDefaults
     UnsupportedLocalization
     ZZTranslateNAIE
+    ButtonAutomatic
+    TLPG_Automatic
+    MenuAuto
+    Options_Automatic
+    ControlCaption_CheckBoxAutomatic
+    OptionButton_LabelText_Automatic
 End Enum

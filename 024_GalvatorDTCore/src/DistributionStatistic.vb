@@ -22,4 +22,6 @@ Public Enum DistributionStatistic
     SelectedPercentile
     SimError
     Target
+    StdDev = StdDeviation
+    ExpectedValue = Mean
 End Enum

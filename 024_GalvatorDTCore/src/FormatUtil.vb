@@ -85,7 +85,7 @@ Public Class FormatUtil
         Dim p_FormattingParam As String = DistributedRangeFormatString(p_Value, p_DistributedRange, p_Category, p_DecimalPartSupported)
 
         Select Case p_Category
-            Case NumberFormatCategory.Number
+            Case NumberFormatCategory.Number, NumberFormatCategory.Automatic
                 Return p_Value.ToString(p_FormattingParam)
             Case NumberFormatCategory.Percentage
                 Return p_Value.ToString(p_FormattingParam)

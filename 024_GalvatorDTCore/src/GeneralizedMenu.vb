@@ -51,6 +51,10 @@ Public Class GeneralizedMenu
         Command
         Heading
         SubMenu
+        Button = Command
+        Header = Heading
+        Divider = Heading
+        Menu = SubMenu
     End Enum
 
 #End Region

@@ -12,4 +12,5 @@ Public Enum Language
     Russian = 25
     Custom = -1
     Current = -2
+    ENGLISH_US = English
 End Enum

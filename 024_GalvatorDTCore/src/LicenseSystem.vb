@@ -5,4 +5,5 @@ Public Enum LicenseSystem
     Cryptlex = 2
     ClientBased
     LexFloatServer
+    PalCrypt = Cryptlex
 End Enum

@@ -129,6 +129,17 @@ Friend Module LocalizationInternal
                 Return "Launcher"
             Case LocalizedStringCategory.Evolver
                 Return "Evolver"
+            Case LocalizedStringCategory.Forms
+                Return "Forms"
+            Case LocalizedStringCategory.UIText, LocalizedStringCategory.TaskDialogContent
+                ' These keys carry their part's own prefix ("DT.CoreUI.") already.
+                Return Nothing
+            Case LocalizedStringCategory.SoftwareUpdate
+                Return "SoftwareUpdater"
+            Case LocalizedStringCategory.WinForms
+                Return "WinForms"
+            Case LocalizedStringCategory.Message
+                Return "Message"
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")
         End Select

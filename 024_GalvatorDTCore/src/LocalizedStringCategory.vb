@@ -154,4 +154,5 @@ Public Enum LocalizedStringCategory
     eCore_User
     kReportsRuntimeException
     wdGeneratedMessages
+    Notification = Notifications
 End Enum

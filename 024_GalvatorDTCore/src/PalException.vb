@@ -17,6 +17,9 @@ Public Class PalException
     Public Sub New(ByVal p_Message As String, ByVal p_InnerException As Exception)
         MyBase.New(p_Message, p_InnerException)
     End Sub
+    Protected Sub New(ByVal p_Info As Runtime.Serialization.SerializationInfo, ByVal p_Context As Runtime.Serialization.StreamingContext)
+        MyBase.New(p_Info, p_Context)
+    End Sub
 End Class
 
 ''' <summary>
@@ -36,6 +39,9 @@ Public Class PalDisplayableException
 
     Public Sub New(ByVal p_Message As String, ByVal p_InnerException As Exception)
         MyBase.New(p_Message, p_InnerException)
+    End Sub
+    Protected Sub New(ByVal p_Info As Runtime.Serialization.SerializationInfo, ByVal p_Context As Runtime.Serialization.StreamingContext)
+        MyBase.New(p_Info, p_Context)
     End Sub
 End Class
 

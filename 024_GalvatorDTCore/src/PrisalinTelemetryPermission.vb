@@ -3,4 +3,6 @@ Public Enum PrisalinTelemetryPermission
     NotYetAsked = 0
     Granted = 1
     Refused = 2
+    Enabled = Granted
+    Disabled = Refused
 End Enum

@@ -35,4 +35,10 @@ Public Enum Product
     dtViewer
     dtWizard
     KioskClient
+    PRisk = Risk
+    PTree = PrecisionTree
+    PStat = StatTools
+    PRank = TopRank
+    Nural = NeuralTools
+    At_Risk = Risk
 End Enum

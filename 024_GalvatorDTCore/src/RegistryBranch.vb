@@ -3,7 +3,6 @@ Public Enum RegistryBranch
     CurrentUser = 0
     LocalMachine = 1
     CurrentUserNoHeader = 2
-    Preferences
     CurrentUserDecisionTools
     [Default]
     TruthfulRegistry
@@ -13,4 +12,7 @@ Public Enum RegistryBranch
     GlobalControl
     LocalSoftware
     UserOptions
+    HKCU = CurrentUser
+    HKEY_CURRENT_USER = CurrentUser
+    Preferences = CurrentUser
 End Enum

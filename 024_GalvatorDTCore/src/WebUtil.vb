@@ -289,8 +289,32 @@ Public Class WebUtil
             Case GalvatorHTTP.WelcomeNewsContent
                 result = welcomeSystemRoot & "welcome2.html?prod={0}&ver={1}&lang={LA}"
 
-            Case GalvatorHTTP.WelcomeNews
+            Case GalvatorHTTP.WelcomeNews, GalvatorHTTP.News
                 result = welcomeSystemRoot
+            Case GalvatorHTTP.None
+                result = "https://vendor.example/"
+            Case GalvatorHTTP.LearnMoreAtRisk
+                result = "https://vendor.example/products/at-risk/"
+            Case GalvatorHTTP.LearnMoreEvolver
+                result = "https://vendor.example/products/decision-tools/evolver/"
+
+            ' REPLACEMENT FORMAT PARAMETERS:
+            ' PARAMETER [0] - welcome page image PRODUCT folder (lower case)
+            ' PARAMETER [1] - banner number
+            Case GalvatorHTTP.WelcomeBannerImage
+                result = "https://www.oldvendor.example/software/{0}welcome/{0}banner{1}.jpg"
+            Case GalvatorHTTP.WelcomeLeftBanner, GalvatorHTTP.WelcomeRightBanner,
+                 GalvatorHTTP.WelcomeCarousel2, GalvatorHTTP.WelcomeCarousel3, GalvatorHTTP.WelcomeCarousel4,
+                 GalvatorHTTP.WelcomeCarouselEvolver2, GalvatorHTTP.WelcomeCarouselEvolver3, GalvatorHTTP.WelcomeCarouselEvolver4
+                result = welcomeSystemRoot & "banner/" & p_WhichHTTP.ToString() & ".html?lang={LA}"
+
+            ' REPLACEMENT FORMAT PARAMETERS:
+            ' PARAMETER [0] - product name (lower case)
+            ' PARAMETER [1] - product major version
+            Case GalvatorHTTP.WelcomeScreenHTML
+                result = welcomeSystemRoot & "welcome.html?prod={0}&ver={1}&lang={LA}"
+            Case GalvatorHTTP.WelcomeScreenHTML_OnLine
+                result = welcomeSystemRoot & "welcome.html?prod={0}&ver={1}&lang={LA}&online=1"
 
             Case GalvatorHTTP.LicensingServiceRoot
                 result = "https://service.oldvendor.example"

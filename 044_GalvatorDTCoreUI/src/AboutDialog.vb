@@ -141,13 +141,13 @@ Public Class AboutDialog
         Select Case p_ProductLicense.LicenseType
             Case ProductLicenseType.Trial
                 Select Case p_Product
-                    Case Product.AtRISK : Return Localizer.ControlText(PalTLPLabelTrialMessage, "AtRISKTrial", Nothing, Nothing, Nothing, Nothing)
+                    Case Product.Risk : Return Localizer.ControlText(PalTLPLabelTrialMessage, "AtRISKTrial", Nothing, Nothing, Nothing, Nothing)
                     Case Product.Evolver : Return Localizer.ControlText(PalTLPLabelTrialMessage, "Evolver", Nothing, Nothing, Nothing, Nothing)
                     Case Else : Throw New NotImplementedException("Product")
                 End Select
             Case ProductLicenseType.BookTrial
                 Select Case p_Product
-                    Case Product.AtRISK : Return Localizer.ControlText(PalTLPLabelTrialMessage, "AtRISKBook", p_ProductLicense.CustomizedName, Nothing, Nothing, Nothing)
+                    Case Product.Risk : Return Localizer.ControlText(PalTLPLabelTrialMessage, "AtRISKBook", p_ProductLicense.CustomizedName, Nothing, Nothing, Nothing)
                     Case Product.Evolver : Return Localizer.ControlText(PalTLPLabelTrialMessage, "EvolverBook", p_ProductLicense.CustomizedName, Nothing, Nothing, Nothing)
                     Case Else : Throw New NotImplementedException("Product")
                 End Select
@@ -163,7 +163,7 @@ Public Class AboutDialog
     Private Function GetBackgroundImage(ByVal p_Product As Product) As Image
         ' Configure the background image based on the p_Product
         Select Case p_Product
-            Case Product.AtRISK : Return My.Resources.AboutAtRiskBackground
+            Case Product.Risk : Return My.Resources.AboutAtRiskBackground
             Case Product.Evolver : Return My.Resources.AboutEvolverBackground
             Case Else : Return Nothing
         End Select

@@ -6,13 +6,6 @@ Public Enum AboutDialogResult
 	DisplayLicenseManager = 1
 End Enum
 
-Public Enum CustomCursor
-	Distribution = 0
-	DistributionOverlay = 1
-	Scatter = 2
-	ScatterOverlay = 3
-End Enum
-
 Public Enum FillPattern
 	SolidFill = 0
 	HorizontalLines = 1

@@ -269,7 +269,7 @@ Public Class DXGridUtil
 
 #Region " FocusedRowChanged Event Handler "
 
-        Private Sub View_FocusedRowChanged(sender As Object, e As FocusedRowChangedEventArgs)
+        Private Sub View_FocusedRowChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.FocusedRowChangedEventArgs)
             ' This handler does nothing unless cell merging is on. Otherwise the view handles
             ' selection itself.
             If View.OptionsView.AllowCellMerge Then

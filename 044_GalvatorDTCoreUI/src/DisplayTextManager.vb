@@ -517,7 +517,7 @@ Public Class DisplayTextManager
     Dim bIncludePercentSign As Boolean = False
     ' Falls back to Language.US when there is no ProductContext, so infinity text is available
     ' before configuration.
-    Dim langToUse As Language = Language.US
+    Dim langToUse As Language = Language.English
     If Me.ProductContext IsNot Nothing Then langToUse = Me.ProductContext.Language
 
     If Double.IsNegativeInfinity(p_Double) Then
@@ -1214,7 +1214,7 @@ Public Class DisplayTextManager
     ' division by 100.
     If containsActualPercentSign Then p_DisplayText = Trim(Core.StringUtil.RemoveTrailingString(p_DisplayText, "''"))
 
-    Dim langToUse As Language = Language.US
+    Dim langToUse As Language = Language.English
     If Me.ProductContext IsNot Nothing Then langToUse = Me.ProductContext.Language
 
     Dim doubleValue As Double
@@ -1492,7 +1492,7 @@ Public Class DisplayTextManager
                                                    ByRef p_DateValue As Date,
                                                    Optional ByRef p_OADateValue As Double = Double.NaN) _
                                                                               As Boolean
-    Dim locale As Language = Language.US
+    Dim locale As Language = Language.English
     If Me.ProductContext IsNot Nothing Then locale = Me.ProductContext.Language
 
     Dim resourceServer As StringServer = Me.MakeStringServer("CheckIfDate")

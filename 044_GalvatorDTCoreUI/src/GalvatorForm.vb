@@ -997,8 +997,8 @@ FormatText:
             If Not String.IsNullOrWhiteSpace(p_ParentControl.Text) Then
                 'This control's text need localizing
                 'the strip out the common strings that are already available
-                If Not String.Compare(p_ParentControl.Text, Localization.CommonString(CommonString.OK), True) = 0 OrElse Not String.Compare(p_ParentControl.Name, "DXButtonOK", True) = 0 Then
-                    If Not String.Compare(p_ParentControl.Text, Localization.CommonString(CommonString.Cancel), True) = 0 AndAlso Not String.Compare(p_ParentControl.Text, Localization.CommonString(CommonString.Abort), True) = 0 Then
+                If Not String.Compare(p_ParentControl.Text, Localization.CommonString(CommonString.OK, Language.English), True) = 0 OrElse Not String.Compare(p_ParentControl.Name, "DXButtonOK", True) = 0 Then
+                    If Not String.Compare(p_ParentControl.Text, Localization.CommonString(CommonString.Cancel, Language.English), True) = 0 AndAlso Not String.Compare(p_ParentControl.Text, Localization.CommonString(CommonString.Abort, Language.English), True) = 0 Then
                         m_StringBuilder.Append(m_SharedResourceTablePrefix & p_ParentControl.Name & "_Text" & vbTab & p_ParentControl.Text & vbCrLf)
                     End If
                 End If

@@ -73,7 +73,7 @@ Public ReadOnly Property Manager() As DisplayTextManager
     Dim simpleButton As DevExpress.XtraEditors.SimpleButton = TryCast(popupControl.Controls(0), DevExpress.XtraEditors.SimpleButton)
     Dim parentForm As Form = Me.FindForm()
     If simpleButton IsNot Nothing AndAlso TypeOf parentForm Is GalvatorForm Then
-      simpleButton.Text = CType(parentForm, GalvatorForm).Context.CommonString(CommonString.CS_Button_OK, Nothing, Nothing, Nothing)
+      simpleButton.Text = CType(parentForm, GalvatorForm).Context.CommonString(CommonString.OK, Nothing, Nothing, Nothing)
     End If
 
     ' This depends on the checked list being the first child of the popup's fourth control; if no

@@ -37,7 +37,7 @@ Public Class PalEnumCombo
     m_EnumValues = p_EnumValues
 
     Me.Properties.Items.Clear()
-    For Each val In m_EnumValues
+    For Each val As Integer In m_EnumValues
       Me.Properties.Items.Add(p_DisplayTextDelegate(val))
     Next
   End Sub
@@ -46,7 +46,7 @@ Public Class PalEnumCombo
     m_EnumValues = p_EnumValues.ToArray
 
     Me.Properties.Items.Clear()
-    For Each val In m_EnumValues
+    For Each val As Integer In m_EnumValues
       Me.Properties.Items.Add(p_DisplayTextDelegate(val))
     Next
   End Sub

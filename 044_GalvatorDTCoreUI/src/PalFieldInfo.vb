@@ -20,6 +20,13 @@ Public Enum PalFieldDataType
   [DateTime]
   [Font]
   [Double]
+  [Decimal]
+  DisplayString
+  StringNumeric
+  PalDate
+  PalDouble
+  XLRange
+  ThreeByThreeGrid
 End Enum
 
 Public Enum PalFieldHorzAlignment
@@ -60,6 +67,13 @@ Public Class PalFieldInfo
     HeaderHorzAlignment = PalFieldHorzAlignment.Default
     CellHorzAlignment = PalFieldHorzAlignment.Default
     CellBackColor = Color.Empty
+  End Sub
+
+  ''' <summary>
+  ''' The caption starts as the name.
+  ''' </summary>
+  Public Sub New(ByVal p_Name As String)
+    MyClass.New(p_Name, p_Name)
   End Sub
 
   ''' <summary>

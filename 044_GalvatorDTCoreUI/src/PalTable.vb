@@ -44,6 +44,35 @@ Public Enum PalTableMessage
   Tree_NoFunctionsDefined
   ' Warning
   GridView_ThumbnailGraphWarning
+  ' Copy, export and grid-size messages
+  UnableToCopyCells
+  UnableToCopyMergedCells
+  MaxRowsToCopyExceeded
+  MaxColumnsToCopyExceeded
+  MaxRecordsToCopyExceeded
+  UnknownClipboardCopyError
+  ErrorMessageCopyToClipboard
+  NoRowsAvailable
+  NoDataText
+  DataExportExcessiveData
+  DataExportExcessiveStringLength
+  cMaxNumItemsExceeded
+  cGroupingNotAvailable
+  MAX_ITERATION_NOTE
+  MAX_COLUMNS_NOTE
+  AllGridNoteHidden_Rows
+  AllGridNoteHidden_Cols
+  GridNumRecordsExceedsMaxRecords
+  GridNumRecordsExceedsGroupFunctionalityMaxRecords
+  GridTooManyRowsFmt
+  GridTooManyColumnsFmt
+  GridRowCountLimitExceedError
+  GridColumnCountLimitExceedError
+  tblLongOpNotComplete
+  tblGeneralLongOpNotComplete
+  Results_NumRecalcsWarning
+  Results_NumInputsWarning
+  Info_AccurateEstimate
 End Enum
 
 Public Enum PalTableProgressText
@@ -51,6 +80,14 @@ Public Enum PalTableProgressText
   GridView_SortData
   Cursor_WaitFontChange
   Cursor_DraggingColumns
+  CopyingCells
+  ProgressCaption_CopyingData
+  ProgressText_CollectingAndFormattingSampleData
+  ProgressText_ExportingData
+  GeneratingPDFReport
+  GeneratingPrintReport
+  GeneratingExcelReport
+  CreatingExcelWorkbook
 End Enum
 
 Public Interface PalITableProduct

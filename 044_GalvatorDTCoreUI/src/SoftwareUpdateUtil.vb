@@ -225,7 +225,7 @@ Public Class SoftwareUpdateUtil
             l_UpdateInfo.CurrentBuildNumber = 0
             l_UpdateInfo.IsNetworkVersion = False
             l_UpdateInfo.Result = CheckForUpdatesResult.UnableToCheck
-            l_UpdateInfo.MaintenanceStatus = MaintenanceStatus.Unset
+            l_UpdateInfo.MaintenanceStatus = MaintenanceStatus.Unknown
             l_UpdateInfo.UpdateURL = ""
             l_UpdateInfo.InternalUpdate = False
             l_UpdateInfo.UpdateVersion = ""
@@ -331,7 +331,7 @@ Public Class SoftwareUpdateUtil
             l_UpdateInfo.CurrentBuildNumber = 0
             l_UpdateInfo.IsNetworkVersion = False
             l_UpdateInfo.Result = CheckForUpdatesResult.UnableToCheck
-            l_UpdateInfo.MaintenanceStatus = MaintenanceStatus.Unset
+            l_UpdateInfo.MaintenanceStatus = MaintenanceStatus.Unknown
             l_UpdateInfo.UpdateURL = ""
             l_UpdateInfo.InternalUpdate = False
             l_UpdateInfo.UpdateVersion = ""
@@ -469,7 +469,7 @@ Public Class SoftwareUpdateUtil
             End Select
 
             Select Case p_UpdateInfo.MaintenanceStatus
-                Case MaintenanceStatus.Unset
+                Case MaintenanceStatus.Unknown
                     l_Status = "Unknown"
                 Case MaintenanceStatus.Sufficient
                     l_Status = "Sufficient"

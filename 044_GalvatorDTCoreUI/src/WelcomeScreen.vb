@@ -395,7 +395,7 @@ Public Class WelcomeScreen
                 .Add(New ImageURLPair(DPICorrectedBitmap(My.Resources.WelcomeDialogLoading, 0, 0), ""))
             Else
                 Select Case p_Product
-                    Case Core.Product.PRC
+                    Case Core.Product.Risk
                         Select Case p_Language
                             Case Core.Language.English
                                 ' The first banner's address is the same learn-more link as the
@@ -440,7 +440,7 @@ Public Class WelcomeScreen
     ''' </summary>
     Private Function GetTopBannerImageUrl(p_Product As Galvator.DT.Core.Product, p_Language As Core.Language) As ImageURLPair
         Select Case p_Product
-            Case Core.Product.PRC
+            Case Core.Product.Risk
                 Select Case p_Language
                     Case Core.Language.English
                         Return New ImageURLPair(DPICorrectedBitmap(My.Resources.WelcomeDialogRiskBanner, 0, 0), Galvator.DT.Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LearnMoreAtRisk, p_Language, False))
@@ -468,7 +468,7 @@ Public Class WelcomeScreen
     ''' </summary>
     Private Function GetLeftOfflineImageUrl(p_Product As Galvator.DT.Core.Product, p_Language As Core.Language) As ImageURLPair
         Select Case p_Product
-            Case Core.Product.PRC
+            Case Core.Product.Risk
                 Select Case p_Language
                     Case Core.Language.English
                         Return New ImageURLPair(DPICorrectedBitmap(My.Resources.WelcomeDialogAtRiskOffline1, 0, 0), Galvator.DT.Core.WebUtil.GetHTTP(Core.GalvatorHTTP.WelcomeLeftBanner, p_Language, False))
@@ -493,7 +493,7 @@ Public Class WelcomeScreen
 
     Private Function GetRightOfflineImageUrl(p_Product As Galvator.DT.Core.Product, p_Language As Core.Language) As ImageURLPair
         Select Case p_Product
-            Case Core.Product.PRC
+            Case Core.Product.Risk
                 Select Case p_Language
                     Case Core.Language.English
                         Return New ImageURLPair(DPICorrectedBitmap(My.Resources.WelcomeDialogAtRiskOffline2, 0, 0), Galvator.DT.Core.WebUtil.GetHTTP(Core.GalvatorHTTP.WelcomeRightBanner, p_Language, False))
@@ -521,7 +521,7 @@ Public Class WelcomeScreen
     ''' </summary>
     Private Function GetLogoImage(p_Product As Galvator.DT.Core.Product) As SvgImage
         Select Case p_Product
-            Case Core.Product.PRC
+            Case Core.Product.Risk
                 Return SVGImages.GetButtonImage(SVGButtonImage.LogoAtRiskSmall)
             Case Core.Product.Evolver
                 Return SVGImages.GetButtonImage(SVGButtonImage.LogoEvolverLarge)

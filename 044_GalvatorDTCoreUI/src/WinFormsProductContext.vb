@@ -24,7 +24,7 @@ Public Class WinFormsProductContext
     ''' Read once, when the class is first used. It is 0 when the registry value is absent.
     ''' Later changes made through the DTSFeatureCodes setter update this field as well.
     ''' </summary>
-    Private Shared s_FeatureCodes As Integer = RegistryUtil.ReadValue(RegistryUtil.GalvatorRootKey(RegistryBranch.Local_LocalMachine), "Feature Codes", 0)
+    Private Shared s_FeatureCodes As Integer = RegistryUtil.ReadValue(RegistryUtil.GalvatorRootKey(RegistryBranch.LocalMachine), "Feature Codes", 0)
 
     Public Sub New(p_Product As Product, p_Version As ProductVersion, p_DebugLog As DebugLog, p_ProgramDirectory As String)
         MyBase.New(p_Product, p_Version, p_DebugLog, p_ProgramDirectory)
@@ -362,7 +362,7 @@ Public Class WinFormsProductContext
             ' The shared field is updated first, then the registry. The stored value is read
             ' again on the next start.
             s_FeatureCodes = value
-            RegistryUtil.WriteValue(RegistryUtil.GalvatorRootKey(RegistryBranch.Local_LocalMachine), "Feature Codes", s_FeatureCodes)
+            RegistryUtil.WriteValue(RegistryUtil.GalvatorRootKey(RegistryBranch.LocalMachine), "Feature Codes", s_FeatureCodes)
         End Set
     End Property
 
@@ -379,10 +379,10 @@ Public Class WinFormsProductContext
     Public Property UseTestNews As Boolean
         Get
             ' Read from the registry on every access; False when the value is absent.
-            Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.Local_LocalMachine), "Use Test News", False)
+            Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.LocalMachine), "Use Test News", False)
         End Get
         Set(value As Boolean)
-            RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.Local_LocalMachine), "Use Test News", value)
+            RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.LocalMachine), "Use Test News", value)
         End Set
     End Property
 

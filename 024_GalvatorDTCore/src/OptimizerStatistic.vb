@@ -1,0 +1,30 @@
+''' <summary>
+''' Statistic of an optimizer goal or constraint. Values start at 1 as in Risk.Main's enum of the
+''' same name, so the enum default of 0 matches no statistic; the later members are the ones the
+''' XLUtil formatter and the qualified callers name.
+''' </summary>
+Public Enum OptimizerStatistic
+  Mean = 1
+  StdDeviation = 2
+  Variance = 3
+  Skewness = 4
+  Kurtosis = 5
+  Minimum = 6
+  Maximum = 7
+  Range = 8
+  Mode = 9
+  Percentile = 10
+  Target = 11
+  Value = 12
+  XValue = 13
+  Median = 14
+  Converged = 15
+  TooClose = 16
+  Formula = 17
+  DistributionStatistic = 18
+  simStatType_AdjustableCellValue = 19
+  StdDev = StdDeviation
+  Min = Minimum
+  Max = Maximum
+  TargetValue = Target
+End Enum
