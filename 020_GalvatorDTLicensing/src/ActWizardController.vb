@@ -153,7 +153,7 @@ Friend Class ActWizardController
         End Select
 
         'display dialog
-        Dim l_RC As Core.ActivationWizardReturnCode = l_Dialog.Display
+        Dim l_RC As ActivationWizardReturnCode = l_Dialog.Display
 
         Globals.g_DebugLog.WriteText(p_WizardStep.ToString & " --> RC = " & l_RC.ToString, False)
 

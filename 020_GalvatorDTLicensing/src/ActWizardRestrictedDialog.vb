@@ -96,7 +96,7 @@ Friend Class ActWizardRestrictedDialog
         End If
 
         ' Nothing completed here. Whether an activation was left pending decides the code.
-        Return If(Me.m_Request.PendingManualRequest, ActivationWizardReturnCode.PendingManualRequestAwaitingCallback, ActivationWizardReturnCode.NoChangeInLicenseState)
+        Return If(Me.m_Request.PendingManualRequest, ActivationWizardReturnCode.LicenseChangePending, ActivationWizardReturnCode.Cancel)
     End Function
 #End Region
 

@@ -52,7 +52,7 @@ Friend Class ActivationRequest
         Dim l_NumberOfUsers As Integer
         Try
 
-            Dim l_RequestDefinitionString As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.HKey_Local_Machine), "PendingRequest", "")
+            Dim l_RequestDefinitionString As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.LocalMachine), "PendingRequest", "")
             If String.IsNullOrEmpty(l_RequestDefinitionString) Then Return Nothing
 
             Dim l_Tokens() As String = Split(l_RequestDefinitionString, ";")
@@ -98,13 +98,13 @@ Friend Class ActivationRequest
             l_RequestDefinitionString &= m_NumberOfUsers & ";"
         End If
         l_RequestDefinitionString &= m_ParsedActivationID.DefinitionString
-        RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.HKey_Local_Machine), "PendingRequest", l_RequestDefinitionString)
+        RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.LocalMachine), "PendingRequest", l_RequestDefinitionString)
 
         m_PendingManualRequest = True
     End Sub
 
     Public Sub ClearPendingRequest()
-        RegistryUtil.DeleteValue(g_Context.RootRegistryKey(RegistryBranch.HKey_Local_Machine), "PendingRequest")
+        RegistryUtil.DeleteValue(g_Context.RootRegistryKey(RegistryBranch.LocalMachine), "PendingRequest")
         m_PendingManualRequest = False
     End Sub
 
@@ -191,7 +191,7 @@ Friend Class ActivationRequest
             ElseIf CryptlexLicenseUtilities.CheckActivationIdFormat(ActivationID) Then
                 Return Core.LicenseSystem.CryptLex
             Else
-                Return Core.LicenseSystem.FlexNet
+                Return Core.LicenseSystem.PalFlex
             End If
         End Get
     End Property
@@ -208,7 +208,7 @@ Friend Class ActivationRequest
 
             If m_CallingLicense IsNot Nothing Then
                 If Not String.IsNullOrEmpty(m_CallingLicense.ActivationID) Then
-                    If m_CallingLicense.LicenseSystemOfActivationID = Core.LicenseSystem.FlexNet Then
+                    If m_CallingLicense.LicenseSystemOfActivationID = Core.LicenseSystem.PalFlex Then
                         If p_ActivationID.Equals(m_CallingLicense.ActivationID, StringComparison.InvariantCultureIgnoreCase) Then l_StandardError.Invoke("IDAlreadyInUse")
                     End If
                 End If
@@ -226,7 +226,7 @@ Friend Class ActivationRequest
 
             Select Case l_ParsedID.LicenseSystem
 
-                Case Core.LicenseSystem.FlexNet
+                Case Core.LicenseSystem.PalFlex
                     If g_LibraryMode = LibraryMode.NetworkServer Then
                         If g_NetworkServer.ViewMode = ServerViewMode.Cryptlex Then l_StandardError.Invoke("FlexeraActivationIdUsedOnCryptlexTab")
                         If Not l_ParsedID.IsAppropriateForServer Then l_StandardError.Invoke("StandaloneClientIDBeingUsedOnServer")
@@ -274,7 +274,7 @@ Friend Class ActivationRequest
             End If
 
             ' PROTECTDS only
-            If l_ParsedID.Product = Core.Product.PROTECTDS AndAlso l_ParsedID.LicenseModel = Core.LicenseModel.Standalone Then
+            If l_ParsedID.Product = Core.Product.PROTECTDS AndAlso l_ParsedID.LicenseModel = LicenseModel.Standalone Then
                 ' Check that we are not on a Windows server O/S (prevent simultaneous trials)
                 If OSUtil.IsWindowsServer Then l_StandardError.Invoke("IDMayNotBeActivatedOnWindowsServerOS")
             End If
@@ -326,7 +326,7 @@ Friend Class ActivationRequest
 
             'ENG-3517 GDPR : 
             ' Do not alter this URL as it's also being used by PDS viewer
-            Dim l_URI As String = WebUtil.GetHTTP(GalvatorHTTP.Portal, Language.English_USA, False).Split("?")(0)
+            Dim l_URI As String = WebUtil.GetHTTP(GalvatorHTTP.Portal, Language.English, False).Split("?")(0)
             If Not p_IncludeQueryString Then Return l_URI
 
             ' ENG-4260
@@ -352,7 +352,7 @@ Friend Class ActivationRequest
                     l_Company = g_Context.RegisteredCompany
                 Else
                     ' get it from the registry
-                    Dim l_RegistryKey As String = ProductInfo.RootRegistryKey(m_CallingLicense.CallingProduct, 8, RegistryBranch.HKey_Current_User)
+                    Dim l_RegistryKey As String = ProductInfo.RootRegistryKey(m_CallingLicense.CallingProduct, 8, RegistryBranch.CurrentUser)
                     l_User = Microsoft.Win32.Registry.GetValue(l_RegistryKey, "Registered Name", "")
                     l_Company = Microsoft.Win32.Registry.GetValue(l_RegistryKey, "Registered Company", "")
                 End If
@@ -403,7 +403,7 @@ Friend Class ActivationRequest
         Select Case LicenseSystem
             Case Core.LicenseSystem.CryptLex
                 FulfillAutomaticRequest_PalCrypt()
-            Case Core.LicenseSystem.FlexNet
+            Case Core.LicenseSystem.PalFlex
                 FulfillAutomaticRequest_PalFlex()
         End Select
 
@@ -571,7 +571,7 @@ Friend Class ActivationRequest
         Select Case LicenseSystem
             Case Core.LicenseSystem.CryptLex
                 SaveManualRequestFile_PalCrypt(p_FilePath)
-            Case Core.LicenseSystem.FlexNet
+            Case Core.LicenseSystem.PalFlex
                 SaveManualRequestFile_PalFlex(p_FilePath)
         End Select
 
@@ -670,7 +670,7 @@ Friend Class ActivationRequest
         Select Case LicenseSystem
             Case Core.LicenseSystem.CryptLex
                 LoadManualResponseFile_PalCrypt(p_FilePath)
-            Case Core.LicenseSystem.FlexNet
+            Case Core.LicenseSystem.PalFlex
                 LoadManualResponseFile_PalFlex(p_FilePath)
         End Select
 

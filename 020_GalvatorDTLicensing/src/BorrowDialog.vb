@@ -404,7 +404,7 @@ Friend Class BorrowDialog
         Dim l_Result As BorrowResult
 
         ' Any licence system other than Flexera goes to the Cryptlex path.
-        If m_License.LicenseSystem = LicenseSystem.Flexera Then
+        If m_License.LicenseSystem = LicenseSystem.PalFlex Then
             l_Result = PerformBorrow_Flexera()
         Else
             l_Result = PerformBorrow_Cryptlex()

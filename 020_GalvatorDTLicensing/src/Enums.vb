@@ -97,6 +97,8 @@ Friend Enum FailureReason
     LicenseActivationDeleted = 21
     LicenseSuspended = 22
     LicenseRevoked = 23
+    NoLicenseFound = 24
+    InvalidLicense = 25
 End Enum
 
 Friend Enum LexFloatServerCallStatus
@@ -127,6 +129,9 @@ Friend Enum LicenseSource
     Certificate = 1
     ConcurrentNetwork = 2
     Registry = 3
+    NetworkServer = 4
+    ElmComponents = 5
+    Cryptlex = 6
 End Enum
 
 Friend Enum Operation

@@ -30,7 +30,7 @@ Public Class Library
             ' The language is read before Initialize because Initialize needs it. If the
             ' registry value is absent, it defaults to "English".
             l_Language = Localization.LanguageFromName(RegistryUtil.ReadValue(
-                RegistryUtil.GalvatorRootKey(RegistryBranch.Local_Machine) & "\NetServer",
+                RegistryUtil.GalvatorRootKey(RegistryBranch.LocalMachine) & "\NetServer",
                 "Language", "English"))
 
             ' Initialize library
@@ -92,7 +92,7 @@ Public Class Library
         ' Only server mode needs a program directory. If it is empty or does not exist, this
         ' throws before any context or log exists.
         If p_LibraryMode = LibraryMode.NetworkServer Then
-            Dim l_RegistryKey As String = RegistryUtil.GalvatorRootKey(RegistryBranch.Local_Machine) & "\NetServer"
+            Dim l_RegistryKey As String = RegistryUtil.GalvatorRootKey(RegistryBranch.LocalMachine) & "\NetServer"
             l_ProgramRoot = RegistryUtil.ReadValue(l_RegistryKey, "Program Directory", "")
             If String.IsNullOrEmpty(l_ProgramRoot) Then Throw New Exception(
                 "Registry Key " & l_RegistryKey & " does not contain a 'Program Directory' entry.")

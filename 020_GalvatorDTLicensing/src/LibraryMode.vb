@@ -8,4 +8,5 @@ Friend Enum LibraryMode
     ClientSoftware
     ClientUninstaller
     NetworkServer
+    NetworkClient
 End Enum

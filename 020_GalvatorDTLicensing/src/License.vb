@@ -98,7 +98,7 @@ Friend Class License
         ' major version, with the calling product itself as the last fallback. The license
         ' product therefore stays Unknown only if the calling product is Unknown.
         If m_LicenseProduct = Core.Product.Unknown Then
-            Dim SKU As String = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(m_CallingProduct, m_CallingVersion.MajorVersion), "ProductSKU", "")
+            Dim SKU As String = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(m_CallingProduct, m_CallingVersion.MajorVersion, RegistryBranch.LocalMachine), "ProductSKU", "")
             m_LicenseProduct = ProductInfo.ProductFromSKU(SKU)
             If m_LicenseProduct = Core.Product.Unknown Then
                 m_LicenseProduct = m_CallingProduct
@@ -646,7 +646,7 @@ Friend Class License
             End If
 
             'Print the version
-            If m_Edition <> ProductEdition.Unknown And Not ProductInfo.IsRepackagedEdition(m_Edition) And m_LicenseProduct <> Core.Product.Match_Deep And m_Edition <> ProductEdition.Reserved Then
+            If m_Edition <> ProductEdition.None And Not ProductInfo.IsRepackagedEdition(m_Edition) And m_LicenseProduct <> Core.Product.Match_Deep And m_Edition <> ProductEdition.Reserved Then
 
                 ' The edition name is skipped for an Unknown or Reserved edition, for
                 ' repackaged editions and for Match_Deep. The condition above uses And, so

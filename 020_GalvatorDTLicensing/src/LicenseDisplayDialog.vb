@@ -51,7 +51,7 @@ Friend Class LicenseDisplayDialog
         Localizer.SetWindowCaption(Nothing, Nothing, Nothing, Nothing)
 
         ' configure the OK button
-        Me.OKButtonText = g_Context.CommonString(CommonString.CloseButtonText, Nothing, Nothing, Nothing)
+        Me.OKButtonText = g_Context.CommonString(CommonString.Close, Nothing, Nothing, Nothing)
         Me.CancelButtonVisible = False
 
         ' configure this form's drop buttons

@@ -53,19 +53,19 @@ Public Class LicenseDisplayDialogController
             ' A context without a license is treated as LicenseSystemNone. In that case the
             ' license info is rebuilt from the checkout failure instead of being read through
             ' an authorization handle.
-            Dim _LicenseSystem As LicenseSystem = If(p_Context.License Is Nothing, LicenseSystem.LicenseSystemNone, p_Context.License.System)
+            Dim _LicenseSystem As LicenseSystem = If(p_Context.License Is Nothing, LicenseSystem.None, p_Context.License.System)
             Select Case _LicenseSystem
                 Case LicenseSystem.Cryptlex
                     PalCryptEx.PCT8_GetLicenseInfoVB(p_Context.License.AuthorizationHandle, _LicenseInfo)
-                Case LicenseSystem.Flexera
+                Case LicenseSystem.PalFlex
                     PalFlexEx.PFX8_GetLicenseInfoVB(p_Context.License.AuthorizationHandle, _LicenseInfo)
-                Case LicenseSystem.LicenseSystemNone
+                Case LicenseSystem.None
                     GetLicenseInfoFailure(p_Context, p_CheckoutFailure, _LicenseInfo)
             End Select
 
             _License = New License(p_Context.Product, _VersionInfo, _LicenseInfo)
 
-            _License.WriteToLog()
+            _License.WriteToLog("Display")
 
             Dim _ReturnCode As ActivationDialogCloseMode = Display(_License, p_Context)
             g_DebugLog.WriteText("LicenseDisplayDialog Return Code = " & _ReturnCode.ToString)
@@ -85,9 +85,9 @@ Public Class LicenseDisplayDialogController
                     Try
                         Select Case _LicenseSystem
                             Case LicenseSystem.Cryptlex
-                                PalCrypt.PCT8_RefreshLicenseVB(p_Context.Language, p_ParentHwnd, p_Context.License.AuthorizationHandle)
-                            Case LicenseSystem.Flexera
-                                PalFlex.PFX8_RefreshLicenseVB(p_Context.Language, p_ParentHwnd, p_Context.License.AuthorizationHandle)
+                                PalCrypt.PCT8_RefreshLicenseVB(p_Context.Language, p_ParentHwnd, p_Context.License.AuthorizationHandle, PackFeatureUtil.GetPermissionFlagsThatIncludeAddin(p_Context.Product))
+                            Case LicenseSystem.PalFlex
+                                PalFlex.PFX8_RefreshLicenseVB(p_Context.Language, p_ParentHwnd, p_Context.License.AuthorizationHandle, PackFeatureUtil.GetPermissionFlagsThatIncludeAddin(p_Context.Product))
                         End Select
                     Catch ex As Exception
                         _RetryProductLocking = True
@@ -296,7 +296,7 @@ Public Class LicenseDisplayDialogController
         Dim _PropertyText As String = ConstructLicenseStatusText_RunningProduct()
 
         _PropertyText &= m_Localizer.MiscText("TrialLicenseDescription",
-                                  m_License.ProductDescription(False)) & vbCrLf
+                                  m_License.LicenseDescription(False)) & vbCrLf
 
         _PropertyText &= ConstructLicenseText_Expiration()
 
@@ -319,7 +319,7 @@ Public Class LicenseDisplayDialogController
         Dim _PropertyText As String = ConstructLicenseStatusText_RunningProduct()
 
         _PropertyText &= m_Localizer.MiscText("BetaLicenseDescription",
-                                  m_License.ProductDescription(False)) & vbCrLf
+                                  m_License.LicenseDescription(False)) & vbCrLf
 
         _PropertyText &= ConstructLicenseText_Expiration()
 
@@ -341,7 +341,7 @@ Public Class LicenseDisplayDialogController
         Dim _PropertyText As String = ConstructLicenseStatusText_RunningProduct()
 
         _PropertyText &= m_Localizer.MiscText("ActivatedLicenseDescription",
-                                  m_License.ProductDescription(False)) & vbCrLf
+                                  m_License.LicenseDescription(False)) & vbCrLf
 
         _PropertyText &= ConstructLicenseStatusText_LicenseType()
 
@@ -361,7 +361,7 @@ Public Class LicenseDisplayDialogController
 
 
         Dim _Permissions As New List(Of ClientLicenseAction)
-        If m_License.LicenseType = ProductLicenseType.Subscriptions Then _Permissions.Add(ClientLicenseAction.Renew)
+        If m_License.LicenseType = ProductLicenseType.Subscription Then _Permissions.Add(ClientLicenseAction.Renew)
         ' Repair replaces Deactivate for a broken license, so the two are never offered
         ' together. Renew appears only for subscriptions.
         _Permissions.Add(If(m_License.IsBroken, ClientLicenseAction.Repair, ClientLicenseAction.Deactivate))
@@ -375,7 +375,7 @@ Public Class LicenseDisplayDialogController
         Dim _PropertyText As String = ConstructLicenseStatusText_RunningProduct()
 
         _PropertyText &= m_Localizer.MiscText("CertificateLicenseDescription",
-                                  m_License.ProductDescription(False)) & vbCrLf
+                                  m_License.LicenseDescription(False)) & vbCrLf
 
         _PropertyText &= ConstructLicenseStatusText_LicenseType()
 
@@ -396,7 +396,7 @@ Public Class LicenseDisplayDialogController
         _PropertyText &= ConstructLicenseText_Permissions(m_License)
 
         Dim _Permissions As New List(Of ClientLicenseAction)
-        If m_License.LicenseType = ProductLicenseType.Subscriptions Then _Permissions.Add(ClientLicenseAction.Renew)
+        If m_License.LicenseType = ProductLicenseType.Subscription Then _Permissions.Add(ClientLicenseAction.Renew)
         _Permissions.Add(ClientLicenseAction.SelectLicense)
         _Permissions.Add(ClientLicenseAction.ActivateNewLicense)
 
@@ -407,7 +407,7 @@ Public Class LicenseDisplayDialogController
         Dim _PropertyText As String = ConstructLicenseStatusText_RunningProduct()
 
         _PropertyText &= m_Localizer.MiscText("NetworkLicenseDescription",
-                                  m_License.ProductDescription(False)) & vbCrLf
+                                  m_License.LicenseDescription(False)) & vbCrLf
 
         _PropertyText &= ConstructLicenseStatusText_LicenseType()
 
@@ -443,7 +443,7 @@ Public Class LicenseDisplayDialogController
         _PropertyText = ConstructLicenseStatusText_RunningProduct()
 
         _PropertyText &= m_Localizer.MiscText("BorrowedLicenseDescription",
-                                  m_License.ProductDescription(False)) & vbCrLf
+                                  m_License.LicenseDescription(False)) & vbCrLf
 
         _PropertyText &= ConstructLicenseStatusText_LicenseType()
 
@@ -531,7 +531,7 @@ Public Class LicenseDisplayDialogController
             ' This relies on the numeric order of ProductLicenseType. Every type from
             ' CourseLicense through Subscriptions, plus Beta, gets a type line. Reordering or
             ' inserting enum members changes which licenses show it.
-            Case ProductLicenseType.Beta, ProductLicenseType.CourseLicense To ProductLicenseType.Subscriptions
+            Case ProductLicenseType.Beta, ProductLicenseType.Course To ProductLicenseType.Subscription
                 Return m_Localizer.MiscText("LicenseTypeDescription",
                                             ProductInfo.LicenseTypeName(m_License.LicenseType, g_Context.Language)) & vbCrLf
             Case Else
@@ -546,7 +546,7 @@ Public Class LicenseDisplayDialogController
         If m_License.ActivationStatus = ActivationStatus.Borrowed Then
             'An expiring License has been checked out.
             Return m_Localizer.MiscText("EndOfBorrowingPeriod", m_License.LicenseExpirationDescription) & vbCrLf
-        ElseIf m_License.LicenseType = ProductLicenseType.Subscriptions And
+        ElseIf m_License.LicenseType = ProductLicenseType.Subscription And
             (Not m_License.FailureReason = FailureReason.SubscriptionInformationNotAvailable And
             Not m_License.FailureReason = FailureReason.ExpiredSubscription) Then
             'Subscriptions DO NOT have separate maintenance dates. Maintenance and Expiration date are identical.
@@ -576,9 +576,9 @@ Public Class LicenseDisplayDialogController
         End If
 
         Select Case m_License.LicenseType
-            Case ProductLicenseType.CourseLicense
+            Case ProductLicenseType.Course
                 Return m_Localizer.MiscText("CourseDescription", m_License.CustomLicenseName) & vbCrLf
-            Case ProductLicenseType.BookLicense
+            Case ProductLicenseType.Book
                 Return m_Localizer.MiscText("BookDescription", m_License.CustomLicenseName) & vbCrLf
             Case Else
                 Return ""
@@ -627,19 +627,19 @@ Public Class LicenseDisplayDialogController
         ' For NoLicenseForProduct, the product name is substituted into the text only when the
         ' license's product is known.
         If m_License.FailureReason = FailureReason.NoLicenseForProduct Then
-            If m_License.LicenseProduct = PalProducts.PDT8ProductUnknown Then
-                _FailureReasonText = g_Context.EnumString(m_License.FailureReason)
+            If m_License.LicenseProduct = Product.Unknown Then
+                _FailureReasonText = g_Context.EnumString(m_License.FailureReason, False)
             Else
                 _FailureReasonText = g_Context.EnumString(m_License.FailureReason, False, "ProductName", m_Context.ProductName)
             End If
         ElseIf [Enum].IsDefined(GetType(FailureReason), m_License.FailureReason) Then
-            _FailureReasonText = g_Context.EnumString(m_License.FailureReason)
+            _FailureReasonText = g_Context.EnumString(m_License.FailureReason, False)
         Else
             'During runtime VB NET allows you to typecast invalid values into an enumerated type.
             'This invalid value WILL cause default handler of EnumStringEx to throw an exception.
             'We will handle KNOWN undocumented failures here, but handle unknown ones with the
             'Unknown FailureReason and tack on the datatype casted to Integer.
-            _FailureReasonText = g_Context.EnumString(FailureReason.Unknown) &
+            _FailureReasonText = g_Context.EnumString(FailureReason.Unknown, False) &
                                  " - " & CStr(CInt(m_License.FailureReason))
         End If
 
@@ -840,7 +840,7 @@ Public Class LicenseDisplayDialogController
 
         ' Every system other than Flexera, including LicenseSystemNone, takes the Cryptlex
         ' path.
-        If m_License.LicenseSystem = LicenseSystem.Flexera Then
+        If m_License.LicenseSystem = LicenseSystem.PalFlex Then
             BorrowReturnLicense_Flexera()
         Else
             BorrowReturnLicense_Cryptlex()
@@ -863,7 +863,7 @@ Public Class LicenseDisplayDialogController
             PalFlexEx.PFX8_ReturnConcurrentUserNetworkLicense(m_License.PalFlexInfo, _ActionStatus, _LicenseStillBorrowed)
             m_Dialog.Cursor = Cursors.Default
 
-            If _ActionStatus = PalFlexEx.BorrowActionStatus.Success Then
+            If _ActionStatus = PalFlexEx.BorrowActionStatus.None Then
                 If _LicenseStillBorrowed Then
                     g_Context.DisplayFormMessage(m_Dialog, m_Localizer.Message("LicenseSuccessfullyReturned"))
                     CloseDialog(ActivationDialogCloseMode.CloseLicenseChanged)
@@ -913,7 +913,7 @@ Public Class LicenseDisplayDialogController
             PalCryptEx.PCT8_ReturnConcurrentUserNetworkLicense(m_License.PalFlexInfo, _ActionStatus, _LicenseStillBorrowed)
             m_Dialog.Cursor = Cursors.Default
 
-            If _ActionStatus = PalCryptEx.BorrowActionStatus.Success Then
+            If _ActionStatus = PalCryptEx.BorrowActionStatus.None Then
                 If _LicenseStillBorrowed Then
                     g_Context.DisplayFormMessage(m_Dialog, m_Localizer.Message("LicenseSuccessfullyReturned"))
                     CloseDialog(ActivationDialogCloseMode.CloseLicenseChanged)
@@ -1090,7 +1090,7 @@ Public Class LicenseDisplayDialogController
         ' The old result file is deleted even if the user then enters nothing.
         IO.File.Delete(_TempPath)
 
-        Dim _Command = g_Context.DisplayFormInputBox(m_Dialog, m_Localizer.Message("EnterLicensingCommandArguments"))
+        Dim _Command = g_Context.DisplayFormInputBox(m_Dialog, m_Localizer.Message("EnterLicensingCommandArguments"), "")
         If String.IsNullOrWhiteSpace(_Command) Then
             Return
         Else
@@ -1218,11 +1218,11 @@ Public Class LicenseDisplayDialogController
                 Case "LicenseExpired"
                     p_LicenseInfo.FailureReason = FailureReason.NoLicenseFound
                 Case "AllLicensesInUse"
-                    p_LicenseInfo.FailureReason = FailureReason.NoLicenseAvailable
+                    p_LicenseInfo.FailureReason = FailureReason.AllConcurrentLicensesInUse
                 Case "RemoteAccessNotAllowed"
                     p_LicenseInfo.FailureReason = FailureReason.RemoteAccessNotAllowed
                 Case "LicenseServerNotResponding"
-                    p_LicenseInfo.FailureReason = FailureReason.NetworkServerNotFound
+                    p_LicenseInfo.FailureReason = FailureReason.CantReachNetworkServer
                 Case "NoAvailableLicense"
                     p_LicenseInfo.FailureReason = FailureReason.InvalidLicense
                 Case "CertificateFileInvalid"
@@ -1232,11 +1232,11 @@ Public Class LicenseDisplayDialogController
                 Case "InsufficientLicenseVersion"
                     p_LicenseInfo.FailureReason = FailureReason.InsufficientLicenseVersion
                 Case "ServerOsNotAllowed"
-                    p_LicenseInfo.FailureReason = FailureReason.FulfillmentOsNotAllowed
+                    p_LicenseInfo.FailureReason = FailureReason.ServerOSNotAllowed
                 Case "VirtualMachineException"
-                    p_LicenseInfo.FailureReason = FailureReason.FulfillmentVmNotAllowed
+                    p_LicenseInfo.FailureReason = FailureReason.VMNotAllowed
                 Case "ObsoleteLicenseReturned"
-                    p_LicenseInfo.FailureReason = FailureReason.ObsoleteLicense
+                    p_LicenseInfo.FailureReason = FailureReason.LicenseObsolete
                 Case "DeletedActivationLicenseReturned"
                     p_LicenseInfo.FailureReason = FailureReason.LicenseActivationDeleted
                 Case "SuspendedLicenseReturned"

@@ -41,7 +41,7 @@ Public Class LicenseManagement
                 (p_BadMaintenanceAlternateLicense.FailureReason = FailureReason.None) AndAlso
                 g_Context.DisplayAppYesNoQuery(
                     l_Strings.ResourceString("SwitchToTrialBecauseOfExpiredMaintenance", Nothing, Nothing, Nothing),
-                    DisplayAlertsOffQueryAction.TakeNoAction, Nothing) Then
+                    DisplayAlertsOffQueryAction.ReturnFalse, Nothing) Then
                 ' The license expired because its maintenance expired.
                 ' However, the user has a trial available.
 

@@ -120,7 +120,7 @@ Friend Class LicenseUtilities
             'H_L_M.  However, if we try to read back the value from the old H_L_M, it tells us the
             'registry write was successful but no such value exists.  In this case, the value exists
             'in the new H_L_M (which can be found under the old HLM in VirtualStore).
-            Dim regKey As String = g_Context.RootRegistryKey(Core.RegistryBranch.HKLM)
+            Dim regKey As String = g_Context.RootRegistryKey(Core.RegistryBranch.LocalMachine)
             ' For example, "HKEY_LOCAL_MACHINE\<key>" becomes
             ' "HKEY_CLASSES_ROOT\VirtualStore\Machine\<key>".
             Dim alternateKey As String = Replace(regKey, "HKEY_LOCAL_MACHINE\", "HKEY_CLASSES_ROOT\VirtualStore\Machine\")
@@ -167,7 +167,7 @@ Friend Class LicenseUtilities
     Public Shared Function BorrowActionStatusText_Flexera(ByVal p_BorrowActionStatus As PalFlexEx.BorrowActionStatus) As String
         ' NoIssue gives an empty string. A number outside the enum gives raw text with the number
         ' instead of a resource lookup.
-        If p_BorrowActionStatus = PalFlexEx.BorrowActionStatus.NoIssue Then
+        If p_BorrowActionStatus = PalFlexEx.BorrowActionStatus.None Then
             Return ""
         ElseIf [Enum].IsDefined(GetType(PalFlexEx.BorrowActionStatus), p_BorrowActionStatus) Then
             ' For example, a member named X looks up "DT.Licensing_BorrowActionStatus_X".
@@ -181,7 +181,7 @@ Friend Class LicenseUtilities
     'specific BorrowActionStatus enumerator enum.  There's probably some
     'way to get them to share the same code, but I gave up trying.
     Public Shared Function BorrowActionStatusText_Cryptlex(ByVal p_BorrowActionStatus As PalCryptEx.BorrowActionStatus) As String
-        If p_BorrowActionStatus = PalCryptEx.BorrowActionStatus.NoIssue Then
+        If p_BorrowActionStatus = PalCryptEx.BorrowActionStatus.None Then
             Return ""
         ElseIf [Enum].IsDefined(GetType(PalCryptEx.BorrowActionStatus), p_BorrowActionStatus) Then
             ' The key prefix differs from the FlexNet version, so both enums can use the same

@@ -52,7 +52,7 @@ Friend Class LicensingUIContext
         Get
             ' An unset or deleted folder falls back to the desktop. The fallback is not written
             ' back, and the setter stores any value without checking it.
-            Dim l_DefaultFileDir As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.Default), "DefaultDirectory")
+            Dim l_DefaultFileDir As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.Default), "DefaultDirectory", "")
             If String.IsNullOrEmpty(l_DefaultFileDir) OrElse Not IO.Directory.Exists(l_DefaultFileDir) Then
                 l_DefaultFileDir = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
             End If

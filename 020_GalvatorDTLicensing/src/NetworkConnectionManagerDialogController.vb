@@ -187,7 +187,7 @@ Friend Class NetworkConnectionManagerDialogController
 
             g_DebugLog.WriteText("INI File Path = " & l_INIFilePath)
 
-            Dim l_Store As New Galvator.DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.File, l_INIFilePath)
+            Dim l_Store As New Galvator.DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.SettingsFile, l_INIFilePath)
             Dim l_FlexeraServerDefinition As String = l_Store.ReadValue("SERVERNAME", "SERVERINFO", "")
             If String.IsNullOrWhiteSpace(l_FlexeraServerDefinition) Then
                 Throw New Exception(m_Localizer.Message("ClientINIMissingX", "SERVERINFO"))

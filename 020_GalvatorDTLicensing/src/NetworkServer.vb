@@ -120,7 +120,7 @@ Friend Class NetworkServer
         Select Case t_PendingRequest?.LicenseSystem
             Case LicenseSystem.LexFloatServer
                 m_CryptlexPendingRequest = t_PendingRequest
-            Case LicenseSystem.FlexNet
+            Case LicenseSystem.PalFlex
                 m_PendingRequest = t_PendingRequest
         End Select
         t_PendingRequest?.WriteObjectStateToLog("Pending Request")
@@ -417,7 +417,7 @@ Friend Class NetworkServer
             Me.ReadOptionsFromServerLicFile()
 
             ' Max Borrowing Period
-            m_MaximumBorrowingPeriod = RegistryUtil.ReadValue(g_Context.RootRegistryKey, "MaxBorrowingPeriod", DEFAULT_MAX_BORROWING_PERIOD)
+            m_MaximumBorrowingPeriod = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.LocalMachine), "MaxBorrowingPeriod", DEFAULT_MAX_BORROWING_PERIOD)
             ' Writes the value just read straight back, which also regenerates the options
             ' file from it.
             Me.UpdateMaximumBorrowingPeriod()
@@ -550,9 +550,9 @@ Friend Class NetworkServer
                     .Edition = DLMLicenseInfoConstants.PVL_Any,
                     .ExpirationDate = New DateInfo(DateUtil.UnixTimestampToDateTime(t_ServerLicenseInfo.expiresAt)),
                     .LicenseProduct = CType(Product.GalvatorServer, Integer),
-                    .ServerLicenseType = Licensing.ServerLicenseType.Concurrent,
+                    .ServerLicenseType = ServerNetworkType.Concurrent,
                     .Source = LicenseSource.Cryptlex,
-                    .ProductType = ProductType.Floating,
+                    .ProductType = ProductEdition.Floating,
                     .ServerNumUsers = CType(t_ServerLicenseInfo.allowedFloatingClients, Integer),
                     .CanBeCheckedOut = True
                 }
@@ -1016,7 +1016,7 @@ Friend Class NetworkServer
         g_DebugLog.WriteText("NetworkServer::UpdateMaximumBorrowingPeriod", False)
         ' The registry value and the options file are written together so they stay in
         ' agreement.
-        RegistryUtil.WriteValue(g_Context.RootRegistryKey, "MaxBorrowingPeriod", m_MaximumBorrowingPeriod)
+        RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.LocalMachine), "MaxBorrowingPeriod", m_MaximumBorrowingPeriod)
         PalNetSvrUtil.PNS6_UpdateOptionsFile(m_MaximumBorrowingPeriod)
     End Sub
 

@@ -206,7 +206,7 @@ Friend Class ParsedActivationID
             Case "N"
                 m_Edition = Core.ProductEdition.Normal
             Case "P"
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
             Case "S"
                 m_Edition = Core.ProductEdition.Student
             ' "X" sets no single edition and stores -1.
@@ -275,7 +275,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Standalone
             Case "02"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "03"
                 m_Product = Core.Product.DtasRuntime
@@ -287,7 +287,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Student
             Case "05"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "06"
                 m_Product = Core.Product.DtasRuntime
@@ -295,7 +295,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "07"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "08"
                 m_Product = Core.Product.DtasRuntime
@@ -303,7 +303,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "09"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "0A"
                 m_Product = Core.Product.DtasRuntime
@@ -320,7 +320,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "0F"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "10"
                 m_Product = -1
@@ -328,7 +328,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "11"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "12"
                 m_Product = -1
@@ -336,7 +336,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Standalone
             Case "13"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "14"
                 m_Product = -1
@@ -344,7 +344,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Student
             Case "15"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "16"
                 m_Product = Core.Product.EvidentialLibrary
@@ -352,7 +352,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Standalone
             Case "17"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "18"
                 m_Product = Core.Product.Decision
@@ -360,7 +360,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Standalone
             Case "19"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "1A"
                 m_Product = Core.Product.StatTools
@@ -368,7 +368,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Standalone
             Case "1B"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "1C"
                 m_Product = Core.Product.Navigator
@@ -376,7 +376,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Standalone
             Case "1D"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "1E"
                 m_Product = Core.Product.StatTools
@@ -384,7 +384,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Student
             Case "1F"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "20"
                 m_Product = Core.Product.Navigator
@@ -392,7 +392,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Student
             Case "21"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "22"
                 m_Product = Core.Product.Decision
@@ -400,7 +400,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Student
             Case "23"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "24"
                 m_Product = Core.Product.EvidentialLibrary
@@ -408,7 +408,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "25"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "26"
                 m_Product = Core.Product.EvidentialLibrary
@@ -416,7 +416,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "27"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "28"
                 m_Product = Core.Product.Decision
@@ -424,7 +424,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "29"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "2A"
                 m_Product = Core.Product.Decision
@@ -432,7 +432,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "2B"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "2C"
                 m_Product = Core.Product.StatTools
@@ -440,7 +440,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "2D"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "2E"
                 m_Product = Core.Product.StatTools
@@ -448,7 +448,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "2F"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "30"
                 m_Product = Core.Product.Navigator
@@ -456,7 +456,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "31"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "32"
                 m_Product = Core.Product.Navigator
@@ -464,7 +464,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "33"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "34"
                 m_Product = Core.Product.EvidentialLibrary
@@ -472,7 +472,7 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.Student
             Case "35"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "3A"
                 m_Product = Core.Product.DtasRuntime
@@ -492,19 +492,19 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "3E"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "3F"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "40"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "41"
                 m_Product = Core.Product.DtasRuntime
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "42"
                 m_Product = Core.Product.DtasRuntime
@@ -536,19 +536,19 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "49"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "4A"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "4B"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "4C"
                 m_Product = -1
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "4D"
                 m_Product = Core.Product.EvidentialLibrary
@@ -568,19 +568,19 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "51"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "52"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "53"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "54"
                 m_Product = Core.Product.EvidentialLibrary
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "55"
                 m_Product = Core.Product.Decision
@@ -600,19 +600,19 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "59"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "5A"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "5B"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "5C"
                 m_Product = Core.Product.Decision
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "5D"
                 m_Product = Core.Product.StatTools
@@ -632,19 +632,19 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "61"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "62"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "63"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "64"
                 m_Product = Core.Product.StatTools
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "65"
                 m_Product = Core.Product.Navigator
@@ -664,19 +664,19 @@ Friend Class ParsedActivationID
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case "69"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Standalone
             Case "6A"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.Student
             Case "6B"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerConcurrent
             Case "6C"
                 m_Product = Core.Product.Navigator
-                m_Edition = Core.ProductEdition.Pro
+                m_Edition = Core.ProductEdition.Professional
                 m_LicenseModel = LicenseModel.ServerEnterprise
             Case Else
                 Return False

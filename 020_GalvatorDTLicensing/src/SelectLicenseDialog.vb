@@ -26,7 +26,7 @@ Friend Class SelectLicenseDialog
         DXPopupMenuUtil.AddMenuItem(DropDownMenu, Localizer.MenuItemText(DXDropDownButtonTools, "Refresh"),
             AddressOf ToolsMenu_Refresh_ItemClick, True)
 
-        InitializeStandardDropDownButton(DXDropDownButtonTools, StandardDropDownButton.Tools, DropDownMenu)
+        InitializeStandardDropDownButton(DXDropDownButtonTools, StandardDropDownButton.Settings, DropDownMenu)
     End Sub
 
     Public Sub ConfigureDialog_BeginLongProcess
@@ -104,7 +104,7 @@ Friend Class SelectLicenseDialog
             If DXCheckedListCryptlexLicenses.CheckedItemsCount = 1 Then
                 Return LicenseSystem.Cryptlex
             ElseIf DXCheckedListLicenses.CheckedItemsCount = 1 Then
-                Return LicenseSystem.Flexera
+                Return LicenseSystem.PalFlex
             Else
                 Return LicenseSystem.None
             End If
@@ -118,7 +118,7 @@ Friend Class SelectLicenseDialog
     Public ReadOnly Property SelectedLicenseIndex As Integer
         Get
             Select Case SelectedLicenseSystem
-                Case LicenseSystem.Flexera
+                Case LicenseSystem.PalFlex
                     ' CheckedIndices holds exactly one entry here, because SelectedLicenseSystem
                     ' returns a system only when that list's CheckedItemsCount is 1.
                     Return DXCheckedListLicenses.CheckedIndices.Item(0)

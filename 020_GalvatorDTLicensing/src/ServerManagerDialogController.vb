@@ -55,7 +55,7 @@ Friend Class ServerManagerDialogController
         Dim _ServiceName As String = If(g_NetworkServer.ViewMode = ServerViewMode.Flexera,
                                         "DTS License Service",
                                         "Galvator License Service")
-        g_DebugLog.WriteText("StartService: " & _ServiceName, preceedWithDateTime:=False)
+        g_DebugLog.WriteText("StartService: " & _ServiceName)
         ' Nothing is refreshed when the service is already running.
         If g_NetworkServer.ServiceIsRunning Then Return
         m_Dialog.UpdateDialogForLongProcess(m_Localizer.OtherText("StatusText_StartingService"))
@@ -76,7 +76,7 @@ Friend Class ServerManagerDialogController
         Dim _ServiceName As String = If(g_NetworkServer.ViewMode = ServerViewMode.Flexera,
                                         "DTS License Service",
                                         "Galvator License Service")
-        g_DebugLog.WriteText("StopService: " & _ServiceName, preceedWithDateTime:=False)
+        g_DebugLog.WriteText("StopService: " & _ServiceName)
         ' Returns before asking for confirmation when the service is already stopped.
         If Not g_NetworkServer.ServiceIsRunning Then Return
         If p_AskConfirmation Then
@@ -112,9 +112,9 @@ Friend Class ServerManagerDialogController
     Private Sub ActivateLicense()
 
         g_DebugLog.WriteFramedText("ActivateLicense",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         ' A new activation has no license and no ActivationID yet.
         Dim _req As New ActivationRequest(ActivationRequestType.LicenseActivation, Nothing, Nothing)
         DoActivationOperation(_req)
@@ -123,9 +123,9 @@ Friend Class ServerManagerDialogController
     Private Sub DeactivateLicense(p_License As License)
 
         g_DebugLog.WriteFramedText("DeactivateLicense",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         Dim _NumberOfBorrowedLicenses As Integer
 
         ' Borrowed count: for Cryptlex, the server's offline floating clients; for Flexera, the
@@ -157,9 +157,9 @@ Friend Class ServerManagerDialogController
     Private Sub RenewLicense(p_License As License)
 
         g_DebugLog.WriteFramedText("Renew License",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         Dim _req As New ActivationRequest(ActivationRequestType.LicenseRenewal, p_License, Nothing)
         DoActivationOperation(_req)
 
@@ -172,18 +172,18 @@ Friend Class ServerManagerDialogController
             Throw New InvalidOperationException
         End If
         g_DebugLog.WriteFramedText("ResumePendingActivationRequest",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         DoActivationOperation(g_NetworkServer.PendingRequest)
 
     End Sub
     Private Sub ResetPendingActivationRequest()
 
         g_DebugLog.WriteFramedText("ResetPendingActivationRequest",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         ' The stored request is cleared first, so the refresh no longer shows it as pending.
         g_NetworkServer.ClearPendingRequest()
         RefreshServerInformation(p_FullLMReread:=False, p_UpdateLicenseCollections:=True, p_RestartService:=False)
@@ -348,7 +348,7 @@ Friend Class ServerManagerDialogController
 
         If StrComp(p_RenwalActivationID, p_LicenseToCheck.ActivationID, CompareMethod.Text) = 0 Then Return False
 
-        If p_LicenseToCheck.LicenseType <> ProductLicenseType.kLicenseType_Subscription Then Return False
+        If p_LicenseToCheck.LicenseType <> ProductLicenseType.Subscription Then Return False
         If p_LicenseToCheck.LicenseSource <> LicenseSource.ElmComponents Then Return False
 
         If LicenseUtilities.EntitlementIDFromActivationID(p_LicenseToCheck.ActivationID) <>
@@ -370,9 +370,9 @@ Friend Class ServerManagerDialogController
     Public Sub RepairLicense(p_License As License)
 
         g_DebugLog.WriteFramedText("RepairLicense",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         ' The cursor is reset on both paths. Any exception, including one raised after the repair
         ' by the message or the refresh, is replaced by the RepairFailed message.
         Try
@@ -394,13 +394,13 @@ Friend Class ServerManagerDialogController
     Public Sub CreateClientINIFile(p_License As License)
 
         g_DebugLog.WriteFramedText("CreateClientINIFile",
-                                   p_SkipLinesBefore:=True,
-                                   p_SkipLinesAfter:=True,
-                                   p_SeparateLengthwise:=False)
+                                   p_AddBlankLineBeforeBox:=True,
+                                   p_AddBlankLineAfterBox:=True,
+                                   p_IncludeTimeStamp:=False)
         'Decide name of configuration file:  Client.ini or Galvator_NetworkClient.ini
         '  Product license is V5 and not the excluded product --> Client.ini
         '  Others --> Galvator_NetworkClient.ini
-        Dim _DefaultName As String = If((p_License.LicenseVersion.MajorVersion = 5) And (p_License.LicenseProduct <> Product.kProduct_KioskClient),
+        Dim _DefaultName As String = If((p_License.LicenseVersion.MajorVersion = 5) And (p_License.LicenseProduct <> Product.KioskClient),
                                         "Client.ini",
                                         "Galvator_NetworkClient.ini")
         ' The default name includes the default directory, so the dialog opens there with the file
@@ -656,7 +656,7 @@ Friend Class ServerManagerDialogController
     Private Sub Dialog_PerformAdvancedCommand(p_Command As AdvancedCommand) Handles m_Dialog.PerformAdvancedCommand
 
         ' The action is logged before it runs, so failed commands also appear in the log.
-        g_DebugLog.WriteText("User Action: " & p_Command.ToString, preceedWithDateTime:=False)
+        g_DebugLog.WriteText("User Action: " & p_Command.ToString)
         Try
             Select Case p_Command
                 Case AdvancedCommand.OpenLicFolder

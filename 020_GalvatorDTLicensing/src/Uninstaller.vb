@@ -14,7 +14,7 @@ Friend Class Uninstaller
         g_DebugLog.WriteText("Product Being Uninstalled = " & p_ProductBeingUninstalled.ToString())
         g_DebugLog.WriteText("Version Being Uninstalled = " & p_VersionBeingUninstalled.ToString())
 
-        Dim l_StringServer As New StringServer(LocalizedStringCategory.Licensing_Uninstaller, g_Context.Language)
+        Dim l_StringServer As New StringServer(LocalizedStringCategory.Licensing_Uninstaller, "DT.Licensing_Uninstaller", g_Context.Language)
 
         g_DebugLog.WriteText("Scanning for licenses.")
 
@@ -72,7 +72,7 @@ Friend Class Uninstaller
             Dim l_BorrowedLicenseQuery As String = l_StringServer.ResourceString("BorrowedLicenseQuery", lInfoForBorrowedLicense.ToString())
 
             ' A No answer cancels the whole uninstall, so no activated-license prompts are shown.
-            If Not g_Context.DisplayAppYesNoQuery(l_BorrowedLicenseQuery, DisplayAlertsOffQueryAction.UndefinedYet) Then
+            If Not g_Context.DisplayAppYesNoQuery(l_BorrowedLicenseQuery, DisplayAlertsOffQueryAction.StillDisplayQuery) Then
                 Throw New OperationCanceledException()
             End If
         End If
@@ -88,7 +88,7 @@ Friend Class Uninstaller
             If lInfoForActivatedLicense.Count > 1 Then
                 l_ActivatedLicenseQuery &= vbCrLf & vbCrLf & l_StringServer.ResourceString("LicenseCounter", licCount, lInfoForActivatedLicense.Count)
             End If
-            Dim queryResult As System.Windows.Forms.DialogResult = g_Context.DisplayAppYesNoCancelQuery(l_ActivatedLicenseQuery, DisplayAlertsOffQueryAction.UndefinedYet)
+            Dim queryResult As System.Windows.Forms.DialogResult = g_Context.DisplayAppYesNoCancelQuery(l_ActivatedLicenseQuery, DisplayAlertsOffQueryAction.StillDisplayQuery)
             Select Case queryResult
                 Case Windows.Forms.DialogResult.Yes
                     Dim success As DialogResult = ActWizardController.Display(New ActivationRequest(ActivationRequestType.LicenseDeactivation, activatedLic))
@@ -118,7 +118,7 @@ Friend Class Uninstaller
         g_DebugLog.WriteText("Product Being Uninstalled = " & p_ProductBeingUninstalled.ToString())
         g_DebugLog.WriteText("Version Being Uninstalled = " & p_VersionBeingUninstalled.ToString())
 
-        Dim l_StringServer As New StringServer(LocalizedStringCategory.Licensing_Uninstaller, g_Context.Language)
+        Dim l_StringServer As New StringServer(LocalizedStringCategory.Licensing_Uninstaller, "DT.Licensing_Uninstaller", g_Context.Language)
 
         g_DebugLog.WriteText("Scanning for licenses.")
 
@@ -171,7 +171,7 @@ Friend Class Uninstaller
             'Ask if the user wants to return the borrowed license.
             Dim l_BorrowedLicenseQuery As String = l_StringServer.ResourceString("BorrowedLicenseQuery", lInfoForBorrowedLicense.ToString())
 
-            If Not g_Context.DisplayAppYesNoQuery(l_BorrowedLicenseQuery, DisplayAlertsOffQueryAction.UndefinedYet) Then
+            If Not g_Context.DisplayAppYesNoQuery(l_BorrowedLicenseQuery, DisplayAlertsOffQueryAction.StillDisplayQuery) Then
                 Throw New OperationCanceledException()
             End If
         End If
@@ -186,7 +186,7 @@ Friend Class Uninstaller
             End If
 
             g_DebugLog.WriteText(" - About to display prompt for Activation ID = " & activatedLic.ActivationID)
-            Dim queryResult As System.Windows.Forms.DialogResult = g_Context.DisplayAppYesNoCancelQuery(l_ActivatedLicenseQuery, DisplayAlertsOffQueryAction.UndefinedYet)
+            Dim queryResult As System.Windows.Forms.DialogResult = g_Context.DisplayAppYesNoCancelQuery(l_ActivatedLicenseQuery, DisplayAlertsOffQueryAction.StillDisplayQuery)
             Select Case queryResult
                 Case Windows.Forms.DialogResult.Yes
                     Dim success As DialogResult = ActWizardController.Display(New ActivationRequest(ActivationRequestType.LicenseDeactivation, activatedLic))

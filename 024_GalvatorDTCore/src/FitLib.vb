@@ -108,6 +108,10 @@ Public Class FitLib
         Reciprocal = 58
         FatigueLife = 59
         MakeInput = 60
+        ' Distribution kinds the Risk model code names that no member above stands for.
+        GenLogistic = 61
+        TrapBimodal = 62
+        PTHistogramZeroShift = 63
 
         Last = 59
         EmpiricalCdf = Cumul

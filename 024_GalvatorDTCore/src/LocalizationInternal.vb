@@ -140,6 +140,9 @@ Friend Module LocalizationInternal
                 Return "WinForms"
             Case LocalizedStringCategory.Message
                 Return "Message"
+            Case LocalizedStringCategory.Licensing, LocalizedStringCategory.Licensing_Uninstaller, LocalizedStringCategory.Interface,
+                 LocalizedStringCategory.Library, LocalizedStringCategory.General
+                Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")
         End Select

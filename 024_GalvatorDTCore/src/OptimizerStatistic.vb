@@ -23,6 +23,10 @@ Public Enum OptimizerStatistic
   Formula = 17
   DistributionStatistic = 18
   simStatType_AdjustableCellValue = 19
+  ' Kinds the RISKOptimizer model code names that no member above stands for.
+  _NotDefined = 0
+  AllEqual = 20
+  ForcePercentile = 21
   StdDev = StdDeviation
   Min = Minimum
   Max = Maximum
