@@ -3,6 +3,9 @@ Imports Excel = Microsoft.Office.Interop.Excel
 Imports System.Globalization, System.Windows.Forms, System.Reflection
 
 Partial Public Class AdvSensitivityAnalysis
+    Private m_ExcelState As InterfaceState
+    Private m_ReportWorkbook As ExcelReportWorkbook
+    Private m_Context As RiskContext
 
 #Region "Events"
     Public Event AddOutput(p_Source As AdvSensitivityAnalysis, p_Cell As Excel.Range)
@@ -177,7 +180,7 @@ Partial Public Class AdvSensitivityAnalysis
 
         For cntSimName = 0 To analysisNames.Count - 1
             If String.IsNullOrWhiteSpace(analysisNames(cntSimName)) Then
-                analysisNames(cntSimName) = Core.SimulationSettings.DefaultSimName(m_Context, cntSimName + 1)
+                analysisNames(cntSimName) = SimulationSettings.DefaultSimName(m_Context, cntSimName + 1)
             End If
         Next
         For cntInputs = 0 To m_Context.ModelScan.NumInputs - 1
@@ -211,7 +214,7 @@ Partial Public Class AdvSensitivityAnalysis
                         Continue For
                     End If
                     While analysisNames.Count < values.Count
-                        analysisNames.Add(Core.SimulationSettings.DefaultSimName(m_Context, analysisNames.Count + 1))
+                        analysisNames.Add(SimulationSettings.DefaultSimName(m_Context, analysisNames.Count + 1))
                     End While
                     Dim newGroup As New AdvSensitivityAnalysisSetup.InputGroup(m_Context)
                     newGroup.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.DistributionBasedInput
@@ -734,7 +737,7 @@ Partial Public Class AdvSensitivityAnalysis
 
         InitializeProgressWindow(m_StringServer.ResourceString("ProgressBarText_CreatingReports"), numReportsToCreate)
         Dim outputReference As SimulatedResultReference = m_Context.SimulationResults.SimulatedResultReferenceFromCell(m_Settings.CellToMonitor, SimulatedResultReferenceType.SimulatedOutput, -1, 0, False).Value
-        Dim outputName As String = m_Context.SimulationResults.SimulatedResult(outputReference, 0)(True)
+        Dim outputName As String = m_Context.SimulationResults.SimulatedResult(outputReference, 0).Name(True)
         Dim statisticName As String = m_Context.EnumString(m_Settings.TrackingStatistic)
         If m_Settings.TrackingStatistic = DistributionStatistic.Percentile Then
             statisticName = statisticName + "(" + FormatUtil.FormatPercentileLabel(m_Settings.TrackingStatisticPercentile) + ")"
@@ -881,7 +884,7 @@ Partial Public Class AdvSensitivityAnalysis
         placeStatisticInformation(8, DistributionStatistic.Maximum)
         placeStatisticInformation(9, DistributionStatistic.Median)
         placeStatisticInformation(10, DistributionStatistic.Mode)
-        placeStatisticInformation(11, DistributionStatistic.Standard_Deviation)
+        placeStatisticInformation(11, DistributionStatistic.StdDeviation)
         placeStatisticInformation(12, DistributionStatistic.Variance)
         placeStatisticInformation(13, DistributionStatistic.Skewness)
         placeStatisticInformation(14, DistributionStatistic.Kurtosis)
@@ -904,7 +907,7 @@ Partial Public Class AdvSensitivityAnalysis
         reportData(1, 8) = m_Context.EnumString(DistributionStatistic.Maximum)
         reportData(1, 9) = m_Context.EnumString(DistributionStatistic.Median)
         reportData(1, 10) = m_Context.EnumString(DistributionStatistic.Mode)
-        reportData(1, 11) = m_Context.EnumString(DistributionStatistic.Standard_Deviation)
+        reportData(1, 11) = m_Context.EnumString(DistributionStatistic.StdDeviation)
         reportData(1, 12) = m_Context.EnumString(DistributionStatistic.Variance)
         reportData(1, 13) = m_Context.EnumString(DistributionStatistic.Skewness)
         reportData(1, 14) = m_Context.EnumString(DistributionStatistic.Kurtosis)
@@ -928,7 +931,7 @@ Partial Public Class AdvSensitivityAnalysis
             reportData(2 + cntReportRow, 8) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Maximum))
             reportData(2 + cntReportRow, 9) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Median))
             reportData(2 + cntReportRow, 10) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Mode))
-            reportData(2 + cntReportRow, 11) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Standard_Deviation))
+            reportData(2 + cntReportRow, 11) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.StdDeviation))
             reportData(2 + cntReportRow, 12) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Variance))
             reportData(2 + cntReportRow, 13) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Skewness))
             reportData(2 + cntReportRow, 14) = DoubleToExcel(simulationResult.Statistic(DistributionStatistic.Kurtosis))
@@ -1049,7 +1052,7 @@ Partial Public Class AdvSensitivityAnalysis
         'Retrieve input, output, and output statistic information from p_OutputReference and the object's member variables
         Dim simValues(m_SimulationsInfo.Length - 1)() As Object
 
-        Dim statisticsToInclude() As DistributionStatistic? = {DistributionStatistic.Mean, DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.Standard_Deviation}
+        Dim statisticsToInclude() As DistributionStatistic? = {DistributionStatistic.Mean, DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.StdDeviation}
 
         'Retrieve informtation regarding the monitored statistic
         Dim indexOfStatisticA As Integer = 3 'When monitoring a statistic that we're not currently retrieving, place its value in the last position
@@ -1316,7 +1319,7 @@ Partial Public Class AdvSensitivityAnalysis
             placeStatisticInformation(4, DistributionStatistic.Maximum)
             placeStatisticInformation(5, DistributionStatistic.Percentile)
             placeStatisticInformation(6, DistributionStatistic.Percentile)
-            placeStatisticInformation(7, DistributionStatistic.Standard_Deviation)
+            placeStatisticInformation(7, DistributionStatistic.StdDeviation)
 
             summaryTable(0, 0) = m_StringServer.ResourceString("Report_InputQR_ColumnHeader_Input")
             summaryTable(0, 2) = m_StringServer.ResourceString("Report_InputQR_ColumnHeader_Output")
@@ -1327,7 +1330,7 @@ Partial Public Class AdvSensitivityAnalysis
             summaryTable(1, 4) = m_Context.EnumString(DistributionStatistic.Maximum)
             summaryTable(1, 5) = FormatUtil.FormatPercentileLabel(0.05)
             summaryTable(1, 6) = FormatUtil.FormatPercentileLabel(0.95)
-            summaryTable(1, 7) = m_Context.EnumString(DistributionStatistic.Standard_Deviation)
+            summaryTable(1, 7) = m_Context.EnumString(DistributionStatistic.StdDeviation)
 
             For cntTestValue = 0 To numSteps - 1
                 Dim simResult As SimulatedResult = m_Context.SimulationResults.SimulatedResult(p_OutputReference, firstSimulationIndex + cntTestValue)
@@ -1338,7 +1341,7 @@ Partial Public Class AdvSensitivityAnalysis
                 summaryTable(2 + cntTestValue, 4) = DoubleToExcel(simResult.Statistic(DistributionStatistic.Maximum))
                 summaryTable(2 + cntTestValue, 5) = DoubleToExcel(simResult.Statistic(DistributionStatistic.Percentile, 0.05))
                 summaryTable(2 + cntTestValue, 6) = DoubleToExcel(simResult.Statistic(DistributionStatistic.Percentile, 0.95))
-                summaryTable(2 + cntTestValue, 7) = DoubleToExcel(simResult.Statistic(DistributionStatistic.Standard_Deviation))
+                summaryTable(2 + cntTestValue, 7) = DoubleToExcel(simResult.Statistic(DistributionStatistic.StdDeviation))
             Next
 
             rightAlignedColumns = New List(Of Tuple(Of Integer, Integer))(New Tuple(Of Integer, Integer)() {New Tuple(Of Integer, Integer)(1, 7)})
@@ -1768,6 +1771,7 @@ Partial Public Class AdvSensitivityAnalysis
     End Sub
 
     Partial Private Class FormulaHelper
+        Private m_Context As RiskContext
         ''' <summary>
         ''' A formula cell is parsed once, and its distribution functions are counted. A
         ''' constant cell has no distributions, and its value is kept for restoring later.
@@ -1871,7 +1875,7 @@ Partial Public Class AdvSensitivityAnalysis
         ''' </summary>
         Public Function PercentilesForDistribution(p_Index As Integer, p_PLabels() As Double) As Double()
             Dim formula As String = ResolveFunction(p_Index)
-            Dim paramDistribution As New Distribution(formula)
+            Dim paramDistribution As New DT.Core.Distribution(formula)
 
             Dim analysisValues(p_PLabels.Length - 1) As Double
             For cntP = 0 To p_PLabels.Length - 1

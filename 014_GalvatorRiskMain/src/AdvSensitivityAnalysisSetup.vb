@@ -6,6 +6,7 @@ Imports Galvator.DT.XLUtil.XLRange
 Imports Galvator.DT.Graphing
 
 Partial Public Class AdvSensitivityAnalysisSetup
+    Private m_Context As RiskContext
 
 #Region "Constants"
 
@@ -91,6 +92,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
         DistributionPercentiles = 3
         ValuesFromTable = 4
         ValuesFromExcelRange = 5
+        NoVariation = 6
     End Enum
 
     ''' <summary>
@@ -105,6 +107,8 @@ Partial Public Class AdvSensitivityAnalysisSetup
         PercentilesGraph = 16
         PercentChangeGraph = 32
         Tornado = 64
+        InputsRank = 128
+        NoReports = 0
     End Enum
 #End Region
 
@@ -169,6 +173,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
     End Class
 
     Partial Public Class InputGroup
+        Private m_Context As RiskContext
         ''' <summary>
         ''' This is a set of ranges whose inputs share one variation method. SingleInputs lists each
         ''' cell or distribution found in them.
@@ -452,8 +457,8 @@ Partial Public Class AdvSensitivityAnalysisSetup
     ''' </summary>
     Private Shared Function ValidTrackingStatistic(p_Statistic As DistributionStatistic) As Boolean
         Select Case p_Statistic
-            Case DistributionStatistic.Min,
-                 DistributionStatistic.Max,
+            Case DistributionStatistic.Minimum,
+                 DistributionStatistic.Maximum,
                  DistributionStatistic.Mean,
                  DistributionStatistic.Mode,
                  DistributionStatistic.StdDev,
@@ -1147,11 +1152,11 @@ Partial Public Class AdvSensitivityAnalysisSetup
             ' DistributionStatistic, and they must match TrackingStatisticEncode. An unknown code
             ' leaves the current statistic unchanged.
             Select Case InputStatisticInt
-                Case 0 : TrackingStatistic = DistributionStatistic.Min
+                Case 0 : TrackingStatistic = DistributionStatistic.Minimum
                 Case 1 : TrackingStatistic = DistributionStatistic.Mean
                 Case 2 : TrackingStatistic = DistributionStatistic.Mode
                 Case 3 : TrackingStatistic = DistributionStatistic.Median
-                Case 4 : TrackingStatistic = DistributionStatistic.Max
+                Case 4 : TrackingStatistic = DistributionStatistic.Maximum
                 Case 5 : TrackingStatistic = DistributionStatistic.StdDev
                 Case 6 : TrackingStatistic = DistributionStatistic.Percentile
                 Case 7 : TrackingStatistic = DistributionStatistic.Variance
@@ -1766,11 +1771,11 @@ Partial Public Class AdvSensitivityAnalysisSetup
     ''' </summary>
     Private Function TrackingStatisticEncode(p_Statistic As DistributionStatistic) As Integer?
         Select Case p_Statistic
-            Case DistributionStatistic.Min : Return 0
+            Case DistributionStatistic.Minimum : Return 0
             Case DistributionStatistic.Mean : Return 1
             Case DistributionStatistic.Mode : Return 2
             Case DistributionStatistic.Median : Return 3
-            Case DistributionStatistic.Max : Return 4
+            Case DistributionStatistic.Maximum : Return 4
             Case DistributionStatistic.StdDev : Return 5
             Case DistributionStatistic.Percentile : Return 6
             Case DistributionStatistic.Variance : Return 7

@@ -6,6 +6,8 @@ Imports Galvator.DT.Graphing
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Friend Class BatchFitReportMaker
+    Private m_ReportWorkbook As ExcelReportWorkbook
+    Private m_Context As RiskContext
     Private m_FitDefinition As FitDefinition
     Private m_NumFits As Integer
 
@@ -169,14 +171,14 @@ Partial Friend Class BatchFitReportMaker
         Dim OutputRange As Excel.Range = m_SummaryRange.Columns(1 + p_FitIndex)
         XLRange.Cell(OutputRange, 1).Value = p_Name
         XLRange.Cell(OutputRange, 2).Value = $"{XLRange.ParentWorksheet(p_SourceRange).Name}!{p_SourceRange.Address(False, False, Excel.XlReferenceStyle.xlA1)}"
-        XLRange.Cell(OutputRange, 3).Value = If(BestFit Is Nothing, m_Context.ExcelLocalization.NAErrorText, BestFit(True))
+        XLRange.Cell(OutputRange, 3).Value = If(BestFit Is Nothing, m_Context.ExcelLocalization.NAErrorText, BestFit.DistributionFunction(True))
         Dim DistributionFunctionCell As Excel.Range = XLRange.Cell(OutputRange, 4)
         If BestFit Is Nothing Then
             ' The leading apostrophe stops Excel from reading the dashes as a formula, so the cell
             ' holds the literal text.
             DistributionFunctionCell.Value = "'---"
         Else
-            Dim DistributionFunctionText As String = $"={BestFit(False)}"
+            Dim DistributionFunctionText As String = $"={BestFit.DistributionFunction(False)}"
             If m_FitDefinition.BatchFitReportREALLYIncludesCorrelations Then
                 Dim CorrMatFunction As String = $"RiskCorrmat({m_CorrelationMatrixRange.Offset(1, 1).Resize(m_NumFits, m_NumFits).Address(True, True, Excel.XlReferenceStyle.xlA1)},{p_FitIndex})"
                 DistributionFunctionText = FormulaUtil.AddParameterToFunction(m_Context, False, DistributionFunctionText, CorrMatFunction)
@@ -266,9 +268,9 @@ Partial Friend Class BatchFitReportMaker
                 InteriorRange.Borders(Excel.XlBordersIndex.xlInsideVertical).Weight = Excel.XlBorderWeight.xlHairline
                 InteriorRange.Borders(Excel.XlBordersIndex.xlInsideHorizontal).Weight = Excel.XlBorderWeight.xlHairline
 
-                ReportExcelThemes.ApplyThemeToTableTopHeader(TopRow, InsideBorderType.Vertical)
-                ReportExcelThemes.ApplyThemeToTableLeftHeader(LeftCol, InsideBorderType.Horizontal)
-                ReportExcelThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.All)
+                ExcelReportThemes.ApplyThemeToTableTopHeader(TopRow, InsideBorderType.Vertical)
+                ExcelReportThemes.ApplyThemeToTableLeftHeader(LeftCol, InsideBorderType.Horizontal)
+                ExcelReportThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.All)
 
                 ' A row with exactly one constant cell holds only its label, as a section header
                 ' does, and is merged across the table. Merging keeps only the top-left value, so
@@ -300,17 +302,17 @@ Partial Friend Class BatchFitReportMaker
         With HeaderRow
             .Borders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle = Excel.XlLineStyle.xlDouble
             .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-            ReportExcelThemes.ApplyThemeToTableTopHeader(HeaderRow, InsideBorderType.Vertical, p_TableType)
+            ExcelReportThemes.ApplyThemeToTableTopHeader(HeaderRow, InsideBorderType.Vertical, p_TableType)
         End With
         Dim FirstColumn As Excel.Range = p_Range.Columns(1)
         With FirstColumn
             .HorizontalAlignment = Excel.XlHAlign.xlHAlignLeft
-            If p_ApplyHeaderColorToFirstColumn Then ReportExcelThemes.ApplyThemeToTableLeftHeader(FirstColumn, InsideBorderType.Horizontal, p_TableType)
+            If p_ApplyHeaderColorToFirstColumn Then ExcelReportThemes.ApplyThemeToTableLeftHeader(FirstColumn, InsideBorderType.Horizontal, p_TableType)
         End With
         Dim InteriorRange As Excel.Range = p_Range.Resize(p_Range.Rows.Count - 1, p_Range.Columns.Count - 1).Offset(1, 1)
-        ReportExcelThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.Horizontal, p_TableType)
+        ExcelReportThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.Horizontal, p_TableType)
 
-        ReportExcelThemes.ApplyThemeToBorder(p_Range, ThemeItem.AccentBorderLine, Excel.XlBordersIndex.xlEdgeBottom)
+        ExcelReportThemes.ApplyThemeToBorder(p_Range, ThemeItem.AccentBorderLine, Excel.XlBordersIndex.xlEdgeBottom)
     End Sub
 
     ''' <summary>

@@ -773,6 +773,10 @@ Public Enum PredictIntegrationSheet
   Summary
   CurrentRisk
   TargetRisk
+  CostAnalysis
+  ImpactOnConfidence
+  WhatIfAnalysis
+  CraConfig
 End Enum
 
 ''' <summary>
@@ -1328,6 +1332,7 @@ Public Enum SimulationCompletionStatus
   CanceledPartialResults = 1
   CompletedSuccessfully = 2
   ErrorOccurred = 3
+  NotStarted = 4
 End Enum
 
 Public Enum StandardRecalcBehavior

@@ -9,6 +9,7 @@ Imports Galvator.DT.XLUtil
 ''' range in Excel, possibly after interactively surveying the various fitting results obtained so far.
 ''' </summary>
 Partial Public Class CopulaFitDefinition
+  Private m_RiskContext As RiskContext
 #Region "user-definable properties"
 
   ''' <summary>

@@ -37,7 +37,7 @@ Public Class CopulaUtil
         Select Case p_CopulaType
             ' number of inputs includes the header (RiZoneIndicator, horizontal list of names) as well as the actual correlation values, organized into a
             ' triangular array and formatted horizontally into a row by column maximizing shape
-            Case CopulaType.Normal, CopulaType.t
+            Case CopulaType.Gaussian, CopulaType.t
                 ' For example, 3 dimensions give a range of 5 rows by 4 columns.
                 Return New RangeSize(2 + p_NumDimensions, 1 + p_NumDimensions)
             ' Every other type uses a fixed 4 by 2 range, whatever the number of dimensions.
@@ -56,7 +56,7 @@ Public Class CopulaUtil
         Dim l_Params() As Double
 
         Select Case p_CopulaType
-            Case CopulaType.Normal, CopulaType.t
+            Case CopulaType.Gaussian, CopulaType.t
                 ' Default to a correlation matrix with 0 off-diagonal entries
                 Dim l_NumParameters As Integer = ((p_NumDimensions * (p_NumDimensions - 1)) \ 2)
                 If p_CopulaType = CopulaType.t Then l_NumParameters += 1

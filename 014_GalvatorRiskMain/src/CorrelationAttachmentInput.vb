@@ -64,7 +64,7 @@ Public Class CorrelationAttachmentInput
 		m_ResolvedFunction = p_NativeItem.ResolvedFormula
 		m_GlobalInputIndex = p_NativeItem.SortedPositionInList
 		m_TypeOfCorrelatedFunction = If(p_NativeItem.IsTimeSeries,
-			TypeOfCorrelatedFunctions.TimeSeriesDistribution,
+			TypeOfCorrelatedFunctions.TimeSeries,
 			TypeOfCorrelatedFunctions.RegularDistribution)
 		m_TokenTypeOfPositionParameter = CType(p_NativeItem.CorrColumnTokenTypes, ParsedExcelFormula.Token.TokenTypes)
 		m_TokenTypeOfInstanceParameter = CType(p_NativeItem.CorrInstanceTokenTypes, ParsedExcelFormula.Token.TokenTypes)

@@ -20,6 +20,7 @@ Imports System.ComponentModel
 ''' </remarks>
 Partial Public Class CorrelationAttachmentInstance
     Implements ICloneable
+    Private m_Context As RiskContext
 
 
     ''' <summary>

@@ -9,6 +9,7 @@ Imports System.Reflection
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Public Class CorrelationDefinition
+    Private m_Context As RiskContext
 
 #Region "Constructors and initializers"
 
@@ -190,7 +191,7 @@ Partial Public Class CorrelationDefinition
         C.m_CorrelationMethod = CorrelationMethod.Copula
         ' An empirical copula has as many dimensions as its source data has columns.
         C.m_NumDimensions = p_SourceDataRange.Columns.Count
-        C.m_CopulaType = CopulaType.CopulaEmpirical
+        C.m_CopulaType = CopulaType.Empirical
         C.m_MatrixValues = Nothing
         C.m_AdjustmentWeightValues = Nothing
         C.m_CopulaStdParameter = 0
@@ -542,7 +543,7 @@ Partial Public Class CorrelationDefinition
 
             'First determine the type of the copula
             m_CopulaType = CopulaCoreUtil.CopulaTypeFromName(CStr(CType(m_ExcelRange.Cells(1, 1), Excel.Range).Value))
-            If m_CopulaType = CopulaType.Unspecified Then
+            If m_CopulaType = CopulaType.None Then
                 Return CorrelationDefinitionStatus.InvalidCopulaType
             End If
 
@@ -564,7 +565,7 @@ Partial Public Class CorrelationDefinition
                     ' follows. For example, 3 columns need 4 rows.
                     m_NumDimensions = p_ExcelRange.Columns.Count
                     If p_ExcelRange.Rows.Count <> NumDimensions + 1 Then Return CorrelationDefinitionStatus.InvalidRangeSize
-                    If CopulaType = CopulaType.CopulaT Then
+                    If CopulaType = CopulaType.t Then
                         m_CopulaStdParameter = ValidateDoubleValue(CType(p_ExcelRange.Cells(1, 2), Excel.Range).Value, Double.NaN)
                     End If
                     Dim ThisRange As Excel.Range = XLRange.Resize(CType(p_ExcelRange.Cells(2, 1), Excel.Range), m_NumDimensions, m_NumDimensions)
@@ -1132,7 +1133,7 @@ AfterVariousTestsOfMatrixFormat:
     Private Sub WriteToModel_CopulaDefinitionRange_Elliptical()
 
         Dim n As Integer = NumDimensions
-        If CopulaType = CopulaType.CopulaT Then
+        If CopulaType = CopulaType.t Then
             With CType(ExpandedRange.Cells(2, 3), Excel.Range)
                 .Value = m_CopulaStdParameter
                 .NumberFormat = "General"  'see earlier note in similar code for a copula

@@ -5,6 +5,7 @@ Imports System
 Imports Galvator.DT.Core
 
 Partial Public Class DefaultParameterOptions
+    Private m_Context As RiskContext
 
 #Region "Members"
 

@@ -108,7 +108,7 @@ Public Class DefineDistributionInputRecord
 		p_Cell.Value = p_Input.FormulaSegment.Start & ChrW(1) & p_Input.FormulaSegment.Length & ChrW(1) & p_Input.InputIndexInFormula & ChrW(1) & p_Input.LocalFunction
 	End Sub
 
-	Private Function ReadPersistedModelInput(p_PersistenceCell As Microsoft.Office.Interop.Excel.Range) As Galvator.DT.Core.UnscannedModelInput
+	Private Function ReadPersistedModelInput(p_PersistenceCell As Microsoft.Office.Interop.Excel.Range) As UnscannedModelInput
 		Dim l_Parts As String() = CStr(p_PersistenceCell.Value).Split(ChrW(1))
 		Dim l_SegmentStart As Integer = CInt(l_Parts(0))
 		Dim l_SegmentLength As Integer = CInt(l_Parts(1))
@@ -151,6 +151,7 @@ End Class
 
 
 Partial Public Class DefineDistributionSerializationRecord
+	Private m_Context As RiskContext
 	Private m_Cell As Microsoft.Office.Interop.Excel.Range
 	Private m_LocalFormula As String
 

@@ -5,6 +5,7 @@ Imports Galvator.DT.Native
 ''' This class provides information about fitted parameters.
 ''' </summary>
 Partial Public Class FitParameter
+    Private m_Context As RiskContext
     ''' <summary>
     ''' Back-pointer to the FitResult containing this FitParameter
     ''' </summary>
@@ -225,7 +226,7 @@ Partial Public Class FitParameter
             ' The snapshot is built from every resampled value, so each index from 0 to
             ' p_NumResamples - 1 must have been set first. The integer and date flags are
             ' carried over so the quantiles follow this parameter's domain.
-            m_BootstrapDataSnapshot = New DataSnapshot(CType(m_Context, ProductContext).NativeContext, m_BootstrapTempData, If(m_IsDiscrete, TriBool.True, TriBool.False), m_IsDate)
+            m_BootstrapDataSnapshot = New DataSnapshot(CType(m_Context, ProductContext).NativeContext, m_BootstrapTempData, If(m_IsDiscrete, TriBool.yes, TriBool.no), m_IsDate)
             ' The buffer is released once the snapshot holds the values, so
             ' Bootstrap_Initialize must run again before another bootstrap round.
             m_BootstrapTempData = Nothing

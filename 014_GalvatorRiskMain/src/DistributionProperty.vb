@@ -10,11 +10,3 @@ Public Enum DistributionProperty
     Category
     MultiWay
 End Enum
-
-Public Enum OptimizerGoalType
-    None = 0
-    Min
-    Target
-    Max
-    Constraint
-End Enum

@@ -349,6 +349,7 @@ Public Enum FunctionSwapState
     SwapOut
     SwapIn
     MissingFunctions
+    [Partial]
 End Enum
 
 Public Enum FunctionSwapThumbnailFunctionType

@@ -1001,7 +1001,7 @@ Public Class FitDefinition
 
         Dim l_NameList As List(Of String) = New List(Of String)()
 
-        For l_Dist As DistributionType = 1 To DistributionType.LastDistribution
+        For l_Dist As DistributionType = 1 To DistributionType.Last
 
             If ((Not p_ExcludeUnlicensedDistributions) OrElse PackFeatureUtil.DistributionIsLicensedForFitting(l_Dist, m_Context.PackFeatureIsLicensed(PackFeature.FitLib))) Then
 

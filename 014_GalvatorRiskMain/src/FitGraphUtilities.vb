@@ -26,8 +26,8 @@ Public Class FitGraphUtilities
     ''' graph needs at least two curves. Further curves use their recommended colour.
     ''' </summary>
     Public Shared Sub ConfigureAutomaticColors(ByVal p_Context As RiskContext, ByVal p_Graph As Graph, ByVal p_ApplyUserPreferences As Boolean)
-        p_Graph.Curves(0).AutomaticColor = p_Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.DistSimulatedInput, Not p_ApplyUserPreferences)
-        p_Graph.Curves(1).AutomaticColor = p_Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.DistSimulatedOutput, Not p_ApplyUserPreferences)
+        p_Graph.Curves(0).AutomaticColor = p_Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.DistSimulatedInput, Not p_ApplyUserPreferences)
+        p_Graph.Curves(1).AutomaticColor = p_Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.DistSimulatedOutput, Not p_ApplyUserPreferences)
         For i As Integer = 2 To p_Graph.Curves.Count - 1
             p_Graph.Curves(i).AutomaticColor = p_Graph.Curves(i).RecommendedAutomaticColor
         Next

@@ -65,6 +65,7 @@ Imports Microsoft.Office.Interop
 ''' is equal to 10527.6.</para>
 ''' </remarks>
 Partial Public Class FitInput
+    Private m_Context As RiskContext
 
     Private m_StringServer As Galvator.DT.Core.StringServer
     Private m_Name As String
@@ -754,7 +755,7 @@ Partial Public Class FitInput
                     Return m_Statistics.Mode
                 Case DistributionStatistic.Median
                     Return m_Statistics.Median
-                Case DistributionStatistic.StandardDeviation
+                Case DistributionStatistic.StdDeviation
                     Return m_Statistics.StandardDeviation
                 Case DistributionStatistic.Minimum
                     Return m_Statistics.Min

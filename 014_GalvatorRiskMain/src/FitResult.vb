@@ -10,6 +10,7 @@ Imports Galvator.DT.Simulation
 Imports Galvator.DT.XLUtil
 
 Partial Public Class FitResult
+	Private m_Context As RiskContext
 
 	''' <summary>Internal constructor</summary>
 	''' <remarks><see cref="FitResult"/> objects must be created by calling

@@ -6,6 +6,7 @@ Imports Galvator.DT.Core
 ''' </summary>
 Partial Public Class FitResultCollection
     Implements IReadOnlyCollection(Of FitResult)
+    Private m_Context As RiskContext
 
     Private m_FitResults As New List(Of FitResult) 'Immutable after the constructor.
     Private m_FitDefinitionClone As FitDefinition 'Immutable after the constructor.  Always read only.

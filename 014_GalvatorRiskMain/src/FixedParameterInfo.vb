@@ -22,9 +22,9 @@ Public Class FixedParameterInfo
             Case FixedFitParameter.GammaShape
                 Initialize(DistributionType.Gamma, 0)
             Case FixedFitParameter.HypergeoN
-                Initialize(DistributionType.Hypergeometric, 0)
+                Initialize(DistributionType.Hypergeo, 0)
             Case FixedFitParameter.NegBinS
-                Initialize(DistributionType.NegativeBinomial, 0)
+                Initialize(DistributionType.Negbin, 0)
             Case FixedFitParameter.NormalMean
                 Initialize(DistributionType.Normal, 0)
             Case FixedFitParameter.NormalStdDev

@@ -7,6 +7,7 @@ Imports Galvator.DT.Reporting
 
 
 Partial Public Class FunctionSwapSummaryReportSettings
+    Private m_Context As RiskContext
 
 #Region "Member Variables"
 

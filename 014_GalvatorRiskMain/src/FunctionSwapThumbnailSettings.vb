@@ -4,6 +4,7 @@ Imports Microsoft.Office.Interop
 
 ''' <summary>Settings related to Function Swap thumbnails.</summary>
 Partial Public Class FunctionSwapThumbnailSettings
+    Private m_Context As RiskContext
     Private m_DefaultsRegistryPath As String
 
     Private m_Visible As Boolean
@@ -24,7 +25,7 @@ Partial Public Class FunctionSwapThumbnailSettings
         m_Context = p_Context
         ' For example, a sheet settings path P gives P\Function Swap, and each value then
         ' lives under the Thumbnails subkey of that path.
-        m_DefaultsRegistryPath = p_Context.SettingDefaults.SheetSettingsRegistryPath & "\" & REGISTRY_KEY
+        m_DefaultsRegistryPath = p_Context.SettingDefaults(False) & "\" & REGISTRY_KEY
         Dim defaultsStore As Galvator.DT.Core.PersistenceStore
         ' Both stores are read through the same ReadProperties call, so they share the value
         ' names and subkey.

@@ -9,6 +9,7 @@ Imports Galvator.DT.XLUtil
 Imports Galvator.DT.Core
 
 Partial Public Class GoalSeekAnalysis
+    Private m_Context As RiskContext
 
     ''' <summary>
     ''' Runs one goal seek over a copy-free view of the settings: the changing cell is rewritten
@@ -172,13 +173,13 @@ Partial Public Class GoalSeekAnalysis
             Select Case m_CompletionStatus
                 Case DT.Core.GoalSeek.GSReturnCode.GS_CANCELLED_SIMULATION
                     Throw New DT.Core.PalDisplayableException(l_StringServer.ResourceString("Message_SimulationCancelled"))
-                Case DT.Core.GoalSeek.GSReturnCode.GS_SEARCH_WITHIN_TOLERANCE,
+                Case DT.Core.GoalSeek.GSReturnCode.LAST_RESULT_WITHIN_ACCURACY,
                     DT.Core.GoalSeek.GSReturnCode.GS_FINAL_EXCEEDED_BEST_H,
-                    DT.Core.GoalSeek.GSReturnCode.GS_GOAL_NOT_REACHED,
+                    DT.Core.GoalSeek.GSReturnCode.EXCEEDED_MAX_REPS,
                     DT.Core.GoalSeek.GSReturnCode.GS_FINAL_EXCEEDED_BEST_L
                     'Simulation finished normally
 
-                    Dim l_GoalReached As Boolean = (m_CompletionStatus = DT.Core.GoalSeek.GSReturnCode.GS_SEARCH_WITHIN_TOLERANCE)
+                    Dim l_GoalReached As Boolean = (m_CompletionStatus = DT.Core.GoalSeek.GSReturnCode.LAST_RESULT_WITHIN_ACCURACY)
                     ' When the goal is reached, NextValue threw before the cell was rewritten,
                     ' so the cell already holds the solution.
                     Dim l_ChangingCellUpdated As Boolean = l_GoalReached
@@ -193,7 +194,7 @@ Partial Public Class GoalSeekAnalysis
                         Catch ex As DT.Core.GoalSeek.GoalSeekException
                             ' Without any simulations there is no best pair; the last written
                             ' value is shown with a NaN result.
-                            If ex.ReturnCode = DT.Core.GoalSeek.GSReturnCode.GS_NO_SIMULATIONS_RAN Then
+                            If ex.ReturnCode = DT.Core.GoalSeek.GSReturnCode.TOO_EARLY_TO_CALL_GS_BEST Then
                                 l_BestChangingCellValue = m_ChangingCellLastValue
                                 l_BestResult = Double.NaN
                             Else
@@ -343,7 +344,7 @@ Partial Public Class GoalSeekAnalysis
             ' Any GoalSeekException ends the search; its code is the completion status
             ' PerformAnalysis checks after StartSimulation returns.
             m_CompletionStatus = ex.ReturnCode
-            If m_CompletionStatus = DT.Core.GoalSeek.GSReturnCode.GS_SEARCH_WITHIN_TOLERANCE Then
+            If m_CompletionStatus = DT.Core.GoalSeek.GSReturnCode.LAST_RESULT_WITHIN_ACCURACY Then
                 'the simulation is terminated and this value is the final best value
                 m_BestResult = l_ObservedStatisticValue
             End If

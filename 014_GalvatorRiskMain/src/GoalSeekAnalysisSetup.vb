@@ -7,6 +7,7 @@ Imports Galvator.DT.Core
 Imports Galvator.DT.XLUtil
 
 Partial Public Class GoalSeekAnalysisSetup
+    Private m_Context As RiskContext
     '// Properties of GoalSeekAnalysisSetup
     Public Property GoalCell() As Microsoft.Office.Interop.Excel.Range             '' Goal Cell
     Public Property GoalStatistic() As DistributionStatistic                       '' Goal Statistic
@@ -124,8 +125,8 @@ Partial Public Class GoalSeekAnalysisSetup
             ' Only the statistics listed in these three cases are accepted; any other
             ' DistributionStatistic value falls to Case Else.
             Case DistributionStatistic.Mean, DistributionStatistic.Median, DistributionStatistic.StdDev, DistributionStatistic.Variance
-            Case DistributionStatistic.Mode, DistributionStatistic.Skew, DistributionStatistic.Kurtosis
-            Case DistributionStatistic.Min, DistributionStatistic.Max, DistributionStatistic.Percentile
+            Case DistributionStatistic.Mode, DistributionStatistic.Skewness, DistributionStatistic.Kurtosis
+            Case DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.Percentile
             Case Else
                 Throw New Exception("Invalid Goal Statistic.")
         End Select
@@ -368,9 +369,9 @@ Partial Public Class GoalSeekAnalysisSetup
             '' 'cascading branching' on Integer is most likely optimized to non-linear time (use binary search optimization).
             Select Case CType(p_SourceCell.Value2, Integer)
                 Case 0
-                    Me.GoalStatistic = DistributionStatistic.Min
+                    Me.GoalStatistic = DistributionStatistic.Minimum
                 Case 1
-                    Me.GoalStatistic = DistributionStatistic.Max
+                    Me.GoalStatistic = DistributionStatistic.Maximum
                 Case 2
                     Me.GoalStatistic = DistributionStatistic.Median
                 Case 3
@@ -382,7 +383,7 @@ Partial Public Class GoalSeekAnalysisSetup
                 Case 6
                     Me.GoalStatistic = DistributionStatistic.Percentile
                 Case 7
-                    Me.GoalStatistic = DistributionStatistic.Skew
+                    Me.GoalStatistic = DistributionStatistic.Skewness
                 Case 8
                     Me.GoalStatistic = DistributionStatistic.Kurtosis
                 Case 9
@@ -657,9 +658,9 @@ Partial Public Class GoalSeekAnalysisSetup
     ''' <returns>old goal statistic for storage in persistence</returns>
     Private Function GoalStatisticEncode(ByVal p_Statistic As DistributionStatistic) As Nullable(Of Integer)
         Select Case p_Statistic
-            Case DistributionStatistic.Min
+            Case DistributionStatistic.Minimum
                 Return 0
-            Case DistributionStatistic.Max
+            Case DistributionStatistic.Maximum
                 Return 1
             Case DistributionStatistic.Median
                 Return 2
@@ -671,7 +672,7 @@ Partial Public Class GoalSeekAnalysisSetup
                 Return 5
             Case DistributionStatistic.Percentile
                 Return 6
-            Case DistributionStatistic.Skew
+            Case DistributionStatistic.Skewness
                 Return 7
             Case DistributionStatistic.Kurtosis
                 Return 8

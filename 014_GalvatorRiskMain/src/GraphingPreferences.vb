@@ -6,6 +6,7 @@ Imports Galvator.DT.Graphing
 ''' Values set through the properties only take effect in the registry once PersistChanges is
 ''' called.
 ''' </summary>
+<Serializable()>
 Public Class GraphingPreferences
 
     '''<summary>The text placed in the registry to denote "Automatic".</summary>
@@ -32,7 +33,7 @@ Public Class GraphingPreferences
     Private m_StandardColors As Dictionary(Of AutomaticGraphColor, System.Drawing.Color)
 
     '''<summary>Used to store the context that owns this preference container.</summary>
-    <NonSerialized()> Private m_Context As Risk.Main.Context
+    <NonSerialized()> Private m_Context As RiskContext
 
 
 #Region "Registry Keys And Property Default Values"

@@ -8,6 +8,7 @@ Imports Galvator.DT.XLUtil
 ''' </summary>
 Partial Public Class UnscannedModelInput
 	Inherits ModelInput
+	Private m_RiskFunction As ParsedExcelFormula.RiskFunction, m_HasLock, m_HasCollect As Boolean, m_Name, m_CustomCategory As String
 
 	''' <summary>
 	''' Uses isTimeSeries to interpret p_Cell; if true, p_Cell is the first cell of a time
@@ -37,18 +38,18 @@ Partial Public Class UnscannedModelInput
 
 			_DefaultNameInUse = True
 			' Any RiskName with at least one argument turns default naming off.
-			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskName) Then
-				Dim p = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskName, 0, 1)
+			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Name) Then
+				Dim p = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Name, 0, 1)
 				If p.Arguments.Count > 0 Then
 					m_Name = StringUtil.TryParseExcelTextArgument(p.Arguments(0).Text)
 					_DefaultNameInUse = False
 				End If
 			End If
-			m_HasLock = m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskLock)
-			m_HasCollect = m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskCollect)
-			Dim unitsTerm As RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskUnits, 1)
+			m_HasLock = m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Lock)
+			m_HasCollect = m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Collect)
+			Dim unitsTerm As RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Units, 1)
 			If unitsTerm IsNot Nothing Then _Units = StringUtil.TryParseExcelTextArgument(unitsTerm.Arguments(0).Text)
-			Dim categoryTerm = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskCategory, 1)
+			Dim categoryTerm = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Category, 1)
 			If categoryTerm IsNot Nothing Then m_CustomCategory = StringUtil.RemoveSurroundingQuotes(categoryTerm.Arguments(0).Text, False)
 			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskDateFormat) Then
 				Dim useDateFormatString As String = DirectCast(ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskDateFormat, 1), RiskPropertyFunction).Arguments(0).Text
@@ -57,8 +58,8 @@ Partial Public Class UnscannedModelInput
 				_UseDateFormatting = CBool(useDateFormatString)
 			End If
 
-			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskCorrmat) Then
-				Dim tCorrFunct As RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskCorrmat, 2, 3)
+			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Corrmat) Then
+				Dim tCorrFunct As RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Corrmat, 2, 3)
 				_CorrelationMethod = CorrelationMethod.Matrix
 				' The matrix name is cut from the raw LocalFunction text rather than taken
 				' from the parsed arguments. It runs from just after the literal
@@ -76,8 +77,8 @@ Partial Public Class UnscannedModelInput
 
 			' This block runs after the RiskCorrmat block, so if a formula carries both,
 			' Copula overwrites the method, name, column and instance.
-			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskCopula) Then
-				Dim tCopulaFunct As RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskCopula, 2, 3)
+			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Copula) Then
+				Dim tCopulaFunct As RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Copula, 2, 3)
 				_CorrelationMethod = CorrelationMethod.Copula
 				' The name is cut from the raw text in the same way as for RiskCorrmat, ending
 				' at the first list separator after "RiskCopula(".
@@ -260,6 +261,7 @@ End Class
 ''' </summary>
 Partial Public Class UnscannedModelOutput
 	Inherits ModelOutput
+	Private m_Name, m_RangeName, m_Units As String, m_RangeIndex As Integer, m_UseDateFormatting As Boolean?
 
 	Sub New(p_Context As RiskContext, p_Cell As Microsoft.Office.Interop.Excel.Range, p_FormulaSegment As TextSegment, p_LocalFunction As String)
 		MyBase.New(p_Context)
@@ -372,32 +374,6 @@ Partial Public Class OptAdjustableCellGroupsInMemory
 	Inherits OptAdjustableCellGroups
 	Implements IReadOnlyCollection(Of OptAdjustableCellGroupInMemory)
 
-	Public Sub New(Optional p_Model As OptModelInMemory = Nothing)
-		MyBase.New(p_Model)
-		m_ModelInMemory = p_Model
-	End Sub
-
-	''' <summary>
-	''' Count is reachable only through the IReadOnlyCollection interface.
-	''' </summary>
-	Private ReadOnly Property CountInMemory As Integer Implements IReadOnlyCollection(Of OptAdjustableCellGroupInMemory).Count
-		Get
-			Return m_Collection.Count
-		End Get
-	End Property
-
-	Public Shadows Function GetEnumerator() As IEnumerator(Of OptAdjustableCellGroupInMemory) Implements IEnumerable(Of OptAdjustableCellGroupInMemory).GetEnumerator
-		' Cast fails during enumeration if the collection holds any item that is not an
-		' in-memory group.
-		Return m_Collection.Cast(Of OptAdjustableCellGroupInMemory).GetEnumerator
-	End Function
-
-	Default Public ReadOnly Property ItemInMemory(index As Integer) As OptAdjustableCellGroupInMemory
-		Get
-			Return m_Collection(index)
-		End Get
-	End Property
-
 	Public Overrides Function Add(p_SolvingMethod As OptimizerSolvingMethod, Optional p_Description As String = "", Optional p_NumTimeBlocks As Integer = 2, Optional p_ConstraintRange As Microsoft.Office.Interop.Excel.Range = Nothing, Optional p_GroupNameRange As Microsoft.Office.Interop.Excel.Range = Nothing, Optional p_AllGroupsMustBeUsed As Boolean = False) As OptAdjustableCellGroup
 		' A new group's index is its position at the end of the collection, which keeps stored
 		' indices equal to list positions.
@@ -411,16 +387,5 @@ Partial Public Class OptAdjustableCellGroupsInMemory
 		m_Collection.Add(acg)
 		Return acg
 	End Function
-
-	Public Overrides Sub Remove(index As Integer)
-		If index < 0 Or index > m_Collection.Count - 1 Then Throw New ArgumentOutOfRangeException("Index")
-		If index < 0 Or index > m_Collection.Count - 1 Then Throw New ArgumentOutOfRangeException("Index")
-		m_Collection.RemoveAt(index)
-		' RemoveAt shifts later groups down one place, so each stored index is reset to match.
-		' Removing index 1 of 4 renumbers the former 2 and 3 as 1 and 2.
-		For z As Integer = index To m_Collection.Count - 1
-			Me.ItemInMemory(z).UpdateCollectionIndex(z)
-		Next
-	End Sub
 
 End Class

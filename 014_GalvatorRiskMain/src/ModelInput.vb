@@ -177,8 +177,8 @@ Public MustInherit Class ModelInput
            Select Case p_WhichStatistic
              ' Statistics are computed for all periods and indexed by this input's period. Each
              ' case regenerates them, and MinMaxDiff does so twice.
-             Case DistributionStatistic.Min : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Min(TimeSeriesIndex)
-             Case DistributionStatistic.Max : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Max(TimeSeriesIndex)
+             Case DistributionStatistic.Minimum : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Min(TimeSeriesIndex)
+             Case DistributionStatistic.Maximum : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Max(TimeSeriesIndex)
              Case DistributionStatistic.Mean : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Mean(TimeSeriesIndex)
              Case DistributionStatistic.Mode : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Mode(TimeSeriesIndex)
              ' The median is the single requested 0.5 percentile, hence Values(0).
@@ -188,7 +188,7 @@ Public MustInherit Class ModelInput
              Case DistributionStatistic.StdDev : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).StdDevs(TimeSeriesIndex)
              Case DistributionStatistic.Variance : Return Math.Pow(TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).StdDevs(TimeSeriesIndex), 2)
              Case DistributionStatistic.Percentile : Return TSDefinition.GenerateStatistics(NumTimePeriods, {p_Percentile}, Nothing).Percentiles.Values(0)(TimeSeriesIndex)
-             Case DistributionStatistic.MinMaxDiff : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Max(TimeSeriesIndex) - TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Min(TimeSeriesIndex)
+             Case DistributionStatistic.Range : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Max(TimeSeriesIndex) - TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Min(TimeSeriesIndex)
              Case Else : Return Double.NaN
            End Select
          Else
@@ -197,16 +197,16 @@ Public MustInherit Class ModelInput
            If PDFDistribution Is Nothing Then
              If IsWhatIfAnalysisFunction Then
                Select Case p_WhichStatistic
-                 Case DistributionStatistic.Min : Return GetMinValue()
-                 Case DistributionStatistic.Max : Return GetMaxValue()
+                 Case DistributionStatistic.Minimum : Return GetMinValue()
+                 Case DistributionStatistic.Maximum : Return GetMaxValue()
                End Select
              End If
              Return Double.NaN
            End If
 
            Select Case p_WhichStatistic
-             Case DistributionStatistic.Min : Return PDFDistribution.Minimum.StdValue
-             Case DistributionStatistic.Max : Return PDFDistribution.Maximum.StdValue
+             Case DistributionStatistic.Minimum : Return PDFDistribution.Minimum.StdValue
+             Case DistributionStatistic.Maximum : Return PDFDistribution.Maximum.StdValue
              Case DistributionStatistic.Mean : Return PDFDistribution.Mean.StdValue
              Case DistributionStatistic.Mode : Return PDFDistribution.Mode.StdValue
              Case DistributionStatistic.Median : Return PDFDistribution.PToX(0.5)
@@ -215,7 +215,7 @@ Public MustInherit Class ModelInput
              Case DistributionStatistic.StdDev : Return PDFDistribution.StdDeviation.StdValue
              Case DistributionStatistic.Variance : Return PDFDistribution.Variance.StdValue
              Case DistributionStatistic.Percentile : Return PDFDistribution.PToX(p_Percentile)
-             Case DistributionStatistic.MinMaxDiff : Return PDFDistribution.Maximum.StdValue - PDFDistribution.Minimum.StdValue
+             Case DistributionStatistic.Range : Return PDFDistribution.Maximum.StdValue - PDFDistribution.Minimum.StdValue
              Case Else : Return Double.NaN
 					End Select
 				End If

@@ -284,7 +284,7 @@ Public Class ModelScan
   Public Function GetModelOutput(ByVal p_Name As String, Optional p_ReplaceBlankNamesWithCellAddress As Boolean = True) As ModelOutput
     For l_IO As Integer = 0 To NumOutputs - 1
       Dim l_ModelOutput As ModelOutput = GetModelOutput(l_IO)
-      Dim l_ModelOutputName As String = l_ModelOutput(p_ReplaceBlankNamesWithCellAddress)
+      Dim l_ModelOutputName As String = l_ModelOutput.Name(p_ReplaceBlankNamesWithCellAddress)
       If Not String.IsNullOrEmpty(l_ModelOutputName) AndAlso l_ModelOutputName = p_Name Then
         Return l_ModelOutput
       End If
@@ -1699,7 +1699,7 @@ Public Class ModelScan
       ' any workbook.
       If UCase(l_CorrelationDefinition.Name) = UCase(p_NameToFind) Then
 
-        Dim l_Workbook As Microsoft.Office.Interop.Excel.Workbook = l_CorrelationDefinition(Context)
+        Dim l_Workbook As Microsoft.Office.Interop.Excel.Workbook = l_CorrelationDefinition.ExcelWorkbook(Context)
 
         If l_Workbook Is Nothing Then Return l_CorrelationDefinition
         If l_Workbook.Name = p_Workbook.Name Then

@@ -186,7 +186,7 @@ Public MustInherit Class ModelStatFunction
 								m_ResultDouble = m_TargetInput.Statistic(DistributionStatistic.Median, Double.NaN)
 
 							Case "STDDEV"
-								m_ResultDouble = m_TargetInput.Statistic(DistributionStatistic.StandardDeviation, Double.NaN)
+								m_ResultDouble = m_TargetInput.Statistic(DistributionStatistic.StdDeviation, Double.NaN)
 
 							Case "VARIANCE"
 								m_ResultDouble = m_TargetInput.Statistic(DistributionStatistic.Variance, Double.NaN)
@@ -284,7 +284,7 @@ Public MustInherit Class ModelStatFunction
 								m_ResultString = m_TargetInput.NumberFormatter.FormatStatistic(Value, DistributionStatistic.Median, True)
 
 							Case "STDDEV"
-								m_ResultString = m_TargetInput.NumberFormatter.FormatStatistic(Value, DistributionStatistic.StandardDeviation, True)
+								m_ResultString = m_TargetInput.NumberFormatter.FormatStatistic(Value, DistributionStatistic.StdDeviation, True)
 
 							Case "VARIANCE"
 								m_ResultString = m_TargetInput.NumberFormatter.FormatStatistic(Value, DistributionStatistic.Variance, True)
@@ -617,7 +617,7 @@ Public MustInherit Class ModelStatFunction
 					Return EnumText.DistributionStatistic(p_Context, DistributionStatistic.Skewness, False)
 
 				Case "STDDEV"
-					Return EnumText.DistributionStatistic(p_Context, DistributionStatistic.StandardDeviation, False)
+					Return EnumText.DistributionStatistic(p_Context, DistributionStatistic.StdDeviation, False)
 
 				Case "VARIANCE"
 					Return EnumText.DistributionStatistic(p_Context, DistributionStatistic.Variance, False)

@@ -2,6 +2,8 @@ Imports Galvator.DT.Core
 
 
 Partial Public Class OptAdjustableCellGroupInWorkbook : Inherits OptAdjustableCellGroup
+    Private m_AdjustableCellRangesInWorkbook As OptAdjustableCellRangesInWorkbook
+    Private m_ModelInWorkbook As OptModelInWorkbook
 
     ''' <summary>
     ''' Both the base m_Model and the typed m_ModelInWorkbook point at the same model, so

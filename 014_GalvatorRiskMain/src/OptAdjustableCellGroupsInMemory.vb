@@ -14,6 +14,7 @@ Imports Galvator.DT.XLUtil
 Partial Public Class OptAdjustableCellGroupsInMemory
     Inherits OptAdjustableCellGroups
     Implements IReadOnlyCollection(Of OptAdjustableCellGroupInMemory)
+    Private m_ModelInMemory As OptModelInMemory
 
     ''' <summary>
     ''' The model is optional. The same reference is kept both in the base class and as
@@ -61,68 +62,6 @@ Partial Public Class OptAdjustableCellGroupsInMemory
             Return DirectCast(m_Collection.Item(index), OptAdjustableCellGroupInMemory)
         End Get
     End Property
-
-    ''' <summary>
-    ''' Add an <see cref="OptAdjustableCellGroupInMemory"/> to the collection.
-    ''' </summary>
-    ''' <param name="p_SolvingMethod">An <see cref="OptimizerSolvingMethod"/>.
-    ''' This parameter is <b>required</b>.</param>
-    ''' <param name="p_Description">The description of the adjustable cell group, as displayed on the 
-    ''' Adjustable Cells panel on the Task Pane.  The default value is an empty string.</param>
-    ''' <param name="p_NumTimeBlocks">The number of time blocks of a group using the 
-    ''' <see cref="OptimizerSolvingMethod.Schedule"/> solving method.  The value will be 2 if not 
-    ''' given an explicit value. </param>
-    ''' <param name="p_ConstraintRange">A table on a spreadsheet for constraint definitions.  
-    ''' This parameter is a <see cref="Microsoft.Office.Interop.Excel.Range"/> object.  This value 
-    ''' should only be set for groups using the <see cref="OptimizerSolvingMethod.Project"/> or 
-    ''' <see cref="OptimizerSolvingMethod.Schedule"/> solving method.</param>
-    ''' <param name="p_GroupNameRange">A row of cell(s) for the group names to reside on a spreadsheet, 
-    ''' with the same size as the number of group names.  
-    ''' This value only needs to be set for groups using the 
-    ''' <see cref="OptimizerSolvingMethod.Grouping"/> solving method.  This parameter is a 
-    ''' <see cref="Microsoft.Office.Interop.Excel.Range"/> object.
-    ''' </param>
-    ''' <returns>An <see cref="OptAdjustableCellGroupInMemory"/> object that was just added to the 
-    ''' collection</returns>
-    ''' <remarks>
-    ''' <para>The p_SolvingMethod parameter is required, and p_Description is optional; if a value is not
-    ''' given, the Description property will be set to an empty string.  p_NumTimeBlocks is optional, and
-    ''' if given, must be within the range of 1 to 32767; if not given, a default value of 2 will be assigned.  
-    ''' p_ConstraintRange can be an empty cells or formula written to a spreadsheet by the user.  
-    ''' So long as governing criteria (dimensions, etc.) are satisfied, no other checks are performed 
-    ''' on the contents of this table.  User defined cell formulas can use functions that reference 
-    ''' adjustable cells from any adjustable cell group less than the current group index.</para>
-    ''' <para>The <see cref="Microsoft.Office.Interop.Excel.Range"/> object for p_ConstraintRange
-    ''' must not have disjoint cells and must not cover cells from more than one worksheet.  This range must have 
-    ''' at least 2 columns. The number of rows must be equal to the number of adjustable cells in the same 
-    ''' adjustable cell group, plus the number of constraints, plus an extra row for header row if objective 
-    ''' cell is ranked by user satisfaction level.</para>
-    ''' <para>p_GroupNameRange is optional and only applicable for the <see cref="OptimizerSolvingMethod.Grouping"/> 
-    ''' solving method.</para>
-    ''' </remarks>
-    Public Overrides Function Add _
-        (ByVal p_SolvingMethod As OptimizerSolvingMethod,
-         Optional ByVal p_Description As String = "",
-         Optional ByVal p_NumTimeBlocks As Integer = 2,
-         Optional ByVal p_ConstraintRange As Excel.Range = Nothing,
-         Optional ByVal p_GroupNameRange As Excel.Range = Nothing) _
-        As OptAdjustableCellGroup
-        ' Add a new group incorporating the applicable defaults
-        Dim l_OptAdjustableCellGroupInMemory As New OptAdjustableCellGroupInMemory(m_ModelInMemory,
-                                                                                   m_Collection.Count())
-        ' The new group was created with the current count as its collection index, which is
-        ' the position it takes once appended below. For example, with groups 0 to 2 present
-        ' it becomes group 3.
-        l_OptAdjustableCellGroupInMemory.SolvingMethod = p_SolvingMethod
-        l_OptAdjustableCellGroupInMemory.Description = p_Description
-        l_OptAdjustableCellGroupInMemory.NumTimeBlocks = p_NumTimeBlocks
-        l_OptAdjustableCellGroupInMemory.ConstraintRange = p_ConstraintRange
-        l_OptAdjustableCellGroupInMemory.GroupNameRange = p_GroupNameRange
-        ' The group is appended only after all properties are set, so if a setter throws,
-        ' nothing is added to the collection.
-        m_Collection.Add(l_OptAdjustableCellGroupInMemory)
-        Return l_OptAdjustableCellGroupInMemory
-    End Function
 
     ''' <summary>
     ''' Remove a <see cref="OptAdjustableCellGroupInMemory"/> object from the collection

@@ -3,7 +3,7 @@ Imports Microsoft.Office.Interop
 ''' <summary>
 ''' Collection of adjustable cell groups in an Optimization model in an Excel workbook.
 ''' </summary>
-Public Class OptAdjustableCellGroupsInWorkbook
+Partial Public Class OptAdjustableCellGroupsInWorkbook
   Inherits OptAdjustableCellGroups
   Implements IReadOnlyCollection(Of OptAdjustableCellGroupInWorkbook)
 

@@ -100,6 +100,7 @@ Public MustInherit Class OptAdjustableCellRange
 End Class
 
 Partial Public Class OptAdjustableCellRangeInMemory : Inherits OptAdjustableCellRange
+    Private m_ModelInMemory As OptModelInMemory
     Private m_AdjustableRange As Microsoft.Office.Interop.Excel.Range
     ''' <summary>
     ''' NaN by default, so a new in-memory range takes its maximum from MaxRange. MinValue has
@@ -303,6 +304,7 @@ Partial Public Class OptAdjustableCellRangeInMemory : Inherits OptAdjustableCell
 End Class
 
 Partial Public Class OptAdjustableCellRangeInWorkbook : Inherits OptAdjustableCellRange
+    Private m_ModelInWorkbook As OptModelInWorkbook
 
     ''' <summary>
     ''' Nothing is stored on the object itself beyond the model and indexes. Every property

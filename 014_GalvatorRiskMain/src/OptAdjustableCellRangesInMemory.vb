@@ -7,7 +7,7 @@ Imports Galvator.DT.XLUtil
 ''' <summary>
 ''' <p>Contains a collection of adjustable cell ranges in a group of adjustable cell ranges.</p>
 ''' </summary>
-Public Class OptAdjustableCellRangesInMemory
+Partial Public Class OptAdjustableCellRangesInMemory
 Inherits OptAdjustableCellRanges
 Implements IReadOnlyCollection(Of OptAdjustableCellRangeInMemory)
 

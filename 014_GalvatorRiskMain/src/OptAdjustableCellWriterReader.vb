@@ -13,6 +13,7 @@ Imports Galvator.DT.XLUtil
 ''' </summary>
 ''' <remarks></remarks>
 Partial Public Class OptAdjustableCellWriterReader
+    Private m_Context As RiskContext
 
     ''' <summary>
     ''' Ranges keep the order they were added in, and the flat value arrays follow that order.

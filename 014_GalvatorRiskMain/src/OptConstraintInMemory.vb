@@ -356,7 +356,7 @@ Partial Public Class OptConstraintInMemory
                     ' Sheet qualifiers are removed relative to cell A1 of the active sheet, so
                     ' references on that sheet are shown bare.
                     Return RunningExcelSimLibContext.FullyDequalifyFormula(
-                        XLRange.Cell(CType(m_ModelInMemory.ExcelWorkbook.ActiveSheet, Worksheet), 1, 1),
+                        XLRange.Cell(CType(m_ModelInMemory.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), 1, 1),
                         Formula_FormulaEntryMode(p_LocalFormat),
                         p_LocalFormat
                         )
@@ -395,7 +395,7 @@ Partial Public Class OptConstraintInMemory
         Get
             If p_OmitActiveSheetName Then
                 Return RunningExcelSimLibContext.FullyDequalifyFormula(
-            XLRange.Cell(CType(m_ModelInMemory.ExcelWorkbook.ActiveSheet, Worksheet), 1, 1),
+            XLRange.Cell(CType(m_ModelInMemory.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), 1, 1),
             m_PenaltyFunctionFormula_Local, True
             )
             Else
@@ -653,7 +653,7 @@ Partial Public Class OptConstraintInMemory
                     ' The stored US formula is prepared for display against the active sheet, and
                     ' its leading "=" is dropped.
                     NewAtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(
-                        FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, NewAtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Worksheet), False), "=")
+                        FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, NewAtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), False), "=")
 
                     NewAtomicConstraint.AtomicDescription = NewAtomicConstraint.AtomicFormula
 
@@ -701,7 +701,7 @@ Partial Public Class OptConstraintInMemory
                                                                                   False)
 
                     NewAtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(
-                        FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, NewAtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Worksheet), False), "=")
+                        FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, NewAtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), False), "=")
 
                     NewAtomicConstraint.AtomicDescription = NewAtomicConstraint.AtomicFormula
 

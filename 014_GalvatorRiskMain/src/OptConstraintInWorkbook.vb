@@ -4,6 +4,7 @@
 ''' </summary>
 Public Class OptConstraintInWorkbook
     Inherits OptConstraint
+    Private m_CollectionIndex As Integer
     Private m_ModelInWorkbook As OptModelInWorkbook
 
     ''' <summary>

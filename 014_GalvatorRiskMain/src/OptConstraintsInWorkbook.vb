@@ -10,6 +10,7 @@ Imports Galvator.DT.XLUtil
 Public Class OptConstraintsInWorkbook
     Inherits OptConstraints
     Implements IReadOnlyCollection(Of OptConstraintInWorkbook)
+    Private m_ModelInWorkbook As OptModelInWorkbook
 
     ''' <summary>
     ''' One wrapper is built per stored constraint, numbered 0 to Count - 1. When the hidden
@@ -122,7 +123,7 @@ Public Class OptConstraintsInWorkbook
 
         ' Evaluating on each iteration is only accepted for a custom-formula statistic.
         If EvaluationTime = OptimizerConstraintEvaluationTime.EachIteration And
-            StatisticToConstrain <> OptimizerStatistic.CustomFormula Then Throw New ArgumentException("Invalid evaluation time.")
+            StatisticToConstrain <> OptimizerStatistic.Formula Then Throw New ArgumentException("Invalid evaluation time.")
 
         ' The stored count is raised first, then the wrapper is created at the new last index.
         ' Field writes need both to be in place.
@@ -367,7 +368,7 @@ Public Class OptConstraintsInWorkbook
             .ConstraintType = OptimizerConstraintType.Hard
             .EntryMode = OptimizerConstraintEntryMode.Formula
             .EvaluationTime = EvaluationTime
-            .ConstraintFormula(ConstraintFormulaIsLocal) = ConstraintFormula
+            .Formula_FormulaEntryMode(ConstraintFormulaIsLocal) = ConstraintFormula
             .Description = Description
             If PrecisionIsAutomatic Then
                 .Precision = -1.0
@@ -410,7 +411,7 @@ Public Class OptConstraintsInWorkbook
         With r_NewConstraint
             .ConstraintType = OptimizerConstraintType.Soft
             .EntryMode = OptimizerConstraintEntryMode.Formula
-            .ConstraintFormula(ConstraintFormulaIsLocal) = ConstraintFormula
+            .Formula_FormulaEntryMode(ConstraintFormulaIsLocal) = ConstraintFormula
             .PenaltyFunctionFormula(PenaltyFunctionFormulaIsLocal) = PenaltyFunctionFormula
             .Description = Description
             .Precision = -1.0

@@ -1,6 +1,8 @@
 Option Explicit On
 Option Strict On
 Partial Public Class OptEFRunInfo
+    Private TheEFConstraint As OptConstraintInMemory
+    Private m_Context As RiskContext
     'part of Optimization.RunInfo
 
     'Any additional (non-OptQuest) information needed to run the in-Excel optimization

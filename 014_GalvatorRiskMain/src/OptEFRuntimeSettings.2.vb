@@ -7,6 +7,9 @@ Imports Galvator.DT.XLUtil
 ''' </summary>
 Public Class OptEFRuntimeSettingsInMemory
     Inherits OptEFRuntimeSettings
+    Private m_EFTimeSpanUnit As OptimizerTimeSpanUnit
+    Private m_EFTrialCountPerConstrainingValue, m_EFTimeSpan, m_EFProgressMaxChange, m_EFProgressTrialCount As Double
+    Private m_EFTrialCountStoppingConditionEnabled, m_EFTimeSpanStoppingConditionEnabled, m_EFProgressStoppingConditionEnabled, m_EFProgressMaxChangeIsPercent As Boolean
 
     Public Sub New(p_Model As OptModelInMemory)
         MyBase.New(p_Model)
@@ -102,6 +105,7 @@ End Class
 ''' </summary>
 Public Class OptEFRuntimeSettingsInWorkbook
     Inherits OptEFRuntimeSettings
+    Private m_ModelInWorkbook As OptModelInWorkbook
 
     Public Sub New(p_Model As OptModelInWorkbook)
         MyBase.New(p_Model)

@@ -3,6 +3,7 @@ Imports System.Collections.Generic
 Imports com.opttek.optquest
 
 Partial Public Class OptFunctionOfAdjustableCells
+    Private m_Context As RiskContext
 
     ''' <summary>Collects values from OQ test to estimate roudning error</summary>
     Public OQValuesCollectedForRoundingErrorEstimate As New List(Of Double)

@@ -4,6 +4,7 @@ Imports Galvator.DT.Core
 Imports Galvator.DT.Reporting
 
 Partial Public Class OptGroupingManager
+    Private m_Context As RiskContext
     'Variables to speed up transformation of array before writing to the adjustable cells in the workbook.
     Private m_GroupInterfaceIDs() As Double
     Private m_GroupInterfaceIDCount As Integer

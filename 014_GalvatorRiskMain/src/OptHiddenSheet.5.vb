@@ -583,7 +583,7 @@ Partial Public Class OptHiddenSheet
         End Set
     End Property
 
-    Public ReadOnly Property Chromosomes_AllGroupsMustBeUsed(ByVal ChromIndex As Integer) As Boolean 'we know for sure that only the Schedule problem is using this, and that one needs to call only this or an enum (user specific) to know the state
+    Public Property Chromosomes_AllGroupsMustBeUsed(ByVal ChromIndex As Integer) As Boolean 'we know for sure that only the Schedule problem is using this, and that one needs to call only this or an enum (user specific) to know the state
         Get
             ValidateChromIndex(ChromIndex)
 
@@ -591,6 +591,11 @@ Partial Public Class OptHiddenSheet
             ' True here.
             Return XLRange.CellToDouble(m_ExcelWorksheet, m_ChromosomeStartingRows(ChromIndex - 1), C5) = 0
         End Get
+        Set(ByVal NewValue As Boolean)
+            ValidateChromIndex(ChromIndex)
+            ' The stored value is inverted: True is written as 0 and False as 1.
+            XLRange.Cell(m_ExcelWorksheet.Cells, m_ChromosomeStartingRows(ChromIndex - 1), 5).Value = IIf(NewValue, 0, 1)
+        End Set
     End Property
 
 #End Region

@@ -29,13 +29,6 @@ Partial Public Class OptHiddenSheet
     'worksheet can have at most 1048576 rows (index span is 1 to 1048576).
 
 
-    Public WriteOnly Property Chromosomes_AllGroupsMustBeUsed(ByVal ChromIndex As Integer) As Boolean
-        Set(ByVal NewValue As Boolean)
-            ValidateChromIndex(ChromIndex)
-            ' The stored value is inverted: True is written as 0 and False as 1.
-            XLRange.Cell(m_ExcelWorksheet.Cells, m_ChromosomeStartingRows(ChromIndex - 1), 5).Value = IIf(NewValue, 0, 1)
-        End Set
-    End Property
 
 
     ''' <summary>

@@ -141,7 +141,7 @@ Partial Public Class OptHiddenSheet
                         New Dictionary(Of String, String)
         Dim PopIndex As Integer
 
-        Dim NumOperStringRows As Integer = Chromosomes_SelectedOperatorCount(ChromIndex)
+        Dim NumOperStringRows As Integer = Chromosomes_NumOperators(ChromIndex)
 
         If NumOperStringRows = 0 Then
             Return ChromOperatorNames
@@ -180,7 +180,7 @@ Partial Public Class OptHiddenSheet
             Return
         End If
 
-        Dim NumFuncStringRows As Integer = Chromosomes_SelectedOperatorCount(ChromIndex)
+        Dim NumFuncStringRows As Integer = Chromosomes_NumOperators(ChromIndex)
 
         ' This keeps a free row inside the group's area before writing. Example: with 3 names
         ' selected and 4 rows in the area, 4 <= 4, so a row segment is added and the new name goes
@@ -195,13 +195,13 @@ Partial Public Class OptHiddenSheet
                             OptUtilsGeneral.OperatorToEnglishString(p_Operator).ToUpperInvariant()
         ' The count is raised only after the name is written, so a failed write leaves the count
         ' unchanged.
-        Chromosomes_SelectedOperatorCount(ChromIndex) = NumFuncStringRows + 1
+        Chromosomes_NumOperators(ChromIndex) = NumFuncStringRows + 1
     End Sub
 
     Public Sub Chromosomes_OperatorDeselectLegacy(ByVal ChromIndex As Integer, ByVal p_Operator As OptimizerOperator)
 
         ValidateChromIndex(ChromIndex)
-        Dim NumFuncStringRows As Integer = Chromosomes_SelectedOperatorCount(ChromIndex)
+        Dim NumFuncStringRows As Integer = Chromosomes_NumOperators(ChromIndex)
         Dim LegacyFuncStrings As Dictionary(Of String, String) = _
                         Chromosomes_SelectedOperatorNamesLegacy(ChromIndex)
         Dim OperString As String = OptUtilsGeneral.OperatorToEnglishString(p_Operator)
@@ -233,7 +233,7 @@ Partial Public Class OptHiddenSheet
             If Chromosomes_NumRanges(ChromIndex) < NumFuncStringRows + 1 Then
                 Chromosomes_DeleteRowSegmentFromChromosomeArea(ChromIndex)
             End If
-            Chromosomes_SelectedOperatorCount(ChromIndex) = NumFuncStringRows - 1
+            Chromosomes_NumOperators(ChromIndex) = NumFuncStringRows - 1
 
         End If
 
@@ -248,7 +248,7 @@ Partial Public Class OptHiddenSheet
             If Engine_GAOperators_CellIsEmpty() Then
                 ' With no shared operator selection stored, the group matches only if it has no
                 ' legacy operators either.
-                Result = (Chromosomes_SelectedOperatorCount(ChromIndex) = 0)
+                Result = (Chromosomes_NumOperators(ChromIndex) = 0)
             Else
                 ' Operators are compared by their numeric values 1 to 11. An operator outside that
                 ' range is never compared here or copied below.

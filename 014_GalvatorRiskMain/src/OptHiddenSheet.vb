@@ -4,6 +4,8 @@ Imports Galvator.DT.XLUtil
 Imports XL = Microsoft.Office.Interop.Excel
 
 Partial Public Class OptHiddenSheet
+    Private m_Parent As OptModelInWorkbook
+    Private m_Context As RiskContext
     ''' "ro_HiddenInfo" seems cryptic, but matches RISKOptimizer_Old, and allows backward compatibility with RISKOptimizer_Old.
     ''' all RISKOptimizer_Old models have a hidden worksheet of this name to hold model defintition. So, our "current version" model must have
     ''' a hidden worksheet of this name so that RISKOptimizer_Old can recognize it as a legitimate RISKOptimizer model, and backward 

@@ -3,6 +3,7 @@ Imports System.Drawing
 Imports Galvator.DT.Core
 
 Partial Public MustInherit Class OptModel
+    Private m_Context As RiskContext
 #Region "Constant Definitions"
 
 #Region "Optimization Settings"

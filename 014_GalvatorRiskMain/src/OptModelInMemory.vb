@@ -4,6 +4,7 @@ Imports Galvator.DT.CoreUI
 Imports Galvator.DT.XLUtil
 Partial Public Class OptModelInMemory
     Inherits OptModel
+    Private m_EFRunInfo As OptEFRunInfo
     ''' <summary>
     ''' Settings start from the defaults of p_DefaultsType. AnalysisType always starts as Standard,
     ''' whatever the caller wants later.

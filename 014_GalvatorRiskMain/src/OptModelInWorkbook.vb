@@ -47,6 +47,14 @@ Partial Public Class OptModelInWorkbook
         End Get
     End Property
     ''' <summary>
+    ''' The hidden sheet, as callers index the model with it: model(True) is HiddenSheet(True).
+    ''' </summary>
+    Default ReadOnly Property Item(p_MakeIfNotThere As Boolean) As OptHiddenSheet
+        Get
+            Return HiddenSheet(p_MakeIfNotThere)
+        End Get
+    End Property
+    ''' <summary>
     ''' Tests for the sheet without creating it.
     ''' </summary>
     ReadOnly Property HiddenSheetExists As Boolean

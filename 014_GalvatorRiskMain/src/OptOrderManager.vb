@@ -2,6 +2,7 @@ Option Strict On
 Option Explicit On
 
 Partial Public Class OptOrderManager
+    Private m_Context As RiskContext
 
     ''' <summary>
     ''' Original cell values of each Order group, indexed by enabled-group index and then

@@ -4,6 +4,7 @@ Imports Galvator.DT.XLUtil
 
 ''' <summary>Class to chck the progress of optimization and signal when to end optimization</summary>
 Partial Public Class OptProgressChecker
+    Private m_Context As RiskContext
 
     Private m_GoalType As OptimizerGoalType
     Private m_TargetValue As Double
@@ -173,20 +174,20 @@ Public Class ExportStatisticsService
         ' target outputs only. The list keeps this order: statistics, then percentiles, then
         ' sensitivity.
         list.AddRange({
-            New CustomStatisticModel(RiskStatisticType.Min, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Min), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Max, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Max), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Mean, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Mean), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Mode, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Mode), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.StdDev, p_Context.EnumString(DistributionStatistic.DistributionStatistic_StdDev), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Variance, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Variance), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Kurtosis, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Kurtosis), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Skewness, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Skewness), statisticGroup, inputsOutputsTarget),
-            New CustomStatisticModel(RiskStatisticType.Range, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Range), statisticGroup, inputsOutputsTarget)}
+            New CustomStatisticModel(RiskStatisticType.Min, p_Context.EnumString(DistributionStatistic.Minimum), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Max, p_Context.EnumString(DistributionStatistic.Maximum), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Mean, p_Context.EnumString(DistributionStatistic.Mean), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Mode, p_Context.EnumString(DistributionStatistic.Mode), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.StdDev, p_Context.EnumString(DistributionStatistic.StdDeviation), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Variance, p_Context.EnumString(DistributionStatistic.Variance), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Kurtosis, p_Context.EnumString(DistributionStatistic.Kurtosis), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Skewness, p_Context.EnumString(DistributionStatistic.Skewness), statisticGroup, inputsOutputsTarget),
+            New CustomStatisticModel(RiskStatisticType.Range, p_Context.EnumString(DistributionStatistic.Range), statisticGroup, inputsOutputsTarget)}
             )
 
         ' Percentiles is the only entry created with HasOptions set to True.
         list.AddRange({
-            New CustomStatisticModel(RiskStatisticType.Percentiles, p_Context.EnumString(DistributionStatistic.DistributionStatistic_Percentile), statisticGroup, inputsOutputsTarget, True)}
+            New CustomStatisticModel(RiskStatisticType.Percentiles, p_Context.EnumString(DistributionStatistic.Percentile), statisticGroup, inputsOutputsTarget, True)}
             )
 
         ' The sensitivity statistic is read when this method runs, so the change-in-output

@@ -5,6 +5,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Public Class OptReportInformation
 	Implements IDisposable
+	Private m_RiskContext As RiskContext
 
 	Private m_Parent As OptResults
 
@@ -195,6 +196,7 @@ Partial Public Class OptRunInfo
 
 	'Workbook(s)
 	Public Wb As Excel.Workbook = Nothing
+	Public ModelInWorkbook As OptModelInWorkbook = Nothing
 	''' <summary>
 	''' This is read through ModelInWorkbook on every access rather than cached, so it reflects
 	''' whatever model is current at the time of the call.

@@ -3,6 +3,7 @@ Option Explicit On
 
 Partial Public Class OptResults
     Implements IDisposable
+    Private m_Model As OptModelInMemory
 
     ''' <summary>
     ''' NaN means not yet set. Test these with Double.IsNaN, because NaN = NaN is False.

@@ -52,7 +52,7 @@ Public Class OptUtilsGeneral
                 l_ConstraintFormula = p_CellRefString
             Case OptimizerStatistic.Mean
                 l_ConstraintFormula = "RiskMean(" & p_CellRefString & ")"
-            Case OptimizerStatistic.StandardDeviation
+            Case OptimizerStatistic.StdDeviation
                 l_ConstraintFormula = "RiskStdDev(" & p_CellRefString & ")"
             Case OptimizerStatistic.Variance
                 l_ConstraintFormula = "RiskVariance(" & p_CellRefString & ")"
@@ -68,9 +68,9 @@ Public Class OptUtilsGeneral
                 l_ConstraintFormula = "RiskRange(" & p_CellRefString & ")"
             Case OptimizerStatistic.Mode
                 l_ConstraintFormula = "RiskMode(" & p_CellRefString & ")"
-            Case OptimizerStatistic.PercentileXForGivenP
+            Case OptimizerStatistic.Percentile
                 l_ConstraintFormula = "RiskPercentile(" & p_CellRefString & l_ListSeparator & FormatDoubleForRiskOptimizerFormula(p_Param, p_Context, p_ReturnInLocalFormat, p_ForDisplayPurposesOnly) & ")"
-            Case OptimizerStatistic.TargetPForGivenX
+            Case OptimizerStatistic.Target
                 l_ConstraintFormula = "RiskTarget(" & p_CellRefString & l_ListSeparator & FormatDoubleForRiskOptimizerFormula(p_Param, p_Context, p_ReturnInLocalFormat, p_ForDisplayPurposesOnly) & ")"
             Case Else
                 ' A new OptimizerStatistic member needs a case here, or building any formula with
@@ -397,7 +397,7 @@ Public Class OptUtilsGeneral
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_Value")
             Case OptimizerStatistic.Mean
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_Mean")
-            Case OptimizerStatistic.StandardDeviation
+            Case OptimizerStatistic.StdDeviation
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_StandardDeviation")
             Case OptimizerStatistic.Variance
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_Variance")
@@ -413,9 +413,9 @@ Public Class OptUtilsGeneral
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_Range")
             Case OptimizerStatistic.Mode
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_Mode")
-            Case OptimizerStatistic.PercentileXForGivenP
+            Case OptimizerStatistic.Percentile
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_PercentileXForGivenP")
-            Case OptimizerStatistic.TargetPForGivenX
+            Case OptimizerStatistic.Target
                 Return GetOptimizerLocalizedString(p_Context, "Statistic_TargetPForGivenX")
             Case Else
                 Throw New PalException("p_Type not recognized")

@@ -4,6 +4,7 @@ Imports Microsoft.Win32
 
 Partial Public Class PredefinedDistributionCollection
     Implements IEnumerable(Of PredefinedDistribution)
+    Private m_Context As RiskContext
 
     ' Stores their own definitions in registry under the user's root key: \Distributions\<distributionName>
 
@@ -155,6 +156,7 @@ End Class
 
 Partial Public Class DistributionTypeList
     Implements System.Collections.Generic.IEnumerable(Of String)
+    Private m_Context As RiskContext
 
     ' Maintains list of recently used or favorite distribution types, presumably maintained the same order as UI.
 
@@ -283,6 +285,7 @@ Partial Public Class DistributionTypeList
 End Class
 
 Partial Public Class PredefinedDistribution
+    Private m_Context As RiskContext
 
     ' User interface for these is handled differently but otherwise these match iPredefinedDistribution so we can
     ' more easily reuse building blocks like DistributionPickerControl.

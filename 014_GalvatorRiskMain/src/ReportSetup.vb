@@ -5,6 +5,7 @@ Imports Galvator.DT.Reporting
 Imports Galvator.DT.Simulation
 
 Partial Public Class ReportSetup
+    Private m_Context As RiskContext
     ''' <summary>
     ''' Settings for one report setup. Each report kind keeps its own ranges, simulation lists,
     ''' formats, subtypes and selection modes in separate fields. The properties without a report

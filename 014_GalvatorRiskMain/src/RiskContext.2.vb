@@ -20,7 +20,7 @@ Partial Public Class RiskContext
   Inherits Galvator.DT.XLUtil.AddinContext
 
   Public Sub New( _
-    ByVal p_AddinWorkbook As Excel.Workbook, _
+    ByVal p_AddinWorkbook As Microsoft.Office.Interop.Excel.Workbook, _
     ByVal p_AddinCallbacks As Object, _
     ByVal p_DebugLog As DebugLog, _
     ByVal p_Version As DT.Core.ProductVersion _
@@ -147,40 +147,8 @@ Partial Public Class RiskContext
     ' phase begun by the opening call that passes True.
     DebugLog.IndentSubtract()
   End Sub
-  Protected Overrides Function MakeTelemetryObject() As Telemetry
-    ' The sandbox flag is passed as a value at creation. Later changes to UseTelemetrySandbox do
-    ' not reach an existing object.
-    Return New RiskTelemetry(Me, UseTelemetrySandbox)
-  End Function
-
-  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-    ' Repeated calls do nothing. The base Dispose runs at most once.
-    If Not m_Disposed Then
-      If disposing Then
-        ' The native context is released only on an explicit Dispose, not on the finalizer path.
-        If Not m_NativeContext Is Nothing Then
-          m_NativeContext.Dispose()
-          m_NativeContext = Nothing
-        End If
-      End If
-      ' Cleared on both paths, so KnownWorkbook indexing fails after disposal.
-      m_KnownWorkbooks = Nothing
-      MyBase.Dispose(disposing)
-    End If
-    ' Set outside the If, so the object counts as disposed even when this call found it already
-    ' disposed.
-    m_Disposed = True
-  End Sub
 
 #Region "Version Info"
-
-  Public ReadOnly Property ExperimentalFunctionsEnabled() As Boolean
-    Get
-      ' Read from the registry on every access, and False when the value is absent.
-      Return RegistryUtil.ReadValue(Of Boolean)(RootRegistryKey, _
-        "Enable Experimental Distributions", False)
-    End Get
-  End Property
 
 #End Region
 
@@ -193,112 +161,20 @@ Partial Public Class RiskContext
     End Get
   End Property
 
-  Public ReadOnly Property NativeContext() As RunningExcelSimLibContext
-    Get
-      Return m_NativeContext
-    End Get
-  End Property
-
-  Public ReadOnly Property HVars() As Integer
-    Get
-      ' m_NativeContext is Nothing before CompleteInitialization and after Dispose, so this throws
-      ' NullReferenceException then.
-      Return m_NativeContext.HVars
-    End Get
-  End Property
-
-  Public ReadOnly Property MultipleCPUMaxCount() As Integer
-    Get
-      Return m_MultipleCPUMaxCount
-    End Get
-  End Property
-
-  Public ReadOnly Property MultipleCPURecommendedCount() As Integer
-    Get
-      Return m_MultipleCPURecommendedCount
-    End Get
-  End Property
-
 #End Region
 
 #Region "Properties"
 
-  Public Shadows ReadOnly Property Telemetry() As RiskTelemetry
-    Get
-      ' The cast holds only while MakeTelemetryObject returns a RiskTelemetry.
-      Return CType(MyBase.Telemetry, RiskTelemetry)
-    End Get
-  End Property
-
 #Region "Warehouses"
-
-  Public ReadOnly Property SettingDefaults() As SettingDefaults
-    Get
-      Return m_SettingDefaults
-    End Get
-  End Property
-
-  Public ReadOnly Property Preferences() As Preferences
-    Get
-      Return m_Preferences
-    End Get
-  End Property
-
-  Public Overrides ReadOnly Property PreferredPercentiles() As Double()
-    Get
-      Return m_Preferences.Percentiles
-    End Get
-  End Property
-
-  Public ReadOnly Property FavoriteDistributions() As DistributionTypeList
-    Get
-      Return m_FavoriteDistributions
-    End Get
-  End Property
-
-  Public ReadOnly Property RecentlyUsedDistributions() As DistributionTypeList
-    Get
-      Return m_RecentlyUsedDistributions
-    End Get
-  End Property
-
-  Public ReadOnly Property PredefinedDistributions() As PredefinedDistributionCollection
-    Get
-      Return m_PredefinedDistributions
-    End Get
-  End Property
-
-  Public ReadOnly Property FavoriteTimeSeries() As DistributionTypeList
-    Get
-      Return m_FavoriteTimeSeries
-    End Get
-  End Property
-
-  Public ReadOnly Property RecentlyUsedTimeSeries() As DistributionTypeList
-    Get
-      Return m_RecentlyUsedTimeSeries
-    End Get
-  End Property
 
 #End Region
 
 #Region "Known Workbooks"
 
   ' Get the collection of known workbooks.
-  Public ReadOnly Property KnownWorkbooks() As RiskWorkbookCollection
-    Get
-      Return m_KnownWorkbooks
-    End Get
-  End Property
 
   ' Get the known workbook given the Excel workbook.  Note that
   ' a known workbook is automatically created if it does not exist.
-  Default Public ReadOnly Property KnownWorkbook(ByVal p_ExcelWorkbook As Excel.Workbook) As RiskWorkbook
-
-    Get
-      Return m_KnownWorkbooks.Item(p_ExcelWorkbook)
-    End Get
-  End Property
 
 #End Region
 
@@ -309,14 +185,6 @@ Partial Public Class RiskContext
   ' the settings for a known workbook.  Note that this should not
   ' occur when a simulation is running because the simulation will be
   ' using the current simulation settings during the simulation.
-  Public Property SimulationSettings() As SimulationSettings
-    Get
-      Return m_SimulationSettings
-    End Get
-    Set(ByVal value As SimulationSettings)
-      m_SimulationSettings = value
-    End Set
-  End Property
 
 #End Region
 
@@ -324,33 +192,8 @@ Partial Public Class RiskContext
 
   ' Return the current model scan.  Note that this object will be 
   ' Nothing if the model scan has not yet been performed.
-  Public ReadOnly Property ModelScan() As ModelScan
-    Get
-      Return m_ModelScan
-    End Get
-  End Property
-
-  Public Sub PerformModelScan( _
-    p_IncludeCorrelations As Boolean, _
-    Optional p_MakeReadOnly As Boolean = True, _
-    Optional p_ThrowExceptionIfSheetUnprotectionNeeded As Boolean = False, _
-    Optional p_ErrorScanningEnabled As Boolean = False _
-    )
-
-    ' Each call replaces the previous scan. The old one is only dropped here.
-    m_ModelScan = New ModelScan( _
-        Me, _
-        p_IncludeCorrelations, _
-        p_MakeReadOnly, _
-        p_ThrowExceptionIfSheetUnprotectionNeeded, _
-        p_ErrorScanningEnabled _
-        )
-  End Sub
 
   ' Do whatever a Native Reset can't do to prepare for an edit phase.
-  Public Sub ClearModelScan()
-    m_ModelScan = Nothing
-  End Sub
 
 #End Region
 
@@ -358,16 +201,8 @@ Partial Public Class RiskContext
 
   ' Return the current simulation's simulation results.
   ' If this object is Nothing, then the last simulation failed.
-  Public ReadOnly Property SimulationResults() As SimulationResults
-    Get
-      Return m_SimulationResults
-    End Get
-  End Property
 
   ' Replace results object for current simulation.
-  Public Sub ChangeSimulationResults(p_NewResults As SimulationResults)
-    m_SimulationResults = p_NewResults
-  End Sub
 
   ' Return the collection of non-empty simulation results.
   Public ReadOnly Property RecentlySimulatedWorkbooks() As RecentlySimulatedWorkbooks
@@ -389,21 +224,6 @@ Partial Public Class RiskContext
     End Set
   End Property
 
-  Public Property OptRunInfo() As OptRunInfo
-    Get
-      Return m_OptRunInfo
-    End Get
-    Set(ByVal value As OptRunInfo)
-      m_OptRunInfo = value
-    End Set
-  End Property
-
-  Public ReadOnly Property OptStoppingOptions() As OptStoppingOptions
-    Get
-      Return m_OptStoppingOptions
-    End Get
-  End Property
-
 #End Region
 
 #Region "Help"
@@ -412,37 +232,6 @@ Partial Public Class RiskContext
   ' if p_HelpContext < 0, it is ignored and the contents page is displayed instead;
   ' if p_HelpContext = 0, the contents page is displayed;
   ' if p_HelpContext > 0 then the specific page is displayed.
-  Public Sub DisplayHelp( _
-      Optional ByVal p_HelpContext As HelpContext = HelpContext.None)
-
-    ' Normalized before the Try, so both help paths only see zero or positive contexts.
-    If p_HelpContext < 0 Then
-      p_HelpContext = HelpContext.None
-    End If
-
-    Try
-      If m_Preferences.UseOnlineHelp Then
-        DisplayHelp_Online(p_HelpContext)
-      Else
-        DisplayHelp_Local(p_HelpContext)
-      End If
-    Catch ex As Exception
-      ' Don't let a help issue bring everything to an ungraceful end
-      DisplayAppException(ex, Nothing, True)
-    End Try
-  End Sub
-
-  Private Sub DisplayHelp_Online(ByVal p_HelpContext As Integer)
-    Dim l_URL As String = HelpOnlinePath
-    ' The Integer converts to Boolean, so any nonzero context appends the cshid anchor and zero
-    ' opens the help root. DisplayHelp has already turned negatives into None.
-    If p_HelpContext Then
-      l_URL &= "#cshid=" & p_HelpContext
-    End If
-    Process.Start(l_URL)
-    ' Recorded only after Process.Start returns without throwing.
-    Telemetry.RecordEvent_Help_Online(p_HelpContext.ToString)
-  End Sub
 
   Private Sub DisplayHelp_Local(ByVal p_HelpContext As Integer)
     ' Note that if the help context is invalid then the contents will be shown
@@ -466,38 +255,6 @@ Partial Public Class RiskContext
     Telemetry.RecordEvent_Help_Local(p_HelpContext.ToString)
   End Sub
 
-  Public Overrides ReadOnly Property CommonHelpSupported(ByVal p_CommonHelpContext As CommonHelpContext) As Boolean
-    Get
-      ' Support is tested by attempting the mapping. Any context not listed in
-      ' CommonHelpContextToID returns False, so new cases only need adding there.
-      Try
-        CommonHelpContextToID(p_CommonHelpContext)
-      Catch ex As Exception
-        Return False
-      End Try
-      Return True
-    End Get
-  End Property
-
-  Public Overrides Sub DisplayCommonHelp(ByVal p_CommonHelpContext As CommonHelpContext)
-    ' The mapping runs outside DisplayHelp's Try, so an unsupported context throws to the caller.
-    ' Check CommonHelpSupported first.
-    DisplayHelp(CommonHelpContextToID(p_CommonHelpContext))
-  End Sub
-
-  Private Function CommonHelpContextToID(ByVal p_CommonHelpContext As CommonHelpContext) As HelpContext
-    Select Case p_CommonHelpContext
-      Case CommonHelpContext.None
-        Return Risk.Main.HelpContext.None
-      Case CommonHelpContext.ChartOptions
-        Return Risk.Main.HelpContext.GraphOptions
-      Case CommonHelpContext.Graph
-        Return Risk.Main.HelpContext.ChartInExcel
-      Case Else
-        Throw New Exception("Context not Supported")
-    End Select
-  End Function
-
   ' Return the full path for the local help file.
   Public ReadOnly Property HelpLocalFilePath() As String
     Get
@@ -509,11 +266,6 @@ Partial Public Class RiskContext
   End Property
 
   ' Return the full path for the help file.
-  Public ReadOnly Property HelpOnlinePath() As String
-    Get
-      Return WebUtil.GetHTTP(DT.Core.GalvatorHTTP.RISKProfessionalHelp, Language, UseTestHelp)
-    End Get
-  End Property
 
   Public Property UseTestHelp() As Boolean
     Get

@@ -1,72 +1,12 @@
 Imports Microsoft.Office.Interop.Excel
 Imports Galvator.DT.XLUtil
 
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
 Partial Public Class RiskContext
     Inherits AddinContext
+    Private _UIMode As InterfaceMode
+    Private m_WhatIfAnalysisSettings As WhatIfAnalysisSettings
 
 
-    ''' <summary>
-    ''' The order below matters. Preferences must exist before the context is fully initialized. The
-    ''' native simulation context is not created here but in CompleteInitialization.
-    ''' </summary>
-    Sub New(p_AddinWorkbook As Workbook,
-            p_AddinCallbacks As Object,
-            p_DebugLog As DT.Core.DebugLog,
-            p_Version As DT.Core.ProductVersion)
-
-        MyBase.New(p_AddinWorkbook, p_AddinCallbacks, Nothing, p_Version, p_DebugLog)
-
-        'Make sure we have a FitLib context object default set, even before we have to specifically initialize
-        'the fit lib for use in the RiskDistributionFit constructor.
-        p_DebugLog.WriteText("Setting FitLib context object", False)
-        DT.Core.FitLib.Context = Me
-
-        'Initialize the preferences objects (must be done before context is fully initialized)
-        p_DebugLog.WriteText("Initializing preferences", False)
-        m_Preferences = New Preferences(Me)
-
-        p_DebugLog.WriteText("Initializing default settings", False)
-        m_SettingDefaults = New SettingDefaults(Me)
-
-        'Initialize the open RISK workbook collection.
-        p_DebugLog.WriteText("Initializing known workbook collection", False)
-        m_KnownWorkbooks = New RiskWorkbookCollection(Me)
-
-        'Initialize the predefined distributions collection.
-        p_DebugLog.WriteText("Initializing predefined distribution collection", False)
-
-        m_PredefinedDistributions = New PredefinedDistributionCollection(Me)
-
-        'Initialize the favorite distributions collection.
-        p_DebugLog.WriteText("Initializing favorite distribution list", False)
-        ' Favourite lists are seeded with defaults from RiskFunctions. Recent lists start from
-        ' Nothing.
-        m_FavoriteDistributions =
-            New DistributionTypeList(Me, "Favorite Distributions", False, 64, RiskFunctions.List(Me, RiskFunctions.Category.DistributionsFavoriteDefaults))
-
-        'Initialize the recently used distribution list.
-        p_DebugLog.WriteText("Initializing recently used distribution list", False)
-        m_RecentlyUsedDistributions = New DistributionTypeList(Me, "Recent Distributions", False, 10, Nothing)
-
-        'Initialize the favorite time-series list.
-        p_DebugLog.WriteText("Initializing favorite time-series list", False)
-        ' The third argument is True only for the two time-series lists.
-        m_FavoriteTimeSeries =
-            New DistributionTypeList(Me, "Favorite Time-Series", True, 64, RiskFunctions.List(Me, RiskFunctions.Category.TimeSeriesFavoritesDefaults))
-
-        'Initialize the recently used time-series list.
-        p_DebugLog.WriteText("Initializing recently used time-series list", False)
-        m_RecentlyUsedTimeSeries = New DistributionTypeList(Me, "Recent Time-Series", True, 10, Nothing)
-
-        'Initialize the RISKOptimizer stopping options. 
-        p_DebugLog.WriteText("Initializing RISKOptimizer stopping options", False)
-        m_OptStoppingOptions = New OptStoppingOptions
-
-        p_DebugLog.WriteText("RiskContext Initialized", False)
-
-        Return
-    End Sub
 
 
     ''' <summary>
@@ -270,7 +210,7 @@ Partial Public Class RiskContext
     End Property
 
 
-    Public ReadOnly Property KnownWorkbook(p_ExcelWorkbook As Workbook) As RiskWorkbook
+    Default Public ReadOnly Property KnownWorkbook(p_ExcelWorkbook As Workbook) As RiskWorkbook
         Get
             Return m_KnownWorkbooks.Item(p_ExcelWorkbook)
         End Get

@@ -217,13 +217,13 @@ Public Class RiskDistributionDefinition
     Private Sub ParseProperties(ByVal p_RiskFunction As RiskDistributionFunction)
 
         ' Handle parsing of individual property functions.
-        m_Name = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskName)
-        m_Units = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskUnits)
-        m_Category = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskCategory)
-        m_StaticValue = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskStatic)
+        m_Name = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Name)
+        m_Units = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Units)
+        m_Category = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Category)
+        m_StaticValue = FlexibleValueFromSingleArgumentPropertyFunction(p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Static)
 
         ' Collect property.
-        m_Collect = p_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskCollect)
+        m_Collect = p_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Collect)
 
         ' Deal with settings for distributions which can be statically defined.
         m_Lock = If(SupportsStandardDefinition, GetLockFromPropertyFunction(p_RiskFunction, m_LockValue), False)
@@ -244,12 +244,12 @@ Public Class RiskDistributionDefinition
 
                 ' List of functions that have been parsed - these will be replaced with the re-generated
                 ' properties when the distribution def is reconstructed to a Excel formula.
-                Case RiskPropertyFunction.PropertyFunctionType.RiskName, RiskPropertyFunction.PropertyFunctionType.RiskCollect,
-                     RiskPropertyFunction.PropertyFunctionType.RiskIsDate, RiskPropertyFunction.PropertyFunctionType.RiskLock,
-                     RiskPropertyFunction.PropertyFunctionType.RiskSeed, RiskPropertyFunction.PropertyFunctionType.RiskUnits,
-                     RiskPropertyFunction.PropertyFunctionType.RiskCategory, RiskPropertyFunction.PropertyFunctionType.RiskStatic,
-                     RiskPropertyFunction.PropertyFunctionType.RiskShift, RiskPropertyFunction.PropertyFunctionType.RiskTruncate,
-                     RiskPropertyFunction.PropertyFunctionType.RiskTruncateP, RiskPropertyFunction.PropertyFunctionType.RiskTruncate2
+                Case RiskPropertyFunction.PropertyFunctionType.Name, RiskPropertyFunction.PropertyFunctionType.Collect,
+                     RiskPropertyFunction.PropertyFunctionType.IsDate, RiskPropertyFunction.PropertyFunctionType.Lock,
+                     RiskPropertyFunction.PropertyFunctionType.Seed, RiskPropertyFunction.PropertyFunctionType.Units,
+                     RiskPropertyFunction.PropertyFunctionType.Category, RiskPropertyFunction.PropertyFunctionType.Static,
+                     RiskPropertyFunction.PropertyFunctionType.Shift, RiskPropertyFunction.PropertyFunctionType.Truncate,
+                     RiskPropertyFunction.PropertyFunctionType.TruncateP, RiskPropertyFunction.PropertyFunctionType.Truncate2
                 ' Anything else goes through unparsed.
                 Case Else
                     ' Kept verbatim, duplicates included.
@@ -319,7 +319,7 @@ Public Class RiskDistributionDefinition
             ' into a form that can be resolved onto the sheet, which is then resolved and converted to a
             ' deterministic value
             Dim l_PropFunc As RiskPropertyFunction =
-                ParsedExcelFormulaHelper.GetPropertyFunction(Context, p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskLock, 0, 1)
+                ParsedExcelFormulaHelper.GetPropertyFunction(Context, p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Lock, 0, 1)
 
             ' Property function hasn't been defined, so return false
             If l_PropFunc Is Nothing Then
@@ -379,7 +379,7 @@ Public Class RiskDistributionDefinition
             ' into a form that can be resolved onto the sheet, which is then resolved and converted to a
             ' deterministic value
             Dim l_PropFunc As RiskPropertyFunction =
-                ParsedExcelFormulaHelper.GetPropertyFunction(Context, p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskSeed, 2)
+                ParsedExcelFormulaHelper.GetPropertyFunction(Context, p_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Seed, 2)
 
             ' Property function has been defined - create a new seed definition associated with this object
             If l_PropFunc IsNot Nothing Then
@@ -1297,7 +1297,7 @@ Public Class RiskDistributionDefinition
                 l_VeryBasicDef.SetParameterValues(l_MinValue, l_MaxValue, l_XArrayParam, TableArrayString(1, 4, 3, 2))
             Case DistributionType.Geomet
                 l_VeryBasicDef.SetParameterValues(0.5)
-            Case DistributionType.HistoGrm
+            Case DistributionType.Histogram
                 l_VeryBasicDef.SetParameterValues(l_MinValue, l_MaxValue, TableArrayString(1, 4, 3, 2))
             Case DistributionType.IntUniform
                 l_VeryBasicDef.SetParameterValues(Math.Floor(l_Min), Math.Ceiling(l_Max))
@@ -1307,9 +1307,9 @@ Public Class RiskDistributionDefinition
                 l_VeryBasicDef.SetParameterValues(l_MeanValue, l_SDValue)
             Case DistributionType.LogLogistic
                 l_VeryBasicDef.SetParameterValues(l_MinValue, l_SDValue, 3)
-            Case DistributionType.LogNormal
+            Case DistributionType.Lognorm
                 l_VeryBasicDef.SetParameterValues(l_Scaler / 2, l_Scaler / 2)
-            Case DistributionType.LogNormal2
+            Case DistributionType.Lognorm2
                 ' Location = ln(scaler / (2·√2)) rounded to 3 places. With scaler 5: 5/2.828 ≈
                 ' 1.768, ln ≈ 0.570.
                 l_VeryBasicDef.SetParameterValues(Math.Round(Math.Log(l_Scaler / (Math.Sqrt(2) * 2)), 3), 1)
@@ -1323,7 +1323,7 @@ Public Class RiskDistributionDefinition
                 l_VeryBasicDef.SetParameterValues(l_MinValue, l_MeanValue, l_MaxValue)
             Case DistributionType.Rayleigh
                 l_VeryBasicDef.SetParameterValues(l_Scaler)
-            Case DistributionType.Triangular
+            Case DistributionType.Triang
                 l_VeryBasicDef.SetParameterValues(l_MinValue, l_MeanValue, l_MaxValue)
             Case DistributionType.Trigen
                 l_VeryBasicDef.SetParameterValues(l_MinValue, l_MeanValue, l_MaxValue, 10, 90)

@@ -11,6 +11,7 @@ Imports O = Microsoft.Office.Interop.Excel
 ''' that describes what the parameter represents.
 ''' </summary>
 Partial Public Class RiskDistributionParameter
+    Private m_Value As FlexibleValue
     ''' <summary>
     ''' Initializes a new instance of the <see cref="RiskDistributionParameter" /> class.
     ''' </summary>

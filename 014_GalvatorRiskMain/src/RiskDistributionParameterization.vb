@@ -14,6 +14,7 @@ Imports Galvator.DT.ParseExcelFormula
 ''' </summary>
 ''' ----------------------------------------------------------------------------
 Partial Public Class RiskDistributionParameterization
+    Private m_Context As RiskContext
 
 #Region " Members"
 
@@ -156,10 +157,10 @@ Partial Public Class RiskDistributionParameterization
         ' construct its set of parameters. We'll setup that information here and pass
         ' the relevant information to the alt param constructor function
         Select Case Me.m_AlternateParameterMode
-            Case FitLib.AlternateParameterMode.NoAlternateParameters
+            Case FitLib.AlternateParameterMode.NotUsed
                 Me.m_BasicParameterDefinitions = ConstructStandardParameterDefinitions()
 
-            Case FitLib.AlternateParameterMode.Alt, FitLib.AlternateParameterMode.AltD
+            Case FitLib.AlternateParameterMode.CumAscPercentiles, FitLib.AlternateParameterMode.CumDesPercentiles
                 ' Alt and AltD modes rely on User Preferences to specify a default alt parameterization
                 ' for each distribution
                 Dim s As String = RiskFunctions.UserDefaultAltParameterization(p_Context, m_DistributionType, True)
@@ -167,9 +168,9 @@ Partial Public Class RiskDistributionParameterization
                 ' substring of "AltD(", the two tests are distinct. If Alt is requested and
                 ' the default contains "AltD(", or AltD is requested and it contains "Alt(",
                 ' the internal default for the requested mode is used instead.
-                If ((s.Contains("AltD(") AndAlso p_AltParamMode = FitLib.AlternateParameterMode.Alt) OrElse
-                    (s.Contains("Alt(") AndAlso p_AltParamMode = FitLib.AlternateParameterMode.AltD)) Then
-                    s = RiskFunctions.InternalDefaultAltParameterization(p_Context, m_DistributionType, p_AltParamMode = FitLib.AlternateParameterMode.AltD, True)
+                If ((s.Contains("AltD(") AndAlso p_AltParamMode = FitLib.AlternateParameterMode.CumAscPercentiles) OrElse
+                    (s.Contains("Alt(") AndAlso p_AltParamMode = FitLib.AlternateParameterMode.CumDesPercentiles)) Then
+                    s = RiskFunctions.InternalDefaultAltParameterization(p_Context, m_DistributionType, p_AltParamMode = FitLib.AlternateParameterMode.CumDesPercentiles, True)
                 End If
                 ' construct everything from the source parameterization
                 Me.InitializeFromDefinitionString(s)
@@ -203,7 +204,7 @@ Partial Public Class RiskDistributionParameterization
         ' This must be set before the loop, because ExtraLocationParameterInUse reads it.
         ' Since the mode is always Alt or AltD here, that property equals
         ' PDFAltParamsUseAdditionalLocationParameter for this distribution.
-        Me.m_AlternateParameterMode = If(p_CumDescendingPercentiles, FitLib.AlternateParameterMode.AltD, FitLib.AlternateParameterMode.Alt)
+        Me.m_AlternateParameterMode = If(p_CumDescendingPercentiles, FitLib.AlternateParameterMode.CumDesPercentiles, FitLib.AlternateParameterMode.CumAscPercentiles)
         Me.m_FunctionName = FitLib.PDFGetName(p_DistType, True, Me.m_AlternateParameterMode)
         Me.m_RiskIsDateMode = p_RiskIsDateMode
 
@@ -301,7 +302,7 @@ Partial Public Class RiskDistributionParameterization
         ' m_AlternateParameterMode is passed along with the function name. For instances built
         ' only from text, no other line in this class assigns it before it is read below.
         Me.m_DistributionType = FitLib.PDFGetIDAndParameterization(p_ParsedDistFunction.Name, Me.m_AlternateParameterMode)
-        If (Me.m_DistributionType = DistributionType.Unknown) Then
+        If (Me.m_DistributionType = DistributionType.None) Then
             ' A name that does not resolve to a known distribution is treated as a programming
             ' fault rather than user input.
             Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.ISL_DISTTYP_UNKNOWN, FunctionParsingErrorCategory.PROGRAMMING_FAULT)
@@ -311,10 +312,10 @@ Partial Public Class RiskDistributionParameterization
         'The user might want to reverse the sense for AltD <-> Alt
         If p_ReverseAltParamSense Then
             Select Case Me.m_AlternateParameterMode
-                Case FitLib.AlternateParameterMode.AltD
-                    Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.Alt
-                Case FitLib.AlternateParameterMode.Alt
-                    Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.AltD
+                Case FitLib.AlternateParameterMode.CumDesPercentiles
+                    Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.CumAscPercentiles
+                Case FitLib.AlternateParameterMode.CumAscPercentiles
+                    Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.CumDesPercentiles
             End Select
         End If
 
@@ -337,7 +338,7 @@ Partial Public Class RiskDistributionParameterization
             Me.m_RiskIsDateMode = p_OverrideDateMode.Value
         End If
 
-        If (Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.NoAlternateParameters) Then
+        If (Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.NotUsed) Then
             Me.m_BasicParameterDefinitions = ConstructStandardParameterDefinitions()
         Else
             Me.m_BasicParameterDefinitions = ConstructAlternateParameterDefinitions(p_ParsedDistFunction, p_ReverseAltParamSense)
@@ -529,7 +530,7 @@ Partial Public Class RiskDistributionParameterization
     ''' <param name="p_IncludeAltParamSuffix">True to include the 'Alt' or 'AltD' suffix in the function name</param>
     Public ReadOnly Property FunctionName(ByVal p_IncludeRiskPrefix As Boolean, ByVal p_IncludeAltParamSuffix As Boolean) As String
         Get
-            Return FitLib.PDFGetName(Me.m_DistributionType, p_IncludeRiskPrefix, If(p_IncludeAltParamSuffix, Me.m_AlternateParameterMode, FitLib.AlternateParameterMode.NoAlternateParameters))
+            Return FitLib.PDFGetName(Me.m_DistributionType, p_IncludeRiskPrefix, If(p_IncludeAltParamSuffix, Me.m_AlternateParameterMode, FitLib.AlternateParameterMode.NotUsed))
         End Get
     End Property
 
@@ -652,7 +653,7 @@ Partial Public Class RiskDistributionParameterization
             If inUse Is Nothing Then
                 ' In standard mode no extra location parameter is used, whatever the
                 ' distribution supports.
-                If Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.NoAlternateParameters Then
+                If Me.m_AlternateParameterMode = FitLib.AlternateParameterMode.NotUsed Then
                     inUse = False
                 Else
                     inUse = FitLib.PDFAltParamsUseAdditionalLocationParameter(Me.m_DistributionType)
@@ -807,7 +808,7 @@ Partial Public Class RiskDistributionParameterization
             ' "AltD" + "Multi", with the alternate suffix always ahead of "Multi".
             Dim baseName As String = FitLib.PDFGetName(Me.m_DistributionType,
                                                    False,
-                                                   FitLib.AlternateParameterMode.NoAlternateParameters)
+                                                   FitLib.AlternateParameterMode.NotUsed)
             Dim fullName As String = baseName
             If (p_IncludeRiskPrefix) Then
                 fullName = "Risk" + baseName
@@ -815,10 +816,10 @@ Partial Public Class RiskDistributionParameterization
 
             If (p_IncludeAltParameterSuffix) Then
                 Select Case Me.m_AlternateParameterMode
-                    Case FitLib.AlternateParameterMode.NoAlternateParameters
-                    Case FitLib.AlternateParameterMode.Alt
+                    Case FitLib.AlternateParameterMode.NotUsed
+                    Case FitLib.AlternateParameterMode.CumAscPercentiles
                         fullName = fullName + "Alt"
-                    Case FitLib.AlternateParameterMode.AltD
+                    Case FitLib.AlternateParameterMode.CumDesPercentiles
                         fullName = fullName + "AltD"
                     ' An unrecognised mode only throws when the suffix is requested.
                     Case Else
@@ -852,7 +853,7 @@ Partial Public Class RiskDistributionParameterization
             ' ConstructStandardParameterDefinitions builds its definitions from the
             ' distribution type alone. The result is a bare function name with an empty
             ' argument list.
-            If (Me.m_AlternateParameterMode <> FitLib.AlternateParameterMode.NoAlternateParameters) Then
+            If (Me.m_AlternateParameterMode <> FitLib.AlternateParameterMode.NotUsed) Then
                 For Each pd As RiskDistributionParameterDefinition In Me.m_BasicParameterDefinitions
                     p.Add(pd.FunctionText)
                     ' Each alternate definition is written as a pair of its own text followed
@@ -881,11 +882,11 @@ Partial Public Class RiskDistributionParameterization
         s = ""
         s += m_DistributionType.ToString
         Select Case m_AlternateParameterMode
-            Case AlternateParameterMode.Alt
+            Case AlternateParameterMode.CumAscPercentiles
                 s += "Alt"
-            Case AlternateParameterMode.AltD
+            Case AlternateParameterMode.CumDesPercentiles
                 s += "AltD"
-            Case AlternateParameterMode.NoAlternateParameters
+            Case AlternateParameterMode.NotUsed
                 'Nothing
         End Select
         If DateMode Then s += "+Date"

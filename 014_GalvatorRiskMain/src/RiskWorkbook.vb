@@ -18,6 +18,8 @@ Imports Galvator.DT.Simulation.Excel
 ''' </para>
 ''' </remarks>
 Partial Public Class RiskWorkbook
+    Private m_OptimizerModel As OptModelInWorkbook
+    Private m_Context As RiskContext
     ''' <summary>
     ''' These sheet and defined names are stored inside users' workbooks. Renaming any of them
     ''' leaves existing workbooks' data unrecognised.

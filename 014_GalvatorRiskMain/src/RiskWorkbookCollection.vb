@@ -8,6 +8,7 @@ Imports Galvator.DT.Simulation.Excel
 '''     The collection of workbooks the Risk add-in knows about
 ''' </summary>
 Partial Public Class RiskWorkbookCollection
+    Private m_Context As RiskContext
 
 #Region "Constructor"
 

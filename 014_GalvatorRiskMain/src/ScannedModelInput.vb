@@ -206,7 +206,7 @@ Partial Public Class ScannedModelInput
 	Public Overrides ReadOnly Property UseDateFormatting() As Boolean
 		Get
 			' Only TriBool.True counts; every other state of DateFlag gives False.
-			Return (DirectCast(Me.m_NativeInput, DT.Simulation.InputOrOutput).DateFlag = DT.Native.TriBool.True)
+			Return (DirectCast(Me.m_NativeInput, DT.Simulation.InputOrOutput).DateFlag = DT.Native.TriBool.yes)
 		End Get
 	End Property
 
@@ -349,7 +349,7 @@ Partial Public Class ScannedModelInput
 					' with an id is rank order.
 					retval = If(m_NativeInput.OtherCorrelation.ToUpperInvariant().Contains(value:="COPULA"),
 							Main.CorrelationMethod.Copula,
-							Main.CorrelationMethod.RankOrder)
+							Main.CorrelationMethod.Matrix)
 				End If
 				m_CachedData.Add(key:=MEMBER_NAME, value:=retval)
 			End If

@@ -152,7 +152,7 @@ Partial Public Class ScannedModelOutput
 	Public Overrides ReadOnly Property UseDateFormatting() As Boolean
 		Get
 			' Only TriBool.True enables date formatting.
-			Return DirectCast(Me.m_NativeOutput, DT.Simulation.InputOrOutput).DateFlag = DT.Native.TriBool.True
+			Return DirectCast(Me.m_NativeOutput, DT.Simulation.InputOrOutput).DateFlag = DT.Native.TriBool.yes
 		End Get
 	End Property
 

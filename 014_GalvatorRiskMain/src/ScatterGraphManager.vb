@@ -260,7 +260,7 @@ Public Class ScatterGraphManager
                 curve.InfoPanelYDataSuppressed = False
             End If
         Next
-        scatterGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.ScatterNormal, Not Me.ApplyUserPreferences)
+        scatterGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterNormal, Not Me.ApplyUserPreferences)
     End Sub
 
     ''' <summary>
@@ -278,7 +278,7 @@ Public Class ScatterGraphManager
         mainCurve.ChangeDataSource(mainDataSource, m_StringServer.ResourceString("CurveDescription_AllValues"))
         mainCurve.InfoPanelXLabel = xName & ControlChars.CrLf & m_StringServer.ResourceString("CurveDescription_AllValues")
         mainCurve.InfoPanelYLabel = yName & ControlChars.CrLf & m_StringServer.ResourceString("CurveDescription_AllValues")
-        mainCurve.AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.ScatterNormal, Not Me.ApplyUserPreferences)
+        mainCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterNormal, Not Me.ApplyUserPreferences)
 
         'conditional sensitivity curves
         Dim conditionalResults As ConditionalSensitivityResults = CalculateConditionalSensitivityResults(p_ResultToGraph)
@@ -315,13 +315,13 @@ Public Class ScatterGraphManager
             minCurve.AutomaticPointStyle = PointStyle.ColorInflow
             minCurve.InfoPanelXLabel = xName & ControlChars.CrLf & minValueDescription
             minCurve.InfoPanelYLabel = yName & ControlChars.CrLf & minValueDescription
-            minCurve.AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.ScatterHighlightPrimary, Not Me.ApplyUserPreferences)
+            minCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterHighlightPrimary, Not Me.ApplyUserPreferences)
             Dim maxCurve As GraphCurve = scatterGraph.Curves(2)
             maxCurve.ChangeDataSource(CreateScatterDataSourceFromSubset(p_ResultToGraph, conditionalResults.BinDataList(maxValueIndex).Iterations), maxValueDescription)
             maxCurve.AutomaticPointStyle = PointStyle.ColorInflow
             maxCurve.InfoPanelXLabel = xName & ControlChars.CrLf & maxValueDescription
             maxCurve.InfoPanelYLabel = yName & ControlChars.CrLf & maxValueDescription
-            maxCurve.AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.ScatterHighlightSecondary, Not Me.ApplyUserPreferences)
+            maxCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterHighlightSecondary, Not Me.ApplyUserPreferences)
         End If
     End Sub
 
@@ -349,7 +349,7 @@ Public Class ScatterGraphManager
         mainCurve.ChangeDataSource(mainDataSource, m_StringServer.ResourceString("CurveDescription_AllValues"))
         mainCurve.InfoPanelXLabel = xName & ControlChars.CrLf & m_StringServer.ResourceString("CurveDescription_AllValues")
         mainCurve.InfoPanelYLabel = yName & ControlChars.CrLf & m_StringServer.ResourceString("CurveDescription_AllValues")
-        mainCurve.AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.ScatterNormal, Not Me.ApplyUserPreferences)
+        mainCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterNormal, Not Me.ApplyUserPreferences)
 
         'highlighted curve
         Dim scenario As ScenarioDefinition = m_HighlightOptions.UserScenario
@@ -360,7 +360,7 @@ Public Class ScatterGraphManager
         highlightedCurve.AutomaticPointStyle = PointStyle.ColorInflow
         highlightedCurve.InfoPanelXLabel = xName & ControlChars.CrLf & highlightedCurveDescription
         highlightedCurve.InfoPanelYLabel = yName & ControlChars.CrLf & highlightedCurveDescription
-        highlightedCurve.AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.ScatterHighlightSecondary, Not Me.ApplyUserPreferences)
+        highlightedCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterHighlightSecondary, Not Me.ApplyUserPreferences)
     End Sub
 
     Private Function ResultsList(ByVal p_ScenarioOverlayMode As ScatterGraphScenarioHighlightMode) As List(Of TwoDSimulatedResult)

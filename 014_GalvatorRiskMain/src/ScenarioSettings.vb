@@ -5,6 +5,7 @@ Imports Galvator.DT.Core
 ''' </summary>
 Partial Public Class ScenarioSettings
     Implements ICloneable
+    Private m_Context As RiskContext
 
 #Region " Class constants "
 

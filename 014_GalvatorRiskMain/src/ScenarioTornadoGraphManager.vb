@@ -209,7 +209,7 @@ Public Class ScenarioTornadoGraphManager
 						If l_ValueString IsNot Nothing Then
 							l_ValueString = "(" & l_ValueString & ")"
 						End If
-						Dim l_TornadoBar As TornadoBar = New TornadoBar(l_Scenario.InputIndex, l_Input(True), l_Scenario.Significance, l_ValueString)
+						Dim l_TornadoBar As TornadoBar = New TornadoBar(l_Scenario.InputIndex, l_Input.Name(True), l_Scenario.Significance, l_ValueString)
 						l_TornadoBar.HitTestTag = New TwoDSimulatedResultReference(Context, New SimulatedResultReference(l_Input), New SimulatedResultReference(p_OutputResult))
 						l_BarInfo.Add(l_TornadoBar)
 						' Coefficients are taken in the order given, and the first 16 that

@@ -5,6 +5,7 @@ Imports Galvator.DT.Core
 ''' ------------------------------------------------------------------------------------------------------------------------
 Partial Public Class SensitivitySettings
   Implements ICloneable
+  Private m_Context As RiskContext
 
 #Region " Constants "
   ''' <summary>

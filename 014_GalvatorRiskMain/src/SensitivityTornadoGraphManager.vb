@@ -286,7 +286,7 @@ Public Class SensitivityTornadoGraphManager
             ' Inputs that do not resolve for this simulation are skipped and do not use up a bar
             ' slot.
             If siminput IsNot Nothing Then
-                retVal.Add(New TornadoBar(correlation.InputIndex, siminput(True), correlation.CorrCoeff, Nothing))
+                retVal.Add(New TornadoBar(correlation.InputIndex, siminput.Name(True), correlation.CorrCoeff, Nothing))
                 If retVal.Count >= maxInputs Then Exit For
             End If
         Next
@@ -318,7 +318,7 @@ Public Class SensitivityTornadoGraphManager
             If siminput IsNot Nothing Then
                 ' Filtering and ordering always use StandardizedB, even when the mapped value is
                 ' what the bar displays.
-                retVal.Add(New TornadoBar(regressionCoeff.InputIndex, siminput(True), If(p_UseMappedValue, regressionCoeff.Mapped, regressionCoeff.StandardizedB), Nothing))
+                retVal.Add(New TornadoBar(regressionCoeff.InputIndex, siminput.Name(True), If(p_UseMappedValue, regressionCoeff.Mapped, regressionCoeff.StandardizedB), Nothing))
                 If retVal.Count >= maxInputs Then Exit For
             End If
         Next
@@ -355,14 +355,14 @@ Public Class SensitivityTornadoGraphManager
                 ' Contribution to variance is unsigned. When direction is requested, the sign
                 ' comes from the Spearman rank correlation, and an exact zero stays positive.
                 If m_SensitivitySettings.GraphContToVarianceUseDirection Then
-                    If p_OutputResult.Correlation(SampleCorrelationType.SpearmanRank, siminput) < 0 Then
+                    If p_OutputResult.Correlation(SampleCorrelationType.Spearman, siminput) < 0 Then
                         variancePercent = -variancePercent
                     End If
                 End If
 
                 ' The label is always unsigned, even when direction flips the bar. For example,
                 ' 0.1234 shows as a tab followed by "12.3%".
-                retVal.Add(New TornadoBar(regressionCoeff.InputIndex, siminput(True), variancePercent, _
+                retVal.Add(New TornadoBar(regressionCoeff.InputIndex, siminput.Name(True), variancePercent, _
                                           vbTab & (100 * Math.Abs(variancePercent)).ToString("N1") & "%"))
                 If retVal.Count >= maxInputs Then Exit For
             End If
@@ -419,7 +419,7 @@ Public Class SensitivityTornadoGraphManager
                 ' 0.15 count as no correlation.
                 If Me.m_SensitivitySettings.GraphStatChangeSplitBars AndAlso Me.Context.PackFeatureIsLicensed(PackFeature.DecisionTools) Then
 
-                    Dim spear As Double = p_SimResult.Correlation(SampleCorrelationType.SpearmanRank, siminput)
+                    Dim spear As Double = p_SimResult.Correlation(SampleCorrelationType.Spearman, siminput)
                     If spear >= 0.15 Then
                         tempShading = TornadoBarShadingStyle.PositiveCorrelation
                     ElseIf spear <= -0.15 Then
@@ -430,7 +430,7 @@ Public Class SensitivityTornadoGraphManager
                 End If
                 ' Each bar spans the lowest and highest conditional statistic instead of holding a
                 ' single value.
-                retVal.Add(New TornadoBar(sensitivity.InputIndex, siminput(True), sensitivity.MinStat, sensitivity.MaxStat, tempShading, Nothing, Nothing))
+                retVal.Add(New TornadoBar(sensitivity.InputIndex, siminput.Name(True), sensitivity.MinStat, sensitivity.MaxStat, tempShading, Nothing, Nothing))
                 If retVal.Count >= maxInputs Then Exit For
             End If
         Next

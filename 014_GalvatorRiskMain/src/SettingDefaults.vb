@@ -1,6 +1,7 @@
 Imports Galvator.DT.Core
 
 Partial Public Class SettingDefaults
+   Private m_Context As RiskContext
    Private Const RELATIVE_REGISTRY_PATH As String = "Setting Defaults"
    Private m_RegistryPersistencePath As String
 

@@ -100,6 +100,7 @@ End Class
 ''' <remarks></remarks>
 Public Class RiskFieldInfoStatus
     Inherits RiskFieldInfo
+    Public Const DEFAULT_WIDTH As Integer = 20
 
     Public Sub New(p_Context As RiskContext)
         MyBase.New(p_Context, RiskFieldCommonType.Status)

@@ -32,7 +32,7 @@ Public MustInherit Class SimulatedResult
     ''' <summary>
     ''' Set only in the constructor; NativeItem, NativeInput and NativeOutput all read it.
     ''' </summary>
-    Private m_NativeItem As Pal.Simulation.IInputOrOutputWithRunResults
+    Protected m_NativeItem As Pal.Simulation.IInputOrOutputWithRunResults
     ''' <summary>
     ''' This index into m_NativeItem.Sims is also used to match filters and to look up the
     ''' simulation name.
@@ -705,7 +705,7 @@ Public MustInherit Class SimulatedResult
 
     Public ReadOnly Property FormatAsDate() As Boolean
         Get
-            Return CType(Me.m_NativeItem, Pal.Simulation.IInputOrOutput).DateFlag = Pal.Native.TriBool.True
+            Return CType(Me.m_NativeItem, Pal.Simulation.IInputOrOutput).DateFlag = Pal.Native.TriBool.yes
         End Get
     End Property
 
@@ -743,7 +743,7 @@ Public MustInherit Class SimulatedResult
 
                 ' In the event of a date, we return a number formatter which formats as a number,
                 ' that is, as " 3.1415" instead of a date
-                If CType(Me.m_NativeItem, Pal.Simulation.IInputOrOutput).DateFlag = Pal.Native.TriBool.True Then
+                If CType(Me.m_NativeItem, Pal.Simulation.IInputOrOutput).DateFlag = Pal.Native.TriBool.yes Then
                     ' Dates are formatted as plain numbers here, using the Number category and
                     ' no currency symbol.
                     l_DistributionNumberFormatter = New DT.Core.DistributionNumberFormatter(l_Context, l_Range, DT.Core.NumberFormatCategory.Number, "", False)
@@ -1261,7 +1261,7 @@ Public MustInherit Class SimulatedResult
                         New RiskDistributionDefinition(Me.Context, Me.ExcelCell, l_PdfFormula, False, Nothing, False)
                     ' Date inputs are reparameterized before display, so that the description
                     ' uses date mode.
-                    If Me.NativeInput.DateFlag = DT.Native.TriBool.True Then
+                    If Me.NativeInput.DateFlag = DT.Native.TriBool.yes Then
                         l_PdfRiskDistributionDefinition = l_PdfRiskDistributionDefinition.ReparameterizeDateMode(True)
                     End If
                     l_Description = l_PdfRiskDistributionDefinition.DisplayFunction

@@ -145,7 +145,7 @@ Public Class SimulatedStatFunction
 
     Public ReadOnly Property FormatAsDate As Boolean
         Get
-            Return (m_NativeItem.DateFlag = TriBool.True)
+            Return (m_NativeItem.DateFlag = TriBool.yes)
         End Get
     End Property
 
@@ -156,7 +156,7 @@ Public Class SimulatedStatFunction
             Dim m_Name As String = m_NativeItem.Name
             ' A blank name is replaced by the target's cell address only when requested; if
             ' the address cannot be found the blank name is returned as is.
-            If p_ReplaceBlankNamesWithCellAddress AndAlso IsNullOrWhiteSpace(m_Name) Then
+            If p_ReplaceBlankNamesWithCellAddress AndAlso String.IsNullOrWhiteSpace(m_Name) Then
                 Dim m_CellAddress As String = TargetCellAddressDisplayText(ExcelCellAddressQualification.Cell)
                 If Not (m_CellAddress Is Nothing) Then
                     m_Name = Context.ResourceString(LocalizedStringCategory.Results, "SimulatedStatFunction_DisplayedCellAddress", m_CellAddress)
@@ -248,7 +248,7 @@ Public Class SimulatedStatFunction
                         ' it is NaN when the target cannot be resolved.
                         Dim m_Range As Double = Me.DetermineDistributedRange()
                         Dim m_Formatter As DistributionNumberFormatter
-                        If m_NativeItem.DateFlag = TriBool.True Then
+                        If m_NativeItem.DateFlag = TriBool.yes Then
                             ' Date values always display numeric or localized, numeric formats and never ordinal, when shown as statfunction values
                             m_Formatter = New DistributionNumberFormatter(Context, m_Range, NumberFormatCategory.Numeric, "", False)
                         Else

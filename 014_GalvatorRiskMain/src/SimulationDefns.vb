@@ -9,6 +9,7 @@ Imports Galvator.DT.Core
 
 #Region "RiskConvergenceDefinition Class"
 Partial Public Class RiskConvergenceDefinition
+    Private _ToleranceAbsolute, _TolerancePercentage, _ConfidenceLevel, _PercentileToTest As Galvator.DT.XLUtil.FlexibleValue
 
     ''' <summary>
     ''' Besides the properties below, this object also carries the defaults set in New.
@@ -331,6 +332,7 @@ End Class
 
 #Region "FunctionSwapOutSettings Class"
 Partial Public Class FunctionSwapOutSettings
+    Private m_Context As RiskContext
 
     Private m_DefaultsRegistryPath As String
     Public Const REGISTRY_KEY As String = "Function Swap"
@@ -500,6 +502,7 @@ End Class
 
 #Region "Preferences Class"
 Partial Public Class Preferences
+    Private m_Context As RiskContext
 
     ''' <summary>
     ''' The Percentiles setter enforces these inclusive limits. The 21 internal defaults fall

@@ -11,6 +11,7 @@ Imports System.Xml.Serialization
 ''' </summary>
 <ComVisible(True), ClassInterface(ClassInterfaceType.AutoDispatch)>
 Partial Public Class SimulationSettings
+	Private m_Context As RiskContext
 
 	Public Const SIMULATION_NAMES_MAX_COUNT As Integer = 1000
 	Public Const AUTO_NUM_ITERATIONS As Integer = -1

@@ -14,6 +14,9 @@ Imports ParsedExcelFormula = Galvator.DT.ParseExcelFormula.ParsedExcelFormula
 Imports PalDisplayableException = Galvator.DT.Core.PalDisplayableException
 
 Partial Public Class StressAnalysis
+    Private m_ExcelState As InterfaceState
+    Private m_ReportWorkbook As ExcelReportWorkbook
+    Private m_Context As RiskContext
 
 #Region "Variables and Properties"
     Private m_StringServer As Galvator.DT.Core.StringServer
@@ -339,7 +342,7 @@ Partial Public Class StressAnalysis
         InitializeProgressWindow(m_StringServer.ResourceString("ProgressBarText_CreatingReports", Nothing, Nothing, Nothing), numReportsToCreate)
 
         Dim outputReference As SimulatedResultReference = m_Context.SimulationResults.SimulatedResultReferenceFromCell(m_Settings.CellToMonitor, SimulatedResultReferenceType.SimulatedOutput, -1, 0, False).Value
-        Dim outputName As String = m_Context.SimulationResults.SimulatedResult(outputReference, 0)(True)
+        Dim outputName As String = m_Context.SimulationResults.SimulatedResult(outputReference, 0).Name(True)
         SetOutputNumberFormatter(outputReference)
         If (m_Settings.IncludedReports And StressAnalysisSetup.ReportType.SummaryReport) <> 0 Then CreateSummaryReport(outputReference, outputName)
         If (m_Settings.IncludedReports And StressAnalysisSetup.ReportType.QuickReport) <> 0 Then CreateSummaryQuickReport(outputReference, outputName)
@@ -428,12 +431,12 @@ Partial Public Class StressAnalysis
         addColumnNumberFormat(7, DistributionStatistic.Maximum)
         addColumnNumberFormat(8, DistributionStatistic.Mode)
         addColumnNumberFormat(9, DistributionStatistic.Median)
-        addColumnNumberFormat(10, DistributionStatistic.StandardDeviation)
+        addColumnNumberFormat(10, DistributionStatistic.StdDeviation)
         addColumnNumberFormat(11, DistributionStatistic.Variance)
         addColumnNumberFormat(12, DistributionStatistic.Skewness)
         addColumnNumberFormat(13, DistributionStatistic.Kurtosis)
-        addColumnNumberFormat(14, DistributionStatistic.RiskPercentile)
-        addColumnNumberFormat(15, DistributionStatistic.RiskPercentile)
+        addColumnNumberFormat(14, DistributionStatistic.Percentile)
+        addColumnNumberFormat(15, DistributionStatistic.Percentile)
         tableValues(0, 0) = m_StringServer.ResourceString("Report_Summary_ColumnHeader_Input", Nothing, Nothing, Nothing)
         tableValues(0, 5) = m_StringServer.ResourceString("Report_Summary_ColumnHeader_Output", p_OutputName, Nothing, Nothing)
         tableValues(1, 0) = m_StringServer.ResourceString("Report_Summary_ColumnHeader_Name", Nothing, Nothing, Nothing)
@@ -446,7 +449,7 @@ Partial Public Class StressAnalysis
         tableValues(1, 7) = m_Context.EnumString(DistributionStatistic.Maximum, False, Nothing, Nothing, Nothing, Nothing, Nothing)
         tableValues(1, 8) = m_Context.EnumString(DistributionStatistic.Mode, False, Nothing, Nothing, Nothing, Nothing, Nothing)
         tableValues(1, 9) = m_Context.EnumString(DistributionStatistic.Median, False, Nothing, Nothing, Nothing, Nothing, Nothing)
-        tableValues(1, 10) = m_Context.EnumString(DistributionStatistic.StandardDeviation, False, Nothing, Nothing, Nothing, Nothing, Nothing)
+        tableValues(1, 10) = m_Context.EnumString(DistributionStatistic.StdDeviation, False, Nothing, Nothing, Nothing, Nothing, Nothing)
         tableValues(1, 11) = m_Context.EnumString(DistributionStatistic.Variance, False, Nothing, Nothing, Nothing, Nothing, Nothing)
         tableValues(1, 12) = m_Context.EnumString(DistributionStatistic.Skewness, False, Nothing, Nothing, Nothing, Nothing, Nothing)
         tableValues(1, 13) = m_Context.EnumString(DistributionStatistic.Kurtosis, False, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -481,12 +484,12 @@ Partial Public Class StressAnalysis
             tableValues(2 + simIndex, 7) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Maximum, Double.NaN))
             tableValues(2 + simIndex, 8) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Mode, Double.NaN))
             tableValues(2 + simIndex, 9) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Median, Double.NaN))
-            tableValues(2 + simIndex, 10) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.StandardDeviation, Double.NaN))
+            tableValues(2 + simIndex, 10) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.StdDeviation, Double.NaN))
             tableValues(2 + simIndex, 11) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Variance, Double.NaN))
             tableValues(2 + simIndex, 12) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Skewness, Double.NaN))
             tableValues(2 + simIndex, 13) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Kurtosis, Double.NaN))
-            tableValues(2 + simIndex, 14) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.RiskPercentile, 0.05))
-            tableValues(2 + simIndex, 15) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.RiskPercentile, 0.95))
+            tableValues(2 + simIndex, 14) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Percentile, 0.05))
+            tableValues(2 + simIndex, 15) = DoubleToExcel(outputResult.Statistic(DistributionStatistic.Percentile, 0.95))
         Next
 
         ' The pair (5, 15) right-aligns every statistic column, from the 6th table column
@@ -559,7 +562,7 @@ Partial Public Class StressAnalysis
         '   to the full report, I'll keep the header and stats in the same order.
         p_DivideAfterColumns = 3
         Dim reportInfo(m_SimulationsInfo.Count - 1)() As Object
-        Dim reportStats() As DistributionStatistic = New DistributionStatistic() {DistributionStatistic.Mean, DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.StandardDeviation}
+        Dim reportStats() As DistributionStatistic = New DistributionStatistic() {DistributionStatistic.Mean, DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.StdDeviation}
         Dim tableHeader(7) As Object
         tableHeader(0) = m_StringServer.ResourceString("Report_SummaryQR_ColumnHeader_Name", Nothing, Nothing, Nothing)
         tableHeader(1) = m_StringServer.ResourceString("Report_SummaryQR_ColumnHeader_Book", Nothing, Nothing, Nothing)
@@ -762,7 +765,7 @@ Partial Public Class StressAnalysis
 
         'Add table labels:
         tableValues(2, 0) = m_Context.EnumString(DistributionStatistic.Mean, False, Nothing, Nothing, Nothing, Nothing, Nothing)
-        tableValues(3, 0) = m_Context.EnumString(DistributionStatistic.StandardDeviation, False, Nothing, Nothing, Nothing, Nothing, Nothing)
+        tableValues(3, 0) = m_Context.EnumString(DistributionStatistic.StdDeviation, False, Nothing, Nothing, Nothing, Nothing, Nothing)
         tableValues(4, 0) = m_StringServer.ResourceString("Chart_Comparison_ChartTitle_5thPercentile", Nothing, Nothing, Nothing)
         tableValues(5, 0) = m_StringServer.ResourceString("Chart_Comparison_ChartTitle_95thPercentile", Nothing, Nothing, Nothing)
 
@@ -770,9 +773,9 @@ Partial Public Class StressAnalysis
         'Get baseline values first
         Dim baselineResults As SimulatedResult = m_Context.SimulationResults.SimulatedResult(p_OutputReference, 0)
         Dim baselineMean As Double = baselineResults.Statistic(DistributionStatistic.Mean, Double.NaN)
-        Dim baselineStdDev As Double = baselineResults.Statistic(DistributionStatistic.StandardDeviation, Double.NaN)
-        Dim baselinePct5 As Double = baselineResults.Statistic(DistributionStatistic.RiskPercentile, 0.05)
-        Dim baselinePct95 As Double = baselineResults.Statistic(DistributionStatistic.RiskPercentile, 0.95)
+        Dim baselineStdDev As Double = baselineResults.Statistic(DistributionStatistic.StdDeviation, Double.NaN)
+        Dim baselinePct5 As Double = baselineResults.Statistic(DistributionStatistic.Percentile, 0.05)
+        Dim baselinePct95 As Double = baselineResults.Statistic(DistributionStatistic.Percentile, 0.95)
         '       Populate column 1 (Comparison numbers) with the straight values since this is the baseline.
         tableValues(2, 1) = DoubleToExcel(baselineMean)
         tableValues(3, 1) = DoubleToExcel(baselineStdDev)
@@ -782,9 +785,9 @@ Partial Public Class StressAnalysis
         For simIndex As Integer = 1 To numInputs - 1
             Dim outputStats As SimulatedResult = m_Context.SimulationResults.SimulatedResult(p_OutputReference, simIndex)
             Dim simMean As Double = outputStats.Statistic(DistributionStatistic.Mean, Double.NaN)
-            Dim simStdDev As Double = outputStats.Statistic(DistributionStatistic.StandardDeviation, Double.NaN)
-            Dim simPct5 As Double = outputStats.Statistic(DistributionStatistic.RiskPercentile, 0.05)
-            Dim simPct95 As Double = outputStats.Statistic(DistributionStatistic.RiskPercentile, 0.95)
+            Dim simStdDev As Double = outputStats.Statistic(DistributionStatistic.StdDeviation, Double.NaN)
+            Dim simPct5 As Double = outputStats.Statistic(DistributionStatistic.Percentile, 0.05)
+            Dim simPct95 As Double = outputStats.Statistic(DistributionStatistic.Percentile, 0.95)
             '       Populate column (Comparison) with the straight values since we want to be able to compare the absolute values.
             tableValues(2, 1 + simIndex) = DoubleToExcel(simMean)
             tableValues(3, 1 + simIndex) = DoubleToExcel(simStdDev)
@@ -806,10 +809,10 @@ Partial Public Class StressAnalysis
 
         'Apply number formats for each column
         XLRange.Offset(XLRange.Resize(wholeTableRange, 1, numInputs), 2, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.Mean)
-        XLRange.Offset(XLRange.Resize(wholeTableRange, 1, numInputs), 3, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.StandardDeviation)
-        XLRange.Offset(XLRange.Resize(wholeTableRange, 2, numInputs), 4, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.RiskPercentile)
+        XLRange.Offset(XLRange.Resize(wholeTableRange, 1, numInputs), 3, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.StdDeviation)
+        XLRange.Offset(XLRange.Resize(wholeTableRange, 2, numInputs), 4, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.Percentile)
         XLRange.Offset(XLRange.Resize(wholeTableRange, 1, numInputs - 1), 2, 1 + numInputs).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.Range)
-        XLRange.Offset(XLRange.Resize(wholeTableRange, 1, numInputs - 1), 3, 1 + numInputs).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.StandardDeviation)
+        XLRange.Offset(XLRange.Resize(wholeTableRange, 1, numInputs - 1), 3, 1 + numInputs).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.StdDeviation)
         XLRange.Offset(XLRange.Resize(wholeTableRange, 2, numInputs - 1), 4, 1 + numInputs).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.Range)
         ' The percent-change block covers all four statistic rows at once, starting at column
         ' 2n.
@@ -1023,8 +1026,8 @@ Partial Public Class StressAnalysis
 
             'Add the percentile markers to the table
             percentileMarkerValues(0, 1 + simIndex) = "y" & simIndex
-            percentileMarkerValues(1, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.RiskPercentile, 0.05)
-            percentileMarkerValues(2, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.RiskPercentile, 0.95)
+            percentileMarkerValues(1, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.Percentile, 0.05)
+            percentileMarkerValues(2, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.Percentile, 0.95)
         Next
 
         'Apply the number formats and fill in the ranges
@@ -1036,7 +1039,7 @@ Partial Public Class StressAnalysis
             ' Only the x columns get the output format; the height columns keep the default.
             XLRange.Offset(outlineAndFillsDataStart, 0, 2 * simIndex).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0)
         Next
-        XLRange.Offset(XLRange.Resize(percentileMarkerRange, 2, numInputs), 1, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.RiskPercentile)
+        XLRange.Offset(XLRange.Resize(percentileMarkerRange, 2, numInputs), 1, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.Percentile)
         MergeRangesIntoRectangle(outlineAndFillsRange, percentileMarkerRange).Columns.AutoFit()
 
         'Now use the table values to make the graphs
@@ -1149,8 +1152,8 @@ Partial Public Class StressAnalysis
             'Add the percentile markers to the table if needed
             If p_CreateIndividualCharts Then
                 percentileMarkerValues(0, 1 + simIndex) = "y" & simIndex
-                percentileMarkerValues(1, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.RiskPercentile, 0.05)
-                percentileMarkerValues(2, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.RiskPercentile, 0.95)
+                percentileMarkerValues(1, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.Percentile, 0.05)
+                percentileMarkerValues(2, 1 + simIndex) = outputResult.Statistic(DistributionStatistic.Percentile, 0.95)
             End If
         Next
 
@@ -1169,7 +1172,7 @@ Partial Public Class StressAnalysis
             cdfRangeLists(simIndex)(0).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0)
         Next
         If p_CreateIndividualCharts Then
-            XLRange.Offset(XLRange.Resize(percentileMarkerRange, 2, numInputs), 1, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.RiskPercentile)
+            XLRange.Offset(XLRange.Resize(percentileMarkerRange, 2, numInputs), 1, 1).NumberFormat = m_OutputNumberFormatter.ExcelNumberFormatEquivalent(0, DistributionStatistic.Percentile)
         End If
 
         'Now use the table values to make the individual CDF graphs, at the anchor points, if needed
@@ -1284,6 +1287,7 @@ Partial Public Class StressAnalysis
 #Region "Nested Classes"
 
     Partial Private Class FormulaHelper
+        Private m_Context As RiskContext
         Private m_Cell As Microsoft.Office.Interop.Excel.Range
         ''' <summary>
         ''' m_FormulaOriginal remains unchanged

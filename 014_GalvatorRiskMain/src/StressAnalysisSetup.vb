@@ -6,6 +6,7 @@ Imports Microsoft.Office.Interop.Excel
 Imports Galvator.DT.Native
 
 Partial Public Class StressAnalysisSetup
+    Private m_Context As RiskContext
 #Region "Constants"
     Public Const MAX_CELLS_IN_INPUT_GROUP As Integer = 20
     Public Const MAX_INPUTS_ENABLED As Integer = 20
@@ -58,6 +59,7 @@ Partial Public Class StressAnalysisSetup
         QuickReport = 2 ^ 2
         ComparisonGraphs = 2 ^ 3
         HistogramsAndCDFs = 2 ^ 4
+        None = 0
     End Enum
 
     Public Property IncludedReports As ReportType
@@ -1126,6 +1128,7 @@ Partial Public Class StressAnalysisSetup
     End Sub
 
     Partial Public Class AnalysisInput
+        Private m_Context As RiskContext
 #Region "Properties"
         Public Property Cell As Range
         Public Property DistributionPosition As Integer
@@ -1244,6 +1247,7 @@ Partial Public Class StressAnalysisSetup
     End Enum
 
     Partial Public Class InputGroup
+        Private m_Context As RiskContext
 #Region "Private Properties"
         ''' <summary>
         ''' Ranges is not set by the constructor and stays Nothing until assigned, which Validate

@@ -95,7 +95,7 @@ Public Class SummaryLetterValueGraphManager
             End If
             LVGraph.Title.AutomaticDescriptionText = ResultGraphUtilities.SimulationDescription(Me.Context, Me.m_SimIndex, ResultGraphTitlingMode.SingleCurve, dataSource.NumSimulations)
 
-            LVGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.GetColorForAutomaticGraphColor(AutomaticGraphColor.LetterValue, False)
+            LVGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.LetterValue, False)
             LVGraph.YAxis.DateScaling = ResultGraphUtilities.AllResultsUseDateFormat(Me.Context, resultsToGraph)
             LVGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxisNumberFormat) = ResultGraphUtilities.CommonExcelNumberFormat(resultsToGraph)
             LVGraph.CustomErrorText = Nothing

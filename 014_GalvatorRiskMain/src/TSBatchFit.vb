@@ -7,6 +7,7 @@ Imports Galvator.DT.Graphing
 Imports Microsoft.Office.Interop
 
 Partial Public Class TSBatchFit
+    Private m_Context As RiskContext
     Private m_Settings As TSFittingSetup
     Private m_StringServer As StringServer
 
@@ -36,10 +37,10 @@ Partial Public Class TSBatchFit
 
             'STEP ONE - prepare data for correlation matrix etc
             Dim numSeries As Integer
-            Dim inputs() As FitInput = Nothing
+            Dim inputs() As DT.TimeSeries.FitInput = Nothing
             Dim inputDataRanges() As Excel.Range = Nothing
             ' One definition is reused for every series; SetInput replaces its input on each pass.
-            Dim template As FitDefinition = m_Settings.GetFitDefinition(Nothing)
+            Dim template As DT.TimeSeries.FitDefinition = m_Settings.GetFitDefinition(Nothing)
 
             If Not GetDataForBatchFitting(numSeries, inputs, inputDataRanges) Then
                 Return False
@@ -49,8 +50,8 @@ Partial Public Class TSBatchFit
             Dim maxIndexStart As Integer
             Dim minIndexEnd As Integer
             Dim maxIndexEnd As Integer
-            Dim allResults() As FitResults = Nothing
-            Dim bestResults() As FitResult = Nothing
+            Dim allResults() As DT.TimeSeries.FitResults = Nothing
+            Dim bestResults() As DT.TimeSeries.FitResult = Nothing
             If Not InitialDataValidations(numSeries, inputs, allResults, bestResults, minIndexStart, maxIndexStart, minIndexEnd, maxIndexEnd) Then
                 Return False
             End If
@@ -73,13 +74,13 @@ Partial Public Class TSBatchFit
 
             'STEP THREE - fit all models and select best
             For series As Integer = 0 To numSeries - 1
-                Dim input As FitInput = inputs(series)
+                Dim input As DT.TimeSeries.FitInput = inputs(series)
 
                 template.SetInput(input)
 
                 allResults(series) = template.Fit()
 
-                Dim bestFit As FitResult = allResults(series).BestFit(m_Settings.FitStatisticType)
+                Dim bestFit As DT.TimeSeries.FitResult = allResults(series).BestFit(m_Settings.FitStatisticType)
                 bestResults(series) = bestFit
 
             Next
@@ -96,8 +97,8 @@ Partial Public Class TSBatchFit
             Dim numSkipped As Integer
             For series As Integer = 0 To numSeries - 1
                 RefreshUI()
-                Dim input As FitInput = inputs(series)
-                Dim fitBest As FitResult = bestResults(series)
+                Dim input As DT.TimeSeries.FitInput = inputs(series)
+                Dim fitBest As DT.TimeSeries.FitResult = bestResults(series)
                 m_ProgressWindow.ProgressText = m_StringServer.ResourceString("BatchReport_ProgressBar_UpdatingReport", input.Name, Nothing, Nothing)
 
                 ' An invalid best fit gets an invalid row and no detail sheets.
@@ -301,9 +302,9 @@ Partial Public Class TSBatchFit
 
     Private Function InitialDataValidations(
         ByVal numSeries As Integer, _
-        ByVal inputs() As FitInput, _
-        ByRef allResults As FitResults(), _
-        ByRef bestResults As FitResult(), _
+        ByVal inputs() As DT.TimeSeries.FitInput, _
+        ByRef allResults As DT.TimeSeries.FitResults(), _
+        ByRef bestResults As DT.TimeSeries.FitResult(), _
         ByRef minIndexStart As Integer, _
         ByRef maxIndexStart As Integer, _
         ByRef minIndexEnd As Integer, _
@@ -315,10 +316,10 @@ Partial Public Class TSBatchFit
         minIndexEnd = Integer.MaxValue
         maxIndexEnd = 0
 
-        allResults = New FitResults(numSeries - 1) {}
-        bestResults = New FitResult(numSeries - 1) {}
+        allResults = New DT.TimeSeries.FitResults(numSeries - 1) {}
+        bestResults = New DT.TimeSeries.FitResult(numSeries - 1) {}
 
-        For Each input As FitInput In inputs
+        For Each input As DT.TimeSeries.FitInput In inputs
             minIndexStart = Math.Min(minIndexStart, input.IndexStart)
             maxIndexStart = Math.Max(maxIndexStart, input.IndexStart)
             minIndexEnd = Math.Min(minIndexEnd, input.IndexEnd)
@@ -354,13 +355,13 @@ Partial Public Class TSBatchFit
         'latest checks and inputData transformation update
         For series As Integer = 0 To numSeries - 1
             'prevent transformation for series too short
-            Dim input As FitInput = inputs(series)
+            Dim input As DT.TimeSeries.FitInput = inputs(series)
             ' With minIndexEnd 20 and IndexStart 12, up to 3 start values keep the transformation
             ' (20 - 12 - 3 + 1 = 6). With 4 start values it is dropped.
             If minIndexEnd - input.IndexStart - input.Transformation.NumberOfStartValues + 1 < 6 Then  'fit needs 5, so force at least 6
                 m_Context.DisplayAppMessage(m_StringServer.ResourceString("BatchReport_Message_TransformationWillNotBeUsed", input.Name, Nothing, Nothing), False, Nothing)
                 'replacement for original input without transformation (only dataOriginal and startIndex used)
-                inputs(series) = New FitInput(input.DataOriginal, Nothing, input.Name, input.IndexStart)
+                inputs(series) = New DT.TimeSeries.FitInput(input.DataOriginal, Nothing, input.Name, input.IndexStart)
             End If
         Next
 
@@ -369,7 +370,7 @@ Partial Public Class TSBatchFit
 
     Private Function GetDataForBatchFitting(
         ByRef p_Num As Integer, _
-        ByRef p_Inputs As FitInput(), _
+        ByRef p_Inputs As DT.TimeSeries.FitInput(), _
         ByRef p_InputDataRanges As Excel.Range()) As Boolean
 
         Dim errMessage As String = Nothing
@@ -396,7 +397,7 @@ Partial Public Class TSBatchFit
         End If
         Dim columns As Excel.Range() = dataRange.Columns.Cast(Of Excel.Range).ToArray
         Dim numSeries As Integer = columns.Count()
-        Dim inputs As FitInput() = New FitInput(numSeries - 1) {}
+        Dim inputs As DT.TimeSeries.FitInput() = New DT.TimeSeries.FitInput(numSeries - 1) {}
         Dim inputDataRanges As Excel.Range() = New Excel.Range(numSeries - 1) {}
 
         'check for integrity of each column
@@ -418,7 +419,7 @@ Partial Public Class TSBatchFit
             RefreshUI()
 
             Try
-                inputs(i) = New FitInput(data, dataTransformation, names(i), firstIndex)
+                inputs(i) = New DT.TimeSeries.FitInput(data, dataTransformation, names(i), firstIndex)
 
             Catch ex As ErrorTransform
                 errMessage = TSUtil.ErrorTransformMessage(ex, m_Context)
@@ -556,7 +557,7 @@ Partial Public Class TSBatchFit
 
 #Region "Correlation Matrix"
 
-    Private Function CalculateCorrelationMatrix(ByVal numSeries As Integer, ByVal inputs As FitInput(), ByVal minIndexEnd As Integer) As Double(,)
+    Private Function CalculateCorrelationMatrix(ByVal numSeries As Integer, ByVal inputs As DT.TimeSeries.FitInput(), ByVal minIndexEnd As Integer) As Double(,)
         Dim correlationMatrix(numSeries - 1, numSeries - 1) As Double
         'get data of series and lengths of series
         Dim transfData As Double()() = New Double(numSeries - 1)() {}
@@ -573,7 +574,7 @@ Partial Public Class TSBatchFit
 
         For series As Integer = 0 To numSeries - 1
             'synchronize fitted series
-            Dim input As FitInput = inputs(series)
+            Dim input As DT.TimeSeries.FitInput = inputs(series)
             ' Skip aligns every series on the latest transformed start, and Take cuts them at
             ' minIndexEnd. If lengthSynchronized is zero or negative, Take returns empty arrays
             ' and CalculateCorrelation returns 0.
@@ -614,7 +615,7 @@ Partial Public Class TSBatchFit
 
 #End Region
 
-    Private Function PrepareDetails(p_Input As FitInput, p_Results As FitResults,
+    Private Function PrepareDetails(p_Input As DT.TimeSeries.FitInput, p_Results As DT.TimeSeries.FitResults,
                                     ByVal p_NumSkipped As Integer, p_DataRangeForSynchronization As Excel.Range,
                                     p_DestinationWorksheet As Excel.Worksheet) As TSBatchReport.FitDetails()
 
@@ -699,7 +700,7 @@ Partial Public Class TSBatchFit
         Return fitDetails
     End Function
 
-    Private Function GetTSDefinition(p_Input As FitInput, p_FitResult As FitResult, p_Start As StartParameters,
+    Private Function GetTSDefinition(p_Input As DT.TimeSeries.FitInput, p_FitResult As DT.TimeSeries.FitResult, p_Start As StartParameters,
                                      p_DataRangeForSynchronization As Excel.Range, p_DestinationWorksheet As Excel.Worksheet,
                                      p_CorrelationMatrixRange As Excel.Range, p_CorrelationIndex As Integer, Optional p_UseFullyQualifiedAddress As Boolean = False) As TSDefinition
 

@@ -7,6 +7,8 @@ Imports Galvator.DT.XLUtil
 Imports Galvator.DT.Reporting
 
 Partial Public Class TSBatchReport
+    Private m_ReportWorkbook As DT.Reporting.ExcelReportWorkbook
+    Private m_Context As RiskContext
 
     ''' <summary>
     ''' Width applied to every column of the main report and of each detail table, so thumbnails and
@@ -348,7 +350,7 @@ Partial Public Class TSBatchReport
                 Do
                     ' Asks again until a cell passes every check; Nothing from the prompt ends the
                     ' report.
-                    m_AnchorCell = XLRange.QueryUser(m_Context.ExcelApplication, m_StringServer.ResourceString("Message_SelectDestinationCell", Nothing, Nothing, Nothing), ProductInfo.ProductName(Product.GalvatorRisk), "", False, Nothing)
+                    m_AnchorCell = XLRange.QueryUser(m_Context.ExcelApplication, m_StringServer.ResourceString("Message_SelectDestinationCell", Nothing, Nothing, Nothing), ProductInfo.ProductName(Product.Risk), "", False, Nothing)
                     If m_AnchorCell Is Nothing Then Return False ' User cancelled
 
                     ' Only the top-left cell of a multi-cell selection is used as the anchor.

@@ -33,7 +33,7 @@ Public Class TSDefinition
     Public Sub New(
         ByVal p_Context As AddinContext, ByVal p_ModelId As String, Optional ByVal p_ModelDisplayName As String = Nothing,
         Optional ByVal p_SourceDefinition As TSDefinition = Nothing,
-        Optional ByVal p_ParametersInfo As ParameterInfo() = Nothing, Optional ByVal p_Parameters As FlexibleValue() = Nothing)
+        Optional ByVal p_ParametersInfo As DT.TimeSeries.ParameterInfo() = Nothing, Optional ByVal p_Parameters As FlexibleValue() = Nothing)
         Context = p_Context
         InitializeStringServer()
 
@@ -95,7 +95,7 @@ Public Class TSDefinition
     End Sub
 
 
-    Private Shared Sub GetParameterDescription(ByRef p_Parameter As ParameterInfo, ByVal p_Model As String, ByVal p_Context As AddinContext, ByVal p_HtmlNamesManager As ResourceManager, p_ParameterIndex As Integer)
+    Private Shared Sub GetParameterDescription(ByRef p_Parameter As DT.TimeSeries.ParameterInfo, ByVal p_Model As String, ByVal p_Context As AddinContext, ByVal p_HtmlNamesManager As ResourceManager, p_ParameterIndex As Integer)
         p_Parameter.DisplayName = p_Parameter.Name
         ' The resource key is built from the model and parameter name, for example
         ' "ParameterNameHTML_RiskGBM_" followed by the parameter name.
@@ -104,7 +104,7 @@ Public Class TSDefinition
         ' match the argument order of the model.
         p_Parameter.Description = PdfLib.pdfGetDistributionArgDescription(p_Context.Language, "Risk" & p_Model, p_ParameterIndex)
     End Sub
-    Private Shared Sub GetParameterDescriptions(ByVal p_Parameters As ParameterInfo(), ByVal p_Model As String, ByVal p_Context As AddinContext)
+    Private Shared Sub GetParameterDescriptions(ByVal p_Parameters As DT.TimeSeries.ParameterInfo(), ByVal p_Model As String, ByVal p_Context As AddinContext)
         Dim HtmlNamesManager As ResourceManager = New ResourceManager("Galvator.Risk.Main.StringResources_TimeSeries", System.Reflection.Assembly.GetExecutingAssembly())
         For i As Integer = 0 To p_Parameters.Length - 1
             ' p_Parameters(i) is passed ByRef, so the display name, HTML name and description are
@@ -168,7 +168,7 @@ Public Class TSDefinition
     End Function
 
     Private Sub GetFunctionFromFormula(ByVal p_Context As AddinContext, ByVal p_ContextCell As Microsoft.Office.Interop.Excel.Range, ByVal p_Function As ParsedExcelFormula.RiskFunction)
-        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSTransform)
+        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsTransform)
             If propFunc.Arguments.Length <= MAX_TRANSFORM_ARGS Then
                 ' The type is resolved to its value, so a cell reference yields the current cell
                 ' content rather than staying a reference.
@@ -196,7 +196,7 @@ Public Class TSDefinition
         Shift = New FlexibleValue(p_Context, 0)
     End Sub
     Private Sub GetIntegrationFromFormula(ByVal p_Context As AddinContext, ByVal p_ContextCell As Microsoft.Office.Interop.Excel.Range, ByVal p_Function As ParsedExcelFormula.RiskFunction)
-        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSIntegrate)
+        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsIntegrate)
             If propFunc.Arguments.Length <= MAX_INTEGRATE_ARGS Then
                 Dim Type As Integer? = IntegerArgumentFromFormula(p_Context, p_ContextCell, propFunc.Arguments, 0)
                 ' A Nothing type makes every comparison Nothing, which If treats as False, so it
@@ -226,7 +226,7 @@ Public Class TSDefinition
         CN1 = New FlexibleValue(p_Context, 0)
     End Sub
     Private Sub GetSeasonalityFromFormula(ByVal p_Context As AddinContext, ByVal p_ContextCell As Microsoft.Office.Interop.Excel.Range, ByVal p_Function As ParsedExcelFormula.RiskFunction)
-        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSSeasonality)
+        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsSeasonality)
             If propFunc.Arguments.Length <= MAX_SEASONALITY_ARGS Then
                 Dim Type As Integer? = IntegerArgumentFromFormula(p_Context, p_ContextCell, propFunc.Arguments, 0)
                 If Type = 0 Then
@@ -269,7 +269,7 @@ Public Class TSDefinition
         SeasonalIndex = New FlexibleValue(p_Context, 1)
     End Sub
     Private Sub GetSynchronizationFromFormula(ByVal p_Context As AddinContext, ByVal p_ContextCell As Microsoft.Office.Interop.Excel.Range, ByVal p_Function As ParsedExcelFormula.RiskFunction)
-        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSSync)
+        For Each propFunc As ParsedExcelFormula.RiskPropertyFunction In p_Function.PropertyFunctionInstances(ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsSync)
             If propFunc.Arguments.Length <= MAX_SYNC_ARGS Then
                 Dim Type As Integer? = IntegerArgumentFromFormula(p_Context, p_ContextCell, propFunc.Arguments, 0)
                 If Type IsNot Nothing Then
@@ -445,8 +445,8 @@ Public Class TSDefinition
         Select Case p_Type
             Case ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Name, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Corrmat,
             ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Category,
-                ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSTransform, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSIntegrate,
-                ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSSeasonality, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.RiskTSSync
+                ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsTransform, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsIntegrate,
+                ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsSeasonality, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TsSync
                 Return True
             Case Else
                 Return False
@@ -503,7 +503,7 @@ Public Class TSDefinition
     Public ReadOnly Property Model As Model
 
     ''' <summary>info about parameters of the TimeSeries model</summary>
-    Public Property ParametersInfo As ParameterInfo()
+    Public Property ParametersInfo As DT.TimeSeries.ParameterInfo()
 
     ''' <summary>flexible values for parameters</summary>
     Public Property Parameters As FlexibleValue()
@@ -875,7 +875,7 @@ Public Class TSDefinition
                     ' Builds the RiskCategory(...) text, evaluates it in the defining cell, then
                     ' strips the wrapper and parses the text argument. Every failure is rethrown
                     ' as one message.
-                    Dim res As String = TryParseExcelTextArgument(RemoveTrailingString(RemoveLeadingString(ResolveFormulaNet(Category.DefiningContextCell, rCat, True), "RiskCategory("), ")"))
+                    Dim res As String = StringUtil.TryParseExcelTextArgument(RemoveTrailingString(RemoveLeadingString(ResolveFormulaNet(Category.DefiningContextCell, rCat, True), "RiskCategory("), ")"))
                     If res Is Nothing Then Throw New Exception
                     Return res
                 End If
@@ -1216,7 +1216,7 @@ Public Class TSDefinition
     Private Shared Function FormatRoundedNumeric(ByVal p_Number As Double) As String
         ' Numbers are formatted with G5 in US English, so the decimal point stays "." whatever the
         ' locale. For example, 3.14159265 becomes 3.1416.
-        Return FormatUtil.FormatSimpleValue(p_Number, False, Language.US_English, "G5", False, False)  'defualt globalization
+        Return FormatUtil.FormatSimpleValue(p_Number, False, Language.English, "G5", False, False)  'defualt globalization
     End Function
     Private Function FormatRoundedArray(ByVal p_Array As Double()) As String
         ' Braces and separators follow the Excel localization while the numbers stay in US format.

@@ -5,6 +5,7 @@ Imports Galvator.DT.TimeSeries
 Imports Range = Microsoft.Office.Interop.Excel.Range
 
 Partial Public Class TSFittingSetup
+	Private m_Context As RiskContext
 
 	''' <summary>
 	''' CommonInitialization must run first, because LoadDefaultOptions reads from
@@ -200,20 +201,20 @@ Partial Public Class TSFittingSetup
 	''' With p_Data Nothing there is no input and no transformation is built, but the definition
 	''' still carries the model list.
 	''' </summary>
-	Public Function GetFitDefinition(ByVal p_Data As Double()) As FitDefinition
-		Dim objInput As FitInput = Nothing
+	Public Function GetFitDefinition(ByVal p_Data As Double()) As DT.TimeSeries.FitDefinition
+		Dim objInput As DT.TimeSeries.FitInput = Nothing
 		If p_Data IsNot Nothing Then
 			Dim objTransformation As Transformation = GetTransformation()
-			objInput = New FitInput(p_Data, objTransformation, Name, 0)
+			objInput = New DT.TimeSeries.FitInput(p_Data, objTransformation, Name, 0)
 		End If
 		' The fit method stays NotSet here.
-		Dim enuMethod As FitDefinition.FitMethod = FitDefinition.FitMethod.NotSet
+		Dim enuMethod As DT.TimeSeries.FitDefinition.FitMethod = DT.TimeSeries.FitDefinition.FitMethod.NotSet
 		Dim collModels As New Collection(Of Galvator.DT.TimeSeries.Model)
 		' Creates one model object per selected type, in the order of m_Models.
 		For Each mt In m_Models
 			collModels.Add(mt.GetModelObject)
 		Next
-		Dim objFitDef As New FitDefinition(objInput, enuMethod, collModels)
+		Dim objFitDef As New DT.TimeSeries.FitDefinition(objInput, enuMethod, collModels)
 		Return objFitDef
     End Function
 

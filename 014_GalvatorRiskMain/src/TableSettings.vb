@@ -2,6 +2,7 @@ Imports Galvator.DT.Core
 
 Partial Public Class TableSettings
     Implements ICloneable
+    Private m_Context As RiskContext
 
 #Region "Member Variables"
 

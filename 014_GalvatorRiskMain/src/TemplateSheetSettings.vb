@@ -6,6 +6,7 @@ Imports Galvator.DT.Core
 Imports Galvator.DT.Reporting
 
 Partial Public Class TemplateSheetSettings
+    Private m_Context As RiskContext
 
 #Region "Members"
 

@@ -8,6 +8,7 @@ Imports Galvator.DT.XLUtil
 ''' <summary> Class to hold information regarding reports generated during What-If Analysis comparisons. </summary>
 Partial Public Class WhatIfAnalysisReportSettings
     Implements ICloneable
+    Private m_Context As RiskContext
 
     Dim m_DefaultsRegistryPath As String
 

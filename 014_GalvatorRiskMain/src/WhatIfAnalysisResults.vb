@@ -56,6 +56,15 @@ Public Class WhatIfAnalysisResults
         End Get
     End Property
 
+    ''' <summary>
+    ''' True when the what-if analysis ran recalcs (one-way or multi-way) in the given simulation.
+    ''' </summary>
+    Public ReadOnly Property IsActive(p_SimulationIndex As Integer) As Boolean
+        Get
+            Return NumOneWayRecalcs(p_SimulationIndex) + NumMultiWayRecalcs(p_SimulationIndex) > 0
+        End Get
+    End Property
+
     Public ReadOnly Property NumOutputs As Integer
         Get
             Return m_Parent.NumOutputs

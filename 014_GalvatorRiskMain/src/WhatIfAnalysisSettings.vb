@@ -14,6 +14,8 @@ Imports Galvator.DT.CoreUI
 ''' ----------------------------------------------------------------------------
 Partial Public Class WhatIfAnalysisSettings
    Implements ICloneable
+   Private m_StepsPerInput, m_MinChange, m_MaxChange As FlexibleValue
+   Private m_Context As RiskContext
 
 #Region "Constants"
    Private Const LEGACY_XLNAME_PREFIX As String = "TopRank"

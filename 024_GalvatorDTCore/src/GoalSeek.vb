@@ -34,6 +34,10 @@ Public Class GoalSeek
         LAST_RESULT_NAN_OR_INFINITY = 17
         SEARCH_IS_OVER = 18
         TOO_EARLY_TO_CALL_GS_BEST = 19
+        ' Outcomes of a goal-seek analysis run that the codes above do not name.
+        GS_CANCELLED_SIMULATION = 20
+        GS_FINAL_EXCEEDED_BEST_H = 21
+        GS_FINAL_EXCEEDED_BEST_L = 22
         GS_DLL_PROGRAM_ERROR = 99
     End Enum
 
