@@ -24,7 +24,7 @@ Friend Class ChatbotWindowController
             ' user's last size and position.
             s_ChatbotDialog.Size = New Drawing.Size(375, 600)
             s_ChatbotDialog.FormBorderStyle = FormBorderStyle.SizableToolWindow
-            Dim s_anchorPosition = New FormPosition(XLApplication.Hwnd(Globals.g_ExcelApplication), s_ChatbotDialog, FormPosition.AnchorPoint.TopRight)
+            Dim s_anchorPosition = New FormPosition(XLApplication.Hwnd(Globals.g_ExcelApplication), s_ChatbotDialog, FormPosition.AnchorPoint.UpperRight)
             s_WindowController = New ChatbotWindowController()
             s_WindowController.Display(s_anchorPosition)
         End If

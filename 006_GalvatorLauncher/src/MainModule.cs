@@ -58,7 +58,7 @@ namespace Galvator.Launcher
 
             var f = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location);
             g_LauncherContext = new LauncherContext(PRODUCT_IDENTIFIER, f.FileVersion,
-                new DebugLog(LOG_FILE_NAME, LogEnabledState.AlwaysEnabled));
+                new DebugLog(LOG_FILE_NAME, LogEnabledState.Enabled));
             g_FormController = ProgressFormController.Initialize(g_LauncherContext);
             var cmdline = string.Join(";", args);
             g_LauncherContext.DebugLog.WriteText(

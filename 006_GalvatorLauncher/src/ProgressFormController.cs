@@ -83,7 +83,7 @@ namespace Galvator.Launcher
             (
                 new IntPtr(p_ParentHwnd),
                 this.m_Form,
-                FormPosition.AnchorPoint.TopLeft
+                FormPosition.AnchorPoint.UpperLeft
             );
 
             position.ApplyToForm(this.m_Form);

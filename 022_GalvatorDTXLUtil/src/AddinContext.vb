@@ -371,7 +371,7 @@ Public MustInherit Class AddinContext
       MyBase.AppEnabledState = value
 
       Dim EnableWindows As Boolean
-      EnableWindows = (value = CoreUI.AppEnabledState.Enabled) OrElse (value = CoreUI.AppEnabledState.LimitedEnabled)
+      EnableWindows = (value = CoreUI.AppEnabledState.FullyEnabled) OrElse (value = CoreUI.AppEnabledState.HostAppEnabledChildWindowsDisabled)
 
       Me.EnableExcelWindows(EnableWindows)
     End Set
@@ -413,7 +413,7 @@ Public MustInherit Class AddinContext
   ' Shows an OK/Cancel question. The default return value is TRUE if OK, otherwise False.
   Public Overrides Function DisplayAppOKCancelQuery(p_Message As String,
                                                     Optional p_DisplayAlertsOffBehavior As DisplayAlertsOffQueryAction =
-                                                      DisplayAlertsOffQueryAction.UseDefault,
+                                                      DisplayAlertsOffQueryAction.StillDisplayQuery,
                                                     Optional p_WindowTitle As String = Nothing) As Boolean
 
     Dim MB As ExcelMsgBox
@@ -422,15 +422,15 @@ Public MustInherit Class AddinContext
     ' off. GenerateException returns the negative answer here and raises nothing.
     If Not Me.DisplayAlerts Then
       Select Case p_DisplayAlertsOffBehavior
-        Case DisplayAlertsOffQueryAction.UseDefault
+        Case DisplayAlertsOffQueryAction.StillDisplayQuery
           ' Use the code further below
-        Case DisplayAlertsOffQueryAction.ReturnAffirmative
+        Case DisplayAlertsOffQueryAction.ReturnTrue
           ' Just return the affirmative response (non-interactive usage)
           Return True
-        Case DisplayAlertsOffQueryAction.ReturnNegative
+        Case DisplayAlertsOffQueryAction.ReturnFalse
           ' Just return the negative response (non-interactive usage)
           Return False
-        Case DisplayAlertsOffQueryAction.GenerateException
+        Case DisplayAlertsOffQueryAction.ReturnCancel
           ' Default behavior if something is attempted and blocked by the
           ' Application.DisplayAlerts = False setting
           Return False
@@ -451,21 +451,21 @@ Public MustInherit Class AddinContext
 
   Public Overrides Function DisplayAppYesNoQuery(p_Message As String,
                                                  Optional p_DisplayAlertsOffBehavior As DisplayAlertsOffQueryAction =
-                                                   DisplayAlertsOffQueryAction.UseDefault,
+                                                   DisplayAlertsOffQueryAction.StillDisplayQuery,
                                                  Optional p_WindowTitle As String = Nothing) As Boolean
     Dim MB As ExcelMsgBox
 
     If Not Me.DisplayAlerts Then
       Select Case p_DisplayAlertsOffBehavior
-        Case DisplayAlertsOffQueryAction.UseDefault
+        Case DisplayAlertsOffQueryAction.StillDisplayQuery
           ' Use the code further below
-        Case DisplayAlertsOffQueryAction.ReturnAffirmative
+        Case DisplayAlertsOffQueryAction.ReturnTrue
           ' Just return the affirmative response (non-interactive usage)
           Return True
-        Case DisplayAlertsOffQueryAction.ReturnNegative
+        Case DisplayAlertsOffQueryAction.ReturnFalse
           ' Just return the negative response (non-interactive usage)
           Return False
-        Case DisplayAlertsOffQueryAction.GenerateException
+        Case DisplayAlertsOffQueryAction.ReturnCancel
           ' Default behavior if something is attempted and blocked by the
           ' Application.DisplayAlerts = False setting
           Return False
@@ -485,22 +485,22 @@ Public MustInherit Class AddinContext
 
   Public Overrides Function DisplayAppYesNoCancelQuery(p_Message As String,
                                                        Optional p_DisplayAlertsOffBehavior As DisplayAlertsOffQueryAction =
-                                                         DisplayAlertsOffQueryAction.UseDefault,
+                                                         DisplayAlertsOffQueryAction.StillDisplayQuery,
                                                        Optional p_WindowTitle As String = Nothing) As DialogResult
     Dim MB As ExcelMsgBox
 
     ' With DisplayAlerts off, GenerateException maps to Cancel and ReturnNegative to No.
     If Not Me.DisplayAlerts Then
       Select Case p_DisplayAlertsOffBehavior
-        Case DisplayAlertsOffQueryAction.UseDefault
+        Case DisplayAlertsOffQueryAction.StillDisplayQuery
           ' Use the code further below
-        Case DisplayAlertsOffQueryAction.ReturnAffirmative
+        Case DisplayAlertsOffQueryAction.ReturnTrue
           ' Just return the affirmative response (non-interactive usage)
           Return DialogResult.Yes
-        Case DisplayAlertsOffQueryAction.ReturnNegative
+        Case DisplayAlertsOffQueryAction.ReturnFalse
           ' Just return the negative response (non-interactive usage)
           Return DialogResult.No
-        Case DisplayAlertsOffQueryAction.GenerateException
+        Case DisplayAlertsOffQueryAction.ReturnCancel
           ' Default behavior if something is attempted and blocked by the
           ' Application.DisplayAlerts = False setting
           Return DialogResult.Cancel
@@ -524,7 +524,7 @@ Public MustInherit Class AddinContext
     Return Me.DisplayModalDialog(p_Form, Nothing, p_ParentForm, p_Position)
   End Function
 
-  Public Function DisplayModalDialog(p_Controller As AddinModalDialogController,
+  Public Overloads Function DisplayModalDialog(p_Controller As AddinModalDialogController,
                                      Optional p_ParentForm As Form = Nothing,
                                      Optional p_Position As FormPosition = Nothing) As DialogResult
     Return Me.DisplayModalDialog(p_Controller.Form, p_Controller, p_ParentForm, p_Position)
@@ -536,7 +536,7 @@ Public MustInherit Class AddinContext
   ''' loop shows the form again whenever its result ends up None, so only a real close result
   ''' leaves it.
   ''' </summary>
-  Private Function DisplayModalDialog(p_Form As Form,
+  Private Overloads Function DisplayModalDialog(p_Form As Form,
                                       p_Controller As AddinModalDialogController,
                                       p_ParentForm As Form,
                                       Optional p_Position As FormPosition = Nothing) As DialogResult
@@ -619,7 +619,7 @@ Public MustInherit Class AddinContext
     If p_SetupOrCompleted = 0 Then
       StoredAppEnabledState = Me.AppEnabledState
       ' Disable, the text is irrelevant for now.
-      Me.AppEnabledState = CoreUI.AppEnabledState.Disabled
+      Me.AppEnabledState = CoreUI.AppEnabledState.FullyDisabled
       TimerWindow = New ExcelModalDialogTimer(m_ExcelApplication)
     Else
       If TimerWindow IsNot Nothing Then

@@ -660,9 +660,9 @@ Imports Galvator.DT.CoreUI
             Dim l_Info As CoreUI.SoftwareUpdateUtil.ProductUpdateInformation
             Select Case m_LicenseSystem
                 Case LicenseSystem.PalFlex
-                    l_Info = SoftwareUpdateUtil.CheckForSoftwareUpdates_ReadUpdateInfo_PalFlex(m_Context, p_ExplicitCallingMode)
+                    l_Info = CoreUI.SoftwareUpdateUtil.CheckForSoftwareUpdates_ReadUpdateInfo_PalFlex(m_Context, p_ExplicitCallingMode)
                 Case LicenseSystem.PalCrypt
-                    l_Info = SoftwareUpdateUtil.CheckForSoftwareUpdates_ReadUpdateInfo_PalCrypt(m_Context, p_ExplicitCallingMode)
+                    l_Info = CoreUI.SoftwareUpdateUtil.CheckForSoftwareUpdates_ReadUpdateInfo_PalCrypt(m_Context, p_ExplicitCallingMode)
                 Case Else
                     ' This throw is inside the Try, so the Catch logs it before it propagates.
                     Throw New InvalidOperationException("There is no license authorization handle.")

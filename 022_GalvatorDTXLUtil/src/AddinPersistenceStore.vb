@@ -156,7 +156,7 @@ Public Class AddinPersistenceStore
     ''' <param name="p_ItemName">Name of the item to read.</param>
     ''' <param name="p_SectionName">Name of the section containing the item to read.</param>
     ''' <param name="p_DefaultValue">Value to return if the requested item cannot be found.</param>
-    Public Overrides Function ReadEnum(Of T As Structure)(ByVal p_ItemName As String,
+    Public Overrides Function ReadEnum(Of T)(ByVal p_ItemName As String,
                                                           ByVal p_SectionName As String,
                                                           ByVal p_DefaultValue As T) As T
         Dim fullName As String = GetFullName(p_ItemName, p_SectionName)
@@ -269,7 +269,7 @@ Public Class AddinPersistenceStore
     ''' <param name="p_ItemName">Name of the item to write.</param>
     ''' <param name="p_SectionName">Name of the section in which to write the item.</param>
     ''' <param name="p_Value">Value to write.</param>
-    Public Overrides Sub WriteEnum(Of T As Structure)(ByVal p_ItemName As String,
+    Public Overrides Sub WriteEnum(Of T)(ByVal p_ItemName As String,
                                                       ByVal p_SectionName As String,
                                                       ByVal p_Value As T)
         Dim fullName As String = GetFullName(p_ItemName, p_SectionName)

@@ -40,7 +40,7 @@ Public MustInherit Class AddinTelemetry
                 Message &= vbCrLf & vbCrLf & m_StringServer.ResourceString("Message_TelemetryAuthorizationEnabled")
         End Select
         ' Any answer other than an explicit Yes returns Disabled.
-        If m_AddinContext.DisplayAppYesNoQuery(Message, DisplayAlertsOffQueryAction.Allowed, m_AddinContext.ProductName) = False Then
+        If m_AddinContext.DisplayAppYesNoQuery(Message, DisplayAlertsOffQueryAction.ReturnTrue, m_AddinContext.ProductName) = False Then
             Return PrisalinTelemetryPermission.Disabled
         Else
             Return PrisalinTelemetryPermission.Enabled

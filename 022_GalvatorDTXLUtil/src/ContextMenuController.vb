@@ -1,7 +1,7 @@
 Imports System.Drawing
 Imports Galvator.DT.Core
 Imports Microsoft.Office.Core
-Imports stdole.StdPicture
+Imports stdole
 
 ''' <summary>
 ''' Builds the menu definition once at construction and locks it. Each PrepareForDisplay then

@@ -317,6 +317,15 @@ Partial Public Class Dtools
     End Function
 
     ''' <summary>
+    ''' Counterpart of InitializeXLL at add-in shutdown: removes the product's application
+    ''' information from the engine and returns the engine's instance id as it stands then.
+    ''' </summary>
+    Public Shared Function UnInitializeXLL(p_Product As Product) As Integer
+        UninitializeXlaInformation(CShort(p_Product))
+        Return Dtools.GetDtoolsInstanceId()
+    End Function
+
+    ''' <summary>
     ''' Initializes under the fixed optimizer app id. Pair each call with
     ''' UnInitializeForRISKOptimizer, which removes the same id.
     ''' </summary>
@@ -1150,6 +1159,24 @@ Partial Public Class Dtools
 #Region "API wrappers to deal with Rskex10"
 
     ''' <summary>
+    ''' Hands the engine Excel, the add-in's callback object and the add-in's identity: its
+    ''' workbook, language, version, the licence checked out (handle and system, 0 without one),
+    ''' the help file and whether the fitting functions may be registered.
+    ''' </summary>
+    Private Shared Sub InitializeXlaInformation(p_Context As AddinContext, p_CallbackObject As Object, p_AppId As Short, p_HelpFilePath As String, p_RiskFitFunctionsAllowed As Boolean)
+        Dim l_XlaFileName As String = p_Context.AddinWorkbook.FullName
+        Dim l_VersionString As String = p_Context.Version.VersionString
+        Dim l_HelpFilePath As String = If(p_HelpFilePath, "")
+        Dim l_AuthorizationHandle As Integer = If(p_Context.License Is Nothing, 0, p_Context.License.AuthorizationHandle)
+        Dim l_LicenseSystem As Short = If(p_Context.License Is Nothing, CShort(LicenseSystem.None), CShort(p_Context.License.System))
+        If Environment.Is64BitProcess Then
+            InitializeXlaInformation64(p_Context.ExcelApplication, p_CallbackObject, p_AppId, l_XlaFileName, CInt(p_Context.Language), l_VersionString, l_AuthorizationHandle, l_HelpFilePath, If(p_RiskFitFunctionsAllowed, 1, 0), l_LicenseSystem)
+        Else
+            InitializeXlaInformation86(p_Context.ExcelApplication, p_CallbackObject, p_AppId, l_XlaFileName, CInt(p_Context.Language), l_VersionString, l_AuthorizationHandle, l_HelpFilePath, If(p_RiskFitFunctionsAllowed, 1, 0), l_LicenseSystem)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' appId must be the same id that was passed when the application was initialized.
     ''' </summary>
     Private Shared Sub UninitializeXlaInformation(appId As Short)
@@ -1177,11 +1204,11 @@ Partial Public Class Dtools
         ' False. A nested call therefore restores nothing, and the outer caller's restore
         ' decides the final state.
         Select Case p_OriginalAppEnabledState
-            Case AppEnabledState.PartiallyEnabled
-                p_Context.AppEnabledState = AppEnabledState.Disabled
+            Case AppEnabledState.HostAppDisabledChildWindowsEnabled
+                p_Context.AppEnabledState = AppEnabledState.FullyDisabled
                 p_NeedToRestoreAppEnabledState = True
-            Case AppEnabledState.Fully_Enabled
-                p_Context.AppEnabledState = AppEnabledState.Disabled
+            Case AppEnabledState.FullyEnabled
+                p_Context.AppEnabledState = AppEnabledState.FullyDisabled
                 p_NeedToRestoreAppEnabledState = True
         End Select
     End Sub

@@ -572,7 +572,7 @@ Public Class ExcelDisplayTextManager
                    ' Splitting on both column and row separators flattens a two-row array into
                    ' one list. For example, with "," and ";" as separators, {1,2;3,4} gives four
                    ' values.
-                   v_ArrayValues = v_ArrayText.Split(Me.AddinContext.ExcelLocalization.ArrayColumnSeparator, Me.AddinContext.ExcelLocalization.ArrayRowSeparator)
+                   v_ArrayValues = v_ArrayText.Split({Me.AddinContext.ExcelLocalization.ArrayColumnSeparator, Me.AddinContext.ExcelLocalization.ArrayRowSeparator}, StringSplitOptions.None)
                End If
 
            Else

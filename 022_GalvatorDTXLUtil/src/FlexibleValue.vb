@@ -205,17 +205,17 @@ Public Class FlexibleValue
         ' The token type picks the single allowed type. If the text does not parse as that type, a
         ' FunctionParsingException is thrown.
         Select Case p_Arg.Token.Types
-            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StaticText
+            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.String
                 Return CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, txt, FlexibleValueAllowedType.StaticText)
-            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StaticNumeric
+            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.Number
                 Return CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, txt, FlexibleValueAllowedType.StaticNumber)
             Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.Array
                 Return CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, txt, FlexibleValueAllowedType.StaticArray)
-            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StaticDate
+            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.Date
                 Return CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, txt, FlexibleValueAllowedType.StaticDate)
-            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.StaticBoolean
+            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.ExcelConstant
                 Return CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, txt, FlexibleValueAllowedType.StaticBoolean)
-            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.SingularExcelError
+            Case ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.ExcelConstant
                 ' The Integer 0 widens to the Double overload, so an Excel error value becomes the
                 ' Number constant 0.
                 Return New FlexibleValue(p_Context, 0)
@@ -699,7 +699,7 @@ Public Class FlexibleValue
         Dim astrElements() As String = Core.StringUtil.RemoveTrailingString(
             Core.StringUtil.RemoveLeadingString(p_SourceText, p_Context.ExcelLocalization.ArrayOpenBrace),
             p_Context.ExcelLocalization.ArrayCloseBrace).Split(
-                p_Context.ExcelLocalization.ArrayColumnSeparator, p_Context.ExcelLocalization.ArrayRowSeparator)
+                {p_Context.ExcelLocalization.ArrayColumnSeparator, p_Context.ExcelLocalization.ArrayRowSeparator}, StringSplitOptions.None)
 
         Dim adbl(astrElements.Length - 1) As Double
         For n As Integer = 0 To astrElements.Length - 1
@@ -720,7 +720,7 @@ Public Class FlexibleValue
         Dim astrElements() As String = Core.StringUtil.RemoveTrailingString(
             Core.StringUtil.RemoveLeadingString(p_SourceText, p_Context.ExcelLocalization.ArrayOpenBrace),
             p_Context.ExcelLocalization.ArrayCloseBrace).Split(
-                p_Context.ExcelLocalization.ArrayColumnSeparator, p_Context.ExcelLocalization.ArrayRowSeparator)
+                {p_Context.ExcelLocalization.ArrayColumnSeparator, p_Context.ExcelLocalization.ArrayRowSeparator}, StringSplitOptions.None)
 
         Dim astr(astrElements.Length - 1) As String
 

@@ -197,7 +197,7 @@ Public Class ParsedExcelFormulaHelper
          ' Uses exact equality, so a token that carries other type flags besides PropertyFunction
          ' does not stop the count. If no argument is a property function, all arguments are
          ' counted.
-         If (p_RiskFunction.Arguments(ArgIndex).Token.Types = Token.TokenTypes.PropertyFunction) Then
+         If (p_RiskFunction.Arguments(ArgIndex).Token.Types = Token.TokenTypes.RiskPropertyFunction) Then
             Return ArgIndex
          End If
       Next
@@ -276,7 +276,7 @@ Public Class ParsedExcelFormulaHelper
       ' The first Correlate or Name property function in list order wins. It must have at least
       ' one argument. Returns an empty string when neither is present.
       For Each PropertyFunction In p_Input.PropertyFunctions
-         If ((PropertyFunction.Type = RiskPropertyFunction.PropertyFunctionType.Correlate) Or
+         If ((PropertyFunction.Type = RiskPropertyFunction.PropertyFunctionType.Corrmat) Or
              (PropertyFunction.Type = RiskPropertyFunction.PropertyFunctionType.Name)) Then
             Return PropertyFunction.Arguments(0).Text
          End If
@@ -292,7 +292,7 @@ Public Class ParsedExcelFormulaHelper
 
       ' Same rule as InputCorrelationName, applied to time series functions.
       For Each PropertyFunction In p_Input.PropertyFunctions
-         If ((PropertyFunction.Type = RiskPropertyFunction.PropertyFunctionType.Correlate) Or
+         If ((PropertyFunction.Type = RiskPropertyFunction.PropertyFunctionType.Corrmat) Or
              (PropertyFunction.Type = RiskPropertyFunction.PropertyFunctionType.Name)) Then
             Return PropertyFunction.Arguments(0).Text
          End If

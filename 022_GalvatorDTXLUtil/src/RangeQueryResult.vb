@@ -1,5 +1,5 @@
 Imports Microsoft.Office.Interop
-Imports Galvator.DT.Core8
+Imports Galvator.DT.XLUtil
 
 ''' <summary>
 ''' Holds the result of a range query in Excel
@@ -35,7 +35,7 @@ Public Class RangeQueryResult
     ''' This is a *Best Effort* to convert a Range to a FlexibleValue. 
     '''   Generally it is best for the range to be an INPUT or OUTPUT cell
     ''' </summary>
-    Public Overloads Function ToFlexibleValue(ByVal p_AddinContext As Galvator.DT.Core8.AddinContext, Optional ByVal p_ReferenceWorksheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing) As Galvator.DT.ParseExcelFormula8.FlexibleValue
+    Public Overloads Function ToFlexibleValue(ByVal p_AddinContext As AddinContext, Optional ByVal p_ReferenceWorksheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing) As FlexibleValue
 
         ''We initialize with defaults of the active worksheet for both where-to-look and starting cell
         If p_ReferenceWorksheet Is Nothing Then
@@ -44,7 +44,7 @@ Public Class RangeQueryResult
             p_ReferenceWorksheet = CType(p_AddinContext.ExcelApplication.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
         End If
         ' The anchor is always cell A1 of the reference sheet, whichever sheet Me.Range lies on.
-        Return New Galvator.DT.ParseExcelFormula8.FlexibleValue(p_AddinContext, Me.Range, Me.DefiningText, p_ReferenceWorksheet.Cells(1, 1), True)
+        Return New FlexibleValue(p_AddinContext, Me.Range, Me.DefiningText, p_ReferenceWorksheet.Cells(1, 1), True)
 
     End Function
 

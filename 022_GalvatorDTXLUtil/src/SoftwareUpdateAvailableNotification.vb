@@ -28,7 +28,7 @@ Public Class SoftwareUpdateAvailableNotification
             ' We know that the user has suppressed this notification, so there is no need
             ' to use up resources checking for it.
             Return False
-        ElseIf SoftwareUpdateUtil.IsPostponed(Context.RootRegistryKey(RegistryBranch.HKEY_CURRENT_USER), "SuppressProductUpdateMessages2") Then
+        ElseIf CoreUI.SoftwareUpdateUtil.IsPostponed(Context.RootRegistryKey(RegistryBranch.HKEY_CURRENT_USER), "SuppressProductUpdateMessages2") Then
             ' Check if the user suppressed the software update notification
             ' in the meantime.
             m_Postponed = True
@@ -57,7 +57,7 @@ Public Class SoftwareUpdateAvailableNotification
                 m_LastCheckTime = l_Now
                 ' Only a found update is cached. A negative result is checked again after the next
                 ' interval.
-                m_UpdateAvailable = SoftwareUpdateUtil.CheckForUpdates(Context, False, True, Context.ExcelHwnd)
+                m_UpdateAvailable = CoreUI.SoftwareUpdateUtil.CheckForUpdates(Context, False, True, Context.ExcelHwnd)
                 Return m_UpdateAvailable
             End If
         End If
@@ -73,7 +73,7 @@ Public Class SoftwareUpdateAvailableNotification
     Public Overrides Sub Invoke()
         ' Unlike the background check in UpdateState, this call passes True as the second
         ' argument.
-        SoftwareUpdateUtil.CheckForUpdates(Context, True, True, Context.ExcelHwnd)
+        CoreUI.SoftwareUpdateUtil.CheckForUpdates(Context, True, True, Context.ExcelHwnd)
     End Sub
 
 End Class

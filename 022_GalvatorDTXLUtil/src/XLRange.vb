@@ -2117,7 +2117,7 @@ Public Class XLRange
 
             Dim leftSide As Integer
             Dim topSide As Integer
-            Dim preferredOrientaion As Side = Side.Unchecked
+            Dim preferredOrientaion As Side = Side.None
             ' A side is chosen only if its free space exceeds the form size plus the minimum
             ' separation. Sides are tried in the order right, left, below, above.
             If screenWidthToRight > formSize.Width + p_MinimumSeparation Then

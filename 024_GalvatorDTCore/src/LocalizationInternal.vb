@@ -140,6 +140,8 @@ Friend Module LocalizationInternal
                 Return "WinForms"
             Case LocalizedStringCategory.Message
                 Return "Message"
+            Case LocalizedStringCategory.MessageBox
+                Return "MessageBox"
             Case LocalizedStringCategory.PRODUCT
                 Return "Product"
             Case LocalizedStringCategory.Licensing, LocalizedStringCategory.Licensing_Uninstaller, LocalizedStringCategory.Interface,

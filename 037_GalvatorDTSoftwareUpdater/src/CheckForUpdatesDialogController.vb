@@ -50,7 +50,7 @@ Public Class CheckForUpdatesDialogController
 
         Call UpdateDialog()
 
-        Dim Position As New FormPosition(g_Configuration.ParentHwnd, m_Dialog, FormPosition.AnchorPoint.CenterScreen)
+        Dim Position As New FormPosition(g_Configuration.ParentHwnd, m_Dialog, FormPosition.AnchorPoint.Center)
         Call g_Context.DisplayModelessWindow(m_Dialog, , Position)
 
     End Sub
@@ -110,7 +110,7 @@ Public Class CheckForUpdatesDialogController
         ' written but the dialog still closes.
         If DateUtil.TryConvertToOADate(DateTime.Now.ToShortDateString, CurrentDateValue) Then
             Dim PostponeString As String = (CurrentDateValue + 30.0).ToString & "|" & g_Configuration.UpdateVersion
-            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.User), "SuppressProductUpdateMessages2", PostponeString)
+            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "SuppressProductUpdateMessages2", PostponeString)
         End If
 
         Call Dialog_CloseAndDispose()
@@ -121,7 +121,7 @@ Public Class CheckForUpdatesDialogController
 
         g_DebugLog.WriteText("CheckForUpdatesDialogController::Dialog_GetInfoButtonClicked")
 
-        Call Process.Start(WebUtil.GetHTTP(GalvatorHTTP.ReleaseNotes, g_Context.Language))
+        Call Process.Start(WebUtil.GetHTTP(GalvatorHTTP.WhatsNew, g_Context.Language))
 
         Call Dialog_CloseAndDispose()
 

@@ -53,7 +53,7 @@ Public Class DownloadProgressDialogController
     Public Sub DisplayDialog()
         g_DebugLog.WriteText("DownloadProgressDialogController::DisplayDialog", False)
         UpdateDialog()
-        g_Context.DisplayModelessWindow(m_dialog, Nothing, New FormPosition(g_Configuration.ParentHwnd, m_dialog, FormPosition.AnchorPoint.TopRight))
+        g_Context.DisplayModelessWindow(m_dialog, Nothing, New FormPosition(g_Configuration.ParentHwnd, m_dialog, FormPosition.AnchorPoint.UpperRight))
         If m_AutoDownload Then
             Dialog_DownloadStarted()
         End If

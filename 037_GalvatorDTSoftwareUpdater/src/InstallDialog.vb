@@ -24,7 +24,7 @@ Friend Class InstallDialog
         Text = Localizer.WindowCaption()
 
         Me.HelpButtonVisible = False
-        Me.OKButtonText = Globals.g_Context.CommonString(Core.CommonString.DTCancel)
+        Me.OKButtonText = Globals.g_Context.CommonString(Core.CommonString.Cancel)
         Me.CancelButtonVisible = False
         Localizer.SetControlText(DXButtonInstall)
     End Sub
@@ -77,13 +77,13 @@ Friend Class InstallDialog
                 OKButtonVisible = True
                 OKButtonText = Localizer.MiscText("SaveButton")
                 CancelButtonVisible = True
-                CancelButtonText = Globals.g_Context.CommonString(Core.CommonString.DTCancel)
+                CancelButtonText = Globals.g_Context.CommonString(Core.CommonString.Cancel)
 
             Case InstallStatus.WaitingForExcel, InstallStatus.Complete, InstallStatus.Failed
                 DXButtonInstall.Hide()
                 OKButtonVisible = False
                 CancelButtonVisible = True
-                CancelButtonText = Globals.g_Context.CommonString(Core.CommonString.DTCancel)
+                CancelButtonText = Globals.g_Context.CommonString(Core.CommonString.Cancel)
 
         End Select
 

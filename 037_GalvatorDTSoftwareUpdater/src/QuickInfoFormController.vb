@@ -54,7 +54,7 @@ Friend Class QuickInfoFormController
         Call UpdateForm()
 
         ' Position the form
-        Dim Position As New FormPosition(g_Configuration.ParentHwnd, m_Form, FormPosition.AnchorPoint.BottomRight)
+        Dim Position As New FormPosition(g_Configuration.ParentHwnd, m_Form, FormPosition.AnchorPoint.LowerRight)
         Call Position.ApplyToForm(m_Form)
 
         ' Set it to TopMost and display it

@@ -13,7 +13,7 @@ Friend Class SoftwareUpdaterUIContext
     Public Sub New(p_Product As Product, p_Version As String, p_LogFileName As String)
 
         ' The version is built with build number 0, whatever build is running.
-        MyBase.New(p_Product, New ProductVersion(p_Version, 0), New DebugLog(p_LogFileName, LogEnabledState.Enabled))
+        MyBase.New(p_Product, New ProductVersion(p_Version, 0), New DebugLog(p_LogFileName, LogEnabledState.Enabled), System.Windows.Forms.Application.StartupPath)
 
     End Sub
 

@@ -76,7 +76,7 @@ Public Class DistributionCurve
     'as follows.  Currently, we do not support changing distribution
     'curves to other kinds of curves
     <System.Runtime.InteropServices.ComVisible(False)> _
-    Public Overrides Function ChangeCurveType(p_NewCurveType As CurveType, Optional p_DataSource As Core.DataSource = Nothing, Optional p_NewDescription As String = Nothing) As GraphCurve
+    Public Overrides Function ChangeCurveType(p_NewCurveType As CurveType, Optional p_DataSource As DataSource = Nothing, Optional p_NewDescription As String = Nothing) As GraphCurve
         ' Asking for the same type only swaps the data source and returns this same curve.
         If p_NewCurveType = Me.CurveType Then
             ChangeDataSource(p_DataSource, p_NewDescription)

@@ -258,7 +258,7 @@ Public Class DistributionDelimiterCollection
 
 	Public Property Font() As System.Drawing.Font
 		Get
-			Return m_Font.GetEffectiveFont(Graph)
+			Return m_Font.EffectiveFont(Graph)
 		End Get
 		Set(ByVal value As System.Drawing.Font)
 			' The layout is always marked dirty, even for the same font. Passing Nothing does not

@@ -208,11 +208,11 @@ Public Class DistributionStatsInfoPanelView
         p_RowHeaders(l_RowIndex) = Graph.GetString("Statistic_Summary_LabelText_Kurtosis")
         l_RowIndex += 1
         If m_DataCountsVisible Then
-            p_RowHeaders(l_RowIndex) = "|" + GraphStrings.Instance.GetString(Graph.DisplayCultureInfo, "StandardLegend_LegendText_Values")
+            p_RowHeaders(l_RowIndex) = "|" + Graph.GetString("StandardLegend_LegendText_Values")
             l_RowIndex += 1
-            p_RowHeaders(l_RowIndex) = GraphStrings.Instance.GetString(Graph.DisplayCultureInfo, "StandardLegend_LegendText_Errors")
+            p_RowHeaders(l_RowIndex) = Graph.GetString("StandardLegend_LegendText_Errors")
             l_RowIndex += 1
-            p_RowHeaders(l_RowIndex) = GraphStrings.Instance.GetString(Graph.DisplayCultureInfo, "StandardLegend_LegendText_Filtered")
+            p_RowHeaders(l_RowIndex) = Graph.GetString("StandardLegend_LegendText_Filtered")
             l_RowIndex += 1
         End If
 
@@ -352,7 +352,7 @@ Public Class DistributionStatsInfoPanelView
                             p_Values(l_RowIndex, l_ColIndex) = l_DistDataSource.FormatXScaledValue(Graph, l_Delimiters.LeftDelimiter.XValue(), False)
                             l_RowIndex += 1
                         End If
-                        p_Values(l_RowIndex, l_ColIndex) = GetPercentileString(l_Delimiters.LeftDelimiter.PValue(l_DistDataSource), Graph.CumulativeDescendingPercentiles)
+                        p_Values(l_RowIndex, l_ColIndex) = GetPercentileString(l_Delimiters.LeftDelimiter.PValue(l_Curve), Graph.CumulativeDescendingPercentiles)
                         l_RowIndex += 1
                         If Graph.XAxis.ScaleFactor = 0 Then
                             p_Values(l_RowIndex, l_ColIndex) = l_Delimiters.RightDelimiter.XValueString
@@ -361,13 +361,13 @@ Public Class DistributionStatsInfoPanelView
                             p_Values(l_RowIndex, l_ColIndex) = l_DistDataSource.FormatXScaledValue(Graph, l_Delimiters.RightDelimiter.XValue(), False)
                             l_RowIndex += 1
                         End If
-                        p_Values(l_RowIndex, l_ColIndex) = GetPercentileString(l_Delimiters.RightDelimiter.PValue(l_DistDataSource), Graph.CumulativeDescendingPercentiles)
+                        p_Values(l_RowIndex, l_ColIndex) = GetPercentileString(l_Delimiters.RightDelimiter.PValue(l_Curve), Graph.CumulativeDescendingPercentiles)
                         l_RowIndex += 1
                         ' Shows the X distance between the delimiters, right minus left.
                         p_Values(l_RowIndex, l_ColIndex) = l_DistDataSource.FormatXScaledValue(Graph, l_Delimiters.RightDelimiter.XValue() - l_Delimiters.LeftDelimiter.XValue(), True)
                         l_RowIndex += 1
                         ' This difference in percentiles should not be cumulative, even if the left and right percentiles are.
-                        p_Values(l_RowIndex, l_ColIndex) = (l_Delimiters.RightDelimiter.PValue(l_DistDataSource) - l_Delimiters.LeftDelimiter.PValue(l_DistDataSource)).ToString("0.0%")
+                        p_Values(l_RowIndex, l_ColIndex) = (l_Delimiters.RightDelimiter.PValue(l_Curve) - l_Delimiters.LeftDelimiter.PValue(l_Curve)).ToString("0.0%")
                         l_RowIndex += 1
                     Else
                         l_RowIndex += 6

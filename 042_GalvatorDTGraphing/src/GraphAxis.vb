@@ -985,6 +985,33 @@ Public MustInherit Class GraphAxis
             Me.Graph.AddDirt(DirtyState.Layout, InfoPanelDirtyState.None)
         End Set
     End Property
+    ''' <summary>Indexing an axis with a flag reads or sets DisplayAxis with that flag: axis(True) = value.</summary>
+    Default Public Property Display(ByVal p_TurnOffAxisSuppressionFlag As Boolean) As Boolean
+        Get
+            Return DisplayAxis(p_TurnOffAxisSuppressionFlag)
+        End Get
+        Set(ByVal value As Boolean)
+            DisplayAxis(p_TurnOffAxisSuppressionFlag) = value
+        End Set
+    End Property
+    ''' <summary>Whether the axis is shown (the same setting as DisplayAxis).</summary>
+    Public Property Displayed() As Boolean
+        Get
+            Return DisplayAxis
+        End Get
+        Set(ByVal value As Boolean)
+            DisplayAxis = value
+        End Set
+    End Property
+    ''' <summary>Whether the axis is shown (the same setting as DisplayAxis).</summary>
+    Public Property Visible() As Boolean
+        Get
+            Return DisplayAxis
+        End Get
+        Set(ByVal value As Boolean)
+            DisplayAxis = value
+        End Set
+    End Property
     Public Property DisplayTickLabels() As Boolean
         Get
             Return m_DisplayTickLabels

@@ -2,6 +2,9 @@
 Partial Class ChartInExcelOptionsDialog
     Inherits CoreUI.GalvatorDialog
 
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()>
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

@@ -10,6 +10,7 @@ Imports DevExpress.Data
 Imports DevExpress.XtraBars
 Imports Galvator.DT.Core
 Imports Galvator.DT.CoreUI
+Imports Drawing = System.Drawing
 
 ''' <summary>
 ''' A chart image beside an optional info panel grid. Mouse input goes to the graph's host
@@ -645,7 +646,7 @@ Public Class GraphControl
                 Dim l_Tag As String = l_TextBoxWithCaption.Tag.ToString()
 
                 'Get the font that will be used in the TextBoxWithCaption control
-                Dim l_Font As Drawing.Font = New GraphFont(7.5).ToolkitFont(Me.Graph)
+                Dim l_Font As Drawing.Font = New GraphFont(7.5).EffectiveFont(Me.Graph)
 
                 'Get the size of the caption based on the contributing factors
                 Dim l_CaptionSize As Drawing.Size = TextRenderer.MeasureText(l_Tag & "= ", l_Font)

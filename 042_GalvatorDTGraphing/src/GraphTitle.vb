@@ -352,7 +352,7 @@ Public NotInheritable Class GraphTitle
 
     Public Property MainFont() As Font
         Get
-            Return m_MainFont.GetFont(m_Graph)
+            Return m_MainFont.EffectiveFont(m_Graph)
         End Get
         Set(value As Font)
             m_MainFont.CustomFont = value
@@ -365,7 +365,7 @@ Public NotInheritable Class GraphTitle
 
     Public Property DescriptionFont() As Font
         Get
-            Return m_DescriptionFont.GetFont(m_Graph)
+            Return m_DescriptionFont.EffectiveFont(m_Graph)
         End Get
         Set(value As Font)
             m_DescriptionFont.CustomFont = value

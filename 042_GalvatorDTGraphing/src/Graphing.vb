@@ -14,6 +14,8 @@ Public Enum LegendPosition As Byte
     Automatic = 0
     Right
     Bottom
+    Unspecified = &HFF
+    [Default] = Automatic
 End Enum
 ''' <summary>
 ''' enum for legend visibility
@@ -61,6 +63,7 @@ Public Enum NumberFormatUsage
     StatisticYDimensioned
     StatisticDimensionless
     StatisticDate
+    UserDefined
 End Enum
 ''' <summary>
 ''' ENUM for legend labels
@@ -138,11 +141,24 @@ Friend Enum DistributionSummaryStatisticType As Byte
     StdDeviation
     Skewness
     Kurtosis
+    StandardDeviation = StdDeviation
+    StdDev = StdDeviation
 End Enum
 
 Public Enum GraphUsage
     Unspecified
     FitComparison
+    ''' <summary>
+    ''' The ordinary use of a graph. Each graph type's compatibility check names it in its own words
+    ''' (Standard, Taskpane, Worksheet, Report, AnalysisResults, Post); they are one usage.
+    ''' </summary>
+    Normal
+    Standard = Normal
+    Taskpane = Normal
+    Worksheet = Normal
+    Report = Normal
+    AnalysisResults = Normal
+    Post = Normal
 End Enum
 
 ''' <summary>
@@ -162,6 +178,10 @@ Public Enum ChartInExcelDisplayFormat
     ''' bitmap picture
     ''' </summary>
     BitmapPicture
+    ''' <summary>
+    ''' a native chart of static values, as automation asks for it
+    ''' </summary>
+    [Static] = ExcelNativeChart
 End Enum
 
 ''' <summary>
@@ -193,6 +213,7 @@ Public Enum ConfidenceEllipseDisplayMode As Byte
     Off
     DataAndEllipse
     EllipseOnly
+    HideEllipse = Off
 End Enum
 
 ''' <summary>
@@ -223,6 +244,9 @@ Public Enum CurveClassification As Byte
     NotSpecified
     Input
     Output
+    Standard
+    Scatter
+    Defined
 End Enum
 
 ''' <summary>
@@ -297,6 +321,11 @@ Public Enum DrawingType
     Line
     TornadoBaseline
     LetterValue
+    Spline
+    Smooth = Spline
+    HorizontalBarChart
+    Scatter = ScatterPoints
+    Linear = Line
 End Enum
 
 ''' <summary>
@@ -377,6 +406,8 @@ Public Enum ImageFileFormat
     PNG
     JPG
     EMF
+    Bitmap = BMP
+    Metafile = EMF
 End Enum
 ''' <summary>
 ''' enum that defines the TYPE of Image when being put on the clipboard
@@ -394,6 +425,7 @@ Public Enum ImageClipboardFormat
     ''' both bitmap and metafile
     ''' </summary>
     CombinedBitmapAndMetafile
+    ClipboardFormatNativeGraphObject
 End Enum
 
 ''' <summary>
@@ -506,7 +538,7 @@ End Structure
 ''' <summary>
 ''' Nothing here requires LowerBound to be at most UpperBound.
 ''' </summary>
-Public Structure LetterValueBoxDefinition
+Partial Public Structure LetterValueBoxDefinition
     Public LowerBound As Double
     Public UpperBound As Double
 End Structure

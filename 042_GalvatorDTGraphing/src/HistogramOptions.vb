@@ -304,7 +304,7 @@ Public NotInheritable Class HistogramOptions
 
         For Each enumItem As DistributedCurve In Me.Graph.Curves
 
-            hr = enumItem.CurveStatistics.GetPrimaryHistogramRequest(distFormat, m_LogScaled)
+            hr = enumItem(distFormat, m_LogScaled)
             If hr IsNot Nothing Then
                 If hr.IsArbitrary Then
                     sawArbitrary = True
@@ -358,7 +358,7 @@ Public NotInheritable Class HistogramOptions
 
          If TypeOf cd Is DistributedCurve Then
             Dim dd As DistributedCurve = CType(cd, DistributedCurve)
-            If Not dd.CurveStatistics.GetPrimaryHistogramRequest(distFormat, Me.Graph.XAxis.LogScale) Is Nothing Then
+            If Not dd(distFormat, Me.Graph.XAxis.LogScale) Is Nothing Then
                min = dd.DistributedDataSource.PracticalMinimum
                Dim max As Double = dd.DistributedDataSource.PracticalMaximum
 

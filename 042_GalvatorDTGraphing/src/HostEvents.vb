@@ -76,7 +76,7 @@ Public Class EditTextHostEvent : Inherits HostEvent
 	''' </summary>
 	Public ReadOnly Property TextAlignment() As Integer
 		Get
-			If m_Owner.Orientation = DirectionType.Horizontal Then
+			If m_Owner.Orientation = TextOrientation.Horizontal Then
 				Select Case m_Owner.Alignment
 					Case StringAlignment.Near
 						Return 0
@@ -92,7 +92,7 @@ Public Class EditTextHostEvent : Inherits HostEvent
 
 	Public ReadOnly Property TextAlignmentNET() As System.Windows.Forms.HorizontalAlignment
 		Get
-			If m_Owner.Orientation = DirectionType.Horizontal Then
+			If m_Owner.Orientation = TextOrientation.Horizontal Then
 				Select Case m_Owner.Alignment
 					Case StringAlignment.Near
 						Return Windows.Forms.HorizontalAlignment.Left

@@ -91,6 +91,11 @@ Public Enum DrawingStyle As Byte
     Bars = 2
 
     Solid = 3
+    Lines = Line
+    Bar = Bars
+    PathSnapped = 4
+    BoxAndWhisker = 5
+    BNW_DashPatterns = 6
 End Enum
 
 ''' <summary>

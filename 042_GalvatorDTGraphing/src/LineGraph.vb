@@ -122,7 +122,7 @@ Public Class LineGraph
  ''' The legend holds a single info panel view, keyed by its InternalName. Collection.Add would
  ''' throw on a duplicate key, so the keys of any added views must differ.
  ''' </summary>
- Friend Overrides Function CreateLegend(ByVal gr As GraphReader) As Layout.Legend
+ Friend Overrides Function CreateLegend(ByVal gr As GraphReader) As Legend
    Dim legendViews As New Collection
    Dim standardInfoPanelView As InfoPanelView = New LineDataInfoPanelView(Me, 0)
    legendViews.Add(standardInfoPanelView, standardInfoPanelView.InternalName)

@@ -114,7 +114,7 @@ Friend Class NumFormatDialog
     ''' values.
     ''' </summary>
     Public Function ValidatePopup() As Boolean
-        If PalTextDecimalPlaces.Manager().ValidateInteractive("", Nothing, Galvator.DT.CoreUI.TextManagerComparisonCriteria.noSpecificComparisonCriteria, Nothing, Nothing, False) Then
+        If PalTextDecimalPlaces.Manager().ValidateInteractive("", Nothing, Galvator.DT.CoreUI.TextManagerComparisonCriteria.None, Nothing, Nothing, False) Then
             Return True
         Else
             Return False

@@ -68,8 +68,8 @@ Friend Class PXGGraph
 	Private Sub Class_Initialize_VB6()
 		' 72 points make an inch, so the ratio is pixels per point. At 96 logical pixels per inch
 		' it is 1.333, and 400 pixels become 300 points.
-		m_PixelPointsWidthRatio = LogicalPixelsPerInch(g_Context.ExcelHwnd).Width / 72
-		m_PixelPointsHeightRatio = LogicalPixelsPerInch(g_Context.ExcelHwnd).Height / 72
+		m_PixelPointsWidthRatio = WindowAPI.LogicalPixelsPerInch(g_Context.ExcelHwnd).Width / 72
+		m_PixelPointsHeightRatio = WindowAPI.LogicalPixelsPerInch(g_Context.ExcelHwnd).Height / 72
     End Sub
 
 	Public Property TornadoShadingInBars() As Boolean

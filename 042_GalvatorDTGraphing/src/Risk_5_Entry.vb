@@ -796,7 +796,7 @@ Module Risk_5_Entry
                 legendCount = XLUtil.XLChartInExcelHelper.Legend_CountLegendEntries(l_oChart)
                 ' The loop runs backwards so each deletion does not shift entries not yet checked.
                 For k = legendCount To 1 Step -1
-                    If l_PXGGraph.PXGLegend.LegendEntry(k - 1) = PXGLegendEntryType.GraphInExcelLegendEntryNone Then
+                    If l_PXGGraph.PXGLegend.LegendEntry(k - 1) = PXGLegendEntryStatusType.PXGLegendEntryStatusInvisible Then
                         XLUtil.XLChartInExcelHelper.Legend_DeleteLegendEntry(l_oChart, k)
                     End If
                 Next k

@@ -789,9 +789,9 @@ Module Risk_5_GraphTornado
             For nx0 = 0 To .NumBars - 1
                 ' Direction -1 shades left of the baseline and 1 shades right. Every other value,
                 ' 0 included, means no shading.
-                If .getTornadoBarShadingDirectionsByBarIndex(nx0) = -1 Then
+                If .ShadingDirection(nx0) = -1 Then
                     ShadingTypes(nx0) = TornadoBarShadingType.TornadoBarShadeLeft
-                ElseIf .getTornadoBarShadingDirectionsByBarIndex(nx0) = 1 Then
+                ElseIf .ShadingDirection(nx0) = 1 Then
                     ShadingTypes(nx0) = TornadoBarShadingType.TornadoBarShadeRight
                 Else
                     ShadingTypes(nx0) = TornadoBarShadingType.TornadoBarShadeNone

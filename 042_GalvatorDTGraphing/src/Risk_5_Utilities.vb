@@ -1464,7 +1464,7 @@ Module Risk_5_Utilities
                         If Index = 1 Then
 
                             ' Delimiter texts are zero-based, so series N takes item N - 1.
-                            .Text = p_Graph.Delimiters.Item(CurveNum - 1)
+                            .Text = p_Graph.Delimiters.PValueLeftArray(CurveNum - 1)
                             .Width = PDelimLeftWidth
                             .Height = HeightOfDataLabel
 

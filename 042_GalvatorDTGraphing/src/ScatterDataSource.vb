@@ -335,7 +335,7 @@ Public Class ScatterDataSource
         End Get
     End Property
 
-    Public ReadOnly Property DataArray(ByVal p_StandardizeXValues As Boolean, ByVal p_StandardizeYValues As Boolean) As Double(,)
+    Public ReadOnly Property DataArray(Optional ByVal p_StandardizeXValues As Boolean = False, Optional ByVal p_StandardizeYValues As Boolean = False) As Double(,)
         Get
             ' Returns the stored array itself, not a copy, so callers must not modify it.
             If Not p_StandardizeXValues And Not p_StandardizeYValues Then Return m_DataArray
@@ -358,26 +358,27 @@ Public Class ScatterDataSource
         ' A new Double array starts filled with 0, so an axis with zero deviation stays all 0.
         ' This matches the 0 standardized minimum and maximum. NaN points stay NaN under
         ' standardization.
-        CalculateStandardizedDataArray = New Double(1, m_NumDataPoints - 1) {}
+        Dim l_Result As Double(,) = New Double(1, m_NumDataPoints - 1) {}
         Dim Index As Integer
         If p_StandardizeXValues = False Then
             For Index = 0 To m_NumDataPoints - 1
-                CalculateStandardizedDataArray(0, Index) = m_DataArray(0, Index)
+                l_Result(0, Index) = m_DataArray(0, Index)
             Next Index
         ElseIf m_XStdDeviation <> 0 Then
             For Index = 0 To m_NumDataPoints - 1
-                CalculateStandardizedDataArray(0, Index) = (m_DataArray(0, Index) - m_XMean) / m_XStdDeviation
+                l_Result(0, Index) = (m_DataArray(0, Index) - m_XMean) / m_XStdDeviation
             Next Index
         End If
         If p_StandardizeYValues = False Then
             For Index = 0 To m_NumDataPoints - 1
-                CalculateStandardizedDataArray(1, Index) = m_DataArray(1, Index)
+                l_Result(1, Index) = m_DataArray(1, Index)
             Next Index
         ElseIf m_YStdDeviation <> 0 Then
             For Index = 0 To m_NumDataPoints - 1
-                CalculateStandardizedDataArray(1, Index) = (m_DataArray(1, Index) - m_YMean) / m_YStdDeviation
+                l_Result(1, Index) = (m_DataArray(1, Index) - m_YMean) / m_YStdDeviation
             Next Index
         End If
+        Return l_Result
 
     End Function
 

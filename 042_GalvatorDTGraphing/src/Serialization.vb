@@ -204,6 +204,10 @@ Public Enum PointStyle As Byte
     ''' None.
     ''' </summary>
     CircleFilledWithLine        ' A plus sign with an enclosed filled circle should be used to display data points.
+    Triangle = TriangleUp
+    Ellipse = Circle
+    RadialDot = CircleFilled
+    Square_Small_Filled = SquareFilled
 End Enum
 
 ''' <summary>
@@ -272,6 +276,10 @@ Friend Enum ScatterStatisticType As Byte
     YStdDeviation                       ' Standard deviation of the Y parameter.
     PearsonCorrelationCoefficient       ' Pearson correlation coefficient between the X and Y parameters.
     RankCorrelationCoefficient          ' Rank (Spearman) correlation coefficient between the X and Y parameters.
+    XStdDev = XStdDeviation
+    YStdDev = YStdDeviation
+    XYPearsonCorrCoeff = PearsonCorrelationCoefficient
+    XYRankCorrCoeff = RankCorrelationCoefficient
 End Enum
 
 ''' <summary>
@@ -433,6 +441,8 @@ Public Enum SummaryBandRange As Byte
     ''' Identifies that 3 standard deviations is desired.
     ''' </summary>
     SD3
+    StdDev1 = SD1
+    None = &HFF
 End Enum
 
 ''' <summary>
@@ -501,7 +511,7 @@ End Structure
 ''' <summary>
 ''' The letter value box definition structure identifies a band to be drawn.
 ''' </summary>
-Public Structure LetterValueBoxDefinition
+Partial Public Structure LetterValueBoxDefinition
     ''' <summary>
     ''' The letter used to identify the box.
     ''' </summary>

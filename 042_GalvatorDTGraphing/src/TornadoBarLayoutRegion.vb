@@ -235,7 +235,7 @@ Public Class TornadoBarDefinition
         End Get
     End Property
 
-    Friend ReadOnly Property LowerBarLabel(ByVal p_GraphContext As Graph, ByVal p_IsCoefficient As Boolean) As String
+    Friend Default ReadOnly Property LowerBarLabel(ByVal p_GraphContext As Graph, ByVal p_IsCoefficient As Boolean) As String
         Get
             ' A label that starts with a tab and has more text after it replaces the formatted
             ' number entirely, with the tab stripped. Example: vbTab & "Base" returns "Base".

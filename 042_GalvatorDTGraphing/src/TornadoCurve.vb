@@ -2,7 +2,7 @@
 ''' The single curve of a TornadoGraph; draws one horizontal bar for each non-suppressed bar definition.
 ''' </summary>
 Public Class TornadoCurve
-    Inherits GraphCurve
+    Inherits TornadoBaseCurve
 
     ''' <summary>
     ''' Creates a new tornado curve.

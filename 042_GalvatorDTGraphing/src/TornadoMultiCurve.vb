@@ -9,7 +9,7 @@ Imports System.Runtime.InteropServices
 ''' complementary color, fill and hatch.
 ''' </summary>
 Public Class TornadoMultiCurve
-    Inherits GraphCurve
+    Inherits TornadoBaseCurve
 
 #Region " Construction, Serialization, and Initialization "
 

@@ -183,7 +183,7 @@ Friend Class TornadoYAxis
                 ' Suppressed bars are not filtered here, so a suppressed bar still gets its
                 ' name. An index past the curve's bar count leaves the tick blank.
                 If (lBarIndex < l_TornadoDataSource.NumBars) Then
-                    l_Labels(lTickIndex) = l_TornadoDataSource.Bar(lBarIndex).Name()
+                    l_Labels(lTickIndex) = l_TornadoDataSource.BarDefinition(lBarIndex).Name()
                 End If
             End If
         Next lTickIndex

@@ -41,6 +41,9 @@ Public MustInherit Class Graph
     ' An 8 pixel border would be too large for that case.
     Private Const THUMBNAIL_BORDER_SIZE As Integer = 2
 
+    ''' <summary>GetDeviceCaps index: horizontal pixels per logical inch.</summary>
+    Private Const LOGPIXELSX As Integer = 88
+
     <DllImport("gdi32.dll", EntryPoint:="GetDeviceCaps")>
     Private Shared Function GetDeviceCaps(ByVal hdc As IntPtr, ByVal nIndex As Integer) As Integer
     End Function

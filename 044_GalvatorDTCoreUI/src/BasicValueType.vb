@@ -4,11 +4,15 @@ Namespace Global.Galvator.DT.Core
   ''' The kind of value a DisplayTextManager reads and writes; the Configure methods set it.
   ''' </summary>
   Public Enum BasicValueType
-    Type_Unknown
-    Type_String
-    Type_Double
-    Type_Date
-    Type_Boolean
+    Unknown
+    Text
+    [Double]
+    [Date]
+    [Boolean]
+    Number
+    Array
+    Formula
+    DateTime
   End Enum
 
 End Namespace

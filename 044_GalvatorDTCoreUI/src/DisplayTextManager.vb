@@ -68,7 +68,7 @@ Public Class DisplayTextManager
     ' This assignment comes after the reset, which chose Type_String.
     ' ValidatePassedText_CheckValue throws for Type_Unknown, so validation needs a Configure call
     ' first.
-    Me.BasicValueType = BasicValueType.Type_Unknown
+    Me.BasicValueType = BasicValueType.Unknown
   End Sub
 
   ''' <summary>
@@ -105,8 +105,8 @@ Public Class DisplayTextManager
     Me.ProductContext = Nothing
     Me.DefaultValidationName = ""
     Me.ControlWithValidationName = Nothing
-    Me.BasicValueType = BasicValueType.Type_String
-    Me.PercentSupport = DisplayTextManager.TextManagerPercentSupport.DisallowPercent
+    Me.BasicValueType = BasicValueType.Text
+    Me.PercentSupport = TextManagerPercentSupport.DisallowPercent
     Me.PermitBlankFieldsDuringValidation = False
     Me.RequireIntegers = False
     Me.MinimumNumericValue = Double.NaN
@@ -194,41 +194,6 @@ Public Class DisplayTextManager
 
 #Region " Configure methods "
 
-  Public Enum TextManagerPercentSupport
-
-    ''' <summary> Percent not allowed. </summary>
-    DisallowPercent
-
-    ''' <summary> Percent permitted on input, but not required. </summary>
-    AllowPercentNoDefault
-
-    ''' <summary> Percent permitted on input. If omitted, percent is assumed. </summary>
-    AllowPercentDefaultPercent
-
-    ''' <summary> Percent required on input. </summary>
-    RequirePercent
-
-  End Enum
-
-  Public Enum TextManagerComparisonCriteria
-
-    ''' <summary> A comparison is <I>not</I> being done. </summary>
-    None
-
-    ''' <summary> Whether the new value is less than the existing value is being checked. </summary>
-    Less
-
-    ''' <summary> Whether the new value is less than or equal to the existing value is being checked. </summary>
-    LessExcludingBounds
-
-    ''' <summary> Whether the new value is greater than the existing value is being checked. </summary>
-    Greater
-
-    ''' <summary> Whether the new value is greater than or equal to the existing value is being checked. </summary>
-    GreaterExcludingBounds
-
-  End Enum
-
   Public Sub ConfigureTextField(p_ProductContext As WinFormsProductContext,
                                 Optional p_DefaultValidationNameOrControl As Object = Nothing,
                                 Optional p_PermitBlankFieldsDuringValidation As Boolean = False)
@@ -251,7 +216,7 @@ Public Class DisplayTextManager
     Me.ProductContext = p_ProductContext
     Me.ProcessDefaultValidationNameOrControlParam(p_DefaultValidationNameOrControl)
 
-    Me.BasicValueType = BasicValueType.Type_Double
+    Me.BasicValueType = BasicValueType.Double
 
     ' Numeric strings are accepted as well, since IsNumeric and CDbl take numeric text. A NaN
     ' limit keeps the NaN from ResetBasicSettings, meaning no fixed bound.
@@ -287,7 +252,7 @@ Public Class DisplayTextManager
     If Me.m_RepositoryItemTextEdit IsNot Nothing Then
       ' Only RequirePercent applies a mask; the other modes leave the editor unmasked after the
       ' reset.
-      If p_PercentSupport = DisplayTextManager.TextManagerPercentSupport.RequirePercent Then
+      If p_PercentSupport = TextManagerPercentSupport.RequirePercent Then
         DXRepositoryItemUtil.ApplyPercentageMask(Me.m_RepositoryItemTextEdit)
       End If
     End If
@@ -306,7 +271,7 @@ Public Class DisplayTextManager
 
     ' Integer fields are doubles with RequireIntegers set. Their bounds are always inclusive,
     ' percent stays disallowed and no disallowed pair is set.
-    Me.BasicValueType = BasicValueType.Type_Double
+    Me.BasicValueType = BasicValueType.Double
     Me.RequireIntegers = True
 
     If p_MinimumValueOrField IsNot Nothing Then
@@ -350,7 +315,7 @@ Public Class DisplayTextManager
     Me.ProductContext = p_ProductContext
     Me.ProcessDefaultValidationNameOrControlParam(p_DefaultValidationNameOrControl)
 
-    Me.BasicValueType = BasicValueType.Type_Date
+    Me.BasicValueType = BasicValueType.Date
 
     ' These floor and ceiling serials also bound ValidateDate and stand for infinity entries. A
     ' MinimumDate below the floor is raised to it, and a MaximumDate above the ceiling is lowered
@@ -476,7 +441,7 @@ Public Class DisplayTextManager
   Public Function DoubleToDisplayText(p_Value As Double) As String
     ' In a date field a double is an OADate serial. Infinities skip the conversion and show the
     ' infinity text.
-    If (Me.BasicValueType = BasicValueType.Type_Date) AndAlso Not Double.IsInfinity(p_Value) Then
+    If (Me.BasicValueType = BasicValueType.Date) AndAlso Not Double.IsInfinity(p_Value) Then
       Return Me.ValueToDisplayString_Date(Date.FromOADate(p_Value))
     Else
       Return Me.ValueToDisplayString_Double(p_Value)
@@ -485,7 +450,7 @@ Public Class DisplayTextManager
 
   Public Function DateToDisplayText(p_Value As Date) As String
     ' In a double field a date is written as its OADate serial number.
-    If Me.BasicValueType = BasicValueType.Type_Double Then
+    If Me.BasicValueType = BasicValueType.Double Then
       Return Me.ValueToDisplayString_Double(p_Value.ToOADate)
     Else
       Return Me.ValueToDisplayString_Date(p_Value)
@@ -584,7 +549,7 @@ Public Class DisplayTextManager
   End Function
 
   Public Function DisplayTextToDoubleOrOADate(p_DisplayText As String) As Double
-    If Me.BasicValueType = BasicValueType.Type_Date Then
+    If Me.BasicValueType = BasicValueType.Date Then
       Return Me.DisplayTextToOADate(p_DisplayText)
     Else
       Return Me.DisplayTextToDouble(p_DisplayText)
@@ -658,7 +623,7 @@ Public Class DisplayTextManager
   End Function
 
   Public Function ReadDoubleOrOADateFromControl() As Double
-    If Me.BasicValueType = BasicValueType.Type_Date Then
+    If Me.BasicValueType = BasicValueType.Date Then
       Return Me.ReadOADateFromControl
     Else
       Return Me.ReadDoubleFromControl
@@ -748,7 +713,7 @@ Public Class DisplayTextManager
     If Not String.IsNullOrWhiteSpace(p_DisplayTextToCompare) Then
 
       Select Case Me.BasicValueType
-        Case BasicValueType.Type_Double
+        Case BasicValueType.Double
           Dim doubleToCompare As Double = Me.DisplayTextToDouble(p_DisplayTextToCompare)
           If Not Double.IsNaN(doubleToCompare) Then
             Dim previousMinimumExcluded As Boolean = Me.MinimumExcluded
@@ -766,7 +731,7 @@ Public Class DisplayTextManager
             Me.MaximumNumericValue = previousMaximumNumericValue
           End If
 
-        Case BasicValueType.Type_Date
+        Case BasicValueType.Date
           Dim dateToCompare As Date? = Me.DisplayTextToDate(p_DisplayTextToCompare)
           If dateToCompare.HasValue Then
             Dim previousMinimumExcluded As Boolean = Me.MinimumExcluded
@@ -944,18 +909,18 @@ Public Class DisplayTextManager
                                                 ByRef p_ErrorMessage As String) As Boolean
 
     Select Case Me.BasicValueType
-      Case BasicValueType.Type_String
+      Case BasicValueType.Text
         Return True
 
-      Case BasicValueType.Type_Double
+      Case BasicValueType.Double
         Return Me.ValidateNumeric(p_DisplayText, p_ValidationName,
                                   p_MinimumFieldText, p_MaximumFieldText, p_ErrorMessage)
 
-      Case BasicValueType.Type_Date
+      Case BasicValueType.Date
         Return Me.ValidateDate(p_DisplayText, p_ValidationName,
                                p_MinimumFieldText, p_MaximumFieldText, p_ErrorMessage)
 
-      Case BasicValueType.Type_Boolean
+      Case BasicValueType.Boolean
         Return Me.DisplayString_CheckIfBoolean(p_DisplayText, p_ValidationName, p_ErrorMessage)
 
       Case Else
@@ -1003,7 +968,7 @@ Public Class DisplayTextManager
           minimumExists = True
           minNumericValue = Me.MinimumNumericValue
         ElseIf Me.MinimumField IsNot Nothing Then
-          If Me.MinimumField.BasicValueType <> BasicValueType.Type_Double Then
+          If Me.MinimumField.BasicValueType <> BasicValueType.Double Then
             Throw New InvalidOperationException("MinimumField is not numeric.")
           Else
             ' The caller may supply the linked field's text, for example another grid cell,
@@ -1058,7 +1023,7 @@ Public Class DisplayTextManager
           maximumExists = True
           maxNumericValue = Me.MaximumNumericValue
         ElseIf Me.MaximumField IsNot Nothing Then
-          If Me.MaximumField.BasicValueType <> BasicValueType.Type_Double Then
+          If Me.MaximumField.BasicValueType <> BasicValueType.Double Then
             Throw New InvalidOperationException("MaximumField is not numeric.")
           Else
             If p_MaximumFieldText Is Nothing Then
@@ -1316,7 +1281,7 @@ Public Class DisplayTextManager
         minimumExists = True
         minimumDateValue = Me.MinimumDate
       ElseIf Me.MinimumField IsNot Nothing Then
-        If Me.MinimumField.BasicValueType <> BasicValueType.Type_Date Then
+        If Me.MinimumField.BasicValueType <> BasicValueType.Date Then
           Throw New InvalidOperationException("MinimumField is not of the date type.")
         Else
           If p_MinimumFieldText Is Nothing Then
@@ -1362,7 +1327,7 @@ Public Class DisplayTextManager
         maximumExists = True
         maximumDateValue = Me.MaximumDate
       ElseIf Me.MaximumField IsNot Nothing Then
-        If Me.MaximumField.BasicValueType <> BasicValueType.Type_Date Then
+        If Me.MaximumField.BasicValueType <> BasicValueType.Date Then
           Throw New InvalidOperationException("MaximumField is not of the date type.")
         Else
           If p_MaximumFieldText Is Nothing Then
@@ -1584,7 +1549,7 @@ Public Class DisplayTextManager
   End Sub
 
   Private Sub m_RepositoryItem_CustomDisplayText(sender As Object, e As CustomDisplayTextEventArgs) Handles m_RepositoryItem.CustomDisplayText
-    If Me.BasicValueType = BasicValueType.Type_Date Then
+    If Me.BasicValueType = BasicValueType.Date Then
       ' DisplayTextToDate throws on empty text, so a blank value keeps the editor's own display
       ' text.
       Dim displayText As String = If(e.Value Is Nothing, Nothing, e.Value.ToString)
@@ -1602,7 +1567,7 @@ Public Class DisplayTextManager
   End Sub
 
   Private Sub m_RepositoryItem_EditValueChanging(sender As Object, e As ChangingEventArgs) Handles m_RepositoryItem.EditValueChanging
-    If Me.BasicValueType = BasicValueType.Type_Date Then
+    If Me.BasicValueType = BasicValueType.Date Then
       ' Only infinity entries are rewritten. Ordinary dates and unparsable text pass through
       ' unchanged, and a null new value is skipped.
       Dim oadateValue As Double = If(e.NewValue Is Nothing, Double.NaN, Me.DisplayTextToOADate(e.NewValue.ToString))

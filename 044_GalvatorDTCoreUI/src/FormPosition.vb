@@ -10,6 +10,7 @@ Public Class FormPosition
         UpperLeft
         LowerRight
         Center
+        UpperRight
     End Enum
 
     'Initializes the FormPosition from a Form object.
@@ -87,6 +88,8 @@ Public Class FormPosition
                 m_Location = New Point(l_windows_rect.Right - 10, l_windows_rect.Bottom - 10)
             Case AnchorPoint.UpperLeft
                 m_Location = New Point(l_windows_rect.X + 10, l_windows_rect.Y + 10)
+            Case AnchorPoint.UpperRight
+                m_Location = New Point(l_windows_rect.Right - 10, l_windows_rect.Y + 10)
         End Select
 
         m_AnchorPoint = p_AnchorPoint
@@ -103,6 +106,8 @@ Public Class FormPosition
                 m_Location = DrawingUtil.RectCenter(l_screen_rect)
             Case AnchorPoint.LowerRight
                 m_Location = DrawingUtil.RectBottomRight(l_screen_rect)
+            Case AnchorPoint.UpperRight
+                m_Location = New Point(l_screen_rect.Right, l_screen_rect.Top)
         End Select
         m_AnchorPoint = p_AnchorPoint
         m_UseSizeInformation = False
@@ -163,6 +168,10 @@ Public Class FormPosition
                 l_final_location = m_Location
                 l_final_location.X -= l_proposed_size.Width
                 l_final_location.Y -= l_proposed_size.Height
+
+            Case AnchorPoint.UpperRight
+                l_final_location = m_Location
+                l_final_location.X -= l_proposed_size.Width
 
             Case Else
                 ' Reached only if an integer outside the declared enum values is stored in

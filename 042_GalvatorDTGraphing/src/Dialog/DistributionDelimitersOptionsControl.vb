@@ -214,7 +214,7 @@ Friend NotInheritable Class DistributionDelimitersOptionsControl
         ' Skipped when delimiters are hidden, matching GetValuesFromControl, which then leaves the
         ' count alone.
         If CheckBoxDisplayDelimiters.Checked AndAlso _
-        Not ValidateValue(Graph,
+        Not Validation.ValidateValue(Graph,
                           TextNumDelimitedCurves.Text,
                           True, 0, Graph.Curves.MaximumAllowed, False, errMsg) Then
             errControl = TextNumDelimitedCurves

@@ -42,7 +42,7 @@ Friend NotInheritable Class DistributionOptionsControl
           ' On a log-scaled axis the lowest accepted limit is 0 instead of negative infinity.
           Dim minValue As Double = If(p_DistributionGraph.XAxis.LogScale, 0, Double.NegativeInfinity)
           AutoComboHistogramMinimum.Manager.ConfigureDoubleField(Graph.WinFormsProductContext, LabelHistogramMinimum.Text,
-                                                                 TextManagerPercentSupport.None,
+                                                                 TextManagerPercentSupport.DisallowPercent,
                                                                  minValue,
                                                                  Double.PositiveInfinity,
                                                                  True,
@@ -50,7 +50,7 @@ Friend NotInheritable Class DistributionOptionsControl
                                                                  Double.NaN,
                                                                  Double.NaN)
           AutoComboHistogramMaximum.Manager.ConfigureDoubleField(Graph.WinFormsProductContext, LabelHistogramMaximum.Text,
-                                                                 TextManagerPercentSupport.None,
+                                                                 TextManagerPercentSupport.DisallowPercent,
                                                                  minValue,
                                                                  Double.PositiveInfinity,
                                                                  True,
@@ -326,7 +326,7 @@ Friend NotInheritable Class DistributionOptionsControl
             If AutoComboHistogramMaximum.IsAutomatic = False And AutoComboHistogramMinimum.IsAutomatic = False Then
                 If AutoComboHistogramMaximum.Manager.ValidateInteractive("",
                   compareValue,
-                  TextManagerComparisonCriteria.NotEqual,
+                  TextManagerComparisonCriteria.None,
                   Nothing,
                   Nothing,
                   False) = False Then

@@ -37,7 +37,7 @@ Friend NotInheritable Class GraphTitleOptionsControl
         ' "LabelText".
         PalGroupText.Text = Me.Graph.GetString("OptionsDialog_TitleTab_ControlCaption_Text")
         'Automatic Buttons 
-        PalGroupFormatting.CustomHeaderButtons.Item(0).Properties.Caption = Me.Graph.AppContext.CommonString(CommonString.CommonStringCaption_Automatic, Nothing, Nothing, Nothing)
+        PalGroupFormatting.CustomHeaderButtons.Item(0).Properties.Caption = Me.Graph.AppContext.CommonString(CommonString.Automatic, Nothing, Nothing, Nothing)
     End Sub
 
     Private Sub AssignControlText(p_Control As Windows.Forms.Control)

@@ -43,7 +43,7 @@ Friend Class LegendOptionsControlTabular
         PreventRecursion = True
         InitializeComponent()
         Call LocalizeControl()
-        TextConfidenceLevel.Manager.ConfigureDoubleField(Graph.WinFormsProductContext, LabelConfidenceLevel.Text, TextManagerPercentSupport.PercentIntegral, 0, 1, True, True, Double.NaN, Double.NaN)
+        TextConfidenceLevel.Manager.ConfigureDoubleField(Graph.WinFormsProductContext, LabelConfidenceLevel.Text, TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, True, True, Double.NaN, Double.NaN)
         With StatisticsList
             .CheckOnClick = True
             .HorizontalScrollbar = False

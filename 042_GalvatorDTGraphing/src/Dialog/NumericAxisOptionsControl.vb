@@ -68,9 +68,9 @@ Namespace Dialog
             Else
                 Dim percentConfiguration As TextManagerPercentSupport
                 If m_Axis.NumberFormatCategory = NumberFormatCategory.Percentage Then
-                    percentConfiguration = TextManagerPercentSupport.Enabled
+                    percentConfiguration = TextManagerPercentSupport.AllowPercentDefaultPercent
                 Else
-                    percentConfiguration = TextManagerPercentSupport.Disabled
+                    percentConfiguration = TextManagerPercentSupport.DisallowPercent
                 End If
                 TextBoxMinimum.Manager.ConfigureDoubleField(
                     Graph.WinFormsProductContext,
@@ -516,7 +516,7 @@ Namespace Dialog
                     If Not TextBoxMaximum.Manager.ValidateInteractive( _
                         "", _
                         minVal, _
-                        DT.CoreUI.TextManagerComparisonCriteria.GreaterThan, _
+                        DT.CoreUI.TextManagerComparisonCriteria.Greater, _
                         Nothing, _
                         Nothing, _
                         False) Then

@@ -85,7 +85,7 @@ Friend NotInheritable Class SummaryLetterValueDomainAxisOptionsControl
       With ComboBoxTickLabelingStartingMonth.Properties.Items
          .Clear()
           For i As Integer = 1 To 12
-             .Add(Galvator.DT.Graphing.Dialog.DateSuppoort.MonthString(Graph, i))
+             .Add(Galvator.DT.Graphing.DateSuppoort.MonthString(Graph, i))
           Next
       End With
 

@@ -182,7 +182,7 @@ Partial Friend NotInheritable Class TornadoYAxisOptionsControl
 
         ' The title text is checked only when it is manual, displayed and editable.
         If Not Me.AutoComboTitle.IsAutomatic() And CheckBoxDisplayTitle.Checked And AutoComboTitle.Enabled Then
-            Return AutoComboTitle.Manager.ValidateInteractive("", Nothing, TextManagerComparisonCriteria.tmcNone, Nothing, Nothing, False)
+            Return AutoComboTitle.Manager.ValidateInteractive("", Nothing, TextManagerComparisonCriteria.None, Nothing, Nothing, False)
         End If
 
         Return True
@@ -203,7 +203,7 @@ Partial Friend NotInheritable Class TornadoYAxisOptionsControl
       Get
          ' A bottom-positioned axis uses the X-axis help topic. Any other position uses the Y-axis
          ' topic.
-         If m_Axis.AxisPosition = XYAxisPosition.Bottom Then
+         If m_Axis.AxisPosition = AxisPosition.XAxis Then
             Return "X-Axis"
          Else
             Return "Y-Axis"

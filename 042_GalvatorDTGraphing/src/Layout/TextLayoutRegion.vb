@@ -484,7 +484,7 @@ Done:
         '''   Should the text be vocalized (be able to cause the height of the 
         '''   text region to increase).
         ''' </param>
-        Public Sub RegisterForInteractivity(ByVal theGraph As Graph, ByVal p_Cursor As ControlCursor, ByVal p_Editable As Boolean, ByVal p_MinimalExpansion As Boolean)
+        Public Overloads Sub RegisterForInteractivity(ByVal theGraph As Graph, ByVal p_Cursor As ControlCursor, ByVal p_Editable As Boolean, ByVal p_MinimalExpansion As Boolean)
             'Set the cursor type
             RegisterForInteractivity(theGraph, p_Cursor)
             ' The base registration sets the cursor and adds the host region first. The edit
@@ -504,7 +504,7 @@ Done:
         '''   Should the text be vocalized (be able to cause the height of the 
         '''   text region to increase).
         ''' </param>
-        Friend Sub RegisterForInteractivity(ByVal theGraph As Graph, ByVal p_Editable As Boolean, ByVal p_MinimalExpansion As Boolean)
+        Friend Overloads Sub RegisterForInteractivity(ByVal theGraph As Graph, ByVal p_Editable As Boolean, ByVal p_MinimalExpansion As Boolean)
             Dim theCursor As ControlCursor
             ' Editable text gets the IBeam cursor.
             If p_Editable Then theCursor = ControlCursor.IBeam Else theCursor = ControlCursor.DefaultCursor

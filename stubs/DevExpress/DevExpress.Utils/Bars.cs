@@ -207,12 +207,14 @@ namespace DevExpress.XtraBars
         }
     }
 
-    public class BarItemLinkReadOnlyCollection : System.Collections.ObjectModel.ReadOnlyCollection<BarItemLink>
+    /// <summary>A list of links (the editable BarItemLinkCollection derives from it, as in DevExpress).</summary>
+    public class BarItemLinkReadOnlyCollection : List<BarItemLink>
     {
-        public BarItemLinkReadOnlyCollection(IList<BarItemLink> list) : base(list) { }
+        public BarItemLinkReadOnlyCollection() { }
+        public BarItemLinkReadOnlyCollection(IEnumerable<BarItemLink> list) : base(list) { }
     }
 
-    public class BarItemLinkCollection : List<BarItemLink>
+    public class BarItemLinkCollection : BarItemLinkReadOnlyCollection
     {
         public BarItemLinkCollection() { }
         public BarItemLinkCollection(object owner) { Owner = owner; }

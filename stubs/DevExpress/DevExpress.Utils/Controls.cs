@@ -407,7 +407,7 @@ namespace DevExpress.XtraEditors
         public event XtraBars.Docking2010.BaseButtonEventHandler CustomButtonClick;
         public event XtraBars.Docking2010.BaseButtonEventHandler CustomButtonChecked;
         public event XtraBars.Docking2010.BaseButtonEventHandler CustomButtonUnchecked;
-        public event CustomDrawEventHandler CustomDrawCaption;
+        public event GroupCaptionCustomDrawEventHandler CustomDrawCaption;
         Font CaptionFont => AppearanceCaption.Options.UseFont ? AppearanceCaption.Font : Font;
         internal override int HeaderHeight => showCaption ? CaptionFont.Height + 8 : 0;
         protected override void OnTextChanged(EventArgs e) { base.OnTextChanged(e); Invalidate(); }
@@ -421,7 +421,7 @@ namespace DevExpress.XtraEditors
             e.Graphics.DrawLine(SystemPens.ControlDark, 0, cap.Bottom - 1, Width, cap.Bottom - 1);
             if (CustomDrawCaption != null)
             {
-                var a = new CustomDrawEventArgs(new Utils.Drawing.GraphicsCache(e.Graphics), cap, null);
+                var a = new GroupCaptionCustomDrawEventArgs(new Utils.Drawing.GraphicsCache(e.Graphics), cap, AppearanceCaption);
                 CustomDrawCaption(this, a);
                 if (a.Handled) return;
             }
@@ -478,16 +478,13 @@ namespace DevExpress.XtraEditors
         }
     }
 
-    public class CustomDrawEventArgs : EventArgs
+    public class GroupCaptionCustomDrawEventArgs : EventArgs
     {
-        readonly Action<CustomDrawEventArgs> defaultDraw;
-        public CustomDrawEventArgs(Utils.Drawing.GraphicsCache cache, Rectangle bounds, AppearanceObject appearance) { Cache = cache; Bounds = bounds; Appearance = appearance; }
-        public CustomDrawEventArgs(Utils.Drawing.GraphicsCache cache, Rectangle bounds, AppearanceObject appearance, Action<CustomDrawEventArgs> defaultDraw) : this(cache, bounds, appearance) { this.defaultDraw = defaultDraw; }
+        public GroupCaptionCustomDrawEventArgs(Utils.Drawing.GraphicsCache cache, Rectangle bounds, AppearanceObject appearance) { Cache = cache; Bounds = bounds; Appearance = appearance; }
         /// <summary>Paints the element as it would be without a handler.</summary>
         public void DefaultDraw()
         {
-            if (defaultDraw != null) defaultDraw(this);
-            else if (Appearance != null && Appearance.Options.UseBackColor) Appearance.FillRectangle(Cache, Bounds);
+            if (Appearance != null && Appearance.Options.UseBackColor) Appearance.FillRectangle(Cache, Bounds);
             Handled = true;
         }
         public Utils.Drawing.GraphicsCache Cache { get; }
@@ -496,7 +493,7 @@ namespace DevExpress.XtraEditors
         public AppearanceObject Appearance { get; }
         public bool Handled { get; set; }
     }
-    public delegate void CustomDrawEventHandler(object sender, CustomDrawEventArgs e);
+    public delegate void GroupCaptionCustomDrawEventHandler(object sender, GroupCaptionCustomDrawEventArgs e);
 
     /// <summary>A form that carries look-and-feel settings.</summary>
     public class XtraForm : Form
@@ -509,6 +506,10 @@ namespace DevExpress.XtraEditors
         public DefaultBoolean FormBorderEffect { get; set; }
         public bool AllowFormSkin { get; set; } = true;
         public static bool SuppressDeactivation { get; set; }
+        bool closeBox = true;
+        /// <summary>Whether the title bar shows the close button (CS_NOCLOSE when not).</summary>
+        public bool CloseBox { get => closeBox; set { closeBox = value; if (IsHandleCreated) RecreateHandle(); } }
+        protected override CreateParams CreateParams { get { var p = base.CreateParams; if (!closeBox) p.ClassStyle |= 0x200; return p; } }
     }
     public enum FormShowMode { Default, AfterInitialization }
     public class FormIconOptions { public Image Image { get; set; } public Utils.Svg.SvgImage SvgImage { get; set; } public bool ShowIcon { get; set; } = true; }
@@ -537,7 +538,7 @@ namespace DevExpress.XtraEditors
         public SeparatorControl() { SetStyle(ControlStyles.Selectable, false); TabStop = false; Padding = new Padding(9); }
         public Color LineColor { get; set; }
         public int LineThickness { get; set; } = 1;
-        public StringAlignment LineAlignment { get; set; } = StringAlignment.Center;
+        public Alignment LineAlignment { get; set; } = Alignment.Center;
         public Orientation LineOrientation { get; set; }
         public bool AutoSizeMode { get; set; }
         protected override Size DefaultSize => new Size(200, 19);
@@ -549,12 +550,12 @@ namespace DevExpress.XtraEditors
             {
                 if (LineOrientation == Orientation.Vertical)
                 {
-                    int x = LineAlignment == StringAlignment.Near ? r.Left : LineAlignment == StringAlignment.Far ? r.Right : r.Left + r.Width / 2;
+                    int x = LineAlignment == Alignment.Near ? r.Left : LineAlignment == Alignment.Far ? r.Right : r.Left + r.Width / 2;
                     e.Graphics.DrawLine(p, x, r.Top, x, r.Bottom);
                 }
                 else
                 {
-                    int y = LineAlignment == StringAlignment.Near ? r.Top : LineAlignment == StringAlignment.Far ? r.Bottom : r.Top + r.Height / 2;
+                    int y = LineAlignment == Alignment.Near ? r.Top : LineAlignment == Alignment.Far ? r.Bottom : r.Top + r.Height / 2;
                     e.Graphics.DrawLine(p, r.Left, y, r.Right, y);
                 }
             }
@@ -756,6 +757,8 @@ namespace DevExpress.XtraEditors
             list.KeyDown += (s, e) => { if (e.KeyCode == Keys.Space && list.SelectedIndex >= 0) { Toggle(list.SelectedIndex); e.Handled = true; } };
         }
         public new CheckedListBoxItemCollection Items => items;
+        public new ViewInfo.CheckedListBoxViewInfo GetViewInfo() => new ViewInfo.CheckedListBoxViewInfo(this);
+        internal ListBox InnerList => list;
         public bool CheckOnClick { get; set; }
         public CheckMode CheckMode { get; set; }
         public DefaultBoolean ShowToolTipForTrimmedText { get; set; }

@@ -191,6 +191,10 @@ namespace DevExpress.XtraEditors.Repository
         {
             if (FormatEditValue != null) { var a = new ConvertEditValueEventArgs(editValue); FormatEditValue(this, a); editValue = a.Value; }
             string text = editValue == null || editValue is DBNull ? NullText : format.GetDisplayText(editValue);
+            return RaiseCustomDisplayText(editValue, text);
+        }
+        protected string RaiseCustomDisplayText(object editValue, string text)
+        {
             if (CustomDisplayText != null) { var a = new CustomDisplayTextEventArgs(editValue, text); CustomDisplayText(OwnerEdit ?? (object)this, a); text = a.DisplayText; }
             return text;
         }
@@ -691,7 +695,8 @@ namespace DevExpress.XtraEditors.Repository
         public int ColumnIndent { get => indent; set { indent = value; OnPropertiesChanged(); } }
         public RadioGroupItemsLayout ItemsLayout { get => layout; set { layout = value; OnPropertiesChanged(); } }
         public RadioItemHorzAlignment ItemHorzAlignment { get; set; }
-        public VertAlignment ItemVertAlignment { get; set; }
+        RadioItemVertAlignment vert;
+        public RadioItemVertAlignment ItemVertAlignment { get => vert; set { vert = value; OnPropertiesChanged(); } }
         public bool EnableFocusRect { get; set; }
         public HorzAlignment GlyphAlignment { get; set; }
         public event EventHandler SelectedIndexChanged;
@@ -743,7 +748,7 @@ namespace DevExpress.XtraEditors.Repository
         {
             if (!PercentView) return base.GetDisplayText(format, editValue);
             double v = editValue == null ? 0 : Convert.ToDouble(editValue);
-            return max == min ? "0%" : Math.Round(100.0 * (v - min) / (max - min)) + "%";
+            return RaiseCustomDisplayText(editValue, max == min ? "0%" : Math.Round(100.0 * (v - min) / (max - min)) + "%");
         }
     }
     public enum ProgressKind { Horizontal, Vertical }

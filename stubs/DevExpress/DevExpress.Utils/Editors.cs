@@ -14,6 +14,8 @@ namespace DevExpress.XtraEditors
     public enum ImageLocation { Default, MiddleCenter, MiddleLeft, MiddleRight, TopCenter, TopLeft, TopRight, BottomCenter, BottomLeft, BottomRight }
     public enum RadioGroupItemsLayout { Default, Columns, Flow }
     public enum RadioItemHorzAlignment { Default, Near, Center, Far }
+    /// <summary>Where a radio item sits in its row: Default at the top, Center in the middle.</summary>
+    public enum RadioItemVertAlignment { Default, Center }
 
     /// <summary>The base of every stand-in control: look-and-feel, tooltips, BeginInit/EndInit.</summary>
     public class BaseControl : Control, ISupportInitialize
@@ -38,6 +40,8 @@ namespace DevExpress.XtraEditors
         public virtual Size CalcBestSize() => GetPreferredSize(Size.Empty);
         public ViewInfo.BaseControlViewInfo GetViewInfo() => new ViewInfo.BaseControlViewInfo(this);
         internal virtual Rectangle ContentRect => Rectangle.Inflate(ClientRectangle, -2, -2);
+        /// <summary>True while a designer hosts the control.</summary>
+        public bool IsDesignMode => DesignMode || LicenseManager.UsageMode == LicenseUsageMode.Designtime;
         /// <summary>Fills the background with a color; a (partly) transparent color shows the parent's color beneath.</summary>
         internal void FillBack(Graphics g, Color c)
         {
@@ -883,8 +887,9 @@ namespace DevExpress.XtraEditors
             int cols = Properties.Columns > 0 ? Math.Min(Properties.Columns, n) : 1;
             int rows = (n + cols - 1) / cols;
             int cw = r.Width / cols, rh = Math.Max(1, r.Height / rows);
+            int bh = Math.Min(rh, Math.Max(19, Font.Height + 6)), dy = Properties.ItemVertAlignment == RadioItemVertAlignment.Center ? (rh - bh) / 2 : 0;
             for (int i = 0; i < n; i++)
-                buttons[i].SetBounds(r.X + (i % cols) * cw + (i % cols == 0 ? 0 : Properties.ColumnIndent), r.Y + (i / cols) * rh, cw, Math.Min(rh, Math.Max(19, Font.Height + 6)) + Math.Max(0, rh - Math.Max(19, Font.Height + 6)) / 2 * 0);
+                buttons[i].SetBounds(r.X + (i % cols) * cw + (i % cols == 0 ? 0 : Properties.ColumnIndent), r.Y + (i / cols) * rh + dy, cw, bh);
         }
         protected override void OnPaint(PaintEventArgs e) { FillBack(e.Graphics, Properties.Appearance.Options.UseBackColor ? Properties.Appearance.BackColor : BackColor); base.OnPaint(e); }
         public List<RadioButton> ItemControls => buttons;
@@ -1035,6 +1040,32 @@ namespace DevExpress.XtraEditors.ViewInfo
         public Rectangle Bounds { get; set; }
         public Rectangle ContentRect { get; protected set; }
         public Rectangle ClientRect { get; protected set; }
+    }
+    /// <summary>Item layout of a checked list box: which item and check box lie under a point.</summary>
+    public class CheckedListBoxViewInfo : BaseControlViewInfo
+    {
+        readonly BaseCheckedListBoxControl list;
+        public CheckedListBoxViewInfo(BaseCheckedListBoxControl owner) : base(owner) { list = owner; }
+        /// <summary>The item under a point of the control (its check box as drawn), or null.</summary>
+        public object GetItemInfoByPoint(Point p)
+        {
+            var lb = list.InnerList;
+            var o = list.PointToClient(lb.PointToScreen(Point.Empty));
+            var q = new Point(p.X - o.X, p.Y - o.Y);
+            int i = lb.IndexFromPoint(q);
+            if (i < 0) return null;
+            var r = lb.GetItemRectangle(i);
+            if (!r.Contains(q)) return null;
+            r.Offset(o);
+            return new CheckedItemInfo(i, r, new Rectangle(r.X + 2, r.Y + (r.Height - 13) / 2, 13, 13));
+        }
+        public class CheckedItemInfo
+        {
+            public CheckedItemInfo(int index, Rectangle bounds, Rectangle check) { Index = index; Bounds = bounds; CheckArgs = new Utils.Drawing.ObjectInfoArgs { Bounds = check }; }
+            public int Index { get; }
+            public Rectangle Bounds { get; }
+            public Utils.Drawing.ObjectInfoArgs CheckArgs { get; }
+        }
     }
     /// <summary>Layout and error-icon state of an editor or of a grid cell drawn with an editor.</summary>
     public class BaseEditViewInfo : BaseControlViewInfo

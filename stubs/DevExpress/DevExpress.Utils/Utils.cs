@@ -31,6 +31,8 @@ namespace DevExpress.Utils
         public float X { get; set; }
         public float Y { get; set; }
         public PointF ToPointF() { return new PointF(X, Y); }
+        public static implicit operator PointF(PointFloat p) { return new PointF(p.X, p.Y); }
+        public static implicit operator PointFloat(PointF p) { return new PointFloat(p); }
         public override string ToString() { return "{X=" + X + ", Y=" + Y + "}"; }
     }
 
@@ -471,7 +473,10 @@ namespace DevExpress.Utils.Drawing
         public Pen GetPen(Color c, int width) { return new Pen(c, width); }
         public void FillRectangle(Brush b, Rectangle r) { Graphics.FillRectangle(b, r); }
         public void FillRectangle(Color c, Rectangle r) { Graphics.FillRectangle(GetSolidBrush(c), r); }
+        public void FillRectangle(Brush b, RectangleF r) { Graphics.FillRectangle(b, r); }
         public void DrawRectangle(Pen p, Rectangle r) { Graphics.DrawRectangle(p, r); }
+        public void DrawRectangle(Pen p, RectangleF r) { Graphics.DrawRectangle(p, r.X, r.Y, r.Width, r.Height); }
+        public void DrawRectangle(Rectangle r, Color c, int width) { using (var p = new Pen(c, width)) Graphics.DrawRectangle(p, r); }
         public void DrawLine(Pen p, Point a, Point b) { Graphics.DrawLine(p, a, b); }
         /// <summary>The skin the painting control uses (empty when none is known).</summary>
         public string ActiveSkinName { get; set; }
@@ -492,6 +497,7 @@ namespace DevExpress.Utils.Drawing
         public void DrawLine(Point a, Point b, Color c, int width) { using (var p = new Pen(c, width)) Graphics.DrawLine(p, a, b); }
         public void DrawString(string s, Font f, Brush b, Rectangle r, StringFormat sf) { Graphics.DrawString(s, f, b, r, sf); }
         public void DrawString(string s, Font f, Brush b, RectangleF r, StringFormat sf) { Graphics.DrawString(s, f, b, r, sf); }
+        public void DrawString(string s, Font f, Color c, Rectangle r, StringFormat sf) { Graphics.DrawString(s, f, GetSolidBrush(c), r, sf); }
         public void DrawImage(Image img, Rectangle r) { Graphics.DrawImage(img, r); }
         public SizeF CalcTextSize(string s, Font f, StringFormat sf, int maxWidth) { return Graphics.MeasureString(s, f, maxWidth, sf); }
         public void Dispose() { foreach (var b in brushes.Values) b.Dispose(); brushes.Clear(); }

@@ -131,7 +131,7 @@ namespace DevExpress.XtraTreeList
         public TreeListColumn AutoFillColumn { get; set; }
         public object StateImageList { get; set; }
         public object SelectImageList { get; set; }
-        public SizeF ScaleFactor => new SizeF(DeviceDpi / 96f, DeviceDpi / 96f);
+        public SizeF ScaleFactor { get { using (var g = CreateGraphics()) return new SizeF(g.DpiX / 96f, g.DpiY / 96f); } } // Mono lacks Control.DeviceDpi
         public TreeListColumn FocusedColumn { get => CurrentCell == null ? null : ColAt(CurrentCell.ColumnIndex); set { int i = shownCols.IndexOf(value); if (i >= 0 && CurrentCell != null) CurrentCell = this[i, CurrentCell.RowIndex]; } }
         public TreeListNode FocusedNode { get => focused; set => SetFocusedNode(value); }
         public int AllNodesCount => AllNodes().Count();

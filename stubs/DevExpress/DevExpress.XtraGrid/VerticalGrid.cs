@@ -131,7 +131,7 @@ namespace DevExpress.XtraVerticalGrid
         public VGridAppearances Appearance { get; } = new VGridAppearances();
         public RepositoryItemCollection RepositoryItems { get; } = new RepositoryItemCollection();
         public ToolTipController ToolTipController { get; set; }
-        public SizeF ScaleFactor => new SizeF(DeviceDpi / 96f, DeviceDpi / 96f);
+        public SizeF ScaleFactor { get { using (var g = CreateGraphics()) return new SizeF(g.DpiX / 96f, g.DpiY / 96f); } } // Mono lacks Control.DeviceDpi
         public int RowHeaderWidth { get => RowHeadersWidth; set => RowHeadersWidth = Math.Max(4, value); }
         public int RecordWidth { get; set; } = 100;
         public int RecordCount => list?.Count ?? 0;

@@ -359,7 +359,7 @@ namespace DevExpress.XtraReports.UI
         public void EndUpdate() { if (updateLock > 0) updateLock--; }
         public void CreateDocument() => CreateDocument(false);
         /// <summary>Lays the bands out on pages; the pages replace any the document held.</summary>
-        public void CreateDocument(bool buildPagesInBackground)
+        public virtual void CreateDocument(bool buildPagesInBackground)
         {
             PrintingSystem.Document.IsCreating = true;
             try

@@ -34,6 +34,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
             m_Functions(Name) = Handler
         End Sub
 
+        Friend Function FindMacro(Name As String) As Func(Of Object(), Object)
+            Dim h As Func(Of Object(), Object) = Nothing
+            m_Macros.TryGetValue(Name, h)
+            Return h
+        End Function
+
         Friend Function FindFunction(Name As String) As Func(Of Object(), Object)
             Dim f As Func(Of Object(), Object) = Nothing
             m_Functions.TryGetValue(Name, f)

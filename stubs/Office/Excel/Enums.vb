@@ -257,6 +257,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
         xlSummaryAbove = 0
         xlSummaryBelow = 1
     End Enum
+    Public Enum XlThemeColor
+        xlThemeColorLight1 = 2
+        xlThemeColorDark2 = 3
+        xlThemeColorLight2 = 4
+        xlThemeColorAccent1 = 5
+        xlThemeColorAccent3 = 7
+    End Enum
     Public Enum XlThemeFont
         xlThemeFontMajor = 1
         xlThemeFontMinor = 2

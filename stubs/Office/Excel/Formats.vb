@@ -16,7 +16,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
         Private Shared ReadOnly Defaults As New Dictionary(Of String, Object) From {
             {"Font.Bold", False}, {"Font.Italic", False}, {"Font.Color", 0.0}, {"Font.ColorIndex", CInt(XlColorIndex.xlColorIndexAutomatic)},
-            {"Font.Name", "Calibri"}, {"Font.Size", 11.0}, {"Font.Underline", CInt(XlUnderlineStyle.xlUnderlineStyleNone)}, {"Font.Strikethrough", False}, {"Font.Subscript", False}, {"Font.Superscript", False}, {"Font.OutlineFont", False}, {"Font.Shadow", False}, {"Font.Background", CInt(Constants.xlAutomatic)}, {"Interior.ThemeColor", 0}, {"Interior.TintAndShade", 0.0},
+            {"Font.Name", "Calibri"}, {"Font.Size", 11.0}, {"Font.Underline", CInt(XlUnderlineStyle.xlUnderlineStyleNone)}, {"Font.Strikethrough", False}, {"Font.Subscript", False}, {"Font.Superscript", False}, {"Font.OutlineFont", False}, {"Font.Shadow", False}, {"Font.Background", CInt(Constants.xlAutomatic)}, {"Font.ThemeFont", CInt(XlThemeFont.xlThemeFontMinor)}, {"Interior.ThemeColor", 0}, {"Interior.TintAndShade", 0.0},
             {"Interior.Color", 16777215.0}, {"Interior.ColorIndex", CInt(XlColorIndex.xlColorIndexNone)}, {"Interior.Pattern", CInt(Constants.xlNone)},
             {"Border.Color", 0.0}, {"Border.ColorIndex", CInt(XlColorIndex.xlColorIndexAutomatic)}, {"Border.LineStyle", CInt(XlLineStyle.xlLineStyleNone)}, {"Border.Weight", CInt(XlBorderWeight.xlThin)}}
         Private Function GetValue(name As String) As Object
@@ -150,6 +150,16 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Dim s = CStr(v)
                 Bold = s.IndexOf("Bold", StringComparison.OrdinalIgnoreCase) >= 0
                 Italic = s.IndexOf("Italic", StringComparison.OrdinalIgnoreCase) >= 0
+            End Set
+        End Property
+        ''' <summary>The theme font (major: headings, minor: body); setting it sets the Office theme's font name.</summary>
+        Public Property ThemeFont As Object Implements Font.ThemeFont
+            Get
+                Return GetValue("ThemeFont")
+            End Get
+            Set(v As Object)
+                SetValue("ThemeFont", CInt(v))
+                Name = If(CInt(v) = XlThemeFont.xlThemeFontMajor, "Calibri Light", "Calibri")
             End Set
         End Property
         Public Property ThemeColor As Object Implements Interior.ThemeColor

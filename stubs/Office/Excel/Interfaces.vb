@@ -136,6 +136,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Sub Protect(Optional Password As Object = Nothing, Optional [Structure] As Object = Nothing, Optional Windows As Object = Nothing)
         Sub Unprotect(Optional Password As Object = Nothing)
         Sub BreakLink(Name As String, Type As XlLinkType)
+        Sub RunAutoMacros(Which As Integer)
     End Interface
 
     Public Delegate Sub WorkbookEvents_OpenEventHandler()
@@ -348,7 +349,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     Public Interface Name
         <Dynamic> ReadOnly Property Parent As Object
-        <Dynamic> ReadOnly Property RefersToLocal As Object
+        <Dynamic> Property RefersToLocal As Object
         ReadOnly Property RefersToRange As Range
         Property Name As String
         <Dynamic> Property RefersTo As Object
@@ -416,6 +417,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         <Dynamic> Property Shadow As Object
         <Dynamic> Property Background As Object
         <Dynamic> Property FontStyle As Object
+        <Dynamic> Property ThemeFont As Object
     End Interface
 
     Public Interface Interior
@@ -454,6 +456,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     <ComImport, Guid("00024427-0000-0000-C000-000000000046")>
     Public Interface Comment
         ReadOnly Property Shape As Shape
+        Property Visible As Boolean
         Function Text(Optional Str As Object = Nothing, Optional Start As Object = Nothing, Optional Overwrite As Object = Nothing) As String
         Sub Delete()
     End Interface

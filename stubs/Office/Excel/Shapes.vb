@@ -27,6 +27,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Interface TextFrame
         Property AutoSize As Boolean
         Property MarginTop As Single
+        Property MarginBottom As Single
+        Property MarginLeft As Single
+        Property MarginRight As Single
+        Property AutoMargins As Boolean
         Property HorizontalAlignment As XlHAlign
         Property VerticalAlignment As XlVAlign
         Function Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As Characters
@@ -87,6 +91,20 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Sub
         Public Property AutoSize As Boolean Implements TextFrame.AutoSize
         Public Property MarginTop As Single = 3.6F Implements TextFrame.MarginTop
+        Public Property MarginBottom As Single = 3.6F Implements TextFrame.MarginBottom
+        Public Property MarginLeft As Single = 7.2F Implements TextFrame.MarginLeft
+        Public Property MarginRight As Single = 7.2F Implements TextFrame.MarginRight
+        Private m_AutoMargins As Boolean
+        ''' <summary>True puts Excel's automatic margins back (left and right 7.2 points, top and bottom 3.6).</summary>
+        Public Property AutoMargins As Boolean Implements TextFrame.AutoMargins
+            Get
+                Return m_AutoMargins
+            End Get
+            Set(value As Boolean)
+                m_AutoMargins = value
+                If value Then MarginLeft = 7.2F : MarginRight = 7.2F : MarginTop = 3.6F : MarginBottom = 3.6F
+            End Set
+        End Property
         Public Function Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As Characters Implements TextFrame.Characters
             Return Me
         End Function

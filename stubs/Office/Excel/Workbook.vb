@@ -211,6 +211,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
             ProtectWindowsFlag = False
         End Sub
 
+        ''' <summary>Runs this workbook's Auto_Open (1), Auto_Close (2), Auto_Activate (3) or Auto_Deactivate (4) macro,
+        ''' registered by the host as "Name!Auto_Open" and so on; a workbook without that macro runs nothing, as in Excel.</summary>
+        Public Sub RunAutoMacros(Which As Integer) Implements _Workbook.RunAutoMacros
+            Dim kinds = {"Auto_Open", "Auto_Close", "Auto_Activate", "Auto_Deactivate"}
+            If Which < 1 OrElse Which > kinds.Length Then Throw New COMException("RunAutoMacros method of Workbook class failed", &H800A03EC)
+            Dim h = App.FindMacro(Name & "!" & kinds(Which - 1))
+            If h IsNot Nothing Then h(New Object() {})
+        End Sub
+
         ''' <summary>Links to other workbooks: formulas naming [Name] are replaced by their values.</summary>
         Public Sub BreakLink(Name As String, Type As XlLinkType) Implements _Workbook.BreakLink
             Dim key = "[" & IO.Path.GetFileName(Name) & "]"
@@ -422,10 +431,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 RefersTo = RefParser.ConvertFormula(CStr(value), XlReferenceStyle.xlR1C1, XlReferenceStyle.xlA1, -1, 1, 1)
             End Set
         End Property
-        Public ReadOnly Property RefersToLocal As Object Implements Name.RefersToLocal
+        Public Property RefersToLocal As Object Implements Name.RefersToLocal
             Get
                 Return CStr(RefersTo).Replace(",", Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator)
             End Get
+            Set(value As Object)
+                RefersTo = CStr(value).Replace(Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator, ",")
+            End Set
         End Property
         Public Property Value As String Implements Name.Value
             Get

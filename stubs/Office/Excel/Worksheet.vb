@@ -411,8 +411,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Private ReadOnly m_Shape As ShapeClass
         Public Sub New(owner As WorksheetClass, row As Integer, col As Integer)
             Me.Owner = owner : Me.Row = row : Me.Col = col
-            m_Shape = New ShapeClass(owner, ShapeKind.Comment, "Comment " & (owner.CellMap.Values.Where(Function(c) c.Comment IsNot Nothing).Count() + 1))
+            m_Shape = New ShapeClass(owner, ShapeKind.Comment, "Comment " & (owner.CellMap.Values.Where(Function(c) c.Comment IsNot Nothing).Count() + 1)) With {.Visible = Core.MsoTriState.msoFalse}
         End Sub
+        ''' <summary>Whether the comment is always shown (its shape's visibility; hidden by default, as in Excel).</summary>
+        Public Property Visible As Boolean Implements Comment.Visible
+            Get
+                Return m_Shape.Visible = Core.MsoTriState.msoTrue
+            End Get
+            Set(value As Boolean)
+                m_Shape.Visible = If(value, Core.MsoTriState.msoTrue, Core.MsoTriState.msoFalse)
+            End Set
+        End Property
         Public ReadOnly Property Shape As Shape Implements Comment.Shape
             Get
                 Return m_Shape

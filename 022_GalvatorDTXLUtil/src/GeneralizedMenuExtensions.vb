@@ -1,0 +1,24 @@
+Imports System.Runtime.CompilerServices
+Imports Galvator.DT.Core
+
+''' <summary>
+''' The add-in menus name GeneralizedMenu.AddCommand's arguments in their own words: a
+''' description is the tooltip, a key the command parameter, a divider line begins a group and
+''' an image name is the image path. A deferred image is marked in the item's style tags
+''' ("DeferImage"), so its picture is fetched by name only when the menu is drawn.
+''' </summary>
+Public Module GeneralizedMenuExtensions
+
+  <Extension>
+  Public Function AddCommand(p_Menu As GeneralizedMenu, p_Parent As GeneralizedMenuItem, p_InternalName As String, p_Caption As String,
+                             Optional p_Description As String = Nothing, Optional p_DisplayDividerLine As Boolean = False,
+                             Optional p_Enabled As Boolean = True, Optional p_Visible As Boolean = True,
+                             Optional p_IsChecked As Boolean = False, Optional p_Key As String = "",
+                             Optional p_ImageName As String = Nothing, Optional p_DeferImage As Boolean = False) As GeneralizedMenuItem
+    Dim l_Item As GeneralizedMenuItem = p_Menu.AddCommand(p_Parent, p_InternalName, p_Caption, p_Description, p_DisplayDividerLine,
+                                                          p_Enabled, p_Visible, p_IsChecked, p_Key, p_ImageName)
+    If p_DeferImage Then l_Item.StyleTags("DeferImage") = True
+    Return l_Item
+  End Function
+
+End Module

@@ -1,0 +1,175 @@
+Imports System.Reflection
+
+''' <summary>The graph library, initialized once for all tests (as a host does at start-up).</summary>
+Friend Module Library
+    Private ReadOnly s_Factory As New Lazy(Of COMSupport.Factory)(
+        Function()
+            ' The distribution library is found in Galvator's system directory: the test folder.
+            Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\" & If(Environment.Is64BitProcess, "Wow6432Node\", "") & "Galvator",
+                                              "System Directory", AppDomain.CurrentDomain.BaseDirectory)
+            GraphLibrary.InitializeLibrary()
+            Return New GraphLibrary().CreateCOMFactory()
+        End Function)
+
+    Friend ReadOnly Property Factory As COMSupport.Factory
+        Get
+            Return s_Factory.Value
+        End Get
+    End Property
+
+    Friend Function NormalGraph(Optional p_Serialization As String = "") As Graph
+        Dim g As Graph = Factory.CreateGraph(GraphType.DistributionGraph, GraphUsage.Normal, LanguageID.English, p_Serialization)
+        g.Curves.Add(CurveType.DistributionCurve, Factory.CreateDistributionDataSource_FromString("RiskNormal(100,15)"), "Sales")
+        Return g
+    End Function
+
+    Friend Function TornadoGraph() As Graph
+        Dim bars() As TornadoBarDefinition = {
+            Factory.CreateTornadoBarDefinition("Price", 70, 140, "", "", TornadoBarShadingStyle.None),
+            Factory.CreateTornadoBarDefinition("Cost", 92, 106, "", "", TornadoBarShadingStyle.None)}
+        Dim g As Graph = Factory.CreateGraph(GraphType.TornadoGraph, GraphUsage.Normal, LanguageID.English, "")
+        g.GlobalDataSource = Factory.CreateTornadoDataSource(bars, False, False)
+        Return g
+    End Function
+
+    ''' <summary>Pixels of the image that are neither white nor grey: the drawn curves and bars.</summary>
+    Friend Function ColouredPixels(p_File As String) As Integer
+        Using bmp As New Bitmap(p_File)
+            Dim n As Integer
+            For x As Integer = 0 To bmp.Width - 1 Step 4
+                For y As Integer = 0 To bmp.Height - 1 Step 4
+                    Dim c As Color = bmp.GetPixel(x, y)
+                    If Math.Abs(CInt(c.R) - c.G) > 60 OrElse Math.Abs(CInt(c.R) - c.B) > 60 Then n += 1
+                Next
+            Next
+            Return n
+        End Using
+    End Function
+End Module
+
+Public Class GraphingJobTests
+
+    <Fact>
+    Public Sub CallerSavesDistributionAndTornadoGraphsAsPng()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "graphing-tests")
+        Directory.CreateDirectory(dir)
+        For Each g As Graph In {NormalGraph(), TornadoGraph()}
+            Using g
+                Dim file As String = Path.Combine(dir, g.GraphType.ToString() & ".png")
+                g.SaveImageFile(file, ImageFileFormat.PNG, 640, 480, False)
+                Assert.Equal("", g.ErrorText)
+                Using bmp As New Bitmap(file)
+                    Assert.Equal(New Size(640, 480), bmp.Size)
+                End Using
+                Assert.True(ColouredPixels(file) > 500, g.GraphType.ToString() & " draws no curve or bars")
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub HostControlRightClickMenuOpensOptionsDialog()
+        Using g As Graph = NormalGraph(), form As New Form With {.Size = New Size(700, 500)}, control As New GraphControl With {.Dock = DockStyle.Fill}
+            form.Controls.Add(control)
+            control.Graph = g
+            form.Show()
+            Application.DoEvents()
+            ' A right click on the control asks the graph for its context menu.
+            GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(
+                control, {New MouseEventArgs(MouseButtons.Right, 1, 100, 100, 0)})
+            Application.DoEvents()
+
+            Dim optionsItem As ContextMenuItem = g.CreateContextMenu(Nothing, False).FindItem("GraphOptions")
+            Assert.NotNull(optionsItem)
+            Dim tabs As New List(Of String)
+            Dim closer As New Timer With {.Interval = 300}
+            AddHandler closer.Tick,
+                Sub()
+                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                        If f.GetType().Name = "OptionsDialog" Then
+                            closer.Stop()
+                            tabs.AddRange(Descendants(f).OfType(Of DevExpress.XtraTab.XtraTabPage).Select(Function(p) p.Text))
+                            f.DialogResult = DialogResult.Cancel
+                        End If
+                    Next
+                End Sub
+            closer.Start()
+            g.InvokeContextMenuCommand(optionsItem)
+            closer.Dispose()
+            Assert.Contains("Other", tabs)
+            Assert.True(tabs.Count >= 4, String.Join(",", tabs))
+        End Using
+    End Sub
+
+    Private Shared Iterator Function Descendants(p_Control As Control) As IEnumerable(Of Control)
+        For Each c As Control In p_Control.Controls
+            Yield c
+            For Each d As Control In Descendants(c)
+                Yield d
+            Next
+        Next
+    End Function
+End Class
+
+Public Class AxisScalingTests
+
+    <Theory>
+    <InlineData(3.0, 40.0, 0.0, 40.0, 9)>
+    <InlineData(50.0, 50.0, 45.0, 55.0, 11)>
+    <InlineData(-0.37, 0.42, -0.4, 0.5, 10)>
+    Public Sub NiceTickSpacingRoundsOutToNiceTicks(dataMin As Double, dataMax As Double, chartMin As Double, chartMax As Double, ticks As Integer)
+        Dim min, max As Double, n As Integer
+        GraphAxis.NiceTickSpacing(dataMin, dataMax, False, False, min, max, n)
+        Assert.Equal(chartMin, min, 9)
+        Assert.Equal(chartMax, max, 9)
+        Assert.Equal(ticks, n)
+    End Sub
+
+    <Fact>
+    Public Sub NiceTickSpacingRejectsReversedOrInfiniteRange()
+        Dim min, max As Double, n As Integer
+        Assert.Throws(Of ArgumentException)(Sub() GraphAxis.NiceTickSpacing(5, 1, False, False, min, max, n))
+        Assert.Throws(Of ArgumentException)(Sub() GraphAxis.NiceTickSpacing(0, Double.PositiveInfinity, False, False, min, max, n))
+    End Sub
+
+    <Fact>
+    Public Sub LogScaledDistributionAxisStartsAtPowerOfTenAboveZero()
+        Using g As Graph = NormalGraph()
+            g.XAxis.LogScale = True
+            g.ConstructBitmap(New Size(640, 480), False).Dispose()
+            Assert.Equal("", g.ErrorText)
+            Dim decade As Double = Math.Log10(g.XAxis.Minimum)
+            Assert.True(g.XAxis.Minimum > 0 AndAlso Math.Abs(decade - Math.Round(decade)) < 0.000000001, g.XAxis.Minimum.ToString())
+            Assert.True(g.XAxis.Maximum >= 100)
+        End Using
+    End Sub
+End Class
+
+Public Class SerializationTests
+
+    <Fact>
+    Public Sub SettingsSurviveRoundTrip()
+        Dim text As String
+        Using g As Graph = NormalGraph()
+            g.Title.MainText = "Quarterly sales"
+            CType(g, DistributionGraph).DistributionDisplayFormat = DistributionDisplayFormat.CumulativeAscending
+            g.XAxis.DisplayGridLines = False
+            text = g.SerializeToString()
+        End Using
+        Assert.StartsWith("GF1_", text)
+        Using copy As Graph = Factory.CreateGraph(GraphType.DistributionGraph, GraphUsage.Normal, LanguageID.English, text)
+            Assert.Equal("Quarterly sales", copy.Title.MainText)
+            Assert.Equal(DistributionDisplayFormat.CumulativeAscending, CType(copy, DistributionGraph).DistributionDisplayFormat)
+            Assert.False(copy.XAxis.DisplayGridLines)
+            Assert.Equal(text, copy.SerializeToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OtherGraphTypesStringIsRejected()
+        Dim tornadoText As String
+        Using t As Graph = TornadoGraph()
+            tornadoText = t.SerializeToString()
+        End Using
+        Assert.ThrowsAny(Of Exception)(Function() Factory.CreateGraph(GraphType.DistributionGraph, GraphUsage.Normal, LanguageID.English, tornadoText))
+    End Sub
+End Class
