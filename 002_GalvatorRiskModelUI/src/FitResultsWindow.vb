@@ -123,9 +123,9 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
 
         Me.PalCheckMenuFitComparison.SVGButtonImage = SVGButtonImage.GraphTypeDistribution
         Me.Localizer.SetControlTooltip(Me.PalCheckMenuFitComparison, Nothing, Nothing, Nothing, Nothing)
-        Me.PalCheckMenuPPGraph.SVGButtonImage = SVGButtonImage.ViewPP
+        Me.PalCheckMenuPPGraph.SVGButtonImage = SVGButtonImage.FitPPPlot
         Me.Localizer.SetControlTooltip(Me.PalCheckMenuPPGraph, Nothing, Nothing, Nothing, Nothing)
-        Me.PalCheckMenuQQGraph.SVGButtonImage = SVGButtonImage.ViewQQ
+        Me.PalCheckMenuQQGraph.SVGButtonImage = SVGButtonImage.FitQQPlot
         Me.Localizer.SetControlTooltip(Me.PalCheckMenuQQGraph, Nothing, Nothing, Nothing, Nothing)
         Me.PalCheckMenuBootstrapAnalysis.SVGButtonImage = SVGButtonImage.BootstrapAnalysis
         Me.Localizer.SetControlTooltip(Me.PalCheckMenuBootstrapAnalysis, Nothing, Nothing, Nothing, Nothing)

@@ -48,7 +48,7 @@ Partial Public Class WhatIfAnalysisSearchRangesDialog
 
             m_ExcelSelector = New D.XtraEditors.Controls.EditorButton(D.XtraEditors.Controls.ButtonPredefines.Glyph)
             m_ExcelSelector.ToolTip = Localizer.MiscText("ClickToChangeRange", Nothing, Nothing, Nothing)
-            DXUT.SVGImages.ApplySVGButtonImage(m_ExcelSelector.ImageOptions, DXUT.SVGButtonImage.ExcelCellRange, 16)
+            DXUT.SVGImages.ApplySVGButtonImage(m_ExcelSelector.ImageOptions, DXUT.SVGButtonImage.ExcelRangeSelector, 16)
 
             With DXTreeList
                 DXUT.DXTreeListUtil.ApplyDefaults(DXTreeList, True, True, True, True)

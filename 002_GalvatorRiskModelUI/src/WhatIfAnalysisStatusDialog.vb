@@ -83,7 +83,7 @@ Public Class WhatIfAnalysisStatusDialog
             Dim l_ChangeApplied As Boolean = .PerformPrecedentScanAtStart()
             Dim l_MinChange As Double = p_Settings.MinChange().Resolve(False).ValueAsDouble
             Dim l_MaxChange As Double = p_Settings.MaxChange().Resolve(False).ValueAsDouble
-            Dim l_ChangeCategory As DT.Core.NumberFormatCategory = If(.RangeType = RiskVaryRangeType.Percentage, DT.Core.NumberFormatCategory.Percent, DT.Core.NumberFormatCategory.Number)
+            Dim l_ChangeCategory As DT.Core.NumberFormatCategory = If(.RangeType = RiskVaryRangeType.Percentage, DT.Core.NumberFormatCategory.Percentage, DT.Core.NumberFormatCategory.Number)
 
             Dim l_MinChangeString As String = DT.Core.FormatUtil.FormatDistributedValue(l_MinChange, 0, l_ChangeCategory, DT.Core.Language.English_USA, True, "$", False)
             Dim l_MaxChangeString As String = DT.Core.FormatUtil.FormatDistributedValue(l_MaxChange, 0, l_ChangeCategory, DT.Core.Language.English_USA, True, "$", False)
@@ -112,7 +112,7 @@ Public Class WhatIfAnalysisStatusDialog
                 ' Shows 0 as a percent when the threshold filter is off, rather than the stored
                 ' threshold.
                 Dim l_ChangeThreshold As Double = If(.SelectOnlyInputsOverThreshold = True, .InputsChangeThreshold, 0)
-                PalTLPLabelInputsChangeThresholdX.Text = DT.Core.FormatUtil.FormatDistributedValue(l_ChangeThreshold, 0, DT.Core.NumberFormatCategory.Percent, DT.Core.Language.English_USA, True, "$", False)
+                PalTLPLabelInputsChangeThresholdX.Text = DT.Core.FormatUtil.FormatDistributedValue(l_ChangeThreshold, 0, DT.Core.NumberFormatCategory.Percentage, DT.Core.Language.English_USA, True, "$", False)
                 PalTLPLabelMaxInputsPerGraphX.Text = l_InputsToGraph.ToString
                 PalTLPLabelGenerateReportsX.Text = If(l_ReportingOptionSelected = True, Context.CommonString(DT.Core.CommonString.Yes), Context.CommonString(DT.Core.CommonString.No))
 

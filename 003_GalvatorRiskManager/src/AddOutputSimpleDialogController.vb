@@ -109,7 +109,7 @@ Friend Class AddOutputSimpleDialogController
 
                 Dim labelRange As Microsoft.Office.Interop.Excel.Range = XLRange.Union(labelNameCell, funcLoc)
                 g_ExcelInterface.ColorCellsManager.HighlightCells(labelRange)
-            ElseIf p_Definition.Name.Source = FlexibleValueSource.XL Then
+            ElseIf p_Definition.Name.Source = FlexibleValueSource.Range Then
                 Dim names As Microsoft.Office.Interop.Excel.Range = p_Definition.Name.ValueAsRange
                 ' Only highlights a name made of exactly two single-cell areas, such as the
                 ' task/header pair built above.

@@ -153,7 +153,7 @@ Friend Class AdvancedSensitivityAnalysisDialogController
         Try
             ' Evaluate the distribution formula.
             Dim formula As String = FunctionUtilities.ResolveRiskFunctionIntoPDFFunction(g_Context, p_Input.FormulaLocal, True, p_Input.Cell, True)
-            formula = DirectCast(g_Context, AddinContext).ExcelLocalization.TranslateFormula(formula, TranslateFormulaMode.ForNames)
+            formula = DirectCast(g_Context, AddinContext).ExcelLocalization.TranslateFormula(formula, TranslateFormulaMode.LocalToUS)
             Dim ws As Microsoft.Office.Interop.Excel.Worksheet = XLRange.ParentWorksheet(p_Input.Cell)
             ' Keeps the previous RiskDoingEvaluate state so the Finally block can restore it,
             ' even if evaluation throws.

@@ -1042,7 +1042,7 @@ Friend Class ColorCellsManager
                 Globals.g_Context.ExcelMajorVersion >= 15,
                 "=FORMULATEXT(INDIRECT(ADDRESS(ROW(), COLUMN())))",
                 "=GET.CELL(6,INDIRECT(ADDRESS(ROW(), COLUMN())))")
-            FormulaTextLocal = Globals.g_Context.ExcelLocalization.TranslateFormula(TargetFunctionText, DTXLUtil.TranslateFormulaMode.BIDIRECTIONAL)
+            FormulaTextLocal = Globals.g_Context.ExcelLocalization.TranslateFormula(TargetFunctionText, DTXLUtil.TranslateFormulaMode.USToLocal)
         End If
 
         Return FormulaTextLocal
@@ -1059,7 +1059,7 @@ Friend Class ColorCellsManager
             ' For 'AbcMulti', SEARCH gives 4, so the length is 3 and the name becomes 'Abc'.
             ' Without 'Multi', SEARCH errors and IFERROR falls back to the full length.
             Dim TargetFunctionText = "IFERROR(SEARCH(""Multi"",RiskColorCellsFunctionNameFull)-1,LEN(RiskColorCellsFunctionNameFull))"
-            FunctionNameLengthLocal = Globals.g_Context.ExcelLocalization.TranslateFormula(TargetFunctionText, DTXLUtil.TranslateFormulaMode.BIDIRECTIONAL)
+            FunctionNameLengthLocal = Globals.g_Context.ExcelLocalization.TranslateFormula(TargetFunctionText, DTXLUtil.TranslateFormulaMode.USToLocal)
         End If
 
         Return FunctionNameLengthLocal

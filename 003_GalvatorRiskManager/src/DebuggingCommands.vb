@@ -81,7 +81,7 @@ Public Class DebuggingCommands
 
         Select Case p_Parameter
             Case "HKCU"
-                l_StartKey = g_Context.RootRegistryKey(RegistryBranch.HKCU)
+                l_StartKey = g_Context.RootRegistryKey(RegistryBranch.CurrentUser)
             Case "HKLM"
                 l_StartKey = g_Context.RootRegistryKey(RegistryBranch.HKLM)
             Case Else
@@ -165,7 +165,7 @@ Public Class DebuggingCommands
 
             ' Nothing is passed as the default so that a missing registry value can be
             ' detected below and replaced by the install-relative path.
-            l_Ret = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.HKCU), "Testing workbook path", l_Ret)
+            l_Ret = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "Testing workbook path", l_Ret)
 
             If l_Ret Is Nothing Then
                 l_Ret = ProductInfo.GalvatorSystemDirectory & "\Testing\Testing.xlsm"
@@ -179,7 +179,7 @@ Public Class DebuggingCommands
 
             ' The value is stored per user under HKCU. The getter reads it back on every
             ' access, so a change applies to the next open without a restart.
-            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.HKCU), "Testing workbook path", Value)
+            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "Testing workbook path", Value)
 
 
         End Set
@@ -191,7 +191,7 @@ Public Class DebuggingCommands
         Get
             Dim l_Ret As String = Nothing
 
-            l_Ret = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.HKCU), "SRA Testing workbook path", l_Ret)
+            l_Ret = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "SRA Testing workbook path", l_Ret)
             If l_Ret Is Nothing Then
                 l_Ret = ProductInfo.GalvatorSystemDirectory & "\Testing\SRATesting.xlsm"
             End If
@@ -201,7 +201,7 @@ Public Class DebuggingCommands
 
         Set(ByVal Value As String)
 
-            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.HKCU), "SRA Testing workbook path", Value)
+            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "SRA Testing workbook path", Value)
 
         End Set
 
@@ -211,7 +211,7 @@ Public Class DebuggingCommands
         Get
             Dim l_Ret As String = Nothing
 
-            l_Ret = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.HKCU), "Optimizer Testing workbook path", l_Ret)
+            l_Ret = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "Optimizer Testing workbook path", l_Ret)
 
             If l_Ret Is Nothing Then
                 l_Ret = ProductInfo.GalvatorSystemDirectory & "\Testing\RISKOptimizer_Testing.xlsm"
@@ -222,7 +222,7 @@ Public Class DebuggingCommands
 
         Set(ByVal Value As String)
 
-            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.HKCU), "Optimizer Testing workbook path", Value)
+            RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "Optimizer Testing workbook path", Value)
 
         End Set
 

@@ -592,7 +592,7 @@ Partial Friend Class DefineDistributionDialogController
                 If Not m_AutoNameHighlightCells Is Nothing Then
                     Dim inputRecord As DefineDistributionInputRecord = Me.ActiveInputRecord
                     If (Not (inputRecord Is Nothing) AndAlso Not (inputRecord.Input.DefaultNameInUse)) Then
-                        If inputRecord.Input.Definition.Name.Source = FlexibleValueSource.CellSelection Then
+                        If inputRecord.Input.Definition.Name.Source = FlexibleValueSource.Range Then
                             Dim rng As Range = inputRecord.Input.Definition.Name.ValueAsRange
                             ' Only a name taken from exactly two cells in two areas is
                             ' highlighted.

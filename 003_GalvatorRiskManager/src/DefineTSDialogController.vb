@@ -488,7 +488,7 @@ Friend Class DefineTSDialogController
             Try
                 ' The formula is built in the local Excel language and written in English, so
                 ' the length limit is checked on the English text.
-                l_EnglishFormula = g_Context.ExcelLocalization.TranslateFormula(l_Formula, TranslateFormulaMode.ToEnglishUnicode)
+                l_EnglishFormula = g_Context.ExcelLocalization.TranslateFormula(l_Formula, TranslateFormulaMode.LocalToUS)
             Catch l_Ex As Exception
                 g_Context.DisplayFormMessage(Form, Localizer.Message("TranslateFormulaFailed"))
                 Return

@@ -175,7 +175,7 @@ Public Class InsertFunctionCommands
                                 ExcelFunction(False, True)
         ' The definition is built with US function names, then translated before "=" is
         ' prepended for SetArrayFormulaEnglish.
-        Dim xlfunc As String = g_Context.ExcelLocalization.TranslateFormula(fullFormula, DT.XLUtil.TranslateFormulaMode.X2E)
+        Dim xlfunc As String = g_Context.ExcelLocalization.TranslateFormula(fullFormula, DT.XLUtil.TranslateFormulaMode.LocalToUS)
         Return "=" & xlfunc
     End Function
 
@@ -285,14 +285,14 @@ Public Class InsertFunctionCommands
         Else
 
             Select Case contentType
-                Case DT.XLUtil.CellContentType.NumberCell
+                Case DT.XLUtil.CellContentType.NumericValue
                     Dim numberValue As Double = p_Cell.Value
                     ' Double.NaN means no static value is stored. The cell value is kept only
                     ' when the preference asks for it.
                     Dim value = If(g_Context.Preferences.InsertRiskStaticValues, numberValue, Double.NaN)
                     distNameUS = RiskDistributionDefaults.ReplacementForNumber(g_Context, p_FunctionName, p_Cell.Value, DefaultSaveNumbersAsStaticValues, value)
 
-                Case DT.XLUtil.CellContentType.DateCell
+                Case DT.XLUtil.CellContentType.DateValue
                     Dim dateValue As Date = p_Cell.Value
                     ' Date.MinValue plays the same "no static value" role for date cells.
                     Dim value = If(g_Context.Preferences.InsertRiskStaticValues, dateValue, Date.MinValue)
@@ -337,7 +337,7 @@ Public Class InsertFunctionCommands
             ' returns string with the built function 
             Dim arguments As New List(Of String)
             Select Case contentType
-                Case DT.XLUtil.CellContentType.NumberCell
+                Case DT.XLUtil.CellContentType.NumericValue
                     Dim num = CDbl(p_Cell.Value)
                     ' A cell value of 100 gives RiskSixSigma(90,110,100,0,6): lower limit,
                     ' upper limit, target, then 0 and 6.
@@ -345,7 +345,7 @@ Public Class InsertFunctionCommands
                     arguments.Add((1.1 * num).ToString())
                     arguments.Add(num.ToString())
 
-                Case DT.XLUtil.CellContentType.DateCell
+                Case DT.XLUtil.CellContentType.DateValue
                     Dim value = CDate(p_Cell.Value)
                     ' Dates use one day either side of the cell date as limits and the date
                     ' itself as target.
@@ -383,7 +383,7 @@ Public Class InsertFunctionCommands
         Dim function_xl As String
         ' Written in English and translated to local form, with {1,2,3} as starter values for
         ' the user to edit.
-        Dim simtable As String = g_Context.ExcelLocalization.TranslateSimpleFormula("RiskSimTable({1,2,3})", DT.XLUtil.TranslateFormulaMode.E2X)
+        Dim simtable As String = g_Context.ExcelLocalization.TranslateSimpleFormula("RiskSimTable({1,2,3})", DT.XLUtil.TranslateFormulaMode.USToLocal)
         Dim priorContent = DT.XLUtil.XLRange.GetFormulaXLocal(g_Context, p_Cell, False)
         If CBool(p_Cell.HasFormula) Then
             function_xl = priorContent & "+" & simtable
@@ -687,7 +687,7 @@ Public Class InsertFunctionCommands
 
         ' Defaults above are written with English names and separators, then translated to the
         ' local form for SetFormulaXLocal.
-        Return g_Context.ExcelLocalization.TranslateFormula(oneArg, DT.XLUtil.TranslateFormulaMode.E2X)
+        Return g_Context.ExcelLocalization.TranslateFormula(oneArg, DT.XLUtil.TranslateFormulaMode.USToLocal)
     End Function
 
 

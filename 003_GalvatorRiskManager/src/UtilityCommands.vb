@@ -17,7 +17,7 @@ Public Class UtilityCommands
 
         Dim l_Options As New Risk.Main.DataViewerOptions(
             l_ExcelRange,
-            DT.XLUtil.ExcelVariableLayout.ByRow,
+            DT.XLUtil.ExcelVariableLayout.Rows,
             l_NamesInFirstCell,
             DT.XLUtil.DataExclusionMode.Error,
             DT.XLUtil.CorrelationCalculationMethod.SimulatedPostCorrelation)

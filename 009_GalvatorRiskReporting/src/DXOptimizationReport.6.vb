@@ -264,7 +264,7 @@ Partial Public Class DXOptimizationReport
                 Dim targetCellValueTreatedAsDate As Boolean = ModelResults.ReportInformation.TargetCellValuesTreatedAsDates
                 Dim meanNumberFormatter As New OptimizationNumberFormatter(OptimizerStatistic.Mean, Me.Context, OptQuantityType.ActualModelOutput,
                                                            targetCellValueTreatedAsDate, numberFormatters.DistributedRange, customNumberFormatString)
-                Dim stdDevNumberFormatter As New OptimizationNumberFormatter(OptimizerStatistic.StdDev, Me.Context, OptQuantityType.ActualModelOutput,
+                Dim stdDevNumberFormatter As New OptimizationNumberFormatter(OptimizerStatistic.StdDeviation, Me.Context, OptQuantityType.ActualModelOutput,
                                                            targetCellValueTreatedAsDate, numberFormatters.DistributedRange, customNumberFormatString)
 
                 ' A probability goal is shown as a percentage ("0.0%") instead of in the

@@ -482,7 +482,7 @@ Partial Public Class DXOutputReport
             CType(CType(.Rows(5), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Mode, False)
             CType(CType(.Rows(6), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Median, False)
             CType(CType(.Rows(7), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Variance, False)
-            CType(CType(.Rows(8), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.StdDev, False)
+            CType(CType(.Rows(8), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.StdDeviation, False)
             CType(CType(.Rows(9), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Skewness, False)
             CType(CType(.Rows(10), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Kurtosis, False)
             CType(CType(.Rows(11), XRTableRow).Cells(0), XRLabel).Text = m_StringServer.ResourceString("TableStatisticsCompact_RowHeader_LeftX", Nothing, Nothing, Nothing)

@@ -169,7 +169,7 @@ Public Class PalFitSummaryTable
     Private Sub ApplyCustomizationsToGridView(ByRef p_Grid As VGridControl, p_FitResults As FitResultCollection)
 
         'Construct the dictionaries describing the rows to display
-        Dim l_ConfidenceCaption As String = FormatUtil.FormatDistributedValue(p_FitResults.BootstrapConfidenceLevel, 0, NumberFormatCategory.Percent, m_Context.Language, True, "$", False)
+        Dim l_ConfidenceCaption As String = FormatUtil.FormatDistributedValue(p_FitResults.BootstrapConfidenceLevel, 0, NumberFormatCategory.Percentage, m_Context.Language, True, "$", False)
         Dim l_BasicRowsDictionary() As Tuple(Of String, String) = {Tuple.Create(Of String, String)("Name", m_StringServer.ResourceString($"RowHeader_Name", Nothing, Nothing, Nothing)),
                                                                    Tuple.Create(Of String, String)("Graph", m_StringServer.ResourceString($"RowHeader_Graph", Nothing, Nothing, Nothing)),
                                                                    Tuple.Create(Of String, String)("Function", m_StringServer.ResourceString($"RowHeader_Function", Nothing, Nothing, Nothing)),

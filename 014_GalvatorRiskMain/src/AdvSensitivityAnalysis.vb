@@ -1844,7 +1844,7 @@ Partial Public Class AdvSensitivityAnalysis
         Public Function BaseValueForDistribution(p_Index As Integer) As Double
             Try
                 Dim formula As String = ResolveFunction(p_Index)
-                Dim localFormula As String = m_Context.ExcelLocalization.TranslateFormula(formula, TranslateFormulaMode.istmSetFormula)
+                Dim localFormula As String = m_Context.ExcelLocalization.TranslateFormula(formula, TranslateFormulaMode.USToLocal)
                 Dim wksht As Excel.Worksheet = m_Cell.ParentWorksheet()
 
                 ' The previous RiskDoingEvaluate state is saved so that the Finally block can
@@ -2102,7 +2102,7 @@ Partial Public Class AdvSensitivityAnalysis
         Public Function GetDistributionName(p_Index As Integer) As String
             Try
                 Dim formulaPart As String = CType(m_ParsedFormula.RiskDistributionFunctions(p_Index - 1), ParsedExcelFormula.Function).Text
-                Dim localFormula As String = m_Context.ExcelLocalization.TranslateFormula(formulaPart, TranslateFormulaMode.istmSetFormula)
+                Dim localFormula As String = m_Context.ExcelLocalization.TranslateFormula(formulaPart, TranslateFormulaMode.USToLocal)
                 Return New UnscannedModelInput(m_Context, m_Cell, Nothing, localFormula, p_Index - 1, False).Name(True)
             Catch ex As Exception
 

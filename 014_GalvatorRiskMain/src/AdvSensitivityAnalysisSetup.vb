@@ -461,7 +461,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
                  DistributionStatistic.Maximum,
                  DistributionStatistic.Mean,
                  DistributionStatistic.Mode,
-                 DistributionStatistic.StdDev,
+                 DistributionStatistic.StdDeviation,
                  DistributionStatistic.Variance,
                  DistributionStatistic.Median,
                  DistributionStatistic.Percentile,
@@ -1157,7 +1157,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
                 Case 2 : TrackingStatistic = DistributionStatistic.Mode
                 Case 3 : TrackingStatistic = DistributionStatistic.Median
                 Case 4 : TrackingStatistic = DistributionStatistic.Maximum
-                Case 5 : TrackingStatistic = DistributionStatistic.StdDev
+                Case 5 : TrackingStatistic = DistributionStatistic.StdDeviation
                 Case 6 : TrackingStatistic = DistributionStatistic.Percentile
                 Case 7 : TrackingStatistic = DistributionStatistic.Variance
                 Case 8 : TrackingStatistic = DistributionStatistic.Skewness
@@ -1776,7 +1776,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
             Case DistributionStatistic.Mode : Return 2
             Case DistributionStatistic.Median : Return 3
             Case DistributionStatistic.Maximum : Return 4
-            Case DistributionStatistic.StdDev : Return 5
+            Case DistributionStatistic.StdDeviation : Return 5
             Case DistributionStatistic.Percentile : Return 6
             Case DistributionStatistic.Variance : Return 7
             Case DistributionStatistic.Skewness : Return 8

@@ -88,7 +88,7 @@ Partial Friend Class BatchFitReportMaker
             ConfigureTableRow(.Rows(8), EnumText.DistributionStatistic(m_Context, DistributionStatistic.Mean), Excel.XlHAlign.xlHAlignRight)
             ConfigureTableRow(.Rows(9), EnumText.DistributionStatistic(m_Context, DistributionStatistic.Mode), Excel.XlHAlign.xlHAlignRight)
             ConfigureTableRow(.Rows(10), EnumText.DistributionStatistic(m_Context, DistributionStatistic.Median), Excel.XlHAlign.xlHAlignRight)
-            ConfigureTableRow(.Rows(11), EnumText.DistributionStatistic(m_Context, DistributionStatistic.StdDev), Excel.XlHAlign.xlHAlignRight)
+            ConfigureTableRow(.Rows(11), EnumText.DistributionStatistic(m_Context, DistributionStatistic.StdDeviation), Excel.XlHAlign.xlHAlignRight)
             If m_FitDefinition.BatchFitReportStyle = BatchFitReportStyle.Standard Then   '+ if Standard report then add graph
                 Dim GraphRow As Excel.Range = .Rows(12)
                 ' The graph row is given a taller height and vertical centring to hold the
@@ -200,7 +200,7 @@ Partial Friend Class BatchFitReportMaker
         XLRange.Cell(OutputRange, 8).Value = ValueFunc(DistributionStatistic.Mean)
         XLRange.Cell(OutputRange, 9).Value = ValueFunc(DistributionStatistic.Mode)
         XLRange.Cell(OutputRange, 10).Value = ValueFunc(DistributionStatistic.Median)
-        XLRange.Cell(OutputRange, 11).Value = ValueFunc(DistributionStatistic.StdDev)
+        XLRange.Cell(OutputRange, 11).Value = ValueFunc(DistributionStatistic.StdDeviation)
 
         ' Row 12 exists only in the Standard style (see SummaryTable_Setup), so this method must
         ' only run for that style.
@@ -485,7 +485,7 @@ Partial Friend Class BatchFitReportMaker
 
     Private Function CreateFitResultsTable(p_FitResults As FitResultCollection, p_OutputCell As Excel.Range) As Excel.Range
         '+Statics
-        Dim ConfidenceNote = FormatUtil.FormatDistributedValue(p_FitResults.BootstrapConfidenceLevel, 0, NumberFormatCategory.Percent, m_Context.Language, True, "$", False)
+        Dim ConfidenceNote = FormatUtil.FormatDistributedValue(p_FitResults.BootstrapConfidenceLevel, 0, NumberFormatCategory.Percentage, m_Context.Language, True, "$", False)
         Dim GeneralStatsToReport As Tuple(Of String, String)() = {Tuple.Create("Name", m_StringServer.ResourceString("RowHeader_Name")),
                                                                   Tuple.Create("Function", m_StringServer.ResourceString("RowHeader_Function")),
                                                                   Tuple.Create("Method", m_StringServer.ResourceString("RowHeader_Method"))}
@@ -506,7 +506,7 @@ Partial Friend Class BatchFitReportMaker
                                                            Tuple.Create("Mean", EnumText.DistributionStatistic(m_Context, DistributionStatistic.Mean)),
                                                            Tuple.Create("Mode", EnumText.DistributionStatistic(m_Context, DistributionStatistic.Mode)),
                                                            Tuple.Create("Median", EnumText.DistributionStatistic(m_Context, DistributionStatistic.Median)),
-                                                           Tuple.Create("StdDeviation", EnumText.DistributionStatistic(m_Context, DistributionStatistic.StdDev)),
+                                                           Tuple.Create("StdDeviation", EnumText.DistributionStatistic(m_Context, DistributionStatistic.StdDeviation)),
                                                            Tuple.Create("Skewness", EnumText.DistributionStatistic(m_Context, DistributionStatistic.Skewness)),
                                                            Tuple.Create("Kurtosis", EnumText.DistributionStatistic(m_Context, DistributionStatistic.Kurtosis))}
 

@@ -2562,7 +2562,7 @@ Public Class FitDefinition
 
         Dim l_USFormula As String = FormulaUtil.ConstructUSFunction("RiskFitDistribution", l_Arguments, True)
         If (p_LocalFormat) Then
-            l_USFormula = m_Context.ExcelLocalization.TranslateFormula(l_USFormula, TranslateFormulaMode.ToLocal)
+            l_USFormula = m_Context.ExcelLocalization.TranslateFormula(l_USFormula, TranslateFormulaMode.USToLocal)
         End If
 
         Return (l_USFormula)

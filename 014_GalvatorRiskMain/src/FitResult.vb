@@ -308,7 +308,7 @@ Partial Public Class FitResult
 			End If
 			' Translation runs after the DATE and TIME text is inserted, so those function names
 			' are localized along with the rest of the formula.
-			If p_LocalFormat Then l_Function = m_Context.ExcelLocalization.TranslateFormula(l_Function, TranslateFormulaMode.CornerCaseNoChange)
+			If p_LocalFormat Then l_Function = m_Context.ExcelLocalization.TranslateFormula(l_Function, TranslateFormulaMode.USToLocal)
 			Return l_Function
 		End Get
 	End Property
@@ -327,7 +327,7 @@ Partial Public Class FitResult
 				' Here the formula is translated before the date text goes in. The
 				' culture-formatted dates added below are display text and are never passed
 				' through the formula translator.
-				l_Function = m_Context.ExcelLocalization.TranslateSimpleFormula(l_Function, TranslateFormulaMode.CornerCaseNoChange)
+				l_Function = m_Context.ExcelLocalization.TranslateSimpleFormula(l_Function, TranslateFormulaMode.USToLocal)
 				For i As Integer = 0 To 9
 					'shift factor replaced with a different magic number
 					If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.Standard Then _
@@ -555,7 +555,7 @@ Partial Public Class FitResult
 			Static s_NumberFormatter As DistributionNumberFormatter
 			Dim l_RoundingScale As Double = m_RoundingScale
 			If s_NumberFormatter IsNot Nothing Then Return s_NumberFormatter
-			s_NumberFormatter = New DistributionNumberFormatter(Me.Context, l_RoundingScale, If(Me.m_ValuesAreDates, NumberFormatCategory.Date, NumberFormatCategory.None), "", False)
+			s_NumberFormatter = New DistributionNumberFormatter(Me.Context, l_RoundingScale, If(Me.m_ValuesAreDates, NumberFormatCategory.DateValue, NumberFormatCategory.None), "", False)
 			Return s_NumberFormatter
 		End Get
 	End Property
@@ -570,7 +570,7 @@ Partial Public Class FitResult
 			Dim l_Statistic As Statistic = m_Statistics(p_WhichStatistic)
 			' A new formatter is built on each call. The estimate suffix is appended after
 			' formatting, so it never goes through the number formatter.
-			Dim l_StatisticDisplayString As String = (New DistributionNumberFormatter(m_Context, m_RoundingScale, If(Me.m_ValuesAreDates, NumberFormatCategory.Date, NumberFormatCategory.None), "", False)).FormatStatistic(l_Statistic.Value, p_WhichStatistic, True)
+			Dim l_StatisticDisplayString As String = (New DistributionNumberFormatter(m_Context, m_RoundingScale, If(Me.m_ValuesAreDates, NumberFormatCategory.DateValue, NumberFormatCategory.None), "", False)).FormatStatistic(l_Statistic.Value, p_WhichStatistic, True)
 
 			'In some cases (mode, kurtosis for fits, also average parameters) we can't compute an answer, so we will 
 			'compute an estimate.  In these cases note that to the user;

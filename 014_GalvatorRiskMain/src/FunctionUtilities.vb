@@ -650,7 +650,7 @@ Public Class FunctionUtilities
 																								p_Cell As Excel.Range, p_RemoveNonPDFAffectingPropertyFunctions As Boolean) As String
 		' The parser below and the range lookup work on English formula text, so a local
 		' formula is translated first.
-		If p_FormulaIsLocal Then p_Formula = p_Context.ExcelLocalization.TranslateFormula(p_Formula, TranslateFormulaMode.LocalToEnglish)
+		If p_FormulaIsLocal Then p_Formula = p_Context.ExcelLocalization.TranslateFormula(p_Formula, TranslateFormulaMode.LocalToUS)
 		Using pf As New ParsedExcelFormula(p_Context.NativeContext, False, p_Formula)
 			Dim dist = pf.RiskDistributionFunctions(0)
 

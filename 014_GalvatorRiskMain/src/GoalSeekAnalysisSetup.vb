@@ -124,7 +124,7 @@ Partial Public Class GoalSeekAnalysisSetup
         Select Case Me.GoalStatistic
             ' Only the statistics listed in these three cases are accepted; any other
             ' DistributionStatistic value falls to Case Else.
-            Case DistributionStatistic.Mean, DistributionStatistic.Median, DistributionStatistic.StdDev, DistributionStatistic.Variance
+            Case DistributionStatistic.Mean, DistributionStatistic.Median, DistributionStatistic.StdDeviation, DistributionStatistic.Variance
             Case DistributionStatistic.Mode, DistributionStatistic.Skewness, DistributionStatistic.Kurtosis
             Case DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.Percentile
             Case Else
@@ -379,7 +379,7 @@ Partial Public Class GoalSeekAnalysisSetup
                 Case 4
                     Me.GoalStatistic = DistributionStatistic.Mode
                 Case 5
-                    Me.GoalStatistic = DistributionStatistic.StdDev
+                    Me.GoalStatistic = DistributionStatistic.StdDeviation
                 Case 6
                     Me.GoalStatistic = DistributionStatistic.Percentile
                 Case 7
@@ -668,7 +668,7 @@ Partial Public Class GoalSeekAnalysisSetup
                 Return 3
             Case DistributionStatistic.Mode
                 Return 4
-            Case DistributionStatistic.StdDev
+            Case DistributionStatistic.StdDeviation
                 Return 5
             Case DistributionStatistic.Percentile
                 Return 6

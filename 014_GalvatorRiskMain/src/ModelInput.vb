@@ -185,7 +185,7 @@ Public MustInherit Class ModelInput
              Case DistributionStatistic.Median : Return TSDefinition.GenerateStatistics(NumTimePeriods, {0.5}, Nothing).Percentiles.Values(0)(TimeSeriesIndex)
              Case DistributionStatistic.Skewness : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Skewness(TimeSeriesIndex)
              Case DistributionStatistic.Kurtosis : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Kurtosis(TimeSeriesIndex)
-             Case DistributionStatistic.StdDev : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).StdDevs(TimeSeriesIndex)
+             Case DistributionStatistic.StdDeviation : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).StdDevs(TimeSeriesIndex)
              Case DistributionStatistic.Variance : Return Math.Pow(TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).StdDevs(TimeSeriesIndex), 2)
              Case DistributionStatistic.Percentile : Return TSDefinition.GenerateStatistics(NumTimePeriods, {p_Percentile}, Nothing).Percentiles.Values(0)(TimeSeriesIndex)
              Case DistributionStatistic.Range : Return TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Max(TimeSeriesIndex) - TSDefinition.GenerateStatistics(NumTimePeriods, Nothing, Nothing).Min(TimeSeriesIndex)
@@ -212,7 +212,7 @@ Public MustInherit Class ModelInput
              Case DistributionStatistic.Median : Return PDFDistribution.PToX(0.5)
              Case DistributionStatistic.Skewness : Return PDFDistribution.Skewness.StdValue
              Case DistributionStatistic.Kurtosis : Return PDFDistribution.Kurtosis.StdValue
-             Case DistributionStatistic.StdDev : Return PDFDistribution.StdDeviation.StdValue
+             Case DistributionStatistic.StdDeviation : Return PDFDistribution.StdDeviation.StdValue
              Case DistributionStatistic.Variance : Return PDFDistribution.Variance.StdValue
              Case DistributionStatistic.Percentile : Return PDFDistribution.PToX(p_Percentile)
              Case DistributionStatistic.Range : Return PDFDistribution.Maximum.StdValue - PDFDistribution.Minimum.StdValue
@@ -261,7 +261,7 @@ Public MustInherit Class ModelInput
      ' 98 give 96. It is NaN when either statistic fails.
      Dim maxmin As Double = Statistic(DistributionStatistic.Percentile, 0.99) - Statistic(DistributionStatistic.Percentile, 0.01)
 		If UseDateFormatting Then
-			Return New DistributionNumberFormatter(Context, maxmin, NumberFormatCategory.Date)
+			Return New DistributionNumberFormatter(Context, maxmin, NumberFormatCategory.DateValue)
 		Else
 			Dim nf As New ParsedExcelNumberFormat(p_ExcelNumberFormat)
 			Return New DistributionNumberFormatter(Context, maxmin, nf.Category, nf.CurrencySymbol, nf.CurrencySymbolAfterText)
@@ -593,11 +593,11 @@ Public MustInherit Class ModelInput
    Private Function ResolveRiskCompoundArgument(p_Value As FlexibleValue, p_NonDistributionsAllowed As Boolean) As String
      If p_Value Is Nothing Then Return Nothing
      Select Case p_Value.Source
-       Case FlexibleValueSource.FixedValue
+       Case FlexibleValueSource.Value
          '  This has to be a constant expected value (if p_NonDistributionsAllowed is true)
          If Not p_NonDistributionsAllowed Then Return Nothing
          Return p_Value.ValueAsDouble.ToString
-       Case FlexibleValueSource.PrecedentCell
+       Case FlexibleValueSource.Range
          '  Get the referenced cell
          Dim pr As Excel.Range = p_Value.ValueAsRange
          Dim formula As String = pr.FormulaLocal

@@ -1973,7 +1973,7 @@ Public Class ModelScan
         l_OriginalFormula = XLRange.GetFormulaXLocal(p_Context, p_Cell, False)
         ' Writing uses SetFormulaXLocal, so a non-local formula is translated here, while a
         ' local formula is used as given.
-        l_EvaluatedFormula = If(p_FormulaIsLocal, p_Formula, p_Context.ExcelLocalization.TranslateFormula(p_Formula, TranslateFormulaMode.Standard))
+        l_EvaluatedFormula = If(p_FormulaIsLocal, p_Formula, p_Context.ExcelLocalization.TranslateFormula(p_Formula, TranslateFormulaMode.USToLocal))
         ' Without a leading "=" Excel would store the text as a constant, not a formula.
         If Not l_EvaluatedFormula.StartsWith("=") Then
           l_EvaluatedFormula = "=" + l_EvaluatedFormula

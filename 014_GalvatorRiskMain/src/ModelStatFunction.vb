@@ -352,7 +352,7 @@ Public MustInherit Class ModelStatFunction
 		' used for date-formatted targets and "0" for the others.
 		If (m_Formula Is Nothing) OrElse (m_Formula = Context.ExcelLocalization.ValueErrorText) Then
 			Try
-				m_ReplacementText = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, LocalFunction, (FlexibleValueAllowedType.String Or FlexibleValueAllowedType.Numeric)).Resolve(True).ExcelLocalArgument(Cell, True)
+				m_ReplacementText = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, LocalFunction, (FlexibleValueAllowedType.StaticText Or FlexibleValueAllowedType.StaticNumber)).Resolve(True).ExcelLocalArgument(Cell, True)
 			Catch ex As Exception
 				If m_UseDateFormatting Then
 					m_ReplacementText = New FlexibleValue(Context, Today, Nothing).ExcelLocalArgument(Cell, True)

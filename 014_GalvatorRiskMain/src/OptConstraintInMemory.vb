@@ -335,9 +335,9 @@ Partial Public Class OptConstraintInMemory
                 ' Both formats are always stored together. Setting one translates it into the
                 ' other through the model's Excel localization, so the fields must not be assigned
                 ' directly.
-                m_FormulaEntryMode_Formula_US = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(value, TranslateFormulaMode.Localized2US)
+                m_FormulaEntryMode_Formula_US = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(value, TranslateFormulaMode.LocalToUS)
             Else
-                m_FormulaEntryMode_Formula_Local = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(value, TranslateFormulaMode.US2Localized)
+                m_FormulaEntryMode_Formula_Local = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(value, TranslateFormulaMode.USToLocal)
                 m_FormulaEntryMode_Formula_US = value
             End If
         End Set
@@ -383,9 +383,9 @@ Partial Public Class OptConstraintInMemory
                 m_PenaltyFunctionFormula_Local = p_Value
                 ' The penalty formula keeps its US and local forms in step the same way the entry
                 ' formula does.
-                m_PenaltyFunctionFormula_US = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(p_Value, TranslateFormulaMode.Localized2US)
+                m_PenaltyFunctionFormula_US = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(p_Value, TranslateFormulaMode.LocalToUS)
             Else
-                m_PenaltyFunctionFormula_Local = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(p_Value, TranslateFormulaMode.US2Localized)
+                m_PenaltyFunctionFormula_Local = m_ModelInMemory.Context.ExcelLocalization.TranslateFormula(p_Value, TranslateFormulaMode.USToLocal)
                 m_PenaltyFunctionFormula_US = p_Value
             End If
         End Set

@@ -157,7 +157,7 @@ Partial Public Class OptHiddenSheet
         ConstraintRowInHiddenSheet = ConstraintIndex + ATOMIC_CONSTRAINT_FORMULAS_BASE_CELL_ROW
         ' A #REF! error in the cell means the range the formula pointed to has been removed
         ' from the workbook.
-        Constraints_RightRange_GotDeleted = XLUtil.XLApplication.IsExcelErrorValue(XLUtil.XLRange.Cell(m_ExcelWorksheet, ConstraintRowInHiddenSheet, CONSTRAINT_RIGHT_VAL_OR_RANGE_COLUMN).Value(), XLUtil.ExcelError.xlExcelErrorRef)
+        Constraints_RightRange_GotDeleted = XLUtil.XLApplication.IsExcelErrorValue(XLUtil.XLRange.Cell(m_ExcelWorksheet, ConstraintRowInHiddenSheet, CONSTRAINT_RIGHT_VAL_OR_RANGE_COLUMN).Value(), XLUtil.ExcelError.xlErrRef)
 
         Exit Function
 

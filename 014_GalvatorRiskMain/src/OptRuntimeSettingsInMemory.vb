@@ -149,14 +149,14 @@ Partial Public Class OptRuntimeSettingsInMemory
         Get
             ' An empty formula returns "" without going through translation.
             If Len(m_Formula) = 0 Then Return ""
-            Return m_Model.Context.ExcelLocalization.TranslateFormula(m_Formula, TranslateFormulaMode.ToLocal)
+            Return m_Model.Context.ExcelLocalization.TranslateFormula(m_Formula, TranslateFormulaMode.USToLocal)
         End Get
         Set(value As String)
             If value Is Nothing Then Throw New ArgumentNullException("value")
             ' The "=" is added before translation to English, so the translator always receives a
             ' formula-shaped string.
             If Not value.StartsWith("=") Then value = "=" + value
-            m_Formula = m_Model.Context.ExcelLocalization.TranslateFormula(value, TranslateFormulaMode.ToEnglish)
+            m_Formula = m_Model.Context.ExcelLocalization.TranslateFormula(value, TranslateFormulaMode.LocalToUS)
         End Set
     End Property
 

@@ -376,7 +376,7 @@ Partial Public Class PredefinedDistribution
                 ' Setting in local format stores the US translation and keeps the given text as
                 ' the cached local form. Setting in US format clears the cache, so the next local
                 ' read translates again.
-                m_USDefinition = m_Context.ExcelLocalization.TranslateFormula(value, DT.XLUtil.TranslateFormulaMode.ToUnitedStates)
+                m_USDefinition = m_Context.ExcelLocalization.TranslateFormula(value, DT.XLUtil.TranslateFormulaMode.LocalToUS)
                 m_CachedLocalDefinition = value
             Else
                 m_USDefinition = value

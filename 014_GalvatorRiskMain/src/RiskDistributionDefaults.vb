@@ -104,7 +104,7 @@ Public Class RiskDistributionDefaults
        End Select
 
        If p_LocalFormat Then
-           strResult = p_Context.ExcelLocalization.TranslateFormula(strResult, XLUtil.TranslateFormulaMode.Remove)
+           strResult = p_Context.ExcelLocalization.TranslateFormula(strResult, XLUtil.TranslateFormulaMode.USToLocal)
        End If
 
        Return strResult
@@ -267,7 +267,7 @@ Public Class RiskDistributionDefaults
        End If
 
        ' Translation is last so that all earlier steps work on invariant text.
-       If p_LocalFormat Then funcToInsert = p_Context.ExcelLocalization.TranslateFormula(funcToInsert, XLUtil.TranslateFormulaMode.Remove)
+       If p_LocalFormat Then funcToInsert = p_Context.ExcelLocalization.TranslateFormula(funcToInsert, XLUtil.TranslateFormulaMode.USToLocal)
 
        Return funcToInsert
 
@@ -595,7 +595,7 @@ Public Class RiskDistributionDefaults
 
        ' Translation is last because the earlier steps build US-form text, including the inserted
        ' date functions.
-       If p_LocalFormat Then dateFunc = p_Context.ExcelLocalization.TranslateFormula(dateFunc, XLUtil.TranslateFormulaMode.Remove)
+       If p_LocalFormat Then dateFunc = p_Context.ExcelLocalization.TranslateFormula(dateFunc, XLUtil.TranslateFormulaMode.USToLocal)
 
        Return dateFunc
 

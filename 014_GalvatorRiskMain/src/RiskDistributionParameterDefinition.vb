@@ -188,7 +188,7 @@ Public Class RiskDistributionAlternateParameterDefinition
                                                            p_FunctionText)
       ' A default-source value is used as is; anything else is resolved to its value before the
       ' type is read.
-      If funcVal IsNot Nothing AndAlso funcVal.Source <> FlexibleValueSource.Default Then
+      If funcVal IsNot Nothing AndAlso funcVal.Source <> FlexibleValueSource.Value Then
         m_UsesFormulaicDefinition = True
         funcVal = funcVal.Resolve(False) ' Allow loading formula value
       End If

@@ -305,7 +305,7 @@ Partial Public Class RiskDistributionParameterization
         If (Me.m_DistributionType = DistributionType.None) Then
             ' A name that does not resolve to a known distribution is treated as a programming
             ' fault rather than user input.
-            Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.ISL_DISTTYP_UNKNOWN, FunctionParsingErrorCategory.PROGRAMMING_FAULT)
+            Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.ISL_DISTTYP_UNKNOWN, FunctionParsingErrorCategory.InternalError)
         End If
 
         Me.m_FunctionName = p_ParsedDistFunction.Name
@@ -330,7 +330,7 @@ Partial Public Class RiskDistributionParameterization
                 Me.m_RiskIsDateMode = DateFormatting.Automatic
             Else
                 ' analyze property data
-                Dim value As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Me.Context, Me.m_ContextCell, r.Arguments(0).Text, FlexibleValueAllowedType.Boolean)
+                Dim value As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Me.Context, Me.m_ContextCell, r.Arguments(0).Text, FlexibleValueAllowedType.StaticBoolean)
                 Me.m_RiskIsDateMode = If(value.ValueAsBoolean, DateFormatting.Enabled, DateFormatting.Disabled)
             End If
         Else
@@ -355,13 +355,13 @@ Partial Public Class RiskDistributionParameterization
         End If
         If ParsedExcelFormulaHelper.GetPropertyFunction(Me.Context, p_ParsedDistFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Truncate2, 0, 2) IsNot Nothing Then
             If truncate <> DistributionTruncation.None Then
-                Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.PUPDF_INVALID_PARAMETER, FunctionParsingErrorCategory.PROGRAMMING_FAULT)
+                Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.PUPDF_INVALID_PARAMETER, FunctionParsingErrorCategory.InternalError)
             End If
             truncate = DistributionTruncation.ValuePS
         End If
         If ParsedExcelFormulaHelper.GetPropertyFunction(Me.Context, p_ParsedDistFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TruncateP, 0, 2) IsNot Nothing Then
             If truncate <> DistributionTruncation.None Then
-                Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.PUPDF_INVALID_PARAMETER, FunctionParsingErrorCategory.PROGRAMMING_FAULT)
+                Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.PUPDF_INVALID_PARAMETER, FunctionParsingErrorCategory.InternalError)
             End If
             truncate = DistributionTruncation.Percentile
         End If
@@ -389,7 +389,7 @@ Partial Public Class RiskDistributionParameterization
 
         Dim p As Integer = FitLib.PDFGetArgCount(Me.m_DistributionType)
         ' A negative argument count means the distribution type is not recognised.
-        If p < 0 Then Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.ISL_DISTTYP_UNKNOWN, FunctionParsingErrorCategory.PROGRAMMING_FAULT)
+        If p < 0 Then Throw New FunctionParsingException(Me.m_Context, FunctionParsingStatus.ISL_DISTTYP_UNKNOWN, FunctionParsingErrorCategory.InternalError)
 
         For i As Integer = 0 To p - 1
             list.Add(New RiskDistributionStandardParameterDefinition(Me, i))

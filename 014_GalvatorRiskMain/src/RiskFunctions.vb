@@ -608,7 +608,7 @@ Public Class RiskFunctions
       If String.IsNullOrEmpty(formula) Then
         Return InternalDefaultAltParameterization(p_Context, p_DistType, p_Context.Preferences.CumulativeDescendingPercentiles, p_LocalFormat)
       Else
-        If p_LocalFormat Then formula = p_Context.ExcelLocalization.TranslateSimpleFormula(formula, TranslateFormulaMode.ToLocal)
+        If p_LocalFormat Then formula = p_Context.ExcelLocalization.TranslateSimpleFormula(formula, TranslateFormulaMode.USToLocal)
         Return formula
       End If
     End Get
@@ -619,7 +619,7 @@ Public Class RiskFunctions
       ' The key is the standard-parameter name, so each distribution has one entry per
       ' percentile direction.
       Dim pdfName As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.Standard)
-      If p_LocalFormat Then value = p_Context.ExcelLocalization.TranslateSimpleFormula(value, TranslateFormulaMode.FromLocal)
+      If p_LocalFormat Then value = p_Context.ExcelLocalization.TranslateSimpleFormula(value, TranslateFormulaMode.LocalToUS)
       GetAltParameterDefaultsPersistenceStore(p_Context).WriteValue(pdfName, Nothing, value)
     End Set
   End Property
@@ -675,7 +675,7 @@ Public Class RiskFunctions
     End If
 
     If p_LocalFormat Then
-      formula = p_Context.ExcelLocalization.TranslateSimpleFormula(formula, TranslateFormulaMode.ToLocal)
+      formula = p_Context.ExcelLocalization.TranslateSimpleFormula(formula, TranslateFormulaMode.USToLocal)
     End If
 
     Return formula

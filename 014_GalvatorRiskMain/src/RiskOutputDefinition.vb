@@ -103,7 +103,7 @@ Public Class RiskOutputDefinition
     Dim parsedFunction As Galvator.DT.ParseExcelFormula.ParsedExcelFormula = Nothing
     Try
       parsedFunction = New Galvator.DT.ParseExcelFormula.ParsedExcelFormula(CType(p_Context.NativeContext, Galvator.DT.Native.LibContext), True, p_LocalFunction)
-      If Not parsedFunction.HasRiskOutputFunction Then Throw New FunctionParsingException(p_Context, FunctionParsingStatus.NoRiskOutput, FunctionParsingErrorCategory.InternalCodeError)
+      If Not parsedFunction.HasRiskOutputFunction Then Throw New FunctionParsingException(p_Context, FunctionParsingStatus.NoRiskOutput, FunctionParsingErrorCategory.InternalError)
 
       Dim outputFunc As Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskFunction = Nothing
       ' The name match ignores case, and only the first RiskOutput is used. Any later one in
@@ -114,7 +114,7 @@ Public Class RiskOutputDefinition
           Exit For
         End If
       Next
-      If outputFunc Is Nothing Then Throw New FunctionParsingException(p_Context, FunctionParsingStatus.NoRiskOutput, FunctionParsingErrorCategory.InternalCodeError)
+      If outputFunc Is Nothing Then Throw New FunctionParsingException(p_Context, FunctionParsingStatus.NoRiskOutput, FunctionParsingErrorCategory.InternalError)
 
       ' A short argument list is valid. For example, RiskOutput("Profit") sets only Name, and
       ' RangeName and RangeIndex stay Nothing.
@@ -145,7 +145,7 @@ Public Class RiskOutputDefinition
       If dateFormattingFunc Is Nothing Then
         DateFormatting = Main.DateFormatting.Automatic
       Else
-        Dim dateFormattingFlexVal As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, dateFormattingFunc.Arguments(0).Text, FlexibleValueAllowedType.BooleanValue)
+        Dim dateFormattingFlexVal As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, dateFormattingFunc.Arguments(0).Text, FlexibleValueAllowedType.StaticBoolean)
         DateFormatting = If(dateFormattingFlexVal.ValueAsBoolean, Main.DateFormatting.Enabled, Main.DateFormatting.Disabled)
       End If
 
@@ -157,7 +157,7 @@ Public Class RiskOutputDefinition
       If dataTypeFunc Is Nothing Then
         DataType = RandomVariableDataType.Automatic
       Else
-        Dim dataTypeFlexVal As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, dataTypeFunc.Arguments(0).Text, FlexibleValueAllowedType.BooleanValue)
+        Dim dataTypeFlexVal As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_Cell, dataTypeFunc.Arguments(0).Text, FlexibleValueAllowedType.StaticBoolean)
         DataType = If(dataTypeFlexVal.ValueAsBoolean, RandomVariableDataType.Discrete, RandomVariableDataType.Continuous)
       End If
 
@@ -189,7 +189,7 @@ Public Class RiskOutputDefinition
       ' ExcelFunctionParsingError.
       Throw ex
     Catch ex As Exception
-      Throw New FunctionParsingException(p_Context, FunctionParsingStatus.ExcelFunctionParsingError, FunctionParsingErrorCategory.InternalCodeError)
+      Throw New FunctionParsingException(p_Context, FunctionParsingStatus.ExcelFunctionParsingError, FunctionParsingErrorCategory.InternalError)
     Finally
       If parsedFunction IsNot Nothing Then parsedFunction.Dispose()
     End Try
@@ -212,14 +212,14 @@ Public Class RiskOutputDefinition
     ' parsed as a value or a percent. Code 1 is absolute and 2 is percentage. If the code is
     ' omitted, the type defaults to absolute; any other code throws InvalidParameter.
     If numArgs >= 2 Then
-      Dim errorTypeFlexVal As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(1).Text, FlexibleValueAllowedType.NonNegativeWholeNumber)
+      Dim errorTypeFlexVal As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(1).Text, FlexibleValueAllowedType.StaticNumber)
       Select Case errorTypeFlexVal.ValueAsInteger
         Case 1
           conv.ToleranceType = ConvergenceToleranceType.Absolute
         Case 2
           conv.ToleranceType = ConvergenceToleranceType.Percentage
         Case Else
-          Throw New FunctionParsingException(Context, FunctionParsingStatus.InvalidParameter, FunctionParsingErrorCategory.InternalCodeError)
+          Throw New FunctionParsingException(Context, FunctionParsingStatus.InvalidParameter, FunctionParsingErrorCategory.InternalError)
       End Select
     Else
       conv.ToleranceType = ConvergenceToleranceType.Absolute
@@ -233,7 +233,7 @@ Public Class RiskOutputDefinition
         Case ConvergenceToleranceType.Percentage
           conv.TolerancePercentage = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(0).Text, FlexibleValueAllowedType.StatisticPercentOrRef)
         Case Else
-          Throw New FunctionParsingException(Context, FunctionParsingStatus.InvalidParameter, FunctionParsingErrorCategory.InternalCodeError)
+          Throw New FunctionParsingException(Context, FunctionParsingStatus.InvalidParameter, FunctionParsingErrorCategory.InternalError)
       End Select
     End If
 
@@ -244,19 +244,19 @@ Public Class RiskOutputDefinition
     ' Omitted test flags default to False. This lets CreateConvergencePropertyFunction drop
     ' trailing False flags without changing the meaning.
     If numArgs >= 4 Then
-      conv.TestMean = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(3).Text, FlexibleValueAllowedType.BooleanValue).ValueAsBoolean
+      conv.TestMean = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(3).Text, FlexibleValueAllowedType.StaticBoolean).ValueAsBoolean
     Else
       conv.TestMean = False
     End If
 
     If numArgs >= 5 Then
-      conv.TestStdDeviation = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(4).Text, FlexibleValueAllowedType.BooleanValue).ValueAsBoolean
+      conv.TestStdDeviation = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(4).Text, FlexibleValueAllowedType.StaticBoolean).ValueAsBoolean
     Else
       conv.TestStdDeviation = False
     End If
 
     If numArgs >= 6 Then
-      conv.TestPercentile = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(5).Text, FlexibleValueAllowedType.BooleanValue).ValueAsBoolean
+      conv.TestPercentile = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, p_ConvergenceFunc.Arguments(5).Text, FlexibleValueAllowedType.StaticBoolean).ValueAsBoolean
     Else
       conv.TestPercentile = False
     End If

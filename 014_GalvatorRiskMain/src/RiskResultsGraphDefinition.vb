@@ -49,13 +49,13 @@ Public Class RiskResultsGraphDefinition
                 If l_ArgumentCount < 1 Then Throw New Exception
                 ' The first argument is required and must be a cell or range. Later arguments
                 ' are optional and read by fixed position; position 3 is not read here.
-                Me._ResultsToGraph = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, Me.FunctionCell, l_Function.Arguments(0).Text, FlexibleValueAllowedType.CellRefOrRange)
+                Me._ResultsToGraph = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, Me.FunctionCell, l_Function.Arguments(0).Text, FlexibleValueAllowedType.Range)
                 If l_ArgumentCount > 1 Then
-                    Dim l_DestinationFV As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, Me.FunctionCell, l_Function.Arguments(1).Text, FlexibleValueAllowedType.CellRef)
+                    Dim l_DestinationFV As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, Me.FunctionCell, l_Function.Arguments(1).Text, FlexibleValueAllowedType.Range)
                     If l_DestinationFV IsNot Nothing Then Me._DestinationRange = l_DestinationFV.ValueAsRange
                 End If
                 If l_ArgumentCount > 2 Then
-                    Dim l_GraphTypeFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(2).Text, FlexibleValueAllowedType.Number)
+                    Dim l_GraphTypeFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(2).Text, FlexibleValueAllowedType.StaticNumber)
                     ' The integer is cast to the enum without a range check. An unknown value
                     ' reaches Case Else in MakeGraph and becomes an error graph.
                     If l_GraphTypeFV IsNot Nothing Then Me._GraphType = CType(l_GraphTypeFV.ValueAsInteger, RiskResultGraphType)
@@ -63,7 +63,7 @@ Public Class RiskResultsGraphDefinition
 
                 Me._LeftDelimiter = Me.Context.Preferences.Graphing.DistLeftDelimiter
                 If l_ArgumentCount > 4 Then
-                    Dim l_LeftDelimFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(4).Text, FlexibleValueAllowedType.Number)
+                    Dim l_LeftDelimFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(4).Text, FlexibleValueAllowedType.StaticNumber)
                     ' The argument is a percentage and is stored as a fraction, so 5 becomes
                     ' 0.05. When it is absent, the preference default is kept unchanged.
                     If l_LeftDelimFV IsNot Nothing Then Me._LeftDelimiter = l_LeftDelimFV.ValueAsDouble / 100.0
@@ -71,28 +71,28 @@ Public Class RiskResultsGraphDefinition
 
                 Me._RightDelimiter = Me.Context.Preferences.Graphing.DistRightDelimiter
                 If l_ArgumentCount > 5 Then
-                    Dim l_RightDelimFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(5).Text, FlexibleValueAllowedType.Number)
+                    Dim l_RightDelimFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(5).Text, FlexibleValueAllowedType.StaticNumber)
                     If l_RightDelimFV IsNot Nothing Then Me._RightDelimiter = l_RightDelimFV.ValueAsDouble / 100.0
                 End If
 
                 If l_ArgumentCount > 6 Then
-                    Dim l_XMinFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(6).Text, FlexibleValueAllowedType.Number)
+                    Dim l_XMinFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(6).Text, FlexibleValueAllowedType.StaticNumber)
                     If l_XMinFV IsNot Nothing Then Me._XMin = l_XMinFV.ValueAsDouble
                 End If
                 If l_ArgumentCount > 7 Then
-                    Dim l_XMaxFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(7).Text, FlexibleValueAllowedType.Number)
+                    Dim l_XMaxFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(7).Text, FlexibleValueAllowedType.StaticNumber)
                     If l_XMaxFV IsNot Nothing Then Me._XMax = l_XMaxFV.ValueAsDouble
                 End If
                 If l_ArgumentCount > 8 Then
-                    Dim l_XScale As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(8).Text, FlexibleValueAllowedType.Number)
+                    Dim l_XScale As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(8).Text, FlexibleValueAllowedType.StaticNumber)
                     If l_XScale IsNot Nothing Then Me._XScale = l_XScale.ValueAsInteger
                 End If
                 If l_ArgumentCount > 9 Then
-                    Dim l_TitleFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(9).Text, FlexibleValueAllowedType.Text)
+                    Dim l_TitleFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(9).Text, FlexibleValueAllowedType.StaticText)
                     If l_TitleFV IsNot Nothing Then Me._Title = l_TitleFV.ValueAsText
                 End If
                 If l_ArgumentCount > 10 Then
-                    Dim l_SimIndexFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(10).Text, FlexibleValueAllowedType.Number)
+                    Dim l_SimIndexFV As FlexibleValue = FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(Me.Context, Me.FunctionCell, l_Function.Arguments(10).Text, FlexibleValueAllowedType.StaticNumber)
                     ' The formula's simulation number is one-based and replaces the default.
                     ' For example, 1 becomes index 0, and 0 becomes -1.
                     If l_SimIndexFV IsNot Nothing Then Me._SimIndex = l_SimIndexFV.ValueAsInteger - 1
@@ -288,7 +288,7 @@ Public Class RiskResultsGraphDefinition
         If Me.ResultsToGraph.Type = BasicValueType.Data Then
             Dim l_SimRef As SimulatedResultReference = Me.GetSimulatedResultReference(Me.RskLibDataTypes.First, Me.RskLibDataIndices.First)
             l_List.Add(l_SimRef)
-        ElseIf Me.ResultsToGraph.Source = FlexibleValueSource.CellOrRange Then
+        ElseIf Me.ResultsToGraph.Source = FlexibleValueSource.Range Then
             Dim l_Address As Microsoft.Office.Interop.Excel.Range = Me.ResultsToGraph.ValueAsRange
             ' A single cell uses the stored target type and index instead of looking the cell
             ' up.

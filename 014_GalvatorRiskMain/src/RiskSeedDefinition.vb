@@ -28,7 +28,7 @@ Public Class RiskSeedDefinition
         _IsReadOnly = p_IsReadOnly
 
         'first arg
-        m_Generator = FlexibleValue.CreateFromExcelLocalFunctionArgument(Parent.Context, Parent.Cell, p_PropFunction.Arguments(0).Text, FlexibleValueAllowedType.Number)
+        m_Generator = FlexibleValue.CreateFromExcelLocalFunctionArgument(Parent.Context, Parent.Cell, p_PropFunction.Arguments(0).Text, FlexibleValueAllowedType.StaticNumber)
         ' A Nothing result means the first argument could not be read as a number, so the whole
         ' RiskSeed call is rejected.
         If m_Generator Is Nothing Then
@@ -36,7 +36,7 @@ Public Class RiskSeedDefinition
         End If
 
         'second arg
-        m_SeedValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Parent.Context, Parent.Cell, p_PropFunction.Arguments(1).Text, FlexibleValueAllowedType.Number)
+        m_SeedValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Parent.Context, Parent.Cell, p_PropFunction.Arguments(1).Text, FlexibleValueAllowedType.StaticNumber)
         If m_SeedValue Is Nothing Then
             Throw New FunctionParsingException(Parent.Context, FunctionParsingStatus.BadFunctionString, FunctionParsingErrorCategory.InvalidValue)
         End If
@@ -99,7 +99,7 @@ Public Class RiskSeedDefinition
                 Dim generatorNumber As Integer
 
                 ' Reference
-                If m_Generator.Source <> FlexibleValueSource.Constant Then
+                If m_Generator.Source <> FlexibleValueSource.Value Then
                     Return Parent.Context.ResourceString(LocalizedStringCategory.Risk, "SeedDefinition_Reference", Nothing, Nothing, Nothing, Nothing)
                 End If
 

@@ -29,7 +29,7 @@ Public Class SensitivityTornadoGraphManager
         m_SensitivitySettings = New SensitivitySettings(Me.Context, Not p_ApplyUserPreferences)
         m_StringServer = Context.CreateStringServer(LocalizedStringCategory.DockableWindows, "SensitivityTornadoGraphManager")
 
-        Dim newGraph As New TornadoMultiGraph(GraphUsage.Standard, "", Context)
+        Dim newGraph As New TornadoMultiGraph(GraphUsage.Normal, "", Context)
 
         Me.CompleteGraphSetup(newGraph, False)
     End Sub
@@ -70,7 +70,7 @@ Public Class SensitivityTornadoGraphManager
             ' By default the graph shows only the given output, with that output's own simulation
             ' index.
             m_CurveSources.Add(New SimulatedResultReference(p_SimResult))
-            newGraph = New TornadoMultiGraph(GraphUsage.Standard, "", Context)
+            newGraph = New TornadoMultiGraph(GraphUsage.Normal, "", Context)
             Me.CompleteGraphSetup(newGraph, False)
         End If
     End Sub
@@ -103,7 +103,7 @@ Public Class SensitivityTornadoGraphManager
         Next
 
         ' deserialize the underlying Graph object
-        Return New TornadoMultiGraph(GraphUsage.Standard, p_SerializedGraph.GraphSerializationString, Context)
+        Return New TornadoMultiGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, Context)
     End Function
 
 

@@ -73,7 +73,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
 
     ' An empty serialization string makes the graph start from default settings rather than
     ' restored ones.
-    Dim l_DistGraph As New DistributionGraph(GraphUsage.Standard, String.Empty, Me.Context)
+    Dim l_DistGraph As New DistributionGraph(GraphUsage.Normal, String.Empty, Me.Context)
     CompleteGraphSetup(l_DistGraph, False)
 
   End Sub
@@ -92,7 +92,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
     End If
 
     ' construct graph
-    Return New DistributionGraph(GraphUsage.Standard, String.Empty, Me.Context)
+    Return New DistributionGraph(GraphUsage.Normal, String.Empty, Me.Context)
 
   End Function
 
@@ -125,7 +125,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
     Next
 
     ' construct graph
-    Return New DistributionGraph(GraphUsage.Standard, p_SerializedGraph.GraphSerializationString, Me.Context)
+    Return New DistributionGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, Me.Context)
 
   End Function
 

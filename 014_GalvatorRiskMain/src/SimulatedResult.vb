@@ -497,7 +497,7 @@ Public MustInherit Class SimulatedResult
                     Return Me.m_NativeResults.Statistics.Skewness
                 Case DT.Core.DistributionStatistic.Kurtosis
                     Return Me.m_NativeResults.Statistics.Kurtosis
-                Case DT.Core.DistributionStatistic.StdDev
+                Case DT.Core.DistributionStatistic.StdDeviation
                     Return Me.m_NativeResults.Statistics.StandardDeviation
                 Case DT.Core.DistributionStatistic.Variance
                     Return Me.m_NativeResults.Statistics.Variance

@@ -250,7 +250,7 @@ Public Class SimulatedStatFunction
                         Dim m_Formatter As DistributionNumberFormatter
                         If m_NativeItem.DateFlag = TriBool.yes Then
                             ' Date values always display numeric or localized, numeric formats and never ordinal, when shown as statfunction values
-                            m_Formatter = New DistributionNumberFormatter(Context, m_Range, NumberFormatCategory.Numeric, "", False)
+                            m_Formatter = New DistributionNumberFormatter(Context, m_Range, NumberFormatCategory.Number, "", False)
                         Else
                             ' Non-date targets borrow the category and currency symbol from
                             ' the target cell's own number format, so the statistic reads in

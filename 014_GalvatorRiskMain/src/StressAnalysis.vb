@@ -1379,7 +1379,7 @@ Partial Public Class StressAnalysis
                 ' p_Index counts from 1. Any failure while translating or naming returns
                 ' Nothing, and the caller then uses Nothing as the input name.
                 Dim formulaText As String = m_ParsedFormula.RiskDistributionFunctions(p_Index - 1).Text
-                Dim localizedText As String = m_Context.ExcelLocalization.TranslateFormula(formulaText, Galvator.DT.XLUtil.TranslateFormulaMode.ToMacroForm)
+                Dim localizedText As String = m_Context.ExcelLocalization.TranslateFormula(formulaText, Galvator.DT.XLUtil.TranslateFormulaMode.USToLocal)
                 Dim inp As New UnscannedModelInput(m_Context, m_Cell, Nothing, localizedText, p_Index - 1, False)
                 Return inp.Name(True)
             Catch

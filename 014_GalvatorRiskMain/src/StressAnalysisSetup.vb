@@ -1153,7 +1153,7 @@ Partial Public Class StressAnalysisSetup
             End Set
             Get
                 If Me.m_SubstitutionFunctionIndividual Is Nothing Then
-                    Me.m_SubstitutionFunctionIndividual = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunctionIndividualLocal, TranslateFormulaMode.ToReference)
+                    Me.m_SubstitutionFunctionIndividual = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunctionIndividualLocal, TranslateFormulaMode.LocalToUS)
                 End If
                 Return Me.m_SubstitutionFunctionIndividual
 
@@ -1171,7 +1171,7 @@ Partial Public Class StressAnalysisSetup
             End Set
             Get
                 If Me.m_SubstitutionFunctionIndividualLocal Is Nothing Then
-                    Me.m_SubstitutionFunctionIndividualLocal = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunctionIndividual, TranslateFormulaMode.ToLocal)
+                    Me.m_SubstitutionFunctionIndividualLocal = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunctionIndividual, TranslateFormulaMode.USToLocal)
                 End If
                 Return Me.m_SubstitutionFunctionIndividualLocal
             End Get
@@ -1282,7 +1282,7 @@ Partial Public Class StressAnalysisSetup
             End Set
             Get
                 If Me.m_SubstitutionFunction Is Nothing Then
-                    Me.m_SubstitutionFunction = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunctionLocal, TranslateFormulaMode.ToReference)
+                    Me.m_SubstitutionFunction = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunctionLocal, TranslateFormulaMode.LocalToUS)
                 End If
                 Return Me.m_SubstitutionFunction
             End Get
@@ -1298,7 +1298,7 @@ Partial Public Class StressAnalysisSetup
             End Set
             Get
                 If Me.m_SubstitutionFunctionLocal Is Nothing Then
-                    Me.m_SubstitutionFunctionLocal = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunction, TranslateFormulaMode.ToLocal)
+                    Me.m_SubstitutionFunctionLocal = m_Context.ExcelLocalization.TranslateFormula(Me.m_SubstitutionFunction, TranslateFormulaMode.USToLocal)
                 End If
                 Return Me.m_SubstitutionFunctionLocal
             End Get

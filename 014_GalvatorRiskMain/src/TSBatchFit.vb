@@ -179,7 +179,7 @@ Partial Public Class TSBatchFit
                         Dim fitDefinition = GetTSDefinition(input, fitBest, startParameters, dataRangeForSynchronization, destinationWorksheet, correlationMatrixRange, series, False)
 
                         Dim r1C1Function = fitDefinition.ExcelFunction(False, True) 'version with (r1c1) style addresses
-                        Dim locFunction As String = m_Context.ExcelLocalization.TranslateFormula(r1C1Function, TranslateFormulaMode.StyleA1ToStyleR1C1)
+                        Dim locFunction As String = m_Context.ExcelLocalization.TranslateFormula(r1C1Function, TranslateFormulaMode.USToLocal)
 
                         Dim fullFunction As String = Nothing
                         If batchReport.MainReportIncludesFunctionToShow Then

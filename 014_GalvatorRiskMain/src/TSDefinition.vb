@@ -314,7 +314,7 @@ Public Class TSDefinition
                     Dim value As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_ContextCell, propFunc.Arguments(0).Text)
                     ' A constant is re-wrapped as text, so a numeric constant 5 is stored and
                     ' rewritten as the text "5".
-                    If value.Source = FlexibleValueSource.Constant Then
+                    If value.Source = FlexibleValueSource.Value Then
                         Category = New FlexibleValue(p_Context, CStr(value.ValueAsObject))
                     Else
                         Category = value
@@ -332,7 +332,7 @@ Public Class TSDefinition
                     Name = Nothing
                 Else
                     Dim value As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_ContextCell, propFunc.Arguments(0).Text)
-                    If value.Source = FlexibleValueSource.Constant Then
+                    If value.Source = FlexibleValueSource.Value Then
                         Name = New FlexibleValue(p_Context, CStr(value.ValueAsObject))
                     Else
                         Name = value
@@ -411,7 +411,7 @@ Public Class TSDefinition
         If arg Is Nothing Then
             p_IsMissing = True
             Return arg
-        ElseIf arg.Source <> FlexibleValueSource.Constant Then
+        ElseIf arg.Source <> FlexibleValueSource.Value Then
             Return arg
         ElseIf arg.Type = BasicValueType.Numeric Then
             Return arg
@@ -430,7 +430,7 @@ Public Class TSDefinition
     Private Shared Function RangeArgumentFromFormula(ByVal p_Context As AddinContext, ByVal p_ContextCell As Microsoft.Office.Interop.Excel.Range, ByVal p_Arguments As ParsedExcelFormula.Function.Argument(), ByVal p_Index As Integer) As FlexibleValue
         Dim arg As FlexibleValue = Nothing
         If p_Index < p_Arguments.Length Then arg = FlexibleValue.CreateFromExcelLocalFunctionArgument(p_Context, p_ContextCell, p_Arguments(p_Index).Text)
-        If arg Is Nothing OrElse arg.Source <> FlexibleValueSource.RangeReference Then
+        If arg Is Nothing OrElse arg.Source <> FlexibleValueSource.Range Then
             Return Nothing
         Else
             Return arg
@@ -747,7 +747,7 @@ Public Class TSDefinition
         Dim value As Double()
 
         Dim syncRangeCopy = Me.SyncRange
-        If p_MaxNumPointsToGet > 0 AndAlso Me.SyncRange.Source = FlexibleValueSource.RangeReference Then
+        If p_MaxNumPointsToGet > 0 AndAlso Me.SyncRange.Source = FlexibleValueSource.Range Then
             Dim syncCells As Range = Me.SyncRange.ValueAsRange
             If syncCells.Cells.Count > p_MaxNumPointsToGet Then 'we need just subrange
                 ' Takes enough whole rows to cover the requested points. For example, 1000 cells
@@ -823,7 +823,7 @@ Public Class TSDefinition
         p_MinSizeExceeded = False
         ' Range size is checked before resolving, so an oversized range is never read. IsLarge is
         ' tested first, and a range it flags is not counted for the minimum.
-        If p_Parameter.Source = FlexibleValueSource.RangeReference Then
+        If p_Parameter.Source = FlexibleValueSource.Range Then
             Dim paramRange As Range = p_Parameter.ValueAsRange
             If p_MaxSize > 0 AndAlso (XLRange.IsLarge(paramRange) OrElse paramRange.Cells.Count > p_MaxSize) Then p_MaxSizeExceeded = True
             If p_MinSize > 0 AndAlso Not XLRange.IsLarge(paramRange) AndAlso paramRange.Cells.Count < p_MinSize Then p_MinSizeExceeded = True
@@ -863,7 +863,7 @@ Public Class TSDefinition
         Try
             If Category Is Nothing Then
                 Return Nothing
-            ElseIf Category.Source = FlexibleValueSource.Constant Then
+            ElseIf Category.Source = FlexibleValueSource.Value Then
                 Dim res As String = Category.ValueAsText
                 ' Constant text is trimmed, and whitespace-only text gives Nothing.
                 Return If(String.IsNullOrWhiteSpace(res), Nothing, res.Trim())
@@ -1202,7 +1202,7 @@ Public Class TSDefinition
     End Function
     Private Function FormatExcelArgument(ByVal p_Argument As FlexibleValue, ByVal p_RoundNumbers As Boolean) As String
         ' Only constants are rounded, and references keep their address text.
-        If p_RoundNumbers AndAlso p_Argument.Source = FlexibleValueSource.Constant Then
+        If p_RoundNumbers AndAlso p_Argument.Source = FlexibleValueSource.Value Then
             Select Case p_Argument.Type
                 Case BasicValueType.Numeric
                     Return FormatRoundedNumeric(p_Argument.ValueAsDouble)

@@ -196,7 +196,7 @@ Partial Public Class UnscannedModelStatFunction
 			If Not CBool(p_TargetCell.HasFormula) AndAlso p_TargetCell.Value2 IsNot Nothing Then
 				p_TargetName = result.ResolveAsName
 			End If
-		ElseIf result.Source = FlexibleValueSource.Raw And result.Type = BasicValueType.String Then
+		ElseIf result.Source = FlexibleValueSource.Value And result.Type = BasicValueType.String Then
 			p_TargetName = result.ResolveAsName
 		End If
 	End Sub

@@ -558,7 +558,7 @@ Partial Public Class WhatIfAnalysisSettings
          Case FlexibleValueSource.Value
             Return (p_FlexValue.ValueAsDouble * If(p_IsPercentage, 100, 1)).ToString()
 
-         Case FlexibleValueSource.Text
+         Case FlexibleValueSource.Value
             Return p_FlexValue.ValueAsText
 
          Case FlexibleValueSource.Range
@@ -706,7 +706,7 @@ Partial Public Class WhatIfAnalysisSettings
       Select Case p_Value.Source
          Case FlexibleValueSource.Value
             p_Store.WriteValue(p_ItemName, Nothing, If(p_DivideByOneHundred, p_Value.ValueAsDouble / 100.0, p_Value.ValueAsDouble))
-         Case FlexibleValueSource.Text
+         Case FlexibleValueSource.Value
             p_Store.WriteValue(p_ItemName, Nothing, p_Value.DefiningText)
          Case FlexibleValueSource.Range
             Dim l_FullyQualifiedAddress As String = p_Value.ValueAsRange.Address(, , Excel.XlReferenceStyle.xlA1, True)

@@ -188,11 +188,11 @@ Public Class Report
             Next
 
             If l_protectedWorkbook Then
-                Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Report, "Report_Message_TemplateReports_ProtectedWorkbookError", Nothing, Nothing, Nothing, Nothing))
+                Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Reporting, "Report_Message_TemplateReports_ProtectedWorkbookError", Nothing, Nothing, Nothing, Nothing))
             End If
 
             If l_mHiddenWorkbook Then
-                Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Report, "Report_Message_TemplateReports_HiddenTemplateProtectedWorkbookError", Nothing, Nothing, Nothing, Nothing))
+                Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Reporting, "Report_Message_TemplateReports_HiddenTemplateProtectedWorkbookError", Nothing, Nothing, Nothing, Nothing))
             End If
 
             ' With no template sheets, nothing is produced and no message is shown.
@@ -1439,7 +1439,7 @@ Public Class Report
     ''' "Report_MiscText_HeaderLabel".
     ''' </summary>
     Private Function LocalizationMiscText(ByVal p_Context As Galvator.DT.Core.ProductContext, ByVal p_Value As String, Optional ByVal p_SubstitutionArg0 As String = Nothing, Optional ByVal p_SubstitutionArg1 As String = Nothing, Optional ByVal p_SubstitutionArg2 As String = Nothing) As String
-        Return p_Context.ResourceString(LocalizedStringCategory.Report, "Report_MiscText_" & p_Value, p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, Nothing)
+        Return p_Context.ResourceString(LocalizedStringCategory.Reporting, "Report_MiscText_" & p_Value, p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, Nothing)
     End Function
 
     ''' <summary>
@@ -1447,7 +1447,7 @@ Public Class Report
     ''' "Report_Message_GeneratingTemplateReport".
     ''' </summary>
     Private Function LocalizationMessage(ByVal p_Context As Galvator.DT.Core.ProductContext, ByVal p_Value As String, Optional ByVal p_SubstitutionArg0 As String = Nothing, Optional ByVal p_SubstitutionArg1 As String = Nothing, Optional ByVal p_SubstitutionArg2 As String = Nothing) As String
-        Return p_Context.ResourceString(LocalizedStringCategory.Report, "Report_Message_" & p_Value, p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, Nothing)
+        Return p_Context.ResourceString(LocalizedStringCategory.Reporting, "Report_Message_" & p_Value, p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, Nothing)
     End Function
 
 #End Region

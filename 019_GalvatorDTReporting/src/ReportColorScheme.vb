@@ -5,4 +5,6 @@ Public Enum ReportColorScheme
     None
     OfficeTheme
     ActualColors
+    ''' <summary>No colours: the summary table is exported as plain values.</summary>
+    Plain
 End Enum

@@ -6,4 +6,16 @@ Public Enum ReportDestinationType
     ''' Print is 5, so the values 3 and 4 are unused.
     ''' </summary>
     Print = 5
+    ''' <summary>Destinations its callers name besides the four above; they follow Print.</summary>
+    PrintOrPDF
+    PrintPreview
+    ExcelTemplate
+    Worksheet
+    ExcelNative
+    ExcelHTML
+    Word
+    PowerPoint
+    Media
+    Export
+    Copy
 End Enum

@@ -29,6 +29,13 @@ Public Class ReportPreview
     Private m_UpdateTimer As Timer
     Private m_PaperSizeUpdated As Boolean
 
+    ''' <summary>True while the dialog is still being built, before its window exists.</summary>
+    Private ReadOnly Property IsInitializing As Boolean
+        Get
+            Return Not IsHandleCreated
+        End Get
+    End Property
+
 #End Region
 
 #Region " Public Methods "
@@ -61,7 +68,7 @@ Public Class ReportPreview
             ' Only custom paper uses the stored width and height. Other kinds take their size from
             ' PaperKind.
             If .PaperKind = PaperKind.Custom Then
-                .PageSize = New Drawing.Size(l_PageSettings.PageWidth, l_PageSettings.PageHeight)
+                .PageSize = New System.Drawing.Size(l_PageSettings.PageWidth, l_PageSettings.PageHeight)
             End If
             .Landscape = l_PageSettings.PageOrientationLandscape
         End With
@@ -272,7 +279,7 @@ Public Class ReportPreview
 
                     ' Editor values are in whole hundreds of report units, so a width of 8 becomes
                     ' a PageSize width of 800.
-                    .PageSize = New Drawing.Size(CInt(PalTextEdit_PaperWidth.EditValue) * 100, CInt(PalTextEdit_PaperHeight.EditValue) * 100)
+                    .PageSize = New System.Drawing.Size(CInt(PalTextEdit_PaperWidth.EditValue) * 100, CInt(PalTextEdit_PaperHeight.EditValue) * 100)
 
                     'Workaround for known DevExpress bug - when custom paper size selected still can't set margins >5/100ths on report preview
                     Dim l_PageSettings As New PageSettings

@@ -10,4 +10,5 @@ Public Enum ThemeItem
     ModelTableInterior
     TableLighterBorder
     TableDarkerBorder
+    DataBackground
 End Enum

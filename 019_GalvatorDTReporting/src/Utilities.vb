@@ -268,7 +268,7 @@ Public Class Utilities
         Return l_sheetName
     End Function
 
-    Private Shared Sub InitializeProgressWindowIfExist(p_SimpleProgressWindow As ISimpleProgressWindow, p_ReportType As ReportType, p_ProgressBarText As String, p_ExpectedItems As Integer)
+    Private Shared Sub InitializeProgressWindowIfExist(p_SimpleProgressWindow As ISimpleProgressWindow, p_ReportType As ReportTypeTemp, p_ProgressBarText As String, p_ExpectedItems As Integer)
         InitializeProgressWindowIfExist(p_SimpleProgressWindow, p_ProgressBarText, p_ExpectedItems)
     End Sub
 

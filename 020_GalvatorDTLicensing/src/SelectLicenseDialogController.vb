@@ -70,7 +70,7 @@ Friend Class SelectLicenseDialogController
                 Case LicenseSystem.PalFlex
                     Call PFX8_SetLicenseToUseByLicense(m_NewLicense.PalFlexInfo, 1)
 
-                Case LicenseSystem.PalCrypt
+                Case LicenseSystem.Cryptlex
                     Call PCT8_SetLicenseToUseByLicense(m_NewLicense.PalFlexInfo, 1)
             End Select
             Return True
@@ -224,7 +224,7 @@ Friend Class SelectLicenseDialogController
                 If (m_Dialog.SelectedLicenseIndex < 0) OrElse (m_Dialog.SelectedLicenseIndex >= m_FlexeraLicenses.Count) Then Return Nothing
                 Return m_FlexeraLicenses(m_Dialog.SelectedLicenseIndex)
 
-            Case LicenseSystem.PalCrypt
+            Case LicenseSystem.Cryptlex
                 If (m_Dialog.SelectedLicenseIndex < 0) OrElse (m_Dialog.SelectedLicenseIndex >= m_CryptlexLicenses.Count) Then Return Nothing
                 Return m_CryptlexLicenses(m_Dialog.SelectedLicenseIndex)
 

@@ -841,7 +841,7 @@ Public Class OptimizationConstraintDialog
     ''' any value type, and stores the parsed value in the control.
     ''' </summary>
     Private Sub DefineFormulaFlexibleValueForControl(ByVal p_Control As ExcelTextEdit, ByVal p_DefinedFormula As String)
-        Dim p_FlexibleValue As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Context.ExcelApplication.ActiveCell, p_DefinedFormula, FlexibleValueAllowedType.Any)
+        Dim p_FlexibleValue As FlexibleValue = FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Context.ExcelApplication.ActiveCell, p_DefinedFormula, FlexibleValueAllowedType.All)
         p_Control.Manager.WriteFlexibleValueToControl(p_FlexibleValue)
     End Sub
 

@@ -165,11 +165,11 @@ Public MustInherit Class AddinContext
       ' attempt. The flag is written only when the add-in was actually put in the list, so a
       ' failed attempt is tried again at the next startup. Any exception here is swallowed and
       ' startup goes on.
-      If CType(RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.Preferences),
+      If CType(RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.CurrentUser),
                                       "AddinAddedToList", ""), String) <> "true" Then
 
         If XLWorkbook.WorkbookPutInAddinsList(m_AddinWorkbook, False) Then
-          RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.Preferences),
+          RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.CurrentUser),
                                   "AddinAddedToList", "true")
         End If
       End If
@@ -920,12 +920,12 @@ Public MustInherit Class AddinContext
       Dim XlamFileName As String
 
       Select Case p_Product
-        Case Core.Product.PRisk : XlamFileName = "Risk.xlam"
-        Case Core.Product.PTree : XlamFileName = "Ptree.xlam"
-        Case Core.Product.PStat : XlamFileName = "StatTools.xlam"
-        Case Core.Product.PRank : XlamFileName = "TopRank.xlam"
+        Case Core.Product.Risk : XlamFileName = "Risk.xlam"
+        Case Core.Product.PrecisionTree : XlamFileName = "Ptree.xlam"
+        Case Core.Product.StatTools : XlamFileName = "StatTools.xlam"
+        Case Core.Product.TopRank : XlamFileName = "TopRank.xlam"
         Case Core.Product.Evolver : XlamFileName = "Evolver.xlam"
-        Case Core.Product.Nural : XlamFileName = "NeuralTools.xlam"
+        Case Core.Product.NeuralTools : XlamFileName = "NeuralTools.xlam"
         Case Else
           Throw New ArgumentOutOfRangeException("Product")
       End Select
@@ -949,12 +949,12 @@ Public MustInherit Class AddinContext
       Dim Path As String
 
       Select Case p_Product
-        Case Core.Product.PRisk : Path = "System\Galvator.Risk.Launcher.exe"
-        Case Core.Product.PTree : Path = "System\Galvator.PrecisionTree.Launcher.exe"
-        Case Core.Product.PStat : Path = "System\Galvator.StatTools.Launcher.exe"
-        Case Core.Product.PRank : Path = "System\Galvator.TopRank.Launcher.exe"
+        Case Core.Product.Risk : Path = "System\Galvator.Risk.Launcher.exe"
+        Case Core.Product.PrecisionTree : Path = "System\Galvator.PrecisionTree.Launcher.exe"
+        Case Core.Product.StatTools : Path = "System\Galvator.StatTools.Launcher.exe"
+        Case Core.Product.TopRank : Path = "System\Galvator.TopRank.Launcher.exe"
         Case Core.Product.Evolver : Path = "System\Galvator.Evolver.Launcher.exe"
-        Case Core.Product.Nural : Path = "System\Galvator.NeuralTools.Launcher.exe"
+        Case Core.Product.NeuralTools : Path = "System\Galvator.NeuralTools.Launcher.exe"
         Case Else
           Throw New ArgumentOutOfRangeException("Product")
       End Select
@@ -1062,11 +1062,11 @@ Public MustInherit Class AddinContext
   Public Property UseTestHelp As Boolean
     Get
       ' A missing value reads as False.
-      Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.Preferences), "Use Test Help",
+      Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.CurrentUser), "Use Test Help",
                                     False)
     End Get
     Set(p_Value As Boolean)
-      RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.Preferences), "Use Test Help",
+      RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.CurrentUser), "Use Test Help",
                               p_Value)
     End Set
   End Property
@@ -1078,13 +1078,13 @@ Public MustInherit Class AddinContext
       If Me.IsUnderGalvatorDomain Then
         Return True
       Else
-        Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.Preferences),
+        Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.CurrentUser),
                                       "Use Telemetry Sandbox", False)
       End If
 
     End Get
     Set(p_Value As Boolean)
-      RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.Preferences),
+      RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.CurrentUser),
                               "Use Telemetry Sandbox", p_Value)
     End Set
   End Property
@@ -1116,10 +1116,10 @@ Public MustInherit Class AddinContext
 
   Public Property DisplayLicenseManagerFromCPP As Boolean
     Get
-      Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.Preferences), "Display License Manager from CPP", False)
+      Return RegistryUtil.ReadValue(RootRegistryKey(RegistryBranch.CurrentUser), "Display License Manager from CPP", False)
     End Get
     Set(p_Value As Boolean)
-      RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.Preferences), "Display License Manager from CPP", p_Value)
+      RegistryUtil.WriteValue(RootRegistryKey(RegistryBranch.CurrentUser), "Display License Manager from CPP", p_Value)
     End Set
   End Property
 

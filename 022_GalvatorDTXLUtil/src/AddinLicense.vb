@@ -66,7 +66,7 @@ Imports Galvator.DT.CoreUI
     ''' </summary>
     Public Overrides Sub CheckInLicense()
         Select Case m_LicenseSystem
-            Case LicenseSystem.PalCrypt
+            Case LicenseSystem.Cryptlex
                 PalCrypt.PCT5_CheckInProduct(m_AuthorizationHandle, m_Context.Language)
 
             Case LicenseSystem.PalFlex
@@ -121,7 +121,7 @@ Imports Galvator.DT.CoreUI
 
             m_Context.DebugLog.WriteText("PalCrypt.PCT8_CheckOutProduct2")
             m_AuthorizationHandle = PalCrypt.PCT8_CheckOutProduct2(m_Context.ExcelHwnd, m_Context.ProductName, m_Context.Version.VersionString, PackFeatureUtil.GetPermissionFlagsThatIncludeAddin(m_Context.Product), m_Context.Language)
-            m_LicenseSystem = LicenseSystem.PalCrypt
+            m_LicenseSystem = LicenseSystem.Cryptlex
             m_Context.DebugLog.WriteText($"PalCrypt.PCT8_CheckOutProduct2 --> AuthorizationHandle = {m_AuthorizationHandle}")
         Catch ex As Exception
             m_Context.DebugLog.WriteText($"PalCrypt.PCT8_CheckOutProduct2 --> Failed due to error = {ex.Message}")
@@ -204,7 +204,7 @@ Imports Galvator.DT.CoreUI
                 .WriteText("LicenseType = " + m_LicenseType.ToString)
                 .WriteText("Borrowed = " & m_IsBorrowedLicense)
                 .WriteText("Concurrent Network = " & m_IsConcurrentNetworkLicense)
-                .WriteText("Edition = " + ProductInfo.EditionName(m_Edition, Language.ENGLISH_US))
+                .WriteText("Edition = " + ProductInfo.EditionName(m_Edition, Language.English))
                 .WriteText("DaysUntilLicenseExpiration = " & m_DaysUntilLicenseExpiration)
                 .WriteText("SerialNumber = " + m_SerialNumber)
                 .WriteText("CustomizedName = " + m_CustomizedName)
@@ -257,7 +257,7 @@ Imports Galvator.DT.CoreUI
                 ' Free licenses are watermarked unless the add-in is in development mode or
                 ' the HKCU value SuppressWatermark equals exactly 111. A missing value reads
                 ' as the default 0, which leaves watermarking on.
-                m_WatermarkGraphs = (Not m_Context.InDevelopmentMode) AndAlso (RegistryUtil.ReadValue(m_Context.RootRegistryKey(RegistryBranch.HKCU), "SuppressWatermark", 0) <> 111)
+                m_WatermarkGraphs = (Not m_Context.InDevelopmentMode) AndAlso (RegistryUtil.ReadValue(m_Context.RootRegistryKey(RegistryBranch.CurrentUser), "SuppressWatermark", 0) <> 111)
             End If
 
             'Read name based on license type
@@ -289,7 +289,7 @@ Imports Galvator.DT.CoreUI
     ''' reader usually belong in the other.
     ''' </summary>
     Private Sub ReadLicenseInformation_PalCrypt()
-        If m_LicenseSystem = LicenseSystem.PalCrypt Then
+        If m_LicenseSystem = LicenseSystem.Cryptlex Then
 
             m_Context.DebugLog.WriteText("ReadLicenseInformation_PalCrypt")
 
@@ -312,7 +312,7 @@ Imports Galvator.DT.CoreUI
             '      licenses but do not behave in "Graph Watermark" mode. This check should be overloaded by
             '      those projects as appropriate.
             If Me.LicenseType = ProductLicenseType.Free Then
-                m_WatermarkGraphs = (Not m_Context.InDevelopmentMode) AndAlso (RegistryUtil.ReadValue(m_Context.RootRegistryKey(RegistryBranch.HKCU), "SuppressWatermark", 0) <> 111)
+                m_WatermarkGraphs = (Not m_Context.InDevelopmentMode) AndAlso (RegistryUtil.ReadValue(m_Context.RootRegistryKey(RegistryBranch.CurrentUser), "SuppressWatermark", 0) <> 111)
             End If
 
             'Read name based on license type
@@ -521,7 +521,7 @@ Imports Galvator.DT.CoreUI
     ''' </summary>
     Public Overrides Function DisplayAuthorizationDialog() As LicenseDialogReturnStatus
         Select Case m_LicenseSystem
-            Case LicenseSystem.PalCrypt
+            Case LicenseSystem.Cryptlex
                 Return DisplayAuthorizationDialog_PalCrypt()
             Case LicenseSystem.PalFlex
                 Return DisplayAuthorizationDialog_PalFlex()
@@ -606,7 +606,7 @@ Imports Galvator.DT.CoreUI
     Public Overloads Sub LegacyTelemetry_IncrementUsageCount(ByVal p_FeatureName As String, Optional p_Increment As Integer = 1)
 
         Select Case m_LicenseSystem
-            Case LicenseSystem.PalCrypt
+            Case LicenseSystem.Cryptlex
                 PalCrypt.PCT7_IncrementUsageCount(m_AuthorizationHandle, p_FeatureName, p_Increment)
 
             Case LicenseSystem.PalFlex
@@ -621,7 +621,7 @@ Imports Galvator.DT.CoreUI
     ''' </summary>
     Public Function LegacyTelemetry_GetSendUsageInfoState() As Integer
         Select Case m_LicenseSystem
-            Case LicenseSystem.PalCrypt
+            Case LicenseSystem.Cryptlex
                 Return PalCrypt.PCT7_GetSendUsageInfoState(m_AuthorizationHandle)
 
             Case LicenseSystem.PalFlex
@@ -633,7 +633,7 @@ Imports Galvator.DT.CoreUI
 
     Public Sub LegacyTelemetry_SetSendUsageInfoState(p_State As Integer)
         Select Case m_LicenseSystem
-            Case LicenseSystem.PalCrypt
+            Case LicenseSystem.Cryptlex
                 PalCrypt.PCT7_SetSendUsageInfoState(m_AuthorizationHandle, p_State)
 
             Case LicenseSystem.PalFlex
@@ -661,7 +661,7 @@ Imports Galvator.DT.CoreUI
             Select Case m_LicenseSystem
                 Case LicenseSystem.PalFlex
                     l_Info = CoreUI.SoftwareUpdateUtil.CheckForSoftwareUpdates_ReadUpdateInfo_PalFlex(m_Context, p_ExplicitCallingMode)
-                Case LicenseSystem.PalCrypt
+                Case LicenseSystem.Cryptlex
                     l_Info = CoreUI.SoftwareUpdateUtil.CheckForSoftwareUpdates_ReadUpdateInfo_PalCrypt(m_Context, p_ExplicitCallingMode)
                 Case Else
                     ' This throw is inside the Try, so the Catch logs it before it propagates.

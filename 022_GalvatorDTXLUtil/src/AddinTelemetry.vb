@@ -34,16 +34,16 @@ Public MustInherit Class AddinTelemetry
         ' A note on the current setting is added only when permission is already Disabled or
         ' Enabled; for any other value the user sees just the header and question.
         Select Case (MyBase.Permission)
-            Case PrisalinTelemetryPermission.Disabled
+            Case PrisalinTelemetryPermission.Refused
                 Message &= vbCrLf & vbCrLf & m_StringServer.ResourceString("Message_TelemetryAuthorizationDisabled")
-            Case PrisalinTelemetryPermission.Enabled
+            Case PrisalinTelemetryPermission.Granted
                 Message &= vbCrLf & vbCrLf & m_StringServer.ResourceString("Message_TelemetryAuthorizationEnabled")
         End Select
         ' Any answer other than an explicit Yes returns Disabled.
         If m_AddinContext.DisplayAppYesNoQuery(Message, DisplayAlertsOffQueryAction.ReturnTrue, m_AddinContext.ProductName) = False Then
-            Return PrisalinTelemetryPermission.Disabled
+            Return PrisalinTelemetryPermission.Refused
         Else
-            Return PrisalinTelemetryPermission.Enabled
+            Return PrisalinTelemetryPermission.Granted
         End If
     End Function
 

@@ -127,8 +127,8 @@ Public MustInherit Class ContextMenuController
 
         With p_ExcelMenuItem
             .BeginGroup = p_MenuItem.BeginGroup
-            .Caption = If(p_IndentingActive And Not p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Header, "     ", "") & p_MenuItem.Caption
-            If p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Button Then
+            .Caption = If(p_IndentingActive And Not p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Heading, "     ", "") & p_MenuItem.Caption
+            If p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Command Then
                 ' Only buttons get the action macro. Popups and headers run nothing when clicked.
                 .OnAction = m_OnActionFullyQualifiedName
             End If
@@ -136,9 +136,9 @@ Public MustInherit Class ContextMenuController
             ' its own tag.
             .Parameter = p_MenuItem.Tag
             .Tag = p_MenuItem.Tag
-            .Enabled = p_MenuItem.Enabled AndAlso Not p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Header
+            .Enabled = p_MenuItem.Enabled AndAlso Not p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Heading
             .Visible = p_MenuItem.Visible
-            If p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Button Then
+            If p_MenuItem.ItemType = GeneralizedMenu.MenuItemType.Command Then
                 With DirectCast(p_ExcelMenuItem, CommandBarButton)
                     If p_MenuItem.Checked Then
                         .State = MsoButtonState.msoButtonDown
@@ -168,7 +168,7 @@ Public MustInherit Class ContextMenuController
                     End If
                     ' The flag is passed ByVal, so setting it here affects only later siblings and
                     ' their subtrees, not the caller's items.
-                    If child.ItemType = GeneralizedMenu.MenuItemType.Header Then p_IndentingActive = True
+                    If child.ItemType = GeneralizedMenu.MenuItemType.Heading Then p_IndentingActive = True
                     ConstructExcelMenuRecursively(NewItem, child, p_IndentingActive)
                 Next
             End With

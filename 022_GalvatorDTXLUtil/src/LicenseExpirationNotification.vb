@@ -20,7 +20,7 @@ Public Class LicenseExpirationNotification
 
     Public Sub New(p_Context As AddinContext, p_OnMenuItemClick As Action)
         MyBase.New(p_Context)
-        m_StrServer = p_Context.CreateStringServer(LocalizedStringCategory.Notification, "Notification_LicenseExpiration")
+        m_StrServer = p_Context.CreateStringServer(LocalizedStringCategory.Notifications, "Notification_LicenseExpiration")
         m_OnMenuItemClick = p_OnMenuItemClick
     End Sub
 
@@ -30,7 +30,7 @@ Public Class LicenseExpirationNotification
         ' the 30-day threshold get the question.
         If ((l_Lic IsNot Nothing) AndAlso (l_Lic.LicenseType = ProductLicenseType.Subscription) AndAlso (l_Lic.DaysUntilLicenseExpiration <= DISPLAY_BOOTUP_DIALOG_THRESHOLD) AndAlso (Not l_Lic.IsBorrowedLicense)) Then
 
-            Dim l_strServer = p_Context.CreateStringServer(LocalizedStringCategory.Notification, "Notification_LicenseExpiration")
+            Dim l_strServer = p_Context.CreateStringServer(LocalizedStringCategory.Notifications, "Notification_LicenseExpiration")
 
             Dim l_MessageText As String
             ' 0 and 1 have their own strings; any other count is passed as text into the "N

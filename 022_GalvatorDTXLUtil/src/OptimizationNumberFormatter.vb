@@ -57,8 +57,8 @@ Public Class OptimizationNumberFormatter
             Return New DistributionNumberFormatter(Me.Context,
                                            If(Double.IsNaN(Me.m_DistributedRange), DEFAULT_DISTRIBUTED_RANGE, Me.m_DistributedRange),
                                            If(Me.IsDate,
-                                           NumberFormatCategory.DateTime,
-                                           NumberFormatCategory.Numeric),
+                                           NumberFormatCategory.DateValue,
+                                           NumberFormatCategory.Number),
                                            "",
                                            False)
         Else
@@ -91,8 +91,8 @@ Public Class OptimizationNumberFormatter
                 New DistributionNumberFormatter(Me.Context,
                                            If(Double.IsNaN(Me.m_DistributedRange), DEFAULT_DISTRIBUTED_RANGE, Me.m_DistributedRange),
                                            If(Me.IsDate,
-                                           NumberFormatCategory.DateTime,
-                                           NumberFormatCategory.Numeric),
+                                           NumberFormatCategory.DateValue,
+                                           NumberFormatCategory.Number),
                                            "",
                                            False)
         Else
@@ -190,7 +190,7 @@ Public Class OptimizationNumberFormatter
             ' Location statistics return the known format, which may be Nothing. Only a date
             ' Target asks the distribution formatter, and shape statistics get General.
             Select Case Me.m_Statistic
-                Case OptimizerStatistic.XValue, OptimizerStatistic.Mean, OptimizerStatistic.StdDev,
+                Case OptimizerStatistic.XValue, OptimizerStatistic.Mean, OptimizerStatistic.StdDeviation,
                     OptimizerStatistic.Minimum, OptimizerStatistic.Median, OptimizerStatistic.Maximum, OptimizerStatistic.Converged
                     Return Me.KnownCellNumberFormat
                 Case OptimizerStatistic.Target
@@ -238,8 +238,8 @@ Public Class OptimizationNumberFormatter
             Select Case p_Statistic
                 Case OptimizerStatistic.Variance
                     Return DistributionStatistic.Variance
-                Case OptimizerStatistic.StdDev
-                    Return DistributionStatistic.StdDev
+                Case OptimizerStatistic.StdDeviation
+                    Return DistributionStatistic.StdDeviation
                 Case OptimizerStatistic.XValue
                     Return DistributionStatistic.XValueOrVariableValue
                 Case OptimizerStatistic.Mean

@@ -24,8 +24,8 @@ Friend Class PalExcelRangeSelectorPopupControl
         Me.m_AddinContext = p_AddinContext
         SVGImages.ApplySVGButtonImage(DXSimpleButtonAdd.ImageOptions, SVGButtonImage.PlusBlue, 16)
         SVGImages.ApplySVGButtonImage(DXSimpleButtonRemove.ImageOptions, SVGButtonImage.DeleteRed, 16)
-        SVGImages.ApplySVGButtonImage(DXSimpleButtonMoveUp.ImageOptions, SVGButtonImage.Move_Up, 16)
-        SVGImages.ApplySVGButtonImage(DXSimpleButtonMoveDown.ImageOptions, SVGButtonImage.Move_Down, 16)
+        SVGImages.ApplySVGButtonImage(DXSimpleButtonMoveUp.ImageOptions, SVGButtonImage.MoveUp, 16)
+        SVGImages.ApplySVGButtonImage(DXSimpleButtonMoveDown.ImageOptions, SVGButtonImage.MoveDown, 16)
         AddHandler DXSimpleButtonAdd.Click, AddressOf AddButton_Click
         AddHandler DXSimpleButtonRemove.Click, AddressOf RemoveButton_Click
         AddHandler DXSimpleButtonMoveUp.Click, AddressOf MoveUpButton_Click

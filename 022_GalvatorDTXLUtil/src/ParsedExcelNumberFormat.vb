@@ -95,7 +95,7 @@ Public Class ParsedExcelNumberFormat
             ' This runs before the currency test, so a section holding "yy", "mm" or "m/d" is
             ' Date even if it also has "$". "hh:mm" counts as Date too. The matches are
             ' case-sensitive.
-            m_Category = NumberFormatCategory.Date
+            m_Category = NumberFormatCategory.DateValue
             Return
         End If
 
@@ -206,7 +206,7 @@ Public Class ParsedExcelNumberFormat
             ' resource.
             Select Case m_Category
 
-                Case NumberFormatCategory.Numeric
+                Case NumberFormatCategory.Number
                     Return Localization.ResourceString(Core.LocalizedStringCategory.Numeric, "Category_Numeric", p_Language)
 
                 Case NumberFormatCategory.Currency
@@ -215,7 +215,7 @@ Public Class ParsedExcelNumberFormat
                 Case NumberFormatCategory.Percentage
                     Return Localization.ResourceString(Core.LocalizedStringCategory.Numeric, "Category_Percentage", p_Language)
 
-                Case NumberFormatCategory.Date
+                Case NumberFormatCategory.DateValue
                     Return Localization.ResourceString(Core.LocalizedStringCategory.Numeric, "Category_Date", p_Language)
 
                 Case Else

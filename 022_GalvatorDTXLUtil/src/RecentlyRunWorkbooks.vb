@@ -91,7 +91,7 @@ Public Class RecentlyRunWorkbooks
     Private ReadOnly Property RegistryKey As String
         Get
             Dim l_KeyBranch As String = If(m_Context.Product = Core.Product.Simulation, "\Recently Simulated Workbooks", "\Recently Run Workbooks")
-            Return m_Context.RootRegistryKey(Core.RegistryBranch.HKEY_CURRENT_USER) & l_KeyBranch
+            Return m_Context.RootRegistryKey(Core.RegistryBranch.CurrentUser) & l_KeyBranch
         End Get
     End Property
 End Class

@@ -430,7 +430,7 @@ Public MustInherit Class RibbonController
         End If
 
         Select Case p_MenuItem.ItemType
-            Case GeneralizedMenu.MenuItemType.Menu
+            Case GeneralizedMenu.MenuItemType.SubMenu
                 Dim c As ReadOnlyCollection(Of GeneralizedMenuItem) = p_MenuItem.ChildItems
                 If p_MenuItem.StyleTags.ContainsKey("Gallery") Then
                     ' Galleries are stored in column-major order, but displaying in gallery order
@@ -523,7 +523,7 @@ Public MustInherit Class RibbonController
 
                 End If
 
-            Case GeneralizedMenu.MenuItemType.Divider
+            Case GeneralizedMenu.MenuItemType.Heading
                 w.WriteStartElement("menuSeparator")
                 w.WriteAttributeString("id", p_MenuItem.InternalName)
                 w.WriteAttributeString("title", p_MenuItem.Caption)

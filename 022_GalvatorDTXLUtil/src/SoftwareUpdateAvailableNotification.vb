@@ -28,7 +28,7 @@ Public Class SoftwareUpdateAvailableNotification
             ' We know that the user has suppressed this notification, so there is no need
             ' to use up resources checking for it.
             Return False
-        ElseIf CoreUI.SoftwareUpdateUtil.IsPostponed(Context.RootRegistryKey(RegistryBranch.HKEY_CURRENT_USER), "SuppressProductUpdateMessages2") Then
+        ElseIf CoreUI.SoftwareUpdateUtil.IsPostponed(Context.RootRegistryKey(RegistryBranch.CurrentUser), "SuppressProductUpdateMessages2") Then
             ' Check if the user suppressed the software update notification
             ' in the meantime.
             m_Postponed = True

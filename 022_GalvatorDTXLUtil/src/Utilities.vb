@@ -401,7 +401,7 @@ Private Shared Sub RemoveUncheckedAddin(p_FileName As String, P_ExcelVersion As 
 
     Friend Shared Function GetLocalizedStringCategoryByProduct(p_Product As Product) As LocalizedStringCategory
         Select Case p_Product
-            Case Product.At_Risk
+            Case Product.Risk
                 Return Core.LocalizedStringCategory.RiskReference
             Case Product.OptQuest
                 Return Core.LocalizedStringCategory.OptQuestReference

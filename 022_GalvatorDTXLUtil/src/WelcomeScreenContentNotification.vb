@@ -53,7 +53,7 @@ Public Class WelcomeScreenContentNotification
         End If
 
         If m_NewContentAvailable Then
-            If m_ContentVersion = RegistryUtil.ReadValue(Context.RootRegistryKey(RegistryBranch.HKEY_CURRENT_USER), "Welcome Screen Content Version", "") Then
+            If m_ContentVersion = RegistryUtil.ReadValue(Context.RootRegistryKey(RegistryBranch.CurrentUser), "Welcome Screen Content Version", "") Then
                 ' This can occur if the user logs into the Welcome Screen from another machine
                 ' and stores a Welcome Screen Content Version in the registry (which this routine reads)
                 m_NewContentAvailable = False
@@ -92,7 +92,7 @@ Public Class WelcomeScreenContentNotification
             m_DownloadInProgress = True
             If p_status Then
                 m_ContentVersion = XMLUtil.GetElement(p_XMLContent, "FileVersion")
-                If m_ContentVersion <> RegistryUtil.ReadValue(Context.RootRegistryKey(RegistryBranch.HKEY_CURRENT_USER), "Welcome Screen Content Version", "") Then
+                If m_ContentVersion <> RegistryUtil.ReadValue(Context.RootRegistryKey(RegistryBranch.CurrentUser), "Welcome Screen Content Version", "") Then
                     m_NewContentAvailable = True
                 Else
                     m_NewContentAvailable = False

@@ -37,16 +37,6 @@ Public Enum FlexibleValueSource
   Value
   Range
   Formula
-  Constant = Value
-  FixedValue = Value
-  Raw = Value
-  Text = Value
-  [Default] = Value
-  RangeReference = Range
-  CellOrRange = Range
-  CellSelection = Range
-  PrecedentCell = Range
-  XL = Range
 End Enum
 
 ''' <summary>
@@ -62,17 +52,7 @@ Public Enum FlexibleValueAllowedType
   Range = 32
   Formula = 64
   All = StaticNumber Or StaticText Or StaticDate Or StaticBoolean Or StaticArray Or Range Or Formula
-  Any = All
-  Number = StaticNumber
-  Numeric = StaticNumber
-  NonNegativeWholeNumber = StaticNumber
-  Text = StaticText
-  [String] = StaticText
   NameString = StaticText Or Range Or Formula
-  [Boolean] = StaticBoolean
-  BooleanValue = StaticBoolean
-  CellRef = Range
-  CellRefOrRange = Range
   StatisticValueOrRef = StaticNumber Or Range Or Formula
   StatisticPercentOrRef = StaticNumber Or Range Or Formula
   FormulaOrPosDouble = StaticNumber Or Formula
@@ -116,8 +96,6 @@ Public Enum FunctionParsingErrorCategory
   InvalidValue
   DistributionFunctionParsing
   InternalError
-  InternalCodeError = InternalError
-  PROGRAMMING_FAULT = InternalError
 End Enum
 
 ''' <summary>
@@ -127,29 +105,6 @@ End Enum
 Public Enum TranslateFormulaMode
   USToLocal
   LocalToUS
-  ToLocal = USToLocal
-  US2Localized = USToLocal
-  E2X = USToLocal
-  StoredFormulaToLocal = USToLocal
-  Standard = USToLocal
-  Remove = USToLocal
-  CornerCaseNoChange = USToLocal
-  istmSetFormula = USToLocal
-  ToMacroForm = USToLocal
-  StyleA1ToStyleR1C1 = USToLocal
-  BIDIRECTIONAL = USToLocal
-  FromLocal = LocalToUS
-  Localized2US = LocalToUS
-  X2E = LocalToUS
-  LocalToStoredFormula = LocalToUS
-  ToUnitedStates = LocalToUS
-  ToEnglish = LocalToUS
-  LocalToEnglish = LocalToUS
-  ToEnglishUnicode = LocalToUS
-  English = LocalToUS
-  ToReference = LocalToUS
-  ForNames = LocalToUS
-  NameGlobal = LocalToUS
 End Enum
 
 ''' <summary>
@@ -162,8 +117,6 @@ Public Enum CellContentType
   OtherValue
   TextCell
   EmptyCell
-  NumberCell = NumericValue
-  DateCell = DateValue
 End Enum
 
 ''' <summary>
@@ -177,7 +130,6 @@ Public Enum ExcelError
   xlErrNum = -2146826252
   xlErrRef = -2146826265
   xlErrValue = -2146826273
-  xlExcelErrorRef = xlErrRef
 End Enum
 
 ''' <summary>
@@ -199,10 +151,6 @@ Public Enum ExcelVariableLayout
   Columns
   SingleBlock
   Vector
-  ByRow = Rows
-  VariableName_Rows = Rows
-  VariableName_Columns = Columns
-  VariablesInColumns = Columns
 End Enum
 
 ''' <summary>
@@ -212,8 +160,6 @@ Public Enum DataExclusionMode
   SimpleExclusion = 0
   ListwiseExclusion
   [Error]
-  Pairwise = SimpleExclusion
-  Listwise = ListwiseExclusion
 End Enum
 
 ''' <summary>
@@ -223,7 +169,6 @@ Public Enum CorrelationCalculationMethod
   Pearson
   SpearmanRankOrder
   SimulatedPostCorrelation
-  Spearman = SpearmanRankOrder
 End Enum
 
 Namespace ExcelRangeSelector

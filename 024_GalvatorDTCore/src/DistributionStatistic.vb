@@ -22,6 +22,4 @@ Public Enum DistributionStatistic
     SelectedPercentile
     SimError
     Target
-    StdDev = StdDeviation
-    ExpectedValue = Mean
 End Enum

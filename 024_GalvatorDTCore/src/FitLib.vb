@@ -114,10 +114,6 @@ Public Class FitLib
         PTHistogramZeroShift = 63
 
         Last = 59
-        EmpiricalCdf = Cumul
-        EmpiricalCdfDescending = CumulD
-        EmpiricalPdf = General
-        Beta_PERT = Pert
     End Enum
 
     Public Enum ArgumentType As Integer
@@ -1960,8 +1956,6 @@ Public Class FitLib
         DoesNotExist = 2  'The statistic does not exist (infinite, NAN, etc.) and is not representable with a number. The value field in this case is ignored. 
         NotUnique = 4     'The value returned is one of a range of discrete values which yield the same value for the statistic in question. The value is not unique.
         CalculationError = 8 'Numerical approximations lead to a significant uncertainty in the value. (The value returned could be negative for a positive only statistic, for example.) 
-        NoFlags = OK
-        IsEstimate = Estimated
     End Enum
 
 End Class

@@ -51,10 +51,6 @@ Public Class GeneralizedMenu
         Command
         Heading
         SubMenu
-        Button = Command
-        Header = Heading
-        Divider = Heading
-        Menu = SubMenu
     End Enum
 
 #End Region

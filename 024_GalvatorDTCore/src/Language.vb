@@ -12,5 +12,4 @@ Public Enum Language
     Russian = 25
     Custom = -1
     Current = -2
-    ENGLISH_US = English
 End Enum

@@ -5,5 +5,4 @@ Public Enum LicenseSystem
     Cryptlex = 2
     ClientBased
     LexFloatServer
-    PalCrypt = Cryptlex
 End Enum

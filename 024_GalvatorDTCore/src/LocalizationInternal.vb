@@ -131,7 +131,7 @@ Friend Module LocalizationInternal
                 Return "Evolver"
             Case LocalizedStringCategory.Forms
                 Return "Forms"
-            Case LocalizedStringCategory.UIText, LocalizedStringCategory.TaskDialogContent
+            Case LocalizedStringCategory.UIText, LocalizedStringCategory.TaskDialogContent, LocalizedStringCategory.Text
                 ' These keys carry their part's own prefix ("DT.CoreUI.") already.
                 Return Nothing
             Case LocalizedStringCategory.SoftwareUpdate
@@ -145,7 +145,8 @@ Friend Module LocalizationInternal
             Case LocalizedStringCategory.PRODUCT
                 Return "Product"
             Case LocalizedStringCategory.Licensing, LocalizedStringCategory.Licensing_Uninstaller, LocalizedStringCategory.Interface,
-                 LocalizedStringCategory.Library, LocalizedStringCategory.General
+                 LocalizedStringCategory.Library, LocalizedStringCategory.General,
+                 LocalizedStringCategory.SourceCode, LocalizedStringCategory.CoreUI, LocalizedStringCategory.Utilities
                 Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")

@@ -154,5 +154,4 @@ Public Enum LocalizedStringCategory
     eCore_User
     kReportsRuntimeException
     wdGeneratedMessages
-    Notification = Notifications
 End Enum

@@ -11,9 +11,4 @@ Public Enum NumberFormatCategory
     Scientific
     StatisticDate
     ValueFormat
-    [Date] = DateValue
-    DateTime = DateValue
-    Numeric = Number
-    Date_ = DateValue
-    Percent = Percentage
 End Enum

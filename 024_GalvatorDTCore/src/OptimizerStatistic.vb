@@ -27,8 +27,4 @@ Public Enum OptimizerStatistic
   _NotDefined = 0
   AllEqual = 20
   ForcePercentile = 21
-  StdDev = StdDeviation
-  Min = Minimum
-  Max = Maximum
-  TargetValue = Target
 End Enum

@@ -3,6 +3,4 @@ Public Enum PrisalinTelemetryPermission
     NotYetAsked = 0
     Granted = 1
     Refused = 2
-    Enabled = Granted
-    Disabled = Refused
 End Enum

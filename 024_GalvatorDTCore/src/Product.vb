@@ -35,10 +35,4 @@ Public Enum Product
     dtViewer
     dtWizard
     KioskClient
-    PRisk = Risk
-    PTree = PrecisionTree
-    PStat = StatTools
-    PRank = TopRank
-    Nural = NeuralTools
-    At_Risk = Risk
 End Enum

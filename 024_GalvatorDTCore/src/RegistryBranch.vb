@@ -12,7 +12,4 @@ Public Enum RegistryBranch
     GlobalControl
     LocalSoftware
     UserOptions
-    HKCU = CurrentUser
-    HKEY_CURRENT_USER = CurrentUser
-    Preferences = CurrentUser
 End Enum

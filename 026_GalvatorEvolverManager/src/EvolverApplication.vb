@@ -191,7 +191,7 @@ Public Class EvolverApplication
             ' This is rechecked because the welcome screen and licence messages shown above run
             ' between the two checks.
             If Not g_Context.NeedRebootAfterLicenseSystemChange Then
-                If g_Context.Telemetry.Permission <> PrisalinTelemetryPermission.Disabled Then
+                If g_Context.Telemetry.Permission <> PrisalinTelemetryPermission.Refused Then
                     XLApplication.SetStatusBar(g_ExcelApplication, g_Context.ResourceString(LocalizedStringCategory.System, "EvolverApplication_Message_InitializingTelemetry"))
                 End If
                 g_Context.Telemetry.StartTelemetryAtProductBootup()

@@ -42,7 +42,7 @@ Public Class EvolverTableStatusItem
     ''' </summary>
     Public Sub New(ByVal p_Location As EvolverTableStatusLocation, ByVal p_ToolTip As String, ByVal p_Image As SVGButtonImage)
         If String.IsNullOrEmpty(p_ToolTip) Then Throw New ArgumentNullException("p_ToolTip")
-        If p_Image = SVGButtonImage.NoImage Then Throw New ArgumentOutOfRangeException("p_Image")
+        If p_Image = SVGButtonImage.None Then Throw New ArgumentOutOfRangeException("p_Image")
         Me._Type = EvolverTableStatusItemType.[Default]
         Me._Location = p_Location
         Me._ToolTip = p_ToolTip

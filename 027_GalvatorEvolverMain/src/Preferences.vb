@@ -36,7 +36,7 @@ Public Class Preferences
         m_LanguageOnNextBootup = m_Context.Language
 
         '=== Preset the absolute path below which our persistence data are located
-        m_RegistryPersistencePath = m_Context.RootRegistryKey(RegistryBranch.HKCU) & "\" & RELATIVE_REGISTRY_PATH
+        m_RegistryPersistencePath = m_Context.RootRegistryKey(RegistryBranch.CurrentUser) & "\" & RELATIVE_REGISTRY_PATH
 
         '=== Read preference settings from Registry
         Dim l_EssentialResetNeeded As Boolean

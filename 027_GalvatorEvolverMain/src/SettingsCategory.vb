@@ -28,7 +28,7 @@ Partial Public Class SettingsCategory
 		m_AppSettingsCategory = p_SettingsCategory
 		' The backslash is added here because RelativeRegistryPath returns the category name
 		' alone.
-		m_RegistryPersistencePath = m_Context.RootRegistryKey(RegistryBranch.HKCU) & "\" & RelativeRegistryPath()
+		m_RegistryPersistencePath = m_Context.RootRegistryKey(RegistryBranch.CurrentUser) & "\" & RelativeRegistryPath()
 	End Sub
 
 #End Region

@@ -1734,8 +1734,8 @@ Public Class OptQuestServer
                     m_Context.OptRunInfo.extraLogData.Iters = .NumIters
                     m_Context.OptRunInfo.extraLogData.Mean = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Mean)
                     m_Context.OptRunInfo.extraLogData.Stdev = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Stdev)
-                    m_Context.OptRunInfo.extraLogData.Min = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Min)
-                    m_Context.OptRunInfo.extraLogData.Max = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Max)
+                    m_Context.OptRunInfo.extraLogData.Min = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Minimum)
+                    m_Context.OptRunInfo.extraLogData.Max = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Maximum)
                 End With
                 With m_Context.OptRunInfo
                     .extraLogData.ValidTrialCount = CInt(.CurrentOptModel.Results.NumValidTrials)
@@ -2148,8 +2148,8 @@ Public Class OptQuestServer
                     .extraLogData.Iters = l_EvaluatedSolution.NumIters
                     .extraLogData.Mean = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Mean)
                     .extraLogData.Stdev = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Stdev)
-                    .extraLogData.Min = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Min)
-                    .extraLogData.Max = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Max)
+                    .extraLogData.Min = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Minimum)
+                    .extraLogData.Max = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Maximum)
 
                     .extraLogData.ValidTrialCount = CInt(.CurrentOptModel.Results.NumValidTrials)
 

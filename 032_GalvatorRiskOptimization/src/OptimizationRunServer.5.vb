@@ -42,7 +42,7 @@ Partial Public Class OptimizationRunServer
                 AndAlso (.Goal.StatisticParameter < 0.0# Or .Goal.StatisticParameter > 1.0#) Then
                 validationTitle = m_Context.ResourceString(Global.Galvator.DT.Core.LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2401_ValidationError_InvalidPercentileValue")
                 exceptionMsg = "Invalid percentile value."
-            ElseIf .Goal.StatisticToOptimize = Global.Galvator.DT.Core.OptimizerStatistic.TargetValue _
+            ElseIf .Goal.StatisticToOptimize = Global.Galvator.DT.Core.OptimizerStatistic.Target _
                 AndAlso (.Goal.StatisticParameter < DoubleUtil.VB6NegativeInfinity Or .Goal.StatisticParameter > DoubleUtil.VB6PositiveInfinity) Then
                 validationTitle = m_Context.ResourceString(Global.Galvator.DT.Core.LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2402_ValidationError_InvalidTargetValue")
                 exceptionMsg = "Invalid target value."

@@ -15,6 +15,9 @@ namespace Galvator.PrecisionTree.Main
 		//! This will cache the Excel application for use by Global subroutines
 		public static Excel.Application g_ExcelApplication;
 
+		//! The add-in's context, created by Library.Initialize and released by Library.Free
+		public static PrecisionTreeContext g_Context;
+
     }
 
 }

@@ -86,7 +86,7 @@ namespace Galvator.PrecisionTree.Main
             DebugLog DebugLog = new DebugLog(p_DebugLogFileName, p_DebugLogFileEnabled ? LogEnabledState.Enabled : LogEnabledState.Disabled);
             // The registry read falls back to build number 0 when the "Product Build" value is
             // missing.
-            int        temp_ProductBuildNumber = RegistryUtil.ReadValue(ProductInfo.get_RootRegistryKey(Galvator.DT.Core.Product.PRODUCT_PRECISIONTREE, p_VersionMajor, RegistryBranch.DEVELOPMENT), "Product Build", 0);
+            int        temp_ProductBuildNumber = RegistryUtil.ReadValue(ProductInfo.get_RootRegistryKey(Galvator.DT.Core.Product.PrecisionTree, p_VersionMajor, RegistryBranch.DEVELOPMENT), "Product Build", 0);
             DebugLog.WriteText("Creating the PrecisionTreeContext", false);
 
 
@@ -159,11 +159,11 @@ namespace Galvator.PrecisionTree.Main
 
             switch (temp_Telemetry.Permission)
             {
-                case PrisalinTelemetryPermission.Enabled:
+                case PrisalinTelemetryPermission.Granted:
                     return 1;
-                case PrisalinTelemetryPermission.Disabled:
+                case PrisalinTelemetryPermission.Refused:
                     return 0;
-                case PrisalinTelemetryPermission.Pending:
+                case PrisalinTelemetryPermission.NotYetAsked:
                     return -1;
                 default:
                     return 0;
@@ -175,14 +175,14 @@ namespace Galvator.PrecisionTree.Main
             PrisalinTelemetry temp_Telemetry = (PrisalinTelemetry)Globals.g_Context.Telemetry;
             // Any state other than 0 or 1, including -1, is treated as Disabled, so pending can
             // never be set here.
-            PrisalinTelemetryPermission temp_Permission = PrisalinTelemetryPermission.Disabled;
+            PrisalinTelemetryPermission temp_Permission = PrisalinTelemetryPermission.Refused;
             switch (p_State)
             {
                 case 0:
-                    temp_Permission = PrisalinTelemetryPermission.Disabled;
+                    temp_Permission = PrisalinTelemetryPermission.Refused;
                     break;
                 case 1:
-                    temp_Permission = PrisalinTelemetryPermission.Enabled;
+                    temp_Permission = PrisalinTelemetryPermission.Granted;
                     break;
             }
 
@@ -211,7 +211,7 @@ namespace Galvator.PrecisionTree.Main
         {
             // The status bar message is shown only when telemetry is not disabled, including while
             // the permission is still pending.
-            if (((PrisalinTelemetry)Globals.g_Context.Telemetry).Permission != PrisalinTelemetryPermission.Disabled)
+            if (((PrisalinTelemetry)Globals.g_Context.Telemetry).Permission != PrisalinTelemetryPermission.Refused)
             {
                 XLApplication.SetStatusBar(Globals.g_ExcelApplication, Globals.g_Context.CommonString(CommonString.INITIALIZING_PROD, Globals.g_Context.ProductName));
             }
@@ -254,6 +254,10 @@ namespace Galvator.PrecisionTree.Main
 
     public class PrecisionTreeTelemetry : Galvator.DT.XLUtil.AddinTelemetry
     {
+        public PrecisionTreeTelemetry(PrecisionTreeContext p_Context) : base(p_Context)
+        {
+        }
+
         //****************************
         //* Protected, yet public Functions
         //****************************

@@ -28,7 +28,7 @@ namespace Galvator.PrecisionTree.Main
         [SuppressMessage("Microsoft.Usage", "CA2214")]
         [SuppressMessage("Microsoft.Design", "CA1062")]
         public PrecisionTreeContext(Excel.Workbook p_AddinWorkbook, object p_AddinCallbacks, DebugLog p_DebugLog, ProductVersion p_Version, string p_RegistryPersistencePath) :
-                        base(p_AddinWorkbook, p_AddinCallbacks, Galvator.DT.Core.Product.PRODUCT_PRECISIONTREE, p_Version, p_DebugLog)
+                        base(p_AddinWorkbook, p_AddinCallbacks, Galvator.DT.Core.Product.PrecisionTree, p_Version, p_DebugLog)
         {
             // Set only after the base constructor has run; the base constructor may already call
             // virtual members such as MakeTelemetryObject.
@@ -66,6 +66,18 @@ namespace Galvator.PrecisionTree.Main
             // dispose.
             GC.SuppressFinalize(this);
         }
+
+        //********************
+        //* Public Properties
+        //********************
+
+        public string RegistryPersistencePath { get; private set; }
+
+        //********************
+        //* Private Members
+        //********************
+
+        private bool m_Disposed = false;
 
     }
 

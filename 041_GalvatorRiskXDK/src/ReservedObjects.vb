@@ -285,7 +285,7 @@ Public Class AtRisk
 
         ' A local-format formula is translated to the global form first, because Evaluate
         ' expects that form.
-        If p_ExpressionIsLocalFormat Then p_Expression = g_Context.ExcelLocalization.TranslateFormula(p_Expression, TranslateFormulaMode.NameGlobal)
+        If p_ExpressionIsLocalFormat Then p_Expression = g_Context.ExcelLocalization.TranslateFormula(p_Expression, TranslateFormulaMode.LocalToUS)
 
         ' The previous evaluate flag is kept so it can be put back once the loop ends.
         Dim l_OldEvaulate As Boolean = Dtools.RiskDoingEvaluate(True)

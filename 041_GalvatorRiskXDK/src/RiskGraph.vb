@@ -109,7 +109,7 @@ Public Class RiskGraph
 
         Dim l_Options As ChartInExcelOptions = New ChartInExcelOptions(g_Context, True)
         ' Automation always produces a static chart.
-        l_Options.DisplayFormat = ChartInExcelDisplayFormat.Static
+        l_Options.DisplayFormat = ChartInExcelDisplayFormat.ExcelNativeChart
         l_Options.Placement = p_Placement
         l_Options.CustomLocation = p_CustomLocation
         Return m_UGraph.ChartInExcel(l_Options, False)

@@ -363,7 +363,7 @@ Partial Public Class RiskSimulatedResult
     End Property
     Public ReadOnly Property StdDeviation() As Double
         Get
-            Return GetStatistic(DT.Core.DistributionStatistic.StdDev)
+            Return GetStatistic(DT.Core.DistributionStatistic.StdDeviation)
         End Get
     End Property
     Public ReadOnly Property Skewness() As Double

@@ -35,8 +35,8 @@ Friend Class DistributionSummaryStatistic
 
         ' A flag set other than IsEstimate alone leaves the value as NaN, even if the library
         ' returned a number. An estimate with no other flag is still kept.
-        If (p_FitLibStatistic.Flags <> FitLib.StatisticFlags.NoFlags) And _
-            Not (p_FitLibStatistic.Flags = FitLib.StatisticFlags.IsEstimate) Then
+        If (p_FitLibStatistic.Flags <> FitLib.StatisticFlags.OK) And _
+            Not (p_FitLibStatistic.Flags = FitLib.StatisticFlags.Estimated) Then
             m_Value = Double.NaN
         Else
             ' The library returns these magnitudes in place of undefined and infinite results.
@@ -55,7 +55,7 @@ Friend Class DistributionSummaryStatistic
 
         ' This is computed from the raw flags, not from the branch above, so a statistic can
         ' be marked estimated while its value was set to NaN.
-        m_ValueIsEstimated = (p_FitLibStatistic.Flags And FitLib.StatisticFlags.IsEstimate) <> 0
+        m_ValueIsEstimated = (p_FitLibStatistic.Flags And FitLib.StatisticFlags.Estimated) <> 0
         m_RangeScale = p_RangeScale
     End Sub
 

@@ -236,10 +236,10 @@ Public Class DistributionDataSource
     Get
       ' Empirical CDF types keep their cumulative format regardless of the discrete flags.
       Select Case FitLib.DistGetID(m_DistPtr)
-        Case FitLib.DistributionType.EmpiricalCdf
+        Case FitLib.DistributionType.Cumul
           Return DistributionDisplayFormat.CumulativeAscending
 
-        Case FitLib.DistributionType.EmpiricalCdfDescending
+        Case FitLib.DistributionType.CumulD
           Return DistributionDisplayFormat.CumulativeDescending
 
         Case Else
@@ -294,7 +294,7 @@ Public Class DistributionDataSource
   Friend ReadOnly Property CanBeGraphedContinuously() As Boolean
     Get
       ' This is checked before the discrete flags, so EmpiricalPdf is always graphed continuously.
-      If FitLib.DistGetID(m_DistPtr) = FitLib.DistributionType.EmpiricalPdf Then
+      If FitLib.DistGetID(m_DistPtr) = FitLib.DistributionType.General Then
         Return True
       End If
 
@@ -379,9 +379,9 @@ Public Class DistributionDataSource
 
       Dim theRiskDistID As FitLib.DistributionType = FitLib.DistGetID(m_DistPtr)
       ' These types never count as integer spaced, even when flagged discrete.
-      Return (theRiskDistID <> FitLib.DistributionType.Beta_PERT _
+      Return (theRiskDistID <> FitLib.DistributionType.Pert _
         And theRiskDistID <> FitLib.DistributionType.Triang _
-        And theRiskDistID <> FitLib.DistributionType.EmpiricalPdf)
+        And theRiskDistID <> FitLib.DistributionType.General)
     End Get
   End Property
 

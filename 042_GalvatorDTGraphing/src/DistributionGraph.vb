@@ -85,7 +85,7 @@ Friend Overrides Function ConstructDefaultLegendStatisticCollection() As Selecta
     {New DistributionMeanConfIntervalStatistic(0.9), False, "MeanCI"},
     {New DistributionSummaryStatistic(Graphing.DistributionSummaryStatisticType.Mode), False, "Mode"},
     {New DistributionSummaryStatistic(Graphing.DistributionSummaryStatisticType.Median), False, "Med"},
-    {New DistributionSummaryStatistic(Graphing.DistributionSummaryStatisticType.StandardDeviation), True, "SD"},
+    {New DistributionSummaryStatistic(Graphing.DistributionSummaryStatisticType.StdDeviation), True, "SD"},
     {New DistributionSummaryStatistic(Graphing.DistributionSummaryStatisticType.Skewness), False, "Skew"},
     {New DistributionSummaryStatistic(Graphing.DistributionSummaryStatisticType.Kurtosis), False, "Kurt"},
     {New DistributionPercentileStatistic(0.1), False, "P1"},

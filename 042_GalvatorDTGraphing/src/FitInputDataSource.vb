@@ -117,7 +117,7 @@ Public Class FitInputDataSource
 		' PtoX reads m_FitInputPtr, so this must stay after the pointer is stored.
 		m_Median = New DistributionSummaryStatistic(DistributionSummaryStatisticType.Median,
 													PtoX(0.5), False, m_PracticalRange)
-		m_StdDeviation = New DistributionSummaryStatistic(DistributionSummaryStatisticType.StandardDeviation,
+		m_StdDeviation = New DistributionSummaryStatistic(DistributionSummaryStatisticType.StdDeviation,
 														  strStdDeviation, False, m_PracticalRange)
 		m_Skewness = New DistributionSummaryStatistic(DistributionSummaryStatisticType.Skewness, strSkewness, False,
 													  m_PracticalRange)

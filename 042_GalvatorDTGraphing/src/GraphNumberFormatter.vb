@@ -106,7 +106,7 @@ Friend Class NumberFormat
     ''' </summary>
     Private Function DetermineCategory() As NumberFormatCategory
         If m_IsDateBasedFormat Then
-            Return NumberFormatCategory.Date_
+            Return NumberFormatCategory.DateValue
         ElseIf m_FormattingIsAutomatic Then
             If m_ExcelCellHasCurrencyFormat Then
                 Return NumberFormatCategory.Currency
@@ -227,7 +227,7 @@ Friend Class NumberFormat
     End Function
     Private Function FormatValue_Automatic(ByVal p_Value As Double, ByVal p_RangeScale As Double) As String
         If m_IsDateBasedFormat Then
-            Return FormatUtil.FormatDistributedValue(p_Value, p_RangeScale, NumberFormatCategory.Date_, Language.English, True, "$", False)
+            Return FormatUtil.FormatDistributedValue(p_Value, p_RangeScale, NumberFormatCategory.DateValue, Language.English, True, "$", False)
         ElseIf Not m_ExcelCellHasCurrencyFormat Then
             Dim p_NFCategory As NumberFormatCategory = CType(IIf(m_ExcelCellHasPercentageFormat, NumberFormatCategory.Percentage, NumberFormatCategory.Automatic), NumberFormatCategory)
             Return FormatUtil.FormatDistributedValue(p_Value, p_RangeScale, p_NFCategory, Language.English, True, "$", False)

@@ -15,7 +15,6 @@ Public Enum LegendPosition As Byte
     Right
     Bottom
     Unspecified = &HFF
-    [Default] = Automatic
 End Enum
 ''' <summary>
 ''' enum for legend visibility
@@ -141,8 +140,6 @@ Friend Enum DistributionSummaryStatisticType As Byte
     StdDeviation
     Skewness
     Kurtosis
-    StandardDeviation = StdDeviation
-    StdDev = StdDeviation
 End Enum
 
 Public Enum GraphUsage
@@ -153,12 +150,6 @@ Public Enum GraphUsage
     ''' (Standard, Taskpane, Worksheet, Report, AnalysisResults, Post); they are one usage.
     ''' </summary>
     Normal
-    Standard = Normal
-    Taskpane = Normal
-    Worksheet = Normal
-    Report = Normal
-    AnalysisResults = Normal
-    Post = Normal
 End Enum
 
 ''' <summary>
@@ -181,7 +172,6 @@ Public Enum ChartInExcelDisplayFormat
     ''' <summary>
     ''' a native chart of static values, as automation asks for it
     ''' </summary>
-    [Static] = ExcelNativeChart
 End Enum
 
 ''' <summary>
@@ -213,7 +203,6 @@ Public Enum ConfidenceEllipseDisplayMode As Byte
     Off
     DataAndEllipse
     EllipseOnly
-    HideEllipse = Off
 End Enum
 
 ''' <summary>
@@ -322,10 +311,7 @@ Public Enum DrawingType
     TornadoBaseline
     LetterValue
     Spline
-    Smooth = Spline
     HorizontalBarChart
-    Scatter = ScatterPoints
-    Linear = Line
 End Enum
 
 ''' <summary>
@@ -406,8 +392,6 @@ Public Enum ImageFileFormat
     PNG
     JPG
     EMF
-    Bitmap = BMP
-    Metafile = EMF
 End Enum
 ''' <summary>
 ''' enum that defines the TYPE of Image when being put on the clipboard

@@ -91,8 +91,6 @@ Public Enum DrawingStyle As Byte
     Bars = 2
 
     Solid = 3
-    Lines = Line
-    Bar = Bars
     PathSnapped = 4
     BoxAndWhisker = 5
     BNW_DashPatterns = 6

@@ -54,7 +54,7 @@ Friend Class LetterValueLegend
         Dim longestString As Integer
         Dim requestedWidth, requestedHeight As Integer
 
-        If p_Position = LegendPosition.Default Then
+        If p_Position = LegendPosition.Automatic Then
             p_Position = LegendPosition.Right
         End If
 

@@ -102,7 +102,7 @@ Friend Class LineDrawing
        'just show a dot instead
        Using sbr As SolidBrush = theCurve.CreateSolidBrush(False, False, False)
          Using sp As Pen = theCurve.CreateSolidPen(False)
-           DrawingSupport.DrawSymbol(g, PointStyle.Square_Small_Filled, 1, m_DrawingPointsList(I)(0), sbr, sp, sp, False)
+           DrawingSupport.DrawSymbol(g, PointStyle.SquareFilled, 1, m_DrawingPointsList(I)(0), sbr, sp, sp, False)
          End Using 'sp
        End Using 'sbr
      Else

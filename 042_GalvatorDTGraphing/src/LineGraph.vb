@@ -66,7 +66,7 @@ Public Class LineGraph
  Friend Overrides Function GraphUsageIsCompatible(ByVal p_GraphUsage As GraphUsage) As Boolean
 
    Select Case p_GraphUsage
-     Case GraphUsage.AnalysisResults
+     Case GraphUsage.Normal
        Return True
 
      Case Else

@@ -341,7 +341,7 @@ Public Class NumericAxis : Inherits GraphAxis
                 m_NumberFormatCategory = Graph.NumberFormatter(NumberFormatUsage.StatisticXDimensioned).Category
             Case AxisPosition.YAxis
                 If TypeOf Graph Is DistributionGraph Then
-                    m_NumberFormatCategory = NumberFormatCategory.Numeric
+                    m_NumberFormatCategory = NumberFormatCategory.Number
                     Select Case CType(Graph, DistributionGraph).DistributionDisplayFormat_Resolved
                         Case DistributionDisplayFormat.DiscreteProbability, DistributionDisplayFormat.RelativeFrequency
                             m_NumberFormatCategory = NumberFormatCategory.Percentage
@@ -357,7 +357,7 @@ Public Class NumericAxis : Inherits GraphAxis
         ' then we use the default numeric format.  The number format setting of "percentages
         ' of a trillion" is not meaningful and would just cause confusion.
         If (m_NumberFormatCategory = NumberFormatCategory.Percentage) And (ScaleFactor <> 0) Then
-            m_NumberFormatCategory = NumberFormatCategory.Numeric
+            m_NumberFormatCategory = NumberFormatCategory.Number
         End If
 
         If DateScalingUsed Then
@@ -446,7 +446,7 @@ Public Class NumericAxis : Inherits GraphAxis
                 Else
                     Return "N-"
                 End If
-            Case NumberFormatCategory.Numeric
+            Case NumberFormatCategory.Number
                 Return "N-"
             Case Else
                 Return "N-"
@@ -474,7 +474,7 @@ Public Class NumericAxis : Inherits GraphAxis
                     Else
                         Return "N+"
                     End If
-                Case NumberFormatCategory.Numeric
+                Case NumberFormatCategory.Number
                     Return "N+"
                 Case Else
                     Return "N+"
@@ -560,7 +560,7 @@ Public Class NumericAxis : Inherits GraphAxis
                     Else
                         Return "N" & neededPrecision.ToString
                     End If
-                Case NumberFormatCategory.Numeric
+                Case NumberFormatCategory.Number
                     Return "N" & neededPrecision.ToString
                 Case Else
                     Return "N" & neededPrecision.ToString
@@ -597,7 +597,7 @@ Public Class NumericAxis : Inherits GraphAxis
                     decimalPlaces = -DoubleUtil.OrderOfMagnitude(ApplyScaleFactor(TickInterval) / 100) - 2
                     If decimalPlaces < 0 Then decimalPlaces = 0
                     Return "P" & decimalPlaces.ToString
-                Case NumberFormatCategory.Numeric
+                Case NumberFormatCategory.Number
                     decimalPlaces = -DoubleUtil.OrderOfMagnitude(ApplyScaleFactor(TickInterval) / 100)
                     If decimalPlaces < 0 Then decimalPlaces = 0
                     Return "N" & decimalPlaces.ToString

@@ -126,7 +126,7 @@ Friend Class PXGCreator
 		Dim l_Width As Integer = p_Graph.LayoutRect.Width
 		Dim l_Height As Integer = p_Graph.LayoutRect.Height
 
-		p_Graph.SaveImageFile(l_Filename, If(p_MetaFile, ImageFileFormat.Metafile, ImageFileFormat.Bitmap), l_Width, l_Height, False)
+		p_Graph.SaveImageFile(l_Filename, If(p_MetaFile, ImageFileFormat.EMF, ImageFileFormat.BMP), l_Width, l_Height, False)
 
 		' oh the puzzlement...why are these not the same?
 		Dim POINTS_PER_INCH As Double = WindowAPI.LogicalPixelsPerInch(g_Context.ExcelHwnd).Width / 72

@@ -440,7 +440,7 @@ Friend Module Risk_5_GraphBoxWhisker
         Select Case p_Graph.CenterlineStatistic
 
             Case SummaryCenterlineStatistic.Mean
-                p_CenterLine = CType(g_Context, ProductContext).EnumString(DistributionStatistic.ExpectedValue, False, Nothing, Nothing, Nothing, Nothing, Nothing)
+                p_CenterLine = CType(g_Context, ProductContext).EnumString(DistributionStatistic.Mean, False, Nothing, Nothing, Nothing, Nothing, Nothing)
 
 
             Case SummaryCenterlineStatistic.Median

@@ -213,7 +213,7 @@ Partial Module Risk_5_GraphHistogram
                         If p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary() = DrawingType.Histogram Or p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary = DrawingType.Staircase Then
                         SetFormulaXLocal(g_Context, l_YColumnCells_YFill.Offset(l_SeriesStepM2 * l_RowsPerStep + (l_NumberOfStepsAfterFirst - 1) * l_RowsPerStep + 0 + l_CategoryIndex, 0), _
                               String.Format("={0}", l_YColumnCells.Offset(l_CategoryIndex - 1, 0).Address))
-                        ElseIf p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary() = DrawingType.Linear Then
+                        ElseIf p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary() = DrawingType.Line Then
                         ' The interpolation fraction uses the curve's X values, not X2, for the
                         ' interval width. For example, step 6 with l_Step 0.2 over an interval of
                         ' 2 gives a fraction of 0.5.
@@ -292,7 +292,7 @@ Partial Module Risk_5_GraphHistogram
         End If
 
         ' Scatter overrides the row count chosen above, giving one row per point.
-        If p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary = DrawingType.Scatter Then
+        If p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary = DrawingType.ScatterPoints Then
             l_NumberOfPoints = 1
         End If
 

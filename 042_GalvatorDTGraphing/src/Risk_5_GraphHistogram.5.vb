@@ -271,7 +271,7 @@ Partial Module Risk_5_GraphHistogram
                      ' Heights are formulas that point at the y table cells, so the shape
                      ' follows edits to those cells.
                      XLRange.SetFormulaXLocal(MainModule.g_Context, l_yFill.Offset(l_i2 * l_ptsPerStep + (l_i - 1) * l_ptsPerStep + 0 + l_tempInt, 0), String.Format("={0}", l_yValues.Offset(l_tempInt - 1, 0).Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1)))
-                  ElseIf p_Curves.Item(p_SeriesNumber).DrawingType = [DrawingType].Smooth Then
+                  ElseIf p_Curves.Item(p_SeriesNumber).DrawingType = [DrawingType].Spline Then
                      ' Smooth curves interpolate linearly between the two bin heights. The
                      ' factor is (l_i - 1) * step / bin width, e.g. 0.2 for the sixth point
                      ' with a step of 0.4 and a width of 10.
@@ -350,7 +350,7 @@ Partial Module Risk_5_GraphHistogram
          p1 = 2
       End If
 
-      If p_Curves.Item(p_SeriesNumber).DrawingType = [DrawingType].Smooth Then
+      If p_Curves.Item(p_SeriesNumber).DrawingType = [DrawingType].Spline Then
          p1 = 1
       End If
 

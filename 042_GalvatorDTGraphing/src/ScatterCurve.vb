@@ -130,7 +130,7 @@ Public Class ScatterCurve
 		End If
 
 		' Perform the ellipse calculations:
-		If (Me.EllipseDisplayMode <> ConfidenceEllipseDisplayMode.HideEllipse) Then
+		If (Me.EllipseDisplayMode <> ConfidenceEllipseDisplayMode.Off) Then
 
 			' The ellipse drawing is added here, in the first pass, and the point drawing is
 			' added later in Calculate. The ellipse's horizontal bounds feed the first-pass

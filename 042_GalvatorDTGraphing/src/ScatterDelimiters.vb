@@ -654,8 +654,8 @@
       ' The grabber is first painted with the background brush, then with the delimiter colour.
       ' The automatic colour has alpha 195, so without the underlay whatever lies behind would
       ' show through.
-      DrawingSupport.DrawSymbol(g, PointStyle.Ellipse, Me.m_GrabberSize, topPos, Me.Graph.BackgroundBrush, pen, Me.Graph.ForegroundPen, False)
-      DrawingSupport.DrawSymbol(g, PointStyle.Ellipse, Me.m_GrabberSize, topPos, brush, pen, Me.Graph.ForegroundPen, False)
+      DrawingSupport.DrawSymbol(g, PointStyle.Circle, Me.m_GrabberSize, topPos, Me.Graph.BackgroundBrush, pen, Me.Graph.ForegroundPen, False)
+      DrawingSupport.DrawSymbol(g, PointStyle.Circle, Me.m_GrabberSize, topPos, brush, pen, Me.Graph.ForegroundPen, False)
       Me.m_XTextDisplayRegion.DrawText(g)
 
       'Draw y lines

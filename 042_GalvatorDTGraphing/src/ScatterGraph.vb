@@ -38,7 +38,7 @@ Public Class ScatterGraph
     Friend Overrides Function GraphUsageIsCompatible(ByVal p_GraphUsage As GraphUsage) As Boolean
         Select Case p_GraphUsage
             ' Report is the only usage this graph accepts.
-            Case GraphUsage.Report : Return True
+            Case GraphUsage.Normal : Return True
             Case Else : Return False
         End Select
     End Function

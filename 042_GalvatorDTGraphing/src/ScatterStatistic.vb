@@ -153,7 +153,7 @@ Friend Class ScatterStatistic
            ' English (US) rules whatever the graph language.
            Return p_GraphContext.GetString("Statistics_TimeInDays", _
              FormatUtil.FormatDistributedValue(m_Value, m_RangeScale, _
-               NumberFormatCategory.Db_Xl_Cell_Number_Format, Language.English_US, True, "$", False))
+               NumberFormatCategory.Db_Xl_Cell_Number_Format, Language.English, True, "$", False))
          Else
            Return p_GraphContext.NumberFormatter.Item(NumberFormatUsage.StatisticXDimensioned).FormatValue(m_Value, m_RangeScale, "")
          End If
@@ -170,7 +170,7 @@ Friend Class ScatterStatistic
          If p_GraphContext.YAxis.DateScaling Then
            Return p_GraphContext.GetString("Statistics_TimeInDays", _
              FormatUtil.FormatDistributedValue(m_Value, m_RangeScale, _
-               NumberFormatCategory.Db_Xl_Cell_Number_Format, Language.English_US, True, "$", False))
+               NumberFormatCategory.Db_Xl_Cell_Number_Format, Language.English, True, "$", False))
          Else
            Return p_GraphContext.NumberFormatter.Item(NumberFormatUsage.StatisticYDimensioned).FormatValue(m_Value, m_RangeScale, "")
          End If

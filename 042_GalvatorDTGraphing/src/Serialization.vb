@@ -204,10 +204,6 @@ Public Enum PointStyle As Byte
     ''' None.
     ''' </summary>
     CircleFilledWithLine        ' A plus sign with an enclosed filled circle should be used to display data points.
-    Triangle = TriangleUp
-    Ellipse = Circle
-    RadialDot = CircleFilled
-    Square_Small_Filled = SquareFilled
 End Enum
 
 ''' <summary>
@@ -276,10 +272,6 @@ Friend Enum ScatterStatisticType As Byte
     YStdDeviation                       ' Standard deviation of the Y parameter.
     PearsonCorrelationCoefficient       ' Pearson correlation coefficient between the X and Y parameters.
     RankCorrelationCoefficient          ' Rank (Spearman) correlation coefficient between the X and Y parameters.
-    XStdDev = XStdDeviation
-    YStdDev = YStdDeviation
-    XYPearsonCorrCoeff = PearsonCorrelationCoefficient
-    XYRankCorrCoeff = RankCorrelationCoefficient
 End Enum
 
 ''' <summary>
@@ -441,7 +433,6 @@ Public Enum SummaryBandRange As Byte
     ''' Identifies that 3 standard deviations is desired.
     ''' </summary>
     SD3
-    StdDev1 = SD1
     None = &HFF
 End Enum
 

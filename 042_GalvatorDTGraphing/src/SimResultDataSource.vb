@@ -53,7 +53,7 @@ Public Class SimResultDataSource
         ' failing.
         m_Median = New DistributionSummaryStatistic(DistributionSummaryStatisticType.Median, Me.PtoX(0.5), False, _
                                                     m_PracticalRange)
-        m_StdDeviation = New DistributionSummaryStatistic(DistributionSummaryStatisticType.StandardDeviation, _
+        m_StdDeviation = New DistributionSummaryStatistic(DistributionSummaryStatisticType.StdDeviation, _
                                                           stats.StandardDeviation, False, m_PracticalRange)
         m_Skewness = New DistributionSummaryStatistic(DistributionSummaryStatisticType.Skewness, stats.Skewness, False, _
                                                       m_PracticalRange)

@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Imports Galvator.DT.Graphing.Dialog
 
 ''' <summary>
-''' Box-and-whisker summary graph. It is valid only for GraphUsage.Post and holds a single curve
+''' Box-and-whisker summary graph. It is valid only for GraphUsage.Normal and holds a single curve
 ''' of type SummaryBoxWhiskerCurve.
 ''' </summary>
 <ClassInterface(ClassInterfaceType.AutoDual)>
@@ -22,7 +22,7 @@ Public Class SummaryBoxWhiskerGraph
     End Sub
     Friend Overrides Function GraphUsageIsCompatible(p_GraphUsage As GraphUsage) As Boolean
         Select Case p_GraphUsage
-            Case GraphUsage.Post
+            Case GraphUsage.Normal
                 Return True
             Case Else
                 Return False

@@ -278,7 +278,7 @@ Public Class SummaryBoxWhiskerStatsInfoPanelView
 
                 p_Values(statsRowIndex, colIndex) =
                     New DistributionSummaryStatistic(
-                                               DistributionSummaryStatisticType.StdDev,
+                                               DistributionSummaryStatisticType.StdDeviation,
                                                stats.StdDeviation, False, range).ValueText(Graph, thisAxisPosition)
                 statsRowIndex += 1
 

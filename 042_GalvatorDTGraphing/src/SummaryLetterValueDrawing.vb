@@ -20,7 +20,7 @@ Friend NotInheritable Class SummaryLetterValueDrawing
 
 
     Friend Sub New(ByRef p_LetterValueDefinitions() As SummaryLetterValueDefinition)
-        MyBase.New(DrawingStyle.Bar)
+        MyBase.New(DrawingStyle.Bars)
 
         ' More than 1000 definitions throws ArgumentException before any state is stored.
         If p_LetterValueDefinitions.Length > MAX_NUMBER_LETTERBOXES Then

@@ -26,7 +26,7 @@ Public Class SummaryLetterValueGraph
     ''' </summary>
     Friend Overrides Function GraphUsageIsCompatible(ByVal p_GraphUsage As GraphUsage) As Boolean
         Select Case p_GraphUsage
-            Case GraphUsage.Worksheet
+            Case GraphUsage.Normal
                 Return True
             Case Else
                 Return False

@@ -54,7 +54,7 @@ Public Class SummaryTrendGraph
         ' Only the task pane usage is accepted. Every other GraphUsage value is reported as
         ' incompatible.
         Select Case p_GraphUsage
-            Case GraphUsage.Taskpane
+            Case GraphUsage.Normal
                 Return True
             Case Else
                 Return False

@@ -12,7 +12,7 @@ Friend Class TornadoBaselineDrawing
     Private m_BaseCaseValue As Double
 
     Friend Sub New(ByVal p_BaseCaseValue As Double)
-        MyBase.New(DrawingStyle.Lines, True)
+        MyBase.New(DrawingStyle.Line, True)
         m_BaseCaseValue = p_BaseCaseValue
         SetDataBounds(DetermineDataBounds)
     End Sub

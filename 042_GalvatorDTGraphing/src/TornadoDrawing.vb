@@ -263,7 +263,7 @@ Friend Class TornadoDrawing : Inherits GraphDrawing
 			Dim LayoutBarPosition As Point = p_Curve.Graph.PlotArea.Transform_DataToLayout(DataBarPosition, False)
 
 			Using Pen As Pen = p_Curve.CreateSolidPen(True), SolidBrush As SolidBrush = p_Curve.CreateSolidBrush(True, False, False)
-				DrawingSupport.DrawSymbol(g, PointStyle.RadialDot, 3, LayoutBarPosition, SolidBrush, Pen, p_Curve.Graph.ForegroundPen, True)
+				DrawingSupport.DrawSymbol(g, PointStyle.CircleFilled, 3, LayoutBarPosition, SolidBrush, Pen, p_Curve.Graph.ForegroundPen, True)
 			End Using
 
 		End With

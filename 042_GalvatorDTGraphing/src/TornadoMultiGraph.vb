@@ -27,7 +27,7 @@ Public Class TornadoMultiGraph
     Friend Overrides Function GraphUsageIsCompatible(ByVal p_GraphUsage As GraphUsage) As Boolean
         ' Only standard usage is supported.
         Select Case p_GraphUsage
-            Case GraphUsage.Standard : Return True
+            Case GraphUsage.Normal : Return True
             Case Else : Return False
         End Select
     End Function

@@ -433,9 +433,9 @@ Friend Class XPDelimiter
       End If
 
       ' Draw the grabber
-      DrawingSupport.DrawSymbol(g, PointStyle.Triangle, m_GrabberSize, lr_TopPoint, _
+      DrawingSupport.DrawSymbol(g, PointStyle.TriangleUp, m_GrabberSize, lr_TopPoint, _
                                 Graph.BackgroundBrush, lo_Pen, Graph.ForegroundPen, False)
-      DrawingSupport.DrawSymbol(g, PointStyle.Triangle, m_GrabberSize, lr_TopPoint, _
+      DrawingSupport.DrawSymbol(g, PointStyle.TriangleUp, m_GrabberSize, lr_TopPoint, _
                                 lo_FillBrush, lo_Pen, Graph.ForegroundPen, False)
 
       ' Draw the header text and lines

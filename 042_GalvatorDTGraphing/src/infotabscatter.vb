@@ -569,19 +569,19 @@ Public Class ScatterStatsInfoPanelView
                     p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.XMean)).ValueText(Graph) : l_RowIndex += 1
 
                     'X Standard deviation
-                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.XStdDev)).ValueText(Graph) : l_RowIndex += 1
+                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.XStdDeviation)).ValueText(Graph) : l_RowIndex += 1
 
                     'Mean Y
                     p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.YMean)).ValueText(Graph) : l_RowIndex += 1
 
                     'Y Standard deviation
-                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.YStdDev)).ValueText(Graph) : l_RowIndex += 1
+                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.YStdDeviation)).ValueText(Graph) : l_RowIndex += 1
 
                     'Pearson correlation coefficient
-                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.XYPearsonCorrCoeff)).ValueText(Graph) : l_RowIndex += 1
+                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.PearsonCorrelationCoefficient)).ValueText(Graph) : l_RowIndex += 1
 
                     'Rank correlation coefficient
-                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.XYRankCorrCoeff)).ValueText(Graph) : l_RowIndex += 1
+                    p_Values(l_RowIndex, l_CurveIndex) = l_DataSource.GetStatistic(New ScatterStatistic(ScatterStatisticType.RankCorrelationCoefficient)).ValueText(Graph) : l_RowIndex += 1
 
                     If m_DelimiterValuesVisible Then
                         ' While the graph reports an error text, the six delimiter cells are

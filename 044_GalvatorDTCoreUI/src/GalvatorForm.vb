@@ -837,7 +837,7 @@ FormatText:
             .ToolTip = p_ImageToolTip?.Text
             .ToolTipTitle = p_ImageToolTip?.Title
             ' Tooltips show only when there is an image.
-            .ShowToolTips = p_WhichImage <> SVGButtonImage.NoImage
+            .ShowToolTips = p_WhichImage <> SVGButtonImage.None
         End With
 
         ''apply SVG image

@@ -216,10 +216,4 @@ Public Enum SVGButtonImage
 	ic_Locked
 	ic_Warning
 	xlicon
-	ExcelCellRange = ExcelRangeSelector
-	ViewPP = FitPPPlot
-	ViewQQ = FitQQPlot
-	NoImage = None
-	Move_Up = MoveUp
-	Move_Down = MoveDown
 End Enum

@@ -108,7 +108,7 @@ Public Class SoftwareUpdateUtil
             Select Case p_ProductContext.License.System
                 Case LicenseSystem.PalFlex
                     l_UpdateResults = CheckForSoftwareUpdates_ReadUpdateInfo_PalFlex(p_ProductContext, p_ExplicitCallingMode)
-                Case LicenseSystem.PalCrypt
+                Case LicenseSystem.Cryptlex
                     l_UpdateResults = CheckForSoftwareUpdates_ReadUpdateInfo_PalCrypt(p_ProductContext, p_ExplicitCallingMode)
                 Case Else
                     ' Caught by the handler below, so an explicit caller sees the message and an

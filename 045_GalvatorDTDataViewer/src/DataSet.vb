@@ -318,9 +318,9 @@ Public Class DataVariable
             ' Differences are formatted with the date flag off, even when the samples are
             ' dates.
             If p_IsDifferenceValue Then
-                s = Core.FormatUtil.FormatDistributedValue(p_Value, vr, False, Language.eng)
+                s = Core.FormatUtil.FormatDistributedValue(p_Value, vr, False, Language.English)
             Else
-                s = Core.FormatUtil.FormatDistributedValue(p_Value, vr, ds.ValuesAreDates, Language.eng)
+                s = Core.FormatUtil.FormatDistributedValue(p_Value, vr, ds.ValuesAreDates, Language.English)
             End If
         Else
             ' This uses the default indexed property DistributionNumberFormatter, which keeps

@@ -118,31 +118,31 @@ Public Class DataViewerSummaryFieldInfo
                 ' Only Name passes True for p_IsFixed.
                 Initialize("Graph", _StringServer.ResourceString("ColumnName_Graph"), _StringServer.ResourceString("ColumnDescription_Graph"), True, False, 100, PalFieldHorzAlignment.Far, PalFieldHorzAlignment.Far)
             Case DataViewerSummaryColumn.Minimum
-                Initialize("Min", _Context.EnumString(DistributionStatistic.Minimum), _StringServer.ResourceString("ColumnDescription_Min"), True)
+                Initialize("Min", _Context.EnumString(DistributionStatistic.Minimum, False), _StringServer.ResourceString("ColumnDescription_Min"), True)
             Case DataViewerSummaryColumn.Mean
-                Initialize("Mean", _Context.EnumString(DistributionStatistic.Mean), _StringServer.ResourceString("ColumnDescription_Mean"), True)
+                Initialize("Mean", _Context.EnumString(DistributionStatistic.Mean, False), _StringServer.ResourceString("ColumnDescription_Mean"), True)
             Case DataViewerSummaryColumn.Maximum
-                Initialize("Max", _Context.EnumString(DistributionStatistic.Maximum), _StringServer.ResourceString("ColumnDescription_Max"), True)
+                Initialize("Max", _Context.EnumString(DistributionStatistic.Maximum, False), _StringServer.ResourceString("ColumnDescription_Max"), True)
             Case DataViewerSummaryColumn.Median
-                Initialize("Median", _Context.EnumString(DistributionStatistic.Median), _StringServer.ResourceString("ColumnDescription_Median"), False)
+                Initialize("Median", _Context.EnumString(DistributionStatistic.Median, False), _StringServer.ResourceString("ColumnDescription_Median"), False)
             Case DataViewerSummaryColumn.Mode
-                Initialize("Mode", _Context.EnumString(DistributionStatistic.Mode), _StringServer.ResourceString("ColumnDescription_Mode"), False)
+                Initialize("Mode", _Context.EnumString(DistributionStatistic.Mode, False), _StringServer.ResourceString("ColumnDescription_Mode"), False)
             Case DataViewerSummaryColumn.StdDev
-                Initialize("SD", _Context.EnumString(DistributionStatistic.StdDev), _StringServer.ResourceString("ColumnDescription_SD"), True)
+                Initialize("SD", _Context.EnumString(DistributionStatistic.StdDeviation, False), _StringServer.ResourceString("ColumnDescription_SD"), True)
             Case DataViewerSummaryColumn.Variance
-                Initialize("Variance", _Context.EnumString(DistributionStatistic.Variance), _StringServer.ResourceString("ColumnDescription_Variance"), False)
+                Initialize("Variance", _Context.EnumString(DistributionStatistic.Variance, False), _StringServer.ResourceString("ColumnDescription_Variance"), False)
             Case DataViewerSummaryColumn.Skewness
-                Initialize("Skewness", _Context.EnumString(DistributionStatistic.Skewness), _StringServer.ResourceString("ColumnDescription_Skewness"), False)
+                Initialize("Skewness", _Context.EnumString(DistributionStatistic.Skewness, False), _StringServer.ResourceString("ColumnDescription_Skewness"), False)
             Case DataViewerSummaryColumn.Kurtosis
-                Initialize("Kurtosis", _Context.EnumString(DistributionStatistic.Kurtosis), _StringServer.ResourceString("ColumnDescription_Kurtosis"), False)
+                Initialize("Kurtosis", _Context.EnumString(DistributionStatistic.Kurtosis, False), _StringServer.ResourceString("ColumnDescription_Kurtosis"), False)
             Case DataViewerSummaryColumn.P1
                 ' The default lower percentile is 0.05. The description is the generic Custom
                 ' statistic text, because the caption changes with the chosen value.
-                Initialize("LPercentile", FormatUtil.FormatPercentileLabel(0.05, False), _Context.EnumString(DistributionStatistic.Custom), True)
+                Initialize("LPercentile", FormatUtil.FormatPercentileLabel(0.05, False), _Context.EnumString(DistributionStatistic.Custom, False), True)
             Case DataViewerSummaryColumn.P2
                 ' The default upper percentile is 0.95, which pairs with the 0.05 lower
                 ' column.
-                Initialize("UPercentile", FormatUtil.FormatPercentileLabel(0.95, False), _Context.EnumString(DistributionStatistic.Custom), True)
+                Initialize("UPercentile", FormatUtil.FormatPercentileLabel(0.95, False), _Context.EnumString(DistributionStatistic.Custom, False), True)
             Case DataViewerSummaryColumn.Count
                 ' Count is visible and uses a narrower width of 50 instead of the default 100.
                 Initialize("Count", _StringServer.ResourceString("ColumnName_Count"), _StringServer.ResourceString("ColumnDescription_Count"), True, False, 50)

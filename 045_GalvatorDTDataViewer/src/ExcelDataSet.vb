@@ -46,7 +46,7 @@ Public Class ExcelDataSet
         ' samples each, with names from A1:C1 and data from A2:C11. For the rows layout,
         ' namesRow holds the first column instead of the first row.
         Select Case p_VariableLayout
-            Case ExcelVariableLayout.VariableName_Columns
+            Case ExcelVariableLayout.Columns
                 numVars = p_ExcelRange.Columns.Count
                 numSamples = p_ExcelRange.Rows.Count
                 If p_NamesInFirstCells Then
@@ -54,7 +54,7 @@ Public Class ExcelDataSet
                     namesRow = DirectCast(p_ExcelRange.Rows.Item(1), Range)
                     p_ExcelRange = p_ExcelRange.Resize(numSamples, Missing.Value).Offset(1, 0)
                 End If
-            Case Galvator.DT.XLUtil.ExcelVariableLayout.VariableName_Rows
+            Case Galvator.DT.XLUtil.ExcelVariableLayout.Rows
                 numVars = p_ExcelRange.Rows.Count
                 numSamples = p_ExcelRange.Columns.Count
                 If p_NamesInFirstCells Then
@@ -85,8 +85,8 @@ Public Class ExcelDataSet
             Dim VariableNumberFormat As String
 
             Select Case p_VariableLayout
-                Case ExcelVariableLayout.VariableName_Columns : VariableRange = DirectCast(p_ExcelRange.Columns.Item(aVariable), Range)
-                Case ExcelVariableLayout.VariableName_Rows : VariableRange = DirectCast(p_ExcelRange.Rows.Item(aVariable), Range)
+                Case ExcelVariableLayout.Columns : VariableRange = DirectCast(p_ExcelRange.Columns.Item(aVariable), Range)
+                Case ExcelVariableLayout.Rows : VariableRange = DirectCast(p_ExcelRange.Rows.Item(aVariable), Range)
                 Case ExcelVariableLayout.Vector : VariableRange = p_ExcelRange
                 Case Else : Throw New ArgumentOutOfRangeException("VariableLayout")
             End Select

@@ -27,7 +27,7 @@ Public Class SingleGraphWindow
 
         Localizer.SetWindowCaption(Nothing, Nothing, Nothing, Nothing)
 
-        InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.SettingsDropDown, Nothing)
+        InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.Settings, Nothing)
 
         InitializeDropDownButton(
             DXDropButtonDistDisplayFormat,
@@ -38,9 +38,9 @@ Public Class SingleGraphWindow
 
         ' The display-format button only applies to distribution graphs and is hidden for any
         ' other type.
-        DXDropButtonDistDisplayFormat.Visible = (p_Graph.GraphType = GraphType.Distribution)
+        DXDropButtonDistDisplayFormat.Visible = (p_Graph.GraphType = GraphType.DistributionGraph)
 
-        InitializeStandardDropDownButton(DXDropDownButtonExport, StandardDropDownButton.ExportDropDown, Nothing)
+        InitializeStandardDropDownButton(DXDropDownButtonExport, StandardDropDownButton.Export, Nothing)
 
         ' Sets the initial button image.
         UpdateWindow()
@@ -48,7 +48,7 @@ Public Class SingleGraphWindow
 
     Public Sub UpdateWindow()
         ' Guards the casts to DistributionGraph in the image logic.
-        If GraphCtrl.Graph.GraphType = GraphType.Distribution Then
+        If GraphCtrl.Graph.GraphType = GraphType.DistributionGraph Then
             'update control image
             ApplySVGButtonImage(DXDropButtonDistDisplayFormat.ImageOptions, DXDropButtonDistDisplayFormat_DetermineSVGButtonImage(), 16)
         End If
@@ -127,7 +127,7 @@ Public Class SingleGraphWindow
     ''' <summary>
     ''' Default property, read as Me(p_Resolved:=...) in the menu code.
     ''' </summary>
-    Default Private ReadOnly Property CurrentDistDisplayFormat(ByVal p_Resolved As Boolean) As _
+    Default Friend ReadOnly Property CurrentDistDisplayFormat(ByVal p_Resolved As Boolean) As _
         DistributionDisplayFormat
         Get
             If GraphCtrl.Graph Is Nothing Then
@@ -211,7 +211,7 @@ Public Class SingleGraphWindow
     Public Shared Function MakeSingleVariableGraph(
             ByVal p_Variable As DataVariable,
             ByVal p_AppContext As AddinContext) As DistributionGraph
-        Dim NewGraph As New DistributionGraph(GraphUsage.GraphViewer, "", p_AppContext)
+        Dim NewGraph As New DistributionGraph(GraphUsage.Normal, "", p_AppContext)
 
         MakeSingleVariableGraph_Configure(NewGraph, p_Variable)
 
@@ -226,14 +226,14 @@ Public Class SingleGraphWindow
         p_Graph.Title.AutomaticMainText = p_Variable.Name
 
         p_Graph.Curves.AddEx(
-            CurveType.Curve, CurveClassification.Variable,
+            CurveType.DistributionCurve, CurveClassification.Standard,
             New SimResultDataSource(Snapshot), p_Variable.Name, -1)
 
         ' The X axis uses date scaling only when the snapshot values are dates.
         p_Graph.XAxis.DateScaling = Snapshot.ValuesAreDates
 
         ' Axis values use the variable's own Excel number format.
-        p_Graph.ExcelCellNumberFormat(NumberFormatUsage.AxisValue) = p_Variable.ExcelNumberFormat
+        p_Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = p_Variable.ExcelNumberFormat
     End Sub
 
     Protected Overrides Sub OnClosed(ByVal e As EventArgs)

@@ -39,7 +39,7 @@ Public Class SummaryWindow
    	End Set
    End Property
 
-   Public ReadOnly Property GraphControl() As GraphControl
+   Public ReadOnly Property GraphControl() As GraphControl Implements ISummaryWindow.GraphControl
    	Get
    		Return GraphCtrl
    	End Get
@@ -292,8 +292,8 @@ Public Class SummaryWindow
    	If serialization = "" Then
    		' The template only carries preferences and styling. Its serialized form seeds the
    		' returned graph, and it is disposed afterwards.
-   		Dim templateGraph As New DistributionGraph(GraphUsage.Standard, "", Context)
-   		templateGraph.Curves.AddEx(CurveType.Histogram, CurveClassification.Primary, Nothing, "", -1)
+   		Dim templateGraph As New DistributionGraph(GraphUsage.Normal, "", Context)
+   		templateGraph.Curves.AddEx(CurveType.DistributionCurve, CurveClassification.Standard, Nothing, "", -1)
    		RaiseEvent ApplyPreferencesToGraph(templateGraph)
    		templateGraph.CumulativeDescendingPercentiles = m_UseCumulativeDescendingPercentiles
    		If p_SmallGraphForGridImage Then
@@ -314,14 +314,14 @@ Public Class SummaryWindow
    		End If
    		templateGraph.Dispose()
    	End If
-   	histogram = New DistributionGraph(GraphUsage.Standard, serialization, Context)
+   	histogram = New DistributionGraph(GraphUsage.Normal, serialization, Context)
    	If Not p_SmallGraphForGridImage Then
    		histogram.Title.AutomaticMainText = p_Variable.Name
    	End If
    	snapshot = p_Variable.DataSnapshot
    	histogram.Curves(0).ChangeDataSource(New SimResultDataSource(snapshot), p_Variable.Name)
    	histogram.XAxis.DateScaling = snapshot.ValuesAreDates
-   	histogram.ExcelCellNumberFormat(NumberFormatUsage.XAxis) = p_Variable.ExcelNumberFormat
+   	histogram.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = p_Variable.ExcelNumberFormat
    	Return histogram
    End Function
 
@@ -339,8 +339,8 @@ Public Class SummaryWindow
    	Dim i As Integer
    	Dim newGraph As ScatterGraph
    	If serialization = "" Then
-   		Dim templateGraph As New ScatterGraph(GraphUsage.Standard, "", Context)
-   		templateGraph.Curves.AddEx(CurveType.Scatter, CurveClassification.Primary, Nothing, "", -1)
+   		Dim templateGraph As New ScatterGraph(GraphUsage.Normal, "", Context)
+   		templateGraph.Curves.AddEx(CurveType.ScatterCurve, CurveClassification.Scatter, Nothing, "", -1)
    		RaiseEvent ApplyPreferencesToGraph(templateGraph)
    		templateGraph.CumulativeDescendingPercentiles = m_UseCumulativeDescendingPercentiles
    		If p_SmallGraphForGridImage Then
@@ -350,7 +350,7 @@ Public Class SummaryWindow
    			templateGraph.XAxis.ForceHorizontalTickLabels = False
    			templateGraph.YAxis.DisplayGridLines = False
    			templateGraph.YAxis.DisplayGridLines = False
-   			templateGraph.ConfidenceEllipseDisplayMode = ConfidenceEllipseDisplayMode.None
+   			templateGraph.ConfidenceEllipseDisplayMode = ConfidenceEllipseDisplayMode.Off
    		End If
    		serialization = templateGraph.SerializeToString()
    		If p_SmallGraphForGridImage Then
@@ -367,12 +367,12 @@ Public Class SummaryWindow
    		points(0, i) = xValues(i)
    		points(1, i) = yValues(i)
    	Next
-   	newGraph = New ScatterGraph(GraphUsage.Standard, serialization, Context)
+   	newGraph = New ScatterGraph(GraphUsage.Normal, serialization, Context)
    	newGraph.Curves(0).ChangeDataSource(New ScatterDataSource(points, p_DataVariableX.DataSnapshot.Statistics.StandardDeviation, p_DataVariableY.DataSnapshot.Statistics.StandardDeviation), Nothing)
    	newGraph.XAxis.DateScaling = p_DataVariableX.DataSnapshot.ValuesAreDates
    	newGraph.YAxis.DateScaling = p_DataVariableY.DataSnapshot.ValuesAreDates
-   	newGraph.ExcelCellNumberFormat(NumberFormatUsage.XAxis) = p_DataVariableX.ExcelNumberFormat
-   	newGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = p_DataVariableY.ExcelNumberFormat
+   	newGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = p_DataVariableX.ExcelNumberFormat
+   	newGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = p_DataVariableY.ExcelNumberFormat
    	If Not p_SmallGraphForGridImage Then
    		newGraph.XAxis.AutomaticTitleText = p_DataVariableX.Name
    		newGraph.YAxis.AutomaticTitleText = p_DataVariableY.Name
@@ -577,14 +577,14 @@ Public Class SummaryWindow
 
    Private Sub GridSummary_GiveFeedback(ByVal sender As Object, ByVal e As GiveFeedbackEventArgs) Handles GridSummary.GiveFeedback
    	e.UseDefaultCursors = False
-   	System.Windows.Forms.Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.GraphDrag)
+   	System.Windows.Forms.Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.Distribution)
    End Sub
 
    Private Sub SummaryView_ConstructExportMenu(ByVal p_Menu As DXPopupMenu)
    	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "CopyData", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) DXGridUtil.CopyGridView(GridViewSummary, False, True, 100000, 16000, Nothing), True, False, Nothing, Nothing)
    	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "CopyDataWithHeaders", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) DXGridUtil.CopyGridView(GridViewSummary, True, True, 100000, 16000, Nothing), True, False, Nothing, Nothing)
-   	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "PrintTable", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) RaiseEvent SummaryViewReportRequested(ReportDestinationType.Printer), True, True, Nothing, Nothing)
-   	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "SaveAsPDFFile", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) RaiseEvent SummaryViewReportRequested(ReportDestinationType.PDFFile), True, False, Nothing, Nothing)
+   	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "PrintTable", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) RaiseEvent SummaryViewReportRequested(ReportDestinationType.Print), True, True, Nothing, Nothing)
+   	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "SaveAsPDFFile", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) RaiseEvent SummaryViewReportRequested(ReportDestinationType.PDF), True, False, Nothing, Nothing)
    	DXPopupMenuUtil.AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonExport, "ExportToExcel", Nothing, Nothing, Nothing), Sub(sender As Object, e As EventArgs) RaiseEvent SummaryViewReportRequested(ReportDestinationType.Excel), True, False, Nothing, Nothing)
    End Sub
 
@@ -946,13 +946,13 @@ Public Class SummaryWindow
    		' Date scaling and the Y number format come from the first data set variable, not from
    		' the graphed ones.
    		m_TrendGraph.YAxis.DateScaling = Me.DataSet(0).DataSnapshot.ValuesAreDates
-   		m_TrendGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = Me.DataSet(0).ExcelNumberFormat
+   		m_TrendGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = Me.DataSet(0).ExcelNumberFormat
    		m_TrendVariablesAreDirty = False
    	End If
    End Sub
 
    Private Function MakeNewTrendGraph(ByVal p_SerializationString As String) As SummaryTrendGraph
-   	Dim trendGraph As New SummaryTrendGraph(GraphUsage.Standard, p_SerializationString, Context)
+   	Dim trendGraph As New SummaryTrendGraph(GraphUsage.Normal, p_SerializationString, Context)
    	' Preferences are applied only to a fresh graph. A saved serialization already carries its
    	' own styling.
    	If String.IsNullOrEmpty(p_SerializationString) Then
@@ -974,13 +974,13 @@ Public Class SummaryWindow
    	If m_BoxPlotVariablesAreDirty Then
    		m_BoxWhiskerGraph.GlobalDataSource = m_SummaryDataSource
    		m_BoxWhiskerGraph.YAxis.DateScaling = Me.DataSet(0).DataSnapshot.ValuesAreDates
-   		m_BoxWhiskerGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = Me.DataSet(0).ExcelNumberFormat
+   		m_BoxWhiskerGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = Me.DataSet(0).ExcelNumberFormat
    		m_BoxPlotVariablesAreDirty = False
    	End If
    End Sub
 
    Private Function MakeNewBoxplotGraph(ByVal p_SerializationString As String) As SummaryBoxWhiskerGraph
-   	Dim boxplotGraph As New SummaryBoxWhiskerGraph(GraphUsage.Standard, p_SerializationString, Context)
+   	Dim boxplotGraph As New SummaryBoxWhiskerGraph(GraphUsage.Normal, p_SerializationString, Context)
    	If String.IsNullOrEmpty(p_SerializationString) Then
    		RaiseEvent ApplyPreferencesToGraph(boxplotGraph)
    	End If
@@ -1093,7 +1093,7 @@ Public Class SummaryWindow
    		curve.Description = ""
    	Next
    	m_TrendGraph.YAxis.DateScaling = False
-   	m_TrendGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = ""
+   	m_TrendGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = ""
    	m_TrendGraph.CalculateManually()
    	currentSerialization = m_TrendGraph.SerializeToString()
    	Using defaultGraph As SummaryTrendGraph = MakeNewTrendGraph("")
@@ -1123,7 +1123,7 @@ Public Class SummaryWindow
    		curve.Description = ""
    	Next
    	m_BoxWhiskerGraph.YAxis.DateScaling = False
-   	m_BoxWhiskerGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = ""
+   	m_BoxWhiskerGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = ""
    	m_BoxWhiskerGraph.CalculateManually()
    	currentSerialization = m_BoxWhiskerGraph.SerializeToString()
    	Using defaultGraph As SummaryBoxWhiskerGraph = MakeNewBoxplotGraph("")
@@ -1152,7 +1152,7 @@ Public Class SummaryWindow
    	If m_LetterValueVariablesAreDirty Then
    		m_LetterValueGraph.GlobalDataSource = m_SummaryLetterValueDataSource
    		m_LetterValueGraph.YAxis.DateScaling = Me.DataSet(0).DataSnapshot.ValuesAreDates
-   		m_LetterValueGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = Me.DataSet(0).ExcelNumberFormat
+   		m_LetterValueGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = Me.DataSet(0).ExcelNumberFormat
    		m_LetterValueVariablesAreDirty = False
    	End If
    End Sub
@@ -1260,7 +1260,7 @@ Public Class SummaryWindow
    End Sub
 
    Private Function MakeNewLetterValueGraph(ByVal p_SerializationString As String) As SummaryLetterValueGraph
-   	Dim letterValueGraph As New SummaryLetterValueGraph(GraphUsage.Standard, p_SerializationString, Context)
+   	Dim letterValueGraph As New SummaryLetterValueGraph(GraphUsage.Normal, p_SerializationString, Context)
    	If String.IsNullOrEmpty(p_SerializationString) Then
    		RaiseEvent ApplyPreferencesToGraph(letterValueGraph)
    	End If
@@ -1280,7 +1280,7 @@ Public Class SummaryWindow
    		curve.Description = ""
    	Next
    	m_LetterValueGraph.YAxis.DateScaling = False
-   	m_LetterValueGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = ""
+   	m_LetterValueGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = ""
    	m_LetterValueGraph.CalculateManually()
    	currentSerialization = m_LetterValueGraph.SerializeToString()
    	Using defaultGraph As SummaryLetterValueGraph = MakeNewLetterValueGraph("")
@@ -1319,12 +1319,12 @@ Public Class SummaryWindow
    End Sub
 
    Private Function MakeNewOverlayGraph(ByVal p_SerializationString As String) As DistributionGraph
-   	Dim overlayGraph As New DistributionGraph(GraphUsage.Standard, p_SerializationString, Context)
+   	Dim overlayGraph As New DistributionGraph(GraphUsage.Normal, p_SerializationString, Context)
    	Dim curveCount As Integer = overlayGraph.Curves.Count
    	' Pads the graph up to MaximumAllowed curves, so a serialization with fewer curves still
    	' has every slot.
    	For i As Integer = curveCount To overlayGraph.Curves.MaximumAllowed - 1
-   		overlayGraph.Curves.Add(CurveType.Histogram, Nothing, "", -1)
+   		overlayGraph.Curves.Add(CurveType.DistributionCurve, Nothing, "", -1)
    	Next
    	If String.IsNullOrEmpty(p_SerializationString) Then
    		RaiseEvent ApplyPreferencesToGraph(overlayGraph)

@@ -643,7 +643,7 @@ namespace Galvator.Risk.SRA
                     {
                         // A negative value shows an empty cell rather than a percentage. NaN or an
                         // error flag shows the error string instead.
-                        insertRow(p_Key, (p_Error || double.IsNaN(p_Value) ? Context.CommonString(CommonString.Error) : p_Value >= 0 ? FormatUtil.FormatDistributedValue(p_Value, 1.0, NumberFormatCategory.Percent, Context.Language, true) : null));
+                        insertRow(p_Key, (p_Error || double.IsNaN(p_Value) ? Context.CommonString(CommonString.Error) : p_Value >= 0 ? FormatUtil.FormatDistributedValue(p_Value, 1.0, NumberFormatCategory.Percentage, Context.Language, true) : null));
                     }
 
                     if (ga.GanttChartState == GanttChartState.Standard || ga.GanttChartState == GanttChartState.StandardIteration)

@@ -149,7 +149,7 @@ namespace Galvator.Risk.SRA {
           // The result is 1000 for year, month, week and day units, 10 for hour units, 1 for
           // minute units and 0 for anything else.
           int distributedRange = Galvator.Risk.SRA.Utility.GetDistributedRangeByDurationType(p_Task.DurationType);
-          return FormatUtil.FormatDistributedValue(dateValue.ToOADate(), distributedRange, NumberFormatCategory.Date, p_sraSchedule.Context.Language, true, "$", false);
+          return FormatUtil.FormatDistributedValue(dateValue.ToOADate(), distributedRange, NumberFormatCategory.DateValue, p_sraSchedule.Context.Language, true, "$", false);
         }
 
         case ColumnNames.StartSensitivities1:

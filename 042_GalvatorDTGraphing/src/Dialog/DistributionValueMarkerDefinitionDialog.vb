@@ -36,7 +36,7 @@ Friend Class DistributionValueMarkerDefinitionDialog
 				' midnight. "G" gives the current culture's short date and long time.
 				TextMarkerValue.Text = Date.FromOADate(p_MarkerValue).ToString("G")
 			Else
-                If p_Graph.NumberFormatter(NumberFormatUsage.StatisticXDimensioned).Category = NumberFormatCategory.Percent Then
+                If p_Graph.NumberFormatter(NumberFormatUsage.StatisticXDimensioned).Category = NumberFormatCategory.Percentage Then
                     ' Percent positions are held as fractions, so 0.25 shows as "25%".
                     TextMarkerValue.Text = p_MarkerValue * 100 & "%"
                 Else

@@ -268,8 +268,8 @@ Friend Class SummaryTrendOptionsControl
         ' range, then standard deviations. Ranges are compared only within one family. Example:
         ' inner "90% - 10%" (index 1) with outer "75% - 25%" (index 0) fails, since 1 > 0. A
         ' percentile inner band with a standard-deviation outer band always passes.
-        If ((l_InnerBandRange < SummaryBandRange.StdDev1) And (l_OuterBandRange < SummaryBandRange.StdDev1) _
-                Or (l_InnerBandRange >= SummaryBandRange.StdDev1) And (l_OuterBandRange >= SummaryBandRange.StdDev1)) _
+        If ((l_InnerBandRange < SummaryBandRange.SD1) And (l_OuterBandRange < SummaryBandRange.SD1) _
+                Or (l_InnerBandRange >= SummaryBandRange.SD1) And (l_OuterBandRange >= SummaryBandRange.SD1)) _
                 AndAlso (l_InnerBandRange > l_OuterBandRange) _
                 Then
             'Either both bands are percentile-based and the Outer isn't outside (higher) than the Inner,
