@@ -19,4 +19,7 @@ Public Class NeuralToolsContext
         Me.RegistryPersistencePath = p_RegistryPersistencePath
     End Sub
 
+    ''' <summary>The registry key under which the add-in keeps its settings (the data viewer's under "\Data Viewer").</summary>
+    Public Property RegistryPersistencePath As String
+
 End Class

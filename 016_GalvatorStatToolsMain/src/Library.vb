@@ -39,11 +39,11 @@ Public Class Library
 
     g_StatTools = p_StatTools
 
-    g_DebugLog = New DebugLog(p_DebugLogFilePath, p_DebugLogFileEnabled)
+    g_DebugLog = New DebugLog(p_DebugLogFilePath, If(p_DebugLogFileEnabled, LogEnabledState.Enabled, LogEnabledState.Disabled))
 
     ' The build number comes from the registry key for this major version. The other version
     ' parts come from the caller.
-    Dim productBuild = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(Product.StatTools, p_VersionMajor), "Product Build", 0)
+    Dim productBuild = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(Product.StatTools, p_VersionMajor, RegistryBranch.LocalMachine), "Product Build", 0)
 
     g_Context = New StatToolsContext(
                                         p_AddinWorkbook,
@@ -168,8 +168,8 @@ Public Class Library
                              p_SpearmanCorrelationCalculationMethod As Boolean
                            )
 
-    Dim exclusionMode = If(p_ListwiseExclusion, DataExclusionMode.Listwise, DataExclusionMode.Pairwise)
-    Dim corrMethod = If(p_SpearmanCorrelationCalculationMethod, CorrelationCalculationMethod.Spearman, CorrelationCalculationMethod.Pearson)
+    Dim exclusionMode = If(p_ListwiseExclusion, DataExclusionMode.ListwiseExclusion, DataExclusionMode.SimpleExclusion)
+    Dim corrMethod = If(p_SpearmanCorrelationCalculationMethod, CorrelationCalculationMethod.SpearmanRankOrder, CorrelationCalculationMethod.Pearson)
 
     Dim variableDataSet As New StatToolsDataSet(p_VariableList, exclusionMode, corrMethod, 25)
 
@@ -204,11 +204,11 @@ Public Class Library
     Dim pref = CType(g_Context.Telemetry, PrisalinTelemetry).Permission
 
     Select Case pref
-      Case PrisalinTelemetryPermission.Allowed
+      Case PrisalinTelemetryPermission.Granted
         GetSendUsageInfoState = 1
-      Case PrisalinTelemetryPermission.Disallowed
+      Case PrisalinTelemetryPermission.Refused
         GetSendUsageInfoState = 0
-      Case PrisalinTelemetryPermission.NotAnswered
+      Case PrisalinTelemetryPermission.NotYetAsked
         GetSendUsageInfoState = -1
       Case Else
         Debug.Assert(False)
@@ -224,12 +224,12 @@ Public Class Library
   Public Sub SetSendUsageInfoState(p_State As Integer)
 
     Dim currentPreference = g_context.Telemetry?.Permission
-    Dim requestedPreference As PrisalinTelemetryPermission = PrisalinTelemetryPermission.Disallowed  'force to an init state
+    Dim requestedPreference As PrisalinTelemetryPermission = PrisalinTelemetryPermission.Refused  'force to an init state
     Select Case p_State
       Case 0
-        requestedPreference = PrisalinTelemetryPermission.Disallowed
+        requestedPreference = PrisalinTelemetryPermission.Refused
       Case 1
-        requestedPreference = PrisalinTelemetryPermission.Allowed
+        requestedPreference = PrisalinTelemetryPermission.Granted
     End Select
 
     ' Unchanged permission skips the update. If Telemetry is Nothing, currentPreference is
@@ -245,7 +245,7 @@ Public Class Library
 
     ' The status-bar message is shown unless consent was refused, and it is cleared after
     ' startup either way.
-    If g_Context.Telemetry.Permission <> PrisalinTelemetryPermission.Disallowed Then
+    If g_Context.Telemetry.Permission <> PrisalinTelemetryPermission.Refused Then
       XLApplication.SetStatusBar(g_ExcelApplication, g_Context.CommonString(CommonString.SetStatusBarTelemetry, g_Context.ProductName))
     End If
 
@@ -273,6 +273,9 @@ End Class
 Public Class StatToolsTelemetry
   Inherits AddinTelemetry
 
+  Public Sub New(p_Context As StatToolsContext)
+    MyBase.New(p_Context)
+  End Sub
 
   Protected Overrides Sub RecordProductProperties()
 

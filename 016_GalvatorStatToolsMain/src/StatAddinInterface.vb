@@ -17,6 +17,7 @@ Friend Module Globals
     Public g_StatTools As Object
     Public g_DebugLog As DebugLog
     Public g_ExcelApplication As Microsoft.Office.Interop.Excel.Application
+    Public g_Context As StatToolsContext
 
 End Module
 
@@ -105,7 +106,7 @@ Friend Class DataViewerSummaryWindowController
 
             .DevExReport.ReportName = Form.Text
 
-            If .DevExReport.ReportOutput = ReportDestinationType.ExcelWorkbook Then
+            If .DevExReport.ReportOutput = ReportDestinationType.Excel Then
 
                 ' If the user cancels the workbook choice, no report is generated.
                 If ExcelReportDestinationQueryDialog.QueryUser(Globals.g_Context, Form, .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook, True, -1) = False Then Exit Sub

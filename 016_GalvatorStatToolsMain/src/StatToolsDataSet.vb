@@ -89,7 +89,7 @@ Public Class StatToolsDataSet
                 Next VariableIndex
 
                 m_DtoolsHandle = Dtools.MakeDataProxyFromMatrix(DataMatrix,
-                                                                ExcelVariableLayout.VariablesInColumns,
+                                                                ExcelVariableLayout.Columns,
                                                                 p_ExclusionMode,
                                                                 p_CorrelationCalculationMethod)
 
@@ -229,6 +229,14 @@ Friend Class WindowController
     Inherits AddinModelessWindowController
 
     Private m_RespectWindowDefaultSizeApplicationSetting As Boolean
+
+    ''' <summary>The add-in's open modeless windows and their remembered positions.</summary>
+    Friend Shared ReadOnly WindowManager As New AddinWindowManager
+
+    Public Sub New(ByVal p_Form As CoreUI.GalvatorForm, ByVal p_RespectWindowDefaultSizeApplicationSetting As Boolean, ByVal p_UsesPositionMemory As Boolean)
+        MyBase.New(g_Context, p_Form, WindowManager, p_UsesPositionMemory)
+        m_RespectWindowDefaultSizeApplicationSetting = p_RespectWindowDefaultSizeApplicationSetting
+    End Sub
 
     Protected Overrides ReadOnly Property DefaultFormPosition() As CoreUI.FormPosition
 
