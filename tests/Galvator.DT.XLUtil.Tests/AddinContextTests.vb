@@ -6,7 +6,7 @@ Public Class AddinContextTests
 
     <Fact>
     Public Sub StartupChecksPassAndForceA1OnAnAddinWorkbook()
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         wb.Application.ReferenceStyle = Excel.XlReferenceStyle.xlR1C1
         Dim ctx As New TestAddinContext(wb)
         ctx.PerformStandardProductChecksAndStartupTasks()
@@ -16,7 +16,7 @@ Public Class AddinContextTests
 
     <Fact>
     Public Sub AddinWorkbookWithoutFormula2TestCellIsRefused()
-        Dim wb = TestAddinContext.NewAddinWorkbook(False)
+        Dim wb = NewAddinWorkbook(False)
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() New TestAddinContext(wb))
         Assert.Contains("Formula2TestCell", ex.Message)
     End Sub

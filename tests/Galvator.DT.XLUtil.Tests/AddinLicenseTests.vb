@@ -4,7 +4,7 @@ Public Class AddinLicenseTests
 
     <Fact>
     Public Sub RefusedCheckoutEndsInTheLicenceManager()
-        Dim ctx As New TestAddinContext(TestAddinContext.NewAddinWorkbook())
+        Dim ctx As New TestAddinContext(NewAddinWorkbook())
         Dim shown As New List(Of String)
         Dim ex As Exception
         ' Closes whatever window comes up (the licence manager), as a user cancelling it would.

@@ -4,7 +4,7 @@ Public Class RangeSelectorTests
 
     <Fact>
     Public Sub SelectorButtonPicksTheRangeTheUserSelectsInExcel()
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         Dim ctx As New TestAddinContext(wb)
         ' The user answers Excel's range input box by selecting B2:C4 (Excel hands it back in R1C1).
         CType(wb.Application, Excel.ApplicationClass).RegisterMacro("InputBox", Function(a) "=R2C2:R4C3")

@@ -7,7 +7,7 @@ Public Class StartupRuleTests
 
     <Fact>
     Public Sub VersionIsReadFromExcelAndNamed()
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         ' The stand-in reports 16.0: Excel 2016, or 2019/365 when the workbook knows AutoSaveOn.
         Assert.Equal(XLMajorVersion.Excel2016, XLApplication.VersionNaive(wb.Application))
         Dim better = XLApplication.VersionBetter(wb)
@@ -24,13 +24,13 @@ Public Class StartupRuleTests
                 Dim c As New CultureInfo("en-US", False)
                 c.TextInfo.ListSeparator = sep
                 Thread.CurrentThread.CurrentCulture = c
-                Dim ctx As New TestAddinContext(TestAddinContext.NewAddinWorkbook())
+                Dim ctx As New TestAddinContext(NewAddinWorkbook())
                 Assert.Throws(Of PalDisplayableException)(Sub() ctx.PerformStandardProductChecksAndStartupTasks())
             Next
         Finally
             Thread.CurrentThread.CurrentCulture = saved
         End Try
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         Dim ctx2 As New TestAddinContext(wb)
         wb.Application.UseSystemSeparators = False
         Assert.Throws(Of PalDisplayableException)(Sub() ctx2.PerformStandardProductChecksAndStartupTasks())
@@ -40,7 +40,7 @@ Public Class StartupRuleTests
     Public Sub BreakInClassModulesIsRefusedOtherTrappingModesPass()
         ' Excel 2013 and later keep the VBA editor's options under VBA 7.1.
         Const key As String = "HKEY_CURRENT_USER\Software\Microsoft\VBA\7.1\Common"
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         Dim ctx As New TestAddinContext(wb)
         Try
             Microsoft.Win32.Registry.SetValue(key, "BreakOnAllErrors", 0)

@@ -7,7 +7,7 @@ Public Class ValueAndFormulaRuleTests
 
     <Fact>
     Public Sub FunctionArgumentsParseIntoTheirKindOfValue()
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         Dim ctx As New TestAddinContext(wb)
         Dim cell As Excel.Range = CType(wb.Worksheets(1), Excel.Worksheet).Range("E5")
         Dim parse = Function(t As String) FlexibleValue.CreateFromExcelLocalFunctionArgument(ctx, cell, t)
@@ -26,7 +26,7 @@ Public Class ValueAndFormulaRuleTests
 
     <Fact>
     Public Sub DisallowedKindsAreRefused()
-        Dim wb = TestAddinContext.NewAddinWorkbook()
+        Dim wb = NewAddinWorkbook()
         Dim ctx As New TestAddinContext(wb)
         Dim cell As Excel.Range = CType(wb.Worksheets(1), Excel.Worksheet).Range("E5")
         Dim ex = Assert.Throws(Of FunctionParsingException)(
@@ -45,7 +45,7 @@ Public Class ValueAndFormulaRuleTests
         Try
             ' A locale with ";" between arguments and "," before decimals.
             Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE", False)
-            Dim ctx As New TestAddinContext(TestAddinContext.NewAddinWorkbook())
+            Dim ctx As New TestAddinContext(NewAddinWorkbook())
             Dim loc = ctx.ExcelLocalization
             Assert.True(loc.LocalFormulasRequireTranslation)
             Dim us = "=IF(A1=""x,1.5"",SUM(1.5,2),{1.5,2;3,4})"
@@ -56,7 +56,7 @@ Public Class ValueAndFormulaRuleTests
             Thread.CurrentThread.CurrentCulture = saved
         End Try
         ' With US separators nothing is translated.
-        Dim usCtx As New TestAddinContext(TestAddinContext.NewAddinWorkbook())
+        Dim usCtx As New TestAddinContext(NewAddinWorkbook())
         Assert.Equal("=SUM(1.5,2)", usCtx.ExcelLocalization.TranslateSimpleFormula("=SUM(1.5,2)", TranslateFormulaMode.USToLocal))
     End Sub
 
