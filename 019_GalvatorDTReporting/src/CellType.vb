@@ -7,4 +7,9 @@ Public Enum CellType
     SubHeader
     Table
     Separator
+    ''' <summary>
+    ''' Row label and numeric value cells that the Risk reports format themselves.
+    ''' </summary>
+    Label
+    Value
 End Enum

@@ -72,6 +72,11 @@ Public NotInheritable Class ExcelReportThemes
         Next
     End Sub
 
+    ''' <summary>One thin line of a theme colour along the given edge.</summary>
+    Public Shared Sub ApplyThemeToBorder(ByVal p_Range As Excel.Range, ByVal p_Item As ThemeItem, ByVal p_Edge As Excel.XlBordersIndex)
+        SetBorder(p_Range, p_Edge, p_Item, Excel.XlBorderWeight.xlThin)
+    End Sub
+
     Private Shared Sub ApplyHeader(ByVal p_Range As Excel.Range, ByVal p_InsideBorders As InsideBorderType, ByVal p_TableType As TableType, ByVal p_Edge As Excel.XlBordersIndex)
         p_Range.Interior.Color = ThemeColor(If(p_TableType = TableType.Model, ThemeItem.ModelTableHeader, ThemeItem.ReportTableHeader), False)
         p_Range.Font.Bold = True

@@ -255,7 +255,7 @@ Public Class AddinLocalization
     ''' <param name="p_Mode">Whether to translate from US->Local or Local->US.</param>
     ''' <returns>Translated formula.</returns>
     ''' <remarks>For use only with predefined addin formulas (see above).</remarks>
-    Public Function TranslateFormula(p_SourceFormula As String, p_Mode As TranslateFormulaMode) As String
+    Public Function TranslateFormula(p_SourceFormula As String, Optional p_Mode As TranslateFormulaMode = TranslateFormulaMode.LocalToUS) As String
         If String.IsNullOrWhiteSpace(p_SourceFormula) Then Return p_SourceFormula
         ' When no translation is needed, the input is returned as given, even without being
         ' trimmed.

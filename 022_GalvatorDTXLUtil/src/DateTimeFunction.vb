@@ -7,6 +7,13 @@ Public Class DateTimeFunction
 	''' then this functions returns the resulting date of
 	'''   20-Sep-2003 00:00:00.000
 	''' </summary>
+	''' <summary>Today's date (no time part), the date default distribution parameters are built around.</summary>
+	Public Shared ReadOnly Property TodayInProgramCulture As Date
+		Get
+			Return Date.Today
+		End Get
+	End Property
+
 	Public Shared Function ParseLocalFunction(p_Context As AddinContext, p_FunctionText As String) As System.Nullable(Of DateTime)
 		If String.IsNullOrWhiteSpace(p_FunctionText) Then
 			Return Nothing

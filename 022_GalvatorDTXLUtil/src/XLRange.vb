@@ -816,7 +816,7 @@ Public Class XLRange
     ''' <returns>String representing the input Range that can be used with a function</returns>
     Public Shared Function DequalifiedAddress(r As Range,
                                             wsContext As Worksheet,
-                                            inLocalizedFormat As Boolean,
+                                            Optional inLocalizedFormat As Boolean = False,
                                             Optional absolute As Boolean = True,
                                             Optional p_ReturnDefinedNameIfAvailable As Boolean = False) As String
 
@@ -1238,8 +1238,8 @@ Public Class XLRange
     End Function
 
     Public Shared Function Get2DDoubleArray(p_Range As Range,
-                                            p_StripRowsWithBlanksOrNonNumericValues As Boolean,
-                                            p_ReadZerosForBlanks As Boolean,
+                                            Optional p_StripRowsWithBlanksOrNonNumericValues As Boolean = False,
+                                            Optional p_ReadZerosForBlanks As Boolean = False,
                                             Optional ByRef p_DataHasBlankValues As Boolean = False,
                                             Optional ByRef p_DataHasNonNumericValues As Boolean = False) As Double(,)
 

@@ -196,3 +196,13 @@ Public Enum CommandUIClassification
   TerminatingCommand
   NonterminatingCommand
 End Enum
+
+Public Enum ExcelCellAddressQualification
+    Cell = 0
+    Worksheet
+    Workbook
+    AutoWorksheet
+    AutoWorkbook
+    OnlyWorksheet
+    OnlyWorkbook
+End Enum

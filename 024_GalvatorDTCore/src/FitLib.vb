@@ -1556,7 +1556,7 @@ Public Class FitLib
     ''' The symbol format flag is sent as -1 or 0. The text comes back as a BSTR through the
     ''' Unicode declare.
     ''' </summary>
-    Public Shared Function PDFGetArgName(ByVal p_DistType As DistributionType, ByVal p_ArgIndex As Integer, ByVal p_SymbolFormat As Boolean, ByVal p_LanguageID As Language) As String
+    Public Shared Function PDFGetArgName(ByVal p_DistType As DistributionType, ByVal p_ArgIndex As Integer, ByVal p_SymbolFormat As Boolean, Optional ByVal p_LanguageID As Language = Language.English) As String
         Dim displayText As String = Nothing
         Dim p_RC As Short
         If Environment.Is64BitProcess Then

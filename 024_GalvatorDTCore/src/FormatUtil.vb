@@ -220,7 +220,7 @@ Public Class FormatUtil
     ''' descending flag for a label to read back to its p; for a descending label, p = 0.05 gives
     ''' "95%".
     ''' </summary>
-    Public Shared Function FormatPercentileLabel(ByVal p As Double, ByVal p_CumulativeDescendingPercentiles As Boolean) As String
+    Public Shared Function FormatPercentileLabel(ByVal p As Double, Optional ByVal p_CumulativeDescendingPercentiles As Boolean = False) As String
         If p_CumulativeDescendingPercentiles Then p = 1.0 - p
         p = Math.Round(p, 6)
         Return (100 * p) & Globalization.CultureInfo.CurrentCulture.NumberFormat.PercentSymbol

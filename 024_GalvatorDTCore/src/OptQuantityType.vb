@@ -10,4 +10,6 @@ Public Enum OptQuantityType
     TargetCell
     ''' <summary>A constrained cell</summary>
     ConstrainedCell
+    ''' <summary>Linking cells, shown without a number format</summary>
+    Linkages
 End Enum

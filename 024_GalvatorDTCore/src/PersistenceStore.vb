@@ -52,7 +52,7 @@ Public Class PersistenceStore
 
   ' === Constructor
 
-  Public Sub New(p_StorageLocation As StorageLocation, p_StoragePath As String)
+  Public Sub New(p_StorageLocation As StorageLocation, Optional p_StoragePath As String = Nothing)
     m_Location = p_StorageLocation
     m_StoragePath = p_StoragePath
   End Sub

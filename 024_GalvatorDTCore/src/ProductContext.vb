@@ -402,13 +402,15 @@ Public Class ProductContext
         End Get
     End Property
 
-    Public ReadOnly Property RootRegistryKey(ByVal p_RegistryBranch As RegistryBranch) As String
+    Public ReadOnly Property RootRegistryKey(Optional ByVal p_RegistryBranch As RegistryBranch = RegistryBranch.CurrentUser) As String
         Get
             ' An unknown branch throws ArgumentOutOfRangeException rather than returning "".
             Select Case p_RegistryBranch
                 Case RegistryBranch.LocalMachine : Return m_RootLocalMachineRegistryKey
                 Case RegistryBranch.CurrentUser : Return m_RootCurrentUserRegistryKey
                 Case RegistryBranch.CurrentUserNoHeader : Return m_RootCurrentUserNoHeaderRegistryKey
+                ' Settings shared by all the DecisionTools products (predefined distributions).
+                Case RegistryBranch.CurrentUserDecisionTools : Return RegistryUtil.GalvatorRootKey(RegistryBranch.CurrentUser) & "\DecisionTools"
                 Case Else : Throw New ArgumentOutOfRangeException("RegistryBranch")
             End Select
         End Get
@@ -730,7 +732,7 @@ Public Class ProductContext
         Return LocalizationInternal.GetResourceString(p_Category, p_PartialResourceKey, m_Language, p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, p_SubstitutionArg3)
     End Function
 
-    Public Function EnumString(ByVal p_EnumValue As Object, ByVal p_IncludeAcceleratorKeysIfAvailable As Boolean,
+    Public Function EnumString(ByVal p_EnumValue As Object, Optional ByVal p_IncludeAcceleratorKeysIfAvailable As Boolean = False,
                 Optional ByVal p_ExtraContext As String = Nothing, Optional ByVal p_SubstitutionArg0 As String = Nothing,
                 Optional ByVal p_SubstitutionArg1 As String = Nothing, Optional ByVal p_SubstitutionArg2 As String = Nothing,
                 Optional ByVal p_SubstitutionArg3 As String = Nothing) As String

@@ -53,6 +53,13 @@ Public Class RegistryUtil
 
 
 #Region "Read Value"
+    ''' <summary>The typed read for callers that name the type: ReadValue(Of Boolean)(key, name, False).</summary>
+    Public Shared Function ReadValue(Of T)(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As T) As T
+        Dim l_Value As Object = ReadValue(p_Key, p_ItemName, CObj(p_DefaultValue))
+        If GetType(T).IsEnum Then Return CType([Enum].ToObject(GetType(T), l_Value), T)
+        Return CType(l_Value, T)
+    End Function
+
     Public Shared Function ReadValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As Object) As Object
         If TypeOf p_DefaultValue Is System.Enum Then
             Return ReadValue(p_Key, p_ItemName, CType(p_DefaultValue, Int32))

@@ -9,6 +9,7 @@ namespace Galvator.DT.Native
         IntEv = 1,                  /* The values that were obtained on the interpolation function of the EV are saved. */
         MonteCarlo = 2,             /* SimTable is a MC table. */
         LatinHypercube = 3,         /* SimTable is a LHS table. */
+        WhatIf = 4,                 /* SimTable holds the stepped values of a what-if analysis. */
         /// <summary>
         /// Codes jump from 3 to 7, leaving 4 to 6 unassigned; a new member must not reuse those
         /// numbers by accident.

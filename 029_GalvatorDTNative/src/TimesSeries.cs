@@ -173,7 +173,9 @@ namespace Galvator.DT.Native
             none,
             differenced,
             doubly_differenced,
-            additive
+            additive,
+            multiplicative,
+            timeVariantMultiplicative
         }
 
         /// <summary>

@@ -158,7 +158,7 @@ namespace Galvator.DT.Simulation {
         }
 
         public sealed class ScenarioResults {
-            public readonly ScenarioCoeffs[] Coeffs;
+            public ScenarioCoeffs[] Coeffs { get; }
 
             /// <summary>
             /// The buffer holds a count followed by that many records.

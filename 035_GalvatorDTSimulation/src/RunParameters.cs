@@ -5,38 +5,40 @@ namespace Galvator.DT.Simulation {
     /// The simulation settings a run was made with, as the native side reports them.
     /// </summary>
     public sealed class RunParameters {
-        public readonly int  NumStartupSimsToSkip;
+        // The native call reports its values in this order (see _GetSimulationParametersNetH);
+        // ModelData passes them through by position.
         public readonly int  NumSims;
-        public readonly int  MaxSecsToRun;
-        public readonly int  MaxSamplesSavedPerInput;
-        public readonly int  SamplesSavePeriod;
-        public readonly int  MinConTrialsPerCheck;
-        public readonly int  MaxConCheckInterval;
-        public readonly int  NumUpdates;
+        public readonly int  ItersPerSim;
+        public readonly int  NumStratifications;
+        public readonly SamplingType SamplingType;
+        public readonly int  Seed;
+        public readonly bool UseSameRandomNumberStreamForEachSim;
+        public readonly int  RngType;
+        public readonly int  SaveInputSamplesMode;
         public readonly int  NumInputsWithSavedSamples;
-        public readonly bool ApplyPrecisionControl;
-        public readonly bool ShouldGenerateReport;
+        public readonly bool ConvergenceTestingEnabled;
+        public readonly bool TestAllOutputsForConvergence;
         public readonly CorrelationEnabledState CorrelationsEnabledState;
-        public readonly bool EnableCullEarlySimulationsWithMemoryUsageExceedsLimit;
+        public readonly bool IsAdvancedAnalysis;
 
-        internal RunParameters(int numStartupSimsToSkip, int numSims, int maxSecsToRun, int maxSamplesSavedPerInput,
-                               int samplesSavePeriod, int minConTrialsPerCheck, int maxConCheckInterval, int numUpdates,
-                               int numInputsWithSavedSamples, bool applyPrecisionControl, bool shouldGenerateReport,
+        internal RunParameters(int numSims, int itersPerSim, int numStratifications, int samplingType,
+                               int seed, int useSameRandomNumberStreamForEachSim, int rngType, int saveInputSamplesMode,
+                               int numInputsWithSavedSamples, bool convergenceTestingEnabled, bool testAllOutputsForConvergence,
                                CorrelationEnabledState correlationsEnabledState,
-                               bool enableCullEarlySimulationsWithMemoryUsageExceedsLimit) {
-            this.NumStartupSimsToSkip      = numStartupSimsToSkip;
+                               bool isAdvancedAnalysis) {
             this.NumSims                   = numSims;
-            this.MaxSecsToRun              = maxSecsToRun;
-            this.MaxSamplesSavedPerInput   = maxSamplesSavedPerInput;
-            this.SamplesSavePeriod         = samplesSavePeriod;
-            this.MinConTrialsPerCheck      = minConTrialsPerCheck;
-            this.MaxConCheckInterval       = maxConCheckInterval;
-            this.NumUpdates                = numUpdates;
+            this.ItersPerSim               = itersPerSim;
+            this.NumStratifications        = numStratifications;
+            this.SamplingType              = (SamplingType)samplingType;
+            this.Seed                      = seed;
+            this.UseSameRandomNumberStreamForEachSim = useSameRandomNumberStreamForEachSim != 0;
+            this.RngType                   = rngType;
+            this.SaveInputSamplesMode      = saveInputSamplesMode;
             this.NumInputsWithSavedSamples = numInputsWithSavedSamples;
-            this.ApplyPrecisionControl     = applyPrecisionControl;
-            this.ShouldGenerateReport      = shouldGenerateReport;
+            this.ConvergenceTestingEnabled = convergenceTestingEnabled;
+            this.TestAllOutputsForConvergence = testAllOutputsForConvergence;
             this.CorrelationsEnabledState  = correlationsEnabledState;
-            this.EnableCullEarlySimulationsWithMemoryUsageExceedsLimit = enableCullEarlySimulationsWithMemoryUsageExceedsLimit;
+            this.IsAdvancedAnalysis        = isAdvancedAnalysis;
         }
     }
 }

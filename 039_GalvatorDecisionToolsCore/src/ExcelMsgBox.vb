@@ -24,7 +24,7 @@ Friend Class ExcelMsgBox
 
         ' The monitor thread starts only for Excel 2013 and later. Older versions show the box
         ' with no monitoring.
-        If ExcelUtil.ApplicationVersion(p_ExcelApplication) >= ExcelUtil.ExcelVersion.Excel2013 Then
+        If ExcelUtil.ApplicationVersion(p_ExcelApplication) >= ExcelUtil.ExcelMajorVersion.Excel2013 Then
             m_XLHwnd = ExcelUtil.ApplicationHwnd(p_ExcelApplication)
             m_ProcessID = WindowsUtil.GetWindowProcessID(m_XLHwnd)
 

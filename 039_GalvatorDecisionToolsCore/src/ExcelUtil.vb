@@ -94,7 +94,7 @@ Public Class ExcelUtil
         Return majorVersion
     End Function
 
-    Public Shared Function ApplicationWin32Window(ByVal xlApp As Excel.Application) As Windows.Forms.IWin32Window
+    Public Shared Function ApplicationWin32Window(ByVal xlApp As Excel.Application) As System.Windows.Forms.IWin32Window
         Return New WinWrapperX(CType(xlApp.Hwnd, IntPtr))
     End Function
 

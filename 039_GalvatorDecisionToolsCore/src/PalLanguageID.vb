@@ -18,5 +18,7 @@ Public Enum PalLanguageID
     Japanese = 17
     Portuguese = 22
     Russian = 25
+    ''' <summary>Neutral language (0): the engine picks the system's language.</summary>
+    UseSystemDefault = 0
 
 End Enum

@@ -3,3 +3,6 @@ Imports System.Runtime.InteropServices
 <Assembly: CLSCompliant(True)> 
 
 <Assembly: PrimaryInteropAssemblyAttribute(9, 0)> 
+
+' Risk.Progress (011) imports the Friend module Serialization.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Galvator.Risk.Progress")>

@@ -798,7 +798,7 @@ Public MustInherit Class GraphAxis
         End Set
     End Property
     Public Sub DefineCustomAutoscaling(ByVal p_Minimum As Double,
-            ByVal p_Maximum As Double, ByVal p_NumTicks As Integer, ByVal p_ScaleFactor As ScaleFactor)
+            ByVal p_Maximum As Double, Optional ByVal p_NumTicks As Integer = -1, Optional ByVal p_ScaleFactor As ScaleFactor = ScaleFactor.None)
         ' NumTicks -1 asks for NiceTickCount; any other count must lie within the axis's tick
         ' limits.
         If p_Minimum >= p_Maximum Then Throw New ArgumentException("Minimum/Maximum")

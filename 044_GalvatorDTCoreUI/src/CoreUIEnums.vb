@@ -10,6 +10,7 @@ Public Enum FillPattern
 	SolidFill = 0
 	HorizontalLines = 1
 	DiagonalLines = 2
+	Transparent = 3
 End Enum
 
 Public Enum Side

@@ -163,7 +163,14 @@ namespace Galvator.DT.ParseExcelFormula
             // formula text itself.
             return Native.RSKLIB_Funcs.RemoveNonPdfAffectingPropertyFunctionsNetH((Native.SafeMemoryHandle)libContext, cellAddr, formula, formulaIsLocal, out removedFunctions);
         }
-        
+
+        /// <summary>The same, for callers that do not need the text of the removed functions.</summary>
+        public static String RemoveNonPdfAffectingPropertyFunctions(Native.LibContext libContext, String cellAddr, bool formulaIsLocal, String formula)
+        {
+            String removedFunctions;
+            return RemoveNonPdfAffectingPropertyFunctions(libContext, cellAddr, formulaIsLocal, formula, out removedFunctions);
+        }
+
         //private unpacking functions
         private static Token[] UnpackTokenArray(byte[] data, ref int offset)
         {
@@ -571,6 +578,12 @@ namespace Galvator.DT.ParseExcelFormula
                     for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
                     return md;
                 }
+            }
+
+            /// <summary>True when the distribution carries a RiskFit property function (it is linked to a fit).</summary>
+            public bool InputIsRiskFitDistribution()
+            {
+                return HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.Fit);
             }
         }; // class RiskDistributionFunction
 

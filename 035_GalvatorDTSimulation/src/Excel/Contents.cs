@@ -53,7 +53,7 @@ namespace Galvator.DT.Simulation.Excel
     /// </summary>
     public class Worksheet : ExcelObject
     {
-        public readonly Workbook ParentWorkbook;
+        public Workbook ParentWorkbook { get; }
         public readonly ModelData.IndexedNamedChannelDataIndexer<Cell> Cells;
         public readonly ModelData.IndexedNamedChannelDataIndexer<Cell> CellByAddress;
 
@@ -77,7 +77,7 @@ namespace Galvator.DT.Simulation.Excel
         private readonly int[] OutputIndices;
         private readonly int[] CellRefFuncIndices;
 
-        public readonly Worksheet ParentWorksheet;
+        public Worksheet ParentWorksheet { get; }
         public readonly int Row;
         public readonly short Col;
         public readonly string FormulaLocal;

@@ -104,9 +104,18 @@ namespace DevExpress.Utils.Drawing
     {
         public string Caption { get; set; } = "";
         public System.Drawing.Rectangle CaptionRect { get; set; }
-        public List<DrawElementInfo> InnerElements { get; } = new List<DrawElementInfo>();
+        public DrawElementInfoCollection InnerElements { get; } = new DrawElementInfoCollection();
     }
 
+    /// <summary>The sort arrow of a column header.</summary>
+    public class SortedShapeObjectInfoArgs : ObjectInfoArgs { }
+    /// <summary>An image (glyph) drawn in a column header.</summary>
+    public class GlyphElementInfoArgs : ObjectInfoArgs { }
+    public class DrawElementInfoCollection : List<DrawElementInfo>
+    {
+        /// <summary>The first element whose info is of the given type (Nothing when none).</summary>
+        public DrawElementInfo Find(Type infoType) => this.FirstOrDefault(e => infoType.IsInstanceOfType(e.ElementInfo));
+    }
     public class DrawElementInfo
     {
         public DrawElementInfo() { }

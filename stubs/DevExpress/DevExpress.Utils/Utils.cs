@@ -494,6 +494,7 @@ namespace DevExpress.Utils.Drawing
                 else Graphics.DrawImage(img, location.X, location.Y, img.Width, img.Height);
             }
         }
+        public void DrawLine(int x1, int y1, int x2, int y2, Color c, int width) { DrawLine(new Point(x1, y1), new Point(x2, y2), c, width); }
         public void DrawLine(Point a, Point b, Color c, int width) { using (var p = new Pen(c, width)) Graphics.DrawLine(p, a, b); }
         public void DrawString(string s, Font f, Brush b, Rectangle r, StringFormat sf) { Graphics.DrawString(s, f, b, r, sf); }
         public void DrawString(string s, Font f, Brush b, RectangleF r, StringFormat sf) { Graphics.DrawString(s, f, b, r, sf); }
@@ -531,6 +532,7 @@ namespace DevExpress.Utils.Drawing
         public Graphics Graphics => Cache?.Graphics;
         public Rectangle Bounds { get; set; }
         public ObjectState State { get; set; }
+        public DevExpress.Utils.Paint.XPaint Paint => DevExpress.Utils.Paint.XPaint.Graphics;
     }
     public class GroupObjectInfoArgs : ObjectInfoArgs
     {
@@ -602,5 +604,15 @@ namespace DevExpress.Utils
         public bool IsHMouseWheel { get; set; }
         /// <summary>The args as DXMouseEventArgs (the same object when it already is one).</summary>
         public static DXMouseEventArgs GetMouseArgs(MouseEventArgs e) => e as DXMouseEventArgs ?? new DXMouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
+    }
+}
+
+namespace DevExpress.Utils.Paint
+{
+    /// <summary>The painting helper element painters draw through.</summary>
+    public class XPaint
+    {
+        public static XPaint Graphics { get; } = new XPaint();
+        public virtual void FillRectangle(System.Drawing.Graphics g, System.Drawing.Brush brush, System.Drawing.Rectangle r) { g.FillRectangle(brush, r); }
     }
 }

@@ -109,7 +109,7 @@ namespace DevExpress.XtraGrid.Columns
         public int MinWidth { get; set; } = 20;
         public int MaxWidth { get; set; }
         public int VisibleWidth => visible ? width : 0;
-        public int AbsoluteIndex => view?.Columns.IndexOf(this) ?? -1;
+        public int AbsoluteIndex { get => view?.Columns.IndexOf(this) ?? -1; set => view?.Columns.Move(this, value); }
         public int ColumnHandle => AbsoluteIndex;
         public FixedStyle Fixed { get; set; }
         public ColumnSortOrder SortOrder { get => sortOrder; set { sortOrder = value; if (value == ColumnSortOrder.None) sortIndex = -1; else if (sortIndex < 0) sortIndex = view?.Columns.Count(c => c.sortIndex >= 0) ?? 0; view?.OnSortChanged(); } }
@@ -183,6 +183,7 @@ namespace DevExpress.XtraGrid.Columns
     {
         readonly ColumnView view;
         internal GridColumnCollection(ColumnView view) { this.view = view; }
+        internal void Move(GridColumn column, int index) { if (!Items.Remove(column)) return; Items.Insert(Math.Max(0, Math.Min(index, Items.Count)), column); }
         public GridColumn this[string fieldName] => ColumnByFieldName(fieldName);
         public GridColumn ColumnByFieldName(string fieldName) => this.FirstOrDefault(c => string.Equals(c.FieldName, fieldName, StringComparison.Ordinal)) ?? this.FirstOrDefault(c => string.Equals(c.FieldName, fieldName, StringComparison.OrdinalIgnoreCase));
         public GridColumn ColumnByName(string name) => this.FirstOrDefault(c => c.Name == name);

@@ -169,10 +169,20 @@ namespace DevExpress.XtraGrid.Views.Base
 
     public class RowObjectCustomDrawEventArgs : CustomDrawEventArgs
     {
-        public RowObjectCustomDrawEventArgs(GraphicsCache cache, Rectangle bounds, AppearanceObject appearance, int rowHandle, object info) : base(cache, bounds, appearance) { RowHandle = rowHandle; Info = info; }
+        public RowObjectCustomDrawEventArgs(GraphicsCache cache, Rectangle bounds, AppearanceObject appearance, int rowHandle, ObjectInfoArgs info) : base(cache, bounds, appearance) { RowHandle = rowHandle; Info = info; if (info != null) info.Cache = cache; }
         public int RowHandle { get; }
-        public object Info { get; }
-        public object Painter => null;
+        public ObjectInfoArgs Info { get; }
+        /// <summary>Draws a group row's text (GridGroupRowInfo.GroupText) in its bounds.</summary>
+        public ObjectPainter Painter { get; } = new GroupRowTextPainter();
+        sealed class GroupRowTextPainter : ObjectPainter
+        {
+            public override void DrawObject(ObjectInfoArgs e)
+            {
+                var g = e as Views.Grid.ViewInfo.GridGroupRowInfo;
+                if (g?.Cache == null) { base.DrawObject(e); return; }
+                TextRenderer.DrawText(g.Cache.Graphics, g.GroupText, Control.DefaultFont, g.Bounds, SystemColors.ControlText, TextFormatFlags.VerticalCenter | TextFormatFlags.Left);
+            }
+        }
     }
     public delegate void RowObjectCustomDrawEventHandler(object sender, RowObjectCustomDrawEventArgs e);
 }

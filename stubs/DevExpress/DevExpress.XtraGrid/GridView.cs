@@ -291,10 +291,9 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         public int RowHandle { get; set; }
         public DevExpress.XtraEditors.ViewInfo.BaseEditViewInfo ViewInfo { get; set; }
     }
-    public class GridRowInfo
+    public class GridRowInfo : DevExpress.Utils.Drawing.ObjectInfoArgs
     {
         public int RowHandle { get; set; }
-        public Rectangle Bounds { get; set; }
         public int VisibleIndex { get; set; }
         public bool IsGroupRow { get; set; }
     }

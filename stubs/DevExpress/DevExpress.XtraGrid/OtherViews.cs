@@ -54,6 +54,7 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
         readonly BandedGridView view; readonly GridBand parent;
         internal GridBandCollection(BandedGridView view, GridBand parent) { this.view = view; this.parent = parent; }
         public void AddRange(GridBand[] bands) { foreach (var b in bands) Add(b); }
+        public GridBand Add() { var b = new GridBand(); Add(b); return b; }
         public GridBand AddBand(string caption) { var b = new GridBand { Caption = caption, Name = caption }; Add(b); return b; }
         public GridBand this[string name] => this.FirstOrDefault(b => b.Name == name) ?? this.FirstOrDefault(b => b.Caption == name);
         protected override void InsertItem(int index, GridBand item) { item.view = view; item.ParentBand = parent; base.InsertItem(index, item); view?.LayoutChanged(); }

@@ -440,7 +440,7 @@ namespace DevExpress.XtraVerticalGrid.Rows
         public int Index => (parent?.ChildRows ?? Grid?.Rows)?.IndexOf(this) ?? -1;
         public int VisibleIndex => Grid?.VisibleRows.IndexOf(this) ?? -1;
         public int Level => parent == null ? 0 : parent.Level + 1;
-        public bool Fixed { get; set; }
+        public DevExpress.XtraGrid.FixedStyle Fixed { get; set; }
         public VGridOptionsRow OptionsRow { get; } = new VGridOptionsRow();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceCell { get; } = new AppearanceObject();
@@ -467,7 +467,13 @@ namespace DevExpress.XtraVerticalGrid.ViewInfo
         public Rectangle RowRect { get; set; }
         public RowHeaderInfo HeaderInfo { get; set; }
     }
-    public class VGridViewInfo { public List<BaseRowViewInfo> RowsViewInfo { get; } = new List<BaseRowViewInfo>(); }
+    public class VGridViewInfo
+    {
+        public List<BaseRowViewInfo> RowsViewInfo { get; } = new List<BaseRowViewInfo>();
+        public int VisibleRowCount => RowsViewInfo.Count;
+        /// <summary>The view info of the row shown at a point (Nothing when none).</summary>
+        public BaseRowViewInfo this[Point pt] => RowsViewInfo.FirstOrDefault(r => r.RowRect.Contains(pt));
+    }
 }
 
 namespace DevExpress.XtraVerticalGrid.Events
@@ -495,18 +501,21 @@ namespace DevExpress.XtraVerticalGrid.Events
     }
     public delegate void GetCustomRowCellEditEventHandler(object sender, GetCustomRowCellEditEventArgs e);
 
-    public class CustomDrawRowHeaderCellEventArgs : DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
+    public class CustomDrawRowEventArgs : DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
     {
-        public CustomDrawRowHeaderCellEventArgs(GraphicsCache cache, Rectangle bounds, BaseRow row, AppearanceObject appearance) : base(cache, bounds, appearance) { Row = row; }
+        public CustomDrawRowEventArgs(GraphicsCache cache, Rectangle bounds, BaseRow row, AppearanceObject appearance) : base(cache, bounds, appearance) { Row = row; }
         public BaseRow Row { get; }
+    }
+    public class CustomDrawRowHeaderCellEventArgs : CustomDrawRowEventArgs
+    {
+        public CustomDrawRowHeaderCellEventArgs(GraphicsCache cache, Rectangle bounds, BaseRow row, AppearanceObject appearance) : base(cache, bounds, row, appearance) { }
         public string Caption { get => Row.Properties.Caption; set => Row.Properties.Caption = value; }
     }
     public delegate void CustomDrawRowHeaderCellEventHandler(object sender, CustomDrawRowHeaderCellEventArgs e);
 
-    public class CustomDrawRowValueCellEventArgs : DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs
+    public class CustomDrawRowValueCellEventArgs : CustomDrawRowEventArgs
     {
-        public CustomDrawRowValueCellEventArgs(GraphicsCache cache, Rectangle bounds, BaseRow row, int recordIndex, object cellValue, AppearanceObject appearance) : base(cache, bounds, appearance) { Row = row; RecordIndex = recordIndex; CellValue = cellValue; }
-        public BaseRow Row { get; }
+        public CustomDrawRowValueCellEventArgs(GraphicsCache cache, Rectangle bounds, BaseRow row, int recordIndex, object cellValue, AppearanceObject appearance) : base(cache, bounds, row, appearance) { RecordIndex = recordIndex; CellValue = cellValue; }
         public int RecordIndex { get; }
         public object CellValue { get; }
         public string CellText { get; set; }

@@ -16,6 +16,7 @@ using DevExpress.XtraGrid.Columns;
 namespace DevExpress.XtraGrid.Views.Base
 {
     public enum ShowButtonModeEnum { Default, ShowAlways, ShowForFocusedRow, ShowForFocusedCell, ShowOnlyInEditor }
+    public enum GridAnimationType { Default, NeverAnimate, AnimateAllContent, AnimateFocusedItem }
     public enum ShowFilterPanelMode { Default, ShowAlways, Never }
     public enum ScrollVisibility { Never, Always, Auto, Vertical, Horizontal, Both }
     public enum ScrollStyleFlags { None = 0, LiveVertScroll = 1, LiveHorzScroll = 2 }
@@ -190,7 +191,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public int GroupRowHeight { get; set; } = -1;
         public bool AutoCalcPreviewLineCount { get; set; }
         public bool ShowBands { get; set; } = true;
-        public DefaultBoolean AnimationType { get; set; }
+        public GridAnimationType AnimationType { get; set; }
         public Views.WinExplorer.WinExplorerViewStyle Style { get; set; }
         public ScrollVisibility ScrollVisibility { get; set; } = ScrollVisibility.Auto;
         public bool ShowCheckBoxes { get; set; }

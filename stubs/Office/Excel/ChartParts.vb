@@ -215,9 +215,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Function Delete() As <Dynamic> Object
         Function [Select](Optional Replace As Object = Nothing) As <Dynamic> Object
         ReadOnly Property InsideLeft As Double
-        ReadOnly Property InsideTop As Double
+        Property InsideTop As Double
         ReadOnly Property InsideWidth As Double
-        ReadOnly Property InsideHeight As Double
+        Property InsideHeight As Double
         Function ClearFormats() As <Dynamic> Object
     End Interface
     Public Interface ChartArea
@@ -411,20 +411,26 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return Left + 7
             End Get
         End Property
-        Public ReadOnly Property InsideTop As Double Implements PlotArea.InsideTop
+        Public Property InsideTop As Double Implements PlotArea.InsideTop
             Get
                 Return Top + 7
             End Get
+            Set(value As Double)
+                Top = value - 7
+            End Set
         End Property
         Public ReadOnly Property InsideWidth As Double Implements PlotArea.InsideWidth
             Get
                 Return Math.Max(0, Width - 14)
             End Get
         End Property
-        Public ReadOnly Property InsideHeight As Double Implements PlotArea.InsideHeight
+        Public Property InsideHeight As Double Implements PlotArea.InsideHeight
             Get
                 Return Math.Max(0, Height - 14)
             End Get
+            Set(value As Double)
+                Height = value + 14
+            End Set
         End Property
         Public ReadOnly Property DataLabel As DataLabel Implements Point.DataLabel
             Get

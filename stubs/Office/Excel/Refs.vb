@@ -280,6 +280,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Function EvaluateText(app As ApplicationClass, ws As WorksheetClass, text As String) As Object
             Dim r = RefParser.TryRange(app, ws, text, ws?.Book)
             If r IsNot Nothing Then Return r
+            ' 'Book'!Name of a workbook-level name holding a constant (=8), as settings are kept
+            Dim bn = Regex.Match(text.Trim().TrimStart("="c), "^'?([^'!]+)'?!([A-Za-z_\][A-Za-z0-9_.]*)$")
+            If bn.Success Then
+                Dim book = app.Books.FirstOrDefault(Function(b) String.Equals(b.Name, bn.Groups(1).Value.Replace("''", "'"), StringComparison.OrdinalIgnoreCase))
+                Dim n = If(book Is Nothing, Nothing, NamesCollection.FindName(book, Nothing, bn.Groups(2).Value))
+                If n IsNot Nothing Then Return Evaluate(app, book.ActiveWs, CStr(n.RefersTo))
+            End If
             Return Evaluate(app, ws, text)
         End Function
 

@@ -1,5 +1,6 @@
 /* Stands in for the distribution library FitLib8_x64.dll: distribution objects made from RiskNormal, RiskUniform,
-   RiskTriang and RiskStudent functions, with density, cumulative probability, percentiles and summary statistics. */
+   RiskTriang, RiskStudent, RiskExpon and RiskBinomial functions, with density, cumulative probability, percentiles and
+   summary statistics; sample inputs and fits of those distributions to them (fitlib_fit.c). */
 #include <math.h>
 #include <stdint.h>
 #include <stdlib.h>
@@ -10,10 +11,10 @@
 #define NO_VALUE 1.01e300
 #define INF_VALUE 1.0e300
 /* Distribution IDs as the managed DistributionType enum numbers them. */
-enum { ID_NORMAL = 25, ID_STUDENT = 33, ID_TRIANG = 34, ID_UNIFORM = 36 };
+enum { ID_NORMAL = 25, ID_STUDENT = 33, ID_TRIANG = 34, ID_UNIFORM = 36, ID_BINOMIAL = 4, ID_EXPON = 11 };
 enum { ERR_NONE = 0, ERR_BAD_FUNCTION = 1, ERR_BAD_ARGS = 2, ERR_NO_DIST = 3 };
 
-typedef struct { int id; double a, b, c; } Dist;
+#include "fitlib.h"
 
 #pragma pack(push, 4)
 typedef struct { double value; short flags; } Statistic;
@@ -40,6 +41,8 @@ static int args_valid(const Dist *d)
     case ID_UNIFORM: return d->a < d->b;
     case ID_TRIANG: return d->a <= d->b && d->b <= d->c && d->a < d->c;
     case ID_STUDENT: return d->a >= 1;
+    case ID_EXPON: return d->a > 0;
+    case ID_BINOMIAL: return d->a >= 0 && d->a == floor(d->a) && d->b >= 0 && d->b <= 1;
     default: return 0;
     }
 }
@@ -68,6 +71,8 @@ short DistSetRiskFunctionEx(Dist *d, const char *text, short allowXValues)
     else if (strcasecmp(name, "Uniform") == 0 && n == 2) { d->id = ID_UNIFORM; d->a = v[0]; d->b = v[1]; }
     else if (strcasecmp(name, "Triang") == 0 && n == 3) { d->id = ID_TRIANG; d->a = v[0]; d->b = v[1]; d->c = v[2]; }
     else if (strcasecmp(name, "Student") == 0 && n == 1) { d->id = ID_STUDENT; d->a = v[0]; }
+    else if (strcasecmp(name, "Expon") == 0 && n == 1) { d->id = ID_EXPON; d->a = v[0]; }
+    else if (strcasecmp(name, "Binomial") == 0 && n == 2) { d->id = ID_BINOMIAL; d->a = v[0]; d->b = v[1]; }
     else return ERR_BAD_FUNCTION;
     return args_valid(d) ? ERR_NONE : ERR_BAD_ARGS;
 }
@@ -75,10 +80,16 @@ short DistSetRiskFunctionEx(Dist *d, const char *text, short allowXValues)
 short DistGetID(const Dist *d) { return d ? (short)d->id : 0; }
 short DistCheckArgsDirect(const Dist *d) { return d && args_valid(d) ? ERR_NONE : ERR_BAD_ARGS; }
 short DistCheckArgs(const Dist *d, double checkValue) { (void)checkValue; return DistCheckArgsDirect(d); }
-short DistIsDiscrete(const Dist *d) { (void)d; return 0; }
+short DistIsDiscrete(const Dist *d) { return d && d->id == ID_BINOMIAL; }
 short DistIsMixedDiscreteContinuous(const Dist *d) { (void)d; return 0; }
 double DistGetSplicePoint(const Dist *d) { (void)d; return NO_VALUE; }
 double DistGetShiftFactor(const Dist *d) { (void)d; return 0.0; }
+
+static double binomial_pmf(int k, int n, double p)
+{
+    if (p == 0 || p == 1) return k == (p == 0 ? 0 : n);
+    return exp(lgamma(n + 1.0) - lgamma(k + 1.0) - lgamma(n - k + 1.0) + k * log(p) + (n - k) * log1p(-p));
+}
 
 static double student_pdf(double x, double nu)
 {
@@ -106,6 +117,8 @@ double DistXToY(const Dist *d, double x)
         return x <= d->b ? 2 * (x - d->a) / ((d->c - d->a) * (d->b - d->a) + 1e-300)
                          : 2 * (d->c - x) / ((d->c - d->a) * (d->c - d->b) + 1e-300);
     case ID_STUDENT: return student_pdf(x, d->a);
+    case ID_EXPON: return x < 0 ? 0 : exp(-x / d->a) / d->a;
+    case ID_BINOMIAL: return x != floor(x) || x < 0 || x > d->a ? 0 : binomial_pmf((int)x, (int)d->a, d->b);
     }
     return NO_VALUE;
 }
@@ -124,6 +137,11 @@ double DistXToP(const Dist *d, double x)
         return x <= d->b ? pow(x - d->a, 2) / ((d->c - d->a) * (d->b - d->a))
                          : 1 - pow(d->c - x, 2) / ((d->c - d->a) * (d->c - d->b));
     case ID_STUDENT: return student_cdf(x, d->a);
+    case ID_EXPON: return x <= 0 ? 0 : 1 - exp(-x / d->a);
+    case ID_BINOMIAL: { int k, top = x >= d->a ? (int)d->a : (int)floor(x); double s = 0;
+        if (x < 0) return 0;
+        for (k = 0; k <= top; k++) s += binomial_pmf(k, (int)d->a, d->b);
+        return s > 1 ? 1 : s; }
     }
     return NO_VALUE;
 }
@@ -135,6 +153,8 @@ double DistPToX(const Dist *d, double p)
     if (!d || !args_valid(d) || p < 0 || p > 1) return NO_VALUE;
     switch (d->id) {
     case ID_UNIFORM: return d->a + p * (d->b - d->a);
+    case ID_EXPON: if (p == 1) return INF_VALUE; return -d->a * log1p(-p);
+    case ID_BINOMIAL: { int k; for (k = 0; k < (int)d->a && DistXToP(d, k) < p - 1e-12; k++); return k; }
     case ID_TRIANG: lo = d->a; hi = d->c; break;
     case ID_NORMAL: if (p == 0) return -INF_VALUE; if (p == 1) return INF_VALUE; lo = d->a - 40 * d->b; hi = d->a + 40 * d->b; break;
     default: if (p == 0) return -INF_VALUE; if (p == 1) return INF_VALUE; lo = -1e6; hi = 1e6; break;
@@ -174,6 +194,14 @@ short DistGetSummaryStatsEx(const Dist *d, Statistic *mean, Statistic *variance,
         if (skewness && a <= 3) skewness->flags = 2;
         if (kurtosis && a <= 4) kurtosis->flags = 2;
         break;
+    case ID_EXPON:
+        stat(mean, a); stat(variance, a * a); stat(skewness, 2); stat(kurtosis, 9); stat(mode, 0);
+        stat(minimum, 0); stat(maximum, INF_VALUE); break;
+    case ID_BINOMIAL:
+        v = a * b * (1 - b);
+        stat(mean, a * b); stat(variance, v); stat(skewness, v > 0 ? (1 - 2 * b) / sqrt(v) : NO_VALUE);
+        stat(kurtosis, v > 0 ? 3 + (1 - 6 * b * (1 - b)) / v : NO_VALUE); stat(mode, floor((a + 1) * b) > a ? a : floor((a + 1) * b));
+        stat(minimum, 0); stat(maximum, a); break;
     }
     return ERR_NONE;
 }
