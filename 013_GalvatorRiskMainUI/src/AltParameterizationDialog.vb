@@ -43,7 +43,7 @@ Friend Class AltParameterizationDialog
     Private ReadOnly m_DefaultParameterization As Main.RiskDistributionParameterization
     Private ReadOnly m_SourcePDF As Core.Distribution
 
-    Private ReadOnly m_DistType As FitLib.PDFType
+    Private ReadOnly m_DistType As FitLib.DistributionType
 
     Private ReadOnly m_NumStdParameters As Int32
     Private ReadOnly m_UseExtraLocationParameter As Boolean
@@ -91,7 +91,7 @@ Friend Class AltParameterizationDialog
 
         ' Parameterization is complex when it uses any formulas -- which closes the dialog for editing
         m_AlternateParameterizationIsComplex = False
-        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.None Then
+        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.NotUsed Then
             For Each l_Def In m_SourceParameterization.BasicParameterDefinitions
                 If l_Def.UsesFormulaicDefinition Then
                     m_AlternateParameterizationIsComplex = True
@@ -113,10 +113,10 @@ Friend Class AltParameterizationDialog
         Dim l_UseCumDescPercentiles As Boolean
         ' Precedence for the descending-percentile check: the source's own mode, then the saved
         ' default, then the user preference.
-        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.None Then
-            l_UseCumDescPercentiles = (m_SourceParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.CDF)
+        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.NotUsed Then
+            l_UseCumDescPercentiles = (m_SourceParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.CumDesPercentiles)
         ElseIf m_DefaultParameterization IsNot Nothing Then
-            l_UseCumDescPercentiles = (m_DefaultParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.CDF)
+            l_UseCumDescPercentiles = (m_DefaultParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.CumDesPercentiles)
         Else
             l_UseCumDescPercentiles = m_Context.Preferences.CumulativeDescendingPercentiles
         End If
@@ -125,7 +125,7 @@ Friend Class AltParameterizationDialog
 
         ' Tune up the buttons on the bottom of the dialog.
 
-        InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Options)
+        InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Settings)
 
         Localizer.SetControlText(DXCheckUseAltParameters)
         Localizer.SetControlText(DXCheckUseCumDescendingPercentiles)
@@ -152,11 +152,11 @@ Friend Class AltParameterizationDialog
         ' l_UsageExists(i) True means row i keeps its standard argument instead of a percentile. A
         ' source in alternate mode takes precedence over the saved default.
         Dim l_UsageExists() As Boolean = New Boolean(0 To m_NumAltParameters - 1) {}
-        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.None Then
+        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.NotUsed Then
             For Each l_Param In m_SourceParameterization.BasicParameterDefinitions
                 Dim l_AltParamType As FitLib.AlternateParameterType = CType(l_Param, Main.RiskDistributionAlternateParameterDefinition).AltParameterType
                 Select Case l_AltParamType
-                    Case FitLib.AlternateParameterType.LocationParameter
+                    Case FitLib.AlternateParameterType.Location
                         ' A location definition always maps to the last row, which exists only
                         ' when m_UseExtraLocationParameter is set.
                         l_UsageExists(m_NumAltParameters - 1) = True
@@ -170,7 +170,7 @@ Friend Class AltParameterizationDialog
             For Each l_Param In m_DefaultParameterization.BasicParameterDefinitions
                 Dim l_AltParamType As FitLib.AlternateParameterType = CType(l_Param, Main.RiskDistributionAlternateParameterDefinition).AltParameterType
                 Select Case l_AltParamType
-                    Case FitLib.AlternateParameterType.LocationParameter
+                    Case FitLib.AlternateParameterType.Location
                         l_UsageExists(m_NumAltParameters - 1) = True
                     Case Is >= 0
                         l_UsageExists(l_AltParamType) = True
@@ -197,7 +197,7 @@ Friend Class AltParameterizationDialog
         If m_DefaultParameterization IsNot Nothing Then
             For l_Idx = 0 To m_NumAltParameters - 1
                 Dim l_ParamDef As Main.RiskDistributionAlternateParameterDefinition = CType(m_DefaultParameterization.BasicParameterDefinitions(l_Idx), Main.RiskDistributionAlternateParameterDefinition)
-                If l_ParamDef.AltParameterType = FitLib.AlternateParameterType.PercentileValue Then
+                If l_ParamDef.AltParameterType = FitLib.AlternateParameterType.Percentile Then
                     l_PercentileText(l_Idx) = l_ParamDef.DisplayText
                 End If
             Next l_Idx
@@ -206,11 +206,11 @@ Friend Class AltParameterizationDialog
         ' Source percentiles fill, in order, the rows not claimed by standard arguments. With
         ' usage {True, False, False}, the first two percentile definitions land in rows 1 and 2.
         ' Percentiles beyond the last row are dropped.
-        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.None Then
+        If m_SourceParameterization.AlternateParameterMode <> FitLib.AlternateParameterMode.NotUsed Then
             Dim l_CurPercentileIdx As Int32 = 0
             For Each l_Param In m_SourceParameterization.BasicParameterDefinitions
                 Dim l_ParamDef As Main.RiskDistributionAlternateParameterDefinition = CType(l_Param, Main.RiskDistributionAlternateParameterDefinition)
-                If l_ParamDef.AltParameterType = FitLib.AlternateParameterType.PercentileValue Then
+                If l_ParamDef.AltParameterType = FitLib.AlternateParameterType.Percentile Then
                     While l_UsageExists(l_CurPercentileIdx)
                         l_CurPercentileIdx += 1
                     End While
@@ -270,7 +270,7 @@ Friend Class AltParameterizationDialog
                 .PalTextEditPercentile.Text = l_PercentileText(l_Idx)
                 .PalTextEditPercentile.Tag = l_Idx
                 ' ValidateDialog accepts only read values from 0 to 1.
-                .PalTextEditPercentile.Manager().ConfigureDoubleField(Context,, TextManagerPercentSupport.PercentGeneralEntry)
+                .PalTextEditPercentile.Manager().ConfigureDoubleField(Context,, TextManagerPercentSupport.AllowPercentDefaultNonPercent)
                 TLPanelParameters.Controls.Add(.PalTextEditPercentile, 2, l_Idx)
             End With   ' l_Controls
         Next l_Idx   ' For each column
@@ -366,7 +366,7 @@ Friend Class AltParameterizationDialog
 
     Private Function GetUpdatedParameterization() As Main.RiskDistributionParameterization
         ' When alternate mode was and remains off, the original object is returned as is.
-        If (Not DXCheckUseAltParameters.Checked) And (m_SourceParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.None) Then
+        If (Not DXCheckUseAltParameters.Checked) And (m_SourceParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.NotUsed) Then
             Return m_SourceParameterization
         Else
             If DXCheckUseAltParameters.Checked Then
@@ -384,7 +384,7 @@ Friend Class AltParameterizationDialog
                 Dim l_shiftPresent As Boolean = m_SourceParameterization.ShiftExists
                 ' Entering alternate mode for a type with the extra location row drops the
                 ' existing shift, because location is then supplied by that row.
-                If m_SourceParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.None And m_UseExtraLocationParameter Then
+                If m_SourceParameterization.AlternateParameterMode = FitLib.AlternateParameterMode.NotUsed And m_UseExtraLocationParameter Then
                     l_shiftPresent = False
                 End If
                 Return New Main.RiskDistributionParameterization(m_Context,
@@ -410,7 +410,7 @@ Friend Class AltParameterizationDialog
                 End If
                 Return New Main.RiskDistributionParameterization(m_Context,
                                                                  m_SourceParameterization.ContextCell,
-                                                                 m_DistType, FitLib.AlternateParameterMode.None,
+                                                                 m_DistType, FitLib.AlternateParameterMode.NotUsed,
                                                                  m_SourceParameterization.RiskIsDateMode,
                                                                  m_SourceParameterization.TruncationType,
                                                                  l_shiftPresent)
@@ -452,7 +452,7 @@ Friend Class AltParameterizationDialog
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As System.EventArgs)
         MyBase.OnHelpClick(sender, e)
-        m_Context.DisplayHelp(Main.HelpContext.Dialog_Parameterization)
+        m_Context.DisplayHelp(Main.HelpContext.AltParameterizationDialog)
     End Sub
 
     Private Sub DXDropDownButtonDefaults_ShowDropDownControl(sender As Object, e As ShowDropDownControlEventArgs) Handles DXDropDownButtonDefaults.ShowDropDownControl
@@ -475,11 +475,11 @@ Friend Class AltParameterizationDialog
 
         ' The family name is taken without any alternate mode so the prompt names the base
         ' distribution.
-        Dim l_DistFamilyName As String = FitLib.PDFGetName(m_SourceParameterization.DistributionType, True, FitLib.AlternateParameterMode.None)
+        Dim l_DistFamilyName As String = FitLib.PDFGetName(m_SourceParameterization.DistributionType, True, FitLib.AlternateParameterMode.NotUsed)
 
         If Not m_Context.DisplayAppYesNoQuery(Localizer.Message("ConfirmMakeAlternateParametersDefaults",
                                                                        l_DistFamilyName),
-                                                    DisplayAlertsOffQueryAction.AcceptDefault) Then
+                                                    DisplayAlertsOffQueryAction.ReturnTrue) Then
             Exit Sub
         End If
 

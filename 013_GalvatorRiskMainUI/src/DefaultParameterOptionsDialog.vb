@@ -66,9 +66,9 @@ Public Class DefaultParameterOptionsDialog
             ' Values (before shift) is also checked when the stored truncation is None, so turning
             ' truncation on later defaults to that choice. The three truncation checkboxes share
             ' RadioGroupIndex 0, so at most one can be checked.
-            PalTLPCheckValues.Checked = p_Settings.Truncation <> DistributionTruncation.Percentiles And p_Settings.Truncation <> DistributionTruncation.ValuesAppliedAfterShift
-            PalTLPCheckValuesPS.Checked = p_Settings.Truncation = DistributionTruncation.ValuesAppliedAfterShift
-            PalTLPCheckPercentiles.Checked = p_Settings.Truncation = DistributionTruncation.Percentiles
+            PalTLPCheckValues.Checked = p_Settings.Truncation <> DistributionTruncation.Percentile And p_Settings.Truncation <> DistributionTruncation.ValuePS
+            PalTLPCheckValuesPS.Checked = p_Settings.Truncation = DistributionTruncation.ValuePS
+            PalTLPCheckPercentiles.Checked = p_Settings.Truncation = DistributionTruncation.Percentile
         Else
             ' When truncation options are disabled, the unchecked box makes GetDialogState write
             ' None on OK, replacing any stored truncation.
@@ -93,11 +93,11 @@ Public Class DefaultParameterOptionsDialog
             ' Only the truncation sub-choices are read while truncation is checked. If none is
             ' checked, the result stays None.
             If PalTLPCheckValues.Checked Then
-                p_Settings.Truncation = DistributionTruncation.TruncateValues
+                p_Settings.Truncation = DistributionTruncation.Value
             ElseIf PalTLPCheckValuesPS.Checked Then
-                p_Settings.Truncation = DistributionTruncation.ValuesAppliedAfterShift
+                p_Settings.Truncation = DistributionTruncation.ValuePS
             ElseIf PalTLPCheckPercentiles.Checked Then
-                p_Settings.Truncation = DistributionTruncation.Percentiles
+                p_Settings.Truncation = DistributionTruncation.Percentile
             End If
         End If
         p_Settings.ShiftFactor = PalTLPCheckShiftFactor.Checked
@@ -128,7 +128,7 @@ Public Class DefaultParameterOptionsDialog
     End Sub
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         MyBase.OnHelpClick(sender, e)
-        m_Context.DisplayHelp(HelpContext.DefaultsParameterOptionsDialogHelpIndex)
+        m_Context.DisplayHelp(HelpContext.DefaultParameterOptionsDialog)
     End Sub
 
 #End Region

@@ -131,4 +131,6 @@ Partial Friend Class DistPanelComboValueItem
 	End Function
 #End Region
 
+	Private m_RowEditorStyle As PalDistributionPanel.RowEditorStyle
+	Private m_ComboItems As String()
 End Class     ' DistPanelComboValueItem

@@ -148,7 +148,7 @@ Friend Class DistPanelValueItem
 	Public Property MinimumAllowedValue As DomainLimit = DomainLimit.NegativeInfinity()
 	Public Property MaximumAllowedValue As DomainLimit = DomainLimit.PositiveInfinity()
 
-	Public Sub New(ByVal p_Context As RiskContext, ByVal p_Cell As Excel.Range, ByVal p_GridControl As VGridControl, ByVal p_InternalName As String, ByVal p_Caption As String, ByVal p_TooltipText As String, ByVal p_ValueType As ValueType, ByVal p_FlexValue As FlexibleValue, Optional ByVal p_IsReadOnly As Boolean = False, Optional ByVal p_CaptionHTML As String = Nothing)
+	Public Sub New(ByVal p_Context As RiskContext, ByVal p_Cell As Excel.Range, ByVal p_GridControl As VGridControl, ByVal p_InternalName As String, ByVal p_Caption As String, ByVal p_TooltipText As String, ByVal p_ValueType As ValueType, Optional ByVal p_FlexValue As FlexibleValue = Nothing, Optional ByVal p_IsReadOnly As Boolean = False, Optional ByVal p_CaptionHTML As String = Nothing)
 		MyBase.New(p_Context, p_Cell, p_GridControl, p_InternalName, p_Caption, p_TooltipText, DevExpress.Data.UnboundColumnType.String, p_IsReadOnly, p_CaptionHTML)
 
 		_Type = p_ValueType
@@ -161,9 +161,9 @@ Friend Class DistPanelValueItem
 		Select Case p_ValueType
 			Case ValueType.DoubleValue
 				' Percent input is accepted for doubles but not for whole numbers.
-				m_TextManager.ConfigureDoubleField(p_Context, Nothing, TextManagerPercentSupport.Allow, Nothing, Nothing, False, False)
+				m_TextManager.ConfigureDoubleField(p_Context, Nothing, TextManagerPercentSupport.AllowPercentDefaultNonPercent, Nothing, Nothing, False, False)
 			Case ValueType.IntegerValue
-				m_TextManager.ConfigureDoubleField(p_Context, Nothing, TextManagerPercentSupport.None, Nothing, Nothing, False, False)
+				m_TextManager.ConfigureDoubleField(p_Context, Nothing, TextManagerPercentSupport.DisallowPercent, Nothing, Nothing, False, False)
 			Case ValueType.DateValue
 				m_TextManager.ConfigureDateField(p_Context, Nothing, Nothing, False, Nothing, False)
 		End Select
@@ -368,7 +368,7 @@ End Class
 Class DistPanelTextItem
 	Inherits DistPanelGridItem
 
-	Public Sub New(ByVal p_Context As RiskContext, ByVal p_Cell As Excel.Range, ByVal p_GridControl As VGridControl, ByVal p_RowEditorStyle As PalDistributionPanel.RowEditorStyle, ByVal p_InternalName As String, ByVal p_Caption As String, ByVal p_TooltipText As String, ByVal p_FlexValue As FlexibleValue, Optional ByVal p_DefaultValue As String = Nothing, Optional ByVal p_CaptionHTML As String = Nothing)
+	Public Sub New(ByVal p_Context As RiskContext, ByVal p_Cell As Excel.Range, ByVal p_GridControl As VGridControl, ByVal p_RowEditorStyle As PalDistributionPanel.RowEditorStyle, ByVal p_InternalName As String, ByVal p_Caption As String, ByVal p_TooltipText As String, Optional ByVal p_FlexValue As FlexibleValue = Nothing, Optional ByVal p_DefaultValue As String = Nothing, Optional ByVal p_CaptionHTML As String = Nothing)
 		MyBase.New(p_Context, p_Cell, p_GridControl, p_InternalName, p_Caption, p_TooltipText, DevExpress.Data.UnboundColumnType.String, False, p_CaptionHTML)
 
 		'Remember the editor style

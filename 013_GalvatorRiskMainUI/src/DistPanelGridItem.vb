@@ -69,6 +69,14 @@ Friend MustInherit Class DistPanelGridItem
 
     Public MustOverride Property GridValue As Object
 
+    ' Shared by the row kinds: the text manager parses the row text relative to the cell, and the
+    ' display text and flexible value are cached in each other's terms.
+    Protected m_TextManager As ExcelDisplayTextManager
+    Protected m_DisplayText As String
+    Protected m_DisplayTextIsDirty As Boolean
+    Protected m_FlexValue As FlexibleValue
+    Protected m_FlexValueIsDirty As Boolean
+
 #End Region
 
 #Region "Construction"

@@ -11,7 +11,7 @@ Friend Class DistPanelRangeItem
 
 		m_TextManager = New ExcelDisplayTextManager
 		' Unlike the combo item, only range support is set up, with ranges required.
-		m_TextManager.ConfigureForExcelRangeSupport(p_Context, rangesAreRequired:=True)
+		m_TextManager.ConfigureForExcelRangeSupport(p_Context, p_RangeRequired:=True)
 		m_FlexValue = p_FlexValue
 		m_FlexValueIsDirty = False
 		m_DisplayTextIsDirty = True

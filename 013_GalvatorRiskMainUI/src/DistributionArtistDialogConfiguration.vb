@@ -51,7 +51,7 @@ Partial Public Class DistributionArtistDialogConfiguration
   ''' DirectCast throws InvalidCastException if CloneInternal returns any other type.
   ''' </summary>
   Public Function Clone() As DistributionArtistDialogConfiguration
-    Return DirectCast(Me.CloneInternal(), DistributionArtistDialogConfiguration)
+    Return DirectCast(Me.IClonable_Clone(), DistributionArtistDialogConfiguration)
   End Function
 
 #End Region

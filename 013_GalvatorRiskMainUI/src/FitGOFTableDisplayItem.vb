@@ -15,7 +15,7 @@ Friend Class FitGOFTableDisplayItem
 
     Public ReadOnly Property StatisticName() As String
         Get
-            Return Main.EnumText.FitStatistic(m_TestStatistic.FitResult().Context(), m_TestStatistic.FitStatistic(), Main.FitStatisticDescriptionFormat.Default, False)
+            Return Main.EnumText.FitStatistic(m_TestStatistic.FitResult().Context(), m_TestStatistic.FitStatistic(), Main.FitStatisticDescriptionFormat.FullDescription, False)
         End Get
     End Property
 

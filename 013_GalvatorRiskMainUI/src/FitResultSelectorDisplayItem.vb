@@ -126,12 +126,12 @@ Friend Class FitResultSelectorDisplayItem
                                 End Sub
             ' These calls set the order of the lines in the tooltip.
             _AddStatistic(R8.FitStatistic.AndersonDarling)
-            _AddStatistic(R8.FitStatistic.Chi2)
-            _AddStatistic(R8.FitStatistic.Kolmogorov)
-            _AddStatistic(R8.FitStatistic.Kuiper)
-            _AddStatistic(R8.FitStatistic.PKolmogorov)
-            _AddStatistic(R8.FitStatistic.PValue)
-            _AddStatistic(R8.FitStatistic.Shapiro)
+            _AddStatistic(R8.FitStatistic.ChiSq)
+            _AddStatistic(R8.FitStatistic.KolmogorovSmirnov)
+            _AddStatistic(R8.FitStatistic.RMSError)
+            _AddStatistic(R8.FitStatistic.AIC)
+            _AddStatistic(R8.FitStatistic.BIC)
+            _AddStatistic(R8.FitStatistic.AvLogL)
             If _InfiniteStatistic Then
                 _InfoText.Text += vbCrLf + vbCrLf + "* " + m_Localizer.MiscText("TooltipDivergentStatistic")
             End If
@@ -192,6 +192,6 @@ Friend Class FitResultSelectorDisplayItem
         ' For example, a value of 0.1235 ranked second with a tie gives the short name, " =
         ' 0.1235 #2" and the tie text.
         Return R8.EnumText.FitStatistic(FitResult.Context, p_FitStatistic,
-         R8.FitStatisticDescriptionFormat.ShortDesc) & " = " & _Displaystring & _RankStr
+         R8.FitStatisticDescriptionFormat.Abbreviation) & " = " & _Displaystring & _RankStr
     End Function
 End Class

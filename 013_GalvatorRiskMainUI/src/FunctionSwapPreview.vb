@@ -24,7 +24,7 @@ Public Structure FunctionSwapPreview
     Current = p_Current
     Recommended = p_Recommended
     ' The formula choice starts as Unknown until the user picks one.
-    Selection = Main.FunctionSwapPreviewFormula.Unknown
+    Selection = Main.FunctionSwapPreviewFormula.Other
     IsLocked = p_IsLocked
   End Sub
 

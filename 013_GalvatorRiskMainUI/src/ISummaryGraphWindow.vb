@@ -10,7 +10,7 @@ Public Interface ISummaryGraphWindow
 	ReadOnly Property ShowSimulationPath () As Boolean
 	ReadOnly Property GraphAnimationIsOn() As Boolean
 
-	Event GraphChanged ()
+	Event GraphChanged (p_DisplayModeOptions As SummaryGraphWindowDisplayMode)
 	Event ActiveSimulationChanged (p_SimIndex as Integer)
 	Event DisplayFilterDialog ()
 	Event DisplayGraphFormattingOptions()

@@ -17,9 +17,9 @@ Public Class ModelListDialogConfiguration
     Dim l_CategorySelectedFields As RiskFieldInfoCollection
 
     Select Case p_DisplayMode
-      Case ModelListDialogDisplayMode.InputDistributions
+      Case ModelListDialogDisplayMode.Inputs
         l_CategorySelectedFields = InputFields
-      Case ModelListDialogDisplayMode.OutputValues
+      Case ModelListDialogDisplayMode.Outputs
         l_CategorySelectedFields = OutputFields
       Case ModelListDialogDisplayMode.StatisticFunctions
         l_CategorySelectedFields = StatisticFunctionFields
@@ -46,9 +46,9 @@ Public Class ModelListDialogConfiguration
     Dim l_StatusField As RiskFieldInfoStatus
 
     Select Case p_DisplayMode
-      Case ModelListDialogDisplayMode.InputDistributions
+      Case ModelListDialogDisplayMode.Inputs
         l_StatusField = InputFields(RiskFieldCommonType.Status)
-      Case ModelListDialogDisplayMode.OutputValues
+      Case ModelListDialogDisplayMode.Outputs
         l_StatusField = OutputFields(RiskFieldCommonType.Status)
       Case ModelListDialogDisplayMode.Correlations
         l_StatusField = CorrelationDetailFields(RiskFieldCommonType.Status)

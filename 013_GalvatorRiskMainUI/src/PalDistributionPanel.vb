@@ -571,13 +571,13 @@ Public Partial Class PalDistributionPanel
             Dim l_DisplayText As String = l_Parameter.ParameterDefinition.DisplayText
 
             Select Case l_ParamDefinition.DateUsage
-                Case ArgumentDateUsage.TakesDate
+                Case ArgumentDateUsage.DateValue
                     l_DisplayText &= $" ({m_Localizer.MiscText("ParameterSuffixDate")})"
-                Case ArgumentDateUsage.TakesDays
+                Case ArgumentDateUsage.Duration
                     l_DisplayText &= $" ({m_Localizer.MiscText("ParameterSuffixDays")})"
-                Case ArgumentDateUsage.Neither
+                Case ArgumentDateUsage.Numeric
                     ' No indication of date usage needed
-                Case ArgumentDateUsage.Both
+                Case ArgumentDateUsage.Numeric
                     ' Can't really happen... just ignore it in the display.
             End Select
 
@@ -587,9 +587,9 @@ Public Partial Class PalDistributionPanel
             If TypeOf l_Parameter.ParameterDefinition Is RiskDistributionTableParameterDefinition Then
                 Dim l_Item As New DistPanelTableItem(m_Context, p_DistDefinition.Cell, DXGridMain,
                     l_ParameterKey, l_DisplayText, l_ParamDefinition.Description, l_ParamDefinition.DateUsage =
-                        ArgumentDateUsage.TakesDate, l_Parameter.Value)
+                        ArgumentDateUsage.DateValue, l_Parameter.Value)
                 ConfigureGridDisplayItems_AddOneRow(l_Item)
-            ElseIf l_Parameter.ParameterDefinition.DistributionType = DistributionType.DTVaryPDF _
+            ElseIf l_Parameter.ParameterDefinition.DistributionType = DistributionType.Vary _
                 And l_Parameter.ParameterDefinition.Position = 3 Then ' Vary range type
                 ' The combo's localized texts are handed to the row as its keys, in the order they
                 ' were added.
@@ -601,7 +601,7 @@ Public Partial Class PalDistributionPanel
                     l_ParameterKey, l_DisplayText, l_ParamDefinition.Description,
                     If(IsReadOnly, RowEditorStyle.None, RowEditorStyle.VaryRangeType), l_KeysArray, l_Parameter.Value)
                 ConfigureGridDisplayItems_AddOneRow(l_Item)
-            ElseIf l_Parameter.ParameterDefinition.DistributionType = DistributionType.DTVaryPDF _
+            ElseIf l_Parameter.ParameterDefinition.DistributionType = DistributionType.Vary _
                 And l_Parameter.ParameterDefinition.Position = 5 Then ' Vary function type
                 Dim l_Item As New DistPanelTextItem(m_Context, p_DistDefinition.Cell, DXGridMain,
                     If(IsReadOnly, RowEditorStyle.None, RowEditorStyle.VaryFunctionType), l_ParameterKey, l_DisplayText, l_ParamDefinition.Description,
@@ -612,7 +612,7 @@ Public Partial Class PalDistributionPanel
                 ' A date-taking parameter shows as a date only in date mode; otherwise it is
                 ' edited as an integer or a double.
                 If p_DistDefinition.Parameterization.DateMode AndAlso
-                    l_ParamDefinition.DateUsage = ArgumentDateUsage.TakesDate Then
+                    l_ParamDefinition.DateUsage = ArgumentDateUsage.DateValue Then
                     l_ValueType = DistPanelValueItem.ValueType.DateValue
                 ElseIf l_Parameter.ParameterDefinition.IntegerValuesOnly Then
                     l_ValueType = DistPanelValueItem.ValueType.IntegerValue
@@ -707,11 +707,11 @@ Public Partial Class PalDistributionPanel
 
         Dim l_Result As String
         Select Case p_Parameterization.AlternateParameterMode
-            Case AlternateParameterMode.Standard
+            Case AlternateParameterMode.NotUsed
                 l_Result = m_Localizer.MiscText("ParameterizationStandard")
-            Case AlternateParameterMode.Alternate
+            Case AlternateParameterMode.CumAscPercentiles
                 l_Result = m_Localizer.MiscText("ParameterizationAlternate")
-            Case AlternateParameterMode.AlternateDescending
+            Case AlternateParameterMode.CumDesPercentiles
                 l_Result = m_Localizer.MiscText("ParameterizationAlternateDescending")
             Case Else
                 Throw New ArgumentOutOfRangeException("AlternateParameterMode")
@@ -773,7 +773,7 @@ Public Partial Class PalDistributionPanel
         Dim l_AltParametersAllowed As Boolean =
             PDFAltParamsAllowed(l_Parameterization.DistributionType)
         Dim l_TruncationAllowed As Boolean =
-            (l_Parameterization.DistributionType <> DistributionType.DTBetaPERT)
+            (l_Parameterization.DistributionType <> DistributionType.Pert)
 
         'Reset the tooltip when the user clicks on the button
         Dim l_Tooltip As String = m_ParameterizationSelector.ToolTip
@@ -787,10 +787,10 @@ Public Partial Class PalDistributionPanel
         DXPopupMenuUtil.AddMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "SpecifyExcelReferences"), AddressOf ParameterizationSelector_SpecifyExcelReferences, Not l_Parameterization.HasTableParameter)
         DXPopupMenuUtil.AddMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "ConfigureAlternateParameters"), AddressOf ParameterizationSelector_ConfigureAlternateParameterization, l_AltParametersAllowed)
         DXPopupMenuUtil.AddMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "DefaultParameterOptions"), AddressOf ParameterizationSelector_DefaultParameterOptions, True)
-        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "ValueTruncationAppliedBeforeShift"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.TruncationBeforeShift, l_TruncationAllowed, True, DistributionTruncation.TruncationBeforeShift)
-        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "ValueTruncationAppliedAfterShift"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.TruncationAfterShift, l_TruncationAllowed, False, DistributionTruncation.TruncationAfterShift)
-        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "PercentileTruncation"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.PercentileTruncation, l_TruncationAllowed, False, DistributionTruncation.PercentileTruncation)
-        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "NoTruncation"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.NoTruncation, m_DefaultParameterOptions.Truncation = DistributionTruncation.NoTruncation, False, DistributionTruncation.NoTruncation)
+        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "ValueTruncationAppliedBeforeShift"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.Value, l_TruncationAllowed, True, DistributionTruncation.Value)
+        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "ValueTruncationAppliedAfterShift"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.ValuePS, l_TruncationAllowed, False, DistributionTruncation.ValuePS)
+        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "PercentileTruncation"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.Percentile, l_TruncationAllowed, False, DistributionTruncation.Percentile)
+        DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "NoTruncation"), AddressOf ParameterizationSelector_ChangeTruncationType, l_Parameterization.TruncationType = DistributionTruncation.None, m_DefaultParameterOptions.Truncation = DistributionTruncation.None, False, DistributionTruncation.None)
         DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "ShiftFactor"), AddressOf ParameterizationSelector_AddOrRemoveShiftFactor, l_Parameterization.ShiftExists, Not m_DefaultParameterOptions.ShiftFactor AndAlso Not l_Parameterization.ShiftRequired, True)
         DXPopupMenuUtil.AddCheckMenuItem(l_Menu, m_Localizer.MenuItemText("DXGridMainParameterizationSelector", "DateFormatting"), AddressOf ParameterizationSelector_ChangeDateFormatting, l_Parameterization.DateMode, True, True)
 
@@ -950,7 +950,7 @@ Public Partial Class PalDistributionPanel
             ' Do the user thing
             If DefaultParameterOptionsDialog.Display(
                 m_Context, Me.ParentForm, m_DefaultParameterOptions,
-                m_Distributions.Any(Function(d) d IsNot Nothing AndAlso d.Parameterization.DistributionType = DistributionType.DTBetaPERT)) Then
+                m_Distributions.Any(Function(d) d IsNot Nothing AndAlso d.Parameterization.DistributionType = DistributionType.Pert)) Then
 
                 ' Save the settings
                 m_DefaultParameterOptions.SaveAsDefaults()
@@ -988,7 +988,7 @@ Public Partial Class PalDistributionPanel
             Dim l_GridItem As DistPanelGridItem = IdentifyDisplayItem(DXGridMain.FocusedRow)
             If l_GridItem Is Nothing Then Exit Sub
 
-            Dim l_SelectFunc As Action(Of RangeQueryResult) =
+            Dim l_SelectFunc As ExcelRangeSelectorAdvancedCallback =
                 Sub(p_Info As RangeQueryResult)
                     ' The callback captures l_GridItem, so it writes to that row even if focus has
                     ' moved by the time the range is picked.
@@ -1034,7 +1034,7 @@ Public Partial Class PalDistributionPanel
 
         ' This is True when the distribution was BetaPERT before the new function was chosen; it
         ' does not mean the type changed.
-        l_DistTypeChanged = (l_Definition.Parameterization.DistributionType = DistributionType.DTBetaPERT)
+        l_DistTypeChanged = (l_Definition.Parameterization.DistributionType = DistributionType.Pert)
 
         'Prepare for obtaining the user's input
         Dim l_ExcelFunction As String = l_Definition.Parameterization.ExcelFunctionName(False, True, False)
@@ -1059,7 +1059,7 @@ Public Partial Class PalDistributionPanel
                         Dim l_Cell As Microsoft.Office.Interop.Excel.Range = l_Definition.Cell
                         ClearDistributions()
                         m_DistributionBeingEdited = 0
-                        Distribution(m_DistributionBeingEdited) = New RiskDistributionDefinition(m_Context, l_Cell, $"{s_RiskMakeInput_Function}(0)")
+                        Distribution(m_DistributionBeingEdited) = New RiskDistributionDefinition(m_Context, l_Cell, $"{s_RiskMakeInput_Function}(0)", False)
                     Else
                         Dim l_ExcelFunctionName As String = l_Definition.ExcelFunction
                         Dim l_NewExcelFunctionName As String = String.Format("{0}({1})", s_RiskMakeInput_Function, l_ExcelFunctionName)
@@ -1075,7 +1075,7 @@ Public Partial Class PalDistributionPanel
 
                 ' The value is read back through the property because the setter stores a
                 ' reparameterized result, which may not be the object that was assigned.
-                l_ChangedToBetaPertFunctions = (Distribution(m_DistributionBeingEdited).Parameterization.DistributionType = DistributionType.DTBetaPERT)
+                l_ChangedToBetaPertFunctions = (Distribution(m_DistributionBeingEdited).Parameterization.DistributionType = DistributionType.Pert)
 
                 If l_ChangedToBetaPertFunctions Then
                     ' Lock, seed and multi-way are cleared on the stored definition for the same
@@ -1224,7 +1224,7 @@ Public Partial Class PalDistributionPanel
                 Sub()
                     Dim l_HelpID As HelpContext = FunctionHelp(m_Context, m_Distributions(l_DistIndex).Parameterization.ExcelFunctionName(False, True, False), False)
                     ' If no obvious help for this distribution, punt to the alphabetical index
-                    If l_HelpID = HelpContext.PAGE__RISK__RISK_FUNCTIONS Then l_HelpID = HelpContext.Page__Risk__Risk_distributions
+                    If l_HelpID = HelpContext.None Then l_HelpID = HelpContext.SelectDistributionWindow
                     m_Context.DisplayHelp(l_HelpID)
                 End Sub
 
@@ -1450,7 +1450,7 @@ Public Partial Class PalDistributionPanel
                 Dim l_ScaledSize As New Size(
                     CInt(16 * l_EditorScaleSizeF.Width),
                     CInt(16 * l_EditorScaleSizeF.Height))
-                Dim l_WarningImage As Drawing.Image = SvgImageExtension.Render(SVGImages.GetButtonImage(SVGButtonImage.Warning), l_ScaledSize, Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)
+                Dim l_WarningImage As System.Drawing.Image = SvgImageExtension.Render(SVGImages.GetButtonImage(SVGButtonImage.Warning), l_ScaledSize, Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)
                 e.DefaultDraw()
                 e.Graphics.DrawImage(l_WarningImage, CreateRowIconRect(e.Bounds, l_ScaledSize))
                 e.Handled = True
@@ -1513,12 +1513,12 @@ Public Partial Class PalDistributionPanel
             Next
 
             If l_ErrInfo IsNot Nothing Then
-                If l_ErrInfo.ErrType = RunningExcelSimLibContext.DistributionErrInfo.ErrorType.ArgError Then
+                If l_ErrInfo.ErrType = RunningExcelSimLibContext.DistributionErrInfo.ErrorType.BadArgs Then
                     For Each l_ArgInfo As RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo In l_ErrInfo.BadArgsInfo
 
                         'Map argument number to parameter number
                         Dim l_IsStandard As Boolean = p_Definition.Parameterization.AlternateParameterMode _
-                            = AlternateParameterMode.Standard
+                            = AlternateParameterMode.NotUsed
                         Dim l_ParameterNumber As Integer
                         If l_IsStandard Then
                             l_ParameterNumber = l_ArgInfo.ArgNum
@@ -1530,11 +1530,11 @@ Public Partial Class PalDistributionPanel
 
                         Dim l_ParameterError As String
                         Select Case l_ArgInfo.ErrType
-                            Case RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.ArgMissing
+                            Case RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.Missing
                                 l_ParameterError = m_Localizer.MiscText("ParameterIsMissing")
-                            Case RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.InvalidArgType
+                            Case RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.InvalidType
                                 l_ParameterError = m_Localizer.MiscText("ParameterIsInvalidType")
-                            Case RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.InvalidArgValue
+                            Case RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.InvalidValue
                                 l_ParameterError = m_Localizer.MiscText("ParameterIsInvalidValue")
                             Case Else
                                 Throw New ArgumentOutOfRangeException("ErrType")
@@ -1621,7 +1621,7 @@ Public Partial Class PalDistributionPanel
             m_Context, l_MainDistribution.Cell, l_OverrideDistribution.ExcelFunction, True, m_Distributions(0))
 
         'Lose the locks and seeds, if any
-        If l_OverrideDistribution.Parameterization.DistributionType = DistributionType.DTBetaPERT Then
+        If l_OverrideDistribution.Parameterization.DistributionType = DistributionType.Pert Then
             l_OverrideDistribution.Lock = False
             l_OverrideDistribution.Seed = Nothing
             l_OverrideDistribution.IsMultiWay = False

@@ -81,7 +81,7 @@ Public Class PalDistributionSelector
     m_Localizer = New FormLocalizer(m_Context, Me, Nothing)
 
     m_DisplayMode = p_DisplayMode
-    m_PersistenceStore = New PersistenceStore(PersistenceStore.StorageLocation.UserRegistry,
+    m_PersistenceStore = New PersistenceStore(PersistenceStore.StorageLocation.Registry,
                                               m_Context.SettingDefaults.RegistryPersistencePath(False) & "\Distribution Selector")
     ' This blocks UpdateControl while the menus are built. The first render comes from the Load
     ' handler, or from a later setter if Load already ran.
@@ -91,30 +91,30 @@ Public Class PalDistributionSelector
 
     Select Case m_DisplayMode
       Case DisplayMode.UnivariateDistributions
-        m_Categories = New List(Of RiskFunctions.Category) From {RiskFunctions.Category.Continuous,
-                                                                 RiskFunctions.Category.SpliceCompound,
-                                                                 RiskFunctions.Category.ContinuousByShape,
-                                                                 RiskFunctions.Category.ContinuousBySpecialUse,
-                                                                 RiskFunctions.Category.CustomContinuous,
-                                                                 RiskFunctions.Category.InverseContinuous,
-                                                                 RiskFunctions.Category.Favorites,
-                                                                 RiskFunctions.Category.CustomFunctions,
-                                                                 RiskFunctions.Category.RecentlyUsed}
+        m_Categories = New List(Of RiskFunctions.Category) From {RiskFunctions.Category.DistributionsContinuous,
+                                                                 RiskFunctions.Category.DistributionsSpecial,
+                                                                 RiskFunctions.Category.DistributionsCommon,
+                                                                 RiskFunctions.Category.DistributionsDiscrete,
+                                                                 RiskFunctions.Category.DistributionsPredefined,
+                                                                 RiskFunctions.Category.DistributionsAlt,
+                                                                 RiskFunctions.Category.DistributionsFavorites,
+                                                                 RiskFunctions.Category.DistributionsAltD,
+                                                                 RiskFunctions.Category.DistributionsRecent}
         m_SelectedCategory = s_RememberedDistributionCategory
         ' An unset Shared field holds 0, which is read here as nothing remembered. The default is
         ' Recently Used when any recent choice exists, else Favorites.
         If s_RememberedDistributionCategory = CType(0, RiskFunctions.Category) Then
           m_SelectedCategory = If(m_Context.RecentlyUsedDistributions.Count = 0,
-                                  RiskFunctions.Category.Favorites, RiskFunctions.Category.RecentlyUsed)
+                                  RiskFunctions.Category.DistributionsFavorites, RiskFunctions.Category.DistributionsRecent)
         End If
 
       Case DisplayMode.TimeSeries
-        m_Categories = New List(Of RiskFunctions.Category) From {RiskFunctions.Category.NonSeasonalTimeSeries, RiskFunctions.Category.SeasonalTimeSeries,
-            RiskFunctions.Category.BlendTimeSeries, RiskFunctions.Category.IrregularPointTimeSeries, RiskFunctions.Category.FavoriteTimeSeries, RiskFunctions.Category.RecentlyUsedTimeSeries}
+        m_Categories = New List(Of RiskFunctions.Category) From {RiskFunctions.Category.TimeSeriesAll, RiskFunctions.Category.TimeSeriesARMA,
+            RiskFunctions.Category.TimeSeriesGBM, RiskFunctions.Category.TimeSeriesARCH, RiskFunctions.Category.TimeSeriesFavorites, RiskFunctions.Category.TimeSeriesRecent}
         m_SelectedCategory = s_RememberedTimeSeriesCategory
         If s_RememberedTimeSeriesCategory = CType(0, RiskFunctions.Category) Then
           m_SelectedCategory = If(m_Context.RecentlyUsedTimeSeries.Count = 0,
-                                  RiskFunctions.Category.FavoriteTimeSeries, RiskFunctions.Category.RecentlyUsedTimeSeries)
+                                  RiskFunctions.Category.TimeSeriesFavorites, RiskFunctions.Category.TimeSeriesRecent)
         End If
 
       Case Else
@@ -179,7 +179,7 @@ Public Class PalDistributionSelector
         categoryItemLink.Hint = categoryItemLink.Caption
         ' Custom Functions is listed but disabled without the TrenderKnowledgeManagement pack
         ' feature.
-        categoryItemLink.Enabled = ((currentCategory <> RiskFunctions.Category.CustomFunctions) OrElse
+        categoryItemLink.Enabled = ((currentCategory <> RiskFunctions.Category.DistributionsAltD) OrElse
                                     (m_Context.PackFeatureIsLicensed(DT.Core.PackFeature.TrenderKnowledgeManagement)))
 
         AddHandler categoryItemLink.LinkClicked, Sub()
@@ -317,11 +317,11 @@ Public Class PalDistributionSelector
       ' This redraws before switching category. The category setter redraws again only if the
       ' category actually changes.
       UpdateFavorites()
-      Me.SelectedCategory = RiskFunctions.Category.Favorites
+      Me.SelectedCategory = RiskFunctions.Category.DistributionsFavorites
     Else
       m_Context.FavoriteTimeSeries.Add(m_SelectedDistribution)
       UpdateFavorites()
-      Me.SelectedCategory = RiskFunctions.Category.FavoriteTimeSeries
+      Me.SelectedCategory = RiskFunctions.Category.TimeSeriesFavorites
     End If
   End Sub
 
@@ -343,8 +343,8 @@ Public Class PalDistributionSelector
 
     ' While favourites are shown, the removed item leaves the list, so the selection is cleared.
     ' The update then focuses the first remaining favourite, if any.
-    If m_SelectedCategory = RiskFunctions.Category.Favorites OrElse
-       m_SelectedCategory = RiskFunctions.Category.FavoriteTimeSeries Then
+    If m_SelectedCategory = RiskFunctions.Category.DistributionsFavorites OrElse
+       m_SelectedCategory = RiskFunctions.Category.TimeSeriesFavorites Then
 
       SelectedDistribution = Nothing
     End If
@@ -409,7 +409,7 @@ Public Class PalDistributionSelector
           ' UpdateControl, which would otherwise return at once and leave the gallery undrawn.
           ' This call then returns and lets the nested update do the drawing.
           m_PreventEvents = False
-          Dim simDistributionCategory = If(m_DisplayMode = DisplayMode.UnivariateDistributions, RiskFunctions.Category.Continuous, RiskFunctions.Category.NonSeasonalTimeSeries)
+          Dim simDistributionCategory = If(m_DisplayMode = DisplayMode.UnivariateDistributions, RiskFunctions.Category.DistributionsContinuous, RiskFunctions.Category.TimeSeriesAll)
           Dim lastDistributionCategory = If(m_DisplayMode = DisplayMode.UnivariateDistributions, s_RememberedDistributionCategory, s_RememberedTimeSeriesCategory)
           ' When the selection is not in this category, pick the first item here if nothing is
           ' selected, if this already is the base category (Continuous or NonSeasonalTimeSeries),
@@ -644,10 +644,10 @@ Public Class PalDistributionSelector
   Private Sub RightClickMenu_AddtoFavorites(sender As Object, e As EventArgs)
     If m_DisplayMode = DisplayMode.UnivariateDistributions Then
       m_Context.FavoriteDistributions.Add(m_RightClickedDistributionFunction)
-      Me.SelectedCategory = RiskFunctions.Category.Favorites
+      Me.SelectedCategory = RiskFunctions.Category.DistributionsFavorites
     Else
       m_Context.FavoriteTimeSeries.Add(m_RightClickedDistributionFunction)
-      Me.SelectedCategory = RiskFunctions.Category.FavoriteTimeSeries
+      Me.SelectedCategory = RiskFunctions.Category.TimeSeriesFavorites
     End If
   End Sub
 
@@ -701,7 +701,7 @@ Public Class PalDistributionSelector
     Dim helpContextID As HelpContext = RiskFunctions.FunctionHelp(m_Context, m_RightClickedDistributionFunction, m_DisplayMode = DisplayMode.UnivariateDistributions)
     ' Functions without a help topic fall back to a general topic.
     If helpContextID = 0 Then
-      helpContextID = HelpContext.IDH_21102
+      helpContextID = HelpContext.DefineDistributionsWindow
     End If
 
     m_Context.DisplayHelp(helpContextID)

@@ -226,7 +226,7 @@ Public Class PalFitResultSelector
             Else
                 ' Higher log-likelihood is better, so it ranks descending; all other statistics
                 ' rank ascending.
-                If (m_RankStatistic = FitStatistic.LogLikelihood) Then
+                If (m_RankStatistic = FitStatistic.AvLogL) Then
                     .SortOrder = ColumnSortOrder.Descending
                 Else
                     .SortOrder = ColumnSortOrder.Ascending
@@ -234,7 +234,7 @@ Public Class PalFitResultSelector
             End If
 
             If Not isNameOnly Then
-                .Caption = EnumText.FitStatistic(m_Context, m_RankStatistic, FitStatisticDescriptionFormat.LongDescription, False)
+                .Caption = EnumText.FitStatistic(m_Context, m_RankStatistic, FitStatisticDescriptionFormat.FullDescription, False)
             End If
         End With
         ' The ranking column takes the spare width; the name column does so when no statistic is

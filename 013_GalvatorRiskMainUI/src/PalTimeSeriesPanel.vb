@@ -324,15 +324,15 @@ Public Class PalTimeSeriesPanel
   Private Property ComboValueFunction As FunctionalType
     Get
       Select Case Me.m_DisplayItemFunction.FlexValue.ValueAsInteger
-        Case 1 : Return FunctionalType.Exp
-        Case 2 : Return FunctionalType.Sq
+        Case 1 : Return FunctionalType.ln
+        Case 2 : Return FunctionalType.sqrt
         Case Else : Return FunctionalType.None
       End Select
     End Get
     Set(ByVal value As FunctionalType)
       Select Case value
-        Case FunctionalType.Exp : Me.m_DisplayItemFunction.FlexValue = New FlexibleValue(Me.m_Context, 1)
-        Case FunctionalType.Sq : Me.m_DisplayItemFunction.FlexValue = New FlexibleValue(Me.m_Context, 2)
+        Case FunctionalType.ln : Me.m_DisplayItemFunction.FlexValue = New FlexibleValue(Me.m_Context, 1)
+        Case FunctionalType.sqrt : Me.m_DisplayItemFunction.FlexValue = New FlexibleValue(Me.m_Context, 2)
         Case Else : Me.m_DisplayItemFunction.FlexValue = New FlexibleValue(Me.m_Context, 0)
       End Select
     End Set
@@ -360,16 +360,16 @@ Public Class PalTimeSeriesPanel
   Private Property ComboValueSeasonalize As Native.TimesSeries.SeasonalityType
     Get
       Select Case Me.m_DisplayItemSeasonalize.FlexValue.ValueAsInteger
-        Case 1 : Return Native.TimesSeries.SeasonalityType.First
-        Case 2 : Return Native.TimesSeries.SeasonalityType.Second
+        Case 1 : Return Native.TimesSeries.SeasonalityType.differenced
+        Case 2 : Return Native.TimesSeries.SeasonalityType.doubly_differenced
         Case 3 : Return Native.TimesSeries.SeasonalityType.Additive
         Case Else : Return Native.TimesSeries.SeasonalityType.None
       End Select
     End Get
     Set(ByVal p_NewValue As Native.TimesSeries.SeasonalityType)
       Select Case p_NewValue
-        Case Native.TimesSeries.SeasonalityType.First : Me.m_DisplayItemSeasonalize.FlexValue = New FlexibleValue(Me.m_Context, 1)
-        Case Native.TimesSeries.SeasonalityType.Second : Me.m_DisplayItemSeasonalize.FlexValue = New FlexibleValue(Me.m_Context, 2)
+        Case Native.TimesSeries.SeasonalityType.differenced : Me.m_DisplayItemSeasonalize.FlexValue = New FlexibleValue(Me.m_Context, 1)
+        Case Native.TimesSeries.SeasonalityType.doubly_differenced : Me.m_DisplayItemSeasonalize.FlexValue = New FlexibleValue(Me.m_Context, 2)
         Case Native.TimesSeries.SeasonalityType.Additive : Me.m_DisplayItemSeasonalize.FlexValue = New FlexibleValue(Me.m_Context, 3)
         Case Else : Me.m_DisplayItemSeasonalize.FlexValue = New FlexibleValue(Me.m_Context, 0)
       End Select
@@ -383,17 +383,17 @@ Public Class PalTimeSeriesPanel
   Private Property ComboValueSynchronization As TSDefinition.SynchronizationType
     Get
       Select Case Me.m_DisplayItemSynchronization.FlexValue.ValueAsInteger
-        Case 1 : Return TSDefinition.SynchronizationType.LastPeriod
-        Case 2 : Return TSDefinition.SynchronizationType.FirstPeriod
-        Case 3 : Return TSDefinition.SynchronizationType.SpecificPeriod
+        Case 1 : Return TSDefinition.SynchronizationType.LastValue
+        Case 2 : Return TSDefinition.SynchronizationType.FirstValue
+        Case 3 : Return TSDefinition.SynchronizationType.AnyValue
         Case Else : Return TSDefinition.SynchronizationType.None
       End Select
     End Get
     Set(ByVal p_NewValue As TSDefinition.SynchronizationType)
       Select Case p_NewValue
-        Case TSDefinition.SynchronizationType.LastPeriod : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 1)
-        Case TSDefinition.SynchronizationType.FirstPeriod : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 2)
-        Case TSDefinition.SynchronizationType.SpecificPeriod : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 3)
+        Case TSDefinition.SynchronizationType.LastValue : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 1)
+        Case TSDefinition.SynchronizationType.FirstValue : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 2)
+        Case TSDefinition.SynchronizationType.AnyValue : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 3)
         Case Else : Me.m_DisplayItemSynchronization.FlexValue = New FlexibleValue(Me.m_Context, 0)
       End Select
     End Set
@@ -748,7 +748,7 @@ Public Class PalTimeSeriesPanel
       ' Second-order seasonality needs two terms per period, so period 12 gives 24 rows. If the
       ' period cannot be resolved, the message is shown to the user and returning Nothing
       ' cancels the edit.
-      If Me.m_Definition.Seasonalize = Native.TimesSeries.SeasonalityType.Second Then
+      If Me.m_Definition.Seasonalize = Native.TimesSeries.SeasonalityType.doubly_differenced Then
         l_SeasonalCount = 2 * m_Definition.GetResolvedSeasonalPeriod()
       Else
         l_SeasonalCount = m_Definition.GetResolvedSeasonalPeriod()
@@ -1093,7 +1093,7 @@ Public Class PalTimeSeriesPanel
     Me.ConfigureGridDisplayItems_SetVisibility(Me.m_DisplayItemSeasonalTerm, Me.ComboValueSeasonalize <> Native.TimesSeries.SeasonalityType.None)
     Me.ConfigureGridDisplayItems_SetVisibility(Me.m_DisplayItemSeasonalIndex, Me.ComboValueSeasonalize = Native.TimesSeries.SeasonalityType.Additive)
     Me.ConfigureGridDisplayItems_SetVisibility(Me.m_DisplayItemSyncRange, Me.ComboValueSynchronization <> TSDefinition.SynchronizationType.None)
-    Me.ConfigureGridDisplayItems_SetVisibility(Me.m_DisplayItemSyncIndex, Me.ComboValueSynchronization = TSDefinition.SynchronizationType.SpecificPeriod)
+    Me.ConfigureGridDisplayItems_SetVisibility(Me.m_DisplayItemSyncIndex, Me.ComboValueSynchronization = TSDefinition.SynchronizationType.AnyValue)
     Me.ConfigureGridDisplayItems_SetVisibility(Me.m_DisplayItemSyncLabels, Me.ComboValueSynchronization <> TSDefinition.SynchronizationType.None)
 
   End Sub

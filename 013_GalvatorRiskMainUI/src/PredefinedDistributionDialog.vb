@@ -134,7 +134,7 @@ Public Class PredefinedDistributionDialog
     End Function
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
-        m_Context.DisplayHelp(HelpContext.UsingMultiplePredefinedDistributions)
+        m_Context.DisplayHelp(HelpContext.PredefinedDistributionWindow)
     End Sub
 
     Protected Overrides Sub OnOKClick(sender As Object, e As EventArgs)

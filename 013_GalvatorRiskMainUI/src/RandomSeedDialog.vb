@@ -72,10 +72,10 @@ Public Class RandomSeedDialog
         If (p_Seed Is Nothing) Then
             Return True
         End If
-        If ((p_Seed.Generator() IsNot Nothing) AndAlso (p_Seed.Generator().Type() <> BasicValueType.Constant)) Then
+        If ((p_Seed.Generator() IsNot Nothing) AndAlso (p_Seed.Generator().Type() <> BasicValueType.Number)) Then
             Return False
         End If
-        If ((p_Seed.SeedValue() IsNot Nothing) AndAlso (p_Seed.SeedValue().Type() <> BasicValueType.Constant)) Then
+        If ((p_Seed.SeedValue() IsNot Nothing) AndAlso (p_Seed.SeedValue().Type() <> BasicValueType.Number)) Then
             Return False
         End If
         Return True
@@ -151,7 +151,7 @@ Public Class RandomSeedDialog
         Me.DialogResult = If(ValidateDialog(), DialogResult.OK, DialogResult.None)
     End Sub
     Protected Overrides Sub OnHelpClick(sender As System.Object, e As System.EventArgs)
-        m_Context.DisplayHelp(HelpContext.DefineSeedDialog)
+        m_Context.DisplayHelp(HelpContext.RandomSeedDialog)
     End Sub
     Private Sub PalTLPCheckUseIndividualSeed_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles PalTLPCheckUseIndividualSeed.CheckStateChanged

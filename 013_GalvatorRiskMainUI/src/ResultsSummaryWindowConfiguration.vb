@@ -37,11 +37,11 @@ Public Class ResultsSummaryWindowConfiguration
     Public Function GetFieldsByDisplayMode(ByVal p_DisplayMode As ResultsSummaryWindowDisplayMode) As RiskFieldInfoCollection
         Dim fields As RiskFieldInfoCollection
         Select Case p_DisplayMode
-            Case ResultsSummaryWindowDisplayMode.kInputs
+            Case ResultsSummaryWindowDisplayMode.Inputs
                 fields = Me.InputFields
-            Case ResultsSummaryWindowDisplayMode.kOutputs
+            Case ResultsSummaryWindowDisplayMode.Outputs
                 fields = Me.OutputFields
-            Case ResultsSummaryWindowDisplayMode.kStatisticFunctions
+            Case ResultsSummaryWindowDisplayMode.StatisticFunctions
                 fields = Me.StatisticFunctionFields
             Case Else
                 Return Nothing

@@ -94,9 +94,9 @@ Partial Public Class SelectFunctionDialog : Inherits GalvatorDialog
 	Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
 		Select Case m_DisplayMode
 			Case PalDistributionSelector.DisplayMode.UnivariateDistributions
-		        m_Context.DisplayHelp(HelpContext.SimulationRandomDistributionChoice)
+		        m_Context.DisplayHelp(HelpContext.SelectDistributionWindow)
 			Case PalDistributionSelector.DisplayMode.TimeSeries
-		        m_Context.DisplayHelp(HelpContext.SimulationRandomProcessChoice)
+		        m_Context.DisplayHelp(HelpContext.TimeSeriesSelectModel)
 			Case Else
 				' Only the two display modes have help topics. Any other mode throws.
 				Throw New ArgumentOutOfRangeException("DisplayMode")

@@ -196,10 +196,10 @@ Public Class Utilities
             menuItems.Add(New DXMenuItem(RiskTable.ExportMenu(p_Context, RiskTableExportMenu.CopyDataWithHeaders, Nothing, Nothing, Nothing), p_CopyDataWithHeadersEventHandler) With {.BeginGroup = (BeginGroupIndex = 1)})
         End If
         If p_PrintTableEventHandler IsNot Nothing Then
-            menuItems.Add(New DXMenuItem(RiskTable.ExportMenu(p_Context, RiskTableExportMenu.Print, Nothing, Nothing, Nothing), p_PrintTableEventHandler) With {.BeginGroup = (BeginGroupIndex = 2)})
+            menuItems.Add(New DXMenuItem(RiskTable.ExportMenu(p_Context, RiskTableExportMenu.PrintTable, Nothing, Nothing, Nothing), p_PrintTableEventHandler) With {.BeginGroup = (BeginGroupIndex = 2)})
         End If
         If p_SaveTableEventHandler IsNot Nothing Then
-            menuItems.Add(New DXMenuItem(RiskTable.ExportMenu(p_Context, RiskTableExportMenu.SaveTableImage, Nothing, Nothing, Nothing), p_SaveTableEventHandler) With {.BeginGroup = (BeginGroupIndex = 3)})
+            menuItems.Add(New DXMenuItem(RiskTable.ExportMenu(p_Context, RiskTableExportMenu.SaveAsPDF, Nothing, Nothing, Nothing), p_SaveTableEventHandler) With {.BeginGroup = (BeginGroupIndex = 3)})
         End If
         If p_ExportTableEventHandler IsNot Nothing Then
             menuItems.Add(New DXMenuItem(RiskTable.ExportMenu(p_Context, RiskTableExportMenu.ExportToExcel, Nothing, Nothing, Nothing), p_ExportTableEventHandler) With {.BeginGroup = (BeginGroupIndex = 4)})
@@ -217,10 +217,10 @@ Public Class Utilities
             DXPopupMenuUtil.AddBarButtonItem(p_Menu, RiskTable.ExportMenu(p_Context, RiskTableExportMenu.CopyDataWithHeaders, Nothing, Nothing, Nothing), Sub(s, e) p_CopyDataWithHeadersEventHandler.Invoke(s, e), True, BeginGroupIndex = 1, Nothing, Nothing)
         End If
         If p_PrintTableEventHandler IsNot Nothing Then
-            DXPopupMenuUtil.AddBarButtonItem(p_Menu, RiskTable.ExportMenu(p_Context, RiskTableExportMenu.Print, Nothing, Nothing, Nothing), Sub(s, e) p_PrintTableEventHandler.Invoke(s, e), True, BeginGroupIndex = 2, Nothing, Nothing)
+            DXPopupMenuUtil.AddBarButtonItem(p_Menu, RiskTable.ExportMenu(p_Context, RiskTableExportMenu.PrintTable, Nothing, Nothing, Nothing), Sub(s, e) p_PrintTableEventHandler.Invoke(s, e), True, BeginGroupIndex = 2, Nothing, Nothing)
         End If
         If p_SaveTableEventHandler IsNot Nothing Then
-            DXPopupMenuUtil.AddBarButtonItem(p_Menu, RiskTable.ExportMenu(p_Context, RiskTableExportMenu.SaveTableImage, Nothing, Nothing, Nothing), Sub(s, e) p_SaveTableEventHandler.Invoke(s, e), True, BeginGroupIndex = 3, Nothing, Nothing)
+            DXPopupMenuUtil.AddBarButtonItem(p_Menu, RiskTable.ExportMenu(p_Context, RiskTableExportMenu.SaveAsPDF, Nothing, Nothing, Nothing), Sub(s, e) p_SaveTableEventHandler.Invoke(s, e), True, BeginGroupIndex = 3, Nothing, Nothing)
         End If
         If p_ExportTableEventHandler IsNot Nothing Then
             DXPopupMenuUtil.AddBarButtonItem(p_Menu, RiskTable.ExportMenu(p_Context, RiskTableExportMenu.ExportToExcel, Nothing, Nothing, Nothing), Sub(s, e) p_ExportTableEventHandler.Invoke(s, e), True, BeginGroupIndex = 4, Nothing, Nothing)
@@ -245,7 +245,7 @@ Public Class Utilities
             ' The separator is placed only when the menu already has a visible item above.
             .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectAll, Nothing, Nothing, Nothing), Sub() DXGridUtil.SelectAllRecords(vGrid)) With {.BeginGroup = e.Menu.Items.Any(Function(x) x.Visible), .Enabled = vGrid.OptionsSelectionAndFocus.MultiSelect})
             If multiSelect Then
-                .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectAllInColumn, Nothing, Nothing, Nothing),
+                .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectColumn, Nothing, Nothing, Nothing),
                                     Sub()
                                         With vGrid
                                             ' In a vertical grid a record is a column, so this
@@ -258,7 +258,7 @@ Public Class Utilities
                                             Next
                                         End With
                                     End Sub))
-                .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectAllInRow, Nothing, Nothing, Nothing),
+                .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectRow, Nothing, Nothing, Nothing),
                                     Sub()
                                         With vGrid
                                             Dim rowProperties As RowProperties = .FocusedRow.Properties
@@ -271,7 +271,7 @@ Public Class Utilities
             End If
             ' Copy starts a group only when the select-in-column and select-in-row items were
             ' added above it.
-            .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.Copy, Nothing, Nothing, Nothing), Sub() DXGridUtil.CopyVGridControl(vGrid, False, False)) With {.Enabled = validFocusedCell, .BeginGroup = multiSelect})
+            .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.CopySelection, Nothing, Nothing, Nothing), Sub() DXGridUtil.CopyVGridControl(vGrid, False, False)) With {.Enabled = validFocusedCell, .BeginGroup = multiSelect})
             .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.CopyWithHeaders, Nothing, Nothing, Nothing), Sub() DXGridUtil.CopyVGridControl(vGrid, True, False)) With {.Enabled = validFocusedCell})
         End With
     End Sub
@@ -299,7 +299,7 @@ Public Class Utilities
                 End If
                 If multiSelectCells Then
                     If multiSelect Then
-                        .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectAllInColumn, Nothing, Nothing, Nothing),
+                        .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectColumn, Nothing, Nothing, Nothing),
                                             Sub()
                                                 Dim clientPoint As Point = currentGridView.GridControl.PointToClient(Control.MousePosition)
                                                 Dim hitInfo As GridHitInfo = currentGridView.CalcHitInfo(clientPoint)
@@ -309,10 +309,10 @@ Public Class Utilities
                                                     DXGridUtil.SelectAllInColumn(currentGridView, hitInfo.Column, False, False)
                                                 End If
                                             End Sub))
-                        .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectAllInRow, Nothing, Nothing, Nothing), Sub() DXGridUtil.SelectAllInRow(currentGridView, currentGridView.FocusedRowHandle, False)))
+                        .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.SelectRow, Nothing, Nothing, Nothing), Sub() DXGridUtil.SelectAllInRow(currentGridView, currentGridView.FocusedRowHandle, False)))
                     End If
                 End If
-                .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.Copy, Nothing, Nothing, Nothing), Sub() DXGridUtil.CopyGridView(currentGridView, False, False, 100000, 16000, Nothing)) With {.Enabled = validFocusedCell, .BeginGroup = multiSelectCells})
+                .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.CopySelection, Nothing, Nothing, Nothing), Sub() DXGridUtil.CopyGridView(currentGridView, False, False, 100000, 16000, Nothing)) With {.Enabled = validFocusedCell, .BeginGroup = multiSelectCells})
                 If multiSelect Then
                     ' Copy is always offered; Copy With Headers only when multi-select is on.
                     .Add(New DXMenuItem(RiskTable.PopUpMenu(context, RiskTablePopUpMenu.CopyWithHeaders, Nothing, Nothing, Nothing), Sub() DXGridUtil.CopyGridView(currentGridView, True, False, 100000, 16000, Nothing)) With {.Enabled = validFocusedCell})

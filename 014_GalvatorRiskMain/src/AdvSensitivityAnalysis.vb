@@ -537,7 +537,7 @@ Partial Public Class AdvSensitivityAnalysis
           "",
           m_StringServer.ResourceString("Message_InitialUserPrompt_Continue")
       })
-        Return m_Context.DisplayAppOKCancelQuery(message, DisplayAlertsOffQueryAction.ImplyYes)
+        Return m_Context.DisplayAppOKCancelQuery(message, DisplayAlertsOffQueryAction.ReturnTrue)
     End Function
 
     Private Sub PerformFormulaSubstitutions()
@@ -587,7 +587,7 @@ Partial Public Class AdvSensitivityAnalysis
         Static alreadyShown As Boolean = False
         If alreadyShown = False Then
             If XLRange.HasSpill(m_Context, p_Cell) Then
-                If m_Context.DisplayAppYesNoQuery(m_StringServer.ResourceString("Message_InputConfictWithDynamicArray"), DisplayAlertsOffQueryAction.ImplyYes) Then
+                If m_Context.DisplayAppYesNoQuery(m_StringServer.ResourceString("Message_InputConfictWithDynamicArray"), DisplayAlertsOffQueryAction.ReturnTrue) Then
                     alreadyShown = True
                 Else
                     Return False
@@ -649,7 +649,7 @@ Partial Public Class AdvSensitivityAnalysis
                 ' The user's sheet count is restored immediately after the workbook is
                 ' created.
                 m_Context.ExcelApplication.SheetsInNewWorkbook = 1 'Temporarily set "Number of Sheets in New Workbook to 1 so that we can create a new book with just 1 worksheet
-                Dim xlWorkBook As Excel.Workbook = XLWorkbook.Create(m_Context.ExcelApplication)
+                Dim xlWorkBook As Excel.Workbook = Galvator.DT.XLUtil.XLWorkbook.Create(m_Context.ExcelApplication)
                 m_Context.ExcelApplication.SheetsInNewWorkbook = numSheets 'Reset "Number of Sheets in New Workbook to previous setting
                 m_TemporaryWorksheet = CType(xlWorkBook.Worksheets(1), Excel.Worksheet)
                 xlWorkBook.Windows(1).WindowState = Excel.XlWindowState.xlMinimized
@@ -685,7 +685,7 @@ Partial Public Class AdvSensitivityAnalysis
     Private Sub CreateReportWorkbook()
         If m_Settings.IncludedReports <> AdvSensitivityAnalysisSetup.ReportType.NoReports Then
             m_ReportWorkbook = New ExcelReportWorkbook(m_Context, m_Settings.ReportDestination)
-            If m_Settings.ReportDestination = ReportExcelWorkbookType.UserChosen Then
+            If m_Settings.ReportDestination = ReportExcelWorkbookType.NewWorkbook Then
                 m_ReportWorkbookWindowState = m_ReportWorkbook.ExcelWorkbook.Windows(1).WindowState
                 m_ReportWorkbook.ExcelWorkbook.Windows(1).WindowState = Excel.XlWindowState.xlMinimized
             End If
@@ -695,7 +695,7 @@ Partial Public Class AdvSensitivityAnalysis
     Private Sub FinalizeReport()
         If m_ReportWorkbook IsNot Nothing Then
             m_ReportWorkbook.ActivateFirstWorksheetCreated()
-            If m_Settings.ReportDestination = ReportExcelWorkbookType.UserChosen Then
+            If m_Settings.ReportDestination = ReportExcelWorkbookType.NewWorkbook Then
                 m_ReportWorkbook.ExcelWorkbook.Windows(1).WindowState = m_ReportWorkbookWindowState
             End If
         End If
@@ -709,7 +709,7 @@ Partial Public Class AdvSensitivityAnalysis
     Private Sub RemoveReportWorkbook()
         If m_ReportWorkbook IsNot Nothing Then
             Try
-                If m_Settings.ReportDestination = ReportExcelWorkbookType.UserChosen Then
+                If m_Settings.ReportDestination = ReportExcelWorkbookType.NewWorkbook Then
                     m_ReportWorkbook.ExcelWorkbook.Close(SaveChanges:=False)
                 End If
             Catch ex As Exception
@@ -1008,11 +1008,11 @@ Partial Public Class AdvSensitivityAnalysis
 
         p_ReportPage.FormatTable(tableRange, True, 2, 0, True)
         p_ReportPage.AdvanceCurrentCell(p_TableValues.GetLength(0) + 1)
-        XLRange.Resize(tableRange, columns:=p_DividerPosition).Borders(Excel.XlBordersIndex.xlEdgeRight).Weight = Excel.XlBorderWeight.xlThin
-        Dim inputColumnHeaderCell As Excel.Range = XLRange.Resize(tableRange, rows:=1, columns:=p_DividerPosition)
+        XLRange.Resize(tableRange, p_NewColumnSize:=p_DividerPosition).Borders(Excel.XlBordersIndex.xlEdgeRight).Weight = Excel.XlBorderWeight.xlThin
+        Dim inputColumnHeaderCell As Excel.Range = XLRange.Resize(tableRange, p_NewRowSize:=1, p_NewColumnSize:=p_DividerPosition)
         inputColumnHeaderCell.Merge()
         inputColumnHeaderCell.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-        Dim outputColumnHeaderCell As Excel.Range = XLRange.Offset(XLRange.Resize(tableRange, 1, p_TableValues.GetLength(1) - p_DividerPosition), columns:=p_DividerPosition)
+        Dim outputColumnHeaderCell As Excel.Range = XLRange.Offset(XLRange.Resize(tableRange, 1, p_TableValues.GetLength(1) - p_DividerPosition), p_ColumnOffset:=p_DividerPosition)
         outputColumnHeaderCell.Merge()
         outputColumnHeaderCell.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
 
@@ -1900,7 +1900,7 @@ Partial Public Class AdvSensitivityAnalysis
             Try
                 ' Reads the first argument of the distribution's NumberFormat property
                 ' function and evaluates it in the context of this cell.
-                Dim formattedArgumentText As String = CType(ParsedExcelFormulaHelper.GetPropertyFunction(m_Context, distributionFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.NumberFormat, 1), ParsedExcelFormula.Function).Arguments(0).Text
+                Dim formattedArgumentText As String = CType(ParsedExcelFormulaHelper.GetPropertyFunction(m_Context, distributionFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Units, 1), ParsedExcelFormula.Function).Arguments(0).Text
                 Return ModelScan.EvaluateFormula(m_Context, m_Cell, formattedArgumentText, False)
             Catch ex As Exception
                 'Error path - if for some reason we end up trying to reinterpret something that succeeds in parsing but fails in determining NumberFormat as an argument - then assume that the distribution isn't date-formatted

@@ -1071,7 +1071,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
         For Each G In p_Ranges.GroupBy(Function(range) XLRange.ParentWorksheet(range),
                                        Function(RangeWorksheet, WorksheetRanges) New With {RangeWorksheet, .Group = WorksheetRanges})
             Dim R As Excel.Range = Nothing
-            For Each Cell In G.Group
+            For Each Cell As Excel.Range In G.Group
                 R = XLRange.Union(R, Cell)
             Next
             If R Is Nothing Then Continue For
@@ -1587,7 +1587,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
             XLRange.Cell(singleParameterRange, 16).Value2 = "groupCount"                  '' retain blanks for legacy columns
 
             Dim NumSelInserted As Integer = 0
-            For Each input In singleInputsInfo
+            For Each input As Tuple(Of AdvSensitivityAnalysisSetup.InputGroup, List(Of AdvSensitivityAnalysisSetup.AnalysisInput)) In singleInputsInfo
                 Dim theAnalysisGroup = input.Item1
                 Dim selectedRanges As List(Of AnalysisInput) = input.Item2
                 ' Column 6 holds all group ranges as text, joined with Excel's list separator.

@@ -18,7 +18,7 @@ Partial Friend Class BatchFitReportMaker
         m_FitDefinition = p_FitDefinition
         m_NumFits = p_NumFits
         m_StringServer = m_Context.CreateStringServer(LocalizedStringCategory.FittingAndBootstrap, "Fitting_BatchReport")
-        m_ReportWorkbook = New ExcelReportWorkbook(m_Context, If(m_FitDefinition.BatchFitReportInNewWorkbook, ReportExcelWorkbookType.CreatedForSpecificProduct, ReportExcelWorkbookType.SharableAcrossProducts))
+        m_ReportWorkbook = New ExcelReportWorkbook(m_Context, If(m_FitDefinition.BatchFitReportInNewWorkbook, ReportExcelWorkbookType.NewWorkbook, ReportExcelWorkbookType.ActiveWorkbook))
     End Sub
 
     ''' <summary>
@@ -75,7 +75,7 @@ Partial Friend Class BatchFitReportMaker
         ' by 4 columns. All later row numbers (1 to 12) depend on this layout.
         m_SummaryRange = ReportSheet.CurrentCell.Resize(11 + If(m_FitDefinition.BatchFitReportStyle = BatchFitReportStyle.Standard, 1, 0), m_NumFits + 1)
         Dim BestFitStatisticTag = EnumText.FitStatistic(m_Context, m_FitDefinition.BestFitSelectorStatistic, FitStatisticDescriptionFormat.Abbreviation, False)
-        ApplyStandardTableFormatting(ReportSheet, m_SummaryRange, False, TableType.Standard)
+        ApplyStandardTableFormatting(ReportSheet, m_SummaryRange, False, TableType.Report)
         With m_SummaryRange
             .ColumnWidth = 20
             ConfigureTableRow(.Rows(1), m_StringServer.ResourceString("RowHeader_Name"), Excel.XlHAlign.xlHAlignCenter)
@@ -110,7 +110,7 @@ Partial Friend Class BatchFitReportMaker
             ' The matrix starts two rows below the summary's last row, leaving one blank row
             ' between them. It is square, with one extra row and column for the fit names.
             m_CorrelationMatrixRange = XLRange.Cell(m_SummaryRange, m_SummaryRange.Rows.Count, 1).Offset(2, 0).Resize(1 + m_NumFits, 1 + m_NumFits)
-            ApplyStandardTableFormatting(ReportSheet, m_CorrelationMatrixRange, True, TableType.Correlations)
+            ApplyStandardTableFormatting(ReportSheet, m_CorrelationMatrixRange, True, TableType.Report)
             With m_CorrelationMatrixRange.Offset(1, 1).Resize(m_NumFits, m_NumFits)
                 .HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
                 .NumberFormat = "0.000"
@@ -270,7 +270,7 @@ Partial Friend Class BatchFitReportMaker
 
                 ExcelReportThemes.ApplyThemeToTableTopHeader(TopRow, InsideBorderType.Vertical)
                 ExcelReportThemes.ApplyThemeToTableLeftHeader(LeftCol, InsideBorderType.Horizontal)
-                ExcelReportThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.All)
+                ExcelReportThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.HorizontalAndVertical)
 
                 ' A row with exactly one constant cell holds only its label, as a section header
                 ' does, and is merged across the table. Merging keeps only the top-left value, so
@@ -312,7 +312,7 @@ Partial Friend Class BatchFitReportMaker
         Dim InteriorRange As Excel.Range = p_Range.Resize(p_Range.Rows.Count - 1, p_Range.Columns.Count - 1).Offset(1, 1)
         ExcelReportThemes.ApplyThemeToTableInterior(InteriorRange, InsideBorderType.Horizontal, p_TableType)
 
-        ExcelReportThemes.ApplyThemeToBorder(p_Range, ThemeItem.AccentBorderLine, Excel.XlBordersIndex.xlEdgeBottom)
+        ExcelReportThemes.ApplyThemeToBorder(p_Range, ThemeItem.TableDarkerBorder, Excel.XlBordersIndex.xlEdgeBottom)
     End Sub
 
     ''' <summary>
@@ -460,7 +460,7 @@ Partial Friend Class BatchFitReportMaker
                                 Dim Stat As FitStatistic = FitStatistic.None
                                 If [Enum].TryParse(p_ParentName, Stat) Then
                                     Dim FitTestStat As FitTestStatistic = p_FitResult.TestStatistic(Stat)
-                                    If FitTestStat IsNot Nothing Then Value = Formatter.FormatDistributedValue(FitTestStat.TestCriticalValue(Probability))
+                                    If FitTestStat IsNot Nothing Then Value = Formatter.FormatDistributedValue(FitTestStat.CriticalValue(Probability))
                                 End If
                         End Select
                     End If

@@ -35,8 +35,8 @@ Public Class CorrelationAttachmentInput
 		m_CorrelationPosition = p_CorrelationPosition
 		m_ResolvedFunction = p_ResolvedFunction
 		m_TypeOfCorrelatedFunction = p_TypeOfCorrelatedFunction
-		m_TokenTypeOfPositionParameter = ParsedExcelFormula.Token.TokenTypes.Position
-		m_TokenTypeOfInstanceParameter = ParsedExcelFormula.Token.TokenTypes.Text
+		m_TokenTypeOfPositionParameter = ParsedExcelFormula.Token.TokenTypes.Number
+		m_TokenTypeOfInstanceParameter = ParsedExcelFormula.Token.TokenTypes.String
 		m_Instance = p_Instance
 
 	End Sub
@@ -450,8 +450,8 @@ Public Class CorrelationAttachmentInput
 			For index As Integer = l_PropertyFunctions.Length - 1 To 0 Step -1
 				Dim l_PropertyFunction As ParsedExcelFormula.RiskPropertyFunction = l_PropertyFunctions(index)
 
-				If l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.InputCorrelationRef Or
-				  l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.InputCorrMat Then
+				If l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Copula Or
+				  l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Corrmat Then
 
 					' The span is widened to take in every space and comma before the function
 					' and every space after it, so the separating comma goes too. For example,
@@ -538,8 +538,8 @@ Public Class CorrelationAttachmentInput
 
 				Dim l_PropertyFunction As ParsedExcelFormula.RiskPropertyFunction = l_PropertyFunctions(index)
 
-				If l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.InputCorrelationRef Or
-				  l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.InputCorrMat Then
+				If l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Copula Or
+				  l_PropertyFunction.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Corrmat Then
 
 					Dim pos As Integer = CType(l_PropertyFunction, ParsedExcelFormula.[Function]).Token.Position.Start
 					Dim length As Integer = CType(l_PropertyFunction, ParsedExcelFormula.[Function]).Token.Position.Length

@@ -81,7 +81,7 @@ Partial Public Class CorrelationDefinition
 
     Private Shared Function GetCorrelationMethod(p_CorrType As DistributionCorrelationType) As CorrelationMethod
         Select Case p_CorrType
-            Case DistributionCorrelationType.CorrelationMatrix : Return CorrelationMethod.Matrix
+            Case DistributionCorrelationType.Corrmat : Return CorrelationMethod.Matrix
             Case DistributionCorrelationType.Copula : Return CorrelationMethod.Copula
             Case DistributionCorrelationType.None : Return CorrelationMethod.None
             Case Else
@@ -1073,9 +1073,9 @@ AfterVariousTestsOfMatrixFormat:
             ' left column. The range must therefore be at least 2 by 2.
             Dim RowHeaders As Excel.Range = CType(.Columns(1), Excel.Range).Resize(.Rows.Count - 1, Missing.Value).Offset(1, 0)
             Dim DataArea As Excel.Range = CType(.Resize(.Rows.Count - 1, .Columns.Count - 1), Excel.Range).Offset(1, 1)
-            ExcelReportThemes.ApplyThemeToTableTopHeader(ColumnHeaders, If(m_CorrelationMethod = CorrelationMethod.Copula, InsideBorderType.InsideBorderWithComments, InsideBorderType.InsideBorderWithoutComments), TableType.MainTable)
-            ExcelReportThemes.ApplyThemeToTableLeftHeader(RowHeaders, InsideBorderType.InsideBorderWithoutComments, TableType.MainTable)
-            ExcelReportThemes.ApplyThemeToTableInterior(DataArea, InsideBorderType.InsideBorderWithoutComments, TableType.MainTable)
+            ExcelReportThemes.ApplyThemeToTableTopHeader(ColumnHeaders, If(m_CorrelationMethod = CorrelationMethod.Copula, InsideBorderType.HorizontalAndVertical, InsideBorderType.HorizontalAndVertical), TableType.Model)
+            ExcelReportThemes.ApplyThemeToTableLeftHeader(RowHeaders, InsideBorderType.HorizontalAndVertical, TableType.Model)
+            ExcelReportThemes.ApplyThemeToTableInterior(DataArea, InsideBorderType.HorizontalAndVertical, TableType.Model)
             ExcelReportThemes.ApplyThemeToTableOutsideBorder(p_ExcelRange)
 
             With p_ExcelRange

@@ -101,13 +101,13 @@ Partial Public Class FitParameter
             m_Name = CType(m_Context, ProductContext).ResourceString(LocalizedStringCategory.GeneralContext, "FitParameter_ShiftFactor", Nothing, Nothing, Nothing, Nothing)
             m_IsDiscrete = False
             m_IsDate = p_DistHasDateDomain
-            rounding = FitLib.ArgumentRoundingMode.FractionalRounding
+            rounding = FitLib.ArgumentRoundingMode.Standard
         Else
             m_Name = DT.Core.FitLib.PDFGetArgName(p_DistType, p_Index, False, CType(m_Context, ProductContext).Language)
             m_IsDiscrete = DT.Core.FitLib.PDFGetArgIsInteger(p_DistType, m_ArgIndex)
             ' A shape or scale argument is a date only when the distribution has a date domain
             ' and the argument itself is marked as a date argument.
-            m_IsDate = p_DistHasDateDomain AndAlso DT.Core.FitLib.PDFGetArgDateUsage(p_DistType, p_Index) = FitLib.ArgumentDateUsage.DateArgument
+            m_IsDate = p_DistHasDateDomain AndAlso DT.Core.FitLib.PDFGetArgDateUsage(p_DistType, p_Index) = FitLib.ArgumentDateUsage.DateValue
             rounding = DT.Core.FitLib.PDFGetArgRoundingMode(p_DistType, p_Index)
         End If
         m_FitValue = p_FitValue
@@ -147,11 +147,11 @@ Partial Public Class FitParameter
 
         Else
             Select Case p_RoundingStyle
-                Case FitLib.ArgumentRoundingMode.IntegerRounding
+                Case FitLib.ArgumentRoundingMode.IntegerValues
 
                     DetermineRecommendedFormatString = "N0"
 
-                Case FitLib.ArgumentRoundingMode.RelativeRounding
+                Case FitLib.ArgumentRoundingMode.Scaled
                     ''If rounding is relative, say 0.0001, then we have to use the most
                     ''significant digit in the fit range.
 
@@ -167,7 +167,7 @@ Partial Public Class FitParameter
 
                     DetermineRecommendedFormatString = "N" & digits
 
-                Case FitLib.ArgumentRoundingMode.FractionalRounding
+                Case FitLib.ArgumentRoundingMode.Standard
 
                     ' Here the rounding scale passed to the constructor decides the decimals.
                     DetermineRecommendedFormatString = FormatUtil.DistributedRangeFormatString(m_FitValue, p_RoundingScale, DT.Core.NumberFormatCategory.ValueFormat, True)
@@ -226,7 +226,7 @@ Partial Public Class FitParameter
             ' The snapshot is built from every resampled value, so each index from 0 to
             ' p_NumResamples - 1 must have been set first. The integer and date flags are
             ' carried over so the quantiles follow this parameter's domain.
-            m_BootstrapDataSnapshot = New DataSnapshot(CType(m_Context, ProductContext).NativeContext, m_BootstrapTempData, If(m_IsDiscrete, TriBool.yes, TriBool.no), m_IsDate)
+            m_BootstrapDataSnapshot = New DataSnapshot(m_Context.NativeContext, m_BootstrapTempData, If(m_IsDiscrete, TriBool.yes, TriBool.no), m_IsDate)
             ' The buffer is released once the snapshot holds the values, so
             ' Bootstrap_Initialize must run again before another bootstrap round.
             m_BootstrapTempData = Nothing

@@ -215,16 +215,6 @@ Public Enum EstimationMethod
     HybridMLETauInversion
 End Enum
 
-Public Enum ExcelCellAddressQualification
-    Cell = 0
-    Worksheet
-    Workbook
-    AutoWorksheet
-    AutoWorkbook
-    OnlyWorksheet
-    OnlyWorkbook
-End Enum
-
 Public Enum FitBootstrapStatus
     NotRun = 0
     NoEstimatedParameters

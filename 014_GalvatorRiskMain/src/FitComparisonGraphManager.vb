@@ -23,7 +23,7 @@ Public Class FitComparisonGraphManager
         ' fresh graph is created instead.
         If Not String.IsNullOrEmpty(p_GraphSerializationString) Then
             Try
-                distGraph = New DistributionGraph(GraphUsage.Fit, p_GraphSerializationString, Context)
+                distGraph = New DistributionGraph(GraphUsage.FitComparison, p_GraphSerializationString, Context)
                 CompleteGraphSetup(distGraph, True)
             Catch ex As Exception
                 ' Eat exception; we'll just re-create graph from scratch
@@ -31,7 +31,7 @@ Public Class FitComparisonGraphManager
         End If
 
         If distGraph Is Nothing Then
-            distGraph = New DistributionGraph(GraphUsage.Fit, Nothing, Context)
+            distGraph = New DistributionGraph(GraphUsage.FitComparison, Nothing, Context)
             CompleteGraphSetup(distGraph, False)
         End If
     End Sub
@@ -103,11 +103,11 @@ Public Class FitComparisonGraphManager
             ' Curve 0 is always the input histogram. Every remaining slot up to the maximum is
             ' filled with a cumulative curve, so fit result i is drawn on curve i + 1.
             If distGraph.Curves.Count = 0 Then
-                distGraph.Curves.Add(CurveType.Histogram, Nothing, "")
+                distGraph.Curves.Add(CurveType.FitInputCurve, Nothing, "")
             End If
             Dim startOfLoop As Integer = distGraph.Curves.Count
             For i As Integer = startOfLoop To Me.Graph.Curves.MaximumAllowed - 1
-                distGraph.Curves.Add(CurveType.Cumulative, Nothing, "")
+                distGraph.Curves.Add(CurveType.DistributionCurve, Nothing, "")
             Next
 
             ' The input data source is attached only while curve 0 has none.

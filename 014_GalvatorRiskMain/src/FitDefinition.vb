@@ -875,7 +875,7 @@ Public Class FitDefinition
     ''' </summary>
     Public Sub SaveAsDefaults()
 
-        Dim l_Store As PersistenceStore = New PersistenceStore(PersistenceStore.StorageLocation.LocalSettings, m_DefaultsRegistryPath)
+        Dim l_Store As PersistenceStore = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         WriteOptions(l_Store)
 
     End Sub
@@ -888,11 +888,11 @@ Public Class FitDefinition
         Dim l_Store As PersistenceStore
         If (p_UseInternalDefaults) Then
 
-            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Hardcoded, "")
+            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, "")
 
         Else
 
-            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.LocalSettings, m_DefaultsRegistryPath)
+            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
 
         End If
 
@@ -1470,7 +1470,7 @@ Public Class FitDefinition
                     ' must return 0, and alternate-parameter forms are refused. Any failure
                     ' becomes one ArgumentException.
                     If (DistCheckArgs(l_Dist, Double.NaN) <> 0) Then Throw New Exception
-                    If (DistGetAltParamsMode(l_Dist) <> AlternateParameterMode.None) Then Throw New Exception
+                    If (DistGetAltParamsMode(l_Dist) <> AlternateParameterMode.NotUsed) Then Throw New Exception
                 Catch ex As Exception
                     Throw New ArgumentException("Invalid Distribution Function.")
                 Finally

@@ -18,7 +18,7 @@ Public Class FitGOFGraphManager
 
         If Not String.IsNullOrEmpty(p_GraphSerializationString) Then
             Try
-                distGraph = New DistributionGraph(GraphUsage.GOFDistribution, p_GraphSerializationString, Context)
+                distGraph = New DistributionGraph(GraphUsage.FitComparison, p_GraphSerializationString, Context)
                 CompleteGraphSetup(distGraph, True)
             Catch ex As Exception
                 ' Eat exception; we'll just re-create graph from scratch
@@ -26,7 +26,7 @@ Public Class FitGOFGraphManager
         End If
 
         If distGraph Is Nothing Then
-            distGraph = New DistributionGraph(GraphUsage.GOFDistribution, Nothing, Context)
+            distGraph = New DistributionGraph(GraphUsage.FitComparison, Nothing, Context)
             CompleteGraphSetup(distGraph, False)
         End If
 
@@ -34,7 +34,7 @@ Public Class FitGOFGraphManager
         ' observed statistic.
         distGraph.Legend.Visible = False
         distGraph.Markers.AddCustomMarker("FitValue", True, m_StringServer.ResourceString("CustomMarker_Name"))
-        CType(distGraph.Delimiters, DistributionDelimiterCollection).ShadingStyle = DelimiterShadingStyle.Outside
+        CType(distGraph.Delimiters, DistributionDelimiterCollection).ShadingStyle = DelimiterShadingStyle.OutsideDelimiters
     End Sub
 
     Public Property TestStatistic() As FitTestStatistic
@@ -90,7 +90,7 @@ Public Class FitGOFGraphManager
                 distGraph.YAxis.ScalingIsAutomatic = True
 
                 If distGraph.Curves.Count = 0 Then
-                    distGraph.Curves.Add(CurveType.ECDFSimulation, Nothing, "")
+                    distGraph.Curves.Add(CurveType.SimResultCurve, Nothing, "")
                 End If
                 distGraph.Curves(0).ChangeDataSource(New SimResultDataSource(TestStatistic.BootstrapDataSnapshot), m_StringServer.ResourceString("CurveDescription"))
                 ' One delimiter sits at the observed test value and the other at positive

@@ -280,11 +280,11 @@ Partial Public Class FitInput
             Case FitDataType.CountedDiscreteSamples
                 m_FitInputPtr = FitLib.InputDefine(InputDataType.Samples, True, False, l_NumDataValues, dataValues)
             Case FitDataType.UnnormalizedDensityPoints
-                m_FitInputPtr = FitLib.InputDefine(InputDataType.DensityPoints, False, True, l_NumDataValues, dataValues)
+                m_FitInputPtr = FitLib.InputDefine(InputDataType.DensityCurve, False, True, l_NumDataValues, dataValues)
             Case FitDataType.NormalizedDensityPoints
-                m_FitInputPtr = FitLib.InputDefine(InputDataType.DensityPoints, False, False, l_NumDataValues, dataValues)
+                m_FitInputPtr = FitLib.InputDefine(InputDataType.DensityCurve, False, False, l_NumDataValues, dataValues)
             Case FitDataType.CumulativePoints
-                m_FitInputPtr = FitLib.InputDefine(InputDataType.CumulativePoints, False, False, l_NumDataValues, dataValues)
+                m_FitInputPtr = FitLib.InputDefine(InputDataType.CumulativeCurve, False, False, l_NumDataValues, dataValues)
             Case Else
                 Throw New ArgumentOutOfRangeException("DataType")
         End Select
@@ -301,7 +301,7 @@ Partial Public Class FitInput
         End Select
 
         '   Set bounds, if any
-        If p_FitMethod = FitMethod.EstimatedParameters And Not (p_DataType = FitDataType.DiscreteSamples Or p_DataType = FitDataType.CountedDiscreteSamples) Then FitLib.InputSetBounds(m_FitInputPtr, p_LowerLimitType, p_LowerLimitValue, p_UpperLimitType, p_UpperLimitValue)
+        If p_FitMethod = FitMethod.EstimatedParameters And Not (p_DataType = FitDataType.DiscreteSamples Or p_DataType = FitDataType.CountedDiscreteSamples) Then FitLib.InputSetBounds(m_FitInputPtr, CType(p_LowerLimitType, FitLib.LimitType), p_LowerLimitValue, CType(p_UpperLimitType, FitLib.LimitType), p_UpperLimitValue)
 
         '   Add the ChiSq bins
         If p_DataType = FitDataType.ContinuousSamples Or p_DataType = FitDataType.DiscreteSamples Or p_DataType = FitDataType.CountedDiscreteSamples Then

@@ -49,7 +49,7 @@ Public Class FitPPQQGraphManager
       Dim l_Graph As LineGraph = Nothing
       If Not String.IsNullOrEmpty(p_GraphSerializationString) Then
          Try
-            l_Graph = New LineGraph(GraphUsage.Display, p_GraphSerializationString, Context)
+            l_Graph = New LineGraph(GraphUsage.Normal, p_GraphSerializationString, Context)
             CompleteGraphSetup(l_Graph, True)
          Catch ex As Exception
             'Could not deserialize graph -- will create one from scratch if the previous save was 
@@ -57,7 +57,7 @@ Public Class FitPPQQGraphManager
          End Try
       End If
       If l_Graph Is Nothing Then
-         l_Graph = New LineGraph(GraphUsage.Display, Nothing, Context)
+         l_Graph = New LineGraph(GraphUsage.Normal, Nothing, Context)
          CompleteGraphSetup(l_Graph, False)
       End If
    End Sub
@@ -144,9 +144,9 @@ Public Class FitPPQQGraphManager
          'Add curves up to the maximum allowed.
          If l_Graph.Curves.Count < l_Graph.Curves.MaximumAllowed Then
             For i As Integer = l_Graph.Curves.Count To Me.Graph.Curves.MaximumAllowed - 1
-               l_Graph.Curves.Add(CurveType.Line)
+               l_Graph.Curves.Add(CurveType.LineCurve)
             Next
-            l_Graph.Curves(0).AutomaticLineWidth = LineWidth.Narrow 'reference lines are narrow by default
+            l_Graph.Curves(0).AutomaticLineWidth = LineWidth.Thin 'reference lines are narrow by default
          End If
 
          'Set data for fit curves.

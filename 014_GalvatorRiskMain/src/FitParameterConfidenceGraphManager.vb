@@ -33,7 +33,7 @@ Public Class FitParameterConfidenceGraphManager
          Try
             ' If this constructor throws, l_Graph stays Nothing and the fallback below builds a
             ' fresh graph.
-            l_Graph = New DistributionGraph(GraphUsage.Display, p_GraphSerializationString, Context)
+            l_Graph = New DistributionGraph(GraphUsage.Normal, p_GraphSerializationString, Context)
             CompleteGraphSetup(l_Graph, True)
          Catch ex As Exception
             'Could not deserialize graph -- will create one from scratch if the previous save was 
@@ -41,7 +41,7 @@ Public Class FitParameterConfidenceGraphManager
          End Try
       End If
       If l_Graph Is Nothing Then
-         l_Graph = New DistributionGraph(GraphUsage.Display, Nothing, Context)
+         l_Graph = New DistributionGraph(GraphUsage.Normal, Nothing, Context)
          CompleteGraphSetup(l_Graph, False)
       End If
 
@@ -125,7 +125,7 @@ Public Class FitParameterConfidenceGraphManager
 
          ' The curve is created once and reused across updates.
          If l_Graph.Curves.Count = 0 Then
-            l_Graph.Curves.Add(CurveType.DistributedLine)
+            l_Graph.Curves.Add(CurveType.SimResultCurve)
          End If
 
          l_Graph.Curves(0).ChangeDataSource(New SimResultDataSource(m_FitParameter.BootstrapDataSnapshot), _

@@ -42,7 +42,7 @@ Partial Public Class FitResult
 		' relies on the count being zero to report NoEstimatedParameters.
 		m_FittedDistributionType = DistGetID(p_FitResultPtr)
 		m_EstimationMethod = If(m_ValidFit, ResultGetEstimationMethod(m_FitResultPtr),
-														FitEstimationMethod.Invalid)
+														FitEstimationMethod.Unknown)
 		m_NumEstimatedParameters = ResultGetNumEstimatedParameters(p_FitResultPtr)
 		m_Statistics = If(m_ValidFit, ResultGetStatistics(m_FitResultPtr), StatisticCollection.Invalid)
 		' Stored at one hundredth of the native value, so a native 1000 becomes 10. It is NaN for
@@ -292,7 +292,7 @@ Partial Public Class FitResult
 				' here would leave the placeholder in the formula.
 				For i As Integer = 0 To 9
 					'shift factor replaced with a different magic number
-					If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.Standard Then _
+					If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.DateValue Then _
 					 l_Function = Replace(l_Function, CStr(SPECIAL_DATE_ESCAPE_VALUE + i),
 					 GetUSDateTimeFunctionText(DistGetArg(m_FitResultPtr, i)))
 				Next
@@ -330,7 +330,7 @@ Partial Public Class FitResult
 				l_Function = m_Context.ExcelLocalization.TranslateSimpleFormula(l_Function, TranslateFormulaMode.USToLocal)
 				For i As Integer = 0 To 9
 					'shift factor replaced with a different magic number
-					If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.Standard Then _
+					If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.DateValue Then _
 						l_Function = Replace(l_Function, CStr(SPECIAL_DATE_ESCAPE_VALUE + i),
 						GetLocalDateFriendlyDisplayText(DistGetArg(m_FitResultPtr, i)))
 				Next
@@ -356,7 +356,7 @@ Partial Public Class FitResult
 			DistCopy(l_FitResultCopyPtr, m_FitResultPtr)
 			For i As Integer = 0 To 9
 				'shift factor replaced with a different magic number
-				If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.Standard Then _
+				If PDFGetArgDateUsage(m_FittedDistributionType, i) = ArgumentDateUsage.DateValue Then _
 					DistSetArg(l_FitResultCopyPtr, i, SPECIAL_DATE_ESCAPE_VALUE + i)
 			Next
 			If DistGetShiftFactor(l_FitResultCopyPtr) <> 0 Then _
@@ -574,7 +574,7 @@ Partial Public Class FitResult
 
 			'In some cases (mode, kurtosis for fits, also average parameters) we can't compute an answer, so we will 
 			'compute an estimate.  In these cases note that to the user;
-			If (l_Statistic.Flags And StatisticFlags.Estimate) = StatisticFlags.Estimate Then
+			If (l_Statistic.Flags And StatisticFlags.Estimated) = StatisticFlags.Estimated Then
 				l_StatisticDisplayString = l_StatisticDisplayString & " " & m_Context.ResourceString(LocalizedStringCategory.Dialogs, "FitResult_EstimationSuffix", Nothing, Nothing, Nothing, Nothing)
 			End If
 			Return l_StatisticDisplayString

@@ -378,11 +378,11 @@ Partial Public Class FitResultCollection
 
         'Construct the function
         Select Case p_FunctionOptions.Format
-            Case FitFunctionFormat.Linked, FitFunctionFormat.Value
+            Case FitFunctionFormat.Linked, FitFunctionFormat.Standard
                 'Get the distribution function and strip the closing parenthesis from the fitted functions.
                 'The larger FitFunction (Linked/Value) will have the terminating parenthesis added as part of the "Risk" function name addition.
                 'This also saves us moving the localization-dependent terminating parenthesis to language neutral format.
-                Dim tFunc = tResult.FitFunctionWithPName(True) 'name is callback (FitName third arg)
+                Dim tFunc = tResult.DistributionFunction(True) 'name is callback (FitName third arg)
                 ' The closing parenthesis is removed so that the RiskFit and RiskName arguments
                 ' can be appended inside the same call. It is added back once, at the end of this
                 ' branch.

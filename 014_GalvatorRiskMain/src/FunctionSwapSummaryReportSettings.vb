@@ -34,7 +34,7 @@ Partial Public Class FunctionSwapSummaryReportSettings
         Dim l_Store As PersistenceStore
 
         If p_UseInternalDefaults Then
-            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Internal, Nothing)
+            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, Nothing)
         Else
             l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         End If
@@ -64,7 +64,7 @@ Partial Public Class FunctionSwapSummaryReportSettings
         ' The built-in defaults are disabled, the ColorfulGalvator scheme and the active
         ' workbook. Key names and the subkey must match WriteProperties.
         m_Enabled = p_Store.ReadValue("Enabled", REGISTRY_SUBKEY, False)
-        m_ColorScheme = p_Store.ReadEnum(Of ReportColorScheme)("ColorScheme", REGISTRY_SUBKEY, ReportColorScheme.ColorfulGalvator)
+        m_ColorScheme = p_Store.ReadEnum(Of ReportColorScheme)("ColorScheme", REGISTRY_SUBKEY, ReportColorScheme.ActualColors)
         m_ReportWhichExcelWorkbook = p_Store.ReadEnum(Of ReportExcelWorkbookType)("ReportWhichExcelWorkbook", REGISTRY_SUBKEY, ReportExcelWorkbookType.ActiveWorkbook)
     End Sub
 

@@ -30,9 +30,9 @@ Partial Public Class FunctionSwapThumbnailSettings
         ' Both stores are read through the same ReadProperties call, so they share the value
         ' names and subkey.
         If p_UseInternalDefaults Then
-            defaultsStore = New Galvator.DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.HardCodedDefaults, Nothing)
+            defaultsStore = New Galvator.DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.InternalDefaults, Nothing)
         Else
-            defaultsStore = New Galvator.DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.RegistryLocalMachine, m_DefaultsRegistryPath)
+            defaultsStore = New Galvator.DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         End If
         ReadProperties(defaultsStore)
     End Sub
@@ -42,7 +42,7 @@ Partial Public Class FunctionSwapThumbnailSettings
     ''' requested, so later instances start from these values.
     ''' </summary>
     Public Sub SaveAsDefaults()
-        Dim registryStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.RegistryLocalMachine, m_DefaultsRegistryPath)
+        Dim registryStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         WriteProperties(registryStore)
     End Sub
 
@@ -51,7 +51,7 @@ Partial Public Class FunctionSwapThumbnailSettings
     ''' Persisting changes therefore also replaces the defaults that later instances load.
     ''' </summary>
     Public Sub PersistChanges()
-        Dim registryStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.RegistryLocalMachine, m_DefaultsRegistryPath)
+        Dim registryStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         WriteProperties(registryStore)
     End Sub
 

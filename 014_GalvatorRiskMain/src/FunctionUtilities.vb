@@ -295,7 +295,7 @@ Public Class FunctionUtilities
 		Using pf As New ParsedExcelFormula(p_Context.NativeContext, True, formula)
 			' replace dist functions with their params
 			' do this first because we do not want to apply any other inputs to the params
-			Dim stochProcFuncs = pf.Functions.Where(Function(f) (f.Token.Types And ParsedExcelFormula.Token.TokenTypes.PROC_FUNCTION) <> 0).OrderBy(Function(o) o.Token.Position.Start).Reverse.ToArray()
+			Dim stochProcFuncs = pf.Functions.Where(Function(f) (f.Token.Types And ParsedExcelFormula.Token.TokenTypes.RiskDistributionFunction) <> 0).OrderBy(Function(o) o.Token.Position.Start).Reverse.ToArray()
 			For Each stochProcFunc As ParsedExcelFormula.Function In stochProcFuncs
 				Dim startPos As Integer = stochProcFunc.Token.Position.Start
 				Dim functionLength As Integer = stochProcFunc.Token.Position.Length
@@ -325,7 +325,7 @@ Public Class FunctionUtilities
 			' Find any tokens ("inputs") in the formula
 			Using pfInputs As New ParsedExcelFormula(p_Context.NativeContext, True, cleanedFormula)
 				' Get inputs but filter out dist functions because these were all replaced with their params above
-				Dim tokens = pfInputs.Functions.Where(Function(f) (f.Token.Types And ParsedExcelFormula.Token.TokenTypes.PROC_FUNCTION) = 0).OrderBy(Function(o) o.Token.Position.Start).Reverse.ToArray()
+				Dim tokens = pfInputs.Functions.Where(Function(f) (f.Token.Types And ParsedExcelFormula.Token.TokenTypes.RiskDistributionFunction) = 0).OrderBy(Function(o) o.Token.Position.Start).Reverse.ToArray()
 				For Each token In tokens
 					Dim getDPFunc As Func(Of ParsedExcelFormula.Function, Boolean) = Function(f) Not (f Is token) AndAlso f.Token.Position.Contains(token.Token.Position)
 
@@ -334,10 +334,10 @@ Public Class FunctionUtilities
 					Dim functionLength As Integer = token.Token.Position.Length
 					' If this is a RiskArray function find out it there is a nested inputs in it and if there is (like in RiskArray( RiskNormal(), RiskExpon())) 
 					' then skip as array function is not editable. If the array only contains values then go ahead and remove them
-					If (token.Token.Types And ParsedExcelFormula.Token.TokenTypes.ARRAY_FUNCTION) <> 0 Then
+					If (token.Token.Types And ParsedExcelFormula.Token.TokenTypes.RiskOtherFunction) <> 0 Then
 						Dim innerInputFound As Boolean = False
 						For Each t In tokens
-							If t IsNot token AndAlso token.Token.Position.Contains(t.Token.Position) AndAlso (t.Token.Types And ParsedExcelFormula.Token.TokenTypes.ARRAY_FUNCTION) <> 0 Then
+							If t IsNot token AndAlso token.Token.Position.Contains(t.Token.Position) AndAlso (t.Token.Types And ParsedExcelFormula.Token.TokenTypes.RiskOtherFunction) <> 0 Then
 								innerInputFound = True
 								Exit For
 							End If
@@ -355,7 +355,7 @@ Public Class FunctionUtilities
 								tokensChanged = True
 							End If
 						End If
-					ElseIf (token.Token.Types And ParsedExcelFormula.Token.TokenTypes.ARRAY_VALUE) <> 0 Then
+					ElseIf (token.Token.Types And ParsedExcelFormula.Token.TokenTypes.Array) <> 0 Then
 						' An array value is removed only when no other function in the formula
 						' contains its position.
 						If Not tokens.Any(getDPFunc) Then
@@ -515,8 +515,8 @@ Public Class FunctionUtilities
 		' the original parse still match the shortened text.
 		For i As Integer = pfuncs.Length - 1 To 0 Step -1
 			Dim pf_i As ParsedExcelFormula.RiskPropertyFunction = pfuncs(i)
-			If pf_i.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Correlate _
-													Or pf_i.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.ImportCopula Then
+			If pf_i.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Corrmat _
+													Or pf_i.Type = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Copula Then
 				Dim seg_i As ParsedExcelFormula.Token.Pos = pf_i.Token.Position
 				Dim length_i As Integer = seg_i.Length
 				Dim start_i As Integer = seg_i.Start
@@ -613,7 +613,7 @@ Public Class FunctionUtilities
 	Private Shared Function LocateRiskOutputInFormula(p_Context As RiskContext, p_Formula As String) As TextSegment
 		If String.IsNullOrWhiteSpace(p_Formula) Then Return New TextSegment
 		Using p As New ParsedExcelFormula(p_Context.NativeContext, True, p_Formula)
-			Dim toks = p.FilterTokens(ParsedExcelFormula.Token.TokenTypes.RISK_OUTPUT)
+			Dim toks = p.FilterTokens(ParsedExcelFormula.Token.TokenTypes.RiskOutputFunction)
 			' Only the first output token is used. An empty segment means the formula is blank
 			' or has no output.
 			If toks.Length <= 0 Then Return New TextSegment
@@ -687,9 +687,9 @@ Public Class FunctionUtilities
 
 		p_ArgText = Dtools.ResolveFormulaNet(p_Cell, p_ArgText, False, True, True, True, False)
 		Return Dtools.RemoveLeadingAmpersandsFromTokens(p_ArgText, False,
-																										ParsedExcelFormula.Token.TokenTypes.DIST_FUNCTION Or
-																										ParsedExcelFormula.Token.TokenTypes.RISK_INPUT Or
-																										ParsedExcelFormula.Token.TokenTypes.STATIC_VALUE)
+																										ParsedExcelFormula.Token.TokenTypes.RiskDistributionFunction Or
+																										ParsedExcelFormula.Token.TokenTypes.RiskMakeInputFunction Or
+																										ParsedExcelFormula.Token.TokenTypes.Constant)
 	End Function
 
 	Public Shared Function CellContainsRiskDistribution(p_Context As RiskContext, p_Cell As Excel.Range) As Boolean

@@ -85,14 +85,14 @@ Partial Public Class GoalSeekAnalysis
         ' Returning False means the user declined to add an output; no analysis runs. Calls
         ' from the XDK add the output without asking.
         If Not l_GoalCellHasFormula Then
-            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(l_StringServer.ResourceString("GoalCellDoesntHaveFormula"), DisplayAlertsOffQueryAction.YesAction, Nothing) Then
+            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(l_StringServer.ResourceString("GoalCellDoesntHaveFormula"), DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then
                 'add output
                 AddOutputToCell(m_Settings.GoalCell)
             Else
                 Return False
             End If
         ElseIf Not l_GoalCellHasOutput Then
-            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(l_StringServer.ResourceString("GoalCellDoesntHaveOutput"), DisplayAlertsOffQueryAction.YesAction, Nothing) Then
+            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(l_StringServer.ResourceString("GoalCellDoesntHaveOutput"), DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then
                 'add output
                 AddOutputToCell(m_Settings.GoalCell)
             Else
@@ -242,7 +242,7 @@ Partial Public Class GoalSeekAnalysis
                         ' When alerts are off, the default answer is Yes if the goal was
                         ' reached and No otherwise.
                         l_UserDecision = m_Context.DisplayAppYesNoQuery(l_FinalMessage,
-                            If(l_GoalReached, DisplayAlertsOffQueryAction.YesAction, DisplayAlertsOffQueryAction.NoAction),
+                            If(l_GoalReached, DisplayAlertsOffQueryAction.ReturnTrue, DisplayAlertsOffQueryAction.ReturnFalse),
                             l_StringServer.ResourceString("ResultSummary_MessageBoxTitle"))
                     End If
 

@@ -33,9 +33,9 @@ Public Class GraphCalculationException
 		' those as usable results.
 		Select Case p_Status
 			' A user cancel and a software cancel both report as Canceled.
-			Case StepwiseRegressionResults.ResultsStatus.UserCanceled, StepwiseRegressionResults.ResultsStatus.SoftwareCanceled
+			Case StepwiseRegressionResults.ResultsStatus.cancelledWithNoResults, StepwiseRegressionResults.ResultsStatus.cancelledWithResults
 				Throw New GraphCalculationException(p_OutputResult.Context, GraphCalculationStatus.Canceled)
-			Case StepwiseRegressionResults.ResultsStatus.MaxSamplesExceeded
+			Case StepwiseRegressionResults.ResultsStatus.manyIterationsRemoved
 				Dim l_NumError As Integer
 				Dim l_NumFiltered As Integer
 
@@ -56,7 +56,7 @@ Public Class GraphCalculationException
 
 			' A regression with no sources reports as NoPrecedents, meaning nothing feeds the
 			' output.
-			Case StepwiseRegressionResults.ResultsStatus.NoSources
+			Case StepwiseRegressionResults.ResultsStatus.noDependantData
 				Throw New GraphCalculationException(p_OutputResult.Context, GraphCalculationStatus.NoPrecedents)
 			Case StepwiseRegressionResults.ResultsStatus.OK
 				' nothing to say on this (the no sources are noted above.)

@@ -133,7 +133,7 @@ Public Class GraphingPreferences
             ' The path is Nothing for this store. The default arguments passed in
             ' ReadProperties therefore act as the application's initial values, and changing
             ' one changes what a reset to internal defaults produces.
-            pStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.INTERNAL_DEFAULTS, Nothing)
+            pStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.InternalDefaults, Nothing)
         Else
             pStore = New DT.Core.PersistenceStore(DT.Core.PersistenceStore.StorageLocation.REGISTRY, m_RegistryPersistencePath)
         End If
@@ -1133,11 +1133,11 @@ Public Class GraphingPreferences
 
             Select Case pCurve.Classification
 
-                Case CurveClassification.SimulatedInputData
+                Case CurveClassification.Input
                     ' Input and output curves take their colours from the automatic colour
                     ' table, not from anything stored with the graph.
                     pCurve.AutomaticColor = Me.GraphInputColor
-                Case CurveClassification.SimulatedOutputData
+                Case CurveClassification.Output
                     pCurve.AutomaticColor = Me.GraphOutputColor
             End Select
         Next
@@ -1195,9 +1195,9 @@ Public Class GraphingPreferences
     Private Sub ApplyGraphPreferences_Scatter(ByVal p_Graph As DT.Graphing.ScatterGraph)
         For Each thisCurve As DT.Graphing.GraphCurve In CType(p_Graph, DT.Graphing.Graph).Curves
             Select Case thisCurve.Classification
-                Case CurveClassification.SimulatedInputData
+                Case CurveClassification.Input
                     thisCurve.AutomaticColor = Me.GraphInputColor
-                Case CurveClassification.SimulatedOutputData
+                Case CurveClassification.Output
                     thisCurve.AutomaticColor = Me.GraphOutputColor
             End Select
         Next

@@ -348,7 +348,7 @@ Public Class Graphs
     ''' </summary>
     Public Shared Function MakeExcelShapeContainingGraph(ByVal p_Context As RiskContext, ByVal p_DestRange As Microsoft.Office.Interop.Excel.Range,
                                                         ByVal p_Graph As Graphing.Graph, ByVal p_Thumbnail As Boolean,
-                                                        ByVal p_ImageFormat As ImageFileFormat) As Microsoft.Office.Interop.Excel.Shape
+                                                        Optional ByVal p_ImageFormat As ImageFileFormat = ImageFileFormat.BMP) As Microsoft.Office.Interop.Excel.Shape
 
         ' Both overloads write to this same fixed file name in the temp folder, overwriting
         ' any earlier image there.

@@ -51,8 +51,8 @@ Partial Public Class UnscannedModelInput
 			If unitsTerm IsNot Nothing Then _Units = StringUtil.TryParseExcelTextArgument(unitsTerm.Arguments(0).Text)
 			Dim categoryTerm = ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.Category, 1)
 			If categoryTerm IsNot Nothing Then m_CustomCategory = StringUtil.RemoveSurroundingQuotes(categoryTerm.Arguments(0).Text, False)
-			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.RiskDateFormat) Then
-				Dim useDateFormatString As String = DirectCast(ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.RiskDateFormat, 1), RiskPropertyFunction).Arguments(0).Text
+			If m_RiskFunction.HasPropertyFunction(RiskPropertyFunction.PropertyFunctionType.IsDate) Then
+				Dim useDateFormatString As String = DirectCast(ParsedExcelFormulaHelper.GetPropertyFunction(Context, m_RiskFunction, RiskPropertyFunction.PropertyFunctionType.IsDate, 1), RiskPropertyFunction).Arguments(0).Text
 				' CBool on a string accepts "True"/"False" in any case or numeric text. Any
 				' other text throws InvalidCastException out of the constructor.
 				_UseDateFormatting = CBool(useDateFormatString)

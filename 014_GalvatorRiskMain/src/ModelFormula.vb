@@ -56,7 +56,7 @@ Public Class ModelFormula
             Dim inputIndex As Integer = 0
             ' Time-series formulas collect only SimpleInput tokens, while other formulas take
             ' every cell or range reference as an input.
-            For Each tok In parsedFormula.FilterTokens(If(m_IsTimeSeriesFormula, ParsedExcelFormula.Token.TokenTypes.SimpleInput, ParsedExcelFormula.Token.TokenTypes.ExcelCellOrRangeRef))
+            For Each tok In parsedFormula.FilterTokens(If(m_IsTimeSeriesFormula, ParsedExcelFormula.Token.TokenTypes.Reference, ParsedExcelFormula.Token.TokenTypes.Reference))
                 'transform to text segment
 
                 Dim ts As New TextSegment(tok.Position.Start, tok.Position.Length)
@@ -79,7 +79,7 @@ Public Class ModelFormula
             ' time-series cells always have an empty Outputs list.
             If m_IsTimeSeriesFormula = False Then
 
-                For Each tok In parsedFormula.FilterTokens(ParsedExcelFormula.Token.TokenTypes.MakeOutput)
+                For Each tok In parsedFormula.FilterTokens(ParsedExcelFormula.Token.TokenTypes.RiskOutputFunction)
                     'transform to text segment
                     Dim ts As New TextSegment(tok.Position.Start, tok.Position.Length)
                     Dim cellText As String = ts.TextSubstring(m_LocalFormula)
@@ -96,9 +96,9 @@ Public Class ModelFormula
                 ' This list order fixes the order of m_StatFunctions: all theoretical functions
                 ' first, then sim-result functions, then six sigma ones.
                 Dim kvp As New List(Of KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)) 'order is theoretical, then sim results, then six sigma
-                kvp.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(ParsedExcelFormula.Token.TokenTypes.TheoreticalStatFunction, StatFunctionCategory.Theoretical))
-                kvp.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(ParsedExcelFormula.Token.TokenTypes.SimResultsStatFunction, StatFunctionCategory.SimResult))
-                kvp.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(ParsedExcelFormula.Token.TokenTypes.SixSigmaStatFunction, StatFunctionCategory.SixSigma))
+                kvp.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, StatFunctionCategory.Theoretical))
+                kvp.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, StatFunctionCategory.SimResult))
+                kvp.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, StatFunctionCategory.SixSigma))
 
                 For Each un As KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory) In kvp
                     For Each tok In parsedFormula.FilterTokens(un.Key)

@@ -110,7 +110,7 @@ Public MustInherit Class ModelInput
              Using formulaParser As New ParsedExcelFormula(Context.NativeContext, True, Me.LocalFunction)
                ' This may be Nothing when no time-series function is found. It is passed on as
                ' is.
-               Dim riskFunction As ParsedExcelFormula.RiskFunction = formulaParser.RiskFunctions.FirstOrDefault(Function(func) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.TimeSeries))
+               Dim riskFunction As ParsedExcelFormula.RiskFunction = formulaParser.RiskFunctions.FirstOrDefault(Function(func) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction))
                tsd = TSDefinition.DefinitionFromFormula(Context, Me.Cell, riskFunction)
              End Using
              m_CachedData.Add(methodName, tsd)
@@ -161,7 +161,7 @@ Public MustInherit Class ModelInput
 			Catch ex As Exception
          ' Any failure, including an ungraphable RiskMakeInput, becomes a blank graph that shows
          ' the exception message.
-         Using g As New DistributionGraph(GraphUsage.none, Nothing, Context) With {.CustomErrorText = ex.Message}
+         Using g As New DistributionGraph(GraphUsage.Unspecified, Nothing, Context) With {.CustomErrorText = ex.Message}
            Return g.ConstructBitmap(p_Size, True)
          End Using
        End Try
@@ -340,7 +340,7 @@ Public MustInherit Class ModelInput
        'Preferentially extract the initial argument to RiskMakeInput.
        Try
          Using formulaParser As New ParsedExcelFormula(Context.NativeContext, True, Me.LocalFunction)
-           Dim func As ParsedExcelFormula.RiskFunction = formulaParser.RiskFunctions.FirstOrDefault(Function(f) f.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.IsRiskMakeInput))
+           Dim func As ParsedExcelFormula.RiskFunction = formulaParser.RiskFunctions.FirstOrDefault(Function(f) f.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.RiskMakeInputFunction))
            If func IsNot Nothing AndAlso func.Arguments.Length > 0 Then
              Return func.Arguments(0).Text
            End If
@@ -460,7 +460,7 @@ Public MustInherit Class ModelInput
 			If value Is Nothing Then Return Double.NaN
 			Select Case value.Type
 				Case BasicValueType.Double : Return value.ValueAsDouble
-				Case BasicValueType.DoubleArray : Return value.ValueAsArray.Min
+				Case BasicValueType.Array : Return value.ValueAsArray.Min
 				Case Else : Return Double.NaN
 			End Select
 		Catch ex As Exception
@@ -475,7 +475,7 @@ Public MustInherit Class ModelInput
 			If value Is Nothing Then Return Double.NaN
 			Select Case value.Type
 				Case BasicValueType.Double : Return value.ValueAsDouble
-				Case BasicValueType.DoubleArray : Return value.ValueAsArray.Max
+				Case BasicValueType.Array : Return value.ValueAsArray.Max
 				Case Else : Return Double.NaN
 			End Select
 		Catch ex As Exception

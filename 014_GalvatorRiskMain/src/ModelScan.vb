@@ -821,7 +821,7 @@ Public Class ModelScan
           Dim l_OutputsToUpdateCol As IEnumerable(Of Integer) = GetModelIndicesByCell(p_Cell, RiskFunctionType.Output, p_OutputStartIndex)
           Dim l_ModelOutputsScanned As New List(Of Integer)
           Dim l_ModelOutputIndex As Integer = 0
-          Dim l_OutputTokens() As ParsedExcelFormula.Token = Mgr.FilterTokens(ParsedExcelFormula.Token.TokenTypes.RiskOutput)
+          Dim l_OutputTokens() As ParsedExcelFormula.Token = Mgr.FilterTokens(ParsedExcelFormula.Token.TokenTypes.RiskOutputFunction)
           For Each l_Output As ParsedExcelFormula.Token In l_OutputTokens
             Try
               Dim l_TextSeg As New Galvator.DT.XLUtil.TextSegment(l_Output.Position.Start, l_Output.Position.Length)
@@ -867,9 +867,9 @@ Public Class ModelScan
           ' When the formula holds a time-series function, only time-series input tokens are
           ' taken and plain input tokens in the same formula are not rescanned.
           If Mgr.HasTimeSeriesFunction Then
-            l_InputTokenTypes = ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesInput
+            l_InputTokenTypes = ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction
           Else
-            l_InputTokenTypes = ParsedExcelFormula.Token.TokenTypes.RiskInput
+            l_InputTokenTypes = ParsedExcelFormula.Token.TokenTypes.RiskDistributionFunction
 
           End If
 
@@ -922,9 +922,9 @@ Public Class ModelScan
           Dim l_StatFunctionsScanned As New List(Of Integer)
           Dim l_TypesOfFuncs As New List(Of KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory))
           l_TypesOfFuncs.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(
-                             ParsedExcelFormula.Token.TokenTypes.TheoStatFunc, StatFunctionCategory.Theoretical))
+                             ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, StatFunctionCategory.Theoretical))
           l_TypesOfFuncs.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(
-                             ParsedExcelFormula.Token.TokenTypes.RiskResultFunction, StatFunctionCategory.SimResult))
+                             ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, StatFunctionCategory.SimResult))
           l_TypesOfFuncs.Add(New KeyValuePair(Of ParsedExcelFormula.Token.TokenTypes, StatFunctionCategory)(
                              ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, StatFunctionCategory.SixSigma))
           ' A single counter runs across the three categories, so the cell's statistic functions
@@ -1547,8 +1547,8 @@ Public Class ModelScan
                     ' Only theoretical, sim-result and six-sigma tokens count as statistic
                     ' functions here. Other cell-reference functions are skipped.
                     Select Case (l_NativeRange.CellRefFuncs(l_StatFuncIndex).TokenType)
-                      Case ParsedExcelFormula.Token.TokenTypes.TheoStatFunc,
-                           ParsedExcelFormula.Token.TokenTypes.RiskResultFunction,
+                      Case ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction,
+                           ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction,
                            ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction
                         ' Valid functions, fall through at end of loop body
                       Case Else
@@ -1919,13 +1919,13 @@ Public Class ModelScan
 
     Select Case p_StaticValueType
       Case StaticValueType.CorrectedExpectedValue
-        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.RSK_ADJUSTED_EXPECTED
+        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.CorrectedExpectedValue
       Case StaticValueType.TrueExpectedValue
-        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.RSK_NORM_EXPECTED
+        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.TrueExpectedValue
       Case StaticValueType.Mode
-        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.RSK_MODE
+        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.PDF_MODE
       Case StaticValueType.Percentile
-        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.RSK_PERCENTILE
+        l_NewExcelRecalcSettings.StaticValuesSamplingType = RskLib.SamplingTypes.PDF_P_TO_X
       Case Else
         Throw New InvalidOperationException("Unexpected Standard Recalc Mode")
     End Select

@@ -589,9 +589,9 @@ Public Class OptAtomicConstraint
             End If
             If m_NumberFormatter Is Nothing Then
                 If ParentConstraint.SimpleEntry_StatisticToConstrain = Galvator.DT.Core.OptimizerStatistic.DistributionStatistic Then
-                    m_NumberFormatter = New Galvator.DT.XLUtil.OptimizationNumberFormatter(m_Context, Galvator.DT.XLUtil.OptQuantityType.QT_ConstraintLimit, FormatAsDate, False, SimpleEntry_ConstrainedCell_NumberFormat)
+                    m_NumberFormatter = New Galvator.DT.XLUtil.OptimizationNumberFormatter(m_Context, Galvator.DT.Core.OptQuantityType.ConstrainedCell, FormatAsDate, False, SimpleEntry_ConstrainedCell_NumberFormat)
                 Else
-                    m_NumberFormatter = New Galvator.DT.XLUtil.OptimizationNumberFormatter(ParentConstraint.SimpleEntry_StatisticToConstrain, m_Context, Galvator.DT.XLUtil.OptQuantityType.QT_ConstraintLimit, FormatAsDate, Double.NaN, SimpleEntry_ConstrainedCell_NumberFormat)
+                    m_NumberFormatter = New Galvator.DT.XLUtil.OptimizationNumberFormatter(ParentConstraint.SimpleEntry_StatisticToConstrain, m_Context, Galvator.DT.Core.OptQuantityType.ConstrainedCell, FormatAsDate, Double.NaN, SimpleEntry_ConstrainedCell_NumberFormat)
                 End If
             End If
             Return m_NumberFormatter

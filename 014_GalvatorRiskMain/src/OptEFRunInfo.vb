@@ -80,7 +80,7 @@ Partial Public Class OptEFRunInfo
         InitializeArrays(TheEFConstraint.EF_ConstrainingValues.Count)
 
         'Modify the constrained formula to link it to the TheEFConstraint settings
-        l_Formula = OptUtilsGeneral.RiskOptCreateFuncFormula(m_Context, TheEFConstraint.SimpleEntry_StatisticToConstrain, TheEFConstraint.SimpleEntry_StatisticParameter, TheEFConstraint.SimpleEntry_ConstrainedRange(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, True), False, False)
+        l_Formula = OptUtilsGeneral.RiskOptCreateFuncFormula(m_Context, TheEFConstraint.SimpleEntry_StatisticToConstrain, TheEFConstraint.SimpleEntry_StatisticParameter, TheEFConstraint.SimpleEntry_ConstrainedRange.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, True), False, False)
         ' The constrained cell's formula is overwritten here to evaluate the EF constraint's
         ' statistic on its constrained range.
         m_Context.OptRunInfo.ModelInWorkbook(True).EFCellOrFormulaToConstrain_Internal.Formula = DT.XLUtil.FormulaUtil.AddEqual(l_Formula)

@@ -336,7 +336,7 @@ Partial Public Class OptHiddenSheet
     Public Property Constraints_Count() As Integer
         Get
             ' If the cell yields the NaN fallback, CInt throws OverflowException.
-            Return CInt(CellToDouble(m_ExcelWorksheet.Range(UTILITY_NUM_CONSTRAINTS_CELL).Value, Double.NaN))
+            Return CInt(CellToDouble(m_ExcelWorksheet.Range(UTILITY_NUM_CONSTRAINTS_CELL), Double.NaN))
         End Get
         Set(ByVal NewValue As Integer)
             ' Only the count cell changes. Rows of constraints beyond a lowered count stay in

@@ -36,7 +36,7 @@ Public MustInherit Class OptMacroSettings
 	''' finish macro is left out of the check. The plain Or evaluates every operand, so
 	''' p_Context and its SimulationSettings must not be Nothing.
 	''' </summary>
-	Public ReadOnly Property ThereAreMacrosNotCountingFinishMacro(p_Context As RiskContext) As Boolean
+	Default Public ReadOnly Property ThereAreMacrosNotCountingFinishMacro(p_Context As RiskContext) As Boolean
 		Get
 			Return (p_Context.SimulationSettings.MacroAfterRecalculationEnabled Or p_Context.SimulationSettings.MacroAfterSimulationEnabled Or Me.AfterStorageMacroEnabled _
 					  Or p_Context.SimulationSettings.MacroBeforeRecalculationEnabled Or p_Context.SimulationSettings.MacroBeforeSimulationEnabled Or Me.StartMacroEnabled)

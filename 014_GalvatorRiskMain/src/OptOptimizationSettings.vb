@@ -233,7 +233,7 @@ Public MustInherit Class OptOptimizationSettings
     ''' </summary>
     Private Function GetSettingsStore(p_Context As RiskContext) As PersistenceStore
         Dim l_KeyPath As String = m_Model.Context.SettingDefaults(False) & "\" & RISKOptimizerRegistry
-        Return New PersistenceStore(PersistenceStore.StorageLocation.User, l_KeyPath)
+        Return New PersistenceStore(PersistenceStore.StorageLocation.Registry, l_KeyPath)
     End Function
 
     ''' <summary>

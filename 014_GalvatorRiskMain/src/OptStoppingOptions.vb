@@ -11,7 +11,7 @@ Public Class OptStoppingOptions
         AtEndWriteLogOfAllTrials = False
         AtEndWriteLogOfProgressSteps = False
         SolutionToKeep = OptimizerWhichSolution.Best
-        ReportsGenerateIn = Reporting.ReportExcelWorkbookType.GridWorkbook
+        ReportsGenerateIn = Reporting.ReportExcelWorkbookType.NewWorkbook
     End Sub
 
     Public Property AtEndShowOptionsToUser As Boolean

@@ -173,7 +173,7 @@ Partial Public Class DistributionTypeList
             m_MaxCount = p_MaxCount
             m_DefaultList = p_DefaultList
 
-            Dim listValue As String = PersistenceStore.ReadValue(m_RegistryValueName)
+            Dim listValue As String = PersistenceStore.ReadValue(m_RegistryValueName, Nothing, CStr(Nothing))
             Dim rawList As List(Of String)
             If String.IsNullOrEmpty(listValue) Then
                 If p_DefaultList Is Nothing Then
@@ -224,7 +224,7 @@ Partial Public Class DistributionTypeList
     Private ReadOnly Property PersistenceStore() As PersistenceStore
         Get
             ' A new store is built on each access and holds nothing between calls.
-            Return New PersistenceStore(PersistenceStore.StorageLocation.HiddenValues, m_Context.RootRegistryKey(RegistryBranch.CurrentUserDecisionTools) & "\Function Lists")
+            Return New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_Context.RootRegistryKey(RegistryBranch.CurrentUserDecisionTools) & "\Function Lists")
         End Get
     End Property
 
@@ -309,8 +309,8 @@ Partial Public Class PredefinedDistribution
             Dim store As PersistenceStore = Me.PersistenceStore
             ' Definitions are stored in US formula format. Definition(True) translates them to the
             ' local format on demand.
-            m_USDefinition = store.ReadValue("Definition", m_StorageName)
-            m_Description = store.ReadValue("Description", m_StorageName)
+            m_USDefinition = store.ReadValue("Definition", m_StorageName, CStr(Nothing))
+            m_Description = store.ReadValue("Description", m_StorageName, CStr(Nothing))
         Else
             m_Name = p_Name
             m_USDefinition = Nothing
@@ -342,7 +342,7 @@ Partial Public Class PredefinedDistribution
 
     Public ReadOnly Property PersistenceStore() As PersistenceStore
         Get
-            Return New PersistenceStore(PersistenceStore.StorageLocation.HiddenValues, m_Context.RootRegistryKey(RegistryBranch.CurrentUserDecisionTools) & "\Distributions")
+            Return New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_Context.RootRegistryKey(RegistryBranch.CurrentUserDecisionTools) & "\Distributions")
         End Get
     End Property
 

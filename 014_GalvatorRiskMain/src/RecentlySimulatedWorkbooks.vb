@@ -81,7 +81,7 @@ Public Class RecentlySimulatedWorkbooks
 
     Private ReadOnly Property RegistryKey As String
         Get
-            Return m_Context.RootRegistryKey(RegistryBranch.GlobalControl) & "\" & REGISTRY_SECTION
+            Return m_Context.RootRegistryKey(RegistryBranch.CurrentUser) & "\" & REGISTRY_SECTION
         End Get
     End Property
 

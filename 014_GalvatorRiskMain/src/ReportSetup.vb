@@ -729,102 +729,102 @@ Partial Public Class ReportSetup
                 Case ReportType.OutputsV8
                     Select Case SubTypeOutputs
                         Case ReportOutputsSubType.Graphs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsDistributionGraphOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeGraphs
                         Case ReportOutputsSubType.Sensitivity
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsGraphAndSensitivity
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsTornadoGraphAndTable
                         Case ReportOutputsSubType.LegacyQR
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsV71LayoutQR
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
                         Case ReportOutputsSubType.OverlayOutputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlayResultsGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlaidOutputs
                         Case ReportOutputsSubType.OverlaySimulations
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlaySimulationsGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlaidSimulations
                         Case ReportOutputsSubType.SummaryTables
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsSummaryStatisticsTableOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeTables
                         ' Unlisted outputs subtypes fall back to the legacy QR layout, not to the
                         ' graph-only layout that the default Graphs subtype gives.
                         Case Else
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsV71LayoutQR
+                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
                     End Select
                 Case ReportType.InputsV8
 
                     Select Case SubTypeInputs
                         Case ReportInputsSubType.Graphs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsDistributionGraphOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsLargeGraphs
                         Case ReportInputsSubType.GraphAndTable
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsGraphAndSummaryStatisticsTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsDistributionGraphAndTable
                         Case ReportInputsSubType.OverlayResults
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOverlayResultsGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOverlaidInputs
                         Case ReportInputsSubType.OverlaySimulations
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOverlaySimulationsGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOverlaidSimulations
                         Case ReportInputsSubType.TimeSeries
-                            Return DT.Reporting.ReportUniversalLayoutStyle.TimeSeriesGraphAndTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsTimeSeries
                         Case Else
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsGraphAndSummaryStatisticsTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsDistributionGraphAndTable
                     End Select
                 Case ReportType.DetailedStatisticsV8
 
                     Select Case SubTypeDetails
                         Case ReportDetailsSubType.InputsOutputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOutputDefaultOrientation
+                            Return DT.Reporting.ReportUniversalLayoutStyle.DetailsInputsOutputs
                         Case ReportDetailsSubType.Outputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsDefaultOrientation
+                            Return DT.Reporting.ReportUniversalLayoutStyle.DetailsOutputs
                         Case ReportDetailsSubType.Inputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsDefaultOrientation
+                            Return DT.Reporting.ReportUniversalLayoutStyle.DetailsInputs
                         Case ReportDetailsSubType.InputsOutputsTable
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOutputsTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.DetailsInputsOutputsTable
 
                         ' Unlisted details subtypes take the same layout as InputsOutputs, which
                         ' is also the subtype SetDefaults picks.
                         Case Else
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOutputDefaultOrientation
+                            Return DT.Reporting.ReportUniversalLayoutStyle.DetailsInputsOutputs
                     End Select
                 Case ReportType.SummaryStatisticsV8
 
                     Select Case SubTypeSummary
                         Case ReportSummarySubType.InputsOutputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOutputsGraphAndTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SummaryInputsOutputs
                         Case ReportSummarySubType.Outputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.OutputsGraphAndTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SummaryOutputs
                         Case ReportSummarySubType.Inputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsGraphAndTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SummaryInputs
                         Case ReportSummarySubType.InputsOutputsTable
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOutputsTableOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SummaryInputsOutputsTable
                         ' Unlisted summary subtypes take the same layout as InputsOutputs, which
                         ' is also the subtype SetDefaults picks.
                         Case Else
-                            Return DT.Reporting.ReportUniversalLayoutStyle.InputsOutputsGraphAndTable
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SummaryInputsOutputs
                     End Select
 
                 Case ReportType.SensitivitiesV8
                     Select Case SubTypeSensitivities
                         Case ReportSensitivitiesSubType.Sensitivity
-                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityTableOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityTable
                         Case ReportSensitivitiesSubType.SensitivityAndGraph
-                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityTableAndGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityGraphTable
                         Case ReportSensitivitiesSubType.SensitivityScatters
-                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityAndScatter
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityScatter
                         Case ReportSensitivitiesSubType.SensitivityScattersAndGraph
-                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityScatterAndGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityGraphScatter
                         Case Else
-                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityTableOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SensitivityTable
                     End Select
                 Case ReportType.ScenariosV8
                     Select Case SubTypeScenarios
                         Case ReportScenariosSubType.Scenarios
-                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosTable
                         Case ReportScenariosSubType.ScenariosAndGraph
-                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosAndGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosGraphTable
                         Case ReportScenariosSubType.ScenariosScatters
-                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosAndScatters
+                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosScatter
                         Case ReportScenariosSubType.ScenariosScattersAndGraph
-                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosScatterAndGraph
+                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosGraphScatter
                         Case Else
-                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosOnly
+                            Return DT.Reporting.ReportUniversalLayoutStyle.ScenariosTable
                     End Select
                 Case ReportType.SimulationData
                     Select Case SubTypeSimulationData
                         Case ReportSimulationDataSubType.InputsOutputs
-                            Return DT.Reporting.ReportUniversalLayoutStyle.SimulationDataInputOutput
+                            Return DT.Reporting.ReportUniversalLayoutStyle.SimulationDataOutputsInputs
                         Case ReportSimulationDataSubType.Outputs
                             Return DT.Reporting.ReportUniversalLayoutStyle.SimulationDataOutputs
                         Case ReportSimulationDataSubType.Inputs
@@ -1350,7 +1350,7 @@ Partial Public Class ReportSetup
             Case DistDisplayFormat.Automatic
                 Return DT.Graphing.DistributionDisplayFormat.Automatic
             Case DistDisplayFormat.Density
-                Return DT.Graphing.DistributionDisplayFormat.Density
+                Return DT.Graphing.DistributionDisplayFormat.ProbabilityDensity
             Case DistDisplayFormat.CumulativeAscending
                 Return DT.Graphing.DistributionDisplayFormat.CumulativeAscending
             Case DistDisplayFormat.CumulativeDescending
@@ -1360,7 +1360,7 @@ Partial Public Class ReportSetup
             ' The two enums name this option differently: RelativeFrequency maps to
             ' RelativeHistogram.
             Case DistDisplayFormat.RelativeFrequency
-                Return DT.Graphing.DistributionDisplayFormat.RelativeHistogram
+                Return DT.Graphing.DistributionDisplayFormat.RelativeFrequency
             ' DistDisplayFormat.None, which DistributionDisplayFormat returns for report types
             ' without their own format, ends up here and becomes Automatic.
             Case Else
@@ -1467,8 +1467,8 @@ Partial Public Class ReportSetup
         m_SensitivitySettings = New SensitivitySettings(m_Context, False)
         m_SensitivitySettingsOutputs = New SensitivitySettings(m_Context, False)
 
-        m_ReportLayoutStyle = DT.Reporting.ReportLayoutStyle.ReportLayoutStyle4
-        m_ReportUniversalLayoutStyle = DT.Reporting.ReportUniversalLayoutStyle.OutputsV71LayoutQR
+        m_ReportLayoutStyle = DT.Reporting.ReportLayoutStyle.LegacyQuickReportV7
+        m_ReportUniversalLayoutStyle = DT.Reporting.ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
 
         m_NumberOfSimulations = 0
 

@@ -125,9 +125,10 @@ Partial Public Class RiskContext
     DebugLog.WriteText("Native context initialized", False)
 
     ' Get multiple CPU information
-    RskLib.RSK7_GetNumCoresForSim( _
+    RskLib.RSK8_GetNumCoresForSim( _
         p_AuthorizationHandle, _
         Nothing, _
+        m_MultipleCPURecommendedCount, _
         m_MultipleCPUMaxCount)
 
     ' Caps the suggestion at 8. For example, a maximum of 16 gives 8 and a maximum of 4 gives 4. A
@@ -227,6 +228,11 @@ Partial Public Class RiskContext
 #End Region
 
 #Region "Help"
+
+  Private Const HH_HELP_CONTEXT As Integer = &HF
+
+  Private Declare Ansi Function HtmlHelp Lib "Hhctrl.ocx" Alias "HtmlHelpA" (ByVal hWndCaller As Integer, ByVal pszFile As String,
+                                                                             ByVal uCommand As Integer, ByVal dwData As Integer) As Integer
 
   ' Display specific help:
   ' if p_HelpContext < 0, it is ignored and the contents page is displayed instead;

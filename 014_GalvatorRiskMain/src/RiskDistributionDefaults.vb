@@ -120,7 +120,7 @@ Public Class RiskDistributionDefaults
                                                p_NumberToReplace As Double, p_LocalFormat As Boolean,
                                                Optional p_StaticValue As Object = Nothing) As String
 
-       Dim altMode As AlternateParameterMode = AlternateParameterMode.None
+       Dim altMode As AlternateParameterMode = AlternateParameterMode.NotUsed
        Dim pdfId As DistributionType = PDFGetIDAndParameterization(p_DistFunctionName, altMode)
 
        ' An unrecognized name yields Undefined and is rejected before any template is chosen.
@@ -129,7 +129,7 @@ Public Class RiskDistributionDefaults
        End If
        ' And evaluates both sides, so PDFAltParamsAllowed is called even when no alternate form
        ' was requested.
-       If altMode <> AlternateParameterMode.None And Not PDFAltParamsAllowed(pdfId) Then
+       If altMode <> AlternateParameterMode.NotUsed And Not PDFAltParamsAllowed(pdfId) Then
            Throw New ArgumentException("Distibution doesn't support alternate parameters")
        End If
 
@@ -233,7 +233,7 @@ Public Class RiskDistributionDefaults
 
        ' Conversion runs on the fully substituted text because the native parser needs concrete
        ' numbers.
-       If altMode <> AlternateParameterMode.None Then
+       If altMode <> AlternateParameterMode.NotUsed Then
            Dim userAltParamsStr As String = RiskFunctions.UserDefaultAltParameterization(p_Context, pdfId, False)
            ' Alternate forms need the user's default template. Without it the call fails before
            ' any conversion.
@@ -244,8 +244,8 @@ Public Class RiskDistributionDefaults
            ' Percentile was requested and it contains "ALT(". ToUpper makes the test
            ' case-insensitive. "ALT(" is not a substring of "ALTD(", so the two tests cannot both
            ' match the same text.
-           Dim reversePercentileSense As Boolean = ((altMode = AlternateParameterMode.Deviation And userAltParamsStr.ToUpper().Contains("ALTD(")) OrElse
-                                                    (altMode = AlternateParameterMode.Percentile And userAltParamsStr.ToUpper().Contains("ALT(")))
+           Dim reversePercentileSense As Boolean = ((altMode = AlternateParameterMode.CumDesPercentiles And userAltParamsStr.ToUpper().Contains("ALTD(")) OrElse
+                                                    (altMode = AlternateParameterMode.CumAscPercentiles And userAltParamsStr.ToUpper().Contains("ALT(")))
            funcToInsert = ConvertDistributionToAlternateParameterization(funcToInsert, userAltParamsStr, reversePercentileSense)
        End If
 
@@ -301,7 +301,7 @@ Public Class RiskDistributionDefaults
            DistSetRiskFunction(altDist, p_AlternateParameterization, False)
            ' This local flag reflects the template's own mode and is separate from
            ' p_ReversePercentileSense.
-           Dim reversePercentileSense As Boolean = DistGetAltParamsMode(altDist) = AlternateParameterMode.Percentile
+           Dim reversePercentileSense As Boolean = DistGetAltParamsMode(altDist) = AlternateParameterMode.CumAscPercentiles
            ' Up to ten parameter slots are examined, and slots of type None are skipped.
            For i As Integer = 0 To 9
                Dim origParamType As Galvator.DT.Core.FitLib.AlternateParameterType
@@ -309,10 +309,10 @@ Public Class RiskDistributionDefaults
                Dim origParamPercentile As Double
                DistGetAltParam(altDist, i, origParamType, origParamUsingX, origParamPercentile)
                Select Case origParamType
-                   Case Galvator.DT.Core.FitLib.AlternateParameterType.None : Continue For
+                   Case Galvator.DT.Core.FitLib.AlternateParameterType.Unused : Continue For
                    ' Minimum takes the original distribution's 0th percentile as its x-value.
-                   Case Galvator.DT.Core.FitLib.AlternateParameterType.Minimum : DistSetAltParam(altDist, i, Galvator.DT.Core.FitLib.AlternateParameterType.Minimum, DistPToX(origDist, 0, True), 1.01E+300)
-                   Case Galvator.DT.Core.FitLib.AlternateParameterType.Ceiling
+                   Case Galvator.DT.Core.FitLib.AlternateParameterType.Location : DistSetAltParam(altDist, i, Galvator.DT.Core.FitLib.AlternateParameterType.Location, DistPToX(origDist, 0, True), 1.01E+300)
+                   Case Galvator.DT.Core.FitLib.AlternateParameterType.Percentile
                        ' When the template is in Percentile mode, x is read at 1 - p. For
                        ' example, p=0.1 reads the original's 90th percentile.
                        If reversePercentileSense Then
@@ -320,7 +320,7 @@ Public Class RiskDistributionDefaults
                        Else
                            origParamUsingX = DistPToX(origDist, origParamPercentile, True)
                        End If
-                       DistSetAltParam(altDist, i, Galvator.DT.Core.FitLib.AlternateParameterType.Ceiling, origParamUsingX, origParamPercentile)
+                       DistSetAltParam(altDist, i, Galvator.DT.Core.FitLib.AlternateParameterType.Percentile, origParamUsingX, origParamPercentile)
                    ' Select Case tests in order, so Minimum and Ceiling are already handled
                    ' above. Remaining non-negative types copy the original's argument for that
                    ' type.
@@ -331,15 +331,15 @@ Public Class RiskDistributionDefaults
            ' Switches the result to the opposite mode. Each Ceiling percentile p becomes 1 - p
            ' while its x-value is kept, so an x listed at 0.1 is relisted at 0.9.
            If p_ReversePercentileSense Then
-               DistSetAltParamsMode(altDist, If(reversePercentileSense, AlternateParameterMode.Deviation, AlternateParameterMode.Percentile))
+               DistSetAltParamsMode(altDist, If(reversePercentileSense, AlternateParameterMode.CumDesPercentiles, AlternateParameterMode.CumAscPercentiles))
 
                For i As Integer = 0 To 9
                    Dim tempType As Galvator.DT.Core.FitLib.AlternateParameterType
                    Dim tempX As Double
                    Dim tempPercentile As Double
                    DistGetAltParam(altDist, i, tempType, tempX, tempPercentile)
-                   If tempType = Galvator.DT.Core.FitLib.AlternateParameterType.Ceiling Then
-                       DistSetAltParam(altDist, i, Galvator.DT.Core.FitLib.AlternateParameterType.Ceiling, tempX, 1.0 - tempPercentile)
+                   If tempType = Galvator.DT.Core.FitLib.AlternateParameterType.Percentile Then
+                       DistSetAltParam(altDist, i, Galvator.DT.Core.FitLib.AlternateParameterType.Percentile, tempX, 1.0 - tempPercentile)
                    End If
                Next
 
@@ -366,7 +366,7 @@ Public Class RiskDistributionDefaults
        Try
            DistSetRiskFunction(dist, p_SourceFunction, False)
            Dim id As DistributionType = DistGetID(dist)
-           Dim hasAlternate As Boolean = DistGetAltParamsMode(dist) <> AlternateParameterMode.None
+           Dim hasAlternate As Boolean = DistGetAltParamsMode(dist) <> AlternateParameterMode.NotUsed
 
            'Enumerate all the argument values that represent dates.
            Dim dateArgs As New List(Of DateArgumentInfo)
@@ -386,13 +386,13 @@ Public Class RiskDistributionDefaults
                    ' count as dates. Other slot types are checked for date usage by parameter
                    ' type, not by slot index.
                    Select Case paramType
-                       Case Galvator.DT.Core.FitLib.AlternateParameterType.Minimum : isDateArg = True
-                       Case Galvator.DT.Core.FitLib.AlternateParameterType.Ceiling : isDateArg = True
-                       Case Is > 0 : isDateArg = PDFGetArgDateUsage(id, paramType) = ArgumentDateUsage.Yes
+                       Case Galvator.DT.Core.FitLib.AlternateParameterType.Location : isDateArg = True
+                       Case Galvator.DT.Core.FitLib.AlternateParameterType.Percentile : isDateArg = True
+                       Case Is > 0 : isDateArg = PDFGetArgDateUsage(id, paramType) = ArgumentDateUsage.DateValue
                        Case Else : isDateArg = False
                    End Select
                Else
-                   isDateArg = PDFGetArgDateUsage(id, argIndex) = ArgumentDateUsage.Yes
+                   isDateArg = PDFGetArgDateUsage(id, argIndex) = ArgumentDateUsage.DateValue
                End If
 
                If isDateArg Then
@@ -456,14 +456,14 @@ Public Class RiskDistributionDefaults
    Public Shared Function ReplacementForDate(p_Context As RiskContext, p_DistFunctionName As String,
                                              p_DateToReplace As Date, p_LocalFormat As Boolean,
                                              Optional p_StaticValue As Date? = Nothing) As String
-       Dim altMode As AlternateParameterMode = AlternateParameterMode.None
+       Dim altMode As AlternateParameterMode = AlternateParameterMode.NotUsed
        Dim pdfId As DistributionType = PDFGetIDAndParameterization(p_DistFunctionName, altMode)
 
        If pdfId = DistributionType.None Then
            Throw New ArgumentException("Unrecognized distribution function.")
        End If
 
-       If altMode <> AlternateParameterMode.None And Not PDFAltParamsAllowed(pdfId) Then
+       If altMode <> AlternateParameterMode.NotUsed And Not PDFAltParamsAllowed(pdfId) Then
            Throw New ArgumentException("Distibution doesn't support alternate parameters")
        End If
 
@@ -567,15 +567,15 @@ Public Class RiskDistributionDefaults
        dateFunc = Replace(dateFunc, "_DVM4RD_", CStr(datePlaceholderDayM4RD))
        dateFunc = Replace(dateFunc, "_DVP4RU_", CStr(datePlaceholderDayP4RU))
 
-       If altMode <> AlternateParameterMode.None Then
+       If altMode <> AlternateParameterMode.NotUsed Then
            Dim userAltParamsStr As String = RiskFunctions.UserDefaultAltParameterization(p_Context, pdfId, False)
            If userAltParamsStr Is Nothing Then
                Throw New Exception("Could not determine default parameterization.")
            End If
            ' Uses the same rule as the numeric path: Deviation with "ALTD(" or Percentile with
            ' "ALT(", compared case-insensitively.
-           Dim reversePercentileSense As Boolean = ((altMode = AlternateParameterMode.Deviation And userAltParamsStr.ToUpper().Contains("ALTD(")) OrElse
-                                                    (altMode = AlternateParameterMode.Percentile And userAltParamsStr.ToUpper().Contains("ALT(")))
+           Dim reversePercentileSense As Boolean = ((altMode = AlternateParameterMode.CumDesPercentiles And userAltParamsStr.ToUpper().Contains("ALTD(")) OrElse
+                                                    (altMode = AlternateParameterMode.CumAscPercentiles And userAltParamsStr.ToUpper().Contains("ALT(")))
            dateFunc = ConvertDistributionToAlternateParameterization(dateFunc, userAltParamsStr, reversePercentileSense)
        End If
 

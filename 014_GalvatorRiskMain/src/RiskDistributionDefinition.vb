@@ -70,10 +70,10 @@ Public Class RiskDistributionDefinition
         ' kept unchanged.
         If l_StaticValue IsNot Nothing Then
 
-            If l_StaticValue.Type = BasicValueType.DateAndTime And Not p_Parameterization.DateMode Then
+            If l_StaticValue.Type = BasicValueType.Date And Not p_Parameterization.DateMode Then
                 ' Static is a date but dist is non-date - set null.
                 l_StaticValue = Nothing
-            ElseIf l_StaticValue.Type = BasicValueType.Numeric And p_Parameterization.DateMode Then
+            ElseIf l_StaticValue.Type = BasicValueType.Number And p_Parameterization.DateMode Then
                 ' Static is numeric but dist is date mode - set null.
                 l_StaticValue = Nothing
             End If
@@ -99,7 +99,7 @@ Public Class RiskDistributionDefinition
             Dim l_DefaultDef As New RiskDistributionDefinition(Context, Cell, l_DefaultString, False, Nothing, False)
 
             ' If this distribution def uses alternate parameters, reparameterize the default dist.
-            If p_Parameterization.AlternateParameterMode <> AlternateParameterMode.None Then
+            If p_Parameterization.AlternateParameterMode <> AlternateParameterMode.NotUsed Then
                 ' The default formula is parsed in standard form, so it is converted to the
                 ' target alternate mode first. CopyCompatibleParameters copies basic values
                 ' only when type and alternate mode both match. A parse failure here
@@ -341,9 +341,9 @@ Public Class RiskDistributionDefinition
                 FlexibleValue.CreateFromExcelLocalFunctionArgument(Context, Cell, l_PropFunc.Arguments(0).Text, CType(59, FlexibleValueAllowedType)).Resolve(False)
 
             Select Case l_PropertyValue.Type
-                Case BasicValueType.Logical
+                Case BasicValueType.Boolean
                     l_Lock = l_PropertyValue.ValueAsBoolean
-                Case BasicValueType.Numeric, BasicValueType.DateAndTime
+                Case BasicValueType.Number, BasicValueType.Date
                     ' Any non zero value equates to TRUE, so return true for a numeric value
                     ' <> 0, or a date serial <> 0 (12/30/1899)
                     l_Lock = True
@@ -553,9 +553,9 @@ Public Class RiskDistributionDefinition
 
             Dim l_ShiftValue As FlexibleValue = ShiftParameter.Value
             Select Case l_ShiftValue.Type
-                Case BasicValueType.Numeric
+                Case BasicValueType.Number
                     Return l_ShiftValue.ValueAsDouble = 0
-                Case BasicValueType.DateAndTime
+                Case BasicValueType.Date
                     Return Not DateUtil.IsValidDateSerial(l_ShiftValue.ValueAsDate.ToOADate)
             End Select
             Return False
@@ -804,7 +804,7 @@ Public Class RiskDistributionDefinition
             Dim l_ExcelFuncArgs As List(Of String) = New List(Of String)
             ' In standard mode arguments are positional, taken in BasicParameterDefinitions
             ' order through each definition's Position.
-            If Parameterization.AlternateParameterMode = AlternateParameterMode.None Then
+            If Parameterization.AlternateParameterMode = AlternateParameterMode.NotUsed Then
                 For Each l_ParameterDefinition As RiskDistributionParameterDefinition In Parameterization.BasicParameterDefinitions
                     Dim l_RiskParam As RiskDistributionParameter = m_Parameters(l_ParameterDefinition.Position)
                     l_ExcelFuncArgs.Add(l_RiskParam(p_DisplayFormat))
@@ -923,11 +923,11 @@ Public Class RiskDistributionDefinition
                         ' and always return FALSE if this is the case
                         Dim l_LockText As String
                         Select Case m_LockValue.Type
-                            Case BasicValueType.Logical
+                            Case BasicValueType.Boolean
                                 l_LockText = Context.ExcelLocalization.BooleanText(m_LockValue.ValueAsBoolean)
-                            Case BasicValueType.Numeric
+                            Case BasicValueType.Number
                                 l_LockText = m_LockValue.ValueAsDouble.ToString
-                            Case BasicValueType.DateAndTime
+                            Case BasicValueType.Date
                                 l_LockText = m_LockValue.ValueAsDate.ToString
                             ' A lock value that resolved to blank, text or any other type is
                             ' written back as the localized FALSE.
@@ -1063,7 +1063,7 @@ Public Class RiskDistributionDefinition
                 Dim l_Dist As New Distribution(l_PDFFunc)
 
                 ' Resolve Alt Params if required
-                If FitLib.DistGetAltParamsMode(l_Dist.Handle) <> AlternateParameterMode.None Then
+                If FitLib.DistGetAltParamsMode(l_Dist.Handle) <> AlternateParameterMode.NotUsed Then
                     ' Alternate-parameter PDFs are resolved before being returned.
                     FitLib.DistResolveAltParams(l_Dist.Handle)
                 End If
@@ -1161,13 +1161,13 @@ Public Class RiskDistributionDefinition
         ' truncation, and a shift that is still blank, are copied from this definition; basic
         ' parameters never are, since the types differ.
         Try
-            If (l_NewParameterization.AlternateParameterMode = AlternateParameterMode.None) Then
+            If (l_NewParameterization.AlternateParameterMode = AlternateParameterMode.NotUsed) Then
                 l_NewDef = Match_StandardParameterization(l_NewParameterization)
             Else
                 ' Matching is done in the standard form and then converted to the requested
                 ' alternate mode.
                 Dim l_NewParameterizationStandard As New RiskDistributionParameterization(Context, Cell, l_DistributionType,
-                        AlternateParameterMode.None, Parameterization.RiskIsDateMode, l_Truncation, l_ShiftExists)
+                        AlternateParameterMode.NotUsed, Parameterization.RiskIsDateMode, l_Truncation, l_ShiftExists)
 
                 ' matching gets done within the std parameters, then a reparameterize is used to
                 ' switch over to the 7.5 AltParams
@@ -1240,7 +1240,7 @@ Public Class RiskDistributionDefinition
 
         ' Some typical Flexible Values for default parameters
         Dim l_MinValue As FlexibleValue =
-            ConstructStandardMatchingParameterValue(FindParameterWithRole(ArgumentType.Minimum),
+            ConstructStandardMatchingParameterValue(FindParameterWithRole(ArgumentType.LowerLocation),
                 l_DateMode, If(l_Dist.Minimum.StdValue = 0, 0, l_Min))
 
         ' Parameters of the current definition with the Minimum, Maximum, Location or Scale
@@ -1248,11 +1248,11 @@ Public Class RiskDistributionDefinition
         ' PDF minimum is exactly 0, else the rounded axis minimum; maximum 1 when the source
         ' maximum is exactly 1, else the rounded axis maximum.
         Dim l_MaxValue As FlexibleValue =
-            ConstructStandardMatchingParameterValue(FindParameterWithRole(ArgumentType.Maximum),
+            ConstructStandardMatchingParameterValue(FindParameterWithRole(ArgumentType.UpperLocation),
                 l_DateMode, If(l_Dist.Maximum.StdValue = 1, 1, l_Max))
 
         Dim l_MeanValue As FlexibleValue =
-            ConstructStandardMatchingParameterValue(FindParameterWithRole(ArgumentType.Location),
+            ConstructStandardMatchingParameterValue(FindParameterWithRole(ArgumentType.CentralLocation),
                 l_DateMode, l_Mid)
 
         ' Scale is a width rather than a position, so it is never converted to a date even in
@@ -1264,7 +1264,7 @@ Public Class RiskDistributionDefinition
         ' Only table-based types get an X array. For the others it stays Nothing and is never
         ' passed.
         Dim l_XArrayParam As String =
-                If(PDFUsesTable(l_DistType, TableParameterType.XArray), ConstructXArrayMatchingArgumentString(l_Min, l_Max), Nothing)
+                If(PDFUsesTable(l_DistType, TableParameterType.XTable), ConstructXArrayMatchingArgumentString(l_Min, l_Max), Nothing)
 
         ' Build new corresponding definition with basic parameters chosen carefully.
         Dim l_VeryBasicDef As New RiskDistributionDefinition(p_Parameterization, Me, False)
@@ -1547,7 +1547,7 @@ Public Class RiskDistributionDefinition
                 ' they are.
                 If l_Value IsNot Nothing AndAlso l_Value.Source = FlexibleValueSource.Value Then
 
-                    If l_NewDefParam.ParameterDefinition.DateUsage = ArgumentDateUsage.Date_ And l_Value.Type = BasicValueType.Numeric Then
+                    If l_NewDefParam.ParameterDefinition.DateUsage = ArgumentDateUsage.DateValue And l_Value.Type = BasicValueType.Number Then
                         ' We're changing from non-date-mode to date-mode.
                         ' Convert any constant date values set as Numeric to Dates..
                         If Not DateUtil.IsValidDateSerial(l_Value.ValueAsDouble) Then
@@ -1558,7 +1558,7 @@ Public Class RiskDistributionDefinition
                         ' Convert date from OLE serial format double value to DateTime value
                         l_Value = New FlexibleValue(Context, DateTime.FromOADate(l_Value.ValueAsDouble), Nothing)
 
-                    ElseIf l_NewDefParam.ParameterDefinition.DateUsage = ArgumentDateUsage.NotApplicable And l_Value.Type = BasicValueType.DateAndTime Then
+                    ElseIf l_NewDefParam.ParameterDefinition.DateUsage = ArgumentDateUsage.Numeric And l_Value.Type = BasicValueType.Date Then
                         ' We're changing from date-mode to non-date-mode.
                         ' Parameter value is DateAndTime but non-date mode - convert it to (undated) 
                         ' "serial format" decimal value. 
@@ -1614,7 +1614,7 @@ Public Class RiskDistributionDefinition
 
         ' A date-usage shift is seeded with today's date so the date distribution has a valid
         ' origin.
-        If p_IncludeShiftFactor AndAlso l_NewDef.ShiftParameter.ParameterDefinition.DateUsage = ArgumentDateUsage.Date_ Then
+        If p_IncludeShiftFactor AndAlso l_NewDef.ShiftParameter.ParameterDefinition.DateUsage = ArgumentDateUsage.DateValue Then
             l_NewDef.ShiftParameter.Value = New FlexibleValue(Context, Today, Nothing)
         End If
 
@@ -1720,7 +1720,7 @@ Public Class RiskDistributionDefinition
                             Dim l_Value As FlexibleValue
                             ' PDF values are OLE date serials, so date-usage parameters become
                             ' DateTime values through FromOADate.
-                            If l_ParamDef.DateUsage = ArgumentDateUsage.Date_ Then
+                            If l_ParamDef.DateUsage = ArgumentDateUsage.DateValue Then
                                 ' We've specified that this is a date property in the definitions (for instance Normal mean).
                                 ' Since the dist parameters in raw "PDF format" are always Numerics rather than integers
                                 ' we need to handle date properties (which are numeric) in the "date space" (ie just PDF dates
@@ -1768,24 +1768,24 @@ Public Class RiskDistributionDefinition
             ' rounded for visual consistency and to avoid potential rounding errors
             l_IsQuantity =
                 FitLib.PDFGetArgRoundingMode(p_ParamDefinition.Parameterization.DistributionType, l_Position) =
-                    ArgumentRoundingMode.Quantity
+                    ArgumentRoundingMode.IntegerValues
 
         ElseIf TypeOf p_ParamDefinition Is RiskDistributionAlternateParameterDefinition Then
 
             Select Case CType(p_ParamDefinition, RiskDistributionAlternateParameterDefinition).AltParameterType
 
-                Case AlternateParameterType.Min
+                Case AlternateParameterType.Location
                     l_Value = p_PDF.PToX(0)
                     l_IsQuantity = True
 
-                Case AlternateParameterType.Max
+                Case AlternateParameterType.Percentile
                     Dim l_Val As Double = CType(p_ParamDefinition, RiskDistributionAlternateParameterDefinition).Percentile
                     If Double.IsNaN(l_Val) Then
                         Return Double.NaN
                     End If
                     ' In FirstAlternate mode the stored percentile counts from the other end,
                     ' so it is flipped before PToX: 0.05 becomes 0.95.
-                    If p_ParamDefinition.Parameterization.AlternateParameterMode = AlternateParameterMode.FirstAlternate Then
+                    If p_ParamDefinition.Parameterization.AlternateParameterMode = AlternateParameterMode.CumDesPercentiles Then
                         l_Val = 1.0 - l_Val
                     End If
                     l_Value = p_PDF.PToX(l_Val)
@@ -1798,7 +1798,7 @@ Public Class RiskDistributionDefinition
                     Dim l_Index As Integer = CType(p_ParamDefinition, RiskDistributionAlternateParameterDefinition).AltParameterType
                     l_Value = FitLib.DistGetArg(p_PDF.Handle, l_Index)
                     l_IsQuantity = FitLib.PDFGetArgRoundingMode(p_ParamDefinition.Parameterization.DistributionType, l_Index) =
-                        ArgumentRoundingMode.Quantity
+                        ArgumentRoundingMode.IntegerValues
 
             End Select
 

@@ -90,11 +90,11 @@ Partial Public Class RiskDistributionParameter
                 Return ""
             ElseIf (p_DisplayFormat) Then
                 Select Case CType(m_Value.Type, BasicValueType)
-                    Case BasicValueType.DateAndTime
+                    Case BasicValueType.Date
                         ' CStr formats the date with the current culture's settings, so this
                         ' display text can differ between machines.
                         Return CStr(m_Value.ValueAsDate)
-                    Case BasicValueType.NotApplicable
+                    Case BasicValueType.Unknown
                         ' With the base DisplayText this gives "{DistParam}".
                         Return "{" & ParameterDefinition.DisplayText & "}"
                     Case Else

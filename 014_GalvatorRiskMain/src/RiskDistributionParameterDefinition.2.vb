@@ -62,7 +62,7 @@ Public MustInherit Class RiskDistributionParameterDefinition
     ''' </summary>
     Public Overridable ReadOnly Property ArgumentRole As ArgumentType
         Get
-            Return ArgumentType.SingleValue
+            Return ArgumentType.Other
         End Get
     End Property
 
@@ -143,7 +143,7 @@ Public MustInherit Class RiskDistributionParameterDefinition
 
     Public Overridable ReadOnly Property DateUsage As ArgumentDateUsage
         Get
-            Return ArgumentDateUsage.PermitExplicityDatesButWarnAgainstImplied
+            Return ArgumentDateUsage.Numeric
         End Get
     End Property
 

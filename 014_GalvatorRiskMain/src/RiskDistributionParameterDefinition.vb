@@ -43,7 +43,7 @@ Public Class RiskDistributionAlternateParameterDefinition
     ' In this class -2 marks a percentile, -3 the Location, -4 a blank argument, and values 0 or
     ' higher a standard argument index.
     m_AlternateParameterType = CType(-2, AlternateParameterType)
-    m_Role = ArgumentType.Probability
+    m_Role = ArgumentType.Other
     m_Percentile = p_Percentile
     m_UsesFormulaicDefinition = False
     ' CStr formats with the current culture, e.g. 0.05 gives "5%". The same text is reused as
@@ -53,7 +53,7 @@ Public Class RiskDistributionAlternateParameterDefinition
     m_Description = m_StringServer.ResourceString("Percentile_Description", m_DisplayText)
     m_DomainMinimum = DomainLimit.NegativeInfinity()
     m_DomainMaximum = DomainLimit.PositiveInfinity()
-    m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.EndDate, ArgumentDateUsage.NotADate)
+    m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.DateValue, ArgumentDateUsage.Numeric)
   End Sub
 
   ''' <summary>
@@ -88,11 +88,11 @@ Public Class RiskDistributionAlternateParameterDefinition
       m_DomainMaximum = DomainLimit.PositiveInfinity()
       m_DateUsage = If(p_Parameterization.DateMode, PDFGetArgDateUsage(Me.DistributionType,
                                                                        CInt(m_AlternateParameterType)),
-                                                    ArgumentDateUsage.NotADate)
+                                                    ArgumentDateUsage.Numeric)
     Else
       ' Special case of the Location argument.
       m_AlternateParameterType = CType(-3, AlternateParameterType)
-      m_Role = ArgumentType.Location
+      m_Role = ArgumentType.CentralLocation
       m_Percentile = Double.NaN
       m_UsesFormulaicDefinition = False
       m_DisplayText = m_StringServer.ResourceString("Location_DisplayText")
@@ -100,7 +100,7 @@ Public Class RiskDistributionAlternateParameterDefinition
       m_Description = m_StringServer.ResourceString("Location_Description")
       m_DomainMinimum = DomainLimit.NegativeInfinity()
       m_DomainMaximum = DomainLimit.PositiveInfinity()
-      m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.StartDate, ArgumentDateUsage.NotADate)
+      m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.DateValue, ArgumentDateUsage.Numeric)
     End If
   End Sub
 
@@ -128,24 +128,24 @@ Public Class RiskDistributionAlternateParameterDefinition
       Case -1 ' Invalid definition?
         m_DisplayText = ""
         m_Description = ""
-        m_Role = ArgumentType.Probability
+        m_Role = ArgumentType.Other
         m_DomainMinimum = DomainLimit.NonExisting()
         m_DomainMaximum = DomainLimit.NonExisting()
-        m_DateUsage = ArgumentDateUsage.NotADate
+        m_DateUsage = ArgumentDateUsage.Numeric
       Case -4 ' Alternate "Blank Parameter" definition? (e.g. RiskSomething("myNamedParameter",) )
         m_DisplayText = "?"
         m_Description = ""
-        m_Role = ArgumentType.Probability
+        m_Role = ArgumentType.Other
         m_DomainMinimum = DomainLimit.NonExisting()
         m_DomainMaximum = DomainLimit.NonExisting()
-        m_DateUsage = ArgumentDateUsage.NotADate
+        m_DateUsage = ArgumentDateUsage.Numeric
       Case -3
         m_DisplayText = m_StringServer.ResourceString("Location_DisplayText")
         m_Description = m_StringServer.ResourceString("Location_Description")
-        m_Role = ArgumentType.Location
+        m_Role = ArgumentType.CentralLocation
         m_DomainMinimum = DomainLimit.NegativeInfinity()
         m_DomainMaximum = DomainLimit.PositiveInfinity()
-        m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.StartDate, ArgumentDateUsage.NotADate)
+        m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.DateValue, ArgumentDateUsage.Numeric)
       Case -2
         Dim percent = m_Percentile * 100.0
         If m_UsesFormulaicDefinition Then
@@ -155,10 +155,10 @@ Public Class RiskDistributionAlternateParameterDefinition
         End If
         m_DisplayText = CStr(percent) & "%"
         m_Description = m_StringServer.ResourceString("Percentile_Description", m_DisplayText)
-        m_Role = ArgumentType.Probability
+        m_Role = ArgumentType.Other
         m_DomainMinimum = DomainLimit.NegativeInfinity()
         m_DomainMaximum = DomainLimit.PositiveInfinity()
-        m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.EndDate, ArgumentDateUsage.NotADate)
+        m_DateUsage = If(p_Parameterization.DateMode, ArgumentDateUsage.DateValue, ArgumentDateUsage.Numeric)
       ' The domain comes from PDFGetArgDomain through the ByRef fields, unlike the index
       ' constructor, which always uses infinite bounds.
       Case Is >= 0
@@ -171,7 +171,7 @@ Public Class RiskDistributionAlternateParameterDefinition
                                                 m_DomainMinimum, m_DomainMaximum)
         m_DateUsage = If(p_Parameterization.DateMode, PDFGetArgDateUsage(Me.DistributionType,
                                                                          CInt(m_AlternateParameterType)),
-                                                      ArgumentDateUsage.NotADate)
+                                                      ArgumentDateUsage.Numeric)
     End Select
   End Sub
 
@@ -200,7 +200,7 @@ Public Class RiskDistributionAlternateParameterDefinition
       ' Only text (an argument name) and number (a percentile) change the type. Blank and every
       ' other value type keep -4.
       Select Case funcVal.Type
-        Case BasicValueType.NotSet ' Nothing (blank) text.
+        Case BasicValueType.Unknown ' Nothing (blank) text.
           Return
 
         Case BasicValueType.Text
@@ -361,7 +361,7 @@ Public Class RiskDistributionAlternateParameterDefinition
           ' or blank types.
           If Double.IsNaN(m_Percentile) Then
             Return Nothing
-          ElseIf Parameterization.AlternateParameterMode = AlternateParameterMode.ProbabilityGreaterThan Then
+          ElseIf Parameterization.AlternateParameterMode = AlternateParameterMode.CumDesPercentiles Then
             ' In ProbabilityGreaterThan mode the key is built from the complement, so a stored
             ' 0.25 yields "AltPercentile:0.75".
             Return "AltPercentile:" & StringUtil.DoubleToInvariantText(1 - m_Percentile)
@@ -413,8 +413,8 @@ Public Class RiskDistributionShiftParameterDefinition
 
     ' In date mode a required shift is a start date and an optional shift is an optional date.
     m_DateUsage = If(Me.Parameterization.DateMode,
-                     If(p_Parameterization.ShiftRequired, ArgumentDateUsage.StartDate, ArgumentDateUsage.OptionalDate),
-                     ArgumentDateUsage.NotADate)
+                     If(p_Parameterization.ShiftRequired, ArgumentDateUsage.DateValue, ArgumentDateUsage.DateValue),
+                     ArgumentDateUsage.Numeric)
     ' Optional exactly when the parameterization does not require a shift.
     m_IsOptional = Not p_Parameterization.ShiftRequired
   End Sub
@@ -518,7 +518,7 @@ Public Class RiskDistributionStandardParameterDefinition
     PDFGetArgDomain(Me.DistributionType, Me.Position, m_DomainMinimum, m_DomainMaximum)
     m_IntegerValuesOnly = PDFGetArgIsInteger(Me.DistributionType, p_Position)
     m_DateUsage = If(p_Parameterization.DateMode, PDFGetArgDateUsage(Me.DistributionType, p_Position),
-                     ArgumentDateUsage.NotADate)
+                     ArgumentDateUsage.Numeric)
   End Sub
 
   ''' <summary>
@@ -674,8 +674,8 @@ Public Class RiskDistributionTableParameterDefinition
     m_Description = PdfLib.pdfGetDistributionArgDescription(Context.Language, p_Parameterization.FunctionName,
                                                             Me.Position)
     ' In date mode only an Xs table is treated as dates, as a start date; a Ps table never is.
-    m_DateUsage = If(p_Parameterization.DateMode And m_TableType = TableParameterType.Xs, ArgumentDateUsage.StartDate,
-                     ArgumentDateUsage.NotADate)
+    m_DateUsage = If(p_Parameterization.DateMode And m_TableType = TableParameterType.XTable, ArgumentDateUsage.DateValue,
+                     ArgumentDateUsage.Numeric)
   End Sub
 
   ''' <summary>
@@ -693,9 +693,9 @@ Public Class RiskDistributionTableParameterDefinition
   Public Overrides ReadOnly Property DisplayText() As String
     Get
       Select Case m_TableType
-        Case TableParameterType.Xs
+        Case TableParameterType.XTable
           Return m_StringServer.ResourceString("TableX_DisplayText")
-        Case TableParameterType.Ps
+        Case TableParameterType.PTable
           Return m_StringServer.ResourceString("TableP_DisplayText")
         Case Else
           ' Any table type other than Xs or Ps throws here on read, not at construction.

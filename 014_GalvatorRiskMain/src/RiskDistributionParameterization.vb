@@ -324,7 +324,7 @@ Partial Public Class RiskDistributionParameterization
         ' argument read as a Boolean.
         If Not p_OverrideDateMode.HasValue Then
             ' obtain date status from parsed function
-            Dim r As ParsedExcelFormula.RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Me.Context, p_ParsedDistFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.DataDate, 1)
+            Dim r As ParsedExcelFormula.RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(Me.Context, p_ParsedDistFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.IsDate, 1)
             If r Is Nothing Then
                 ' property not defined
                 Me.m_RiskIsDateMode = DateFormatting.Automatic
@@ -396,15 +396,15 @@ Partial Public Class RiskDistributionParameterization
         Next
 
         ' make provision for tables... 1st and 2nd table
-        If FitLib.PDFUsesTable(Me.m_DistributionType, TableParameterType.FirstTable) Then
+        If FitLib.PDFUsesTable(Me.m_DistributionType, TableParameterType.XTable) Then
             ' Table definitions follow the standard arguments. For example, 2 arguments and
             ' both tables give positions 0 and 1 for the standard arguments, 2 for the first
             ' table and 3 for the second.
-            list.Add(New RiskDistributionTableParameterDefinition(Me, FitLib.TableParameterType.FirstTable, p))
+            list.Add(New RiskDistributionTableParameterDefinition(Me, FitLib.TableParameterType.XTable, p))
             p += 1
         End If
-        If FitLib.PDFUsesTable(Me.m_DistributionType, TableParameterType.SecondTable) Then
-            list.Add(New RiskDistributionTableParameterDefinition(Me, FitLib.TableParameterType.SecondTable, p))
+        If FitLib.PDFUsesTable(Me.m_DistributionType, TableParameterType.PTable) Then
+            list.Add(New RiskDistributionTableParameterDefinition(Me, FitLib.TableParameterType.PTable, p))
             p += 1
         End If
 
@@ -686,7 +686,7 @@ Partial Public Class RiskDistributionParameterization
         Get
             ' This depends only on the distribution type. In Alt and AltD modes it can be true
             ' even though no table definition was built.
-            Return FitLib.PDFUsesTable(Me.m_DistributionType, FitLib.TableParameterType.FirstTable) OrElse FitLib.PDFUsesTable(Me.m_DistributionType, FitLib.TableParameterType.SecondTable)
+            Return FitLib.PDFUsesTable(Me.m_DistributionType, FitLib.TableParameterType.XTable) OrElse FitLib.PDFUsesTable(Me.m_DistributionType, FitLib.TableParameterType.PTable)
         End Get
     End Property
 

@@ -25,12 +25,12 @@ Public Class RiskDistributionTruncationParameterDefinition
     ' is shifted only when the parameterization requires a shift.
     Select Case m_TruncationType
       Case DistributionTruncation.Percentile
-        m_DateUsage = ArgumentDateUsage.NotADate
+        m_DateUsage = ArgumentDateUsage.Numeric
       Case DistributionTruncation.Value, DistributionTruncation.ValuePS
         If (p_Parameterization.DateMode) Then
-          m_DateUsage = If(p_Parameterization.ShiftRequired, ArgumentDateUsage.Shifted, ArgumentDateUsage.AsDate)
+          m_DateUsage = If(p_Parameterization.ShiftRequired, ArgumentDateUsage.Duration, ArgumentDateUsage.DateValue)
         Else
-          m_DateUsage = ArgumentDateUsage.NotADate
+          m_DateUsage = ArgumentDateUsage.Numeric
         End If
       ' None is rejected here, so a constructed definition always has a real truncation type.
       Case Else
@@ -113,11 +113,11 @@ Public Class RiskDistributionTruncationParameterDefinition
       Case DistributionTruncation.None
         Return Nothing
       Case DistributionTruncation.Percentile
-        l_CustomFunctionType = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TruncatedP
+        l_CustomFunctionType = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TruncateP
       Case DistributionTruncation.Value
-        l_CustomFunctionType = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Truncated
+        l_CustomFunctionType = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Truncate
       Case DistributionTruncation.ValuePS
-        l_CustomFunctionType = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.TruncatedPS
+        l_CustomFunctionType = ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Truncate2
       Case Else
         Throw New FunctionParsingException(Context, FunctionParsingStatus.InvalidParameterization, FunctionParsingErrorCategory.InternalError)
     End Select

@@ -51,37 +51,37 @@ Public Class RiskFieldInfo
             ' Group indices 0 to 3 fix the default grouping order: data type, workbook,
             ' worksheet, then category.
             Case RiskFieldCommonType.DataType
-                Initialize(p_GroupIndex:=0, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowShowHide:=False, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=0, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowShowHide:=False, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Workbook
-                Initialize(p_GroupIndex:=1, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=1, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Worksheet
-                Initialize(p_GroupIndex:=2, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=2, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Category
-                Initialize(p_GroupIndex:=3, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=3, p_GroupEnabled:=True, p_IsFixed:=True, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Target
                 ' Target is groupable at index 4 but starts with grouping turned off.
-                Initialize(p_GroupIndex:=4, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=4, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Name
                 ' Name allows merging, but merging starts disabled because MergeEnabled keeps
                 ' its default of False.
-                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowShowHide:=False, p_AllowSort:=True, p_AllowMerge:=True, p_Width:=0, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowShowHide:=False, p_AllowSort:=True, p_AllowMerge:=True, p_Width:=0, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Simulation
-                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Number)
+                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Double)
 
             Case RiskFieldCommonType.SimulationName
-                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowShowHide:=False, p_AllowSort:=True, p_Width:=0, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowShowHide:=False, p_AllowSort:=True, p_Width:=0, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Cell
-                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Text)
+                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.String)
 
             Case RiskFieldCommonType.Function
-                Initialize(p_GroupIndex:=-1, p_AllowSort:=True, p_AllowMerge:=True, p_HeaderHorzAlignment:=PalFieldHorzAlignment.Left, p_CellHorzAlignment:=PalFieldHorzAlignment.Left)
+                Initialize(p_GroupIndex:=-1, p_AllowSort:=True, p_AllowMerge:=True, p_HeaderHorzAlignment:=PalFieldHorzAlignment.Near, p_CellHorzAlignment:=PalFieldHorzAlignment.Near)
 
             Case RiskFieldCommonType.Graph
                 Initialize(p_GroupIndex:=-1, p_Width:=100, p_HeaderHorzAlignment:=PalFieldHorzAlignment.Center, p_CellHorzAlignment:=PalFieldHorzAlignment.Center)
@@ -106,7 +106,7 @@ Public Class RiskFieldInfo
             Case RiskFieldCommonType.FilterType, RiskFieldCommonType.FilterValueType
                 ' Filter columns are the only editable ones besides those set up elsewhere,
                 ' and they cannot be hidden.
-                Initialize(p_GroupIndex:=-1, p_AllowEdit:=True, p_AllowShowHide:=False, p_Width:=100, p_HeaderHorzAlignment:=PalFieldHorzAlignment.Left, p_CellHorzAlignment:=PalFieldHorzAlignment.Left)
+                Initialize(p_GroupIndex:=-1, p_AllowEdit:=True, p_AllowShowHide:=False, p_Width:=100, p_HeaderHorzAlignment:=PalFieldHorzAlignment.Near, p_CellHorzAlignment:=PalFieldHorzAlignment.Near)
 
             Case RiskFieldCommonType.FilterMin, RiskFieldCommonType.FilterMax
                 Initialize(p_GroupIndex:=-1, p_AllowEdit:=True, p_AllowShowHide:=False, p_Width:=100)
@@ -122,7 +122,7 @@ Public Class RiskFieldInfo
                 Initialize(p_GroupIndex:=-1, p_Width:=100)
 
             Case RiskFieldCommonType.Step
-                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Number)
+                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Double)
 
             ' None and any member without a case here throw, so each new common type needs its
             ' own case.

@@ -600,7 +600,7 @@ Public Class RiskFunctions
     Get
       If Not FitLib.PDFAltParamsAllowed(p_DistType) Then Return Nothing
 
-      Dim pdfName As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.Standard)
+      Dim pdfName As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.NotUsed)
       Dim formula As String = GetAltParameterDefaultsPersistenceStore(p_Context).ReadValue(pdfName, Nothing, "")
 
       ' An empty or missing stored value falls back to the built-in default for the current
@@ -618,7 +618,7 @@ Public Class RiskFunctions
 
       ' The key is the standard-parameter name, so each distribution has one entry per
       ' percentile direction.
-      Dim pdfName As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.Standard)
+      Dim pdfName As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.NotUsed)
       If p_LocalFormat Then value = p_Context.ExcelLocalization.TranslateSimpleFormula(value, TranslateFormulaMode.LocalToUS)
       GetAltParameterDefaultsPersistenceStore(p_Context).WriteValue(pdfName, Nothing, value)
     End Set
@@ -630,7 +630,7 @@ Public Class RiskFunctions
     ' descending. Changing the preference changes which set is read and written.
     If p_Context.Preferences.CumulativeDescendingPercentiles Then locationStr &= " (D)"
     ' OnlyUser keeps the defaults separate for each user.
-    Return New PersistenceStore(PersistenceStore.StorageLocation.OnlyUser, locationStr)
+    Return New PersistenceStore(PersistenceStore.StorageLocation.Registry, locationStr)
   End Function
 
   Public Shared Function InternalDefaultAltParameterization(ByVal p_Context As RiskContext, ByVal p_DistType As FitLib.DistributionType, ByVal p_DescendingPercentiles As Boolean, ByVal p_LocalFormat As Boolean) As String
@@ -640,7 +640,7 @@ Public Class RiskFunctions
     ' parameter.
     Dim altParamCount As Integer = FitLib.PDFGetArgCount(p_DistType) + If(FitLib.PDFAltParamsUseAdditionalLocationParameter(p_DistType), 1, 0)
 
-    Dim formula As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.Standard) & "Alt"
+    Dim formula As String = FitLib.PDFGetName(p_DistType, False, FitLib.AlternateParameterMode.NotUsed) & "Alt"
     ' Example: two alternate arguments give "XAlt(5%,x,95%,x)" ascending and "XAltD(95%,x,5%,x)"
     ' descending, where X is the standard name and x is written literally. Descending lists the
     ' same percentiles from high to low.

@@ -139,7 +139,7 @@ Public Class RiskOutputDefinition
 
       'get the date formatting property function
       Dim numDateFormattingFuncs As Integer = 1
-      Dim dateFormattingFunc As Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(p_Context, outputFunc, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.DateFormatting, numDateFormattingFuncs)
+      Dim dateFormattingFunc As Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction = ParsedExcelFormulaHelper.GetPropertyFunction(p_Context, outputFunc, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.IsDate, numDateFormattingFuncs)
       ' An absent RiskIsDate means Automatic, which ExcelFunction writes back as no RiskIsDate
       ' at all. An explicit FALSE is kept as Disabled, so it survives a round-trip.
       If dateFormattingFunc Is Nothing Then
@@ -297,7 +297,7 @@ Public Class RiskOutputDefinition
       ' A literal 0 shift means no shift, which matches the "0" that
       ' CreateSixSigmaPropertyFunction writes when UseLongTermShift is off. A nonzero number,
       ' or any shift taken from a non-literal source, enables the shift and keeps the value.
-      If (f.Type = BasicValueType.DoubleValue AndAlso f.ValueAsDouble <> 0) Or f.Source <> FlexibleValueSource.Value Then
+      If (f.Type = BasicValueType.Number AndAlso f.ValueAsDouble <> 0) Or f.Source <> FlexibleValueSource.Value Then
         sixSig.UseLongTermShift = True
         sixSig.LongTermShift = f
       Else

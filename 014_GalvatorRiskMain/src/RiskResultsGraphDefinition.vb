@@ -131,17 +131,17 @@ Public Class RiskResultsGraphDefinition
         Try
             Select Case Me.GraphType
                 Case RiskResultGraphType.Histogram
-                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.Histogram, False)
+                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.RelativeFrequency, False)
                 Case RiskResultGraphType.HistogramWithTheoOverlay
-                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.Histogram, True)
+                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.RelativeFrequency, True)
                 Case RiskResultGraphType.CumAscending
                     l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.CumulativeAscending, False)
                 Case RiskResultGraphType.HistogramWithCumAscOverlay
-                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.Histogram, False, DistributionSecondaryAxisDisplay.CumulativeAscending)
+                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.RelativeFrequency, False, DistributionSecondaryAxisDisplay.CumulativeAscending)
                 Case RiskResultGraphType.CumDescending
                     l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.CumulativeDescending, False, DistributionSecondaryAxisDisplay.None)
                 Case RiskResultGraphType.HistogramWithCumDesOverlay
-                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.Histogram, False, DistributionSecondaryAxisDisplay.CumulativeDescending)
+                    l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.RelativeFrequency, False, DistributionSecondaryAxisDisplay.CumulativeDescending)
                 Case RiskResultGraphType.RelativeFrequency
                     l_Graph = Me.MakeGraph_SimResultDistribution(DistributionDisplayFormat.RelativeFrequency, False)
                 Case RiskResultGraphType.RelativeFrequencyWithTheoOverlay
@@ -188,7 +188,7 @@ Public Class RiskResultsGraphDefinition
         Catch ex As Exception
             ' MakeGraph never throws. If building failed before any graph existed, a blank
             ' DistributionGraph carries the error text so the caller always receives a Graph.
-            If l_Graph Is Nothing Then l_Graph = New DistributionGraph(GraphUsage.StandardStatic, Nothing, Me.Context)
+            If l_Graph Is Nothing Then l_Graph = New DistributionGraph(GraphUsage.Normal, Nothing, Me.Context)
             l_Graph.CustomErrorText = Me.Context.CommonString(CommonString.Error_GraphBuildError_P, ex.Message, Nothing, Nothing)
         End Try
         Return l_Graph
@@ -285,7 +285,7 @@ Public Class RiskResultsGraphDefinition
         Dim l_List As New List(Of SimulatedResultReference)
         ' For a Data value, only the first stored target type and index are used; any others
         ' are ignored.
-        If Me.ResultsToGraph.Type = BasicValueType.Data Then
+        If Me.ResultsToGraph.Type = BasicValueType.Array Then
             Dim l_SimRef As SimulatedResultReference = Me.GetSimulatedResultReference(Me.RskLibDataTypes.First, Me.RskLibDataIndices.First)
             l_List.Add(l_SimRef)
         ElseIf Me.ResultsToGraph.Source = FlexibleValueSource.Range Then
@@ -337,7 +337,7 @@ Public Class RiskResultsGraphDefinition
                 Return New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, p_DataIndex, Me.SimIndex)
             Case SampleDataType.Output
                 Return New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, p_DataIndex, Me.SimIndex)
-            Case SampleDataType.RskLibTarget
+            Case SampleDataType.CellRefFuncTarget
                 ' The reference resolved from the target's own cell is preferred. The
                 ' CellRefFuncTarget reference is used only when that lookup finds nothing.
                 With Me.Context.SimulationResults.NativeResults.CellRefFuncTargets(p_DataIndex)

@@ -7,6 +7,10 @@ Imports Galvator.DT.XLUtil
 Public Class RiskTelemetry : Inherits AddinTelemetry
     Private Const USAGE_DATA_VERSION As Integer = 2
 
+    Public Sub New(p_Context As RiskContext)
+        MyBase.New(p_Context)
+    End Sub
+
     ''' <summary>
     ''' Private to this class. Reported text comes only from CategoryText, so the order of
     ''' members has no effect on it.

@@ -154,7 +154,7 @@ Partial Public Class RiskWorkbook
     Public Property SimulationDataStorageSettings As SimulationDataStorageSettings
         Get
             Dim l_Location As ResultsStorage = m_Context.Preferences.ResultsStorage
-            If l_Location = ResultsStorage.None Then l_Location = ResultsStorage.SaveInWorkbook 'We no longer want to allow DataView final calculation to be set to "None"
+            If l_Location = ResultsStorage.NeverSave Then l_Location = ResultsStorage.SaveInWorkbook 'We no longer want to allow DataView final calculation to be set to "None"
             ' The preference (with None mapped to SaveInWorkbook) is only the fallback. A location
             ' stored in the workbook's defined name takes precedence.
             l_Location = CType(XLWorkbook.DefinedNameGetStringValue(m_Workbook, SIMULATION_DATA_STORAGE_LOCATION_DEFINED_NAME, CInt(l_Location)), ResultsStorage)

@@ -63,7 +63,7 @@ Partial Public Class ScannedModelInput
 			Else
 				' The range is resolved from the scanned address only once per instance, and
 				' later calls return the same Range object.
-				Dim retval As Excel.Range = XLRange.FromFullyQualifiedString(cellText:=m_NativeInput.Cell.FullyQualifiedAddress, app:=Context.ExcelApplication)
+				Dim retval As Excel.Range = XLRange.FromFullyQualifiedString(s:=m_NativeInput.Cell.FullyQualifiedAddress, p_ExcelApplication:=Context.ExcelApplication)
 				m_CachedData.Add(key:=MEMBER_NAME, value:=retval)
 				Return retval
 			End If
@@ -381,9 +381,9 @@ Partial Public Class ScannedModelInput
 					' Only string and integer results set retval; string values are returned
 					' in quotes. Any other type caches Nothing, and later calls return that.
 					Select Case resolvedCorrInstance.Type
-						Case BasicValueType.String
+						Case BasicValueType.Text
 							retval = StringUtil.SurroundInQuotes(resolvedCorrInstance.ValueAsText)
-						Case BasicValueType.Integer
+						Case BasicValueType.Number
 							retval = resolvedCorrInstance.ValueAsInteger.ToString()
 					End Select
 				End If

@@ -72,8 +72,8 @@ Partial Public Class ScannedModelOutput
 				Return CType(m_CachedData(key:=MEMBER_NAME), Excel.Range)
 			Else
 				Dim retval As Excel.Range = XLRange.FromFullyQualifiedString(
-						cellText:=m_NativeOutput.Cell.FullyQualifiedAddress,
-						app:=Context.ExcelApplication)
+						s:=m_NativeOutput.Cell.FullyQualifiedAddress,
+						p_ExcelApplication:=Context.ExcelApplication)
 				m_CachedData.Add(key:=MEMBER_NAME, value:=retval)
 				Return retval
 			End If

@@ -24,8 +24,8 @@ Partial Public Class ScannedModelStatFunction
 		' The category is fixed by the overload; this one is always SimResult.
 		MyBase.New(p_Context,
 				StatFunctionCategory.SimResult,
-				XLRange.FromFullyQualifiedString(cellText:=DirectCast(p_NativeItem, NativeExcel.CellRefFunc).Cell.FullyQualifiedAddress,
-												app:=p_Context.ExcelApplication))
+				XLRange.FromFullyQualifiedString(s:=DirectCast(p_NativeItem, NativeExcel.CellRefFunc).Cell.FullyQualifiedAddress,
+												p_ExcelApplication:=p_Context.ExcelApplication))
 		m_NativeItem = p_NativeItem
 	End Sub
 
@@ -36,8 +36,8 @@ Partial Public Class ScannedModelStatFunction
 		' Six Sigma functions always get the SixSigma category.
 		MyBase.New(p_Context,
 				StatFunctionCategory.SixSigma,
-				XLRange.FromFullyQualifiedString(cellText:=DirectCast(p_NativeItem, NativeExcel.CellRefFunc).Cell.FullyQualifiedAddress,
-												app:=p_Context.ExcelApplication))
+				XLRange.FromFullyQualifiedString(s:=DirectCast(p_NativeItem, NativeExcel.CellRefFunc).Cell.FullyQualifiedAddress,
+												p_ExcelApplication:=p_Context.ExcelApplication))
 		m_NativeItem = p_NativeItem
 	End Sub
 
@@ -48,8 +48,8 @@ Partial Public Class ScannedModelStatFunction
 		' Theoretical statistic functions always get the Theoretical category.
 		MyBase.New(p_Context,
 				StatFunctionCategory.Theoretical,
-				XLRange.FromFullyQualifiedString(cellText:=DirectCast(p_NativeItem, NativeExcel.CellRefFunc).Cell.FullyQualifiedAddress,
-												app:=p_Context.ExcelApplication))
+				XLRange.FromFullyQualifiedString(s:=DirectCast(p_NativeItem, NativeExcel.CellRefFunc).Cell.FullyQualifiedAddress,
+												p_ExcelApplication:=p_Context.ExcelApplication))
 		m_NativeItem = p_NativeItem
 	End Sub
 
@@ -58,7 +58,7 @@ Partial Public Class ScannedModelStatFunction
 	''' </summary>
 	Public Sub New(ByVal p_Context As RiskContext, ByVal p_Category As StatFunctionCategory, ByVal p_NativeItem As NativeExcel.CellRefFunc)
 		' The caller chooses the category for any other cell reference function.
-		MyBase.New(p_Context:=p_Context, p_Category:=p_Category, p_Cell:=XLRange.FromFullyQualifiedString(cellText:=p_NativeItem.Cell.FullyQualifiedAddress, app:=p_Context.ExcelApplication))
+		MyBase.New(p_Context:=p_Context, p_Category:=p_Category, p_Cell:=XLRange.FromFullyQualifiedString(s:=p_NativeItem.Cell.FullyQualifiedAddress, p_ExcelApplication:=p_Context.ExcelApplication))
 		m_NativeItem = p_NativeItem
 	End Sub
 
@@ -141,13 +141,13 @@ Partial Public Class ScannedModelStatFunction
 				Case NativeSimLib.SampleDataType.Output
 					nativeCell = DirectCast(DirectCast(Context.ModelScan.NativeScan, NativeExcel.ExcelModelData).Outputs, NativeModelDataGuts.IndexedNamedChannelDataIndexer(Of NativeExcel.Output))(
 							m_NativeItem.TargetIndex).Cell
-				Case NativeSimLib.SampleDataType.CellRefFunc
+				Case NativeSimLib.SampleDataType.CellRefFuncTarget
 					nativeCell = DirectCast(Context.ModelScan.NativeScan, NativeExcel.ExcelModelData).CellRefFuncTargets(m_NativeItem.TargetIndex).Cell
 				Case Else
 					Return Nothing
 			End Select
-			m_TargetCell = XLRange.FromFullyQualifiedString(cellText:=nativeCell.FullyQualifiedAddress,
-														app:=Context.ExcelApplication)
+			m_TargetCell = XLRange.FromFullyQualifiedString(s:=nativeCell.FullyQualifiedAddress,
+														p_ExcelApplication:=Context.ExcelApplication)
 			Return m_TargetCell
 		End Get
 	End Property

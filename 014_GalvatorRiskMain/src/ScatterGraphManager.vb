@@ -27,7 +27,7 @@ Public Class ScatterGraphManager
         Me.CurveSources = p_CurveSources
         m_HighlightOptions = New ScatterGraphHighlightOptions
         m_StringServer = p_Context.CreateStringServer(LocalizedStringCategory.GraphingComponents, "ScatterGraph")
-        Dim ScatterGraph As New ScatterGraph(GraphUsage.DefaultGraph, "", p_Context)
+        Dim ScatterGraph As New ScatterGraph(GraphUsage.Normal, "", p_Context)
         CType(ScatterGraph.Delimiters, ScatterDelimiters).NumDelimitedCurves = 4
         CompleteGraphSetup(ScatterGraph, False)
     End Sub
@@ -172,7 +172,7 @@ Public Class ScatterGraphManager
                 Case ScatterGraphScenarioHighlightMode.ConditionalSensitivity
                     descriptiveText = m_StringServer.ResourceString("TitleDescription_ConditionalSensitivity")
                 Case ScatterGraphScenarioHighlightMode.UserScenario
-                    descriptiveText = m_StringServer.ResourceString("TitleDescription_UserScenario", m_HighlightOptions.UserScenario(Context))
+                    descriptiveText = m_StringServer.ResourceString("TitleDescription_UserScenario", m_HighlightOptions.UserScenario.Description(Context))
             End Select
             Dim simulationText As String = ResultGraphUtilities.SimulationDescription(Context, PrimarySimIndex, titlingMode, resultsToGraph.Count)
             If Not String.IsNullOrEmpty(simulationText) Then
@@ -184,7 +184,7 @@ Public Class ScatterGraphManager
 
             'x axis
             ScatterGraph.XAxis.DateScaling = firstResult.X.FormatAsDate
-            ScatterGraph.ExcelCellNumberFormat(NumberFormatUsage.XAxisNumberFormat) = firstResult.X.ExcelNumberFormat
+            ScatterGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = firstResult.X.ExcelNumberFormat
             ' An axis title is shown only when every curve shares that axis's source.
             ' Otherwise it is blank, because one name would mislabel the other curves.
             If titlingMode = ResultGraphTitlingMode.MultipleCurvesSameSourceDifferentSimulations _
@@ -196,7 +196,7 @@ Public Class ScatterGraphManager
 
             'y axis
             ScatterGraph.YAxis.DateScaling = firstResult.Y.FormatAsDate
-            ScatterGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxisNumberFormat) = firstResult.Y.ExcelNumberFormat
+            ScatterGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = firstResult.Y.ExcelNumberFormat
             If titlingMode = ResultGraphTitlingMode.MultipleCurvesSameSourceDifferentSimulations _
                 Or titlingMode = ResultGraphTitlingMode.SingleCurve _
                 Or mutlipleCurvesWithMatchingY Then
@@ -208,10 +208,10 @@ Public Class ScatterGraphManager
             'curves
             For i As Integer = 0 To ScatterGraph.Curves.MaximumAllowed - 1
                 If i > ScatterGraph.Curves.Count - 1 Then
-                    ScatterGraph.Curves.Add(CurveType.Scatter, Nothing)
+                    ScatterGraph.Curves.Add(CurveType.ScatterCurve, Nothing)
                 End If
                 ScatterGraph.Curves(i).ChangeDataSource(Nothing, Nothing)
-                ScatterGraph.Curves(i).AutomaticPointStyle = PointStyle.DefaultStyle
+                ScatterGraph.Curves(i).AutomaticPointStyle = PointStyle.None
             Next
             Dim curvesToDraw As Integer = ScatterGraph.Curves.CountWithDataSource
             Select Case Me.ActualScenarioOverlayMode
@@ -312,13 +312,13 @@ Public Class ScatterGraphManager
             Dim maxValueDescription As String = ConditionalCurveDescription(maxValueIndex, numBins)
             Dim minCurve As GraphCurve = scatterGraph.Curves(1)
             minCurve.ChangeDataSource(CreateScatterDataSourceFromSubset(p_ResultToGraph, conditionalResults.BinDataList(minValueIndex).Iterations), minValueDescription)
-            minCurve.AutomaticPointStyle = PointStyle.ColorInflow
+            minCurve.AutomaticPointStyle = PointStyle.CircleFilled
             minCurve.InfoPanelXLabel = xName & ControlChars.CrLf & minValueDescription
             minCurve.InfoPanelYLabel = yName & ControlChars.CrLf & minValueDescription
             minCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterHighlightPrimary, Not Me.ApplyUserPreferences)
             Dim maxCurve As GraphCurve = scatterGraph.Curves(2)
             maxCurve.ChangeDataSource(CreateScatterDataSourceFromSubset(p_ResultToGraph, conditionalResults.BinDataList(maxValueIndex).Iterations), maxValueDescription)
-            maxCurve.AutomaticPointStyle = PointStyle.ColorInflow
+            maxCurve.AutomaticPointStyle = PointStyle.CircleFilled
             maxCurve.InfoPanelXLabel = xName & ControlChars.CrLf & maxValueDescription
             maxCurve.InfoPanelYLabel = yName & ControlChars.CrLf & maxValueDescription
             maxCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterHighlightSecondary, Not Me.ApplyUserPreferences)
@@ -354,10 +354,10 @@ Public Class ScatterGraphManager
         'highlighted curve
         Dim scenario As ScenarioDefinition = m_HighlightOptions.UserScenario
         Dim iterations As Integer() = GetIterationsThatMatchScenario(p_ResultToGraph.Y, scenario)
-        Dim highlightedCurveDescription As String = scenario.UserString(Context)
+        Dim highlightedCurveDescription As String = scenario.Description(Context)
         Dim highlightedCurve As GraphCurve = scatterGraph.Curves(1)
         highlightedCurve.ChangeDataSource(CreateScatterDataSourceFromSubset(p_ResultToGraph, iterations), highlightedCurveDescription)
-        highlightedCurve.AutomaticPointStyle = PointStyle.ColorInflow
+        highlightedCurve.AutomaticPointStyle = PointStyle.CircleFilled
         highlightedCurve.InfoPanelXLabel = xName & ControlChars.CrLf & highlightedCurveDescription
         highlightedCurve.InfoPanelYLabel = yName & ControlChars.CrLf & highlightedCurveDescription
         highlightedCurve.AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.ScatterHighlightSecondary, Not Me.ApplyUserPreferences)

@@ -41,7 +41,7 @@ Public Class ScenarioTornadoGraphManager
 		If l_TornadoGraph Is Nothing Then
 			' The given result becomes curve source 0, the primary result.
 			m_CurveSources.Add(New SimulatedResultReference(p_SimResult))
-			l_TornadoGraph = New TornadoMultiGraph(GraphUsage.Display, "", Me.Context)
+			l_TornadoGraph = New TornadoMultiGraph(GraphUsage.Normal, "", Me.Context)
 			CompleteGraphSetup(l_TornadoGraph, False)
 		End If
 
@@ -52,7 +52,7 @@ Public Class ScenarioTornadoGraphManager
 		Me.DisplayMode = p_DisplayMode
 		Me.m_ScenarioDefinition = p_ScenarioDefinition
 		m_CurveSources = New List(Of SimulatedResultReference)(p_ResultsToGraph)
-		Dim l_TornadoGraph As TornadoMultiGraph = New TornadoMultiGraph(GraphUsage.Display, "", Me.Context)
+		Dim l_TornadoGraph As TornadoMultiGraph = New TornadoMultiGraph(GraphUsage.Normal, "", Me.Context)
 		CompleteGraphSetup(l_TornadoGraph, False)
 	End Sub
 
@@ -82,7 +82,7 @@ Public Class ScenarioTornadoGraphManager
 				End If
 			End If
 		Next
-		Return New TornadoMultiGraph(GraphUsage.Display, p_SerializedGraph.GraphSerializationString, Context)
+		Return New TornadoMultiGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, Context)
 	End Function
 
 	''' <summary>Serialize this graph along with appropriate options and curve references</summary>
@@ -269,7 +269,7 @@ Public Class ScenarioTornadoGraphManager
 			' Determine description
 			Dim l_Description As String
 
-			l_Description = m_StringServer.ResourceString("MiscText_GraphDescription", m_ScenarioDefinition.LongName(Context, 0, False))
+			l_Description = m_StringServer.ResourceString("MiscText_GraphDescription", m_ScenarioDefinition.Description(Context, 0, False))
 
 			Select Case m_DisplayMode
 				Case ScenarioDisplayMode.ActualValues
@@ -285,7 +285,7 @@ Public Class ScenarioTornadoGraphManager
 			l_Graph.Title.AutomaticDescriptionText = l_Description
 
 			l_Graph.XAxis.AutomaticTitleText = m_StringServer.ResourceString("MiscText_GraphXAxisText")
-			l_Graph.ExcelCellNumberFormat(NumberFormatUsage.AxisTickLabels) = "0.0"
+			l_Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = "0.0"
 
 			' retrieve  tornado bar info
 			Dim l_Bars(l_ResultsList.Count - 1) As List(Of TornadoBar)
@@ -301,7 +301,7 @@ Public Class ScenarioTornadoGraphManager
 
 				' add curve if necessary
 				If l_Graph.Curves.Count <= l_CurveIndex Then
-					l_Graph.Curves.Add(CurveType.Tornado, Nothing, "", -1)
+					l_Graph.Curves.Add(CurveType.TornadoMultiCurve, Nothing, "", -1)
 				End If
 
 				' if necessary, figure out what to put into the curve

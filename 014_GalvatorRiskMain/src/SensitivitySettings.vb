@@ -51,7 +51,7 @@ Partial Public Class SensitivitySettings
 
     Dim l_Store As PersistenceStore
     If p_UseInternalDefaults Then
-      l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Internal)
+      l_Store = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults)
     Else
       l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
     End If
@@ -68,18 +68,18 @@ Partial Public Class SensitivitySettings
   ''' names must match WriteProperties, or the read returns the default given here.
   ''' </summary>
   Private Sub ReadProperties(ByVal p_Store As PersistenceStore)
-    m_CalculationMethod = p_Store.ReadEnum(Of SensitivityTornadoFormat)("CalculationMethod", , SensitivityTornadoFormat.ChangeInOutputStatistic)
-    m_NumDivisions = p_Store.ReadValue("NumDivisions", , DEFAULT_NUM_DIVISIONS)
-    m_Statistic = p_Store.ReadEnum(Of DistributionStatistic)("Statistic", , DistributionStatistic.Mean)
-    m_Percentile = p_Store.ReadValue("Percentile", , 0.95)
+    m_CalculationMethod = p_Store.ReadEnum(Of SensitivityTornadoFormat)("CalculationMethod", Nothing, SensitivityTornadoFormat.ChangeInOutputStatistic)
+    m_NumDivisions = p_Store.ReadValue("NumDivisions", Nothing, DEFAULT_NUM_DIVISIONS)
+    m_Statistic = p_Store.ReadEnum(Of DistributionStatistic)("Statistic", Nothing, DistributionStatistic.Mean)
+    m_Percentile = p_Store.ReadValue("Percentile", Nothing, 0.95)
 
-    m_GraphMaxTornadoBars = p_Store.ReadValue("GraphMaxNumTornadoBars", , DEFAULT_MAXIMUM_NUM_TORNADO_BARS)
-    m_GraphMaxSpiderLines = p_Store.ReadValue("GraphMaxNumSpiderLines", , DEFAULT_MAXIMUM_NUM_SPIDER_LINES)
-    m_GraphStatChangeThresholdEnabled = p_Store.ReadValue("GraphStatChangeThresholdEnabled", , False)
-    m_GraphStatChangeThreshold = p_Store.ReadValue("GraphStatChangeThreshold", , CDbl(0))
-    m_GraphStatChangeThresholdIsPercentage = p_Store.ReadValue("GraphStatChangeThresholdIsPercentage", , True)
-    m_GraphStatChangeSplitBars = p_Store.ReadValue("GraphStatChangeSplitBars", , True)
-    m_GraphContToVarianceUseDirection = p_Store.ReadValue("GraphContToVarianceUseDirection", , True)
+    m_GraphMaxTornadoBars = p_Store.ReadValue("GraphMaxNumTornadoBars", Nothing, DEFAULT_MAXIMUM_NUM_TORNADO_BARS)
+    m_GraphMaxSpiderLines = p_Store.ReadValue("GraphMaxNumSpiderLines", Nothing, DEFAULT_MAXIMUM_NUM_SPIDER_LINES)
+    m_GraphStatChangeThresholdEnabled = p_Store.ReadValue("GraphStatChangeThresholdEnabled", Nothing, False)
+    m_GraphStatChangeThreshold = p_Store.ReadValue("GraphStatChangeThreshold", Nothing, CDbl(0))
+    m_GraphStatChangeThresholdIsPercentage = p_Store.ReadValue("GraphStatChangeThresholdIsPercentage", Nothing, True)
+    m_GraphStatChangeSplitBars = p_Store.ReadValue("GraphStatChangeSplitBars", Nothing, True)
+    m_GraphContToVarianceUseDirection = p_Store.ReadValue("GraphContToVarianceUseDirection", Nothing, True)
   End Sub
 
   ''' <summary>
@@ -87,18 +87,18 @@ Partial Public Class SensitivitySettings
   ''' defaults mean.
   ''' </summary>
   Private Sub WriteProperties(ByVal p_Store As PersistenceStore)
-    p_Store.WriteValue("CalculationMethod", , CInt(m_CalculationMethod))
-    p_Store.WriteValue("NumDivisions", , m_NumDivisions)
-    p_Store.WriteValue("Statistic", , CInt(m_Statistic))
-    p_Store.WriteValue("Percentile", , m_Percentile)
+    p_Store.WriteValue("CalculationMethod", Nothing, CInt(m_CalculationMethod))
+    p_Store.WriteValue("NumDivisions", Nothing, m_NumDivisions)
+    p_Store.WriteValue("Statistic", Nothing, CInt(m_Statistic))
+    p_Store.WriteValue("Percentile", Nothing, m_Percentile)
 
-    p_Store.WriteValue("GraphMaxNumTornadoBars", , m_GraphMaxTornadoBars)
-    p_Store.WriteValue("GraphMaxNumSpiderLines", , m_GraphMaxSpiderLines)
-    p_Store.WriteValue("GraphStatChangeThresholdEnabled", , m_GraphStatChangeThresholdEnabled)
-    p_Store.WriteValue("GraphStatChangeThreshold", , m_GraphStatChangeThreshold)
-    p_Store.WriteValue("GraphStatChangeThresholdIsPercentage", , m_GraphStatChangeThresholdIsPercentage)
-    p_Store.WriteValue("GraphStatChangeSplitBars", , m_GraphStatChangeSplitBars)
-    p_Store.WriteValue("GraphContToVarianceUseDirection", , m_GraphContToVarianceUseDirection)
+    p_Store.WriteValue("GraphMaxNumTornadoBars", Nothing, m_GraphMaxTornadoBars)
+    p_Store.WriteValue("GraphMaxNumSpiderLines", Nothing, m_GraphMaxSpiderLines)
+    p_Store.WriteValue("GraphStatChangeThresholdEnabled", Nothing, m_GraphStatChangeThresholdEnabled)
+    p_Store.WriteValue("GraphStatChangeThreshold", Nothing, m_GraphStatChangeThreshold)
+    p_Store.WriteValue("GraphStatChangeThresholdIsPercentage", Nothing, m_GraphStatChangeThresholdIsPercentage)
+    p_Store.WriteValue("GraphStatChangeSplitBars", Nothing, m_GraphStatChangeSplitBars)
+    p_Store.WriteValue("GraphContToVarianceUseDirection", Nothing, m_GraphContToVarianceUseDirection)
   End Sub
 
   ''' <summary>

@@ -49,20 +49,20 @@ Public Class SensitivitySpiderGraphManager
         End Try
 
         If l_Graph Is Nothing Then
-            l_Graph = New LineGraph(GraphUsage.Levels, "", MyBase.Context)
+            l_Graph = New LineGraph(GraphUsage.Normal, "", MyBase.Context)
 
             ' complete generic setup of a new line graph
             CompleteGraphSetup(l_Graph, False)
         End If
 
         ' set the graph's chart-type specific cell format
-        l_Graph.ExcelCellNumberFormat(NumberFormatUsage.X) = "%"
+        l_Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = "%"
 
         ' set the graph's chart-type specific title
         l_Graph.XAxis.AutomaticTitleText = m_StringServer.ResourceString("MiscText_GraphXAxisText", Nothing, Nothing, Nothing)
 
         ' set the graph's chart-type specific cell format
-        l_Graph.ExcelCellNumberFormat(NumberFormatUsage.Y) = p_OutputResult.ExcelNumberFormat
+        l_Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = p_OutputResult.ExcelNumberFormat
         ' A date-formatted output gets date scaling on the statistic (Y) axis.
         l_Graph.YAxis.DateScaling = p_OutputResult.FormatAsDate
 
@@ -90,7 +90,7 @@ Public Class SensitivitySpiderGraphManager
             End If
         Next
 
-        Return New LineGraph(GraphUsage.Levels, p_SerializedGraph.GraphSerializationString, MyBase.Context)
+        Return New LineGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, MyBase.Context)
     End Function
 
     ''' <summary>
@@ -336,7 +336,7 @@ Public Class SensitivitySpiderGraphManager
 
             ' Ensure that we have enough curves in the Graph
             For li As Integer = Graph.Curves.Count To Graph.Curves.MaximumAllowed - 1
-                Graph.Curves.Add(CurveType.Line, Nothing, "", -1)
+                Graph.Curves.Add(CurveType.LineCurve, Nothing, "", -1)
             Next
 
             For li As Integer = 0 To lResultsToDisplay.Count - 1

@@ -286,7 +286,7 @@ Public Class SensitivityTornadoGraphManager
             ' Inputs that do not resolve for this simulation are skipped and do not use up a bar
             ' slot.
             If siminput IsNot Nothing Then
-                retVal.Add(New TornadoBar(correlation.InputIndex, siminput.Name(True), correlation.CorrCoeff, Nothing))
+                retVal.Add(New TornadoBar(correlation.InputIndex, siminput.Name(True), correlation.CorrCoeff))
                 If retVal.Count >= maxInputs Then Exit For
             End If
         Next
@@ -307,7 +307,7 @@ Public Class SensitivityTornadoGraphManager
 
         'Regression
         Dim stepwiseRegressionResultsLocal As OutputSimResults.StepwiseRegressionResults
-        stepwiseRegressionResultsLocal = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.MostSignficant)
+        stepwiseRegressionResultsLocal = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.stdBCoeff)
         GraphCalculationException.ThrowIfBadRegressionsResultsStatus(p_OutputResult, stepwiseRegressionResultsLocal.Status)
 
         For Each regressionCoeff As OutputSimResults.StepwiseRegressionResults.RegressionCoeffs In stepwiseRegressionResultsLocal.Coeffs
@@ -318,7 +318,7 @@ Public Class SensitivityTornadoGraphManager
             If siminput IsNot Nothing Then
                 ' Filtering and ordering always use StandardizedB, even when the mapped value is
                 ' what the bar displays.
-                retVal.Add(New TornadoBar(regressionCoeff.InputIndex, siminput.Name(True), If(p_UseMappedValue, regressionCoeff.Mapped, regressionCoeff.StandardizedB), Nothing))
+                retVal.Add(New TornadoBar(regressionCoeff.InputIndex, siminput.Name(True), If(p_UseMappedValue, regressionCoeff.Mapped, regressionCoeff.StandardizedB)))
                 If retVal.Count >= maxInputs Then Exit For
             End If
         Next
@@ -340,7 +340,7 @@ Public Class SensitivityTornadoGraphManager
         Dim regressionResult As OutputSimResults.StepwiseRegressionResults
         ' The significance filter below uses StandardizedB, not the variance fraction that is
         ' graphed.
-        regressionResult = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.HighestPositiveContributionToVariance)
+        regressionResult = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.sssrFraction)
         GraphCalculationException.ThrowIfBadRegressionsResultsStatus(p_OutputResult, regressionResult.Status)
 
         For Each regressionCoeff As OutputSimResults.StepwiseRegressionResults.RegressionCoeffs In regressionResult.Coeffs
@@ -421,11 +421,11 @@ Public Class SensitivityTornadoGraphManager
 
                     Dim spear As Double = p_SimResult.Correlation(SampleCorrelationType.Spearman, siminput)
                     If spear >= 0.15 Then
-                        tempShading = TornadoBarShadingStyle.PositiveCorrelation
+                        tempShading = TornadoBarShadingStyle.Positive
                     ElseIf spear <= -0.15 Then
-                        tempShading = TornadoBarShadingStyle.NegativeCorrelation
+                        tempShading = TornadoBarShadingStyle.Negative
                     Else
-                        tempShading = TornadoBarShadingStyle.NoCorrelation
+                        tempShading = TornadoBarShadingStyle.None
                     End If
                 End If
                 ' Each bar spans the lowest and highest conditional statistic instead of holding a
@@ -531,7 +531,7 @@ Public Class SensitivityTornadoGraphManager
                 Case SensitivityTornadoFormat.ChangeInOutputStatistic
                     graphFormatString = Me.PrimaryResult.ExcelNumberFormat
             End Select
-            CType(tornadoGraph, Graph).ExcelCellNumberFormat(NumberFormatUsage.DataPoint) = graphFormatString
+            CType(tornadoGraph, Graph).ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = graphFormatString
 
             ' Always set the DateScaling flag based on the primary result.
             tornadoGraph.XAxis.DateScaling = (Me.m_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ChangeInOutputStatistic And primarySimResult.FormatAsDate)
@@ -550,7 +550,7 @@ Public Class SensitivityTornadoGraphManager
             For currStat As Integer = 0 To Me.Graph.Curves.MaximumAllowed - 1
                 ' Create the curve if necessary (and initialize it on assignment)
                 If tornadoGraph.Curves.Count <= currStat Then
-                    tornadoGraph.Curves.Add(CurveType.Tornado, Nothing, "", -1)
+                    tornadoGraph.Curves.Add(CurveType.TornadoMultiCurve, Nothing, "", -1)
                 End If
 
                 If currStat < results.Count Then

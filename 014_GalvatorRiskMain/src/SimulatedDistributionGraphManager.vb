@@ -268,7 +268,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
 
       ' set other properties
       l_DistGraph.XAxis.DateScaling = l_PrimaryResult.FormatAsDate
-      l_DistGraph.ExcelCellNumberFormat(NumberFormatUsage.XAxisLabel) = l_PrimaryResult.ExcelNumberFormat
+      l_DistGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = l_PrimaryResult.ExcelNumberFormat
       l_DistGraph.XAxis.AutomaticTitleText = l_PrimaryResult.UnitsLabel
 
       ' Apply preferences
@@ -294,13 +294,13 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
                SimulatedResultReferenceType.SimulatedCellRefFuncTarget, _
                SimulatedResultReferenceType.SimulatedInput
 
-            l_CurveType = CurveType.SimulatedResult
+            l_CurveType = CurveType.SimResultCurve
             l_InputDataSrc = New SimResultDataSource(l_CurveResult.DataSnapshot)
             l_CurveDescription = ResultGraphUtilities.StandardCurveDescription(l_CurveResult, l_TitlingMode)
 
           Case SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation
 
-            l_CurveType = CurveType.SimulatedResult
+            l_CurveType = CurveType.SimResultCurve
             ' Without a first-simulation snapshot the curve gets no data source, but it still
             ' holds its index.
             If Me.Context.SimulationResults.RISKOptimizerFirstSimulationDataSnapshot Is Nothing Then
@@ -312,7 +312,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
 
           Case SimulatedResultReferenceType.TheoreticalInput
 
-            l_CurveType = CurveType.TheoreticalDistribution
+            l_CurveType = CurveType.DistributionCurve
             Dim l_PDFFormula As String = l_CurveResult.PDFFormula()
             ' Without a PDF formula the curve has neither a data source nor a description.
             If l_PDFFormula IsNot Nothing Then
@@ -341,7 +341,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
           ' set drawing style and binning behavior
           .AutomaticPreferredDrawingStyle = If(l_CurveRef.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation, _
                                                DrawingStyle.Line, _
-                                               DrawingStyle.Automatic)
+                                               DrawingStyle.None)
           ' The original-optimization overlay is drawn as a line and binned independently of the
           ' other curves.
           .AutomaticIndependentBinningOfOverlays = (l_CurveRef.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation)
@@ -349,7 +349,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
           ' set color
           Dim l_Color As Color
           If l_CurveIdx = 0 Then
-            l_Color = Me.Context.Preferences.Graphing.AutomaticColor(CType(If(l_PrimaryResult.IsOutput, AutomaticGraphColor.Output, AutomaticGraphColor.Input), 
+            l_Color = Me.Context.Preferences.Graphing.AutomaticColor(CType(If(l_PrimaryResult.IsOutput, AutomaticGraphColor.DistSimulatedOutput, AutomaticGraphColor.DistSimulatedInput), 
                                                                              AutomaticGraphColor), 
                                                                       Not Me.ApplyUserPreferences)
           Else
@@ -529,14 +529,14 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
       Dim l_SixSigmaStats As Nullable(Of SixSigmaStatistics) = l_Result.SixSigmaStatistics
 
       If l_SixSigmaParams2.HasValue = True AndAlso l_SixSigmaStats.HasValue = True Then
-        l_Curve.CustomStatisticSetData("LSL", Me.m_StringServer.ResourceString("MiscText_LSLLegendLabel"), l_SixSigmaParams2.Value.LSL, NumberFormatUsage.DistributionStatistic)
-        l_Curve.CustomStatisticSetData("USL", Me.m_StringServer.ResourceString("MiscText_USLLegendLabel"), l_SixSigmaParams2.Value.USL, NumberFormatUsage.DistributionStatistic)
-        l_Curve.CustomStatisticSetData("Target", Me.m_StringServer.ResourceString("MiscText_TargetLegendLabel"), l_SixSigmaParams2.Value.Target, NumberFormatUsage.DistributionStatistic)
+        l_Curve.CustomStatisticSetData("LSL", Me.m_StringServer.ResourceString("MiscText_LSLLegendLabel"), l_SixSigmaParams2.Value.LSL, NumberFormatUsage.StatisticXDimensioned)
+        l_Curve.CustomStatisticSetData("USL", Me.m_StringServer.ResourceString("MiscText_USLLegendLabel"), l_SixSigmaParams2.Value.USL, NumberFormatUsage.StatisticXDimensioned)
+        l_Curve.CustomStatisticSetData("Target", Me.m_StringServer.ResourceString("MiscText_TargetLegendLabel"), l_SixSigmaParams2.Value.Target, NumberFormatUsage.StatisticXDimensioned)
 
-        l_Curve.CustomStatisticSetData("Cp", Me.m_StringServer.ResourceString("MiscText_CpLegendLabel"), l_SixSigmaStats.Value.Cp, NumberFormatUsage.DistributionSummaryStatistic)
-        l_Curve.CustomStatisticSetData("Cpk", Me.m_StringServer.ResourceString("MiscText_CpkLegendLabel"), l_SixSigmaStats.Value.Cpk, NumberFormatUsage.DistributionSummaryStatistic)
-        l_Curve.CustomStatisticSetData("Sigma Level", Me.m_StringServer.ResourceString("MiscText_SigmaLevelLegendLabel"), l_SixSigmaStats.Value.SigmaLevel, NumberFormatUsage.DistributionSummaryStatistic)
-        l_Curve.CustomStatisticSetData("DPM", Me.m_StringServer.ResourceString("MiscText_DPMLegendLabel"), l_SixSigmaStats.Value.DPM, NumberFormatUsage.DistributionSummaryStatistic)
+        l_Curve.CustomStatisticSetData("Cp", Me.m_StringServer.ResourceString("MiscText_CpLegendLabel"), l_SixSigmaStats.Value.Cp, NumberFormatUsage.StatisticDimensionless)
+        l_Curve.CustomStatisticSetData("Cpk", Me.m_StringServer.ResourceString("MiscText_CpkLegendLabel"), l_SixSigmaStats.Value.Cpk, NumberFormatUsage.StatisticDimensionless)
+        l_Curve.CustomStatisticSetData("Sigma Level", Me.m_StringServer.ResourceString("MiscText_SigmaLevelLegendLabel"), l_SixSigmaStats.Value.SigmaLevel, NumberFormatUsage.StatisticDimensionless)
+        l_Curve.CustomStatisticSetData("DPM", Me.m_StringServer.ResourceString("MiscText_DPMLegendLabel"), l_SixSigmaStats.Value.DPM, NumberFormatUsage.StatisticDimensionless)
       Else
         l_Curve.CustomMarkerClearData("LSL")
         l_Curve.CustomMarkerClearData("USL")

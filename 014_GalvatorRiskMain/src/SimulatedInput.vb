@@ -157,7 +157,7 @@ Partial Public Class SimulatedInput
                 Dim l_FlexibleValue As DT.XLUtil.FlexibleValue = DT.XLUtil.FlexibleValue.CreateFromResolvedExcelLocalFunctionArgument(CType (Context,DT.XLUtil.AddinContext), Me.ExcelCell, Me.FormulaLocal)
                 ' A missing or non-numeric result falls through to 0, while an exception yields
                 ' NaN. Callers see two different non-values.
-                If l_FlexibleValue IsNot Nothing AndAlso l_FlexibleValue.Type = BasicValueType.NumericData Then
+                If l_FlexibleValue IsNot Nothing AndAlso l_FlexibleValue.Type = BasicValueType.Number Then
                     Return l_FlexibleValue.ValueAsDouble
                 End If
             Catch ex As Exception

@@ -329,7 +329,7 @@ Public MustInherit Class SimulatedResult
     ''' </remarks>
     Public ReadOnly Property IsDiscrete() As Boolean
         Get
-            Return M_NativeResults.IsDiscrete(Pal.Native.IsDiscreteUses.Automatic)
+            Return M_NativeResults.IsDiscrete(Pal.Native.IsDiscreteUses.Percentile)
         End Get
     End Property
 
@@ -431,7 +431,7 @@ Public MustInherit Class SimulatedResult
     End Property
 
 
-    Public ReadOnly Property DescriptionForGraph(ByVal p_QualifyWithSimulationNameIfMoreThanOneSimulation As Boolean) As String
+    Public ReadOnly Property DescriptionForGraph(Optional ByVal p_QualifyWithSimulationNameIfMoreThanOneSimulation As Boolean = False) As String
         Get
             Dim l_ItemName As String = Me.Name
 
@@ -450,7 +450,7 @@ Public MustInherit Class SimulatedResult
         End Get
     End Property
 
-    Public ReadOnly Property ExcelCellAddressDisplayText(ByVal p_Qualification As ExcelCellAddressQualification) As String
+    Public ReadOnly Property ExcelCellAddressDisplayText(Optional ByVal p_Qualification As ExcelCellAddressQualification = ExcelCellAddressQualification.AutoWorkbook) As String
         Get
             Return Me.m_Parent.NativeCellAddressDisplayText(Me.Cell, p_Qualification)
         End Get
@@ -565,7 +565,7 @@ Public MustInherit Class SimulatedResult
     ''' <param name="p_RemoveErrors">Remove error values from returned array</param>
     ''' <param name="p_Sort">Sort array in ascending order before returning</param>
     ''' <returns></returns>
-    Public Function GetSamples(ByVal p_Filter As Boolean, ByVal p_RemoveErrors As Boolean, ByVal p_Sort As Boolean) As Double()
+    Public Function GetSamples(Optional ByVal p_Filter As Boolean = False, Optional ByVal p_RemoveErrors As Boolean = False, Optional ByVal p_Sort As Boolean = False) As Double()
         ' go to native sim results to get these samples
         Return Me.m_NativeResults.Samples(p_Filter, p_RemoveErrors, p_Sort, 0, -1)
     End Function
@@ -596,8 +596,8 @@ Public MustInherit Class SimulatedResult
     ''' <returns>Value corresponding to specified percentile</returns>
     ''' <remarks></remarks>
     Public Function PtoX(ByVal p As Double) As Double
-        'The DT default is PercentileMethod.Excel97, which will avoid always interpolating between values
-        Return Me.m_NativeResults.PtoX(Pal.Native.PercentileMethod.Excel97, p)
+        'The DT default is PercentileMethod.Excel, which will avoid always interpolating between values
+        Return Me.m_NativeResults.PtoX(Pal.Native.PercentileMethod.Excel, p)
     End Function
 
     ''' <summary>
@@ -607,8 +607,8 @@ Public MustInherit Class SimulatedResult
     ''' <returns>Array of values corresponding to specified percentiles</returns>
     ''' <remarks></remarks>
     Public Function PtoX(ByVal p() As Double) As Double()
-        'The DT default is PercentileMethod.Excel97, which will avoid always interpolating between values
-        Return Me.m_NativeResults.PtoX(Pal.Native.PercentileMethod.Excel97, p)
+        'The DT default is PercentileMethod.Excel, which will avoid always interpolating between values
+        Return Me.m_NativeResults.PtoX(Pal.Native.PercentileMethod.Excel, p)
     End Function
 
     ''' <summary>
@@ -739,7 +739,7 @@ Public MustInherit Class SimulatedResult
             Else
                 ' This is the spread between the 1st and 99th percentiles, which sets the
                 ' display resolution. For example, P99 = 250 and P1 = 50 give 200.
-                l_Range = Me.m_NativeItem.Sims(Me.m_SimIndex).PtoX(Galvator.DT.Native.PercentileMethod.Excel97, 0.99) - Me.m_NativeItem.Sims(Me.m_SimIndex).PtoX(Galvator.DT.Native.PercentileMethod.Excel97, 0.01)
+                l_Range = Me.m_NativeItem.Sims(Me.m_SimIndex).PtoX(Galvator.DT.Native.PercentileMethod.Excel, 0.99) - Me.m_NativeItem.Sims(Me.m_SimIndex).PtoX(Galvator.DT.Native.PercentileMethod.Excel, 0.01)
 
                 ' In the event of a date, we return a number formatter which formats as a number,
                 ' that is, as " 3.1415" instead of a date
@@ -770,7 +770,7 @@ Public MustInherit Class SimulatedResult
     ''' <param name="p_DisplayFormat">Display format for thumbnail</param>
     ''' <returns>Bitmap object containing draft copy of thumbnail graph</returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property StandardThumbnail(Optional p_Size As Drawing.Size = Nothing, Optional ByVal p_DisplayFormat As DT.Graphing.DistributionDisplayFormat = Pal.Graphing.DistributionDisplayFormat.Bars) As Drawing.Bitmap
+    Public ReadOnly Property StandardThumbnail(Optional p_Size As Drawing.Size = Nothing, Optional ByVal p_DisplayFormat As DT.Graphing.DistributionDisplayFormat = Pal.Graphing.DistributionDisplayFormat.RelativeFrequency) As Drawing.Bitmap
         Get
             Try
                 If p_Size.IsEmpty Then p_Size = New Drawing.Size(100, 65)
@@ -1021,7 +1021,7 @@ Public MustInherit Class SimulatedResult
                 Case SensitivityTornadoFormat.RegressionCoefficients, SensitivityTornadoFormat.RegressionMappedValues, SensitivityTornadoFormat.ContributionToVariance
                     ' Contribution to variance orders the regression by Ssrfraction. Both
                     ' coefficient formats use Sss.
-                    Dim l_OrderMethod As Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod = If(p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ContributionToVariance, Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.Ssrfraction, Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.Sss)
+                    Dim l_OrderMethod As Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod = If(p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ContributionToVariance, Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.sssrFraction, Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.stdBCoeff)
                     Dim l_StepwiseRegressionResults As Simulation.OutputSimResults.StepwiseRegressionResults = GetStepwiseRegressionResults(l_OrderMethod)
 
                     If Not l_StepwiseRegressionResults Is Nothing Then
@@ -1223,7 +1223,7 @@ Public MustInherit Class SimulatedResult
 
 #Region " PDF "
 
-    Public ReadOnly Property PDFFormula(ByVal p_LocalFormat As Boolean) As String
+    Public ReadOnly Property PDFFormula(Optional ByVal p_LocalFormat As Boolean = False) As String
         Get
             Try
                 'input only 

@@ -194,7 +194,7 @@ Public Class SimulatedStatFunction
     Public ReadOnly Property TargetIsMultiple As Boolean
         Get
             ' The cast throws if the native item is not a CellRefFunc.
-            Return CType(m_NativeItem, CellRefFunc).TargetIndices.Length > 1
+            Return CType(m_NativeItem, Simulation.Excel.CellRefFunc).TargetIndices.Length > 1
         End Get
     End Property
 
@@ -206,11 +206,11 @@ Public Class SimulatedStatFunction
         Get
             Select Case m_NativeItem.TargetType
                 Case SampleDataType.Output
-                    Return CType(m_Parent.NativeResults.Outputs(m_NativeItem.TargetIndex), Output).Cell
+                    Return CType(m_Parent.NativeResults.Outputs(m_NativeItem.TargetIndex), Simulation.Excel.Output).Cell
                 Case SampleDataType.Input
-                    Return CType(m_Parent.NativeResults.Inputs(m_NativeItem.TargetIndex), Input).Cell
-                Case SampleDataType.CellRef
-                    Return CType(m_Parent.NativeResults.CellRefFuncTargets(m_NativeItem.TargetIndex), CellRefFuncTarget).Cell
+                    Return CType(m_Parent.NativeResults.Inputs(m_NativeItem.TargetIndex), Simulation.Excel.Input).Cell
+                Case SampleDataType.CellRefFuncTarget
+                    Return CType(m_Parent.NativeResults.CellRefFuncTargets(m_NativeItem.TargetIndex), Simulation.Excel.CellRefFuncTarget).Cell
             End Select
             Return Nothing
         End Get
@@ -315,14 +315,14 @@ Public Class SimulatedStatFunction
                     m_Value = m_Parent.NativeResults.Outputs(m_NativeItem.TargetIndex).Sims(m_SimIndex)
                 Case SampleDataType.Input
                     m_Value = m_Parent.NativeResults.Inputs(m_NativeItem.TargetIndex).Sims(m_SimIndex)
-                Case SampleDataType.CellRef
+                Case SampleDataType.CellRefFuncTarget
                     m_Value = m_Parent.NativeResults.CellRefFuncTargets(m_NativeItem.TargetIndex).Sims(m_SimIndex)
             End Select
 
             If m_Value Is Nothing Then Return Double.NaN
 
             ' Range is based on 98% worthwhile spread
-            Return m_Value.PtoX(PercentileMethod.OccurredX, 0.99) - m_Value.PtoX(PercentileMethod.OccurredX, 0.01)
+            Return m_Value.PtoX(PercentileMethod.ObservationNumberedClosestToNP, 0.99) - m_Value.PtoX(PercentileMethod.ObservationNumberedClosestToNP, 0.01)
         Catch ex As Exception
             Return Double.NaN
         End Try

@@ -176,6 +176,7 @@ Partial Public Class CellFormattingPreferences
     ''' nothing is stored is 10000.
     ''' </summary>
     Public Const MAX_COLOR_CELL_MAX_COUNT As Integer = 100000
+    Private m_Context As RiskContext
     Private m_RegistryPersistencePath As String
 
     Public Sub New(ByVal p_Preferences As Preferences, Optional ByVal p_UseInternalDefaults As Boolean = False)

@@ -85,13 +85,13 @@ Public Class SimulationResults
         ' Results count as partial only while a run is in progress and no other application
         ' generated it. The non-short-circuit And evaluates both sides. RunComplete later
         ' overwrites this flag with the caller's value.
-        m_PartialResults = (p_RunStatus = ResultsRunStatus.InProgress) And (p_NativeResults.GeneratingApp = Galvator.DT.Native.GalvatorApp.NONE)
+        m_PartialResults = (p_RunStatus = ResultsRunStatus.InProgress) And (p_NativeResults.GeneratingApp = Galvator.DT.Native.GalvatorApp.Unknown)
 
         m_StringServer = p_Context.CreateStringServer(LocalizedStringCategory.SimulationResults, "SimulationResults")
         Me.m_CachedResults = New Dictionary(Of String, SimulatedResult)()
 
         '### Make sure internal workbook guids are up to date.
-        Dtools.RiskUpdateWorkbookGuids(Dtools.Channel.InProgressWorkbookChanged)
+        Dtools.RiskUpdateWorkbookGuids(Dtools.Channel.Simulation)
         p_Context.DebugLog.WriteText("Workbook Guids Updated", False)
 
         '### Match up the @RISK Simulation Model Map with the discovered Excel objects.
@@ -300,7 +300,7 @@ Public Class SimulationResults
     ''' <value>One of the values of the RandomNumberGenerator enumeration</value>
     Public ReadOnly Property RandomGenerator As RandomNumberGenerator
         Get
-            Return Me.m_NativeResults.RunParameters.RngType
+            Return CType(Me.m_NativeResults.RunParameters.RngType, RandomNumberGenerator)
         End Get
     End Property
 
@@ -429,7 +429,7 @@ Public Class SimulationResults
     ''' <param name="p_SimulationIndex">Index of the simulation for which the number of completed iterations is desired</param>
     ''' <returns>The number of iterations in simulation p_SimulationIndex for which
     ''' simulation data is available</returns>
-    Public ReadOnly Property NumCompletedIterations(p_SimulationIndex As Integer) As Integer
+    Public ReadOnly Property NumCompletedIterations(Optional p_SimulationIndex As Integer = 0) As Integer
         Get
             ' An index outside the simulation array throws.
             Return m_NativeResults.Sims(p_SimulationIndex).NumItersWithData
@@ -621,7 +621,7 @@ Public Class SimulationResults
     ''' <value>One of the CorrelationEnabledState values</value>
     Public ReadOnly Property CorrelationEnabledState As CorrelationEnabledState
         Get
-            Return Me.m_NativeResults.RunParameters.CorrelationsEnabledState
+            Return CType(Me.m_NativeResults.RunParameters.CorrelationsEnabledState, CorrelationEnabledState)
         End Get
     End Property
 
@@ -1033,7 +1033,7 @@ Public Class SimulationResults
                             Dim nativeStat = p_Cell.CellRefFuncs(j)
                             ' The first cell-ref function of the requested token type wins,
                             ' and later ones in the same cell are ignored.
-                            If p_Cell.CellRefFuncs(j).TokenType = Math.Cell.CellTokenType.SimResultFunction Then
+                            If p_Cell.CellRefFuncs(j).TokenType = Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction Then
                                 Return New SimulatedResultReference(
                                         SimulatedResultReferenceType.SimResultFunction,
                                         nativeStat.Index,
@@ -1048,7 +1048,7 @@ Public Class SimulationResults
                     If p_Cell.CellRefFuncs.Length > 0 Then
                         For j As Integer = 0 To p_Cell.CellRefFuncs.Length - 1
                             Dim nativeStat = p_Cell.CellRefFuncs(j)
-                            If p_Cell.CellRefFuncs(j).TokenType = Math.Cell.CellTokenType.SixSigmaFunction Then
+                            If p_Cell.CellRefFuncs(j).TokenType = Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction Then
                                 Return New SimulatedResultReference(
                                         SimulatedResultReferenceType.SixSigmaFunction,
                                         nativeStat.Index,

@@ -109,13 +109,13 @@ Partial Public Class StressAnalysis
         ' AddOutput event. XDK callers skip the question and always add it, and declining it
         ' ends the run with False.
         If Not cellHasFormula Then
-            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(m_StringServer.ResourceString("Message_CellToMonitorDoesntHaveFormula", Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.ReturnDefault, Nothing) Then
+            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(m_StringServer.ResourceString("Message_CellToMonitorDoesntHaveFormula", Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then
                 AddOutputToCell(m_Settings.CellToMonitor)
             Else
                 Return False
             End If
         ElseIf Not cellIsOutput Then
-            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(m_StringServer.ResourceString("Message_CellToMonitorDoesntHaveOutput", Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.ReturnDefault, Nothing) Then
+            If m_CalledFromXDK OrElse m_Context.DisplayAppYesNoQuery(m_StringServer.ResourceString("Message_CellToMonitorDoesntHaveOutput", Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then
                 AddOutputToCell(m_Settings.CellToMonitor)
             Else
                 Return False
@@ -260,7 +260,7 @@ Partial Public Class StressAnalysis
         ' Example: a baseline plus 4 stressed simulations at 1000 iterations each shows 5
         ' simulations and 5000 total iterations.
         Dim msg As String = String.Join(vbCrLf, {m_StringServer.ResourceString("Message_InitialUserPrompt_CurrentSettings", Nothing, Nothing, Nothing), "", vbTab & m_StringServer.ResourceString("Message_InitialUserPrompt_Simulations", CStr(numSims), Nothing, Nothing), vbTab & m_StringServer.ResourceString("Message_InitialUserPrompt_IterationsPerSim", CStr(itersPerSim), Nothing, Nothing), vbTab & m_StringServer.ResourceString("Message_InitialUserPrompt_TotalIterations", CStr(totalIters), Nothing, Nothing), "", m_StringServer.ResourceString("Message_InitialUserPrompt_Continue", Nothing, Nothing, Nothing)})
-        Return m_Context.DisplayAppOKCancelQuery(msg, DisplayAlertsOffQueryAction.ReturnOK, Nothing)
+        Return m_Context.DisplayAppOKCancelQuery(msg, DisplayAlertsOffQueryAction.ReturnTrue, Nothing)
     End Function
 
     Private Sub PerformFormulaSubstitutions()

@@ -73,7 +73,7 @@ Partial Public Class StressAnalysisSetup
     Private Shared Function ValidReportDestination(ByVal p_ReportDestination As ReportExcelWorkbookType) As Boolean
 
         Select Case p_ReportDestination
-            Case ReportExcelWorkbookType.NewWorkbook, ReportExcelWorkbookType.CurrentWorkbook
+            Case ReportExcelWorkbookType.NewWorkbook, ReportExcelWorkbookType.ActiveWorkbook
                 Return True
             Case Else
                 Return False
@@ -699,7 +699,7 @@ Partial Public Class StressAnalysisSetup
 
         If TryGetExcelNameBoolean(p_Workbook, "riskATSTreportsInActiveBook", val) Then
             If val Then
-                Me.ReportDestination = ReportExcelWorkbookType.CurrentWorkbook
+                Me.ReportDestination = ReportExcelWorkbookType.ActiveWorkbook
             Else
                 Me.ReportDestination = ReportExcelWorkbookType.NewWorkbook
             End If
@@ -970,7 +970,7 @@ Partial Public Class StressAnalysisSetup
         p_Workbook.Names.Add("riskATSTprintReport", , False,
                              , , , , , , (Me.IncludedReports And ReportType.QuickReport) <> 0)
         p_Workbook.Names.Add("riskATSTreportsInActiveBook", , False,
-                             , , , , , , Me.ReportDestination = ReportExcelWorkbookType.CurrentWorkbook)
+                             , , , , , , Me.ReportDestination = ReportExcelWorkbookType.ActiveWorkbook)
 
     End Sub
 
@@ -1394,7 +1394,7 @@ Partial Public Class StressAnalysisSetup
                 Throw New Exception("Error in object StressAnalysis. SingleInputs Is Nothing")
             End If
 
-            For Each input In Me.SingleInputs
+            For Each input As AnalysisInput In Me.SingleInputs
                 input.Validate()
             Next
 

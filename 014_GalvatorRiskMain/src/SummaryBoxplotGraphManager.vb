@@ -35,7 +35,7 @@ Public Class SummaryBoxplotGraphManager
         Next
 
         ' Set graph curve sources
-        Dim theBoxplotGraph As New SummaryBoxWhiskerGraph(GraphUsage.WinFormsForms, "", p_Context)
+        Dim theBoxplotGraph As New SummaryBoxWhiskerGraph(GraphUsage.Normal, "", p_Context)
 
         ' False because the graph is built fresh, not restored from a serialized string.
         Me.CompleteGraphSetup(theBoxplotGraph, False)
@@ -123,7 +123,7 @@ Public Class SummaryBoxplotGraphManager
 
 
             theBoxPlotGraph.YAxis.DateScaling = ResultGraphUtilities.AllResultsUseDateFormat(Me.Context, results)
-            theBoxPlotGraph.ExcelCellNumberFormat(NumberFormatUsage.Axis) = ResultGraphUtilities.CommonExcelNumberFormat(results)
+            theBoxPlotGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = ResultGraphUtilities.CommonExcelNumberFormat(results)
 
             ' Custom error text
             theBoxPlotGraph.CustomErrorText = Nothing

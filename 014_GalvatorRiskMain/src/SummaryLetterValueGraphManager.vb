@@ -25,7 +25,7 @@ Public Class SummaryLetterValueGraphManager
         For i As Integer = 0 To p_CurveSources.Count - 1
             m_CurveSources.Add(New SimulatedResultReference(p_CurveSources(i), -1))
         Next
-        Dim slvGraph As New SummaryLetterValueGraph(GraphUsage.DefaultGraph, "", p_Context)
+        Dim slvGraph As New SummaryLetterValueGraph(GraphUsage.Normal, "", p_Context)
         CompleteGraphSetup(slvGraph, False)
     End Sub
 
@@ -97,7 +97,7 @@ Public Class SummaryLetterValueGraphManager
 
             LVGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.LetterValue, False)
             LVGraph.YAxis.DateScaling = ResultGraphUtilities.AllResultsUseDateFormat(Me.Context, resultsToGraph)
-            LVGraph.ExcelCellNumberFormat(NumberFormatUsage.YAxisNumberFormat) = ResultGraphUtilities.CommonExcelNumberFormat(resultsToGraph)
+            LVGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = ResultGraphUtilities.CommonExcelNumberFormat(resultsToGraph)
             LVGraph.CustomErrorText = Nothing
 
         Catch ex As GraphCalculationException

@@ -60,7 +60,7 @@ Public Class SummaryTrendGraphManager
         Next
 
         ' Set graph curve sources
-        Dim theTrendGraph As New SummaryTrendGraph(GraphUsage.WinFormsForms, "", p_Context)
+        Dim theTrendGraph As New SummaryTrendGraph(GraphUsage.Normal, "", p_Context)
 
         ' Set up graph
         Me.CompleteGraphSetup(theTrendGraph, False)
@@ -171,11 +171,11 @@ Public Class SummaryTrendGraphManager
         ' keeps the current look.
         m_SimulationPathFormattingIsAutomatic = True
         m_SimulationPathAutomaticColor = simPathColor
-        m_SimulationPathAutomaticWidth = LineWidth.Narrow
+        m_SimulationPathAutomaticWidth = LineWidth.Thin
         m_SimulationPathAutomaticStyle = LineStyle.Solid
 
         m_SimulationPathColor = simPathColor
-        m_SimulationPathWidth = LineWidth.Narrow
+        m_SimulationPathWidth = LineWidth.Thin
         m_SimulationPathStyle = LineStyle.Solid
     End Sub
 
@@ -233,7 +233,7 @@ Public Class SummaryTrendGraphManager
 
 
             theTrendGraph.YAxis.DateScaling = ResultGraphUtilities.AllResultsUseDateFormat(Me.Context, results)
-            theTrendGraph.ExcelCellNumberFormat(NumberFormatUsage.Axis) = ResultGraphUtilities.CommonExcelNumberFormat(results)
+            theTrendGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = ResultGraphUtilities.CommonExcelNumberFormat(results)
 
             ' Custom error text
             theTrendGraph.CustomErrorText = Nothing
@@ -269,7 +269,7 @@ Public Class SummaryTrendGraphManager
                     m_SimulationPathCurve.ChangeDataSource(value, Nothing)
                 Else
                     ' Empty curve is being added; add a curve to the graph
-                    m_SimulationPathCurve = TrendGraph.Curves.Add(CurveType.LineDataSource, value, m_StringServer.ResourceString("Graph_Curve_TrendLine"), -1)
+                    m_SimulationPathCurve = TrendGraph.Curves.Add(CurveType.LineCurve, value, m_StringServer.ResourceString("Graph_Curve_TrendLine"), -1)
                     ' Automatic values are always set so the curve can return to automatic
                     ' formatting; manual values are applied only if formatting was manual when the
                     ' last curve was removed.

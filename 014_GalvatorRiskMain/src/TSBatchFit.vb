@@ -710,11 +710,11 @@ Partial Public Class TSBatchFit
         Dim sync As TSDefinition.SynchronizationType
         Select Case m_Settings.ForecastType
             Case TSFittingSetup.ForecastSyncEnum.FirstValue
-                sync = TSDefinition.SynchronizationType.FirstValue
+                sync = Global.Galvator.Risk.Main.TSDefinition.SynchronizationType.FirstValue
             Case TSFittingSetup.ForecastSyncEnum.LastValue
-                sync = TSDefinition.SynchronizationType.LastValue
+                sync = Global.Galvator.Risk.Main.TSDefinition.SynchronizationType.LastValue
             Case TSFittingSetup.ForecastSyncEnum.AnyValue
-                sync = TSDefinition.SynchronizationType.AnyValue
+                sync = Global.Galvator.Risk.Main.TSDefinition.SynchronizationType.AnyValue
         End Select
 
         'used only to set where TS functions are located

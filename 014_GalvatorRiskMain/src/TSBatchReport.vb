@@ -917,7 +917,7 @@ Partial Public Class TSBatchReport
     Private Sub ApplyStandardTableFormatting(p_Range As Excel.Range, p_ApplyThemeToLeftHeader As Boolean, Optional p_FormatLeftHeaderAsText As Boolean = True, Optional p_FormatTopHeaderAsText As Boolean = True, Optional p_HideBleeds As Boolean = True)
         Dim topHeader As Excel.Range = XLRange.Resize(p_Range, 1, Integer.MinValue)
 
-        DT.Reporting.ExcelReportThemes.ApplyThemeToTableTopHeader(topHeader, DT.Reporting.InsideBorderType.TableCells, DT.Reporting.TableType.Standard)
+        DT.Reporting.ExcelReportThemes.ApplyThemeToTableTopHeader(topHeader, DT.Reporting.InsideBorderType.HorizontalAndVertical, DT.Reporting.TableType.Report)
         If p_FormatTopHeaderAsText Then
             FormatAsText(topHeader)
         End If
@@ -928,7 +928,7 @@ Partial Public Class TSBatchReport
             ' The interior excludes both the header row and the header column.
             tableInterior = XLRange.Resize(p_Range, p_Range.Rows.Count - 1, p_Range.Columns.Count - 1)
             tableInterior = XLRange.Offset(tableInterior, 1, 1)
-            DT.Reporting.ExcelReportThemes.ApplyThemeToTableLeftHeader(leftHeader, DT.Reporting.InsideBorderType.AllCells, DT.Reporting.TableType.Standard)
+            DT.Reporting.ExcelReportThemes.ApplyThemeToTableLeftHeader(leftHeader, DT.Reporting.InsideBorderType.HorizontalAndVertical, DT.Reporting.TableType.Report)
             If p_FormatLeftHeaderAsText Then
                 FormatAsText(leftHeader)
             End If
@@ -937,7 +937,7 @@ Partial Public Class TSBatchReport
             tableInterior = XLRange.Resize(p_Range, p_Range.Rows.Count - 1, Integer.MinValue)
             tableInterior = XLRange.Offset(tableInterior, 1, 0)
         End If
-        DT.Reporting.ExcelReportThemes.ApplyThemeToTableInterior(tableInterior, DT.Reporting.InsideBorderType.AllCells, DT.Reporting.TableType.Standard)
+        DT.Reporting.ExcelReportThemes.ApplyThemeToTableInterior(tableInterior, DT.Reporting.InsideBorderType.HorizontalAndVertical, DT.Reporting.TableType.Report)
 
         ' Left-justify the data in the interior so that a format change to a column to the left of the table
         ' won't make the ordinl text jump if it switches from current number format to left-justified text.
@@ -1025,7 +1025,7 @@ Partial Public Class TSBatchReport
         ' pixels.
         Dim scaledWidth As Integer = Convert.ToInt32(4 / 3 * p_Scale * width)
         Dim scaledHeight As Integer = Convert.ToInt32(4 / 3 * p_Scale * height)
-        p_Graph.SaveImageFile(tempFile, ImageFileFormat.PNGFormat, scaledWidth, scaledHeight, p_ThumbnailMode)
+        p_Graph.SaveImageFile(tempFile, ImageFileFormat.PNG, scaledWidth, scaledHeight, p_ThumbnailMode)
 
         ' The picture is embedded rather than linked, so it does not depend on the temp file
         ' afterwards.

@@ -158,7 +158,7 @@ Public Class TSDefinition
                         Definition.GetCollectFromPropertyFunction(propFunc)
                     Case ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Lock
                         Definition.GetLockFromPropertyFunction(p_Context, p_ContextCell, propFunc)
-                    Case ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.StaticValue
+                    Case ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Static
                         Definition.GetStaticValueFromPropertyFunction(p_Context, p_ContextCell, propFunc)
                 End Select
             End If
@@ -177,9 +177,9 @@ Public Class TSDefinition
                 If Type = 0 Then
                     Func = Native.TimesSeries.FunctionalType.None
                 ElseIf Type = 1 Then
-                    Func = Native.TimesSeries.FunctionalType.NaturalLog
+                    Func = Native.TimesSeries.FunctionalType.ln
                 ElseIf Type = 2 Then
-                    Func = Native.TimesSeries.FunctionalType.LogDifference
+                    Func = Native.TimesSeries.FunctionalType.sqrt
                 Else
                     Continue For
                 End If
@@ -413,7 +413,7 @@ Public Class TSDefinition
             Return arg
         ElseIf arg.Source <> FlexibleValueSource.Value Then
             Return arg
-        ElseIf arg.Type = BasicValueType.Numeric Then
+        ElseIf arg.Type = BasicValueType.Number Then
             Return arg
         ElseIf IsNumeric(arg.ValueAsObject) Then
             Return New FlexibleValue(p_Context, CDbl(arg.ValueAsObject))
@@ -462,7 +462,7 @@ Public Class TSDefinition
                 Case BasicValueType.Boolean
                     m_Lock = value.ValueAsBoolean
                 ' Any numeric value locks, including 0. Only a boolean value can unlock.
-                Case BasicValueType.Numeric, CType(3, BasicValueType)
+                Case BasicValueType.Number, CType(3, BasicValueType)
                     m_Lock = True
                 Case Else
                     m_Lock = False
@@ -521,7 +521,7 @@ Public Class TSDefinition
             ' rebuilt formula for these models therefore always carries RiskTSTransform with type
             ' 1.
             If IsLogReturnRequired Then
-                Return Native.TimesSeries.FunctionalType.NaturalLog
+                Return Native.TimesSeries.FunctionalType.ln
             Else
                 Return m_Func
             End If
@@ -875,7 +875,7 @@ Public Class TSDefinition
                     ' Builds the RiskCategory(...) text, evaluates it in the defining cell, then
                     ' strips the wrapper and parses the text argument. Every failure is rethrown
                     ' as one message.
-                    Dim res As String = StringUtil.TryParseExcelTextArgument(RemoveTrailingString(RemoveLeadingString(ResolveFormulaNet(Category.DefiningContextCell, rCat, True), "RiskCategory("), ")"))
+                    Dim res As String = StringUtil.TryParseExcelTextArgument(RemoveTrailingString(RemoveLeadingString(Dtools.ResolveFormulaNet(Category.DefiningContextCell, rCat, True, True, False, False, True), "RiskCategory("), ")"))
                     If res Is Nothing Then Throw New Exception
                     Return res
                 End If
@@ -1101,9 +1101,9 @@ Public Class TSDefinition
         Select Case Func
             Case Native.TimesSeries.FunctionalType.None
                 Return Nothing
-            Case Native.TimesSeries.FunctionalType.NaturalLog
+            Case Native.TimesSeries.FunctionalType.ln
                 args.Add("1")
-            Case Native.TimesSeries.FunctionalType.LogDifference
+            Case Native.TimesSeries.FunctionalType.sqrt
                 args.Add("2")
         End Select
         args.Add(FormatExcelArgument(Shift, p_RoundNumbers))
@@ -1204,7 +1204,7 @@ Public Class TSDefinition
         ' Only constants are rounded, and references keep their address text.
         If p_RoundNumbers AndAlso p_Argument.Source = FlexibleValueSource.Value Then
             Select Case p_Argument.Type
-                Case BasicValueType.Numeric
+                Case BasicValueType.Number
                     Return FormatRoundedNumeric(p_Argument.ValueAsDouble)
                 Case BasicValueType.Array
                     Return FormatRoundedArray(p_Argument.ValueAsArray)

@@ -77,7 +77,7 @@ Partial Public Class TSFittingSetup
 	Private Sub LoadDefaultOptions(ByVal p_UseInternalDefaults As Boolean)
 		Dim objStore As PersistenceStore
 		If p_UseInternalDefaults Then
-			objStore = New PersistenceStore(PersistenceStore.StorageLocation.Resource, "")
+			objStore = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, "")
 		Else
 			objStore = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
 		End If
@@ -128,7 +128,7 @@ Partial Public Class TSFittingSetup
         m_ForecastType = p_Store.ReadEnum(Of ForecastSyncEnum)(FIELD_FORECASTTYPE, Nothing, ForecastSyncEnum.LastValue)
         m_ForecastLength = p_Store.ReadValue(FIELD_FORECASTLENGTH, Nothing, 24)
         m_ForecastStartIndex = p_Store.ReadValue(FIELD_FORECASTSTARTINDEX, Nothing, 0)
-        m_FitStatisticType = p_Store.ReadEnum(Of Statistic.StatisticType)(FIELD_FITSTATISTICTYPE, Nothing, Statistic.StatisticType.RootMeanSquareError)
+        m_FitStatisticType = p_Store.ReadEnum(Of Statistic.StatisticType)(FIELD_FITSTATISTICTYPE, Nothing, Statistic.StatisticType.AIC)
         ' Using Nothing as the fallback lets a missing Models entry be told apart. A missing entry
         ' then means every fittable model type.
         Dim strDefaultModels As String = Nothing
@@ -150,7 +150,7 @@ Partial Public Class TSFittingSetup
 		' Splits on the same comma that ModelTypesToString writes. Each piece must be a name that
 		' Model.ModelByFunctionName resolves.
 		Dim arrayOfStrings As String() = p_String.Split(c_MODELSEPARATOR)
-		Return New Collection(Of Type)((From singleString In arrayOfStrings Select Model.ModelByFunctionName(singleString).GetType).ToList)
+		Return New Collection(Of Type)((From singleString In arrayOfStrings Select modelType = Model.ModelByFunctionName(singleString).GetType).ToList)
 	End Function
 	Private Function AllModelTypes() As Collection(Of Type)
 		' Item1 of each AllFittableModelTypes entry is the model type.
@@ -208,7 +208,7 @@ Partial Public Class TSFittingSetup
 			objInput = New DT.TimeSeries.FitInput(p_Data, objTransformation, Name, 0)
 		End If
 		' The fit method stays NotSet here.
-		Dim enuMethod As DT.TimeSeries.FitDefinition.FitMethod = DT.TimeSeries.FitDefinition.FitMethod.NotSet
+		Dim enuMethod As DT.TimeSeries.FitDefinition.FitMethod = DT.TimeSeries.FitDefinition.FitMethod.MLE
 		Dim collModels As New Collection(Of Galvator.DT.TimeSeries.Model)
 		' Creates one model object per selected type, in the order of m_Models.
 		For Each mt In m_Models

@@ -151,8 +151,8 @@ Public Module TSUtil
     ''' <returns>The exception message.</returns>
     Public Function ErrorTransformMessage(ByVal p_Exception As ErrorTransform, p_Context As ProductContext) As String
         Select Case p_Exception.Type
-            Case ErrorTransform.ErrorType.NegativeValues : Return ResourseStringTSMessage(p_Context).ResourceString("TransformNegativeValues")
-            Case ErrorTransform.ErrorType.DataHasSmallSize : Return ResourseStringTSMessage(p_Context).ResourceString("InvalidDataSize")
+            Case ErrorTransform.ErrorType.NegativeValue : Return ResourseStringTSMessage(p_Context).ResourceString("TransformNegativeValues")
+            Case ErrorTransform.ErrorType.TooShortData : Return ResourseStringTSMessage(p_Context).ResourceString("InvalidDataSize")
             ' Only the two known error types are turned into messages. Any other type is
             ' rethrown to the caller.
             Case Else : Throw p_Exception
@@ -171,7 +171,7 @@ Public Module TSUtil
         ' COUNTA counts any non-empty cell, including text. The user is asked only when
         ' something would be overwritten.
         If p_Context.ExcelApplication.WorksheetFunction.CountA(p_Range) > 0 Then
-            Return p_Context.DisplayAppOKCancelQuery(ResourseStringTSMessage(p_Context).ResourceString("OverwriteDataWarning"), DisplayAlertsOffQueryAction.AnswerOK, Nothing)
+            Return p_Context.DisplayAppOKCancelQuery(ResourseStringTSMessage(p_Context).ResourceString("OverwriteDataWarning"), DisplayAlertsOffQueryAction.ReturnTrue, Nothing)
         End If
         Return True
     End Function
@@ -595,7 +595,7 @@ Public Module TSUtil
 
         ' The width is capped at the maximum number of batch subranges, one per column.
         If (p_SelectedRange.Columns.Count > TS_MAXIMUM_BATCH_FIT_SUBRANGES) Then
-            p_SelectedRange = XLRange.Resize(p_SelectedRange, columns:=TS_MAXIMUM_BATCH_FIT_SUBRANGES)
+            p_SelectedRange = XLRange.Resize(p_SelectedRange, p_NewColumnSize:=TS_MAXIMUM_BATCH_FIT_SUBRANGES)
         End If
     End Sub
 
@@ -614,7 +614,7 @@ Public Module TSUtil
         Using parsedExcelFormula As ParsedExcelFormula = New ParsedExcelFormula(p_Context.NativeContext, True, oldFormula)
             ' Only time series functions are kept, sorted by start position, so that the
             ' nesting filter below can compare each one with its predecessor.
-            Dim tsFunctions As List(Of ParsedExcelFormula.RiskFunction) = parsedExcelFormula.RiskFunctions.Where(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.TimeSeriesFunc)).OrderBy(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Position.Start).ToList()
+            Dim tsFunctions As List(Of ParsedExcelFormula.RiskFunction) = parsedExcelFormula.RiskFunctions.Where(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction)).OrderBy(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Position.Start).ToList()
             ' The cell is left unchanged when its formula has no time series function.
             If tsFunctions.Count = 0 Then Return False
             Dim lastValidPosition As Integer = tsFunctions(0).Token.Position.End

@@ -52,7 +52,7 @@ Partial Public Class TableSettings
         Dim l_Store As PersistenceStore
 
         If p_UseInternalDefaults Then
-            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Internal, Nothing)
+            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, Nothing)
         Else
             l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         End If

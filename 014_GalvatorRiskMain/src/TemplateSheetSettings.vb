@@ -33,7 +33,7 @@ Partial Public Class TemplateSheetSettings
         ' With p_UseInternalDefaults the registry is not read, but SaveAsDefaults still writes
         ' to the registry path.
         If p_UseInternalDefaults Then
-            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Internal, Nothing)
+            l_Store = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, Nothing)
         Else
             l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
         End If
@@ -52,7 +52,7 @@ Partial Public Class TemplateSheetSettings
     Private Sub ReadProperties(ByVal p_Store As PersistenceStore)
         ' The built-in defaults are a new worksheet as destination and the active workbook.
         ' Key names must match WriteProperties.
-        m_ApplicationType = p_Store.ReadEnum(Of ReportDestinationType)("ApplicationType", Nothing, ReportDestinationType.NewWorksheet)
+        m_ApplicationType = p_Store.ReadEnum(Of ReportDestinationType)("ApplicationType", Nothing, ReportDestinationType.Worksheet)
         m_ExcelWorkbookType = p_Store.ReadEnum(Of ReportExcelWorkbookType)("ExcelWorkbookType", Nothing, ReportExcelWorkbookType.ActiveWorkbook)
     End Sub
 

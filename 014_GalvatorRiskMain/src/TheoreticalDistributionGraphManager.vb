@@ -26,7 +26,7 @@ Public Class TheoreticalDistributionGraphManager
         If (Not String.IsNullOrEmpty(p_GraphSerializationString)) Then
             Try
                 'NOTE This is only called when a Theo Graph has been deserialized as the entire AnalyzeView has been deserialized
-                theGraph = New DistributionGraph(GraphUsage.WinFormsForms, p_GraphSerializationString, p_Context)
+                theGraph = New DistributionGraph(GraphUsage.Normal, p_GraphSerializationString, p_Context)
 
                 ' True because the graph comes from a serialized string.
                 Me.CompleteGraphSetup(theGraph, True)
@@ -38,7 +38,7 @@ Public Class TheoreticalDistributionGraphManager
 
         If (theGraph Is Nothing) Then
             ' Using graph serialization string was not possible; just create a blank Theoretical Graph
-            theGraph = New DistributionGraph(GraphUsage.WinFormsForms, Nothing, p_Context)
+            theGraph = New DistributionGraph(GraphUsage.Normal, Nothing, p_Context)
 
             Me.CompleteGraphSetup(theGraph, False)
 
@@ -159,7 +159,7 @@ Public Class TheoreticalDistributionGraphManager
             End If
 
 
-            theGraph.ExcelCellNumberFormat(NumberFormatUsage.All) = CStr(theInput.Cell.NumberFormat)
+            theGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = CStr(theInput.Cell.NumberFormat)
 
             For i As Integer = 0 To m_CurveSources.Count - 1
                 Dim input As ModelInput = m_CurveSources(i)
@@ -173,7 +173,7 @@ Public Class TheoreticalDistributionGraphManager
                 Select Case input.FunctionName
 
                     Case "COMPOUND"
-                        curveType = CurveType.SimResultDataSource
+                        curveType = CurveType.SimResultCurve
                         Dim theSnapshot As DataSnapshot = input.RiskCompoundSnapshot
                         If theSnapshot Is Nothing Then
                             Throw New GraphCalculationException(Me.Context, GraphCalculationStatus.UngraphableRiskCompound)
@@ -185,7 +185,7 @@ Public Class TheoreticalDistributionGraphManager
                         numValues = 1000
 
                     Case "MAKEINPUT"
-                        curveType = CurveType.SimResultDataSource
+                        curveType = CurveType.SimResultCurve
                         Dim theSnapshot As DataSnapshot = input.RiskMakeInputSnapshot
                         If theSnapshot Is Nothing Then
                             Throw New GraphCalculationException(Me.Context, GraphCalculationStatus.UngraphableRiskMakeInput)
@@ -195,7 +195,7 @@ Public Class TheoreticalDistributionGraphManager
                         numValues = theSnapshot.Statistics.NumTotalValues
 
                     Case Else
-                        curveType = CurveType.DistributionDataSource
+                        curveType = CurveType.DistributionCurve
 
                         dataSource = New DistributionDataSource(input.PDFFunction)
 
@@ -215,7 +215,7 @@ Public Class TheoreticalDistributionGraphManager
                 End If
 
                 If (i = 0) Then
-                    theGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.Item(AutomaticGraphColor.DistTheoreticalDistribution, Not Me.ApplyUserPreferences)
+                    theGraph.Curves(0).AutomaticColor = Me.Context.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.DistTheoreticalDistribution, Not Me.ApplyUserPreferences)
                 End If
             Next
 

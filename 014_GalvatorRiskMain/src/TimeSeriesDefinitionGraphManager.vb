@@ -184,7 +184,7 @@ Public Class TimeSeriesDefinitionGraphManager
         ' graph is built below.
         If (Not String.IsNullOrEmpty(p_GraphSerializationString)) Then
             Try
-                OriginalGraph = New SummaryTrendGraph(GraphUsage.ExternalSettings, p_GraphSerializationString, _
+                OriginalGraph = New SummaryTrendGraph(GraphUsage.Normal, p_GraphSerializationString, _
                                                       p_Context)
                 Me.CompleteGraphSetup(OriginalGraph, True)
             Catch
@@ -193,7 +193,7 @@ Public Class TimeSeriesDefinitionGraphManager
 
         ' Default to a normal setup and hidden data source, if required.
         If (OriginalGraph Is Nothing) Then
-            OriginalGraph = New SummaryTrendGraph(GraphUsage.ExternalSettings, Nothing, p_Context)
+            OriginalGraph = New SummaryTrendGraph(GraphUsage.Normal, Nothing, p_Context)
             Me.CompleteGraphSetup(OriginalGraph, False)
             ' Default colours and styles are loaded only on this path. Passing Not
             ' p_ApplyUserPreferences selects the internal defaults over the user's.
@@ -234,7 +234,7 @@ Public Class TimeSeriesDefinitionGraphManager
             Using ParsedLocalFunc As New Galvator.DT.ParseExcelFormula.ParsedExcelFormula(SourceModelInput.Context.NativeContext, True, ModelInputAsLocalFunction)
                 ' Only the first function flagged as a time-series distribution is used, and
                 ' any others in the formula are ignored.
-                Dim FirstLevelFunction As Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskFunction = ParsedLocalFunc.RiskFunctions.FirstOrDefault(Function(func) func.Token.Types.HasFlag(Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.IsTimeSeriesDistribution))
+                Dim FirstLevelFunction As Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskFunction = ParsedLocalFunc.RiskFunctions.FirstOrDefault(Function(func) func.Token.Types.HasFlag(Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction))
                 Return TSDefinition.DefinitionFromFormula(SourceModelInput.Context, SourceModelInput.Cell, FirstLevelFunction)
             End Using
         End Get
@@ -415,7 +415,7 @@ Public Class TimeSeriesDefinitionGraphManager
             .OuterBandRange = Pref.TrendOuterRange
 
             ' This is being done automatically for now
-            Me.SummaryGraph.Curves(INDEX_CENTER_LINE).AutomaticLineWidth = LineWidth.Normal
+            Me.SummaryGraph.Curves(INDEX_CENTER_LINE).AutomaticLineWidth = LineWidth.Medium
             .Legend.Visible = Pref.TrendDisplayLegend
         End With
     End Sub
@@ -437,20 +437,20 @@ Public Class TimeSeriesDefinitionGraphManager
         ' same defaults, so switching to manual starts from the default look.
         m_SamplePathFormattingIsAutomatic = True
         m_SamplePathAutomaticColor = SamplePathDefaultColor
-        m_SamplePathAutomaticWidth = LineWidth.AutomaticOrNormal
-        m_SamplePathAutomaticStyle = LineStyle.AutomaticOrSolid
+        m_SamplePathAutomaticWidth = LineWidth.Medium
+        m_SamplePathAutomaticStyle = LineStyle.Solid
         m_SamplePathColor = SamplePathDefaultColor
-        m_SamplePathWidth = LineWidth.AutomaticOrNormal
-        m_SamplePathStyle = LineStyle.AutomaticOrSolid
+        m_SamplePathWidth = LineWidth.Medium
+        m_SamplePathStyle = LineStyle.Solid
 
         ' Set colors and styles for historical path
         m_HistoricalPathFormattingIsAutomatic = True
         m_HistoricalPathAutomaticColor = HistoricalPathDefaultColor
-        m_HistoricalPathAutomaticWidth = LineWidth.AutomaticOrNormal
-        m_HistoricalPathAutomaticStyle = LineStyle.AutomaticOrSolid
+        m_HistoricalPathAutomaticWidth = LineWidth.Medium
+        m_HistoricalPathAutomaticStyle = LineStyle.Solid
         m_HistoricalPathColor = HistoricalPathDefaultColor
-        m_HistoricalPathWidth = LineWidth.AutomaticOrNormal
-        m_HistoricalPathStyle = LineStyle.AutomaticOrSolid
+        m_HistoricalPathWidth = LineWidth.Medium
+        m_HistoricalPathStyle = LineStyle.Solid
     End Sub
 
 #End Region
@@ -507,7 +507,7 @@ Public Class TimeSeriesDefinitionGraphManager
             Dim SourceDef As TSDefinition = Me.SourceDefinition
             If (Not SourceMI Is Nothing) Then
                 Me.SummaryGraph.XAxis.DateScaling = SourceModelInput.UseDateFormatting
-                Me.SummaryGraph.ExcelCellNumberFormat(NumberFormatUsage.Tick) = SourceModelInput.Cell.NumberFormat
+                Me.SummaryGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = SourceModelInput.Cell.NumberFormat
 
             End If
 
@@ -658,7 +658,7 @@ Public Class TimeSeriesDefinitionGraphManager
             Dim SourceMI As ModelInput = Me.SourceModelInput
             Dim SourceDef As TSDefinition = Me.SourceDefinition
             If (SourceMI IsNot Nothing) Then SummaryGraph.XAxis.DateScaling = SourceModelInput.UseDateFormatting
-            If (SourceMI IsNot Nothing) Then SummaryGraph.ExcelCellNumberFormat(NumberFormatUsage.Tick) = SourceModelInput.Cell.NumberFormat
+            If (SourceMI IsNot Nothing) Then SummaryGraph.ExcelCellNumberFormat(NumberFormatUsage.StatisticXDimensioned) = SourceModelInput.Cell.NumberFormat
 
             ' See Note below in this sub regarding horizontal autoranging during animations
             If (Me.ShowSamplePath AndAlso m_SamplePathCurve IsNot Nothing) Then
@@ -684,14 +684,14 @@ Public Class TimeSeriesDefinitionGraphManager
         ' Any other format, including None, blanks both title lines.
         Select Case Me.Title
             Case TitleFormat.NameModelTransformations
-                p_Graph.Title.AutomaticMainText = p_Definition.Name(True)
+                p_Graph.Title.AutomaticMainText = p_Definition.GraphTitle(True)
                 ' The subtitle includes the sync range only in this format. NameFunction shows
                 ' the function text instead.
                 p_Graph.Title.AutomaticDescriptionText = Me.GraphSubtitle(p_Definition, True)
 
             Case TitleFormat.NameFunction
                 ' Note that the sync range is not involved in the function, so we're not going to show it
-                p_Graph.Title.AutomaticMainText = p_Definition.Name(False)
+                p_Graph.Title.AutomaticMainText = p_Definition.GraphTitle(False)
                 p_Graph.Title.AutomaticDescriptionText = p_Definition.ExcelFunction(True, True)
 
             Case Else
@@ -736,7 +736,7 @@ Public Class TimeSeriesDefinitionGraphManager
 
             ' Set or create the curve.
             If (m_SamplePathCurve Is Nothing) Then
-                m_SamplePathCurve = SummaryGraph.Curves.Add(CurveType.Line, value, m_StringServer.ResourceString("CurveDescription_SamplePath"))
+                m_SamplePathCurve = SummaryGraph.Curves.Add(CurveType.LineCurve, value, m_StringServer.ResourceString("CurveDescription_SamplePath"))
                 ' The automatic values are always stored on the new curve, so switching back
                 ' to automatic later has them. Manual values are applied only when formatting
                 ' is not automatic.
@@ -783,7 +783,7 @@ Public Class TimeSeriesDefinitionGraphManager
 
             ' Set or create the curve.
             If (m_HistoricalPathCurve Is Nothing) Then
-                m_HistoricalPathCurve = Me.SummaryGraph.Curves.Add(CurveType.Line, value, m_StringServer.ResourceString("CurveDescription_Historical"))
+                m_HistoricalPathCurve = Me.SummaryGraph.Curves.Add(CurveType.LineCurve, value, m_StringServer.ResourceString("CurveDescription_Historical"))
                 ' This follows the same pattern as the sample path: automatic values are
                 ' always set and manual values only when chosen.
                 m_HistoricalPathCurve.AutomaticColor = m_HistoricalPathAutomaticColor
@@ -966,10 +966,10 @@ Public Class TimeSeriesDefinitionGraphManager
             With p_Definition
                 ' Function     
                 Select Case .Func
-                    Case Native.TimesSeries.FunctionalType.Exponential
+                    Case Native.TimesSeries.FunctionalType.ln
                         Statements.Add(m_StringServer.ResourceString("TitleDescription_FunctionExponential"))
 
-                    Case Native.TimesSeries.FunctionalType.Square
+                    Case Native.TimesSeries.FunctionalType.sqrt
                         Statements.Add(m_StringServer.ResourceString("TitleDescription_FunctionSquare"))
 
                 End Select
@@ -987,13 +987,13 @@ Public Class TimeSeriesDefinitionGraphManager
                 ' Type of detrending
                 Select Case .Seasonalize
 
-                    Case Native.TimesSeries.SeasonalityType.Detrend
+                    Case Native.TimesSeries.SeasonalityType.differenced
                         Statements.Add(m_StringServer.ResourceString("TitleDescription_SeasonalityFirst"))
 
-                    Case Native.TimesSeries.SeasonalityType.SubtractSecondDifference
+                    Case Native.TimesSeries.SeasonalityType.doubly_differenced
                         Statements.Add(m_StringServer.ResourceString("TitleDescription_SeasonalitySecond"))
 
-                    Case Native.TimesSeries.SeasonalityType.SubtractSeasonality
+                    Case Native.TimesSeries.SeasonalityType.additive
                         Statements.Add(m_StringServer.ResourceString("TitleDescription_SeasonalityAdditive"))
                 End Select
 

@@ -35,7 +35,7 @@ Public Class TornadoBar
       _AdditionalUpperLabel = p_AdditionalLabel
     End If
     ' One-sided bars always get Custom shading.
-    _ShadingStyle = TornadoBarShadingStyle.Custom
+    _ShadingStyle = TornadoBarShadingStyle.None
   End Sub
 
 
@@ -47,7 +47,7 @@ Public Class TornadoBar
                  p_InputName As String, _
                  p_LowerValue As Double, _
                  p_UpperValue As Double, _
-                 Optional p_ShadingStyle As TornadoBarShadingStyle = TornadoBarShadingStyle.Custom, _
+                 Optional p_ShadingStyle As TornadoBarShadingStyle = TornadoBarShadingStyle.None, _
                  Optional p_AdditionalLowerLabel As String = Nothing, _
                  Optional p_AdditionalUpperLabel As String = Nothing)
 

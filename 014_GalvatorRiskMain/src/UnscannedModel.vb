@@ -110,11 +110,11 @@ Partial Public Class UnscannedModelInput
 
             ' the correlation properties
             If riskFunction.HasPropertyFunction(ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction.
-                                                             PropertyFunctionType.Correlate) Then
+                                                             PropertyFunctionType.Corrmat) Then
                 Dim correlation As ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction = _
                     XLUtil.ParsedExcelFormulaHelper.GetPropertyFunction(Context, riskFunction, _
                                                          ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction.
-                                                             PropertyFunctionType.Correlate, 2, 3)
+                                                             PropertyFunctionType.Corrmat, 2, 3)
                 ' The correlation name is the raw first argument text of RiskCorrmat in
                 ' LocalFunction, up to the next list separator. For example, with "," as
                 ' separator, "RiskCorrmat(Matrix1,2)" starts just past the "(" and stops at

@@ -190,13 +190,13 @@ Partial Public Class UnscannedModelStatFunction
 				False)
 		' For a range argument, the anchor cell is kept. A name is read only when that cell
 		' holds a non-empty constant rather than a formula.
-		If result.Source = FlexibleValueSource.Range And result.Type = BasicValueType.Range Then
+		If result.Source = FlexibleValueSource.Range And result.Type = BasicValueType.Formula Then
 			p_TargetCell = result.ValueAsRange
 
 			If Not CBool(p_TargetCell.HasFormula) AndAlso p_TargetCell.Value2 IsNot Nothing Then
 				p_TargetName = result.ResolveAsName
 			End If
-		ElseIf result.Source = FlexibleValueSource.Value And result.Type = BasicValueType.String Then
+		ElseIf result.Source = FlexibleValueSource.Value And result.Type = BasicValueType.Text Then
 			p_TargetName = result.ResolveAsName
 		End If
 	End Sub

@@ -50,7 +50,7 @@ Partial Public Class WhatIfAnalysisReportSettings
     Private Const DEFAULT_SPIDER_GRAPH_REPORT = True
     Private Const DEFAULT_TORNADO_GRAPH_REPORT = True
     Private Const DEFAULT_USE_PERCENT_CHANGE_IN_GRAPHS = False
-    Private Const DEFAULT_REPORT_DESTINATION = ReportExcelWorkbookType.New_along_with_Current
+    Private Const DEFAULT_REPORT_DESTINATION = ReportExcelWorkbookType.NewWorkbook
     Private Const DEFAULT_SELECT_ALL_OUTPUTS = True
     Private Const DEFAULT_SELECT_ONLY_TOP_RANKING_INPUTS = True
     Private Const DEFAULT_SELECT_ONLY_INPUTS_OVER_THRESHOLD = True

@@ -16,7 +16,7 @@ Public Class WhatIfAnalysisResults
         m_CachedOutputBaseValues = GetOutputBaseValues()
         m_CachedInputBaseValues = GetInputBaseValues()
         GetInputIndices(m_CachedOneWayInputIndices, m_CachedMultiWayInputIndices, m_CachedAutoVaryInputIndices)
-        RiskVaryCount(Channel.Analysis, m_NumOneWayRecalcs, m_NumMultiWayRecalcs)
+        Dtools.RiskVaryCount(Dtools.Channel.ModelScan, m_NumOneWayRecalcs, m_NumMultiWayRecalcs)
     End Sub
 
 #Region "Completed Run Stats"

@@ -102,9 +102,9 @@ Partial Public Class WhatIfAnalysisSettings
       'Read defaults settings from internal defaults or from HKEY_CURRENT_USER registry. 
       Dim l_Store As PersistenceStore
       If p_UseInternalDefaults Then
-         l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Internal, Nothing)
+         l_Store = New PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, Nothing)
       Else
-         l_Store = New PersistenceStore(PersistenceStore.StorageLocation.RegistryHKCU, m_DefaultsRegistryPath)
+         l_Store = New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
       End If
 
       ReadProperties(l_Store)
@@ -132,7 +132,7 @@ Partial Public Class WhatIfAnalysisSettings
    Public Sub SaveAsDefaults()
 
       'Write as settings to HKEY_CURRENT_USER registry.
-      Dim l_Store As New PersistenceStore(PersistenceStore.StorageLocation.RegistryHKCU, m_DefaultsRegistryPath)
+      Dim l_Store As New PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath)
 
       WriteProperties(l_Store)
 
@@ -584,7 +584,7 @@ Partial Public Class WhatIfAnalysisSettings
       'handle legacy naming - remove "TopRank" from the name
       'i.e. "TopRankNumberOfRuns" to "NumberOfRuns" for save as default to registry
       'adding "_AtRisk_WhatIfSetting_" prefix for xlnames
-      If p_Store.Location = PersistenceStore.StorageLocation.XLName Then
+      If p_Store.Location = PersistenceStore.StorageLocation.Workbook Then
          If p_Name.StartsWith(LEGACY_XLNAME_PREFIX) Then
             Return p_Name
          End If

@@ -148,6 +148,23 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.Library, LocalizedStringCategory.General,
                  LocalizedStringCategory.SourceCode, LocalizedStringCategory.CoreUI, LocalizedStringCategory.Utilities
                 Return p_Category.ToString()
+            ' The Risk add-in's own string groups: the keys are prefixed with the category name.
+            Case LocalizedStringCategory.AdvSensitivityAnalysis, LocalizedStringCategory.AdvancedTools, LocalizedStringCategory.Analysis,
+                 LocalizedStringCategory.Application, LocalizedStringCategory.ApplicationMessage, LocalizedStringCategory.Base,
+                 LocalizedStringCategory.Charting, LocalizedStringCategory.Components, LocalizedStringCategory.Correlation,
+                 LocalizedStringCategory.Dialogs, LocalizedStringCategory.DockableWindows, LocalizedStringCategory.DomainClasses,
+                 LocalizedStringCategory.FitDefinition, LocalizedStringCategory.FittingAndBootstrap, LocalizedStringCategory.Formulas,
+                 LocalizedStringCategory.Frequency_Graph, LocalizedStringCategory.GeneralContext, LocalizedStringCategory.GoalSeek,
+                 LocalizedStringCategory.Graphing, LocalizedStringCategory.GraphingComponents, LocalizedStringCategory.GraphingWinForms,
+                 LocalizedStringCategory.GuiText, LocalizedStringCategory.InputsOrOutputs, LocalizedStringCategory.Main,
+                 LocalizedStringCategory.MainMiscText, LocalizedStringCategory.ModelDocumentInsights, LocalizedStringCategory.Optimization,
+                 LocalizedStringCategory.RISKOptimizer, LocalizedStringCategory.ReportsGlobalObjects, LocalizedStringCategory.Results,
+                 LocalizedStringCategory.RiskApp, LocalizedStringCategory.RiskGraph, LocalizedStringCategory.RiskMain,
+                 LocalizedStringCategory.RiskResult, LocalizedStringCategory.RiskUI, LocalizedStringCategory.Risk_Queries,
+                 LocalizedStringCategory.SIM, LocalizedStringCategory.SimulationResults, LocalizedStringCategory.Specific,
+                 LocalizedStringCategory.StressAnalysis, LocalizedStringCategory.Table, LocalizedStringCategory.TimeSeries,
+                 LocalizedStringCategory.TwoDSimulatedResult, LocalizedStringCategory.WarningMessage, LocalizedStringCategory.XL
+                Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")
         End Select

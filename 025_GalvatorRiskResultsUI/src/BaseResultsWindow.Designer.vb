@@ -239,7 +239,7 @@ Partial Class BaseResultsWindow
     Private WithEvents DXPanelSeparator4 As DevExpress.XtraEditors.PanelControl
     Private WithEvents DXPanelSeparatorOverlays As DevExpress.XtraEditors.PanelControl
     Private WithEvents DXPanelSeparator6 As DevExpress.XtraEditors.PanelControl
-    Private WithEvents DXDropDownButtonSettings As DevExpress.XtraEditors.DropDownButton
+    Friend WithEvents DXDropDownButtonSettings As DevExpress.XtraEditors.DropDownButton
     Private WithEvents DXCheckButtonFilter As DevExpress.XtraEditors.CheckButton
     Private WithEvents PanelControl3 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents DXDropDownButtonOverlays As DevExpress.XtraEditors.DropDownButton

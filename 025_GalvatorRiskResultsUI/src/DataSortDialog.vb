@@ -363,7 +363,7 @@ Partial Public Class DataSortDialog
 
     Protected Overrides Sub OnHelpClick(sender As Object, ByVal e As EventArgs)
         MyBase.OnHelpClick(sender, e)
-        Me.Context.DisplayHelp(HelpContext.ShowingTheBestDataInTheGrid)
+        Me.Context.DisplayHelp(HelpContext.DataSortDialog)
     End Sub
 
     Protected Overrides Sub OnOKClick(sender As Object, ByVal e As EventArgs)
@@ -407,7 +407,7 @@ Partial Public Class DataSortDialog
                         ' the row position.
                         e.Value = s_GridColumn.AbsoluteIndex
                     Case "Cell"
-                        e.Value = s_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.WorkbookSheetRow)
+                        e.Value = s_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)
                     Case "Name"
                         e.Value = s_SimulatedResult.Name(True)
                     Case "Simulation"

@@ -63,7 +63,7 @@ Public Class DetailedStatisticsWindow
     ''' Applies the configuration to the grid in order: row count, columns, simulation visibility,
     ''' then focus on FocusedResult.
     ''' </summary>
-    Public Overrides Sub UpdateWindowState()
+    Public Overrides Sub UpdateWindowState() Implements IDetailedStatisticsWindow.UpdateWindowState
         ' m_PreventEvents blocks re-entry. It also silences FocusedColumnChanged while this method
         ' moves the focus itself; otherwise each focus step below would raise
         ' FocusedResultChanged. The whole update is skipped while the grid is still loading data
@@ -132,12 +132,12 @@ Public Class DetailedStatisticsWindow
                     ' StatName is focused first so that a result of type None still leaves a valid
                     ' focused column.
                     .FocusedColumn = .Columns.ColumnByFieldName("StatName")
-                    If FocusedResult.Type = SimulatedResultReferenceType.Output Then
+                    If FocusedResult.Type = SimulatedResultReferenceType.SimulatedOutput Then
                         ' Output columns come first at ItemIndex * numSimulations + SimIndex. With
                         ' 3 simulations, output 2 of simulation 1 is column 7.
                         Dim columnIndex As Integer = FocusedResult.ItemIndex * numSimulations + FocusedResult.SimIndex
                         .FocusedColumn = .Columns.Item(columnIndex)
-                    ElseIf FocusedResult.Type = SimulatedResultReferenceType.Input Then
+                    ElseIf FocusedResult.Type = SimulatedResultReferenceType.SimulatedInput Then
                         ' Input columns follow all output columns, so the output block of
                         ' NumOutputs * numSimulations is added. With 2 outputs and 3 simulations,
                         ' input 1 of simulation 2 is column 1*3 + 2 + 6 = 11.
@@ -204,11 +204,11 @@ Public Class DetailedStatisticsWindow
             Dim message As String
             Select Case p_ReportType
                 Case ReportDestinationType.WorkSheet
-                    message = RiskTable.Message(Context, RiskTableMessage.ReportSizeWarning, maxRows.ToString("N0"), Nothing, Nothing)
+                    message = RiskTable.Message(Context, RiskTableMessage.UnableToExportToExcel, maxRows.ToString("N0"), Nothing, Nothing)
                 Case ReportDestinationType.Word
-                    message = RiskTable.Message(Context, RiskTableMessage.TooManyColumnValuesFoReport, maxRows.ToString("N0"), Nothing, Nothing)
+                    message = RiskTable.Message(Context, RiskTableMessage.UnableToPrintTable, maxRows.ToString("N0"), Nothing, Nothing)
                 Case ReportDestinationType.Copy
-                    message = RiskTable.Message(Context, RiskTableMessage.ReportFullFileSizeWarning, maxRows.ToString("N0"), Nothing, Nothing)
+                    message = RiskTable.Message(Context, RiskTableMessage.UnableToSaveAsPDF, maxRows.ToString("N0"), Nothing, Nothing)
                 Case Else
                     Throw New ArgumentOutOfRangeException("ReportType")
             End Select
@@ -268,8 +268,8 @@ Public Class DetailedStatisticsWindow
                     Dim toolTipText As String = String.Format("{1}{0}{2}{0}{3}{0}{4}", _
                                            Environment.NewLine, _
                                            result.Name(True), _
-                                           result.Description(SimResultDescriptionStyle.Standard, True), _
-                                           result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Full), _
+                                           result.Description(SimResultDescriptionStyle.InputOutputTableHeader, True), _
+                                           result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook), _
                                            result.FormulaLocal)
 
                     .Caption = toolTipText
@@ -284,7 +284,7 @@ Public Class DetailedStatisticsWindow
     End Sub
     Protected Overrides Sub OnHelpClick(ByVal sender As Object, ByVal e As EventArgs)
         MyBase.OnHelpClick(sender, e)
-        Context.DisplayHelp(HelpContext.HowToManageDetailedStatistics)
+        Context.DisplayHelp(HelpContext.DetailedStatisticsWindow)
     End Sub
 
     Protected Overrides Sub OnSimulationChanged(ByVal p_SimulationIndex As Integer)
@@ -298,8 +298,8 @@ Public Class DetailedStatisticsWindow
 
         ' Distribution graphs need a focused input or output. Sensitivity and scenario graphs
         ' below need a focused output.
-        Dim isFocusedAnInputOrOutput As Boolean = (FocusedResult.Type = SimulatedResultReferenceType.Input Or FocusedResult.Type = SimulatedResultReferenceType.Output)
-        Dim isFocusedAnOutput As Boolean = (FocusedResult.Type = SimulatedResultReferenceType.Output)
+        Dim isFocusedAnInputOrOutput As Boolean = (FocusedResult.Type = SimulatedResultReferenceType.SimulatedInput Or FocusedResult.Type = SimulatedResultReferenceType.SimulatedOutput)
+        Dim isFocusedAnOutput As Boolean = (FocusedResult.Type = SimulatedResultReferenceType.SimulatedOutput)
 
         Dim transFormat As FormLocalizer = New FormLocalizer(Context, Me, GetType(ResultGridWindow))
 
@@ -319,16 +319,16 @@ Public Class DetailedStatisticsWindow
             EnumText.DistDisplayFormat(Context, DistDisplayFormat.CumulativeAscending, True), _
             AddressOf DisplayCumulativeAscendingChart, True, True, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Frequency, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.RelativeFrequency, True), _
             AddressOf DisplayFrequencyChart, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Tornado, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Density, True), _
             AddressOf DisplayDistributionPercentileChart_Tornado, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.CumulativeOverlay, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Automatic, True), _
             AddressOf DisplayCumulativeOverlayChart, True, True, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.BoxPlot, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.DiscreteProbability, True), _
             AddressOf DisplayBoxPlotChart, True, False, Nothing, Nothing)
 
         Dim secondaryAxisOverlaySubMenu As BarSubItem = DXPopupMenuUtil.AddBarSubMenu(distSubMenu, _
@@ -350,24 +350,24 @@ Public Class DetailedStatisticsWindow
              isFocusedAnOutput, False, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(sensitivitySubMenu, _
             transFormat.MenuItemText("DXDropDownButtonExplore", "Tornado", _
-            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.RankCorrelation, True), Nothing, Nothing), _
+            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.CorrelationCoefficients, True), Nothing, Nothing), _
             AddressOf DisplaySensitivityChart_RankCorrelation, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(sensitivitySubMenu, _
             transFormat.MenuItemText("DXDropDownButtonExplore", "Tornado", _
-            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.CriticalityIndex, True), Nothing, Nothing), _
+            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.ChangeInOutputStatistic, True), Nothing, Nothing), _
             AddressOf DisplaySensitivityChart_Criticality, True, False, Nothing, Nothing)
 
         ' Regression, contribution to variance and spider items are enabled only when the
         ' configuration supports them.
         DXPopupMenuUtil.AddBarButtonItem(sensitivitySubMenu, _
             transFormat.MenuItemText("DXDropDownButtonExplore", "Tornado", _
-            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.Regression, True), Nothing, Nothing), _
+            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.RegressionMappedValues, True), Nothing, Nothing), _
             AddressOf DisplaySensitivityChart_Regression, _
             WindowConfiguration.SupportsRegressionMappedValues, False, Nothing, Nothing)
 
         DXPopupMenuUtil.AddBarButtonItem(sensitivitySubMenu, _
             transFormat.MenuItemText("DXDropDownButtonExplore", "Tornado", _
-            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.PercentContributionToVariance, True), Nothing, Nothing), _
+            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.RegressionCoefficients, True), Nothing, Nothing), _
             AddressOf DisplaySensitivityChart_PercentContributionToVariance, True, False, Nothing, Nothing)
 
         DXPopupMenuUtil.AddBarButtonItem(sensitivitySubMenu, _
@@ -377,7 +377,7 @@ Public Class DetailedStatisticsWindow
             WindowConfiguration.SupportsContributionToVariance, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(sensitivitySubMenu, _
             transFormat.MenuItemText("DXDropDownButtonExplore", "Spider", _
-            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.RankCorrelation, False), Nothing, Nothing), _
+            EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.CorrelationCoefficients, False), Nothing, Nothing), _
             AddressOf DisplaySensitivityChart_Spider, _
            WindowConfiguration.SupportsSpiderGraphs, _
             True, Nothing, Nothing)
@@ -407,16 +407,16 @@ Public Class DetailedStatisticsWindow
         RaiseEvent DisplayDistributionGraph(DistDisplayFormat.CumulativeAscending, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayFrequencyChart()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Frequency, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.RelativeFrequency, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayDistributionPercentileChart_Tornado()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Tornado, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Density, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayCumulativeOverlayChart()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.CumulativeOverlay, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayBoxPlotChart()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.BoxPlot, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.DiscreteProbability, DistSecondaryAxisOverlay.None, False)
     End Sub
     ''' <summary>
     ''' Both overlay choices keep a cumulative descending primary curve and differ only in the
@@ -429,22 +429,22 @@ Public Class DetailedStatisticsWindow
         RaiseEvent DisplayDistributionGraph(DistDisplayFormat.CumulativeDescending, DistSecondaryAxisOverlay.CumulativeDescending, False)
     End Sub
     Private Sub DisplaySensitivityChart_RankCorrelation()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.RankCorrelation, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoCorrelationCoefficients, False)
     End Sub
     Private Sub DisplaySensitivityChart_Criticality()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.CriticalityIndex, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoChangeInOutputStatistic, False)
     End Sub
     Private Sub DisplaySensitivityChart_Regression()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.Regression, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoRegressionMappedValues, False)
     End Sub
     Private Sub DisplaySensitivityChart_PercentContributionToVariance()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.PercentContributionToVariance, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoRegressionCoefficients, False)
     End Sub
     Private Sub DisplaySensitivityChart_ContributionToVariance()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.ContributionToVariance, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoContributionToVariance, False)
     End Sub
     Private Sub DisplaySensitivityChart_Spider()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.Spider, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.SpiderChangeInOutputStatistic, False)
     End Sub
     Protected Overrides Sub OnFilterClick(ByVal p_IsChecked As Boolean)
         MyBase.OnFilterClick(p_IsChecked)
@@ -522,7 +522,7 @@ Public Class DetailedStatisticsWindow
             Else
                 'This is either a fixed column, the statistic name column, or none of the above.
                 'We should look for a matching focused result in the same simulation.
-                newFocusedResult = New SimulatedResultReference(SimulatedResultReferenceType.None, 0, FocusedResult.SimIndex)
+                newFocusedResult = New SimulatedResultReference(SimulatedResultReferenceType.Unspecified, 0, FocusedResult.SimIndex)
             End If
             RaiseEvent FocusedResultChanged(newFocusedResult)
             ' MyBase.UpdateWindowState is called rather than the override in this class. The
@@ -568,8 +568,8 @@ Public Class DetailedStatisticsWindow
                     ' example 75 at a factor of 1.5. CalcRowHeight uses the same formula so the
                     ' image matches the row. Width follows the column's current visible width.
                     Dim defaultheight As Integer = CInt(Scale.Height * 50)
-                    Dim thumbnailSize = New Drawing.Size(e.Column.VisibleWidth, defaultheight)
-                    e.Value = simulationResult.StandardThumbnail(thumbnailSize, DT.Graphing.DistributionDisplayFormat.Cumulative)
+                    Dim thumbnailSize = New System.Drawing.Size(e.Column.VisibleWidth, defaultheight)
+                    e.Value = simulationResult.StandardThumbnail(thumbnailSize, DT.Graphing.DistributionDisplayFormat.CumulativeAscending)
                     Exit Sub
                 Case "Category"
                     ' Outputs show a range name and inputs a category name, both using the
@@ -623,11 +623,11 @@ Public Class DetailedStatisticsWindow
                     End If
                     Select Case simulationResult.Filter(True).FilterType
                         ' Filter types not listed here leave the cell empty.
-                        Case FilterType.None, FilterType.NotSet
+                        Case FilterType.None, FilterType.Off
                             e.Value = Localizer.ControlText("DXGridStats_FilterTypeRow", "None", Nothing, Nothing, Nothing, Nothing)
                         Case FilterType.Standard
                             e.Value = Localizer.ControlText("DXGridStats_FilterTypeRow", "Standard", Nothing, Nothing, Nothing, Nothing)
-                        Case FilterType.IterationFiltered
+                        Case FilterType.Iteration
                             e.Value = Localizer.ControlText("DXGridStats_FilterTypeRow", "Iteration", Nothing, Nothing, Nothing, Nothing)
                     End Select
                     Exit Sub
@@ -679,7 +679,7 @@ Public Class DetailedStatisticsWindow
                 Case "Median"
                     e.DisplayText = numberFormatter.FormatStatistic(value, DistributionStatistic.Median, True)
                 Case "StdDeviation"
-                    e.DisplayText = numberFormatter.FormatStatistic(value, DistributionStatistic.StandardDeviation, True)
+                    e.DisplayText = numberFormatter.FormatStatistic(value, DistributionStatistic.StdDeviation, True)
                 Case "Variance"
                     e.DisplayText = numberFormatter.FormatStatistic(value, DistributionStatistic.Variance, True)
                 Case "Skewness"
@@ -838,7 +838,7 @@ Public Class DetailedStatisticsWindow
                         Case "Median"
                             numberFormat = numberFormatter.ExcelNumberFormatEquivalent(value, DistributionStatistic.Median)
                         Case "StdDeviation"
-                            numberFormat = numberFormatter.ExcelNumberFormatEquivalent(value, DistributionStatistic.StandardDeviation)
+                            numberFormat = numberFormatter.ExcelNumberFormatEquivalent(value, DistributionStatistic.StdDeviation)
                         Case "Variance"
                             numberFormat = numberFormatter.ExcelNumberFormatEquivalent(value, DistributionStatistic.Variance)
                         Case "Skewness"

@@ -29,15 +29,15 @@ Public Class ReportPlacementOptionsDialog
 
         ' Index 0 maps to WORKBOOK_SETTINGS_ACTIVE_WORKBOOK and any other value selects index 1.
         ' GetDialogState uses the same mapping, so change both together.
-        PalRadioGroupLocation.SelectedIndex = If(p_Location = DT.Reporting.ReportExcelWorkbookType.WORKBOOK_SETTINGS_ACTIVE_WORKBOOK, 0, 1)
+        PalRadioGroupLocation.SelectedIndex = If(p_Location = DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook, 0, 1)
 
     End Sub
 
     Public Sub GetDialogState(ByRef p_Location As DT.Reporting.ReportExcelWorkbookType) _
         Implements IReportPlacementOptionsDialog.GetDialogState
         ' With no item selected (index -1) this yields CURRENT_WORKBOOK.
-        p_Location = If(PalRadioGroupLocation.SelectedIndex = 0, DT.Reporting.ReportExcelWorkbookType.WORKBOOK_SETTINGS_ACTIVE_WORKBOOK,
-                        DT.Reporting.ReportExcelWorkbookType.CURRENT_WORKBOOK)
+        p_Location = If(PalRadioGroupLocation.SelectedIndex = 0, DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook,
+                        DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook)
 
     End Sub
 #End Region

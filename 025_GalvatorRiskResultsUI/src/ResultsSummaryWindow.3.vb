@@ -40,7 +40,7 @@ Partial Public Class ResultsSummaryWindow
 
 #Region "Overrides"
 
-    Public Overrides Sub UpdateWindowState()
+    Public Overrides Sub UpdateWindowState() Implements IResultsSummaryWindow.UpdateWindowState
         'This can happen when updating due to an iteration changed event.
         'Since all messages are queued, we'd end up processing multiple UpdateWindowState() calls 
         'if the user clicked on several iterations. This prevents double clicks, although 

@@ -14,7 +14,7 @@ Partial Public Class ResultsSummaryWindow
     Public Sub GenerateReport(ByVal p_Report As Report, ByVal p_ExportActiveTableOnly As Boolean) Implements IResultsSummaryWindow.GenerateReport
         ' Only PDF and printer output are capped in size. Every other destination skips this check
         ' and exports all rows.
-        If (p_Report.DevExReport.ReportOutput = ReportDestinationType.Pdf Or p_Report.DevExReport.ReportOutput = ReportDestinationType.Printer) Then
+        If (p_Report.DevExReport.ReportOutput = ReportDestinationType.Pdf Or p_Report.DevExReport.ReportOutput = ReportDestinationType.Print) Then
             Dim gridViews As New List(Of GridView)
 
             If p_ExportActiveTableOnly Then
@@ -210,13 +210,13 @@ Partial Public Class ResultsSummaryWindow
                     defaultCtgSubMenu,
                         Localizer.MenuItemText("DXDropDownButtonSettings", "RowHeading"),
                         Sub() Me.Category_SetDefaultRowCategoryOrRangeType(isRangeMode),
-                        If(isRangeMode, (WindowConfiguration.DefaultOutputRangeType = HeadingType.Row), (WindowConfiguration.DefaultInputCategoryType = HeadingType.Row)),
+                        If(isRangeMode, (WindowConfiguration.DefaultOutputRangeType = HeadingType.RowHeading), (WindowConfiguration.DefaultInputCategoryType = HeadingType.RowHeading)),
                         True)
                 DXPopupMenuUtil.AddCheckMenuItem(
                         defaultCtgSubMenu,
                         Localizer.MenuItemText("DXDropDownButtonSettings", "ColumnHeading"),
                         Sub() Me.Category_SetDefaultColumnCategoryOrRangeType(isRangeMode),
-                        If(isRangeMode, (WindowConfiguration.DefaultOutputRangeType = HeadingType.Column), (WindowConfiguration.DefaultInputCategoryType = HeadingType.Column)),
+                        If(isRangeMode, (WindowConfiguration.DefaultOutputRangeType = HeadingType.ColumnHeading), (WindowConfiguration.DefaultInputCategoryType = HeadingType.ColumnHeading)),
                         True)
                 DXPopupMenuUtil.AddCheckMenuItem(
                         defaultCtgSubMenu,
@@ -229,7 +229,7 @@ Partial Public Class ResultsSummaryWindow
 
         ' Group By...
         Dim groupByFieldsMenu As DXSubMenuItem = DXPopupMenuUtil.AddSubMenu(
-            p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.GroupBy), fields.AllowGroup, True)
+            p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.GroupRowsBy), fields.AllowGroup, True)
         ' A new fld is created on every loop pass. Each lambda therefore groups by its own field.
         For Each fld In fields.GroupFields
             DXPopupMenuUtil.AddCheckMenuItem(
@@ -256,7 +256,7 @@ Partial Public Class ResultsSummaryWindow
 
         ' Show Find Panel
         DXPopupMenuUtil.AddCheckMenuItem(
-            p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.ShowHideFindPanel),
+            p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Find),
             AddressOf Show_FindPanel,
             GetActiveGridView.IsFindPanelVisible, GetActiveGridView.OptionsFind.AllowFindPanel, WindowConfiguration.DisplayMode = ResultsSummaryWindowDisplayMode.visualizationPreview)
 

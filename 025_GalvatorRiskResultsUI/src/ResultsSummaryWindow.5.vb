@@ -92,7 +92,7 @@ Partial Public Class ResultsSummaryWindow
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         ' The base handler runs first, then the summary help topic is shown.
         MyBase.OnHelpClick(sender, e)
-        Context.DisplayHelp(HelpContext.ResultsWindow_Summary)
+        Context.DisplayHelp(HelpContext.ResultsSummaryWindow)
     End Sub
 
     Protected Overrides Sub OnFilterClick(p_IsChecked As Boolean)

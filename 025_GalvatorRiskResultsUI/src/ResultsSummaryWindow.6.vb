@@ -69,7 +69,7 @@ Partial Public Class ResultsSummaryWindow
             Case "Worksheet"
               e.Value = targetResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Worksheet)
             Case "Cell"
-              e.Value = targetResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None)
+              e.Value = targetResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
             Case "Simulation"
               ' SimulationIndex is zero-based; it is shown one-based, so index 0 is displayed as
               ' 1.

@@ -105,7 +105,7 @@ Partial Public Class ResultsSummaryWindow
                     returnValue = .ExcelCellAddressDisplayText(ExcelCellAddressQualification.Worksheet)
                     Return returnValue
                 Case "Cell"
-                    returnValue = .ExcelCellAddressDisplayText(ExcelCellAddressQualification.None)
+                    returnValue = .ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
                     Return returnValue
                 Case "Simulation"
                     ' The simulation index is zero-based but displayed one-based, so index 0

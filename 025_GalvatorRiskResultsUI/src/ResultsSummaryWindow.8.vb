@@ -20,9 +20,9 @@ Partial Public Class ResultsSummaryWindow
         Dim l_StringFormat = "N"
         Select Case p_FieldName
             Case SimulatedResult.DistributionFieldNames.Minimum
-                l_StringFormat = l_Formatter.FormatStatistic(p_Value, Galvator.DT.Core.DistributionStatistic.Min, True)
+                l_StringFormat = l_Formatter.FormatStatistic(p_Value, Galvator.DT.Core.DistributionStatistic.Minimum, True)
             Case SimulatedResult.DistributionFieldNames.Maximum
-                l_StringFormat = l_Formatter.FormatStatistic(p_Value, Galvator.DT.Core.DistributionStatistic.Max, True)
+                l_StringFormat = l_Formatter.FormatStatistic(p_Value, Galvator.DT.Core.DistributionStatistic.Maximum, True)
             Case SimulatedResult.DistributionFieldNames.Mean
                 l_StringFormat = l_Formatter.FormatStatistic(p_Value, Galvator.DT.Core.DistributionStatistic.Mean, True)
             Case SimulatedResult.DistributionFieldNames.Mode
@@ -104,9 +104,9 @@ Partial Public Class ResultsSummaryWindow
         Dim l_XLNumberFormat = "General"
         Select Case p_FieldName
             Case SimulatedResult.DistributionFieldNames.Minimum
-                l_XLNumberFormat = l_Formatter.ExcelNumberFormatEquivalent(p_Value, Galvator.DT.Core.DistributionStatistic.Min)
+                l_XLNumberFormat = l_Formatter.ExcelNumberFormatEquivalent(p_Value, Galvator.DT.Core.DistributionStatistic.Minimum)
             Case SimulatedResult.DistributionFieldNames.Maximum
-                l_XLNumberFormat = l_Formatter.ExcelNumberFormatEquivalent(p_Value, Galvator.DT.Core.DistributionStatistic.Max)
+                l_XLNumberFormat = l_Formatter.ExcelNumberFormatEquivalent(p_Value, Galvator.DT.Core.DistributionStatistic.Maximum)
             Case SimulatedResult.DistributionFieldNames.Mean
                 l_XLNumberFormat = l_Formatter.ExcelNumberFormatEquivalent(p_Value, Galvator.DT.Core.DistributionStatistic.Mean)
             Case SimulatedResult.DistributionFieldNames.Mode

@@ -5,13 +5,6 @@ Partial Class ResultsSummaryWindow
     Inherits Galvator.Risk.ResultsUI.ResultGridWindow
     Implements Galvator.Risk.MainUI.IResultsSummaryWindow
 
-    ''' <summary>
-    ''' This window only raises requests; the graphs are drawn by whatever handles these events.
-    ''' </summary>
-    Public Event DisplayDistributionGraph As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayDistributionGraphEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayDistributionGraph
-    Public Event DisplaySensitivityGraph As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySensitivityGraphEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySensitivityGraph
-    Public Event DisplaySummaryGraph As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySummaryGraphEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplaySummaryGraph
-    Public Event DisplayScatterPlot As Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayScatterPlotEventHandler Implements Galvator.Risk.MainUI.IResultsSummaryWindow.DisplayScatterPlot
 
     Private Sub ShowRelativeFrequencyGraph()
         RaiseEvent DisplayDistributionGraph(DistDisplayFormat.RelativeFrequency, DistSecondaryAxisOverlay.None, False)
@@ -72,7 +65,7 @@ Partial Class ResultsSummaryWindow
     End Sub
 
     Private Sub ShowBoxPlotSummaryGraph()
-        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.BoxPlot)
+        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.SummaryBoxPlot)
     End Sub
 
     Private Sub ShowSummaryTrendGraph()
@@ -80,7 +73,7 @@ Partial Class ResultsSummaryWindow
     End Sub
 
     Private Sub ShowLetterValueSummaryGraph()
-        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.LetterValue)
+        RaiseEvent DisplaySummaryGraph(SummaryGraphWindowDisplayMode.SummaryLetterValue)
     End Sub
 
     ''' <summary>

@@ -61,7 +61,7 @@ Public Class ScatterGraphSelectorDialog
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         MyBase.OnHelpClick(sender, e)
-        Context.DisplayHelp(HelpContext.DISPLAY_SCATTER_PROPERTIES)
+        Context.DisplayHelp(HelpContext.ScatterGraphWindow)
     End Sub
 
     Protected Overrides Sub OnOKClick(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -27,7 +27,7 @@ Public Class ScatterGraphWindow
             Return MyBase.WindowConfiguration
         End Get
     End Property
-    Public Overrides Sub UpdateWindowState()
+    Public Overrides Sub UpdateWindowState() Implements Galvator.Risk.MainUI.IScatterGraphWindow.UpdateWindowState
         MyBase.UpdateWindowState()
     End Sub
 
@@ -63,9 +63,9 @@ Public Class ScatterGraphWindow
         ' Only the KeyInput and Output modes add a highlight item; any other mode leaves the
         ' Settings menu without one.
         Select Case l_Config.HighlightScenarioMode
-            Case Main.ScatterGraphScenarioHighlightMode.KeyInput
+            Case Main.ScatterGraphScenarioHighlightMode.ConditionalSensitivity
                 DT.CoreUI.DXPopupMenuUtil.AddCheckMenuItem(p_Menu, MyBase.Localizer.MenuItemText("DXDropDownButtonSettings", "HighlightKeyInputScenarios", Nothing, Nothing, Nothing), AddressOf Me.SettingsMenu_HighlightScenarios, l_Config.HighlightScenarioChecked, l_Config.HighlightScenarioEnabled, False, Nothing, Nothing)
-            Case Main.ScatterGraphScenarioHighlightMode.Output
+            Case Main.ScatterGraphScenarioHighlightMode.UserScenario
                 DT.CoreUI.DXPopupMenuUtil.AddCheckMenuItem(p_Menu, MyBase.Localizer.MenuItemText("DXDropDownButtonSettings", "HighlightOutputScenario", Nothing, Nothing, Nothing), AddressOf Me.SettingsMenu_HighlightScenarios, l_Config.HighlightScenarioChecked, l_Config.HighlightScenarioEnabled, False, Nothing, Nothing)
         End Select
     End Sub
@@ -116,7 +116,7 @@ Public Class ScatterGraphWindow
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         ' The base click handling runs first, then help opens at the scatter-graph topic.
         MyBase.OnHelpClick(sender, e)
-        Me.Context.DisplayHelp(Main.HelpContext.ScatterGraph)
+        Me.Context.DisplayHelp(Main.HelpContext.ScatterGraphWindow)
     End Sub
 
     '' Simulation Selection Triggers

@@ -23,6 +23,7 @@ Public Class SingleFilterDialog
     ''' </summary>
     Private m_PreventEvents As Boolean = False
     Private m_Filter As Filter
+    Private m_SimResult As SimulatedResult
 #End Region
 
 #Region "Construction"
@@ -56,7 +57,7 @@ Public Class SingleFilterDialog
 #End Region
 
 #Region "Public Methods"
-    Public Sub SetDialogState(ByRef p_SimResult As SimulatedResult)
+    Public Sub SetDialogState(ByRef p_SimResult As SimulatedResult) Implements Galvator.Risk.MainUI.ISingleFilterDialog.SetDialogState
         m_SimResult = p_SimResult
 
         ' With no stored filter, a default Identity filter over percentiles 0 to 1 is used.
@@ -68,7 +69,7 @@ Public Class SingleFilterDialog
         UpdateDialog()
     End Sub
 
-    Public Sub GetDialogState(ByRef p_SimResult As SimulatedResult)
+    Public Sub GetDialogState(ByRef p_SimResult As SimulatedResult) Implements Galvator.Risk.MainUI.ISingleFilterDialog.GetDialogState
 
         If (Not (m_Filter Is Nothing)) Then
             ' Keeps every filter except one for this same result (same DataIndex, SimNum and
@@ -79,7 +80,7 @@ Public Class SingleFilterDialog
                 ToList()
 
             'don't add identity filters, but do allow disabling of them via context menu items
-            If (Not (m_Filter.FilterType = FilterType.Identity And m_Filter.ValueType = FilterValueType.Percentile And m_Filter.MinX = 0 And m_Filter.MaxX = 1)) Then
+            If (Not (m_Filter.FilterType = FilterType.None And m_Filter.ValueType = FilterValueType.Percentile And m_Filter.MinX = 0 And m_Filter.MaxX = 1)) Then
                 ' An identity filter over percentiles 0 to 1 is left out. Saving with Disabled and
                 ' default bounds therefore removes this result's filter from the list.
                 newFiltersList.Add(m_Filter)
@@ -89,7 +90,7 @@ Public Class SingleFilterDialog
             p_SimResult.Parent.NativeResults.Filters.Store(newFiltersList)
             ' Filtering is on only while some filter is not Identity. A Disabled filter with
             ' narrowed bounds is stored but does not turn filtering on.
-            p_SimResult.Parent.NativeResults.Filters.Enabled = newFiltersList.Exists(Function(x) x.FilterType <> FilterType.Identity)
+            p_SimResult.Parent.NativeResults.Filters.Enabled = newFiltersList.Exists(Function(x) x.FilterType <> FilterType.None)
 
         End If
 
@@ -108,7 +109,7 @@ Public Class SingleFilterDialog
         With m_Filter
             ' The default identity filter skips control validation, so OK works even when the
             ' bound fields hold text that would not validate.
-            If (.FilterType = FilterType.Identity And .ValueType = FilterValueType.Percentile And .MinX = 0 And .MaxX = 1) Then
+            If (.FilterType = FilterType.None And .ValueType = FilterValueType.Percentile And .MinX = 0 And .MaxX = 1) Then
                 'no messy validation if it's the identity filter.....
                 Return True
             Else
@@ -132,7 +133,7 @@ Public Class SingleFilterDialog
             Try
                 m_PreventEvents = True
 
-                DXLabelResultInfo.Text = $"<b>{m_SimResult.Name(True)}</b><br>{m_SimResult.Description(SimResultDescriptionStyle.Standard, True)}<br>{m_SimResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Full)}"
+                DXLabelResultInfo.Text = $"<b>{m_SimResult.Name(True)}</b><br>{m_SimResult.Description(SimResultDescriptionStyle.InputOutputTableHeader, True)}<br>{m_SimResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)}"
                 ' The tooltip reuses the HTML text, which displays as formatted only because
                 ' AllowHtmlTextInToolTip is set in the constructor.
                 DXLabelResultInfo.ToolTip = DXLabelResultInfo.Text
@@ -151,7 +152,7 @@ Public Class SingleFilterDialog
                     If (m_Filter.ValueType = FilterValueType.Percentile) Then
 
                         ' Percentile minimums are restricted to the range 0 to 1.
-                        .Manager.ConfigureDoubleField(Context, DXLabelFilterMin, TextManagerPercentSupport.Required, 0, 1, False, True, Double.NaN, Double.NaN)
+                        .Manager.ConfigureDoubleField(Context, DXLabelFilterMin, TextManagerPercentSupport.RequirePercent, 0, 1, False, True, Double.NaN, Double.NaN)
                         .Manager.AllowNegativeInfinity = False
                         .Manager.AllowPositiveInfinity = False
                         .Manager.AddNumbersToList(True, 0, MainUI.Utilities.GetDefaultPercentiles())
@@ -159,7 +160,7 @@ Public Class SingleFilterDialog
                     Else
 
                         If (Not (m_SimResult.FormatAsDate)) Then
-                            .Manager.ConfigureDoubleField(Context, DXLabelFilterMin, TextManagerPercentSupport.Disallowed, Double.NegativeInfinity, Double.PositiveInfinity, False, True, Double.NaN, Double.NaN)
+                            .Manager.ConfigureDoubleField(Context, DXLabelFilterMin, TextManagerPercentSupport.DisallowPercent, Double.NegativeInfinity, Double.PositiveInfinity, False, True, Double.NaN, Double.NaN)
                             .Manager.AllowNegativeInfinity = True
                             .Manager.AllowPositiveInfinity = False
                             ' Negative infinity is the only list entry, which lets the user pick
@@ -188,7 +189,7 @@ Public Class SingleFilterDialog
                     If (m_Filter.ValueType = FilterValueType.Percentile) Then
                         ' The maximum is checked against the minimum's manager, so it cannot fall
                         ' below the entered minimum.
-                        .Manager.ConfigureDoubleField(Context, DXLabelFilterMax, TextManagerPercentSupport.Required, PalComboFilterMin.Manager, 1, True, False, 0.0, 1.0)
+                        .Manager.ConfigureDoubleField(Context, DXLabelFilterMax, TextManagerPercentSupport.RequirePercent, PalComboFilterMin.Manager, 1, True, False, 0.0, 1.0)
                         .Manager.AllowNegativeInfinity = False
                         .Manager.AllowPositiveInfinity = False
                         .Manager.AddNumbersToList(True, 0, MainUI.Utilities.GetDefaultPercentiles())
@@ -197,7 +198,7 @@ Public Class SingleFilterDialog
                     Else
 
                         If (Not (m_SimResult.FormatAsDate)) Then
-                            .Manager.ConfigureDoubleField(Context, DXLabelFilterMax, TextManagerPercentSupport.Disallowed, PalComboFilterMin.Manager, Double.PositiveInfinity, True, False, Double.NegativeInfinity, Double.PositiveInfinity)
+                            .Manager.ConfigureDoubleField(Context, DXLabelFilterMax, TextManagerPercentSupport.DisallowPercent, PalComboFilterMin.Manager, Double.PositiveInfinity, True, False, Double.NegativeInfinity, Double.PositiveInfinity)
                             .Manager.AllowNegativeInfinity = False
                             .Manager.AllowPositiveInfinity = True
                             ' Positive infinity is the only list entry, which lets the user pick
@@ -219,7 +220,7 @@ Public Class SingleFilterDialog
                 End With
 
                 With PalGroupFilterType
-                    Dim resultDataType As SampleDataType = If(m_SimResult.IsOutput, SampleDataType.DataOutput, SampleDataType.DataInput)
+                    Dim resultDataType As SampleDataType = If(m_SimResult.IsOutput, SampleDataType.Output, SampleDataType.Input)
 
                     Dim alreadyAppliedToSimulations = m_SimResult.Parent.NativeResults.Filters.
                         ToList().
@@ -227,7 +228,7 @@ Public Class SingleFilterDialog
 
                     Dim alreadyAppliedToResult = m_SimResult.Parent.NativeResults.Filters.
                         ToList().
-                        Any(Function(x) x.DataType = resultDataType AndAlso x.DataIndex = m_SimResult.ItemIndex AndAlso x.SimNum = m_SimResult.SimulationIndex AndAlso x.FilterType <> FilterType.Identity)
+                        Any(Function(x) x.DataType = resultDataType AndAlso x.DataIndex = m_SimResult.ItemIndex AndAlso x.SimNum = m_SimResult.SimulationIndex AndAlso x.FilterType <> FilterType.None)
 
                     ' Warns when this simulation already has an Iteration filter but this result
                     ' has no filter of its own that is not Identity.
@@ -260,7 +261,7 @@ Public Class SingleFilterDialog
     ''' <remarks></remarks>
     Private Function CreateNewFilter(
                                     ByRef p_SimResult As SimulatedResult,
-                            Optional ByVal p_FilterType As FilterType = FilterType.Identity,
+                            Optional ByVal p_FilterType As FilterType = FilterType.None,
                             Optional ByVal p_FilterValueType As FilterValueType = FilterValueType.Percentile,
                             Optional ByVal p_FilterMin As Double = Double.NaN,
                             Optional ByVal p_FilterMax As Double = Double.NaN
@@ -269,7 +270,7 @@ Public Class SingleFilterDialog
         Try
             Dim filterDataIndex As Integer = p_SimResult.ItemIndex
             Dim filterSimNum As Integer = p_SimResult.SimulationIndex
-            Dim filterDataType As SampleDataType = If(p_SimResult.IsOutput, SampleDataType.DataOutput, SampleDataType.DataInput)
+            Dim filterDataType As SampleDataType = If(p_SimResult.IsOutput, SampleDataType.Output, SampleDataType.Input)
 
             ' NaN means no bound was given. For percentiles it becomes 0, otherwise negative
             ' infinity. For example, CreateNewFilter(r) yields Identity, Percentile, 0, 1.
@@ -296,7 +297,7 @@ Public Class SingleFilterDialog
 #Region "Protected Methods"
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         MyBase.OnHelpClick(sender, e)
-        Context.DisplayHelp(Main.HelpContext.SingleFilterDialog)
+        Context.DisplayHelp(Main.HelpContext.FilterSingleItemDialog)
     End Sub
 
     Protected Overrides Sub OnOKClick(sender As Object, e As EventArgs)

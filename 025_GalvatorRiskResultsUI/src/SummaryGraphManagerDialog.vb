@@ -137,8 +137,8 @@ Public Class SummaryGraphManagerDialog
 
     Private Function CurveTypeDescription(p_ReferenceType As SimulatedResultReferenceType) As String
         Select Case p_ReferenceType
-            Case SimulatedResultReferenceType.Output : Return Localizer.MiscText("CurveDescriptionOutput")
-            Case SimulatedResultReferenceType.Input : Return Localizer.MiscText("CurveDescriptionInput")
+            Case SimulatedResultReferenceType.SimulatedOutput : Return Localizer.MiscText("CurveDescriptionOutput")
+            Case SimulatedResultReferenceType.SimulatedInput : Return Localizer.MiscText("CurveDescriptionInput")
             Case Else : Return ""
         End Select
     End Function
@@ -208,7 +208,7 @@ Public Class SummaryGraphManagerDialog
                 ' shown third reads "3".
                 Case "Index" : e.Value = e.Column.View.GetRowHandle(sourceRowIndex) + 1
                 Case "Type" : e.Value = CurveTypeDescription(m_CurveSources.Item(sourceRowIndex).Type)
-                Case "Cell" : e.Value = Context.SimulationResults.SimulatedResult(m_CurveSources.Item(sourceRowIndex), -1).ExcelCellAddressDisplayText(ExcelCellAddressQualification.Full)
+                Case "Cell" : e.Value = Context.SimulationResults.SimulatedResult(m_CurveSources.Item(sourceRowIndex), -1).ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)
                 Case "Name" : e.Value = Context.SimulationResults.SimulatedResult(m_CurveSources.Item(sourceRowIndex), -1).Name(True)
             End Select
         End If
@@ -255,25 +255,25 @@ Public Class SummaryGraphManagerDialog
             DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderDescending"), AddressOf Menu_ReorderDescending)
         End If
         DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.SelectAll), Sub() gridView.SelectAll(), True, True)
-        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopyValues), Sub() Galvator.DT.CoreUI.DXGridUtil.CopyGridView(gridView, False))
-        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopyWithHeadersValues), Sub() Galvator.DT.CoreUI.DXGridUtil.CopyGridView(gridView, True))
+        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopySelection), Sub() Galvator.DT.CoreUI.DXGridUtil.CopyGridView(gridView, False))
+        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopyWithHeaders), Sub() Galvator.DT.CoreUI.DXGridUtil.CopyGridView(gridView, True))
 
     End Sub
 
     Private Sub Menu_AppendOutputs(sender As Object, e As EventArgs)
-        AddCurves(SimulatedResultReferenceType.Output, False)
+        AddCurves(SimulatedResultReferenceType.SimulatedOutput, False)
     End Sub
 
     Private Sub Menu_AppendInputs(sender As Object, e As EventArgs)
-        AddCurves(SimulatedResultReferenceType.Input, False)
+        AddCurves(SimulatedResultReferenceType.SimulatedInput, False)
     End Sub
 
     Private Sub Menu_InsertOutputs(sender As Object, e As EventArgs)
-        AddCurves(SimulatedResultReferenceType.Output, True)
+        AddCurves(SimulatedResultReferenceType.SimulatedOutput, True)
     End Sub
 
     Private Sub Menu_InsertInputs(sender As Object, e As EventArgs)
-        AddCurves(SimulatedResultReferenceType.Input, True)
+        AddCurves(SimulatedResultReferenceType.SimulatedInput, True)
     End Sub
 
     Private Sub Menu_MoveUp(sender As Object, e As EventArgs) Handles DXButtonMoveUp.Click
@@ -416,7 +416,7 @@ Public Class SummaryGraphManagerDialog
     ' Dialog Buttons
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
-        Context.DisplayHelp(HelpContext.SummaryGraphProperties)
+        Context.DisplayHelp(HelpContext.SummaryGraphManager)
     End Sub
 
     Protected Overrides Sub OnOKClick(sender As Object, e As EventArgs)

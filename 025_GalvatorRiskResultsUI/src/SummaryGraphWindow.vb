@@ -92,22 +92,22 @@ Public Class SummaryGraphWindow
     ''' Copies the configuration onto the controls with events suppressed, so checking a mode button
     ''' here does not raise DisplayModeChanged back to the presenter.
     ''' </summary>
-    Public Overrides Sub UpdateWindowState()
+    Public Overrides Sub UpdateWindowState() Implements ISummaryGraphWindow.UpdateWindowState
         MyBase.UpdateWindowState()
 
         Try
             m_PreventEvents = True
 
             Dim configuration As SummaryGraphWindowConfiguration = Me.WindowConfiguration()
-            Dim isTrendMode As Boolean = configuration.DisplayMode = SummaryGraphWindowDisplayMode.Trend
+            Dim isTrendMode As Boolean = configuration.DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrend
             ' The animate button and the iteration editor are usable only when path display is
             ' enabled in the configuration, switched on locally, and animation controls are not
             ' disabled.
             Dim enableShowSimulationPath = configuration.ShowSimulationPathEnabled AndAlso m_ShowSimulationPath AndAlso Not configuration.DisableGraphAnimationControls
 
-            Me.DXCheckButtonSummaryTrend.Checked = configuration.DisplayMode = SummaryGraphWindowDisplayMode.Trend
-            Me.DXCheckButtonSummaryBoxPlot.Checked = configuration.DisplayMode = SummaryGraphWindowDisplayMode.BoxPlot
-            Me.DXCheckButtonSummaryLetterValue.Checked = configuration.DisplayMode = SummaryGraphWindowDisplayMode.LetterValue
+            Me.DXCheckButtonSummaryTrend.Checked = configuration.DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrend
+            Me.DXCheckButtonSummaryBoxPlot.Checked = configuration.DisplayMode = SummaryGraphWindowDisplayMode.SummaryBoxPlot
+            Me.DXCheckButtonSummaryLetterValue.Checked = configuration.DisplayMode = SummaryGraphWindowDisplayMode.SummaryLetterValue
 
             Me.DXCheckButtonSummaryBoxPlot.Enabled = Me.WindowConfiguration.SupportsSummaryBoxPlots
             Me.DXCheckButtonSummaryLetterValue.Enabled = Me.WindowConfiguration.SupportsSummaryLetterValueGraphs
@@ -225,7 +225,7 @@ Public Class SummaryGraphWindow
 
         DXPopupMenuUtil.AddMenuItem(p_Menu, Me.Localizer.MenuItemText("DXDropDownButtonSettings", "ResetGraphToDefaults", Nothing, Nothing, Nothing), AddressOf Me.DXDropButtonSettings_ResetToDefaults, True, False, Nothing, Nothing)
 
-        If configuration.DisplayMode = SummaryGraphWindowDisplayMode.Trend Then
+        If configuration.DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrend Then
             ' The item is shown only in Trend mode. It is ticked from the local flag and enabled
             ' from the configuration.
             DXPopupMenuUtil.AddCheckMenuItem(p_Menu, Me.Localizer.MenuItemText("DXDropDownButtonSettings", "ShowSamplePath", Nothing, Nothing, Nothing), AddressOf Me.DXDropDownSettings_ShowSimulationPath, m_ShowSimulationPath, configuration.ShowSimulationPathEnabled, True, Nothing, Nothing)
@@ -306,28 +306,28 @@ Public Class SummaryGraphWindow
     ''' </summary>
     Private Sub DXCheckButtonSummaryTrend_CheckChanged(sender As Object, e As EventArgs) Handles DXCheckButtonSummaryTrend.CheckedChanged
         If Not m_PreventEvents Then
-            RaiseEvent DisplayModeChanged(SummaryGraphWindowDisplayMode.Trend)
+            RaiseEvent DisplayModeChanged(SummaryGraphWindowDisplayMode.SummaryTrend)
             Me.ActiveControl = Nothing
         End If
     End Sub
 
     Private Sub DXCheckButtonSummaryBoxplot_CheckChanged(sender As Object, e As EventArgs) Handles DXCheckButtonSummaryBoxPlot.CheckedChanged
         If Not m_PreventEvents Then
-            RaiseEvent DisplayModeChanged(SummaryGraphWindowDisplayMode.BoxPlot)
+            RaiseEvent DisplayModeChanged(SummaryGraphWindowDisplayMode.SummaryBoxPlot)
             Me.ActiveControl = Nothing
         End If
     End Sub
 
     Private Sub DXCheckButtonSummaryLetterValue_CheckChanged(sender As Object, e As EventArgs) Handles DXCheckButtonSummaryLetterValue.CheckedChanged
         If Not m_PreventEvents Then
-            RaiseEvent DisplayModeChanged(SummaryGraphWindowDisplayMode.LetterValue)
+            RaiseEvent DisplayModeChanged(SummaryGraphWindowDisplayMode.SummaryLetterValue)
             Me.ActiveControl = Nothing
         End If
     End Sub
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         ' Every mode other than Trend, LetterValue included, opens the box plot help topic.
-        Dim l_HelpContext As HelpContext = If(Me.WindowConfiguration.DisplayMode = SummaryGraphWindowDisplayMode.Trend, Main.HelpContext.SummaryTrendGraph, Main.HelpContext.SummaryBoxPlot)
+        Dim l_HelpContext As HelpContext = If(Me.WindowConfiguration.DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrend, Main.HelpContext.SummaryGraphWindow_TrendView, Main.HelpContext.SummaryGraphWindow_BoxPlotView)
         Me.Context.DisplayHelp(l_HelpContext)
     End Sub
 

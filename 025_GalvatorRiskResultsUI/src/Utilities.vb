@@ -85,9 +85,9 @@ Friend Module Utilities
 
 			simresultRef = New SimulatedResultReference()
 			If isOutput Then
-				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.Output, fullIndex, subIndex)
+				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, fullIndex, subIndex)
 			Else
-				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.Input, fullIndex - numOutputs, subIndex)
+				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, fullIndex - numOutputs, subIndex)
 			End If
 		Catch ex As Exception
 			simresultRef = Nothing
@@ -118,9 +118,9 @@ Friend Module Utilities
 
 			simresultRef = New SimulatedResultReference()
 			If isStatFunction Then
-				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.StatFunctionOutput, fullIndex, subIndex)
+				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.SimResultFunction, fullIndex, subIndex)
 			Else
-				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.SixSigmaOutput, fullIndex - numSixSigmaStatFunctions, subIndex)
+				simresultRef = New SimulatedResultReference(SimulatedResultReferenceType.SixSigmaFunction, fullIndex - numSixSigmaStatFunctions, subIndex)
 			End If
 		Catch
 			simresultRef = Nothing
@@ -194,11 +194,11 @@ Friend Module Utilities
 						.Filtered = (p_SimResult.Filter(True) IsNot Nothing)
 						If .Filtered Then
 							Select Case p_SimResult.Filter(True).FilterType
-								Case FilterType.CustomExpression, FilterType.Function
+								Case FilterType.Standard, FilterType.Iteration
 									.State = ObjectState.Pressed
-								Case FilterType.DefaultExpression
+								Case FilterType.Off
 									.State = ObjectState.Selected
-								Case FilterType.Undefined
+								Case FilterType.None
 									.State = ObjectState.Normal
 							End Select
 						End If

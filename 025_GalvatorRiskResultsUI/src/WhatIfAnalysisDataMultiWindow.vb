@@ -51,7 +51,7 @@ Public Class WhatIfAnalysisDataMultiWindow
         ' Add any initialization after the InitializeComponent() call.
         Me.Localizer.SetWindowCaption()
         Me.Localizer.SetControlText(DXLabelRankInputsForOutput)
-        DXGridMulti.RemoveIconsFromFindPanelPopups(Me.BarManager)
+        DXGridUtil.RemoveIconsFromFindPanelPopups(DXGridMulti, Me.BarManager)
     End Sub
 #End Region
 
@@ -64,11 +64,11 @@ Public Class WhatIfAnalysisDataMultiWindow
 
 #Region " Public Methods "
 
-    Public Sub GenerateReport(p_Report as Report)
+    Public Sub GenerateReport(p_Report as Report) Implements IWhatIfAnalysisDataMultiWindow.GenerateReport
         p_Report.GenerateGridReport(Context, me, DXGridViewMulti)
     End Sub
 
-    Public Overrides Sub UpdateWindowState()
+    Public Overrides Sub UpdateWindowState() Implements IWhatIfAnalysisDataMultiWindow.UpdateWindowState
         ' Re-entrant calls and calls during an asynchronous grid operation are ignored rather than
         ' queued.
         If Not m_PreventEvents AndAlso Not DXGridViewMulti.IsAsyncInProgress Then
@@ -134,13 +134,13 @@ Public Class WhatIfAnalysisDataMultiWindow
 
                                 If isOutput Then
                                     Dim simResult As SimulatedOutput = Context.SimulationResults.SimulatedOutputResult(index, SelectedOutput.SimulationIndex)
-                                    band.Caption = String.Format("{1}{0}{2}{0}{3}{0}", Environment.NewLine, simResult.Name(True), simResult.Description(SimResultDescriptionStyle.Standard, True), simResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.ShowSheetName))
+                                    band.Caption = String.Format("{1}{0}{2}{0}{3}{0}", Environment.NewLine, simResult.Name(True), simResult.Description(SimResultDescriptionStyle.InputOutputTableHeader, True), simResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.AutoWorksheet))
                                     ' Only the selected output's band is shown; every input band
                                     ' stays visible.
                                     band.Visible = SelectedOutput.ItemIndex = index
                                 Else
                                     Dim simResult As SimulatedInput = Context.SimulationResults.WhatIfAnalysis.GetMultiWayInput(index, SelectedOutput.SimulationIndex)
-                                    band.Caption = String.Format("{1}{0}{2}{0}{3}{0}", Environment.NewLine, simResult.Name(True), simResult.Description(SimResultDescriptionStyle.Standard, True), simResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.ShowSheetName))
+                                    band.Caption = String.Format("{1}{0}{2}{0}{3}{0}", Environment.NewLine, simResult.Name(True), simResult.Description(SimResultDescriptionStyle.InputOutputTableHeader, True), simResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.AutoWorksheet))
                                 End If
                             End If
                         Next
@@ -166,9 +166,9 @@ Public Class WhatIfAnalysisDataMultiWindow
                     ' the user (see ApplyCustomizationsToGridColumn), even if it was hidden while
                     ' unsorted.
                     sortedColumn.Visible = True
-                    sortedColumn.SortColumn(ColumnSortOrder.Descending)
+                    DXGridUtil.SortColumn(sortedColumn, ColumnSortOrder.Descending)
 
-                    DXGridViewMulti.SelectAllInColumn(sortedColumn, False, False)
+                    DXGridUtil.SelectAllInColumn(DXGridViewMulti, sortedColumn, False, False)
 
                     .EndUpdate()
                     .RefreshData()
@@ -177,7 +177,7 @@ Public Class WhatIfAnalysisDataMultiWindow
                     Me.BeginInvoke(New MethodInvoker(
                         Sub()
                             Dim lastFieldName As String = .VisibleColumns.Last().FieldName
-                            DXGridViewMulti.ApplyBestFit(GridBestFitMode.Fast, -1, lastFieldName, 0, 300)
+                            DXGridUtil.ApplyBestFit(DXGridViewMulti, GridBestFitMode.Fast, -1, lastFieldName, 0, 300)
                             .TopRowIndex = 0
                             .Focus()
                             ' FirstOrDefault allows for a grid with no visible columns.
@@ -227,15 +227,15 @@ Public Class WhatIfAnalysisDataMultiWindow
             Return CType(MyBase.WindowConfiguration, WhatIfAnalysisDataMultiWindowConfiguration)
         End Get
     End Property
-    Public Property SelectedOutput As SimulatedOutput Implements IDistributionResultsWindow.SelectedOutput
+    Public Property SelectedOutput As SimulatedOutput Implements IWhatIfAnalysisDataMultiWindow.SelectedOutput
 #End Region
 
 #Region " Toolbar Methods "
     Private Sub ApplyCustomizationsToGridView(ByRef p_GridView As BandedGridView,
                                               p_Fields As RiskFieldInfoCollection)
         With p_GridView
-            ApplyGridViewDefaults(Me.Context, p_GridView, False, False, True, True, True, True)
-            .GridControl.RemoveIconsFromFindPanelPopups(Me.BarManager)
+            MainUI.Utilities.ApplyGridViewDefaults(Me.Context, p_GridView, False, False, True, True, True, True)
+            DXGridUtil.RemoveIconsFromFindPanelPopups(.GridControl, Me.BarManager)
             .ViewCaption = Localizer.ControlText(NameOf(DXGridMulti), "Report")
             .OptionsSelection.MultiSelectMode = GridMultiSelectMode.CellSelect
             .FocusRectStyle = DrawFocusRectStyle.RowFocus
@@ -265,7 +265,7 @@ Public Class WhatIfAnalysisDataMultiWindow
             .AppearanceHeader.Options.UseTextOptions = True
         End With
         For Each outputField As RiskFieldInfo In p_Fields
-            Dim simulationGridColumn As BandedGridColumn = p_GridView.AddUnboundGridColumn(outputField, True)
+            Dim simulationGridColumn As BandedGridColumn = DXGridUtil.AddUnboundGridColumn(p_GridView, outputField, True)
             simulationGridColumn.DisplayFormat.FormatType = FormatType.None
             simulationGridColumn.OwnerBand = simBand
             ' Custom sort mode routes sorting through DXGridViewMulti_CustomColumnSort.
@@ -307,9 +307,9 @@ Public Class WhatIfAnalysisDataMultiWindow
 
         ' The lambdas capture this local copy of the view.
         Dim gridViewCopy As GridView = DXGridViewMulti
-        ApplyDefaultsToExportMenu(Context, p_Menu,
-                                  Sub(sender, e) gridViewCopy.CopyGridView(False, True, 100000, 16000, Nothing),
-                                  Sub(sender, e) gridViewCopy.CopyGridView(True, True, 100000, 16000, Nothing),
+        MainUI.Utilities.ApplyDefaultsToExportMenu(Context, p_Menu,
+                                  Sub(sender, e) DXGridUtil.CopyGridView(gridViewCopy, False, True, 100000, 16000, Nothing),
+                                  Sub(sender, e) DXGridUtil.CopyGridView(gridViewCopy, True, True, 100000, 16000, Nothing),
                                   Sub(sender, e) GenerateReportRequest(ReportDestinationType.Print),
                                   Sub(sender, e) GenerateReportRequest(ReportDestinationType.PDF),
                                   Sub(sender, e) GenerateReportRequest(ReportDestinationType.Excel),
@@ -344,7 +344,7 @@ Public Class WhatIfAnalysisDataMultiWindow
     End Sub
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         MyBase.OnHelpClick(sender, e)
-        Context.DisplayHelp(HelpContext.WhatIfAnalysisOutputTable)
+        Context.DisplayHelp(HelpContext.WhatIfResults_DataMultiWay)
     End Sub
 
     Protected Overrides Sub OnSimulationChanged(p_SimulationIndex As Integer)
@@ -438,7 +438,7 @@ Public Class WhatIfAnalysisDataMultiWindow
                 Case "Simulation"
                     e.Value = outputResult.SimulationName
                 Case "Cell"
-                    e.Value = outputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.ShowSheetNameAndCloseBracket)
+                    e.Value = outputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.AutoWorksheet)
             End Select
         End If
     End Sub

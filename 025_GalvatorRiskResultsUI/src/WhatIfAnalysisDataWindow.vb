@@ -113,7 +113,7 @@ Public Class WhatIfAnalysisDataWindow
     Public Property IterationStepModeEnabled As Boolean _
     Implements IWhatIfAnalysisDataWindow.IterationStepModeEnabled
 
-    Public Overrides Sub UpdateWindowState()
+    Public Overrides Sub UpdateWindowState() Implements IWhatIfAnalysisDataWindow.UpdateWindowState
 
         ' m_PreventEvents stops re-entry and silences the grid and button handlers while the grid
         ' is rebuilt. Otherwise, programmatic focus and check changes would raise events back to
@@ -151,8 +151,8 @@ Public Class WhatIfAnalysisDataWindow
                                 ' a line break.
                                 Dim l_BandCaption As String = String.Format("{1}{0}{2}{0}{3}{0}",
                                         Environment.NewLine, l_SimulatedOutput.Name(True),
-                                        l_SimulatedOutput.Description(SimResultDescriptionStyle.Full, False),
-                                        l_SimulatedOutput.ExcelCellAddressDisplayText(ExcelCellAddressQualification.File))
+                                        l_SimulatedOutput.Description(SimResultDescriptionStyle.InputOutputTableHeader, False),
+                                        l_SimulatedOutput.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook))
                                 AddColumnsToGridView(DXGridViewData, WindowConfiguration.OutputFields, l_BandName, l_BandCaption, False, l_SimulatedOutput)
                             Next
 
@@ -283,7 +283,7 @@ Public Class WhatIfAnalysisDataWindow
             Dim l_GroupMenuItemsEnabled As Boolean = .GroupCount > 0
             Dim l_GroupMenu As DXSubMenuItem = DXPopupMenuUtil.AddSubMenu(p_Menu,
                                                           RiskTable.SettingsMenu(Context,
-                                                                                     RiskTableSettingsMenu.GroupBy, Nothing, Nothing, Nothing), l_GroupMenuItemsEnabled, True, Nothing)
+                                                                                     RiskTableSettingsMenu.GroupRowsBy, Nothing, Nothing, Nothing), l_GroupMenuItemsEnabled, True, Nothing)
 
             For Each l_SortedField As PalFieldInfo In l_InputFields.GroupFields
                 DXPopupMenuUtil.AddCheckMenuItem(l_GroupMenu, l_SortedField.Caption,
@@ -293,9 +293,9 @@ Public Class WhatIfAnalysisDataWindow
                                  End Sub, l_SortedField.GroupEnabled, l_SortedField.Visible, False, Nothing, Nothing)
             Next
 
-            DXPopupMenuUtil.AddMenuItem(p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Collapse_All_Groups, Nothing, Nothing, Nothing), Sub() .CollapseAllGroups(), l_GroupMenuItemsEnabled, False, Nothing, Nothing)
-            DXPopupMenuUtil.AddMenuItem(p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Expand_All_Groups, Nothing, Nothing, Nothing), Sub() .ExpandAllGroups(), l_GroupMenuItemsEnabled, False, Nothing, Nothing)
-            DXPopupMenuUtil.AddCheckMenuItem(p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Show_Find_Panel, Nothing, Nothing, Nothing),
+            DXPopupMenuUtil.AddMenuItem(p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Collapse, Nothing, Nothing, Nothing), Sub() .CollapseAllGroups(), l_GroupMenuItemsEnabled, False, Nothing, Nothing)
+            DXPopupMenuUtil.AddMenuItem(p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Expand, Nothing, Nothing, Nothing), Sub() .ExpandAllGroups(), l_GroupMenuItemsEnabled, False, Nothing, Nothing)
+            DXPopupMenuUtil.AddCheckMenuItem(p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Find, Nothing, Nothing, Nothing),
                              Sub()
                                  If .IsFindPanelVisible Then
 
@@ -318,7 +318,7 @@ Public Class WhatIfAnalysisDataWindow
         Galvator.Risk.MainUI.Utilities.ApplyDefaultsToExportMenu(Context, p_Menu,
                                             Sub(s, ea) DXGridUtil.CopyGridView(l_GridView, False, True, 100000, 16000, Nothing),
                                             Sub(s, ea) DXGridUtil.CopyGridView(l_GridView, True, True, 100000, 16000, Nothing),
-                                            Sub(s, ea) RaiseEvent GenerateReportRequested(ReportDestinationType.Printer),
+                                            Sub(s, ea) RaiseEvent GenerateReportRequested(ReportDestinationType.Print),
                                             Sub(s, ea) RaiseEvent GenerateReportRequested(ReportDestinationType.PDF),
                                             Sub(s, ea) RaiseEvent GenerateReportRequested(ReportDestinationType.Excel),
                                             ExportLimitsThreshold.Normal)
@@ -328,7 +328,7 @@ Public Class WhatIfAnalysisDataWindow
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         MyBase.OnHelpClick(sender, e)
 
-        Context.DisplayHelp(HelpContext.What_ifAnalysisData)
+        Context.DisplayHelp(HelpContext.WhatIfResults_DataOneWay)
 
     End Sub
 
@@ -391,11 +391,11 @@ Public Class WhatIfAnalysisDataWindow
                                Sub() m_SelectionHelper.SelectAll(),
                                True, True, Nothing, Nothing)
 
-        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.Copy, Nothing, Nothing, Nothing),
+        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopySelection, Nothing, Nothing, Nothing),
                                Sub() DXGridUtil.CopyGridView(l_GridView, False, False, 100000, 16000, m_SelectionHelper),
                                True, False, Nothing, Nothing)
 
-        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopyWithHeadings, Nothing, Nothing, Nothing),
+        DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopyWithHeaders, Nothing, Nothing, Nothing),
                                   Sub() DXGridUtil.CopyGridView(l_GridView, True, False, 100000, 16000, m_SelectionHelper),
                            True, False, Nothing, Nothing)
 
@@ -606,7 +606,7 @@ Public Class WhatIfAnalysisDataWindow
                             End If
 
                             ' A reference of type None is never forwarded to listeners.
-                            If l_FocusedResult.Type <> SimulatedResultReferenceType.None Then
+                            If l_FocusedResult.Type <> SimulatedResultReferenceType.Unspecified Then
 
                                 RaiseEvent FocusedResultChanged(l_FocusedResult)
 
@@ -701,9 +701,9 @@ Public Class WhatIfAnalysisDataWindow
             ' comes from the focused row.
             If l_FieldNameTokens.Length = 2 Then
                 l_SimulatedResultReference =
-                    New SimulatedResultReference(SimulatedResultReferenceType.OutputResult, CInt(l_FieldNameTokens(1)), l_DataIndex.SimIndex)
+                    New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, CInt(l_FieldNameTokens(1)), l_DataIndex.SimIndex)
             Else
-                l_SimulatedResultReference = New SimulatedResultReference(SimulatedResultReferenceType.InputResult, l_DataIndex.InputIndex, l_DataIndex.SimIndex)
+                l_SimulatedResultReference = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, l_DataIndex.InputIndex, l_DataIndex.SimIndex)
             End If
         End If
         Return l_SimulatedResultReference
@@ -717,7 +717,7 @@ Public Class WhatIfAnalysisDataWindow
             Case "Workbook"
                 l_Value = l_InputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)
             Case "Worksheet"
-                l_Value = l_InputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook_WorksheetOnly)
+                l_Value = l_InputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.OnlyWorksheet)
             Case "Category"
                 Dim l_Category As String = l_InputResult.InputCategoryName(WindowConfiguration.DefaultCategoriesOrRanges)
                 l_Value = If(String.IsNullOrEmpty(l_Category),
@@ -726,7 +726,7 @@ Public Class WhatIfAnalysisDataWindow
             Case "Name"
                 l_Value = l_InputResult.Name(True)
             Case "Cell"
-                l_Value = l_InputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None)
+                l_Value = l_InputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
             Case "Function"
                 l_Value = l_InputResult.FormulaLocal
             Case "InputValue"
@@ -735,21 +735,21 @@ Public Class WhatIfAnalysisDataWindow
                 ' NaN, and input display formatting only touches Double values.
                 Dim l_SampleValue As Double = l_InputResult.GetSampleValue(p_DataIndex.IterationIndex)
                 If Double.IsNaN(l_SampleValue) Then
-                    l_Value = Context.CommonString(CommonString.Not_Available, Nothing, Nothing, Nothing)
+                    l_Value = Context.CommonString(CommonString.NA, Nothing, Nothing, Nothing)
                 Else
                     l_Value = l_SampleValue
                 End If
             Case "InputChange"
                 Dim l_ChangeValue As Double = l_InputResult.GetChangeValue(p_DataIndex.IterationIndex)
                 If Double.IsNaN(l_ChangeValue) Then
-                    l_Value = Context.CommonString(CommonString.Not_Available, Nothing, Nothing, Nothing)
+                    l_Value = Context.CommonString(CommonString.NA, Nothing, Nothing, Nothing)
                 Else
                     l_Value = l_ChangeValue
                 End If
             Case "InputPercentChange"
                 Dim l_PercentChange As Double = l_InputResult.GetPercentChange(p_DataIndex.IterationIndex)
                 If Double.IsNaN(l_PercentChange) Then
-                    l_Value = Context.CommonString(CommonString.Not_Available, Nothing, Nothing, Nothing)
+                    l_Value = Context.CommonString(CommonString.NA, Nothing, Nothing, Nothing)
                 Else
                     l_Value = l_PercentChange
                 End If
@@ -924,7 +924,7 @@ Public Class WhatIfAnalysisDataWindow
     End Sub
 #End Region
 
-    Public Sub GenerateReport(p_Report As Report)
+    Public Sub GenerateReport(p_Report As Report) Implements IWhatIfAnalysisDataWindow.GenerateReport
         Dim l_ReportDestinationType As ReportDestinationType = p_Report.DevExReport.ReportOutput
         ' CLng makes the multiplication run in Long, so a large grid cannot overflow Integer. For
         ' example, 10 visible columns and 1,002 rows give 10 × 1,000 = 10,000 cells. Only the
@@ -940,7 +940,7 @@ Public Class WhatIfAnalysisDataWindow
                     l_Message = Localizer.Message("ExcelCellsLimitError", Context.ProductName, Format(l_CellsLimit, "N0"), Nothing)
                 Case ReportDestinationType.PDF
                     l_Message = Localizer.Message("PDFCellsLimitError", Context.ProductName, Format(l_CellsLimit, "N0"), Nothing)
-                Case ReportDestinationType.Printer
+                Case ReportDestinationType.Print
                     l_Message = Localizer.Message("PrintCellsLimitError", Context.ProductName, Format(l_CellsLimit, "N0"), Nothing)
                 Case Else
                     ' An unknown destination is only rejected when the size limit has been

@@ -608,11 +608,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return Common(Function(c)
                               Dim v As Object = Nothing
                               If c IsNot Nothing AndAlso c.Formats IsNot Nothing AndAlso c.Formats.TryGetValue(name, v) Then Return v
+                              If Sheet.SheetFormats.TryGetValue(name, v) Then Return v
                               Return dflt
                           End Function)
         End Function
         Friend Sub SetFormat(name As String, value As Object)
-            For Each p In CellPositions()
+            ' A format on the whole sheet goes to the sheet and the cells that exist, not to every one of its cells.
+            Dim l_WholeSheet = AreaList.Any(Function(a) a.R1 = 1 AndAlso a.C1 = 1 AndAlso a.R2 = WorksheetClass.MaxRows AndAlso a.C2 = WorksheetClass.MaxColumns)
+            If l_WholeSheet Then Sheet.SheetFormats(name) = value
+            For Each p In If(l_WholeSheet, StoredPositions(), CellPositions())
                 Dim c = Sheet.EnsureCell(p.Item1, p.Item2)
                 If c.Formats Is Nothing Then c.Formats = New Dictionary(Of String, Object)
                 c.Formats(name) = value

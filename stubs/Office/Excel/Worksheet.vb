@@ -35,6 +35,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Const MaxRows As Integer = 1048576, MaxColumns As Integer = 16384
         Friend ReadOnly Book As WorkbookClass
         Friend ReadOnly CellMap As New Dictionary(Of Long, CellData)
+        ''' <summary>Formats set on the whole sheet (Cells): kept once here rather than in every cell.</summary>
+        Friend ReadOnly SheetFormats As New Dictionary(Of String, Object)
         Friend ReadOnly Merged As New List(Of Rect)
         Friend ReadOnly RowHeights As New Dictionary(Of Integer, Double)
         Friend ReadOnly ColumnWidths As New Dictionary(Of Integer, Double)
