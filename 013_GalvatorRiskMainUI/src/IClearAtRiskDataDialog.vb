@@ -18,4 +18,9 @@ Public Interface IClearAtRiskDataDialog
     ''' <param name="p_ItemsToClear">The setting object onto which to copy the dialog state</param>
     Sub GetDialogState(ByRef p_ItemsToClear As ClearDataItem)
 
+    ''' <summary>
+    ''' True when the dialog's choices can be accepted.
+    ''' </summary>
+    Function ValidateDialog() As Boolean
+
 End Interface

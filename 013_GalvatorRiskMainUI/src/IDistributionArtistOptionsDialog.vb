@@ -31,4 +31,6 @@ Public Interface IDistributionArtistOptionsDialog
 
 #End Region
 
+    ReadOnly Property Context As Galvator.Risk.Main.RiskContext
+
 End Interface

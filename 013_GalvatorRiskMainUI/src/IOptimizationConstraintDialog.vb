@@ -37,4 +37,6 @@ Public Interface IOptimizationConstraintDialog
 
 #End Region
 
+    Sub UpdateDialog()
+
 End Interface

@@ -12,4 +12,9 @@ Public Interface IPredictLoginDialog
     ''' </summary>
     Sub GetDialogState(ByRef p_LoginData As PredictLoginData)
 
+    ''' <summary>
+    ''' True when the login data entered can be accepted.
+    ''' </summary>
+    Function ValidateDialog() As Boolean
+
 End Interface

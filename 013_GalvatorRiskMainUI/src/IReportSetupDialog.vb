@@ -49,6 +49,16 @@ Public Interface IReportSetupDialog
     Sub GetDialogState(ByVal p_Settings As ReportSetup, Optional ByRef p_ExcelSelectedRange As String = Nothing)
 
     ''' <summary>
+    ''' Copy into the Report Setup object the choices an update of the settings takes.
+    ''' </summary>
+    Sub GetDialogStateForUpdates(ByVal p_Settings As ReportSetup)
+
+    ''' <summary>
+    ''' Show the given Report Setup object's settings in the dialog.
+    ''' </summary>
+    Sub UpdateSettings(ByVal settings As ReportSetup)
+
+    ''' <summary>
     ''' This mirrors TileBarSelectionChanged and lets the caller move the tile selection using
     ''' the same tag.
     ''' </summary>

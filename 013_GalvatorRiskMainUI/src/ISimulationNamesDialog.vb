@@ -10,4 +10,6 @@ Public Interface ISimulationNamesDialog
 	''' </summary>
 	Sub GetDialogState (p_SimulationNamesSettings As SimulationNamesSettings)
 
+	Sub LoadExcelRange(p_Range As Microsoft.Office.Interop.Excel.Range, Optional p_StartIndex As Integer = 0)
+
 End Interface

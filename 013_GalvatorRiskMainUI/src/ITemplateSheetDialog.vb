@@ -11,4 +11,6 @@ Public Interface ITemplateSheetDialog
   ''' </summary>
   Sub GetDialogState(ByRef p_ReportType As Risk.Main.TemplateSheetSettings)
 
+  ReadOnly Property Context As Risk.Main.RiskContext
+
 End Interface

@@ -1111,15 +1111,17 @@ Public Enum RiskStatisticType
 
   None = -1
   ''' <summary>
-  ''' Values are hex: &amp;H64 is 100, so the sample statistics run 100 to 111. 105 and 107 are
-  ''' unused: StdDev is 104, Variance 106 and Kurtosis 108.
+  ''' Values are hex: &amp;H64 is 100, so the sample statistics run 100 to 111: StdDev is 104,
+  ''' Median 105, Variance 106, CountBlanks 107 and Kurtosis 108.
   ''' </summary>
   Min = &H64
   Max = &H65
   Mean = &H66
   Mode = &H67
   StdDev = &H68
+  Median = &H69
   Variance = &H6A
+  CountBlanks = &H6B
   Kurtosis = &H6C
   Skewness = &H6D
   Range = &H6E
@@ -1134,6 +1136,7 @@ Public Enum RiskStatisticType
   TheoMean = &HCA
   TheoMode = &HCB
   TheoStdDev = &HCC
+  TheoMedian = &HCD
   TheoVariance = &HCE
   TheoKurtosis = &HD0
   TheoSkewness = &HD1
@@ -1148,6 +1151,9 @@ Public Enum RiskStatisticType
   RegressionMappedValues = &H29
   CorrelationsCoefficients = &H2A
   ContributionToVariance = &H2B
+  DeltaAdjustedSensitivity = &H2C
+  SkewnessVsNormal = &H12C
+  WorkbookRecalcs = &H12D
   ''' <summary>
   ''' P1 to P25 equal 1 to 25. P26 to P29 would still fit, but P30 would take the value of
   ''' ChangeInOutStat.
