@@ -402,6 +402,52 @@ Public Enum HelpContext
   ' ----------------------------------------------------------------------------------------------
   UploadResultsToPredict = 24306
 
+  ' ----------------------------------------------------------------------------------------------
+  ' The model dialogs' help topics.
+  CopulaResultWindow = 27000
+  D_GEN_FeatureOverviewRISK_1664_distrib = 27001
+  DialogGeneralUserPreferences = 27002
+  DialogModelBrowser = 27003
+  ExportSimulationResultsDb = 27004
+  FitExpClassic_Parameters = 27005
+  FitResultWindow = 27006
+  HCPredictUploadDialog = 27007
+  HelpGoalSeekAdvancedOptions = 27008
+  HelpGoalSeekBasicSetup = 27009
+  ID_IMPORT_CRA_MODEL_DIALOG = 27010
+  RangeSearchSelector = 27011
+  ReportOptionsHelp = 27012
+  RulerReference_Correlations_EditCopula_CoeffView = 27013
+  RulerReference_Correlations_EditCopula_GraphView = 27014
+  RulerReference_Correlations_EditCopula_SampleValuesView = 27015
+  RulerReference_Correlations_EditCorrMatrix_CorrCoeffView = 27016
+  RulerReference_Correlations_EditCorrMatrix_GraphView = 27017
+  RulerReference_Correlations_EditCorrMatrix_SampleValuesView = 27018
+  RulerReference_Correlations_EditCorrMatrix_WeightsView = 27019
+  ScanFormulasHelp = 27020
+  SolveSubstitutionFunctionsDialog = 27021
+  StressAnalysisAdditionalSetup = 27022
+  StressBuilder_CreateVariation = 27023
+  SwapPluggingInData = 27024
+  TSFitBatchFitAdvStatus = 27025
+  TSFitBatchFitOut = 27026
+  TSFitBatchFitResults = 27027
+  TSFitSingleFitAdvStatus = 27028
+  TSFitSingleFitOut = 27029
+  UserGuide_ChartDB_Settings = 27030
+  VaryInputsRangesHelp = 27031
+  ViewOptionsHelp = 27032
+  WhatIfAnalysisSettingsDialogHelp = 27033
+  WhatIfAnalysisStatus = 27034
+  eHelp_riskmidistributiondlg = 27035
+  e_FitButtonFunction = 27036
+  DlgClearAtRiskData = 27037
+  DistributionArtistOptions = 27038
+  Model_Inputs_Settings__Categories_Tab = 27039
+  PredictLoginDialog = 27040
+  MSO_MLO_DT_RT_SampleKleijnenTests = 27041
+  PSIAP_SendToTemplateDlg = 27042
+
 End Enum
 
 Public Enum InterfaceMode

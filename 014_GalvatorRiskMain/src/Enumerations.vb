@@ -267,6 +267,7 @@ End Enum
 Public Enum FitMethod
     EstimatedParameters = 0
     PredefinedDistributions
+    Maximum_Likelihood_Estimation
 End Enum
 
 Public Enum FitStatistic

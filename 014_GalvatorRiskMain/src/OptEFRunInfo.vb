@@ -1,7 +1,7 @@
 Option Explicit On
 Option Strict On
 Partial Public Class OptEFRunInfo
-    Private TheEFConstraint As OptConstraintInMemory
+    Public TheEFConstraint As OptConstraintInMemory
     Private m_Context As RiskContext
     'part of Optimization.RunInfo
 

@@ -21,6 +21,12 @@ Partial Public Class ReportSetup
     Private m_ReportType As ReportType
     Private m_SavedReportType As ReportType
 
+    ''' <summary>
+    ''' The inputs and outputs a report shows in bold; the report clears them once it is laid out.
+    ''' </summary>
+    Public ReadOnly Property BoldInputs As New List(Of SimulatedResult)
+    Public ReadOnly Property BoldOutputs As New List(Of SimulatedResult)
+
     Private m_DistributionDisplayFormat As DistDisplayFormat
     Private m_SensitivityTornadoFormat As SensitivityTornadoFormat
     Private m_CumulativeOverlayFormat As DistSecondaryAxisOverlay

@@ -42,7 +42,6 @@ Partial Public Class ScannedModelInput
 #Region " Private Member Variables "
 
     Private m_NativeInput As DT.Simulation.Excel.Input
-    Private m_ErrorInfo As RunningExcelSimLibContext.DistributionErrInfo
 
 #End Region
 

@@ -295,7 +295,7 @@ Partial Public Class StressAnalysisSetup
     ''' </summary>
     Private Function GetLabelIndices(ByVal p_HeaderRow As Range, Optional ByVal p_MaxNumCols As Integer = 100) As Dictionary(Of String, Integer)
         If p_HeaderRow.Columns.Count > p_MaxNumCols Then
-            p_HeaderRow = p_HeaderRow.Resize(Integer.MinValue, p_MaxNumCols)
+            p_HeaderRow = XLRange.Resize(p_HeaderRow, Integer.MinValue, p_MaxNumCols)
         Else
             p_MaxNumCols = p_HeaderRow.Columns.Count
         End If
@@ -847,7 +847,7 @@ Partial Public Class StressAnalysisSetup
         ' The block from row 1 must cover 6 + groups + inputs rows: main header, values, blank,
         ' group header, groups, blank, input header, inputs. Rows left below it from an earlier,
         ' larger save stay, but the loader reads only as many rows as NumGroups and NumInputs say.
-        Dim mainRange As Range = dataRowMain.Resize(7 + Me.Inputs.Count + cellInputs.Count, Integer.MinValue)
+        Dim mainRange As Range = XLRange.Resize(dataRowMain, 7 + Me.Inputs.Count + cellInputs.Count, Integer.MinValue)
         mainRange.Clear()
 
         dataRowMain.Cell(1).Value2 = PERSISTENCE_HEADER_MAIN_RECOMMENDEDVERSION
@@ -1011,7 +1011,7 @@ Partial Public Class StressAnalysisSetup
         If stressTotal = 0 Then Exit Sub
 
         Dim dataRow As Range = p_PersistenceWorksheet.Rows(1)
-        Dim inRangeRow As Range = dataRow.Resize(5 + stressTotal, Integer.MinValue)
+        Dim inRangeRow As Range = XLRange.Resize(dataRow, 5 + stressTotal, Integer.MinValue)
         inRangeRow.Clear()
         ' Layout read by LoadSettingsFromWorksheetV0: labels in row 1, the monitored cell in E2,
         ' the input count in B3, column headers in row 4 and inputs from row 5.
