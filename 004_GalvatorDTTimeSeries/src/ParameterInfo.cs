@@ -3,7 +3,7 @@ using Galvator.DT.Core;
 namespace Galvator.DT.TimeSeries
 {
     /// <summary>
-    /// Describes one @Risk argument of a time-series function: its name, default value and
+    /// Describes one argument of a time-series worksheet function: its name, default value and
     /// domain, and whether it is a model parameter or a start value.
     /// </summary>
     public class ParameterInfo

@@ -7,6 +7,8 @@ using System.Web.UI.WebControls;
 using static Galvator.DecisionTools.RiskCustomRuntime.FitLib;
 using Galvator.DecisionTools.RiskCustomRuntime;
 using Galvator.DecisionTools.Core;
+// Core and the runtime both hold a FitLib: the runtime's is meant here.
+using FitLib = Galvator.DecisionTools.RiskCustomRuntime.FitLib;
 using System.Globalization;
 using System.Net;
 using System.Windows.Forms;
@@ -20,7 +22,7 @@ namespace Galvator.DecisionTools.WelleTo
     /// fit-result ordering, the list of selectable distributions, and input and label setup for
     /// distribution arguments.
     /// </summary>
-    internal class Utilities
+    internal partial class Utilities
     {
         //The following function is used by all modules to produce the standard distribution open definition
         //PAL 1.2 Mod - Adding support for string and date cells.
@@ -64,185 +66,185 @@ namespace Galvator.DecisionTools.WelleTo
             // so a new FitLibDistributionID value needs a case here and in the date-mode switch.
             switch (p_DistributionType)
             {
-                case FitLibDistributionID.fitDistBeta:
+                case FitLibDistributionID.Beta:
                     outputDistributionDefinition = "RiskBeta(2,2)";
                     break;
-                case FitLibDistributionID.fitDistBetaGeneral:
+                case FitLibDistributionID.BetaGeneral:
                     outputDistributionDefinition = "RiskBetaGeneral(2,2,0,1)";
                     break;
-                case FitLibDistributionID.fitDistBetaSubj:
+                case FitLibDistributionID.BetaSubj:
                     outputDistributionDefinition = "RiskBetaSubj(0,3,4,10)";
                     break;
-                case FitLibDistributionID.fitDistBinomial:
+                case FitLibDistributionID.Binomial:
                     outputDistributionDefinition = "RiskBinomial(5,.5)";
                     break;
-                case FitLibDistributionID.fitDistBurr12:
+                case FitLibDistributionID.Burr12:
                     outputDistributionDefinition = "RiskBurr12(0,1,2,2)";
                     break;
-                case FitLibDistributionID.fitDistCauchy:
+                case FitLibDistributionID.Cauchy:
                     outputDistributionDefinition = "RiskCauchy(0,1)";
                     break;
-                case FitLibDistributionID.fitDistCompound:
+                case FitLibDistributionID.Compound:
                     outputDistributionDefinition = "RiskCompound(RiskGeomet(.5),RiskLognorm(1,1))";
                     break;
-                case FitLibDistributionID.fitDistChiSq:
+                case FitLibDistributionID.ChiSq:
                     outputDistributionDefinition = "RiskChiSq(5)";
                     break;
-                case FitLibDistributionID.fitDistCumul:
+                case FitLibDistributionID.Cumul:
                     // Array items use ";" so the locale step can tell them apart from the argument
                     // commas.
                     outputDistributionDefinition = "RiskCumul(0,5,{1;2;3;4},{.2;.4;.7;.8})";
                     break;
-                case FitLibDistributionID.fitDistCumulD:
+                case FitLibDistributionID.CumulD:
                     outputDistributionDefinition = "RiskCumulD(0,5,{1;2;3;4},{.8;.7;.4;.2})";
                     break;
-                case FitLibDistributionID.fitDistDagum:
+                case FitLibDistributionID.Dagum:
                     outputDistributionDefinition = "RiskDagum(0,1,2,2)";
                     break;
-                case FitLibDistributionID.fitDistDiscrete:
+                case FitLibDistributionID.Discrete:
                     outputDistributionDefinition = "RiskDiscrete({1;2;3;4},{2;1;2;1})";
                     break;
-                case FitLibDistributionID.fitDistDUniform:
+                case FitLibDistributionID.DUniform:
                     outputDistributionDefinition = "RiskDUniform({1;2;3;4})";
                     break;
-                case FitLibDistributionID.fitDistErf:
+                case FitLibDistributionID.Erf:
                     outputDistributionDefinition = "RiskErf(1)";
                     break;
-                case FitLibDistributionID.fitDistErlang:
+                case FitLibDistributionID.Erlang:
                     outputDistributionDefinition = "RiskErlang(2,1)";
                     break;
-                case FitLibDistributionID.fitDistExpon:
+                case FitLibDistributionID.Expon:
                     outputDistributionDefinition = "RiskExpon(1)";
                     break;
-                case FitLibDistributionID.fitDistExtValue:
+                case FitLibDistributionID.ExtValue:
                     outputDistributionDefinition = "RiskExtValue(1,1)";
                     break;
-                case FitLibDistributionID.fitDistFatigueLife:
+                case FitLibDistributionID.FatigueLife:
                     outputDistributionDefinition = "RiskFatigueLife(0,1,2)";
                     break;
-                case FitLibDistributionID.fitDistFrechet:
+                case FitLibDistributionID.Frechet:
                     outputDistributionDefinition = "RiskFrechet(0,1,2)";
                     break;
-                case FitLibDistributionID.fitDistGamma:
+                case FitLibDistributionID.Gamma:
                     outputDistributionDefinition = "RiskGamma(2,1)";
                     break;
-                case FitLibDistributionID.fitDistGeneral:
+                case FitLibDistributionID.General:
                     outputDistributionDefinition = "RiskGeneral(0,5,{1;2;3;4},{2;1;2;1})";
                     break;
-                case FitLibDistributionID.fitDistGeomet:
+                case FitLibDistributionID.Geomet:
                     outputDistributionDefinition = "RiskGeomet(.5)";
                     break;
-                case FitLibDistributionID.fitDistHistogrm:
+                case FitLibDistributionID.Histogrm:
                     outputDistributionDefinition = "RiskHistogrm(0,5,{1;2;3;4})";
                     break;
-                case FitLibDistributionID.fitDistHypergeo:
+                case FitLibDistributionID.Hypergeo:
                     outputDistributionDefinition = "RiskHypergeo(3,3,6)";
                     break;
-                case FitLibDistributionID.fitDistHypSecant:
+                case FitLibDistributionID.HypSecant:
                     outputDistributionDefinition = "RiskHypSecant(0,1)";
                     break;
-                case FitLibDistributionID.fitDistIntUniform:
+                case FitLibDistributionID.IntUniform:
                     outputDistributionDefinition = "RiskIntUniform(1,8)";
                     break;
-                case FitLibDistributionID.fitDistInvGauss:
+                case FitLibDistributionID.InvGauss:
                     outputDistributionDefinition = "RiskInvGauss(1,1)";
                     break;
-                case FitLibDistributionID.fitDistJohnsonSB:
+                case FitLibDistributionID.JohnsonSB:
                     outputDistributionDefinition = "RiskJohnsonSB(1,1,0,1)";
                     break;
-                case FitLibDistributionID.fitDistJohnsonSU:
+                case FitLibDistributionID.JohnsonSU:
                     outputDistributionDefinition = "RiskJohnsonSU(1,1,0,3)";
                     break;
-                case FitLibDistributionID.fitDistJohnsonMoments:
+                case FitLibDistributionID.JohnsonMoments:
                     outputDistributionDefinition = "RiskJohnsonMoments(0,1,0,3)";
                     break;
-                case FitLibDistributionID.fitDistKumaraswamy:
+                case FitLibDistributionID.Kumaraswamy:
                     outputDistributionDefinition = "RiskKumaraswamy(2,2,0,1)";
                     break;
-                case FitLibDistributionID.fitDistLogistic:
+                case FitLibDistributionID.Logistic:
                     outputDistributionDefinition = "RiskLogistic(0,1)";
                     break;
-                case FitLibDistributionID.fitDistLoglogistic:
+                case FitLibDistributionID.Loglogistic:
                     outputDistributionDefinition = "RiskLoglogistic(0,5,5)";
                     break;
-                case FitLibDistributionID.fitDistLognorm:
+                case FitLibDistributionID.Lognorm:
                     outputDistributionDefinition = "RiskLognorm(1,1)";
                     break;
-                case FitLibDistributionID.fitDistLognorm2:
+                case FitLibDistributionID.Lognorm2:
                     outputDistributionDefinition = "RiskLognorm2(0,1)";
                     break;
-                case FitLibDistributionID.fitDistNegBin:
+                case FitLibDistributionID.NegBin:
                     outputDistributionDefinition = "RiskNegBin(1,.5)";
                     break;
-                case FitLibDistributionID.fitDistNormal:
+                case FitLibDistributionID.Normal:
                     outputDistributionDefinition = "RiskNormal(0,1)";
                     break;
-                case FitLibDistributionID.fitDistPareto:
+                case FitLibDistributionID.Pareto:
                     outputDistributionDefinition = "RiskPareto(2,1)";
                     break;
-                case FitLibDistributionID.fitDistPareto2:
+                case FitLibDistributionID.Pareto2:
                     outputDistributionDefinition = "RiskPareto2(3,3)";
                     break;
-                case FitLibDistributionID.fitDistPearson5:
+                case FitLibDistributionID.Pearson5:
                     outputDistributionDefinition = "RiskPearson5(3,3)";
                     break;
-                case FitLibDistributionID.fitDistPearson6:
+                case FitLibDistributionID.Pearson6:
                     outputDistributionDefinition = "RiskPearson6(2,5,1)";
                     break;
-                case FitLibDistributionID.fitDistPERT:
+                case FitLibDistributionID.PERT:
                     outputDistributionDefinition = "RiskPert(0,4,10)";
                     break;
-                case FitLibDistributionID.fitDistPoisson:
+                case FitLibDistributionID.Poisson:
                     outputDistributionDefinition = "RiskPoisson(1)";
                     break;
-                case FitLibDistributionID.fitDistRayleigh:
+                case FitLibDistributionID.Rayleigh:
                     outputDistributionDefinition = "RiskRayleigh(1)";
                     break;
-                case FitLibDistributionID.fitDistReciprocal:
+                case FitLibDistributionID.Reciprocal:
                     outputDistributionDefinition = "RiskReciprocal(1,2)";
                     break;
-                case FitLibDistributionID.fitDistResample:
+                case FitLibDistributionID.Resample:
                     outputDistributionDefinition = "RiskResample(1,{1,2,3,4,5})";
                     break;
-                case FitLibDistributionID.fitDistSplice:
+                case FitLibDistributionID.Splice:
                     // The third argument is the point where the two normal distributions are
                     // joined.
                     outputDistributionDefinition = "RiskSplice(RiskNormal(0,1),RiskNormal(1,2),1)";
                     break;
-                case FitLibDistributionID.fitDistStudent:
+                case FitLibDistributionID.Student:
                     outputDistributionDefinition = "RiskStudent(6)";
                     break;
-                case FitLibDistributionID.fitDistTriang:
+                case FitLibDistributionID.Triang:
                     outputDistributionDefinition = "RiskTriang(-2,0,3)";
                     break;
-                case FitLibDistributionID.fitDistTrigen:
+                case FitLibDistributionID.Trigen:
                     outputDistributionDefinition = "RiskTrigen(0,1,4,10,90)";
                     break;
-                case FitLibDistributionID.fitDistUniform:
+                case FitLibDistributionID.Uniform:
                     outputDistributionDefinition = "RiskUniform(-1,1)";
                     break;
-                case FitLibDistributionID.fitDistWeibull:
+                case FitLibDistributionID.Weibull:
                     outputDistributionDefinition = "RiskWeibull(2,1)";
                     break;
-                case FitLibDistributionID.fitDistVary:
+                case FitLibDistributionID.Vary:
                     outputDistributionDefinition = "RiskVary(10,-10,10,0,5,\"Uniform\")";
                     break;
-                case FitLibDistributionID.fitDistBernoulli:
+                case FitLibDistributionID.Bernoulli:
                     outputDistributionDefinition = "RiskBernoulli(.5)";
                     break;
-                case FitLibDistributionID.fitDistDoubleTriang:
+                case FitLibDistributionID.DoubleTriang:
                     outputDistributionDefinition = "RiskDoubleTriang(-2,0,3,.4)";
                     break;
-                case FitLibDistributionID.fitDistExtValueMin:
+                case FitLibDistributionID.ExtValueMin:
                     outputDistributionDefinition = "RiskExtValueMin(1,1)";
                     break;
-                case FitLibDistributionID.fitDistF:
+                case FitLibDistributionID.F:
                     outputDistributionDefinition = "RiskF(3,3)";
                     break;
-                case FitLibDistributionID.fitDistLaplace:
+                case FitLibDistributionID.Laplace:
                     outputDistributionDefinition = "RiskLaplace(0,1)";
                     break;
-                case FitLibDistributionID.fitDistLevy:
+                case FitLibDistributionID.Levy:
                     outputDistributionDefinition = "RiskLevy(0,1)";
                     break;
                 default:
@@ -262,189 +264,189 @@ namespace Galvator.DecisionTools.WelleTo
             // take no location argument are moved to today with RiskShift(TODAY) instead.
             switch (p_DistributionType)
             {
-                case FitLibDistributionID.fitDistBeta:
+                case FitLibDistributionID.Beta:
                     outputDistributionDefinition = "RiskBeta(2,2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistBetaGeneral:
+                case FitLibDistributionID.BetaGeneral:
                     // _DM3_ and _DP3_ become the dates three days before and after today. _DM4_
                     // and _DP4_ are four days either side.
                     outputDistributionDefinition = "RiskBetaGeneral(2,2,_DM3_,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistBetaSubj:
+                case FitLibDistributionID.BetaSubj:
                     outputDistributionDefinition = "RiskBetaSubj(_DM4_,TOMORROW,TODAY,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistBinomial:
+                case FitLibDistributionID.Binomial:
                     outputDistributionDefinition = "RiskBinomial(5,.5,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistBurr12:
+                case FitLibDistributionID.Burr12:
                     outputDistributionDefinition = "RiskBurr12(TODAY,1,2,2)";
                     break;
-                case FitLibDistributionID.fitDistCauchy:
+                case FitLibDistributionID.Cauchy:
                     outputDistributionDefinition = "RiskCauchy(TODAY,1)";
                     break;
-                case FitLibDistributionID.fitDistChiSq:
+                case FitLibDistributionID.ChiSq:
                     outputDistributionDefinition = "RiskChiSq(5,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistCompound:
+                case FitLibDistributionID.Compound:
                     outputDistributionDefinition = "RiskCompound(RiskGeomet(0.5),RiskLognorm(1,1),RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistCumul:
+                case FitLibDistributionID.Cumul:
                     // XARRAY expands to three dates, so each matching probability or weight array
                     // here must keep exactly three entries.
                     outputDistributionDefinition = "RiskCumul(_DM4_,_DP4_,{XARRAY},{.2,.6,.7})";
                     break;
-                case FitLibDistributionID.fitDistCumulD:
+                case FitLibDistributionID.CumulD:
                     outputDistributionDefinition = "RiskCumulD(_DM4_,_DP4_,{XARRAY},{.8,.4,.3})";
                     break;
-                case FitLibDistributionID.fitDistDagum:
+                case FitLibDistributionID.Dagum:
                     outputDistributionDefinition = "RiskDagum(TODAY,1,2,2)";
                     break;
-                case FitLibDistributionID.fitDistDiscrete:
+                case FitLibDistributionID.Discrete:
                     outputDistributionDefinition = "RiskDiscrete({XARRAY},{.2,.5,.3})";
                     break;
-                case FitLibDistributionID.fitDistDUniform:
+                case FitLibDistributionID.DUniform:
                     outputDistributionDefinition = "RiskDUniform({XARRAY})";
                     break;
-                case FitLibDistributionID.fitDistErf:
+                case FitLibDistributionID.Erf:
                     outputDistributionDefinition = "RiskErf(.5,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistErlang:
+                case FitLibDistributionID.Erlang:
                     outputDistributionDefinition = "RiskErlang(2,1,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistExpon:
+                case FitLibDistributionID.Expon:
                     outputDistributionDefinition = "RiskExpon(2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistExtValue:
+                case FitLibDistributionID.ExtValue:
                     outputDistributionDefinition = "RiskExtValue(TODAY,1)";
                     break;
-                case FitLibDistributionID.fitDistFatigueLife:
+                case FitLibDistributionID.FatigueLife:
                     outputDistributionDefinition = "RiskFatigueLife(TODAY,1,2)";
                     break;
-                case FitLibDistributionID.fitDistFrechet:
+                case FitLibDistributionID.Frechet:
                     outputDistributionDefinition = "RiskFrechet(TODAY,1,2)";
                     break;
-                case FitLibDistributionID.fitDistGamma:
+                case FitLibDistributionID.Gamma:
                     outputDistributionDefinition = "RiskGamma(2,1,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistGeneral:
+                case FitLibDistributionID.General:
                     outputDistributionDefinition = "RiskGeneral(_DM4_,_DP4_,{XARRAY},{2,5,3})";
                     break;
-                case FitLibDistributionID.fitDistGeomet:
+                case FitLibDistributionID.Geomet:
                     outputDistributionDefinition = "RiskGeomet(.5,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistHistogrm:
+                case FitLibDistributionID.Histogrm:
                     // This array keeps ";" separators and numeric items; only the two bounds are
                     // dates.
                     outputDistributionDefinition = "RiskHistogrm(_DM3_,_DP3_,{1;2;3;4})";
                     break;
-                case FitLibDistributionID.fitDistHypergeo:
+                case FitLibDistributionID.Hypergeo:
                     outputDistributionDefinition = "RiskHypergeo(5,7,12,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistHypSecant:
+                case FitLibDistributionID.HypSecant:
                     outputDistributionDefinition = "RiskHypSecant(TODAY,2)";
                     break;
-                case FitLibDistributionID.fitDistIntUniform:
+                case FitLibDistributionID.IntUniform:
                     outputDistributionDefinition = "RiskIntUniform(_DM3_,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistInvGauss:
+                case FitLibDistributionID.InvGauss:
                     outputDistributionDefinition = "RiskInvGauss(2,2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistJohnsonMoments:
+                case FitLibDistributionID.JohnsonMoments:
                     outputDistributionDefinition = "RiskJohnsonMoments(TODAY,2,0,3)";
                     break;
-                case FitLibDistributionID.fitDistJohnsonSB:
+                case FitLibDistributionID.JohnsonSB:
                     outputDistributionDefinition = "RiskJohnsonSB(1,1,_DM3_,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistJohnsonSU:
+                case FitLibDistributionID.JohnsonSU:
                     outputDistributionDefinition = "RiskJohnsonSU(1,1,TODAY,1)";
                     break;
-                case FitLibDistributionID.fitDistKumaraswamy:
+                case FitLibDistributionID.Kumaraswamy:
                     outputDistributionDefinition = "RiskKumaraswamy(2,2,_DM3_,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistLogistic:
+                case FitLibDistributionID.Logistic:
                     outputDistributionDefinition = "RiskLogistic(TODAY,1)";
                     break;
-                case FitLibDistributionID.fitDistLoglogistic:
+                case FitLibDistributionID.Loglogistic:
                     outputDistributionDefinition = "RiskLogLogistic(TODAY,5,5)";
                     break;
-                case FitLibDistributionID.fitDistLognorm:
+                case FitLibDistributionID.Lognorm:
                     outputDistributionDefinition = "RiskLognorm(2,2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistLognorm2:
+                case FitLibDistributionID.Lognorm2:
                     outputDistributionDefinition = "RiskLognorm2(0,1,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistNegBin:
+                case FitLibDistributionID.NegBin:
                     outputDistributionDefinition = "RiskNegBin(1,.5,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistNormal:
+                case FitLibDistributionID.Normal:
                     outputDistributionDefinition = "RiskNormal(TODAY,2)";
                     break;
-                case FitLibDistributionID.fitDistPareto:
+                case FitLibDistributionID.Pareto:
                     outputDistributionDefinition = "RiskPareto(3,3,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistPareto2:
+                case FitLibDistributionID.Pareto2:
                     outputDistributionDefinition = "RiskPareto2(3,3,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistPearson5:
+                case FitLibDistributionID.Pearson5:
                     outputDistributionDefinition = "RiskPearson5(3,4,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistPearson6:
+                case FitLibDistributionID.Pearson6:
                     outputDistributionDefinition = "RiskPearson6(2,5,3,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistPERT:
+                case FitLibDistributionID.PERT:
                     outputDistributionDefinition = "RiskPert(_DM3_,TODAY,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistPoisson:
+                case FitLibDistributionID.Poisson:
                     outputDistributionDefinition = "RiskPoisson(2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistRayleigh:
+                case FitLibDistributionID.Rayleigh:
                     outputDistributionDefinition = "RiskRayleigh(2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistReciprocal:
+                case FitLibDistributionID.Reciprocal:
                     outputDistributionDefinition = "RiskReciprocal(1,2,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistResample:
+                case FitLibDistributionID.Resample:
                     outputDistributionDefinition = "RiskResample(1,{XARRAY})";
                     break;
-                case FitLibDistributionID.fitDistSplice:
+                case FitLibDistributionID.Splice:
                     // YESTERDAY and TOMORROW are one day either side of today, so the splice point
                     // TODAY lies between the two means.
                     outputDistributionDefinition = "RiskSplice(RiskNormal(YESTERDAY,1),RiskNormal(TOMORROW,2),TODAY)";
                     break;
-                case FitLibDistributionID.fitDistStudent:
+                case FitLibDistributionID.Student:
                     outputDistributionDefinition = "RiskStudent(6,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistTriang:
+                case FitLibDistributionID.Triang:
                     outputDistributionDefinition = "RiskTriang(_DM3_,TODAY,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistTrigen:
+                case FitLibDistributionID.Trigen:
                     outputDistributionDefinition = "RiskTrigen(_DM3_,TODAY,_DP3_,10,90)";
                     break;
-                case FitLibDistributionID.fitDistUniform:
+                case FitLibDistributionID.Uniform:
                     outputDistributionDefinition = "RiskUniform(_DM3_,_DP3_)";
                     break;
-                case FitLibDistributionID.fitDistWeibull:
+                case FitLibDistributionID.Weibull:
                     outputDistributionDefinition = "RiskWeibull(2,3,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistVary:
+                case FitLibDistributionID.Vary:
                     outputDistributionDefinition = "RiskVary(TODAY,-10,10,1,5,\"Uniform\")";
                     break;
-                case FitLibDistributionID.fitDistBernoulli:
+                case FitLibDistributionID.Bernoulli:
                     outputDistributionDefinition = "RiskBernoulli(.5,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistDoubleTriang:
+                case FitLibDistributionID.DoubleTriang:
                     outputDistributionDefinition = "RiskDoubleTriang(_DM3_,TODAY,_DP3_,.4)";
                     break;
-                case FitLibDistributionID.fitDistExtValueMin:
+                case FitLibDistributionID.ExtValueMin:
                     outputDistributionDefinition = "RiskExtValueMin(TODAY,1)";
                     break;
-                case FitLibDistributionID.fitDistF:
+                case FitLibDistributionID.F:
                     outputDistributionDefinition = "RiskF(3,3,RiskShift(TODAY))";
                     break;
-                case FitLibDistributionID.fitDistLaplace:
+                case FitLibDistributionID.Laplace:
                     outputDistributionDefinition = "RiskLaplace(TODAY,1)";
                     break;
-                case FitLibDistributionID.fitDistLevy:
+                case FitLibDistributionID.Levy:
                     outputDistributionDefinition = "RiskLevy(TODAY,1)";
                     break;
                 default:
@@ -681,7 +683,7 @@ namespace Galvator.DecisionTools.WelleTo
         /// <param name="p_DistID">Distribution ID</param>
         /// <param name="p_ArgIndex">Argument Index in the collection</param>
         /// <param name="p_SymbolFormat">True if we want symbol in the name, false if we want a text</param>
-        internal static void SetNameFormatToLabel(System.Web.UI.WebControls.Label p_LblControl, string p_PropertyName, FitLibDistributionID p_DistID, short p_ArgIndex, bool p_SymbolFormat, FitLibArgumentDateUsage p_ArgUsage = FitLibArgumentDateUsage.GeneralDate)
+        internal static void SetNameFormatToLabel(System.Web.UI.WebControls.Label p_LblControl, string p_PropertyName, FitLibDistributionID p_DistID, short p_ArgIndex, bool p_SymbolFormat, FitLibArgumentDateUsage p_ArgUsage = FitLibArgumentDateUsage.Standard)
         {
             string l_argName = null;
             // A nonzero return means there is no argument name from the library, and the label
@@ -746,7 +748,7 @@ namespace Galvator.DecisionTools.WelleTo
             }
 
             //PAL 1.2 Mod - Adding distinction between date, time offsets, and normal values to names.
-            if ((p_ArgUsage == FitLibArgumentDateUsage.DateInTime) && (!p_PropertyName.EndsWith("_P")))
+            if ((p_ArgUsage == FitLibArgumentDateUsage.Date) && (!p_PropertyName.EndsWith("_P")))
             {
                 p_LblControl.Text = p_LblControl.Text + " (Date)";
             }
@@ -824,7 +826,7 @@ namespace Galvator.DecisionTools.WelleTo
         /// <param name="p_DistID">Distribution ID</param>
         /// <param name="p_ArgIndex">Argument Index in the collection</param>
         /// <param name="p_SymbolFormat">True if we want symbol in the name, false if we want a text</param>
-        internal static System.Windows.Forms.Label SetNameFormatToLabel(string p_PropertyName, FitLibDistributionID p_DistID, short p_ArgIndex, bool p_SymbolFormat, FitLibArgumentDateUsage p_ArgUsage = FitLibArgumentDateUsage.GeneralDate)
+        internal static System.Windows.Forms.Label SetNameFormatToLabel(string p_PropertyName, FitLibDistributionID p_DistID, short p_ArgIndex, bool p_SymbolFormat, FitLibArgumentDateUsage p_ArgUsage = FitLibArgumentDateUsage.Standard)
         {
             System.Windows.Forms.Label l_LocalLabelControl = new System.Windows.Forms.Label();
             string l_argName = null;
@@ -880,7 +882,7 @@ namespace Galvator.DecisionTools.WelleTo
             }
 
             //PAL 1.2 Mod - Adding distinction between date, time offsets, and normal values to names.
-            if ((p_ArgUsage == FitLibArgumentDateUsage.DateInTime) && (!p_PropertyName.EndsWith("_P")))
+            if ((p_ArgUsage == FitLibArgumentDateUsage.Date) && (!p_PropertyName.EndsWith("_P")))
             {
                 l_LocalLabelControl.Text = l_LocalLabelControl.Text + " (Date)";
             }

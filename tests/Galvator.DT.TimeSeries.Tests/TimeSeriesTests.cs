@@ -61,7 +61,7 @@ namespace Galvator.DT.TimeSeries.Tests
             Assert.False(double.IsNaN(result.GetStatistic(Statistic.StatisticType.AIC).Value));
         }
 
-        // Job: a fitted series is carried forward as its @Risk function, started at the end of the data.
+        // Job: a fitted series is carried forward as its worksheet function, started at the end of the data.
         [Fact]
         public void FittedSeriesGivesItsRiskFunctionFromTheLastValue()
         {

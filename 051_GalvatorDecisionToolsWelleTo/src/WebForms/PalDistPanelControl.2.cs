@@ -9,8 +9,8 @@ using System.Web.UI;
 using System.Web.UI.WebControls;
 using System.Web.UI.WebControls.WebParts;
 using Galvator.DecisionTools.RiskCustomRuntime;
-using Galvator.DecisionTools.RiskCustomRuntime.FitLib;
-using Galvator.DecisionTools.Graphing;
+using static Galvator.DecisionTools.RiskCustomRuntime.FitLib;
+using Galvator.DT.Graphing;
 
 namespace Galvator.DecisionTools.WelleTo.WebForms
 {

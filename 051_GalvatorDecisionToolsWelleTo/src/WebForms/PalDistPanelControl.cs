@@ -2,9 +2,9 @@ using System;
 using System.Linq;
 using System.Reflection;
 using System.Web.UI.WebControls;
-using Galvator.DecisionTools.Graphing;
+using Galvator.DT.Graphing;
 using Galvator.DecisionTools.RiskCustomRuntime;
-using Galvator.DecisionTools.RiskCustomRuntime.FitLib;
+using static Galvator.DecisionTools.RiskCustomRuntime.FitLib;
 
 namespace Galvator.DecisionTools.WelleTo.WebForms
 {
@@ -73,7 +73,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                     // Changing the category always resets the function to the category's default:
                     // RiskBinomial for discrete, RiskNormal otherwise.
                     this.FunctionType = (value == PDPDistributionCategory.PDPDiscreteDistributions) ?
-                        FitLibDistributionID.RiskBinomial.ToString() : FitLibDistributionID.RiskNormal.ToString();
+                        FitLibDistributionID.Binomial.ToString() : FitLibDistributionID.Normal.ToString();
                 }
             }
         }
@@ -100,7 +100,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                     // With no stored value, the default follows the current category, so it
                     // matches the value the category setter would assign.
                     return (this.DistributionSupportedCategory == PDPDistributionCategory.PDPDiscreteDistributions) ?
-                        FitLibDistributionID.RiskBinomial.ToString() : FitLibDistributionID.RiskNormal.ToString();
+                        FitLibDistributionID.Binomial.ToString() : FitLibDistributionID.Normal.ToString();
                 }
             }
             set
@@ -317,7 +317,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
             // Initialize the Graph control.
             this.pdgGraphControl = new PalGraphControl();
             this.pdgGraphControl.ID = "pgcGraph";
-            this.pdgGraphControl.Graph = new DistributionGraph(GraphUsage.Standard, LanguageID.en_us, String.Empty);
+            this.pdgGraphControl.Graph = new DistributionGraph(GraphUsage.Normal, LanguageID.English, String.Empty);
 
             // Initialize the Main Table and Settings Table.
             this.tblMainPanel = new Table();
@@ -341,7 +341,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
             this.ddlFunction.ID = "ddlFunction";
             foreach (var distributionType in Utilities.DefaultDistributionList(this.DistributionSupportedCategory, true))
             {
-                if (distributionType != FitLibDistributionID.RiskDUniform)
+                if (distributionType != FitLibDistributionID.DUniform)
                 {
                     this.ddlFunction.Items.Add(distributionType.ToString());
                 }
@@ -589,13 +589,13 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                 // "...Alt".
                 if (p_DistributionFunction.StartsWith("Risk" + distributionType.ToString() + "AltD", StringComparison.OrdinalIgnoreCase))
                 {
-                    parameterMode = FitLibAltParameterMode.AltD;
+                    parameterMode = FitLibAltParameterMode.AlternateWithStdDev;
                     // Index 1 is the "Alternate" item. Both AltD and Alt map to it.
                     this.ddlParameters.SelectedIndex = 1;
                 }
                 else if (p_DistributionFunction.StartsWith("Risk" + distributionType.ToString() + "Alt", StringComparison.OrdinalIgnoreCase))
                 {
-                    parameterMode = FitLibAltParameterMode.Alt;
+                    parameterMode = FitLibAltParameterMode.Alternate;
                     this.ddlParameters.SelectedIndex = 1;
                 }
                 else
@@ -648,8 +648,8 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                             parameterIndex++;
                             this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                             FitLibArgumentDateUsage argumentUsage = (this.IsDate) ?
-                                RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Value, unusedInXlArguments) :
-                                FitLibArgumentDateUsage.Cannot;
+                                RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.AlternateParameter, unusedInXlArguments) :
+                                FitLibArgumentDateUsage.Standard;
                             Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, valueString,
                                 distributionType, unusedInXlArguments, this.ShowSymbolsAsArgumentNames, argumentUsage);
                             
@@ -680,8 +680,8 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                             // The argument index resolved from the preceding ParamType decides
                             // whether this value is shown as a date.
                             var dateUsage = (this.IsDate) ?
-                                (int)RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Value, unusedInXlArguments) :
-                                (int)FitLibArgumentDateUsage.Cannot;
+                                (int)RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.AlternateParameter, unusedInXlArguments) :
+                                (int)FitLibArgumentDateUsage.Standard;
                             TextBox txtParameter = this.FindControl("txtP" + parameterIndex) as TextBox;
                             if (dateUsage == (int)FitLibArgumentDateUsage.Date)
                             {
@@ -700,8 +700,8 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                             parameterIndex++;
                             this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                             FitLibArgumentDateUsage argumentUsage = (this.IsDate) ?
-                                RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Argument, parameterIndex) :
-                                FitLibArgumentDateUsage.Cannot;
+                                RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Numeric, parameterIndex) :
+                                FitLibArgumentDateUsage.Standard;
                             Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, property.Name,
                                 distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, argumentUsage);
                             
@@ -725,8 +725,8 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         // Properties ending in "_X" use array index 0; all others use index 1.
                         int arrayIndex = (property.Name.EndsWith("_X")) ? 0 : 1;
                         FitLibArgumentDateUsage argumentUsage = (this.IsDate) ?
-                            RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.ValueArray, (short)arrayIndex) :
-                            FitLibArgumentDateUsage.Cannot;
+                            RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.DataArray, (short)arrayIndex) :
+                            FitLibArgumentDateUsage.Standard;
 
                         Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, property.Name,
                             distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, argumentUsage);
@@ -752,7 +752,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         parameterIndex++;
                         this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                         Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, property.Name,
-                            distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Cannot);
+                            distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Standard);
                         TextBox txtParameter = this.FindControl("txtP" + parameterIndex) as TextBox;
                         var parameterDistribution = (RiskDistribution)property.GetValue(distribution, null);
                         txtParameter.TextMode = TextBoxMode.SingleLine;
@@ -765,8 +765,8 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                         int intValue = Convert.ToInt32(property.GetValue(distribution, null));
                         FitLibArgumentDateUsage argumentUsage = (this.IsDate) ?
-                            RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Argument, parameterIndex) :
-                            FitLibArgumentDateUsage.Cannot;
+                            RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Numeric, parameterIndex) :
+                            FitLibArgumentDateUsage.Standard;
                         Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, property.Name,
                             distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, argumentUsage);
                         TextBox txtParameter = this.FindControl("txtP" + parameterIndex) as TextBox;
@@ -786,7 +786,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                         int intValue = Convert.ToInt32(property.GetValue(distribution, null));
                         Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, property.Name,
-                            distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Cannot);
+                            distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Standard);
                         // The allowed range is derived from the enum's defined values, so adding a
                         // sampling method widens it without further changes.
                         Utilities.SetNumberFormatToTextBox(this.FindControl("txtP" + parameterIndex) as TextBox, intValue,
@@ -799,7 +799,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                         int intValue = Convert.ToInt32(property.GetValue(distribution, null));
                         Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, property.Name,
-                            distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Cannot);
+                            distributionType, parameterIndex, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Standard);
                         Utilities.SetNumberFormatToTextBox(this.FindControl("txtP" + parameterIndex) as TextBox, intValue,
                             Int16.MinValue, Int16.MaxValue, 1);
                     }
@@ -817,8 +817,8 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         this.tblSettings.Rows[NumberOfFixedRows + MaxNumberOfDistArgs].Visible = true;
                         this.tblSettings.Rows[NumberOfFixedRows + MaxNumberOfDistArgs + 1].Visible = true;
                         var argumentUsage = (this.IsDate) ?
-                            RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.TruncationMin, (short)0) :
-                            FitLibArgumentDateUsage.Cannot;
+                            RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Truncation, (short)0) :
+                            FitLibArgumentDateUsage.Standard;
                         Utilities.SetNameFormatToLabel(this.lblTruncMin, "Trunc. Min", 
                             distributionType, -1, this.ShowSymbolsAsArgumentNames, argumentUsage);
                         Utilities.SetNameFormatToLabel(this.lblTruncMax, "Trunc. Max", 
@@ -846,9 +846,9 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         // The label text ending in "P" is what GetDistributionFunctionFromControls
                         // reads to emit RiskTruncateP.
                         Utilities.SetNameFormatToLabel(this.lblTruncMin, "Trunc. Min P", 
-                            distributionType, -1, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Cannot);
+                            distributionType, -1, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Standard);
                         Utilities.SetNameFormatToLabel(this.lblTruncMax, "Trunc. Max P", 
-                            distributionType, -1, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Cannot);
+                            distributionType, -1, this.ShowSymbolsAsArgumentNames, FitLibArgumentDateUsage.Standard);
                         Utilities.SetNumberFormatToTextBox(this.txtTruncMin, distribution.Modifiers.TruncationMinP, 
                             double.MinValue, double.MaxValue, 0.1);
                         Utilities.SetNumberFormatToTextBox(this.txtTruncMax, distribution.Modifiers.TruncationMaxP, 
@@ -862,7 +862,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                         this.tblSettings.Rows[NumberOfFixedRows + MaxNumberOfDistArgs + 2].Visible = true;
                         var argumentUsage = (this.IsDate) ?
                             RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.Shift, (short)0) :
-                            FitLibArgumentDateUsage.Cannot;
+                            FitLibArgumentDateUsage.Standard;
                         Utilities.SetNameFormatToLabel(this.lblShift, "Shift", 
                             distributionType, -1, this.ShowSymbolsAsArgumentNames, argumentUsage);
                         if (argumentUsage == FitLibArgumentDateUsage.Date)

@@ -23,7 +23,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
     ]
     public class PalGraphControl : Panel
     {
-        private Galvator.DecisionTools.Graphing.Graph m_Graph;
+        private Galvator.DT.Graphing.Graph m_Graph;
         private bool m_IsThumbnailMode;
 
         [
@@ -52,7 +52,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
         Description("The graph object associated to the control."),
 
         ]
-        public Galvator.DecisionTools.Graphing.Graph Graph
+        public Galvator.DT.Graphing.Graph Graph
         {
             get
             {

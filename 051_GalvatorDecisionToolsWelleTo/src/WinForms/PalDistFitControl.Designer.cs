@@ -19,7 +19,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         private System.Windows.Forms.Label lblRankBy;
         private System.Windows.Forms.ComboBox cboFitStatisticType;
         private System.Windows.Forms.TableLayoutPanel tlpMainPanel;
-        private Graphing.GraphControl pgcGraphControl;
+        private Galvator.DT.Graphing.GraphControl pgcGraphControl;
         private System.Windows.Forms.TableLayoutPanel tlpSettings;
         private System.Windows.Forms.DataGridView dgvFitResults;
         private System.Windows.Forms.DataGridViewCheckBoxColumn Selection;
@@ -84,7 +84,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
             this.btnClose = new System.Windows.Forms.ToolStripButton();
             this.btnWriteToCell = new System.Windows.Forms.ToolStripButton();
             this.btnBack = new System.Windows.Forms.ToolStripButton();
-            this.pgcGraphControl = new Galvator.DecisionTools.Graphing.GraphControl();
+            this.pgcGraphControl = new Galvator.DT.Graphing.GraphControl();
             this.tlpSettings = new System.Windows.Forms.TableLayoutPanel();
             this.dgvFitResults = new System.Windows.Forms.DataGridView();
             this.Selection = new System.Windows.Forms.DataGridViewCheckBoxColumn();

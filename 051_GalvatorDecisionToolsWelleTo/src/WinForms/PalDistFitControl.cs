@@ -3,9 +3,11 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Linq;
-using Galvator.DecisionTools.Graphing;
+using Galvator.DT.Graphing;
 using Galvator.DecisionTools.RiskCustomRuntime;
 using Galvator.DecisionTools.Core;
+// Core and the runtime both hold a FitLib: the runtime's is meant here.
+using FitLib = Galvator.DecisionTools.RiskCustomRuntime.FitLib;
 
 namespace Galvator.DecisionTools.WelleTo.WinForms
 {
@@ -27,7 +29,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         /// Default constructor initializes the form using English, the current Dtools HVars,
         /// and all distribution fitting methods.
         /// </summary>
-        public PalDistFitControl() : this(PalLanguageID.LANGUAGEID_ENGLISH, Dtools.HVars)
+        public PalDistFitControl() : this(PalLanguageID.English, Dtools.HVars)
         {
         }
 
@@ -303,7 +305,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
 
 
         private void UpdateGraph(PDFResultsToDisplay p_ResultsToDisplay,
-            DistributionDisplayFormat p_DistributionDisplayFormat = DistributionDisplayFormat.DISPLAYFORMAT_DEFAULT)
+            DistributionDisplayFormat p_DistributionDisplayFormat = DistributionDisplayFormat.Automatic)
         {
             if (m_SelectedFitResults != null)
             {
@@ -413,6 +415,8 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
             var selectedFitStatistic = (RiskFitStatistic) cboFitStatisticType.SelectedItem;
             // Rows are rebuilt in ranked order for the new statistic. Tick marks are restored from
             // m_SelectedFitResults, so the selection survives a change of statistic.
+            // Filling is no user edit (Mono raises CellValueChanged while Rows.Add sets the values).
+            dgvFitResults.CellValueChanged -= dgvFitResults_OnCellValueChanged;
             foreach (var fitResult in Utilities.SortFitResults(m_FitDefinition.FitResults, selectedFitStatistic))
             {
                 dgvFitResults.Rows.Add(
@@ -420,6 +424,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                     fitResult.FitName,
                     fitResult.TestStatistic(selectedFitStatistic).TestValue);
             }
+            dgvFitResults.CellValueChanged += dgvFitResults_OnCellValueChanged;
         }
 
         private void dgvFitResults_OnCellValueChanged(object sender, System.Windows.Forms.DataGridViewCellEventArgs e)
@@ -437,7 +442,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                 // The current graph type decides how to redraw. A distribution graph keeps its
                 // display format, so ticking a fit does not reset a chosen PDF or CDF view. Any
                 // other graph is redrawn as P-P if that button is checked, and as Q-Q otherwise.
-                if (pgcGraphControl.Graph.GraphType == GraphType.GRAPHTYPE_DISTRIBUTION)
+                if (pgcGraphControl.Graph.GraphType == GraphType.DistributionGraph)
                     // Refresh the graph to the most current selected selection
                     UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, ((DistributionGraph) pgcGraphControl.Graph).DistributionDisplayFormat);
                 else
@@ -500,7 +505,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         private void copyGraphToolStripMenuItem_Click(object sender, System.EventArgs e)
         {
             // The graph is copied as a metafile sized to the plot area's layout rectangle.
-            pgcGraphControl.Graph.CopyToClipoard(ImageClipboardFormat.METAFILE, false,
+            pgcGraphControl.Graph.CopyToClipoard(ImageClipboardFormat.Metafile, false,
                 pgcGraphControl.Graph.PlotArea.LayoutRectangle.Width,
                 pgcGraphControl.Graph.PlotArea.LayoutRectangle.Height, false);
         }
@@ -520,7 +525,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         {
             // This does nothing while a P-P or Q-Q plot is showing. Otherwise it repeats the click
             // on whichever display format is checked, which redraws that view.
-            if (this.pgcGraphControl.Graph.GraphType != GraphType.GRAPHTYPE_DISTRIBUTION) return;
+            if (this.pgcGraphControl.Graph.GraphType != GraphType.DistributionGraph) return;
             foreach (var item in this.menuDistributionType.DropDownItems)
             {
                 if (!(item is System.Windows.Forms.ToolStripMenuItem)) continue;
@@ -542,34 +547,34 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         private void probabilityDensityToolStripMenuItem_Click(object sender, System.EventArgs e)
         {
             UpdateCheck((System.Windows.Forms.ToolStripMenuItem) sender, menuDistributionType.DropDownItems);
-            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.DISPLAYFORMAT_PDF);
+            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.ProbabilityDensity);
         }
 
 
         private void relativeFrequencyToolStripMenuItem_Click(object sender, System.EventArgs e)
         {
             UpdateCheck((System.Windows.Forms.ToolStripMenuItem) sender, menuDistributionType.DropDownItems);
-            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.DISPLAYFORMAT_RELATIVEFREQUENCY);
+            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.RelativeFrequency);
         }
 
 
         private void discreteProbabilityToolStripMenuItem_Click(object sender, System.EventArgs e)
         {
             UpdateCheck((System.Windows.Forms.ToolStripMenuItem) sender, menuDistributionType.DropDownItems);
-            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.DISPLAYFORMAT_DISCRETEPROBABILITY);
+            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.DiscreteProbability);
         }
 
 
         private void cumulativeAscendingToolStripMenuItem_Click(object sender, System.EventArgs e)
         {
             UpdateCheck((System.Windows.Forms.ToolStripMenuItem) sender, menuDistributionType.DropDownItems);
-            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.DISPLAYFORMAT_CDF);
+            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.CumulativeAscending);
         }
 
         private void cumulativeDescendingToolStripMenuItem_Click(object sender, System.EventArgs e)
         {
             UpdateCheck((System.Windows.Forms.ToolStripMenuItem) sender, menuDistributionType.DropDownItems);
-            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.DISPLAYFORMAT_INVERSECDF);
+            UpdateGraph(PDFResultsToDisplay.FitComparisonGraph, DistributionDisplayFormat.CumulativeDescending);
         }
 
         private void btnPPPlot_Click(object sender, System.EventArgs e)

@@ -1,10 +1,13 @@
 namespace Galvator.DecisionTools.WelleTo.WinForms
 {
     using Galvator.DecisionTools.Core;
-    using Galvator.DecisionTools.Graphing;
+    using Galvator.DT.Graphing;
     using Galvator.DecisionTools.RiskCustomRuntime;
-    using Galvator.DecisionTools.RiskCustomRuntime.FitLib;
+    using static Galvator.DecisionTools.RiskCustomRuntime.FitLib;
     using Galvator.DecisionTools.RiskCustomRuntime.RskLib;
+    // Core and the runtime both hold a FitLib, and the runtime a Utilities: these are the ones meant here.
+    using FitLib = Galvator.DecisionTools.RiskCustomRuntime.FitLib;
+    using Utilities = Galvator.DecisionTools.WelleTo.Utilities;
     using System;
     using System.ComponentModel;
     using System.Drawing;
@@ -38,7 +41,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         private System.Windows.Forms.ComboBox cboFunction;
         private System.Windows.Forms.ComboBox cboParameters;
         private System.Windows.Forms.Label lblFormula;
-        private Galvator.DecisionTools.Graphing.GraphControl pgcGraphControl;
+        private Galvator.DT.Graphing.GraphControl pgcGraphControl;
         private System.Windows.Forms.TextBox txtFormula;
         private System.Windows.Forms.SplitContainer splitContainer1;
 
@@ -75,7 +78,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                 // starts with a parsed distribution and its rows. Discrete-only panels default to
                 // BinomialLike and all others to Normal.
                 FunctionType = (this.m_DistributionSupportedCategory == PDPDistributionCategory.PDPDiscreteDistributions) ?
-                    FitLibDistributionID.BinomialLike.ToString() :
+                    FitLibDistributionID.Binomial.ToString() :
                     FitLibDistributionID.Normal.ToString();
                 Library.Logger.WriteLine("Exiting PalDistPanelControl Constructor.");
             }
@@ -103,7 +106,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
         {
             // The designer leaves Graph null, so the graph is created here before any distribution
             // is parsed into it.
-            this.pgcGraphControl.Graph = new DistributionGraph(GraphUsage.Display, LanguageID.English, "");
+            this.pgcGraphControl.Graph = new DistributionGraph(GraphUsage.Normal, LanguageID.English, "");
             this.txtFormula.Visible = this.lblFormula.Visible = this.m_ShowFormulaBar;
             this.txtFormula.TextChanged += this.OnFormulaChanged;
             this.txtFormula.KeyDown += this.OnFormulaKeyDown;
@@ -175,7 +178,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                     // FunctionType is set before the new category is stored. Its setter changes
                     // Text only when the default name differs from the current one.
                     FunctionType = (value == PDPDistributionCategory.PDPDiscreteDistributions) ?
-                        FitLibDistributionID.BinomialLike.ToString() :
+                        FitLibDistributionID.Binomial.ToString() :
                         FitLibDistributionID.Normal.ToString();
                 }
                 this.m_DistributionSupportedCategory = value;
@@ -355,7 +358,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                 // displayed graph, together with its date scaling.
                 GraphCurve source = distGraph.Curves[0];
                 this.pgcGraphControl.Graph.Curves.Clear();
-                GraphCurve curve = this.pgcGraphControl.Graph.Curves.AddEx(source.CurveType, CurveClassification.GraphCurve, source.DataSource, source.Description);
+                GraphCurve curve = this.pgcGraphControl.Graph.Curves.AddEx(source.CurveType, CurveClassification.Standard, source.DataSource, source.Description);
                 curve.AutomaticColor = source.AutomaticColor;
                 Graph distGraph2 = distGraph;
                 this.pgcGraphControl.Graph.XAxis.DateScaling = distGraph2.XAxis.DateScaling;
@@ -851,7 +854,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
             this.cboParameters = new System.Windows.Forms.ComboBox();
             this.lblParameters = new System.Windows.Forms.Label();
             this.txtFormula = new System.Windows.Forms.TextBox();
-            this.pgcGraphControl = new Galvator.DecisionTools.Graphing.GraphControl();
+            this.pgcGraphControl = new Galvator.DT.Graphing.GraphControl();
             this.splitContainer1 = new System.Windows.Forms.SplitContainer();
             this.tlpMainPanel.SuspendLayout();
             this.tlpSettings.SuspendLayout();
