@@ -9,6 +9,9 @@ namespace Galvator.Risk.ResultsDB
         private Galvator.Risk.Main.RiskContext m_Context;
         private Excel.Workbook m_Workbook;
         private string m_SimulationName;
+        private List<DBInput> m_Inputs;
+        private List<DBOutput> m_Outputs;
+        private List<DBStatFunction> m_StatFunctions;
 
         public List<DBInput> Inputs
         {

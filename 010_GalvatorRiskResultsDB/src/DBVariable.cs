@@ -27,13 +27,13 @@ namespace Galvator.Risk.ResultsDB
                 {
                     SimulatedInput v = (SimulatedInput)this.m_NativeResults;
 
-                    return v.get_InputCategoryName(HeadingType.Category);
+                    return v.get_InputCategoryName(HeadingType.UserDefined);
                 }
                 else if (this.m_NativeResults is SimulatedOutput)
                 {
                     SimulatedOutput v = (SimulatedOutput)this.m_NativeResults;
 
-                    return v.get_OutputRangeName(HeadingType.Category);
+                    return v.get_OutputRangeName(HeadingType.UserDefined);
                 }
                 else
                 {
@@ -49,7 +49,7 @@ namespace Galvator.Risk.ResultsDB
         {
             get
             {
-                return this.m_NativeResults.get_ExcelCellAddressDisplayText(ExcelCellAddressQualification.CellAddressNoQualification);
+                return this.m_NativeResults.get_ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell);
             }
         }
 
@@ -190,7 +190,7 @@ namespace Galvator.Risk.ResultsDB
             {
                 // The address must include the workbook name so the range resolves in the right
                 // workbook when several are open in the same Excel instance.
-                dynamic l_Cell = XLRange.ParentWorksheet(XLRange.FromFullyQualifiedString(this.m_NativeResults.get_ExcelCellAddressDisplayText(ExcelCellAddressQualification.IncludeQualifiedWorkbookName), XLApplication));
+                dynamic l_Cell = XLRange.ParentWorksheet(XLRange.FromFullyQualifiedString(this.m_NativeResults.get_ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook), XLApplication));
                 // A range that cannot be resolved gives an empty worksheet name rather than null.
                 if (l_Cell != null)
                 {

@@ -4,7 +4,7 @@ using System.Linq;
 
 using Galvator.DT.Core;
 using Galvator.Risk.Main;
-using Galvator.Risk.Main.ResultsDBModel;
+using static Galvator.Risk.Main.ResultsDBModel;
 using Galvator.Risk.ResultsDB.Exporter;
 
 

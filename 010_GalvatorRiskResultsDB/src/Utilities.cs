@@ -4,7 +4,7 @@ using System.IO;
 using System.Linq;
 
 using Galvator.DT.Core;
-using Galvator.DT.Simulation.Excel.Models;
+using Galvator.DT.Simulation.Excel;
 using Galvator.DT.XLUtil;
 
 namespace Galvator.Risk.ResultsDB
@@ -131,33 +131,33 @@ namespace Galvator.Risk.ResultsDB
             {
                 // The returned group names are resource key suffixes for GetStaGroupName, so
                 // renaming one breaks its lookup.
-                case Main.RiskStatisticType.SimulatedPercentile:
+                case Main.RiskStatisticType.Percentiles:
                     return "Percentiles";
-                case Main.RiskStatisticType.RankRegressionCoefficient:
-                case Main.RiskStatisticType.RegressionCoefficient:
-                case Main.RiskStatisticType.RegressedMean:
-                case Main.RiskStatisticType.RegressedStdDev:
-                case Main.RiskStatisticType.CorrBasedPercentInVariance:
+                case Main.RiskStatisticType.CorrelationsCoefficients:
+                case Main.RiskStatisticType.RegressionCoefficients:
+                case Main.RiskStatisticType.RegressionMappedValues:
+                case Main.RiskStatisticType.ChangeInOutStat:
+                case Main.RiskStatisticType.ContributionToVariance:
                     return "Sensitivities";
-                case Main.RiskStatisticType.SimulatedMean:
-                case Main.RiskStatisticType.SimulatedMedian:
-                case Main.RiskStatisticType.SimulatedMode:
-                case Main.RiskStatisticType.SimulatedRange:
-                case Main.RiskStatisticType.SimulatedStdDev:
-                case Main.RiskStatisticType.SimulatedVariance:
-                case Main.RiskStatisticType.SimulatedSkew:
-                case Main.RiskStatisticType.SimulatedKurtosis:
-                case Main.RiskStatisticType.SimulatedCountBlanks:
+                case Main.RiskStatisticType.Mean:
+                case Main.RiskStatisticType.Median:
+                case Main.RiskStatisticType.Mode:
+                case Main.RiskStatisticType.Range:
+                case Main.RiskStatisticType.StdDev:
+                case Main.RiskStatisticType.Variance:
+                case Main.RiskStatisticType.Skewness:
+                case Main.RiskStatisticType.Kurtosis:
+                case Main.RiskStatisticType.CountBlanks:
                     return "StandardStatistics";
-                case Main.RiskStatisticType.TheoreticalMean:
-                case Main.RiskStatisticType.TheoreticalMedian:
-                case Main.RiskStatisticType.TheoreticalMode:
-                case Main.RiskStatisticType.TheoreticalRange:
-                case Main.RiskStatisticType.TheoreticalStdDev:
-                case Main.RiskStatisticType.TheoreticalVariance:
-                case Main.RiskStatisticType.TheoreticalSkew:
-                case Main.RiskStatisticType.TheoreticalKurtosis:
-                case Main.RiskStatisticType.TheoreticalPercentile:
+                case Main.RiskStatisticType.TheoMean:
+                case Main.RiskStatisticType.TheoMedian:
+                case Main.RiskStatisticType.TheoMode:
+                case Main.RiskStatisticType.TheoRange:
+                case Main.RiskStatisticType.TheoStdDev:
+                case Main.RiskStatisticType.TheoVariance:
+                case Main.RiskStatisticType.TheoSkewness:
+                case Main.RiskStatisticType.TheoKurtosis:
+                case Main.RiskStatisticType.TheoPercentiles:
                     return "TheoreticalStatistics";
                 // Any statistic type not listed here falls into Other.
                 default:

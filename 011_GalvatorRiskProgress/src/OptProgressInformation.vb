@@ -69,8 +69,8 @@ Friend Class OptProgressInformation
   Private m_BestTrialNumber As Integer = 0
 
   'For displaying numbers in appropriate formats
-  Private m_TargetFormatter As OptimizationNumberFormatter
-  Private m_AdjustableCellFormatter As OptimizationNumberFormatter()
+  Private m_TargetFormatter As DT.XLUtil.OptimizationNumberFormatter
+  Private m_AdjustableCellFormatter As DT.XLUtil.OptimizationNumberFormatter()
   Private m_FormattersDefined As Boolean 'false unless we have done this
 
   ''' <summary>
@@ -114,18 +114,18 @@ Friend Class OptProgressInformation
       ' Statuses not listed leave the previous mode in place. This is how StopPending survives an
       ' Update unless the engine reports one of these four.
       Select Case EvPopGetRunStatus(g_ProductContext, m_Configuration.PopHandle)
-        Case EvRunStatus.Init '1
+        Case EvRunStatus.Initializing '1
           m_ProgressMode = OptimizationProgressMode.Initializing
-        Case EvRunStatus.Running '2
+        Case EvRunStatus.Optimizing '2
           m_ProgressMode = OptimizationProgressMode.Running
         Case EvRunStatus.Paused '5
           m_ProgressMode = OptimizationProgressMode.Paused
-        Case EvRunStatus.Stopping '6
+        Case EvRunStatus.MarkToStop '6
           m_ProgressMode = OptimizationProgressMode.Stopping
       End Select
       m_CurrentIteration = OptSharedXLWatcherUtils.WatcherXLChannel_NumIterations
       m_TrialsUnderWay = OptSharedXLWatcherUtils.WatcherXLChannel_NumTrialUnderWay
-      If m_Configuration.AnalysisType = OptimizerAnalysisType.RegularOpt Then
+      If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
         Dim l_WVB As Integer
         Dim l_Trial As Integer
 
@@ -139,7 +139,7 @@ Friend Class OptProgressInformation
           ' l_WVB and l_Trial are discarded. The timer value written here is replaced from the
           ' engine further down.
           m_OriginalValuesInitialized = _
-          OptSharedXLWatcherUtils.GetOptimizationResult(m_Context, OptimizerWhichSolution.OriginalTrial, m_Configuration.LogPath, _
+          OptSharedXLWatcherUtils.GetOptimizationResult(m_Context, OptimizerWhichSolution.Original, m_Configuration.LogPath, _
                                                         l_WVB, m_ProgressStep, m_EVTimerValue, _
                                                         m_OriginalValueWithoutPenalties, _
                                                         m_OriginalValueWithPenalties, l_Trial, _
@@ -148,7 +148,7 @@ Friend Class OptProgressInformation
           m_ExtraLogData = l_ExtraData
         Else
           'Update the last information
-          OptSharedXLWatcherUtils.GetOptimizationResult(m_Context, OptimizerWhichSolution.LastTrial, m_Configuration.LogPath, _
+          OptSharedXLWatcherUtils.GetOptimizationResult(m_Context, OptimizerWhichSolution.Last, m_Configuration.LogPath, _
                                                         l_WVB, m_ProgressStep, m_EVTimerValue, _
                                                         Me.m_LastValueWithoutPenalties, _
                                                         Me.m_LastValueWithPenalties, l_Trial, _
@@ -156,7 +156,7 @@ Friend Class OptProgressInformation
                                                         Me.m_LastAdjustableCellValues, Me.m_LastExtraData)
 
           'Update the best information
-          OptSharedXLWatcherUtils.GetOptimizationResult(m_Context, OptimizerWhichSolution.BestTrial, m_Configuration.LogPath, _
+          OptSharedXLWatcherUtils.GetOptimizationResult(m_Context, OptimizerWhichSolution.Best, m_Configuration.LogPath, _
                                                         l_WVB, m_ProgressStep, m_EVTimerValue, _
                                                         m_BestValueWithoutPenalties, _
                                                         m_BestValueWithPenalties, m_BestTrialNumber, _
@@ -386,13 +386,13 @@ Friend Class OptProgressInformation
   ' The existence of valid trials is indicated by the m_LastExtraData.ValidTrialCount > 0  (then you can use Last values)
   '    so whether you look at LastTrial part or BestTrial part does not really matter much.
 
-  Friend ReadOnly Property TargetFormatter() As OptimizationNumberFormatter
+  Friend ReadOnly Property TargetFormatter() As DT.XLUtil.OptimizationNumberFormatter
     Get
       Return Me.m_TargetFormatter
     End Get
   End Property
 
-  Friend ReadOnly Property AdjustableCellFormatter() As OptimizationNumberFormatter()
+  Friend ReadOnly Property AdjustableCellFormatter() As DT.XLUtil.OptimizationNumberFormatter()
     Get
       Return Me.m_AdjustableCellFormatter
     End Get
@@ -666,12 +666,12 @@ L0:
 
     Dim strBestValueLine As String
     If Double.IsNaN(Me.BestValueWithPenalties) Then
-      strBestValueLine = GetWatcherLocalizedString("StatusLabel_BestNA", Me.FormatOptimizationValue(Me.BestValueWithPenalties, OptQuantityType.Target))
+      strBestValueLine = GetWatcherLocalizedString("StatusLabel_BestNA", Me.FormatOptimizationValue(Me.BestValueWithPenalties, OptQuantityType.TargetCell))
     Else
-      strBestValueLine = GetWatcherLocalizedString("StatusLabel_BestValue", Me.FormatOptimizationValue(Me.BestValueWithPenalties, OptQuantityType.Target), Me.BestTrialNumber)
+      strBestValueLine = GetWatcherLocalizedString("StatusLabel_BestValue", Me.FormatOptimizationValue(Me.BestValueWithPenalties, OptQuantityType.TargetCell), Me.BestTrialNumber)
     End If
 
-    Dim strOrigBestValueLine As String = GetWatcherLocalizedString("StatusLabel_Original", Me.FormatOptimizationValue(Me.OriginalValueWithPenalties, OptQuantityType.Target))
+    Dim strOrigBestValueLine As String = GetWatcherLocalizedString("StatusLabel_Original", Me.FormatOptimizationValue(Me.OriginalValueWithPenalties, OptQuantityType.TargetCell))
 
     GetStatusString_RegularMode = String.Format("{0} {1} {2} {3}", strBestValueLine, strOrigBestValueLine, l_strTrialsLine, l_strTimeLine)
 
@@ -683,11 +683,11 @@ L0:
   'LAST - For indicating that the last trial is desired
   Public Function GetObjectiveValue(ByVal p_WhichSolution As OptimizerWhichSolution) As Double
     Select Case p_WhichSolution
-      Case OptimizerWhichSolution.BestTrial
+      Case OptimizerWhichSolution.Best
         Return m_BestValueWithPenalties
-      Case OptimizerWhichSolution.OriginalTrial
+      Case OptimizerWhichSolution.Original
         Return m_OriginalValueWithPenalties
-      Case OptimizerWhichSolution.LastTrial
+      Case OptimizerWhichSolution.Last
         Return m_LastValueWithPenalties
       Case Else
         ' The parameter name is taken from the method's first parameter by reflection.
@@ -700,11 +700,11 @@ L0:
   'LAST - For indicating that the last trial is desired
   Public Sub GetAdjustableCellValues(ByVal whichSolution As OptimizerWhichSolution, ByRef theGenes As Double())
     Select Case whichSolution
-      Case OptimizerWhichSolution.BestTrial
+      Case OptimizerWhichSolution.Best
         theGenes = m_BestAdjustableCellValues
-      Case OptimizerWhichSolution.OriginalTrial
+      Case OptimizerWhichSolution.Original
         theGenes = m_OriginalAdjustableCellValues
-      Case OptimizerWhichSolution.LastTrial
+      Case OptimizerWhichSolution.Last
         theGenes = m_LastAdjustableCellValues
       Case Else
         Throw New ArgumentOutOfRangeException(System.Reflection.MethodInfo.GetCurrentMethod().GetParameters(0).Name)
@@ -718,12 +718,12 @@ L0:
     ' There is no Case Else. Unlisted values leave p_ConstraintValues unchanged, and only the
     ' first constraint array is ever returned.
     Select Case p_WhichSolution
-      Case OptimizerWhichSolution.BestTrial
+      Case OptimizerWhichSolution.Best
         p_ConstraintValues = m_BestConstraintArray1
-      Case OptimizerWhichSolution.OriginalTrial
+      Case OptimizerWhichSolution.Original
         p_ConstraintValues = m_OriginalConstraintArray1
-      Case OptimizerWhichSolution.LastTrial, _
-                OptimizerWhichSolution.LastValueTrial, OptimizerWhichSolution.LastViolationTrial
+      Case OptimizerWhichSolution.Last, _
+                OptimizerWhichSolution.Last, OptimizerWhichSolution.Last
         p_ConstraintValues = m_LastConstraintArray1
     End Select
   End Sub
@@ -735,18 +735,18 @@ L0:
   Private Sub DefineValueFormatters()
     ' The guard keeps the formatters from being rebuilt; they are created once per instance.
     If Not m_FormattersDefined Then
-      m_TargetFormatter = New OptimizationNumberFormatter( _
+      m_TargetFormatter = New DT.XLUtil.OptimizationNumberFormatter( _
                   m_Configuration.TargetDistributionStatistic, _
                   g_ProductContext, _
-                  OptQuantityType.Target, _
+                  OptQuantityType.TargetCell, _
                   m_Configuration.TargetCellValuesTreatedAsDates, _
                   Double.NaN, _
                   m_Configuration.TargetCellNumberFormat)
       ' The upper bound is count - 1, giving one formatter per adjustable cell; a count of zero
       ' gives an empty array.
-      m_AdjustableCellFormatter = New OptimizationNumberFormatter(m_Configuration.AllAdjustableCellNames_Count - 1) {}
+      m_AdjustableCellFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Configuration.AllAdjustableCellNames_Count - 1) {}
       For l_I As Integer = 0 To m_AdjustableCellFormatter.Length - 1
-        m_AdjustableCellFormatter(l_I) = New OptimizationNumberFormatter( _
+        m_AdjustableCellFormatter(l_I) = New DT.XLUtil.OptimizationNumberFormatter( _
                     g_ProductContext, _
                     OptQuantityType.AdjustableCell, _
                     m_Configuration.AllAdjustableCells_IsDate(l_I), _
@@ -764,9 +764,9 @@ L0:
   Public Function FormatOptimizationValue(ByVal p_Value As Double, ByVal p_QuantityType As OptQuantityType, _
                                           Optional ByVal p_Index As Integer = -1) As String
     Dim resultString As String = ""
-    Dim l_Formatter As OptimizationNumberFormatter
+    Dim l_Formatter As DT.XLUtil.OptimizationNumberFormatter
     Select Case p_QuantityType
-      Case OptQuantityType.Target
+      Case OptQuantityType.TargetCell
         l_Formatter = m_TargetFormatter
       Case OptQuantityType.AdjustableCell
         If m_AdjustableCellFormatter Is Nothing Then

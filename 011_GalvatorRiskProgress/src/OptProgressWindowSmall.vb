@@ -151,7 +151,7 @@ Friend Class OptProgressWindowSmall
 
         If m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier AndAlso m_Configuration.MCoreOptimization Then
             l_WidthIncreaseFactor += 0.152
-        ElseIf m_Configuration.AnalysisType = OptimizerAnalysisType.GRG And m_Configuration.MCoreOptimization Then
+        ElseIf m_Configuration.AnalysisType = OptimizerAnalysisType.Standard And m_Configuration.MCoreOptimization Then
             l_WidthIncreaseFactor += 0.05
         End If
 
@@ -271,8 +271,8 @@ Friend Class OptProgressWindowSmall
                 DXTextOriginal.Text = Utilities.ConstraintSolver_ObjFuncValToDisplayString(m_ProgressInfo.OriginalValueWithPenalties, m_Configuration.ConstraintSolverMode)
                 DXTextBest.Text = Utilities.ConstraintSolver_ObjFuncValToDisplayString(m_ProgressInfo.BestValueWithPenalties, m_Configuration.ConstraintSolverMode)
             Else
-                DXTextOriginal.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.OriginalValueWithPenalties, OptQuantityType.OptGoalFunction, -1)
-                DXTextBest.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.BestValueWithPenalties, OptQuantityType.OptGoalFunction, -1)
+                DXTextOriginal.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.OriginalValueWithPenalties, OptQuantityType.TargetCell, -1)
+                DXTextBest.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.BestValueWithPenalties, OptQuantityType.TargetCell, -1)
             End If
 
             If p_IncludeInterfaceStateChanges Then

@@ -87,7 +87,7 @@ Public Class OptWatcherConfiguration
     ''' formatter is rebuilt on first use.
     ''' </summary>
     <NonSerialized>
-    Private m_EFConstraintCellNumberFormatter As OptimizationNumberFormatter
+    Private m_EFConstraintCellNumberFormatter As DT.XLUtil.OptimizationNumberFormatter
 
     Public ReadOnly Property AllAdjustableCellNames_Count As Integer
         Get
@@ -166,7 +166,7 @@ Public Class OptWatcherConfiguration
     ''' </summary>
     Public Function EFConstrainedCellNumberFormatter(p_Context As ProductContext) As DT.XLUtil.OptimizationNumberFormatter
         If (m_EFConstraintCellNumberFormatter Is Nothing) Then
-            m_EFConstraintCellNumberFormatter = New OptimizationNumberFormatter(OptimizerStatistic.Mean, p_Context, OptQuantityType.CellValue, EFConstrainedCellValuesTreatedAsDates, 100.0, EFConstraintCellNumberFormat)
+            m_EFConstraintCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(OptimizerStatistic.Mean, p_Context, OptQuantityType.ConstrainedCell, EFConstrainedCellValuesTreatedAsDates, 100.0, EFConstraintCellNumberFormat)
         End If
         Return m_EFConstraintCellNumberFormatter
     End Function

@@ -98,9 +98,9 @@ Public Class OptWatcherController
         ' A count of zero yields 0 instead of dividing by zero. "/" gives a Double and CInt rounds
         ' half to even: 25 trials over 10 values gives 2.5, stored as 2, while 35 over 10 gives 4.
         l_OptStoppping.EFNumTrialsDone = If(m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count = 0, 0, CInt(m_ProgressInfo.LastTrial / m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count))
-        m_ProgressInfo.GetConstraintValues(Main.OptimizerWhichSolution.BestConstrainedSolution, l_OptStoppping.BestConstraintArray)
-        m_ProgressInfo.GetConstraintValues(Main.OptimizerWhichSolution.OriginalSpreadSheetDistribution, l_OptStoppping.OriginalConstraintArray)
-        m_ProgressInfo.GetConstraintValues(Main.OptimizerWhichSolution.LastVisitedConstrainedSolution, l_OptStoppping.LastConstraintArray)
+        m_ProgressInfo.GetConstraintValues(Main.OptimizerWhichSolution.Best, l_OptStoppping.BestConstraintArray)
+        m_ProgressInfo.GetConstraintValues(Main.OptimizerWhichSolution.Original, l_OptStoppping.OriginalConstraintArray)
+        m_ProgressInfo.GetConstraintValues(Main.OptimizerWhichSolution.Last, l_OptStoppping.LastConstraintArray)
         l_OptStoppping.VisitedTabs = m_ProgressInfo.VisitedTabs
         l_OptStoppping.WatcherDisplayed = m_ProgressInfo.WatcherDisplayed
         Return l_OptStoppping
@@ -185,7 +185,7 @@ Public Class OptWatcherController
 
                 ' With alerts off the query answers No, so the optimization continues.
                 If g_ProductContext.DisplayAppYesNoQuery(inputPrompt,
-                                                         Galvator.DT.CoreUI.DisplayAlertsOffQueryAction.No, Nothing) Then
+                                                         Galvator.DT.CoreUI.DisplayAlertsOffQueryAction.ReturnFalse, Nothing) Then
                     l_Response = MainConstants.WatcherChannel_ResponseErrorCancelOptimization
                 Else
                     l_Response = MainConstants.WatcherChannel_NoResponseUseDefault 'use default, i.e. continue
@@ -222,7 +222,7 @@ Public Class OptWatcherController
                 'show windows stopped, as otherwise they are still showing while the problem message is shown.
                 ProgressWindows_Stoptimers()
 
-                If g_ProductContext.DisplayAppYesNoQuery(g_ProductContext.ResourceString(Galvator.DT.Core.LocalizedStringCategory.Optimizer, "RiskOptimizer_S5201_Message_ConstraintsProbablyCannotBeMet", Nothing, Nothing, Nothing, Nothing), Galvator.DT.CoreUI.DisplayAlertsOffQueryAction.No, Nothing) Then
+                If g_ProductContext.DisplayAppYesNoQuery(g_ProductContext.ResourceString(Galvator.DT.Core.LocalizedStringCategory.Optimizer, "RiskOptimizer_S5201_Message_ConstraintsProbablyCannotBeMet", Nothing, Nothing, Nothing, Nothing), Galvator.DT.CoreUI.DisplayAlertsOffQueryAction.ReturnFalse, Nothing) Then
                     l_Response = MainConstants.WatcherChannel_ResponseErrorCancelOptimization
                 Else
                     ' Continuing under MCore also stops the small window's initialization timer,
@@ -264,7 +264,7 @@ Public Class OptWatcherController
         m_ProgressInfo.Update()
 
         If m_ProgressInfo.ProgressMode = OptimizationProgressMode.Paused Then _
-            OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvRunStatus.Running)
+            OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvRunStatus.Optimizing)
         ProcessProgressWindowUpdateRequest(True, True)
 
         'do this last so that the status bars in the windows appear white (running) at the end
@@ -284,7 +284,7 @@ Public Class OptWatcherController
             ' Only a running optimizer is asked to pause, but the windows switch to the pausing
             ' look in every case.
             If m_ProgressInfo.ProgressMode = OptimizationProgressMode.Running Then
-                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvRunStatus.Pausing)
+                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvRunStatus.MarkToPause)
             End If
             ProcessProgressWindowUpdateRequest(True, True)
 
@@ -320,7 +320,7 @@ Public Class OptWatcherController
         ' an Abort to be called instantly following a trial so if checked simultaneously with the pop lock/lock command
         ' the progress window will not get the chance to display the 'confirm stop dialog' 
         If lastProgressStatus <> OptimizationProgressMode.Paused Then _
-        OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvRunStatus.Pausing)
+        OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvRunStatus.MarkToPause)
 
         ProgressWindows_Stoptimers()
 
@@ -351,7 +351,7 @@ Public Class OptWatcherController
         m_ProgressInfo.Update()
 
         If l_IsStopping Then
-            OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, Galvator.DT.Core.EvLib.EvRunStatus.Stopping)
+            OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, Galvator.DT.Core.EvLib.EvRunStatus.MarkToStop)
             m_ProgressInfo.StopInitiated()
 
             ' Timers resume even after a pause so the windows can show the stop in progress.
@@ -363,8 +363,8 @@ Public Class OptWatcherController
             ' goes back to Running.
             OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle,
                                                     If(lastProgressStatus = OptimizationProgressMode.Paused,
-                                                       EvRunStatus.Pending,
-                                                       EvRunStatus.Running))
+                                                       EvRunStatus.Paused,
+                                                       EvRunStatus.Optimizing))
             ProgressWindowsResumePreviousStatus()
 
             If Not m_IsPaused Then ProcessProgressWindowUpdateRequest(True, True)

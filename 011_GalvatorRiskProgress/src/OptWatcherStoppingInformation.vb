@@ -23,9 +23,9 @@ Public Class OptWatcherStoppingInformation
 
     ' Keep in mind that anything you make public will be seen by VBA.
 
-    <NonSerialized> Dim m_TargetFormatter As OptimizationNumberFormatter
-    <NonSerialized> Dim m_AdjustableCellFormatter() As OptimizationNumberFormatter
-    <NonSerialized> Dim m_ConstrainedCellFormatter() As OptimizationNumberFormatter
+    <NonSerialized> Dim m_TargetFormatter As DT.XLUtil.OptimizationNumberFormatter
+    <NonSerialized> Dim m_AdjustableCellFormatter() As DT.XLUtil.OptimizationNumberFormatter
+    <NonSerialized> Dim m_ConstrainedCellFormatter() As DT.XLUtil.OptimizationNumberFormatter
     <NonSerialized> Dim m_FormattersInitialized As Boolean
 
 
@@ -220,7 +220,7 @@ Public Class OptWatcherStoppingInformation
         End Set
     End Property
 
-    Public ReadOnly Property TargetFormatter As OptimizationNumberFormatter
+    Public ReadOnly Property TargetFormatter As DT.XLUtil.OptimizationNumberFormatter
         Get
             Return Me.m_TargetFormatter
         End Get
@@ -310,7 +310,7 @@ Public Class OptWatcherStoppingInformation
             ' BestStdDev is read only at this point. Set it before the first call, because
             ' later changes don't reach the target formatter.
             Me.m_TargetFormatter = New Galvator.DT.XLUtil.OptimizationNumberFormatter(p_Configuration.TargetDistributionStatistic,
-                                                                    p_Context, OptQuantityType.OptTarget,
+                                                                    p_Context, OptQuantityType.TargetCell,
                                                                     p_Configuration.TargetCellValuesTreatedAsDates,
                                                                     Me.BestStdDev, p_Configuration.TargetCellNumberFormat)
             ' The upper bound is Count - 1, so a count of 3 gives indexes 0 to 2. A count of 0
@@ -321,7 +321,7 @@ Public Class OptWatcherStoppingInformation
                 ' The three per-cell configuration lists are read by the same index, so they
                 ' must each hold at least AllAdjustableCellNames_Count items in matching
                 ' order.
-                Me.m_AdjustableCellFormatter(i) = New Galvator.DT.XLUtil.OptimizationNumberFormatter(p_Context, OptQuantityType.OptAdjustable, p_Configuration.AllAdjustableCells_IsDate_Item(i),
+                Me.m_AdjustableCellFormatter(i) = New Galvator.DT.XLUtil.OptimizationNumberFormatter(p_Context, OptQuantityType.AdjustableCell, p_Configuration.AllAdjustableCells_IsDate_Item(i),
                                                                     p_Configuration.AllAdjustableCells_IsInteger_Item(i), p_Configuration.AllAdjustableCellNumberFormat_Item(i))
             Next
 
@@ -334,7 +334,7 @@ Public Class OptWatcherStoppingInformation
     ''' p_Index is only used for adjustable and constraint values. The default of -1 is out of
     ''' range for both, so callers must pass a valid index for those types.
     ''' </summary>
-    Public Function FormatOptimizationValue(p_Value As Double, p_QuantityType As Galvator.DT.XLUtil.OptQuantityType, Optional p_Index As Integer = -1) As String
+    Public Function FormatOptimizationValue(p_Value As Double, p_QuantityType As OptQuantityType, Optional p_Index As Integer = -1) As String
         Dim strReturnStr As String = ""
 
         ' This guard also fires on a deserialized instance, because the initialized flag is
@@ -343,18 +343,18 @@ Public Class OptWatcherStoppingInformation
             Throw New Data.ConstraintException("Formatters are not initialized, call InitializeOptimizationFormatters first.")
         End If
 
-        Dim v_Which As OptimizationNumberFormatter
+        Dim v_Which As DT.XLUtil.OptimizationNumberFormatter
 
         Select Case (p_QuantityType)
-            Case OptQuantityType.OptTarget
+            Case OptQuantityType.TargetCell
                 v_Which = Me.m_TargetFormatter
-            Case OptQuantityType.OptAdjustable
+            Case OptQuantityType.AdjustableCell
                 ' If we have our individual formatters use them, otherwise return an empty string.
                 If Me.m_AdjustableCellFormatter Is Nothing Then Return strReturnStr
                 ' Throws IndexOutOfRangeException when p_Index falls outside 0 to
                 ' AllAdjustableCellNames_Count - 1.
                 v_Which = Me.m_AdjustableCellFormatter(p_Index)
-            Case OptQuantityType.OptConstraint
+            Case OptQuantityType.ConstrainedCell
                 If Me.m_ConstrainedCellFormatter Is Nothing Then Return strReturnStr
                 v_Which = Me.m_ConstrainedCellFormatter(p_Index)
             Case Else
@@ -379,12 +379,12 @@ Public Class OptWatcherStoppingInformation
     Public Sub GetConstraintValues(p_optimizerWhichSolution As OptimizerWhichSolution, ByRef p_ConstraintValues() As Double)
         Select Case p_optimizerWhichSolution
 
-            Case OptimizerWhichSolution.BestSolution
+            Case OptimizerWhichSolution.Best
                 p_ConstraintValues = Me.BestConstraintArray
-            Case OptimizerWhichSolution.OriginalSolution
+            Case OptimizerWhichSolution.Original
                 p_ConstraintValues = Me.OriginalConstraintArray
             ' All three last-trial modes share one stored array.
-            Case OptimizerWhichSolution.LastTrial, OptimizerWhichSolution.LastNumberOfTrials, OptimizerWhichSolution.LastPercentageOfTrials
+            Case OptimizerWhichSolution.Last, OptimizerWhichSolution.Last, OptimizerWhichSolution.Last
                 p_ConstraintValues = Me.LastConstraintArray
         End Select
 

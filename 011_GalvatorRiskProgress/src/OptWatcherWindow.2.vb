@@ -87,7 +87,7 @@ Partial Friend Class OptWatcherWindow
         Dim PopulationTabVisible As Boolean
         ' The population and diversity tabs exist only for the PremiumSolver engine. Their grids
         ' are initialized only in that case.
-        PopulationTabVisible = (m_Configuration.OptimizationEngine = Main.OptimizerEngine.PremiumSolver)
+        PopulationTabVisible = (m_Configuration.OptimizationEngine = Main.OptimizerEngine.GeneticAlgorithm)
         If PopulationTabVisible = True Then
             Call DXGridPopulation_Initialize()
             DebugLog.WriteText($"WATCHER: GridInitialize {Me.DXGridPopulation.Name}, True returned", False)
@@ -324,7 +324,7 @@ L0:
 
             ' Update population tabs (PS only)
             Dim PopulationTabVisible As Boolean
-            PopulationTabVisible = (m_Configuration.OptimizationEngine = Main.OptimizerEngine.PremiumSolver)
+            PopulationTabVisible = (m_Configuration.OptimizationEngine = Main.OptimizerEngine.GeneticAlgorithm)
             If PopulationTabVisible = True Then
                 ' This constant sets how many population rows can appear, and with it the cost of
                 ' each population table update.
@@ -390,8 +390,8 @@ L0:
             ' Constraint solver progress is shown as whole numbers with thousands separators.
             NumberFormat = "#,##0" ' for constraint solver mode, show rounded values
         End If
-        Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = NumberFormat
-        Me.PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.YAxis) = NumberFormat
+        Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = NumberFormat
+        Me.PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = NumberFormat
         DebugLog.WriteText("WATCHER, ProgressTab_Initialize, done setting number format of Y axes", False)
 
         ' Efficient frontier runs do not rebuild the all-trials data from the log.
@@ -507,8 +507,8 @@ L0:
 
 
         ' Initialize graphs 
-        m_GraphLastTrials = New LineGraph(GraphUsage.WatcherLastTrials, String.Empty, DirectCast(ProductContext, Galvator.DT.Core.ProductContext))
-        m_GraphAllTrials = New LineGraph(GraphUsage.WatcherLastTrials, String.Empty, DirectCast(ProductContext, Galvator.DT.Core.ProductContext))
+        m_GraphLastTrials = New LineGraph(GraphUsage.Normal, String.Empty, DirectCast(ProductContext, Galvator.DT.Core.ProductContext))
+        m_GraphAllTrials = New LineGraph(GraphUsage.Normal, String.Empty, DirectCast(ProductContext, Galvator.DT.Core.ProductContext))
 
         DebugLog.WriteText("WATCHER, ProgressTab_Initialize, created and initialized graphs", False)
 
@@ -545,7 +545,7 @@ L0:
         ' Date scaling applies only when target values are dates and the statistic is neither
         ' BestValue nor Target.
         If (m_Configuration.TargetCellValuesTreatedAsDates = True) And
-           ((m_Configuration.TargetDistributionStatistic <> OptimizerStatistic.BestValue) And (m_Configuration.TargetDistributionStatistic <> OptimizerStatistic.Target)) Then
+           ((m_Configuration.TargetDistributionStatistic <> OptimizerStatistic.Value) And (m_Configuration.TargetDistributionStatistic <> OptimizerStatistic.Target)) Then
             DebugLog.WriteText("WATCHER, ProgressTab_Initialize, about to set DateScaling", False)
             Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.YAxis.DateScaling = True
             Me.PalGraphAllTrials_EfficientFrontier.Graph.YAxis.DateScaling = True

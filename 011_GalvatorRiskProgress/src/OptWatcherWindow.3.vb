@@ -62,10 +62,10 @@ Partial Friend Class OptWatcherWindow
         ReDim m_AllTrialsGraphNumPoints_EF(0 To l_EFNumberOfConstrainingValues)
 
         Context.DebugLog.WriteText("About to create graph to create progress PGrGraph object", False)
-        m_GraphAllTrials = New LineGraph(GraphUsage.xiGraphX_Generic, String.Empty, Context)
+        m_GraphAllTrials = New LineGraph(GraphUsage.Normal, String.Empty, Context)
 
         Context.DebugLog.WriteText("About to create graph to create efficient frontier PGrGraph object", False)
-        m_GraphEfficientFrontier = New LineGraph(GraphUsage.xiGraphX_Generic, String.Empty, Context)
+        m_GraphEfficientFrontier = New LineGraph(GraphUsage.Normal, String.Empty, Context)
 
         ' The graphs must be attached before any code below goes through the controls' Graph
         ' property. The EF graph goes to PalGraphAllTrials_EfficientFrontier and
@@ -93,7 +93,7 @@ Partial Friend Class OptWatcherWindow
 
             Context.DebugLog.WriteText("About to assign title to EF graph", False)
 
-            If m_Configuration.RuntimeGoalType = OptimizerGoalType.xoTarget Then
+            If m_Configuration.RuntimeGoalType = OptimizerGoalType.TargetValue Then
                 .Title.AutomaticMainText = String.Format("{0}{1}{2}", Localizer.MiscText("EFGraphTitle"), vbNewLine,
                                                          Localizer.MiscText("EFGraphDescriptionForTarget"))
             Else
@@ -164,9 +164,9 @@ Partial Friend Class OptWatcherWindow
         ' Std-dev and VaR statistics are excluded, so those Y values are plotted as plain
         ' numbers even when the target cells hold dates.
         If m_Configuration.TargetCellValuesTreatedAsDates And (Not (m_Configuration.TargetDistributionStatistic =
-                                                                    OptimizerStatistic.xoStdDevOfStat Or
+                                                                    OptimizerStatistic.StdDeviation Or
                                                                     m_Configuration.TargetDistributionStatistic =
-                                                                    OptimizerStatistic.xoVaROfStat)) Then
+                                                                    OptimizerStatistic.Percentile)) Then
             Context.DebugLog.WriteText("WATCHER, ProgressTab_Initialize, about to set DateScaling", False)
             PalGraphLastTrials_ProgressConstrainingValues.Graph.YAxis.DateScaling = True
             PalGraphAllTrials_EfficientFrontier.Graph.YAxis.DateScaling = True
@@ -182,13 +182,13 @@ Partial Friend Class OptWatcherWindow
         Else
             l_E = m_ProgressInfo.TargetFormatter.ExcelNumberFormatEquivalent(0)
         End If
-        PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.xiNFPoint0) = l_E
-        PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.xiNFPoint0) = l_E
+        PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = l_E
+        PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = l_E
         Context.DebugLog.WriteText("WATCHER, ProgressTab_Initialize, done setting number format of Y axes", False)
         If m_Configuration.EFConstrainedCellValuesTreatedAsDates Then
             Context.DebugLog.WriteText("WATCHER, ProgressTab_Initialize, about to set X Axis DateScaling", False)
-            If Not (m_Configuration.TargetDistributionStatistic = OptimizerStatistic.xoStdDevOfStat Or
-                    m_Configuration.TargetDistributionStatistic = OptimizerStatistic.xoVaROfStat) Then
+            If Not (m_Configuration.TargetDistributionStatistic = OptimizerStatistic.StdDeviation Or
+                    m_Configuration.TargetDistributionStatistic = OptimizerStatistic.Percentile) Then
                 PalGraphLastTrials_ProgressConstrainingValues.Graph.XAxis.DateScaling = True
             End If
             ' The EF X axis plots the constraining values themselves, so it follows their date
@@ -202,7 +202,7 @@ Partial Friend Class OptWatcherWindow
         ' The argument is first minus last constraining value, so it is negative when the
         ' collection runs high to low.
         PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(
-            NumberFormatUsage.xiNFEfficientFrontierXAxis) =
+            NumberFormatUsage.StatisticXDimensioned) =
             m_Configuration.EFConstrainedCellNumberFormatter(Context).ExcelNumberFormatEquivalent(l_MaxEFConstrainingValue -
                                                                                                  l_MinEFConstrainingValue)
         Context.DebugLog.WriteText("WATCHER, ProgressTab_Initialize, done setting number format of X axis of EF graph", False)
@@ -223,7 +223,7 @@ Errors_Cleanup:
 
     Private Sub ProgressTab_InitializeAfterFirstTrial(p_GraphAllTrialsInitialNumTrialsShown As Integer,
                                                       p_NumLastTrialsToShow As Integer)
-        If m_Configuration.AnalysisType = OptimizerAnalysisType.xoAnalysisTypeOptimize Then
+        If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
             ProgressTab_InitializeAfterFirstTrial_Standard(p_GraphAllTrialsInitialNumTrialsShown,
                                                            p_NumLastTrialsToShow)
         Else
@@ -306,7 +306,7 @@ Errors_Handler:
     End Sub
 
     Friend Sub ProgressTab_UpdateProgressStepInfo()
-        If m_Configuration.AnalysisType = OptimizerAnalysisType.xoAnalysisTypeOptimize Then
+        If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
             UpdateProgressStepInfo_Standard()
         Else
             UpdateProgressStepInfo_EF()
@@ -497,7 +497,7 @@ Errors_Handler:
         ' statement.
         On Error Resume Next
 
-        If m_Configuration.AnalysisType = OptimizerAnalysisType.xoAnalysisTypeOptimize Then
+        If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
             ' Past the step cap, and before the first step, the standard graphs are not
             ' redrawn and keep their last state.
             If m_ProgressStepsValues.Count > MAX_PROGRESS_STEPS_TO_SHOW Then
@@ -555,7 +555,7 @@ Errors_Handler:
             ' The first update creates the single curve. Later ones swap its data source, so
             ' the curve count stays at one.
             If (PalGraphAllTrials_EfficientFrontier.Graph.Curves.Count = 0) Then
-                PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(CurveType.xiLine, l_LineDataSourceAllTrials)
+                PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(CurveType.LineCurve, l_LineDataSourceAllTrials)
             Else
                 PalGraphAllTrials_EfficientFrontier.Graph.Curves(0).ChangeDataSource(l_LineDataSourceAllTrials)
             End If
@@ -622,7 +622,7 @@ Errors_Handler:
                         Context.DebugLog.WriteText("FormProgressEF, about to add curve to progress graph", False)
                         Dim lMcLineDataSource As New LineDataSource(l_AllTrialsGraphDataForCurrentConstrainingValue)
                         Dim lMcGraphCurve As GraphCurve = _
-                                           PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.xiLine, lMcLineDataSource)
+                                           PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, lMcLineDataSource)
                         ' Curves.Count - 1 is the new curve's index because Add appends. Later
                         ' updates find the curve through this map, so it stays valid only
                         ' while curves are added only here.

@@ -74,7 +74,7 @@ Partial Friend Class OptWatcherWindow
 
         ' Curve 0 is reused once it exists. Only its data source is swapped on later updates.
         If PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Count = 0 Then
-            PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(Graphing.CurveType.SymbolsAndPoints, LineData, "")
+            PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(Graphing.CurveType.LineCurve, LineData, "")
         Else
             PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves(0).ChangeDataSource(LineData)
         End If
@@ -148,7 +148,7 @@ Err:
                 bestXValues.Add(configColumnIndex)
 
                 'normalize the result for the type of optimization goal being performed
-                If m_Configuration.RuntimeGoalType = Main.OptimizerGoalType.Target Then
+                If m_Configuration.RuntimeGoalType = Main.OptimizerGoalType.TargetValue Then
                     ' For a target goal the plotted value is the distance from the target. For
                     ' example, a result of 95 with a target of 100 plots as 5.
                     watcherParmsForThisEFStep = Math.Abs(watcherParmsForThisEFStep - m_Configuration.RuntimeTargetValue)
@@ -193,12 +193,12 @@ Err:
                 CType(Me.Context, DT.Core.ProductContext).DebugLog.WriteText("FormProgressEF, about to add curve to EF graph")
                 Dim LineData As New Graphing.LineDataSource(graphPoints)
                 Dim GraphCurve As Graphing.GraphCurve
-                GraphCurve = PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(Graphing.CurveType.SymbolsAndPoints, LineData, "")
+                GraphCurve = PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(Graphing.CurveType.LineCurve, LineData, "")
                 CType(Me.Context, DT.Core.ProductContext).DebugLog.WriteText("FormProgressEF, the call to add curve to EF graph returned")
 
                 CType(Me.Context, DT.Core.ProductContext).DebugLog.WriteText("FormProgressEF, about to set curve properties for EF graph")
                 GraphCurve.LineStyle = Graphing.LineStyle.Solid
-                GraphCurve.LineWidth = Graphing.LineWidth.VeryThick
+                GraphCurve.LineWidth = Graphing.LineWidth.Thick
                 CType(Me.Context, DT.Core.ProductContext).DebugLog.WriteText("FormProgressEF, done setting curve properties for EF graph")
             End If
             ' Keeps the plotted points so the current EF graph data can be read back later.
@@ -221,11 +221,11 @@ Finally_Exit:
             CurrentCombo.Properties.Items.Clear()
 
             'the number of attempts is a function of the complexity and the type of solve
-            If m_Configuration.AnalysisType = Main.OptimizerAnalysisType.Optimization Then
+            If m_Configuration.AnalysisType = Main.OptimizerAnalysisType.Standard Then
                 'in optimization mode, can log the first trial and the best
                 CurrentCombo.ConfigureEnumItems(
                     Function(p_value As Integer) Utilities.WatcherLogTrialsToDisplayString(p_value, Me.ProductContext),
-                    New Integer() {WatcherLogTrials.StartingTrialOnly, WatcherLogTrials.BestTrialOnly})
+                    New Integer() {WatcherLogTrials.AllTrials, WatcherLogTrials.ProgressSteps})
             Else
                 'hard coding one item for the EF
                 CurrentCombo.ConfigureEnumItems(
@@ -244,7 +244,7 @@ Finally_Exit:
             End If
 
             'set the default value
-            CurrentCombo.SelectedEnum = 0 'WatcherLogTrials.StartingTrialOnly
+            CurrentCombo.SelectedEnum = 0 'WatcherLogTrials.AllTrials
             CurrentCombo = Nothing
 
             'next, with one column per trial, we need to begin enumerating columns to display in the work sheet

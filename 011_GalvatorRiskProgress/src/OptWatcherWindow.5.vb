@@ -118,7 +118,7 @@ Partial Friend Class OptWatcherWindow
   ''' 12.5. Any text that does not parse as a Double, such as the error or met/not-met strings,
   ''' yields an empty string.
   ''' </summary>
-  Private Function FormatConstraintValue(ByVal p_Value As Object, ByVal p_NumberFormatter As OptimizationNumberFormatter) As String
+  Private Function FormatConstraintValue(ByVal p_Value As Object, ByVal p_NumberFormatter As DT.XLUtil.OptimizationNumberFormatter) As String
     Dim result As String = String.Empty
     Dim lString As String
     If p_Value.ToString.StartsWith("*") Then
@@ -146,27 +146,27 @@ Partial Friend Class OptWatcherWindow
     If (m_OutputMeanFormatter Is Nothing) Then
       ' Formatters are created on the first display request and then reused, so the target
       ' number format and the date setting are read only once.
-      m_OutputMeanFormatter = New OptimizationNumberFormatter(
-                                  CType(OptimizerStatistic.OptMean, DT.Core.OptimizerStatistic), ProductContext,
-                                  CType(OptQuantityType.OutputCell, OptQuantityType),
+      m_OutputMeanFormatter = New DT.XLUtil.OptimizationNumberFormatter(
+                                  CType(OptimizerStatistic.Mean, DT.Core.OptimizerStatistic), ProductContext,
+                                  CType(OptQuantityType.TargetCell, OptQuantityType),
                                   m_Configuration.TargetCellValuesTreatedAsDates, Double.NaN, lTargetCellNumberFormat)
     End If
     If (m_OutputStddevFormatter Is Nothing) Then
-      m_OutputStddevFormatter = New OptimizationNumberFormatter(
-                                  CType(OptimizerStatistic.OptStdDev, DT.Core.OptimizerStatistic), ProductContext,
-                                  CType(OptQuantityType.OutputCell, OptQuantityType),
+      m_OutputStddevFormatter = New DT.XLUtil.OptimizationNumberFormatter(
+                                  CType(OptimizerStatistic.StdDeviation, DT.Core.OptimizerStatistic), ProductContext,
+                                  CType(OptQuantityType.TargetCell, OptQuantityType),
                                   m_Configuration.TargetCellValuesTreatedAsDates, Double.NaN, lTargetCellNumberFormat)
     End If
     If (m_OutputMinFormatter Is Nothing) Then
-      m_OutputMinFormatter = New OptimizationNumberFormatter(
-                                  CType(OptimizerStatistic.OptMin, DT.Core.OptimizerStatistic), ProductContext,
-                                  CType(OptQuantityType.OutputCell, OptQuantityType),
+      m_OutputMinFormatter = New DT.XLUtil.OptimizationNumberFormatter(
+                                  CType(OptimizerStatistic.Minimum, DT.Core.OptimizerStatistic), ProductContext,
+                                  CType(OptQuantityType.TargetCell, OptQuantityType),
                                   m_Configuration.TargetCellValuesTreatedAsDates, Double.NaN, lTargetCellNumberFormat)
     End If
     If (m_OutputMaxFormatter Is Nothing) Then
-      m_OutputMaxFormatter = New OptimizationNumberFormatter(
-                                  CType(OptimizerStatistic.OptMax, DT.Core.OptimizerStatistic), ProductContext,
-                                  CType(OptQuantityType.OutputCell, OptQuantityType),
+      m_OutputMaxFormatter = New DT.XLUtil.OptimizationNumberFormatter(
+                                  CType(OptimizerStatistic.Maximum, DT.Core.OptimizerStatistic), ProductContext,
+                                  CType(OptQuantityType.TargetCell, OptQuantityType),
                                   m_Configuration.TargetCellValuesTreatedAsDates, Double.NaN, lTargetCellNumberFormat)
     End If
     Select Case e.Column.FieldName
@@ -186,10 +186,10 @@ Partial Friend Class OptWatcherWindow
           ' the stopping information. Index -1 marks the output cell rather than an input.
           If Not m_OptimizationStopMode Then
             e.DisplayText = m_ProgressInfo.FormatOptimizationValue(
-                            CDbl(e.Value), CType(OptQuantityType.OutputCell, OptQuantityType), -1)
+                            CDbl(e.Value), CType(OptQuantityType.TargetCell, OptQuantityType), -1)
           Else
             e.DisplayText = m_StoppingInformation.FormatOptimizationValue(
-                            CDbl(e.Value), CType(OptQuantityType.OutputCell, OptQuantityType), -1)
+                            CDbl(e.Value), CType(OptQuantityType.TargetCell, OptQuantityType), -1)
           End If
         End If
       Case LOGColumnKeyOutputMean
@@ -210,9 +210,9 @@ Partial Friend Class OptWatcherWindow
           ' in GeneValues.
           Dim lFirstInputIndex As Integer = DXGridViewLog.Columns("LOGColumnKeyGenesPrefix_0").AbsoluteIndex
           If Not m_OptimizationStopMode Then
-            e.DisplayText = m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), CType(OptQuantityType.InputCell, OptQuantityType), e.Column.AbsoluteIndex - lFirstInputIndex)
+            e.DisplayText = m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), CType(OptQuantityType.AdjustableCell, OptQuantityType), e.Column.AbsoluteIndex - lFirstInputIndex)
           Else
-            e.DisplayText = m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), CType(OptQuantityType.InputCell, OptQuantityType), e.Column.AbsoluteIndex - lFirstInputIndex)
+            e.DisplayText = m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), CType(OptQuantityType.AdjustableCell, OptQuantityType), e.Column.AbsoluteIndex - lFirstInputIndex)
           End If
         End If
         If e.Column.FieldName.StartsWith(LOGColumnKeyHardConstraintPrefix) Then
@@ -275,14 +275,14 @@ Partial Friend Class OptWatcherWindow
       Dim lNumRows As Integer = 0
       ' For parameter finding the non-"All" filter shows one row per progress step. For the
       ' efficient frontier the count comes from the log itself.
-      If m_Configuration.AnalysisType = OptimizerAnalysisType.OptimizerFindParameters Then
-        If Me.PalEnumComboLogTrials.SelectedEnum = CType(OptimizerLogTrials.OptLogAllTrials, OptimizerLogTrials) Then
+      If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
+        If Me.PalEnumComboLogTrials.SelectedEnum = CType(WatcherLogTrials.AllTrials, WatcherLogTrials) Then
           lNumRows = m_StoppingInformation.NumTrialsDone
         Else
           lNumRows = m_StoppingInformation.LastProgressStep
         End If
       Else
-        If Me.PalEnumComboLogTrials.SelectedEnum = CType(OptimizerLogTrials.OptLogAllTrials, OptimizerLogTrials) Then
+        If Me.PalEnumComboLogTrials.SelectedEnum = CType(WatcherLogTrials.AllTrials, WatcherLogTrials) Then
           lNumRows = m_StoppingInformation.NumTrialsDone
         Else
           lNumRows = EFGetRecordCount()
@@ -339,7 +339,7 @@ Partial Friend Class OptWatcherWindow
       Dim lEFFormula As String = String.Empty
       ' The row-label column header reads as the frontier constraint: the left-hand side, then
       ' the operator, then X. It is empty for other analysis types.
-      If m_Configuration.AnalysisType = OptimizerAnalysisType.OptimizerEfficientFrontier Then
+      If m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
         lEFFormula = String.Format("{0}{1}X",
                                    m_Configuration.EFConstraintDisplayFormula_LHSide,
                                    OptUtilsGeneral.ConstraintOperatorToString(m_Configuration.EFOperator_Cached))
@@ -373,10 +373,10 @@ Partial Friend Class OptWatcherWindow
       .OptionsClipboard.CopyColumnHeaders = DevExpress.Utils.DefaultBoolean.True
       .GridControl.EndUpdate()
     End With
-    If m_Configuration.AnalysisType = OptimizerAnalysisType.OptimizerFindParameters Then
+    If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
       ' Three fixed rows for the original, best and last solution, matching DefineWhichSolution.
       DXGridUtil.AttachUnboundSource(DXGridViewSummary, 3)
-    ElseIf (m_Configuration.AnalysisType = OptimizerAnalysisType.OptimizerEfficientFrontier) Then
+    ElseIf (m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier) Then
       ' One row per efficient-frontier constraining value.
       DXGridUtil.AttachUnboundSource(DXGridViewSummary, m_Configuration.EFConstrainingValues)
     End If
@@ -390,10 +390,10 @@ Partial Friend Class OptWatcherWindow
   Private Sub DXGridViewAdjustableCells_CustomUnboundColumnData(ByVal sender As Object, ByVal e As CustomColumnDataEventArgs) Handles DXGridViewSummary.CustomUnboundColumnData
     ' For analysis types other than these two the array stays empty and no cell gets a value.
     Dim lValueData() As Object = New Object() {}
-    If m_Configuration.AnalysisType = OptimizerAnalysisType.OptimizerFindParameters Then
+    If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
       Dim lWhatSolution As OptimizerWhichSolution = DefineWhichSolution(e.ListSourceRowIndex)
       lValueData = DefineSolutionRowData(lWhatSolution)
-    ElseIf m_Configuration.AnalysisType = OptimizerAnalysisType.OptimizerEfficientFrontier Then
+    ElseIf m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
       lValueData = DefineEFRowData(e.ListSourceRowIndex)
     End If
     If (lValueData.Length = 0) Then
@@ -434,11 +434,11 @@ Partial Friend Class OptWatcherWindow
   Private Function DefineWhichSolution(p_RowIndex As Integer) As OptimizerWhichSolution
     Select Case p_RowIndex
       Case 0
-        Return OptimizerWhichSolution.OptOriginal
+        Return OptimizerWhichSolution.Original
       Case 1
-        Return OptimizerWhichSolution.OptAllTime
+        Return OptimizerWhichSolution.Best
       Case 2
-        Return OptimizerWhichSolution.OptLastSolution
+        Return OptimizerWhichSolution.Last
       Case Else
         Dim lMethod As Reflection.MethodBase = Reflection.MethodBase.GetCurrentMethod()
         Throw New ArgumentOutOfRangeException(lMethod.Name, lMethod.GetParameters(0).Name)

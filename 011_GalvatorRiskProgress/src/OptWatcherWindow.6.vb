@@ -109,9 +109,9 @@ Partial Friend Class OptWatcherWindow
                     ' After the optimisation stops, values are formatted from the stopping
                     ' information instead of the live progress information.
                     If Not m_OptimizationStopMode Then
-                        e.DisplayText = m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.Value, -1)
+                        e.DisplayText = m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.TargetCell, -1)
                     Else
-                        e.DisplayText = m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.Value, -1)
+                        e.DisplayText = m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.TargetCell, -1)
                     End If
                 Else
                     e.DisplayText = OptUtilsGeneral.ConstraintSolver_ObjFuncValToDisplayString(Context, CDbl(e.Value), False)
@@ -124,11 +124,11 @@ Partial Friend Class OptWatcherWindow
             If Not m_OptimizationStopMode Then
                 e.DisplayText =
                     m_ProgressInfo.FormatOptimizationValue(
-                        CDbl(e.Value), OptQuantityType.AdjustableCellValue, adjustableCellIndex)
+                        CDbl(e.Value), OptQuantityType.AdjustableCell, adjustableCellIndex)
             Else
                 e.DisplayText =
                     m_StoppingInformation.FormatOptimizationValue(
-                         CDbl(e.Value), OptQuantityType.AdjustableCellValue, adjustableCellIndex)
+                         CDbl(e.Value), OptQuantityType.AdjustableCell, adjustableCellIndex)
             End If
         End If
 
@@ -286,9 +286,9 @@ Partial Friend Class OptWatcherWindow
             Case POPColumnKeyResult
                 If Not m_Configuration.ConstraintSolverMode Then
                     If Not m_OptimizationStopMode Then
-                        e.DisplayText = m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.Value, -1)
+                        e.DisplayText = m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.TargetCell, -1)
                     Else
-                        e.DisplayText = m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.Value, -1)
+                        e.DisplayText = m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.TargetCell, -1)
                     End If
                 Else
                     e.DisplayText = OptUtilsGeneral.ConstraintSolver_ObjFuncValToDisplayString(Context, CDbl(e.Value), False)
@@ -299,10 +299,10 @@ Partial Friend Class OptWatcherWindow
             Dim adjustableCellStartColumnIndex As Integer = DXGridViewPopulation.Columns.Item(POPColumnKeyAdjustableCellPrefix & "0").AbsoluteIndex
             If Not m_OptimizationStopMode Then
                 e.DisplayText =
-                    m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.AdjustableCellValue, e.Column.AbsoluteIndex - adjustableCellStartColumnIndex)
+                    m_ProgressInfo.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.AdjustableCell, e.Column.AbsoluteIndex - adjustableCellStartColumnIndex)
             Else
                 e.DisplayText =
-                    m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.AdjustableCellValue, e.Column.AbsoluteIndex - adjustableCellStartColumnIndex)
+                    m_StoppingInformation.FormatOptimizationValue(CDbl(e.Value), OptQuantityType.AdjustableCell, e.Column.AbsoluteIndex - adjustableCellStartColumnIndex)
             End If
         End If
 
@@ -385,7 +385,7 @@ Veryerr:
                         If whichGene > m_NumGenesInColorGraph - 1 Then
                             GoTo GenesCollected
                         End If
-                        If geneMethod = OptimizerSolvingMethod.Integer OrElse geneMethod = OptimizerSolvingMethod.MDV Then
+                        If geneMethod = OptimizerSolvingMethod.Recipe OrElse geneMethod = OptimizerSolvingMethod.Budget Then
                             lognum = EvGeneGetRange(ProductContext, m_Configuration.PopHandle, adjustableGroupIndex, groupGeneIndex, min, max, Nothing)
                             If lognum <> 0 Then
                                 LogEvLibError(ProductContext, "colorgraph_update", "evgenegetrange", lognum, False)

@@ -60,9 +60,9 @@ Partial Friend Class OptWatcherWindow
                                         Dim intval As Integer
                                         If Integer.TryParse(CType(e.CellValue, String), intval) = True Then
                                           If intval = 0 Then
-                                            e.Appearance.ForeColor = Drawing.Color.Red
+                                            e.Appearance.ForeColor = System.Drawing.Color.Red
                                           Else
-                                            e.Appearance.ForeColor = Drawing.Color.Green
+                                            e.Appearance.ForeColor = System.Drawing.Color.Green
                                           End If
                                         End If
                                       End If
@@ -177,21 +177,21 @@ Partial Friend Class OptWatcherWindow
     'Get the context id for the selected tab
     Select Case DXTabControlWatcher.SelectedTabPageIndex
       Case 0
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressChart
+        m_HelpContextID = HelpContext.IDH_riskoptimizerwatcherprogresstab
       Case 1
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressSummary
+        m_HelpContextID = HelpContext.IDH_riskoptimizerwatchersummarytab
       ' Help IDs are keyed by tab position, not in page order; indexes 2 and 3 are swapped
       ' relative to the case order. Reordering the tab pages requires updating these cases.
       Case 3
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressLog
+        m_HelpContextID = HelpContext.IDH_riskoptimizerwatcherlogtab
       Case 2
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressDiversity
+        m_HelpContextID = HelpContext.IDH_riskoptimizerwatcherdiversitytab
       Case 4
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressPopulation
+        m_HelpContextID = HelpContext.IDH_riskoptimizerwatcherpopulationtab
       Case 6
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressStoppingOptions
+        m_HelpContextID = HelpContext.IDH_riskoptimizerwatcherstoppingoptionstab
       Case 5
-        m_HelpContextID = HelpContext.eHela_TabOptimizationProgressConstraintSolver
+        m_HelpContextID = HelpContext.IDH_constraintsolver
     End Select
     On Error GoTo 0
   End Sub
@@ -384,7 +384,7 @@ LNoXL:
     DebugLog.WriteText("TimerUpdate_Timer, past section telling XL to update screen.", False)
 
     'Check if XL population is stopped.  
-    Dim xlStoppedOptimization As Boolean = EvLib.EvPopGetRunStatus(ProductContext, m_Configuration.PopHandle) = EvLib.EvRunStatus.EvRunStatusStopped
+    Dim xlStoppedOptimization As Boolean = EvLib.EvPopGetRunStatus(ProductContext, m_Configuration.PopHandle) = EvLib.EvRunStatus.Stopped
 
     DebugLog.WriteText(String.Format("TimerUpdate_Timer, xlStoppedOptimization: {0}", xlStoppedOptimization), False)
 
@@ -396,7 +396,7 @@ LNoXL:
 
     Else
 
-      If EvLib.EvPopGetRunStatus(ProductContext, m_Configuration.PopHandle) = EvLib.EvRunStatus.EvRunStatusStopped Then
+      If EvLib.EvPopGetRunStatus(ProductContext, m_Configuration.PopHandle) = EvLib.EvRunStatus.Stopped Then
 
         DebugLog.WriteText("TimerUpdate_Timer: status is EvRunStatusStopped", False)
 

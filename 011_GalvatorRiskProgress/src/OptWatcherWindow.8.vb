@@ -73,7 +73,7 @@ Partial Friend Class OptWatcherWindow
 			DebugLog.WriteText("WATCHER: GridInitialize Me.SGGridSummary, False returned", False)
 			' The population and diversity tabs, and their grid and color graph, exist only for
 			' the GalvatorGA engine.
-			Dim namePopulationMode As Boolean = (Me.m_Configuration.OptimizationEngine = OptimizerEngine.GalvatorGA)
+			Dim namePopulationMode As Boolean = (Me.m_Configuration.OptimizationEngine = OptimizerEngine.GeneticAlgorithm)
 			If namePopulationMode Then
 				DXGridPopulation_Initialize()
 				DebugLog.WriteText($"WATCHER: GridInitialize {DXGridPopulation.Name}, True returned", False)
@@ -117,7 +117,7 @@ Partial Friend Class OptWatcherWindow
 			PalEnumReportsGenerateIn.ConfigureEnumItems(Function(p_Value As Integer)
 															Return EnumText.ReportExcelWorkbookType(Me.Context, p_Value)
 														End Function,
-														ReportExcelWorkbookType.Current_Workbook, ReportExcelWorkbookType.New_Workbook)
+														ReportExcelWorkbookType.ActiveWorkbook, ReportExcelWorkbookType.NewWorkbook)
 
 			PalTLPLabelRandomNumberConstraintSolver.Visible = m_Configuration.ConstraintSolverMode
 			PalTLPCheckEditConstraintSolverSeed.Visible = m_Configuration.ConstraintSolverMode
@@ -152,10 +152,10 @@ Partial Friend Class OptWatcherWindow
 
 		' Shows either all trials done or only the trials of the last progress step, depending on
 		' the log combo.
-		LoggingTab_Update(If(Me.PalEnumComboLogTrials.SelectedEnum = PalEnumLogTrials.AllTrials, Me.m_StoppingInformation.NumTrialsDone, Me.m_StoppingInformation.LastProgressStep))
+		LoggingTab_Update(If(Me.PalEnumComboLogTrials.SelectedEnum = WatcherLogTrials.AllTrials, Me.m_StoppingInformation.NumTrialsDone, Me.m_StoppingInformation.LastProgressStep))
 
 		'Fill population records table
-		If Me.m_Configuration.OptimizationEngine = OptimizerEngine.GalvatorGA Then
+		If Me.m_Configuration.OptimizationEngine = OptimizerEngine.GeneticAlgorithm Then
 			'Update population grid
 			Dim maxRecords As Integer = Math.Min(Me.m_Configuration.PopulationSize, 1024)
 			PopulationTable_Update(maxRecords)
@@ -276,14 +276,14 @@ Partial Friend Class OptWatcherWindow
 			End If
 
 			' Both graphs share the same Y axis number format.
-			Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.Axis_Value_Labels) = numberFormatYAxis
-			Me.PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.Axis_Value_Labels) = numberFormatYAxis
+			Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = numberFormatYAxis
+			Me.PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = numberFormatYAxis
 			Me.DebugLog.WriteText($"WATCHER, UpdateGraphsForStoppedOptimization, done setting number format of Y axes", False)
 
 			'Populate AllTrials graph
 			'Add Optimization progress curve
 			Dim allTrialsDataSource As New LineDataSource(Me.m_StoppingInformation.AllTrialsGraphData)
-			Call Me.PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(CurveType.Line, allTrialsDataSource, String.Empty, -1)
+			Call Me.PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(CurveType.LineCurve, allTrialsDataSource, String.Empty, -1)
 
 			'Update xAxis range for the All Trials graph
 			If Me.m_Configuration.Runtime_TrialCount > 0 And Not Me.m_Configuration.ConstraintSolverMode Then
@@ -303,7 +303,7 @@ Partial Friend Class OptWatcherWindow
 			'Add Progress Last Steps curve
 			lastTrialsDataSource = New LineDataSource(Me.m_StoppingInformation.LastTrialsGraphData)
 
-			Call Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.Line, lastTrialsDataSource, String.Empty, -1)
+			Call Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, lastTrialsDataSource, String.Empty, -1)
 
 			'</DISABLED PERF_WATCHER_STOP_TT>
 
@@ -355,8 +355,8 @@ Partial Friend Class OptWatcherWindow
 				numberFormatYAxis = "#,##0"
 			End If
 
-			Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.Axis_Value_Labels) = numberFormatYAxis		'Applies to value constraint curves
-			Me.PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.Axis_Value_Labels) = numberFormatYAxis		'Applies to value constraint curves and error
+			Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = numberFormatYAxis		'Applies to value constraint curves
+			Me.PalGraphAllTrials_EfficientFrontier.Graph.ExcelCellNumberFormat(NumberFormatUsage.StatisticYDimensioned) = numberFormatYAxis		'Applies to value constraint curves and error
 
 			Me.DebugLog.WriteText($"WATCHER, UpdateGraphsForStoppedOptimization, done setting number format of Y axes", False)
 
@@ -381,7 +381,7 @@ Partial Friend Class OptWatcherWindow
 					Dim AugmentedMatrix As Double(,) = AddDummyPointsEFSerie(matrix)
 					Dim efAllTrialsDatasource = New LineDataSource(AugmentedMatrix)
 					leg = Me.m_Configuration.EFConstrainedCellNumberFormatter(Me.Context).FormatValue(Me.m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Item(counterMatrix), True, False)
-					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.Line, efAllTrialsDatasource, "", -1).Description = leg
+					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, efAllTrialsDatasource, "", -1).Description = leg
 					counterMatrix -= 1
 
 				Next
@@ -408,7 +408,7 @@ Partial Friend Class OptWatcherWindow
 					Dim AugmentedMatrix As Double(,) = AddDummyPointsEFSerie(PartialEfTrialsMatrices.Item(index))
 					Dim efAllTrialsDatasource = New LineDataSource(AugmentedMatrix)
 					leg = Me.m_Configuration.EFConstrainedCellNumberFormatter(Me.Context).FormatValue(Me.m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Item(index), True, False)
-					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.Line, efAllTrialsDatasource, "", -1).Description = leg
+					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, efAllTrialsDatasource, "", -1).Description = leg
 				Next
 			End If
 			' Ends at NumTrialsDone, the same X as the end point added by AddDummyPointsEFSerie,
@@ -424,7 +424,7 @@ Partial Friend Class OptWatcherWindow
 
 			efDataSource = New LineDataSource(Me.m_StoppingInformation.EFGraphData)
 
-			Call Me.PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(CurveType.Line, efDataSource, String.Empty, -1)
+			Call Me.PalGraphAllTrials_EfficientFrontier.Graph.Curves.Add(CurveType.LineCurve, efDataSource, String.Empty, -1)
 
 			'</DISABLED PERF_WATCHER_STOP_TT>
 

@@ -152,14 +152,14 @@ Partial Friend Class OptWatcherWindow
     ''' but be displayed in formats that support greatest accuracy for current input values range
     ''' </summary>
     ''' <remarks></remarks>
-    Private m_OutputMeanFormatter As OptimizationNumberFormatter
+    Private m_OutputMeanFormatter As DT.XLUtil.OptimizationNumberFormatter
     ''' <summary>
     ''' Each output statistic has its own formatter, so the mean, standard deviation, minimum and
     ''' maximum columns each pick a format for their own value range.
     ''' </summary>
-    Private m_OutputStddevFormatter As OptimizationNumberFormatter
-    Private m_OutputMinFormatter As OptimizationNumberFormatter
-    Private m_OutputMaxFormatter As OptimizationNumberFormatter
+    Private m_OutputStddevFormatter As DT.XLUtil.OptimizationNumberFormatter
+    Private m_OutputMinFormatter As DT.XLUtil.OptimizationNumberFormatter
+    Private m_OutputMaxFormatter As DT.XLUtil.OptimizationNumberFormatter
 
     ' *** Keep track when to update color graph
     Private m_LastSeenBestValue As Double

@@ -79,7 +79,7 @@ Friend Class ProgressInformation
             Select Case Me.m_ProgressData.Status
                 Case UserDisplayProgressData.State.Initializing
                     m_ProgressMode = SimulationProgressMode.Initializing
-                Case UserDisplayProgressData.State.Running
+                Case UserDisplayProgressData.State.DoingIters
                     ' A pending stop survives while the native status is still Running. It changes
                     ' only when the status moves to another state.
                     If ProgressMode <> SimulationProgressMode.StopPending Then
@@ -92,9 +92,9 @@ Friend Class ProgressInformation
                             m_ProgressMode = SimulationProgressMode.Running
                         End If
                     End If
-                Case UserDisplayProgressData.State.Stopping
+                Case UserDisplayProgressData.State.Finalizing
                     m_ProgressMode = SimulationProgressMode.Stopping
-                Case UserDisplayProgressData.State.Completed
+                Case UserDisplayProgressData.State.Done
                     m_ProgressMode = SimulationProgressMode.Completed
                 Case UserDisplayProgressData.State.Invalid
                     m_ProgressMode = SimulationProgressMode.Invalid
@@ -197,7 +197,7 @@ Friend Class ProgressInformation
         Get
             If m_ProgressData Is Nothing Then
                 Return Double.NaN
-            ElseIf m_ProgressData.Status <> UserDisplayProgressData.State.Running Then
+            ElseIf m_ProgressData.Status <> UserDisplayProgressData.State.DoingIters Then
                 Return Double.NaN
             Else
                 Return m_ProgressData.IterationsPerSecond
@@ -221,7 +221,7 @@ Friend Class ProgressInformation
         Get
             If m_ProgressData Is Nothing Then
                 Return (New TimeSpan(0, 0, 0))
-            ElseIf m_ProgressData.Status <> UserDisplayProgressData.State.Running Then
+            ElseIf m_ProgressData.Status <> UserDisplayProgressData.State.DoingIters Then
                 Return (New TimeSpan(0, 0, 0))
             Else
                 ' Seconds are converted to ticks at 10,000,000 per second, so 1.5 s becomes
@@ -235,7 +235,7 @@ Friend Class ProgressInformation
         Get
             If m_ProgressData Is Nothing Then
                 Return (New TimeSpan(0, 0, 0))
-            ElseIf m_ProgressData.Status <> UserDisplayProgressData.State.Running Then
+            ElseIf m_ProgressData.Status <> UserDisplayProgressData.State.DoingIters Then
                 Return (New TimeSpan(0, 0, 0))
             Else
                 Return (New TimeSpan(CLng(10000000.0 * m_ProgressData.EstimatedStateTime)))

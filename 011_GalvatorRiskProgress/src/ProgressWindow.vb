@@ -65,7 +65,7 @@ Friend Class ProgressWindow
         ApplySVGButtonImage(DXCheckButtonStartSimulation.ImageOptions, SVGButtonImage.StartSimulation, 16)
         ApplySVGButtonImage(DXCheckButtonPauseSimulation.ImageOptions, SVGButtonImage.PauseSimulation, 16)
         ApplySVGButtonImage(DXCheckButtonStopSimulation.ImageOptions, SVGButtonImage.StopSimulation, 16)
-        InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.SimulationSettings, Nothing)
+        InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.Settings, Nothing)
 
         ' The hint stays hidden until the check in UpdateWindow decides it.
         DXPictureMultipleCPUMessage.Visible = False
@@ -321,7 +321,7 @@ Friend Class ProgressWindow
         Dim l_PauseState As PauseState = If(m_ProgressInfo.ProgressMode = SimulationProgressMode.Paused, PauseState.StandardPause, PauseState.None)
         ' The flags are combined with Or, so a paused run stays paused while Excel is
         ' minimized or restored.
-        l_PauseState = l_PauseState Or (If(l_Minimized, PauseState.UserRestoreExcel, PauseState.UserMinimizeExcel))
+        l_PauseState = l_PauseState Or (If(l_Minimized, PauseState.UnminimizeExcel, PauseState.MinimizeExcel))
         SetPauseState(l_PauseState)
         UpdateWindow(True)
     End Sub

@@ -10,7 +10,7 @@ Public Class SerializedInformation
     Private Shared ReadOnly Property RegistryLocation As String
         Get
             ' Requires g_ProductContext, so Library must be initialized first.
-            Return g_ProductContext.RootRegistryKey(RegistryBranch.Local) + "\Progress Window"
+            Return g_ProductContext.RootRegistryKey(RegistryBranch.LocalMachine) + "\Progress Window"
         End Get
     End Property
 

@@ -48,22 +48,22 @@ Friend Class WorkerInformation
             Case ParallelWorkerStatus.State.Error
                 m_Status = p_WorkerStatus.ErrorText
                 m_StatusColor = WorkerStatusColor.Red
-            Case ParallelWorkerStatus.State.LaunchingExcel
+            Case ParallelWorkerStatus.State.StartingExcel
                 m_Status = m_Localizer.MiscText("WorkerStatusStartingExcel")
                 m_StatusColor = WorkerStatusColor.Yellow
-            Case ParallelWorkerStatus.State.LoadingExcel
+            Case ParallelWorkerStatus.State.InitializingExcel
                 m_Status = m_Localizer.MiscText("WorkerStatusInitializingExcel")
                 m_StatusColor = WorkerStatusColor.Yellow
             Case ParallelWorkerStatus.State.LoadingModel
                 m_Status = m_Localizer.MiscText("WorkerStatusLoadingModel")
                 m_StatusColor = WorkerStatusColor.Yellow
-            Case ParallelWorkerStatus.State.ModelLoadComplete
+            Case ParallelWorkerStatus.State.RunFinished
                 m_Status = m_Localizer.MiscText("WorkerStatusFinishedWork")
                 m_StatusColor = WorkerStatusColor.Green
             Case ParallelWorkerStatus.State.WaitingForWork
                 m_Status = m_Localizer.MiscText("WorkerStatusWaitingForWork")
                 m_StatusColor = WorkerStatusColor.Yellow
-            Case ParallelWorkerStatus.State.Working
+            Case ParallelWorkerStatus.State.WorkingOnIters
                 ' Iteration numbers are zero-based and shown one-based. Start 4 with 10 iterations
                 ' displays 5 to 14, and start 4 with 1 displays 5.
                 If p_WorkerStatus.CurrentNumIters = 1 Then

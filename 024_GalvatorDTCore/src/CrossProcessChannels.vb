@@ -1,6 +1,7 @@
 ''' <summary>Named channels between an add-in and its progress process.</summary>
 Public Enum CrossProcessChannels
-    CloseProgressWindowInProgressProcessRequested
+    ' The same EvLib temp-data slots carry the watcher channels 1 to 22 (011 OptSharedXLWatcherUtils); these start above them.
+    CloseProgressWindowInProgressProcessRequested = 100
     CreateProgressWindowInProgressProcessRequested
     CreateWatcherViewInProgressProcessRequested
     ProgressProcessDisposedOfOptimizationWindows

@@ -163,7 +163,12 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.RiskResult, LocalizedStringCategory.RiskUI, LocalizedStringCategory.Risk_Queries,
                  LocalizedStringCategory.SIM, LocalizedStringCategory.SimulationResults, LocalizedStringCategory.Specific,
                  LocalizedStringCategory.StressAnalysis, LocalizedStringCategory.Table, LocalizedStringCategory.TimeSeries,
-                 LocalizedStringCategory.TwoDSimulatedResult, LocalizedStringCategory.WarningMessage, LocalizedStringCategory.XL
+                 LocalizedStringCategory.TwoDSimulatedResult, LocalizedStringCategory.WarningMessage, LocalizedStringCategory.XL,
+                 LocalizedStringCategory.StringDefinitionReports, LocalizedStringCategory.OptimizationReports,
+                 LocalizedStringCategory.ResultsDatabase,
+                 LocalizedStringCategory.UI, LocalizedStringCategory.Reports, LocalizedStringCategory.Reports_Message,
+                 LocalizedStringCategory.ReportSpecific, LocalizedStringCategory.StringCategoryReporting,
+                 LocalizedStringCategory.WPFUI_SchedulingSRAMainUI
                 Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")

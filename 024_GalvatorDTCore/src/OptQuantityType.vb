@@ -12,4 +12,8 @@ Public Enum OptQuantityType
     ConstrainedCell
     ''' <summary>Linking cells, shown without a number format</summary>
     Linkages
+    ''' <summary>A percentage in a report</summary>
+    Percent
+    ''' <summary>Any other number in a report</summary>
+    GeneralNumber
 End Enum

@@ -30,4 +30,5 @@ Public Enum ProductEdition
     Standalone
     StandardAcademic
     Textbook
+    PlatformMath
 End Enum

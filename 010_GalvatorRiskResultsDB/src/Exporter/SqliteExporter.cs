@@ -7,7 +7,7 @@ using Galvator.DT.Core;
 using Galvator.DT.Simulation;
 using Galvator.DT.XLUtil;
 using Galvator.Risk.Main;
-using Galvator.Risk.Main.ResultsDBModel;
+using static Galvator.Risk.Main.ResultsDBModel;
 
 namespace Galvator.Risk.ResultsDB.Exporter
 {
@@ -207,7 +207,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				// Excluded here are NA, Percentile (percentiles get one row each below),
 				// DeltaAdjustedSensitivity, every type from SkewnessVsNormal to WorkbookRecalcs
 				// inclusive, and every name starting with "Theo".
-				if (riskStatisticType != RiskStatisticType.NA && riskStatisticType != RiskStatisticType.Percentile && riskStatisticType != RiskStatisticType.DeltaAdjustedSensitivity && (riskStatisticType < RiskStatisticType.SkewnessVsNormal || riskStatisticType > RiskStatisticType.WorkbookRecalcs) && !riskStatisticType.ToString().StartsWith("Theo"))
+				if (riskStatisticType != RiskStatisticType.None && riskStatisticType != RiskStatisticType.Percentiles && riskStatisticType != RiskStatisticType.DeltaAdjustedSensitivity && (riskStatisticType < RiskStatisticType.SkewnessVsNormal || riskStatisticType > RiskStatisticType.WorkbookRecalcs) && !riskStatisticType.ToString().StartsWith("Theo"))
 				{
 					// The localized name stored here must match what InsertStatistic later passes
 					// to GetStatId, since that lookup is by name.
@@ -228,7 +228,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				p_Command.Parameters.AddWithValue("@ID", this.GetPercentileID(num));
 				// A fraction is shown as a percent. Example: 0.05 is stored as "5%".
 				p_Command.Parameters.AddWithValue("@StatName", string.Format("{0}%", num2 * 100.0));
-				p_Command.Parameters.AddWithValue("@StatGroup", Utilities.GetStaGroupName(this.m_Context, RiskStatisticType.Percentile));
+				p_Command.Parameters.AddWithValue("@StatGroup", Utilities.GetStaGroupName(this.m_Context, RiskStatisticType.Percentiles));
 				p_Command.ExecuteNonQuery();
 				num++;
 				// At most 25 percentile rows are created, with IDs 111 to 135.
@@ -315,7 +315,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		{
 			foreach (CustomStatisticModel customStatisticModel in base.ExportSettings.SelectedCustomStats)
 			{
-				if (customStatisticModel.Id != RiskStatisticType.Percentile)
+				if (customStatisticModel.Id != RiskStatisticType.Percentiles)
 				{
 					int parsedDistributionStat = this.GetParsedDistributionStat(customStatisticModel.Id);
 					if (parsedDistributionStat != -1)
@@ -324,14 +324,14 @@ namespace Galvator.Risk.ResultsDB.Exporter
 					}
 				}
 			}
-			if (base.ExportSettings.SelectedPercentiles != null && base.ExportSettings.SelectedCustomStats.Select((CustomStatisticModel x) => x.Id).Contains(RiskStatisticType.Percentile))
+			if (base.ExportSettings.SelectedPercentiles != null && base.ExportSettings.SelectedCustomStats.Select((CustomStatisticModel x) => x.Id).Contains(RiskStatisticType.Percentiles))
 			{
 				// The percentile position here must follow the same order as in
 				// FillupStatisticsMainTable, so each value lands on the StatID created for it.
 				int num = 1;
 				foreach (double p_Percentile in base.ExportSettings.SelectedPercentiles)
 				{
-					this.InsertStatistic(p_Command, p_Item, DistributionStatistic.Percentile, RiskStatisticType.Percentile, p_Percentile, num);
+					this.InsertStatistic(p_Command, p_Item, DistributionStatistic.Percentile, RiskStatisticType.Percentiles, p_Percentile, num);
 					num++;
 				}
 			}
@@ -346,23 +346,23 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			switch (p_RiskStatisticType)
 			{
 			case RiskStatisticType.Mean:
-				return 0;
-			case RiskStatisticType.StandardDev:
-				return 1;
+				return (int)DistributionStatistic.Mean;
+			case RiskStatisticType.StdDev:
+				return (int)DistributionStatistic.StdDeviation;
 			case RiskStatisticType.Variance:
-				return 2;
+				return (int)DistributionStatistic.Variance;
 			case RiskStatisticType.Skewness:
-				return 3;
-			case RiskStatisticType.Minimum:
-				return 5;
-			case RiskStatisticType.Maximum:
-				return 6;
+				return (int)DistributionStatistic.Skewness;
+			case RiskStatisticType.Min:
+				return (int)DistributionStatistic.Minimum;
+			case RiskStatisticType.Max:
+				return (int)DistributionStatistic.Maximum;
 			case RiskStatisticType.Kurtosis:
-				return 7;
+				return (int)DistributionStatistic.Kurtosis;
 			case RiskStatisticType.Median:
-				return 8;
+				return (int)DistributionStatistic.Median;
 			case RiskStatisticType.Mode:
-				return 10;
+				return (int)DistributionStatistic.Mode;
 			default:
 				return -1;
 			}
@@ -429,16 +429,16 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		{
 			switch (p_RiskStatisticType)
 			{
-			case RiskStatisticType.StandardizedSensitivity:
-				return SensitivityTornadoFormat.StandardizedSensitivity;
-			case RiskStatisticType.UnstandardizedSensitivity:
-				return SensitivityTornadoFormat.UnstandardizedSensitivity;
+			case RiskStatisticType.RegressionCoefficients:
+				return SensitivityTornadoFormat.RegressionCoefficients;
+			case RiskStatisticType.RegressionMappedValues:
+				return SensitivityTornadoFormat.RegressionMappedValues;
 			default:
-				return SensitivityTornadoFormat.StandardizedSensitivity;
-			case RiskStatisticType.ConditionalSensitivity:
-				return SensitivityTornadoFormat.ConditionalSensitivity;
-			case RiskStatisticType.SignedSensitivity:
-				return SensitivityTornadoFormat.SignedSensitivity;
+				return SensitivityTornadoFormat.RegressionCoefficients;
+			case RiskStatisticType.ContributionToVariance:
+				return SensitivityTornadoFormat.ContributionToVariance;
+			case RiskStatisticType.CorrelationsCoefficients:
+				return SensitivityTornadoFormat.CorrelationCoefficients;
 			}
 		}
 
@@ -446,7 +446,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		{
 			// This is the set of sensitivity kinds the export writes. Selected statistics are
 			// filtered with HasFlag against this combined value.
-			RiskStatisticType allowedSensitivityData = RiskStatisticType.StandardizedSensitivity | RiskStatisticType.UnstandardizedSensitivity | RiskStatisticType.ConditionalSensitivity | RiskStatisticType.SignedSensitivity | RiskStatisticType.SimpleSensitivity;
+			RiskStatisticType allowedSensitivityData = RiskStatisticType.RegressionCoefficients | RiskStatisticType.RegressionMappedValues | RiskStatisticType.ContributionToVariance | RiskStatisticType.CorrelationsCoefficients | RiskStatisticType.ChangeInOutStat;
 			IEnumerable<CustomStatisticModel> enumerable = from stat in base.ExportSettings.SelectedCustomStats
 			where allowedSensitivityData.HasFlag(stat.Id)
 			select stat;
@@ -457,14 +457,14 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			{
 				switch (stat2.Id)
 				{
-				case RiskStatisticType.SimpleSensitivity:
-					p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.SimpleSensitivity;
+				case RiskStatisticType.ChangeInOutStat:
+					p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ChangeInOutputStatistic;
 					this.FillupdSimSensitivity_ChangeInOutputStat(p_Command, p_ModelOutput, p_SensitivitySettings);
 					break;
-				case RiskStatisticType.StandardizedSensitivity:
-				case RiskStatisticType.UnstandardizedSensitivity:
-				case RiskStatisticType.ConditionalSensitivity:
-				case RiskStatisticType.SignedSensitivity:
+				case RiskStatisticType.RegressionCoefficients:
+				case RiskStatisticType.RegressionMappedValues:
+				case RiskStatisticType.ContributionToVariance:
+				case RiskStatisticType.CorrelationsCoefficients:
 					SensitivityTornadoFormat parsedSensitivity = this.GetParsedSensitivity(stat2.Id);
 					p_SensitivitySettings.CalculationMethod = parsedSensitivity;
 					this.FillupdSimSensitivity_StandardCoefficients(p_Command, p_ModelOutput, p_SensitivitySettings, stat2.Id);
@@ -494,7 +494,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 					p_Command.Parameters.AddWithValue("@SimID", p_ModelOutput.SimIndex);
 					p_Command.Parameters.AddWithValue("@OutputID", p_ModelOutput.Index);
 					p_Command.Parameters.AddWithValue("@InputID", conditionalSensitivityResults2.InputIndex);
-					p_Command.Parameters.AddWithValue("@StatID", RiskStatisticType.SimpleSensitivity);
+					p_Command.Parameters.AddWithValue("@StatID", RiskStatisticType.ChangeInOutStat);
 					p_Command.Parameters.AddWithValue("@Baseline", num);
 					p_Command.Parameters.AddWithValue("@Min", conditionalSensitivityResults2.MinStat);
 					p_Command.Parameters.AddWithValue("@Max", conditionalSensitivityResults2.MaxStat);

@@ -1,5 +1,6 @@
 /* Stands in for the engine library RSKLIB8_x64.DLL: only its process start and end (the engine itself cannot be had). */
 #include <stdint.h>
+#include <stdlib.h>
 
 /* The imports are PreserveSig=false (HRESULT f(int *result)), but Mono 6.8 calls such a P/Invoke as declared, int f(),
    with no trailing out pointer and no HRESULT check: so these take no pointer and return the HRESULT. */
@@ -26,4 +27,21 @@ int32_t RsklibFreeLibrary2Net(void)
             return E_UNEXPECTED;
     } while (!__sync_bool_compare_and_swap(&s_StartCount, n, n - 1));
     return S_OK;
+}
+
+/* A context on the engine's variables: the caller's hVars handle, or a new one for -1. */
+typedef struct { int32_t hVars; } Vars;
+static int32_t s_NextHVars = 1;
+
+void *InitVarsNetH(int32_t hVars)
+{
+    Vars *v = (Vars *)malloc(sizeof(Vars));
+    if (v)
+        v->hVars = hVars == -1 ? __sync_fetch_and_add(&s_NextHVars, 1) : hVars;
+    return v;
+}
+
+void FreeVarsNetH(void *pVars)
+{
+    free(pVars);
 }
