@@ -38,6 +38,9 @@ Partial Class AllFiltersDialog
         Me.DXPanelMain.Controls.Add(Me.DXLabelNote)
         Me.DXPanelMain.Controls.Add(Me.DXPanelOptions)
         Me.ClientSize = New System.Drawing.Size(760, 460)
+        Me.DXPanelRoot.Size = Me.ClientSize
+        Me.DXPanelMain.Size = New System.Drawing.Size(Me.ClientSize.Width - 10, Me.ClientSize.Height - 39)
+        Me.DXPanelBottom.SetBounds(5, Me.ClientSize.Height - 29, Me.ClientSize.Width - 10, 24)
         Me.Name = "AllFiltersDialog"
     End Sub
 

@@ -30,6 +30,9 @@ Partial Class BrowseResultOverlaysDialog
         Me.DXPanelMain.Controls.Add(Me.DXListCurves)
         Me.DXPanelMain.Controls.Add(Me.DXPanelButtons)
         Me.ClientSize = New System.Drawing.Size(520, 320)
+        Me.DXPanelRoot.Size = Me.ClientSize
+        Me.DXPanelMain.Size = New System.Drawing.Size(Me.ClientSize.Width - 10, Me.ClientSize.Height - 39)
+        Me.DXPanelBottom.SetBounds(5, Me.ClientSize.Height - 29, Me.ClientSize.Width - 10, 24)
         Me.Name = "BrowseResultOverlaysDialog"
     End Sub
 

@@ -41,6 +41,9 @@ Partial Class BrowseResultWindow
         Me.DXPanelMain.Controls.Add(Me.DXGraphControl)
         Me.DXPanelMain.Controls.Add(Me.DXPanelChoices)
         Me.ClientSize = New System.Drawing.Size(640, 480)
+        Me.DXPanelRoot.Size = Me.ClientSize
+        Me.DXPanelMain.Size = New System.Drawing.Size(Me.ClientSize.Width - 10, Me.ClientSize.Height - 40)
+        Me.DXPanelBottom.SetBounds(5, Me.ClientSize.Height - 29, Me.ClientSize.Width - 10, 24)
         Me.Name = "BrowseResultWindow"
     End Sub
 

@@ -21,6 +21,9 @@ Partial Class DataWindow
         Me.DXPanelMain.Controls.Add(Me.DXLabelNote)
         Me.DXPanelMain.Controls.Add(Me.DXCheckIterationStep)
         Me.ClientSize = New System.Drawing.Size(800, 500)
+        Me.DXPanelRoot.Size = Me.ClientSize
+        Me.DXPanelMain.Size = New System.Drawing.Size(Me.ClientSize.Width - 10, Me.ClientSize.Height - 40)
+        Me.DXPanelBottom.SetBounds(5, Me.ClientSize.Height - 29, Me.ClientSize.Width - 10, 24)
         Me.Name = "DataWindow"
     End Sub
 

@@ -21,6 +21,14 @@ Public Class ReportPlacementOptionsDialog
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' For several reports at once the caption is its "MultipleReports" variant.
+    ''' </summary>
+    Sub New(ByVal p_Context As Main.RiskContext, ByVal p_MultipleReports As Boolean)
+        Me.New(p_Context)
+        If p_MultipleReports AndAlso Localizer IsNot Nothing Then Localizer.SetWindowCaption("MultipleReports")
+    End Sub
 #End Region
 
 #Region " Public interface "
@@ -29,14 +37,14 @@ Public Class ReportPlacementOptionsDialog
 
         ' Index 0 maps to WORKBOOK_SETTINGS_ACTIVE_WORKBOOK and any other value selects index 1.
         ' GetDialogState uses the same mapping, so change both together.
-        PalRadioGroupLocation.SelectedIndex = If(p_Location = DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook, 0, 1)
+        PalRadioGroupLocation.SelectedIndex = If(p_Location = DT.Reporting.ReportExcelWorkbookType.NewWorkbook, 0, 1)
 
     End Sub
 
     Public Sub GetDialogState(ByRef p_Location As DT.Reporting.ReportExcelWorkbookType) _
         Implements IReportPlacementOptionsDialog.GetDialogState
         ' With no item selected (index -1) this yields CURRENT_WORKBOOK.
-        p_Location = If(PalRadioGroupLocation.SelectedIndex = 0, DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook,
+        p_Location = If(PalRadioGroupLocation.SelectedIndex = 0, DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
                         DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook)
 
     End Sub

@@ -8,6 +8,9 @@ Partial Class ScenarioAnalysisWindow
         Me.DXComboScenario.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.DXComboScenario.SetBounds(260, 4, 220, 20)
         Me.DXPanelTop.Controls.Add(Me.DXComboScenario)
+        Me.DXPanelRoot.Size = Me.ClientSize
+        Me.DXPanelMain.Size = New System.Drawing.Size(Me.ClientSize.Width - 10, Me.ClientSize.Height - 40)
+        Me.DXPanelBottom.SetBounds(5, Me.ClientSize.Height - 29, Me.ClientSize.Width - 10, 24)
         Me.Name = "ScenarioAnalysisWindow"
     End Sub
 

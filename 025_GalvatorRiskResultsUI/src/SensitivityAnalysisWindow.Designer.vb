@@ -8,6 +8,9 @@ Partial Class SensitivityAnalysisWindow
         Me.DXComboMethod.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
         Me.DXComboMethod.SetBounds(260, 4, 220, 20)
         Me.DXPanelTop.Controls.Add(Me.DXComboMethod)
+        Me.DXPanelRoot.Size = Me.ClientSize
+        Me.DXPanelMain.Size = New System.Drawing.Size(Me.ClientSize.Width - 10, Me.ClientSize.Height - 40)
+        Me.DXPanelBottom.SetBounds(5, Me.ClientSize.Height - 29, Me.ClientSize.Width - 10, 24)
         Me.Name = "SensitivityAnalysisWindow"
     End Sub
 

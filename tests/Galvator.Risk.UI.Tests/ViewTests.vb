@@ -1,0 +1,60 @@
+Imports Galvator.Risk.MainUI
+Imports Galvator.Risk.ResultsUI
+
+''' <summary>The views the Risk controllers open, on a Risk context over the Excel stand-in.</summary>
+Public Class ViewTests
+
+    Private Shared Function NewView(p_Name As String) As Form
+        Select Case p_Name
+            Case NameOf(BrowseResultOverlaysDialog) : Return New BrowseResultOverlaysDialog(Context(), 3, True, False)
+            Case NameOf(ReportPlacementOptionsDialog) : Return New ReportPlacementOptionsDialog(Context(), True)
+            Case Else : Return CType(Activator.CreateInstance(GetType(DataWindow).Assembly.GetType("Galvator.Risk.ResultsUI." & p_Name), Context()), Form)
+        End Select
+    End Function
+
+    <Theory>
+    <InlineData(NameOf(BrowseResultWindow))>
+    <InlineData(NameOf(BrowseResultOverlaysDialog))>
+    <InlineData(NameOf(DataWindow))>
+    <InlineData(NameOf(AllFiltersDialog))>
+    <InlineData(NameOf(SensitivityAnalysisWindow))>
+    <InlineData(NameOf(ScenarioAnalysisWindow))>
+    <InlineData(NameOf(ReportPlacementOptionsDialog))>
+    Public Sub ResultViewOpensWithItsControls(p_Name As String)
+        Dim l_Shown As New List(Of String)
+        Dim l_Controls As Integer = 0
+        Dim l_Error As Exception = ClosingWindows(Sub()
+                                                      Using l_View As Form = NewView(p_Name)
+                                                          l_Controls = l_View.Controls.Count
+                                                          l_View.Show()
+                                                          Application.DoEvents()
+                                                          l_View.Close()
+                                                      End Using
+                                                  End Sub, l_Shown)
+        Assert.Null(l_Error)
+        Assert.True(l_Controls > 0)
+    End Sub
+
+    <Fact>
+    Public Sub FunctionDialogGalleryListsTheDistributionsOfTheChosenCategory()
+        Using l_Dialog As New SelectFunctionDialog(Context(), False, PalDistributionSelector.DisplayMode.UnivariateDistributions)
+            l_Dialog.Show()
+            Dim l_Selector As PalDistributionSelector = l_Dialog.SelectorControl
+            l_Selector.SelectedCategory = RiskFunctions.Category.DistributionsContinuous
+            l_Selector.SelectedDistribution = "Normal"
+            Dim l_Names = GalleryItems(l_Selector).Select(Function(i) i.Key).ToList()
+            Assert.Contains("Normal", l_Names)
+            Assert.Contains("Weibull", l_Names)
+            Assert.DoesNotContain("Binomial", l_Names)
+            l_Dialog.Close()
+        End Using
+    End Sub
+
+    Friend Shared Function GalleryItems(p_Selector As PalDistributionSelector) As List(Of KeyValuePair(Of String, String))
+        Dim l_View = p_Selector.DXWEViewDistributionGallery
+        ' The item text is marked up: the function's name is the bold part.
+        Return Enumerable.Range(0, l_View.RowCount).Select(Function(i) New KeyValuePair(Of String, String)(
+            Text.RegularExpressions.Regex.Match(CStr(l_View.GetRowCellValue(i, "FunctionName")), "<b>(.*?)</b>").Groups(1).Value, CStr(l_View.GetRowCellValue(i, "Description")))).ToList()
+    End Function
+
+End Class
