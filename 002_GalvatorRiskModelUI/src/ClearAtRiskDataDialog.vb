@@ -21,9 +21,9 @@ Public Class ClearAtRiskDataDialog
 
     Public Sub SetDialogState(ByVal p_ItemsToClear As ClearDataItem) Implements MainUI.IClearAtRiskDataDialog.SetDialogState
         ' Each checkbox mirrors one flag. Bits other than these three are ignored.
-        PalTLPCheckSimResults.Checked = p_ItemsToClear.HasFlag(ClearDataItem.SimResults)
+        PalTLPCheckSimResults.Checked = p_ItemsToClear.HasFlag(ClearDataItem.SimulationResults)
         PalTLPCheckSettings.Checked = p_ItemsToClear.HasFlag(ClearDataItem.Settings)
-        PalTLPCheckFitDefinitions.Checked = p_ItemsToClear.HasFlag(ClearDataItem.DistFitDefinitions)
+        PalTLPCheckFitDefinitions.Checked = p_ItemsToClear.HasFlag(ClearDataItem.FitDefinitions)
     End Sub
 
     Public Sub GetDialogState(ByRef p_ItemsToClear As ClearDataItem) Implements MainUI.IClearAtRiskDataDialog.GetDialogState
@@ -31,13 +31,13 @@ Public Class ClearAtRiskDataDialog
         ' keeps bits from the caller's previous value.
         p_ItemsToClear = 0
         If PalTLPCheckSimResults.Checked Then
-            p_ItemsToClear = p_ItemsToClear Or ClearDataItem.SimResults
+            p_ItemsToClear = p_ItemsToClear Or ClearDataItem.SimulationResults
         End If
         If PalTLPCheckSettings.Checked Then
             p_ItemsToClear = p_ItemsToClear Or ClearDataItem.Settings
         End If
         If PalTLPCheckFitDefinitions.Checked Then
-            p_ItemsToClear = p_ItemsToClear Or ClearDataItem.DistFitDefinitions
+            p_ItemsToClear = p_ItemsToClear Or ClearDataItem.FitDefinitions
         End If
     End Sub
 

@@ -14,8 +14,6 @@ Partial Public Class DefineCopulaDialog
 #Region "IDefineCopulaDialog"
     Public Event TestIfRangeOverlapsCopulaOrCorrelationTable As Galvator.Risk.MainUI.IDefineCopulaDialog.TestIfRangeOverlapsCopulaOrCorrelationTableEventHandler Implements Galvator.Risk.MainUI.IDefineCopulaDialog.TestIfRangeOverlapsCopulaOrCorrelationTable
 
-    Public Event DisplayRepeatedCorrelationOptionsDialog As Galvator.Risk.MainUI.IDefineCopulaDialog.DisplayRepeatedCorrelationOptionsDialogEventHandler Implements Galvator.Risk.MainUI.IDefineCopulaDialog.DisplayRepeatedCorrelationOptionsDialog
-
     Public Event DisplayCopulaOptionsDialog As Galvator.Risk.MainUI.IDefineCopulaDialog.DisplayCopulaOptionsDialogEventHandler Implements Galvator.Risk.MainUI.IDefineCopulaDialog.DisplayCopulaOptionsDialog
 #End Region
 
@@ -186,7 +184,7 @@ Partial Public Class DefineCopulaDialog
     ''' Loads an existing definition into the controls for editing, with events suppressed while the
     ''' values are written. p_DisplayInstanceIndex selects which attached instance is shown first.
     ''' </summary>
-    Public Sub SetUpDialogBeforeDisplaying(p_SourceDefinition As Galvator.Risk.Main.CorrelationDefinition, Optional p_DisplayInstanceIndex As Integer = 0)
+    Public Sub SetUpDialogBeforeDisplaying(p_SourceDefinition As Galvator.Risk.Main.CorrelationDefinition, Optional p_DisplayInstanceIndex As Integer = 0) Implements MainUI.IDefineCopulaDialog.SetUpDialogBeforeDisplaying
         ' A missing definition is rejected before any state is touched. An invalid definition
         ' shows its validation text to the user instead of opening.
         If p_SourceDefinition Is Nothing Then Throw New ArgumentOutOfRangeException("SourceDefinition")

@@ -54,14 +54,6 @@ Partial Public Class DefineCopulaDialog
 		EmpiricalSourceRangeHasNonNumericValues
 	End Enum
 
-	Private Enum DialogView
-		None
-		CoefficientView
-		WeightView
-		GraphView
-		InstanceView
-	End Enum
-
 	<Flags>
 	Private Enum DirtyState
 		None = 0
@@ -78,11 +70,6 @@ Partial Public Class DefineCopulaDialog
 		All = -1
 	End Enum
 
-	Private Enum MatrixCheckResult
-		OK
-		Asymmetric
-		BadValues
-	End Enum
 	Private Enum WhichNumericGrid
 		Coefficients
 		Weights

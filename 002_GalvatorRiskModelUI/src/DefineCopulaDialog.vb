@@ -272,13 +272,6 @@ Partial Public Class DefineCopulaDialog : Inherits DT.CoreUI.GalvatorDialog
 
 #Region "EVENTS"
 
-    '====================================================================
-    ' EVENT: 	DisplayRepeatedCorrelationOptionsDialogEvent
-    ' PURPOSE:	Call this dialog when we detect that someone needs repeated
-    '			correlation options inputs
-    '====================================================================
-    Public Event DisplayRepeatedCorrelationOptionsDialog As MainUI.IDefineCopulaDialog.DisplayRepeatedCorrelationOptionsDialogEventHandler _
-        Implements MainUI.IDefineCopulaDialog.DisplayRepeatedCorrelationOptionsDialog
 
 #End Region
 

@@ -46,7 +46,7 @@ Public Class DistributionArtistOptionsDialog
     ' <summary>
     ' Update all the dialogs state from the config
     ' </summary>
-    Public Sub UpdateDialogState(ByVal settings As DistributionArtistDialogConfiguration)
+    Public Sub UpdateDialogState(ByVal settings As DistributionArtistDialogConfiguration) Implements IDistributionArtistOptionsDialog.UpdateDialogState
         ' While this is set, CheckedChanged does not raise ChangeDateFormat. It must be cleared
         ' again at the end, or later user toggles go unreported.
         m_PreventEvents = True
@@ -69,7 +69,7 @@ Public Class DistributionArtistOptionsDialog
     End Sub
 
 
-    Public Sub GetDialogState(ByVal settings As DistributionArtistDialogConfiguration)
+    Public Sub GetDialogState(ByVal settings As DistributionArtistDialogConfiguration) Implements IDistributionArtistOptionsDialog.GetDialogState
         With settings
             ' An empty editor gives Nothing rather than an empty string.
             .DistributionName = If(PalTextDistributionName.EditValue IsNot Nothing, PalTextDistributionName.EditValue.ToString(), Nothing)

@@ -20,7 +20,7 @@ Public Class DistributionArtistWindow
     ''' m_DialogConfiguration.
     ''' </summary>
     Private Event DisplayArtistOptionsDialog(ByRef p_DialogConfig As Galvator.Risk.MainUI.DistributionArtistDialogConfiguration) Implements MainUI.IDistributionArtistWindow.DisplayArtistOptionsDialog
-    Private Event UpdateArtistBackgroundImage() Implements MainUI.IDistributionArtistWindow.UpdateArtistBackgroundImage
+    Private Event UpdateArtistBackgroundImage(ByVal Width As Integer, ByVal Height As Integer) Implements MainUI.IDistributionArtistWindow.UpdateArtistBackgroundImage
     Private Event DrawPane_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Implements MainUI.IDistributionArtistWindow.DrawPane_MouseMove
     Private Event DrawPane_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Implements MainUI.IDistributionArtistWindow.DrawPane_MouseDown
     Private Event DrawPane_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Implements MainUI.IDistributionArtistWindow.DrawPane_MouseUp

@@ -77,7 +77,7 @@ Public Class FitCopulaResultWindow
 #End Region
 
 #Region "Window Configuration and State Management"
-    Public Sub PassSavedFitInfo(p_SavedCopulaFitInfo As SavedCopulaFitInformation)
+    Public Sub PassSavedFitInfo(p_SavedCopulaFitInfo As SavedCopulaFitInformation) Implements IFitCopulaResultWindow.PassSavedFitInfo
         'Logic
         m_FitInput = p_SavedCopulaFitInfo.FitInput
         m_FitResults = p_SavedCopulaFitInfo.FitResults
@@ -93,7 +93,7 @@ Public Class FitCopulaResultWindow
 
     Public Sub PassFitInput(p_FitInput As CopulaFitInput,
                              p_FitResults As List(Of CopulaFitResult),
-                             p_FitTookLongTime As Boolean)
+                             p_FitTookLongTime As Boolean) Implements IFitCopulaResultWindow.PassFitInput
         'Logic
         m_FitInput = p_FitInput
         m_FitResults = p_FitResults

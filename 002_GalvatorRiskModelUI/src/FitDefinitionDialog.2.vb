@@ -116,7 +116,7 @@ Partial Public Class FitDefinitionDialog
     Private Sub DisplayFixedParameterDialog()
         ' The value is true only for complete or sample data types. Both comparisons are always
         ' evaluated because the code uses Or.
-        Dim l_IsData As Boolean = (PalRadioGroupDataType_Value = FitDataType.CompleteData Or PalRadioGroupDataType_Value = FitDataType.SampleData)
+        Dim l_IsData As Boolean = (PalRadioGroupDataType_Value = FitDataType.ContinuousSamples Or PalRadioGroupDataType_Value = FitDataType.DiscreteSamples)
         Call FixedParameterDialog.Display(m_Context, Me, m_FixedParameters, l_IsData)
     End Sub
 

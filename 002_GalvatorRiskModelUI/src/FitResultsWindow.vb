@@ -42,19 +42,19 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
         End Get
     End Property
 
-    Public ReadOnly Property ResultSelector As IFitResultSelector
+    Public ReadOnly Property ResultSelector As IFitResultSelector Implements IFitResultWindow.ResultSelector
         Get
             Return Me.PalFitSelector
         End Get
     End Property
 
-    Public ReadOnly Property ParameterConfidenceTable As IFitParameterConfidenceTable
+    Public ReadOnly Property ParameterConfidenceTable As IFitParameterConfidenceTable Implements IFitResultWindow.ParameterConfidenceTable
         Get
             Return Me.PalConfidenceTable
         End Get
     End Property
 
-    Public ReadOnly Property GOFTable As IFitGOFTable
+    Public ReadOnly Property GOFTable As IFitGOFTable Implements IFitResultWindow.GOFTable
         Get
             Return Me.PalGOFTable
         End Get
@@ -64,7 +64,7 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
     ''' Every control state here is derived from m_Configuration. Call this after changing the
     ''' configuration; the window's own handlers only raise events and never change it.
     ''' </summary>
-    Public Sub UpdateWindowState()
+    Public Sub UpdateWindowState() Implements IFitResultWindow.UpdateWindowState
 
         With m_Configuration
             Me.PalConfidenceTable.Visible = (.ActiveView = FitResultWindowView.ParameterConfidenceIntervals)

@@ -53,7 +53,7 @@ Public Class FitWriteToExcelDialog
             Next
 
             'Get display item from Enum
-            Dim l_StatTextFunc = Function(p_Value As Integer) EnumText.FitStatistic(m_Context, p_Value, FitStatisticDescriptionFormat.ShortText, False)
+            Dim l_StatTextFunc = Function(p_Value As Integer) EnumText.FitStatistic(m_Context, p_Value, FitStatisticDescriptionFormat.Abbreviation, False)
             PalEnumComboFitStatistic.ConfigureEnumItems(l_StatTextFunc, l_FitStatisticList)
 
             'Initial fit statistic is given by the options, if available

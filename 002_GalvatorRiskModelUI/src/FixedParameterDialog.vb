@@ -115,7 +115,7 @@ Partial Friend Class FixedParameterDialog
           .PalTextEditValue.Manager.ConfigureIntegerField(m_Context, "Value", minInt32, maxInt32)
         Else
           ' The field takes exclusivity flags, so each Inclusive value is negated.
-          .PalTextEditValue.Manager.ConfigureDoubleField(m_Context, "Value", TextManagerPercentSupport.PercentNotAllowed,
+          .PalTextEditValue.Manager.ConfigureDoubleField(m_Context, "Value", TextManagerPercentSupport.DisallowPercent,
                                                          RangeMin.Value, RangeMax.Value, Not RangeMin.Inclusive, Not RangeMax.Inclusive)
         End If
 

@@ -42,7 +42,7 @@ Partial Public Class FunctionSwapInDialog
             .Items.Add(New DXMenuItem(Context.CommonString(CommonString.ResetToDefaults), AddressOf DXMenuItemResetDefaults_Click))
         End With
 
-        InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.StandardDefatulResetSaveDefaults, l_DXMenu)
+        InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Settings, l_DXMenu)
 
         Text = Localizer.WindowCaption()
 
@@ -63,7 +63,7 @@ Partial Public Class FunctionSwapInDialog
     End Property
     Private _Context As RiskContext
 
-    Public Sub SetDialogState(p_Settings As FunctionSwapInSettings)
+    Public Sub SetDialogState(p_Settings As FunctionSwapInSettings) Implements IFunctionSwapInDialog.SetDialogState
         ' The index is taken straight from the enum, so the enum values must equal the positions
         ' of the radio items, 0 to 3.
         DXRadioGroupSwapPreviewChanges.SelectedIndex = p_Settings.PreviewChanges
@@ -72,7 +72,7 @@ Partial Public Class FunctionSwapInDialog
     ''' <summary>
     ''' The parameter is ByRef, so the caller's settings variable gets the new value.
     ''' </summary>
-    Public Sub GetDialogState(ByRef p_Settings As FunctionSwapInSettings)
+    Public Sub GetDialogState(ByRef p_Settings As FunctionSwapInSettings) Implements IFunctionSwapInDialog.GetDialogState
         p_Settings.PreviewChanges = CType(DXRadioGroupSwapPreviewChanges.SelectedIndex, FunctionSwapPreviewChanges)
     End Sub
 

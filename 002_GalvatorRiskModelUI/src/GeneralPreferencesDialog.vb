@@ -203,17 +203,17 @@ Public Class GeneralPreferencesDialog
     Private Overloads Property PalComboSaveResults_Value() As Main.ResultsStorage
         Get
             Select Case PalComboSaveResults.SelectedIndex
-                Case 0 : Return Main.ResultsStorage.Prompt
+                Case 0 : Return Main.ResultsStorage.PromptOnSave
                 Case 1 : Return Main.ResultsStorage.SaveInWorkbook
                 Case 2 : Return Main.ResultsStorage.SaveToExternalFile
                 Case 3 : Return Main.ResultsStorage.NeverSave
-                Case Else : Return Main.ResultsStorage.Prompt
+                Case Else : Return Main.ResultsStorage.PromptOnSave
             End Select
         End Get
         Set(ByVal value As Main.ResultsStorage)
             Dim Index As Integer
             Select Case value
-                Case Main.ResultsStorage.Prompt : Index = 0
+                Case Main.ResultsStorage.PromptOnSave : Index = 0
                 Case Main.ResultsStorage.SaveInWorkbook : Index = 1
                 Case Main.ResultsStorage.SaveToExternalFile : Index = 2
                 Case Main.ResultsStorage.NeverSave : Index = 3

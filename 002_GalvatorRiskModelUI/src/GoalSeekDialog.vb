@@ -11,7 +11,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
     Private m_PreventEvents As Boolean = True
 
     'Action to perform when exit carriage return pressed
-    Private m_ActionToPerform As IGoalSeekDialog.Action = IGoalSeekDialog.Action.ENone
+    Private m_ActionToPerform As IGoalSeekDialog.Action = IGoalSeekDialog.Action.None
 
     'This flag tracks whether under certain user input settings we have forced actual values versus
     'percent of target.  Specifically, when the goal value is a date, we cannot interpret the comparison
@@ -61,7 +61,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
                                                     DistributionStatistic.ModeKDE,
                                                     DistributionStatistic.PercentileLessThan,
                                                     DistributionStatistic.Percentile,
-                                                    DistributionStatistic.StandardDeviation,
+                                                    DistributionStatistic.StdDeviation,
                                                     DistributionStatistic.VariationStandardError,
                                                     DistributionStatistic.Minimum,
                                                     DistributionStatistic.Maximum)
@@ -75,7 +75,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         ' The field label uses the localized Percentile statistic name. Bounds 0 and 1 are given
         ' with percent display.
         l_Manager.ConfigureDoubleField(p_Context, EnumText.DistributionStatistic(p_Context, DistributionStatistic.Percentile, False),
-                DT.CoreUI.TextManagerPercentSupport.PercentAs0_100, 0, 1)
+                DT.CoreUI.TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1)
 
         'Target value
         Me.Localizer.SetControlText(Me.DXLabelGoalValue)
@@ -98,7 +98,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         'Variation maximum
         Me.Localizer.SetControlText(Me.DXLabelVariationMaximum)
         ' This matches AllowPositiveInfinity on the maximum field.
-        Me.PalComboVariationMaximum.Properties.Items.Add(p_Context.CommonString(CommonString.Infinity))
+        Me.PalComboVariationMaximum.Properties.Items.Add(p_Context.CommonString(CommonString.Infinite))
         Me.InitializeFieldsMinMax(False)
 
         'Comparison accuracy group
@@ -113,14 +113,14 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         l_Manager = Me.PalComboComparisonAccuracyPercent.Manager()
         ' Lower bound 0 and no upper bound. The label comes from the percent option's own text.
         l_Manager.ConfigureDoubleField(p_Context, Me.DXCheckComparisonPercentOfTargetValue,
-                DT.CoreUI.TextManagerPercentSupport.PercentAs0_100, 0, Nothing, True)
+                DT.CoreUI.TextManagerPercentSupport.AllowPercentDefaultPercent, 0, Nothing, True)
 
         'Actual value
         Me.Localizer.SetControlText(Me.DXCheckComparisonActualValue)
         ' The actual-value tolerance uses the same lower limit that GoalSeekAnalysisSetup defines.
         Me.PalTextComparisonAccuracyValue.Manager.ConfigureDoubleField(p_Context,
                 Me.Localizer.ControlText(Me.DXCheckComparisonActualValue),
-                DT.CoreUI.TextManagerPercentSupport.DontUsePercent, GoalSeekAnalysisSetup.ValueAccuracyLowerLimit)
+                DT.CoreUI.TextManagerPercentSupport.DisallowPercent, GoalSeekAnalysisSetup.ValueAccuracyLowerLimit)
 
         'Simulation group
         '=======================
@@ -163,7 +163,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         Else
 
             l_Manager = Me.PalTextGoalValue.Manager()
-            l_Manager.ConfigureDoubleField(Context, l_LabelText, DT.CoreUI.TextManagerPercentSupport.DontUsePercent)
+            l_Manager.ConfigureDoubleField(Context, l_LabelText, DT.CoreUI.TextManagerPercentSupport.DisallowPercent)
 
         End If
 
@@ -191,11 +191,11 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         Else
 
             l_Manager = Me.PalComboVariationMinimum.Manager()
-            l_Manager.ConfigureDoubleField(Context, l_LabelTextMin, DT.CoreUI.TextManagerPercentSupport.DontUsePercent)
+            l_Manager.ConfigureDoubleField(Context, l_LabelTextMin, DT.CoreUI.TextManagerPercentSupport.DisallowPercent)
 
             l_Manager = Me.PalComboVariationMaximum.Manager()
             l_Manager.ConfigureDoubleField(Context, l_LabelTextMax,
-                    DT.CoreUI.TextManagerPercentSupport.DontUsePercent, Me.PalComboVariationMinimum.Manager(), Nothing, True)
+                    DT.CoreUI.TextManagerPercentSupport.DisallowPercent, Me.PalComboVariationMinimum.Manager(), Nothing, True)
 
         End If
 
@@ -279,7 +279,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
 
                 'Option percent vs actual
                 Dim l_AccuracyControl As DevExpress.XtraEditors.CheckEdit
-                If (.ComparisonMethod = GoalSeekAnalysisSetup.ComparisonMethodEnum.ExactlyMatchWithinPercentOfTarget) Then
+                If (.ComparisonMethod = GoalSeekAnalysisSetup.ComparisonMethodEnum.Percent) Then
                     l_AccuracyControl = Me.DXCheckComparisonPercentOfTargetValue
                 Else
                     l_AccuracyControl = Me.DXCheckComparisonActualValue
@@ -361,8 +361,8 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
 
             'Option percent vs actual
             .ComparisonMethod = If(Me.DXCheckComparisonPercentOfTargetValue.Checked,
-                GoalSeekAnalysisSetup.ComparisonMethodEnum.ExactlyMatchWithinPercentOfTarget,
-                GoalSeekAnalysisSetup.ComparisonMethodEnum.WithinCertainActualValue)
+                GoalSeekAnalysisSetup.ComparisonMethodEnum.Percent,
+                GoalSeekAnalysisSetup.ComparisonMethodEnum.ActualValue)
 
             'Percent
             If (Not Me.EnabledComparisonAccuracyPercent()) _
@@ -459,7 +459,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
                     Me.InitializeFieldGoalValue(True)
                     Me.DisablePercentAccuracy()
 
-                Case DistributionStatistic.StandardDeviation, DistributionStatistic.Minimum, DistributionStatistic.Maximum
+                Case DistributionStatistic.StdDeviation, DistributionStatistic.Minimum, DistributionStatistic.Maximum
                     Me.DXLabelGoalValue.Text = Me.DXLabelGoalValue.Text & l_DaysSuffix
                     Me.DXCheckComparisonActualValue.Text = Me.DXCheckComparisonActualValue.Text & l_DaysSuffix
                     Me.InitializeFieldGoalValue(False)
@@ -768,7 +768,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         If Not Me.ValidateDialogInteractive() Then Exit Sub
 
         ' ESave only stores the setup. OnOKClick records ERun instead.
-        Me.m_ActionToPerform = IGoalSeekDialog.Action.ESave
+        Me.m_ActionToPerform = IGoalSeekDialog.Action.SaveAndExit
         Me.DialogResult = DialogResult.OK
 
     End Sub
@@ -779,7 +779,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
 
         If Not Me.ValidateDialogInteractive() Then Exit Sub
 
-        Me.m_ActionToPerform = IGoalSeekDialog.Action.ERun
+        Me.m_ActionToPerform = IGoalSeekDialog.Action.PerformAnalysis
         Me.DialogResult = DialogResult.OK
 
     End Sub

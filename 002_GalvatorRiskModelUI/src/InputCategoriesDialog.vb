@@ -36,7 +36,7 @@ Public Class InputCategoriesDialog
             ' This must follow SetRadioButtonItems so that the field name is the localized
             ' "Specific" caption. It reads Context, so _Context must already be set.
             .Manager.ConfigureForExcelRangeSupport(Context, PalRadioCategoryOptions.Properties.Items(1).Description, False, False, True, True)
-            .Manager.BasicValueType = Galvator.DT.Core.BasicValueType.None
+            .Manager.BasicValueType = Galvator.DT.Core.BasicValueType.Unknown
             ' A blank category is rejected when validating.
             .Manager.PermitBlankFieldsDuringValidation = False
             .ButtonToolTip = Localizer.ControlToolTip(ExcelComboCategories)

@@ -22,9 +22,6 @@ Partial Public Class ModelListDialog
 
 #Region "Events"
 
-    Public Event DisplayModeChanged As MainUI.IModelListDialog.DisplayModeChangedEventHandler Implements MainUI.IModelListDialog.DisplayModeChanged
-
-    Public Event IssuesViewChanged As MainUI.IModelListDialog.IssuesViewChangedEventHandler Implements MainUI.IModelListDialog.IssuesViewChanged
 
 #End Region
 

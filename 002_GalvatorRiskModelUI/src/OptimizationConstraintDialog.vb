@@ -153,7 +153,7 @@ Public Class OptimizationConstraintDialog
     ''' </summary>
     ''' <param name="p_Constraint"></param>
     ''' <remarks></remarks>
-    Public Sub SetDialogState(p_Constraint As OptConstraint)
+    Public Sub SetDialogState(p_Constraint As OptConstraint) Implements IOptimizationConstraintDialog.SetDialogState
         'Input Constraint
         m_Constraint = p_Constraint
 

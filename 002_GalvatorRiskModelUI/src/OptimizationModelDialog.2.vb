@@ -118,7 +118,7 @@ Partial Public Class OptimizationModelDialog
         Me.PalTextPValue.Manager.ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.Fractile), 1, 0, 1, True, True, Double.NaN, Double.NaN) 'min value of P Value is zero
     End Sub
 
-    Public Sub SetDialogState(ByVal p_OptimizationModel As OptModel)
+    Public Sub SetDialogState(ByVal p_OptimizationModel As OptModel) Implements MainUI.IOptimizationModelDialog.SetDialogState
         ' Adjustable cell groups are edited in this in-memory copy. The passed model only receives
         ' them when GetDialogState calls CopyFrom.
         m_AdjustableCellGroups = New OptAdjustableCellGroupsInMemory(Nothing)
@@ -188,7 +188,7 @@ Partial Public Class OptimizationModelDialog
         Me.UpdateDialog()
     End Sub
 
-    Public Sub GetDialogState(ByVal p_OptimizationModel As OptModel)
+    Public Sub GetDialogState(ByVal p_OptimizationModel As OptModel) Implements MainUI.IOptimizationModelDialog.GetDialogState
         p_OptimizationModel.Goal.GoalType = Me.PalComboGoalType_Value
         ' Target value is written only for the Target goal. For other goals the model keeps its
         ' earlier target value.

@@ -81,7 +81,7 @@ Public Class PercentileDefaultsDialog
 
     Private Sub ApplyCustomizationsToGridView(ByRef p_GridView As GridView, p_Fields As RiskFieldInfoCollection, p_DataSource As BindingList(Of Double))
         With p_GridView
-            Utilities.ApplyGridViewDefaults(Context, p_GridView)
+            MainUI.Utilities.ApplyGridViewDefaults(Context, p_GridView)
             .OptionsBehavior.AllowAddRows = DevExpress.Utils.DefaultBoolean.True
             .OptionsBehavior.AllowDeleteRows = DevExpress.Utils.DefaultBoolean.True
             .OptionsBehavior.EditingMode = GridEditingMode.Default
@@ -107,7 +107,7 @@ Public Class PercentileDefaultsDialog
                             m_TextManager = New DisplayTextManager(txtPercentile)
                             m_TextManager.ConfigureDoubleField(Me.Context,
                                                                l_Column.Caption,
-                                                               TextManagerPercentSupport.PercentEdit,
+                                                               TextManagerPercentSupport.RequirePercent,
                                                                0, 1, True, True,
                                                                Double.NaN, Double.NaN)
                             .ColumnEdit = txtPercentile
@@ -336,7 +336,7 @@ Public Class PercentileDefaultsDialog
                 Dim l_Value As FlexibleValue = (New FlexibleValue(Context, l_Cell)).Resolve()
 
                 Dim l_Percentile As Double
-                If l_Value IsNot Nothing AndAlso l_Value.Type = Galvator.DT.Core.BasicValueType.eDouble Then
+                If l_Value IsNot Nothing AndAlso l_Value.Type = Galvator.DT.Core.BasicValueType.Double Then
                     l_Percentile = l_Value.ValueAsDouble
                 Else
                     l_Percentile = 0.0

@@ -77,7 +77,7 @@ Partial Class PredictImportCRAModelDialog
         Me.PalFileSelectorSaveTo.AutoSize = True
         Me.PalFileSelectorSaveTo.ButtonCaption = "&Browse"
         Me.PalFileSelectorSaveTo.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.PalFileSelectorSaveTo.FileDialogMode = Galvator.DT.CoreUI.PalFileSelector.DialogMode.Open
+        Me.PalFileSelectorSaveTo.FileDialogMode = Galvator.DT.CoreUI.PalFileSelector.DialogMode.OpenFile
         Me.PalFileSelectorSaveTo.Location = New System.Drawing.Point(46, 376)
         Me.PalFileSelectorSaveTo.Name = "PalFileSelectorSaveTo"
         Me.PalFileSelectorSaveTo.Size = New System.Drawing.Size(339, 20)

@@ -55,7 +55,7 @@ Public Class PredictImportCRAModelDialog
             End With
 
             ' Replaces the Open mode set in the designer.
-            PalFileSelectorSaveTo.FileDialogMode = PalFileSelector.DialogMode.Save
+            PalFileSelectorSaveTo.FileDialogMode = PalFileSelector.DialogMode.SaveFile
         Finally
             m_PreventEvents = False
         End Try

@@ -140,7 +140,7 @@ Partial Class ResultsDBExportDialog
         '
         Me.PalFileSelectorSaveTo.AutoSize = True
         Me.PalFileSelectorSaveTo.ButtonCaption = "&Browse"
-        Me.PalFileSelectorSaveTo.FileDialogMode = Galvator.DT.CoreUI.PalFileSelector.DialogMode.Open
+        Me.PalFileSelectorSaveTo.FileDialogMode = Galvator.DT.CoreUI.PalFileSelector.DialogMode.OpenFile
         Me.PalFileSelectorSaveTo.Location = New System.Drawing.Point(78, 13)
         Me.PalFileSelectorSaveTo.Name = "PalFileSelectorSaveTo"
         Me.PalFileSelectorSaveTo.Size = New System.Drawing.Size(347, 20)

@@ -26,7 +26,7 @@ Public Class ResultsDBExportDialog : Inherits GalvatorDialog : Implements IResul
         LocalizeControls()
 
         'Always save to a new file
-        PalFileSelectorSaveTo.FileDialogMode = PalFileSelector.DialogMode.Save
+        PalFileSelectorSaveTo.FileDialogMode = PalFileSelector.DialogMode.SaveFile
 
         'Future proofing needs to enable. 
         PalComboEditFileType.Enabled = False

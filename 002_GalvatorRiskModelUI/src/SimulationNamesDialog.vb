@@ -105,7 +105,7 @@ Public Class SimulationNamesDialog
 
         With p_GridView
 
-            Call Utilities.ApplyGridViewDefaults(Me.Context, p_GridView, True, True, True, True, True, True)
+            Call MainUI.Utilities.ApplyGridViewDefaults(Me.Context, p_GridView, True, True, True, True, True, True)
 
             .OptionsBehavior.AllowAddRows = DevExpress.Utils.DefaultBoolean.True
             .OptionsBehavior.AllowDeleteRows = DevExpress.Utils.DefaultBoolean.True

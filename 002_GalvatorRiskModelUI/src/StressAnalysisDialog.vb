@@ -143,7 +143,7 @@ Partial Public Class StressAnalysisDialog
         DXGridUtil.AttachUnboundSource(DXGridViewInputs)
     End Sub
 
-    Public Sub SetDialogState(p_Settings As StressAnalysisSetup)
+    Public Sub SetDialogState(p_Settings As StressAnalysisSetup) Implements IStressAnalysisDialog.SetDialogState
         Dim l_SavePreventEvents As Boolean = m_PreventEvents
         ' Events stay suppressed while controls are filled, so their change handlers do not run on
         ' half-loaded state. The previous flag is restored afterwards, and UpdateDialog runs once

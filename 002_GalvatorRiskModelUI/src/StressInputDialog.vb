@@ -155,7 +155,7 @@ Partial Public Class StressInputDialog
         End If
     End Sub
 
-    Public Sub SetDialogState(ByVal p_Settings As Main.StressAnalysisSetup.InputGroup)
+    Public Sub SetDialogState(ByVal p_Settings As Main.StressAnalysisSetup.InputGroup) Implements MainUI.IStressInputDialog.SetDialogState
 
         ' The caller's flag is saved and restored rather than forced to False, so a call made
         ' while events are already suppressed stays suppressed. UpdateDialog then runs once, at
@@ -247,7 +247,7 @@ Partial Public Class StressInputDialog
         End If
     End Sub
 
-    Public Sub GetDialogState(ByRef p_Settings As Main.StressAnalysisSetup.InputGroup)
+    Public Sub GetDialogState(ByRef p_Settings As Main.StressAnalysisSetup.InputGroup) Implements MainUI.IStressInputDialog.GetDialogState
         ' A fresh InputGroup is built each time. Fields that belong to the method not selected
         ' keep the new object's defaults.
         Dim result As New Main.StressAnalysisSetup.InputGroup(Me.Context)

@@ -57,7 +57,7 @@ Partial Public Class TSFittingSetupDialog
         Dim AutoTransformerStatus As AutoTransformer.StationarityStatus = AutoTransformer.StationarityTest(p_Data)
         ' The flags are tested in priority order. An error or too little data returns True, so the
         ' OK button does not show a stationarity prompt for those cases.
-        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.ErrorOccured) > 0) Then
+        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.ErrorOccurred) > 0) Then
             p_StationarityMessage = Localizer.ControlText(PalTLPLabelAutoDetectStatusMessage, "ErrorOccured")
             Return True
         End If
@@ -67,19 +67,19 @@ Partial Public Class TSFittingSetupDialog
             Return True
         End If
 
-        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.MeanNonStationary) > 0 AndAlso (AutoTransformerStatus And AutoTransformer.StationarityStatus.VarianceNonStationary) > 0) Then
+        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.MeanNotStationary) > 0 AndAlso (AutoTransformerStatus And AutoTransformer.StationarityStatus.VarianceNotStationary) > 0) Then
             p_StationarityMessage = Localizer.ControlText(PalTLPLabelAutoDetectStatusMessage, "MeanAndVarianceNonStationary")
             Return False
         End If
 
-        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.MeanNonStationary) > 0) Then
+        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.MeanNotStationary) > 0) Then
             p_StationarityMessage = Localizer.ControlText(PalTLPLabelAutoDetectStatusMessage, "MeanNonStationary")
             Return False
         End If
 
         ' Variance-only non-stationarity sets a message but returns True. OnOKClick prompts only
         ' on a False result, so this case gets no prompt there.
-        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.VarianceNonStationary) > 0) Then
+        If ((AutoTransformerStatus And AutoTransformer.StationarityStatus.VarianceNotStationary) > 0) Then
             p_StationarityMessage = Localizer.ControlText(PalTLPLabelAutoDetectStatusMessage, "VarianceNonStationary")
             Return True
         End If
@@ -112,9 +112,9 @@ Partial Public Class TSFittingSetupDialog
         ' The autocorrelation at lag 0 is always 1, so it is not computed.
         m_Autocorrelations(0) = 1
         For i = 1 To lMaximumLagNumber - 1
-            m_Autocorrelations(i) = Utilities.Autocorrelation(m_TransformedData, i)
+            m_Autocorrelations(i) = DT.TimeSeries.Utilities.Autocorrelation(m_TransformedData, i)
         Next
-        m_PartialAutocorrelations = Utilities.CalculatePartialAutocorrelations(m_Autocorrelations)
+        m_PartialAutocorrelations = DT.TimeSeries.Utilities.CalculatePartialAutocorrelations(m_Autocorrelations)
 
     End Sub
 #End Region
@@ -149,13 +149,13 @@ Partial Public Class TSFittingSetupDialog
 
         ' Batch mode always checks both forecast length and start index. Single mode checks only
         ' the field that starting point index 1 or 2 uses.
-        If m_DialogMode = TSFittingSetup.FittingModeEnum.BatchFitting OrElse DXComboStartingPoint.SelectedIndex = 1 Then
+        If m_DialogMode = TSFittingSetup.FittingModeEnum.Batch OrElse DXComboStartingPoint.SelectedIndex = 1 Then
             If Not ValidateForecastLength(DXTextNumberOfElements.Text, errorMessage) Then
                 control = DXTextNumberOfElements
                 Return False
             End If
         End If
-        If m_DialogMode = TSFittingSetup.FittingModeEnum.BatchFitting OrElse DXComboStartingPoint.SelectedIndex = 2 Then
+        If m_DialogMode = TSFittingSetup.FittingModeEnum.Batch OrElse DXComboStartingPoint.SelectedIndex = 2 Then
             If Not ValidateForecastStartIndex(DXTextStartIndex.Text, errorMessage) Then
                 control = DXTextStartIndex
                 Return False
@@ -180,7 +180,7 @@ Partial Public Class TSFittingSetupDialog
 
         ' Batch fitting accepts table, label, header, footer, body and dynamic ranges. Single
         ' fitting accepts only a standard range.
-        errorMessage = XLRange.ValidateSelection(Context, textToValidate, ,,, If((m_DialogMode = TSFittingSetup.FittingModeEnum.BatchFitting), (XLRange.RangeTypeFlags.StandardRange Or XLRange.RangeTypeFlags.ArrayFormulaRange Or XLRange.RangeTypeFlags.TableRange Or XLRange.RangeTypeFlags.ColumnLabelRange Or XLRange.RangeTypeFlags.RowLabelRange Or XLRange.RangeTypeFlags.HeaderRange Or XLRange.RangeTypeFlags.FooterRange Or XLRange.RangeTypeFlags.BodyRange Or XLRange.RangeTypeFlags.DynamicRange), XLRange.RangeTypeFlags.StandardRange))
+        errorMessage = XLRange.ValidateSelection(Context, textToValidate)
         ' A Nothing result from ValidateSelection means the text is valid. On success the message
         ' is reset to an empty string.
         If errorMessage IsNot Nothing Then
@@ -319,7 +319,7 @@ Partial Public Class TSFittingSetupDialog
         With lAutoTransformer
             ' An error or too little data aborts before any control is changed. A non-stationary
             ' result only informs the user and then goes on to apply the suggestions.
-            If (.Status And AutoTransformer.StationarityStatus.ErrorOccured) > 0 Then
+            If (.Status And AutoTransformer.StationarityStatus.ErrorOccurred) > 0 Then
                 DirectCast(Context, WinFormsProductContext).DisplayFormError(Me, Localizer.Message("AutoDetectResult_ErrorOccured"), Nothing)
                 Exit Sub
             End If
@@ -327,24 +327,24 @@ Partial Public Class TSFittingSetupDialog
                 DirectCast(Context, WinFormsProductContext).DisplayFormMessage(Me, Localizer.Message("AutoDetectResult_NotEnoughData"))
                 Exit Sub
             End If
-            If ((.Status And AutoTransformer.StationarityStatus.MeanNonStationary) > 0 AndAlso (.Status And AutoTransformer.StationarityStatus.VarianceNonStationary) > 0) Then
+            If ((.Status And AutoTransformer.StationarityStatus.MeanNotStationary) > 0 AndAlso (.Status And AutoTransformer.StationarityStatus.VarianceNotStationary) > 0) Then
                 DirectCast(Context, WinFormsProductContext).DisplayFormMessage(Me, Localizer.Message("AutoDetectResult_MeanAndVarianceNonStationary"))
-            ElseIf ((.Status And AutoTransformer.StationarityStatus.MeanNonStationary) > 0) Then
+            ElseIf ((.Status And AutoTransformer.StationarityStatus.MeanNotStationary) > 0) Then
                 DirectCast(Context, WinFormsProductContext).DisplayFormMessage(Me, Localizer.Message("AutoDetectResult_MeanNonStationary"))
-            ElseIf ((.Status And AutoTransformer.StationarityStatus.VarianceNonStationary) > 0) Then
+            ElseIf ((.Status And AutoTransformer.StationarityStatus.VarianceNotStationary) > 0) Then
                 DirectCast(Context, WinFormsProductContext).DisplayFormMessage(Me, Localizer.Message("AutoDetectResult_VarianceNonStationary"))
             End If
         End With
 
         With lAutoTransformer
             Select Case .TransformFunction
-                Case AutoTransformer.TransformFunctionEnum.BoxCox_Log
+                Case AutoTransformer.TransformFunctionEnum.Logarithmic
                     PalTLPCheckTransformFunction.Checked = True
                     DXComboBoxCox.SelectedIndex = 0
-                Case AutoTransformer.TransformFunctionEnum.BoxCox_Square_Root
+                Case AutoTransformer.TransformFunctionEnum.SquareRoot
                     PalTLPCheckTransformFunction.Checked = True
                     DXComboBoxCox.SelectedIndex = 1
-                Case AutoTransformer.TransformFunctionEnum.None
+                Case AutoTransformer.TransformFunctionEnum.NoTransform
                     PalTLPCheckTransformFunction.Checked = False
             End Select
             If PalTLPCheckTransformFunction.Checked Then
@@ -354,29 +354,29 @@ Partial Public Class TSFittingSetupDialog
             End If
 
             Select Case .DetrendingMethod
-                Case AutoTransformer.DetrendingMethodEnum.Linear
+                Case AutoTransformer.DetrendingMethodEnum.FirstOrderDifferencing
                     PalTLPCheckTransformDetrend.Checked = True
                     DXComboDetrend.SelectedIndex = 0
-                Case AutoTransformer.DetrendingMethodEnum.Polynomial
+                Case AutoTransformer.DetrendingMethodEnum.SecondOrderDifferencing
                     PalTLPCheckTransformDetrend.Checked = True
                     DXComboDetrend.SelectedIndex = 1
-                Case AutoTransformer.DetrendingMethodEnum.None
+                Case AutoTransformer.DetrendingMethodEnum.NoDetrending
                     PalTLPCheckTransformDetrend.Checked = False
             End Select
 
             Select Case .DeseasonalizationMethod
-                Case AutoTransformer.DeseasonalizationMethodEnum.Multiplicative
+                Case AutoTransformer.DeseasonalizationMethodEnum.SecondOrderSeasonalDifferencing
                     ' The combo order does not follow the enum order. Additive is 0, seasonal
                     ' differencing is 1 and multiplicative is 2.
                     PalTLPCheckTransformDeseasonalize.Checked = True
                     DXComboDeseasonalize.SelectedIndex = 2
-                Case AutoTransformer.DeseasonalizationMethodEnum.Additive
+                Case AutoTransformer.DeseasonalizationMethodEnum.AdditiveCorrection
                     PalTLPCheckTransformDeseasonalize.Checked = True
                     DXComboDeseasonalize.SelectedIndex = 0
-                Case AutoTransformer.DeseasonalizationMethodEnum.SeasonalDifferencing
+                Case AutoTransformer.DeseasonalizationMethodEnum.FirstOrderSeasonalDifferencing
                     PalTLPCheckTransformDeseasonalize.Checked = True
                     DXComboDeseasonalize.SelectedIndex = 1
-                Case AutoTransformer.DeseasonalizationMethodEnum.None
+                Case AutoTransformer.DeseasonalizationMethodEnum.NoDeseasonalization
                     PalTLPCheckTransformDeseasonalize.Checked = False
             End Select
             If PalTLPCheckTransformDeseasonalize.Checked Then
@@ -387,9 +387,9 @@ Partial Public Class TSFittingSetupDialog
 
             ' This flag is only ever set to True here and is not cleared when a later run does
             ' suggest a transformation.
-            If .TransformFunction = AutoTransformer.TransformFunctionEnum.None _
-                AndAlso .DetrendingMethod = AutoTransformer.DetrendingMethodEnum.None _
-                AndAlso .DeseasonalizationMethod = AutoTransformer.DeseasonalizationMethodEnum.None Then
+            If .TransformFunction = AutoTransformer.TransformFunctionEnum.NoTransform _
+                AndAlso .DetrendingMethod = AutoTransformer.DetrendingMethodEnum.NoDetrending _
+                AndAlso .DeseasonalizationMethod = AutoTransformer.DeseasonalizationMethodEnum.NoDeseasonalization Then
                 m_AutodetectWithNoSuggestions = True
             End If
         End With
@@ -463,7 +463,7 @@ Partial Public Class TSFittingSetupDialog
         Dim lErrorMessage As String = Nothing
         Dim lStationarityMessage As String = Nothing
         Dim lControl As System.Windows.Forms.Control = Nothing
-        If m_DialogMode = TSFittingSetup.FittingModeEnum.BatchFitting Then
+        If m_DialogMode = TSFittingSetup.FittingModeEnum.Batch Then
             ' Batch fitting skips the stationarity check and counts rows against the 100000 limit.
             If ValidateDialogControls(lErrorMessage, lControl) AndAlso UserConfirmationBigDataRange(100000, "ConfirmLargeDataRangeBatchFitting", True) Then
                 Context.Telemetry.RecordEvent_TimeSeriesFit_RunBatch()
@@ -504,7 +504,7 @@ Partial Public Class TSFittingSetupDialog
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
         ' Single fitting has no help topic for the Results tab. Any tab not listed opens no help.
-        If m_DialogMode = TSFittingSetup.FittingModeEnum.SingleFitting Then
+        If m_DialogMode = TSFittingSetup.FittingModeEnum.Normal Then
             Select Case ActiveTab
                 Case ITSFittingSetupDialog.Tab.Output
                     Context.DisplayHelp(HelpContext.TSFitSingleFitOut)
@@ -626,7 +626,7 @@ Partial Public Class TSFittingSetupDialog
         Dim lAdjuestedTSName As String = Nothing
         ' Only a single cell in single fitting mode is adjusted, and that may also give a series
         ' name.
-        If m_DialogMode = TSFittingSetup.FittingModeEnum.SingleFitting AndAlso p_Range.Cells.Count = 1 Then
+        If m_DialogMode = TSFittingSetup.FittingModeEnum.Normal AndAlso p_Range.Cells.Count = 1 Then
             TSUtil.AdjustInputDataRange(p_Range, lAdjuestedTSName, Context)
         End If
 

@@ -7,8 +7,6 @@ Partial Public Class TSFittingSetupDialog
     Inherits DT.CoreUI.GalvatorDialog
     Implements ITSFittingSetupDialog
 
-    Public Event DisplayExcelRangeSelector As ITSFittingSetupDialog.DisplayExcelRangeSelectorEventHandler Implements ITSFittingSetupDialog.DisplayExcelRangeSelector
-
     ''' <summary>
     ''' The range selector calls this to check the picked range. It shows the error and returns
     ''' False when the range fails ValidateInputDataRange. The single-area range it returns is not

@@ -54,7 +54,7 @@ Public Class TemplateSheetDialog
         'Add the default button and dropdown menu to the user interface
         InitializeStandardDropDownButton(
             Me.DXDropDownButtonDefaults,
-            StandardDropDownButton.Defaults,
+            StandardDropDownButton.Settings,
             p_DropDownMenu
         )
     End Sub

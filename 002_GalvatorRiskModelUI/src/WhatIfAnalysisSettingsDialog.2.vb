@@ -169,17 +169,5 @@ Partial Public Class WhatIfAnalysisSettingsDialog
 
     End Sub
 
-    Public Event DisplayExcelRangeSelector As Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.DisplayExcelRangeSelectorEventHandler _
-        Implements Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.DisplayExcelRangeSelector
-
-    Public Event DisplaySearchRangesDialog As Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.DisplaySearchRangesDialogEventHandler _
-        Implements Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.DisplaySearchRangesDialog
-
-    Public Event SetAsDefaults As Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.SetAsDefaultsEventHandler _
-        Implements Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.SetAsDefaults
-
-    Public Event ResetToDefaults As Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.ResetToDefaultsEventHandler _
-        Implements Galvator.Risk.MainUI.IWhatIfAnalysisSettingsDialog.ResetToDefaults
-
 
 End Class

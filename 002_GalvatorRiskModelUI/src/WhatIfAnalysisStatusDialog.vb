@@ -67,7 +67,7 @@ Public Class WhatIfAnalysisStatusDialog
     ''' Fills every value label from the settings and model data and enables or greys rows to match.
     ''' </summary>
     Public Sub SetDialogState(p_Settings As Global.Galvator.Risk.Main.WhatIfAnalysisSettings,
-                              p_ModelData As MainUI.WhatIfAnalysisModelData)
+                              p_ModelData As MainUI.WhatIfAnalysisModelData) Implements IWhatIfAnalysisStatusDialog.SetDialogState
 
         'Populate the fixed text fields
         PalTLPLabelOutputsX.Text = p_ModelData.TotalOutputs.ToString()
@@ -83,10 +83,10 @@ Public Class WhatIfAnalysisStatusDialog
             Dim l_ChangeApplied As Boolean = .PerformPrecedentScanAtStart()
             Dim l_MinChange As Double = p_Settings.MinChange().Resolve(False).ValueAsDouble
             Dim l_MaxChange As Double = p_Settings.MaxChange().Resolve(False).ValueAsDouble
-            Dim l_ChangeCategory As DT.Core.NumberFormatCategory = If(.RangeType = RiskVaryRangeType.Percentage, DT.Core.NumberFormatCategory.Percentage, DT.Core.NumberFormatCategory.Number)
+            Dim l_ChangeCategory As DT.Core.NumberFormatCategory = If(.RangeType = RiskVaryRangeType.RelativeDifference, DT.Core.NumberFormatCategory.Percentage, DT.Core.NumberFormatCategory.Number)
 
-            Dim l_MinChangeString As String = DT.Core.FormatUtil.FormatDistributedValue(l_MinChange, 0, l_ChangeCategory, DT.Core.Language.English_USA, True, "$", False)
-            Dim l_MaxChangeString As String = DT.Core.FormatUtil.FormatDistributedValue(l_MaxChange, 0, l_ChangeCategory, DT.Core.Language.English_USA, True, "$", False)
+            Dim l_MinChangeString As String = DT.Core.FormatUtil.FormatDistributedValue(l_MinChange, 0, l_ChangeCategory, DT.Core.Language.English, True, "$", False)
+            Dim l_MaxChangeString As String = DT.Core.FormatUtil.FormatDistributedValue(l_MaxChange, 0, l_ChangeCategory, DT.Core.Language.English, True, "$", False)
 
             PalTLPLabelRunsX.Text = p_Settings.NumRuns.ToString
             PalTLPLabelIdentifyInputsX.Text = If(l_ChangeApplied, Context.CommonString(DT.Core.CommonString.Yes), Context.CommonString(DT.Core.CommonString.No))
@@ -112,7 +112,7 @@ Public Class WhatIfAnalysisStatusDialog
                 ' Shows 0 as a percent when the threshold filter is off, rather than the stored
                 ' threshold.
                 Dim l_ChangeThreshold As Double = If(.SelectOnlyInputsOverThreshold = True, .InputsChangeThreshold, 0)
-                PalTLPLabelInputsChangeThresholdX.Text = DT.Core.FormatUtil.FormatDistributedValue(l_ChangeThreshold, 0, DT.Core.NumberFormatCategory.Percentage, DT.Core.Language.English_USA, True, "$", False)
+                PalTLPLabelInputsChangeThresholdX.Text = DT.Core.FormatUtil.FormatDistributedValue(l_ChangeThreshold, 0, DT.Core.NumberFormatCategory.Percentage, DT.Core.Language.English, True, "$", False)
                 PalTLPLabelMaxInputsPerGraphX.Text = l_InputsToGraph.ToString
                 PalTLPLabelGenerateReportsX.Text = If(l_ReportingOptionSelected = True, Context.CommonString(DT.Core.CommonString.Yes), Context.CommonString(DT.Core.CommonString.No))
 

@@ -4,6 +4,11 @@
 Public Class AutomaticReportWarningItem
 
     ''' <summary>
+    ''' Zero names no report type, so it marks an item that only labels a section.
+    ''' </summary>
+    Private Const DummyReportType As Main.ReportType = CType(0, Main.ReportType)
+
+    ''' <summary>
     ''' The Reporttype of this item
     ''' </summary>
     Public Property ReportType As Main.ReportType

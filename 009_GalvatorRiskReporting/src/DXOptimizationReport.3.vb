@@ -43,13 +43,13 @@ Partial Public Class DXOptimizationReport
 
         ' Used only for the overall width. There are 3 descriptive columns, plus 4 more for
         ' Mean, StdDev, Min and Max when the optimized statistic is not Expected.
-        If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Expected Then
+        If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Mean Then
             l_ColumnsPerStat = 3
         Else
             l_ColumnsPerStat = 7
         End If
 
-        Dim l_AddStatisticsColumns As Boolean = (ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Expected)
+        Dim l_AddStatisticsColumns As Boolean = (ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Mean)
 
         Dim l_ReportTable As New DXTable(True)
 
@@ -130,19 +130,19 @@ Partial Public Class DXOptimizationReport
                 l_CurrentColumn += 1
 
                 If l_AddStatisticsColumns Then
-                    .Cells.Add(New DXCell(CellType.Number) With {
+                    .Cells.Add(New DXCell(CellType.Value) With {
                         .Text = GetReportLocalizedString("ColumnHeader_Mean"),
                         .WidthF = resultsColumnsWidth})
 
-                    .Cells.Add(New DXCell(CellType.Number) With {
+                    .Cells.Add(New DXCell(CellType.Value) With {
                         .Text = GetReportLocalizedString("ColumnHeader_StdDev"),
                         .WidthF = resultsColumnsWidth})
 
-                    .Cells.Add(New DXCell(CellType.Number) With {
+                    .Cells.Add(New DXCell(CellType.Value) With {
                         .Text = GetReportLocalizedString("ColumnHeader_Min"),
                         .WidthF = resultsColumnsWidth})
 
-                    .Cells.Add(New DXCell(CellType.Number) With {
+                    .Cells.Add(New DXCell(CellType.Value) With {
                         .Text = GetReportLocalizedString("ColumnHeader_Max"),
                         .WidthF = resultsColumnsWidth})
 
@@ -153,7 +153,7 @@ Partial Public Class DXOptimizationReport
 
                 If l_AdjustableCellCount > 0 Then
                     For Each l_AddressString As String In ModelResults.ReportInformation.AdjustableCellAddressStringsCol
-                        .Cells.Add(New DXCell(CellType.Number) With {
+                        .Cells.Add(New DXCell(CellType.Value) With {
                             .Text = l_AddressString,
                             .WidthF = 105.0F})
                     Next l_AddressString
@@ -166,7 +166,7 @@ Partial Public Class DXOptimizationReport
                 ' This column shows the left side of the efficient-frontier constraint and
                 ' sits first under the hard constraints header.
                 .Cells.AddRange(New XRControl() {
-                        New DXCell(CellType.Number) With {.Text = m_OptModel.CurrentOptModel.EFRunInfo.TheEFConstraint.EFDisplayFormula_LHSide(True, True), .WidthF = 105.0F}})
+                        New DXCell(CellType.Value) With {.Text = m_OptModel.CurrentOptModel.EFRunInfo.TheEFConstraint.EFDisplayFormula_LHSide(True, True), .WidthF = 105.0F}})
 
                 Dim l_ConstraintHardCells As New List(Of DXCell)
                 Dim l_ConstraintSoftCells As New List(Of DXCell)
@@ -176,12 +176,12 @@ Partial Public Class DXOptimizationReport
                     If Len(l_ConstraintHeaderString) = 0 Then
                         l_ConstraintHeaderString = ModelResults.ReportInformation.AtomicConstraintDefinitions(l_ChanceConstraintIndex)
                     End If
-                    Dim l_ConstraintCell As New DXCell(CellType.Number) With {.Text = l_ConstraintHeaderString, .WidthF = 105.0F}
+                    Dim l_ConstraintCell As New DXCell(CellType.Value) With {.Text = l_ConstraintHeaderString, .WidthF = 105.0F}
                     l_ConstraintCell.CanGrow = False
                     l_ConstraintCell.CanShrink = False
                     ' Every type other than HardTradespace is shown as soft. All hard headers
                     ' come before all soft headers, whatever their definition order.
-                    If (ModelResults.ReportInformation.AtomicConstraintTypes(l_ChanceConstraintIndex) = OptimizerConstraintType.HardTradespace) Then
+                    If (ModelResults.ReportInformation.AtomicConstraintTypes(l_ChanceConstraintIndex) = OptimizerConstraintType.Hard) Then
                         l_ConstraintHardCells.Add(l_ConstraintCell)
                     Else
                         l_ConstraintSoftCells.Add(l_ConstraintCell)
@@ -239,8 +239,8 @@ Partial Public Class DXOptimizationReport
             Dim l_CurrentReportIndex As Integer = 0
 
             ' set up formatter
-            Dim l_ConstrainedCellFormatter As OptimizationNumberFormatter = ModelInMemory.EFRunInfo.EFConstrainedCellNumberFormatter
-            Dim l_ResultFormatter As OptimizationNumberFormatter = ModelInMemory.Results.ReportInformation.TargetCellNumberFormatter
+            Dim l_ConstrainedCellFormatter As DT.XLUtil.OptimizationNumberFormatter = ModelInMemory.EFRunInfo.EFConstrainedCellNumberFormatter
+            Dim l_ResultFormatter As DT.XLUtil.OptimizationNumberFormatter = ModelInMemory.Results.ReportInformation.TargetCellNumberFormatter
             ' l_CurrentReportIndex advances only on reported rows, so it trails the
             ' constraining value index by the number of NA rows. With 2 NA rows, row 2 reads
             ' report 0.
@@ -250,19 +250,19 @@ Partial Public Class DXOptimizationReport
                 Dim l_Cells As New List(Of XRTableCell)
 
                 ' First cell of the row gets the constraining value for this row
-                l_Cells.Add(SetRowCellWithFormat(ModelInMemory.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(l_ConstrainingValueIndex), CellType.Number, l_ConstrainedCellFormatter))
+                l_Cells.Add(SetRowCellWithFormat(ModelInMemory.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(l_ConstrainingValueIndex), CellType.Value, l_ConstrainedCellFormatter))
 
                 ' The NA rows are always the leading rows of the table.
                 If l_NotReportedRowCount > 0 Then
                     ' not reported, no valid trial populated
                     For l_CellNumber As Integer = 1 To l_ColumnWidthNumber - 1
                         ' Starts at 1 because the constraining value cell is already added.
-                        l_Cells.Add(New DXCell(CellType.Text) With {.Text = Context.CommonString(CommonString.NA), .XlsxFormatString = "General"})
+                        l_Cells.Add(New DXCell(CellType.Label) With {.Text = Context.CommonString(CommonString.NA), .XlsxFormatString = "General"})
                     Next
                     l_NotReportedRowCount -= 1
                 Else
                     ' valid trial populated
-                    l_Cells.Add(SetRowCellWithFormat(ModelInMemory.EFRunInfo.NumTrialsOnWhichAllConstraintsMet(l_CurrentReportIndex), CellType.Text, Nothing, "#,##0"))
+                    l_Cells.Add(SetRowCellWithFormat(ModelInMemory.EFRunInfo.NumTrialsOnWhichAllConstraintsMet(l_CurrentReportIndex), CellType.Label, Nothing, "#,##0"))
                     ' The last progress step, at index l_NumReports - 1, is the one read for
                     ' this report index. With no steps, the row gets NA after the valid-trial
                     ' count.
@@ -286,34 +286,34 @@ Partial Public Class DXOptimizationReport
                         If (l_RC) Then EvLib.LogEvLibError(Context, "LogRecords", "EvLogReadRecordVB", l_RC)
 
                         Dim l_NextCell As Integer = 2
-                        l_Cells.Add(SetRowCellWithFormat(l_ResultWithoutPenalties, CellType.Text, l_ResultFormatter))
+                        l_Cells.Add(SetRowCellWithFormat(l_ResultWithoutPenalties, CellType.Label, l_ResultFormatter))
                         l_NextCell += 1
-                        l_Cells.Add(SetRowCellWithFormat(l_TrialNumber, CellType.Text, Nothing, "#,##0"))
+                        l_Cells.Add(SetRowCellWithFormat(l_TrialNumber, CellType.Label, Nothing, "#,##0"))
                         ' These four cells line up with the Mean, StdDev, Min and Max headers,
                         ' which exist only when the statistic is not Expected.
                         If l_AddStatisticsColumns Then
                             ' Mean
-                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Mean, CellType.Text, l_ResultFormatter))
+                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Mean, CellType.Label, l_ResultFormatter))
                             l_NextCell += 1
                             ' Standard Deviation
-                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Stdev, CellType.Text, l_ResultFormatter))
+                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Stdev, CellType.Label, l_ResultFormatter))
                             l_NextCell += 1
                             ' Min
-                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Min, CellType.Text, l_ResultFormatter))
+                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Min, CellType.Label, l_ResultFormatter))
                             l_NextCell += 1
                             ' Max
-                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Max, CellType.Text, l_ResultFormatter))
+                            l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.Max, CellType.Label, l_ResultFormatter))
                             l_NextCell += 1
                         End If
 
                         ' Expects at least l_AdjustableCellCount values from the log, one per
                         ' address, in header order.
                         For l_AdjustableCell As Integer = 0 To l_AdjustableCellCount - 1
-                            l_Cells.Add(SetRowCellWithFormat(l_AdjustableCellValues(l_AdjustableCell), CellType.Text, Nothing, ModelInMemory.Results.ReportInformation.AdjustableCellNumberFormatCol.Item(l_AdjustableCell)))
+                            l_Cells.Add(SetRowCellWithFormat(l_AdjustableCellValues(l_AdjustableCell), CellType.Label, Nothing, ModelInMemory.Results.ReportInformation.AdjustableCellNumberFormatCol.Item(l_AdjustableCell)))
                             l_NextCell += 1
                         Next l_AdjustableCell
 
-                        l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.EFConstrainedValue, CellType.Text, ModelInMemory.EFRunInfo.EFConstrainedCellNumberFormatter))
+                        l_Cells.Add(SetRowCellWithFormat(l_ConstraintStats.EFConstrainedValue, CellType.Label, ModelInMemory.EFRunInfo.EFConstrainedCellNumberFormatter))
                         l_NextCell += 1
                         Dim l_FirstHardConstraintCell As Integer = l_NextCell
                         Dim l_FirstSoftConstraintCell As Integer = l_NextCell + l_AtomicConstraintHardCount
@@ -322,13 +322,13 @@ Partial Public Class DXOptimizationReport
                             ' so the log order must match the order of AtomicConstraintTypes.
                             ' Cells are appended in that same log order.
                             For l_ChanceConstraintIndex As Integer = 0 To l_ConstrainedCellValues.Count - 1
-                                If (ModelResults.ReportInformation.AtomicConstraintTypes(l_ChanceConstraintIndex) = OptimizerConstraintType.HardTradespace) Then
+                                If (ModelResults.ReportInformation.AtomicConstraintTypes(l_ChanceConstraintIndex) = OptimizerConstraintType.Hard) Then
                                     If ModelResults.ReportInformation.AtomicConstraintReportedAsNumber(l_ChanceConstraintIndex) Then
                                         If Double.IsNaN(l_ConstrainedCellValues(l_ChanceConstraintIndex)) Then
                                             ' The evaluation of this constraint generated an error, so it is reported as "Error"
-                                            l_Cells.Add(New DXCell(CellType.Text) With {.Value = GetReportLocalizedString("LogEntryError"), .XlsxFormatString = "General"})
+                                            l_Cells.Add(New DXCell(CellType.Label) With {.Value = GetReportLocalizedString("LogEntryError"), .XlsxFormatString = "General"})
                                         Else
-                                            l_Cells.Add(SetRowCellWithFormat(l_ConstrainedCellValues(l_ChanceConstraintIndex), CellType.Text, ModelInMemory.Results.ReportInformation.AtomicConstraintNumberFormatters.Item(l_ChanceConstraintIndex)))
+                                            l_Cells.Add(SetRowCellWithFormat(l_ConstrainedCellValues(l_ChanceConstraintIndex), CellType.Label, ModelInMemory.Results.ReportInformation.AtomicConstraintNumberFormatters.Item(l_ChanceConstraintIndex)))
                                         End If
                                     Else
                                         Dim l_ConstraintEvaluation As String
@@ -338,11 +338,11 @@ Partial Public Class DXOptimizationReport
                                         Else
                                             l_ConstraintEvaluation = GetReportLocalizedString("ConstraintEvaluation_Met")
                                         End If
-                                        l_Cells.Add(New DXCell(CellType.Text) With {.Value = l_ConstraintEvaluation, .XlsxFormatString = "General"})
+                                        l_Cells.Add(New DXCell(CellType.Label) With {.Value = l_ConstraintEvaluation, .XlsxFormatString = "General"})
                                     End If
                                     l_FirstHardConstraintCell += 1
                                 Else
-                                    l_Cells.Add(SetRowCellWithFormat(l_ConstrainedCellValues(l_ChanceConstraintIndex), CellType.Text, ModelInMemory.Results.ReportInformation.AtomicConstraintNumberFormatters.Item(l_ChanceConstraintIndex)))
+                                    l_Cells.Add(SetRowCellWithFormat(l_ConstrainedCellValues(l_ChanceConstraintIndex), CellType.Label, ModelInMemory.Results.ReportInformation.AtomicConstraintNumberFormatters.Item(l_ChanceConstraintIndex)))
                                     l_FirstSoftConstraintCell += 1
                                 End If
                             Next
@@ -351,7 +351,7 @@ Partial Public Class DXOptimizationReport
                         ' Starts at 2 because the constraining value and valid-trial count
                         ' cells are already added.
                         For l_CellNumber As Integer = 2 To l_ColumnWidthNumber - 1
-                            l_Cells.Add(New DXCell(CellType.Text) With {.Text = Context.CommonString(CommonString.NA), .XlsxFormatString = "General"})
+                            l_Cells.Add(New DXCell(CellType.Label) With {.Text = Context.CommonString(CommonString.NA), .XlsxFormatString = "General"})
                         Next
                     End If
                     ' Advances only for reported rows, so the next log read and valid-trial

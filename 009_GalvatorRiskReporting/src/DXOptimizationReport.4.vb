@@ -8,6 +8,14 @@ Partial Public Class DXOptimizationReport
     Inherits DXReportObject
 
 #Region "Variables"
+    ' Report string resource keys of the adjustable cells table.
+    Private Const STR_TABLETITLE_ADJUSTABLECELLS As String = "TableTitle_AdjustableCells"
+    Private Const STR_TABLEITEM_GROUPDESCRIPTION As String = "TableItem_GroupDescription"
+    Private Const STR_TABLEITEM_SOLVINGMETHOD As String = "TableItem_SolvingMethod"
+    Private Const STR_TABLEITEM_GROUPNAMES As String = "TableItem_GroupNames"
+    Private Const STR_TABLEITEM_PROJECTORSCHEDULECONSTRAINTS As String = "TableItem_ProjectOrScheduleConstraints"
+    Private Const STR_TABLEITEM_NUMBERTIMEBLOCKS As String = "TableItem_NumberTimeBlocks"
+    Private Const STR_TABLEITEM_CELLRANGE As String = "TableItem_CellRange"
 
 #End Region
 
@@ -28,7 +36,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableTitle_Constraints")},
-                      {CellType.TABLETITLE}))
+                      {CellType.Header}))
 
             Dim EqualityConstraintsRows As New List(Of XRTableRow)
             Dim InequalityConstraintsRows As New List(Of XRTableRow)
@@ -46,31 +54,31 @@ Partial Public Class DXOptimizationReport
 
                 ConstraintRows.Add(GenerateGenericRowVerticalTable(
                    New String() {GetReportLocalizedString("TableItem_ConstraintsDescription"), ModelResults.ReportInformation.AtomicConstraintDescriptions(ConstraintIndex)},
-                   {CellType.TABLEITEM, CellType.TABLEVALUE}, , ShowBorder))
+                   {CellType.Label, CellType.Value}, , ShowBorder))
 
                 ConstraintRows.Add(GenerateGenericRowVerticalTable(
                    New String() {GetReportLocalizedString("TableItem_ConstraintsDefinition"), ModelResults.ReportInformation.AtomicConstraintDefinitions(ConstraintIndex)},
-                   {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                   {CellType.Label, CellType.Value}, , False))
 
                 ConstraintRows.Add(GenerateGenericRowVerticalTable(
                     New String() {GetReportLocalizedString("TableItem_ConstraintsConstraintType"), OptUtilsGeneral.ConstraintTypeToDisplayString(Context, ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex))},
-                    {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                    {CellType.Label, CellType.Value}, , False))
 
                 ' Precision applies only to equality constraints, and it is hidden in constraint
                 ' solver mode.
-                If (ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.ConstraintTypeEquality) Then
+                If (ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.Hard) Then
                     If Not ConstraintSolverMode Then
 
                         ConstraintRows.Add(GenerateGenericRowVerticalTable(
                                  New String() {GetReportLocalizedString("TableItem_Precision"), FormatUtil.FormatSimpleValue(ModelResults.ReportInformation.AtomicConstraintPrecision(ConstraintIndex), False, CType(Context, ProductContext))},
-                                 {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                                 {CellType.Label, CellType.Value}, , False))
                     End If
 
                 End If
 
                 ConstraintRows.Add(GenerateGenericRowVerticalTable(
                   New String() {GetReportLocalizedString("TableItem_ConstraintsEvaluationTime"), OptUtilsGeneral.EvaluationTimeShortToDisplayString(Context, ModelResults.ReportInformation.AtomicConstraintEvalTimes(ConstraintIndex))},
-                  {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                  {CellType.Label, CellType.Value}, , False))
 
                 If Not ConstraintSolverMode Then
                     ' NaN stays when no trials were run, so no percentage is read from results
@@ -82,23 +90,23 @@ Partial Public Class DXOptimizationReport
 
                     ' The value is a ratio, so 0.875 prints as "87.50%", and 1234.5 prints as
                     ' "123,450.00%".
-                    Dim PctNumberFormat As New OptimizationNumberFormatter(CType(Context, ProductContext), OptQuantityType.Ratio, False, False, "#,0.00%")
+                    Dim PctNumberFormat As New DT.XLUtil.OptimizationNumberFormatter(CType(Context, ProductContext), OptQuantityType.TargetCell, False, False, "#,0.00%")
 
                     ConstraintRows.Add(GenerateGenericRowVerticalTable(
                              New Object() {GetReportLocalizedString("TableItem_ConstraintsSatisfiedPctTrials"), ConstraintSatisfiedPercentage},
-                             New OptimizationNumberFormatter() {Nothing, PctNumberFormat},
-                             {CellType.TABLEITEM, CellType.TABLEVALUE}, 0))
+                             New DT.XLUtil.OptimizationNumberFormatter() {Nothing, PctNumberFormat},
+                             {CellType.Label, CellType.Value}, 0))
                 End If
                 ' A penalty function row exists only for penalty-type constraints.
-                If ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.ConstraintTypePenalty Then
+                If ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.Soft Then
                     ConstraintRows.Add(GenerateGenericRowVerticalTable(
                New String() {GetReportLocalizedString("TableItem_PenaltyFunction"), ModelResults.ReportInformation.AtomicConstraintPenaltyFunctions(ConstraintIndex)},
-               {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+               {CellType.Label, CellType.Value}, , False))
                 End If
 
                 ' Penalty constraints take the Else branch, so they are listed with the inequality
                 ' constraints. Only equality constraints go into the first group.
-                If (ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.ConstraintTypeEquality) Then
+                If (ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.Hard) Then
                     EqualityConstraintsRows.AddRange(ConstraintRows)
                 Else
                     InequalityConstraintsRows.AddRange(ConstraintRows)
@@ -131,7 +139,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString(STR_TABLETITLE_ADJUSTABLECELLS)},
-                      {CellType.TABLETITLE}))
+                      {CellType.Header}))
 
             For i As Integer = 0 To ModelInMemory.AdjustableCellGroups.Count - 1
                 Dim GroupInMemory As OptAdjustableCellGroupInMemory = ModelInMemory.AdjustableCellGroups(i)
@@ -143,13 +151,13 @@ Partial Public Class DXOptimizationReport
 
                     .Rows.Add(GenerateGenericRowVerticalTable(
                          New String() {GetReportLocalizedString(STR_TABLEITEM_GROUPDESCRIPTION), GroupInMemory.Description},
-                         {CellType.TABLEITEM, CellType.TABLEVALUE}, , ShowBorder))
+                         {CellType.Label, CellType.Value}, , ShowBorder))
 
                     .Rows.Add(GenerateGenericRowVerticalTable(
                          New String() {GetReportLocalizedString(STR_TABLEITEM_SOLVINGMETHOD), OptUtilsGeneral.SolvingMethodToDisplayString(Context, GroupInMemory.SolvingMethod)},
-                         {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                         {CellType.Label, CellType.Value}, , False))
 
-                    If GroupInMemory.SolvingMethod = OptimizerSolvingMethod.SolvingMethodVariableLinking Then
+                    If GroupInMemory.SolvingMethod = OptimizerSolvingMethod.Grouping Then
                         ' The address stays empty when the group has no name range, so the row is
                         ' still printed with a blank value.
                         Dim GroupNamesAddress As String = ""
@@ -160,13 +168,13 @@ Partial Public Class DXOptimizationReport
 
                         .Rows.Add(Me.GenerateGenericRowVerticalTable(
                             New String() {GetReportLocalizedString(STR_TABLEITEM_GROUPNAMES), GroupNamesAddress},
-                            {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                            {CellType.Label, CellType.Value}, , False))
 
                     End If
 
                     ' Project selection and scheduling groups both list their constraint range.
                     ' Scheduling groups also get the time-block row below.
-                    If (GroupInMemory.SolvingMethod = OptimizerSolvingMethod.SolvingMethodProjectSelection) Or (GroupInMemory.SolvingMethod = OptimizerSolvingMethod.SolvingMethodScheduling) Then
+                    If (GroupInMemory.SolvingMethod = OptimizerSolvingMethod.Project) Or (GroupInMemory.SolvingMethod = OptimizerSolvingMethod.Schedule) Then
                         Dim GroupConstraintsAddress As String = ""
                         If (GroupInMemory.ConstraintRange IsNot Nothing) Then
                             GroupConstraintsAddress = XLRange.GetWorkbookDequalifiedAddress(GroupInMemory.ConstraintRange, ModelInMemory.ExcelWorkbook)
@@ -174,14 +182,14 @@ Partial Public Class DXOptimizationReport
 
                         .Rows.Add(Me.GenerateGenericRowVerticalTable(
                             New String() {GetReportLocalizedString(STR_TABLEITEM_PROJECTORSCHEDULECONSTRAINTS), GroupConstraintsAddress},
-                            {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                            {CellType.Label, CellType.Value}, , False))
 
                     End If
 
-                    If GroupInMemory.SolvingMethod = OptimizerSolvingMethod.SolvingMethodScheduling Then
+                    If GroupInMemory.SolvingMethod = OptimizerSolvingMethod.Schedule Then
                         .Rows.Add(GenerateGenericRowVerticalTable(
                                   New String() {GetReportLocalizedString(STR_TABLEITEM_NUMBERTIMEBLOCKS), FormatUtil.FormatSimpleValue(GroupInMemory.NumTimeBlocks, False, CType(Context, ProductContext))},
-                                  {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                                  {CellType.Label, CellType.Value}, , False))
                     End If
 
                     ' Add Each of the Cell Ranges
@@ -193,7 +201,7 @@ Partial Public Class DXOptimizationReport
                             Dim RangeAddress As String = GetReportDisplayString(CellRangeInMemory, GroupInMemory)
                             .Rows.Add(GenerateGenericRowVerticalTable(
                                       New String() {GetReportLocalizedString(STR_TABLEITEM_CELLRANGE), RangeAddress},
-                                      {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                                      {CellType.Label, CellType.Value}, , False))
                         End If
                     Next CellRangeInMemory
 
@@ -220,7 +228,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableTitle_SimulationSettings")},
-                      {CellType.TABLETITLE}))
+                      {CellType.Header}))
 
             Dim NumIterations As String = ""
             ' Simulation_NumIterations is -1 when the run does not override the iteration count.
@@ -234,15 +242,15 @@ Partial Public Class DXOptimizationReport
             End If
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableItem_NumberIterations"), NumIterations},
-                      {CellType.TABLEITEM, CellType.TABLEVALUE}))
+                      {CellType.Label, CellType.Value}))
 
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableItem_SamplingType"), EnumText.SamplingType(Context, ModelInMemory.Results.ReportInformation.Simulation_SamplingType)},
-                      {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                      {CellType.Label, CellType.Value}, , False))
 
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableItem_RandomGenerator"), EnumText.RandomNumberGenerator(Context, ModelInMemory.Results.ReportInformation.Simulation_RandomNumberGenerator)},
-                      {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                      {CellType.Label, CellType.Value}, , False))
 
             Dim RandomSeedGenerator As String = ""
             ' An automatic seed is inserted into the localized "TableValue_RandomSeed" text. A
@@ -254,14 +262,14 @@ Partial Public Class DXOptimizationReport
             End If
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableItem_RandomGeneratorSeed"), RandomSeedGenerator},
-                      {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                      {CellType.Label, CellType.Value}, , False))
 
             ' These are fixed literals and are not localized, unlike the other values in this
             ' table.
             Dim RandomSeedChanges = If(ModelInMemory.Results.ReportInformation.Simulation_RandomSeedChangesForMultipleSimulations = True, "TRUE", "FALSE")
             .Rows.Add(GenerateGenericRowVerticalTable(
                       New String() {GetReportLocalizedString("TableItem_RandomSeedChanges"), RandomSeedChanges},
-                      {CellType.TABLEITEM, CellType.TABLEVALUE}, , False))
+                      {CellType.Label, CellType.Value}, , False))
 
             .EndInit()
 

@@ -20,7 +20,7 @@ Partial Public Class DXOptimizationReport
             .BeginInit()
 
             'Table Title
-            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableTitle_OptimizationSettings")}, New CellType() {CellType.Title}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableTitle_OptimizationSettings")}, New CellType() {CellType.Header}))
 
             'Table Section - Runtime
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableSection_Runtime")}, New CellType() {CellType.Label}))
@@ -34,7 +34,7 @@ Partial Public Class DXOptimizationReport
 
                 ' Every analysis type other than StandardOptimization goes to the Else branch
                 ' and reads EfficientFrontierRuntime, not Runtime.
-                If (ModelInMemory.AnalysisType = OptimizerAnalysisType.StandardOptimization) Then
+                If (ModelInMemory.AnalysisType = OptimizerAnalysisType.Standard) Then
 
                     ' The last argument is 1 for each stopping condition and 2 for the rows
                     ' that only appear when that condition is on.
@@ -125,7 +125,7 @@ Partial Public Class DXOptimizationReport
                             ' divided by 100 before a %-style pattern scales it back: a
                             ' setting of 2 becomes 0.02 and shows as 2%. The pattern asks for
                             ' at least one and at most three decimal digits.
-                            Dim numFormatPercent As New OptimizationNumberFormatter(Context, OptQuantityType.Percent, False, False, "#" & Context.NumberFormat.NumberDecimalSeparator & "0##%")
+                            Dim numFormatPercent As New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, "#" & Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & "0##%")
                             ' This overload takes Object values and a parallel formatter
                             ' array. Nothing leaves the label cell unformatted, and
                             ' numFormatPercent applies to the value cell only.
@@ -247,7 +247,7 @@ Partial Public Class DXOptimizationReport
                             ' This is the same percent handling as the standard runtime
                             ' section: EFProgressMaxChange is a percentage number divided by
                             ' 100, so 2 shows as 2%.
-                            Dim numFormatPercent As New OptimizationNumberFormatter(Context, OptQuantityType.Percent, False, False, "#" & Context.NumberFormat.NumberDecimalSeparator & "0##%")
+                            Dim numFormatPercent As New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, "#" & Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & "0##%")
                             .Rows.Add(GenerateGenericRowVerticalTable(New Object() {
                                     GetReportLocalizedString("TableItem_MaximumChange"),
                                     __optSettings.EfficientFrontierRuntime.EFProgressMaxChange / 100
@@ -312,7 +312,7 @@ Partial Public Class DXOptimizationReport
             ' The formula and stop-on-error rows depend only on the analysis type, so they
             ' appear for a standard optimization even in constraint solver mode. They never
             ' appear for other analysis types.
-            If (ModelInMemory.AnalysisType = OptimizerAnalysisType.StandardOptimization) Then
+            If (ModelInMemory.AnalysisType = OptimizerAnalysisType.Standard) Then
 
                 .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                     GetReportLocalizedString("TableItem_Formula"),
@@ -374,7 +374,7 @@ Partial Public Class DXOptimizationReport
                 ' number, and GAMutationRate is not shown.
                 .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                     GetReportLocalizedString("TableItem_MutationRate"),
-                                    If(ModelInMemory.OptimizationSettings.Engine.GAMutationRateIsAuto = True, Context.CommonString(CommonString.Auto), __optSettings.Engine.GAMutationRate.ToString())
+                                    If(ModelInMemory.OptimizationSettings.Engine.GAMutationRateIsAuto = True, Context.CommonString(CommonString.Automatic), __optSettings.Engine.GAMutationRate.ToString())
                                                     },
                             New CellType() {
                                 CellType.Label,
@@ -425,7 +425,7 @@ Partial Public Class DXOptimizationReport
             ' ReportInformation. A disabled macro shows the None text instead of its name.
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_AtStartOptimization"),
-                                If(__optSettings.Macro.StartMacroEnabled, __optSettings.Macro.StartMacro, Context.CommonString(CommonString._None))
+                                If(__optSettings.Macro.StartMacroEnabled, __optSettings.Macro.StartMacro, Context.CommonString(CommonString.None))
                                     },
                                     New CellType() {
                                 CellType.Label,
@@ -434,7 +434,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_BeforeSimulation"),
-                                If(ModelResults.ReportInformation.Simulation_MacroBeforeSimulationEnabled, ModelResults.ReportInformation.Simulation_MacroBeforeSimulation, Context.CommonString(CommonString._None))
+                                If(ModelResults.ReportInformation.Simulation_MacroBeforeSimulationEnabled, ModelResults.ReportInformation.Simulation_MacroBeforeSimulation, Context.CommonString(CommonString.None))
                                     },
                                     New CellType() {
                                 CellType.Label,
@@ -443,7 +443,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_BeforeRecalculation"),
-                                If(ModelResults.ReportInformation.Simulation_MacroBeforeRecalculationEnabled, ModelResults.ReportInformation.Simulation_MacroBeforeRecalculation, Context.CommonString(CommonString._None))
+                                If(ModelResults.ReportInformation.Simulation_MacroBeforeRecalculationEnabled, ModelResults.ReportInformation.Simulation_MacroBeforeRecalculation, Context.CommonString(CommonString.None))
                                     },
                                 New CellType() {
                                 CellType.Label,
@@ -452,7 +452,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_AfterRecalculation"),
-                                If(ModelResults.ReportInformation.Simulation_MacroAfterRecalculationEnabled, ModelResults.ReportInformation.Simulation_MacroAfterRecalculation, Context.CommonString(CommonString._None))
+                                If(ModelResults.ReportInformation.Simulation_MacroAfterRecalculationEnabled, ModelResults.ReportInformation.Simulation_MacroAfterRecalculation, Context.CommonString(CommonString.None))
                                     },
                                 New CellType() {
                                 CellType.Label,
@@ -461,7 +461,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_AfterSimulation"),
-                                If(ModelResults.ReportInformation.Simulation_MacroAfterSimulationEnabled, ModelResults.ReportInformation.Simulation_MacroAfterSimulation, Context.CommonString(CommonString._None))
+                                If(ModelResults.ReportInformation.Simulation_MacroAfterSimulationEnabled, ModelResults.ReportInformation.Simulation_MacroAfterSimulation, Context.CommonString(CommonString.None))
                                     },
                                 New CellType() {
                                 CellType.Label,
@@ -470,7 +470,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_AfterStoringOutput"),
-                                If(__optSettings.Macro.AfterStorageMacroEnabled, __optSettings.Macro.AfterStorageMacro, Context.CommonString(CommonString._None))
+                                If(__optSettings.Macro.AfterStorageMacroEnabled, __optSettings.Macro.AfterStorageMacro, Context.CommonString(CommonString.None))
                                     },
                                     New CellType() {
                                 CellType.Label,
@@ -479,7 +479,7 @@ Partial Public Class DXOptimizationReport
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {
                                 GetReportLocalizedString("TableItem_AtEndOptimization"),
-                                If(__optSettings.Macro.FinishMacroEnabled, __optSettings.Macro.FinishMacro, Context.CommonString(CommonString._None))
+                                If(__optSettings.Macro.FinishMacroEnabled, __optSettings.Macro.FinishMacro, Context.CommonString(CommonString.None))
                                     },
                                     New CellType() {
                                 CellType.Label,
@@ -503,7 +503,7 @@ Partial Public Class DXOptimizationReport
 
             'Table Title
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {"|Opt_Comment_Placeholder", GetReportLocalizedString("TableTitle_CellValue")},
-                            New CellType() {CellType.Title, CellType.Title}))
+                            New CellType() {CellType.Header, CellType.Header}))
 
             Dim i As Integer = 0
 

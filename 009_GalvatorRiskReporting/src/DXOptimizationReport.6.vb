@@ -59,10 +59,10 @@ Partial Public Class DXOptimizationReport
         Dim numberOfCells As Integer = ModelResults.ReportInformation.AdjustableCellAddressStringsCol.Count
         Dim numberOfConstraintValues = ModelResults.ReportInformation.AtomicConstraintHardCount + ModelResults.ReportInformation.AtomicConstraintSoftCount
         ' A regression goal has no mean, std dev, min or max columns.
-        Dim hasStatistics As Boolean = ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Regression
+        Dim hasStatistics As Boolean = ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Value
         ' Worked example with statistics, 3 adjustable cells, 2 constraints and no frontier:
         ' 100*4 + 120*4 + 105*3 + 105*2 = 1405.
-        Dim tableWidth As Single = descriptiveColumnsWidth * 4 + resultsColumnsWidth * If(hasStatistics, 4, 0) + 105.0 * numberOfCells + numberOfConstraintValues * 105.0 + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.Frontier, 105.0, 0.0)
+        Dim tableWidth As Single = descriptiveColumnsWidth * 4 + resultsColumnsWidth * If(hasStatistics, 4, 0) + 105.0 * numberOfCells + numberOfConstraintValues * 105.0 + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier, 105.0, 0.0)
         Bands.Add(New GroupHeaderBand())
         With Bands(BandKind.GroupHeader)
             .Controls.Add(headersTable)
@@ -84,7 +84,7 @@ Partial Public Class DXOptimizationReport
                 End If
                 ' This list must stay the same length and order as headerList, so every header
                 ' added or removed is mirrored here.
-                Dim cellTypeList As New List(Of CellType)({CellType.Text, CellType.Text, CellType.Text, CellType.Text, CellType.Text, CellType.Text})
+                Dim cellTypeList As New List(Of CellType)({CellType.Label, CellType.Label, CellType.Label, CellType.Label, CellType.Label, CellType.Label})
                 If Not hasStatistics Then cellTypeList.RemoveAt(4)
                 Dim setHardRowSpan As Boolean = False
                 Dim setSoftRowSpan As Boolean = False
@@ -93,22 +93,22 @@ Partial Public Class DXOptimizationReport
                     ' In a frontier run the hard header is needed even with no hard
                     ' constraints, because the frontier boundary column sits under it (see the
                     ' +1 in its width below).
-                    If ModelResults.ReportInformation.AtomicConstraintHardCount > 0 Or ModelInMemory.AnalysisType = OptimizerAnalysisType.Frontier Then
+                    If ModelResults.ReportInformation.AtomicConstraintHardCount > 0 Or ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                         headerList.Add(GetReportLocalizedString("ColumnHeader_HardConstraints"))
-                        cellTypeList.Add(CellType.Text)
+                        cellTypeList.Add(CellType.Label)
                         setHardRowSpan = True
                     End If
                     If ModelResults.ReportInformation.AtomicConstraintSoftCount > 0 Then
                         headerList.Add(GetReportLocalizedString("ColumnHeader_SoftConstraints"))
-                        cellTypeList.Add(CellType.Text)
+                        cellTypeList.Add(CellType.Label)
                         setSoftRowSpan = True
                     End If
                 Else
                     ' No constraints at all, but a frontier run still needs the hard header to
                     ' cover the boundary column.
-                    If ModelInMemory.AnalysisType = OptimizerAnalysisType.Frontier Then
+                    If ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                         headerList.Add(GetReportLocalizedString("ColumnHeader_HardConstraints"))
-                        cellTypeList.Add(CellType.Text)
+                        cellTypeList.Add(CellType.Label)
                         setHardRowSpan = True
                     End If
                 End If
@@ -138,7 +138,7 @@ Partial Public Class DXOptimizationReport
                         ElseIf cellItem.Index = 6 - deltaCell And setHardRowSpan Then
                             ' Worked example: 3 hard constraints in a frontier run give (3 +
                             ' 1) * 105 = 420.
-                            .WidthF = (ModelResults.ReportInformation.AtomicConstraintHardCount + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.Frontier, 1, 0)) * 105.0
+                            .WidthF = (ModelResults.ReportInformation.AtomicConstraintHardCount + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier, 1, 0)) * 105.0
                         ElseIf cellItem.Index = 7 - deltaCell Or ((cellItem.Index = 6 - deltaCell) And Not setHardRowSpan And setSoftRowSpan) Then
                             .WidthF = ModelResults.ReportInformation.AtomicConstraintSoftCount * 105.0
                         End If
@@ -196,7 +196,7 @@ Partial Public Class DXOptimizationReport
                     Next
 
                     'Adding the Boundary column with EF result for TOR Supported throughout
-                    If m_OptModel.AnalysisType = OptimizerAnalysisType.Frontier Then
+                    If m_OptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                         ' The boundary column comes after the adjustable cells and before the
                         ' hard constraint names, in the same position as the data cell added
                         ' for a frontier run.
@@ -252,35 +252,35 @@ Partial Public Class DXOptimizationReport
             With dataTableRow
                 ' Trial number, elapsed time and iterations, in the same order as the first
                 ' three headers.
-                AddBindCellToRow(dataTableRow, CellType.TextBind, "#0", descriptiveColumnsWidth)
-                AddBindCellToRow(dataTableRow, CellType.TextBind, "hh:mm:ss", descriptiveColumnsWidth)
-                AddBindCellToRow(dataTableRow, CellType.TextBind, "#0", descriptiveColumnsWidth)
+                AddBindCellToRow(dataTableRow, CellType.Label, "#0", descriptiveColumnsWidth)
+                AddBindCellToRow(dataTableRow, CellType.Label, "hh:mm:ss", descriptiveColumnsWidth)
+                AddBindCellToRow(dataTableRow, CellType.Label, "#0", descriptiveColumnsWidth)
                 'do a calculation to keep track of the digits shown on the target cell window of the model. It applies to both the Excel Workbook (via numberFormatStyle) or Custom string (via customNumberFormatString)
-                Dim numberFormatters As OptimizationNumberFormatter = ModelInMemory.Results.ReportInformation.TargetCellNumberFormatter
+                Dim numberFormatters As DT.XLUtil.OptimizationNumberFormatter = ModelInMemory.Results.ReportInformation.TargetCellNumberFormatter
                 ' The result format is sized on the best value without penalties, so the
                 ' digits match what the target cell shows in the model.
                 Dim numberFormatStyle As String = numberFormatters.ExcelNumberFormatEquivalent(ModelResults.BestValueWithoutPenalties)
                 Dim customNumberFormatString As String = ModelResults.ReportInformation.TargetCellNumberFormat
                 Dim targetCellValueTreatedAsDate As Boolean = ModelResults.ReportInformation.TargetCellValuesTreatedAsDates
-                Dim meanNumberFormatter As New OptimizationNumberFormatter(OptimizerStatistic.Mean, Me.Context, OptQuantityType.ActualModelOutput,
+                Dim meanNumberFormatter As New DT.XLUtil.OptimizationNumberFormatter(OptimizerStatistic.Mean, Me.Context, OptQuantityType.TargetCell,
                                                            targetCellValueTreatedAsDate, numberFormatters.DistributedRange, customNumberFormatString)
-                Dim stdDevNumberFormatter As New OptimizationNumberFormatter(OptimizerStatistic.StdDeviation, Me.Context, OptQuantityType.ActualModelOutput,
+                Dim stdDevNumberFormatter As New DT.XLUtil.OptimizationNumberFormatter(OptimizerStatistic.StdDeviation, Me.Context, OptQuantityType.TargetCell,
                                                            targetCellValueTreatedAsDate, numberFormatters.DistributedRange, customNumberFormatString)
 
                 ' A probability goal is shown as a percentage ("0.0%") instead of in the
                 ' target cell's own format.
-                If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Probability Then
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, percentFormat, resultsColumnsWidth)
+                If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Target Then
+                    AddBindCellToRow(dataTableRow, CellType.Label, percentFormat, resultsColumnsWidth)
                 Else
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, numberFormatStyle, resultsColumnsWidth)
+                    AddBindCellToRow(dataTableRow, CellType.Label, numberFormatStyle, resultsColumnsWidth)
                 End If
                 If hasStatistics Then
                     ' The placeholder tag marks the first statistics cell. Min and max share
                     ' the mean formatter, and only the std dev uses its own.
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, meanNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMean), resultsColumnsWidth, "|OptData_Stats_Placeholder")
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, stdDevNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputStdDev), resultsColumnsWidth)
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, meanNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMin), resultsColumnsWidth)
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, meanNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMax), resultsColumnsWidth)
+                    AddBindCellToRow(dataTableRow, CellType.Label, meanNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMean), resultsColumnsWidth, "|OptData_Stats_Placeholder")
+                    AddBindCellToRow(dataTableRow, CellType.Label, stdDevNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputStdDev), resultsColumnsWidth)
+                    AddBindCellToRow(dataTableRow, CellType.Label, meanNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMin), resultsColumnsWidth)
+                    AddBindCellToRow(dataTableRow, CellType.Label, meanNumberFormatter.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMax), resultsColumnsWidth)
                 End If
 
                 IncreaseProgressWindowCountIfExist(p_ProgressWindow, 1)
@@ -288,16 +288,16 @@ Partial Public Class DXOptimizationReport
                 For i = 0 To ModelResults.ReportInformation.AdjustableCellAddressStringsCol.Count - 1
                     ' AdjustableCellNumberFormatCol is read by the same index as the address
                     ' list, so both must have the same length.
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, ModelResults.ReportInformation.AdjustableCellNumberFormatCol(i), 105.0)
+                    AddBindCellToRow(dataTableRow, CellType.Label, ModelResults.ReportInformation.AdjustableCellNumberFormatCol(i), 105.0)
                     IncreaseProgressWindowCountIfExist(p_ProgressWindow, 1)
                 Next
 
                 'Adding the Boundary result for TOR Supported throughout
-                If ModelInMemory.AnalysisType = OptimizerAnalysisType.Frontier Then
+                If ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                     ' The boundary format is sampled on the first constraining value in
                     ' optimization order.
                     Dim constrainingValueNumberFormat As String = ModelInMemory.EFRunInfo.EFConstrainedCellNumberFormatter.ExcelNumberFormatEquivalent(ModelInMemory.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Final(0))
-                    AddBindCellToRow(dataTableRow, CellType.TextBind, constrainingValueNumberFormat, 105.0, "|OptData_EFConstrainedValue_Placeholder")
+                    AddBindCellToRow(dataTableRow, CellType.Label, constrainingValueNumberFormat, 105.0, "|OptData_EFConstrainedValue_Placeholder")
                 End If
 
                 'add all hard constraints values
@@ -339,7 +339,7 @@ Partial Public Class DXOptimizationReport
         With p_DataRow
             For i As Integer = 0 To totalValues - 1
                 If ModelResults.ReportInformation.AtomicConstraintTypes(i) = p_ConstraintType Then
-                    Dim constraintCell As New DXCell(CellType.TextBind)
+                    Dim constraintCell As New DXCell(CellType.Label)
                     With constraintCell
                         .WidthF = p_ColumnWidth
                         .Multiline = True

@@ -11,8 +11,6 @@ Imports DevExpress.XtraPrinting
 Partial Public Class DXOptimizationReport
     Inherits DXReportObject
 
-    Private Const descriptiveColumnsWidth As Single = 100
-    Private Const resultsColumnsWidth As Single = 120
 
     ''' <summary>
     ''' Build a progress steps log
@@ -28,7 +26,7 @@ Partial Public Class DXOptimizationReport
         If m_LogTrialsSource.Count = 0 Then
             ' Stop before any band is built. The number formats further down read the first trial,
             ' so the list must not be empty.
-            Throw New PalDisplayableException(Context.ResourceString(LocalizedStringCategory.kReportsRuntimeException))
+            Throw New PalDisplayableException(Context.ResourceString(LocalizedStringCategory.Risk, "OptimizationReports_ErrorMessage_NoLogInformationExist"))
         End If
 
         DataSource = m_LogTrialsSource
@@ -94,7 +92,7 @@ Partial Public Class DXOptimizationReport
         End With
 
         ' This is true for every statistic except tornado sensitivity, not only the mean.
-        Dim isMeanStatistic = ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.kTornadoSensitivity
+        Dim isMeanStatistic = ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Value
 
         'Format the table
         With thisTable_ConstraintsValues
@@ -122,12 +120,12 @@ Partial Public Class DXOptimizationReport
             End If
 
             Dim cellsType As New List(Of CellType) From {
-                CellType.Group_Col_Header,
-                CellType.Group_Col_Header,
-                CellType.Group_Col_Header,
-                CellType.Group_Col_Header,
-                CellType.Group_Col_Header,
-                CellType.Group_Col_Header
+                CellType.SubHeader,
+                CellType.SubHeader,
+                CellType.SubHeader,
+                CellType.SubHeader,
+                CellType.SubHeader,
+                CellType.SubHeader
             }
 
             If Not isMeanStatistic Then
@@ -138,13 +136,13 @@ Partial Public Class DXOptimizationReport
 
 
             columnsText.Add(GetReportLocalizedString("ColumnHeader_HardConstraints"))
-            cellsType.Add(CellType.Group_Col_Header)
+            cellsType.Add(CellType.SubHeader)
 
             ' A soft-constraints header is added only when soft constraints exist. The
             ' hard-constraints header is always added, even when there are no hard constraints.
             If ConstraintsCount > 0 AndAlso ModelResults.ReportInformation.AtomicConstraintSoftCount > 0 Then
                 columnsText.Add(GetReportLocalizedString("ColumnHeader_SoftConstraints"))
-                cellsType.Add(CellType.Group_Col_Header)
+                cellsType.Add(CellType.SubHeader)
             End If
 
             thisFirstHeaderTableRowValues = GenerateGenericRowVerticalTable(columnsText.ToArray, cellsType.ToArray, isSeparatorRow:=False)
@@ -165,7 +163,7 @@ Partial Public Class DXOptimizationReport
                 ElseIf tableCell.Index = 6 - indexOffset Then
                     ' The efficient-frontier constraint column sits under the hard-constraints
                     ' header, so it adds one 105-wide slot here.
-                    tableCell.WidthF = 105 * (ModelResults.ReportInformation.AtomicConstraintHardCount + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.kOptTypeEfficientFrontier, 1, 0))
+                    tableCell.WidthF = 105 * (ModelResults.ReportInformation.AtomicConstraintHardCount + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier, 1, 0))
                 ElseIf tableCell.Index = 7 - indexOffset Then
                     tableCell.WidthF = 105 * ModelResults.ReportInformation.AtomicConstraintSoftCount
                 End If
@@ -181,28 +179,28 @@ Partial Public Class DXOptimizationReport
             Dim thisSecondHeaderTableRowDescr As New XRTableRow
 
             With thisSecondHeaderTableRowDescr.Cells
-                Dim riloStatTypeCell As New DXCell(CellType.Group_Row_Header)
+                Dim riloStatTypeCell As New DXCell(CellType.Header)
                 riloStatTypeCell.Text = ""
                 riloStatTypeCell.WidthF = descriptiveColumnsWidth
                 riloStatTypeCell.CanGrow = False
                 riloStatTypeCell.CanShrink = False
                 .Add(riloStatTypeCell)
 
-                Dim RiloPSCell As New DXCell(CellType.Group_Row_Header)
+                Dim RiloPSCell As New DXCell(CellType.Header)
                 RiloPSCell.Text = ""
                 RiloPSCell.WidthF = descriptiveColumnsWidth
                 RiloPSCell.CanGrow = False
                 RiloPSCell.CanShrink = False
                 .Add(RiloPSCell)
 
-                Dim RiloNOECell As New DXCell(CellType.Group_Row_Header)
+                Dim RiloNOECell As New DXCell(CellType.Header)
                 RiloNOECell.Text = ""
                 RiloNOECell.WidthF = descriptiveColumnsWidth
                 RiloNOECell.CanGrow = False
                 RiloNOECell.CanShrink = False
                 .Add(RiloNOECell)
 
-                Dim RiloResCell As New DXCell(CellType.Group_Row_Header)
+                Dim RiloResCell As New DXCell(CellType.Header)
                 RiloResCell.Text = ""
                 RiloResCell.WidthF = resultsColumnsWidth
                 RiloResCell.CanGrow = False
@@ -212,28 +210,28 @@ Partial Public Class DXOptimizationReport
                 ' These four cells must stay in step with the 480-wide goal statistics header
                 ' above.
                 If isMeanStatistic Then 'Only if stats is NOT tornado sensitivity.
-                    Dim meanCell As New DXCell(CellType.Group_Row_Header)
+                    Dim meanCell As New DXCell(CellType.Header)
                     meanCell.Text = GetReportLocalizedString("ColumnHeader_Mean")
                     meanCell.WidthF = resultsColumnsWidth
                     meanCell.CanGrow = False
                     meanCell.CanShrink = False
                     .Add(meanCell)
 
-                    Dim stdDevCell As New DXCell(CellType.Group_Row_Header)
+                    Dim stdDevCell As New DXCell(CellType.Header)
                     stdDevCell.Text = GetReportLocalizedString("ColumnHeader_StdDev")
                     stdDevCell.WidthF = resultsColumnsWidth
                     stdDevCell.CanGrow = False
                     stdDevCell.CanShrink = False
                     .Add(stdDevCell)
 
-                    Dim minCell As New DXCell(CellType.Group_Row_Header)
+                    Dim minCell As New DXCell(CellType.Header)
                     minCell.Text = GetReportLocalizedString("ColumnHeader_Min")
                     minCell.WidthF = resultsColumnsWidth
                     minCell.CanGrow = False
                     minCell.CanShrink = False
                     .Add(minCell)
 
-                    Dim maxCell As New DXCell(CellType.Group_Row_Header)
+                    Dim maxCell As New DXCell(CellType.Header)
                     maxCell.Text = GetReportLocalizedString("ColumnHeader_Max")
                     maxCell.WidthF = resultsColumnsWidth
                     maxCell.CanGrow = False
@@ -242,7 +240,7 @@ Partial Public Class DXOptimizationReport
                 End If
 
                 For Each strCellAdd As String In ModelResults.ReportInformation.AdjustableCellAddressStringsCol
-                    Dim CellAddressDescriptionCell As New DXCell(CellType.Group_Row_Header)
+                    Dim CellAddressDescriptionCell As New DXCell(CellType.Header)
                     CellAddressDescriptionCell.Text = strCellAdd
                     CellAddressDescriptionCell.WidthF = 105
                     CellAddressDescriptionCell.CanGrow = False
@@ -252,8 +250,8 @@ Partial Public Class DXOptimizationReport
 
                 ' The efficient-frontier constraint column comes after the adjustable cells and
                 ' before the hard constraints. The format row puts it in the same place.
-                If m_OptModel.AnalysisType = OptimizerAnalysisType.kOptTypeEfficientFrontier Then
-                    Dim EFConstraintFormulaCell As New DXCell(CellType.Group_Row_Header)
+                If m_OptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
+                    Dim EFConstraintFormulaCell As New DXCell(CellType.Header)
                     EFConstraintFormulaCell.Text = m_OptModel.CurrentOptModel.EFRunInfo.TheEFConstraint.EFDisplayFormula_LHSide(True)
                     EFConstraintFormulaCell.WidthF = 105
                     EFConstraintFormulaCell.CanGrow = False
@@ -274,14 +272,14 @@ Partial Public Class DXOptimizationReport
                         constraintDescription = ModelResults.ReportInformation.AtomicConstraintDefinitions(constraintindex)
                     End If
 
-                    Dim thisConstraintCell As New DXCell(CellType.Group_Row_Header)
+                    Dim thisConstraintCell As New DXCell(CellType.Header)
                     thisConstraintCell.Text = constraintDescription
                     thisConstraintCell.WidthF = 105
                     thisConstraintCell.CanGrow = False
                     thisConstraintCell.CanShrink = False
                     Dim constraintType As OptimizerConstraintType = ModelResults.ReportInformation.AtomicConstraintTypes(constraintindex)
 
-                    If constraintType = OptimizerConstraintType.kOptConstraintHard Then
+                    If constraintType = OptimizerConstraintType.Hard Then
                         listHardCells.Add(thisConstraintCell)
                     Else
                         listSoftCells.Add(thisConstraintCell)
@@ -317,58 +315,58 @@ Partial Public Class DXOptimizationReport
             .Rows.Add(thisFormatTableRowPlaceholder)
 
             'Trial #
-            AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, "#0", descriptiveColumnsWidth, "|OptDataPlaceholder")
+            AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, "#0", descriptiveColumnsWidth, "|OptDataPlaceholder")
 
             'Elapsed, iterations
-            AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, "hh:mm:ss", descriptiveColumnsWidth)
-            AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, "#0", descriptiveColumnsWidth)
+            AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, "hh:mm:ss", descriptiveColumnsWidth)
+            AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, "#0", descriptiveColumnsWidth)
 
             'Output cell
             With ModelInMemory.Results.ReportInformation
-                Dim nfEach As OptimizationNumberFormatter = .TargetCellNumberFormatter
+                Dim nfEach As DT.XLUtil.OptimizationNumberFormatter = .TargetCellNumberFormatter
                 Dim bestValNoPenalty As Object = ModelResults.BestValueWithoutPenalties
                 Dim targetExcelNumberFormat As String = ModelInMemory.Results.ReportInformation.TargetCellNumberFormat
                 Dim treatAsADate As Boolean = ModelResults.ReportInformation.TargetCellValuesTreatedAsDates
-                Dim nfEachMean As OptimizationNumberFormatter = New OptimizationNumberFormatter(OptimizerStatistic.kMean, Context, OptQuantityType.kOptQuantityTypeOutput, treatAsADate, nfEach.DistributedRange, targetExcelNumberFormat)
-                Dim nfEachStdDev As OptimizationNumberFormatter = New OptimizationNumberFormatter(OptimizerStatistic.kStdDev, Context, OptQuantityType.kOptQuantityTypeOutput, treatAsADate, nfEach.DistributedRange, targetExcelNumberFormat)
+                Dim nfEachMean As DT.XLUtil.OptimizationNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(OptimizerStatistic.Mean, Context, OptQuantityType.TargetCell, treatAsADate, nfEach.DistributedRange, targetExcelNumberFormat)
+                Dim nfEachStdDev As DT.XLUtil.OptimizationNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(OptimizerStatistic.StdDeviation, Context, OptQuantityType.TargetCell, treatAsADate, nfEach.DistributedRange, targetExcelNumberFormat)
 
                 ' For the target statistic the result is a probability, so it is shown as a
                 ' percentage. Any other statistic uses the target cell's own Excel format.
-                If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.kTarget Then
-                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, percentFormat, resultsColumnsWidth)
+                If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Target Then
+                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, percentFormat, resultsColumnsWidth)
                 Else
-                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, targetExcelNumberFormat, resultsColumnsWidth)
+                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, targetExcelNumberFormat, resultsColumnsWidth)
                 End If
 
                 If isMeanStatistic Then 'Only if stats is NOT tornado sensitivity.
                     ' Every row shares one format, chosen from the first trial's values. Mean, min
                     ' and max use the mean formatter; the standard deviation uses its own.
-                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, nfEachMean.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMean), resultsColumnsWidth, "|OptData_Stats_Placeholder")
-                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, nfEachStdDev.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputStdDev), resultsColumnsWidth)
-                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, nfEachMean.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMin), resultsColumnsWidth)
-                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, nfEachMean.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMax), resultsColumnsWidth)
+                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, nfEachMean.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMean), resultsColumnsWidth, "|OptData_Stats_Placeholder")
+                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, nfEachStdDev.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputStdDev), resultsColumnsWidth)
+                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, nfEachMean.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMin), resultsColumnsWidth)
+                    AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, nfEachMean.ExcelNumberFormatEquivalent(m_LogTrialsSource(0).OutputMax), resultsColumnsWidth)
                 End If
             End With
 
             'Adjustable cells
             For cellIndex As Integer = 0 To ModelResults.ReportInformation.AdjustableCellAddressStringsCol.Count - 1
 
-                AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, ModelResults.ReportInformation.AdjustableCellNumberFormatCol.Item(cellIndex), 105)
+                AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, ModelResults.ReportInformation.AdjustableCellNumberFormatCol.Item(cellIndex), 105)
                 Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow, 1)
             Next
 
             'Efficient Frontier constraint
-            If m_OptModel.CurrentOptModel.AnalysisType = OptimizerAnalysisType.kOptTypeEfficientFrontier Then
+            If m_OptModel.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                 ' The constraining value at p_ConstrainingValueIndex sets both this format and the
                 ' value shown in the report title.
-                AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Simulation_Values, thisExcelNumberFormat, 105, "|OptData_EFConstrainedValue_Placeholder")
+                AddBindCellToRow(thisFormatTableRowPlaceholder, CellType.Value, thisExcelNumberFormat, 105, "|OptData_EFConstrainedValue_Placeholder")
             End If
 
             'Constraint cells - HARD
-            AddConstraintCells(OptimizerConstraintType.kOptConstraintHard, thisFormatTableRowPlaceholder, 105, p_ProgressWindow)
+            AddConstraintCells(OptimizerConstraintType.Hard, thisFormatTableRowPlaceholder, 105, p_ProgressWindow)
 
             'Constraint cells - SOFT
-            AddConstraintCells(OptimizerConstraintType.kOptConstraintSoft, thisFormatTableRowPlaceholder, 105, p_ProgressWindow)
+            AddConstraintCells(OptimizerConstraintType.Soft, thisFormatTableRowPlaceholder, 105, p_ProgressWindow)
 
             .AdjustSize()
             .EndInit()
@@ -405,7 +403,7 @@ Partial Public Class DXOptimizationReport
             ' Add the first column of the vertical table
             Dim firstColumnCell As XRTableCell = New DXCell(p_CellsType(i))
 
-            If p_CellsType(i) = CellType.Group_Col_Header AndAlso p_IndentLevel > 0 Then
+            If p_CellsType(i) = CellType.SubHeader AndAlso p_IndentLevel > 0 Then
                 ' Additional indentation.
                 Dim tableCellLabel As XRLabel = New XRLabel()
 
@@ -432,7 +430,7 @@ Partial Public Class DXOptimizationReport
 
                     .Tag = p_IndentLevel
 
-                    If p_CellsType(i) = CellType.Simulation_Values Then
+                    If p_CellsType(i) = CellType.Value Then
                         .TextAlignment = TextAlignment.MiddleRight
                     End If
                 End With
@@ -450,12 +448,12 @@ Partial Public Class DXOptimizationReport
 
                     .XlsxFormatString = "General"
 
-                    If p_CellsType(i) = CellType.Simulation_Values Then
+                    If p_CellsType(i) = CellType.Value Then
                         .TextAlignment = TextAlignment.MiddleRight
                     End If
                 End With
 
-                If (p_CellsType(i) = CellType.Group_Col_Header Or p_CellsType(i) = CellType.Group_Row_Header) _
+                If (p_CellsType(i) = CellType.SubHeader Or p_CellsType(i) = CellType.Header) _
                         AndAlso p_IndentLevel > 0 Then
 
                     AddHandler firstColumnCell.BeforePrint,

@@ -28,7 +28,7 @@ Partial Public Class DXOptimizationReport
     Private Class AdjustableCellsSummaryInfo
         Public Property Address As String
         Public Property OriginalValue As Double
-        Public Property Formatter As OptimizationNumberFormatter
+        Public Property Formatter As DT.XLUtil.OptimizationNumberFormatter
         Public Property IsHeader As Boolean
         Public Property BestValue As Double
         ''' <summary>
@@ -54,7 +54,7 @@ Partial Public Class DXOptimizationReport
     ''' <param name="p_CellsType">Array holding cells type</param>
     ''' <returns>A filled in Table row</returns>
     ''' <remarks>Parameters p_ColumnsValue, p_CellsType and p_ColumnsFormatter MUST have the same size</remarks>
-    Private Function GenerateGenericRowVerticalTable(p_ColumnsValue() As Object, p_ColumnsFormatter() As OptimizationNumberFormatter, p_CellsType() As CellType, Optional p_IndentLevel As Integer = 0) As XRTableRow
+    Private Function GenerateGenericRowVerticalTable(p_ColumnsValue() As Object, p_ColumnsFormatter() As DT.XLUtil.OptimizationNumberFormatter, p_CellsType() As CellType, Optional p_IndentLevel As Integer = 0) As XRTableRow
         Dim currentTable As New XRTableRow
 
         'manage exception if passed array does not have the same size
@@ -66,7 +66,7 @@ Partial Public Class DXOptimizationReport
 
             Dim cell As New DXCell(p_CellsType(i))
 
-            If p_CellsType(i) = CellType.LabelCell AndAlso p_IndentLevel > 0 Then
+            If p_CellsType(i) = CellType.Label AndAlso p_IndentLevel > 0 Then
                 'if cell is a label and indentation is needed we need to use second label in this cell (XRLabel) to create a padding left
                 '(required because XRTable seems to limit the padding left and top of a XRTableCell)
                 Dim indentedValue As New XRLabel
@@ -83,7 +83,7 @@ Partial Public Class DXOptimizationReport
                         .XlsxFormatString = "General" 'name it if any Number format
                     End If
                     .Borders = BorderSide.Top Or BorderSide.Right Or BorderSide.Bottom 'set cell borders
-                    If p_CellsType(i) = CellType.NumericCell Then
+                    If p_CellsType(i) = CellType.Value Then
                         .TextAlignment = TextAlignment.MiddleRight
                     End If
                 End With
@@ -102,7 +102,7 @@ Partial Public Class DXOptimizationReport
                             ' unset.
                             If Double.IsNaN(value) Then
                                 'work around - value=double.Nan is not displayed
-                                .Text = Context.CommonString(CommonString.NoneWord, Nothing, Nothing, Nothing)
+                                .Text = Context.CommonString(CommonString.None, Nothing, Nothing, Nothing)
                             Else
                                 .Value = p_ColumnsValue(i) 'set the value that it get formatted later
                                 .XlsxFormatString = p_ColumnsFormatter(i).ExcelNumberFormatEquivalent(CDbl(p_ColumnsValue(i)))
@@ -118,14 +118,14 @@ Partial Public Class DXOptimizationReport
                         .Text = p_ColumnsValue(i).ToString
                         .XlsxFormatString = "General" 'name it if any Number format
                     End If
-                    If p_CellsType(i) = CellType.NumericCell Then
+                    If p_CellsType(i) = CellType.Value Then
                         .TextAlignment = TextAlignment.MiddleRight
                     End If
 
                     ' Only note cells reach this with an indent, because indented label cells take
                     ' the XRLabel branch above. Each indent level adds 4 spaces to both Text and
                     ' Value, so level 2 adds 8 spaces.
-                    If (p_CellsType(i) = CellType.LabelCell Or p_CellsType(i) = CellType.NoteCell) And p_IndentLevel > 0 Then
+                    If (p_CellsType(i) = CellType.Label Or p_CellsType(i) = CellType.Label) And p_IndentLevel > 0 Then
                         AddHandler .BeforePrint, Sub(sender As Object, e As PrintEventArgs)
                                                      Dim currentCell As DXCell = DirectCast(sender, DXCell)
                                                      currentCell.Text = StrDup(p_IndentLevel * 4, " ") & currentCell.Text
@@ -276,7 +276,7 @@ Partial Public Class DXOptimizationReport
 
         ' Only simulated annealing and genetic search show a bound expression such as "min <=
         ' cells <= max". Other methods show only the address of the adjustable cells.
-        If p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.SimulatedAnnealing Or p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.GeneticSearch Then
+        If p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.Recipe Or p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.Budget Then
             ' CollectionIndex must be a valid index into the report's adjustable cell number
             ' formats.
             Dim p_NumberFormatter As String = ModelInMemory.Results.ReportInformation.AdjustableCellNumberFormatCol(p_AdjustableCellRange.CollectionIndex)
@@ -401,7 +401,7 @@ Partial Public Class DXOptimizationReport
                                                      ' the cell shows the localized none word instead of
                                                      ' a number.
                                                      DirectCast(valueCell, XRLabel).Value = Double.NaN
-                                                     .Text = Context.CommonString(CommonString.NoneWord, Nothing, Nothing, Nothing)
+                                                     .Text = Context.CommonString(CommonString.None, Nothing, Nothing, Nothing)
                                                  End If
 
                                              Case Else
@@ -410,7 +410,7 @@ Partial Public Class DXOptimizationReport
                                          ' A NaN value in the data source is shown as the
                                          ' localized none word instead.
                                          If Double.TryParse(value, doublevalue) AndAlso Double.IsNaN(doublevalue) Then
-                                             DirectCast(valueCell, XRLabel).Value = Context.CommonString(CommonString.NoneWord, Nothing, Nothing, Nothing)
+                                             DirectCast(valueCell, XRLabel).Value = Context.CommonString(CommonString.None, Nothing, Nothing, Nothing)
                                          End If
                                      End Sub
         End With
@@ -438,7 +438,7 @@ Partial Public Class DXOptimizationReport
     ''' <param name="p_Value"></param>
     ''' <param name="p_CellType"></param>
     ''' <param name="p_Formatter"></param>
-    Private Function SetRowCellWithFormat(p_Value As Double, p_CellType As CellType, Optional p_Formatter As OptimizationNumberFormatter = Nothing) As DXCell
+    Private Function SetRowCellWithFormat(p_Value As Double, p_CellType As CellType, Optional p_Formatter As DT.XLUtil.OptimizationNumberFormatter = Nothing) As DXCell
         Dim numberFormat As String = "General"
         Dim formatedString As String = Nothing
         ' Without a formatter, the cell gets a single-space text and the "General" format.

@@ -28,9 +28,7 @@ Partial Public Class DXOptimizationReport
     Private Const INDENT_OFFSET As Integer = 10
     Private Const cell_height As Single = 35.0F
     Private Const percentFormat As String = "0.0%"
-    Private Const descriptiveColumnsWidth As Single = 100.0F
     Private Const descriptiveColumnsWidthExtra As Single = 125.0F
-    Private Const resultsColumnsWidth As Single = 120.0F
     Private Const adjCellsColumnsWidth As Single = 105.0F
     Private Const constraintsColumnsWidth As Single = 105.0F
 #End Region
@@ -70,7 +68,7 @@ Partial Public Class DXOptimizationReport
 
     Public ReadOnly Property Context As RiskContext
         Get
-            Return m_OptModel.RiskContext
+            Return m_OptModel.Context
         End Get
     End Property
 
@@ -125,7 +123,7 @@ Partial Public Class DXOptimizationReport
         ' The Detail band comes from the report template and prints once per record of the report
         ' DataSource. The adjustable-cell summary table placed in it therefore repeats once for
         ' each adjustable cell.
-        Dim adjCellSummaryDetail As Band = Bands.Item(NameOf(ReportBandType.Detail))
+        Dim adjCellSummaryDetail As Band = Bands.Item(NameOf(BandKind.Detail))
         Dim summaryParametersAndAdjustableCellsFooterHeader As New ReportFooterBand
 
         ' The tables are three quarters of the graph width: 650 × 0.75 = 487.5 units.
@@ -292,23 +290,23 @@ Partial Public Class DXOptimizationReport
 
 
         With adjCellsTable
-            Dim addressRowHeader As DXCell = New DXCell(CellType.String) With {.Text = GetReportLocalizedString("TableItem_AdjustableCellValues", Nothing, Nothing, Nothing, Nothing)}
+            Dim addressRowHeader As DXCell = New DXCell(CellType.Label) With {.Text = GetReportLocalizedString("TableItem_AdjustableCellValues", Nothing, Nothing, Nothing, Nothing)}
             headerCellsRow.Cells.Add(addressRowHeader)
-            AddBindAdjustableCellToRow(headerCellsRow, "Address", CellType.String)
+            AddBindAdjustableCellToRow(headerCellsRow, "Address", CellType.Label)
             .Rows.Add(headerCellsRow)
             headerCellsRow = New XRTableRow()
 
             ' The four leading spaces indent the Original and Best row labels beneath the address
             ' header row.
-            Dim originalValueRowHeader As DXCell = New DXCell(CellType.String) With {.Text = "    " + GetReportLocalizedString("TableItem_Original", Nothing, Nothing, Nothing, Nothing)}
+            Dim originalValueRowHeader As DXCell = New DXCell(CellType.Label) With {.Text = "    " + GetReportLocalizedString("TableItem_Original", Nothing, Nothing, Nothing, Nothing)}
             headerCellsRow.Cells.Add(originalValueRowHeader)
-            AddBindAdjustableCellToRow(headerCellsRow, "OriginalValue", CellType.PureNumber)
+            AddBindAdjustableCellToRow(headerCellsRow, "OriginalValue", CellType.Value)
             .Rows.Add(headerCellsRow)
             headerCellsRow = New XRTableRow()
 
-            Dim bestValueRowHeader As DXCell = New DXCell(CellType.String) With {.Text = "    " + GetReportLocalizedString("TableItem_Best", Nothing, Nothing, Nothing, Nothing)}
+            Dim bestValueRowHeader As DXCell = New DXCell(CellType.Label) With {.Text = "    " + GetReportLocalizedString("TableItem_Best", Nothing, Nothing, Nothing, Nothing)}
             headerCellsRow.Cells.Add(bestValueRowHeader)
-            AddBindAdjustableCellToRow(headerCellsRow, "BestValue", CellType.PureNumber)
+            AddBindAdjustableCellToRow(headerCellsRow, "BestValue", CellType.Value)
             .Rows.Add(headerCellsRow)
 
             .AdjustSize()
@@ -333,7 +331,7 @@ Partial Public Class DXOptimizationReport
             .BeginInit()
             Dim headerCellsRow As New XRTableRow()
 
-            Dim cellValueLabel As DXCell = New DXCell(CellType.String)
+            Dim cellValueLabel As DXCell = New DXCell(CellType.Label)
             ' "General" keeps the worksheet export from applying a number format to the label
             ' text.
             cellValueLabel.XlsxFormatString = "General"
@@ -342,7 +340,7 @@ Partial Public Class DXOptimizationReport
             cellValueLabel.ExpressionBindings.Add(
                 New DevExpress.XtraReports.UI.ExpressionBinding("Text", $"Iif([DataSource.CurrentRowIndex] = 0, '{GetReportLocalizedString("TableItem_AdjustableCellValues", Nothing, Nothing, Nothing, Nothing)}','')"))
 
-            Dim addressRowHeader As DXCell = New DXCell(CellType.PureNumber)
+            Dim addressRowHeader As DXCell = New DXCell(CellType.Value)
             addressRowHeader.XlsxFormatString = "General"
             ' The address is bound through the Address field of each data source entry and shown
             ' right-aligned, matching the value columns.
@@ -366,7 +364,7 @@ Partial Public Class DXOptimizationReport
         ' read with the same index, so it must have at least as many entries as the address
         ' collection.
         For x As Integer = 0 To ModelResults.ReportInformation.AdjustableCellAddressStringsCol.Count - 1
-            Dim adjustableCellNumberFormatter As OptimizationNumberFormatter = New OptimizationNumberFormatter(Context, OptQuantityType.Custom, False, False, ModelResults.ReportInformation.AdjustableCellNumberFormatCol(x))
+            Dim adjustableCellNumberFormatter As DT.XLUtil.OptimizationNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, ModelResults.ReportInformation.AdjustableCellNumberFormatCol(x))
             Dim newSummaryInformation As New AdjustableCellsSummaryInfo With {
                     .Address = ModelResults.ReportInformation.AdjustableCellAddressStringsCol(x),
                     .Formatter = adjustableCellNumberFormatter
@@ -502,57 +500,57 @@ Partial Public Class DXOptimizationReport
         With goalTable
             .BeginInit()
 
-            .Rows.Add(GenerateGenericRowVerticalTable({GetReportLocalizedString("TableTitle_Goal", Nothing, Nothing, Nothing, Nothing)}, {CellType.SectionHeader}, 0, False))
+            .Rows.Add(GenerateGenericRowVerticalTable({GetReportLocalizedString("TableTitle_Goal", Nothing, Nothing, Nothing, Nothing)}, {CellType.Header}, 0, False))
 
             .Rows.Add(GenerateGenericRowVerticalTable({
                 GetReportLocalizedString("TableItem_CellToOptimize", Nothing, Nothing, Nothing, Nothing),
                 XLRange.GetWorkbookDequalifiedAddress(ModelInMemory.Goal.CellToOptimize, ModelInMemory.ExcelWorkbook, True, False, False)
-            }, {CellType.String, CellType.PureNumber}, 0, False))
+            }, {CellType.Label, CellType.Value}, 0, False))
 
             .Rows.Add(GenerateGenericRowVerticalTable({
                 GetReportLocalizedString("TableItem_StatisticToOptimize", Nothing, Nothing, Nothing, Nothing),
                 OptUtilsGeneral.StatisticToDisplayString(Context, ModelInMemory.Goal.StatisticToOptimize)
-            }, {CellType.String, CellType.PureNumber}, 0, False))
+            }, {CellType.Label, CellType.Value}, 0, False))
 
             ' A parameter row is added only for Percentile and CVaR goals. Percentile shows its
             ' parameter with the "0.0%" format, so 0.95 displays as 95.0%.
-            If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Or ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.CVaR Then
+            If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Or ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
                 If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
-                    Dim percentileDisplayFormatter As OptimizationNumberFormatter =
-                        New OptimizationNumberFormatter(Context, OptQuantityType.PercentConfidence, False, False, percentFormat)
+                    Dim percentileDisplayFormatter As DT.XLUtil.OptimizationNumberFormatter =
+                        New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, percentFormat)
                     .Rows.Add(GenerateGenericRowVerticalTable({
                         GetReportLocalizedString("TableItem_StatisticParameter", Nothing, Nothing, Nothing, Nothing),
                         ModelInMemory.Goal.StatisticParameter
-                    }, {Nothing, percentileDisplayFormatter}, {CellType.String, CellType.PureNumber}, 0))
-                ElseIf ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.CVaR Then
+                    }, {Nothing, percentileDisplayFormatter}, {CellType.Label, CellType.Value}, 0))
+                ElseIf ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
                     ' The CVaR parameter is formatted with the Mean-statistic formatter
                     ' constructor, using the target cell's number format.
-                    Dim cVaRPercentileDisplayFormatter As OptimizationNumberFormatter =
-                        New OptimizationNumberFormatter(OptimizerStatistic.Mean, Context, OptQuantityType.PercentConfidence, False, Double.NaN,
+                    Dim cVaRPercentileDisplayFormatter As DT.XLUtil.OptimizationNumberFormatter =
+                        New DT.XLUtil.OptimizationNumberFormatter(OptimizerStatistic.Mean, Context, OptQuantityType.TargetCell, False, Double.NaN,
                                                         ModelResults.ReportInformation.TargetCellNumberFormat)
                     .Rows.Add(GenerateGenericRowVerticalTable({
                         GetReportLocalizedString("TableItem_StatisticParameter", Nothing, Nothing, Nothing, Nothing),
                         ModelInMemory.Goal.StatisticParameter
-                    }, {Nothing, cVaRPercentileDisplayFormatter}, {CellType.String, CellType.PureNumber}, 0))
+                    }, {Nothing, cVaRPercentileDisplayFormatter}, {CellType.Label, CellType.Value}, 0))
                 Else
                     .Rows.Add(GenerateGenericRowVerticalTable({
                         GetReportLocalizedString("TableItem_StatisticParameter", Nothing, Nothing, Nothing, Nothing),
                         ModelInMemory.Goal.StatisticParameter
-                    }, {Nothing, ModelResults.ReportInformation.TargetCellNumberFormatter}, {CellType.String, CellType.PureNumber}, 0))
+                    }, {Nothing, ModelResults.ReportInformation.TargetCellNumberFormatter}, {CellType.Label, CellType.Value}, 0))
                 End If
             End If
 
             .Rows.Add(GenerateGenericRowVerticalTable({
                 GetReportLocalizedString("TableItem_TypeOfGoal", Nothing, Nothing, Nothing, Nothing),
                 OptUtilsGeneral.GoalTypeToDisplayString(Context, ModelInMemory.Goal.GoalType)
-            }, {CellType.String, CellType.PureNumber}, 0, False))
+            }, {CellType.Label, CellType.Value}, 0, False))
 
             ' A target value row is added only for HitTarget goals. Other goal types have no
             ' target to show.
-            If ModelInMemory.Goal.GoalType = OptimizerGoalType.HitTarget Then
+            If ModelInMemory.Goal.GoalType = OptimizerGoalType.TargetValue Then
                 .Rows.Add(GenerateGenericRowVerticalTable({GetReportLocalizedString("TableItem_Target", Nothing, Nothing, Nothing, Nothing), ModelInMemory.Goal.TargetValue},
                                                             {Nothing, ModelResults.ReportInformation.TargetCellNumberFormatter},
-                                                            {CellType.String, CellType.PureNumber}, 0))
+                                                            {CellType.Label, CellType.Value}, 0))
             End If
 
             .EndInit()
@@ -567,13 +565,13 @@ Partial Public Class DXOptimizationReport
         With goalTable
             .BeginInit()
 
-            .Rows.Add(GenerateGenericRowVerticalTable({GetReportLocalizedString("TableTitle_Goal", Nothing, Nothing, Nothing, Nothing)}, {CellType.SectionHeader}, 0, False))
+            .Rows.Add(GenerateGenericRowVerticalTable({GetReportLocalizedString("TableTitle_Goal", Nothing, Nothing, Nothing, Nothing)}, {CellType.Header}, 0, False))
 
 
             .Rows.Add(GenerateGenericRowVerticalTable({
                 GetReportLocalizedString("TableItem_TypeOfGoal", Nothing, Nothing, Nothing, Nothing),
                 GetReportLocalizedString("TableItem_MultipleConstraintsMet", CStr(ModelResults.ReportInformation.AtomicConstraintHardCount), Nothing, Nothing, Nothing)
-            }, {CellType.String, CellType.PureNumber}, 0, False))
+            }, {CellType.Label, CellType.Value}, 0, False))
 
 
             .EndInit()

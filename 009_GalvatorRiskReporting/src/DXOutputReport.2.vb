@@ -28,7 +28,7 @@ Partial Public Class DXOutputReport
 	Friend Sub MakeReportOutputsLargeGraphs(ByVal p_OutputIndex As Integer, ByVal p_SimulationIndeX As Integer)
 		BeginInit()
 
-		Dim graphpref As SensitivityMethod = Context.Preferences.SensitivityPreferredMethod
+		Dim graphpref As SensitivityTornadoFormat = Context.Preferences.SensitivityPreferredMethod
 		Dim p_GraphSize As New Size(c_LargeGraphWidth, c_LargeGraphHeight)
 		Dim p_DistributionBitmap As Bitmap
 		Dim p_TornadoBitmap As Bitmap
@@ -38,7 +38,7 @@ Partial Public Class DXOutputReport
 		Dim p_GraphBand As New SubBand
 		Dim pictureBoxStatistics As New XRPictureBox
 
-		Dim p_Calc As SensitivityMethod = ReportSetup.SensitivitySettingsOutputs.CalculationMethod
+		Dim p_Calc As SensitivityTornadoFormat = ReportSetup.SensitivitySettingsOutputs.CalculationMethod
 
 		' Treats the 690 x 400 graph size as report units and converts it to 96-dpi pixels, so
 		' the bitmap matches the picture box at screen resolution. In hundredths of an inch
@@ -52,7 +52,7 @@ Partial Public Class DXOutputReport
 		' The bitmap has to be built inside the Using block, before the graph is disposed.
 		' This is the bitmap that ends up in the top picture box.
 		p_DistributionBitmap = CType(CType(p_DistributionGraph, Graph).ConstructBitmap(p_LayoutRect, False), Bitmap)
-			p_DistributionGraph.DistributionDisplayFormat = DistributionDisplayFormat.ProbabilityView
+			p_DistributionGraph.DistributionDisplayFormat = DistributionDisplayFormat.ProbabilityDensity
                CType(p_DistributionGraph, Graph).ConstructBitmap(p_LayoutRect, False)
            End Using
            'Tornado
@@ -67,7 +67,7 @@ Partial Public Class DXOutputReport
 
            ' The flag is true only for Excel output with each page on its own tab.
            AddWorksheetName(Galvator.DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeGraphs,
-               (ReportSetup.ReportDestination = ReportDestinationType.EXCEL) AndAlso (ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.EACH_PAGE_TO_TAB),
+               (ReportSetup.ReportDestination = ReportDestinationType.EXCEL) AndAlso (ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook),
                result, Nothing, -1, True)
 
            'Page Header
@@ -108,7 +108,7 @@ Partial Public Class DXOutputReport
        Private Shared Function GetResultNameForTitle(p_SimulationResults As SimulatedResult,
         Optional p_IncludeSimulationName As Boolean = True) As String
            Dim p_TitleResultName As String = p_SimulationResults.Name(True)
-           p_TitleResultName &= $" - {p_SimulationResults.ExcelCellAddressDisplayText(ExcelCellAddressQualification.QualificationNone)}"
+           p_TitleResultName &= $" - {p_SimulationResults.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell)}"
            ' The simulation name is appended only when more than one simulation completed. The
            ' title then reads "Name - Address (Simulation)".
            If p_IncludeSimulationName AndAlso p_SimulationResults.Parent.NumCompletedSimulations > 1 Then

@@ -15,14 +15,6 @@ Partial Public Class DXOutputReport
     Inherits DT.Reporting.DXReportObject
 
 
-    ''' <summary>
-    ''' This is the gap between the top of a subband and its first table.
-    ''' </summary>
-    Private Const c_VerticalBandOffset As Single = 25
-    ''' <summary>
-    ''' This offset sits above a header table inside a repeating group band.
-    ''' </summary>
-    Private Const c_VerticalTopBandOffset As Single = 15
 
 #Region "Not Implemented Reports"
     ''' <summary>
@@ -58,8 +50,8 @@ Partial Public Class DXOutputReport
 
         Dim l_OutputResult As SimulatedResult = ReportSetup.OutputResultByIndexAndSimNumber(m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
         ' The flag is true only for print or PDF output with one workbook per report.
-        AddWorksheetName(SensitivityAnalysis, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
-             AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.OneWorkbookPerReport,
+        AddWorksheetName(SensitivityTable, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
+             AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
              l_OutputResult, Nothing, -1, True)
 
         rih.Initialize(GetResultNameForTitle(l_OutputResult, True), False)
@@ -98,7 +90,7 @@ Partial Public Class DXOutputReport
 
         l_NumberOfInputs = p_NumberOfInputs
 
-        Dim l_CalculationMethod As SensitivityAnalyzeItemType = p_SensitivitySettings.CalculationMethod
+        Dim l_CalculationMethod As SensitivityTornadoFormat = p_SensitivitySettings.CalculationMethod
 
         Dim rih As New DXPageHeader(Context)
         Dim sb As New SubBand
@@ -136,7 +128,7 @@ Partial Public Class DXOutputReport
 
         Dim l_NumberOfInputs As Integer
         l_NumberOfInputs = p_NumberOfInputs
-        Dim l_CalculationMethod As SensitivityAnalyzeItemType = p_SensitivitySettings.CalculationMethod
+        Dim l_CalculationMethod As SensitivityTornadoFormat = p_SensitivitySettings.CalculationMethod
 
         Dim rih As New DXPageHeader(Context)
         Dim sb As New SubBand
@@ -145,8 +137,8 @@ Partial Public Class DXOutputReport
 
 
         Dim l_OutputResult As SimulatedResult = ReportSetup.OutputResultByIndexAndSimNumber(m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
-        AddWorksheetName(SensitivityAnalysisScatters, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
-             AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.OneWorkbookPerReport,
+        AddWorksheetName(SensitivityScatter, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
+             AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
              l_OutputResult, Nothing, -1, True)
 
         rih.Initialize(GetResultNameForTitle(l_OutputResult, True), False)
@@ -223,8 +215,8 @@ Partial Public Class DXOutputReport
         Dim ScenarioNumInputs As New List(Of Integer)
         BeginInit()
 
-        AddWorksheetName(ScenarioAnalysis, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
-            AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.OneWorkbookPerReport,
+        AddWorksheetName(ScenariosTable, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
+            AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
              l_OutputResult, Nothing, -1, True)
 
         rih.Initialize(GetResultNameForTitle(l_OutputResult, True), False)
@@ -359,10 +351,10 @@ Partial Public Class DXOutputReport
         BeginInit()
 
         ' Scenario numbers are shown one-based, so index 0 reads as scenario 1.
-        Dim l_ScenarioText As String = l_OutputResult2.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None) & " - " &
+        Dim l_ScenarioText As String = l_OutputResult2.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell) & " - " &
             m_StringServer.ResourceString("ReportSheetName_Scenarios_OneScenario", (p_ScenarioIndex + 1).ToString, Nothing, Nothing)
-        AddWorksheetName(ScenarioAnalysisScatters, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
-            AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.OneWorkbookPerReport,
+        AddWorksheetName(ScenariosScatter, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
+            AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
              l_OutputResult, l_ScenarioText, -1, True)
 
 
@@ -450,6 +442,19 @@ Partial Public Class DXOutputReport
     End Sub
 
     ''' <summary>
+    ''' Title table of the scenario scatter page: the caption reads from the left and the header
+    ''' cells may wrap, as the last one holds the display mode and the scenario on two lines.
+    ''' </summary>
+    Private Sub TableScenariosMultipleScatterTitleLabels(ByVal p_Table As TableScenariosMultiple)
+        p_Table.Rows(0).Cells(0).TextAlignment = DevExpress.XtraPrinting.TextAlignment.MiddleLeft
+        For Each l_Cell As XRTableCell In p_Table.Rows(1).Cells
+            l_Cell.Multiline = True
+            l_Cell.WordWrap = True
+            l_Cell.CanGrow = True
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Builds the tornado chart picture for one scenario, followed by its scenario table.
     ''' </summary>
     Friend Sub MakeReportScenariosLargeTornadoAndTable(ByVal p_OutputIndex As Integer, ByVal p_SimulationIndeX As Integer, ByVal p_NumberOfOutputs As Integer, ByVal p_NumberOfInputs As Integer, ByVal p_SimulationResults As SimulationResults, Optional p_ScenarioIndex As Integer = 0)
@@ -462,10 +467,10 @@ Partial Public Class DXOutputReport
         ' This converts the 690x400 size from report units to 96 DPI pixels, so the bitmap
         ' fills the picture box at screen resolution. In hundredths of an inch (100 DPI),
         ' 690x400 becomes 662x384 pixels.
-        Dim ImageSize As Drawing.Size = DevExpress.XtraPrinting.GraphicsUnitConverter.Convert(
-                        New Drawing.Size(c_LargeGraphWidth, c_LargeGraphHeight),
+        Dim ImageSize As System.Drawing.Size = DevExpress.XtraPrinting.GraphicsUnitConverter.Convert(
+                        New System.Drawing.Size(c_LargeGraphWidth, c_LargeGraphHeight),
                         CType(MyBase.ReportUnit.ToDpi(), Single), 96.0F)
-        Dim tornadoBitmap As Drawing.Bitmap
+        Dim tornadoBitmap As System.Drawing.Bitmap
 
         Dim l_Unused As Integer = 0
         Dim rih As New DXPageHeader(Context)
@@ -481,10 +486,10 @@ Partial Public Class DXOutputReport
 
         BeginInit()
 
-        Dim l_ScenarioText As String = l_OutputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None) & " - " &
+        Dim l_ScenarioText As String = l_OutputResult.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell) & " - " &
             m_StringServer.ResourceString("ReportSheetName_Scenarios_OneScenario", (p_ScenarioIndex + 1).ToString, Nothing, Nothing)
-        AddWorksheetName(ScenarioAnalysisLargeTornado, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
-            AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.OneWorkbookPerReport,
+        AddWorksheetName(ScenariosGraphTable, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
+            AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
              l_OutputResult, l_ScenarioText, -1, True)
 
         ' The graph is disposed once the bitmap is built; only the bitmap is kept, for the

@@ -15,8 +15,6 @@ Partial Public Class DXOutputReport
 	Inherits DXReportObject
 
 #Region "Declarations"
-	Private Const c_VerticalBandOffset As Single = 25
-	Private Const c_VerticalTopBandOffset As Single = 15
 
 #End Region 'Global declarations
 
@@ -47,7 +45,7 @@ Partial Public Class DXOutputReport
 		Dim l_SubBandLargeTableStack As New SubBand
 
 		Dim l_SubBandTorPicture As New XRPictureBox
-		Dim l_SubBandSensTable As New TableSensitivity(l_tornadoFormat, ReportTableFormat.Standard)
+		Dim l_SubBandSensTable As New TableSensitivity(l_tornadoFormat, ReportTableFormat.Small)
 
 		l_tornadoFormat = p_TornadoFormat
 		Using l_LargeTornadoGraph As TornadoMultiGraph = GetTornadoGraph(p_OutputIndex, Me.ReportSetup.NumberOfSimulations, p_SimulationIndeX, Me.ReportSetup, l_tornadoFormat, p_SensitivitySettings, -1)
@@ -57,7 +55,7 @@ Partial Public Class DXOutputReport
 		Dim l_SimResult = Me.ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
 		' The flag is True only when the destination is Media and the workbook is the active
 		' results.
-		Call AddWorksheetName(ReportUniversalLayoutStyle.OutputTornadoTable, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveResults), l_SimResult, Nothing, -1, True)
+		Call AddWorksheetName(ReportUniversalLayoutStyle.OutputsTornadoGraphAndTable, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), l_SimResult, Nothing, -1, True)
 
 		'Setup PageHeader
 		l_PageHeader.Initialize(GetResultNameForTitle(l_SimResult, True), False)
@@ -115,14 +113,14 @@ Partial Public Class DXOutputReport
 		Dim l_SubBandStatisticsStack As New SubBand
 		Dim l_SubBandSensTableStack As New SubBand
 
-		Dim l_SubBandStandardTable As New TableSummary(ReportTableFormat.Standard)
-		Dim l_SubBandStatisticsTable As New TableStatistics(ReportTableFormat.Standard)
-		Dim l_SubBandSensTable As New TableSensitivity(l_tornadoFormat, ReportTableFormat.Standard)
+		Dim l_SubBandStandardTable As New TableSummary(ReportTableFormat.Small)
+		Dim l_SubBandStatisticsTable As New TableStatistics(ReportTableFormat.Small)
+		Dim l_SubBandSensTable As New TableSensitivity(l_tornadoFormat, ReportTableFormat.Small)
 
 		'these barinformations are for the table.
 		Dim l_TornadoBarInformation As List(Of TornadoBar)
 		Dim l_SimResult = Me.ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
-		Call AddWorksheetName(ReportUniversalLayoutStyle.PortraitTable, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveResults), l_SimResult, Nothing, -1, True)
+		Call AddWorksheetName(ReportUniversalLayoutStyle.OutputsLargeTables, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), l_SimResult, Nothing, -1, True)
 
 		'Setup PageHeader
 		l_PageHeader.Initialize(GetResultNameForTitle(l_SimResult, True), False)
@@ -195,7 +193,7 @@ Partial Public Class DXOutputReport
 
 		'Setup DisplayDistributions Graph
 		Using l_OverlaidDistributionGraph As DistributionGraph = Graphs.SimResultDistributionGraph(Context, Me.ReportSetup.OutputResultsRef.Take(MAX_NUMBER_CURVES).Select(Function(p1) New SimulatedResultReference(p1, p_SimulationIndex)).ToList, True)
-			l_OverlaidDistributionGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.OutputsReport))
+			l_OverlaidDistributionGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.OutputsV8))
 			l_OverlaidDistributionGraph.Legend.InfoPanelActiveView = "Legend"
 			l_OverlaidDistributionGraph.Legend.Visible = True
 			l_OverlaidGraphBitmap = l_OverlaidDistributionGraph.ConstructBitmap(l_DefinedGraphSize, False)
@@ -204,7 +202,7 @@ Partial Public Class DXOutputReport
 		'Setup PageHeader
 		l_PageHeader.Initialize(Me.m_StringServer.ResourceString("PageHeader_Title_Outputs", Nothing, Nothing, Nothing), False)
 		l_PageHeader.ReportTypeValue = Me.m_StringServer.ResourceString("PageHeader_Report_OverlaidOutputsReport", Nothing, Nothing, Nothing)
-		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.LandscapeGraphStatistics, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveResults), Nothing, Nothing, -1, True)
+		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.OutputsLargeGraphs, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), Nothing, Nothing, -1, True)
 		Me.Bands.AddRange({l_PageHeader})
 
 		Call MyBase.AddResultsReportSubBands(l_ResultBand)
@@ -263,7 +261,7 @@ Partial Public Class DXOutputReport
 
 		' One data column per result in the range. For example, start 12 and stop 13 gives 2
 		' columns.
-		Dim l_SubBandStatisticsTable = New TableStatistics(ReportTableFormat.Standard, (p_StopIndex - p_StartIndex) + 1, True, True)
+		Dim l_SubBandStatisticsTable = New TableStatistics(ReportTableFormat.Small, (p_StopIndex - p_StartIndex) + 1, True, True)
 
 		l_SubBandStatisticsTableStack.Controls.AddRange({l_SubBandStatisticsTable})
 
@@ -280,7 +278,7 @@ Partial Public Class DXOutputReport
 				' gets the result name and row 2 its sheet-qualified cell address.
 				DirectCast(l_SubBandStatisticsTable.Rows(1).Cells(TableColIndex + 1), XRTableCell).Text = Me.m_SimulationResults.SimulatedResult(p_ResultsRef(ResultsIndex), p_SimulationIndex).Name(True)
 
-				DirectCast(l_SubBandStatisticsTable.Rows(2).Cells(TableColIndex + 1), XRTableCell).Text = Me.m_SimulationResults.SimulatedResult(p_ResultsRef(ResultsIndex), p_SimulationIndex).ExcelCellAddressDisplayText(ExcelCellAddressQualification.Sheet)
+				DirectCast(l_SubBandStatisticsTable.Rows(2).Cells(TableColIndex + 1), XRTableCell).Text = Me.m_SimulationResults.SimulatedResult(p_ResultsRef(ResultsIndex), p_SimulationIndex).ExcelCellAddressDisplayText(ExcelCellAddressQualification.Worksheet)
 				Call Me.StatisticsDataOverlayOutputs(l_SubBandStatisticsTable, p_ResultsRef, p_ReportPercentiles, p_SimulationIndex, ResultsIndex, TableColIndex)
 				TableColIndex += 1
 			Next
@@ -319,7 +317,7 @@ Partial Public Class DXOutputReport
 		End If
 
 		Using l_inputGraph As DistributionGraph = Graphs.SimResultDistributionGraph(Context, l_OverlaySimResults.Take(MAX_NUMBER_CURVES), False)
-			l_inputGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.InputsReport))
+			l_inputGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.InputsV8))
 			l_inputGraph.Legend.InfoPanelActiveView = "Legend"
 			l_inputGraph.Legend.Visible = True
 			l_inputGraph.Title.AutomaticMainText = Me.m_StringServer.ResourceString("GraphOverlaidInputs_Title", Nothing, Nothing, Nothing)
@@ -329,7 +327,7 @@ Partial Public Class DXOutputReport
 
 		'Setup PageHeader
 		l_PageHeader.Initialize(Me.m_StringServer.ResourceString("PageHeader_Title_Inputs", Nothing, Nothing, Nothing), False)
-		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.InputOverlaidGraph, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveResults), Nothing, Nothing, -1, False)
+		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.InputsOverlaidInputs, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), Nothing, Nothing, -1, False)
 		l_PageHeader.ReportTypeValue = Me.m_StringServer.ResourceString("PageHeader_Report_OverlaidInputsReport", Nothing, Nothing, Nothing)
 		Me.Bands.AddRange({l_PageHeader})
 
@@ -404,18 +402,18 @@ Partial Public Class DXOutputReport
 		Dim outputSimResult As SimulatedResult
 
 		Using l_OverlaidDistributionGraph As DistributionGraph = Graphs.SimResultDistributionGraph(Context, l_SimList, True)
-			l_OverlaidDistributionGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.OutputsReport))
+			l_OverlaidDistributionGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.OutputsV8))
 			l_OverlaidDistributionGraph.Legend.InfoPanelActiveView = "Legend"
 			l_OverlaidDistributionGraph.Legend.Visible = True
 			l_OverlaidGraphBitmap = l_OverlaidDistributionGraph.ConstructBitmap(l_DefinedGraphSize, False)
-			l_OverlaidDistributionGraph.DistributionDisplayFormat = Galvator.DT.Graphing.DistributionDisplayFormat.NoDisplay
+			l_OverlaidDistributionGraph.DistributionDisplayFormat = Galvator.DT.Graphing.DistributionDisplayFormat.Automatic
 		End Using
 
 		' The title and worksheet name come from this result, not from any one selected
 		' simulation.
 		outputSimResult = Me.m_SimulationResults.SimulatedResult(Me.ReportSetup.OutputResultsRef(p_OutputIndex), -1)
 
-		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.AcrossGraphAndAllSimStatistic, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveResults), outputSimResult, Nothing, -1, True)
+		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.OutputsOverlaidSimulations, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), outputSimResult, Nothing, -1, True)
 		'Setup PageHeader
 		l_PageHeader.Initialize(GetResultNameForTitle(outputSimResult, False), False)
 		l_PageHeader.ReportTypeValue = Me.m_StringServer.ResourceString("PageHeader_Report_OverlaidSimulationsReportOutputs", Nothing, Nothing, Nothing)
@@ -451,13 +449,88 @@ Partial Public Class DXOutputReport
 		Me.EndInit()
 	End Sub
 
+	''' <summary>
+	''' Media: one input overlaid across the selected simulations, with its statistics tables in
+	''' six-column pages.
+	''' </summary>
+	Friend Sub MakeReportInputsOverlaySimulations(ByVal p_InputIndex As Integer)
+		Dim l_SimList As New List(Of SimulatedResultReference)
+		Dim l_DefinedGraphSize As Size = GraphicsUnitConverter.Convert(New Size(c_LargeGraphWidth, c_LargeGraphHeight), XR.ReportUnitExtensions.ToDpi(ReportUnit), 96.0F)
+		Dim l_ResultBand = New SubBand
+		Dim l_PageHeader = New DXPageHeader(Me.Context)
+		Dim l_OverlaidDistribution As New XRPictureBox
+		Dim l_Count As Integer = Me.ReportSetup.SelectedSimulations.Count
+
+		Me.BeginInit()
+		For Each index In Me.ReportSetup.SelectedSimulations.Take(MAX_NUMBER_CURVES)
+			l_SimList.Add(New SimulatedResultReference(Me.ReportSetup.InputResultsRef(p_InputIndex), index))
+		Next
+		Using l_Graph As DistributionGraph = Graphs.SimResultDistributionGraph(Context, l_SimList, True)
+			l_Graph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.InputsV8))
+			l_Graph.Legend.InfoPanelActiveView = "Legend"
+			l_Graph.Legend.Visible = True
+			l_OverlaidDistribution.Image = l_Graph.ConstructBitmap(l_DefinedGraphSize, False)
+		End Using
+
+		Dim inputSimResult As SimulatedResult = Me.m_SimulationResults.SimulatedResult(Me.ReportSetup.InputResultsRef(p_InputIndex), -1)
+		Call Me.AddWorksheetName(ReportUniversalLayoutStyle.InputsOverlaidSimulations, (Me.ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (Me.ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), inputSimResult, Nothing, -1, False)
+		l_PageHeader.Initialize(GetResultNameForTitle(inputSimResult, False), False)
+		l_PageHeader.ReportTypeValue = Me.m_StringServer.ResourceString("PageHeader_Report_OverlaidSimulationsReportInputs", Nothing, Nothing, Nothing)
+		Me.Bands.AddRange({l_PageHeader})
+		l_ResultBand.Controls.AddRange(New XR.XRControl() {l_OverlaidDistribution})
+		l_OverlaidDistribution.LocationFloat = New PointFloat(0, 10)
+		l_OverlaidDistribution.Name = "PictureBoxDistribution"
+		l_OverlaidDistribution.SizeF = New SizeF(c_LargeGraphWidth, c_LargeGraphHeight)
+		Call SetupGraphPictureBox(l_OverlaidDistribution)
+		Call Me.AddResultsReportSubBands(l_ResultBand)
+
+		For l_Start As Integer = 0 To l_Count - 1 Step 6
+			Call AddStatisticsSubBandsForSimulations(p_InputIndex, inputSimResult.Name(True), l_Start, Math.Min(l_Start + 5, l_Count - 1), False)
+			If Me.ReportSetup.PreviewMode Then Exit For
+		Next
+		Me.EndInit()
+	End Sub
+
+	''' <summary>
+	''' Media: summary trend graph of one time-series section in one simulation, then the
+	''' section's band and centerline values in pages of rows.
+	''' </summary>
+	Friend Sub MakeReportTimeSeries(ByVal p_TSGroup As ReportTSGroup, ByVal p_ReportSetup As ReportSetup, ByVal p_SimulationIndex As Integer)
+		Const c_RowsPerPage As Integer = 20
+		Dim l_GraphSize As Size = GraphicsUnitConverter.Convert(New Size(c_LargeGraphWidth, c_LargeGraphHeight), XR.ReportUnitExtensions.ToDpi(ReportUnit), 96.0F)
+		Dim l_PageHeader = New DXPageHeader(Me.Context)
+		Dim l_GraphBand = New SubBand
+		Dim l_TrendPicture As New XRPictureBox
+
+		Me.BeginInit()
+		Using l_Graph As SummaryTrendGraph = Graphs.SummaryTrendGraph(Context, p_SimulationIndex, p_TSGroup.TSInputsReferences, True, False)
+			l_TrendPicture.Image = l_Graph.ConstructBitmap(l_GraphSize, False)
+		End Using
+		Call Me.AddWorksheetName(DT.Reporting.ReportUniversalLayoutStyle.InputsTimeSeries, (p_ReportSetup.ReportDestination = ReportDestinationType.Media) AndAlso (p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook), Nothing, p_TSGroup.CategoryName, p_SimulationIndex, False)
+		l_PageHeader.Initialize(p_TSGroup.CategoryName & " (" & p_TSGroup.RangeReference & ")", False)
+		l_PageHeader.ReportTypeValue = Me.m_StringServer.ResourceString("PageHeader_Report_TimeSeriesReportInputs", Nothing, Nothing, Nothing)
+		Me.Bands.AddRange({l_PageHeader})
+		l_GraphBand.Controls.AddRange(New XR.XRControl() {l_TrendPicture})
+		l_TrendPicture.LocationFloat = New PointFloat(0, 10)
+		l_TrendPicture.Name = "PictureBoxTimeSeries"
+		l_TrendPicture.SizeF = New SizeF(c_LargeGraphWidth, c_LargeGraphHeight)
+		Call SetupGraphPictureBox(l_TrendPicture)
+		Call Me.AddResultsReportSubBands(l_GraphBand)
+
+		For l_Start As Integer = 0 To p_TSGroup.SimResults.Count - 1 Step c_RowsPerPage
+			Call AddTSStatisticsTableSubBand(p_TSGroup, l_Start, Math.Min(l_Start + c_RowsPerPage - 1, p_TSGroup.SimResults.Count - 1), p_ReportSetup)
+			If p_ReportSetup.PreviewMode Then Exit For
+		Next
+		Me.EndInit()
+	End Sub
+
 #Region "Helper Routines for the report"
 
 	Private Sub AddStatisticsSubBandsForSimulations(ByVal p_OutputIndex As Integer, ByVal p_OutputName As String, ByVal l_StartIndex As Integer, ByVal l_StopIndex As Integer, ByVal p_IsOutput As Boolean)
 		Dim l_Resultband = New SubBand
 		Dim l_TableStatistics As TableStatistics
 
-		l_TableStatistics = New TableStatistics(ReportTableFormat.Standard, (l_StopIndex - l_StartIndex) + 1, False, False)
+		l_TableStatistics = New TableStatistics(ReportTableFormat.Small, (l_StopIndex - l_StartIndex) + 1, False, False)
 
 		Call MyBase.AddResultsReportSubBands(l_Resultband)
 		' Each table chunk ends its page, as with the outputs and inputs tables.
@@ -557,12 +630,12 @@ Partial Public Class DXOutputReport
 			'set up the label
 			DirectCast(l_TableTSStatistics.Rows(l_tablerowindex).Cells(0), XRTableCell).Text = l_textCell
 			'set up the data
-			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(1), l_outerLowValue, D20s.Min, l_SimResult.NumberFormatter, "", "")
-			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(2), l_innerLowValue, D20s.Min, l_SimResult.NumberFormatter, "", "")
+			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(1), l_outerLowValue, D20s.Minimum, l_SimResult.NumberFormatter, "", "")
+			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(2), l_innerLowValue, D20s.Minimum, l_SimResult.NumberFormatter, "", "")
 			' Input here for centerline
 			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(3), l_centerlineValue, D20s.Mean, l_SimResult.NumberFormatter, "", "")
-			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(4), l_innerHighValue, D20s.Min, l_SimResult.NumberFormatter, "", "")
-			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(5), l_outerHighValue, D20s.Min, l_SimResult.NumberFormatter, "", "")
+			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(4), l_innerHighValue, D20s.Minimum, l_SimResult.NumberFormatter, "", "")
+			Call PutValuesInTableCell(l_TableTSStatistics.Rows(l_tablerowindex).Cells(5), l_outerHighValue, D20s.Minimum, l_SimResult.NumberFormatter, "", "")
 
 			l_tablerowindex += 1
 

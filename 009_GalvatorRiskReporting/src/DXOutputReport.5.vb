@@ -8,7 +8,6 @@ Partial Public Class DXOutputReport
     Inherits DT.Reporting.DXReportObject
 
 #Region " Private Constants and Members "
-    Private Const c_VerticalBandOffset As Single = 25
 
     ' String Server for Page Headers
 
@@ -36,7 +35,7 @@ Partial Public Class DXOutputReport
 
         ' Registers the worksheet name that export uses for this layout style; the page header is
         ' not needed for that.
-        AddWorksheetNameForReportType(DT.Reporting.ReportUniversalLayoutStyle.AutomaticReportWarnings,
+        AddWorksheetNameForReportType(DT.Reporting.ReportUniversalLayoutStyle.WarningReport,
                                       Nothing)
 
         XrPageHeader.Initialize(reportTypeValue, False)
@@ -60,7 +59,7 @@ Partial Public Class DXOutputReport
         Dim captionRow As New XRTableRow()
         warningTable.Rows.AddRange({captionRow})
 
-        Dim xrTableCellCaption = New DT.Reporting.DXCell(DT.Reporting.CellType.TableCaption)
+        Dim xrTableCellCaption = New DT.Reporting.DXCell(DT.Reporting.CellType.Header)
         captionRow.Cells.AddRange(({xrTableCellCaption}))
         xrTableCellCaption.Text = m_StringServer.ResourceString(
             "TableAutomaticReportWarnings_TableCaption", Nothing, Nothing, Nothing)
@@ -69,8 +68,8 @@ Partial Public Class DXOutputReport
         For Each item As AutomaticReportWarningItem In p_WarningItems
             Dim newRow As New XRTableRow()
             warningTable.Controls.AddRange({newRow})
-            Dim dataCell1 As New DT.Reporting.DXCell(DT.Reporting.CellType.TableCell)
-            Dim dataCell2 As New DT.Reporting.DXCell(DT.Reporting.CellType.TableTextCell)
+            Dim dataCell1 As New DT.Reporting.DXCell(DT.Reporting.CellType.Value)
+            Dim dataCell2 As New DT.Reporting.DXCell(DT.Reporting.CellType.Label)
 
             newRow.Controls.AddRange({dataCell1, dataCell2})
 
@@ -143,9 +142,9 @@ Partial Public Class DXOutputReport
         If p_IsOutputsReport Then
             ' The second argument is True only when the destination is Excel and the workbook
             ' choice is ReportOnly.
-            AddWorksheetName(DT.Reporting.ReportUniversalLayoutStyle.SimulationDataOutput,
+            AddWorksheetName(DT.Reporting.ReportUniversalLayoutStyle.SimulationDataOutputs,
                              (ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.Excel) AndAlso
-                             (ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.ReportOnly),
+                             (ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook),
                              Nothing,
                              Nothing,
                              p_SimulationIndeX,
@@ -154,9 +153,9 @@ Partial Public Class DXOutputReport
             reportTypeValue = m_StringServer.ResourceString(
                 "PageHeader_Title_Outputs", Nothing, Nothing, Nothing)
         Else
-            AddWorksheetName(DT.Reporting.ReportUniversalLayoutStyle.SimulationDataInput,
+            AddWorksheetName(DT.Reporting.ReportUniversalLayoutStyle.SimulationDataInputs,
                              (ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.Excel) AndAlso
-                             (ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.ReportOnly),
+                             (ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook),
                              Nothing,
                              Nothing,
                              p_SimulationIndeX,
@@ -234,7 +233,7 @@ Partial Public Class DXOutputReport
 
             row += 1
             dataTable.Rows(row).Cells(simResultsColumn + 1).Text _
-                = result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.SimulationSheetQualified)
+                = result.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Worksheet)
 
             row += 1
 
@@ -249,7 +248,7 @@ Partial Public Class DXOutputReport
 
                 ' The metafile has to be built inside the Using block, because the graph object is
                 ' disposed when the block ends.
-                Using dataObject = Graphs.SimResultDistributionGraph(result, GraphDefaultsMode.UsePreferences, False)
+                Using dataObject = Graphs.SimResultDistributionGraph(result, GraphDefaultsMode.ApplyUserPreferences, False)
                     ' CInt rounds to the nearest integer, with halves going to the even number;
                     ' for example, a width of 120.5 gives 120 pixels.
                     sizeOfImage = New Size(CInt(cellWidth), CInt(cellHeight))
@@ -302,7 +301,7 @@ Partial Public Class DXOutputReport
 
             PutValuesInTableCell(dataTable.Rows(row).Cells(simResultsColumn + 1),
                                  0,
-                                 DT.Core.DistributionStatistic.Average,
+                                 DT.Core.DistributionStatistic.Mean,
                                  result.NumberFormatter,
                                  "",
                                  ""
@@ -327,7 +326,7 @@ Partial Public Class DXOutputReport
 
                     PutValuesInTableCell(dataTable.Rows(row + j).Cells(simResultsColumn + 1),
                                          values(j),
-                                         DT.Core.DistributionStatistic.Average,
+                                         DT.Core.DistributionStatistic.Mean,
                                          result.NumberFormatter,
                                          "",
                                          ""
@@ -476,9 +475,9 @@ Partial Public Class DXOutputReport
             CType(CType(.Rows(1), XRTableRow).Cells(1), XRLabel).Text = m_StringServer.ResourceString("TableStatisticsCompact_ColumnHeader_Value", Nothing, Nothing, Nothing)
             ' Rows 2 to 10 list the statistics in a fixed order. Rows 11 to 14 hold the left and
             ' right X and P headers, so TableStatisticsCompact needs at least 15 rows.
-            CType(CType(.Rows(2), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Min, False)
-            CType(CType(.Rows(3), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Max, False)
-            CType(CType(.Rows(4), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Average, False)
+            CType(CType(.Rows(2), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Minimum, False)
+            CType(CType(.Rows(3), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Maximum, False)
+            CType(CType(.Rows(4), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Mean, False)
             CType(CType(.Rows(5), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Mode, False)
             CType(CType(.Rows(6), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Median, False)
             CType(CType(.Rows(7), XRTableRow).Cells(0), XRLabel).Text = EnumText.DistributionStatistic(Context, DT.Core.DistributionStatistic.Variance, False)

@@ -41,7 +41,7 @@ Partial Public Class DXOutputReport
             CType(.Rows(2).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Minimum, False)
             CType(.Rows(3).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Maximum, False)
             CType(.Rows(4).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Mean, False)
-            CType(.Rows(5).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.StandardDeviation, False)
+            CType(.Rows(5).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.StdDeviation, False)
             CType(.Rows(6).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Variance, False)
             CType(.Rows(7).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Skewness, False)
             CType(.Rows(8).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Kurtosis, False)
@@ -82,7 +82,7 @@ Partial Public Class DXOutputReport
             CType(.Rows(3).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Minimum, False)
             CType(.Rows(4).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Maximum, False)
             CType(.Rows(5).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Mean, False)
-            CType(.Rows(6).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.StandardDeviation, False)
+            CType(.Rows(6).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.StdDeviation, False)
             CType(.Rows(7).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Variance, False)
             CType(.Rows(8).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Skewness, False)
             CType(.Rows(9).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Kurtosis, False)
@@ -112,7 +112,7 @@ Partial Public Class DXOutputReport
             CType(.Rows(2).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Minimum, False)
             CType(.Rows(3).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Maximum, False)
             CType(.Rows(4).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Mean, False)
-            CType(.Rows(5).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.StandardDeviation, False)
+            CType(.Rows(5).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.StdDeviation, False)
             CType(.Rows(6).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Variance, False)
             CType(.Rows(7).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Skewness, False)
             CType(.Rows(8).Cells(0), XRFieldEmbeddableControl).Text = pal_main.EnumText.DistributionStatistic(Context, pal_core.DistributionStatistic.Kurtosis, False)
@@ -164,7 +164,7 @@ Partial Public Class DXOutputReport
             PutValuesInTableCell(.Rows(2).Cells(1), ss.Minimum, pal_core.DistributionStatistic.Minimum, nf, "", "")
             PutValuesInTableCell(.Rows(3).Cells(1), ss.Maximum, pal_core.DistributionStatistic.Maximum, nf, "", "")
             PutValuesInTableCell(.Rows(4).Cells(1), ss.Mean, pal_core.DistributionStatistic.Mean, nf, "", "")
-            PutValuesInTableCell(.Rows(5).Cells(1), ss.StandardDeviation, pal_core.DistributionStatistic.StandardDeviation, nf, "", "")
+            PutValuesInTableCell(.Rows(5).Cells(1), ss.StandardDeviation, pal_core.DistributionStatistic.StdDeviation, nf, "", "")
             PutValuesInTableCell(.Rows(6).Cells(1), ss.Variance, pal_core.DistributionStatistic.Variance, nf, "", "")
             PutValuesInTableCell(.Rows(7).Cells(1), ss.Skewness, pal_core.DistributionStatistic.Skewness, nf, "", "")
             PutValuesInTableCell(.Rows(8).Cells(1), ss.Kurtosis, pal_core.DistributionStatistic.Kurtosis, nf, "", "")
@@ -209,7 +209,7 @@ Partial Public Class DXOutputReport
             PutValuesInTableCell(.Rows(2).Cells(1), ss.Minimum, pal_core.DistributionStatistic.Minimum, nf, "", "")
             PutValuesInTableCell(.Rows(3).Cells(1), ss.Maximum, pal_core.DistributionStatistic.Maximum, nf, "", "")
             PutValuesInTableCell(.Rows(4).Cells(1), ss.Mean, pal_core.DistributionStatistic.Mean, nf, "", "")
-            PutValuesInTableCell(.Rows(5).Cells(1), ss.StandardDeviation, pal_core.DistributionStatistic.StandardDeviation, nf, "", "")
+            PutValuesInTableCell(.Rows(5).Cells(1), ss.StandardDeviation, pal_core.DistributionStatistic.StdDeviation, nf, "", "")
             PutValuesInTableCell(.Rows(6).Cells(1), ss.Variance, pal_core.DistributionStatistic.Variance, nf, "", "")
             PutValuesInTableCell(.Rows(7).Cells(1), ss.Skewness, pal_core.DistributionStatistic.Skewness, nf, "", "")
             PutValuesInTableCell(.Rows(8).Cells(1), ss.Kurtosis, pal_core.DistributionStatistic.Kurtosis, nf, "", "")
@@ -271,7 +271,7 @@ Partial Public Class DXOutputReport
                 PutValuesInTableCell(.Rows(4).Cells(1), fs.StdValue, pal_core.DistributionStatistic.Mean, nf, "", "")
 
                 fs = theoreticalDist.StdDeviation
-                PutValuesInTableCell(.Rows(5).Cells(1), fs.StdValue, pal_core.DistributionStatistic.StandardDeviation, nf, "", "")
+                PutValuesInTableCell(.Rows(5).Cells(1), fs.StdValue, pal_core.DistributionStatistic.StdDeviation, nf, "", "")
 
                 fs = theoreticalDist.Variance
                 PutValuesInTableCell(.Rows(6).Cells(1), fs.StdValue, pal_core.DistributionStatistic.Variance, nf, "", "")
@@ -304,7 +304,7 @@ Partial Public Class DXOutputReport
                 ' Rows 12 and 14 are set to N/A here and then overwritten below. The overwrite
                 ' must stay after this loop.
                 For ixRow As Integer = 2 To 14
-                    CType(.Rows(ixRow).Cells(1), XRFieldEmbeddableControl).Text = Context.CommonString(pal_core.CommonString.csNa, Nothing, Nothing, Nothing)
+                    CType(.Rows(ixRow).Cells(1), XRFieldEmbeddableControl).Text = Context.CommonString(pal_core.CommonString.NA, Nothing, Nothing, Nothing)
                 Next
 
                 ' Fixed 5% and 95% labels, with False passed in place of the descending

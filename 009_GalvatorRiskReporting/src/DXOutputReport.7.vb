@@ -54,7 +54,7 @@ Partial Public Class DXOutputReport
             .Rows(l_Graphrow + 6).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.Maximum, False)
             .Rows(l_Graphrow + 7).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.Mean, False)
             .Rows(l_Graphrow + 8).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.Mode, False)
-            .Rows(l_Graphrow + 9).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.StandardDeviation, False)
+            .Rows(l_Graphrow + 9).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.StdDeviation, False)
             .Rows(l_Graphrow + 10).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.Variance, False)
 
             .Rows(l_Graphrow + 11).Cells(0).Text = EnumText.DistributionStatistic(Context, DistributionStatistic.Skewness, False)
@@ -182,7 +182,7 @@ Partial Public Class DXOutputReport
         If Double.IsNaN(p_Value) Then Return l_formatString
         Select Case p_DistributionStat
             Case DistributionStatistic.Practical, DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.Mean, DistributionStatistic.Mode,
-                 DistributionStatistic.StandardDeviation, DistributionStatistic.Percentile
+                 DistributionStatistic.StdDeviation, DistributionStatistic.Percentile
 
                 ' Scientific values keep the formatter's own Excel format and get no decimal
                 ' adjustment.
@@ -341,7 +341,7 @@ Partial Public Class DXOutputReport
 
             Dim l_distBitmap As Bitmap
 
-            Using l_resultGraph As DistributionGraph = Graphs.SimResultDistributionGraph(p_OutputResult, GraphDefaultsMode.ReportBlockDefault, False)
+            Using l_resultGraph As DistributionGraph = Graphs.SimResultDistributionGraph(p_OutputResult, GraphDefaultsMode.ApplyUserPreferences, False)
 
 
                 ' The bitmap is drawn at 96 DPI, so the cell size is converted from report
@@ -351,7 +351,7 @@ Partial Public Class DXOutputReport
 
                 ' The chart takes the distribution and cumulative overlay formats set up for
                 ' the detailed statistics report.
-                l_resultGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.DetailedStatistics))
+                l_resultGraph.DistributionDisplayFormat = Me.ReportSetup.ParseDistributionDisplayFormat(Me.ReportSetup.GetDistributionFormatForReportType(ReportType.DetailedStatisticsV8))
                 l_resultGraph.SecondaryAxisDisplay = ReportSetup.ParseCumulativeOverlayFormat(ReportSetup.CumulativeOverlayDetailsFormat)
                 l_distBitmap = l_resultGraph.ConstructBitmap(sizereport, True)
 
@@ -368,10 +368,10 @@ Partial Public Class DXOutputReport
             p_TableStatistics.Rows(l_graph).Cells(p_Index + l_index).Controls.AddRange(New XRControl() {l_image})
 
             ' With graphs, row 3 holds the image and the cell address goes directly below it.
-            p_TableStatistics.Rows(l_graph + 1).Cells(p_Index + l_index).Text = p_OutputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Unqualified)
+            p_TableStatistics.Rows(l_graph + 1).Cells(p_Index + l_index).Text = p_OutputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
         Else
             ' With no graphs, row 3 holds the cell address.
-            p_TableStatistics.Rows(l_graph).Cells(p_Index + l_index).Text = p_OutputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Unqualified)
+            p_TableStatistics.Rows(l_graph).Cells(p_Index + l_index).Text = p_OutputResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
         End If
 
 
@@ -382,7 +382,7 @@ Partial Public Class DXOutputReport
             PutValuesInTableCell(.Rows(l_graphnsamples + 2).Cells(p_Index + l_index), l_resultantstats.Maximum, DistributionStatistic.Maximum, l_numDistFormatter)
             PutValuesInTableCell(.Rows(l_graphnsamples + 3).Cells(p_Index + l_index), l_resultantstats.Mean, DistributionStatistic.Mean, l_numDistFormatter)
             PutValuesInTableCell(.Rows(l_graphnsamples + 4).Cells(p_Index + l_index), l_resultantstats.Mode, DistributionStatistic.Mode, l_numDistFormatter)
-            PutValuesInTableCell(.Rows(l_graphnsamples + 5).Cells(p_Index + l_index), l_resultantstats.StandardDeviation, DistributionStatistic.StandardDeviation, l_numDistFormatter)
+            PutValuesInTableCell(.Rows(l_graphnsamples + 5).Cells(p_Index + l_index), l_resultantstats.StandardDeviation, DistributionStatistic.StdDeviation, l_numDistFormatter)
             PutValuesInTableCell(.Rows(l_graphnsamples + 6).Cells(p_Index + l_index), l_resultantstats.Variance, DistributionStatistic.Variance, l_numDistFormatter)
             PutValuesInTableCell(.Rows(l_graphnsamples + 7).Cells(p_Index + l_index), l_resultantstats.Skewness, DistributionStatistic.Skewness, l_numDistFormatter)
             PutValuesInTableCell(.Rows(l_graphnsamples + 8).Cells(p_Index + l_index), l_resultantstats.Kurtosis, DistributionStatistic.Kurtosis, l_numDistFormatter)
@@ -405,7 +405,7 @@ Partial Public Class DXOutputReport
             If p_OutputResult.Filter(True) IsNot Nothing Then
                 ' Value filters show MinX and MaxX as numbers. Any other filter type shows
                 ' them as percentiles.
-                If p_OutputResult.Filter(True).ValueType = FilterValueType.Value Then
+                If p_OutputResult.Filter(True).ValueType = FilterValueType.ActualValue Then
                     PutValuesInTableCell(.Rows(l_mesureFrom).Cells(p_Index + l_index), p_OutputResult.Filter(True).MinX, DistributionStatistic.Practical, l_numDistFormatter)
                     PutValuesInTableCell(.Rows(l_mesureFrom + 1).Cells(p_Index + l_index), p_OutputResult.Filter(True).MaxX, DistributionStatistic.Practical, l_numDistFormatter)
                 Else

@@ -87,7 +87,7 @@ Partial Public Class DXOutputReport
             scenarioInputUsingToStringBonus = Nothing
             If Not coeffs Is Nothing AndAlso (displayMode = ScenarioDisplayMode.ActualValues OrElse _
                 displayMode = ScenarioDisplayMode.PercentileValues OrElse _
-                displayMode = ScenarioDisplayMode.SignificanceValues) Then
+                displayMode = ScenarioDisplayMode.InputSignificance) Then
                 ' Only inputs that have coefficients under one of the three display modes are
                 ' counted. Both the row index and the "#n" label follow this count rather than
                 ' j, so skipped inputs leave no gap in the table.
@@ -106,7 +106,7 @@ Partial Public Class DXOutputReport
                 End If
 
 
-                TryCast(p_TableScenariosMultiple.Rows(scenarioInputNumber - 1 + offset).Cells(1), XRFieldEmbeddableControl).Text = inputSimResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Worksheet)
+                TryCast(p_TableScenariosMultiple.Rows(scenarioInputNumber - 1 + offset).Cells(1), XRFieldEmbeddableControl).Text = inputSimResult.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Worksheet)
                 TryCast(p_TableScenariosMultiple.Rows(scenarioInputNumber - 1 + offset).Cells(2), XRFieldEmbeddableControl).Text = inputSimResult.Name(True)
                 TryCast(p_TableScenariosMultiple.Rows(scenarioInputNumber - 1 + offset).Cells(3), XRFieldEmbeddableControl).Text = inputSimResult.FormulaLocal
 
@@ -114,7 +114,7 @@ Partial Public Class DXOutputReport
                 ' always agree on whether an input is significant.
                 If Math.Abs(coeffs.Significance) >= correlationThreshold Then
                     Select Case displayMode
-                        Case ScenarioDisplayMode.SignificanceValues
+                        Case ScenarioDisplayMode.InputSignificance
                             Dim xSigTemp As Double = coeffs.Significance
                             ' "N4" prints four decimals with the current culture's separators.
                             ' For example, 0.73456 becomes 0.7346.
@@ -135,7 +135,7 @@ Partial Public Class DXOutputReport
 
                 ' All three modes build the same kind of scatter. Only the label text passed
                 ' in differs by mode.
-                If displayMode = ScenarioDisplayMode.SignificanceValues Then
+                If displayMode = ScenarioDisplayMode.InputSignificance Then
                     currentGraphCtrl = GetScatterForOutputInput(p_OutputResult, inputSimResult, scatterHeight, scatterWidth, scenarioInputUsingToStringBonus, currentScenario)
                 ElseIf displayMode = ScenarioDisplayMode.ActualValues Then
                     currentGraphCtrl = GetScatterForOutputInput(p_OutputResult, inputSimResult, scatterHeight, scatterWidth, scenarioInputUsingToStringBonus, currentScenario)
@@ -173,7 +173,7 @@ Partial Public Class DXOutputReport
                 Return m_StringServer.ResourceString("TableScenarios_ColumnHeader_ScenarioInputUsing_ActualValues", Nothing, Nothing, Nothing)
             Case Main.ScenarioDisplayMode.PercentileValues
                 Return m_StringServer.ResourceString("TableScenarios_ColumnHeader_ScenarioInputUsing_PercentileValues", Nothing, Nothing, Nothing)
-            Case Main.ScenarioDisplayMode.SignificanceValues
+            Case Main.ScenarioDisplayMode.InputSignificance
                 Return m_StringServer.ResourceString("TableScenarios_ColumnHeader_ScenarioInputUsing_InputSignificance", Nothing, Nothing, Nothing)
             Case Else
                 Return "UNKNOWN"
@@ -194,20 +194,20 @@ Partial Public Class DXOutputReport
         Dim conditionalSensResults As IEnumerable(Of Galvator.DT.Simulation.OutputSimResults.ConditionalSensitivityResults)
         Select Case p_SensitivitySettings.CalculationMethod
 
-            Case SensitivityTornadoFormat.Regression, SensitivityTornadoFormat.RegressionMapped
-                regressionResults = p_OutputResult.GetStepwiseRegressionResults(Galvator.DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.Label)
+            Case SensitivityTornadoFormat.RegressionCoefficients, SensitivityTornadoFormat.RegressionMappedValues
+                regressionResults = p_OutputResult.GetStepwiseRegressionResults(Galvator.DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.stdBCoeff)
                 sensitivityInputNumber = regressionResults.Coeffs.Count
 
             Case SensitivityTornadoFormat.ContributionToVariance
-                regressionResults = p_OutputResult.GetStepwiseRegressionResults(Galvator.DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.ContributionToVariance)
+                regressionResults = p_OutputResult.GetStepwiseRegressionResults(Galvator.DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.sssrFraction)
                 sensitivityInputNumber = regressionResults.Coeffs.Count
 
-            Case SensitivityTornadoFormat.CorrelationCoefficient
+            Case SensitivityTornadoFormat.CorrelationCoefficients
 
                 correlations = p_OutputResult.GetCorrelationResults()
                 sensitivityInputNumber = correlations.Count
 
-            Case SensitivityTornadoFormat.Statistic
+            Case SensitivityTornadoFormat.ChangeInOutputStatistic
 
                 ' The count is of results returned for these settings. GraphMaxTornadoBars is
                 ' passed in with them, so the count depends on it as well as on the inputs.
@@ -686,7 +686,7 @@ Partial Public Class DXOutputReport
     ByVal p_OutputResult As Main.SimulatedResult)
 
         Select Case p_ReportSensitivityType
-            Case SensitivityTornadoFormat.Statistic
+            Case SensitivityTornadoFormat.ChangeInOutputStatistic
 
                 With p_TableSensitivity
                     TryCast(.Rows(0).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_TableCaption_ChangeInOutput", Nothing, Nothing, Nothing)
@@ -702,14 +702,14 @@ Partial Public Class DXOutputReport
                     TryCast(.Rows(1).Cells(1), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Name", Nothing, Nothing, Nothing)
                     TryCast(.Rows(1).Cells(2), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Contribution", Nothing, Nothing, Nothing)
                 End With
-            Case SensitivityTornadoFormat.CorrelationCoefficient
+            Case SensitivityTornadoFormat.CorrelationCoefficients
                 With p_TableSensitivity
                     TryCast(.Rows(0).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_TableCaption_CorrelationCoefficient", Nothing, Nothing, Nothing)
                     TryCast(.Rows(1).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Rank", Nothing, Nothing, Nothing)
                     TryCast(.Rows(1).Cells(1), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Name", Nothing, Nothing, Nothing)
                     TryCast(.Rows(1).Cells(2), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Correlation", Nothing, Nothing, Nothing)
                 End With
-            Case SensitivityTornadoFormat.Regression
+            Case SensitivityTornadoFormat.RegressionCoefficients
                 With p_TableSensitivity
                     TryCast(.Rows(0).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_TableCaption_RegressionCoefficient", Nothing, Nothing, Nothing)
                     TryCast(.Rows(1).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Rank", Nothing, Nothing, Nothing)
@@ -717,7 +717,7 @@ Partial Public Class DXOutputReport
                     TryCast(.Rows(1).Cells(2), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Regression", Nothing, Nothing, Nothing)
                 End With
 
-            Case SensitivityTornadoFormat.RegressionMapped
+            Case SensitivityTornadoFormat.RegressionMappedValues
                 With p_TableSensitivity
                     TryCast(.Rows(0).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_TableCaption_RegressionMappedValues", Nothing, Nothing, Nothing)
                     TryCast(.Rows(1).Cells(0), XRFieldEmbeddableControl).Text = m_StringServer.ResourceString("TableSensitivitySimple_ColumnHeader_Rank", Nothing, Nothing, Nothing)

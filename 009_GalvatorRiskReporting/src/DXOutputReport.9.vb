@@ -79,14 +79,14 @@ Partial Public Class DXOutputReport
             Select Case p_ReportSensitivityType
                 ' Only the Percentile format fills two value columns (lower and upper). The
                 ' other formats put a single net value in column 2.
-                Case SensitivityTornadoFormat.Percentile
+                Case SensitivityTornadoFormat.ChangeInOutputStatistic
                     With p_TableSensitivity
                         .Rows(iCount + 2).Cells(0).Text = CStr(iCount + 1)
                         .Rows(iCount + 2).Cells(1).Text = p_TornadoData(iCount).InputName
-                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), p_TornadoData(iCount).LowerValue, DistributionStatistic.Value, dFormatter, "", "")
-                        PutValuesInTableCell(.Rows(iCount + 2).Cells(3), p_TornadoData(iCount).UpperValue, DistributionStatistic.Value, dFormatter, "", "")
+                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), p_TornadoData(iCount).LowerValue, DistributionStatistic.XValueOrVariableValue, dFormatter, "", "")
+                        PutValuesInTableCell(.Rows(iCount + 2).Cells(3), p_TornadoData(iCount).UpperValue, DistributionStatistic.XValueOrVariableValue, dFormatter, "", "")
                     End With
-                Case SensitivityTornadoFormat.Percent2
+                Case SensitivityTornadoFormat.ContributionToVariance
                     With p_TableSensitivity
                         .Rows(iCount + 2).Cells(0).Text = CStr(iCount + 1)
                         .Rows(iCount + 2).Cells(1).Text = p_TornadoData(iCount).InputName
@@ -94,31 +94,31 @@ Partial Public Class DXOutputReport
                         ' value. For example, upper 0.30 and lower -0.10 give 0.20, shown as
                         ' "20.0%".
                         Dim dTemp As Double = p_TornadoData(iCount).UpperValue - Math.Abs(p_TornadoData(iCount).LowerValue)
-                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.Value, dFormatter, String.Format("{0:0.0%}", dTemp), "0.0%")
+                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.XValueOrVariableValue, dFormatter, String.Format("{0:0.0%}", dTemp), "0.0%")
                     End With
-                Case SensitivityTornadoFormat.Fourplace2
+                Case SensitivityTornadoFormat.RegressionCoefficients
                     With p_TableSensitivity
                         .Rows(iCount + 2).Cells(0).Text = CStr(iCount + 1)
                         .Rows(iCount + 2).Cells(1).Text = p_TornadoData(iCount).InputName
                         Dim dTemp As Double = p_TornadoData(iCount).UpperValue - Math.Abs(p_TornadoData(iCount).LowerValue)
-                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.Value, dFormatter, String.Format("{0:0.0000}", dTemp), "0.0000")
+                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.XValueOrVariableValue, dFormatter, String.Format("{0:0.0000}", dTemp), "0.0000")
                     End With
                 ' Fourplace3 produces exactly the same cell as Fourplace2.
-                Case SensitivityTornadoFormat.Fourplace3
+                Case SensitivityTornadoFormat.CorrelationCoefficients
                     With p_TableSensitivity
                         .Rows(iCount + 2).Cells(0).Text = CStr(iCount + 1)
                         .Rows(iCount + 2).Cells(1).Text = p_TornadoData(iCount).InputName
                         Dim dTemp As Double = p_TornadoData(iCount).UpperValue - Math.Abs(p_TornadoData(iCount).LowerValue)
-                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.Value, dFormatter, String.Format("{0:0.0000}", dTemp), "0.0000")
+                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.XValueOrVariableValue, dFormatter, String.Format("{0:0.0000}", dTemp), "0.0000")
                     End With
                 ' Range passes no explicit format, so the cell is formatted only through the
                 ' result's number formatter.
-                Case SensitivityTornadoFormat.Range
+                Case SensitivityTornadoFormat.RegressionMappedValues
                     With p_TableSensitivity
                         .Rows(iCount + 2).Cells(0).Text = CStr(iCount + 1)
                         .Rows(iCount + 2).Cells(1).Text = p_TornadoData(iCount).InputName
                         Dim dTemp As Double = p_TornadoData(iCount).UpperValue - Math.Abs(p_TornadoData(iCount).LowerValue)
-                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.Value, dFormatter, "", "")
+                        PutValuesInTableCell(.Rows(iCount + 2).Cells(2), dTemp, DistributionStatistic.XValueOrVariableValue, dFormatter, "", "")
                     End With
             End Select
         Next
@@ -152,8 +152,8 @@ Partial Public Class DXOutputReport
             ' right. That is cells 0 to 5 of row 1, so the table needs at least six cells in
             ' that row.
             Select Case p_Reportsetup.TimeSeries_OuterBandStatistic
-                Case SummaryGraphRange.TimeSeriesMinMax, SummaryGraphRange.TimeSeriesStdDev1, _
-                    SummaryGraphRange.TimeSeriesStdDev2, SummaryGraphRange.TimeSeriesStdDev3
+                Case SummaryGraphRange.MinMax, SummaryGraphRange.SD1, _
+                    SummaryGraphRange.SD2, SummaryGraphRange.SD3
                     .Rows(1).Cells(1).Text = sOuterLeftText
                     .Rows(1).Cells(5).Text = sOuterRightText
                 Case Else
@@ -169,8 +169,8 @@ Partial Public Class DXOutputReport
             .Rows(1).Cells(3).Text = sCenterlineText
 
             Select Case p_Reportsetup.TimeSeries_InnerBandStatistic
-                Case SummaryGraphRange.TimeSeriesMinMax, SummaryGraphRange.TimeSeriesStdDev1, _
-                    SummaryGraphRange.TimeSeriesStdDev2, SummaryGraphRange.TimeSeriesStdDev3
+                Case SummaryGraphRange.MinMax, SummaryGraphRange.SD1, _
+                    SummaryGraphRange.SD2, SummaryGraphRange.SD3
                     .Rows(1).Cells(2).Text = sInnerLeftText
                     .Rows(1).Cells(4).Text = sInnerRightText
                 Case Else
@@ -187,30 +187,30 @@ Partial Public Class DXOutputReport
     ''' </summary>
     Private Sub GetSummaryGraphRangeLabel(ByVal p_BandStatistic As Main.SummaryGraphRange, ByRef p_LeftIndicator As String, ByRef p_RightIndicator As String)
         Select Case p_BandStatistic
-            Case SummaryGraphRange.TimeSeriesMinMax
+            Case SummaryGraphRange.MinMax
                 p_LeftIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_Min", Nothing, Nothing, Nothing)
                 p_RightIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_Max", Nothing, Nothing, Nothing)
-            Case SummaryGraphRange.TimeSeriesPercent25_75
+            Case SummaryGraphRange.P25P75
                 p_LeftIndicator = "25%"
                 p_RightIndicator = "75%"
-            Case SummaryGraphRange.TimeSeriesPercent10_90
+            Case SummaryGraphRange.P10P90
                 p_LeftIndicator = "10%"
                 p_RightIndicator = "90%"
-            Case SummaryGraphRange.TimeSeriesPercent5_95
+            Case SummaryGraphRange.P5P95
                 p_LeftIndicator = "5%"
                 p_RightIndicator = "95%"
-            Case SummaryGraphRange.TimeSeriesPercent1_99
+            Case SummaryGraphRange.P1P99
                 p_LeftIndicator = "1%"
                 p_RightIndicator = "99%"
-            Case SummaryGraphRange.TimeSeriesStdDev1
+            Case SummaryGraphRange.SD1
                 ' The standard deviation labels pass the signed multiplier, such as "- 1" or
                 ' "+ 1", as the first argument of the resource string.
                 p_LeftIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_StdDev", "- 1", Nothing, Nothing)
                 p_RightIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_StdDev", "+ 1", Nothing, Nothing)
-            Case SummaryGraphRange.TimeSeriesStdDev2
+            Case SummaryGraphRange.SD2
                 p_LeftIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_StdDev", "- 2", Nothing, Nothing)
                 p_RightIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_StdDev", "+ 2", Nothing, Nothing)
-            Case SummaryGraphRange.TimeSeriesStdDev3
+            Case SummaryGraphRange.SD3
                 p_LeftIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_StdDev", "- 3", Nothing, Nothing)
                 p_RightIndicator = m_StringServer.ResourceString("TableTimeSeries_ColumnHeader_StdDev", "+ 3", Nothing, Nothing)
             Case Else
@@ -225,28 +225,28 @@ Partial Public Class DXOutputReport
                                            ByRef p_RightValue As Double, ByVal p_RangeStatistic As Main.SummaryGraphRange)
         ' For an unlisted range both ByRef values keep whatever the caller passed in.
         Select Case p_RangeStatistic
-            Case SummaryGraphRange.TimeSeriesMinMax
+            Case SummaryGraphRange.MinMax
                 p_LeftValue = p_SimulatedResult.Statistics.Minimum
                 p_RightValue = p_SimulatedResult.Statistics.Maximum
-            Case SummaryGraphRange.TimeSeriesPercent10_90
+            Case SummaryGraphRange.P10P90
                 p_LeftValue = p_SimulatedResult.PtoX(0.1)
                 p_RightValue = p_SimulatedResult.PtoX(0.9)
-            Case SummaryGraphRange.TimeSeriesPercent1_99
+            Case SummaryGraphRange.P1P99
                 p_LeftValue = p_SimulatedResult.PtoX(0.01)
                 p_RightValue = p_SimulatedResult.PtoX(0.99)
-            Case SummaryGraphRange.TimeSeriesPercent25_75
+            Case SummaryGraphRange.P25P75
                 p_LeftValue = p_SimulatedResult.PtoX(0.25)
                 p_RightValue = p_SimulatedResult.PtoX(0.75)
-            Case SummaryGraphRange.TimeSeriesPercent5_95
+            Case SummaryGraphRange.P5P95
                 p_LeftValue = p_SimulatedResult.PtoX(0.05)
                 p_RightValue = p_SimulatedResult.PtoX(0.95)
-            Case SummaryGraphRange.TimeSeriesStdDev1
+            Case SummaryGraphRange.SD1
                 p_LeftValue = GetNumberNumberStdDeviations(p_SimulatedResult, 1, True)
                 p_RightValue = GetNumberNumberStdDeviations(p_SimulatedResult, 1, False)
-            Case SummaryGraphRange.TimeSeriesStdDev2
+            Case SummaryGraphRange.SD2
                 p_LeftValue = GetNumberNumberStdDeviations(p_SimulatedResult, 2, True)
                 p_RightValue = GetNumberNumberStdDeviations(p_SimulatedResult, 2, False)
-            Case SummaryGraphRange.TimeSeriesStdDev3
+            Case SummaryGraphRange.SD3
                 p_LeftValue = GetNumberNumberStdDeviations(p_SimulatedResult, 3, True)
                 p_RightValue = GetNumberNumberStdDeviations(p_SimulatedResult, 3, False)
         End Select
@@ -310,7 +310,7 @@ Partial Public Class DXOutputReport
         ' The cell address is appended only to a generated name. A name passed in by the
         ' caller is used exactly as given, apart from numbering and truncation.
         If bHasSimulatedResult And p_SuggestedName Is Nothing Then
-            sName = sSuggestedName & " " & p_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None)
+            sName = sSuggestedName & " " & p_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
         End If
         Dim sUniqueName As String = sName
         Dim iNumber As Integer = 1
@@ -337,7 +337,7 @@ Partial Public Class DXOutputReport
             Dim iDiff As Integer = sUniqueName.Length - 33 '30 plus 3 for the trailing "..."
             sUniqueName = Mid(sSuggestedName, 1, sSuggestedName.Length - iDiff)
             If bHasSimulatedResult Then
-                sUniqueName &= "... " & p_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None)
+                sUniqueName &= "... " & p_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
             End If
             If iNumber > 1 Then
                 sUniqueName &= " (" & iNumber.ToString() & ")"

@@ -36,6 +36,8 @@ Partial Public Class DXOutputReport
 
 #Region " Constructor "
     Private ReadOnly m_ReportPercentiles As New List(Of Double)
+    Private m_SimulationResults As SimulationResults
+    Private _ReportSetup As ReportSetup
     Public Sub New(p_ReportSetup As ReportSetup, ByRef p_Context As RiskContext)
         MyBase.New()
         Me.Context = p_Context
@@ -52,7 +54,7 @@ Partial Public Class DXOutputReport
         AddReportParameter(REPORT_SHEET_ORIENTATION, GetReportSheetOrientation(p_ReportSetup.ReportUniversalLayoutStyle).ToString, False)
         ' True only for the standard output layout and the two scenario output layouts. Every
         ' other layout gets False.
-        AddReportParameter(REPORT_REQUIRES_POST_DEVEX_UPDATE, ((p_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.rtOutputsStandard) Or (p_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.rtOutputsScenarioNoTornado) Or (p_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.rtOutputsScenarioNothing)).ToString, False)
+        AddReportParameter(REPORT_REQUIRES_POST_DEVEX_UPDATE, ((p_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.OutputsLargeGraphs) Or (p_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.ScenariosTable) Or (p_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.ScenariosScatter)).ToString, False)
         ' Each parameter starts with a single entry. The sheet handler reads these entries by
         ' sheet index.
         AddReportParameter(REPORT_SHEET_SIMULATION_INDEX, (-1).ToString, False)
@@ -176,8 +178,8 @@ Partial Public Class DXOutputReport
         If lSR Is Nothing Then
             graph = GetNoResultsGraph(lDistributionGraph)
         Else
-            lDistributionGraph = SimResultDistributionGraph(lSR, GraphDefaultsMode.Reporting, False)
-            lDistributionGraph.DistributionDisplayFormat = p_ReportSetup.ParseDistributionDisplayFormat(p_ReportSetup.GetDistributionFormatForReportType(ReportType.rtOutputAnalysisReport))
+            lDistributionGraph = SimResultDistributionGraph(lSR, GraphDefaultsMode.ApplyUserPreferences, False)
+            lDistributionGraph.DistributionDisplayFormat = p_ReportSetup.ParseDistributionDisplayFormat(p_ReportSetup.GetDistributionFormatForReportType(ReportType.OutputsV8))
             lDistributionGraph.SecondaryAxisDisplay = p_ReportSetup.ParseCumulativeOverlayFormat(p_ReportSetup.CumulativeOverlayFormat)
             graph = lDistributionGraph
         End If
@@ -190,7 +192,7 @@ Partial Public Class DXOutputReport
     ''' </summary>
     Private Function GetNoResultsGraph(ByRef g As DistributionGraph) As DistributionGraph
         ' Construct the no results error condition graph
-        g = New DistributionGraph(GraphUsage.GraphUsageGeneral, String.Empty, m_SimulationResults.Context)
+        g = New DistributionGraph(GraphUsage.Normal, String.Empty, m_SimulationResults.Context)
         g.CustomErrorText = m_StringServer.ResourceString("Message_NoSimulationResults", Nothing, Nothing, Nothing)
 
         Return g
@@ -204,8 +206,8 @@ Partial Public Class DXOutputReport
         If lInpResultSet Is Nothing Then
             graph = GetNoResultsGraph(lInpDistributionGraph)
         Else
-            lInpDistributionGraph = SimResultDistributionGraph(lInpResultSet, GraphDefaultsMode.Reporting, False)
-            lInpDistributionGraph.DistributionDisplayFormat = p_ReportSetup.ParseDistributionDisplayFormat(p_ReportSetup.GetDistributionFormatForReportType(ReportType.rtInputDistributionsReport))
+            lInpDistributionGraph = SimResultDistributionGraph(lInpResultSet, GraphDefaultsMode.ApplyUserPreferences, False)
+            lInpDistributionGraph.DistributionDisplayFormat = p_ReportSetup.ParseDistributionDisplayFormat(p_ReportSetup.GetDistributionFormatForReportType(ReportType.InputsV8))
             lInpDistributionGraph.SecondaryAxisDisplay = p_ReportSetup.ParseCumulativeOverlayFormat(p_ReportSetup.CumulativeOverlayInputsFormat)
             graph = lInpDistributionGraph
         End If
@@ -226,7 +228,7 @@ Partial Public Class DXOutputReport
             OverriddenTornadoBars = True
         End If
 
-        Dim lGraph As TornadoMultiGraph = SensitivityTornadoGraph(p_ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndex), GraphDefaultsMode.Reporting, p_TornadoDisplayFormat, p_SensitivitySetting)
+        Dim lGraph As TornadoMultiGraph = SensitivityTornadoGraph(p_ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndex), GraphDefaultsMode.ApplyUserPreferences, p_TornadoDisplayFormat, p_SensitivitySetting)
 
         'Returning tornado bar count to its original value
         If OverriddenTornadoBars Then
@@ -238,7 +240,7 @@ Partial Public Class DXOutputReport
 
     Private Function GetScenarioTornadoGraph(p_OutputIndex As Integer, p_NumberOfSimulations As Integer, p_SimulationIndex As Integer, p_ReportSetup As ReportSetup, p_ScenarioIndex As Integer) As TornadoMultiGraph
         ' p_ScenarioIndex must be a valid index into ScenariosAnalysisSetting.Scenarios.
-        Return ScenarioTornadoGraph(p_ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndex), GraphDefaultsMode.Reporting, p_ReportSetup.ScenariosAnalysisSetting.DisplayMode, p_ReportSetup.ScenariosAnalysisSetting.Scenarios(p_ScenarioIndex))
+        Return ScenarioTornadoGraph(p_ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndex), GraphDefaultsMode.ApplyUserPreferences, p_ReportSetup.ScenariosAnalysisSetting.DisplayMode, p_ReportSetup.ScenariosAnalysisSetting.Scenarios(p_ScenarioIndex))
     End Function
 
     Private Sub SetPageProperties()
@@ -301,7 +303,7 @@ Partial Public Class DXOutputReport
             ' switched to a cumulative format for the second bitmap. The format is Pareto when
             ' descending percentiles are preferred, and ascending CDF otherwise.
             lPdfImage = lPdfChart.ConstructBitmap(lGraphSize, False) 'Pdf Chart for report.
-            lPdfChart.DistributionDisplayFormat = If(Me.Context.Preferences.CumulativeDescendingPercentiles, DistributionDisplayFormat.Pareto, DistributionDisplayFormat.CumulativeAscending) 'Order of Preference. Defaults to Ascending CDF
+            lPdfChart.DistributionDisplayFormat = If(Me.Context.Preferences.CumulativeDescendingPercentiles, DistributionDisplayFormat.CumulativeDescending, DistributionDisplayFormat.CumulativeAscending) 'Order of Preference. Defaults to Ascending CDF
             lCDfImage = lPdfChart.ConstructBitmap(lGraphSize, False)
         End Using
         Using lTornadoGraph As TornadoMultiGraph = Me.GetTornadoGraph(p_OutputIndex,
@@ -314,7 +316,7 @@ Partial Public Class DXOutputReport
         lSensitivityResult = Me.ReportSetup.OutputResultByIndexAndSimNumber(Me.m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
 
         'Add Worksheet Name
-        AddWorksheetName(ReportUniversalLayoutStyle.rtOutputsCompact, ReportSetup.ReportDestination = ReportDestinationType.rdExcel AndAlso ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.rwkbTemporary, lSensitivityResult, Nothing, -1, True) 'Added to differentiate sheet names from rtOutputsStandard.
+        AddWorksheetName(ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7, ReportSetup.ReportDestination = ReportDestinationType.Excel AndAlso ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook, lSensitivityResult, Nothing, -1, True) 'Added to differentiate sheet names from rtOutputsStandard.
 
         'Bands/Subbands
         'NOTE: These need to be added in order or appear on different pages
@@ -333,7 +335,7 @@ Partial Public Class DXOutputReport
         ' gap to the right of the 350-wide picture.
         lPictureBoxPdfChart.SizeF = New SizeF(350, 250)
         lPictureBoxPdfChart.ImageSource = New ImageSource(lPdfImage, False)
-        lPictureBoxPdfChart.SetupGraphPictureBox()
+        DT.Reporting.Utilities.SetupGraphPictureBox(lPictureBoxPdfChart)
         lStatisticsDataTable.LocationFloat = New DevExpress.Utils.PointFloat(360, c_VerticalTopBandOffset)
         StatisticsCompactLabels(lStatisticsDataTable, lSensitivityResult, "")
         StatisticsDataCompact(lStatisticsDataTable, lSensitivityResult)
@@ -343,7 +345,7 @@ Partial Public Class DXOutputReport
         lPictureBoxCdfChart.LocationFloat = New DevExpress.Utils.PointFloat(0, c_VerticalBandOffset)
         lPictureBoxCdfChart.Name = "PictureBoxStatistics"
         lPictureBoxCdfChart.SizeF = New SizeF(350, 250)
-        lPictureBoxCdfChart.SetupGraphPictureBox()
+        DT.Reporting.Utilities.SetupGraphPictureBox(lPictureBoxCdfChart)
         lPictureBoxCdfChart.Image = lCDfImage
 
         'Determine Percentiles to display
@@ -362,7 +364,7 @@ Partial Public Class DXOutputReport
         lPictureBoxTornadoChart.LocationFloat = New DevExpress.Utils.PointFloat(0, c_VerticalBandOffset)
         lPictureBoxTornadoChart.Name = "PictureBoxSensitivity"
         lPictureBoxTornadoChart.SizeF = New SizeF(350, 250)
-        lPictureBoxTornadoChart.SetupGraphPictureBox()
+        DT.Reporting.Utilities.SetupGraphPictureBox(lPictureBoxTornadoChart)
         lPictureBoxTornadoChart.Image = lTornadoImage
 
         lSensitivityDataTable.LocationFloat = New DevExpress.Utils.PointFloat(360, c_VerticalBandOffset)
@@ -396,7 +398,7 @@ Partial Public Class DXOutputReport
 
         Dim lPictureBoxTheoretical As New XRPictureBox
 
-        Dim lStatisticsDataTable As New TableStatistics(ReportTableFormat.rtTableHorizontal, True)
+        Dim lStatisticsDataTable As New TableStatistics(ReportTableFormat.Wide, True)
 
         Using lTheoreticalDistChart As DistributionGraph = Me.GetDistributionGraphInput(pInputIndex, Me.ReportSetup.NumberOfSimulations, p_SimulationIndeX, Me.ReportSetup)
             ' Sets the overlay format again on whichever graph came back. This includes the
@@ -407,7 +409,7 @@ Partial Public Class DXOutputReport
 
         Dim lSimulatedResultInput = ReportSetup.InputResultByIndexAndSimNumber(Me.m_SimulationResults, pInputIndex, p_SimulationIndeX)
 
-        AddWorksheetName(ReportUniversalLayoutStyle.rtInputsTheoreticalDistribution, ReportSetup.ReportDestination = ReportDestinationType.rdExcel AndAlso ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.rwkbTemporary, lSimulatedResultInput, Nothing, -1, False)
+        AddWorksheetName(ReportUniversalLayoutStyle.InputsDistributionGraphAndTable, ReportSetup.ReportDestination = ReportDestinationType.Excel AndAlso ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook, lSimulatedResultInput, Nothing, -1, False)
 
         ' Initialize the report header. 
         lReportHeader.Initialize(GetResultNameForTitle(lSimulatedResultInput, True), False)
@@ -424,7 +426,7 @@ Partial Public Class DXOutputReport
         ' Matches c_LargeGraphWidth and c_LargeGraphHeight in report units.
         lPictureBoxTheoretical.SizeF = New SizeF(690, 400)
         lPictureBoxTheoretical.Image = lTheoreticalDistImage
-        lPictureBoxTheoretical.SetupGraphPictureBox()
+        DT.Reporting.Utilities.SetupGraphPictureBox(lPictureBoxTheoretical)
 
         ' Add the table to the subband. 
         lSubBandStatistics.Controls.AddRange(New XRControl() {lStatisticsDataTable})

@@ -73,15 +73,15 @@ Partial Public Class DXOutputReport
 
             ' The graph is disposed when this block ends. The metafile is built inside it and is
             ' the only thing kept afterwards.
-            Using graph As DistributionGraph = Graphs.SimResultDistributionGraph(p_OutputResult, GraphDefaultsMode.SmallOutput, False)
+            Using graph As DistributionGraph = Graphs.SimResultDistributionGraph(p_OutputResult, GraphDefaultsMode.ApplyUserPreferences, False)
                 ' CInt rounds the cell's point size to whole units for the metafile. The picture
                 ' box below keeps the cell's exact size and stretches the image to fit.
                 Dim graphSize As Size = New Size(CInt(graphWidthInPoints), CInt(graphHeightInPoints))
                 ' The statistics report's own distribution format and the summary cumulative
                 ' overlay setting control how the thumbnail looks, not the graph defaults.
-                graph.DistributionDisplayFormat = ReportSetup.ParseDistributionDisplayFormat(ReportSetup.GetDistributionFormatForReportType(ReportType.Statistics))
+                graph.DistributionDisplayFormat = ReportSetup.ParseDistributionDisplayFormat(ReportSetup.GetDistributionFormatForReportType(ReportType.SummaryStatisticsV8))
                 graph.SecondaryAxisDisplay = ReportSetup.ParseCumulativeOverlayFormat(ReportSetup.CumulativeOverlaySummaryFormat)
-                mf = graph.ConstructMetafile(graphSize)
+                mf = graph.ConstructMetafile(graphSize, False)
             End Using
 
             Dim picGraph As New XRPictureBox
@@ -102,7 +102,7 @@ Partial Public Class DXOutputReport
             PutValuesInTableCell(CType(.Rows(offsetForAll + p_Index).Cells(OffsetForCell + OffsetForGraphs + 2), XRTableCell), stats.Minimum, DistributionStatistic.Minimum, dfmt)
             PutValuesInTableCell(CType(.Rows(offsetForAll + p_Index).Cells(OffsetForCell + OffsetForGraphs + 3), XRTableCell), stats.Maximum, DistributionStatistic.Maximum, dfmt)
             PutValuesInTableCell(CType(.Rows(offsetForAll + p_Index).Cells(OffsetForCell + OffsetForGraphs + 4), XRTableCell), stats.Mean, DistributionStatistic.Mean, dfmt)
-            PutValuesInTableCell(CType(.Rows(offsetForAll + p_Index).Cells(OffsetForCell + OffsetForGraphs + 5), XRTableCell), stats.StandardDeviation, DistributionStatistic.StandardDeviation, dfmt)
+            PutValuesInTableCell(CType(.Rows(offsetForAll + p_Index).Cells(OffsetForCell + OffsetForGraphs + 5), XRTableCell), stats.StandardDeviation, DistributionStatistic.StdDeviation, dfmt)
         End With
         ' Percentile columns come two past the statistic block. For example, with one graph: 1 + 1
         ' + 4 + 0 + 2 = 8 and 9.
@@ -136,7 +136,7 @@ Partial Public Class DXOutputReport
             ' Column 4's title follows the ranking measure. For a method not listed here,
             ' txt_SetupColumn stays Nothing.
             Select Case p_SensitivitySettings.CalculationMethod
-                Case SensitivityTornadoFormat.StatisticChange
+                Case SensitivityTornadoFormat.ChangeInOutputStatistic
                     Dim statName As String = EnumText.DistributionStatistic(Context, p_SensitivitySettings.Statistic)
                     ' Only a percentile statistic needs its level in the title, shown in the
                     ' ascending or descending convention from preferences.
@@ -145,16 +145,16 @@ Partial Public Class DXOutputReport
                     End If
                     txt_SetupColumn = m_StringServer.ResourceString("TableSensitivityAnalysis_ColumnHeader_RangeOfStatistic", statName)
 
-                Case SensitivityTornadoFormat.VarianceContribution
+                Case SensitivityTornadoFormat.ContributionToVariance
                     txt_SetupColumn = m_StringServer.ResourceString("TableSensitivityAnalysis_ColumnHeader_ContributionToVariance")
 
-                Case SensitivityTornadoFormat.CorrelationCoefficient
+                Case SensitivityTornadoFormat.CorrelationCoefficients
                     txt_SetupColumn = m_StringServer.ResourceString("TableSensitivityAnalysis_ColumnHeader_CorrelationCoefficient")
 
-                Case SensitivityTornadoFormat.SimpleRegressionCoefficient
+                Case SensitivityTornadoFormat.RegressionCoefficients
                     txt_SetupColumn = m_StringServer.ResourceString("TableSensitivityAnalysis_ColumnHeader_RegressionCoefficient")
 
-                Case SensitivityTornadoFormat.SimpleRegressionMapped
+                Case SensitivityTornadoFormat.RegressionMappedValues
                     txt_SetupColumn = m_StringServer.ResourceString("TableSensitivityAnalysis_ColumnHeader_RegressionMappedValue")
 
             End Select
@@ -211,15 +211,15 @@ Partial Public Class DXOutputReport
         Dim offsetForAll = 0
         If p_TableSensitivityMultiple.HasHeader Then offsetForAll = 2
 
-        If sensMethod = SensitivityTornadoFormat.SimpleRegressionCoefficient Or sensMethod = SensitivityTornadoFormat.SimpleRegressionMapped Then
+        If sensMethod = SensitivityTornadoFormat.RegressionCoefficients Or sensMethod = SensitivityTornadoFormat.RegressionMappedValues Then
             ' Both regression displays share stepwise results ordered by value. Variance
             ' contribution asks for the Sssr order instead, so ranks differ between the methods.
-            swResults = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.Value)
-        ElseIf sensMethod = SensitivityTornadoFormat.VarianceContribution Then
-            swResults = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.Sssr)
-        ElseIf sensMethod = SensitivityTornadoFormat.CorrelationCoefficient Then
+            swResults = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.stdBCoeff)
+        ElseIf sensMethod = SensitivityTornadoFormat.ContributionToVariance Then
+            swResults = p_OutputResult.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.sssrFraction)
+        ElseIf sensMethod = SensitivityTornadoFormat.CorrelationCoefficients Then
             correlationResults = p_OutputResult.GetCorrelationResults()
-        ElseIf sensMethod = SensitivityTornadoFormat.StatisticChange Then
+        ElseIf sensMethod = SensitivityTornadoFormat.ChangeInOutputStatistic Then
             ' The number of divisions, statistic, percentile and bar limit all come from the
             ' settings, so the conditional results match the report's tornado settings.
             conditionalSensitivityResults = p_OutputResult.GetConditionalSensitivityResults(p_SensitivitySettings.NumDivisions, p_SensitivitySettings.Statistic, p_SensitivitySettings.Percentile, p_SensitivitySettings.GraphMaxTornadoBars)
@@ -237,7 +237,7 @@ Partial Public Class DXOutputReport
         Dim valueText As String = Nothing
 
         Select Case (sensMethod)
-            Case SensitivityTornadoFormat.SimpleRegressionCoefficient, SensitivityTornadoFormat.SimpleRegressionMapped, SensitivityTornadoFormat.VarianceContribution
+            Case SensitivityTornadoFormat.RegressionCoefficients, SensitivityTornadoFormat.RegressionMappedValues, SensitivityTornadoFormat.ContributionToVariance
                 For Each r In swResults.Coeffs
                     ' The scatter uses the input's result from this output's simulation. The cell
                     ' address, name and formula texts come from simulation 0.
@@ -248,20 +248,20 @@ Partial Public Class DXOutputReport
                     CType(p_TableSensitivityMultiple.Rows(offsetForAll + rank - 1).Cells(1), XRFieldEmbeddableControl).Text = inputResult.ExcelCellAddressDisplayText(1)
                     CType(p_TableSensitivityMultiple.Rows(offsetForAll + rank - 1).Cells(2), XRFieldEmbeddableControl).Text = inputResult.Name
                     CType(p_TableSensitivityMultiple.Rows(offsetForAll + rank - 1).Cells(3), XRFieldEmbeddableControl).Text = inputResult.FormulaLocal
-                    If (sensMethod = SensitivityTornadoFormat.SimpleRegressionCoefficient) Then
+                    If (sensMethod = SensitivityTornadoFormat.RegressionCoefficients) Then
                         value = r.StandardizedB
                         ' valueText feeds both the table cell and the scatter caption, so both
                         ' show the same formatting.
                         valueText = value.ToString("N4")
                         PutValuesInTableCell(CType(p_TableSensitivityMultiple.Rows(offsetForAll + rank - 1).Cells(4), XRTableCell), value, p_SensitivitySettings.Statistic, dfmt, valueText, "0.0000")
-                    ElseIf (sensMethod = SensitivityTornadoFormat.SimpleRegressionMapped) Then
+                    ElseIf (sensMethod = SensitivityTornadoFormat.RegressionMappedValues) Then
                         value = r.Mapped
                         ' The caption uses the statistic formatter. The cell itself is written
                         ' without the text override and uses PutValuesInTableCell's default
                         ' formatting.
                         valueText = dfmt.FormatStatistic(value, p_SensitivitySettings.Statistic, True)
                         PutValuesInTableCell(CType(p_TableSensitivityMultiple.Rows(offsetForAll + rank - 1).Cells(4), XRTableCell), value, p_SensitivitySettings.Statistic, dfmt)
-                    ElseIf (sensMethod = SensitivityTornadoFormat.VarianceContribution) Then
+                    ElseIf (sensMethod = SensitivityTornadoFormat.ContributionToVariance) Then
                         value = r.SssrFraction
                         valueText = DialogUtilities.GetFormattedPercentile(value)
                         PutValuesInTableCell(CType(p_TableSensitivityMultiple.Rows(offsetForAll + rank - 1).Cells(4), XRTableCell), value, p_SensitivitySettings.Statistic, dfmt, valueText, "0.00%")
@@ -279,7 +279,7 @@ Partial Public Class DXOutputReport
                 Next r
 
                 'this one requires header
-                If sensMethod = SensitivityTornadoFormat.SimpleRegressionCoefficient Then
+                If sensMethod = SensitivityTornadoFormat.RegressionCoefficients Then
 
                     'write r-squared of the regression at top of column
                     Dim rSquaredText As String = m_StringServer.ResourceString("TableSensitivityAnalysis_ColumnHeader_RSquared") & "=" & FormatUtil.FormatVarianceValue(swResults.RSquared, Context.Language)
@@ -299,7 +299,7 @@ Partial Public Class DXOutputReport
 
                 End If
 
-            Case SensitivityTornadoFormat.CorrelationCoefficient   'get correlation results and report ranked by CorrCoeff of Input on Output
+            Case SensitivityTornadoFormat.CorrelationCoefficients   'get correlation results and report ranked by CorrCoeff of Input on Output
                 For Each r In correlationResults
                     Dim simInputResult As SimulatedResult = p_SimulationResults.SimulatedInputResult(r.InputIndex, simIndex)
                     rank += 1
@@ -321,7 +321,7 @@ Partial Public Class DXOutputReport
                     dictionaryInputRankedOrder.Add(r.InputIndex, rank)
                 Next r
 
-            Case SensitivityTornadoFormat.StatisticChange
+            Case SensitivityTornadoFormat.ChangeInOutputStatistic
                 'get conditional sensitivity results and report ranked by Range of Statistic (max SensR - min SensR)
                 For Each r In conditionalSensitivityResults
                     Dim simInputResult As SimulatedResult = p_SimulationResults.SimulatedInputResult(r.InputIndex, simIndex)
@@ -361,7 +361,7 @@ p_ImageHeight As Single, p_ImageWidtht As Single, p_ThumbnailText As String, p_S
         Dim graphOptions As ScatterGraphHighlightOptions = Nothing
 
         ' If the sensitivity is statisticsChange then Set up the options for the scatter graph to show the Highlight Subset as well
-        If (p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.StatisticChange) Then
+        If (p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ChangeInOutputStatistic) Then
             graphOptions = New ScatterGraphHighlightOptions(p_SensitivitySettings)
         End If
 
@@ -450,7 +450,7 @@ p_ThumbnailText As String, graphOptions As ScatterGraphHighlightOptions) As XRPi
             If ((scResults IsNot Nothing) AndAlso (Math.Abs(scResults.Significance) >= 0.5)) Then
                 'first column is Significance/Corr Coeff, then SubsetMedian and then SubsetMedianPercentile
                 Select Case scenariosDisplayMode
-                    Case ScenarioDisplayMode.Rank, ScenarioDisplayMode.Median, ScenarioDisplayMode.MedianPercentile
+                    Case ScenarioDisplayMode.ActualValues, ScenarioDisplayMode.PercentileValues, ScenarioDisplayMode.PercentileValues
                         printedRank += 1
                         ' Data rows always start at row 2, whether or not the table reports a
                         ' header.
@@ -461,13 +461,13 @@ p_ThumbnailText As String, graphOptions As ScatterGraphHighlightOptions) As XRPi
                         CType(p_TableScenariosMultiple.Rows(printedRank - 1 + 2).Cells(1), XRFieldEmbeddableControl).Text = simInputResult.ExcelCellAddressDisplayText(1)
                         CType(p_TableScenariosMultiple.Rows(printedRank - 1 + 2).Cells(2), XRFieldEmbeddableControl).Text = simInputResult.Name
 
-                        If (scenariosDisplayMode = ScenarioDisplayMode.Rank) Then
+                        If (scenariosDisplayMode = ScenarioDisplayMode.ActualValues) Then
                             ' Significance is shown as a plain four-decimal number. The Mean
                             ' statistic only selects a numeric format in PutValuesInTableCell.
                             PutValuesInTableCell(CType(p_TableScenariosMultiple.Rows(printedRank - 1 + 2).Cells(3 + scenarioIndex), XRTableCell), scResults.Significance, DistributionStatistic.Mean, dfmt, scResults.Significance.ToString("N4"), "0.0000")
-                        ElseIf (scenariosDisplayMode = ScenarioDisplayMode.Median) Then
+                        ElseIf (scenariosDisplayMode = ScenarioDisplayMode.PercentileValues) Then
                             PutValuesInTableCell(CType(p_TableScenariosMultiple.Rows(printedRank - 1 + 2).Cells(3 + scenarioIndex), XRTableCell), scResults.SubsetMedian, DistributionStatistic.Mean, dfmt)
-                        ElseIf (scenariosDisplayMode = ScenarioDisplayMode.MedianPercentile) Then
+                        ElseIf (scenariosDisplayMode = ScenarioDisplayMode.PercentileValues) Then
                             ' The cell's text is the percentile label, while the numeric value
                             ' stays the raw subset median percentile.
                             PutValuesInTableCell(CType(p_TableScenariosMultiple.Rows(printedRank - 1 + 2).Cells(3 + scenarioIndex), XRTableCell), scResults.SubsetMedianPercentile, DistributionStatistic.Mean, dfmt, FormatUtil.FormatPercentileLabel(scResults.SubsetMedianPercentile))

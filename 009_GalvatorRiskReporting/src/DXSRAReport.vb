@@ -57,7 +57,7 @@ Public Class DXSRAReport
         InitializeReport()
 
         ' First set Paper Kind to Custom to change the page width and height
-        PaperKind = Drawing.Printing.PaperKind.Custom
+        PaperKind = System.Drawing.Printing.PaperKind.Custom
 
         Me.PageWidth = 8000000  ' width of page
         Me.PageHeight = Int32.MaxValue  ' height of page (setting to max so label does not split
@@ -115,7 +115,7 @@ Public Class DXSRAReport
         ' DataSource must be set before the cells are built, because AddBindCellToRow passes
         ' it to every XRBinding.
         DataSource = m_GanttTasks
-        FillDataSources()
+        FillDataSources(False)
 
         ' The Titles table - defines the title and the top set of column headers for the report
         tblHeader = New DXTable
@@ -138,31 +138,31 @@ Public Class DXSRAReport
         ' without the other mislabels the columns.
         With rowHeader.Cells
             ' Create cells for the column headers
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_ID"),
                 .WidthF = ID_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_TaskName"),
                 .WidthF = TASKNAME_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_DeterministicStart"),
                 .WidthF = DATES_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_DeterministicFinish"),
                 .WidthF = DATES_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_StartMin"),
                 .WidthF = DATES_COLUMN_WIDTH
             }
@@ -170,31 +170,31 @@ Public Class DXSRAReport
 
             ' The same resource key serves the percentile column and the mid-statistic column,
             ' and only the substitution argument differs.
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_Start", FormatUtil.FormatPercentileLabel(p_StartDatesPercentile, False)),
                 .WidthF = DATES_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_Start", EnumText.DistributionStatistic(m_Context, p_StartDatesMidStatistic, False)),
                 .WidthF = DATES_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_Finish", EnumText.DistributionStatistic(m_Context, p_FinishDatesMidStatistic, False)),
                 .WidthF = DATES_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_Finish", FormatUtil.FormatPercentileLabel(p_FinishDatesPercentile, False)),
                 .WidthF = DATES_COLUMN_WIDTH
             }
             .Add(cell)
 
-            cell = New DXCell(CellType.stringCell) With {
+            cell = New DXCell(CellType.Label) With {
                 .Text = GetReportLocalizedString("ColumnHeader_FinishMax"),
                 .WidthF = DATES_COLUMN_WIDTH
             }
@@ -203,7 +203,7 @@ Public Class DXSRAReport
             ' This header cell, the extra width above and the CriticalIndex data cell all
             ' depend on the same flag.
             If p_DisplayCriticalIndex Then
-                cell = New DXCell(CellType.stringCell) With {
+                cell = New DXCell(CellType.Label) With {
                     .Text = GetReportLocalizedString("ColumnHeader_CriticalIndex"),
                     .WidthF = CRITICALINDEX_COLUMN_WIDTH
                 }
@@ -242,40 +242,40 @@ Public Class DXSRAReport
         tblData.Rows.Add(rowData)
         ' The columns are too wide to show up as a shape - this is because I'm setting them to
         ' be detached but adding them to the collection does not automatically check for fits
-        AddBindCellToRow(rowData, "Id", CellType.NumericCell, ID_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "Id", CellType.Value, ID_COLUMN_WIDTH,
             TextAlignment.MiddleCenter)
         ' Highlighting requires both flags, so tasks are never colored unless the critical
         ' index column is displayed. The Name cell gets the default "General" format.
-        AddBindCellToRow(rowData, "Name", CellType.StringCell, TASKNAME_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "Name", CellType.Label, TASKNAME_COLUMN_WIDTH,
             TextAlignment.MiddleLeft, , p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "OriginalStartDate", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "OriginalStartDate", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "OriginalFinishDate", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "OriginalFinishDate", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "AltStartDate", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "AltStartDate", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "AltPStartDate", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "AltPStartDate", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "AltStartMid", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "AltStartMid", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "AltFinishMid", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "AltFinishMid", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "AltPFinishDate", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "AltPFinishDate", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
-        AddBindCellToRow(rowData, "AltFinishDate", CellType.StringCell, DATES_COLUMN_WIDTH,
+        AddBindCellToRow(rowData, "AltFinishDate", CellType.Label, DATES_COLUMN_WIDTH,
             TextAlignment.MiddleCenter, strCellFormat, p_DisplayCriticalIndex And p_HighLightCriticalTasks,
             p_HighlightLimit)
         If p_DisplayCriticalIndex Then
             ' With "0.0%", Excel shows 0.853 as 85.3%.
-            AddBindCellToRow(rowData, "CriticalIndex", CellType.StringCell, CRITICALINDEX_COLUMN_WIDTH,
+            AddBindCellToRow(rowData, "CriticalIndex", CellType.Label, CRITICALINDEX_COLUMN_WIDTH,
                 TextAlignment.MiddleCenter, "0.0%", p_DisplayCriticalIndex And p_HighLightCriticalTasks,
                 p_HighlightLimit)
         End If

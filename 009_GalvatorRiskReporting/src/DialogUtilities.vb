@@ -46,9 +46,9 @@ Friend Class DialogUtilities
     Public Shared Function ComboPlacementIndexToApplicationType(ByVal p_Index As Integer) As DT.Reporting.ReportDestinationType
         Select Case p_Index
             Case 0 : Return DT.Reporting.ReportDestinationType.PDF
-            Case 1 : Return DT.Reporting.ReportDestinationType.ExcelWorkbook
-            Case 2 : Return DT.Reporting.ReportDestinationType.ExcelWorkbook
-            Case 3 : Return DT.Reporting.ReportDestinationType.Printer
+            Case 1 : Return DT.Reporting.ReportDestinationType.Excel
+            Case 2 : Return DT.Reporting.ReportDestinationType.Excel
+            Case 3 : Return DT.Reporting.ReportDestinationType.Print
         End Select
     End Function
 
@@ -79,13 +79,13 @@ Friend Class DialogUtilities
         Select Case p_ReportApplicationType
             Case DT.Reporting.ReportDestinationType.PDF
                 Return 0
-            Case DT.Reporting.ReportDestinationType.ExcelWorkbook
+            Case DT.Reporting.ReportDestinationType.Excel
                 If p_ReportExcelWorkbookType = DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook Then
                     Return 1
                 Else
                     Return 2
                 End If
-            Case DT.Reporting.ReportDestinationType.Printer
+            Case DT.Reporting.ReportDestinationType.Print
                 Return 3
         End Select
     End Function
@@ -140,7 +140,7 @@ Friend Class DialogUtilities
         sm_SaveFileDialog.Filter = aFileFilter
 
         ' Printer skips the dialog and falls through to Nothing.
-        If p_ReportApplicationType <> DT.Reporting.ReportDestinationType.Printer Then
+        If p_ReportApplicationType <> DT.Reporting.ReportDestinationType.Print Then
             ' the opening of the actual printers dialog (outside of this code) does take care of this but here's the place to put the 
             ' similar check for PDF that the user is not trying to save it to a file that 
             ' was opened by some other application.

@@ -42,9 +42,9 @@ Public Class PalReportGeneralOptions
         'Setup content of enum list 
         m_DistributionFormat = New List(Of Integer)
         ' The order of this list is the combo order, and its first entry is the setter's fallback.
-        m_DistributionFormat.Add(Main.DistDisplayFormat.Histogram)
         m_DistributionFormat.Add(Main.DistDisplayFormat.RelativeFrequency)
-        m_DistributionFormat.Add(Main.DistDisplayFormat.ProbabilityDensity)
+        m_DistributionFormat.Add(Main.DistDisplayFormat.RelativeFrequency)
+        m_DistributionFormat.Add(Main.DistDisplayFormat.Density)
         m_DistributionFormat.Add(Main.DistDisplayFormat.DiscreteProbability)
         m_DistributionFormat.Add(Main.DistDisplayFormat.CumulativeAscending)
         m_DistributionFormat.Add(Main.DistDisplayFormat.CumulativeDescending)
@@ -52,14 +52,14 @@ Public Class PalReportGeneralOptions
         PalEnumDistributionFormat.ConfigureEnumItems(
             Function(p_Value As Integer) Main.EnumText.DistDisplayFormat(p_Context, CType(p_Value, Main.DistDisplayFormat), False),
                                    m_DistributionFormat)
-        PalEnumDistributionFormat.SelectedEnum = Main.DistDisplayFormat.Histogram
+        PalEnumDistributionFormat.SelectedEnum = Main.DistDisplayFormat.RelativeFrequency
         PalEnumCumulativeOverlayType.ConfigureEnumItems(
             Function(p_Value As Integer) Main.EnumText.DistSecondaryAxisOverlay(p_Context, CType(p_Value, Main.DistSecondaryAxisOverlay), False),
-                                    {Main.DistSecondaryAxisOverlay.None, Main.DistSecondaryAxisOverlay.PDF, Main.DistSecondaryAxisOverlay.CDF})
+                                    {Main.DistSecondaryAxisOverlay.None, Main.DistSecondaryAxisOverlay.CumulativeDescending, Main.DistSecondaryAxisOverlay.CumulativeAscending})
         PalEnumCumulativeOverlayType.SelectedEnum = Main.DistSecondaryAxisOverlay.None
         PalEnumSensitivitiesSelection.ConfigureEnumItems(
             Function(p_Value As Integer) Main.EnumText.SensitivityTornadoFormat(p_Context, CType(p_Value, Main.SensitivityTornadoFormat), False),
-                                    {Main.SensitivityTornadoFormat.ChangeInOutputStatistic, Main.SensitivityTornadoFormat.RegressionCoefficients, Main.SensitivityTornadoFormat.MappedVariableRegressionValues,
+                                    {Main.SensitivityTornadoFormat.ChangeInOutputStatistic, Main.SensitivityTornadoFormat.RegressionCoefficients, Main.SensitivityTornadoFormat.RegressionMappedValues,
                                      Main.SensitivityTornadoFormat.CorrelationCoefficients, Main.SensitivityTornadoFormat.ContributionToVariance})
         'Set default values
         PalEnumSensitivitiesSelection.SelectedEnum = Main.SensitivityTornadoFormat.ChangeInOutputStatistic
@@ -67,8 +67,8 @@ Public Class PalReportGeneralOptions
         DT.CoreUI.SVGImages.ApplySVGButtonImage(SimpleButtonSensitivitiesDefinition.ImageOptions, DT.CoreUI.SVGButtonImage.Help, 16)
         ' DirectCast throws InvalidCastException if the context is not an AddinContext. Licensing
         ' is read once here and is not refreshed later.
-        m_SupportedSensitivityAnalysis_RegressionMappedValues = DirectCast(p_Context, DT.XLUtil.AddinContext).PackFeatureIsLicensed(DT.Core.PackFeature.SensitivityAnalysisRegressionMappedValues)
-        m_SupportedSensitivityAnalysis_ContributionToVariance = DirectCast(p_Context, DT.XLUtil.AddinContext).PackFeatureIsLicensed(DT.Core.PackFeature.SensitivityAnalysisContributionToVariance)
+        m_SupportedSensitivityAnalysis_RegressionMappedValues = DirectCast(p_Context, DT.XLUtil.AddinContext).PackFeatureIsLicensed(DT.Core.PackFeature.SensitivityAnalysis_RegressionMappedValues)
+        m_SupportedSensitivityAnalysis_ContributionToVariance = DirectCast(p_Context, DT.XLUtil.AddinContext).PackFeatureIsLicensed(DT.Core.PackFeature.SensitivityAnalysis_ContributionToVariance)
         UpdateControl()
     End Sub
 
@@ -152,16 +152,16 @@ Public Class PalReportGeneralOptions
         ' method. Report types not listed here show all four rows. Graphs reports leave only the
         ' sensitivity row.
         Select Case m_ReportType
-            Case Main.ReportType.DetailedStatistics
+            Case Main.ReportType.OutputsV8
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPCheckEditIncludeGraphs))
-            Case Main.ReportType.UncertaintySensitivity
+            Case Main.ReportType.InputsV8
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPCheckEditIncludeGraphs))
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPLabelSensitivityCalculationMethod))
-            Case Main.ReportType.OutcomeSensitivity
+            Case Main.ReportType.DetailedStatisticsV8
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPLabelSensitivityCalculationMethod))
-            Case Main.ReportType.KPISensitivity
+            Case Main.ReportType.SummaryStatisticsV8
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPLabelSensitivityCalculationMethod))
-            Case Main.ReportType.Graphs
+            Case Main.ReportType.SensitivitiesV8
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPCheckEditIncludeGraphs))
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPLabelDistributionFormat))
                 hideOptionList.Add(TableLayoutPanelOptions.GetRow(PalTLPLabelCumulativeOverlay))
@@ -196,17 +196,17 @@ Public Class PalReportGeneralOptions
         ResetButtonEnableStatus()
 
         Select Case m_ReportType
-            Case Main.ReportType.DetailedStatistics
+            Case Main.ReportType.OutputsV8
                 Select Case p_ReportType
                     ' Selection layouts keep the sensitivity options but drop distribution and
                     ' overlay.
-                    Case DT.Reporting.ReportUniversalLayoutStyle.DefinedSelection, DT.Reporting.ReportUniversalLayoutStyle.DefinedSelectionWords
+                    Case DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeTables, DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeTables
                         'Only Selection-based report has no graphs
                         loc_DistributionFormatEnabled = False
                         loc_CumulativeOverlayEnabled = False
                     ' Double-range layouts keep the distribution format but drop sensitivity, its
                     ' help button and the overlay.
-                    Case DT.Reporting.ReportUniversalLayoutStyle.DoubleRangeSelection, DT.Reporting.ReportUniversalLayoutStyle.DoubleRangeSelectionWords
+                    Case DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeTables, DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeTables
                         'Only Double-range report has no sensitivity options
                         loc_SensitivitiesSelection = False
                         loc_CumulativeOverlayEnabled = False
@@ -215,7 +215,7 @@ Public Class PalReportGeneralOptions
                 PalEnumCumulativeOverlayType.Enabled = loc_CumulativeOverlayEnabled
                 PalEnumSensitivitiesSelection.Enabled = loc_SensitivitiesSelection
                 SimpleButtonSensitivitiesDefinition.Enabled = loc_SensitivitiesSelection
-            Case Main.ReportType.UncertaintySensitivity
+            Case Main.ReportType.InputsV8
                 'ReportGraphOptions doesn't detect whether each simulation result from Graph sheet is licensed or not.
                 'Therefore included option for RM simulation itself. This should be redesigned with direct access to license information
                 loc_IncludeGraphEnabled = p_NumberOfSimulations < 2
@@ -225,9 +225,9 @@ Public Class PalReportGeneralOptions
                 End If
                 Select Case p_ReportType
                     ' Histogram layouts keep the distribution format but not the overlay.
-                    Case DT.Reporting.ReportUniversalLayoutStyle.HistogramAndStatistics, DT.Reporting.ReportUniversalLayoutStyle.GraphsOnlyHistogramDefault
+                    Case DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeGraphs, DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeGraphs
                         loc_CumulativeOverlayEnabled = False
-                    Case DT.Reporting.ReportUniversalLayoutStyle.GraphsOnlyTornadoDefault
+                    Case DT.Reporting.ReportUniversalLayoutStyle.SensitivityGraphTable
                         'Only Tornado report has no Distribution options
                         loc_DistributionFormatEnabled = False
                         loc_CumulativeOverlayEnabled = False
@@ -239,7 +239,7 @@ Public Class PalReportGeneralOptions
                 PalEnumCumulativeOverlayType.Enabled = loc_CumulativeOverlayEnabled
             ' Distribution and overlay follow the current IncludeGraphs state, so this must be
             ' called again after the box changes.
-            Case Main.ReportType.OutcomeSensitivity, Main.ReportType.KPISensitivity
+            Case Main.ReportType.DetailedStatisticsV8, Main.ReportType.SummaryStatisticsV8
                 PalEnumDistributionFormat.Enabled = IncludeGraphs
                 PalEnumCumulativeOverlayType.Enabled = IncludeGraphs
         End Select
@@ -253,7 +253,7 @@ Public Class PalReportGeneralOptions
         'Determine Sensitivity Approach warning
         Dim loc_SensitivitiesWarningStatus As Boolean = False
         Select Case PalEnumSensitivitiesSelection.SelectedEnum
-            Case Main.SensitivityTornadoFormat.MappedVariableRegressionValues
+            Case Main.SensitivityTornadoFormat.RegressionMappedValues
                 loc_SensitivitiesWarningStatus = Not SupportedRegressionMappedValues
             Case Main.SensitivityTornadoFormat.ContributionToVariance
                 loc_SensitivitiesWarningStatus = Not SupportedContributionToVariance

@@ -15,7 +15,7 @@ Public Class ReportRange
     ''' <summary>
     ''' Stays UNDEFINED when the parameterless constructor is used, until Status is set.
     ''' </summary>
-    Private m_Status As ReportRangeStatus = ReportRangeStatus.UNDEFINED
+    Private m_Status As ReportRangeStatus = ReportRangeStatus.None
     ''' <summary>
     ''' No constructor sets this. It keeps the enum default until SelectionType is assigned.
     ''' </summary>
@@ -37,7 +37,7 @@ Public Class ReportRange
     ''' <summary>
     ''' Constructor
     ''' </summary>
-    Public Sub New(ByRef p_Range() As Excel.Range, ByVal p_Status As ReportRangeStatus, ByVal p_ReportSelectionMode As ReportSelectionMode, ByVal p_ReportType As ReportType, ByVal p_ReportTypeSelected As Boolean)
+    Public Sub New(ByRef p_Range() As Excel.Range, ByVal p_Status As ReportRangeStatus, ByVal p_ReportSelectionMode As ReportSelectionMode, ByVal p_ReportType As ReportType, Optional ByVal p_ReportTypeSelected As Boolean = True)
         ' Arrays are reference types, so the caller's array is stored, not a copy. Later
         ' changes to its elements show up here.
         Me.m_Range = p_Range

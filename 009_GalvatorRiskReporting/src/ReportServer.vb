@@ -83,7 +83,7 @@ Public Class ReportServer
     ' The table is sized from the array and anchored at the current cell. A 5 by 8 array fills 5
     ' rows and 8 columns.
     Dim tableRange As Excel.Range = p_ReportPage.CurrentCell.Resize(p_TableValues.GetLength(0), p_TableValues.GetLength(1))
-    p_ReportPage.FormatTable(tableRange, True, p_HeaderRows, HasOuterBorder:=True)
+    p_ReportPage.FormatTable(tableRange, True, p_HeaderRows, p_AllBordersInsideHeaders:=True)
 
 
     ' The current cell moves past the table plus one blank row. tableRange keeps the original
@@ -190,11 +190,11 @@ Public Class ReportServer
     Try
       'bug 7558 The default reportsetup that gets returned from GetReportSettings does not make any calls to the Main project routines to get ranges so there is no need to open a workbook silently and wrap
       'it with specific application states. The default report setup can be called either in Silent mode or Application error-free mode.
-      Dim reportSetup As New ReportSetup(ctx, "Automatic report", ReportType.MultiReport, p_SimulationResults.Context.ExcelApplication.ActiveWorkbook, False)
+      Dim reportSetup As New ReportSetup(ctx, "Automatic report", ReportType.MultipleV8, p_SimulationResults.Context.ExcelApplication.ActiveWorkbook, False)
       Settings.GetReportSettings(ctx, reportSetup, ctx.ExcelApplication.ActiveWorkbook)
       ' Set again after loading settings, so the automatic report is a multi-report whatever the
       ' stored settings hold.
-      reportSetup.ReportType = ReportType.MultiReport
+      reportSetup.ReportType = ReportType.MultipleV8
 
       ' Nothing is built when automatic reports are turned off.
       If (Not reportSetup.AutomaticallyGenerateReports) Then
@@ -250,14 +250,14 @@ Public Class ReportServer
       Galvator.DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, sRes.ResourceString("ProgressWindow_Status_Initializing"), 100)
 
       Dim origStatusText As String = sRes.ResourceString("ExcelStatus_GeneratingReport", p_ReportSetup.ReportFileName)
-      p_InterfaceState = XLApplication.SetInterfaceState(c.ExcelApplication, statusText:=origStatusText)
+      p_InterfaceState = XLApplication.SetInterfaceState(c.ExcelApplication, p_StatusBarMessage:=origStatusText)
 
       'Turn on copy objects with cells for benefit of progress bar.
       c.ExcelApplication.CopyObjectsWithCells = True
 
 
       'Create DevEx report object.
-      If p_ReportSetup.ReportType = ReportType.MultiReport Then
+      If p_ReportSetup.ReportType = ReportType.MultipleV8 Then
         reportDevEx = New DXOutputReport(p_ReportSetup, c)
         mainReport = Utilities.MakeMultipleReport(reportDevEx, p_ReportSetup, p_SimulationResults, c, p_SimpleProgressWindow)
       Else
@@ -272,7 +272,7 @@ Public Class ReportServer
       End If
 
       'Do not show alerts
-      c.AppEnabledState = AppEnabledState.None
+      c.AppEnabledState = AppEnabledState.FullyEnabled
 
       'Send Report somewhere depending on its destination.
       SendReportSomewhere(c, mainReport, p_ReportSetup, p_SimpleProgressWindow, p_IsAutomaticSimulationReport)
@@ -320,7 +320,7 @@ Public Class ReportServer
     Dim destSheet As Excel.Worksheet = Nothing
     Dim warningSheet As Excel.Worksheet = Nothing
 
-    If p_ReportSetup.ReportType = ReportType.MultiReport Then
+    If p_ReportSetup.ReportType = ReportType.MultipleV8 Then
       isMultiReportButNotOnlyReport = p_ReportSetup.MultiOutputReports Or p_ReportSetup.MultiInputReports Or
                                       p_ReportSetup.MultiSummaryOutputResults Or p_ReportSetup.MultiDetailedStatistics Or
                                       p_ReportSetup.MultiSensitivities Or p_ReportSetup.MultiScenarios Or p_ReportSetup.MultiSimulationData
@@ -331,7 +331,7 @@ Public Class ReportServer
       Dim fileName As String = p_ReportSetup.ReportFileName
       Dim tempExcelFilepath As String = Nothing
 
-      If Not p_ReportSetup.ReportDestination = ReportDestinationType.Printer Then
+      If Not p_ReportSetup.ReportDestination = ReportDestinationType.Print Then
         Galvator.DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, sRes.ResourceString("ProgressWindow_Status_ExportingReports"), p_Report.DevExReport.Pages.Count)
         LinkProgressBarToReport(p_Report.DevExReport, p_SimpleProgressWindow)
       End If
@@ -345,7 +345,7 @@ Public Class ReportServer
             p_Report.DevExReport.PageWidth = 50000
             p_Report.DevExReport.PageHeight = 50000
 
-            p_InterfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, statusText:=sRes.ResourceString("ExcelStatus_GeneratingExcelReports"), deactivateUserInterface:=True)
+            p_InterfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, p_StatusBarMessage:=sRes.ResourceString("ExcelStatus_GeneratingExcelReports"), p_TurnScreenUpdateOff:=True)
             Dim isOldXLSFormat As Boolean = DestinationWorkbookIsInOldXLSFormat(p_ReportSetup.ReportWhichExcelWorkbook, p_ReportSetup.SourceWorkbook)
             ' The temporary export uses the destination's file format. Excel will not copy sheets
             ' from a larger-grid .xlsx workbook into an old .xls workbook.
@@ -354,14 +354,14 @@ Public Class ReportServer
             Thread.Sleep(1000)
             GCUtil.CollectAndRunFinalizers()
 
-          Case ReportDestinationType.Printer
+          Case ReportDestinationType.Print
             Using printTool As ReportPrintTool = New ReportPrintTool(p_Report.DevExReport, False)
               printTool.PrintDialog()
             End Using
         End Select
 
 
-        If p_ReportSetup.ReportDestination <> ReportDestinationType.Printer Then
+        If p_ReportSetup.ReportDestination <> ReportDestinationType.Print Then
           ' Without this flag nothing is opened or copied, and the Excel export stays in the
           ' temporary folder.
           If p_ReportSetup.OpenGeneratedReport Then
@@ -391,10 +391,10 @@ Public Class ReportServer
 
     'Bug 8543
     'We are not sure about this utility for Printing or generate PDf files
-    If p_ReportSetup.ReportType = ReportType.MultiReport AndAlso (p_ReportSetup.MultiTemplate And p_ReportSetup.ReportDestination = ReportDestinationType.Excel) Then
+    If p_ReportSetup.ReportType = ReportType.MultipleV8 AndAlso (p_ReportSetup.MultiTemplate And p_ReportSetup.ReportDestination = ReportDestinationType.Excel) Then
       ' When no workbook came from the copy step and an existing workbook was requested, the
       ' active workbook receives the template sheets.
-      If workbookCreated Is Nothing And p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.UseExisting Then
+      If workbookCreated Is Nothing And p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
         workbookCreated = p_Context.ExcelApplication.ActiveWorkbook
       End If
       'ED-16506-Incorrect naming of sheets
@@ -412,7 +412,7 @@ Public Class ReportServer
 
     ' Only new workbooks are saved, as .xlsx, to ReportFileName. Existing workbooks are left
     ' unsaved.
-    If (p_ReportSetup.ReportDestination = ReportDestinationType.Excel And p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.CreateNew AndAlso workbookCreated IsNot Nothing) Then
+    If (p_ReportSetup.ReportDestination = ReportDestinationType.Excel And p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook AndAlso workbookCreated IsNot Nothing) Then
       workbookCreated.SaveAs(p_ReportSetup.ReportFileName, Excel.XlFileFormat.xlOpenXMLWorkbook)
       Thread.Sleep(500)
     End If
@@ -439,19 +439,19 @@ Public Class ReportServer
 
     ' A new workbook is used only when CreateNew was requested and none exists yet. Otherwise
     ' p_DestinationWorkbook must not be Nothing, because it is activated.
-    If p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.CreateNew And p_DestinationWorkbook Is Nothing Then
-      sheets.ExcelWorkbookType = ReportExcelWorkbookType.CreateNew
+    If p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook And p_DestinationWorkbook Is Nothing Then
+      sheets.ExcelWorkbookType = ReportExcelWorkbookType.NewWorkbook
     Else
       'If we have not selected a destination workbook then we should create a new one.
       'If we have a destination workbook then we must activate it before adding any sheets to it.
-      sheets.ExcelWorkbookType = ReportExcelWorkbookType.UseExisting
+      sheets.ExcelWorkbookType = ReportExcelWorkbookType.ActiveWorkbook
       p_DestinationWorkbook.Activate()
     End If
 
     With wrapperReport
       .DevExReport.ReportOutput = sheets.ApplicationType
       .DevExReport.ReportName = sRes.ResourceString("TemplateSheet_ReportName")
-      .DevExReport.ColorScheme = ReportColorScheme.Blue
+      .DevExReport.ColorScheme = ReportColorScheme.OfficeTheme
       .DevExReport.ReportWhichExcelWorkbook = sheets.ExcelWorkbookType
       ' Progress is shown only when there is more than one template sheet.
       .ShowProgress = If(p_ReportSetup.Context.KnownWorkbooks.NumTemplateSheets > 1, True, False)
@@ -483,7 +483,7 @@ Public Class ReportServer
       sheetName = CType(p_SourceWorkBook.Sheets(y), Excel.Worksheet).Name
       ' The warning sheet is recognized by its localized name in the source workbook, before any
       ' renaming.
-      isWarningReportWorksheet = (sheetName.CompareTo(Utilities.GetReportSheetName(p_Context, ReportUniversalLayoutStyle.RiskComputerSpeedWarning)) = 0)
+      isWarningReportWorksheet = (sheetName.CompareTo(Utilities.GetReportSheetName(p_Context, ReportUniversalLayoutStyle.WarningReport)) = 0)
       ' The unique name is chosen before the copy, against names already in the destination, and
       ' applied to the copy afterwards.
       If XLWorksheet.Exists(p_DestinationWorkBook, sheetName) Then
@@ -562,7 +562,7 @@ Public Class ReportServer
   End Function
   Private Shared Function DestinationWorkbookIsInOldXLSFormat(p_reportWhichExcelWorkbook As ReportExcelWorkbookType, p_SourceWorkbook As Excel.Workbook) As Boolean
     ' Only an existing workbook can be in an old format; new workbooks are saved as .xlsx.
-    If p_reportWhichExcelWorkbook = ReportExcelWorkbookType.UseExisting Then
+    If p_reportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
       Select Case p_SourceWorkbook.FileFormat
         ' Pre-2007 binary formats, whose sheets have a smaller grid.
         Case Excel.XlFileFormat.xlExcel5, Excel.XlFileFormat.xlExcel8, Excel.XlFileFormat.xlExcel9795
@@ -606,7 +606,7 @@ Public Class ReportServer
       ' Opened read-only with links not updated. The copy step only reads from it.
       tempWorkbook = p_Context.ExcelApplication.Workbooks.Open(tempExcelFilepath, UpdateLinks:=False, ReadOnly:=True)
 
-      If reportWhichExcelWorkbook = ReportExcelWorkbookType.UseExisting Then
+      If reportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
         destinationWorkbook.Activate()
         System.Windows.Forms.Application.DoEvents()
         Dim XLd As Integer = destinationWorkbook.Worksheets.Count
@@ -643,7 +643,7 @@ Public Class ReportServer
     Finally
       ' For a new workbook this runs on success and on failure, removing leftover non-report
       ' sheets and selecting the first sheet.
-      If reportWhichExcelWorkbook = ReportExcelWorkbookType.CreateNew AndAlso destinationWorkbook IsNot Nothing Then
+      If reportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook AndAlso destinationWorkbook IsNot Nothing Then
         RemoveNonReportSheets(destinationWorkbook)
         'BUG 8495 When running a Simulation, the current master model does not become the master sheet of a Multi-Report. 
         'Set the current worksheet back to the first sheet.
@@ -748,12 +748,12 @@ Public Class ReportServer
     Dim p_ProgressWindow As ISimpleProgressWindow
     Dim rprt As DXOptimizationReport = New DXOptimizationReport(p_OptModel)
 
-    If p_OptimizationReportType = OptimizationReport.EFLogReports Then
+    If p_OptimizationReportType = OptimizationReport.LogProgressSteps Then
       ' Efficient frontier logs need a valid trial; plain logs need any trial.
       If p_OptModel.CurrentOptModel.Results.NumValidTrials < 1 Then
         Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Risk, "OptimizationReports_ErrorMessage_NoLogInformationExist"))
       End If
-    ElseIf p_OptimizationReportType = OptimizationReport.LogReports Then
+    ElseIf p_OptimizationReportType = OptimizationReport.LogAllTrials Then
       If p_OptModel.CurrentOptModel.Results.NumTrials < 1 Then
         Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Risk, "OptimizationReports_ErrorMessage_NoLogInformationExist"))
       End If
@@ -773,8 +773,8 @@ Public Class ReportServer
     p_ProgressWindow = p_Context.ShowSimpleProgressWindow(sRes.ResourceString("ProgressWindow_Status_Initializing"))
 
     Dim wrapperReport As New Report(rprt)
-    Dim p_InterfaceState As InterfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, statusText:=sRes.ResourceString("StatusBar_GeneratingResults"),
-                                                                             deactivateUserInterface:=True)
+    Dim p_InterfaceState As InterfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, p_StatusBarMessage:=sRes.ResourceString("StatusBar_GeneratingResults"),
+                                                                             p_TurnScreenUpdateOff:=True)
 
     Dim isMainReportFromHanldedLogDetails As Boolean = False
     Dim isMainReportMergedWithHanldedLogDetails As Boolean = False
@@ -792,7 +792,7 @@ Public Class ReportServer
 
         isMainReportFromHanldedLogDetails = True
       End If
-      If p_OptimizationReportType And OptimizationReport.LogReports Then
+      If p_OptimizationReportType And OptimizationReport.LogAllTrials Then
         Dim trials As DXOptimizationReport = New DXOptimizationReport(p_OptModel)
         Dim pageInfo As ReportSetup.ExcelPage = trials.BuildLogTrialsReport(p_ProgressWindow, True)
 
@@ -812,10 +812,10 @@ Public Class ReportServer
 
         isMainReportFromHanldedLogDetails = True
       End If
-      If p_OptimizationReportType And OptimizationReport.EFLogReports Then
+      If p_OptimizationReportType And OptimizationReport.LogProgressSteps Then
         ' An optimization-with-simulation run gets one efficient frontier log. Other runs get one
         ' log per efficient frontier run.
-        If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.OptSimulation Then
+        If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Standard Then
           Dim efTrials As DXOptimizationReport = New DXOptimizationReport(p_OptModel)
           Dim pageInfo As ReportSetup.ExcelPage = efTrials.BuildLogTrialsReport(p_ProgressWindow, False)
 
@@ -909,8 +909,8 @@ Public Class ReportServer
       Dim progressWindow As ISimpleProgressWindow = c.ShowSimpleProgressWindow(sRes.ResourceString("ProgressWindow_Status_Initializing"))
       rprt.BuildEfficientFrontierLog(progressWindow, p_Index)
       Dim wrapperReport As New Report(rprt)
-      Dim p_InterfaceState As InterfaceState = XLApplication.SetInterfaceState(c.ExcelApplication, statusText:=sRes.ResourceString("StatusBar_GeneratingResults"),
-                                                                               deactivateUserInterface:=True)
+      Dim p_InterfaceState As InterfaceState = XLApplication.SetInterfaceState(c.ExcelApplication, p_StatusBarMessage:=sRes.ResourceString("StatusBar_GeneratingResults"),
+                                                                               p_TurnScreenUpdateOff:=True)
       Try
         Dim sheetNames As List(Of String) = New List(Of String)() From {
           sRes.ResourceString("ReportSheetName_LogReports")}
@@ -1116,8 +1116,8 @@ Public Class ReportServer
     Dim p_ProgressWindow As ISimpleProgressWindow = p_Context.ShowSimpleProgressWindow(sRes.ResourceString("ProgressWindow_Status_Initializing"))
 
     Dim wrapperReport As New Report(rprt)
-    Dim p_InterfaceState As InterfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, statusText:=sRes.ResourceString("StatusBar_GeneratingResults"),
-                                                                             deactivateUserInterface:=True)
+    Dim p_InterfaceState As InterfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, p_StatusBarMessage:=sRes.ResourceString("StatusBar_GeneratingResults"),
+                                                                             p_TurnScreenUpdateOff:=True)
     Try
       ' The Gantt report exports as a single page.
       Dim ganttPageInfo As Galvator.Risk.Main.ReportSetup.ExcelPage = rprt.GenerateProbabilisticReport(p_DisplayCriticalIndex, p_StartDatesPercentile,

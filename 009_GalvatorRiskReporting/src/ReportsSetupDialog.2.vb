@@ -20,10 +20,6 @@ Partial Public Class ReportsSetupDialog
     ''' declaration, or the Implements clause stops compiling. RaiseEvent does nothing when no
     ''' handler is attached, so the dialog does not depend on a listener being present.
     ''' </summary>
-    Public Event DisplayScenarioAnalysisSettingsDialog As Galvator.Risk.MainUI.IReportSetupDialog.DisplayScenarioAnalysisSettingsDialogEventHandler Implements Galvator.Risk.MainUI.IReportSetupDialog.DisplayScenarioAnalysisSettingsDialog
-    Public Event DisplaySensitivitySettingsDialogForOutputReport As Galvator.Risk.MainUI.IReportSetupDialog.DisplaySensitivitySettingsDialogForOutputReportEventHandler Implements Galvator.Risk.MainUI.IReportSetupDialog.DisplaySensitivitySettingsDialogForOutputReport
-    Public Event DisplaySensitivitySettingsDialogForSensitivityReport As Galvator.Risk.MainUI.IReportSetupDialog.DisplaySensitivitySettingsDialogForSensitivityReportEventHandler Implements Galvator.Risk.MainUI.IReportSetupDialog.DisplaySensitivitySettingsDialogForSensitivityReport
-    Public Event TileBarSelectionChanged As Galvator.Risk.MainUI.IReportSetupDialog.TileBarSelectionChangedEventHandler Implements Galvator.Risk.MainUI.IReportSetupDialog.TileBarSelectionChanged
     Public Event ResetSettingsToDefault As Galvator.Risk.MainUI.IReportSetupDialog.ResetSettingsToDefaultEventHandler Implements Galvator.Risk.MainUI.IReportSetupDialog.ResetSettingsToDefault
     Public Event SetSettingsToDefault As Galvator.Risk.MainUI.IReportSetupDialog.SetSettingsToDefaultEventHandler Implements Galvator.Risk.MainUI.IReportSetupDialog.SetSettingsToDefault
 

@@ -7,10 +7,8 @@ Partial Public Class ReportsSetupDialog
     Inherits DT.CoreUI.GalvatorDialog
     Implements MainUI.IReportSetupDialog
 
-    Public Event SetSettingsToDefault As MainUI.IReportSetupDialog.SetSettingsToDefaultEventHandler Implements MainUI.IReportSetupDialog.SetSettingsToDefault
-
-    Public Property ScenarioAnalysisSettings As Main.ScenarioSettings
-    Public Property SensitivitySettings As Main.SensitivitySettings
+    Public Property ScenarioAnalysisSettings As Main.ScenarioSettings Implements MainUI.IReportSetupDialog.ScenarioAnalysisSettings
+    Public Property SensitivitySettings As Main.SensitivitySettings Implements MainUI.IReportSetupDialog.SensitivitySettings
 
     Private WithEvents m_ReportGeneralOptions As PalReportGeneralOptions
     Private WithEvents m_ReportTimeSeriesOptions As PalReportTimeSeriesOptions
@@ -41,7 +39,7 @@ Partial Public Class ReportsSetupDialog
         m_ReportSetupUpdate = New ReportSetup(m_RiskContext, "TempName")
 
         'The minimize/restore button is replaced with a DropDown button. 
-        InitializeStandardDropDownButton(DXDropDownGearButton, DT.CoreUI.StandardDropDownButton.SetDefaults, Nothing)
+        InitializeStandardDropDownButton(DXDropDownGearButton, DT.CoreUI.StandardDropDownButton.Settings, Nothing)
 
         ' The callback is kept in a field, so the selector and the dialog refer to one delegate
         ' instance.
@@ -86,18 +84,18 @@ Partial Public Class ReportsSetupDialog
         Dim sensInOut As SelectionInputOutputType = SelectionInputOutputType.None
 
         'Set the mode to get the correct number allowed for the selector
-        If m_ReportSetup.ReportType = ReportType.SensitivityAnalysis Or m_ReportSetup.ReportType = ReportType.SimulationDetailedResults Or m_ReportSetup.ReportType = ReportType.ExportSimulationData Then
+        If m_ReportSetup.ReportType = ReportType.SummaryStatisticsV8 Or m_ReportSetup.ReportType = ReportType.DetailedStatisticsV8 Or m_ReportSetup.ReportType = ReportType.SimulationData Then
             Select Case m_ReportSetup.ReportType
-                Case ReportType.SensitivityAnalysis
-                    If m_ReportSetup.SubTypeSummary = ReportSummarySubType.InputOutput Then
+                Case ReportType.SummaryStatisticsV8
+                    If m_ReportSetup.SubTypeSummary = ReportSummarySubType.InputsOutputs Then
                         sensInOut = SelectionInputOutputType.InputOutput
                     End If
-                Case ReportType.SimulationDetailedResults
-                    If m_ReportSetup.SubTypeDetails = ReportDetailsSubType.InputOutput Then
+                Case ReportType.DetailedStatisticsV8
+                    If m_ReportSetup.SubTypeDetails = ReportDetailsSubType.InputsOutputs Then
                         sensInOut = SelectionInputOutputType.InputOutput
                     End If
-                Case ReportType.ExportSimulationData
-                    If m_ReportSetup.SubTypeSimulationData = ReportSimulationDataSubType.InputOutput Then
+                Case ReportType.SimulationData
+                    If m_ReportSetup.SubTypeSimulationData = ReportSimulationDataSubType.InputsOutputs Then
                         sensInOut = SelectionInputOutputType.InputOutput
                     End If
             End Select
@@ -138,23 +136,23 @@ Partial Public Class ReportsSetupDialog
         ' SensitivitySettings holds the setup's own settings object, not a copy. Writing
         ' CalculationMethod to it later changes the setup directly. For other report types,
         ' SensitivitySettings keeps whatever it held before.
-        If p_ReportSetup.ReportType = ReportType.SimulationSummary Then
+        If p_ReportSetup.ReportType = ReportType.OutputsV8 Then
             SensitivitySettings = m_ReportSetup.SensitivitySettingsOutputs
-        ElseIf p_ReportSetup.ReportType = ReportType.Sensitivity Then
+        ElseIf p_ReportSetup.ReportType = ReportType.SensitivitiesV8 Then
             SensitivitySettings = m_ReportSetup.SensitivitySettings
         End If
 
         ' Exporting simulation data may only go to a worksheet or a workbook. The other report
         ' types also offer PDF and Word.
-        If p_ReportSetup.ReportType = ReportType.ExportSimulationData Then
+        If p_ReportSetup.ReportType = ReportType.SimulationData Then
             PalEnumComboApplicationType.ConfigureEnumItems(Function(p_Value) DialogUtilities.ComboPlacementValueToString(m_RiskContext, p_Value),
-                 {DialogUtilities.ReportDestination.tabWorksheet, DialogUtilities.ReportDestination.tabImportWorkbook})
+                 {DialogUtilities.ReportDestination.ReportDestinationExcelActiveWorkbook, DialogUtilities.ReportDestination.ReportDestinationExcelNewWorkbook})
         Else
             PalEnumComboApplicationType.ConfigureEnumItems(Function(p_Value) DialogUtilities.ComboPlacementValueToString(m_RiskContext, p_Value),
-                DialogUtilities.ReportDestination.tabPDF,
-                DialogUtilities.ReportDestination.tabWorksheet,
-                DialogUtilities.ReportDestination.tabImportWorkbook,
-                    DialogUtilities.ReportDestination.tabWord)
+                DialogUtilities.ReportDestination.ReportDestinationPDF,
+                DialogUtilities.ReportDestination.ReportDestinationExcelActiveWorkbook,
+                DialogUtilities.ReportDestination.ReportDestinationExcelNewWorkbook,
+                    DialogUtilities.ReportDestination.ReportDestinationPrinter)
         End If
 
         ' The destination is reset to the first listed entry on every call: worksheet for data
@@ -201,33 +199,33 @@ Partial Public Class ReportsSetupDialog
     ''' </summary>
     Private Sub GetReportSubTypesSelectionsCopy(ByRef p_ReportSetup As ReportSetup, ByVal p_ReportType As Main.ReportType)
         Select Case p_ReportType
-            Case Main.ReportType.SimulationSummary
+            Case Main.ReportType.OutputsV8
                 p_ReportSetup.SelectedOutputMode = PalRadioGroupSelectionMode
                 p_ReportSetup.OutputResultRefsOutputs = New List(Of Main.SimulatedResultReference)(p_ReportSetup.OutputResultsRef)
                 ' Only the summary and inputs-only types keep a count, and it is taken from the
                 ' copy just made.
                 p_ReportSetup.NumberOfOutputs = p_ReportSetup.OutputResultRefsOutputs.Count
-            Case Main.ReportType.ReportInputsOnly
+            Case Main.ReportType.InputsV8
                 p_ReportSetup.SelectedInputMode = PalRadioGroupSelectionMode
                 p_ReportSetup.InputResultRefsInputs = New List(Of Main.SimulatedResultReference)(p_ReportSetup.InputResultsRef)
                 p_ReportSetup.NumberOfInputs = p_ReportSetup.InputResultRefsInputs.Count
-            Case Main.ReportType.SimulationDetailedResults
+            Case Main.ReportType.DetailedStatisticsV8
                 p_ReportSetup.SelectedDetailsMode = PalRadioGroupSelectionMode
                 p_ReportSetup.OutputResultRefsDetails = New List(Of Main.SimulatedResultReference)(p_ReportSetup.OutputResultsRef)
                 p_ReportSetup.InputResultRefsSDetails = New List(Of Main.SimulatedResultReference)(p_ReportSetup.InputResultsRef)
-            Case Main.ReportType.SensitivityAnalysis
+            Case Main.ReportType.SummaryStatisticsV8
                 p_ReportSetup.SelectedSummaryMode = PalRadioGroupSelectionMode
                 p_ReportSetup.OutputResultRefsSummary = New List(Of Main.SimulatedResultReference)(p_ReportSetup.OutputResultsRef)
                 p_ReportSetup.InputResultRefsSummary = New List(Of Main.SimulatedResultReference)(p_ReportSetup.InputResultsRef)
-            Case Main.ReportType.Sensitivity
+            Case Main.ReportType.SensitivitiesV8
                 p_ReportSetup.SelectedSensitivityMode = PalRadioGroupSelectionMode
                 p_ReportSetup.OutputResultRefsSensitivity = New List(Of Main.SimulatedResultReference)(p_ReportSetup.OutputResultsRef)
                 p_ReportSetup.InputResultRefsSensitivity = New List(Of Main.SimulatedResultReference)(p_ReportSetup.InputResultsRef)
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 p_ReportSetup.SelectedScenariosMode = PalRadioGroupSelectionMode
                 p_ReportSetup.OutputResultRefsScenarios = New List(Of Main.SimulatedResultReference)(p_ReportSetup.OutputResultsRef)
                 p_ReportSetup.InputResultRefsScenarios = New List(Of Main.SimulatedResultReference)(p_ReportSetup.InputResultsRef)
-            Case ReportType.ExportSimulationData
+            Case ReportType.SimulationData
                 p_ReportSetup.SelectedSimulationDataMode = PalRadioGroupSelectionMode
                 p_ReportSetup.SimulationDataOutputResultsRef = New List(Of Main.SimulatedResultReference)(p_ReportSetup.OutputResultsRef)
                 p_ReportSetup.SimulationDataInputResultsRef = New List(Of Main.SimulatedResultReference)(p_ReportSetup.InputResultsRef)
@@ -244,12 +242,12 @@ Partial Public Class ReportsSetupDialog
         m_ReportSetup.ReportDestination = DialogUtilities.ComboPlacementIndexToApplicationType(PalEnumComboApplicationType.SelectedEnum)
         m_ReportSetup.OpenGeneratedReport = (DXCheckOpenInApplication.CheckState = CheckState.Checked)
 
-        If m_ReportSetup.ReportType = ReportType.SimulationSummary Then
+        If m_ReportSetup.ReportType = ReportType.OutputsV8 Then
             ' CalculationMethod is written into the shared settings object before it is assigned
             ' back to the setup.
             SensitivitySettings.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
             m_ReportSetup.SensitivitySettingsOutputs = SensitivitySettings
-        ElseIf m_ReportSetup.ReportType = ReportType.Sensitivity Then
+        ElseIf m_ReportSetup.ReportType = ReportType.SensitivitiesV8 Then
             SensitivitySettings.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
             m_ReportSetup.SensitivitySettings = SensitivitySettings
         End If
@@ -257,28 +255,28 @@ Partial Public Class ReportsSetupDialog
         m_ReportSetup.DistributionDisplayFormat = m_ReportGeneralOptions.DistributionFormat
 
         Select Case m_ReportSetup.ReportType
-            Case Main.ReportType.SimulationSummary
+            Case Main.ReportType.OutputsV8
                 m_ReportSetup.CumulativeOverlayFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 m_ReportSetup.SelectedOutputMode = selectionMode
-            Case Main.ReportType.ReportInputsOnly
+            Case Main.ReportType.InputsV8
                 m_ReportSetup.CumulativeOverlayInputsFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 m_ReportSetup.TimeSeries_CenterlineStatistic = m_ReportTimeSeriesOptions.CenterLine
                 m_ReportSetup.TimeSeries_InnerBandStatistic = m_ReportTimeSeriesOptions.InnerBand
                 m_ReportSetup.TimeSeries_OuterBandStatistic = m_ReportTimeSeriesOptions.OuterBand
                 m_ReportSetup.SelectedInputMode = selectionMode
-            Case Main.ReportType.SimulationDetailedResults
+            Case Main.ReportType.DetailedStatisticsV8
                 m_ReportSetup.CumulativeOverlayDetailsFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 m_ReportSetup.IncludeGraphsDetails = m_ReportGeneralOptions.IncludeGraphs
                 m_ReportSetup.SelectedDetailsMode = selectionMode
-            Case ReportType.SensitivityAnalysis
+            Case ReportType.SummaryStatisticsV8
                 m_ReportSetup.CumulativeOverlaySummaryFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 m_ReportSetup.IncludeGraphsSummary = m_ReportGeneralOptions.IncludeGraphs
                 m_ReportSetup.SelectedSummaryMode = selectionMode
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 m_ReportSetup.SelectedScenariosMode = selectionMode
-            Case ReportType.Sensitivity
+            Case ReportType.SensitivitiesV8
                 m_ReportSetup.SelectedSensitivityMode = selectionMode
-            Case ReportType.ExportSimulationData
+            Case ReportType.SimulationData
                 m_ReportSetup.SimulationDataIncludeFiltersErrorsSummary = m_ReportSimulationDataOptions.IncludeFiltersErrorsSummary
                 m_ReportSetup.SimulationDataIncludeGraphs = m_ReportSimulationDataOptions.IncludeGraphs
                 m_ReportSetup.SelectedSimulationDataMode = selectionMode
@@ -286,7 +284,7 @@ Partial Public Class ReportsSetupDialog
 
         ' A range is kept only for a customized selection. For any other mode it is cleared, so an
         ' earlier range is not carried into the report.
-        If selectionMode = ReportSelectionMode.CustomizedSelection Then
+        If selectionMode = ReportSelectionMode.Selection Then
             m_ReportSetup.SelectedExcelRange = ExcelTextRangeSelector.SelectedRanges
         Else
             m_ReportSetup.SelectedExcelRange = Nothing
@@ -307,33 +305,33 @@ Partial Public Class ReportsSetupDialog
         End If
 
         Select Case m_ReportSetup.ReportType
-            Case ReportType.SensitivityAnalysis
+            Case ReportType.SummaryStatisticsV8
                 ' If the tag matches no case, or the report type has no sub type, m_SelectionType
                 ' keeps its previous value.
                 Select Case Utilities.ParseEnumFromString(Of ReportSummarySubType)(ItemTag.ToString)
-                    Case ReportSummarySubType.InputOutput
+                    Case ReportSummarySubType.InputsOutputs
                         m_SelectionType = SelectionInputOutputType.InputOutput
-                    Case ReportSummarySubType.OutputsOnly
+                    Case ReportSummarySubType.Outputs
                         m_SelectionType = SelectionInputOutputType.Output
-                    Case ReportSummarySubType.InputsOnly
+                    Case ReportSummarySubType.Inputs
                         m_SelectionType = SelectionInputOutputType.Input
                 End Select
-            Case ReportType.SimulationDetailedResults
+            Case ReportType.DetailedStatisticsV8
                 Select Case Utilities.ParseEnumFromString(Of ReportDetailsSubType)(ItemTag.ToString)
-                    Case ReportDetailsSubType.InputOutput
+                    Case ReportDetailsSubType.InputsOutputs
                         m_SelectionType = SelectionInputOutputType.InputOutput
-                    Case ReportDetailsSubType.OutputsOnly
+                    Case ReportDetailsSubType.Outputs
                         m_SelectionType = SelectionInputOutputType.Output
-                    Case ReportDetailsSubType.InputsOnly
+                    Case ReportDetailsSubType.Inputs
                         m_SelectionType = SelectionInputOutputType.Input
                 End Select
-            Case ReportType.ExportSimulationData
+            Case ReportType.SimulationData
                 Select Case Utilities.ParseEnumFromString(Of ReportSimulationDataSubType)(ItemTag.ToString)
-                    Case ReportSimulationDataSubType.InputOutput
+                    Case ReportSimulationDataSubType.InputsOutputs
                         m_SelectionType = SelectionInputOutputType.InputOutput
-                    Case ReportSimulationDataSubType.OutputsOnly
+                    Case ReportSimulationDataSubType.Outputs
                         m_SelectionType = SelectionInputOutputType.Output
-                    Case ReportSimulationDataSubType.InputsOnly
+                    Case ReportSimulationDataSubType.Inputs
                         m_SelectionType = SelectionInputOutputType.Input
                 End Select
         End Select
@@ -370,15 +368,15 @@ Partial Public Class ReportsSetupDialog
 
         Dim selectionMode As ReportSelectionMode = PalRadioGroupSelectionMode
 
-        If p_ReportSetup.ReportType = ReportType.SimulationSummary Then
+        If p_ReportSetup.ReportType = ReportType.OutputsV8 Then
             p_ReportSetup.SensitivitySettingsOutputs = SensitivitySettings
-        ElseIf p_ReportSetup.ReportType = ReportType.Sensitivity Then
+        ElseIf p_ReportSetup.ReportType = ReportType.SensitivitiesV8 Then
             p_ReportSetup.SensitivitySettings = SensitivitySettings
         End If
 
         ' A range is kept only for a customized selection. Otherwise it is set to Nothing so an
         ' earlier range does not remain.
-        If selectionMode = ReportSelectionMode.CustomizedSelection Then
+        If selectionMode = ReportSelectionMode.Selection Then
             p_ReportSetup.SelectedExcelRange = ExcelTextRangeSelector.SelectedRanges
         Else
             p_ReportSetup.SelectedExcelRange = Nothing
@@ -387,32 +385,32 @@ Partial Public Class ReportsSetupDialog
         'General Options Tab
         p_ReportSetup.DistributionDisplayFormat = m_ReportGeneralOptions.DistributionFormat
         Select Case p_ReportSetup.ReportType
-            Case Main.ReportType.SimulationSummary
+            Case Main.ReportType.OutputsV8
                 p_ReportSetup.SelectedOutputMode = selectionMode
                 p_ReportSetup.CumulativeOverlayFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 ' SensitivitySettingsOutputs was just assigned from SensitivitySettings above, so
                 ' this also changes the dialog's SensitivitySettings object.
                 p_ReportSetup.SensitivitySettingsOutputs.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
-            Case Main.ReportType.ReportInputsOnly
+            Case Main.ReportType.InputsV8
                 p_ReportSetup.SelectedInputMode = selectionMode
                 p_ReportSetup.CumulativeOverlayInputsFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_ReportSetup.TimeSeries_CenterlineStatistic = m_ReportTimeSeriesOptions.CenterLine
                 p_ReportSetup.TimeSeries_InnerBandStatistic = m_ReportTimeSeriesOptions.InnerBand
                 p_ReportSetup.TimeSeries_OuterBandStatistic = m_ReportTimeSeriesOptions.OuterBand
-            Case Main.ReportType.SimulationDetailedResults
+            Case Main.ReportType.DetailedStatisticsV8
                 p_ReportSetup.SelectedDetailsMode = selectionMode
                 p_ReportSetup.CumulativeOverlayDetailsFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_ReportSetup.IncludeGraphsDetails = m_ReportGeneralOptions.IncludeGraphs
-            Case Main.ReportType.SensitivityAnalysis
+            Case Main.ReportType.SummaryStatisticsV8
                 p_ReportSetup.SelectedSummaryMode = selectionMode
                 p_ReportSetup.CumulativeOverlaySummaryFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_ReportSetup.IncludeGraphsSummary = m_ReportGeneralOptions.IncludeGraphs
-            Case Main.ReportType.Sensitivity
+            Case Main.ReportType.SensitivitiesV8
                 p_ReportSetup.SelectedSensitivityMode = selectionMode
                 p_ReportSetup.SensitivitySettings.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
-            Case Main.ReportType.Scenarios
+            Case Main.ReportType.ScenariosV8
                 p_ReportSetup.SelectedScenariosMode = selectionMode
-            Case ReportType.ExportSimulationData
+            Case ReportType.SimulationData
                 p_ReportSetup.SimulationDataIncludeFiltersErrorsSummary = m_ReportSimulationDataOptions.IncludeFiltersErrorsSummary
                 p_ReportSetup.SimulationDataIncludeGraphs = m_ReportSimulationDataOptions.IncludeGraphs
                 p_ReportSetup.SelectedSimulationDataMode = selectionMode

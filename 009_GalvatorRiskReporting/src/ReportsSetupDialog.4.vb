@@ -46,11 +46,11 @@ Partial Public Class ReportsSetupDialog
         ' Only the Excel mode writes the selected ranges. Model, Sensitivities and Scenarios leave
         ' SelectedExcelRange as it was, and any other mode clears it.
         Select Case PalRadioGroupSelectionMode
-            Case ReportSelectionMode.Excel
+            Case ReportSelectionMode.Selection
                 p_Settings.SelectedExcelRange = ExcelTextRangeSelector.SelectedRanges
-            Case ReportSelectionMode.Model
-            Case ReportSelectionMode.Sensitivities
-            Case ReportSelectionMode.Scenarios
+            Case ReportSelectionMode.All
+            Case ReportSelectionMode.Selection
+            Case ReportSelectionMode.Selection
             Case Else
                 p_Settings.SelectedExcelRange = Nothing
         End Select
@@ -60,28 +60,28 @@ Partial Public Class ReportsSetupDialog
         ' Each report type stores its selection mode and overlay format in its own fields.
         ' Building one type leaves the saved choices of the other types unchanged.
         Select Case m_SelectedReportType
-            Case ReportType.Outputs
+            Case ReportType.OutputsV8
                 p_Settings.SelectedOutputMode = PalRadioGroupSelectionMode
                 p_Settings.CumulativeOverlayFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_Settings.SensitivitySettingsOutputs.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
-            Case ReportType.Inputs
+            Case ReportType.InputsV8
                 p_Settings.SelectedInputMode = PalRadioGroupSelectionMode
                 p_Settings.CumulativeOverlayInputsFormat = m_ReportGeneralOptions.CumulativeOverlayType
 
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 p_Settings.SelectedDetailsMode = PalRadioGroupSelectionMode
                 p_Settings.CumulativeOverlayDetailsFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_Settings.IncludeGraphsDetails = m_ReportGeneralOptions.IncludeGraphs
 
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 p_Settings.SelectedSummaryMode = PalRadioGroupSelectionMode
                 p_Settings.CumulativeOverlaySummaryFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_Settings.IncludeGraphsSummary = m_ReportGeneralOptions.IncludeGraphs
 
-            Case ReportType.Sensitivities
+            Case ReportType.SensitivitiesV8
                 p_Settings.SelectedSensitivityMode = PalRadioGroupSelectionMode
                 p_Settings.SensitivitySettings.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 p_Settings.SelectedScenariosMode = PalRadioGroupSelectionMode
                 p_Settings.ScenariosAnalysisSetting = ScenarioAnalysisSettings
             Case ReportType.SimulationData
@@ -111,17 +111,17 @@ Partial Public Class ReportsSetupDialog
     Private Sub GetReportSubTypes(ByRef p_ReportSetup As ReportSetup, p_ReportType As ReportType)
 
         Select Case p_ReportType
-            Case ReportType.Outputs
+            Case ReportType.OutputsV8
                 p_ReportSetup.SubTypeOutputs = ParseEnumFromString(Of ReportOutputsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
-            Case ReportType.Inputs
+            Case ReportType.InputsV8
                 p_ReportSetup.SubTypeInputs = ParseEnumFromString(Of ReportInputsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 p_ReportSetup.SubTypeDetails = ParseEnumFromString(Of ReportDetailsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 p_ReportSetup.SubTypeSummary = ParseEnumFromString(Of ReportSummarySubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
-            Case ReportType.Sensitivities
+            Case ReportType.SensitivitiesV8
                 p_ReportSetup.SubTypeSensitivities = ParseEnumFromString(Of ReportSensitivitiesSubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 p_ReportSetup.SubTypeScenarios = ParseEnumFromString(Of ReportScenariosSubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
             Case ReportType.SimulationData
                 p_ReportSetup.SubTypeSimulationData = ParseEnumFromString(Of ReportSimulationDataSubType)(TileBarReportGallery.SelectedItem.Tag.ToString())
@@ -151,21 +151,21 @@ Partial Public Class ReportsSetupDialog
         p_Settings.DistributionDisplayFormat = m_ReportGeneralOptions.DistributionFormat
 
         Select Case m_ReportSetup.ReportType
-            Case ReportType.Outputs
+            Case ReportType.OutputsV8
                 p_Settings.CumulativeOverlayFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_Settings.SensitivitySettingsOutputs.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
-            Case ReportType.Inputs
+            Case ReportType.InputsV8
                 p_Settings.CumulativeOverlayInputsFormat = m_ReportGeneralOptions.CumulativeOverlayType
 
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 p_Settings.CumulativeOverlayDetailsFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_Settings.IncludeGraphsDetails = m_ReportGeneralOptions.IncludeGraphs
 
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 p_Settings.CumulativeOverlaySummaryFormat = m_ReportGeneralOptions.CumulativeOverlayType
                 p_Settings.IncludeGraphsSummary = m_ReportGeneralOptions.IncludeGraphs
 
-            Case ReportType.Sensitivities
+            Case ReportType.SensitivitiesV8
                 p_Settings.SensitivitySettings.CalculationMethod = m_ReportGeneralOptions.SensitivitiesSelection
             Case ReportType.SimulationData
                 p_Settings.SimulationDataIncludeFiltersErrorsSummary = m_ReportSimulationDataOptions.IncludeFiltersErrorsSummary
@@ -185,7 +185,7 @@ Partial Public Class ReportsSetupDialog
 #Region "Event Handlers"
 
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
-        m_RiskContext.DisplayHelp(HelpContext.ReportsSetup)
+        m_RiskContext.DisplayHelp(HelpContext.SingleReportDialog)
     End Sub
 
     Protected Overrides Sub OnOKClick(sender As Object, ByVal e As EventArgs)
@@ -206,11 +206,11 @@ Partial Public Class ReportsSetupDialog
             ' In a multiple-report setup the destination is never read from the controls, so no
             ' file name is set here.
             If Not m_MultipleReportSetup Then
-                If m_ReportSetup.ReportDestination <> ReportDestinationType.Screen Then
+                If m_ReportSetup.ReportDestination <> ReportDestinationType.PrintPreview Then
                     ' A file name is only set for Word, PowerPoint and other non-screen
                     ' destinations, and for Excel only when the target is the user's workbook.
                     ' Other Excel workbook types skip naming.
-                    If (m_ReportSetup.ReportDestination = ReportDestinationType.Excel And m_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.UserWorkbook) Or
+                    If (m_ReportSetup.ReportDestination = ReportDestinationType.Excel And m_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook) Or
                             (m_ReportSetup.ReportDestination <> ReportDestinationType.Excel) Then
                         'Determine if the file already exists in which case, ask the user to correct the name or overwrite the file
 
@@ -252,93 +252,93 @@ Partial Public Class ReportsSetupDialog
         Dim l_ReportLayoutStyleUniversal As ReportUniversalLayoutStyle
 
         Select Case p_ReportType
-            Case p_ReportType.Outputs
+            Case p_ReportType.OutputsV8
                 Select Case ParseEnumFromString(Of ReportOutputsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString)
-                    Case ReportOutputsSubType.SingleCumulative
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleOutputCumulativesOne2DGraph
-                    Case ReportOutputsSubType.SingleOverlay
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleOutputCumulativesOverlayAndCP
-                    Case ReportOutputsSubType.Single
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleOutputGraphColorCodedArea
-                    Case ReportOutputsSubType.Multiple
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.MultipleOutputs
-                    Case ReportOutputsSubType.TornadoGraphs
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleOutputTornado
-                    Case ReportOutputsSubType.SpiderGraphs
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleOutputSpider
+                    Case ReportOutputsSubType.Graphs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsLargeGraphs
+                    Case ReportOutputsSubType.OverlayOutputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsOverlaidOutputs
+                    Case ReportOutputsSubType.SummaryTables
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsLargeTables
+                    Case ReportOutputsSubType.OverlaySimulations
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsOverlaidSimulations
+                    Case ReportOutputsSubType.Sensitivity
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsTornadoGraphAndTable
+                    Case ReportOutputsSubType.LegacyQR
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
 
 
                     Case Else
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleOutputGraphColorCodedArea
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.OutputsLargeTables
                 End Select
-            Case p_ReportType.Inputs
+            Case p_ReportType.InputsV8
                 Select Case ParseEnumFromString(Of ReportInputsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString)
-                    Case ReportInputsSubType.Single
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SingleInput
-                    Case ReportInputsSubType.Multiple
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.MultipleInputs
+                    Case ReportInputsSubType.Graphs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.InputsLargeGraphs
+                    Case ReportInputsSubType.OverlaySimulations
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.InputsOverlaidSimulations
 
-                    Case ReportInputsSubType.CorrelationTable
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.CorrelationsTable
-                    Case ReportInputsSubType.DistributionsTable
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DistributionsTable
-                    Case ReportInputsSubType.DistributionFitsTable
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DistributionFitsTable
+                    Case ReportInputsSubType.OverlayResults
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.InputsOverlaidInputs
+                    Case ReportInputsSubType.GraphAndTable
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.InputsDistributionGraphAndTable
+                    Case ReportInputsSubType.TimeSeries
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.InputsTimeSeries
                     Case Else
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.MultipleInputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.InputsOverlaidSimulations
                 End Select
-            Case p_ReportType.Details
+            Case p_ReportType.DetailedStatisticsV8
                 Select Case ParseEnumFromString(Of ReportDetailsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString)
-                    Case ReportDetailsSubType.SingleCumulative
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.Details1Cumulative
-                    Case ReportDetailsSubType.SingleScenarioSummary
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.Details2ScenarioSummary
-                    Case ReportDetailsSubType.ScenarioSummaryGraphs
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.Details3ScenarioSummaryWhereMax
-                    Case ReportDetailsSubType.CumulativeOverlay
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.Details4CumulativeOverlay
+                    Case ReportDetailsSubType.InputsOutputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DetailsInputsOutputs
+                    Case ReportDetailsSubType.Outputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DetailsOutputs
+                    Case ReportDetailsSubType.Inputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DetailsInputs
+                    Case ReportDetailsSubType.InputsOutputsTable
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DetailsInputsOutputsTable
                     Case Else
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.Details1Cumulative
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.DetailsInputsOutputs
                 End Select
-            Case p_ReportType.Summary
+            Case p_ReportType.SummaryStatisticsV8
                 Select Case ParseEnumFromString(Of ReportSummarySubType)(TileBarReportGallery.SelectedItem.Tag.ToString)
-                    Case ReportSummarySubType.BasicSummary
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryTable
-                    Case ReportSummarySubType.CumulativeOverlay
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryCumulativeOverlay
-                    Case ReportSummarySubType.SensitivitySummary
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummarySensitivity
-                    Case ReportSummarySubType.ScenarioSummary
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryScenarioGraphs
+                    Case ReportSummarySubType.InputsOutputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryInputsOutputs
+                    Case ReportSummarySubType.Outputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryOutputs
+                    Case ReportSummarySubType.Inputs
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryInputs
+                    Case ReportSummarySubType.InputsOutputsTable
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryInputsOutputsTable
                     Case Else
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryTable
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SummaryInputsOutputs
                 End Select
-            Case p_ReportType.Sensitivities
+            Case p_ReportType.SensitivitiesV8
                 Select Case ParseEnumFromString(Of ReportSensitivitiesSubType)(TileBarReportGallery.SelectedItem.Tag.ToString)
-                    Case ReportSensitivitiesSubType.Tornado
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivitiesTornado
-                    Case ReportSensitivitiesSubType.Spider
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivitiesSpider
-                    Case ReportSensitivitiesSubType.Summary
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivitiesSummary
-                    Case ReportSensitivitiesSubType.Breakdown
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivitiesBreakdown
+                    Case ReportSensitivitiesSubType.Sensitivity
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivityTable
+                    Case ReportSensitivitiesSubType.SensitivityAndGraph
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivityGraphTable
+                    Case ReportSensitivitiesSubType.SensitivityScatters
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivityScatter
+                    Case ReportSensitivitiesSubType.SensitivityScattersAndGraph
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivityGraphScatter
                     Case Else
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivitiesTornado
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.SensitivityTable
                 End Select
 
-            Case p_ReportType.Scenarios
+            Case p_ReportType.ScenariosV8
                 Select Case ParseEnumFromString(Of ReportScenariosSubType)(TileBarReportGallery.SelectedItem.Tag.ToString)
-                    Case ReportScenariosSubType.SensitivitySummary
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosSensitivitySummary
-                    Case ReportScenariosSubType.SensitivityToInputBreakdown
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosSensitivityBreakdown
-                    Case ReportScenariosSubType.ScenarioSummary2D
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosSummary2D
-                    Case ReportScenariosSubType.ScenarioSummary3D
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosSummary3D
+                    Case ReportScenariosSubType.Scenarios
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosTable
+                    Case ReportScenariosSubType.ScenariosAndGraph
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosGraphTable
+                    Case ReportScenariosSubType.ScenariosScatters
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosScatter
+                    Case ReportScenariosSubType.ScenariosScattersAndGraph
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosGraphScatter
                     Case Else
-                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosSensitivitySummary
+                        l_ReportLayoutStyleUniversal = ReportUniversalLayoutStyle.ScenariosTable
                 End Select
             ' SimulationData and any other type reach this branch and return the enum's zero
             ' value, because the local is never assigned.
@@ -357,7 +357,7 @@ Partial Public Class ReportsSetupDialog
         Dim l_Index As Integer = 2
 
         'DTDLGS-470 Cumulative is index 4 not 2
-        If m_ReportSetup.ReportType = ReportType.Outputs Then
+        If m_ReportSetup.ReportType = ReportType.OutputsV8 Then
             l_Index = 4
         End If
 
@@ -369,7 +369,7 @@ Partial Public Class ReportsSetupDialog
             ' This switch and the index choice read m_ReportSetup.ReportType, not
             ' m_SelectedReportType.
             Select Case m_ReportSetup.ReportType
-                Case ReportType.Outputs, ReportType.Details
+                Case ReportType.OutputsV8, ReportType.DetailedStatisticsV8
                     'DTDLGS-470 Cumulative allows only one simulationwhich is a not min 2
                     l_Result = (l_SelectedSimulations.Count > 1)
                     If Not l_Result Then

@@ -49,7 +49,7 @@ Partial Public Class ReportsSetupDialog
 
         ' In this mode p_Range is ignored. The lists are filled from every simulated item,
         ' subject to the report's maximum, and the report-type checks below still run.
-        If PalRadioGroupSelectionMode = ReportSelectionMode.AllItems Then ' 1 = Selection, Mode.AllItems
+        If PalRadioGroupSelectionMode = ReportSelectionMode.All Then ' 1 = Selection, Mode.AllItems
             ResetRangeSelectionVariables()
             SetListIfAllSelectedByVal(m_ReportSetup, m_ReportMaximumNumberInputsOutputs, m_RiskContext)
         Else
@@ -162,7 +162,7 @@ Partial Public Class ReportsSetupDialog
                                         m_RiskContext.DisplayFormMessage(Me, Localizer.Message("NoInputCellsSelected"))
                                         passed = False
                                         Exit For
-                                    ElseIf m_ReportSetup.ReportType = ReportType.Overlay AndAlso m_ReportSetup.SubTypeInputs = ReportInputsSubType.TimeSeriesGraph Then
+                                    ElseIf m_ReportSetup.ReportType = ReportType.InputsV8 AndAlso m_ReportSetup.SubTypeInputs = ReportInputsSubType.TimeSeries Then
                                         Dim foundTimeSeries As Boolean = False
                                         For Each inputResults As SimulatedResultReference In m_ReportSetup.InputResultsRef
                                             ' Each ItemIndex must address an entry of
@@ -220,31 +220,31 @@ Partial Public Class ReportsSetupDialog
 
         Select Case m_ReportSetup.ReportType
 
-            Case ReportType.Graph
+            Case ReportType.OutputsV8
 
                 ' The overlay layout needs at least two outputs. A count of zero gets this
                 ' message and not the plain missing-output one, because of the ElseIf.
-                If ((m_ReportSetup.OutputResultsRef.Count <= 1) And (m_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.OverlayOutputs)) Then
+                If ((m_ReportSetup.OutputResultsRef.Count <= 1) And (m_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.OutputsOverlaidOutputs)) Then
                     missingOutputsInOverlayOutputs = True
                 ElseIf m_ReportSetup.OutputResultsRef.Count <= 0 Then
                     missingOutputs = True
                 End If
 
-            Case ReportType.Overlay
+            Case ReportType.InputsV8
 
                 ' The same rule as the output overlay: with the OverlayInputs layout, zero or
                 ' one input produces only the "two inputs" message.
-                If ((m_ReportSetup.InputResultsRef.Count <= 1) And (m_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.OverlayInputs)) Then
+                If ((m_ReportSetup.InputResultsRef.Count <= 1) And (m_ReportSetup.ReportUniversalLayoutStyle = ReportUniversalLayoutStyle.InputsOverlaidInputs)) Then
                     missingInputsInOverlayInputs = True
                 ElseIf m_ReportSetup.InputResultsRef.Count <= 0 Then
                     missingInputs = True
                 End If
 
-            Case ReportType.QuickStat
+            Case ReportType.SummaryStatisticsV8
 
                 ' An Undefined sub-type accepts either kind. The check fails only when both
                 ' lists are empty.
-                If m_ReportSetup.SubTypeSummary <> ReportSummarySubType.Undefined Then
+                If m_ReportSetup.SubTypeSummary <> ReportSummarySubType.None Then
                     If m_ReportSetup.SubTypeSummary = ReportSummarySubType.Outputs Then
                         missingOutputs = If(m_ReportSetup.OutputResultsRef.Count > 0, False, True)
                     ElseIf m_ReportSetup.SubTypeSummary = ReportSummarySubType.Inputs Then
@@ -254,8 +254,8 @@ Partial Public Class ReportsSetupDialog
                     noOutputsOrInputsSelected = (m_ReportSetup.OutputResultsRef.Count <= 0) And (m_ReportSetup.InputResultsRef.Count <= 0)
                 End If
 
-            Case ReportType.Statistics
-                If m_ReportSetup.SubTypeDetails <> ReportDetailsSubType.Undefined Then
+            Case ReportType.DetailedStatisticsV8
+                If m_ReportSetup.SubTypeDetails <> ReportDetailsSubType.None Then
                     If m_ReportSetup.SubTypeDetails = ReportDetailsSubType.Outputs Then
                         missingOutputs = If(m_ReportSetup.OutputResultsRef.Count > 0, False, True)
                     ElseIf m_ReportSetup.SubTypeDetails = ReportDetailsSubType.Inputs Then
@@ -265,17 +265,17 @@ Partial Public Class ReportsSetupDialog
                     noOutputsOrInputsSelected = (m_ReportSetup.OutputResultsRef.Count <= 0) And (m_ReportSetup.InputResultsRef.Count <= 0)
                 End If
 
-            Case ReportType.Sensitivity
+            Case ReportType.SensitivitiesV8
 
                 missingOutputs = m_ReportSetup.OutputResultsRef.Count <= 0
 
-            Case ReportType.ScenarioGraph
+            Case ReportType.ScenariosV8
 
                 missingOutputs = m_ReportSetup.OutputResultsRef.Count <= 0
 
             Case ReportType.SimulationData
 
-                If (m_ReportSetup.SubTypeSimulationData <> ReportSimulationDataSubType.Undefined) Then
+                If (m_ReportSetup.SubTypeSimulationData <> ReportSimulationDataSubType.None) Then
                     If (m_ReportSetup.SubTypeSimulationData = ReportSimulationDataSubType.Inputs) Then
                         missingInputs = If(m_ReportSetup.InputResultsRef.Count > 0, False, True)
                     ElseIf (m_ReportSetup.SubTypeSimulationData = ReportSimulationDataSubType.Outputs) Then
@@ -330,7 +330,7 @@ Partial Public Class ReportsSetupDialog
     Private Function ValidateTimeSeriesParameters() As Boolean
         Dim fsOuterBand As SummaryGraphRange = m_ReportTimeSeriesOptions.InnerBand
         Dim fsInnerBand As SummaryGraphRange = m_ReportTimeSeriesOptions.OuterBand
-        If (m_ReportSetup.ReportType <> ReportType.Overlay) OrElse (m_ReportSetup.SubTypeInputs <> ReportInputsSubType.TimeSeriesGraph) Then
+        If (m_ReportSetup.ReportType <> ReportType.InputsV8) OrElse (m_ReportSetup.SubTypeInputs <> ReportInputsSubType.TimeSeries) Then
             Return True
         ElseIf fsOuterBand = fsInnerBand Then
             m_RiskContext.DisplayFormMessage(Me, Localizer.Message("OuterBandCannotBeSameAsInnerBand"))
@@ -385,13 +385,13 @@ Partial Public Class ReportsSetupDialog
         ' is a graph or sensitivity report. Calculation methods other than these two always
         ' pass.
         If m_ReportGeneralOptions.PalEnumSensitivitiesSelection.Enabled Then
-            If (m_ReportSetup.ReportType = ReportType.Graph) Or (m_ReportSetup.ReportType = ReportType.Sensitivity) Then
+            If (m_ReportSetup.ReportType = ReportType.OutputsV8) Or (m_ReportSetup.ReportType = ReportType.SensitivitiesV8) Then
                 ' The method is read from the shared SensitivitySettings, not from a control
                 ' on this dialog.
                 Dim cachedSensitivitySetting As SensitivityTornadoFormat = SensitivitySettings.CalculationMethod
-                If cachedSensitivitySetting = SensitivityTornadoFormat.Rank_Correlation Then
+                If cachedSensitivitySetting = SensitivityTornadoFormat.CorrelationCoefficients Then
                     validSensitivitySetting = m_RiskContext.PackFeatureIsLicensed(PackFeature.tornado_graphs3)
-                ElseIf cachedSensitivitySetting = SensitivityTornadoFormat.Standardized_Regression_Coefficient Then
+                ElseIf cachedSensitivitySetting = SensitivityTornadoFormat.RegressionCoefficients Then
                     validSensitivitySetting = m_RiskContext.PackFeatureIsLicensed(PackFeature.beta_coefficients3)
                 End If
             End If
@@ -448,7 +448,7 @@ Partial Public Class ReportsSetupDialog
         ' results exist. Otherwise it is the number configured in the simulation settings.
         Dim selectionMode As ReportSelectionMode = PalRadioGroupSelectionMode
         Select Case selectionMode
-            Case ReportSelectionMode.AllItems
+            Case ReportSelectionMode.All
                 If m_ReportSetupUpdate.HasSimulationResults Then
                     m_ReportSetupUpdate.NumberOfSimulations = m_SimulatedResults.NumCompletedSimulations
                 Else
@@ -462,7 +462,7 @@ Partial Public Class ReportsSetupDialog
 
         ' The range selector is editable only in SomeItems mode. InitializeControls starts in
         ' AllItems, so the selector begins disabled.
-        ExcelTextRangeSelector.Enabled = selectionMode = ReportSelectionMode.SomeItems
+        ExcelTextRangeSelector.Enabled = selectionMode = ReportSelectionMode.Selection
 
         m_ReportGeneralOptions.UpdateControlStatus(m_ReportSetupUpdate.ReportUniversalLayoutStyle, m_ReportSetup.NumberOfSimulations)
 
@@ -470,13 +470,13 @@ Partial Public Class ReportsSetupDialog
         ' types other than Overlay and SimulationData leave the current panel in place.
         If m_CurrentReportType <> p_ReportType Or m_TileIsChanged Then
 
-            If p_ReportType = ReportType.Overlay Then ' Overlay inputs 
+            If p_ReportType = ReportType.InputsV8 Then ' Overlay inputs 
                 ' Whatever is in cell (0, 2) of the outer panel is removed first, so that only
                 ' one options panel occupies that cell.
                 RemoveOptionsFromPanel()
                 ' SelectedItem must be set, and its Tag must name a ReportInputsSubType value.
                 ' Otherwise this line throws.
-                If ParseEnumFromString(Of ReportInputsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString) = ReportInputsSubType.TimeSeriesGraph Then
+                If ParseEnumFromString(Of ReportInputsSubType)(TileBarReportGallery.SelectedItem.Tag.ToString) = ReportInputsSubType.TimeSeries Then
                     TLPanelOuter.Controls.Add(m_ReportTimeSeriesOptions, 0, 2)
                 Else
                     TLPanelOuter.Controls.Add(m_ReportGeneralOptions, 0, 2)
@@ -497,27 +497,27 @@ Partial Public Class ReportsSetupDialog
 
         If m_ReportSetup.HasSimulationResults Then ' Simulations already run
             Select Case p_ReportType
-                Case ReportType.Graph
+                Case ReportType.OutputsV8
                     TileBarGroupReportsGallery.Items.Item(3).Enabled = m_SimulatedResults.NumOutputs > 1
                     TileBarGroupReportsGallery.Items.Item(4).Enabled = m_SimulatedResults.NumCompletedSimulations > 1
-                Case ReportType.Overlay
+                Case ReportType.InputsV8
                     ' The overlay-inputs tile needs at least two inputs with saved samples,
                     ' which matches the two-input rule in ValidateExcelRangeOnOK.
                     TileBarGroupReportsGallery.Items.Item(1).Enabled = m_SimulatedResults.NumInputsWithSavedSamples > 1
                     TileBarGroupReportsGallery.Items.Item(2).Enabled = m_SimulatedResults.NumCompletedSimulations > 1
                     TileBarGroupReportsGallery.Items.Item(3).Enabled = DialogConfiguration.SupportsTimeSeries AndAlso AreTimeSeriesFunctionsAvailable(m_SimulatedResults)
-                Case ReportType.Sensitivity
+                Case ReportType.SensitivitiesV8
                     TileBarGroupReportsGallery.Items.Item(2).Enabled = DialogConfiguration.SupportsScatterPlots
-                Case ReportType.ScenarioGraph
+                Case ReportType.ScenariosV8
                     TileBarGroupReportsGallery.Items.Item(1).Enabled = DialogConfiguration.SupportsScenarioGraphs
                     TileBarGroupReportsGallery.Items.Item(2).Enabled = DialogConfiguration.SupportsScatterPlots
             End Select
         Else ' Simulations not yet run
             Select Case p_ReportType
-                Case ReportType.Graph
+                Case ReportType.OutputsV8
                     TileBarGroupReportsGallery.Items.Item(3).Enabled = True 'SimulateRestrictionsAdjustment1
                     TileBarGroupReportsGallery.Items.Item(4).Enabled = m_ReportSetup.SimulationSettings.NumSimulations > 1
-                Case ReportType.Overlay
+                Case ReportType.InputsV8
                     TileBarGroupReportsGallery.Items.Item(1).Enabled = True 'SimulateRestrictionsAdjustment1
                     TileBarGroupReportsGallery.Items.Item(2).Enabled = m_ReportSetup.SimulationSettings.NumSimulations > 1
                     TileBarGroupReportsGallery.Items.Item(3).Enabled = True 'SimulateRestrictionsAdjustment1
@@ -543,7 +543,7 @@ Partial Public Class ReportsSetupDialog
                 m_SavedDestination = DXCheckOpenInApplication.CheckState
                 DXCheckOpenInApplication.CheckState = CheckState.Checked
                 DXCheckOpenInApplication.Enabled = False
-            Case ReportDestinationType.Preview
+            Case ReportDestinationType.PrintPreview
                 DXCheckOpenInApplication.CheckState = CheckState.Unchecked
                 DXCheckOpenInApplication.Enabled = False
             Case Else
@@ -581,7 +581,7 @@ Partial Public Class ReportsSetupDialog
 
         ' Initialize controls and settings to default values
         PalEnumComboApplicationType.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
-        PalRadioGroupSelectionMode = ReportSelectionMode.AllItems
+        PalRadioGroupSelectionMode = ReportSelectionMode.All
 
     End Sub
 

@@ -24,8 +24,6 @@ Partial Public Class ReportsSetupDialog
     Inherits Galvator.DT.CoreUI.GalvatorDialog
     Implements Galvator.Risk.MainUI.IReportSetupDialog
 
-    Private ReadOnly Property m_ReportTimeSeriesOptions As PalReportTimeSeriesOptions
-
     Private Sub SetupTiles()
 
         ' Clearing first keeps tiles from a previously shown report type out of the gallery.
@@ -33,43 +31,43 @@ Partial Public Class ReportsSetupDialog
 
         ' Populate the tile array with items that we can put up into the report window.
         Select Case m_ReportSetup.ReportType
-            Case ReportType.ReportOutputs
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputGraphs"), "ReportsOutputGraph", ReportOutputsSubType.Graph)
+            Case ReportType.OutputsV8
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputGraphs"), "ReportsOutputGraph", ReportOutputsSubType.Graphs)
                 AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputSensitivity"), "ReportsOutputSensitivity", ReportOutputsSubType.Sensitivity)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputCompactOutput"), "ReportsOutputCompact", ReportOutputsSubType.CompactOutputs)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputCompactOutput"), "ReportsOutputCompact", ReportOutputsSubType.LegacyQR)
                 AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputOverlayOutputs"), "ReportsOverlayOutputInput", ReportOutputsSubType.OverlayOutputs)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputOverlaySimulations"), "ReportsOverlaySimulations", ReportOutputsSubType.OverlaySimulation)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "OutputOverlaySimulations"), "ReportsOverlaySimulations", ReportOutputsSubType.OverlaySimulations)
 
-            Case ReportType.ReportInputs
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "InputDistribution"), "ReportsInputDistribution", ReportInputsSubType.DistributionTemplates)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "InputOverlayInputs"), "ReportsOverlayOutputInput", ReportInputsSubType.OverlayInputs)
+            Case ReportType.InputsV8
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "InputDistribution"), "ReportsInputDistribution", ReportInputsSubType.GraphAndTable)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "InputOverlayInputs"), "ReportsOverlayOutputInput", ReportInputsSubType.OverlayResults)
                 AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "InputOverlaySimulations"), "ReportsOverlaySimulations", ReportInputsSubType.OverlaySimulations)
                 AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "InputTimeSeries"), "ReportsInputTimeSeries", ReportInputsSubType.TimeSeries)
 
-            Case ReportType.ReportDetails
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputsAndInputs"), "ReportsDetailedInputOutput", ReportDetailsSubType.OutputsInputs)
+            Case ReportType.DetailedStatisticsV8
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputsAndInputs"), "ReportsDetailedInputOutput", ReportDetailsSubType.InputsOutputs)
                 AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputs"), "ReportsDetailedOutput", ReportDetailsSubType.Outputs)
                 AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsInputs"), "ReportsDetailedInput", ReportDetailsSubType.Inputs)
 
-            Case ReportType.ReportSummary
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputsAndInputs"), "ReportsSummaryOutputInput", ReportSummarySubType.OutputInput)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputs"), "ReportsSummaryOutput", ReportSummarySubType.Output)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsInputs"), "ReportsSummaryInput", ReportSummarySubType.Input)
+            Case ReportType.SummaryStatisticsV8
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputsAndInputs"), "ReportsSummaryOutputInput", ReportSummarySubType.InputsOutputs)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsOutputs"), "ReportsSummaryOutput", ReportSummarySubType.Outputs)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "StatisticsInputs"), "ReportsSummaryInput", ReportSummarySubType.Inputs)
 
-            Case ReportType.ReportSensitivities
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "Sensitivity"), "ReportsSensitivityScenarioTable", ReportSensitivitiesSubType.SensitivityTable)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SensitivityAndGraph"), "ReportsOutputSensitivity", ReportSensitivitiesSubType.SensitivityTableAndGraph)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SensitivityScatters"), "ReportsSensitivityScenarioScatter", ReportSensitivitiesSubType.Scatter)
+            Case ReportType.SensitivitiesV8
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "Sensitivity"), "ReportsSensitivityScenarioTable", ReportSensitivitiesSubType.Sensitivity)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SensitivityAndGraph"), "ReportsOutputSensitivity", ReportSensitivitiesSubType.SensitivityAndGraph)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SensitivityScatters"), "ReportsSensitivityScenarioScatter", ReportSensitivitiesSubType.SensitivityScatters)
 
-            Case ReportType.ReportScenarios
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "Scenario"), "ReportsSensitivityScenarioTable", ReportScenariosSubType.ScenarioTable)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "ScenarioAndGraph"), "ReportsOutputSensitivity", ReportScenariosSubType.ScenarioTableAndGraph)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "ScenarioScatters"), "ReportsSensitivityScenarioScatter", ReportScenariosSubType.Scatter)
+            Case ReportType.ScenariosV8
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "Scenario"), "ReportsSensitivityScenarioTable", ReportScenariosSubType.Scenarios)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "ScenarioAndGraph"), "ReportsOutputSensitivity", ReportScenariosSubType.ScenariosAndGraph)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "ScenarioScatters"), "ReportsSensitivityScenarioScatter", ReportScenariosSubType.ScenariosScatters)
 
-            Case ReportType.ReportSimulationData
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SimulationDataOutputsAndInputs"), "ReportsSummaryOutputInput", ReportSimulationDataSubType.AllSimulationValues)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SimulationDataOutputs"), "ReportsSummaryOutput", ReportSimulationDataSubType.OutputSimulationValues)
-                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SimulationDataInputs"), "ReportsSummaryInput", ReportSimulationDataSubType.InputSimulationValues)
+            Case ReportType.SimulationData
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SimulationDataOutputsAndInputs"), "ReportsSummaryOutputInput", ReportSimulationDataSubType.InputsOutputs)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SimulationDataOutputs"), "ReportsSummaryOutput", ReportSimulationDataSubType.Outputs)
+                AddSVGTileItem(TileBarGroupReportsGallery, Localizer.ControlText("ReportGalleryTile", "SimulationDataInputs"), "ReportsSummaryInput", ReportSimulationDataSubType.Inputs)
         End Select
 
         ' The flag is raised only while the first tile is selected by code, so handlers that check
@@ -94,7 +92,7 @@ Partial Public Class ReportsSetupDialog
             ' Reads the same index the combo was just set to, so the PDF and Printer test sees the
             ' stored destination.
             Dim l_Destination As DialogUtilities.ReportDestination = CType(DialogUtilities.ComboPlacementApplicationAndWorkbooToIndex(.ReportDestination, .ReportWhichExcelWorkbook), DialogUtilities.ReportDestination)
-            If .ReportType = ReportType.ReportSimulationData Then
+            If .ReportType = ReportType.SimulationData Then
                 ' No PDF or Printer support for simulation data reports.
                 If (l_Destination = DialogUtilities.ReportDestination.ReportDestinationPDF Or l_Destination = DialogUtilities.ReportDestination.ReportDestinationPrinter) Then
                     ' Simulation data reports fall back to the first destination entry when the
@@ -113,37 +111,37 @@ Partial Public Class ReportsSetupDialog
             m_ReportGeneralOptions.DistributionFormat = p_ReportSetup.DistributionDisplayFormat
 
             Select Case .ReportType
-                Case ReportType.ReportOutputs
+                Case ReportType.OutputsV8
                     m_ReportGeneralOptions.CumulativeOverlayType = .CumulativeOverlayFormat
                     m_ReportGeneralOptions.SensitivitiesSelection = SensitivitySettings.CalculationMethod
 
-                Case ReportType.ReportInputs
+                Case ReportType.InputsV8
                     m_ReportGeneralOptions.CumulativeOverlayType = .CumulativeOverlayInputsFormat
 
                     m_ReportTimeSeriesOptions.CenterLine = .TimeSeries_CenterlineStatistic
                     m_ReportTimeSeriesOptions.InnerBand = .TimeSeries_InnerBandStatistic
                     m_ReportTimeSeriesOptions.OuterBand = .TimeSeries_OuterBandStatistic
 
-                Case ReportType.ReportDetails
+                Case ReportType.DetailedStatisticsV8
                     m_ReportGeneralOptions.CumulativeOverlayType = .CumulativeOverlayDetailsFormat
                     m_ReportGeneralOptions.IncludeGraphs = .IncludeGraphsDetails
 
-                Case ReportType.ReportSummary
+                Case ReportType.SummaryStatisticsV8
                     m_ReportGeneralOptions.CumulativeOverlayType = .CumulativeOverlaySummaryFormat
                     m_ReportGeneralOptions.IncludeGraphs = .IncludeGraphsSummary
 
-                Case ReportType.ReportSensitivities
+                Case ReportType.SensitivitiesV8
 
                     ' The sensitivity choice comes from the global SensitivitySettings, not from
                     ' p_ReportSetup.
                     m_ReportGeneralOptions.SensitivitiesSelection = SensitivitySettings.CalculationMethod
 
-                Case ReportType.ReportSimulationData
+                Case ReportType.SimulationData
                     m_ReportSimulationDataOptions.IncludeFiltersErrorsSummary = .SimulationDataIncludeFiltersErrorsSummary
                     m_ReportSimulationDataOptions.IncludeGraphs = .SimulationDataIncludeGraphs
 
                 ' Scenario reports need nothing beyond the distribution format set above.
-                Case ReportType.ReportScenarios
+                Case ReportType.ScenariosV8
 
             End Select
         End With
@@ -158,37 +156,37 @@ Partial Public Class ReportsSetupDialog
         Localizer.SetControlText(DXLabelApplicationType)
         Localizer.SetControlText(DXCheckOpenInApplication)
         Select Case p_ReportType
-            Case ReportType.ReportOutputs
+            Case ReportType.OutputsV8
                 ' Output report options
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllOutputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedOutputs")
 
-            Case ReportType.ReportInputs
+            Case ReportType.InputsV8
                 ' Input report options
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllInputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedInputs")
 
-            Case ReportType.ReportDetails
+            Case ReportType.DetailedStatisticsV8
                 ' Details report options
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllOutputsAndInputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedOutputsAndIntputs")
 
-            Case ReportType.ReportSummary
+            Case ReportType.SummaryStatisticsV8
                 ' Summary report options
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllOutputsAndInputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedOutputsAndIntputs")
 
-            Case ReportType.ReportSensitivities
+            Case ReportType.SensitivitiesV8
 
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllOutputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedOutputs")
 
-            Case ReportType.ReportScenarios
+            Case ReportType.ScenariosV8
 
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllOutputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedOutputs")
 
-            Case ReportType.ReportSimulationData
+            Case ReportType.SimulationData
 
                 Localizer.SetControlText(PalRadioGroupSelectionModeAllItems, "AllOutputsAndInputs", m_ReportMaximumNumberInputsOutputs.ToString)
                 Localizer.SetControlText(PalRadioGroupSelectionModeSomeItems, "SelectedOutputsAndIntputs")
@@ -298,9 +296,9 @@ Partial Public Class ReportsSetupDialog
     ''' control keeps its current value.
     ''' </summary>
     Private Sub TempSetControls(ByRef p_ReportSetup As ReportSetup)
-        If p_ReportSetup.ReportType = ReportType.ReportDetails Then
+        If p_ReportSetup.ReportType = ReportType.DetailedStatisticsV8 Then
             m_ReportGeneralOptions.IncludeGraphs = p_ReportSetup.IncludeGraphsDetails
-        ElseIf p_ReportSetup.ReportType = ReportType.ReportSummary Then
+        ElseIf p_ReportSetup.ReportType = ReportType.SummaryStatisticsV8 Then
             m_ReportGeneralOptions.IncludeGraphs = p_ReportSetup.IncludeGraphsSummary
         End If
     End Sub
@@ -318,19 +316,19 @@ Partial Public Class ReportsSetupDialog
     ''' </summary>
     Private Sub SetReportSubType(ByVal p_ReportSetup As ReportSetup, ByVal p_ReportType As ReportType)
         Select Case p_ReportType
-            Case ReportType.ReportOutputs
+            Case ReportType.OutputsV8
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportOutputsSubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeOutputs)
-            Case ReportType.ReportInputs
+            Case ReportType.InputsV8
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportInputsSubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeInputs)
-            Case ReportType.ReportDetails
+            Case ReportType.DetailedStatisticsV8
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportDetailsSubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeDetails)
-            Case ReportType.ReportSummary
+            Case ReportType.SummaryStatisticsV8
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportSummarySubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeSummary)
-            Case ReportType.ReportSensitivities
+            Case ReportType.SensitivitiesV8
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportSensitivitiesSubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeSensitivities)
-            Case ReportType.ReportScenarios
+            Case ReportType.ScenariosV8
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportScenariosSubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeScenarios)
-            Case ReportType.ReportSimulationData
+            Case ReportType.SimulationData
                 TileBarReportGallery.SelectedItem = SelectTileItem(Of ReportSimulationDataSubType)(TileBarGroupReportsGallery, p_ReportSetup.SubTypeSimulationData)
         End Select
 

@@ -25,11 +25,11 @@ Partial Public Class ReportsSetupDialog
 
         Select Case p_ReportType
 
-            Case ReportType.Output
+            Case ReportType.OutputsV8
                 m_SelectionType = SelectionInputOutputType.Output
                 Localizer.SetWindowCaption("OutputReportSetup", Nothing, Nothing, Nothing)
                 TLPanelOuter.Controls.Add(m_ReportGeneralOptions, 0, 2)
-            Case ReportType.Input
+            Case ReportType.InputsV8
                 m_SelectionType = SelectionInputOutputType.Input
                 Localizer.SetWindowCaption("InputReportSetup", Nothing, Nothing, Nothing)
                 ' Check if we want to Show TimeSeries options instead of ReportGeneralOptions instance
@@ -40,19 +40,19 @@ Partial Public Class ReportsSetupDialog
                     TLPanelOuter.Controls.Add(m_ReportGeneralOptions, 0, 2)
                 End If
 
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 m_SelectionType = SelectionInputOutputType.InputOutput
                 Localizer.SetWindowCaption("DetailedStatisticsSetup", Nothing, Nothing, Nothing)
                 TLPanelOuter.Controls.Add(m_ReportGeneralOptions, 0, 2)
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 m_SelectionType = SelectionInputOutputType.InputOutput
                 Localizer.SetWindowCaption("SummaryStatisticsSetup", Nothing, Nothing, Nothing)
                 TLPanelOuter.Controls.Add(m_ReportGeneralOptions, 0, 2)
-            Case ReportType.Sensitivity
+            Case ReportType.SensitivitiesV8
                 m_SelectionType = SelectionInputOutputType.Output
                 Localizer.SetWindowCaption("SensitivityReportSetup", Nothing, Nothing, Nothing)
                 TLPanelOuter.Controls.Add(m_ReportGeneralOptions, 0, 2)
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 m_SelectionType = SelectionInputOutputType.Output
                 Localizer.SetWindowCaption("ScenariosReportSetup", Nothing, Nothing, Nothing)
 
@@ -148,17 +148,17 @@ Partial Public Class ReportsSetupDialog
         Dim l_ReportSelectionMode As ReportSelectionMode
 
         Select Case p_ReportType
-            Case ReportType.Output
+            Case ReportType.OutputsV8
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedOutputMode
-            Case ReportType.Input
+            Case ReportType.InputsV8
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedInputMode
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedSummaryMode
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedDetailsMode
-            Case ReportType.Sensitivity
+            Case ReportType.SensitivitiesV8
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedSensitivityMode
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedScenariosMode
             Case ReportType.SimulationData
                 Me.PalRadioGroupSelectionMode = p_ReportSetup.SelectedSimulationDataMode
@@ -182,15 +182,15 @@ Partial Public Class ReportsSetupDialog
         ' The mode is taken from the setup's own ReportType, not from p_ReportType. Output,
         ' and any type not listed, keep SelectedOutputMode from the line above.
         Select Case p_ReportSetup.ReportType
-            Case ReportType.Input
+            Case ReportType.InputsV8
                 l_ReportSelectionMode = p_ReportSetup.SelectedInputMode
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 l_ReportSelectionMode = p_ReportSetup.SelectedSummaryMode
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 l_ReportSelectionMode = p_ReportSetup.SelectedDetailsMode
-            Case ReportType.Sensitivity
+            Case ReportType.SensitivitiesV8
                 l_ReportSelectionMode = p_ReportSetup.SelectedSensitivityMode
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 l_ReportSelectionMode = p_ReportSetup.SelectedScenariosMode
             Case ReportType.SimulationData
                 l_ReportSelectionMode = p_ReportSetup.SelectedSimulationDataMode
@@ -263,9 +263,9 @@ Partial Public Class ReportsSetupDialog
         'If the control's "Select All Mode" - Specific Inputs/Outputs is selected then check if all outputs selected
         '     based on selection mode and that will determine which to select among inputs and outputs
         '*****************
-        If Me.PalRadioGroupSelectionMode = ReportSelectionMode.AllItems Then
+        If Me.PalRadioGroupSelectionMode = ReportSelectionMode.All Then
             SetListIfAllSelectedByVal(m_ReportSetupUpdate, m_ReportMaximumNumberInputsOutputs, m_RiskContext)
-            Return ReportRangeStatus.Valid
+            Return ReportRangeStatus.None
         End If
 
 
@@ -273,7 +273,7 @@ Partial Public Class ReportsSetupDialog
         'Perform these checks only if the "Select All Mode" - Specific Inputs/Outputs is selected
         '*********************************************************************************
         If p_Range Is Nothing Then
-            Return ReportRangeStatus.Null
+            Return ReportRangeStatus.NoRange
         End If
 
         ' Only the setup's counts are cleared here; see the note on the dialog-level counters
@@ -312,7 +312,7 @@ Partial Public Class ReportsSetupDialog
                         'See if the selected range contains atleast one output
                         '***************************
                         If l_Reference.HasValue Then
-                            If l_Reference.Value.Type = SimulatedResultReferenceType.Output Then
+                            If l_Reference.Value.Type = SimulatedResultReferenceType.SimulatedOutput Then
                                 ' m_NumberOfOutputs and m_NumberOfInputs are dialog fields
                                 ' that this function never resets; only
                                 ' ResetRangeSelectionVariables zeroes them. A second
@@ -321,19 +321,19 @@ Partial Public Class ReportsSetupDialog
                                 If m_NumberOfOutputs < m_ReportMaximumNumberInputsOutputs Then
 
                                     m_ReportSetupUpdate.OutputResultsRef.Add(
-                                        m_SimulatedResults.SimulatedResultReferenceFromCell(l_Cell, SimulatedResultReferenceType.Output, -1, 0, False).Value)
+                                        m_SimulatedResults.SimulatedResultReferenceFromCell(l_Cell, SimulatedResultReferenceType.SimulatedOutput, -1, 0, False).Value)
                                     m_NumberOfOutputs += 1
                                     m_ReportSetupUpdate.NumberOfOutputs += 1
                                 Else
-                                    l_ReportRangeState = ReportRangeStatus.TooManyOutputs
+                                    l_ReportRangeState = ReportRangeStatus.TooManyCellsOutputs
                                     ' Stops at the first output over the limit. References
                                     ' already added stay in OutputResultsRef, and the status
                                     ' is no longer Valid.
                                     Exit For
                                 End If
-                            ElseIf l_Reference.Value.Type = SimulatedResultReferenceType.Input Then
+                            ElseIf l_Reference.Value.Type = SimulatedResultReferenceType.SimulatedInput Then
                                 Dim l_Ref = m_SimulatedResults.SimulatedResultReferenceFromCell(l_Cell,
-                                                                                                  SimulatedResultReferenceType.Input, -1, 0, False)
+                                                                                                  SimulatedResultReferenceType.SimulatedInput, -1, 0, False)
                                 ' Inputs whose local formula contains "risksimtable" in any
                                 ' letter case, or that used no samples, are skipped silently.
                                 ' They add no reference, do not count toward the limit and
@@ -350,7 +350,7 @@ Partial Public Class ReportsSetupDialog
                                         m_NumberOfInputs += 1
                                         m_ReportSetupUpdate.NumberOfInputs += 1
                                     Else
-                                        l_ReportRangeState = ReportRangeStatus.TooManyInputs
+                                        l_ReportRangeState = ReportRangeStatus.TooManyCellsInputs
                                         Exit For
                                     End If
                                 End If
@@ -364,7 +364,7 @@ Partial Public Class ReportsSetupDialog
                 ' l_ReportRangeState starts at the enum's default value and is set only on
                 ' failure, so these presence checks run only when that default equals Valid.
                 ' Once an overflow or cell-count failure is recorded, they are skipped.
-                If l_ReportRangeState = ReportRangeStatus.Valid Then
+                If l_ReportRangeState = ReportRangeStatus.None Then
                     If p_SelectionType = SelectionInputOutputType.Output Then
                         If m_ReportSetupUpdate.OutputResultsRef.Count < 1 Then
                             l_ReportRangeState = ReportRangeStatus.NoOutputs
@@ -384,7 +384,7 @@ Partial Public Class ReportsSetupDialog
                 End If
 
             Else
-                l_ReportRangeState = ReportRangeStatus.NoSelection
+                l_ReportRangeState = ReportRangeStatus.NoRange
             End If
         Else 'Selection is for too many inputs / outputs
 
@@ -525,20 +525,20 @@ Partial Public Class ReportsSetupDialog
         Get
             ' NotSet is returned when neither radio button is checked.
             If Me.PalRadioGroupSelectionModeAllItems.Checked Then
-                Return ReportSelectionMode.AllItems
+                Return ReportSelectionMode.All
             ElseIf Me.PalRadioGroupSelectionModeSomeItems.Checked Then
-                Return ReportSelectionMode.SpecificItems
+                Return ReportSelectionMode.Selection
             Else
-                Return ReportSelectionMode.NotSet
+                Return ReportSelectionMode.None
             End If
         End Get
         Set(p_Value As ReportSelectionMode)
             ' NotSet and any unlisted value leave both radio buttons as they were. A setup
             ' whose stored mode is NotSet therefore keeps the previous radio state.
             Select Case p_Value
-                Case ReportSelectionMode.AllItems
+                Case ReportSelectionMode.All
                     Me.PalRadioGroupSelectionModeAllItems.Checked = True
-                Case ReportSelectionMode.SpecificItems
+                Case ReportSelectionMode.Selection
                     Me.PalRadioGroupSelectionModeSomeItems.Checked = True
             End Select
         End Set
@@ -567,12 +567,12 @@ Partial Public Class ReportsSetupDialog
             ' rebuilds no references.
             If m_ReportSetup.HasSimulationResults Then      'Has already Run
                 Select Case Me.PalRadioGroupSelectionMode
-                    Case ReportSelectionMode.NotSet
+                    Case ReportSelectionMode.None
                         Exit Select
-                    Case ReportSelectionMode.AllItems
+                    Case ReportSelectionMode.All
                         Call GetAllOutputs(m_ReportMaximumNumberInputsOutputs)
                         Call GetAllInputs(m_ReportMaximumNumberInputsOutputs)
-                    Case ReportSelectionMode.SpecificItems
+                    Case ReportSelectionMode.Selection
                         l_Ranges = Me.ExcelTextRangeSelector.SelectedRanges
                         Dim l_Max As Integer
                         ' This uses the same doubled limit for input/output selections as
@@ -615,7 +615,7 @@ Partial Public Class ReportsSetupDialog
         'Set the sensitivity measure for this report
 
 
-        If m_ReportSetup.ReportType = ReportType.Output Then
+        If m_ReportSetup.ReportType = ReportType.OutputsV8 Then
             'we are displaying the dialog for the output report
             RaiseEvent DisplaySensitivitySettingsDialogForOutputReport()
 

@@ -77,6 +77,10 @@ Partial Public Class ReportsSetupDialog
     ''' Dim at class level declares a Private field.
     ''' </summary>
     Dim m_RiskContext As Risk.Main.RiskContext
+    Dim m_ReportSetup As Risk.Main.ReportSetup
+    Dim m_ReportSetupUpdate As Risk.Main.ReportSetup
+    Dim m_SimulatedResults As Risk.Main.SimulationResults
+    Dim m_ExcelRangeSelectorValidationCallback As DT.XLUtil.ExcelRangeSelectorValidationCallback
 
     Dim m_NumberOfInputs As Integer
     Dim m_NumberOfOutputs As Integer

@@ -43,13 +43,13 @@ Public Class Settings
     Friend Shared Sub ValidateMultipleExcelRanges(ByVal p_ReportSetup As ReportSetup, ByVal p_SimulatedResults As SimulationResults, ByVal p_RiskContext As RiskContext)
         p_ReportSetup.NumberOfSimulations = p_SimulatedResults.NumCompletedSimulations
 
-        If (p_ReportSetup.ReportType = ReportType.Multi) Then
-            If (p_ReportSetup.MultiOutputReports = True) Then ValidateReportType(ReportType.Outputs, p_ReportSetup, p_RiskContext)
-            If (p_ReportSetup.MultiInputReports = True) Then ValidateReportType(ReportType.Inputs, p_ReportSetup, p_RiskContext)
-            If (p_ReportSetup.MultiSummaryOutputResults = True) Then ValidateReportType(ReportType.Summary, p_ReportSetup, p_RiskContext)
-            If (p_ReportSetup.MultiDetailedStatistics = True) Then ValidateReportType(ReportType.Details, p_ReportSetup, p_RiskContext)
-            If (p_ReportSetup.MultiSensitivities = True) Then ValidateReportType(ReportType.Sensitivities, p_ReportSetup, p_RiskContext)
-            If (p_ReportSetup.MultiScenarios = True) Then ValidateReportType(ReportType.Scenarios, p_ReportSetup, p_RiskContext)
+        If (p_ReportSetup.ReportType = ReportType.MultipleV8) Then
+            If (p_ReportSetup.MultiOutputReports = True) Then ValidateReportType(ReportType.OutputsV8, p_ReportSetup, p_RiskContext)
+            If (p_ReportSetup.MultiInputReports = True) Then ValidateReportType(ReportType.InputsV8, p_ReportSetup, p_RiskContext)
+            If (p_ReportSetup.MultiSummaryOutputResults = True) Then ValidateReportType(ReportType.SummaryStatisticsV8, p_ReportSetup, p_RiskContext)
+            If (p_ReportSetup.MultiDetailedStatistics = True) Then ValidateReportType(ReportType.DetailedStatisticsV8, p_ReportSetup, p_RiskContext)
+            If (p_ReportSetup.MultiSensitivities = True) Then ValidateReportType(ReportType.SensitivitiesV8, p_ReportSetup, p_RiskContext)
+            If (p_ReportSetup.MultiScenarios = True) Then ValidateReportType(ReportType.ScenariosV8, p_ReportSetup, p_RiskContext)
             If (p_ReportSetup.MultiSimulationData = True) Then ValidateReportType(ReportType.SimulationData, p_ReportSetup, p_RiskContext)
         End If
     End Sub
@@ -66,29 +66,29 @@ Public Class Settings
         Dim l_temp_two As New List(Of SimulatedResultReference)
 
         Select Case p_reportType
-            Case ReportType.Outputs
+            Case ReportType.OutputsV8
                 rr.SelectionMode = p_ReportSetup.SelectedOutputMode
-            Case ReportType.Inputs
+            Case ReportType.InputsV8
                 rr.SelectionMode = p_ReportSetup.SelectedInputMode
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 rr.SelectionMode = p_ReportSetup.SelectedSummaryMode
                 ' Incremental summary statistics need both inputs and outputs. Other cases leave
                 ' SelectionType at ReportRange's default.
-                If p_ReportSetup.SubTypeSummary = ReportSummarySubType.IncrementalSummaryStats Then
+                If p_ReportSetup.SubTypeSummary = ReportSummarySubType.InputsOutputs Then
                     rr.SelectionType = SelectionInputOutputType.InputOutput
                 End If
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 rr.SelectionMode = p_ReportSetup.SelectedDetailsMode
-                If p_ReportSetup.SubTypeDetails = ReportDetailsSubType.IncrementalSummaryStats Then
+                If p_ReportSetup.SubTypeDetails = ReportDetailsSubType.InputsOutputs Then
                     rr.SelectionType = SelectionInputOutputType.InputOutput
                 End If
-            Case ReportType.Sensitivities
+            Case ReportType.SensitivitiesV8
                 rr.SelectionMode = p_ReportSetup.SelectedSensitivityMode
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 rr.SelectionMode = p_ReportSetup.SelectedScenariosMode
             Case ReportType.SimulationData
                 rr.SelectionMode = p_ReportSetup.SelectedSimulationDataMode
-                If p_ReportSetup.SubTypeSimulationData = ReportSimulationDataSubType.TabbedOutputData Then
+                If p_ReportSetup.SubTypeSimulationData = ReportSimulationDataSubType.Outputs Then
                     rr.SelectionType = SelectionInputOutputType.InputOutput
                 End If
         End Select
@@ -109,27 +109,27 @@ Public Class Settings
                 p_RiskContext.DisplayAppMessage(l_errString, False, Nothing)
             Else
                 Select Case p_reportType
-                    Case ReportType.Outputs
+                    Case ReportType.OutputsV8
                         p_ReportSetup.OutputResultRefsOutputs = l_temp_one
                         p_ReportSetup.InputResultRefsOutputs = l_temp_two
                         p_ReportSetup.OutputNoOutputCells = NoOutputs
-                    Case ReportType.Inputs
+                    Case ReportType.InputsV8
                         p_ReportSetup.OutputResultRefsInputs = l_temp_one
                         p_ReportSetup.InputResultRefsInputs = l_temp_two
                         p_ReportSetup.InputNoInputCells = NoOutputs
-                    Case ReportType.Summary
+                    Case ReportType.SummaryStatisticsV8
                         p_ReportSetup.OutputResultRefsSummary = l_temp_one
                         p_ReportSetup.InputResultRefsSummary = l_temp_two
                         p_ReportSetup.SummaryNoInputOutputCells = NoOutputs
-                    Case ReportType.Details
+                    Case ReportType.DetailedStatisticsV8
                         p_ReportSetup.OutputResultRefsDetails = l_temp_one
                         p_ReportSetup.InputResultRefsSDetails = l_temp_two
                         p_ReportSetup.DetailsNoInputOutputCells = NoOutputs
-                    Case ReportType.Sensitivities
+                    Case ReportType.SensitivitiesV8
                         p_ReportSetup.OutputResultRefsSensitivity = l_temp_one
                         p_ReportSetup.InputResultRefsSensitivity = l_temp_two
                         p_ReportSetup.SensitivityNoOutputCells = NoOutputs
-                    Case ReportType.Scenarios
+                    Case ReportType.ScenariosV8
                         p_ReportSetup.OutputResultRefsScenarios = l_temp_one
                         p_ReportSetup.InputResultRefsScenarios = l_temp_two
                         p_ReportSetup.ScenarioNoOutputCells = NoOutputs
@@ -353,14 +353,14 @@ Public Class Settings
         End If
 
         ' Licensing checks
-        If (p_ReportSetup.SubTypeSensitivities = ReportSensitivitiesSubType.InfluencedByResults) _
+        If (p_ReportSetup.SubTypeSensitivities = ReportSensitivitiesSubType.SensitivityAndGraph) _
                 AndAlso Not p_ReportSetup.Context.PackFeatureIsLicensed(DT.Core.PackFeature.Advanced) Then
-            p_ReportSetup.SubTypeSensitivities = ReportSensitivitiesSubType.ImportedData
+            p_ReportSetup.SubTypeSensitivities = ReportSensitivitiesSubType.Sensitivity
         End If
 
-        If (p_ReportSetup.SubTypeScenarios = ReportScenariosSubType.Summary Or p_ReportSetup.SubTypeScenarios = ReportScenariosSubType.Detailed) _
+        If (p_ReportSetup.SubTypeScenarios = ReportScenariosSubType.Scenarios Or p_ReportSetup.SubTypeScenarios = ReportScenariosSubType.ScenariosAndGraph) _
                 AndAlso Not p_ReportSetup.Context.PackFeatureIsLicensed(DT.Core.PackFeature.Advanced) Then
-            p_ReportSetup.SubTypeScenarios = ReportScenariosSubType.ItemList
+            p_ReportSetup.SubTypeScenarios = ReportScenariosSubType.Scenarios
         End If
 
         Return True
@@ -370,10 +370,10 @@ Public Class Settings
         Dim result As String = "GRA:"
         ' As in the multi-selection string, each digit is read back as a single character, so
         ' distribution and overlay formats must stay within 0–9.
-        result += "OUT:" & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.Outputs)).ToString() & CInt(p_ReportSetup.CumulativeOverlayFormat).ToString()
-        result += "INS:" & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.Inputs)).ToString() & CInt(p_ReportSetup.CumulativeOverlayInputsFormat).ToString()
-        result += "SUM:" & CStr(IIf(p_ReportSetup.IncludeGraphsSummary = True, "T", "F")) & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.Summary)).ToString() & CInt(p_ReportSetup.CumulativeOverlaySummaryFormat).ToString()
-        result += "DET:" & CStr(IIf(p_ReportSetup.IncludeGraphsDetails = True, "T", "F")) & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.Details)).ToString() & CInt(p_ReportSetup.CumulativeOverlayDetailsFormat).ToString()
+        result += "OUT:" & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.OutputsV8)).ToString() & CInt(p_ReportSetup.CumulativeOverlayFormat).ToString()
+        result += "INS:" & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.InputsV8)).ToString() & CInt(p_ReportSetup.CumulativeOverlayInputsFormat).ToString()
+        result += "SUM:" & CStr(IIf(p_ReportSetup.IncludeGraphsSummary = True, "T", "F")) & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.SummaryStatisticsV8)).ToString() & CInt(p_ReportSetup.CumulativeOverlaySummaryFormat).ToString()
+        result += "DET:" & CStr(IIf(p_ReportSetup.IncludeGraphsDetails = True, "T", "F")) & CInt(p_ReportSetup.GetDistributionFormatForReportType(ReportType.DetailedStatisticsV8)).ToString() & CInt(p_ReportSetup.CumulativeOverlayDetailsFormat).ToString()
 
         result += "SCE:" & CInt(0).ToString() & CInt(p_ReportSetup.ScenariosAnalysisSetting.DisplayMode).ToString()
         ' The nested settings strings are length-prefixed like AFN, so the reader copies exactly
@@ -432,39 +432,39 @@ Public Class Settings
 
         l_idx = InStr(1, l_objStr, "OUT:")
         If l_idx <> 0 Then
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Outputs, CInt(Mid(l_objStr, l_idx + 4, 1)))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.OutputsV8, CInt(Mid(l_objStr, l_idx + 4, 1)))
             p_ReportSetup.CumulativeOverlayFormat = CInt(Mid(l_objStr, l_idx + 5, 1))
         Else
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Outputs, l_startingValueReport.GetDistributionFormatForReportType(ReportType.Outputs))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.OutputsV8, l_startingValueReport.GetDistributionFormatForReportType(ReportType.OutputsV8))
             p_ReportSetup.CumulativeOverlayFormat = l_startingValueReport.CumulativeOverlayFormat
         End If
 
         l_idx = InStr(1, l_objStr, "INS:")
         If l_idx <> 0 Then
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Inputs, CInt(Mid(l_objStr, l_idx + 4, 1)))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.InputsV8, CInt(Mid(l_objStr, l_idx + 4, 1)))
             p_ReportSetup.CumulativeOverlayInputsFormat = CInt(Mid(l_objStr, l_idx + 5, 1))
         Else
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Inputs, l_startingValueReport.GetDistributionFormatForReportType(ReportType.Inputs))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.InputsV8, l_startingValueReport.GetDistributionFormatForReportType(ReportType.InputsV8))
             p_ReportSetup.CumulativeOverlayInputsFormat = l_startingValueReport.CumulativeOverlayInputsFormat
         End If
 
         l_idx = InStr(1, l_objStr, "SUM:")
         If l_idx <> 0 Then
             p_ReportSetup.IncludeGraphsSummary = CBool(IIf(Mid(l_objStr, l_idx + 4, 1) = "T", True, False))
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Summary, CInt(Mid(l_objStr, l_idx + 5, 1)))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.SummaryStatisticsV8, CInt(Mid(l_objStr, l_idx + 5, 1)))
             p_ReportSetup.CumulativeOverlaySummaryFormat = CInt(Mid(l_objStr, l_idx + 6, 1))
         Else
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Summary, l_startingValueReport.GetDistributionFormatForReportType(ReportType.Summary))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.SummaryStatisticsV8, l_startingValueReport.GetDistributionFormatForReportType(ReportType.SummaryStatisticsV8))
             p_ReportSetup.CumulativeOverlaySummaryFormat = l_startingValueReport.CumulativeOverlaySummaryFormat
         End If
 
         l_idx = InStr(1, l_objStr, "DET:")
         If l_idx <> 0 Then
             p_ReportSetup.IncludeGraphsDetails = CBool(IIf(Mid(l_objStr, l_idx + 4, 1) = "T", True, False))
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Details, CInt(Mid(l_objStr, l_idx + 5, 1)))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.DetailedStatisticsV8, CInt(Mid(l_objStr, l_idx + 5, 1)))
             p_ReportSetup.CumulativeOverlayDetailsFormat = CInt(Mid(l_objStr, l_idx + 6, 1))
         Else
-            p_ReportSetup.SetDistributionFormatForReportType(ReportType.Details, l_startingValueReport.GetDistributionFormatForReportType(ReportType.Details))
+            p_ReportSetup.SetDistributionFormatForReportType(ReportType.DetailedStatisticsV8, l_startingValueReport.GetDistributionFormatForReportType(ReportType.DetailedStatisticsV8))
             p_ReportSetup.CumulativeOverlayDetailsFormat = l_startingValueReport.CumulativeOverlayDetailsFormat
         End If
 
@@ -659,38 +659,38 @@ Public Class Settings
     ''' </summary>
     Friend Shared Sub SaveReportRanges(ByVal p_Context As Main.RiskContext, ByRef p_ReportSetup As Main.ReportSetup, ByVal p_Workbook As Microsoft.Office.Interop.Excel.Workbook)
         If (p_Workbook IsNot Nothing) Then
-            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.Outputs)) Then
-                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeOutputs, p_ReportSetup.GetSelectedRangeForReportType(ReportType.Outputs), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
+            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.OutputsV8)) Then
+                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeOutputs, p_ReportSetup.GetSelectedRangeForReportType(ReportType.OutputsV8), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
             Else
                 XLWorkbook.DefinedNameDeleteIfExists(p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeOutputs)
             End If
 
-            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.Inputs)) Then
-                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeInputs, p_ReportSetup.GetSelectedRangeForReportType(ReportType.Inputs), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
+            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.InputsV8)) Then
+                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeInputs, p_ReportSetup.GetSelectedRangeForReportType(ReportType.InputsV8), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
             Else
                 XLWorkbook.DefinedNameDeleteIfExists(p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeInputs)
             End If
 
-            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.Summary)) Then
-                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSummary, p_ReportSetup.GetSelectedRangeForReportType(ReportType.Summary), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
+            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.SummaryStatisticsV8)) Then
+                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSummary, p_ReportSetup.GetSelectedRangeForReportType(ReportType.SummaryStatisticsV8), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
             Else
                 XLWorkbook.DefinedNameDeleteIfExists(p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSummary)
             End If
 
-            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.Details)) Then
-                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeDetails, p_ReportSetup.GetSelectedRangeForReportType(ReportType.Details), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
+            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.DetailedStatisticsV8)) Then
+                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeDetails, p_ReportSetup.GetSelectedRangeForReportType(ReportType.DetailedStatisticsV8), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
             Else
                 XLWorkbook.DefinedNameDeleteIfExists(p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeDetails)
             End If
 
-            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.Sensitivities)) Then
-                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSensitivity, p_ReportSetup.GetSelectedRangeForReportType(ReportType.Sensitivities), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
+            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.SensitivitiesV8)) Then
+                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSensitivity, p_ReportSetup.GetSelectedRangeForReportType(ReportType.SensitivitiesV8), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
             Else
                 XLWorkbook.DefinedNameDeleteIfExists(p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSensitivity)
             End If
 
-            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.Scenarios)) Then
-                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeScenarios, p_ReportSetup.GetSelectedRangeForReportType(ReportType.Scenarios), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
+            If Not IsNothing(p_ReportSetup.GetSelectedRangeForReportType(ReportType.ScenariosV8)) Then
+                StoreArrayRangeAsStringReference(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeScenarios, p_ReportSetup.GetSelectedRangeForReportType(ReportType.ScenariosV8), DEBUG_FORCE_EXCEL_NAMES_VISIBLE)
             Else
                 XLWorkbook.DefinedNameDeleteIfExists(p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeScenarios)
             End If
@@ -779,12 +779,12 @@ Public Class Settings
 
     Friend Shared Sub GetReportRanges(ByVal p_Context As Main.RiskContext, ByRef p_ReportSetup As Main.ReportSetup, ByVal p_Workbook As Microsoft.Office.Interop.Excel.Workbook)
         If (p_Workbook IsNot Nothing) Then
-            p_ReportSetup.SetSelectedRangeForReportType(ReportType.Outputs, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeOutputs))
-            p_ReportSetup.SetSelectedRangeForReportType(ReportType.Inputs, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeInputs))
-            p_ReportSetup.SetSelectedRangeForReportType(ReportType.Summary, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSummary))
-            p_ReportSetup.SetSelectedRangeForReportType(ReportType.Details, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeDetails))
-            p_ReportSetup.SetSelectedRangeForReportType(ReportType.Sensitivities, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSensitivity))
-            p_ReportSetup.SetSelectedRangeForReportType(ReportType.Scenarios, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeScenarios))
+            p_ReportSetup.SetSelectedRangeForReportType(ReportType.OutputsV8, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeOutputs))
+            p_ReportSetup.SetSelectedRangeForReportType(ReportType.InputsV8, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeInputs))
+            p_ReportSetup.SetSelectedRangeForReportType(ReportType.SummaryStatisticsV8, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSummary))
+            p_ReportSetup.SetSelectedRangeForReportType(ReportType.DetailedStatisticsV8, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeDetails))
+            p_ReportSetup.SetSelectedRangeForReportType(ReportType.SensitivitiesV8, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSensitivity))
+            p_ReportSetup.SetSelectedRangeForReportType(ReportType.ScenariosV8, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeScenarios))
             p_ReportSetup.SetSelectedRangeForReportType(ReportType.SimulationData, GetStoredRangeArrayFromDefinedRangeName(p_Context, p_Workbook, NEW_STANDARD_PREFIX & c_ReportSelectedRangeSimulationData))
         End If
     End Sub
@@ -796,10 +796,10 @@ Public Class Settings
             l_Result = XLWorkbook.DefinedNameGetStringValue(p_Context.ExcelApplication.ActiveWorkbook, NEW_STANDARD_PREFIX & REPORT_OPTIONS, Nothing)
             ' An empty or missing workbook name falls back to the registry defaults.
             If l_Result = Nothing Then
-                l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), REPORT_OPTIONS, Nothing)
+                l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), REPORT_OPTIONS, DirectCast(Nothing, String))
             End If
         Else
-            l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), REPORT_OPTIONS, Nothing)
+            l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), REPORT_OPTIONS, DirectCast(Nothing, String))
         End If
         ' When neither source has a value, p_ReportSetup keeps whatever values it already had.
         If (l_Result <> Nothing) Then
@@ -813,10 +813,10 @@ Public Class Settings
         If (p_Workbook IsNot Nothing) Then
             l_Result = XLWorkbook.DefinedNameGetStringValue(p_Context.ExcelApplication.ActiveWorkbook, NEW_STANDARD_PREFIX & c_ReportMuliSelections, Nothing)
             If l_Result = Nothing Then
-                l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportMuliSelections, Nothing)
+                l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportMuliSelections, DirectCast(Nothing, String))
             End If
         Else
-            l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportMuliSelections, Nothing)
+            l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportMuliSelections, DirectCast(Nothing, String))
         End If
         If (l_Result <> Nothing) Then
             ReportMultiSelectionsFromSerialString(l_Result, p_ReportSetup)
@@ -829,10 +829,10 @@ Public Class Settings
         If (p_Workbook IsNot Nothing) Then
             l_Result = XLWorkbook.DefinedNameGetStringValue(p_Context.ExcelApplication.ActiveWorkbook, NEW_STANDARD_PREFIX & c_ReportGraphOptions, Nothing)
             If l_Result = Nothing Then
-                l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportGraphOptions, Nothing)
+                l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportGraphOptions, DirectCast(Nothing, String))
             End If
         Else
-            l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportGraphOptions, Nothing)
+            l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportGraphOptions, DirectCast(Nothing, String))
         End If
         If (l_Result <> Nothing) Then
             ReportGraphOptionsFromSerialString(p_Context, l_Result, p_ReportSetup)

@@ -53,15 +53,15 @@ Friend Class TableDetailedStatistics
 		Dim l_HeaderColumnTypes(l_NumberOfColumns) As CellSubType
 
 		l_ColumnWidths(0) = 95.0F : l_HeaderColumnWidths(0) = 95.0F
-		l_ColumnTypes(0) = CellSubType.FirstStatHeader
-		l_HeaderColumnTypes(0) = CellSubType.FirstStatHeader
+		l_ColumnTypes(0) = CellSubType.Label
+		l_HeaderColumnTypes(0) = CellSubType.Label
 
 		' Column 0 keeps FirstStatHeader. Columns 1 to l_NumberOfColumns - 1 are all
 		' SecondStatHeader.
 		For index As Integer = 1 To l_NumberOfColumns - 1
 			l_ColumnWidths(index) = 95.0F : l_HeaderColumnWidths(index) = 95.0F
-			l_ColumnTypes(index) = CellSubType.SecondStatHeader
-			l_HeaderColumnTypes(index) = CellSubType.SecondStatHeader
+			l_ColumnTypes(index) = CellSubType.Data
+			l_HeaderColumnTypes(index) = CellSubType.Data
 		Next index
 
 		Me.DataColumnWidths = l_ColumnWidths

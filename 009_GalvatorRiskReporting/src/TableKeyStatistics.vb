@@ -108,6 +108,60 @@ Friend Class TableStatistics
 
 #End Region
 
+    ''' <summary>
+    ''' Key statistics table: caption, a statistic/percentile sub-header and four data columns.
+    ''' Wide formats span the page width.
+    ''' </summary>
+    Public Sub New(ByVal p_TableFormat As ReportTableFormat)
+        MyBase.New(True)
+        Dim width As Single = If(IsWide(p_TableFormat), c_WideTableWidth, c_WideTableWidth / 2)
+        m_ColumnWidths = Enumerable.Repeat(width / c_DataColumns, c_DataColumns).ToArray()
+        m_SubheaderColumnWidths = Enumerable.Repeat(width / c_SubHeaderRowColumns, c_SubHeaderRowColumns).ToArray()
+        m_ColumnTypeTable = {CellSubType.Label, CellSubType.Data, CellSubType.Label, CellSubType.Data}
+        m_ColumnTypeSubheader = {CellSubType.Label, CellSubType.Label}
+        DataColumnWidths = m_ColumnWidths
+        SubheaderColumnWidths = m_SubheaderColumnWidths
+        Initialize(c_DataRowsTall, c_DataColumns, c_HeaderRows, c_SubHeaderRows, c_SubHeaderRowColumns, width, c_TallTableHeight, m_ColumnTypeTable, m_ColumnTypeSubheader)
+    End Sub
+
+    ''' <summary>
+    ''' Theoretical against simulated statistics of an input: statistic, theoretical value and
+    ''' simulation value columns.
+    ''' </summary>
+    Public Sub New(ByVal p_TableFormat As ReportTableFormat, ByVal p_Theoretical As Boolean)
+        MyBase.New(True)
+        Dim width As Single = If(IsWide(p_TableFormat), c_WideTableWidth, c_WideTableWidth / 2)
+        Dim columns As Integer = If(p_Theoretical, 3, c_DataColumns)
+        m_ColumnWidthsWideTheoretical = Enumerable.Repeat(width / columns, columns).ToArray()
+        m_SubheaderColumnWidthsWideTheoretical = m_ColumnWidthsWideTheoretical
+        m_ColumnTypeTableTheoretical = Enumerable.Repeat(CellSubType.Data, columns).ToArray()
+        m_ColumnTypeTableTheoretical(0) = CellSubType.Label
+        m_ColumnTypeSubheaderTheoretical = m_ColumnTypeTableTheoretical
+        DataColumnWidths = m_ColumnWidthsWideTheoretical
+        SubheaderColumnWidths = m_SubheaderColumnWidthsWideTheoretical
+        Initialize(c_DataRowsTall, columns, c_HeaderRows, c_SubHeaderRows, columns, width, c_TallTableHeight, m_ColumnTypeTableTheoretical, m_ColumnTypeSubheaderTheoretical)
+    End Sub
+
+    ''' <summary>
+    ''' Overlay statistics: a label column and one column per curve. With p_HasCellRow one more
+    ''' row holds the cell addresses; with p_FillPageWidth the columns share the page width,
+    ''' otherwise each has the fixed column width.
+    ''' </summary>
+    Public Sub New(ByVal p_TableFormat As ReportTableFormat, ByVal p_NumCurves As Integer, ByVal p_HasCellRow As Boolean, ByVal p_FillPageWidth As Boolean)
+        MyBase.New(True)
+        Dim width As Single = If(p_FillPageWidth OrElse IsWide(p_TableFormat), c_WideTableWidth, c_ColumnFixedWidth * (p_NumCurves + 1))
+        GetColumnWidthsForOverlays(p_NumCurves, width, m_ColumnWidthsWide)
+        m_SubheaderColumnWidthsWide = m_ColumnWidthsWide
+        GetTypesForOverlays(p_NumCurves, width, m_ColumnTypeTable, m_ColumnTypeSubheader)
+        DataColumnWidths = m_ColumnWidthsWide
+        SubheaderColumnWidths = m_SubheaderColumnWidthsWide
+        Initialize(c_DataRowsTall + If(p_HasCellRow, 1, 0), p_NumCurves + 1, c_HeaderRows, c_SubHeaderRows, p_NumCurves + 1, width, c_TallTableHeight, m_ColumnTypeTable, m_ColumnTypeSubheader)
+    End Sub
+
+    Private Shared Function IsWide(ByVal p_TableFormat As ReportTableFormat) As Boolean
+        Return p_TableFormat = ReportTableFormat.Wide OrElse p_TableFormat = ReportTableFormat.WideAndTall
+    End Function
+
 
 #Region "Code to support the showing of the overlay stats in the summary report if requested by the user "
 
@@ -143,8 +197,8 @@ Friend Class TableStatistics
         ReDim p_ColumnTypeTable(p_NumCurves + 1)
         ReDim p_ColumnTypeSubheader(p_NumCurves + 1)
         For aCurve = 1 To p_NumCurves
-            p_ColumnTypeTable(aCurve) = CellSubType.CELL_SUB_TYPE_NUMBER
-            p_ColumnTypeSubheader(aCurve) = CellSubType.CELL_SUB_TYPE_NUMBER
+            p_ColumnTypeTable(aCurve) = CellSubType.Data
+            p_ColumnTypeSubheader(aCurve) = CellSubType.Data
         Next
 
     End Sub
@@ -210,12 +264,12 @@ Friend Class TableSummary
     ''' <summary>
     ''' The cell types (if any) for the table part of the table
     ''' </summary>
-    Private m_ColumnTypeTable As CellSubType() = New CellSubType() {CellSubType.CELL_SUB_TYPE_STRING, CellSubType.CELL_SUB_TYPE_NUMBER}
+    Private m_ColumnTypeTable As CellSubType() = New CellSubType() {CellSubType.Label, CellSubType.Data}
 
     ''' <summary>
     ''' The cell types (if any) for the subheader part of the table
     ''' </summary>
-    Private m_ColumnTypeSubheader As CellSubType() = New CellSubType() {CellSubType.CELL_SUB_TYPE_STRING, CellSubType.CELL_SUB_TYPE_NUMBER}
+    Private m_ColumnTypeSubheader As CellSubType() = New CellSubType() {CellSubType.Label, CellSubType.Data}
 
 #End Region
 

@@ -13,8 +13,8 @@ Friend Class TableNotImplemented
   Private m_SubheaderColumnWidths() As Single = {170.0F}
   Private m_ColumnWidthsWide() As Single = {340.0F}
   Private m_SubheaderColumnWidthsWide() As Single = {340.0F}
-  Private m_ColumnTypeTable() As CellSubType = {CellSubType.FirstStatHeader}
-  Private m_ColumnTypeSubheader() As CellSubType = {CellSubType.FirstStatHeader}
+  Private m_ColumnTypeTable() As CellSubType = {CellSubType.Label}
+  Private m_ColumnTypeSubheader() As CellSubType = {CellSubType.Label}
 
   Private Const c_HeaderRows As Integer = 1
   Private Const c_SubHeaderRows As Integer = 0

@@ -13,8 +13,8 @@ Friend Class TablePercentilesCompact
 	Private m_SubheaderColumnWidths() As Single = {170.0F, 170.0F}
 	Private m_ColumnWidthsWide() As Single = {c_StandardTableWidth, c_StandardTableWidth}
 	Private m_SubheaderColumnWidthsWide() As Single = {c_StandardTableWidth, c_StandardTableWidth}
-	Private m_ColumnTypeTable() As CellSubType = {CellSubType.FirstStatHeader, CellSubType.SecondStatHeader}
-	Private m_ColumnTypeSubheader() As CellSubType = {CellSubType.FirstStatHeader, CellSubType.SecondStatHeader}
+	Private m_ColumnTypeTable() As CellSubType = {CellSubType.Label, CellSubType.Data}
+	Private m_ColumnTypeSubheader() As CellSubType = {CellSubType.Label, CellSubType.Data}
 
 	Private Const c_StandardTableWidth As Single = 340.0F
 	Private Const c_WideTableWidth As Single = 680.0F

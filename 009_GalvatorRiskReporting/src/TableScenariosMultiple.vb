@@ -67,21 +67,21 @@ Friend Class TableScenariosMultiple
 		l_ColumnTypeSubheader = New CellSubType(5) {}
 
 		l_ColumnWidthsWide(0) = c_RankWidthSingle : l_SubheaderColumnWidthsWide(0) = c_RankWidthSingle
-		l_ColumnTypeTable(0) = CellSubType.FirstStatHeader
-		l_ColumnTypeSubheader(0) = CellSubType.FirstStatHeader
+		l_ColumnTypeTable(0) = CellSubType.Label
+		l_ColumnTypeSubheader(0) = CellSubType.Label
 
 		l_ColumnWidthsWide(1) = c_CellReferenceWidthSingle : l_SubheaderColumnWidthsWide(1) = c_CellReferenceWidthSingle
-		l_ColumnTypeTable(1) = CellSubType.FirstStatHeader
-		l_ColumnTypeSubheader(1) = CellSubType.FirstStatHeader
+		l_ColumnTypeTable(1) = CellSubType.Label
+		l_ColumnTypeSubheader(1) = CellSubType.Label
 
 		l_ColumnWidthsWide(2) = c_NameWidthSingle : l_SubheaderColumnWidthsWide(2) = c_NameWidthSingle
-		l_ColumnTypeTable(2) = CellSubType.FirstStatHeader
-		l_ColumnTypeSubheader(2) = CellSubType.FirstStatHeader
+		l_ColumnTypeTable(2) = CellSubType.Label
+		l_ColumnTypeSubheader(2) = CellSubType.Label
 
 		For index As Integer = 0 To 1
 			l_ColumnWidthsWide(index + 3) = c_DataColumnWidth : l_SubheaderColumnWidthsWide(index + 3) = c_DataColumnWidth
-			l_ColumnTypeTable(index + 3) = CellSubType.SecondStatHeader
-			l_ColumnTypeSubheader(index + 3) = CellSubType.SecondStatHeader
+			l_ColumnTypeTable(index + 3) = CellSubType.Data
+			l_ColumnTypeSubheader(index + 3) = CellSubType.Data
 		Next
 
 		DataColumnWidths = l_ColumnWidthsWide
@@ -128,23 +128,23 @@ Friend Class TableScenariosMultiple
 
 
 		l_ColumnWidthsWide(0) = c_RankWidthSingle : l_SubheaderColumnWidthsWide(0) = c_RankWidthSingle
-		columnTypeTable(0) = CellSubType.FirstStatHeader
-		columnTypeSubheader(0) = CellSubType.FirstStatHeader
+		columnTypeTable(0) = CellSubType.Label
+		columnTypeSubheader(0) = CellSubType.Label
 
 
 		l_ColumnWidthsWide(1) = c_CellReferenceWidthSingle : l_SubheaderColumnWidthsWide(1) = c_CellReferenceWidthSingle
-		columnTypeTable(1) = CellSubType.FirstStatHeader
-		columnTypeSubheader(1) = CellSubType.FirstStatHeader
+		columnTypeTable(1) = CellSubType.Label
+		columnTypeSubheader(1) = CellSubType.Label
 
 		l_ColumnWidthsWide(2) = c_NameWidthSingle : l_SubheaderColumnWidthsWide(2) = c_NameWidthSingle
-     columnTypeTable(2) = CellSubType.FirstStatHeader
-     columnTypeSubheader(2) = CellSubType.FirstStatHeader
+     columnTypeTable(2) = CellSubType.Label
+     columnTypeSubheader(2) = CellSubType.Label
 
 		' Data columns start at index 3, after the three fixed columns.
 		For index As Integer = 0 To numberOfDataColumns - 1
 			l_ColumnWidthsWide(index + 3) = c_DataColumnWidth : l_SubheaderColumnWidthsWide(index + 3) = c_DataColumnWidth
-			columnTypeTable(index + 3) = CellSubType.SecondStatHeader
-			columnTypeSubheader(index + 3) = CellSubType.SecondStatHeader
+			columnTypeTable(index + 3) = CellSubType.Data
+			columnTypeSubheader(index + 3) = CellSubType.Data
 		Next
 
 		DataColumnWidths = l_ColumnWidthsWide

@@ -80,4 +80,35 @@ Friend Class TableSensitivity
     Private m_ColumnTypeSubheaderCorrelation() As CellSubType
     Private m_ColumnTypeTableContributionToVariance() As CellSubType
     Private m_ColumnTypeSubheaderContributionToVariance() As CellSubType
+
+    ''' <summary>
+    ''' Sensitivity table for one output: rank, input name and the value columns of the method
+    ''' (lower and upper for Change In Output Statistics, one value for the others).
+    ''' </summary>
+    Public Sub New(ByVal p_Method As SensitivityTornadoFormat, Optional ByVal p_TableFormat As ReportTableFormat = ReportTableFormat.None)
+        MyBase.New(True)
+        Dim wide As Boolean = (p_TableFormat = ReportTableFormat.Wide OrElse p_TableFormat = ReportTableFormat.WideAndTall)
+        Dim width As Single = If(wide, c_WideTableWidth, c_StandardTableWidth)
+        Dim columns As Integer = c_DataColumnsRegression
+        Dim subColumns As Integer = c_SubHeaderRowColumnsRegression
+        If p_Method = SensitivityTornadoFormat.ChangeInOutputStatistic OrElse p_Method = SensitivityTornadoFormat.Automatic Then
+            columns = c_DataColumnsChangeInOutputStatistics
+            subColumns = c_SubHeaderRowColumnsChangeInOutputStatistics
+        End If
+        ' Rank takes an eighth of the width, each value a quarter and the name the rest.
+        m_ColumnWidths = New Single(columns - 1) {}
+        Dim types(columns - 1) As CellSubType
+        m_ColumnWidths(0) = width / 8
+        types(0) = CellSubType.Data
+        m_ColumnWidths(1) = width - width / 8 - (width / 4) * (columns - 2)
+        types(1) = CellSubType.Label
+        For i As Integer = 2 To columns - 1
+            m_ColumnWidths(i) = width / 4
+            types(i) = CellSubType.Data
+        Next
+        m_SubheaderColumnWidths = m_ColumnWidths
+        DataColumnWidths = m_ColumnWidths
+        SubheaderColumnWidths = m_SubheaderColumnWidths
+        Initialize(c_DataRows, columns, c_HeaderRows, c_SubHeaderRows, subColumns, width, c_StandardTableHeight, types, types)
+    End Sub
 End Class

@@ -112,26 +112,26 @@ Friend Class TableSensitivityMultiple
       ReDim columnTypeSubheader(numberOfDataColumns + 5)
 
       dataColumnsWide(0) = c_RankWidthSingle : subheaderColumnsWide(0) = c_RankWidthSingle
-      columnTypeTable(0) = CellSubType.FirstStatHeader
-      columnTypeSubheader(0) = CellSubType.FirstStatHeader
+      columnTypeTable(0) = CellSubType.Label
+      columnTypeSubheader(0) = CellSubType.Label
 
       dataColumnsWide(1) = c_CellRefWidthSingle : subheaderColumnsWide(1) = c_CellRefWidthSingle
-      columnTypeTable(1) = CellSubType.FirstStatHeader
-      columnTypeSubheader(1) = CellSubType.FirstStatHeader
+      columnTypeTable(1) = CellSubType.Label
+      columnTypeSubheader(1) = CellSubType.Label
 
       dataColumnsWide(2) = c_NameWidthSingle : subheaderColumnsWide(2) = c_NameWidthSingle
-      columnTypeTable(2) = CellSubType.FirstStatHeader
-      columnTypeSubheader(2) = CellSubType.FirstStatHeader
+      columnTypeTable(2) = CellSubType.Label
+      columnTypeSubheader(2) = CellSubType.Label
 
       dataColumnsWide(3) = c_DescriptionWidthSingle : subheaderColumnsWide(3) = c_DescriptionWidthSingle
-      columnTypeTable(3) = CellSubType.FirstStatHeader
-      columnTypeSubheader(3) = CellSubType.FirstStatHeader
+      columnTypeTable(3) = CellSubType.Label
+      columnTypeSubheader(3) = CellSubType.Label
 
       ' Data columns start at index 4, after the four fixed columns.
       For index As Integer = 0 To numberOfDataColumns - 1
         dataColumnsWide(index + 4) = c_DataColumnWidth : subheaderColumnsWide(index + 4) = c_DataColumnWidth
-        columnTypeTable(index + 4) = CellSubType.SecondStatHeader
-        columnTypeSubheader(index + 4) = CellSubType.SecondStatHeader
+        columnTypeTable(index + 4) = CellSubType.Data
+        columnTypeSubheader(index + 4) = CellSubType.Data
       Next
     Else
       'TFS 33968 Pad array for all columns
@@ -141,26 +141,26 @@ Friend Class TableSensitivityMultiple
       ReDim columnTypeSubheader(numberOfDataColumns + 5)
 
       dataColumnsWide(0) = c_RankWidthSingle : subheaderColumnsWide(0) = c_RankWidthSingle
-      columnTypeTable(0) = CellSubType.FirstStatHeader
-      columnTypeSubheader(0) = CellSubType.FirstStatHeader
+      columnTypeTable(0) = CellSubType.Label
+      columnTypeSubheader(0) = CellSubType.Label
 
       dataColumnsWide(1) = c_CellRefWidthSingle : subheaderColumnsWide(1) = c_CellRefWidthSingle
 
-      columnTypeTable(1) = CellSubType.FirstStatHeader
-      columnTypeSubheader(1) = CellSubType.FirstStatHeader
+      columnTypeTable(1) = CellSubType.Label
+      columnTypeSubheader(1) = CellSubType.Label
 
       dataColumnsWide(2) = c_NameWidthSingle : subheaderColumnsWide(2) = c_NameWidthSingle
-      columnTypeTable(2) = CellSubType.FirstStatHeader
-      columnTypeSubheader(2) = CellSubType.FirstStatHeader
+      columnTypeTable(2) = CellSubType.Label
+      columnTypeSubheader(2) = CellSubType.Label
 
       dataColumnsWide(3) = c_DescriptionWidthSingle : subheaderColumnsWide(3) = c_DescriptionWidthSingle
-      columnTypeTable(3) = CellSubType.FirstStatHeader
-      columnTypeSubheader(3) = CellSubType.FirstStatHeader
+      columnTypeTable(3) = CellSubType.Label
+      columnTypeSubheader(3) = CellSubType.Label
 
       For index As Integer = 0 To numberOfDataColumns - 1
         dataColumnsWide(index + 4) = c_DataColumnWidth : subheaderColumnsWide(index + 4) = c_DataColumnWidth
-        columnTypeTable(index + 4) = CellSubType.SecondStatHeader
-        columnTypeSubheader(index + 4) = CellSubType.SecondStatHeader
+        columnTypeTable(index + 4) = CellSubType.Data
+        columnTypeSubheader(index + 4) = CellSubType.Data
       Next
     End If
 

@@ -36,8 +36,8 @@ Class TableSimulationData
         ' inputs give 115 + 4 * 95 = 495.
         iDataColumnWidths(0) = 115
         iSubheaderColumnWidths(0) = iDataColumnWidths(0)
-        iDataColumnTypes(0) = CellSubType.Name
-        iSubheaderColumnTypes(0) = CellSubType.Name
+        iDataColumnTypes(0) = CellSubType.Label
+        iSubheaderColumnTypes(0) = CellSubType.Label
 
         ' Set the columns for the Inputs or Outputs
         For i As Integer = 1 To numColumns - 1

@@ -22,8 +22,8 @@ Friend Class TableStatisticsCompact
    Private m_SubheaderColumnWidths() As Single = {170.0F, 170.0F}
    Private m_ColumnWidthsWide() As Single = {340.0F, 340.0F}
    Private m_SubheaderColumnWidthsWide() As Single = {340.0F, 340.0F}
-   Private m_ColumnTypeTable() As CellSubType = {CellSubType.FirstStatHeader, CellSubType.SecondStatHeader}
-   Private m_ColumnTypeSubheader() As CellSubType = {CellSubType.FirstStatHeader, CellSubType.SecondStatHeader}
+   Private m_ColumnTypeTable() As CellSubType = {CellSubType.Label, CellSubType.Data}
+   Private m_ColumnTypeSubheader() As CellSubType = {CellSubType.Label, CellSubType.Data}
 
 #End Region
 

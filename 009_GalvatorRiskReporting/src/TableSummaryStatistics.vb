@@ -90,19 +90,19 @@ Friend Class TableSummaryStatistics
         For j = 2 To numberOfDataColumns - 1
             dataColumns(j) = largeColumnWidth
             subheaderColumns(j) = largeColumnWidth
-            columnTypeTable(j) = CellSubType.NUMERIC
-            columnTypeSubheader(j) = CellSubType.NUMERIC
+            columnTypeTable(j) = CellSubType.Data
+            columnTypeSubheader(j) = CellSubType.Data
         Next
 
         'Now the first, second, and third column in each row have to be of type text
-        columnTypeTable(0) = CellSubType.TEXT
-        columnTypeSubheader(0) = CellSubType.TEXT
-        columnTypeTable(1) = CellSubType.TEXT
-        columnTypeSubheader(1) = CellSubType.TEXT
+        columnTypeTable(0) = CellSubType.Label
+        columnTypeSubheader(0) = CellSubType.Label
+        columnTypeTable(1) = CellSubType.Label
+        columnTypeSubheader(1) = CellSubType.Label
         ' This has to come after the loop, which would otherwise reset column 2 to NUMERIC.
         ' Index 2 always exists because ReDim takes the upper bound, which is at least 2 here.
-        columnTypeTable(2) = CellSubType.TEXT
-        columnTypeSubheader(2) = CellSubType.TEXT
+        columnTypeTable(2) = CellSubType.Label
+        columnTypeSubheader(2) = CellSubType.Label
 
         MyBase.DataColumnWidths = dataColumns
         MyBase.SubheaderColumnWidths = subheaderColumns

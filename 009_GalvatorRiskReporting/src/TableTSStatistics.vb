@@ -31,8 +31,8 @@ Public Class TableTSStatistics
         Dim columnTypeData(N) As CellSubType
         Dim columnWidth(N) As Single
         For i = 0 To 5
-            columnTypeSubheader(i) = CellSubType.TEXT
-            columnTypeData(i) = CellSubType.NUMERIC
+            columnTypeSubheader(i) = CellSubType.Label
+            columnTypeData(i) = CellSubType.Data
             If (i = 0) Then
                 ' The first column is wider than the other five.
                 columnWidth(i) = 120.0

@@ -33,7 +33,7 @@ Partial Public Class Utilities
         Dim l_LoopInput As Integer
 
         'the report header name is the same name as the new graph name of how to merge the simulations
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputsOverlaid, p_ReportSetup), p_ReportSetup.NumberOfInputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputsV8, p_ReportSetup), p_ReportSetup.NumberOfInputs)
 
         ' With zero inputs the loop is skipped and the passed report is returned unchanged,
         ' with the progress total set to zero.
@@ -86,7 +86,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
 
         'the InputsOverlaid report has a separate graph for each input with overlays of the chosen simulations
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputsOverlaid, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count)
 
         For Each l_SimIndex As Integer In p_ReportSetup.SelectedSimulations
 
@@ -146,7 +146,7 @@ Partial Public Class Utilities
 
         'the report header name is the same name as the new graph name of how to merge the simulations
         'the InputDistributionTableGraph report has a separate graph for each input with overlays of the chosen simulations on the same graph
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputDistributionTableGraph, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfInputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfInputs)
 
         For Each l_SimIndex As Integer In p_ReportSetup.SelectedSimulations
             ' Reset for every simulation, so only the first simulation skips input 0. That
@@ -223,7 +223,7 @@ Partial Public Class Utilities
         ' initialized and the passed report is returned as it came in.
         If p_ReportSetup.OutputResultsRef.Count > 0 Then
 
-            InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Sensitivity, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
+            InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SensitivitiesV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
             For Each l_SimIndex As Integer In p_ReportSetup.SelectedSimulations
                 l_LoopWithinSim = 0
@@ -285,7 +285,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
         Dim l_LoopWithinSims As Integer
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Sensitivity, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SensitivitiesV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         For Each l_SimIndex As Integer In p_ReportSetup.SelectedSimulations
 
@@ -346,7 +346,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
         Dim l_blnIncludeGraphs As Integer
         ' The progress total counts inputs plus outputs for every selected simulation.
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.DetailInputsOutputs, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * (p_ReportSetup.NumberOfInputs + p_ReportSetup.NumberOfOutputs))
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.DetailedStatisticsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * (p_ReportSetup.NumberOfInputs + p_ReportSetup.NumberOfOutputs))
         If p_ReportSetup.IncludeGraphsDetails Then
             ' The page builders take the graph switch as 1 or 0 rather than as a Boolean.
             l_blnIncludeGraphs = 1
@@ -369,7 +369,7 @@ Partial Public Class Utilities
 
                 If l_FirstReport = False Then
                     'call function to add item to output report
-                    p_DXOutputReport.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, blnIsShortVer:=False)
+                    p_DXOutputReport.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, p_ExcelReport:=False)
                     ' Merge setup is also needed when inputs with saved samples exist, because
                     ' their pages are merged into this same report further down.
                     If p_ReportSetup.SelectedSimulations.Count > 1 Or p_SimulationResults.NumInputsWithSavedSamples > 0 Then p_DXOutputReport.InitializeMergeReport()
@@ -377,7 +377,7 @@ Partial Public Class Utilities
                 Else
                     Dim l_DXOutputReportTemp As DXOutputReport
                     l_DXOutputReportTemp = New DXOutputReport(p_ReportSetup, p_Context)
-                    l_DXOutputReportTemp.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, blnIsShortVer:=False)
+                    l_DXOutputReportTemp.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, p_ExcelReport:=False)
                     p_DXOutputReport.MergeReport(l_DXOutputReportTemp)
 
                 End If
@@ -438,7 +438,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
         Dim l_blnIncludeGraphs As Integer
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.DetailInputsOutputs, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfInputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.DetailedStatisticsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfInputs)
 
         If p_ReportSetup.IncludeGraphsDetails Then
             l_blnIncludeGraphs = 1
@@ -503,7 +503,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
         Dim l_blnIncludeGraphs As Integer
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.DetailInputsOutputs, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.DetailedStatisticsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         If p_ReportSetup.IncludeGraphsDetails Then
             l_blnIncludeGraphs = 1
@@ -527,7 +527,7 @@ Partial Public Class Utilities
 
                 If l_FirstReport = False Then
                     'call function to add item to output report
-                    p_DXOutputReport.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, blnIsShortVer:=False)
+                    p_DXOutputReport.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, p_ExcelReport:=False)
                     ' A single selected simulation means no page will be merged, so merge
                     ' setup is skipped.
                     If p_ReportSetup.SelectedSimulations.Count > 1 Then p_DXOutputReport.InitializeMergeReport()
@@ -535,7 +535,7 @@ Partial Public Class Utilities
                 Else
                     Dim l_DXOutputReportTemp As DXOutputReport
                     l_DXOutputReportTemp = New DXOutputReport(p_ReportSetup, p_Context)
-                    l_DXOutputReportTemp.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, blnIsShortVer:=False)
+                    l_DXOutputReportTemp.MakeReportDetailsOutputs(0, l_SimIndex, l_blnIncludeGraphs, 9, 13, 4, p_SimpleProgressWindow, p_ExcelReport:=False)
                     p_DXOutputReport.MergeReport(l_DXOutputReportTemp)
 
                 End If
@@ -567,7 +567,7 @@ Partial Public Class Utilities
         ' second.
         Dim l_FirstReport As Boolean = False
         Dim l_blnIncludeGraphs As Integer
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SummaryInputsOutputs, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * (p_ReportSetup.NumberOfOutputs + p_ReportSetup.NumberOfInputs))
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SummaryStatisticsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * (p_ReportSetup.NumberOfOutputs + p_ReportSetup.NumberOfInputs))
 
         If p_ReportSetup.IncludeGraphsSummary Then
             l_blnIncludeGraphs = 1
@@ -654,7 +654,7 @@ Partial Public Class Utilities
         ' and merge rules as the detail reports.
         Dim l_FirstReport As Boolean = False
         Dim l_blnIncludeGraphs As Integer
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SummaryInputsOutputs, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfInputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SummaryStatisticsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfInputs)
 
         If p_ReportSetup.IncludeGraphsSummary Then
             l_blnIncludeGraphs = 1
@@ -708,7 +708,7 @@ Partial Public Class Utilities
         ' outputs are referenced.
         Dim l_FirstReport As Boolean = False
         Dim l_blnIncludeGraphs As Integer
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SummaryInputsOutputs, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.SummaryStatisticsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         If p_ReportSetup.IncludeGraphsSummary Then
             l_blnIncludeGraphs = 1
@@ -800,7 +800,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
         Dim l_LoopWithinSim As Integer
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.LargeTableAndTornadoTable, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.OutputsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         For Each l_SimIndex As Integer In p_ReportSetup.SelectedSimulations
             l_LoopWithinSim = 0
@@ -858,7 +858,7 @@ Partial Public Class Utilities
         Dim l_FirstReport As Boolean = False
         Dim l_LoopWithinSim As Integer
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.LargeTables, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.OutputsV8, p_ReportSetup), p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         For Each l_SimIndex As Integer In p_ReportSetup.SelectedSimulations
             l_LoopWithinSim = 0

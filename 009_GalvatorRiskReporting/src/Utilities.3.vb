@@ -25,7 +25,7 @@ Partial Public Class Utilities
                                                                      p_Context As RiskContext,
                                                                      p_SimpleProgressWindow As ISimpleProgressWindow) _
                                                                      As DXOutputReport
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Outputs,
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.OutputsV8,
                                                                 p_ReportSetup),
                                         p_ReportSetup.NumberOfOutputs)
 
@@ -76,7 +76,7 @@ Partial Public Class Utilities
 
         bFirst = False
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Outputs,
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.OutputsV8,
                                                                 p_ReportSetup),
                                         p_ReportSetup.SelectedSimulations.Count)
 
@@ -124,7 +124,7 @@ Partial Public Class Utilities
 
         ' One step per output per simulation: 3 simulations with 4 outputs give 12, the first
         ' simulation counting 1 here plus 3 in the inner loop, the others 4 each.
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Outputs,
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.OutputsV8,
                                                                 p_ReportSetup),
                                         p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
@@ -190,7 +190,7 @@ Partial Public Class Utilities
 
         bFirst = False
 
-        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Outputs,
+        InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.OutputsV8,
                                                                 p_ReportSetup),
                                         p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
@@ -246,7 +246,7 @@ Partial Public Class Utilities
 
         With p_ReportSetup.Context.SimulationResults
             ' Initialize Progress Window
-            InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.Inputs,
+            InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(ReportType.InputsV8,
                                                                     p_ReportSetup),
                                             p_ReportSetup.SelectedSimulations.Count)
 
@@ -264,9 +264,9 @@ Partial Public Class Utilities
                 ' below).
                 Dim Sections =
                         (From item In CompleteInputCollection Group item
-                         By SectionName = item.Section
+                         By SectionName = item.InputCategoryName(HeadingType.RowHeading)
                          Into Group
-                         Select New ReportTSGroup With {.SectionName = SectionName, .InputItems = CType(Group, IEnumerable(Of Galvator.Risk.Main.SimulatedResult))}
+                         Select New ReportTSGroup(SectionName, Group.ToList())
                          )
 
                 If p_SimpleProgressWindow IsNot Nothing Then
@@ -512,32 +512,32 @@ Partial Public Class Utilities
         Static cs As StringServer = p_Context.CreateStringServer(LocalizedStringCategory.Reports, "Reports_ReportSheetName")
 
         Select Case p_ReportUniversalLayoutStyle
-            Case ReportUniversalLayoutStyle.Summary,
-                     ReportUniversalLayoutStyle.Outputs,
-                     ReportUniversalLayoutStyle.OutputsTornado,
-                     ReportUniversalLayoutStyle.LargeGraphs,
-                     ReportUniversalLayoutStyle.Compact
+            Case ReportUniversalLayoutStyle.OutputsLargeTables,
+                     ReportUniversalLayoutStyle.OutputsLargeGraphs,
+                     ReportUniversalLayoutStyle.OutputsTornadoGraphAndTable,
+                     ReportUniversalLayoutStyle.OutputsLargeGraphs,
+                     ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
                 ' Several output layouts share one sheet name.
                 Return cs.ResourceString("Output", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_Output 
 
-            Case ReportUniversalLayoutStyle.OutputsOverlay
+            Case ReportUniversalLayoutStyle.OutputsOverlaidOutputs
                 Return cs.ResourceString("OutputsOverlay", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_OutputsOverlay 
 
-            Case ReportUniversalLayoutStyle.OutputOverlay
+            Case ReportUniversalLayoutStyle.OutputsOverlaidSimulations
                 Return cs.ResourceString("OutputOverlay", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_OutputOverlay 
 
-            Case ReportUniversalLayoutStyle.Inputs,
-                     ReportUniversalLayoutStyle.InputsTornado,
+            Case ReportUniversalLayoutStyle.InputsLargeGraphs,
+                     ReportUniversalLayoutStyle.InputsDistributionGraphAndTable,
                      ReportUniversalLayoutStyle.InputsLargeGraphs
                 Return cs.ResourceString("Input", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_Input 
 
-            Case ReportUniversalLayoutStyle.InputsOverlay
+            Case ReportUniversalLayoutStyle.InputsOverlaidInputs
                 Return cs.ResourceString("InputsOverlay", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_InputsOverlay 
 
-            Case ReportUniversalLayoutStyle.InputsTS
+            Case ReportUniversalLayoutStyle.InputsTimeSeries
                 Return cs.ResourceString("TimeSeries", Nothing, Nothing, Nothing) ' TimeSeries 
 
-            Case ReportUniversalLayoutStyle.InputOverlay
+            Case ReportUniversalLayoutStyle.InputsOverlaidSimulations
                 Return cs.ResourceString("InputOverlay", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_InputOverlay 
 
             Case ReportUniversalLayoutStyle.SummaryOutputs
@@ -546,28 +546,28 @@ Partial Public Class Utilities
             Case ReportUniversalLayoutStyle.SummaryInputs
                 Return cs.ResourceString("SummaryInputs", Nothing, Nothing, Nothing) ' SummaryInputs 
 
-            Case ReportUniversalLayoutStyle.SummaryOutputsInputs
+            Case ReportUniversalLayoutStyle.SummaryInputsOutputs
                 Return cs.ResourceString("SummaryOutputsInputs", Nothing, Nothing, Nothing) ' SummaryOutputs/Inputs 
 
-            Case ReportUniversalLayoutStyle.DetailedOutputs
+            Case ReportUniversalLayoutStyle.DetailsOutputs
                 Return cs.ResourceString("DetailedOutputs", Nothing, Nothing, Nothing) ' DetailedOutputs 
 
-            Case ReportUniversalLayoutStyle.DetailedInputs
+            Case ReportUniversalLayoutStyle.DetailsInputs
                 Return cs.ResourceString("DetailedInputs", Nothing, Nothing, Nothing) ' DetailedInputs 
 
-            Case ReportUniversalLayoutStyle.DetailedOutputsInputs
+            Case ReportUniversalLayoutStyle.DetailsInputsOutputs
                 Return cs.ResourceString("DetailedOutputsInputs", Nothing, Nothing, Nothing) ' Detailed Outputs/Inputs 
 
-            Case ReportUniversalLayoutStyle.SensitivityTornadoOutputs,
-                     ReportUniversalLayoutStyle.SensitivityScatterGraphs
+            Case ReportUniversalLayoutStyle.SensitivityGraphTable,
+                     ReportUniversalLayoutStyle.SensitivityScatter
                 Return cs.ResourceString("Sensitivity", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_Sensitivity 
 
-            Case ReportUniversalLayoutStyle.ScenariosSingleComparison,
-                 ReportUniversalLayoutStyle.ScenariosTornado,
-                 ReportUniversalLayoutStyle.ScenariosSimulationGraphsOverlaid
+            Case ReportUniversalLayoutStyle.ScenariosTable,
+                 ReportUniversalLayoutStyle.ScenariosGraphTable,
+                 ReportUniversalLayoutStyle.ScenariosGraphTable
                 Return cs.ResourceString("Scenarios", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_Scenarios 
 
-            Case ReportUniversalLayoutStyle.ExceptionReport
+            Case ReportUniversalLayoutStyle.WarningReport
                 Return cs.ResourceString("WarningReport", Nothing, Nothing, Nothing) ' Reports_ReportSheetName_WarningReport 
 
                 'Add tab for outputs, inputs and outputs and inputs (Simulation data report)
@@ -593,31 +593,31 @@ Partial Public Class Utilities
         ' every other style, including any not listed, is portrait.
         Dim bIsLandscape As Boolean = False
         Select Case p_ReportUniversalLayoutStyle
-            Case ReportUniversalLayoutStyle.Summary,
-             ReportUniversalLayoutStyle.Outputs,
-             ReportUniversalLayoutStyle.OutputsTornado,
-             ReportUniversalLayoutStyle.LargeGraphs,
-             ReportUniversalLayoutStyle.Compact
+            Case ReportUniversalLayoutStyle.OutputsLargeTables,
+             ReportUniversalLayoutStyle.OutputsLargeGraphs,
+             ReportUniversalLayoutStyle.OutputsTornadoGraphAndTable,
+             ReportUniversalLayoutStyle.OutputsLargeGraphs,
+             ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.OutputsOverlay
+            Case ReportUniversalLayoutStyle.OutputsOverlaidOutputs
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.OutputOverlay
+            Case ReportUniversalLayoutStyle.OutputsOverlaidSimulations
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.Inputs,
-                        ReportUniversalLayoutStyle.InputsTornado,
+            Case ReportUniversalLayoutStyle.InputsLargeGraphs,
+                        ReportUniversalLayoutStyle.InputsDistributionGraphAndTable,
                         ReportUniversalLayoutStyle.InputsLargeGraphs
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.InputsOverlay
+            Case ReportUniversalLayoutStyle.InputsOverlaidInputs
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.InputsTS
+            Case ReportUniversalLayoutStyle.InputsTimeSeries
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.InputOverlay
+            Case ReportUniversalLayoutStyle.InputsOverlaidSimulations
                 bIsLandscape = False
 
             Case ReportUniversalLayoutStyle.SummaryOutputs
@@ -626,28 +626,28 @@ Partial Public Class Utilities
             Case ReportUniversalLayoutStyle.SummaryInputs
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.SummaryOutputsInputs
+            Case ReportUniversalLayoutStyle.SummaryInputsOutputs
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.DetailedOutputs
+            Case ReportUniversalLayoutStyle.DetailsOutputs
                 bIsLandscape = True
 
-            Case ReportUniversalLayoutStyle.DetailedInputs
+            Case ReportUniversalLayoutStyle.DetailsInputs
                 bIsLandscape = True
 
-            Case ReportUniversalLayoutStyle.DetailedOutputsInputs
+            Case ReportUniversalLayoutStyle.DetailsInputsOutputs
                 bIsLandscape = True
 
-            Case ReportUniversalLayoutStyle.SensitivityTornadoOutputs,
-             ReportUniversalLayoutStyle.SensitivityScatterGraphs
+            Case ReportUniversalLayoutStyle.SensitivityGraphTable,
+             ReportUniversalLayoutStyle.SensitivityScatter
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.ScenariosSingleComparison,
-                 ReportUniversalLayoutStyle.ScenariosTornado,
-                 ReportUniversalLayoutStyle.ScenariosSimulationGraphsOverlaid
+            Case ReportUniversalLayoutStyle.ScenariosTable,
+                 ReportUniversalLayoutStyle.ScenariosGraphTable,
+                 ReportUniversalLayoutStyle.ScenariosGraphTable
                 bIsLandscape = False
 
-            Case ReportUniversalLayoutStyle.ExceptionReport
+            Case ReportUniversalLayoutStyle.WarningReport
                 bIsLandscape = False
 
             Case ReportUniversalLayoutStyle.SimulationDataOutputsInputs,

@@ -61,7 +61,7 @@ Partial Public Class Utilities
         '***********
 
         Select Case p_ReportSetup.SensitivitySettingsOutputs.CalculationMethod
-            Case SensitivityTornadoFormat.Spearman
+            Case SensitivityTornadoFormat.CorrelationCoefficients
                 ' Only the outputs settings (SensitivitySettingsOutputs) are looked at here. The
                 ' sensitivity section below makes its own check against SensitivitySettings.
                 IsSpearmanRankCorrelation = Not IsSpearmanLicensed
@@ -89,19 +89,19 @@ Partial Public Class Utilities
                     ' A sub-type not listed here generates nothing, and the empty report from
                     ' above is kept.
                     Select Case p_ReportSetup.SubTypeOutputs
-                        Case ReportOutputsSubType.GraphsLarge
+                        Case ReportOutputsSubType.Graphs
                             DXOutputsReport = GenerateOutputsLargeGraphsReport(DXOutputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportOutputsSubType.Compact
+                        Case ReportOutputsSubType.LegacyQR
                             DXOutputsReport = GenerateOutputsCompactReport(DXOutputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportOutputsSubType.Overlaid
+                        Case ReportOutputsSubType.OverlayOutputs
                             DXOutputsReport = GenerateOutputsOverlaidReport(DXOutputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportOutputsSubType.OverlaidSimulation
+                        Case ReportOutputsSubType.OverlaySimulations
                             ' The overlaid-simulations variant is the only one that is not given
                             ' p_SimulationResults.
                             DXOutputsReport = GenerateOutputsOverlaidSimulationsReport(DXOutputsReport, p_ReportSetup, p_Context, p_ProgressWindow)
-                        Case ReportOutputsSubType.TableLarge
+                        Case ReportOutputsSubType.SummaryTables
                             DXOutputsReport = GenerateOutputLargeTablesReport(DXOutputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportOutputsSubType.Tornado
+                        Case ReportOutputsSubType.Sensitivity
                             DXOutputsReport = GenerateOutputsTornadoTableReport(DXOutputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     End Select
 
@@ -110,22 +110,22 @@ Partial Public Class Utilities
                     ' were picked than the simulation holds. For example, 3 picked out of 5 gives
                     ' GenerateOutputsAutomatic, while 5 out of 5 gives none.
                     If p_ReportSetup.OutputNoOutputCells IsNot Nothing Then
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Outputs, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.OutputNoOutputCells))
-                    ElseIf p_ReportSetup.NumberOfOutputs < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedOutputMode = ReportSelectionMode.Manual Then
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.OutputsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.OutputNoOutputCells))
+                    ElseIf p_ReportSetup.NumberOfOutputs < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedOutputMode = ReportSelectionMode.Selection Then
                         'No Outputs are valid
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Outputs, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.OutputsV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                     End If
 
                 Else
                     ' Outputs were selected but no simulation was, so the page is skipped and a
                     ' warning is recorded.
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Outputs, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.OutputsV8, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 End If
             ElseIf IsSpearmanRankCorrelation Or IsPearsonProductMomentCorrelation Then
                 ' Raised even if no outputs were selected, because the licence check comes first.
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Outputs, p_ReportSetup, WarningMessageType.CorrelationNotAvailable, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.OutputsV8, p_ReportSetup, WarningMessageType.CalculationMethodNotSupportedWithLicense, Nothing))
             Else
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Outputs, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.OutputsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             End If
         End If
 
@@ -141,11 +141,11 @@ Partial Public Class Utilities
 
                 If p_ReportSetup.SelectedSimulations.Count > 0 Then
                     Select Case p_ReportSetup.SubTypeInputs
-                        Case ReportInputsSubType.ReportTables
+                        Case ReportInputsSubType.GraphAndTable
                             DXInputsReport = GenerateInputDistributionTableReport(DXInputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportInputsSubType.OverlaidOnly
+                        Case ReportInputsSubType.OverlayResults
                             DXInputsReport = GenerateInputsOverlaidReport(DXInputsReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportInputsSubType.OverlaidSimulation
+                        Case ReportInputsSubType.OverlaySimulations
                             DXInputsReport = GenerateInputsOverlaidSimulationsReport(DXInputsReport, p_ReportSetup, p_Context, p_ProgressWindow)
                         Case ReportInputsSubType.TimeSeries
                             ' The time-series variant needs neither simulation results nor
@@ -156,16 +156,16 @@ Partial Public Class Utilities
                     ' As for outputs, the no-input-cells warning takes precedence over the partial
                     ' manual-selection warning.
                     If p_ReportSetup.InputNoInputCells IsNot Nothing Then
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Inputs, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.InputNoInputCells))
-                    ElseIf p_ReportSetup.NumberOfInputs < p_SimulationResults.NumInputs And p_ReportSetup.SelectedInputMode = ReportSelectionMode.Manual Then
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.InputsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.InputNoInputCells))
+                    ElseIf p_ReportSetup.NumberOfInputs < p_SimulationResults.NumInputs And p_ReportSetup.SelectedInputMode = ReportSelectionMode.Selection Then
                         'No Inputs are valid
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Inputs, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.InputsV8, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                     End If
                 Else
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Inputs, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.InputsV8, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 End If
             Else
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Inputs, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.InputsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             End If
         End If
 
@@ -184,7 +184,7 @@ Partial Public Class Utilities
             p_ReportSetup.SelectedSimulations = p_ReportSetup.SelectedSimulationsSummary
 
             Select Case p_ReportSetup.SubTypeSummary
-                Case ReportSummarySubType.SummaryOutputStatistics
+                Case ReportSummarySubType.Outputs
                     ' An empty list here only sets a flag, and the single warning further down
                     ' reports it.
                     If p_ReportSetup.OutputResultRefsSummary.Count > 0 Then
@@ -192,13 +192,13 @@ Partial Public Class Utilities
                     Else
                         NoInputOutputDXReport = True
                     End If
-                Case ReportSummarySubType.SummaryInputStatistics
+                Case ReportSummarySubType.Inputs
                     If p_ReportSetup.InputResultRefsSummary.Count > 0 Then
                         DXSummaryReport = GenerateSummaryInputsReport(DXSummaryReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     Else
                         NoInputOutputDXReport = True
                     End If
-                Case ReportSummarySubType.SummaryBothStatistics
+                Case ReportSummarySubType.InputsOutputs
                     ' The combined sub-type runs if either side has items. If one side is empty,
                     ' it still generates and adds a GenerateNoOutput warning that carries
                     ' SummaryNoInputOutputCells.
@@ -207,7 +207,7 @@ Partial Public Class Utilities
                         ' This warning can appear together with a manual-selection warning from
                         ' the checks below, so one section may add more than one warning.
                         If p_ReportSetup.InputResultRefsSummary.Count = 0 Or p_ReportSetup.OutputResultRefsSummary.Count = 0 Then
-                            RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.SummaryNoInputOutputCells))
+                            RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.SummaryNoInputOutputCells))
                         End If
                     Else
                         NoInputOutputDXReport = True
@@ -217,37 +217,37 @@ Partial Public Class Utilities
             ' When the flag is set, DXSummaryReport stays the empty report created above, and that
             ' empty report is still added to the main report.
             If NoInputOutputDXReport Then
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             Else
                 ' Only reached when a summary was generated. A count of zero or below means no
                 ' simulation was selected.
                 If p_ReportSetup.SelectedSimulations.Count <= 0 Then
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 Else 'cehck to see if some, but not all, summary items selected
                     Select Case p_ReportSetup.SubTypeSummary
-                        Case ReportSummarySubType.SummaryInputStatistics
-                            If p_ReportSetup.InputResultRefsSummary.Count < p_SimulationResults.NumInputs And p_ReportSetup.SelectedSummaryMode = ReportSelectionMode.Manual Then
+                        Case ReportSummarySubType.Inputs
+                            If p_ReportSetup.InputResultRefsSummary.Count < p_SimulationResults.NumInputs And p_ReportSetup.SelectedSummaryMode = ReportSelectionMode.Selection Then
                                 'No Inputs are valid
-                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                             End If
-                        Case ReportSummarySubType.SummaryOutputStatistics
-                            If p_ReportSetup.OutputResultRefsSummary.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedSummaryMode = ReportSelectionMode.Manual Then
+                        Case ReportSummarySubType.Outputs
+                            If p_ReportSetup.OutputResultRefsSummary.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedSummaryMode = ReportSelectionMode.Selection Then
                                 'No Outputs are valid
-                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                             End If
-                        Case ReportSummarySubType.SummaryBothStatistics
-                            If p_ReportSetup.SelectedSummaryMode = ReportSelectionMode.Manual Then
+                        Case ReportSummarySubType.InputsOutputs
+                            If p_ReportSetup.SelectedSummaryMode = ReportSelectionMode.Selection Then
                                 ' If both sides fall short, one combined warning is raised instead
                                 ' of two. For example, with NumOutputs 4 and NumInputs 10, picking
                                 ' 4 outputs and 6 inputs gives GenerateInputsAutomatic only, while
                                 ' picking 3 and 6 gives GenerateNoInputOutput.
                                 If p_ReportSetup.OutputResultRefsSummary.Count < p_SimulationResults.NumOutputs And p_ReportSetup.InputResultRefsSummary.Count < p_SimulationResults.NumInputs Then
                                     'No Inputs or Outputs are valid
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateNoInputOutput, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
                                 ElseIf p_ReportSetup.OutputResultRefsSummary.Count < p_SimulationResults.NumOutputs Then
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                                 ElseIf p_ReportSetup.InputResultRefsSummary.Count < p_SimulationResults.NumInputs Then
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Summary, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SummaryStatisticsV8, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                                 End If
                             End If
                     End Select
@@ -271,25 +271,25 @@ Partial Public Class Utilities
             p_ReportSetup.SelectedSimulations = p_ReportSetup.SelectedSimulationsDetails 'This is just the parme 'borrowed'
 
             Select Case p_ReportSetup.SubTypeDetails
-                Case ReportDetailsSubType.OutputsOnly
+                Case ReportDetailsSubType.Outputs
                     If p_ReportSetup.OutputResultRefsDetails.Count > 0 Then
                         DXDetailReport = GenerateDetailOutputsReport(DXDetailReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     Else
                         NoInputOutputDXReport = True
                     End If
-                Case ReportDetailsSubType.InputsOnly
+                Case ReportDetailsSubType.Inputs
                     If p_ReportSetup.InputResultRefsSDetails.Count > 0 Then
                         DXDetailReport = GenerateDetailInputsReport(DXDetailReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     Else
                         NoInputOutputDXReport = True
                     End If
-                Case ReportDetailsSubType.InputsAndOutputs
+                Case ReportDetailsSubType.InputsOutputs
                     If p_ReportSetup.InputResultRefsSDetails.Count > 0 Or p_ReportSetup.OutputResultRefsDetails.Count > 0 Then
                         DXDetailReport = GenerateDetailInputsOutputsReport(DXDetailReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                         ' A combined report with one empty side is still produced and gets a
                         ' GenerateNoOutput warning carrying DetailsNoInputOutputCells.
                         If p_ReportSetup.InputResultRefsSDetails.Count = 0 Or p_ReportSetup.OutputResultRefsDetails.Count = 0 Then
-                            RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.DetailsNoInputOutputCells))
+                            RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.DetailsNoInputOutputCells))
                         End If
                     Else
                         NoInputOutputDXReport = True
@@ -298,33 +298,33 @@ Partial Public Class Utilities
 
             ' A flagged section keeps its empty report and gets one GenerateNoOutput warning.
             If NoInputOutputDXReport Then
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             Else
                 If p_ReportSetup.SelectedSimulations.Count <= 0 Then
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 Else
                     Select Case p_ReportSetup.SubTypeDetails
-                        Case ReportDetailsSubType.InputsOnly
-                            If p_ReportSetup.InputResultRefsSDetails.Count < p_SimulationResults.NumInputs And p_ReportSetup.SelectedDetailsMode = ReportSelectionMode.Manual Then
+                        Case ReportDetailsSubType.Inputs
+                            If p_ReportSetup.InputResultRefsSDetails.Count < p_SimulationResults.NumInputs And p_ReportSetup.SelectedDetailsMode = ReportSelectionMode.Selection Then
                                 'No Inputs are valid
-                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                             End If
-                        Case ReportDetailsSubType.OutputsOnly
-                            If p_ReportSetup.OutputResultRefsDetails.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedDetailsMode = ReportSelectionMode.Manual Then
+                        Case ReportDetailsSubType.Outputs
+                            If p_ReportSetup.OutputResultRefsDetails.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedDetailsMode = ReportSelectionMode.Selection Then
                                 'No Outputs are valid
-                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                             End If
-                        Case ReportDetailsSubType.InputsAndOutputs
-                            If p_ReportSetup.SelectedDetailsMode = ReportSelectionMode.Manual Then
+                        Case ReportDetailsSubType.InputsOutputs
+                            If p_ReportSetup.SelectedDetailsMode = ReportSelectionMode.Selection Then
                                 ' Same precedence as in the summary: both short gives one combined
                                 ' warning, otherwise the side that is short gets its own warning.
                                 If p_ReportSetup.OutputResultRefsDetails.Count < p_SimulationResults.NumOutputs And p_ReportSetup.InputResultRefsSDetails.Count < p_SimulationResults.NumInputs Then
                                     'No Inputs or Outputs are valid
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateNoInputOutput, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
                                 ElseIf p_ReportSetup.OutputResultRefsDetails.Count < p_SimulationResults.NumOutputs Then
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                                 ElseIf p_ReportSetup.InputResultRefsSDetails.Count < p_SimulationResults.NumInputs Then
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Details, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.DetailedStatisticsV8, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                                 End If
                             End If
                     End Select
@@ -341,7 +341,7 @@ Partial Public Class Utilities
         Dim IsSensTornadoOrScatter As Boolean = False
 
         Select Case p_ReportSetup.SensitivitySettings.CalculationMethod
-            Case SensitivityTornadoFormat.Spearman
+            Case SensitivityTornadoFormat.CorrelationCoefficients
                 IsSensTornadoOrScatter = Not IsSpearmanLicensed
             Case SensitivityTornadoFormat.Pearson
                 IsSensTornadoOrScatter = Not IsPearsonLicensed
@@ -358,29 +358,29 @@ Partial Public Class Utilities
             If p_ReportSetup.OutputResultRefsSensitivity.Count > 0 AndAlso Not IsSensTornadoOrScatter Then
                 If p_ReportSetup.SelectedSimulations.Count > 0 Then
                     Select Case p_ReportSetup.SubTypeSensitivities
-                        Case ReportSensitivitiesSubType.TornadoGraph
+                        Case ReportSensitivitiesSubType.SensitivityAndGraph
                             DXSensitivityReport = GenerateSensitivityGraphTableReport(DXSensitivityReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportSensitivitiesSubType.TornadoTable
+                        Case ReportSensitivitiesSubType.Sensitivity
                             DXSensitivityReport = GenerateSensitivityTableReport(DXSensitivityReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportSensitivitiesSubType.CorrelationMatrix
+                        Case ReportSensitivitiesSubType.SensitivityScatters
                             DXSensitivityReport = GenerateSensitivityScattersReport(DXSensitivityReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     End Select
                     ' The no-output-cells warning takes precedence over the partial
                     ' manual-selection warning.
                     If p_ReportSetup.SensitivityNoOutputCells IsNot Nothing Then
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Sensitivities, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.SensitivityNoOutputCells))
-                    ElseIf p_ReportSetup.OutputResultRefsSensitivity.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedSensitivityMode = ReportSelectionMode.Manual Then
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.SensitivityNoOutputCells))
+                    ElseIf p_ReportSetup.OutputResultRefsSensitivity.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedSensitivityMode = ReportSelectionMode.Selection Then
                         'No Outputs are valid
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Sensitivities, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                     End If
                 Else
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Sensitivities, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 End If
             ElseIf IsSensTornadoOrScatter Then
                 ' Only the sensitivity section is dropped. The other sections are unaffected.
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Sensitivities, p_ReportSetup, WarningMessageType.CorrelationNotAvailable, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.CalculationMethodNotSupportedWithLicense, Nothing))
             Else
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Sensitivities, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             End If
         End If
 
@@ -398,26 +398,26 @@ Partial Public Class Utilities
             If p_ReportSetup.OutputResultRefsScenarios.Count > 0 Then
                 If p_ReportSetup.SelectedSimulations.Count > 0 Then
                     Select Case p_ReportSetup.SubTypeScenarios
-                        Case ReportScenariosSubType.ScenarioTable
+                        Case ReportScenariosSubType.Scenarios
                             DXScenarioReport = GenerateScenariosTableReport(DXScenarioReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportScenariosSubType.ScenarioScatter
+                        Case ReportScenariosSubType.ScenariosScatters
                             DXScenarioReport = GenerateScenariosScatterReport(DXScenarioReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
-                        Case ReportScenariosSubType.ScenarioTableGraph
+                        Case ReportScenariosSubType.ScenariosAndGraph
                             DXScenarioReport = GenerateScenariosGraphTableReport(DXScenarioReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     End Select
                     ' The no-output-cells warning takes precedence over the partial
                     ' manual-selection warning.
                     If p_ReportSetup.ScenarioNoOutputCells IsNot Nothing Then
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Scenarios, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.ScenarioNoOutputCells))
-                    ElseIf p_ReportSetup.OutputResultRefsScenarios.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedScenariosMode = ReportSelectionMode.Manual Then
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.ScenariosV8, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.ScenarioNoOutputCells))
+                    ElseIf p_ReportSetup.OutputResultRefsScenarios.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedScenariosMode = ReportSelectionMode.Selection Then
                         'No Outputs are valid
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Scenarios, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.ScenariosV8, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                     End If
                 Else
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Scenarios, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.ScenariosV8, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 End If
             Else
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Scenarios, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.ScenariosV8, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             End If
 
         End If
@@ -435,25 +435,25 @@ Partial Public Class Utilities
             p_ReportSetup.SelectedSimulations = p_ReportSetup.SelectedSimulationsSimulationData
 
             Select Case p_ReportSetup.SubTypeSimulationData
-                Case ReportSimulationDataSubType.InputsOnly
+                Case ReportSimulationDataSubType.Inputs
                     If p_ReportSetup.SimulationDataInputResultsRef.Count > 0 Then
                         DxSmltnDataReport = GenerateSimulationDataInputsReport(DxSmltnDataReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     Else
                         NoInputOutputDXReport = True
                     End If
-                Case ReportSimulationDataSubType.OutputsOnly
+                Case ReportSimulationDataSubType.Outputs
                     If p_ReportSetup.SimulationDataOutputResultsRef.Count > 0 Then
                         DxSmltnDataReport = GenerateSimulationDataOutputsReport(DxSmltnDataReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                     Else
                         NoInputOutputDXReport = True
                     End If
-                Case ReportSimulationDataSubType.InputsAndOutputs
+                Case ReportSimulationDataSubType.InputsOutputs
                     If p_ReportSetup.SimulationDataOutputResultsRef.Count > 0 Or p_ReportSetup.SimulationDataInputResultsRef.Count > 0 Then
                         DxSmltnDataReport = GenerateSimulationDataOutputsInputsReport(DxSmltnDataReport, p_ReportSetup, p_SimulationResults, p_Context, p_ProgressWindow)
                         ' A combined report with one empty side is still produced and gets a
                         ' warning carrying SimulationDataNoInputOutputCells.
                         If p_ReportSetup.SimulationDataOutputResultsRef.Count = 0 Or p_ReportSetup.SimulationDataInputResultsRef.Count = 0 Then
-                            RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateNoOutput, p_ReportSetup.SimulationDataNoInputOutputCells))
+                            RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.InputOutputMissing, p_ReportSetup.SimulationDataNoInputOutputCells))
                         End If
                     Else
                         NoInputOutputDXReport = True
@@ -461,32 +461,32 @@ Partial Public Class Utilities
             End Select
 
             If NoInputOutputDXReport Then
-                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateNoOutput, Nothing))
+                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
             Else
                 If p_ReportSetup.SelectedSimulations.Count <= 0 Then
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateNoSimulations, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.SimulationMissing, Nothing))
                 Else
                     Select Case p_ReportSetup.SubTypeSimulationData
-                        Case ReportSimulationDataSubType.InputsOnly
-                            If p_ReportSetup.SimulationDataInputResultsRef.Count < p_SimulationResults.NumInputs And p_ReportSetup.SelectedSimulationDataMode = ReportSelectionMode.Manual Then
+                        Case ReportSimulationDataSubType.Inputs
+                            If p_ReportSetup.SimulationDataInputResultsRef.Count < p_SimulationResults.NumInputs And p_ReportSetup.SelectedSimulationDataMode = ReportSelectionMode.Selection Then
                                 'No Inputs are valid
-                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                             End If
-                        Case ReportSimulationDataSubType.OutputsOnly
-                            If p_ReportSetup.SimulationDataOutputResultsRef.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedSimulationDataMode = ReportSelectionMode.Manual Then
+                        Case ReportSimulationDataSubType.Outputs
+                            If p_ReportSetup.SimulationDataOutputResultsRef.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SelectedSimulationDataMode = ReportSelectionMode.Selection Then
                                 'No Outputs are valid
-                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                                RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                             End If
-                        Case ReportSimulationDataSubType.InputsAndOutputs
-                            If p_ReportSetup.SelectedSimulationDataMode = ReportSelectionMode.Manual Then
+                        Case ReportSimulationDataSubType.InputsOutputs
+                            If p_ReportSetup.SelectedSimulationDataMode = ReportSelectionMode.Selection Then
                                 ' Same precedence as in the other combined sections.
                                 If p_ReportSetup.SimulationDataOutputResultsRef.Count < p_SimulationResults.NumOutputs And p_ReportSetup.SimulationDataInputResultsRef.Count < p_SimulationResults.NumInputs Then
                                     'No Inputs or Outputs are valid
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateNoInputOutput, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.InputOutputMissing, Nothing))
                                 ElseIf p_ReportSetup.SimulationDataOutputResultsRef.Count < p_SimulationResults.NumOutputs Then
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateOutputsAutomatic, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.TooManyOutputs, Nothing))
                                 ElseIf p_ReportSetup.SimulationDataInputResultsRef.Count < p_SimulationResults.NumInputs Then
-                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.GenerateInputsAutomatic, Nothing))
+                                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SimulationData, p_ReportSetup, WarningMessageType.TooManyInputs, Nothing))
                                 End If
                             End If
                     End Select
@@ -501,9 +501,9 @@ Partial Public Class Utilities
             ' is added only when reports are generated automatically.
             If Not p_Context.PackFeatureIsLicensed(PackFeature.Reporting) Then
                 If p_ReportSetup.AutomaticallyGenerateReports Then
-                    ' Template warnings are filed under ReportType.Tornado, whatever sections were
+                    ' Template warnings are filed under ReportType.TemplateSheetV8, whatever sections were
                     ' selected.
-                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Tornado, p_ReportSetup, WarningMessageType.TemplateNotCreated, Nothing))
+                    RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.TemplatesNotAvailableDueToLicense, Nothing))
                 End If
                 p_ReportSetup.MultiTemplate = False
             ElseIf p_ReportSetup.SourceWorkbook.ProtectStructure Then 'this doesn't rely on the HasRiskInternal Flag
@@ -519,7 +519,7 @@ Partial Public Class Utilities
                 Next Sheet
                 If IvisibleSheets Then
                     If p_ReportSetup.AutomaticallyGenerateReports Then
-                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.Tornado, p_ReportSetup, WarningMessageType.TemplateNotFound, Nothing))
+                        RiskAutomaticWarningList.Add(New AutomaticReportWarningItem(ReportType.SensitivitiesV8, p_ReportSetup, WarningMessageType.TemplatesNotAvailableDueToLicense, Nothing))
                         ' In this case MultiTemplate is cleared only for automatic generation.
                         ' Manual generation keeps it set, unlike the unlicensed case above.
                         p_ReportSetup.MultiTemplate = False

@@ -34,7 +34,7 @@ Partial Public Class Utilities
         ' Every page of the incoming report gets one ExcelPage entry, in page order, whether
         ' it started the merge or was appended. ExcelPages therefore lines up with the merged
         ' page sequence.
-        If p_ReportSetup.ReportDestination = ReportDestinationType.ExcelSheet Then
+        If p_ReportSetup.ReportDestination = ReportDestinationType.Excel Then
             ' Reports sent to an Excel sheet must carry all five of these parameters with
             ' values convertible to String, Boolean and Integer.
             Dim pagesIdentifier As String = p_DXReport.Parameters("ReportSheetName").Value.ToString()
@@ -90,7 +90,7 @@ Partial Public Class Utilities
                 ReportOutputsSubTypeToString = stringTable.ResourceString("Graphs", Nothing, Nothing, Nothing)
             Case ReportOutputsSubType.Sensitivity
                 ReportOutputsSubTypeToString = stringTable.ResourceString("Sensitivity", Nothing, Nothing, Nothing)
-            Case ReportOutputsSubType.Compact
+            Case ReportOutputsSubType.LegacyQR
                 ReportOutputsSubTypeToString = stringTable.ResourceString("Compact", Nothing, Nothing, Nothing)
             Case ReportOutputsSubType.OverlayOutputs
                 ReportOutputsSubTypeToString = stringTable.ResourceString("OverlayOutputs", Nothing, Nothing, Nothing)
@@ -113,7 +113,7 @@ Partial Public Class Utilities
         Select Case p_ReportInputsSubType
             Case ReportInputsSubType.Graphs
                 ReportInputsSubTypeToString = stringTable.ResourceString("Graphs", Nothing, Nothing, Nothing)
-            Case ReportInputsSubType.Distribution
+            Case ReportInputsSubType.GraphAndTable
                 ReportInputsSubTypeToString = stringTable.ResourceString("Distribution", Nothing, Nothing, Nothing)
             Case ReportInputsSubType.OverlayResults
                 ReportInputsSubTypeToString = stringTable.ResourceString("OverlayResults", Nothing, Nothing, Nothing)
@@ -132,13 +132,13 @@ Partial Public Class Utilities
         ReportSummarySubTypeToString = Nothing
 
         Select Case p_ReportSummarySubType
-            Case ReportSummarySubType.OutputsInputs
+            Case ReportSummarySubType.InputsOutputs
                 ReportSummarySubTypeToString = stringTable.ResourceString("OutputsInputs", Nothing, Nothing, Nothing)
             Case ReportSummarySubType.Outputs
                 ReportSummarySubTypeToString = stringTable.ResourceString("Outputs", Nothing, Nothing, Nothing)
             Case ReportSummarySubType.Inputs
                 ReportSummarySubTypeToString = stringTable.ResourceString("Inputs", Nothing, Nothing, Nothing)
-            Case ReportSummarySubType.OutputsInputsTable
+            Case ReportSummarySubType.InputsOutputsTable
                 ReportSummarySubTypeToString = stringTable.ResourceString("OutputsInputsTable", Nothing, Nothing, Nothing)
             Case Else
                 Throw New ArgumentException("Unsupported report type: " & p_ReportSummarySubType, "ReportSummarySubType")
@@ -151,13 +151,13 @@ Partial Public Class Utilities
         ReportDetailsSubTypeToString = Nothing
 
         Select Case p_ReportSummarySubTypee
-            Case ReportDetailsSubType.OutputsInputs
+            Case ReportDetailsSubType.InputsOutputs
                 ReportDetailsSubTypeToString = stringTable.ResourceString("OutputsInputs", Nothing, Nothing, Nothing)
             Case ReportDetailsSubType.Outputs
                 ReportDetailsSubTypeToString = stringTable.ResourceString("Outputs", Nothing, Nothing, Nothing)
             Case ReportDetailsSubType.Inputs
                 ReportDetailsSubTypeToString = stringTable.ResourceString("Inputs", Nothing, Nothing, Nothing)
-            Case ReportDetailsSubType.OutputsInputsTable
+            Case ReportDetailsSubType.InputsOutputsTable
                 ReportDetailsSubTypeToString = stringTable.ResourceString("OutputsInputsTable", Nothing, Nothing, Nothing)
             Case Else
                 Throw New ArgumentException("Unsupported report type: " & p_ReportSummarySubTypee, "ReportSummarySubTypee")
@@ -228,11 +228,11 @@ Partial Public Class Utilities
 
         CollectionType = Nothing
         Select Case p_Value
-            Case SaveInputSamplesMode.All
+            Case SaveInputSamplesMode.SaveAllSamples
                 Return stringResource.ResourceString("All", Nothing, Nothing, Nothing)
-            Case SaveInputSamplesMode.Collect
+            Case SaveInputSamplesMode.SaveCollectSamples
                 Return stringResource.ResourceString("SaveCollect", Nothing, Nothing, Nothing)
-            Case SaveInputSamplesMode.None
+            Case SaveInputSamplesMode.SaveNoSamples
                 Return stringResource.ResourceString("SaveNone", Nothing, Nothing, Nothing)
             Case Else
                 Throw New ArgumentOutOfRangeException("SaveInputSamplesMode")
@@ -285,7 +285,7 @@ Partial Public Class Utilities
         ValidateReasonableRange = True
         ' No selection counts as empty rather than as valid.
         If (p_RangeObject.SelectedExcelRange Is Nothing) Then
-            p_RangeObject.Status = ReportRangeStatus.Empty
+            p_RangeObject.Status = ReportRangeStatus.NoCells
             ValidateReasonableRange = False
         Else
             ' Each selected range is checked on its own, so the limit applies per range, not
@@ -293,12 +293,12 @@ Partial Public Class Utilities
             ' status, and the loop stops there.
             For Each excelRange In p_RangeObject.SelectedExcelRange
                 If (excelRange.Cells.Count > cellLimit) Then
-                    p_RangeObject.Status = ReportRangeStatus.ExceedsMaximum
+                    p_RangeObject.Status = ReportRangeStatus.TooManyCells
                     ValidateReasonableRange = False
 
                     Exit For
                 ElseIf excelRange.Cells.Count < 1 Then
-                    p_RangeObject.Status = ReportRangeStatus.Empty
+                    p_RangeObject.Status = ReportRangeStatus.NoCells
                     ValidateReasonableRange = False
 
                     Exit For
@@ -416,7 +416,7 @@ Partial Public Class Utilities
         ' inputs and outputs identically.
         Dim inputsOutputsLimit As Integer = GetInputsOutputsLimitForReportType(p_RiskContext, p_ReportType)
 
-        If p_SelectionMode = ReportSelectionMode.SelectAll Then
+        If p_SelectionMode = ReportSelectionMode.All Then
             ' assert that everything is selected 
             Call SetListIfAllSelectedByVal(p_ReportSetup, inputsOutputsLimit, p_RiskContext)
         Else

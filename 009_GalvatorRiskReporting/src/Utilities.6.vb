@@ -43,19 +43,19 @@ Partial Public Class Utilities
                 If xlRange.Cells.Count >= 1 AndAlso p_SimulatedResults.NumInputsWithSavedSamples > 0 Then
                     For Each xlCell In xlRange.Cells
                         CellCount += 1
-                        Dim cellRef = p_SimulatedResults.SimulatedResultReferenceFromCell(xlCell)
+                        Dim cellRef = p_SimulatedResults.SimulatedResultReferenceFromCell(xlCell, SimulatedResultReferenceType.Auto)
                         If cellRef.HasValue Then
-                            If cellRef.Value.Type = SimulatedResultReferenceType.Output Then
-                                p_OutputResultsRef.Add(p_SimulatedResults.SimulatedResultReferenceFromCell(xlCell, SimulatedResultReferenceType.Output).Value)
+                            If cellRef.Value.Type = SimulatedResultReferenceType.SimulatedOutput Then
+                                p_OutputResultsRef.Add(p_SimulatedResults.SimulatedResultReferenceFromCell(xlCell, SimulatedResultReferenceType.SimulatedOutput).Value)
                                 p_NumberOfOutputs += 1
-                            ElseIf cellRef.Value.Type = SimulatedResultReferenceType.Input Then
+                            ElseIf cellRef.Value.Type = SimulatedResultReferenceType.SimulatedInput Then
                                 ' The formula is lower-cased, so a "RiskSimTable" cell in any
                                 ' casing is not taken as an input. The cell still counts
                                 ' toward CellCount.
                                 If xlCell.Formula.ToString.ToLower.Contains("risksimtable") Then
                                     Continue For
                                 End If
-                                Dim SRF As SimulatedResultReference = p_SimulatedResults.SimulatedResultReferenceFromCell(xlCell, SimulatedResultReferenceType.Input).Value
+                                Dim SRF As SimulatedResultReference = p_SimulatedResults.SimulatedResultReferenceFromCell(xlCell, SimulatedResultReferenceType.SimulatedInput).Value
                                 Dim indexSimForSims As Integer = SRF.SimIndex
                                 ' A SimIndex of -1 is read as the first simulation, so
                                 ' SimulatedInputResult always gets an index of 0 or more.
@@ -140,12 +140,12 @@ Partial Public Class Utilities
 
             For Each rng In p_ReportRange.SelectedExcelRange
                 If rng Is Nothing Then
-                    p_ReportRange.Status = ReportRangeStatus.NoCellsSpecified
+                    p_ReportRange.Status = ReportRangeStatus.NoCells
                     Return
                 End If
                 ' An empty range stops the whole selection, even if other ranges hold cells.
                 If rng.Cells.Count < 1 Then
-                    p_ReportRange.Status = ReportRangeStatus.NoCellsSpecified
+                    p_ReportRange.Status = ReportRangeStatus.NoCells
                     Return
                 End If
                 ' Each range is checked on its own, not as a total. Two ranges of 40 cells
@@ -188,11 +188,11 @@ Partial Public Class Utilities
             ' Inputs are checked before outputs, so when both are over the limit the status is
             ' TooManyInputs.
             If localNumInputs > numberInputOutputMax Then
-                p_ReportRange.Status = ReportRangeStatus.TooManyInputs
+                p_ReportRange.Status = ReportRangeStatus.TooManyCellsInputs
                 Return
             End If
             If localNumOutputs > numberInputOutputMax Then
-                p_ReportRange.Status = ReportRangeStatus.TooManyOutputs
+                p_ReportRange.Status = ReportRangeStatus.TooManyCellsOutputs
                 Return
             End If
             ' These ByRef assignments swap in the local lists. The caller's variables then
@@ -224,7 +224,7 @@ Partial Public Class Utilities
         ' never looked at. With a limit of 10 and 15 outputs, where 3 of the first 10 are in
         ' another workbook, only 7 are kept.
         For i = 0 To Math.Min(p_ReportSetup.Context.SimulationResults.NumOutputs, p_MaxInsOrOuts) - 1
-            resultRef = New SimulatedResultReference(SimulatedResultReferenceType.Output, i)
+            resultRef = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, i, 0)
             ' Worksheet.Parent is the Workbook, and Is compares COM object identity with the
             ' report's source workbook.
             If p_ReportSetup.Context.SimulationResults.SimulatedResult(resultRef).ExcelCell.Worksheet.Parent Is p_ReportSetup.SourceWorkbook Then
@@ -246,7 +246,7 @@ Partial Public Class Utilities
                 If simInput.ExcelCell IsNot Nothing AndAlso simInput.ExcelCell.Worksheet.Parent Is p_ReportSetup.SourceWorkbook AndAlso
                    Not simInput.FormulaLocal.ToLower.Contains("risksimtable") AndAlso
                    simInput.SamplesWereCollected Then
-                    p_InputResultsRef.Add(New SimulatedResultReference(SimulatedResultReferenceType.Input, i))
+                    p_InputResultsRef.Add(New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, i, 0))
                     p_NumberOfInputs += 1
                 End If
             Next
@@ -268,33 +268,33 @@ Partial Public Class Utilities
         Dim xlRange As Microsoft.Office.Interop.Excel.Range() = New Microsoft.Office.Interop.Excel.Range() {Nothing}
         Dim NumberInputOutputMax As Integer = GetInputsOutputsLimitForReportType(p_ReportSetup.Context, p_ReportType)
         xlRange(0) = p_Range
-        Dim ReportRange As New ReportRange(xlRange, ReportRangeStatus.Ok, p_ReportSelectionMode, p_ReportType)
+        Dim ReportRange As New ReportRange(xlRange, ReportRangeStatus.None, p_ReportSelectionMode, p_ReportType)
 
         Select Case p_ReportType
-            Case ReportType.Response, ReportType.Sensitivity, ReportType.Scenarios
+            Case ReportType.OutputsV8, ReportType.SensitivitiesV8, ReportType.ScenariosV8
                 SelectionType = SelectionInputOutputType.Output
-            Case ReportType.Inputs
+            Case ReportType.InputsV8
                 SelectionType = SelectionInputOutputType.Input
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 Select Case p_ReportSetup.SubTypeSummary
                     Case ReportSummarySubType.Inputs
                         SelectionType = SelectionInputOutputType.Input
                     Case ReportSummarySubType.Outputs
                         SelectionType = SelectionInputOutputType.Output
-                    Case ReportSummarySubType.InputOutput
+                    Case ReportSummarySubType.InputsOutputs
                         SelectionType = SelectionInputOutputType.InputOutput
-                    Case ReportSummarySubType.InputOutputAndForecasts
+                    Case ReportSummarySubType.InputsOutputs
                         SelectionType = SelectionInputOutputType.InputOutput
                 End Select
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 Select Case p_ReportSetup.SubTypeDetails
                     Case ReportDetailsSubType.Inputs
                         SelectionType = SelectionInputOutputType.Input
                     Case ReportDetailsSubType.Outputs
                         SelectionType = SelectionInputOutputType.Output
-                    Case ReportDetailsSubType.InputOutput
+                    Case ReportDetailsSubType.InputsOutputs
                         SelectionType = SelectionInputOutputType.InputOutput
-                    Case ReportDetailsSubType.InputOutputAndSensitivityData
+                    Case ReportDetailsSubType.InputsOutputs
                         SelectionType = SelectionInputOutputType.InputOutput
                 End Select
             Case ReportType.SimulationData
@@ -303,7 +303,7 @@ Partial Public Class Utilities
                         SelectionType = SelectionInputOutputType.Input
                     Case ReportSimulationDataSubType.Outputs
                         SelectionType = SelectionInputOutputType.Output
-                    Case ReportSimulationDataSubType.InputsOutput
+                    Case ReportSimulationDataSubType.InputsOutputs
                         SelectionType = SelectionInputOutputType.InputOutput
                 End Select
         End Select
@@ -311,7 +311,7 @@ Partial Public Class Utilities
 
         GetOutputsAndInputsForRangeOrAll(ReportRange, 1, ListOfOutputsRef, ListOfInputsRef, p_NumberOfOutputs, p_NumberOfInputs, p_ReportSetup, p_ReportType)
 
-        If ReportRange.Status <> ReportRangeStatus.Ok Then
+        If ReportRange.Status <> ReportRangeStatus.None Then
             ' A Static local is set up on the first error and reused in every later call. It
             ' keeps the string server of the first context it was created from.
             Static s_MessageStringServer As StringServer = p_ReportSetup.Context.CreateStringServer(LocalizedStringCategory.Reports_Message, "Reports_Message")
@@ -326,11 +326,11 @@ Partial Public Class Utilities
                 Case ReportRangeStatus.TooManyCells
                     ' The limit is passed to the message as its format argument.
                     ErrorMessage = s_MessageStringServer.ResourceString(NameOf(LocalizedReports.XDKTooManyCells), NumberInputOutputMax.ToString)
-                Case ReportRangeStatus.TooManyInputs
+                Case ReportRangeStatus.TooManyCellsInputs
                     ErrorMessage = s_MessageStringServer.ResourceString(NameOf(LocalizedReports.XDKTooManyCellsForInputs), NumberInputOutputMax.ToString)
-                Case ReportRangeStatus.TooManyOutputs
+                Case ReportRangeStatus.TooManyCellsOutputs
                     ErrorMessage = s_MessageStringServer.ResourceString(NameOf(LocalizedReports.XDKTooManyCellsForOutputs), NumberInputOutputMax.ToString)
-                Case ReportRangeStatus.NoCellsSpecified
+                Case ReportRangeStatus.NoCells
                     ErrorMessage = s_MessageStringServer.ResourceString(NameOf(LocalizedReports.XDKNoCellsSpecified))
             End Select
             ' Any status other than Ok ends here with an exception, so the settings are
@@ -338,25 +338,25 @@ Partial Public Class Utilities
             Throw New InvalidOperationException(ErrorMessage)
         Else
             Select Case p_ReportType
-                Case ReportType.Response
+                Case ReportType.OutputsV8
                     ' The same List objects go to the report-type fields and to the general
                     ' OutputResultsRef and InputResultsRef below. Changing one list also
                     ' changes the other field.
                     p_ReportSetup.InputResultRefsOutputs = ListOfInputsRef
                     p_ReportSetup.OutputResultRefsOutputs = ListOfOutputsRef
-                Case ReportType.Inputs
+                Case ReportType.InputsV8
                     p_ReportSetup.InputResultRefsInputs = ListOfInputsRef
                     p_ReportSetup.OutputResultRefsInputs = ListOfOutputsRef
-                Case ReportType.Details
+                Case ReportType.DetailedStatisticsV8
                     p_ReportSetup.InputResultRefsSDetails = ListOfInputsRef
                     p_ReportSetup.OutputResultRefsDetails = ListOfOutputsRef
-                Case ReportType.Summary
+                Case ReportType.SummaryStatisticsV8
                     p_ReportSetup.InputResultRefsSummary = ListOfInputsRef
                     p_ReportSetup.OutputResultRefsSummary = ListOfOutputsRef
-                Case ReportType.Sensitivity
+                Case ReportType.SensitivitiesV8
                     p_ReportSetup.InputResultRefsSensitivity = ListOfInputsRef
                     p_ReportSetup.OutputResultRefsSensitivity = ListOfOutputsRef
-                Case ReportType.Scenarios
+                Case ReportType.ScenariosV8
                     p_ReportSetup.InputResultRefsScenarios = ListOfInputsRef
                     p_ReportSetup.OutputResultRefsScenarios = ListOfOutputsRef
                 Case ReportType.SimulationData
@@ -388,7 +388,7 @@ Partial Public Class Utilities
             For i = 0 To Math.Min(p_RiskContext.SimulationResults.NumOutputs, p_MaxInsOrOuts) - 1
                 If p_RiskContext.SimulationResults.SimulatedOutputResult(i, 0).ExcelCell IsNot Nothing AndAlso
                 p_RiskContext.ExcelApplication.ActiveWorkbook Is p_RiskContext.SimulationResults.SimulatedOutputResult(i, 0).ExcelCell.Worksheet.Parent Then
-                    resultRef = New SimulatedResultReference(SimulatedResultReferenceType.Output, i)
+                    resultRef = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, i, 0)
                     p_ReportSetup.OutputResultsRef.Add(resultRef)
                     p_ReportSetup.NumberOfOutputs += 1
                 End If
@@ -404,7 +404,7 @@ Partial Public Class Utilities
                         Dim simInput As SimulatedInput = p_RiskContext.SimulationResults.SimulatedInputResult(i, 0)
                         If Not simInput.FormulaLocal.ToLower.Contains("risksimtable") AndAlso
                             simInput.SamplesWereCollected Then
-                            p_ReportSetup.InputResultsRef.Add(New SimulatedResultReference(SimulatedResultReferenceType.Input, i))
+                            p_ReportSetup.InputResultsRef.Add(New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, i, 0))
                             p_ReportSetup.NumberOfInputs += 1
                         End If
                     End If
@@ -423,14 +423,14 @@ Partial Public Class Utilities
         Dim inputs As New List(Of SimulatedResult)
         Dim simulatedInput As SimulatedInput
 
-        Dim rangeSelected As Microsoft.Office.Interop.Excel.Range() = p_ReportSetup.GetSelectedRangeForReportType(ReportType.Inputs)
+        Dim rangeSelected As Microsoft.Office.Interop.Excel.Range() = p_ReportSetup.GetSelectedRangeForReportType(ReportType.InputsV8)
         ' Only indexes below NumInputsWithSavedSamples are checked.
         For i = 0 To simulationResults.NumInputsWithSavedSamples - 1
-            Dim resultReference As New SimulatedResultReference(SimulatedResultReferenceType.Input, i, p_SimulationIndex)
+            Dim resultReference As New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, i, p_SimulationIndex)
             simulatedInput = simulationResults.SimulatedInputResult(resultReference.ItemIndex, p_SimulationIndex)
 
             If simulatedInput.IsTimeSeriesInput Then
-                If p_ReportSetup.SelectedInputMode = ReportSelectionMode.Custom Then
+                If p_ReportSetup.SelectedInputMode = ReportSelectionMode.Selection Then
                     Dim TSrangeToCheck As Microsoft.Office.Interop.Excel.Range = Nothing
 
                     For Each currentRange In rangeSelected
@@ -454,3 +454,15 @@ Partial Public Class Utilities
     End Function
 
 End Class
+
+''' <summary>
+''' Keys of the XDK report range messages in the reports string table.
+''' </summary>
+Friend Enum LocalizedReports
+    XDKNoCellsSpecified
+    XDKNoInputsInSpecifiedCells
+    XDKNoOutputsInSpecifiedCells
+    XDKTooManyCells
+    XDKTooManyCellsForInputs
+    XDKTooManyCellsForOutputs
+End Enum

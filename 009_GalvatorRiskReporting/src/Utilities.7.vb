@@ -23,95 +23,95 @@ Partial Public Class Utilities
 
         'build header based on appropriate subTypes
         Select Case p_ReportType
-            Case ReportType.Outputs
+            Case ReportType.OutputsV8
                 Select Case p_ReportSetup.SubTypeOutputs
                     Case ReportOutputsSubType.Graphs
                         Return stringServer.ResourceString("GraphOutputReport", Nothing, Nothing, Nothing)
-                    Case ReportOutputsSubType.FullTable
+                    Case ReportOutputsSubType.LegacyQR
                         Return stringServer.ResourceString("CompactOutputReport", Nothing, Nothing, Nothing)
-                    Case ReportOutputsSubType.CustomizedTable
+                    Case ReportOutputsSubType.SummaryTables
                         Return stringServer.ResourceString("TableReport", Nothing, Nothing, Nothing)
-                    Case ReportOutputsSubType.CustomizedSensitivities
+                    Case ReportOutputsSubType.Sensitivity
                         Return stringServer.ResourceString("SensitivityReport", Nothing, Nothing, Nothing)
-                    Case ReportOutputsSubType.OverlaidOutputs
+                    Case ReportOutputsSubType.OverlayOutputs
                         Return stringServer.ResourceString("OverlaidOutputsReport", Nothing, Nothing, Nothing)
-                    Case ReportOutputsSubType.OverlaidSimulations
+                    Case ReportOutputsSubType.OverlaySimulations
                         Return stringServer.ResourceString("OverlaidSimulationsReportOutputs", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
-            Case ReportType.Inputs
+            Case ReportType.InputsV8
                 Select Case p_ReportSetup.SubTypeInputs
-                    Case ReportInputsSubType.CustomizedTable
+                    Case ReportInputsSubType.GraphAndTable
                         Return stringServer.ResourceString("InputReport", Nothing, Nothing, Nothing)
-                    Case ReportInputsSubType.OverlaidInputs
+                    Case ReportInputsSubType.OverlayResults
                         Return stringServer.ResourceString("OverlaidInputsReport", Nothing, Nothing, Nothing)
-                    Case ReportInputsSubType.OverlaidSimulations
+                    Case ReportInputsSubType.OverlaySimulations
                         Return stringServer.ResourceString("OverlaidSimulationsReportInputs", Nothing, Nothing, Nothing)
                     Case ReportInputsSubType.TimeSeries
                         Return stringServer.ResourceString("TimeSeriesReport", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
-            Case ReportType.Summary
+            Case ReportType.SummaryStatisticsV8
                 ' All three summary subtypes share one title. They are listed so that an
                 ' unknown subtype still throws.
                 Select Case p_ReportSetup.SubTypeSummary
-                    Case ReportSummarySubType.Graphs
+                    Case ReportSummarySubType.InputsOutputs
                         Return stringServer.ResourceString("SummaryStatisticsReport", Nothing, Nothing, Nothing)
-                    Case ReportSummarySubType.Tables
+                    Case ReportSummarySubType.InputsOutputsTable
                         Return stringServer.ResourceString("SummaryStatisticsReport", Nothing, Nothing, Nothing)
-                    Case ReportSummarySubType.Combined
+                    Case ReportSummarySubType.InputsOutputs
                         Return stringServer.ResourceString("SummaryStatisticsReport", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
-            Case ReportType.Details
+            Case ReportType.DetailedStatisticsV8
                 Select Case p_ReportSetup.SubTypeDetails
-                    Case ReportDetailsSubType.Graphs
+                    Case ReportDetailsSubType.InputsOutputs
                         Return stringServer.ResourceString("DetailedStatisticsReport", Nothing, Nothing, Nothing)
-                    Case ReportDetailsSubType.Tables
+                    Case ReportDetailsSubType.InputsOutputsTable
                         Return stringServer.ResourceString("DetailedStatisticsReport", Nothing, Nothing, Nothing)
-                    Case ReportDetailsSubType.Combined
+                    Case ReportDetailsSubType.InputsOutputs
                         Return stringServer.ResourceString("DetailedStatisticsReport", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
-            Case ReportType.Sensitivities
+            Case ReportType.SensitivitiesV8
                 Select Case p_ReportSetup.SubTypeSensitivities
-                    Case ReportSensitivitiesSubType.Graphs
+                    Case ReportSensitivitiesSubType.SensitivityAndGraph
                         Return stringServer.ResourceString("SensitivityReport", Nothing, Nothing, Nothing)
-                    Case ReportSensitivitiesSubType.Text
+                    Case ReportSensitivitiesSubType.Sensitivity
                         Return stringServer.ResourceString("SensitivityReport", Nothing, Nothing, Nothing)
-                    Case ReportSensitivitiesSubType.Combined
+                    Case ReportSensitivitiesSubType.SensitivityAndGraph
                         Return stringServer.ResourceString("SensitivityReport", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
-            Case ReportType.Scenarios
+            Case ReportType.ScenariosV8
                 Select Case p_ReportSetup.SubTypeScenarios
-                    Case ReportScenariosSubType.ScenarioAnalysis
+                    Case ReportScenariosSubType.ScenariosAndGraph
                         Return stringServer.ResourceString("ScenariosReport", Nothing, Nothing, Nothing)
-                    Case ReportScenariosSubType.ScenarioScatter
+                    Case ReportScenariosSubType.ScenariosScatters
                         Return stringServer.ResourceString("ScenariosScatterReport", Nothing, Nothing, Nothing)
-                    Case ReportScenariosSubType.ScenarioPreset
+                    Case ReportScenariosSubType.Scenarios
                         Return stringServer.ResourceString("ScenariosReport", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
             Case ReportType.SimulationData
                 Select Case p_ReportSetup.SubTypeSimulationData
-                    Case ReportSimulationDataSubType.OutputSimulationData
+                    Case ReportSimulationDataSubType.Outputs
                         Return stringServer.ResourceString("SimulationData", Nothing, Nothing, Nothing)
-                    Case ReportSimulationDataSubType.InputSimulationData
+                    Case ReportSimulationDataSubType.Inputs
                         Return stringServer.ResourceString("SimulationData", Nothing, Nothing, Nothing)
-                    Case ReportSimulationDataSubType.Combined
+                    Case ReportSimulationDataSubType.InputsOutputs
                         Return stringServer.ResourceString("SimulationData", Nothing, Nothing, Nothing)
                     Case Else
                         Throw New PalException("Unexpected enumeration.")
                 End Select
             ' Template reports have no subtype, so there is only one title.
-            Case ReportType.Template
+            Case ReportType.TemplateSheetV8
                 Return stringServer.ResourceString("TemplateReport", Nothing, Nothing, Nothing)
             Case Else
                 Throw New PalException("Unexpected enumeration.")
@@ -134,21 +134,21 @@ Partial Public Class Utilities
         Dim lstrWarningMessage As String
 
         Select Case p_WarningMessageType
-            Case WarningMessageType.InputsOutputsNotFoundInModel
+            Case WarningMessageType.InputOutputMissing
                 Select Case p_ReportType
-                    Case ReportType.Outputs, ReportType.Sensitivities, _
-                         ReportType.Scenarios
+                    Case ReportType.OutputsV8, ReportType.SensitivitiesV8, _
+                         ReportType.ScenariosV8
                         lstrIOTypes = "Outputs"
 
-                    Case ReportType.Inputs
+                    Case ReportType.InputsV8
                         lstrIOTypes = "Inputs"
 
-                    Case ReportType.Details
+                    Case ReportType.DetailedStatisticsV8
                         Select Case p_Reportsetup.SubTypeDetails
-                            Case ReportDetailsSubType.Graphs
+                            Case ReportDetailsSubType.InputsOutputs
                                 lstrIOTypes = "Outputs"
 
-                            Case ReportDetailsSubType.Tables
+                            Case ReportDetailsSubType.InputsOutputsTable
                                 lstrIOTypes = "Inputs"
 
                             Case Else
@@ -162,12 +162,12 @@ Partial Public Class Utilities
                                     lstrIOTypes = "OutputsInputs"
                                 End If
                         End Select
-                    Case ReportType.Summary
+                    Case ReportType.SummaryStatisticsV8
                         Select Case p_Reportsetup.SubTypeSummary
-                            Case ReportSummarySubType.Graphs
+                            Case ReportSummarySubType.InputsOutputs
                                 lstrIOTypes = "Outputs"
 
-                            Case ReportSummarySubType.Tables
+                            Case ReportSummarySubType.InputsOutputsTable
                                 lstrIOTypes = "Inputs"
 
                             Case Else
@@ -181,9 +181,9 @@ Partial Public Class Utilities
                         End Select
                     Case ReportType.SimulationData
                         Select Case p_Reportsetup.SubTypeSimulationData
-                            Case ReportSimulationDataSubType.OutputSimulationData
+                            Case ReportSimulationDataSubType.Outputs
                                 lstrIOTypes = "Outputs"
-                            Case ReportSimulationDataSubType.InputSimulationData
+                            Case ReportSimulationDataSubType.Inputs
                                 lstrIOTypes = "Inputs"
                             Case Else
                                 If p_Reportsetup.SimulationDataInputResultsRef.Count = 0 Then
@@ -216,7 +216,7 @@ Partial Public Class Utilities
                     lstrWarningMessage = StringUtil.RemoveLeadingString(lstrWarningMessage, "=")
                     Return stringServer.ResourceString("No" & lstrIOTypes & "FoundInSelectedRange", lstrWarningMessage, Nothing, Nothing)
                 End If
-            Case WarningMessageType.SimulationsNotFoundInModel
+            Case WarningMessageType.SimulationMissing
                 Return stringServer.ResourceString("TheSelectedSimulationsCouldntBeFound", Nothing, Nothing, Nothing)
             Case WarningMessageType.TooManyOutputs
                 Return stringServer.ResourceString("TooManyOutputs", Nothing, Nothing, Nothing)
@@ -224,11 +224,11 @@ Partial Public Class Utilities
                 Return stringServer.ResourceString("TooManyInputs", Nothing, Nothing, Nothing)
             Case WarningMessageType.TooManyInputsOutputs
                 Return stringServer.ResourceString("TooManyInputsOutputs", Nothing, Nothing, Nothing)
-            Case WarningMessageType.TemplateReportNotAvailableDueToLicense
+            Case WarningMessageType.TemplatesNotAvailableDueToLicense
                 Return stringServer.ResourceString("TemplateReportNotAvailableDueToLicense", Nothing, Nothing, Nothing)
-            Case WarningMessageType.TemplateReportNotAvailableDueToProtectedWorkbook
+            Case WarningMessageType.TemplatesNotAvailableDueToProtectedWorkbook
                 Return stringServer.ResourceString("TemplateReportNotAvailableDueToProtectedWorkbook", Nothing, Nothing, Nothing)
-            Case WarningMessageType.CalculatedMethodNotSupportedWithLicense
+            Case WarningMessageType.CalculationMethodNotSupportedWithLicense
                 Return stringServer.ResourceString("CalculatedMethodNotSupportedWithLicense", Nothing, Nothing, Nothing)
             ' Unknown warning types yield an empty string instead of throwing.
             Case Else
@@ -241,7 +241,7 @@ Partial Public Class Utilities
 
         ' Summary and Details read a per-user limit from the registry, defaulting to 500.
         ' Every other type is fixed at 100. CInt throws if the stored value is not numeric.
-        If p_ReportType = ReportType.Summary Or p_ReportType = ReportType.Details Then
+        If p_ReportType = ReportType.SummaryStatisticsV8 Or p_ReportType = ReportType.DetailedStatisticsV8 Then
             lintInputsOutputsLimit = CInt(RegistryUtil.ReadValue(p_Context.RootRegistryKey(RegistryBranch.UserOptions), "Custom Table Report Limit", 500).ToString)
         End If
 
@@ -315,9 +315,9 @@ Partial Public Class Utilities
                 Dim lenumResultType As SimulatedResultReferenceType
 
                 If p_IsOutputData Then
-                    lenumResultType = SimulatedResultReferenceType.Output
+                    lenumResultType = SimulatedResultReferenceType.SimulatedOutput
                 Else
-                    lenumResultType = SimulatedResultReferenceType.Input
+                    lenumResultType = SimulatedResultReferenceType.SimulatedInput
                 End If
 
                 ' Each non-empty cell in the label row must hold a fully qualified reference
@@ -335,9 +335,9 @@ Partial Public Class Utilities
 
                     ' The reference carries its own item and simulation index. Its type
                     ' decides which result collection to read from.
-                    If lSimulatedResultReference.Value.Type = SimulatedResultReferenceType.Input Then
+                    If lSimulatedResultReference.Value.Type = SimulatedResultReferenceType.SimulatedInput Then
                         lSimulatedResult = p_SimulationResults.SimulatedInputResult(lSimulatedResultReference.Value.ItemIndex, lSimulatedResultReference.Value.SimIndex)
-                    ElseIf lSimulatedResultReference.Value.Type = SimulatedResultReferenceType.Output Then
+                    ElseIf lSimulatedResultReference.Value.Type = SimulatedResultReferenceType.SimulatedOutput Then
                         lSimulatedResult = p_SimulationResults.SimulatedOutputResult(lSimulatedResultReference.Value.ItemIndex, lSimulatedResultReference.Value.SimIndex)
                     Else
                         Continue For
@@ -367,7 +367,7 @@ Partial Public Class Utilities
                     XLRange.Resize(XLRange.Offset(lrngLabelCell, lrngDataPlaceholder.Row - lrngLabelCell.Row, 0), lintTotalIterationsToSave, 1).Value = lRowData
 
                     'put the custom cell address as the label string for all input/output data
-                    lrngLabelCell.Value = lSimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.FullyQualified)
+                    lrngLabelCell.Value = lSimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)
                 End If
 
                 lintLabelCounter += 1

@@ -45,14 +45,14 @@ Partial Public Class Utilities
         If p_ReportSetup.MultiOutputReports Then
             ' Each report kind reads its own selection. Output graphs use the ScaleGraphs
             ' selection.
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.ScaleGraphs)
-            Dim oRROutputs As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedOutputMode, ReportType.ScaleGraphs)
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.OutputsV8)
+            Dim oRROutputs As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedOutputMode, ReportType.OutputsV8)
             ' Or evaluates both sides, so ValidateReasonableRange runs even in RangeAndAll
             ' mode. RangeAndAll goes on to counting whatever that call returns. When the call
             ' returns False in any other mode, this block is skipped: this kind adds no
             ' message and does not stop the remaining checks.
-            If ValidateReasonableRange(oRROutputs, p_ReportSetup.Context, ReportType.ScaleGraphs) Or
-                oRROutputs.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            If ValidateReasonableRange(oRROutputs, p_ReportSetup.Context, ReportType.OutputsV8) Or
+                oRROutputs.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -67,7 +67,7 @@ Partial Public Class Utilities
                     ' inputs and outputs.
                     GetOutputsAndInputsForRangeOrAll(oRROutputs, iNumCompletedSimulations, oOutputResultRefsOutputs,
                                                            oInputResultRefsOutputs, iNumberOfOutputs, iNumberOfInputs,
-                                                           p_ReportSetup, ReportType.ScaleGraphs)
+                                                           p_ReportSetup, ReportType.OutputsV8)
                     oRROutputs.NumberOfInputs = iNumberOfInputs
                     oRROutputs.NumberOfOutputs = iNumberOfOutputs
                     ' The recounted lists are stored back on the setup, each under the
@@ -77,7 +77,7 @@ Partial Public Class Utilities
                 End If
                 ' Without simulation results this check uses the counts the ReportRange
                 ' constructor produced from the selection.
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRROutputs, ReportType.ScaleGraphs)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRROutputs, ReportType.OutputsV8)
                 If p_ErrorString <> String.Empty Then
                     ' The message is shown only when a parent form is given, but the caller
                     ' always gets it through p_ErrorString.
@@ -91,10 +91,10 @@ Partial Public Class Utilities
         If p_ReportSetup.MultiInputReports Then
             ' Input graphs use the TornadoGraphs selection. ErrorStringFromStatus checks
             ' inputs only for this type, whatever the SelectionType.
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.TornadoGraphs)
-            Dim oRRInputs As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedInputMode, ReportType.TornadoGraphs)
-            If ValidateReasonableRange(oRRInputs, p_ReportSetup.Context, ReportType.TornadoGraphs) Or
-                oRRInputs.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.InputsV8)
+            Dim oRRInputs As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedInputMode, ReportType.SensitivitiesV8)
+            If ValidateReasonableRange(oRRInputs, p_ReportSetup.Context, ReportType.InputsV8) Or
+                oRRInputs.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -105,13 +105,13 @@ Partial Public Class Utilities
 
                     GetOutputsAndInputsForRangeOrAll(oRRInputs, iNumCompletedSimulations, oOutputResultRefsInputs,
                                                            oInputResultRefsInputs, iNumberOfOutputs, iNumberOfInputs,
-                                                            p_ReportSetup, ReportType.TornadoGraphs)
+                                                            p_ReportSetup, ReportType.InputsV8)
                     oRRInputs.NumberOfOutputs = iNumberOfOutputs
                     oRRInputs.NumberOfInputs = iNumberOfInputs
                     p_ReportSetup.OutputResultRefsInputs = oOutputResultRefsInputs
                     p_ReportSetup.InputResultRefsInputs = oInputResultRefsInputs
                 End If
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRInputs, ReportType.TornadoGraphs)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRInputs, ReportType.InputsV8)
                 If p_ErrorString <> String.Empty Then
                     If p_ParentForm IsNot Nothing Then p_ReportSetup.Context.DisplayFormMessage(p_ParentForm, p_ErrorString)
                     Return False
@@ -121,8 +121,8 @@ Partial Public Class Utilities
 
         'summary of simulation results
         If p_ReportSetup.MultiSummaryOutputResults Then
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.SummaryStatistics)
-            Dim oRRSummary As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedSummaryMode, ReportType.SummaryStatistics)
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.SummaryStatisticsV8)
+            Dim oRRSummary As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedSummaryMode, ReportType.SummaryStatisticsV8)
             ' Correlation is validated like All, so it needs inputs or outputs. If the subtype
             ' matches no case, SelectionType keeps the value the constructor gave it.
             Select Case p_ReportSetup.SubTypeSummary
@@ -130,11 +130,11 @@ Partial Public Class Utilities
                     oRRSummary.SelectionType = SelectionInputOutputType.Input
                 Case ReportSummarySubType.Outputs
                     oRRSummary.SelectionType = SelectionInputOutputType.Output
-                Case ReportSummarySubType.All, ReportSummarySubType.Correlation
+                Case ReportSummarySubType.InputsOutputs, ReportSummarySubType.InputsOutputs
                     oRRSummary.SelectionType = SelectionInputOutputType.InputOutput
             End Select
-            If ValidateReasonableRange(oRRSummary, p_ReportSetup.Context, ReportType.SummaryStatistics) Or
-                oRRSummary.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            If ValidateReasonableRange(oRRSummary, p_ReportSetup.Context, ReportType.SummaryStatisticsV8) Or
+                oRRSummary.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -145,13 +145,13 @@ Partial Public Class Utilities
 
                     GetOutputsAndInputsForRangeOrAll(oRRSummary, iNumCompletedSimulations, oOutputResultRefsSummary,
                                                            oInputResultRefsSummary, iNumberOfOutputs, iNumberOfInputs,
-                                                            p_ReportSetup, ReportType.SummaryStatistics)
+                                                            p_ReportSetup, ReportType.SummaryStatisticsV8)
                     oRRSummary.NumberOfInputs = iNumberOfInputs
                     oRRSummary.NumberOfOutputs = iNumberOfOutputs
                     p_ReportSetup.InputResultRefsSummary = oInputResultRefsSummary
                     p_ReportSetup.OutputResultRefsSummary = oOutputResultRefsSummary
                 End If
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRSummary, ReportType.SummaryStatistics)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRSummary, ReportType.SummaryStatisticsV8)
                 If p_ErrorString <> String.Empty Then
                     If p_ParentForm IsNot Nothing Then p_ReportSetup.Context.DisplayFormMessage(p_ParentForm, p_ErrorString)
                     Return False
@@ -161,18 +161,18 @@ Partial Public Class Utilities
 
         'detailed statistics 
         If p_ReportSetup.MultiDetailedStatistics Then
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.DetailedStatistics)
-            Dim oRRDetails As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedDetailsMode, ReportType.DetailedStatistics)
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.DetailedStatisticsV8)
+            Dim oRRDetails As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedDetailsMode, ReportType.DetailedStatisticsV8)
             Select Case p_ReportSetup.SubTypeDetails
                 Case ReportDetailsSubType.Inputs
                     oRRDetails.SelectionType = SelectionInputOutputType.Input
                 Case ReportDetailsSubType.Outputs
                     oRRDetails.SelectionType = SelectionInputOutputType.Output
-                Case ReportDetailsSubType.All, ReportDetailsSubType.Correlation
+                Case ReportDetailsSubType.InputsOutputs, ReportDetailsSubType.InputsOutputs
                     oRRDetails.SelectionType = SelectionInputOutputType.InputOutput
             End Select
-            If ValidateReasonableRange(oRRDetails, p_ReportSetup.Context, ReportType.DetailedStatistics) Or
-                oRRDetails.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            If ValidateReasonableRange(oRRDetails, p_ReportSetup.Context, ReportType.DetailedStatisticsV8) Or
+                oRRDetails.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -183,13 +183,13 @@ Partial Public Class Utilities
 
                     GetOutputsAndInputsForRangeOrAll(oRRDetails, iNumCompletedSimulations, oOutputResultRefsDetails,
                                                            oInputResultRefsSDetails, iNumberOfOutputs, iNumberOfInputs,
-                                                            p_ReportSetup, ReportType.DetailedStatistics)
+                                                            p_ReportSetup, ReportType.DetailedStatisticsV8)
                     oRRDetails.NumberOfInputs = iNumberOfInputs
                     oRRDetails.NumberOfOutputs = iNumberOfOutputs
                     p_ReportSetup.InputResultRefsSDetails = oInputResultRefsSDetails
                     p_ReportSetup.OutputResultRefsDetails = oOutputResultRefsDetails
                 End If
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRDetails, ReportType.DetailedStatistics)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRDetails, ReportType.DetailedStatisticsV8)
                 If p_ErrorString <> String.Empty Then
                     If p_ParentForm IsNot Nothing Then p_ReportSetup.Context.DisplayFormMessage(p_ParentForm, p_ErrorString)
                     Return False
@@ -199,13 +199,13 @@ Partial Public Class Utilities
 
         'sensitivities
         If p_ReportSetup.MultiSensitivities Then
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.Sensitivities)
-            Dim oRRSensitivity As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedSensitivityMode, ReportType.Sensitivities)
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.SensitivitiesV8)
+            Dim oRRSensitivity As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedSensitivityMode, ReportType.SensitivitiesV8)
             ' Sensitivities are always validated against outputs, so a range holding only
             ' inputs yields the no-output message.
             oRRSensitivity.SelectionType = SelectionInputOutputType.Output
-            If ValidateReasonableRange(oRRSensitivity, p_ReportSetup.Context, ReportType.Sensitivities) Or
-                oRRSensitivity.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            If ValidateReasonableRange(oRRSensitivity, p_ReportSetup.Context, ReportType.SensitivitiesV8) Or
+                oRRSensitivity.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -216,13 +216,13 @@ Partial Public Class Utilities
 
                     GetOutputsAndInputsForRangeOrAll(oRRSensitivity, iNumCompletedSimulations, oOutputResultRefsSensitivity,
                                                            oInputResultRefsSensitivity, iNumberOfOutputs, iNumberOfInputs,
-                                                           p_ReportSetup, ReportType.Sensitivities)
+                                                           p_ReportSetup, ReportType.SensitivitiesV8)
                     oRRSensitivity.NumberOfInputs = iNumberOfInputs
                     oRRSensitivity.NumberOfOutputs = iNumberOfOutputs
                     p_ReportSetup.InputResultRefsSensitivity = oInputResultRefsSensitivity
                     p_ReportSetup.OutputResultRefsSensitivity = oOutputResultRefsSensitivity
                 End If
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRSensitivity, ReportType.Sensitivities)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRSensitivity, ReportType.SensitivitiesV8)
                 If p_ErrorString <> String.Empty Then
                     If p_ParentForm IsNot Nothing Then p_ReportSetup.Context.DisplayFormMessage(p_ParentForm, p_ErrorString)
                     Return False
@@ -232,12 +232,12 @@ Partial Public Class Utilities
 
         'saved scenarios
         If p_ReportSetup.MultiScenarios Then
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.Scenarios)
-            Dim oRRScenarios As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedScenariosMode, ReportType.Scenarios)
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.ScenariosV8)
+            Dim oRRScenarios As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedScenariosMode, ReportType.ScenariosV8)
             ' Scenarios are also validated as outputs only.
             oRRScenarios.SelectionType = SelectionInputOutputType.Output
-            If ValidateReasonableRange(oRRScenarios, p_ReportSetup.Context, ReportType.Scenarios) Or
-                oRRScenarios.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            If ValidateReasonableRange(oRRScenarios, p_ReportSetup.Context, ReportType.ScenariosV8) Or
+                oRRScenarios.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -248,13 +248,13 @@ Partial Public Class Utilities
 
                     GetOutputsAndInputsForRangeOrAll(oRRScenarios, iNumCompletedSimulations, oOutputResultRefsScenarios,
                                                            oInputResultRefsScenarios, iNumberOfOutputs, iNumberOfInputs,
-                                                           p_ReportSetup, ReportType.Scenarios)
+                                                           p_ReportSetup, ReportType.ScenariosV8)
                     oRRScenarios.NumberOfInputs = iNumberOfInputs
                     oRRScenarios.NumberOfOutputs = iNumberOfOutputs
                     p_ReportSetup.InputResultRefsScenarios = oInputResultRefsScenarios
                     p_ReportSetup.OutputResultRefsScenarios = oOutputResultRefsScenarios
                 End If
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRScenarios, ReportType.Scenarios)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRScenarios, ReportType.ScenariosV8)
                 If p_ErrorString <> String.Empty Then
                     If p_ParentForm IsNot Nothing Then p_ReportSetup.Context.DisplayFormMessage(p_ParentForm, p_ErrorString)
                     Return False
@@ -265,19 +265,19 @@ Partial Public Class Utilities
         'simulation data
         If p_ReportSetup.MultiSimulationData Then
             ' Simulation data is selected and validated under the Scatters report type.
-            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.Scatters)
-            Dim oRRSimulationData As New ReportRange(aRange, ReportRangeStatus.Other, p_ReportSetup.SelectedSimulationDataMode, ReportType.Scatters)
+            Dim aRange() As Excel.Range = p_ReportSetup.GetSelectedRangeForReportType(ReportType.SimulationData)
+            Dim oRRSimulationData As New ReportRange(aRange, ReportRangeStatus.None, p_ReportSetup.SelectedSimulationDataMode, ReportType.SimulationData)
             Select Case p_ReportSetup.SubTypeSimulationData
                 Case ReportSimulationDataSubType.Inputs
                     oInputOutput = SelectionInputOutputType.Input
                 Case ReportSimulationDataSubType.Outputs
                     oInputOutput = SelectionInputOutputType.Output
-                Case ReportSimulationDataSubType.Both
+                Case ReportSimulationDataSubType.InputsOutputs
                     oInputOutput = SelectionInputOutputType.InputOutput
             End Select
             oRRSimulationData.SelectionType = oInputOutput
-            If ValidateReasonableRange(oRRSimulationData, p_ReportSetup.Context, ReportType.Scatters) Or
-                oRRSimulationData.SelectionMode = ReportSelectionMode.RangeAndAll Then
+            If ValidateReasonableRange(oRRSimulationData, p_ReportSetup.Context, ReportType.SimulationData) Or
+                oRRSimulationData.SelectionMode = ReportSelectionMode.Selection Then
                 If p_ReportSetup.HasSimulationResults Then
                     Dim iNumCompletedSimulations As Integer = p_SimulationResults.NumCompletedSimulations
 
@@ -288,13 +288,13 @@ Partial Public Class Utilities
 
                     GetOutputsAndInputsForRangeOrAll(oRRSimulationData, iNumCompletedSimulations, oOutputResultRefsSimulationData,
                                                            oInputResultRefsSimulationData, iNumberOfOutputs, iNumberOfInputs,
-                                                           p_ReportSetup, ReportType.Scatters)
+                                                           p_ReportSetup, ReportType.SimulationData)
                     oRRSimulationData.NumberOfInputs = iNumberOfInputs
                     oRRSimulationData.NumberOfOutputs = iNumberOfOutputs
                     p_ReportSetup.SimulationDataInputResultsRef = oInputResultRefsSimulationData
                     p_ReportSetup.SimulationDataOutputResultsRef = oOutputResultRefsSimulationData
                 End If
-                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRSimulationData, ReportType.Scatters)
+                p_ErrorString = ErrorStringFromStatus(p_ReportSetup.Context, oRRSimulationData, ReportType.SimulationData)
                 If p_ErrorString <> String.Empty Then
                     If p_ParentForm IsNot Nothing Then p_ReportSetup.Context.DisplayFormMessage(p_ParentForm, p_ErrorString)
                     Return False
@@ -315,14 +315,14 @@ Partial Public Class Utilities
 
         ' In RangeAndAll mode only the counts are checked and the status is ignored, so the
         ' limit and blank-range messages below never apply there.
-        If p_ReportRange.Status = ReportRangeStatus.Valid Or p_ReportRange.SelectionMode = ReportSelectionMode.RangeAndAll Then
+        If p_ReportRange.Status = ReportRangeStatus.None Or p_ReportRange.SelectionMode = ReportSelectionMode.Selection Then
             Select Case p_ReportRange.ReportType
-                Case ReportType.TornadoGraphs
+                Case ReportType.InputsV8
                     ' Tornado graphs need at least one input and ignore the output count.
                     If p_ReportRange.NumberOfInputs < 1 Then
                         Return sSR.ResourceString("NoInputCellsSelected")
                     End If
-                Case ReportType.ScaleGraphs
+                Case ReportType.OutputsV8
                     ' Scale graphs need at least one output and ignore the input count.
                     If p_ReportRange.NumberOfOutputs < 1 Then
                         Return sSR.ResourceString("NoOutputCellsSelected")
@@ -352,23 +352,23 @@ Partial Public Class Utilities
             ' though only the three limit messages use it.
             Dim lInputsOutputsLimit As Integer = Utilities.GetInputsOutputsLimitForReportType(p_Context, p_ReportType)
             Select Case p_ReportRange.Status
-                Case ReportRangeStatus.NoResultsOnRange
+                Case ReportRangeStatus.NoOutputs
                     ' An empty range and a range without results give the same message.
                     Return sSR.ResourceString("NoCellsSelected")
-                Case ReportRangeStatus.Blank
+                Case ReportRangeStatus.NoCells
                     Return sSR.ResourceString("NoCellsSelected")
-                Case ReportRangeStatus.MaximumLimitOfCellsExceeded
+                Case ReportRangeStatus.TooManyCells
                     ' The limit is passed as the message argument. For example, a limit of 50
                     ' lets the message name 50 cells.
                     Return sSR.ResourceString("ExceededMaximumLimitOfCellsInRange", lInputsOutputsLimit.ToString)
-                Case ReportRangeStatus.MaximumLimitOfInputsExceeded
+                Case ReportRangeStatus.TooManyCellsInputs
                     Return sSR.ResourceString("ExceededMaximumLimitOfCellsInRangeForInputs", lInputsOutputsLimit.ToString)
-                Case ReportRangeStatus.MaximumLimitOfOutputsExceeded
+                Case ReportRangeStatus.TooManyCellsOutputs
                     Return sSR.ResourceString("ExceededMaximumLimitOfCellsInRangeForOutputs", lInputsOutputsLimit.ToString)
                 ' The message follows the SelectionType, not which of these two statuses was
                 ' set. An Output selection with NoInputCellsSelected status still reports
                 ' missing outputs. A SelectionType outside these three returns nothing here.
-                Case ReportRangeStatus.NoInputCellsSelected, ReportRangeStatus.NoResultsOnInputs
+                Case ReportRangeStatus.NoInputs, ReportRangeStatus.NoInputs
                     Select Case p_ReportRange.SelectionType
                         Case SelectionInputOutputType.Output
                             Return sSR.ResourceString("NoOutputCellsSelected")

@@ -133,7 +133,7 @@ Partial Public Class Utilities
                     ' All hard constraints are written before any soft constraint, whatever
                     ' their order in the definitions. The colouring code relies on the hard
                     ' columns being contiguous and starting at the hard placeholder column.
-                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(constraintIndex) = OptimizerConstraintType.HardConstraint Then 'This is a hard constraint
+                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(constraintIndex) = OptimizerConstraintType.Hard Then 'This is a hard constraint
                         If IsActualConstraintSolverMode = False Then
                             If p_OptimizationResult.ReportInformation.AtomicConstraintReportedAsNumber(constraintIndex) Then
                                 Dim constraintvalue As Double = CurrentTrialInfo.ConstrainedCellsValues(constraintIndex)
@@ -167,7 +167,7 @@ Partial Public Class Utilities
                 Next
 
                 For constraintIndex As Integer = 0 To totalConstraintDefinitionsCount - 1
-                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(constraintIndex) = OptimizerConstraintType.SoftConstraint Then
+                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(constraintIndex) = OptimizerConstraintType.Soft Then
                         ' Soft constraints are written as their raw ConstrainValues entry.
                         contentsArr(contentsArrRow - 1, contentsArrCol) = CurrentTrialInfo.ConstrainValues(constraintIndex)
                         contentsArrCol += 1

@@ -3,6 +3,7 @@ Option Explicit On
 Option Infer Off
 
 Partial Public Class Utilities
+    Inherits DT.Reporting.Utilities
 
     Private Const c_DEBUG_FORCE_EXCEL_NAMES_VISIBLE As Boolean = True
 
@@ -54,19 +55,19 @@ Partial Public Class Utilities
         Select Case p_ReportSetup.ReportUniversalLayoutStyle
             Case DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeGraphs
                 p_DXOutputReport = GenerateOutputsLargeGraphsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.OutputsCompact
+            Case DT.Reporting.ReportUniversalLayoutStyle.OutputsLegacyQuickReportV7
                 p_DXOutputReport = GenerateOutputsCompactReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlaid
+            Case DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlaidOutputs
                 p_DXOutputReport = GenerateOutputsOverlaidReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.OutputsOverlaidSimulations
                 p_DXOutputReport = GenerateOutputsOverlaidSimulationsReport(p_DXOutputReport, p_ReportSetup, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.OutputsLargeTables
                 p_DXOutputReport = GenerateOutputLargeTablesReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.OutputsTornado
+            Case DT.Reporting.ReportUniversalLayoutStyle.OutputsTornadoGraphAndTable
                 p_DXOutputReport = GenerateOutputsTornadoTableReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.InputsDistributionTable
+            Case DT.Reporting.ReportUniversalLayoutStyle.InputsDistributionGraphAndTable
                 p_DXOutputReport = GenerateInputDistributionTableReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.InputsOverlaid
+            Case DT.Reporting.ReportUniversalLayoutStyle.InputsOverlaidInputs
                 p_DXOutputReport = GenerateInputsOverlaidReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.InputsOverlaidSimulations
                 p_DXOutputReport = GenerateInputsOverlaidSimulationsReport(p_DXOutputReport, p_ReportSetup, p_Context, p_SimpleProgressWindow)
@@ -78,17 +79,17 @@ Partial Public Class Utilities
                 p_DXOutputReport = GenerateSummaryInputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.SummaryInputsOutputs
                 p_DXOutputReport = GenerateSummaryInputsOutputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.DetailOutputs
+            Case DT.Reporting.ReportUniversalLayoutStyle.DetailsOutputs
                 p_DXOutputReport = GenerateDetailOutputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.DetailInputs
+            Case DT.Reporting.ReportUniversalLayoutStyle.DetailsInputs
                 p_DXOutputReport = GenerateDetailInputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.DetailInputsOutputs
+            Case DT.Reporting.ReportUniversalLayoutStyle.DetailsInputsOutputs
                 p_DXOutputReport = GenerateDetailInputsOutputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.SensitivityTable
                 p_DXOutputReport = GenerateSensitivityTableReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.SensitivityGraphTable
                 p_DXOutputReport = GenerateSensitivityGraphTableReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.SensitivityScatters
+            Case DT.Reporting.ReportUniversalLayoutStyle.SensitivityScatter
                 p_DXOutputReport = GenerateSensitivityScattersReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.ScenariosTable
                 p_DXOutputReport = GenerateScenariosTableReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
@@ -98,7 +99,7 @@ Partial Public Class Utilities
                 p_DXOutputReport = GenerateSimulationDataInputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.SimulationDataOutputs
                 p_DXOutputReport = GenerateSimulationDataOutputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
-            Case DT.Reporting.ReportUniversalLayoutStyle.SimulationDataInputsOutputs
+            Case DT.Reporting.ReportUniversalLayoutStyle.SimulationDataOutputsInputs
                 p_DXOutputReport = GenerateSimulationDataOutputsInputsReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
             Case DT.Reporting.ReportUniversalLayoutStyle.ScenariosGraphTable
                 p_DXOutputReport = GenerateScenariosGraphTableReport(p_DXOutputReport, p_ReportSetup, p_SimulationResults, p_Context, p_SimpleProgressWindow)
@@ -107,7 +108,7 @@ Partial Public Class Utilities
             Case Else
                 'Not yet implemented
                 Dim l_NotYetDoneMessage As String = "Not yet implemented."
-                p_DXOutputReport.MakeReportNotImplemented(p_ReportSetup.ReportUniversalLayoutStyle, l_NotYetDoneMessage)
+                p_DXOutputReport.MakeReportNotImplemented(CType(p_ReportSetup.ReportUniversalLayoutStyle, DXOutputReport.ReportUniversalLayoutStyle), l_NotYetDoneMessage)
         End Select
 
         ' A generator returns Nothing when it sees cancellation, and that Nothing has just
@@ -164,7 +165,7 @@ Partial Public Class Utilities
 
         ' The progress total assumes exactly three scenarios per output, matching the fixed 0
         ' To 2 loops below. Example: 2 simulations with 4 outputs gives 2 * 4 * 3 = 24 steps.
-        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.ScenariosAndSensitivitiesAnalysis, p_ReportSetup), _
+        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.ScenariosV8, p_ReportSetup), _
                                                   p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs * 3)
 
         'For the selected simulations selected, do the following...
@@ -250,7 +251,7 @@ Partial Public Class Utilities
 
         ' One progress step per output per simulation, even though each step may build several
         ' scenario pages.
-        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.ScenariosAndSensitivitiesAnalysis, p_ReportSetup), _
+        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.ScenariosV8, p_ReportSetup), _
                                                   p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         For Each l_SimulationIndex As Integer In p_ReportSetup.SelectedSimulations
@@ -341,7 +342,7 @@ Partial Public Class Utilities
             Return p_DXOutputReport
         End If
 
-        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.ScenariosAndSensitivitiesAnalysis, p_ReportSetup), _
+        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.ScenariosV8, p_ReportSetup), _
                                                   p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         For Each l_SimulationIndex As Integer In p_ReportSetup.SelectedSimulations
@@ -399,7 +400,7 @@ Partial Public Class Utilities
         ' There is no OutputResultsRef check here, unlike the scenario layouts. With
         ' NumberOfOutputs = 0 the inner loop never runs, and the passed-in report is returned
         ' unchanged.
-        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.Sensitivity, p_ReportSetup), _
+        DT.Reporting.Utilities.InitializeProgressWindowIfExist(p_SimpleProgressWindow, GetHeaderLabelForReportType(Main.ReportType.SensitivitiesV8, p_ReportSetup), _
                                                   p_ReportSetup.SelectedSimulations.Count * p_ReportSetup.NumberOfOutputs)
 
         For Each l_SimulationIndex As Integer In p_ReportSetup.SelectedSimulations

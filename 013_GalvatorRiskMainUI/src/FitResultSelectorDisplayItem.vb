@@ -128,10 +128,10 @@ Friend Class FitResultSelectorDisplayItem
             _AddStatistic(R8.FitStatistic.AndersonDarling)
             _AddStatistic(R8.FitStatistic.ChiSq)
             _AddStatistic(R8.FitStatistic.KolmogorovSmirnov)
-            _AddStatistic(R8.FitStatistic.RMSError)
-            _AddStatistic(R8.FitStatistic.AIC)
-            _AddStatistic(R8.FitStatistic.BIC)
-            _AddStatistic(R8.FitStatistic.AvLogL)
+            _AddStatistic(R8.FitStatistic.Kuiper)
+            _AddStatistic(R8.FitStatistic.PKolmogorov)
+            _AddStatistic(R8.FitStatistic.PValue)
+            _AddStatistic(R8.FitStatistic.Shapiro)
             If _InfiniteStatistic Then
                 _InfoText.Text += vbCrLf + vbCrLf + "* " + m_Localizer.MiscText("TooltipDivergentStatistic")
             End If

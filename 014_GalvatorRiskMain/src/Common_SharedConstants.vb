@@ -526,6 +526,10 @@ Public Enum OptimizerAnalysisType
 
   Standard
   EfficientFrontier
+  ConstraintAnalysis
+  ValueAnalysis
+  ExcelFunctions
+  Maximization
 
 End Enum
 
@@ -571,6 +575,11 @@ Public Enum OptimizerConstraintOperator
   GreaterOrEqual
   Equal
   None
+  ' Kinds the efficient-frontier and OptQuest code (032) compares against.
+  Minimize
+  Maximize
+  EfficientFrontier
+  ImmediateValue
 
 End Enum
 
@@ -596,6 +605,7 @@ Public Enum OptimizerEngine
   Automatic
   GeneticAlgorithm
   OptQuest
+  ConstraintsOnly
 
 End Enum
 
@@ -631,6 +641,7 @@ Public Enum OptimizerGoalType
   Minimize = 1
   Maximize
   TargetValue
+  Solve
 
 End Enum
 
@@ -781,6 +792,10 @@ Public Enum OptimizerStopReason
   NextOptimizationButtonPressed
 
   TimeToMoveOnToTheNextConstrainingValue
+  ' The RISKOptimizer run server (032) also reports these.
+  StoppedByCompletionOfRankAndSelection
+  FinishedConstrainingValues
+  ConstraintCannotBeMet
 
 End Enum
 
@@ -801,6 +816,9 @@ Public Enum OptimizerWhichSolution
   Best = -1
   Original = -2
   Last = -5
+  NoneBecauseNoTrials = -6
+  UserSelectsWorkbookDisplay = -7
+  Undefined = -8
 
 End Enum
 
@@ -1352,6 +1370,10 @@ Public Enum SensitivityTornadoFormat
   CorrelationCoefficients = 2
   ChangeInOutputStatistic = 3
   ContributionToVariance = 4
+  ''' <summary>
+  ''' Pearson product-moment correlation coefficients (CorrelationCoefficients are rank correlations).
+  ''' </summary>
+  Pearson = 5
 End Enum
 
 Public Enum SimResultDescriptionStyle

@@ -171,6 +171,9 @@ Public Enum DistDisplayFormat
     DiscreteProbability
     CumulativeAscending
     CumulativeDescending
+    Tornado
+    CumulativeOverlay
+    BoxPlot
     ''' <summary>
     ''' None stands apart at 255, so formats added after CumulativeDescending (5) can count on
     ''' from 6 without meeting it.
@@ -283,6 +286,10 @@ Public Enum FitStatistic
     AIC
     BIC
     AvLogL
+    Kuiper
+    PKolmogorov
+    PValue
+    Shapiro
 End Enum
 
 Public Enum FitStatisticDescriptionFormat

@@ -12,4 +12,13 @@ Public Enum CellType
     ''' </summary>
     Label
     Value
+    ''' <summary>
+    ''' The optimization report's cell kinds: titles, column heads, descriptive text, values written in the
+    ''' invariant (US) format, and cells marked with an X.
+    ''' </summary>
+    Title
+    ColumnHead
+    Descriptive
+    XlUsValue
+    XUs
 End Enum

@@ -62,7 +62,7 @@ Public Class OptimizationConstraintAdvancedOptionsDialog
             Function(p_Value As Integer) ' Evaluator delegate
                 Return Engine.OptUtilsGeneral.ConstraintTypeToDisplayString(Context, DirectCast(p_Value, Engine.OptimizerConstraintType))
             End Function,
-            Engine.OptimizerConstraintType.LessThanEqualTo, Engine.OptimizerConstraintType.GreaterThanEqualTo)
+            Engine.OptimizerConstraintType.Hard, Engine.OptimizerConstraintType.Soft)
 
         ' Precision combo
         PalComboEditPrecision.Properties.Items.Clear()
@@ -98,7 +98,7 @@ Public Class OptimizationConstraintAdvancedOptionsDialog
             With p_Constraint
                 If (m_EfficientFrontierMode) Then
                     ' turn this into a constraint style constraint
-                    PalEnumComboConstraintType.SelectedEnum = CInt(Engine.OptimizerConstraintType.LessThanEqualTo)
+                    PalEnumComboConstraintType.SelectedEnum = CInt(Engine.OptimizerConstraintType.Hard)
                 Else
                     PalEnumComboConstraintType.SelectedEnum = CInt(.ConstraintType)
                 End If
@@ -137,7 +137,7 @@ Public Class OptimizationConstraintAdvancedOptionsDialog
         ' In efficient frontier mode the kind is always stored as LessThanEqualTo, whatever the
         ' combo shows.
         If (m_EfficientFrontierMode) Then
-            p_Constraint.ConstraintType = Engine.OptimizerConstraintType.LessThanEqualTo
+            p_Constraint.ConstraintType = Engine.OptimizerConstraintType.Hard
         Else
             p_Constraint.ConstraintType = CType(PalEnumComboConstraintType.SelectedEnum, Engine.OptimizerConstraintType)
         End If
@@ -186,7 +186,7 @@ Public Class OptimizationConstraintAdvancedOptionsDialog
                 userFormulaRowVisible = False
             Else
                 ' Any kind other than LessThanEqualTo is treated as the penalty-formula kind.
-                If PalEnumComboConstraintType.SelectedEnum = CInt(Engine.OptimizerConstraintType.LessThanEqualTo) Then
+                If PalEnumComboConstraintType.SelectedEnum = CInt(Engine.OptimizerConstraintType.Hard) Then
                     useTypeCombo = True
                     precisionRowVisible = True
                     lambdaRowVisible = True
@@ -273,7 +273,7 @@ Public Class OptimizationConstraintAdvancedOptionsDialog
         ' This checks Enabled, like GetDialogState, so only a formula that will be stored is
         ' validated. Blank text is rejected before FormulaIsValid is called.
         If ExcelTextEditPenaltyFunction.Enabled Then
-            If ((Trim(ExcelTextEditPenaltyFunction.Text) = "") OrElse (Not FormulaUtil.FormulaIsValid(CType(Context, AddinContext), ExcelTextEditPenaltyFunction.Text))) Then
+            If ((Trim(ExcelTextEditPenaltyFunction.Text) = "") OrElse (Not FormulaUtil.FormulaIsValid(CType(Context, AddinContext), ExcelTextEditPenaltyFunction.Text, True))) Then
                 Context.DisplayFormError(Me, Localizer.Message("InvalidPenaltyFunction"))
                 Return (False)
             End If

@@ -130,15 +130,15 @@ Public Class OptimizationConstraintDialog
             PalTextEditDescription.Text = p_Constraint.Description
             ' Order matters: formula entry wins, then the efficient frontier flag. Two values is
             ' chosen only when both operators are set, and one operator means Values.
-            Dim p_ConstraintFormat As OptimizerConstraintFormat = OptimizerConstraintFormat.Values
-            If p_Constraint.EntryMode = OptimizerConstraintEntryMode.FormulaEntry Then
+            Dim p_ConstraintFormat As OptimizerConstraintFormat = OptimizerConstraintFormat.OneSided
+            If p_Constraint.EntryMode = OptimizerConstraintEntryMode.Formula Then
                 p_ConstraintFormat = OptimizerConstraintFormat.Formula
             ElseIf p_Constraint.UseForEfficientFrontier Then
-                p_ConstraintFormat = OptimizerConstraintFormat.SingleValueForEfficientFrontier
+                p_ConstraintFormat = OptimizerConstraintFormat.EfficientFrontier
             ElseIf (Not p_Constraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.None) And (Not p_Constraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.None) Then
-                p_ConstraintFormat = OptimizerConstraintFormat.TwoValues
+                p_ConstraintFormat = OptimizerConstraintFormat.TwoSided
             Else
-                p_ConstraintFormat = OptimizerConstraintFormat.Values
+                p_ConstraintFormat = OptimizerConstraintFormat.OneSided
             End If
             PalEnumComboConstraintFormat.SelectedEnum = p_ConstraintFormat
             If Not p_ConstraintFormat = OptimizerConstraintFormat.Formula Then
@@ -206,24 +206,24 @@ Public Class OptimizationConstraintDialog
             Dim p_NewConstrainFormat As OptimizerConstraintFormat = CType(PalEnumComboConstraintFormat.SelectedEnum, OptimizerConstraintFormat)
 
             Select Case p_NewConstrainFormat
-                Case OptimizerConstraintFormat.Values, OptimizerConstraintFormat.TwoValues, OptimizerConstraintFormat.SingleValueForEfficientFrontier
-                    .EntryMode = OptimizerConstraintEntryMode.SimpleEntry
+                Case OptimizerConstraintFormat.OneSided, OptimizerConstraintFormat.TwoSided, OptimizerConstraintFormat.EfficientFrontier
+                    .EntryMode = OptimizerConstraintEntryMode.Simple
                 Case OptimizerConstraintFormat.Formula
-                    .EntryMode = OptimizerConstraintEntryMode.FormulaEntry
+                    .EntryMode = OptimizerConstraintEntryMode.Formula
             End Select
 
-            .UseForEfficientFrontier = p_NewConstrainFormat = OptimizerConstraintFormat.SingleValueForEfficientFrontier
+            .UseForEfficientFrontier = p_NewConstrainFormat = OptimizerConstraintFormat.EfficientFrontier
             If Not p_NewConstrainFormat = OptimizerConstraintFormat.Formula Then
                 ' The constrained range is read for every non-formula format, including the
                 ' efficient frontier.
                 .SimpleEntry_ConstrainedRange = ExcelTextEditRangeToConstrain.Manager().ReadRangeFromControl()
 
-                If Not p_NewConstrainFormat = OptimizerConstraintFormat.SingleValueForEfficientFrontier Then
+                If Not p_NewConstrainFormat = OptimizerConstraintFormat.EfficientFrontier Then
                     Dim p_LeftExcelRange = ExcelTextEditLeftValue.Manager.ReadRangeFromControl()
                     Dim p_RightExcelRange = ExcelTextEditRightValue.Manager.ReadRangeFromControl()
 
                     Select Case p_NewConstrainFormat
-                        Case OptimizerConstraintFormat.Values
+                        Case OptimizerConstraintFormat.OneSided
                             .SimpleEntry_RightOperator = PalEnumComboRightOperator.SelectedEnum
                             If p_RightExcelRange IsNot Nothing Then
                                 .SimpleEntry_RightValueOrRange_Set(p_RightExcelRange)
@@ -234,7 +234,7 @@ Public Class OptimizationConstraintDialog
                             ' Values, not TwoValues.
                             .SimpleEntry_LeftOperator = OptimizerConstraintOperator.None
 
-                        Case OptimizerConstraintFormat.TwoValues
+                        Case OptimizerConstraintFormat.TwoSided
                             If p_LeftExcelRange IsNot Nothing Then
                                 .SimpleEntry_LeftValueOrRange_Set(p_LeftExcelRange)
                             Else
@@ -256,15 +256,15 @@ Public Class OptimizationConstraintDialog
                     .EF_LocationOfConstrainingValues = CType(PalEnumComboEFConstrainingValues.SelectedEnum, OptimizerLocationOfEfficientFrontierConstrainingValues)
 
                     Select Case .EF_LocationOfConstrainingValues
-                        Case OptimizerLocationOfEfficientFrontierConstrainingValues.LimitsWithNumberOfSteps
+                        Case OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax
                             .EF_MinimumConstrainingValue = PalTextEditEFMinimumValue.Manager.ReadDoubleFromControl()
                             .EF_MaximumConstrainingValue = PalTextEditEFMaximumValue.Manager.ReadDoubleFromControl()
                             .EF_NumberOfConstrainingValuesBetweenMinAndMax = PalTextEditEFNumValues.Manager.ReadIntegerFromControl(Integer.MinValue)
-                        Case OptimizerLocationOfEfficientFrontierConstrainingValues.TableOfConstrainingValues
+                        Case OptimizerLocationOfEfficientFrontierConstrainingValues.Listed
                             .EF_ConstrainingValuesFromList = m_TempEFListedValues
                             ' The count is stored together with the list so the two stay in step.
                             .EF_NumberOfConstrainingValuesListed = m_TempEFListedValues.Count
-                        Case OptimizerLocationOfEfficientFrontierConstrainingValues.ExcelRange
+                        Case OptimizerLocationOfEfficientFrontierConstrainingValues.InExcelRange
                             .EF_ExcelRangeWithConstrainingValues = ExcelTextEditEFRange.Manager.ReadRangeFromControl()
                     End Select
 
@@ -331,22 +331,22 @@ Public Class OptimizationConstraintDialog
     ''' Re-lays out the dialog for the selected format and refreshes the derived texts. It does
     ''' nothing while m_PreventEvents is set.
     ''' </summary>
-    Public Sub UpdateDialog()
+    Public Sub UpdateDialog() Implements IOptimizationConstraintDialog.UpdateDialog
         If m_PreventEvents Then
         Else
             Dim p_SelectedConstraintFormat As OptimizerConstraintFormat = CType(PalEnumComboConstraintFormat.SelectedEnum, OptimizerConstraintFormat)
 
             'Default values for left operator
-            If p_SelectedConstraintFormat = OptimizerConstraintFormat.TwoValues AndAlso PalEnumComboLeftOperator.SelectedIndex = -1 Then
+            If p_SelectedConstraintFormat = OptimizerConstraintFormat.TwoSided AndAlso PalEnumComboLeftOperator.SelectedIndex = -1 Then
                 ' An unselected left operator in TwoValues defaults to TwoDots.
-                PalEnumComboLeftOperator.SelectedEnum = CInt(OptimizerConstraintOperator.TwoDots)
+                PalEnumComboLeftOperator.SelectedEnum = CInt(OptimizerConstraintOperator.LessOrEqual)
             End If
 
             UpdateDynamicControlsDisplay(p_SelectedConstraintFormat)
             ' In efficient frontier mode the right value control shows localized placeholder text
             ' and is disabled; other formats get back the text saved in
             ' m_RightConstrainTemporalValue.
-            If p_SelectedConstraintFormat = OptimizerConstraintFormat.SingleValueForEfficientFrontier Then
+            If p_SelectedConstraintFormat = OptimizerConstraintFormat.EfficientFrontier Then
                 Localizer.SetControlText(ExcelTextEditRightValue)
             Else
                 ExcelTextEditRightValue.Text = m_RightConstrainTemporalValue
@@ -384,14 +384,14 @@ Public Class OptimizationConstraintDialog
         SuspendLayout()
 
         Select Case p_SelectedConstraintFormat
-            Case OptimizerConstraintFormat.TwoValues
+            Case OptimizerConstraintFormat.TwoSided
                 p_Text = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Value")
                 p_ShowLeftControl = True
                 p_ShowLeftOperator = True
                 p_ShowSecondOperand = True
                 p_ShowRight = True
                 p_ShowRightOperator = True
-            Case OptimizerConstraintFormat.Values
+            Case OptimizerConstraintFormat.OneSided
                 p_Text = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Value")
                 p_ShowSecondOperand = True
                 p_ShowRight = True
@@ -399,7 +399,7 @@ Public Class OptimizationConstraintDialog
             Case OptimizerConstraintFormat.Formula
                 p_Text = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Formula")
                 p_IsEditingAFormula = True
-            Case OptimizerConstraintFormat.SingleValueForEfficientFrontier
+            Case OptimizerConstraintFormat.EfficientFrontier
                 p_Text = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Value")
                 p_ShowSecondOperand = True
                 p_ShowRight = True
@@ -439,7 +439,7 @@ Public Class OptimizationConstraintDialog
         ExcelTextEditRightValue.Visible = p_ShowRight
         ' Visible but disabled in efficient frontier mode, since it only shows placeholder text
         ' there.
-        ExcelTextEditRightValue.Enabled = p_ShowRight And Not (p_SelectedConstraintFormat = OptimizerConstraintFormat.SingleValueForEfficientFrontier)
+        ExcelTextEditRightValue.Enabled = p_ShowRight And Not (p_SelectedConstraintFormat = OptimizerConstraintFormat.EfficientFrontier)
         TableLayoutPanelDefinitionSettings.ColumnStyles(4).Width = p_ColumnRightValWidth
 
 
@@ -452,7 +452,7 @@ Public Class OptimizationConstraintDialog
         ExcelTextEditFormula.Visible = p_IsEditingAFormula
 
         ' Enable / disable EF controls inclusion
-        UpdateEFControlsStatus(PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.SingleValueForEfficientFrontier)
+        UpdateEFControlsStatus(PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier)
         ' With the designer's zero margin on the settings panel, the margin correction is 0.
         ' Example for Values: the formula row (26) plus all six EF rows (156) are hidden, 182 in
         ' total, so the settings row goes from 236 to 54.
@@ -487,15 +487,15 @@ Public Class OptimizationConstraintDialog
             p_DefinitionRowHeight = m_StandardRowHeight
 
             Select Case CType(PalEnumComboEFConstrainingValues.SelectedEnum, OptimizerLocationOfEfficientFrontierConstrainingValues)
-                Case OptimizerLocationOfEfficientFrontierConstrainingValues.LimitsWithNumberOfSteps
+                Case OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax
                     p_EnableMinMax = True
                     p_EnableTableValuesList = False
                     p_EnableExcelRangeRef = False
-                Case OptimizerLocationOfEfficientFrontierConstrainingValues.TableOfConstrainingValues
+                Case OptimizerLocationOfEfficientFrontierConstrainingValues.Listed
                     p_EnableMinMax = False
                     p_EnableTableValuesList = True
                     p_EnableExcelRangeRef = False
-                Case OptimizerLocationOfEfficientFrontierConstrainingValues.ExcelRange
+                Case OptimizerLocationOfEfficientFrontierConstrainingValues.InExcelRange
                     p_EnableMinMax = False
                     p_EnableTableValuesList = False
                     p_EnableExcelRangeRef = True
@@ -526,7 +526,7 @@ Public Class OptimizationConstraintDialog
 
         ' Defaults the sweep to 90% and 110% of the right value, e.g. 200 gives 180 and 220. This
         ' runs only in min/max mode while the flag is set.
-        If m_EFValuesRequireUpdate And PalEnumComboEFConstrainingValues.SelectedEnum = OptimizerLocationOfEfficientFrontierConstrainingValues.LimitsWithNumberOfSteps Then
+        If m_EFValuesRequireUpdate And PalEnumComboEFConstrainingValues.SelectedEnum = OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax Then
             Dim p_TempDoubleVal As Double = Double.NaN
             Dim p_RightExcelRange As Excel.Range = ExcelTextEditRightValue.Manager.ReadRangeFromControl()
             If p_RightExcelRange Is Nothing Then
@@ -603,18 +603,18 @@ Public Class OptimizationConstraintDialog
         If m_PreventEvents Then
             Exit Sub
         Else
-            If PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.SingleValueForEfficientFrontier Then
+            If PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier Then
                 m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
                 ' The efficient frontier format forces a hard constraint, changed directly on
                 ' m_Constraint.
-                If m_Constraint.ConstraintType = OptimizerConstraintType.SoftConstraint Then
-                    m_Constraint.ConstraintType = OptimizerConstraintType.HardConstraint
+                If m_Constraint.ConstraintType = OptimizerConstraintType.Soft Then
+                    m_Constraint.ConstraintType = OptimizerConstraintType.Hard
                 End If
             End If
 
             ' Default limits are requested only when entering the efficient frontier format; any
             ' other format cancels a pending request.
-            m_EFValuesRequireUpdate = PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.SingleValueForEfficientFrontier
+            m_EFValuesRequireUpdate = PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier
 
             UpdateDialog()
         End If
@@ -624,7 +624,7 @@ Public Class OptimizationConstraintDialog
         ' The advanced options close path calls UpdateDialog, which restores the right text from
         ' this field. Without this snapshot, edits made since the last one would be lost.
         m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
-        RaiseEvent DisplayAdvancedOptionsDialog(m_Constraint, PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.SingleValueForEfficientFrontier)
+        RaiseEvent DisplayAdvancedOptionsDialog(m_Constraint, PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier)
     End Sub
 
     Private Sub PalEnumComboEFConstrainingValues_SelectedIndexChanged(s As Object, e As EventArgs) Handles PalEnumComboEFConstrainingValues.SelectedIndexChanged
@@ -689,11 +689,11 @@ Public Class OptimizationConstraintDialog
         ' Help topic follows the selected format; Values and anything unexpected use the default
         ' topic.
         Select Case CType(PalEnumComboConstraintFormat.SelectedEnum, OptimizerConstraintFormat)
-            Case OptimizerConstraintFormat.TwoValues
+            Case OptimizerConstraintFormat.TwoSided
                 p_HelpContext = HelpContext.h_constraints4
             Case OptimizerConstraintFormat.Formula
                 p_HelpContext = HelpContext.h_constraints5
-            Case OptimizerConstraintFormat.SingleValueForEfficientFrontier
+            Case OptimizerConstraintFormat.EfficientFrontier
                 p_HelpContext = HelpContext.h_constraints3V7_Settings_Dialog_EF
             Case Else
                 p_HelpContext = HelpContext.h_constraints2
@@ -729,14 +729,14 @@ Public Class OptimizationConstraintDialog
             Dim p_RightExcelRange = ExcelTextEditRightValue.Manager.ReadRangeFromControl()
 
             Select Case p_NewConstrainFormat
-                Case OptimizerConstraintFormat.Values
+                Case OptimizerConstraintFormat.OneSided
                     ' A range on the other side must match the constrained range cell for cell,
                     ' e.g. A1:A3 against B1:B2 gives 3 vs 2 and fails. A plain number is exempt.
                     If p_RightExcelRange IsNot Nothing AndAlso CDbl(p_ConstrRangeExcelRange.CountLarge) <> CDbl(p_RightExcelRange.CountLarge) Then
                         ExcelTextEditRightValue.Manager.DisplayError(Localizer.Message("RangesSameNumberCells"))
                         Return False
                     End If
-                Case OptimizerConstraintFormat.TwoValues
+                Case OptimizerConstraintFormat.TwoSided
                     If p_LeftExcelRange IsNot Nothing AndAlso CDbl(p_ConstrRangeExcelRange.CountLarge) <> CDbl(p_LeftExcelRange.CountLarge) Then
                         ExcelTextEditLeftValue.Manager.DisplayError(Localizer.Message("RangesSameNumberCells"))
                         Return False
@@ -755,7 +755,7 @@ Public Class OptimizationConstraintDialog
                         Context.DisplayFormError(Me, Localizer.Message("InconsistentOperators"))
                         Return False
                     End Try
-                Case OptimizerConstraintFormat.SingleValueForEfficientFrontier
+                Case OptimizerConstraintFormat.EfficientFrontier
                     ' An efficient frontier constraint may target only one cell.
                     If CDbl(p_ConstrRangeExcelRange.CountLarge) > 1 Then
                         ExcelTextEditRangeToConstrain.Manager.DisplayError(Localizer.Message("EFConstraintSingleCellRestriction"))
@@ -820,10 +820,10 @@ Public Class OptimizationConstraintDialog
     Private Function GetConstraintAdvancedOptionsText() As String
         Dim p_Text As String = Localizer.MiscText("AdvancedOptionsSummary_None")
         With m_Constraint
-            If .ConstraintType = OptimizerConstraintType.HardConstraint And .Precision = -1 Then
+            If .ConstraintType = OptimizerConstraintType.Hard And .Precision = -1 Then
                 Return p_Text
             End If
-            If .ConstraintType = OptimizerConstraintType.HardConstraint Then
+            If .ConstraintType = OptimizerConstraintType.Hard Then
                 p_Text = Localizer.MiscText("AdvancedOptionsSummary_HardConstraint")
                 If .Precision <> -1 Then
                     p_Text += ", " + Localizer.MiscText("AdvancedOptionsSummary_Precision", FormatUtil.FormatSimpleValue(.Precision, False, Context))

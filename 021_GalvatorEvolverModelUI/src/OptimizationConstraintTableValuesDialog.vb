@@ -43,7 +43,7 @@ Public Class OptimizationConstraintTableValuesDialog
     Private Sub InitializeValuesGrid(ByVal p_Values As ComponentModel.BindingList(Of Double))
 
         With DXGridViewTableValues
-            Utilities.ApplyGridViewDefaults(Context, DXGridViewTableValues, True, True, True, True, True, True)
+            DXGridUtil.ApplyGridViewDefaults(DXGridViewTableValues, True, True, True, True)
             .OptionsBehavior.AllowAddRows = DevExpress.Utils.DefaultBoolean.True
             .OptionsBehavior.AllowDeleteRows = DevExpress.Utils.DefaultBoolean.True
             .OptionsBehavior.EditingMode = GridEditingMode.Default
@@ -86,7 +86,7 @@ Public Class OptimizationConstraintTableValuesDialog
                                 ' SetDialogState must run before the grid shows data.
                                 m_TextManager = New Galvator.DT.CoreUI.DisplayTextManager(style)
                                 ' Any finite double is accepted, with no percent handling.
-                                m_TextManager.ConfigureDoubleField(DirectCast(Me.Context, WinFormsProductContext), column.Caption, TextManagerPercentSupport.None,
+                                m_TextManager.ConfigureDoubleField(DirectCast(Me.Context, WinFormsProductContext), column.Caption, TextManagerPercentSupport.DisallowPercent,
                                                                     Double.MinValue, Double.MaxValue, True, True, Double.NaN, Double.NaN)
                                 column.ColumnEdit = style
                     End Select

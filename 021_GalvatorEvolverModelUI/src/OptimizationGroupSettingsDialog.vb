@@ -80,19 +80,19 @@ Public Class OptimizationGroupSettingsDialog
             With p_GroupSettings
                 DXMemoDescription.Text = .Description
                 Me.PalComboSolvingMethod_Value = .SolvingMethod
-                If .SolvingMethod = OptimizerSolvingMethod.Velocity Then
+                If .SolvingMethod = OptimizerSolvingMethod.Schedule Then
                     PalTextNumTimeBlocks.Manager().WriteIntegerToControl(.NumTimeBlocks)
                 End If
                 ' One text box serves two settings. It holds ConstraintRange for task precedence
                 ' and velocity, and GroupNameRange for exclusive risk.
-                If (.SolvingMethod = OptimizerSolvingMethod.StandardWithTaskPrecedence _
+                If (.SolvingMethod = OptimizerSolvingMethod.Project _
                     Or
-                    .SolvingMethod = OptimizerSolvingMethod.Velocity) _
+                    .SolvingMethod = OptimizerSolvingMethod.Schedule) _
                     AndAlso .ConstraintRange IsNot Nothing Then
 
                     Me.ExcelTextConstraintRange.Manager().WriteRangeToControl(.ConstraintRange)
                 End If
-                If .SolvingMethod = OptimizerSolvingMethod.StandardWithExclusiveRisk AndAlso .GroupNameRange IsNot Nothing Then
+                If .SolvingMethod = OptimizerSolvingMethod.Grouping AndAlso .GroupNameRange IsNot Nothing Then
                     Me.ExcelTextConstraintRange.Manager().WriteRangeToControl(.GroupNameRange)
                 End If
                 Me.DXCheckAllGroupsMustBeUsed.Checked = .AllGroupsMustBeUsed
@@ -110,16 +110,16 @@ Public Class OptimizationGroupSettingsDialog
         With p_GroupSettings
             .Description = DXMemoDescription.Text
             .SolvingMethod = Me.PalComboSolvingMethod_Value
-            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity Then
+            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Then
                 .NumTimeBlocks = PalTextNumTimeBlocks.Manager.ReadIntegerFromControl(Integer.MinValue)
             End If
-            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithTaskPrecedence _
+            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Project _
                Or
-               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity Then
+               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Then
 
                 .ConstraintRange = Me.ExcelTextConstraintRange.Manager().ReadRangeFromControl()
             End If
-            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithExclusiveRisk Then
+            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Grouping Then
                 .GroupNameRange = Me.ExcelTextConstraintRange.Manager().ReadRangeFromControl()
                 ' The check box is loaded for every method but saved only for exclusive risk,
                 ' where it is visible.
@@ -142,15 +142,15 @@ Public Class OptimizationGroupSettingsDialog
             ' still relies on suppression. SetDialogState calls it only after its own Finally.
             m_PreventEvents = True
 
-            Dim _ConstraintRangeVisible = Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithTaskPrecedence _
+            Dim _ConstraintRangeVisible = Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Project _
                Or
-               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity Or Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithExclusiveRisk
+               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Or Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Grouping
             DXLabelConstraintRange.Visible = _ConstraintRangeVisible
-            If PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithTaskPrecedence Then
+            If PalComboSolvingMethod_Value = OptimizerSolvingMethod.Project Then
                 Me.Localizer.SetControlText(DXLabelConstraintRange, "PrecedingTasks", Nothing, Nothing, Nothing, Nothing)
-            ElseIf PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity Then
+            ElseIf PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Then
                 Me.Localizer.SetControlText(DXLabelConstraintRange, "ConstraintCells", Nothing, Nothing, Nothing, Nothing)
-            ElseIf PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithExclusiveRisk Then
+            ElseIf PalComboSolvingMethod_Value = OptimizerSolvingMethod.Grouping Then
                 Me.Localizer.SetControlText(DXLabelConstraintRange, "GroupNames", Nothing, Nothing, Nothing, Nothing)
             Else
                 DXLabelConstraintRange.Text = ""
@@ -158,15 +158,15 @@ Public Class OptimizationGroupSettingsDialog
 
             ExcelTextConstraintRange.Visible = _ConstraintRangeVisible
 
-            Dim _NumTimeBlocksVisible = Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity
+            Dim _NumTimeBlocksVisible = Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule
             DXLabelNumTimeBlocks.Visible = _NumTimeBlocksVisible
             DXLabelNumTimeBlocks.Visible = _NumTimeBlocksVisible
             PalTextNumTimeBlocks.Visible = _NumTimeBlocksVisible
 
             Dim _AllGroupsMustBeUsedVisible =
-                Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithExclusiveRisk
+                Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Grouping
             Me.DXCheckAllGroupsMustBeUsed.Visible = _AllGroupsMustBeUsedVisible
-            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithExclusiveRisk Then
+            If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Grouping Then
                 TLPanelMain.SetColumnSpan(Me.DXCheckAllGroupsMustBeUsed, 2)
             Else
                 TLPanelMain.SetColumnSpan(Me.DXCheckAllGroupsMustBeUsed, 1)
@@ -176,13 +176,13 @@ Public Class OptimizationGroupSettingsDialog
         End Try
     End Sub
     Public Function ValidateDialog() As Boolean
-        If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithTaskPrecedence _
+        If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Project _
                OrElse
-               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity Then
+               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Then
             If Not ExcelTextConstraintRange.Manager().ValidateInteractive("", Nothing, TextManagerComparisonCriteria.None, Nothing, Nothing, False) Then Return False
         End If
 
-        If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.StandardWithTaskPrecedence Then
+        If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Project Then
             Dim _constraintRange = ExcelTextConstraintRange.Manager().ReadRangeFromControl()
             ' The range is optional, so an empty one skips the column check. Task precedence needs
             ' two or more columns.
@@ -190,7 +190,7 @@ Public Class OptimizationGroupSettingsDialog
                 ExcelTextConstraintRange.Manager().DisplayError(Localizer.Message("AtLeast2ColumnsRequired", Nothing, Nothing, Nothing))
                 Return False
             End If
-        ElseIf Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Velocity Then
+        ElseIf Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Then
             Dim _constraintRange = ExcelTextConstraintRange.Manager().ReadRangeFromControl()
             ' Velocity needs exactly three columns.
             If _constraintRange IsNot Nothing AndAlso _constraintRange.Columns.Count <> 3 Then

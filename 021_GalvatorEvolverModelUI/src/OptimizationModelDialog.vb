@@ -131,15 +131,15 @@ Partial Public Class OptimizationModelDialog
         ' The item order must match PalComboGoalType_Value: 0 Maximize, 1 Minimize, 2 Target.
         items.Add(OptUtilsGeneral.GoalTypeToDisplayString(m_EvolverContext, OptimizerGoalType.Maximize))
         items.Add(OptUtilsGeneral.GoalTypeToDisplayString(m_EvolverContext, OptimizerGoalType.Minimize))
-        items.Add(OptUtilsGeneral.GoalTypeToDisplayString(m_EvolverContext, OptimizerGoalType.Target))
+        items.Add(OptUtilsGeneral.GoalTypeToDisplayString(m_EvolverContext, OptimizerGoalType.TargetValue))
 
-        Me.PalTextTargetValue.Manager().ConfigureDoubleField(m_EvolverContext, OptUtilsGeneral.GoalTypeToDisplayString(m_EvolverContext, OptimizerGoalType.Target), CoreUI.TextManagerPercentSupport.None, DT.Core.DoubleUtil.VB6NegativeInfinity, DT.Core.DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+        Me.PalTextTargetValue.Manager().ConfigureDoubleField(m_EvolverContext, OptUtilsGeneral.GoalTypeToDisplayString(m_EvolverContext, OptimizerGoalType.TargetValue), CoreUI.TextManagerPercentSupport.DisallowPercent, DT.Core.DoubleUtil.VB6NegativeInfinity, DT.Core.DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
 
         Me.ExcelTextCellToOptimize.Manager.ConfigureForExcelRangeSupport(m_EvolverContext, Me.DXLabelCellToOptimize, True, False, False, True, 1, 1, False, True)
     End Sub
 
 
-    Public Sub SetDialogState(ByVal p_OptimizationModel As OptModel)
+    Public Sub SetDialogState(ByVal p_OptimizationModel As OptModel) Implements Galvator.Evolver.MainUI.IOptimizationModelDialog.SetDialogState
         'Convert OptimizationModel to ACGridModel
         m_AdjustableCellGroups = New OptAdjustableCellGroupsInMemory(Nothing)
         ' Groups are copied into a separate collection, so grid edits reach the model only through
@@ -196,11 +196,11 @@ Partial Public Class OptimizationModelDialog
         UpdateDialog()
     End Sub
 
-    Public Sub GetDialogState(ByVal p_OptimizationModel As OptModel)
+    Public Sub GetDialogState(ByVal p_OptimizationModel As OptModel) Implements Galvator.Evolver.MainUI.IOptimizationModelDialog.GetDialogState
         p_OptimizationModel.Goal.GoalType = PalComboGoalType_Value
         ' The target value is written only for the Target goal. For other goals the model keeps
         ' its earlier target value.
-        If PalComboGoalType_Value = OptimizerGoalType.Target Then
+        If PalComboGoalType_Value = OptimizerGoalType.TargetValue Then
             p_OptimizationModel.Goal.TargetValue = Me.PalTextTargetValue.Manager().ReadDoubleFromControl()
         End If
         p_OptimizationModel.Goal.CellToOptimize = Me.ExcelTextCellToOptimize.Manager().ReadRangeFromControl()
@@ -236,7 +236,7 @@ Partial Public Class OptimizationModelDialog
 
             ' The target box shows only for the Target goal, and ValidateDialog checks it only
             ' while it is visible.
-            Me.PalTextTargetValue.Visible = (PalComboGoalType_Value = OptimizerGoalType.Target)
+            Me.PalTextTargetValue.Visible = (PalComboGoalType_Value = OptimizerGoalType.TargetValue)
 
             ' Delete is enabled only when at least one group exists.
             Me.DXButtonRangeDelete.Enabled = (m_AdjustableCellGroups.Count > 0)
@@ -327,7 +327,7 @@ Partial Public Class OptimizationModelDialog
                         m_ACGMinManager = New ExcelDisplayTextManager(columnEdit)
                         ' Bounds accept any double, including percent input, or a range reference
                         ' as configured on the next line.
-                        m_ACGMinManager.ConfigureDoubleField(m_EvolverContext, Localizer.GridColumnHeader(Me.DXGridAdjustableCells, ACGColumnKeyMinimum), CoreUI.TextManagerPercentSupport.Allowed, DT.Core.DoubleUtil.VB6NegativeInfinity, DT.Core.DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+                        m_ACGMinManager.ConfigureDoubleField(m_EvolverContext, Localizer.GridColumnHeader(Me.DXGridAdjustableCells, ACGColumnKeyMinimum), CoreUI.TextManagerPercentSupport.AllowPercentDefaultNonPercent, DT.Core.DoubleUtil.VB6NegativeInfinity, DT.Core.DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
                         m_ACGMinManager.ConfigureForExcelRangeSupport(m_EvolverContext, Localizer.GridColumnHeader(Me.DXGridAdjustableCells, ACGColumnKeyMinimum), False, False, False, False, 1, 10000000, True, False)
 
                     Case ACGColumnKeyAdjustableCells
@@ -341,7 +341,7 @@ Partial Public Class OptimizationModelDialog
                         columnEdit = ACGSharedFormattingOfMinRangeMaxColumns(col, col.FieldName)
 
                         m_ACGMaxManager = New ExcelDisplayTextManager(columnEdit)
-                        m_ACGMaxManager.ConfigureDoubleField(m_EvolverContext, Localizer.GridColumnHeader(Me.DXGridAdjustableCells, ACGColumnKeyMaximum), CoreUI.TextManagerPercentSupport.Allowed, DT.Core.DoubleUtil.VB6NegativeInfinity, DT.Core.DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+                        m_ACGMaxManager.ConfigureDoubleField(m_EvolverContext, Localizer.GridColumnHeader(Me.DXGridAdjustableCells, ACGColumnKeyMaximum), CoreUI.TextManagerPercentSupport.AllowPercentDefaultNonPercent, DT.Core.DoubleUtil.VB6NegativeInfinity, DT.Core.DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
                         m_ACGMaxManager.ConfigureForExcelRangeSupport(m_EvolverContext, Localizer.GridColumnHeader(Me.DXGridAdjustableCells, ACGColumnKeyMaximum), False, False, False, False, 1, 10000000, True, False)
 
                     Case ACGColumnKeyExcludeMinimum, ACGColumnKeyExcludeMaximum
@@ -1690,7 +1690,7 @@ Partial Public Class OptimizationModelDialog
                 Case 1
                     selectedValue = OptimizerGoalType.Minimize
                 Case 2
-                    selectedValue = OptimizerGoalType.Target
+                    selectedValue = OptimizerGoalType.TargetValue
             End Select
             Return selectedValue
         End Get
@@ -1703,7 +1703,7 @@ Partial Public Class OptimizationModelDialog
                     Me.PalComboGoalType.SelectedIndex = 0
                 Case OptimizerGoalType.Minimize
                     Me.PalComboGoalType.SelectedIndex = 1
-                Case OptimizerGoalType.Target
+                Case OptimizerGoalType.TargetValue
                     Me.PalComboGoalType.SelectedIndex = 2
             End Select
         End Set
@@ -1716,13 +1716,13 @@ Partial Public Class OptimizationModelDialog
             If Me.DXCheckStandard.Checked Then
                 Return OptimizerAnalysisType.Standard
             Else
-                Return OptimizerAnalysisType.EFRisk
+                Return OptimizerAnalysisType.EfficientFrontier
             End If
         End Get
         Set(ByVal value As OptimizerAnalysisType)
             ' An analysis type other than Standard or EFRisk unchecks both options.
             Me.DXCheckStandard.Checked = (value = OptimizerAnalysisType.Standard)
-            Me.DXCheckEfficientFrontier.Checked = (value = OptimizerAnalysisType.EFRisk)
+            Me.DXCheckEfficientFrontier.Checked = (value = OptimizerAnalysisType.EfficientFrontier)
         End Set
     End Property
 

@@ -31,7 +31,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
             End If
             .Runtime.ProgressStoppingCondition = PalTLPCheckProgress.Checked
             If PalTLPCheckProgress.Checked Then
-                .Runtime.ProgressMaxChangeIsPercent = (PalEnumComboProgressMaxChange.SelectedEnum = ProgressMaxChange.percent)
+                .Runtime.ProgressMaxChangeIsPercent = (PalEnumComboProgressMaxChange.SelectedEnum = OptimizerMaximumChangeFormat.Percentage)
                 ' In percent mode the value read is multiplied by 100 before storing, so 0.05 is
                 ' stored as 5. An absolute change is stored as read.
                 If .Runtime.ProgressMaxChangeIsPercent Then
@@ -58,7 +58,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
             End If
             .EfficientFrontierRuntime.EFProgressStoppingConditionEnabled = PalTLPCheckEditEFProgress.Checked
             If PalTLPCheckEditEFProgress.Checked Then
-                .EfficientFrontierRuntime.EFProgressMaxChangeIsPercent = (PalEnumComboEFProgressMaxChange.SelectedEnum = ProgressMaxChange.percent)
+                .EfficientFrontierRuntime.EFProgressMaxChangeIsPercent = (PalEnumComboEFProgressMaxChange.SelectedEnum = OptimizerMaximumChangeFormat.Percentage)
                 ' The same scaling as the standard run applies here, so 0.02 in percent mode is
                 ' stored as 2.
                 If .EfficientFrontierRuntime.EFProgressMaxChangeIsPercent Then
@@ -84,7 +84,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
             .Engine.OptimizationEngine = CType(PalEnumComboOptimizationEngine.SelectedEnum, OptimizerEngine)
             ' GA values are written only for the GA engine. Any other engine leaves the stored GA
             ' values unchanged.
-            If (.Engine.OptimizationEngine = OptimizerEngine.GA) Then
+            If (.Engine.OptimizationEngine = OptimizerEngine.GeneticAlgorithm) Then
                 .Engine.GAPopulationSize = PalTextEditGAPopulationSize.Manager.ReadIntegerFromControl()
                 .Engine.GACrossoverRate = PalTextEditGACrossoverRate.Manager.ReadDoubleFromControl()
                 ' Index 0 selects the automatic mutation rate, so no number is read from the
@@ -126,7 +126,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
             If PalTLPCheckEditShowExcelRecalculation.Checked Then
                 .ViewSettings.ShowExcelRecalculations = CType(PalEnumComboEditRecalculations.SelectedEnum, OptimizerShowRecalculations)
             Else
-                .ViewSettings.ShowExcelRecalculations = OptimizerShowRecalculations.None
+                .ViewSettings.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcOff
             End If
         End With
     End Sub
@@ -202,7 +202,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
 
             ' For Nomad and Ensemble the GA editors and their labels are hidden and disabled. This
             ' also takes them out of validation.
-            If (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.Nomad) Or (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.Ensemble) Then
+            If (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.OptQuest) Or (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.Automatic) Then
                 PalTextEditGAPopulationSize.Enabled = False
                 PalTextEditGACrossoverRate.Enabled = False
                 PalComboEditGAMutationRate.Enabled = False
@@ -313,7 +313,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
             ' An all-blank formula trims to an empty string, and VB treats Nothing as an empty
             ' string in this comparison. So whitespace alone is rejected.
             If Me.PalTextEditFormula.EditValue Is Nothing OrElse Trim(Me.PalTextEditFormula.EditValue.ToString) = Nothing Then
-                m_EvolverContext.DisplayFormError(Me, m_EvolverContext.ResourceString(ResID.CheckForNullOrEmpty_WithValidationName, "Formula"),
+                m_EvolverContext.DisplayFormError(Me, m_EvolverContext.ResourceString(LocalizedStringCategory.Evolver, "CheckForNullOrEmpty_WithValidationName", "Formula"),
                     PalTextEditFormula)
                 Return False
             End If

@@ -79,9 +79,9 @@ Partial Public Class OptimizationSettingsDialog
         If p_IsPercent Then
             ' In percent mode the field is limited to 0 through 1. Absolute mode sets only a lower
             ' bound of 0.
-            p_TextEdit.Manager().ConfigureDoubleField(m_EvolverContext, p_ValidationControl, TextManagerPercentSupport.AllowPercent, 0, 1, True, True, Double.NaN, Double.NaN)
+            p_TextEdit.Manager().ConfigureDoubleField(m_EvolverContext, p_ValidationControl, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, True, True, Double.NaN, Double.NaN)
         Else
-            p_TextEdit.Manager().ConfigureDoubleField(m_EvolverContext, p_ValidationControl, TextManagerPercentSupport.NoPercent, 0, Nothing, True, False, Double.NaN, Double.NaN)
+            p_TextEdit.Manager().ConfigureDoubleField(m_EvolverContext, p_ValidationControl, TextManagerPercentSupport.DisallowPercent, 0, Nothing, True, False, Double.NaN, Double.NaN)
         End If
         ' The value is written only after the new configuration is in place, so it is checked
         ' against the new mode's range.

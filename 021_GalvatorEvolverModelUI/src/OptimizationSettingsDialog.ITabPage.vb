@@ -17,9 +17,6 @@ Partial Public Class OptimizationSettingsDialog
     ' Custom events:
 #Region "Event declarations"
     ' = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = = =
-    Event SaveAsDefaults As MainUI.IOptimizationSettingsDialog.SaveAsDefaultsEventHandler Implements MainUI.IOptimizationSettingsDialog.SaveAsDefaults
-    Event ResetToDefaults As MainUI.IOptimizationSettingsDialog.ResetToDefaultsEventHandler Implements MainUI.IOptimizationSettingsDialog.ResetToDefaults
-    Event DefineExcelFormula As MainUI.IOptimizationSettingsDialog.DefineExcelFormulaEventHandler Implements MainUI.IOptimizationSettingsDialog.DefineExcelFormula
 #End Region
 
 #Region "Constructors"
@@ -63,10 +60,10 @@ Partial Public Class OptimizationSettingsDialog
             ' bounded 0 to 1 and takes a fraction, so it is divided by 100 (5 becomes 0.05). In
             ' actual-value mode the field has a lower bound of 0 and no upper bound.
             If m_settings.Runtime.ProgressMaxChangeIsPercent Then
-                PalTextEditProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.WholeNumber, 0, 1, True, True, Double.NaN, Double.NaN)
+                PalTextEditProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, True, True, Double.NaN, Double.NaN)
                 PalTextEditProgressMaximumChange.Manager().WriteDoubleToControl(m_settings.Runtime.ProgressMaxChange / 100)
             Else
-                PalTextEditProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.None, 0, Nothing, True, False, Double.NaN, Double.NaN)
+                PalTextEditProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.DisallowPercent, 0, Nothing, True, False, Double.NaN, Double.NaN)
                 PalTextEditProgressMaximumChange.Manager().WriteDoubleToControl(m_settings.Runtime.ProgressMaxChange)
             End If
             ' Combo index 0 means percent and 1 means actual value; this must agree with the
@@ -97,10 +94,10 @@ Partial Public Class OptimizationSettingsDialog
             ' Same percent-to-fraction conversion as the standard progress field: a stored 5 is
             ' written as 0.05.
             If m_settings.EfficientFrontierRuntime.EFProgressMaxChangeIsPercent Then
-                PalTextEditEFProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.WholeNumber, 0, 1, True, True, Double.NaN, Double.NaN)
+                PalTextEditEFProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, True, True, Double.NaN, Double.NaN)
                 PalTextEditEFProgressMaximumChange.Manager().WriteDoubleToControl(m_settings.EfficientFrontierRuntime.EFProgressMaxChange / 100)
             Else
-                PalTextEditEFProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.None, 0, Nothing, True, False, Double.NaN, Double.NaN)
+                PalTextEditEFProgressMaximumChange.Manager().ConfigureDoubleField(m_EvolverContext, PalTLPLabelProgressMaximumChange, UI.TextManagerPercentSupport.DisallowPercent, 0, Nothing, True, False, Double.NaN, Double.NaN)
                 PalTextEditEFProgressMaximumChange.Manager().WriteDoubleToControl(m_settings.EfficientFrontierRuntime.EFProgressMaxChange)
             End If
 
@@ -118,10 +115,10 @@ Partial Public Class OptimizationSettingsDialog
             ' For the PlatformMath edition, the Evolutionary engine is offered only when the model
             ' already uses it; otherwise the list holds GRG and Classic alone.
             If (m_EvolverContext.License.Edition = DTC.ProductEdition.PlatformMath AndAlso
-                m_settings.Engine.OptimizationEngine <> Main.OptimizerEngine.Evolutionary) Then
-                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.GRG, Main.OptimizerEngine.Classic)
+                m_settings.Engine.OptimizationEngine <> Main.OptimizerEngine.GeneticAlgorithm) Then
+                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.OptQuest, Main.OptimizerEngine.Automatic)
             Else
-                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.GRG, Main.OptimizerEngine.Evolutionary, Main.OptimizerEngine.Classic)
+                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.OptQuest, Main.OptimizerEngine.GeneticAlgorithm, Main.OptimizerEngine.Automatic)
             End If
 
             ' Set only after the item list is configured, so the saved engine is among the
@@ -155,11 +152,11 @@ Partial Public Class OptimizationSettingsDialog
             ' View Settings
             PalTLPCheckEditMinimizeExcel.Checked = m_settings.ViewSettings.MinimizeExcelAtStart
             ' The check box alone carries the Off state; any other setting checks it.
-            PalTLPCheckEditShowExcelRecalculation.Checked = (m_settings.ViewSettings.ShowExcelRecalculations <> Galvator.Evolver.Main.OptimizerShowRecalculations.Off)
+            PalTLPCheckEditShowExcelRecalculation.Checked = (m_settings.ViewSettings.ShowExcelRecalculations <> Galvator.Evolver.Main.OptimizerShowRecalculations.ShowRecalcOff)
 
             ' When recalculations are Off, the combo gets the fixed value 2 instead of Off, so it
             ' always holds a non-Off choice.
-            If (m_settings.ViewSettings.ShowExcelRecalculations = Galvator.Evolver.Main.OptimizerShowRecalculations.Off) Then
+            If (m_settings.ViewSettings.ShowExcelRecalculations = Galvator.Evolver.Main.OptimizerShowRecalculations.ShowRecalcOff) Then
                 PalEnumComboEditRecalculations.SelectedEnum = 2
             Else
                 PalEnumComboEditRecalculations.SelectedEnum = m_settings.ViewSettings.ShowExcelRecalculations

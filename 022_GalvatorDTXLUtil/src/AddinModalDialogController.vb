@@ -18,6 +18,11 @@ Public Class AddinModalDialogController
     m_Form = p_Form
   End Sub
 
+  ''' <summary>Controllers pass their view through its interface; the view is the dialog form.</summary>
+  Public Sub New(p_Context As AddinContext, p_View As Object)
+    Me.New(p_Context, DirectCast(p_View, Form))
+  End Sub
+
   Public ReadOnly Property Context As AddinContext
     Get
       Return m_Context
@@ -39,6 +44,26 @@ Public Class AddinModalDialogController
 
   Protected Overridable Sub OnTemporaryClose()
     RaiseEvent TemporaryClose(Me, EventArgs.Empty)
+    Dim PendingAction As Action = m_TemporaryCloseAction
+    m_TemporaryCloseAction = Nothing
+    If PendingAction IsNot Nothing Then PendingAction()
   End Sub
+
+  Private m_TemporaryCloseAction As Action
+
+  ''' <summary>
+  ''' Hides the dialog (result Retry), runs p_Action while it is hidden, and lets the dialog loop show it again.
+  ''' </summary>
+  Protected Sub CloseTemporarily(p_Action As Action)
+    m_TemporaryCloseAction = p_Action
+    m_Form.DialogResult = DialogResult.Retry
+  End Sub
+
+  ''' <summary>The localizer of the dialog form, when it is a GalvatorForm.</summary>
+  Public ReadOnly Property Localizer As Galvator.DT.CoreUI.FormLocalizer
+    Get
+      Return DirectCast(m_Form, Galvator.DT.CoreUI.GalvatorForm).Localizer
+    End Get
+  End Property
 
 End Class

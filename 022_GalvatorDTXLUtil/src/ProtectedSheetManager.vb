@@ -53,7 +53,7 @@ Public Class ProtectedSheetManager
             info.AllowFormattingRows = .AllowFormattingRows
         End With
 
-        Dim passwords As New List(Of String) From {""}
+        Dim passwords As New List(Of String) From {"", New ProtectedSheetInfo(m_Context).GetStoredPasswordFromWorksheet(p_Worksheet)}
         Dim workbookInfo As New ProtectedWorkbookInfo(m_Context)
         passwords.Add(workbookInfo.GetStoredPasswordFromWorkbook(CType(p_Worksheet.Parent, Excel.Workbook)))
         For Each OtherWorkbook As Excel.Workbook In m_Context.ExcelApplication.Workbooks
@@ -76,6 +76,11 @@ Public Class ProtectedSheetManager
             End If
         End Using
         Return False
+    End Function
+
+    ''' <summary>True when this manager has unprotected the sheet and not yet restored its protection.</summary>
+    Public Function IsWorksheetUnprotected(p_Worksheet As Excel.Worksheet) As Boolean
+        Return m_UnprotectedSheets.Any(Function(x) XLWorksheet.Equivalent(x.Worksheet, p_Worksheet))
     End Function
 
     Private Function TryPassword(p_Info As UnprotectedSheet, p_Password As String) As Boolean

@@ -106,7 +106,7 @@ Public Class ProtectedWorkbookInfo
         On Error GoTo 0
     End Sub
 
-    Private Function EncodeString(ByVal p_String As String) As String
+    Friend Function EncodeString(ByVal p_String As String) As String
         Dim sAns As String = "P"
         Dim nChar As Integer
 
@@ -118,7 +118,7 @@ Public Class ProtectedWorkbookInfo
     End Function
 
 
-    Private Function DecodeString(ByVal p_String As String) As String
+    Friend Function DecodeString(ByVal p_String As String) As String
         Dim sAns As String = String.Empty
         Dim sToken As String
         Dim nChar As Integer

@@ -168,7 +168,8 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.ResultsDatabase,
                  LocalizedStringCategory.UI, LocalizedStringCategory.Reports, LocalizedStringCategory.Reports_Message,
                  LocalizedStringCategory.ReportSpecific, LocalizedStringCategory.StringCategoryReporting,
-                 LocalizedStringCategory.WPFUI_SchedulingSRAMainUI
+                 LocalizedStringCategory.WPFUI_SchedulingSRAMainUI,
+                 LocalizedStringCategory.InfoMessage, LocalizedStringCategory.EnumDescription, LocalizedStringCategory.MiscText
                 Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")

@@ -27,4 +27,10 @@ Public Enum OptimizerStatistic
   _NotDefined = 0
   AllEqual = 20
   ForcePercentile = 21
+  ' Statistics the RISKOptimizer run server (032) names.
+  PercRisk = 22
+  CertaintyToMinimum = 23
+  CertaintyToMaximum = 24
+  CellToOptimize = 25
+  Custom = 26
 End Enum

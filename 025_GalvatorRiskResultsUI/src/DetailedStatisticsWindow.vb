@@ -322,13 +322,13 @@ Public Class DetailedStatisticsWindow
             EnumText.DistDisplayFormat(Context, DistDisplayFormat.RelativeFrequency, True), _
             AddressOf DisplayFrequencyChart, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Density, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Tornado, True), _
             AddressOf DisplayDistributionPercentileChart_Tornado, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.Automatic, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.CumulativeOverlay, True), _
             AddressOf DisplayCumulativeOverlayChart, True, True, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(distSubMenu, _
-            EnumText.DistDisplayFormat(Context, DistDisplayFormat.DiscreteProbability, True), _
+            EnumText.DistDisplayFormat(Context, DistDisplayFormat.BoxPlot, True), _
             AddressOf DisplayBoxPlotChart, True, False, Nothing, Nothing)
 
         Dim secondaryAxisOverlaySubMenu As BarSubItem = DXPopupMenuUtil.AddBarSubMenu(distSubMenu, _
@@ -410,13 +410,13 @@ Public Class DetailedStatisticsWindow
         RaiseEvent DisplayDistributionGraph(DistDisplayFormat.RelativeFrequency, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayDistributionPercentileChart_Tornado()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Density, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Tornado, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayCumulativeOverlayChart()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.CumulativeOverlay, DistSecondaryAxisOverlay.None, False)
     End Sub
     Private Sub DisplayBoxPlotChart()
-        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.DiscreteProbability, DistSecondaryAxisOverlay.None, False)
+        RaiseEvent DisplayDistributionGraph(DistDisplayFormat.BoxPlot, DistSecondaryAxisOverlay.None, False)
     End Sub
     ''' <summary>
     ''' Both overlay choices keep a cumulative descending primary curve and differ only in the

@@ -67,7 +67,7 @@ Public Class EvolverFieldInfo
                 Initialize(p_IsFixed:=True, p_AllowCustomization:=True, p_AllowEdit:=False, p_AllowShowHide:=True, p_AllowSort:=True, p_AllowFocus:=True, p_AllowMerge:=False, p_MergeEnabled:=False, p_Visible:=True, p_Width:=50, p_Printable:=True, p_DataType:=PalFieldDataType.[String])
             Case EvolverFieldCommonType.Function
                 ' Function is the only common field that is not fixed.
-                Initialize(p_IsFixed:=False, p_AllowCustomization:=True, p_AllowEdit:=False, p_AllowShowHide:=True, p_AllowSort:=True, p_AllowFocus:=True, p_AllowMerge:=True, p_MergeEnabled:=False, p_Visible:=True, p_Width:=0, p_Printable:=True, p_DataType:=PalFieldDataType.[Object], p_HeaderHorzAlignment:=PalFieldHorzAlignment.Left, p_CellHorzAlignment:=PalFieldHorzAlignment.Left)
+                Initialize(p_IsFixed:=False, p_AllowCustomization:=True, p_AllowEdit:=False, p_AllowShowHide:=True, p_AllowSort:=True, p_AllowFocus:=True, p_AllowMerge:=True, p_MergeEnabled:=False, p_Visible:=True, p_Width:=0, p_Printable:=True, p_DataType:=PalFieldDataType.[Object], p_HeaderHorzAlignment:=PalFieldHorzAlignment.Near, p_CellHorzAlignment:=PalFieldHorzAlignment.Near)
             Case Else
                 Throw New ArgumentOutOfRangeException("CommonType")
         End Select

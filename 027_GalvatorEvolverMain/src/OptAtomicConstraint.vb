@@ -40,7 +40,7 @@ Partial Public Class OptAtomicConstraint
     ''' 0 means no failed trial has been recorded yet. A stored value is never below 1e-10.
     ''' </summary>
     Public ConstraintSolver_DeviationOnFirstFailedTrial As Double
-    Private m_NumberFormatter As OptimizationNumberFormatter
+    Private m_NumberFormatter As DT.XLUtil.OptimizationNumberFormatter
 
     Public Sub New(ByVal p_Context As EvolverContext, ByVal p_AtomicConstraintIndex As Integer, ByVal p_ParentConstraint As OptConstraintInMemory)
         m_Context = p_Context
@@ -388,7 +388,7 @@ Partial Public Class OptAtomicConstraint
         Return l_Precision
     End Function
 
-    Public ReadOnly Property NumberFormatter() As OptimizationNumberFormatter
+    Public ReadOnly Property NumberFormatter() As DT.XLUtil.OptimizationNumberFormatter
         Get
             If Not ReportedAsNumber Then
                 NumberFormatter = Nothing
@@ -396,7 +396,7 @@ Partial Public Class OptAtomicConstraint
                 If m_NumberFormatter Is Nothing Then
                     ' Created on first use and cached, so the date flag and number format are
                     ' fixed from then on.
-                    m_NumberFormatter = New OptimizationNumberFormatter(m_Context, OptQuantityType.Constraint, FormatAsDate, False, SimpleEntry_ConstrainedCell_NumberFormat)
+                    m_NumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.ConstrainedCell, FormatAsDate, False, SimpleEntry_ConstrainedCell_NumberFormat)
                 End If
                 NumberFormatter = m_NumberFormatter
             End If

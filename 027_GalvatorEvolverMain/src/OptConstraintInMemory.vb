@@ -502,7 +502,7 @@ Partial Public Class OptConstraintInMemory
                     ' empty.
                     p_AtomicConstraint.RuntimeFormulaUS = OptUtilsGeneral.SimpleConstraintToFormula(p_Context, p_LeftFormula, p_LeftValue, SimpleEntry_LeftOperator, p_ConstrainIntoD(p_CurrentIndex).Address(True, True, XlReferenceStyle.xlA1, True), OptimizerConstraintOperator.None, 0, "", False, False)
 
-                    p_AtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, p_AtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Worksheet), False), "=")
+                    p_AtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, p_AtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), False), "=")
                     p_AtomicConstraint.AtomicDescription = p_AtomicConstraint.AtomicFormula
                 End If
                 If SimpleEntry_RightOperator <> OptimizerConstraintOperator.None Then
@@ -518,7 +518,7 @@ Partial Public Class OptConstraintInMemory
                     ' The right side is written as "cell operator bound", with the left side left
                     ' empty.
                     p_AtomicConstraint.RuntimeFormulaUS = OptUtilsGeneral.SimpleConstraintToFormula(p_Context, "", 0, OptimizerConstraintOperator.None, p_ConstrainIntoD(p_CurrentIndex).Address(True, True, XlReferenceStyle.xlA1, True), SimpleEntry_RightOperator, p_RightValue, p_RightFormula, False, False)
-                    p_AtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, p_AtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Worksheet), False), "=")
+                    p_AtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, p_AtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), False), "=")
                     p_AtomicConstraint.AtomicDescription = p_AtomicConstraint.AtomicFormula
                 End If
 
@@ -638,7 +638,7 @@ Partial Public Class OptConstraintInMemory
         m_SimpleEntry_RightOperator = OptimizerConstraintOperator.LessOrEqual
         m_SimpleEntry_RightRange = Nothing
         m_SimpleEntry_RightValue = 0
-        m_SimpleEntry_StatisticToConstrain = OptimizerStatistic.TargetMean
+        m_SimpleEntry_StatisticToConstrain = OptimizerStatistic.Value
         m_SimpleEntry_StatisticParameter = 0
     End Sub
 

@@ -14,8 +14,8 @@ Public Class OptModelInWorkbook
 
     ' Assign hidden information, if present.
     '
-    If XLWorksheet.Exists(p_Workbook, "ev_HiddenInfo") Then
-      m_HiddenSheet = New OptHiddenSheet(Me, XLWorksheet.FromName(p_Workbook, "ev_HiddenInfo"))
+    If XLWorksheet.Exists(p_Workbook, OptHiddenSheet.HIDDEN_SHEET_NAME) Then
+      m_HiddenSheet = New OptHiddenSheet(Me, XLWorksheet.FromName(p_Workbook, OptHiddenSheet.HIDDEN_SHEET_NAME))
     End If
 
     ' Assign groups.
@@ -48,7 +48,7 @@ Public Class OptModelInWorkbook
   ' in order to make DEBUG mode operations possible. (The general framework is in place. For now
   ' do it only for a few top level Opt objects.) IAGNI.
   '
-  Default Public ReadOnly Property HiddenSheet(Optional ByVal p_MakeIfNotThere As Boolean = True) As OptHiddenSheet
+  Default Public ReadOnly Property HiddenSheet(ByVal p_MakeIfNotThere As Boolean) As OptHiddenSheet
     Get
       ' With p_MakeIfNotThere True (the default, and what m_ModelInWorkbook(True) passes), any
       ' read creates the sheet. Pass False to get Nothing instead when the sheet is absent.
@@ -71,10 +71,10 @@ Public Class OptModelInWorkbook
   Public Overrides Property AnalysisType() As OptimizerAnalysisType
     Get
       ' Uses the default argument, so reading AnalysisType creates the hidden sheet if needed.
-      Return HiddenSheet.Model_AnalysisType
+      Return HiddenSheet(True).Model_AnalysisType
     End Get
     Set(Value As OptimizerAnalysisType)
-      HiddenSheet.Model_AnalysisType = Value
+      HiddenSheet(True).Model_AnalysisType = Value
     End Set
   End Property
 

@@ -313,7 +313,7 @@ Public MustInherit Class OptOptimizationSettings
         Dim l_CategoryName As String = m_Model.Context.AddinSettings.SettingsCategories.Item(p_AddInSettingsCategory)(False)
         ' Every call returns a new store at the user storage location, so each category is
         ' read or written through its own instance.
-        Return New Galvator.DT.Core.PersistenceStore(Galvator.DT.Core.PersistenceStore.StorageLocation.User, l_CategoryName)
+        Return New Galvator.DT.Core.PersistenceStore(Galvator.DT.Core.PersistenceStore.StorageLocation.Registry, l_CategoryName)
     End Function
 
     ''' <summary>

@@ -82,7 +82,7 @@ Partial Public Class OptReportInformation
 	Public Property AtomicConstraintPenaltyFunctions As New List(Of String)
 	Public Property AtomicConstraintPrecision As New List(Of Double)
 	Public Property AtomicConstraintReportedAsNumber As New List(Of Boolean)
-	Public Property AtomicConstraintNumberFormatters As New List(Of OptimizationNumberFormatter)
+	Public Property AtomicConstraintNumberFormatters As New List(Of DT.XLUtil.OptimizationNumberFormatter)
 
 #End Region
 
@@ -122,7 +122,7 @@ Partial Public Class OptReportInformation
 		End Get
 	End Property
 
-	Public Property TargetCellNumberFormatter As OptimizationNumberFormatter
+	Public Property TargetCellNumberFormatter As DT.XLUtil.OptimizationNumberFormatter
 	Public Property TargetCellNumberFormat As String
 	Public Property TargetCellValuesTreatedAsDates As Boolean
 	Public Property RuntimeOptimizationEngine As OptimizerEngine
@@ -481,7 +481,7 @@ Public Class OptStoppingOptions
 	Public Property AtEndWriteLogOfAllTrials As Boolean = False
 	Public Property AtEndWriteLogOfProgressSteps As Boolean = False
 	Public Property SolutionToKeep As OptimizerWhichSolution = OptimizerWhichSolution.Best
-	Public Property ReportsGenerateIn As Galvator.DT.Reporting.ReportExcelWorkbookType = Galvator.DT.Reporting.ReportExcelWorkbookType.Replacing
+	Public Property ReportsGenerateIn As Galvator.DT.Reporting.ReportExcelWorkbookType = Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook
 
 	Public Property StopConstraintSolver_FixedSeed As Boolean
 

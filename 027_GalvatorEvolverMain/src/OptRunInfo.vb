@@ -85,7 +85,7 @@ Partial Public Class OptRunInfo
 	Public GroupingManager As OptGroupingManager
 	Public TightenedLinearConstraintsPassedToOptQuest As Boolean
 	Public TargetCellValuesTreatedAsDates As Boolean
-	Public TargetCellNumberFormatter As OptimizationNumberFormatter
+	Public TargetCellNumberFormatter As DT.XLUtil.OptimizationNumberFormatter
 	Public OQRunningLinearProgrammingInInterface As Boolean
 	Public WatcherInitializedAfterFirstTrial As Boolean
 

@@ -519,7 +519,7 @@ Public Class OptUtilsGeneral
         Dim l_OMIW As OptModelInWorkbook
 
         Dim l_Result As OptModelInWorkbook = Nothing
-        Dim l_KnownWorkbook As KnownWorkbook
+        Dim l_KnownWorkbook As EvolverWorkbook
 
         Dim l_CurrentWkb As Workbook
 
@@ -853,7 +853,7 @@ bye:
 
         ' NaN, the infinities and the exact value -1.001E+300 all display as not applicable.
         If Double.IsNaN(p_Value) Or p_Value = -1.001E+300 Or p_Value >= Double.PositiveInfinity Or p_Value <= Double.NegativeInfinity Then
-            Return p_Context.CommonString(CommonString.NotApplicable, Nothing, Nothing, Nothing)
+            Return p_Context.CommonString(CommonString.NA, Nothing, Nothing, Nothing)
         End If
 
         Dim resourceReader = Function(p_Item As String, p_SubstitutionValue As String) p_Context.ResourceString(LocalizedStringCategory.Evolver, "OptimizationReports_" & p_Item, p_SubstitutionValue, "", "", "")

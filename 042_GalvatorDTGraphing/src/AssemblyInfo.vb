@@ -6,3 +6,6 @@ Imports System.Runtime.InteropServices
 
 ' Risk.Progress (011) imports the Friend module Serialization.
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Galvator.Risk.Progress")>
+
+' Evolver.Progress (001) compiles the same watcher window files.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Galvator.Evolver.Progress")>

@@ -11,6 +11,8 @@ Public Enum FillPattern
 	HorizontalLines = 1
 	DiagonalLines = 2
 	Transparent = 3
+	CrossHatchHorizontal = 4
+	CrossHatchDiagonal = 5
 End Enum
 
 Public Enum Side

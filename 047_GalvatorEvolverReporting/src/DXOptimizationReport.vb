@@ -10,6 +10,7 @@ Imports Galvator.Evolver.Main
 Imports System.Reflection
 Imports Galvator.DT.XLUtil
 Imports Galvator.DT.Reporting
+Imports OptimizationNumberFormatter = Galvator.DT.XLUtil.OptimizationNumberFormatter
 
 Public Class DXOptimizationReport
     Inherits DXReportObject
@@ -608,7 +609,7 @@ Public Class DXOptimizationReport
                     {CellType.Descriptive, CellType.XlUsValue}))
 
             'Row 04 - GoalTarget only for target goal 
-            If ModelInMemory.Goal.GoalType = OptimizerGoalType.Target Then
+            If ModelInMemory.Goal.GoalType = OptimizerGoalType.TargetValue Then
                 ' A target value row is added only for target goals, and the value is formatted
                 ' like the goal cell.
                 .Rows.Add(
@@ -811,7 +812,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeOptimizationStarted"),
-                                FormatUtil.FormatSimpleValue(ModelResults.StartTime.ToOADate, True, Language.en_US, "", False, False)
+                                FormatUtil.FormatSimpleValue(ModelResults.StartTime.ToOADate, True, Language.English, "", False, False)
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -820,7 +821,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeOptimizationFinished"),
-                                FormatUtil.FormatSimpleValue(ModelResults.FinishTime.ToOADate, True, Language.en_US, "", False, False)
+                                FormatUtil.FormatSimpleValue(ModelResults.FinishTime.ToOADate, True, Language.English, "", False, False)
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -938,7 +939,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeOptimizationStarted"),
-                                FormatUtil.FormatSimpleValue(ModelResults.StartTime.ToOADate, True, Language.en_US, "", False, False)
+                                FormatUtil.FormatSimpleValue(ModelResults.StartTime.ToOADate, True, Language.English, "", False, False)
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -947,7 +948,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeOptimizationFinished"),
-                                FormatUtil.FormatSimpleValue(ModelResults.FinishTime.ToOADate, True, Language.en_US, "", False, False)
+                                FormatUtil.FormatSimpleValue(ModelResults.FinishTime.ToOADate, True, Language.English, "", False, False)
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -1034,7 +1035,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeOptimizationStarted"),
-                                FormatUtil.FormatSimpleValue(ModelResults.StartTime.ToOADate, True, Language.en_US, "", False, False)
+                                FormatUtil.FormatSimpleValue(ModelResults.StartTime.ToOADate, True, Language.English, "", False, False)
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -1043,7 +1044,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeOptimizationFinished"),
-                                FormatUtil.FormatSimpleValue(ModelResults.FinishTime.ToOADate, True, Language.en_US, "", False, False)
+                                FormatUtil.FormatSimpleValue(ModelResults.FinishTime.ToOADate, True, Language.English, "", False, False)
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -1547,7 +1548,7 @@ Public Class DXOptimizationReport
                 End If
 
                 'Row 07 - Penalty Function
-                If ModelResults.ReportInformation.AtomicConstraintTypes(i) = OptimizerConstraintType.Penalty Then
+                If ModelResults.ReportInformation.AtomicConstraintTypes(i) = OptimizerConstraintType.Soft Then
                     ' The penalty function row appears only for penalty constraints.
                     list.Add(
                         GenerateGenericRowVerticalTable(
@@ -1623,7 +1624,7 @@ Public Class DXOptimizationReport
                                   {CellType.Descriptive, CellType.XlUsValue}))
 
                     'Row x+2 - Only for category solving method
-                    If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Category Then
+                    If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Grouping Then
 
                         'local variable for the range
                         Dim rangeString As String = ""
@@ -1643,7 +1644,7 @@ Public Class DXOptimizationReport
                     End If
 
                     'Row x+2 or x+3 - Facilities ranges on "k out of n" solving method
-                    If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Facility Or
+                    If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Schedule Or
                         adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Project Then
 
                         Dim constraints As String = ""
@@ -1737,7 +1738,7 @@ Public Class DXOptimizationReport
                 ' Simple runs report the Runtime settings, and any other analysis type reports
                 ' EfficientFrontierRuntime. The "TRUE"/"FALSE" texts parse as Booleans in the
                 ' generic row builder, so they export as Boolean values.
-                If ModelInMemory.AnalysisType = OptimizerAnalysisType.Simple Then
+                If ModelInMemory.AnalysisType = OptimizerAnalysisType.Standard Then
                     'Row 03 - Trials
                     .Rows.Add(GenerateGenericRowVerticalTable(
                                   {
@@ -1940,7 +1941,7 @@ Public Class DXOptimizationReport
                 End If
 
                 'Row 09 - Trials Formula
-                If ModelInMemory.AnalysisType = OptimizerAnalysisType.Simple Then
+                If ModelInMemory.AnalysisType = OptimizerAnalysisType.Standard Then
                     ' The formula and stop-on-error rows exist only for Simple runs.
                     .Rows.Add(GenerateGenericRowVerticalTable(
                                   {
@@ -2021,7 +2022,7 @@ Public Class DXOptimizationReport
                           {CellType.Descriptive, CellType.XlUsValue}, 1))
 
             'Engine options
-            If (ModelResults.ReportInformation.RuntimeOptimizationEngine = OptimizerEngine.OptimizationEngine_Evolutionary) Then
+            If (ModelResults.ReportInformation.RuntimeOptimizationEngine = OptimizerEngine.GeneticAlgorithm) Then
 
                 'Row 15 - Population size
                 .Rows.Add(GenerateGenericRowVerticalTable(
@@ -2032,7 +2033,7 @@ Public Class DXOptimizationReport
                 'Row 16 - Mutation Size
                 .Rows.Add(GenerateGenericRowVerticalTable(
                               {GetReportLocalizedString("TableItem_MutationRate"),
-                               If(settings.Engine.GAMutationRateIsAuto, Context.CommonString(CommonString.auto, Nothing, Nothing, Nothing), settings.Engine.GAMutationRate.ToString())},
+                               If(settings.Engine.GAMutationRateIsAuto, Context.CommonString(CommonString.Automatic, Nothing, Nothing, Nothing), settings.Engine.GAMutationRate.ToString())},
                               {CellType.Descriptive, CellType.XlUsValue}, 2))
 
                 'Row 17 - CrossoverRate
@@ -2042,7 +2043,7 @@ Public Class DXOptimizationReport
                               {CellType.Descriptive, CellType.XlUsValue}, 2))
 
                 'Row 17.1 - Operators
-                If m_OptModel.AdjustableCellGroups.CountEnabledGroupsWithGivenSolvingMethod(OptimizerSolvingMethod.Continuous) > 0 Then
+                If m_OptModel.AdjustableCellGroups.CountEnabledGroupsWithGivenSolvingMethod(OptimizerSolvingMethod.Recipe) > 0 Then
                     Dim optOperators As Array
                     optOperators = System.Enum.GetValues(GetType(OptimizerOperator))
 
@@ -2442,7 +2443,7 @@ Public Class DXOptimizationReport
 
 
             AddConstraintCells(OptimizerConstraintType.Hard, .Rows(0), constraintsColumnsWidth, p_ProgressWindow)
-            AddConstraintCells(OptimizerConstraintType.Penalty, .Rows(0), constraintsColumnsWidth, p_ProgressWindow)
+            AddConstraintCells(OptimizerConstraintType.Soft, .Rows(0), constraintsColumnsWidth, p_ProgressWindow)
 
             'Adds the Custom info place holder
             .Rows(0).Cells(0).Text = "|OptDataPlaceholder"
@@ -2502,12 +2503,12 @@ Public Class DXOptimizationReport
 
                     ' Correctly format numeric readouts.
                     If ModelResults.ReportInformation.AtomicConstraintReportedAsNumber(i) = True And
-                       Not p_ConstraintType = OptimizerConstraintType.Penalty Then
+                       Not p_ConstraintType = OptimizerConstraintType.Soft Then
                         ' The Excel format can depend on the value, so the first log record's
                         ' readout for this constraint serves as the sample for the whole column.
                         theCell.XlsxFormatString =
                                 ModelResults.ReportInformation.AtomicConstraintNumberFormatters(i).ExcelNumberFormatEquivalent(m_LogTrialsSource(0).ConstrainedCellsValues(i))
-                    ElseIf p_ConstraintType <> OptimizerConstraintType.Penalty Then
+                    ElseIf p_ConstraintType <> OptimizerConstraintType.Soft Then
                         ' Non-numeric readouts and all penalty constraints export as General.
                         theCell.XlsxFormatString = "General"
                     Else
@@ -2831,7 +2832,7 @@ Public Class DXOptimizationReport
             ' Constraint cells use adjCellsColumnsWidth here, which has the same value as
             ' constraintsColumnsWidth.
             AddConstraintCells(OptimizerConstraintType.Hard, .Rows(0), adjCellsColumnsWidth, p_ProgressWindow)
-            AddConstraintCells(OptimizerConstraintType.Penalty, .Rows(0), adjCellsColumnsWidth, p_ProgressWindow)
+            AddConstraintCells(OptimizerConstraintType.Soft, .Rows(0), adjCellsColumnsWidth, p_ProgressWindow)
 
             .AdjustSize()
             .EndInit()
@@ -3223,8 +3224,8 @@ Public Class DXOptimizationReport
         'local var
         Dim result As String = ""
 
-        If p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.Ordinal Or
-           p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.Continuous Then
+        If p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.Budget Or
+           p_ParentGroup.SolvingMethod = OptimizerSolvingMethod.Recipe Then
             ' The format is picked by the range's CollectionIndex, which must therefore be valid
             ' in AdjustableCellNumberFormatCol.
             Dim numberFormat As String =

@@ -156,7 +156,7 @@ Public Class ReportServer
             p_reportWhichExcelWorkbook As ReportExcelWorkbookType,
             p_SourceWorkbook As Excel.Workbook) As Boolean
 
-        If p_reportWhichExcelWorkbook = ReportExcelWorkbookType.EVExisting Then
+        If p_reportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
             Select Case p_SourceWorkbook.FileFormat
                 Case Excel.XlFileFormat.xlExcel5
                     Return True
@@ -213,7 +213,7 @@ Public Class ReportServer
                                                                         UpdateLinks:=False,
                                                                         ReadOnly:=True)
 
-            If reportWhichExcelWorkbook = ReportExcelWorkbookType.EVExisting Then
+            If reportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
                 ' Opening the temporary file made it active, so the destination is activated again
                 ' before copying.
                 destinationWorkbook.Activate()
@@ -253,7 +253,7 @@ Public Class ReportServer
         Finally
             ' A new workbook starts with its default sheets. Those without the report marker are
             ' removed, and the first sheet is selected.
-            If reportWhichExcelWorkbook = ReportExcelWorkbookType.EVNew AndAlso destinationWorkbook IsNot Nothing Then
+            If reportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook AndAlso destinationWorkbook IsNot Nothing Then
                 RemoveNonReportSheets(destinationWorkbook)
                 currentWorksheet = CType(destinationWorkbook.Worksheets(1), Excel.Worksheet)
             End If
@@ -380,12 +380,12 @@ Public Class ReportServer
         Dim mainReport As New DXOptimizationReport(p_OptModel)
         ' These checks run only when the type is exactly that single value. Combined flag values
         ' skip them.
-        If p_OptimizationReportType = OptimizationReport.SensitivityLogTrials Then
+        If p_OptimizationReportType = OptimizationReport.LogProgressSteps Then
             If p_OptModel.CurrentOptModel.Results.NumValidTrials < 1 Then
                 Throw New DT.Core.PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.StringDefinitionReports, "OptimizationReports_ErrorMessage_NoLogInformationExist"))
             End If
         Else
-            If p_OptimizationReportType = OptimizationReport.LogTrials Then
+            If p_OptimizationReportType = OptimizationReport.LogAllTrials Then
                 If p_OptModel.CurrentOptModel.Results.NumTrials < 1 Then
                     Throw New DT.Core.PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.StringDefinitionReports, "OptimizationReports_ErrorMessage_NoLogInformationExist"))
                 End If
@@ -396,7 +396,7 @@ Public Class ReportServer
             p_DestinationWorkbook = p_OptModel.ExcelWorkbook
         End If
 
-        Dim destinationWorkbookIsInOldXLSFormat = DestinationWorkbookIsInOldXLSFormat(p_ReportExcelWorkbookType, p_DestinationWorkbook)
+        Dim destinationWorkbookIsInOldXLSFormat = ReportServer.DestinationWorkbookIsInOldXLSFormat(p_ReportExcelWorkbookType, p_DestinationWorkbook)
         ' The temporary file's format follows the destination, so its sheets fit the destination's
         ' grid.
         Dim tempExcelFilepath = TempQualifiedFileName(If(destinationWorkbookIsInOldXLSFormat, "TempOptimizationReport.xls", "TempOptimizationReport.xlsx"))
@@ -413,7 +413,7 @@ Public Class ReportServer
         Try
             ' OptimizationReport is tested as flags, so several reports can be built in one call,
             ' in the order summary, log trials, then sensitivity or efficient-frontier logs.
-            If ((p_OptimizationReportType And OptimizationReport.OptimizationSummary) = OptimizationReport.OptimizationSummary) Then
+            If ((p_OptimizationReportType And OptimizationReport.Summary) = OptimizationReport.Summary) Then
                 Dim summaryReport = New DXOptimizationReport(p_OptModel)
                 Dim pagename As ExcelPage = summaryReport.BuildSummaryReport(p_SimpleProgressWindow)
                 mainReport = summaryReport
@@ -421,7 +421,7 @@ Public Class ReportServer
                 summaryReportRequired = True
             End If
 
-            If ((p_OptimizationReportType And OptimizationReport.LogTrials) = OptimizationReport.LogTrials) Then
+            If ((p_OptimizationReportType And OptimizationReport.LogAllTrials) = OptimizationReport.LogAllTrials) Then
                 Dim logTrialsReport = New DXOptimizationReport(p_OptModel)
                 Dim pagename As ExcelPage = logTrialsReport.BuildLogTrialsReport(p_SimpleProgressWindow)
 
@@ -438,8 +438,8 @@ Public Class ReportServer
                 summaryReportRequired = True
             End If
 
-            If ((p_OptimizationReportType And OptimizationReport.SensitivityLogTrials) = OptimizationReport.SensitivityLogTrials) Then
-                If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.OneOfAKind Then
+            If ((p_OptimizationReportType And OptimizationReport.LogProgressSteps) = OptimizationReport.LogProgressSteps) Then
+                If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Standard Then
                     Dim logTrialsReport = New DXOptimizationReport(p_OptModel)
                     Dim pagename As ExcelPage = logTrialsReport.BuildLogTrialsReport(p_SimpleProgressWindow, False)
 
@@ -512,7 +512,7 @@ Public Class ReportServer
             p_SpecifiedWorkbook = p_OptModel.ExcelWorkbook
         End If
 
-        Dim destinationWorkbookIsInOldXLSFormat = DestinationWorkbookIsInOldXLSFormat(p_ReportExcelWorkbookType, p_SpecifiedWorkbook)
+        Dim destinationWorkbookIsInOldXLSFormat = ReportServer.DestinationWorkbookIsInOldXLSFormat(p_ReportExcelWorkbookType, p_SpecifiedWorkbook)
         Dim tempExcelFilepath = TempQualifiedFileName(If(destinationWorkbookIsInOldXLSFormat, "TempOptimizationReport.xls", "TempOptimizationReport.xlsx"))
 
         ' Nothing is built or exported when this run has no progress steps.

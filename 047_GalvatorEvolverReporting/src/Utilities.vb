@@ -119,7 +119,7 @@ Public Class Utilities
                 l_Index_CurrentColumn = l_Index_CurrentColumn + 1
 
                 For l_GeneValueIndex = 0 To p_OptimizationResult.ReportInformation.AdjustableCellAddressStringsCol.Count - 1
-                    l_DataToExportArray(l_Index_CurrentLine, l_Index_CurrentColumn) = EvaluateValueNA(l_CurrentOptTrialInfo.GeneValues.Item(l_GeneValueIndex), p_Context)
+                    l_DataToExportArray(l_Index_CurrentLine, l_Index_CurrentColumn) = EvaluateValueNA(l_CurrentOptTrialInfo.GeneValues(l_GeneValueIndex), p_Context)
                     l_Index_CurrentColumn = l_Index_CurrentColumn + 1
                 Next
 
@@ -133,7 +133,7 @@ Public Class Utilities
                 ' AtomicConstraintTypes. Example: types Soft, Hard, Soft give columns for index 1,
                 ' then 0, then 2.
                 For l_SpecificIndex = 0 To l_ExtraColumn_ApputToUse - 1
-                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(l_SpecificIndex) = Evolver.Main.OptimizerConstraintType.HardConstraint Then
+                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(l_SpecificIndex) = Evolver.Main.OptimizerConstraintType.Hard Then
                         'tells if it is not in constraint solver mode
                         If l_ConstraintSolverMode = False Then
                             If p_OptimizationResult.ReportInformation.AtomicConstraintReportedAsNumber(l_SpecificIndex) Then
@@ -169,7 +169,7 @@ Public Class Utilities
                 Next
 
                 For l_SpecificIndex = 0 To l_ExtraColumn_ApputToUse - 1
-                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(l_SpecificIndex) = Evolver.Main.OptimizerConstraintType.SoftConstraint Then
+                    If p_OptimizationResult.ReportInformation.AtomicConstraintTypes(l_SpecificIndex) = Evolver.Main.OptimizerConstraintType.Soft Then
                         l_DataToExportArray(l_Index_CurrentLine, l_Index_CurrentColumn) = l_CurrentOptTrialInfo.ConstrainValues(l_SpecificIndex)
                         l_Index_CurrentColumn = l_Index_CurrentColumn + 1
                         l_SoftBoundConstraintsInputListIndex.Add(l_SpecificIndex)

@@ -17,6 +17,10 @@ Public Class AnalysisSetupTests
         Assert.True(l_Read.StressMultipleInputsSimultaneously)
         Assert.Equal(Galvator.DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook, l_Read.ReportDestination)
 
+        ' Settings written for a newer version than the running one are left alone.
+        Dim l_Older As New StressAnalysisSetup(NewRiskContext("8.0.0"), l_Workbook, l_Loaded)
+        Assert.False(l_Loaded)
+
         StressAnalysisSetup.ClearWorkbookInformation(l_Workbook)
         Dim l_Cleared As New StressAnalysisSetup(l_Context, l_Workbook, l_Loaded)
         Assert.False(l_Loaded)

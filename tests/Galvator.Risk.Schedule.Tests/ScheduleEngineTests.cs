@@ -9,10 +9,10 @@ using Xunit;
 public class ScheduleEngineTests
 {
     static readonly string File1 = Path.Combine(AppContext.BaseDirectory, "SmallProject.xml");
-    static readonly ColumnAttribute Duration = new ColumnAttribute { ColumnName = ColumnNames.TaskDuration, InputSourceIndex = 0 };
+    static readonly ColumnAttribute Duration = new ColumnAttribute { ColumnName = ColumnNames.Duration, InputSourceIndex = 0 };
     static readonly ColumnAttribute Delay = new ColumnAttribute { ColumnName = ColumnNames.TaskDelay, InputSourceIndex = 1 };
-    static readonly ColumnAttribute Finish = new ColumnAttribute { ColumnName = ColumnNames.TaskFinishDate, OutputSourceIndex = 0 };
-    static readonly ColumnAttribute Critical = new ColumnAttribute { ColumnName = ColumnNames.TaskCriticalPath, OutputSourceIndex = 1 };
+    static readonly ColumnAttribute Finish = new ColumnAttribute { ColumnName = ColumnNames.FinishDate, OutputSourceIndex = 0 };
+    static readonly ColumnAttribute Critical = new ColumnAttribute { ColumnName = ColumnNames.CriticalPath, OutputSourceIndex = 1 };
 
     static ISchedule Open(string p_File = null)
     {

@@ -301,6 +301,8 @@ namespace Galvator.Risk.Schedule
                 m_TaskNodeList.GetByIndex(i).RemainingDurationUnit = Utility.ConvertTimeUnitTypeToString(m_Context, p_OriginalProject, m_TaskNodeList.GetByIndex(i).RemainingDurationTimeUnitType, m_TimeUnitLocalizationDelegate, p_ScheduleType);
                 m_TaskNodeList.GetByIndex(i).RemainingWorkUnit = Utility.ConvertTimeUnitTypeToString(m_Context, p_OriginalProject, m_TaskNodeList.GetByIndex(i).RemainingWorkTimeUnitType, m_TimeUnitLocalizationDelegate, p_ScheduleType);
                 m_TaskNodeList.GetByIndex(i).WorkUnit = Utility.ConvertTimeUnitTypeToString(m_Context, p_OriginalProject, m_TaskNodeList.GetByIndex(i).WorkTimeUnitType, m_TimeUnitLocalizationDelegate, p_ScheduleType);
+                m_TaskNodeList.GetByIndex(i).FreeSlackDurationUnit = Utility.ConvertTimeUnitTypeToString(m_Context, p_OriginalProject, m_TaskNodeList.GetByIndex(i).FreeSlackDurationTimeUnitType, m_TimeUnitLocalizationDelegate, p_ScheduleType);
+                m_TaskNodeList.GetByIndex(i).TotalSlackDurationUnit = Utility.ConvertTimeUnitTypeToString(m_Context, p_OriginalProject, m_TaskNodeList.GetByIndex(i).TotalSlackDurationTimeUnitType, m_TimeUnitLocalizationDelegate, p_ScheduleType);
                 // The *Original and Deterministic copies are the baseline. Each iteration restores
                 // StartDate, FinishDate, DurationInternal and SimulatedCost from them before
                 // applying new samples, so one iteration's results never feed into the next.
@@ -520,7 +522,7 @@ namespace Galvator.Risk.Schedule
                         {
                             switch (col.ColumnName)
                             {
-                                case ColumnNames.TaskDuration:
+                                case ColumnNames.Duration:
                                     // Input rows are read by the position of the node in
                                     // m_TaskNodeList, so input row i must be the same task as node
                                     // i.
@@ -531,7 +533,7 @@ namespace Galvator.Risk.Schedule
                                     t.DurationInternal = m_CalcProject.GetDuration(t.SimulatedDuration, t.DurationTimeUnitType);
                                     t.SimulatedDurationTotalHours = t.DurationInternal.TimeSpan.TotalHours;
                                     break;
-                                case ColumnNames.TaskCost:
+                                case ColumnNames.Cost:
                                     t.SimulatedCost = Convert.ToDecimal(p_InputTaskData.GetValue(i, col.InputSourceIndex));
                                     break;
                             }
@@ -656,17 +658,17 @@ namespace Galvator.Risk.Schedule
                             {
                                 // These columns are inputs or fixed original values, so nothing is
                                 // written for them; their cells stay 0.
-                                case ColumnNames.TaskDurationOriginal:
-                                case ColumnNames.TaskStartDateOriginal:
-                                case ColumnNames.TaskFinishDateOriginal:
-                                case ColumnNames.TaskPredecessors:
-                                case ColumnNames.TaskResourceNames:
+                                case ColumnNames.DurationOriginal:
+                                case ColumnNames.StartDateOriginal:
+                                case ColumnNames.FinishDateOriginal:
+                                case ColumnNames.Predecessors:
+                                case ColumnNames.ResourceNames:
                                 case ColumnNames.TaskDelay:
                                 case ColumnNames.TaskAdditionalCost:
 
                                     break;
 
-                                case ColumnNames.TaskDuration:
+                                case ColumnNames.Duration:
                                     // Summary rows report their rolled-up duration. Detail rows
                                     // report the sampled figure as given, in their own unit.
                                     if (t.IsSummary)
@@ -678,34 +680,34 @@ namespace Galvator.Risk.Schedule
                                         p_OutputTaskData.SetValue((double)t.SimulatedDuration, i, col.OutputSourceIndex);
                                     }
                                     break;
-                                case ColumnNames.TaskStartDate:
+                                case ColumnNames.StartDate:
                                     // Dates go out as OLE Automation values, the serial day
                                     // numbers Excel uses for dates.
                                     p_OutputTaskData.SetValue(t.StartDate.ToOADate(), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskFinishDate:
+                                case ColumnNames.FinishDate:
                                     p_OutputTaskData.SetValue(t.FinishDate.ToOADate(), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskCost:
+                                case ColumnNames.Cost:
                                     p_OutputTaskData.SetValue(Convert.ToDouble(t.SimulatedCost), i, col.OutputSourceIndex);
                                     break;
                                 case ColumnNames.TaskCriticalIndex:
                                     p_OutputTaskData.SetValue(Convert.ToDouble(t.CriticalIndex), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskCriticalPath:
+                                case ColumnNames.CriticalPath:
                                     // Critical flags are written as 1 or 0.
                                     p_OutputTaskData.SetValue(Convert.ToInt32(t.IsCriticalCalculated), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskEarlyFinish:
+                                case ColumnNames.EarlyFinish:
                                     p_OutputTaskData.SetValue(t.EarlyFinish.ToOADate(), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskEarlyStart:
+                                case ColumnNames.EarlyStart:
                                     p_OutputTaskData.SetValue(t.EarlyStart.ToOADate(), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskLateFinish:
+                                case ColumnNames.LateFinish:
                                     p_OutputTaskData.SetValue(t.LateFinish.ToOADate(), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskLateStart:
+                                case ColumnNames.LateStart:
                                     p_OutputTaskData.SetValue(t.LateStart.ToOADate(), i, col.OutputSourceIndex);
                                     break;
                             }

@@ -86,7 +86,12 @@ namespace Galvator.Risk.Schedule
         Day,
         Week,
         Month,
-        Year
+        Year,
+        // The duration units the SRA layer (018) distinguishes when it reads a schedule's time units.
+        Mins, Emins, Hours, Ehours, Days, DayE, DaysE, Edays, Ndays, Weeks, WeekE, WeeksE, Mons, MonthE, Months, MonthsE,
+        Quarter, QuarterE, Quarters, QuartersE, Years, YearsE, Eyears, AppxYears, ElapsedAppxYears, ElapsedDays, ElapsedHours,
+        ElapsedMinutes, ElapsedMonths, ElapsedNonWorkingDays, ElapsedNonWorkingHours, ElapsedNonWorkingMinutes, ElapsedWeeks,
+        ElapsedYears, Pay, PayE, Pays, PaysE, SemiMonthlies, SemiMonthliesE, SemiMonthly, SemiMonthlyE, NotUsed
     }
 
     public enum ResourceType

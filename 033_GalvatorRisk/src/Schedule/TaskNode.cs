@@ -32,6 +32,8 @@ namespace Galvator.Risk.Schedule
         public string ActualWorkUnit { get; set; }
         public string RegularWorkUnit { get; set; }
         public string RemainingDurationUnit { get; set; }
+        public string FreeSlackDurationUnit { get; set; }
+        public string TotalSlackDurationUnit { get; set; }
         public string RemainingWorkUnit { get; set; }
         public string WorkUnit { get; set; }
         public string SuccessorDisplay { get; set; }
@@ -307,6 +309,9 @@ namespace Galvator.Risk.Schedule
         public EarnedValueMethodType EarnedValueMethod => EarnedValueMethodInternal;
         public FixedCostAccrualType FixedCostAccrual => Utility.ConvertFixedCostAccrualFromAspose(FixedCostAccrualInternal);
         public TaskCalcMode TaskMode => Utility.ConvertIsManual(TaskModeInternal);
+        public TaskCalcMode Mode => TaskMode;
+        public double Delay => SimulatedDelay;
+        public decimal AdditionalCost => SimulatedAdditionalCost;
         public string ResourceNames => string.Join(",", Resources.Where(r => r != null).Select(r => r.Get(Rsc.Name)));
         public string PredecessorUids => PredecessorUidDisplay;
         public string SuccessorUids => SuccessorUidDisplay;
@@ -342,6 +347,8 @@ namespace Galvator.Risk.Schedule
         string ActualWorkUnit { get; }
         string RegularWorkUnit { get; }
         string RemainingDurationUnit { get; }
+        string FreeSlackDurationUnit { get; }
+        string TotalSlackDurationUnit { get; }
         string RemainingWorkUnit { get; }
         string WorkUnit { get; }
         string SuccessorDisplay { get; }
@@ -554,6 +561,9 @@ namespace Galvator.Risk.Schedule
         EarnedValueMethodType EarnedValueMethod { get; }
         FixedCostAccrualType FixedCostAccrual { get; }
         TaskCalcMode TaskMode { get; }
+        TaskCalcMode Mode { get; }
+        double Delay { get; }
+        decimal AdditionalCost { get; }
         string ResourceNames { get; }
         string PredecessorUids { get; }
         string SuccessorUids { get; }
@@ -565,6 +575,7 @@ namespace Galvator.Risk.Schedule
     public interface ITasks : System.Collections.IEnumerable, IDisposable
     {
         ITask Item(int p_Index);
+        [System.Runtime.CompilerServices.IndexerName("TaskAt")] ITask this[int p_Index] { get; }
         ITask ItemByUniqueID(int p_UniqueID);
         int Count { get; }
     }

@@ -21,6 +21,8 @@ namespace Galvator.Risk.Schedule
 			return ((Collection<TaskNode>)this)[p_Index];
 		}
 
+		ITask ITasks.this[int p_Index] => Item(p_Index);
+
 		public ITask ItemByUniqueID(int p_UniqueID)
 		{
 			return this.FirstOrDefault(x => x.UniqueID == p_UniqueID);

@@ -698,6 +698,9 @@ namespace DevExpress.XtraEditors.Repository
         RadioItemVertAlignment vert;
         public RadioItemVertAlignment ItemVertAlignment { get => vert; set { vert = value; OnPropertiesChanged(); } }
         public bool EnableFocusRect { get; set; }
+        System.Windows.Forms.Padding padding;
+        /// <summary>Space between the editor's border and its items.</summary>
+        public System.Windows.Forms.Padding Padding { get => padding; set { padding = value; OnPropertiesChanged(); } }
         public HorzAlignment GlyphAlignment { get; set; }
         public event EventHandler SelectedIndexChanged;
         internal void RaiseSelectedIndexChanged(object s) => SelectedIndexChanged?.Invoke(s, EventArgs.Empty);

@@ -98,6 +98,8 @@ namespace DevExpress.XtraEditors
             return info != null ? (RepositoryItem)Activator.CreateInstance(info.PropertiesType) : new RepositoryItem();
         }
         public virtual string EditorTypeName => "BaseEdit";
+        /// <summary>An editor's font is its appearance font (the default font while none is set), never the parent's.</summary>
+        public override Font Font { get => properties.Appearance.Font; set { if (!Equals(properties.Appearance.Font, value)) properties.Appearance.Font = value; base.Font = value; } }
         public bool AutoSizeInLayoutControl { get; set; }
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public RepositoryItem Properties => properties;
@@ -837,8 +839,16 @@ namespace DevExpress.XtraEditors
         public int SelectedIndex
         {
             get => selectedIndex;
-            set { EditValue = value >= 0 && value < Properties.Items.Count ? Properties.Items[value].Value : null; if (value < 0) SetIndex(-1); }
+            set
+            {
+                // Items may share a value (often null): the index chosen is kept, not the first item with that value.
+                int i = value >= 0 && value < Properties.Items.Count ? value : -1;
+                settingIndex = i;
+                try { EditValue = i >= 0 ? Properties.Items[i].Value : null; } finally { settingIndex = -2; }
+                SetIndex(i);
+            }
         }
+        int settingIndex = -2;
         void SetIndex(int i)
         {
             if (i == selectedIndex) return;
@@ -846,7 +856,7 @@ namespace DevExpress.XtraEditors
             for (int k = 0; k < buttons.Count; k++) buttons[k].Checked = k == i;
             Properties.RaiseSelectedIndexChanged(this);
         }
-        protected override void OnEditValueChanged() { SetIndex(Properties.Items.GetItemIndexByValue(EditValue)); base.OnEditValueChanged(); }
+        protected override void OnEditValueChanged() { SetIndex(settingIndex != -2 ? settingIndex : Properties.Items.GetItemIndexByValue(EditValue)); base.OnEditValueChanged(); }
         protected internal override void OnPropertiesChanged() { if (Properties == null) return; Rebuild(); base.OnPropertiesChanged(); }
         void Rebuild()
         {
@@ -860,7 +870,7 @@ namespace DevExpress.XtraEditors
                 var item = Properties.Items[i];
                 int idx = i;
                 var rb = new RadioButton { Text = item.Description, Enabled = item.Enabled, Visible = item.Visible, AutoSize = false, BackColor = Color.Transparent, Tag = item, UseMnemonic = true };
-                rb.CheckedChanged += (s, e) => { if (!building && rb.Checked && selectedIndex != idx && !Properties.ReadOnly) SetEditValueByUser(Properties.Items[idx].Value); else if (Properties.ReadOnly && rb.Checked && selectedIndex != idx) rb.Checked = false; };
+                rb.CheckedChanged += (s, e) => { if (!building && rb.Checked && selectedIndex != idx && !Properties.ReadOnly) { settingIndex = idx; try { SetEditValueByUser(Properties.Items[idx].Value); } finally { settingIndex = -2; } SetIndex(idx); } else if (Properties.ReadOnly && rb.Checked && selectedIndex != idx) rb.Checked = false; };
                 buttons.Add(rb); Controls.Add(rb);
             }
             selectedIndex = Properties.Items.GetItemIndexByValue(EditValue);
@@ -969,7 +979,9 @@ namespace DevExpress.XtraEditors
         public void Increment(int value) { Position += value; }
         public void Decrement(int value) { Position -= value; }
         public void ResetProgress() { Position = Properties.Minimum; }
-        protected override void OnEditValueChanged() { base.OnEditValueChanged(); PositionChanged?.Invoke(this, EventArgs.Empty); }
+        int shownPosition;
+        /// <summary>PositionChanged carries the old and new position (as ChangingEventArgs).</summary>
+        protected override void OnEditValueChanged() { base.OnEditValueChanged(); var args = new ChangingEventArgs(shownPosition, Position); shownPosition = Position; PositionChanged?.Invoke(this, args); }
         protected override void OnPaint(PaintEventArgs e)
         {
             FillBack(e.Graphics, Properties.Appearance.Options.UseBackColor ? Properties.Appearance.BackColor : SystemColors.Control);
@@ -994,8 +1006,10 @@ namespace DevExpress.XtraEditors
     // ------------------------------------------------------------ editor events in this namespace
     public class CustomItemDisplayTextEventArgs : EventArgs
     {
-        public CustomItemDisplayTextEventArgs(RepositoryItem item, object value, string displayText) { Item = item; Value = value; DisplayText = displayText; }
-        public RepositoryItem Item { get; }
+        public CustomItemDisplayTextEventArgs(RepositoryItem item, object value, string displayText) { Properties = item; Item = value; Value = value; DisplayText = displayText; }
+        /// <summary>The list item whose text is asked for.</summary>
+        public object Item { get; }
+        public RepositoryItem Properties { get; }
         public object Value { get; }
         public string DisplayText { get; set; }
     }

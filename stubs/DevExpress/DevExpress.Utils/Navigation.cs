@@ -123,4 +123,9 @@ namespace DevExpress.Utils.Extensions
 {
     /// <summary>Marks the namespace, which a caller imports without using any of its types.</summary>
     internal static class NamespaceMarker { }
+    public static class RectangleFExtensions
+    {
+        /// <summary>The rectangle rounded to whole pixels.</summary>
+        public static System.Drawing.Rectangle ToRectangle(this System.Drawing.RectangleF r) => System.Drawing.Rectangle.Round(r);
+    }
 }

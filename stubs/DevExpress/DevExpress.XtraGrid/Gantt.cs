@@ -18,6 +18,7 @@ using DevExpress.XtraTreeList.Nodes;
 namespace DevExpress.XtraGantt
 {
     public enum GanttTimescaleUnit { Milliseconds, Seconds, Minutes, Hours, Days, Weeks, Months, Quarters, HalfYears, Years, Hour = Hours, Day = Days, Week = Weeks, Month = Months, Quarter = Quarters, Year = Years }
+    public enum DependencyType { FinishToStart, StartToStart, FinishToFinish, StartToFinish }
     public enum GanttZoomMode { Default, FitToChart, None }
     public enum GanttChartItemType { Task, SummaryTask, Milestone }
 
@@ -338,6 +339,8 @@ namespace DevExpress.XtraGantt
         public bool Handled { get; set; }
         /// <summary>X position (chart coordinates) of a date.</summary>
         public float GetPosition(DateTime date) => gantt.PositionIn(cell, date);
+        /// <summary>A task without the date has no position (NaN).</summary>
+        public float GetPosition(DateTime? date) => date.HasValue ? GetPosition(date.Value) : float.NaN;
         public void DrawShape()
         {
             var r = Info.ShapeBounds; if (r.IsEmpty) return;

@@ -23,6 +23,7 @@ namespace DevExpress.XtraTreeList
     public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
     public enum ScrollVisibility { Never, Always, Auto }
     public enum NodeCheckState { Unchecked, Checked, Indeterminate }
+    public enum DefaultNodeCheckBoxStyle { Default, Check, Radio }
 
     public class TreeListOptionsBehavior
     {
@@ -61,13 +62,15 @@ namespace DevExpress.XtraTreeList
         public DefaultBoolean ShowTreeLines { get; set; }
         public DrawFocusRectStyle FocusRectStyle { get; set; } = DrawFocusRectStyle.CellFocus;
         public bool ShowFocusedFrame { get; set; } = true;
-        public DevExpress.XtraEditors.Controls.CheckBoxStyle CheckBoxStyle { get; set; }
+        public DefaultNodeCheckBoxStyle CheckBoxStyle { get; set; }
         public bool ShowBandsMode { get; set; }
         public bool ShowSummaryFooter { get; set; }
         public bool ShowBaselines { get; set; } = true;
     }
-    public class TreeListOptionsPrint { public bool UsePrintStyles { get; set; } = true; public bool AutoWidth { get; set; } = true; public bool AllowCancelPrintExport { get; set; } = true; public bool ShowPrintExportProgress { get; set; } = true; public bool PrintHorzLines { get; set; } = true; public bool PrintFilledTreeIndent { get; set; } public bool PrintLegend { get; set; } public DateTime ChartStartDate { get; set; } public DateTime ChartFinishDate { get; set; } }
+    public class TreeListOptionsPrint { public bool UsePrintStyles { get; set; } = true; public bool AutoWidth { get; set; } = true; public bool AllowCancelPrintExport { get; set; } = true; public bool ShowPrintExportProgress { get; set; } = true; public bool PrintHorzLines { get; set; } = true; public bool PrintFilledTreeIndent { get; set; } public DefaultBoolean PrintLegend { get; set; } public DateTime? ChartStartDate { get; set; } public DateTime? ChartFinishDate { get; set; } }
     public class TreeListOptionsMenu { public bool EnableColumnMenu { get; set; } = true; public bool EnableNodeMenu { get; set; } = true; public bool EnableFooterMenu { get; set; } = true; }
+    /// <summary>The find panel's text box, added to the list's controls while the panel is shown.</summary>
+    public class FindControl : TextBox { }
     public class TreeListOptionsFind { public bool AllowFindPanel { get; set; } = true; public bool AlwaysVisible { get; set; } }
     public class TreeListAppearances
     {
@@ -192,14 +195,14 @@ namespace DevExpress.XtraTreeList
         public void ForceInitialize() { if (!IsHandleCreated) CreateControl(); RefreshDataSource(); }
         public void ExpandAll() { foreach (var n in AllNodes()) n.expanded = true; RefreshLayout(); }
         public void CollapseAll() { foreach (var n in AllNodes()) n.expanded = false; RefreshLayout(); }
-        TextBox findBox;
+        FindControl findBox;
         string findText = "";
         /// <summary>A text box under the list; nodes whose cells (or descendants' cells) contain its text stay shown.</summary>
         public void ShowFindPanel()
         {
             if (findBox == null)
             {
-                findBox = new TextBox { Dock = DockStyle.Bottom };
+                findBox = new FindControl { Dock = DockStyle.Bottom };
                 findBox.TextChanged += (s, e) => { findText = findBox.Text; RefreshLayout(); };
                 findBox.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) HideFindPanel(); };
                 Controls.Add(findBox);
@@ -583,6 +586,8 @@ namespace DevExpress.XtraTreeList.Nodes
         public int ImageIndex { get; set; } = -1;
         public int SelectImageIndex { get; set; } = -1;
         public bool Focused => TreeList?.FocusedNode == this;
+        public void Expand() => Expanded = true;
+        public void Collapse() => Expanded = false;
         public bool Expanded { get => expanded; set { if (expanded == value) return; expanded = value; TreeList?.RefreshLayout(); TreeList?.RaiseNodeEvent(this, value ? "expand" : "collapse"); } }
         public bool Checked
         {

@@ -27,6 +27,7 @@ namespace DevExpress.XtraReports.UI
     internal class ReportLayout
     {
         const float PixelDpi = 96f;
+        const float MaxPaperInches = 44f;
         readonly XtraReport report;
         readonly float dpi, pageW, pageH, scale;
         readonly List<Page> pages = new List<Page>();
@@ -44,6 +45,14 @@ namespace DevExpress.XtraReports.UI
             report = r; dpi = r.Dpi;
             pageW = r.Landscape ? r.PageHeight : r.PageWidth;
             pageH = r.Landscape ? r.PageWidth : r.PageHeight;
+            // A custom page far larger than any paper (sized so that a whole table stays in one piece) is cut to the
+            // report's content width and to a tall sheet's height; what is taller goes on further pages.
+            if (pageW > MaxPaperInches * dpi)
+            {
+                float contentW = r.Bands.SelectMany(b => new[] { b }.Concat(b.SubBands)).SelectMany(b => b.Controls).Select(c => c.RightF).DefaultIfEmpty(0f).Max();
+                pageW = Math.Max(contentW + r.Margins.Left + r.Margins.Right, 8.5f * dpi);
+            }
+            if (pageH > MaxPaperInches * dpi) pageH = MaxPaperInches * dpi;
             var doc = r.PrintingSystem.Document;
             float s = doc.ScaleFactor <= 0 ? 1f : doc.ScaleFactor;
             if (doc.AutoFitToPagesWidth > 0)
@@ -73,13 +82,16 @@ namespace DevExpress.XtraReports.UI
             foreach (var b in sequence) PrintWithSubBands(b);
             foreach (var b in groups) { PrintWithSubBands(b); if (b.RepeatEveryPage) repeatHeaders.Add(b); }
             var detail = bands.OfType<DetailBand>().FirstOrDefault();
-            for (int i = 0; i < rows.Count; i++)
+            for (int i = 0; i < rows.Count && !report.PageBuildingStopped; i++)
             {
                 currentRow = rows[i];
+                report.CurrentRow = currentRow;
                 if (detail != null) PrintWithSubBands(detail);
                 progress?.RangeValue(i + 1);
             }
+            foreach (var dr in bands.OfType<DetailReportBand>().Where(d => d.Visible)) foreach (var b in dr.Bands) PrintWithSubBands(b);
             currentRow = rows.LastOrDefault();
+            report.CurrentRow = currentRow;
             foreach (var b in bands.OfType<GroupFooterBand>().OrderBy(b => b.Level)) PrintWithSubBands(b);
             foreach (var b in bands.OfType<ReportFooterBand>()) PrintWithSubBands(b);
             FinishPage();

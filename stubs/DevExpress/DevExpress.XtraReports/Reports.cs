@@ -49,7 +49,10 @@ namespace DevExpress.XtraReports.UI
         public string DataMember { get; }
         public string FormatString { get; set; }
     }
-    public class XRBindingCollection : List<XRBinding> { }
+    public class XRBindingCollection : List<XRBinding>
+    {
+        public void Add(string propertyName, object dataSource, string dataMember) => Add(new XRBinding(propertyName, dataSource, dataMember));
+    }
 
     /// <summary>Sets a control property from an expression over the current data row when the event named fires.</summary>
     public class ExpressionBinding
@@ -213,6 +216,8 @@ namespace DevExpress.XtraReports.UI
         public XRTableCell this[string name] => Items.FirstOrDefault(c => c.Name == name);
         public void Add(XRTableCell cell) => row.Controls.Add(cell);
         public void AddRange(XRTableCell[] cells) { foreach (var c in cells) Add(c); }
+        /// <summary>Cells given as controls (each must be a table cell).</summary>
+        public void AddRange(XRControl[] cells) { foreach (var c in cells) Add((XRTableCell)c); }
         public void Insert(int index, XRTableCell cell) => row.Controls.Insert(index, cell);
         public void Remove(XRTableCell cell) => row.Controls.Remove(cell);
         public int IndexOf(XRTableCell cell) => Items.ToList().IndexOf(cell);
@@ -240,6 +245,8 @@ namespace DevExpress.XtraReports.UI
         public XRTableRow this[int index] => Items.ElementAt(index);
         public void Add(XRTableRow row) => table.Controls.Add(row);
         public void AddRange(XRTableRow[] rows) { foreach (var r in rows) Add(r); }
+        /// <summary>Rows given as controls (each must be a table row).</summary>
+        public void AddRange(XRControl[] rows) { foreach (var r in rows) Add((XRTableRow)r); }
         public void Insert(int index, XRTableRow row) => table.Controls.Insert(index, row);
         public void Remove(XRTableRow row) => table.Controls.Remove(row);
         public int IndexOf(XRTableRow row) => Items.ToList().IndexOf(row);
@@ -306,11 +313,18 @@ namespace DevExpress.XtraReports.UI
         public bool RepeatEveryPage { get; set; }
     }
     public class GroupFooterBand : Band { public override BandKind BandKind => BandKind.GroupFooter; public int Level { get; set; } }
+    /// <summary>A band holding its own bands, printed once after the report's detail rows.</summary>
+    public class DetailReportBand : Band
+    {
+        public DetailReportBand() { Bands = new BandCollection(this); }
+        public override BandKind BandKind => BandKind.DetailReport;
+        public BandCollection Bands { get; }
+    }
 
     public class BandCollection : Collection<Band>
     {
-        readonly XtraReport owner;
-        internal BandCollection(XtraReport owner) { this.owner = owner; }
+        readonly XRControl owner;
+        internal BandCollection(XRControl owner) { this.owner = owner; }
         public void AddRange(Band[] bands) { foreach (var b in bands) Add(b); }
         public Band this[BandKind kind] => this.FirstOrDefault(b => b.BandKind == kind);
         public Band this[string name] => this.FirstOrDefault(b => b.Name == name);
@@ -319,8 +333,19 @@ namespace DevExpress.XtraReports.UI
     }
 
     /// <summary>A report: bands with controls, page settings, and a document of pages created by CreateDocument.</summary>
-    public class XtraReport : XRControl, ISupportInitialize, IPageSource, IPrintingSystemHolder
+    public class XtraReport : XRControl, ISupportInitialize, IPageSource, IPrintingSystemHolder, System.ComponentModel.Design.IServiceContainer
     {
+        readonly System.ComponentModel.Design.ServiceContainer services = new System.ComponentModel.Design.ServiceContainer();
+        public void AddService(Type serviceType, object serviceInstance) => services.AddService(serviceType, serviceInstance);
+        public void AddService(Type serviceType, object serviceInstance, bool promote) => services.AddService(serviceType, serviceInstance, promote);
+        public void AddService(Type serviceType, System.ComponentModel.Design.ServiceCreatorCallback callback) => services.AddService(serviceType, callback);
+        public void AddService(Type serviceType, System.ComponentModel.Design.ServiceCreatorCallback callback, bool promote) => services.AddService(serviceType, callback, promote);
+        public void RemoveService(Type serviceType) => services.RemoveService(serviceType);
+        public void RemoveService(Type serviceType, bool promote) => services.RemoveService(serviceType, promote);
+        public object GetService(Type serviceType) => services.GetService(serviceType);
+        /// <summary>Set by StopPageBuilding: the document being built takes no more data rows.</summary>
+        internal bool PageBuildingStopped { get; private set; }
+        public void StopPageBuilding() => PageBuildingStopped = true;
         internal static readonly Font DefaultFont = new Font("Arial", 9.75f);
         PrintingSystem ps;
         int pageWidth = 850, pageHeight = 1100;
@@ -358,13 +383,29 @@ namespace DevExpress.XtraReports.UI
         public void BeginUpdate() => updateLock++;
         public void EndUpdate() { if (updateLock > 0) updateLock--; }
         public void CreateDocument() => CreateDocument(false);
+        internal object CurrentRow;
+        /// <summary>The data row being printed (the detail band's record while the layout runs).</summary>
+        public object GetCurrentRow() => CurrentRow;
+        /// <summary>Resolves a list-source DataSource to the list whose rows the layout prints.</summary>
+        public void FillDataSource() { if (DataSource is System.ComponentModel.IListSource ls) DataSource = ls.GetList(); }
+        /// <summary>FillDataSource for the report's data; this stand-in has no subreports, so this report's is the only one.</summary>
+        public void FillDataSources(bool onlyThisReport) => FillDataSource();
         /// <summary>Lays the bands out on pages; the pages replace any the document held.</summary>
         public virtual void CreateDocument(bool buildPagesInBackground)
         {
             PrintingSystem.Document.IsCreating = true;
+            PageBuildingStopped = false;
             try
             {
-                var pages = new ReportLayout(this, 0).Run();
+                List<Page> pages;
+                try { pages = new ReportLayout(this, 0).Run(); }
+                catch (Exception ex)
+                {
+                    var args = new ExceptionEventArgs(ex);
+                    PrintingSystem.OnCreateDocumentException(args);
+                    if (!args.Handled) throw;
+                    return;
+                }
                 if (AllControls<XRPageInfo>().Any()) pages = new ReportLayout(this, pages.Count).Run(); // again, now that the page count is known
                 Pages.Clear();
                 Pages.AddRange(pages);

@@ -1,0 +1,31 @@
+Imports Microsoft.Office.Interop
+Imports Galvator.Evolver.ModelUI
+
+Public Class ConstraintDialogTests
+
+    <Fact>
+    Public Sub TwoSidedConstraintComesBackFromTheDialogAsEntered()
+        Dim l_Context = NewContext()
+        Dim l_Workbook = NewUserWorkbook(l_Context)
+        Dim l_Model As New OptModelInMemory(l_Context, l_Workbook, True)
+        Dim l_Constraint = CType(l_Model.Constraints, OptConstraintsInMemory).AddNewConstraint()
+        l_Constraint.SimpleEntry_ConstrainedRange = CType(l_Workbook.Worksheets(1), Excel.Worksheet).Range("A1")
+        l_Constraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.LessOrEqual
+        l_Constraint.SimpleEntry_LeftValueOrRange_Set(0.0)
+        l_Constraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.Less
+        l_Constraint.SimpleEntry_RightValueOrRange_Set(10.0)
+        Using l_Dialog As New OptimizationConstraintDialog(l_Context, False)
+            Dim l_State As MainUI.IOptimizationConstraintDialog = l_Dialog
+            l_State.SetDialogState(l_Constraint)
+            Dim l_Back = CType(l_Model.Constraints, OptConstraintsInMemory).AddNewConstraint()
+            l_State.GetDialogState(l_Back)
+            Assert.Equal(OptimizerConstraintEntryMode.Simple, l_Back.EntryMode)
+            Assert.Equal(OptimizerConstraintOperator.LessOrEqual, l_Back.SimpleEntry_LeftOperator)
+            Assert.Equal(0.0, l_Back.SimpleEntry_LeftValue)
+            Assert.Equal(OptimizerConstraintOperator.Less, l_Back.SimpleEntry_RightOperator)
+            Assert.Equal(10.0, l_Back.SimpleEntry_RightValue)
+            Assert.Equal("$A$1", l_Back.SimpleEntry_ConstrainedRange.Address)
+        End Using
+    End Sub
+
+End Class
