@@ -19,7 +19,7 @@ Friend Class DeprecatedFunctionalityNotification
   ''' Always returns True, whatever the update source, so this notification counts as active on
   ''' every update.
   ''' </summary>
-  Public Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
+  Friend Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
     g_DebugLog.WriteText(NameOf(DeprecatedFunctionalityNotification) & "." & NameOf(UpdateState), False)
     Return True
   End Function

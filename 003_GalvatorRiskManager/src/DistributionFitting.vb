@@ -96,7 +96,7 @@ Public Class DistributionFitting
     ''' non-batch fit.
     ''' </summary>
     Private Shared Function DetermineDefaultDataRange(p_BatchFit As Boolean) As Microsoft.Office.Interop.Excel.Range
-        Dim defaultRange As Microsoft.Office.Interop.Excel.Range = SelectionRange(g_ExcelApplication)
+        Dim defaultRange As Microsoft.Office.Interop.Excel.Range = XLApplication.SelectionRange(g_ExcelApplication)
 
         ' Make sure it is a single area.
         If defaultRange Is Nothing Then Return defaultRange
@@ -317,7 +317,7 @@ Public Class DistributionFitting
         Dim fitDefinitions As New List(Of Risk.Main.FitDefinition)
 
         For Each workbook In g_Context.KnownWorkbooks
-            For Each fitDefinition In workbook.FitDefinitions
+            For Each fitDefinition As Galvator.Risk.Main.FitDefinition In workbook.FitDefinitions
                 If fitDefinition.BatchFit = p_BatchFits Then
                     fitDefinitions.Add(fitDefinition)
                 End If

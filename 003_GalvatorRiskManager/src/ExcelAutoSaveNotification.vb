@@ -10,7 +10,7 @@ Friend Class ExcelAutoSaveNotification
   ''' Active when any open workbook has AutoSaveOn set. The property is late-bound, so if any
   ''' workbook fails to supply it, the exception makes the result False.
   ''' </summary>
-  Public Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
+  Friend Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
     Try
       g_DebugLog.WriteText(ClassString & "." & NameOf(UpdateState), False)
       For Each p_Workbook As Object In g_ExcelApplication.Workbooks

@@ -113,7 +113,7 @@ Public Class ExcelInterface
 		End Get
 	End Property
 
-	Friend ReadOnly Property ContextMenu() As XLUtil.ContextMenuController
+	Friend ReadOnly Property ContextMenu() As DT.XLUtil.ContextMenuController
 		Get
 			Return m_ContextMenu
 		End Get
@@ -474,7 +474,7 @@ Public Class ExcelInterface
 			If Not XLWorkbook.Equivalent(XLRange.ParentWorkbook(rng), g_ExcelApplication.ActiveWorkbook) AndAlso
 			   (check = AppEnabledState.WindowOpen Or check = AppEnabledState.WizardOpen) Then
 				changedAppEnabledState = True
-				CType(g_Context, AddinContext).AppEnabledState = AppEnabledState.Enabled
+				CType(g_Context, AddinContext).AppEnabledState = AppEnabledState.FullyEnabled
 			End If
 
 			XLRange.SetAsSelection(rng, False)

@@ -767,7 +767,7 @@ Public Class FunctionSwapCommands
 
 
                 Case RiskFunctionType.Statistic
-                    Dim l_StatFunc As CellRefFunc = Nothing
+                    Dim l_StatFunc As Galvator.DT.Simulation.Excel.CellRefFunc = Nothing
                     If (p_Cell.CellRefFuncs Is Nothing) OrElse (p_Cell.CellRefFuncs.Length = 0) Then Return False
                     For l_Function As Integer = 0 To p_Cell.CellRefFuncs.Length - 1
                         Select Case p_Cell.CellRefFuncs(l_Function).TokenType
@@ -840,7 +840,7 @@ Public Class FunctionSwapCommands
     ''' This returns Nothing for a null function, an unsupported token type or any error.
     ''' p_StatName and p_StatFunc are set only on the supported paths.
     ''' </summary>
-    Private Shared Function GetCommentTextForStatFunction(ByVal p_CellRefFunc As CellRefFunc, ByRef p_StatName As String, ByRef p_StatFunc As String) As String
+    Private Shared Function GetCommentTextForStatFunction(ByVal p_CellRefFunc As Galvator.DT.Simulation.Excel.CellRefFunc, ByRef p_StatName As String, ByRef p_StatFunc As String) As String
         If p_CellRefFunc Is Nothing Then Return Nothing
         Try
             Dim l_StatCategoryText As String, l_StatTarget As String

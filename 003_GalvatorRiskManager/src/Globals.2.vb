@@ -190,9 +190,9 @@ Public Class Interop
                    xdata(6, i) = "F"
                Next
 
-               Dim links As New List(Of Galvator.Risk.Main.LinkedFitUpdater.LinkedFitUpdateInfo)
+               Dim links As New List(Of LinkedFitUpdater.LinkedFitUpdateInfo)
                For i As Integer = 1 To numLinks
-                   Dim linkInfo As New Galvator.Risk.Main.LinkedFitUpdater.LinkedFitUpdateInfo
+                   Dim linkInfo As New LinkedFitUpdater.LinkedFitUpdateInfo
                    ' Addresses are parsed against the first worksheet of the application, not the
                    ' sheet that holds the fit.
                    linkInfo.CellLocation = DT.XLUtil.XLRange.FromUSEnglishString(xdata(1, i), g_ExcelApplication.Worksheets.Item(1))
@@ -204,13 +204,13 @@ Public Class Interop
                    links.Add(linkInfo)
                Next
 
-               Dim updater As New Galvator.Risk.Main.LinkedFitUpdater(links)
+               Dim updater As New LinkedFitUpdater(links)
                updater.PeformUpdate()
 
                For i As Integer = 1 To numLinks
                    ' The list is 0-based while the array columns start at 1, so column i maps to
                    ' links(i - 1).
-                   Dim linkInfo As Galvator.Risk.Main.LinkedFitUpdater.LinkedFitUpdateInfo = links(i - 1)
+                   Dim linkInfo As LinkedFitUpdater.LinkedFitUpdateInfo = links(i - 1)
                    ' The array is ByRef, so these writes are how the results reach the host.
                    xdata(2, i) = linkInfo.FitName
                    xdata(3, i) = linkInfo.FitSelector

@@ -4,7 +4,7 @@ Imports Galvator.DT.XLUtil
 Imports Galvator.Risk.MainUI
 Imports Galvator.Risk.ModelUI
 
-Public Class PredictFileAvailableNotification
+Friend Class PredictFileAvailableNotification
   Inherits Notification
 
 #Region "Notification Implementation"
@@ -12,7 +12,7 @@ Public Class PredictFileAvailableNotification
   ''' <summary>
   ''' Active exactly while CheckIfPredictFileIsAvailable reports a file.
   ''' </summary>
-  Public Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
+  Friend Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
     Return PredictIntegrationCommands.CheckIfPredictFileIsAvailable()
   End Function
 

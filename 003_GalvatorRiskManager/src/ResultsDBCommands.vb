@@ -41,7 +41,7 @@ Public Class ResultsDBCommands
                                                                        End Sub
 
                         ' Enumerable.Range(0, 1) yields a one-element array holding 0.
-                        Library.ExportToDB(settings, g_Context, progressHandler, Enumerable.Range(0, 1).ToArray, DestinationType.Local)
+                        Galvator.Risk.ResultsDB.Library.ExportToDB(settings, g_Context, progressHandler, Enumerable.Range(0, 1).ToArray, DestinationType.SQLite)
                         ' Set only after ExportToDB returns, so a cancelled export falls through
                         ' with no message beyond the log entry.
                         success = True

@@ -122,7 +122,7 @@ Public Class RiskApplication
             l_Version = FileUtil.FileVersion(System.Reflection.Assembly.GetExecutingAssembly.Location, 0)
             l_VersionMajor = CInt(l_Version.Substring(0, l_Version.IndexOf(".")))
             ' The build number is 0 when the registry value is missing.
-            l_BuildNumber = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(Product.DT_Tools, l_VersionMajor), "Product Build", 0)
+            l_BuildNumber = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(Product.Risk, l_VersionMajor, RegistryBranch.LocalMachine), "Product Build", 0)
             Dim l_ApplicationVersion As New ProductVersion(l_Version, l_BuildNumber)
 
             g_Context = New RiskContext(CType(p_AddinWorkbook, Microsoft.Office.Interop.Excel.Workbook), p_AddinCallbacks, g_DebugLog, l_ApplicationVersion)
@@ -295,7 +295,7 @@ Public Class RiskApplication
                 g_ExcelApplication.Workbooks.Add()
             End If
 
-            g_Context.AppEnabledState = AppEnabledState.Enabled
+            g_Context.AppEnabledState = AppEnabledState.FullyEnabled
             ' The interface starts in function-swapped mode if any known workbook has its
             ' functions swapped out.
             g_ExcelInterface.SetUIMode(If(g_Context.KnownWorkbooks.HasFunctionSwappedOutWorkbook, InterfaceMode.FunctionSwapped, InterfaceMode.Enabled), True)
@@ -303,7 +303,7 @@ Public Class RiskApplication
             If g_Context.Preferences.ShowWelcomeScreenAtStartup Then
                 RiskMenuCommands.DisplayWelcomeScreen()
             End If
-            LicenseExpirationNotification.DisplayMessageAtBootupIfAppropriate(g_Context, AddressOf RiskMenuCommands.DisplayLicenseManager)
+            DT.XLUtil.LicenseExpirationNotification.DisplayMessageAtBootupIfAppropriate(g_Context, AddressOf RiskMenuCommands.DisplayLicenseManager)
 
             ' This is read again because the licence message above can open the licence
             ' manager.
@@ -413,7 +413,7 @@ Public Class RiskApplication
         End If
 
         'Unload the dtools DLL
-        If m_DtoolsInitialized Then g_returnVal = Dtools.UnInitializeXLL(Product.DT_Tools)
+        If m_DtoolsInitialized Then g_returnVal = Dtools.UnInitializeXLL(Product.Risk)
 
         'Un-initialize EvLib
         If m_EvLibInitialized Then

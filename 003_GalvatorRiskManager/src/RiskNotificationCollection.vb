@@ -1,7 +1,7 @@
 Imports Galvator.DT.Core
 Imports Galvator.DT.XLUtil
 
-Public Class RiskNotificationCollection
+Friend Class RiskNotificationCollection
   Inherits NotificationCollection
 
 #Region "Public methods and properties"

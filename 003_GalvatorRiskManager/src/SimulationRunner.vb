@@ -20,6 +20,8 @@ Partial Friend Class SimulationRunner
     Private m_SimulationNames As String()
 	Private m_AdvancedAnalysisCollectDistributionSamples As CollectDistributionSamples
 	Private m_AfterSimulationPrivateCallback As String
+	Private m_SimulationWasCancelled As Boolean
+	Private m_BadResultMutex As Boolean
 
 	Private m_ProgressWindow As ProgressWindow = Nothing
 
@@ -292,7 +294,7 @@ Partial Friend Class SimulationRunner
                 ' raised. The first argument is True when iterations are automatic, and the window
                 ' is flagged as advanced for advanced analysis or while SRA phase reports run.
                 SerializationUtil.SerializeObjectToTempFile(New ProgressWindowStartupConfiguration(SimulationSettings.NumIterations = -1, g_Context.ExcelHwnd, Localization.DebugMode, m_IsAdvancedAnalysis Or isSRA, False))
-                ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.ShowSimulationProgressBar) = True
+                ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.CreateProgressWindowInProgressProcessRequested) = True
             End If
 
 
@@ -545,7 +547,7 @@ Partial Friend Class SimulationRunner
 	End Property
 
 	Private Sub CloseProgressWindow()
-        ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.CloseSimulationProgressBar) = True
+        ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.CloseProgressWindowInProgressProcessRequested) = True
 	End Sub
 
 	Public Overrides Sub UpdateLiveWindows()

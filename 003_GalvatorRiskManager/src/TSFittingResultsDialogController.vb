@@ -20,7 +20,7 @@ Friend Class TSFittingResultsDialogController
     ''' go back to the settings; any other close returns True. The Using block disposes the dialog
     ''' after the call.
     ''' </summary>
-    Public Shared Function Display(p_Setup As TSFittingSetup, p_Input As FitInput, p_Results As FitResults, Optional p_Parent As Form = Nothing) As Boolean
+    Public Shared Function Display(p_Setup As TSFittingSetup, p_Input As DT.TimeSeries.FitInput, p_Results As DT.TimeSeries.FitResults, Optional p_Parent As Form = Nothing) As Boolean
         Using l_Dialog As New TSFittingResultsDialog(g_Context)
             Dim l_Controller As New TSFittingResultsDialogController(l_Dialog)
             Return l_Controller.DisplayDialog(p_Setup, p_Input, p_Results, p_Parent)
@@ -42,7 +42,7 @@ Friend Class TSFittingResultsDialogController
 #End Region 'Constructor
 
 
-    Private Function DisplayDialog(p_Setup As TSFittingSetup, p_Input As FitInput, p_Results As FitResults, p_Parent As Form) As Boolean
+    Private Function DisplayDialog(p_Setup As TSFittingSetup, p_Input As DT.TimeSeries.FitInput, p_Results As DT.TimeSeries.FitResults, p_Parent As Form) As Boolean
         ' The view is filled before the modal call, which blocks until the dialog closes.
         m_View.UpdateWindow(p_Setup, p_Input, p_Results)
 

@@ -313,14 +313,14 @@ Friend Class WhatIfAnalysisDataMultiWindowController
         End If
     End Sub
 
-    Public Shadows Sub GenerateReportRequested(p_ReportType As Reporting.ReportDestinationType) Handles m_View.GenerateReportRequested
+    Public Shadows Sub GenerateReportRequested(p_ReportType As DT.Reporting.ReportDestinationType) Handles m_View.GenerateReportRequested
         Dim l_Report = New Reporting.Report(New Reporting.DXReportObject)
         With l_Report
             .DevExReport.ReportOutput = p_ReportType
             .DevExReport.ReportName = Form.Text
             .DevExReport.ExportAsValue = True
 
-            If (.DevExReport.ReportOutput = Reporting.ReportDestinationType.Excel) Then
+            If (.DevExReport.ReportOutput = DT.Reporting.ReportDestinationType.Excel) Then
                 ' Cancelling the Excel destination prompt abandons the report before anything
                 ' is generated.
                 If Not Reporting.ExcelReportDestinationQueryDialog.QueryUser(g_Context, Form, .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook) Then

@@ -123,7 +123,7 @@ Friend Class WhatIfAnalysisRunner
 
         ' The app stays Disabled during setup and becomes Busy only after SetupSim8 succeeds
         ' and was not cancelled.
-        g_Context.AppEnabledState = AppEnabledState.Disabled
+        g_Context.AppEnabledState = AppEnabledState.FullyDisabled
 
         ' The engine is given NumRuns as its iteration count, and m_SimulationNames holds
         ' exactly NumRuns names.
@@ -495,7 +495,7 @@ Friend Class WhatIfAnalysisRunner
     End Sub
 
     Private Sub RunningSimulationUpdate_PauseSimulation()
-        g_Context.AppEnabledState = AppEnabledState.Enabled
+        g_Context.AppEnabledState = AppEnabledState.FullyEnabled
         ' ScreenUpdating is saved so that it can be turned on during the pause and restored
         ' afterwards.
         Dim l_CurrentScreenUpdateState As Boolean = g_ExcelApplication.ScreenUpdating
@@ -597,6 +597,11 @@ Friend Class WhatIfAnalysisRunner
 
     Private m_WhatIfAnalysisSettings As Main.WhatIfAnalysisSettings
     Private m_UpdatePeriodIsDynamic As Boolean = False
+    Private m_SimulationNames As String()
+    Private m_AfterSimulationPrivateCallback As String
+    Private m_OldStanderdRecalcBehavior As StandardRecalcBehavior
+    Private m_SimulationWasCancelled As Boolean
+    Private m_BadResultMutex As Boolean
 
     Private m_ModelData As WhatIfAnalysisModelData = Nothing
 

@@ -1,0 +1,31 @@
+Public Class StartTests
+
+    Shared Sub New()
+        UseTestFolderAsSystemDirectory()
+    End Sub
+
+    <Fact>
+    Public Sub StartIsRefusedAtTheLicenceCheckAndLeavesNothingBehind()
+        Dim l_Workbook = NewAddinWorkbook()
+        Dim l_Excel = l_Workbook.Application
+        l_Excel.EnableEvents = True
+        l_Excel.DisplayAlerts = True
+        Dim l_Shown As New List(Of String)
+        Dim l_Error = ClosingWindows(Sub() Dim l_App As New RiskApplication(l_Workbook, Nothing), l_Shown)
+        ' The refusal opens the licence manager; closing it cancels the start (under Mono the manager may stop
+        ' before its window, inside the licence dialog controller).
+        Assert.NotNull(l_Error)
+        If TypeOf l_Error Is OperationCanceledException Then
+            Assert.Contains("LicenseDisplayDialog", l_Shown)
+        Else
+            Assert.Contains("LicenseDisplayDialogController.Display", l_Error.StackTrace)
+        End If
+        Assert.Contains("CheckOutLicense", l_Error.StackTrace)
+        ' The failed start shuts down: no licence, no application object, and Excel's settings are given back.
+        Assert.Null(g_Context?.License)
+        Assert.Null(g_Application)
+        Assert.True(l_Excel.EnableEvents)
+        Assert.True(l_Excel.DisplayAlerts)
+    End Sub
+
+End Class
