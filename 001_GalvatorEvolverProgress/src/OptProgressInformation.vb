@@ -73,8 +73,8 @@ Friend Class OptProgressInformation
   Private m_BestTrialNumber As Integer = 0
 
 
-  Private m_TargetFormatter As OptimizationNumberFormatter
-  Private m_AdjustableCellFormatter As OptimizationNumberFormatter()
+  Private m_TargetFormatter As DT.XLUtil.OptimizationNumberFormatter
+  Private m_AdjustableCellFormatter As DT.XLUtil.OptimizationNumberFormatter()
   Private m_FormattersDefined As Boolean
 
   Private m_ShowExcelRecalcuations As Galvator.Evolver.Main.OptimizerShowRecalculations
@@ -137,18 +137,18 @@ Friend Class OptProgressInformation
       ' StopPending set by StopInitiated survives only in that case; any of the four listed
       ' statuses overwrites it.
       Select Case EvPopGetRunStatus(g_ProductContext, m_Configuration.PopHandle)
-        Case EvRunStatus.RunStatusPopInitializing : m_ProgressMode = OptimizationProgressMode.Initializing
+        Case EvRunStatus.Initializing : m_ProgressMode = OptimizationProgressMode.Initializing
 
-        Case EvRunStatus.RunStatusPopRunning : m_ProgressMode = OptimizationProgressMode.Running
+        Case EvRunStatus.Optimizing : m_ProgressMode = OptimizationProgressMode.Running
 
-        Case EvRunStatus.RunStatusPopPaused : m_ProgressMode = OptimizationProgressMode.Paused
+        Case EvRunStatus.Paused : m_ProgressMode = OptimizationProgressMode.Paused
 
-        Case EvRunStatus.RunStatusPopStopping : m_ProgressMode = OptimizationProgressMode.Stopping
+        Case EvRunStatus.MarkToStop : m_ProgressMode = OptimizationProgressMode.Stopping
       End Select
 
       m_TrialsUnderWay = WatcherXLChannel_NumTrialUnderWay
 
-      If m_Configuration.AnalysisType = OptimizerAnalysisType.OptAnalysisStandard Then
+      If m_Configuration.AnalysisType = OptimizerAnalysisType.Standard Then
 
         ' The flag takes the return of GetOptimizationResult, so the original values are retried
         ' on every Update until one read succeeds. The last and best solutions are only read on
@@ -165,7 +165,7 @@ Friend Class OptProgressInformation
           ' optNumber and optTemp are discarded. m_EVTimerValue is replaced from the population
           ' below, and m_ProgressStep may be replaced from the record counts in
           ' DetermineDisplayableRuntimeVariables.
-          m_OriginalValuesInitialized = GetOptimizationResult(m_Context, OptimizerWhichSolution.OptSolutionOriginal, m_Configuration.LogPath,
+          m_OriginalValuesInitialized = GetOptimizationResult(m_Context, OptimizerWhichSolution.Original, m_Configuration.LogPath,
                                                               optNumber, m_ProgressStep, m_EVTimerValue,
                                                               m_OriginalValueWithoutPenalties,
                                                               m_OriginalValueWithPenalties,
@@ -179,7 +179,7 @@ Friend Class OptProgressInformation
 
         Else
           ' If downloaded while running or after paused
-          GetOptimizationResult(m_Context, OptimizerWhichSolution.OptSolution_Optimization_Last, m_Configuration.LogPath,
+          GetOptimizationResult(m_Context, OptimizerWhichSolution.Last, m_Configuration.LogPath,
                                 optNumber, m_ProgressStep, m_EVTimerValue,
                                 m_LastValueWithoutPenalties,
                                 m_LastValueWithPenalties,
@@ -193,7 +193,7 @@ Friend Class OptProgressInformation
 
           ' Best is read after last, and both write m_ProgressStep and m_EVTimerValue, so the
           ' values from the best read are the ones that stand.
-          GetOptimizationResult(m_Context, OptimizerWhichSolution.OptSolutionBest, m_Configuration.LogPath,
+          GetOptimizationResult(m_Context, OptimizerWhichSolution.Best, m_Configuration.LogPath,
                                 optNumber, m_ProgressStep, m_EVTimerValue,
                                 m_BestValueWithoutPenalties,
                                 m_BestValueWithPenalties,
@@ -210,7 +210,7 @@ Friend Class OptProgressInformation
 
         End If
 
-      ElseIf m_Configuration.AnalysisType = OptimizerAnalysisType.OptAnalysisEfficientFrontier Then
+      ElseIf m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
         m_EFCurrentConstrainingValue = WatcherXLChannel_EFCurrentConstrainingValue
         m_EFNumOptimizationUnderWay = WatcherXLChannel_EFNumOptimizationUnderWay
         ' CInt rounds the channel value to the nearest integer, with ties going to even. This
@@ -374,13 +374,13 @@ Friend Class OptProgressInformation
     End Get
   End Property
 
-  Friend ReadOnly Property TargetFormatter As OptimizationNumberFormatter
+  Friend ReadOnly Property TargetFormatter As DT.XLUtil.OptimizationNumberFormatter
     Get
       Return m_TargetFormatter
     End Get
   End Property
 
-  Friend ReadOnly Property AdjustableCellFormatter As OptimizationNumberFormatter()
+  Friend ReadOnly Property AdjustableCellFormatter As DT.XLUtil.OptimizationNumberFormatter()
     Get
       Return m_AdjustableCellFormatter
     End Get
@@ -541,7 +541,7 @@ Friend Class OptProgressInformation
   Private Sub DetermineDisplayableRuntimeVariables()
     Dim optNumberTrialsUnderway As Double = 0
 
-    If m_Configuration.AnalysisType = OptimizerAnalysisType.OptAnalysisEfficientFrontier Then
+    If m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
       optNumberTrialsUnderway = WatcherXLChannel_NumTrialUnderWay
 
     Else
@@ -607,7 +607,7 @@ Friend Class OptProgressInformation
     Dim text As String
 
     ' Efficient Frontier takes precedence over ConstraintSolverMode.
-    If m_Configuration.AnalysisType = OptimizerAnalysisType.OptAnalysisEfficientFrontier Then
+    If m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
       text = GetStatusString_EfficientFrontier()
 
     Else
@@ -698,17 +698,17 @@ ErrorHandler:
     '   aborted).
     If Double.IsNaN(BestValueWithPenalties) Then
       bestText = GetWatcherLocalizedString("StatusLabel_BestNA",
-                                           FormatOptimizationValue(BestValueWithPenalties, OptQuantityType.QuantityTypeTarget, -1, False))
+                                           FormatOptimizationValue(BestValueWithPenalties, OptQuantityType.TargetCell, -1, False))
 
     Else
       bestText = GetWatcherLocalizedString("StatusLabel_BestValue",
-                                           FormatOptimizationValue(BestValueWithPenalties, OptQuantityType.QuantityTypeTarget, -1, True),
+                                           FormatOptimizationValue(BestValueWithPenalties, OptQuantityType.TargetCell, -1, True),
                                            CStr(BestTrialNumber))
     End If
 
     ' We should always have the original case.  It should never be NaN.
     Dim originalText As String = GetWatcherLocalizedString("StatusLabel_Original",
-                                                           FormatOptimizationValue(OriginalValueWithPenalties, OptQuantityType.QuantityTypeTarget, -1, True))
+                                                           FormatOptimizationValue(OriginalValueWithPenalties, OptQuantityType.TargetCell, -1, True))
 
     GetStatusString_RegularMode = $"{bestText} {originalText} {trialsText} {runtimeText}"
 
@@ -720,13 +720,13 @@ ErrorHandler:
     Dim value As Double
 
     Select Case p_WhichSolution
-      Case OptimizerWhichSolution.OptSolutionBest
+      Case OptimizerWhichSolution.Best
         value = m_BestValueWithPenalties
 
-      Case OptimizerWhichSolution.OptSolutionOriginal
+      Case OptimizerWhichSolution.Original
         value = m_OriginalValueWithPenalties
 
-      Case OptimizerWhichSolution.OptSolution_Optimization_Last
+      Case OptimizerWhichSolution.Last
         value = m_LastValueWithPenalties
 
       Case Else
@@ -740,15 +740,15 @@ ErrorHandler:
   Public Sub GetAdjustableCellValues(whichSolution As OptimizerWhichSolution,
                                      ByRef theGenes As Double())
     Select Case whichSolution
-      Case OptimizerWhichSolution.OptSolutionBest
+      Case OptimizerWhichSolution.Best
         ' The internal array itself is handed out, not a copy, so changes made by the caller show
         ' up here.
         theGenes = m_BestAdjustableCellValues
 
-      Case OptimizerWhichSolution.OptSolutionOriginal
+      Case OptimizerWhichSolution.Original
         theGenes = m_OriginalAdjustableCellValues
 
-      Case OptimizerWhichSolution.OptSolution_Optimization_Last
+      Case OptimizerWhichSolution.Last
         theGenes = m_LastAdjustableCellValues
 
       Case Else
@@ -759,14 +759,14 @@ ErrorHandler:
   Public Sub GetConstraintValues(ByVal p_WhichSolution As OptimizerWhichSolution, ByRef p_ConstraintValues As Double())
 
     Select Case p_WhichSolution
-      Case OptimizerWhichSolution.OptSolutionBest
+      Case OptimizerWhichSolution.Best
         ' Only the first constraint array is exposed here.
         p_ConstraintValues = m_BestConstraintArray1
 
-      Case OptimizerWhichSolution.OptSolutionOriginal
+      Case OptimizerWhichSolution.Original
         p_ConstraintValues = m_OriginalConstraintArray1
 
-      Case OptimizerWhichSolution.OptSolution_Optimization_Last
+      Case OptimizerWhichSolution.Last
         p_ConstraintValues = m_LastConstraintArray1
 
       Case Else
@@ -780,13 +780,13 @@ ErrorHandler:
   Private Sub DefineValueFormatters()
     ' Formatters are built once from the configuration; later calls reuse them.
     If Not m_FormattersDefined Then
-      m_TargetFormatter = New OptimizationNumberFormatter(g_ProductContext, OptQuantityType.QuantityTypeTarget, m_Configuration.TargetCellValuesTreatedAsDates, False, m_Configuration.TargetCellNumberFormat)
+      m_TargetFormatter = New DT.XLUtil.OptimizationNumberFormatter(g_ProductContext, OptQuantityType.TargetCell, m_Configuration.TargetCellValuesTreatedAsDates, False, m_Configuration.TargetCellNumberFormat)
 
       ' With zero adjustable cells this creates an empty array, and the loop below does nothing.
       ReDim m_AdjustableCellFormatter(m_Configuration.AllAdjustableCellNames_Count - 1)
 
       For i As Integer = 0 To m_AdjustableCellFormatter.Length - 1
-        m_AdjustableCellFormatter(i) = New OptimizationNumberFormatter(g_ProductContext, OptQuantityType.QuantityTypeAdjustable, m_Configuration.AllAdjustableCells_IsDate(i), m_Configuration.AllAdjustableCells_IsInteger(i), m_Configuration.AllAdjustableCellNumberFormat(i))
+        m_AdjustableCellFormatter(i) = New DT.XLUtil.OptimizationNumberFormatter(g_ProductContext, OptQuantityType.AdjustableCell, m_Configuration.AllAdjustableCells_IsDate(i), m_Configuration.AllAdjustableCells_IsInteger(i), m_Configuration.AllAdjustableCellNumberFormat(i))
       Next
 
       m_FormattersDefined = True
@@ -799,14 +799,14 @@ ErrorHandler:
                                           Optional ByVal p_DisallowDecimalPointIntegers As Boolean = False) As String
 
     Dim text As String = ""
-    Dim formatter As OptimizationNumberFormatter
+    Dim formatter As DT.XLUtil.OptimizationNumberFormatter
 
     Select Case p_QuantityType
 
-      Case OptQuantityType.QuantityTypeTarget
+      Case OptQuantityType.TargetCell
         formatter = m_TargetFormatter
 
-      Case OptQuantityType.QuantityTypeAdjustable
+      Case OptQuantityType.AdjustableCell
         If m_AdjustableCellFormatter Is Nothing Then
           Return text  ' Nothing
         End If
@@ -814,7 +814,7 @@ ErrorHandler:
         ' here.
         formatter = m_AdjustableCellFormatter(p_Index)
 
-      Case OptQuantityType.QuantityTypeConstraint
+      Case OptQuantityType.ConstrainedCell
         ' Constraints have no formatter and always format to an empty string.
         Return text ' Nothing
 

@@ -45,7 +45,7 @@ Friend Class OptProgressWindowSmall
         If m_Configuration.ConstraintSolverMode Then
             Localizer.SetWindowCaption("ConstraintSolver")
         Else
-            Dim modeExtension As String = If(m_Configuration.AnalysisType = OptimizerAnalysisType.EF, "_EF", "")
+            Dim modeExtension As String = If(m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier, "_EF", "")
             Localizer.SetWindowCaption($"SingleCPU{modeExtension}")
         End If
 
@@ -66,7 +66,7 @@ Friend Class OptProgressWindowSmall
 
         ' In EF mode, rows 4 and 5 (Original and Best) are hidden. The panel and client area
         ' shrink by the same amount so no blank band is left.
-        If m_Configuration.AnalysisType = OptimizerAnalysisType.EF Then
+        If m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
             Dim rowsToHide As New List(Of Integer) From {4, 5}
             Dim reductionInHeight As Integer = OptSharedXLWatcherUtils.HideTableLayoutRows(tlpProgressInformation, rowsToHide)
             Me.DXPanelRoot.Height -= reductionInHeight
@@ -185,8 +185,8 @@ Friend Class OptProgressWindowSmall
                 DXTextOriginal.Text = ConstraintSolver_ObjFuncValToDisplayString(m_ProgressInfo.OriginalValueWithPenalties, m_Configuration.ConstraintSolverMode)
                 DXTextBest.Text = ConstraintSolver_ObjFuncValToDisplayString(m_ProgressInfo.BestValueWithPenalties, m_Configuration.ConstraintSolverMode)
             Else
-                DXTextOriginal.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.OriginalValueWithPenalties)
-                DXTextBest.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.BestValueWithPenalties)
+                DXTextOriginal.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.OriginalValueWithPenalties, OptQuantityType.TargetCell)
+                DXTextBest.Text = m_ProgressInfo.FormatOptimizationValue(m_ProgressInfo.BestValueWithPenalties, OptQuantityType.TargetCell)
             End If
 
             ' Make sure we're still on top.
@@ -388,8 +388,8 @@ Friend Class OptProgressWindowSmall
         Dim items As DevExpress.Utils.Menu.DXMenuItemCollection = dropDownControl.Items
         ' Items are rebuilt on every open, so they reflect the current m_ProgressInfo. Each item
         ' raises CommandShowExcelRecalcuations with its own option.
-        items.Add(CreateShowExcelRecalculationsMenuItem(Context, m_ProgressInfo, OptimizerShowRecalculations.NoShowRecalcs, Sub(sender2 As Object, e2 As EventArgs) RaiseEvent CommandShowExcelRecalcuations(OptimizerShowRecalculations.NoShowRecalcs), False))
-        items.Add(CreateShowExcelRecalculationsMenuItem(Context, m_ProgressInfo, OptimizerShowRecalculations.ShowLastBestTrial, Sub(sender2 As Object, e2 As EventArgs) RaiseEvent CommandShowExcelRecalcuations(OptimizerShowRecalculations.ShowLastBestTrial), False))
-        items.Add(CreateShowExcelRecalculationsMenuItem(Context, m_ProgressInfo, OptimizerShowRecalculations.ShowAllTrials, Sub(sender2 As Object, e2 As EventArgs) RaiseEvent CommandShowExcelRecalcuations(OptimizerShowRecalculations.ShowAllTrials), False))
+        items.Add(CreateShowExcelRecalculationsMenuItem(Context, m_ProgressInfo, OptimizerShowRecalculations.ShowRecalcOff, Sub(sender2 As Object, e2 As EventArgs) RaiseEvent CommandShowExcelRecalcuations(OptimizerShowRecalculations.ShowRecalcOff), False))
+        items.Add(CreateShowExcelRecalculationsMenuItem(Context, m_ProgressInfo, OptimizerShowRecalculations.ShowRecalcBest, Sub(sender2 As Object, e2 As EventArgs) RaiseEvent CommandShowExcelRecalcuations(OptimizerShowRecalculations.ShowRecalcBest), False))
+        items.Add(CreateShowExcelRecalculationsMenuItem(Context, m_ProgressInfo, OptimizerShowRecalculations.ShowRecalcOn, Sub(sender2 As Object, e2 As EventArgs) RaiseEvent CommandShowExcelRecalcuations(OptimizerShowRecalculations.ShowRecalcOn), False))
     End Sub
 End Class

@@ -15,7 +15,7 @@ Public Class OptWatcherConfiguration
     ''' Kept out of serialization, so a deserialized copy starts with no cached formatter and
     ''' builds a new one on its first EFConstrainedCellNumberFormatter call.
     ''' </summary>
-    <NonSerialized> Private m_EFConstraintCellNumberFormatter As OptimizationNumberFormatter
+    <NonSerialized> Private m_EFConstraintCellNumberFormatter As DT.XLUtil.OptimizationNumberFormatter
 #End Region ' Private member variables
 
 #Region " Properties "
@@ -82,6 +82,13 @@ Public Class OptWatcherConfiguration
     Public Property AllConstraints_IsDate As New List(Of Boolean)
 
     Public Property AllConstraints_NumberFormat As New List(Of String)
+    ' The watcher window shared with the simulation optimizer reads these. An Evolver target and its constraints are
+    ' plain cell values: not distributed, with the Value statistic, unless the run server sets otherwise.
+    Public Property TargetIsDistributed As Boolean
+    Public Property TargetDistributionStatistic As OptimizerStatistic = OptimizerStatistic.Value
+    Public Property AllConstraints_DistributionStatistic As New List(Of OptimizerStatistic)
+    Public Property AllConstraints_IsDistributed As New List(Of Boolean)
+    Public Property AllConstraints_DistributedRange As New List(Of Double)
     Public Property AnalysisType As OptimizerAnalysisType
 
     ' -------------------------------------------------------
@@ -205,6 +212,18 @@ Public Class OptWatcherConfiguration
         Return AllConstraints_NumberFormat(p_Index)
     End Function
 
+    Public Function AllConstraints_IsDistributed_Item(p_Index As Integer) As Boolean
+        Return p_Index < AllConstraints_IsDistributed.Count AndAlso AllConstraints_IsDistributed(p_Index)
+    End Function
+
+    Public Function AllConstraints_DistributionStatistic_Item(p_Index As Integer) As OptimizerStatistic
+        Return If(p_Index < AllConstraints_DistributionStatistic.Count, AllConstraints_DistributionStatistic(p_Index), OptimizerStatistic.Value)
+    End Function
+
+    Public Function AllConstraints_DistributedRange_Item(p_Index As Integer) As Double
+        Return If(p_Index < AllConstraints_DistributedRange.Count, AllConstraints_DistributedRange(p_Index), 0.0)
+    End Function
+
     ''' <summary>
     ''' Counts only AllConstraints_IsDate. AllConstraints_NumberFormat must hold at least as
     ''' many entries, or AllConstraints_NumberFormat_Item fails in a loop bounded by this count.
@@ -227,12 +246,12 @@ Public Class OptWatcherConfiguration
     ''' before the first call, because later changes do not reach the returned formatter. The
     ''' field is assigned only here, so only a serialization round trip clears it.
     ''' </summary>
-    Public Function EFConstrainedCellNumberFormatter(p_Context As ProductContext) As OptimizationNumberFormatter
+    Public Function EFConstrainedCellNumberFormatter(p_Context As ProductContext) As DT.XLUtil.OptimizationNumberFormatter
         If m_EFConstraintCellNumberFormatter Is Nothing Then
-            m_EFConstraintCellNumberFormatter = New OptimizationNumberFormatter(
-                OptimizerStatistic.ConstraintBase,
+            m_EFConstraintCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(
+                OptimizerStatistic.Value,
                 p_Context,
-                OptQuantityType.EFConstrainingCell,
+                OptQuantityType.ConstrainedCell,
                 EFConstrainedCellValuesTreatedAsDates,
                 100,
                 EFConstraintCellNumberFormat)

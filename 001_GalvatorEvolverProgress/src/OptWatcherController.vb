@@ -108,7 +108,7 @@ Public Class OptWatcherController
         l_WatcherStoppingInformation.EFNumTrialsDone = If(m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count = 0, 0, CType(CType(m_ProgressInfo.LastTrial, Double) / CType((m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count), Double), Integer))
         m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.Best, l_WatcherStoppingInformation.BestConstraintArray)
         m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.Original, l_WatcherStoppingInformation.OriginalConstraintArray)
-        m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.LastTrial, l_WatcherStoppingInformation.LastConstraintArray)
+        m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.Last, l_WatcherStoppingInformation.LastConstraintArray)
         l_WatcherStoppingInformation.VisitedTabs = m_ProgressInfo.VisitedTabs
         l_WatcherStoppingInformation.WatcherDisplayed = m_ProgressInfo.WatcherDisplayed
 
@@ -288,7 +288,7 @@ Public Class OptWatcherController
         ' Only a paused run is set back to Running. Otherwise the call just refreshes the windows
         ' and timers.
         If m_ProgressInfo.ProgressMode = OptimizationProgressMode.Paused Then
-            OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.Running)
+            OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.Optimizing)
         End If
 
         ProcessProgressWindowUpdateRequest(True, True)
@@ -309,7 +309,7 @@ Public Class OptWatcherController
         If Not (m_ProgressInfo.ProgressMode = OptimizationProgressMode.Paused Or m_IsPaused) Then
 
             If m_ProgressInfo.ProgressMode = OptimizationProgressMode.Running Then
-                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.PausePending)
+                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.MarkToPause)
             End If
 
             ProcessProgressWindowUpdateRequest(True, True)
@@ -343,7 +343,7 @@ Public Class OptWatcherController
             'Otherwise other trials after the best trial get evaluated and the best trial appears
             'as red in the watcher.
             If l_ProgressMode <> OptimizationProgressMode.Paused Then
-                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.PausePending)
+                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.MarkToPause)
             End If
             ProgressWindows_Stoptimers()
 
@@ -386,13 +386,13 @@ Public Class OptWatcherController
             ' After a confirmed stop, timers resume even if the run was paused, so the windows
             ' keep updating until the stop completes.
             If l_Confirmed Then
-                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.StopPending)
+                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, EvLib.EvRunStatus.MarkToStop)
                 m_ProgressInfo.StopInitiated()
                 ProgressWindows_Resumetimers()
                 ProcessProgressWindowUpdateRequest(True, True)
 
             Else
-                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, If(l_ProgressMode = OptimizationProgressMode.Paused, EvLib.EvRunStatus.PauseDone, EvLib.EvRunStatus.Running))
+                OptSharedXLWatcherUtils.SetRunningState(m_Configuration.PopHandle, If(l_ProgressMode = OptimizationProgressMode.Paused, EvLib.EvRunStatus.Paused, EvLib.EvRunStatus.Optimizing))
                 ProgressWindowsResumePreviousStatus()
                 ' A paused run is not refreshed after a declined stop, so the paused display stays
                 ' as it was.

@@ -72,11 +72,11 @@ Module Utilities
 
 	Public Function ShowExcelRecalculationsToDisplayString(p_Context As DT.Core.ProductContext, ByVal p_Option As OptimizerShowRecalculations) As String
 		Select Case p_Option
-			Case OptimizerShowRecalculations.Recalculate_EveryNewBestTrial
+			Case OptimizerShowRecalculations.ShowRecalcBest
 				Return p_Context.ResourceString(LocalizedStringCategory.Evolver, "EvolverApplication_ShowExcelRecalculationsOption_RecalculateEveryNewBestTrial")
-			Case OptimizerShowRecalculations.Recalculate_EveryTrial
+			Case OptimizerShowRecalculations.ShowRecalcOn
 				Return p_Context.ResourceString(LocalizedStringCategory.Evolver, "EvolverApplication_ShowExcelRecalculationsOption_RecalculateEveryTrial")
-			Case OptimizerShowRecalculations.DoNotUpdate
+			Case OptimizerShowRecalculations.ShowRecalcOff
 				Return p_Context.ResourceString(LocalizedStringCategory.Evolver, "EvolverApplication_ShowExcelRecalculationsOption_DoNotUpdate")
 			Case Else
 				' Unlike WatcherLogTrialsToDisplayString, an unknown option yields an empty

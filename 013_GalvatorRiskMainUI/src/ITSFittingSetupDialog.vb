@@ -8,6 +8,9 @@ Public Interface ITSFittingSetupDialog
 		Data = 0
 		Models
 		Report
+		Output
+		Results
+		Diagnostics
 	End Enum
 
 	Event SetAsDefaults As SetAsDefaultsEventHandler

@@ -462,6 +462,7 @@ Public Enum InterfaceMode
   ApplicationInitializing = 4
   ApplicationTerminating = 5
   FunctionsRemoved = 6
+  Contextual = 7
 
 End Enum
 
@@ -483,6 +484,7 @@ Public Enum MacroMode
   GoalSeekTool
   SolverTool
   EvolverTool
+  DoNotUseMacros
 
 End Enum
 
@@ -753,6 +755,7 @@ Public Enum OptimizerSolvingMethod
   Project
   Recipe
   Schedule
+  OptQuest
 
 End Enum
 
@@ -1257,6 +1260,10 @@ Public Enum RiskTableExportMenu
   PrintTable = 3
 
   SaveAsPDF = 4
+  CopySelection = 5
+  GenerateReport = 6
+  SendSummaryToWord = 7
+  SendSummaryToPowerPoint = 8
 End Enum
 
 
@@ -1286,6 +1293,7 @@ Public Enum RiskTableSettingsMenu
   Find = 2
   GroupRowsBy = 3
   TableSettings = 4
+  SortBy = 5
 End Enum
 
 Public Enum RiskTableStatusItemType

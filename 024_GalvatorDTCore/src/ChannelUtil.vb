@@ -12,7 +12,7 @@ Public Class ChannelUtil
 
     ' Utility method to wait for a boolean flag to be set. We normally then 
     ' erase the flag as part of the same method.
-    Public Shared Sub WaitForBooleanFlag(p_Flag As CrossProcessChannels, p_SecondsToWait As Integer, Optional p_HideFlag As Boolean = True)
+    Public Shared Function WaitForBooleanFlag(p_Flag As CrossProcessChannels, p_SecondsToWait As Integer, Optional p_HideFlag As Boolean = True) As Boolean
         Try
             ' Polls every 200 ms, 5 times per second; for example 3 s gives 15 polls. Zero or
             ' negative seconds means no wait.
@@ -20,17 +20,17 @@ Public Class ChannelUtil
                 System.Threading.Thread.Sleep(200)
 
                 If (CrossProcessChannel_BooleanValue(p_Flag)) Then
-                    Exit Sub
+                    Return True
                 End If
             Next i
         Finally
-            ' The flag is cleared whether it was seen, timed out or the read threw, so callers
-            ' cannot tell a timeout from success.
+            ' The flag is cleared whether it was seen, timed out or the read threw, so the
+            ' returned value (True once the flag was seen) is the only sign of success.
             If p_HideFlag Then
                 CrossProcessChannel_BooleanValue(p_Flag) = False
             End If
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' 176152 - Array list of values passed to Excel

@@ -101,7 +101,8 @@ Friend Module LocalizationInternal
     Friend Function LocalizedStringCategoryKeyPrefix(ByVal p_Category As LocalizedStringCategory) As String
         ' Every category needs a case here; an unlisted value throws ArgumentOutOfRangeException.
         Select Case p_Category
-            Case LocalizedStringCategory.None
+            ' Legacy keys are written in full ("DT_WinFormsProductContext_...").
+            Case LocalizedStringCategory.None, LocalizedStringCategory.Legacy
                 Return Nothing
             Case LocalizedStringCategory.EnumText
                 Return "EnumText"

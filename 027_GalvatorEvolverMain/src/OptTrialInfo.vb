@@ -15,5 +15,11 @@ Public Class OptTrialInfo
     Public Property ConstrainedCellsValues() As Double()
     Public Property EFConstrainedValue() As Double
     Public Property EFConstraintMetForSomeConstrainingValue() As Integer
+    ' The watcher's log columns of the trial's simulation (iterations and output statistics), when it has one.
+    Public Property Iterations() As Integer
+    Public Property OutputMean() As Double
+    Public Property OutputStdDev() As Double
+    Public Property OutputMin() As Double
+    Public Property OutputMax() As Double
 
 End Class

@@ -171,6 +171,19 @@ Public Enum OptimizerWhichSolution
 	Last = -5
 End Enum
 
+' How a run goes: a standard optimization, the efficient frontier, or the constraint solver.
+Public Enum OptimizationMode
+	Normal
+	EF
+	ConstraintSolver
+End Enum
+
+' Whether a finished run found any solution that meets the hard constraints.
+Public Enum OptimizationCompletionStatus
+	NoFeasibleSolution
+	FeasibleSolutions
+End Enum
+
 Public Enum InterfaceMode
 	Disabled = -1
 	Active
@@ -201,6 +214,13 @@ Public Enum HelpContext
 	DIALOG_OPTIMIZATION_SETTINGS_MACROS_TAB
 	Optimization_EfficientFrontier_Advanced_SolutionManager
 	GeneralPreferencesDialog
+	IDH_riskoptimizerwatcherprogresstab
+	IDH_riskoptimizerwatchersummarytab
+	IDH_riskoptimizerwatcherlogtab
+	IDH_riskoptimizerwatcherdiversitytab
+	IDH_riskoptimizerwatcherpopulationtab
+	IDH_riskoptimizerwatcherstoppingoptionstab
+	IDH_constraintsolver
 End Enum
 
 ' The table pop-up menu items, as in the Risk table (keys Table_PopUpMenu_MenuItem_<name>).

@@ -27,9 +27,9 @@ Public Class EfficientFrontierUtils
         ' Each listed operator maps to a VB6 infinity. An operator not listed here leaves the
         ' Select, and the function returns 0, the Double default.
         Select Case p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFOperator_Cached
-            Case OptimizerConstraintOperator.GreaterThanOrEqualTo
+            Case OptimizerConstraintOperator.GreaterOrEqual
                 Return DT.Core.DoubleUtil.VB6NegativeInfinity
-            Case OptimizerConstraintOperator.LessThanOrEqualTo
+            Case OptimizerConstraintOperator.LessOrEqual
                 Return DT.Core.DoubleUtil.VB6PositiveInfinity
             Case OptimizerConstraintOperator.Minimize
                 Return DT.Core.DoubleUtil.VB6NegativeInfinity

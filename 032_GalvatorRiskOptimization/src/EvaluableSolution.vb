@@ -28,7 +28,7 @@ Friend Class EvaluableSolution
         ' whether the original values were forced on the first trial.
         Dim l_SolutionIDDtools As Integer = OptQuestUtils.OptQuestSolutionID_To_DtoolsSolutionID(SolutionID_OptQuest, m_Context.OptRunInfo.OQOriginalValuesWereForcedOnFirstTrial)
         If Me.m_Context.DebugLog.Enabled Then Me.m_Context.DebugLog.WriteText("About to call RiskOptMultiCoreRunVB with l_SolutionIDDtools " & l_SolutionIDDtools)
-        If Me.m_Context.DebugLog.Enabled Then Me.m_Context.DebugLog.WriteEnumerable(l_AdjustableCellValues, "l_AdjustableCellValues that's getting passed to RiskOptMultiCoreRunVB")
+        If Me.m_Context.DebugLog.Enabled Then Me.m_Context.DebugLog.WriteEnumerable(l_AdjustableCellValues, "l_AdjustableCellValues that's getting passed to RiskOptMultiCoreRunVB", 20)
         DT.XLUtil.Dtools.RiskOptMultiCoreRunVB(Me.m_Context, l_AdjustableCellValues, l_SolutionIDDtools)
 
     End Sub

@@ -86,7 +86,7 @@ Public Class EvaluatedSolution
         ' into this one.
         ReDim m_RequirementValuesToPassToOptQuest(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
         ReDim m_RequirementValuesToSendToLog(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
-        Me.GetConstraintValues(OptimizerOQConstraintTempColumn.UsedForOptQuestConstraint, l_ConstraintValues) 'this method uses the config of the adjustable cells in the model to find the return values from Dtools
+        Me.GetConstraintValues(OptimizerOQConstraintTempColumn.RequirementValueFinal, l_ConstraintValues) 'this method uses the config of the adjustable cells in the model to find the return values from Dtools
         m_RequirementsEvaluateToError = False
         'OK, we add all the idiosyncracies associated with each atomic constraints requirement value here...
         Dim l_AtomicConstraintObject As OptAtomicConstraint
@@ -209,7 +209,7 @@ Public Class EvaluatedSolution
             Select Case whichStatistic
                 Case OptimizerStatistic.Mean
                     l_ReturnedValueIndex = 1 + l_ReturnOffs
-                Case OptimizerStatistic.StandardDeviation
+                Case OptimizerStatistic.StdDeviation
                     l_ReturnedValueIndex = 2 + l_ReturnOffs
                 Case OptimizerStatistic.CertaintyToMinimum
                     l_ReturnedValueIndex = 3 + l_ReturnOffs

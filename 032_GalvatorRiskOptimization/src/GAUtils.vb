@@ -23,7 +23,7 @@ Public Class GAUtils
         Dim l_Constraint As OptAtomicConstraint
         For l_i = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
             l_Constraint = p_Context.OptRunInfo.AtomicConstraintObjects(l_i)
-            If l_Constraint.ParentConstraint.ConstraintType = OptimizerConstraintType.HardConstraint Then
+            If l_Constraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                 l_ConstraintID = 0
             Else
                 l_ConstraintID = 1
@@ -72,46 +72,46 @@ Public Class GAUtils
                 ' The deviation cell is this row's OutputValue4. Its address is only refreshed
                 ' here, and it is read later by the soft penalty formula and by OutputValue5 in
                 ' solver mode.
-                If p_Context.OptRunInfo.ConstraintSolverMode Or .ParentConstraint.ConstraintType = OptimizerConstraintType.SoftConstraint Then
-                    l_TargetCellAddress = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue4).Address
+                If p_Context.OptRunInfo.ConstraintSolverMode Or .ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
+                    l_TargetCellAddress = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.Deviation).Address
                 End If
-                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.AtomicConstraintIndex, .ParentConstraint.CollectionIndex + 1)
-                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.GAConstraintIndex, l_ConstraintTemp)
+                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.InterfaceConstraintIndex, .ParentConstraint.CollectionIndex + 1)
+                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.AtomicConstraintIndex, l_ConstraintTemp)
                 ' The leading apostrophe makes Excel keep the constraint text as a literal string
                 ' rather than evaluating it.
                 l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.AtomicFormula, "'" & .AtomicFormula)
 
-                If .RuntimeMode = OptimizerConstraintEntryMode.SimpleEntry Then
-                    l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.LeftConstraint, .SimpleEntry_LeftValue)
-                    l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.RightConstraint, .SimpleEntry_RightValue)
+                If .RuntimeMode = OptimizerConstraintEntryMode.Simple Then
+                    l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.SimpleFormatLeftValue, .SimpleEntry_LeftValue)
+                    l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.SimpleFormatRightValue, .SimpleEntry_RightValue)
                     ' These operand addresses are only set in simple entry mode, and only the
                     ' simple-entry formulas use them.
-                    l_LeftOperatorAddress = l_HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.LeftConstraint).Address
-                    l_RightOperatorAddress = l_HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.RightConstraint).Address
+                    l_LeftOperatorAddress = l_HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.SimpleFormatLeftValue).Address
+                    l_RightOperatorAddress = l_HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.SimpleFormatRightValue).Address
 
                     If .ParentConstraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.PercRisk Then
                         'For percentile risk, current value is the constrained cell's value
                         l_FormulaText = "=" & .SimpleEntry_ConstrainedCell.AddressLocal(External:=True)
                     Else
-                        l_FormulaText = FormulaUtil.AddEqual(OptUtilsGeneral.RiskOptCreateFuncFormula(p_Context, .ParentConstraint.SimpleEntry_StatisticToConstrain, .ParentConstraint.SimpleEntry_StatisticParameter, .SimpleEntry_ConstrainedCell.AddressLocal(External:=True)))
+                        l_FormulaText = FormulaUtil.AddEqual(OptUtilsGeneral.RiskOptCreateFuncFormula(p_Context, .ParentConstraint.SimpleEntry_StatisticToConstrain, .ParentConstraint.SimpleEntry_StatisticParameter, .SimpleEntry_ConstrainedCell.AddressLocal(External:=True), False, False))
                     End If
-                    l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.TargetCellFormula, l_FormulaText)
+                    l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue, l_FormulaText)
                     ' Despite its name, this holds the address of the TargetCellFormula cell, not
                     ' a formula. The Atomic output formulas reference it.
-                    l_TargetCellFormula = l_HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.TargetCellFormula).Address
+                    l_TargetCellFormula = l_HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue).Address
                 End If
 
                 Select Case .ParentConstraint.ConstraintType
-                    Case OptimizerConstraintType.HardConstraint
-                        If .RuntimeMode = OptimizerConstraintEntryMode.SimpleEntry Then
+                    Case OptimizerConstraintType.Hard
+                        If .RuntimeMode = OptimizerConstraintEntryMode.Simple Then
                             ' The operators are passed as their integer enum values.
                             l_FormulaText = "=EvRiskOptDeltaSHAtomic(" & l_LeftOperatorAddress & "," & CInt(.ParentConstraint.SimpleEntry_LeftOperator) & "," & l_TargetCellFormula & "," &
                                                     CInt(.ParentConstraint.SimpleEntry_RightOperator) & "," & l_RightOperatorAddress & ")"
-                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue1, l_FormulaText)
+                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.ConstraintValue, l_FormulaText)
                             If p_Context.OptRunInfo.ConstraintSolverMode Then
                                 l_FormulaText = "=EvDevSSAtomic(" & l_LeftOperatorAddress & "," & CInt(.ParentConstraint.SimpleEntry_LeftOperator) & "," &
                                             l_TargetCellFormula & "," & CInt(.ParentConstraint.SimpleEntry_RightOperator) & "," & l_RightOperatorAddress & ")"
-                                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue4, l_FormulaText)
+                                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.Deviation, l_FormulaText)
                             End If
 
                         Else
@@ -124,7 +124,7 @@ Public Class GAUtils
                                 ' AtomicConstraintIndex column.
                                 l_FormulaText = "=IF(" & l_HiddenSheet.Constraints_FormulaCell(.ParentConstraint.CollectionIndex + 1).Address & ",-1,1)"
                             End If
-                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue1, l_FormulaText)
+                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.ConstraintValue, l_FormulaText)
                             If p_Context.OptRunInfo.ConstraintSolverMode Then
                                 If OptUtilsConstraints.SeparateFormula(.RuntimeFormulaUS, l_Formula, l_AtomicFormula, l_ConstraintID) Then
                                     l_FormulaText = "=EvDevFS(" & l_Formula & "," & CInt(l_ConstraintID) & "," & l_AtomicFormula & ")"
@@ -134,52 +134,52 @@ Public Class GAUtils
                                     l_FormulaText = "=IF(" & l_HiddenSheet.Constraints_FormulaCell(.ParentConstraint.CollectionIndex + 1).Address & ",0,1)"
                                 End If
 
-                                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue4, l_FormulaText)
+                                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.Deviation, l_FormulaText)
                             End If
                         End If
 
                         If p_Context.OptRunInfo.ConstraintSolverMode Then
                             ' With Mean evaluation, the deviation is averaged over the simulation.
                             ' Otherwise the cell's current value is used.
-                            If .RuntimeEvaluationTime = OptimizerConstraintEvaluationTime.Mean Then
+                            If .RuntimeEvaluationTime = OptimizerConstraintEvaluationTime.EachSimulation Then
                                 l_FormulaText = "=RiskMean(" & l_TargetCellAddress & ")"
                             Else
                                 l_FormulaText = "=" & l_TargetCellAddress
                             End If
 
-                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue5, l_FormulaText)
+                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.ConstraintSolverValue, l_FormulaText)
                         End If
 
-                    Case OptimizerConstraintType.SoftConstraint
+                    Case OptimizerConstraintType.Soft
 
-                        If .RuntimeMode = OptimizerConstraintEntryMode.SimpleEntry Then
+                        If .RuntimeMode = OptimizerConstraintEntryMode.Simple Then
                             l_FormulaText = "=EvDevSSAtomic(" & l_LeftOperatorAddress & "," & CInt(.ParentConstraint.SimpleEntry_LeftOperator) & "," & l_TargetCellFormula & "," &
                                             CInt(.ParentConstraint.SimpleEntry_RightOperator) & "," & l_RightOperatorAddress & ")"
-                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue4, l_FormulaText)
+                            l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.Deviation, l_FormulaText)
                         Else
                             If OptUtilsConstraints.SeparateFormula(.RuntimeFormulaUS, l_Formula, l_AtomicFormula, l_ConstraintID) Then
                                 l_FormulaText = "=EvDevFS(" & l_Formula & "," & CInt(l_ConstraintID) & "," & l_AtomicFormula & ")"
-                                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue4, l_FormulaText)
+                                l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.Deviation, l_FormulaText)
                             Else
                                 ' Soft constraints in formula mode have no fallback. A formula
                                 ' that cannot be split into sides and an operator stops the whole
                                 ' setup.
-                                Throw New PalException("Invalid soft constraint formula (not separable): " & .ParentConstraint.Formula_FormulaEntryMode())
+                                Throw New PalException("Invalid soft constraint formula (not separable): " & .ParentConstraint.Formula_FormulaEntryMode(True))
                             End If
                         End If
-                        l_AtomicObjectiveCellAddress = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue3).Address
+                        l_AtomicObjectiveCellAddress = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetCell(l_ConstraintTemp, OptimizerGAConstraintTempColumn.RISKOptimizerValue).Address
                         ' Uppercased so that the DEVIATION placeholder matches in any case,
                         ' because Replace compares binary by default. Every occurrence becomes
                         ' this row's OutputValue4 deviation cell. For example, "=deviation^2" with
                         ' a deviation cell of $K$5 becomes "=EvConstSoft($K$5^2)".
-                        l_TempFormulaText = UCase(.ParentConstraint.PenaltyFunctionFormula())
+                        l_TempFormulaText = UCase(.ParentConstraint.PenaltyFunctionFormula(False))
                         l_TempFormulaText = Replace(l_TempFormulaText, "DEVIATION", l_TargetCellAddress)
                         l_FormulaText = "=EvConstSoft(" & StringUtil.RemoveLeadingString(l_TempFormulaText, "=") & ")"
-                        l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue3, l_FormulaText)
+                        l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.RISKOptimizerValue, l_FormulaText)
                         ' For soft constraints, OutputValue1 mirrors the penalty cell, so
                         ' OutputValue1 is filled for both constraint types.
                         l_FormulaText = "=" & l_AtomicObjectiveCellAddress
-                        l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.OutputValue1, l_FormulaText)
+                        l_Writer.CacheValue(l_ConstraintTemp, OptimizerGAConstraintTempColumn.ConstraintValue, l_FormulaText)
                 End Select
 
             End With

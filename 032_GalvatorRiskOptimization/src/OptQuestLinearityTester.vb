@@ -31,7 +31,7 @@ Public Class OptQuestLinearityTester
             ' to the rounding-error collection. Which column is used depends only on whether
             ' macros other than the finish macro exist.
             l_TempCellsConstraintColumnA = CType(IIf(CType(m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.ThereAreMacrosNotCountingFinishMacro(m_Context), Boolean),
-                    OptimizerOQConstraintTempColumn.eSaved_Column_F, OptimizerOQConstraintTempColumn.ePotentiallyLinear_Column_L), OptimizerOQConstraintTempColumn)
+                    OptimizerOQConstraintTempColumn.RequirementValueInitial, OptimizerOQConstraintTempColumn.RequirementValueFinal), OptimizerOQConstraintTempColumn)
             ' With no budget cells there is nothing to vary. The throw lands in the Catch below,
             ' which marks every atomic constraint nonlinear, and FinishUp still writes back the
             ' saved cells.
@@ -63,7 +63,7 @@ Public Class OptQuestLinearityTester
             m_Context.ExcelApplication.Calculate()
 
             OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, l_TempCellsConstraintColumnA, l_TestValuesForCellOrFormula)
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                 ' NaN is passed as the fallback for the efficient-frontier cell, and the error
                 ' check further down decides from it whether the item can stay linear. Outside
                 ' efficient-frontier runs l_TestValuesForCell0 stays 0 and is not used.
@@ -77,7 +77,7 @@ Public Class OptQuestLinearityTester
                 Next
             End If
 
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                 m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_SetToNonlinearIfErrorValue(l_TestValuesForCell0)
             End If
             ' IfRunningEFThenDecidedToNotTreatConstrainedItemAsLinear returns True outside
@@ -118,7 +118,7 @@ Public Class OptQuestLinearityTester
                     Next
                 End If
 
-                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                     ' Both reads of the efficient-frontier cell in this block follow the same
                     ' recalculation, so they see the same value.
                     m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_SetToNonlinearIfErrorValue(
@@ -155,7 +155,7 @@ Public Class OptQuestLinearityTester
                 End With
             Next
 
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                 With m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction
                     If (Not .OQ_DecidedToNotTreatAsLinear) AndAlso .OQ_AllCoefficientsEqualZero() Then
                         .OQ_DecidedToNotTreatAsLinear = True
@@ -182,7 +182,7 @@ Public Class OptQuestLinearityTester
                 Next
             End If
 
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier AndAlso
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier AndAlso
                     (Not m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear) Then
                 m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_CalculateAndSetIntercept(l_ModifiedInputRangeAdjustableCellValues, l_TestValuesForCell0)
             End If
@@ -269,7 +269,7 @@ Public Class OptQuestLinearityTester
             End If
             If m_Context.DebugLog.Enabled Then
                 AtomicConstraintsLogLinearFunction()
-                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                     m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_LogLinearFunction()
                 End If
             End If
@@ -310,7 +310,7 @@ FinishUp:
     ''' depend only on the count of potentially linear atomic constraints.
     ''' </summary>
     Private Function IfRunningEFThenDecidedToNotTreatConstrainedItemAsLinear() As Boolean
-        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
             Return m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear
         Else
             Return True
@@ -361,7 +361,7 @@ FinishUp:
             OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, p_ConstraintTempColumn, l_TestValuesForCellOrFormula)
             OptQuestUtils.TestIfRequirementValuesCorrespondToLinearFunctions(m_Context, p_TestAdjustableCellValues, l_TestValuesForCellOrFormula, False, Nothing)
         End If
-        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
             If Not (m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear) Then
                 m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_TestIfCellValueCorrespondsToLinearFunction(
                     p_TestAdjustableCellValues,
@@ -403,7 +403,7 @@ FinishUp:
                     OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, p_ConstraintTempColumn, l_TestValuesForCellOrFormula)
                     StoreRequirementValuesForRoundingErrorEstimate(l_TestValuesForCellOrFormula)
                 End If
-                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                     If Not (m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear) Then
                         m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_StoreFunctionValueForRoundingErrorEstimate(
                             XLRange.CellToDouble(m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).EFCellOrFormulaToConstrain_Internal, Double.NaN))
@@ -446,7 +446,7 @@ FinishUp:
                         OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, p_ConstraintTempColumn, l_TestValuesForCellOrFormula)
                         StoreRequirementValuesForRoundingErrorEstimate(l_TestValuesForCellOrFormula)
                     End If
-                    If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+                    If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                         If Not (m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear) Then
                             m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_StoreFunctionValueForRoundingErrorEstimate(
                                 XLRange.CellToDouble(m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).EFCellOrFormulaToConstrain_Internal, Double.NaN))
@@ -464,7 +464,7 @@ FinishUp:
             If m_Context.DebugLog.Enabled Then
                 m_Context.DebugLog.WriteText("CollectFunctionValuesForRoundingErrorEstimate, CalculateRoundingErrorEstimates returned.", False)
             End If
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.eOptimize_EfficientFrontier Then
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                 m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_CalculateMedianAndRoundingErrorEstimateFromCollectionOfValues()
             End If
             If m_Context.DebugLog.Enabled Then

@@ -133,7 +133,7 @@ Public Class OptQuestServer
             ' goals, is passed as a minimization. Evaluate first passes the objective through
             ' IfLookingForTargetValueConvertObjectiveFunctionBeforePassingToEngine before giving
             ' it to OptQuest.
-            If .RuntimeGoalType = OptimizerGoalType.GoalTypeMaximizeMean Then
+            If .RuntimeGoalType = OptimizerGoalType.Maximize Then
                 m_UserControlledObjective.SetMaximize()
             Else
                 m_UserControlledObjective.SetMinimize()
@@ -279,7 +279,7 @@ Public Class OptQuestServer
         End If
         For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
             l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                 AddAtomicConstraintToOptQuest(lAtomicConstraintIndex, l_AtomicConstraint.OQ_LowerRequirementLimit, l_AtomicConstraint.OQ_UpperRequirementLimit)
             End If
         Next
@@ -310,7 +310,7 @@ Public Class OptQuestServer
         If m_Context.OptRunInfo.AtomicConstraints_NumPotentialLinear <> 0 Then
             'Add Atomic constraints
             For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
-                If m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint AndAlso _
+                If m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso _
                         Not m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).TheFunction.OQ_DecidedToNotTreatAsLinear Then
                     m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).OQ_AddLinearConstraintsToOptQuest(Me, m_Variables, p_TightenSharpLinearConstraintsPassedToOptQuest, p_TightenNonSharpLinearConstraintsPassedToOptQuest, p_UseLinearProgramming, p_MILPTighteningDegreeForSharpConstraints, p_MILPTighteningDegreeForNonsharpConstraints)
                     m_Context.OptRunInfo.OQLinearConstraintsAddedBasedOnLinearityTesting = True
@@ -354,7 +354,7 @@ Public Class OptQuestServer
                     ' tested.
                     If EF_LinearConstraintTesting_WithSpecificConstrainingValue(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count - 1) Then
                         'Constraints for all constraining value cannot be met; inform the user and quit the EF calculation.
-                        l_Msg = "(" & .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True) & ", " & IIf(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count > 2, "..., ", "") & .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count - 1), Double), True) & ")"
+                        l_Msg = "(" & .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True) & ", " & IIf(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count > 2, "..., ", "") & .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count - 1), Double), True) & ")"
                         Throw New PalException(m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5301_ErrorMessage_ConstraintsCannotBeMetForAny", .TheEFConstraint.EFDisplayFormula_LHSide(True, True)) & " " & l_Msg & ".")
                     Else  'There is at least one constraining value for which constraints are met
                         If .EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count = 2 Then
@@ -382,17 +382,17 @@ Public Class OptQuestServer
                         ' When only the last value can still be met, this is raised as an error
                         ' rather than offered to the user.
                         If l_LastConstrainingValueThatViolatesConstraint = .EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count - 1 Then
-                            Throw New PalDisplayableException(m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5302_ErrorMessage_ConstraintsCanBeMetForOneValueOnly", .TheEFConstraint.EFDisplayFormula_LHSide(True, True), .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count - 1), Double), True)))
+                            Throw New PalDisplayableException(m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5302_ErrorMessage_ConstraintsCanBeMetForOneValueOnly", .TheEFConstraint.EFDisplayFormula_LHSide(True, True), .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count - 1), Double), True)))
                         End If
                         If l_LastConstrainingValueThatViolatesConstraint = 1 Then
-                            l_Msg = m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5303_Message_ConstraintsCannotBeMetForConstrainingValue", .TheEFConstraint.EFDisplayFormula_LHSide(True, True), .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True))
+                            l_Msg = m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5303_Message_ConstraintsCannotBeMetForConstrainingValue", .TheEFConstraint.EFDisplayFormula_LHSide(True, True), .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True))
                         ElseIf l_LastConstrainingValueThatViolatesConstraint = 2 Then
-                            l_LowestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True)
-                            l_HighestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(1), Double), True)
+                            l_LowestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True)
+                            l_HighestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(1), Double), True)
                             l_Msg = m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5304_Message_ConstraintsCannotBeMeForConstrainingValues", .TheEFConstraint.EFDisplayFormula_LHSide(True, True), l_LowestConstrainingValueThatViolatesConstraintAsAString & ", " & l_HighestConstrainingValueThatViolatesConstraintAsAString)
                         Else
-                            l_LowestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True)
-                            l_HighestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(DirectCast(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(l_LastConstrainingValueThatViolatesConstraint - 1), Double), True)
+                            l_LowestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(0), Double), True)
+                            l_HighestConstrainingValueThatViolatesConstraintAsAString = .EFConstrainedCellNumberFormatter.FormatValue(CType(.EFCollectionOfConstrainingValues_OptimizationOrder_Initial(l_LastConstrainingValueThatViolatesConstraint - 1), Double), True)
                             l_Msg = m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5304_Message_ConstraintsCannotBeMeForConstrainingValues", .TheEFConstraint.EFDisplayFormula_LHSide(True, True), l_LowestConstrainingValueThatViolatesConstraintAsAString & ", ..., " & l_HighestConstrainingValueThatViolatesConstraintAsAString)
                         End If
                         XLApplication.ClearStatusBar(m_Context.ExcelApplication)
@@ -820,13 +820,13 @@ Public Class OptQuestServer
             Dim l_RequirementValues() As Double = Nothing, l_LinearFunctionEvaluations() As Double = Nothing
             If m_Context.OptRunInfo.AtomicConstraintObjects.Count > 0 Then
                 ReDim m_Context.OptRunInfo.OQRequirementValuesToSendToLog(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
-                OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.RequirementValues, l_RequirementValues)
+                OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.RequirementValueFinal, l_RequirementValues)
                 If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(l_RequirementValues, "l_RequirementValues (final values of constraints)", 100)
                 If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.ConstraintAnalysis AndAlso m_Context.OptRunInfo.OQLinearConstraintsAddedBasedOnLinearityTesting AndAlso m_Context.OptRunInfo.AtomicConstraints_NumPotentialLinear > 0 Then
                     If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("About to test linearity of constraints during optimization, m_Context.OptRunInfo.AtomicConstraints_NumPotentialLinear:" & m_Context.OptRunInfo.AtomicConstraints_NumPotentialLinear)
                     If m_Context.OptRunInfo.ModelInWorkbook.OptimizationSettings.Macro.ThereAreMacrosNotCountingFinishMacro(m_Context) Then
                         'With macros, the linearity is tested on the values evaluated before the macros are run.
-                        OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.TempEvaluationValues, l_LinearFunctionEvaluations)
+                        OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.RequirementValueInitial, l_LinearFunctionEvaluations)
                         OptQuestUtils.TestIfRequirementValuesCorrespondToLinearFunctions(m_Context, m_Context.OptRunInfo.CurrentGenes, l_LinearFunctionEvaluations, True, Me)
                     Else
                         OptQuestUtils.TestIfRequirementValuesCorrespondToLinearFunctions(m_Context, m_Context.OptRunInfo.CurrentGenes, l_RequirementValues, True, Me)
@@ -854,7 +854,7 @@ Public Class OptQuestServer
                     If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                         l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_AtomicConstraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(lConf)
                     Else
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             p_Solution.SetRequirementValue(m_Context.OptRunInfo.OptQuestRequirements(lAtomicConstraintIndex), lConf)
                         End If
                     End If
@@ -1007,7 +1007,7 @@ Public Class OptQuestServer
                 ' exactly 0.
                 For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                     l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                         l_LocationReached = 70
                         If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                             l_LocationReached = 80
@@ -1105,7 +1105,7 @@ Public Class OptQuestServer
             If m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.AfterStorageMacroEnabled Then
                 RaiseEvent RequestUpdateOfSimulationResults(False)
                 l_LocationReached = 285
-                OptimizationUtils.RunUserMacro(m_Context, m_Context.OptRunInfo.Wb.QualifyMacroName(m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.AfterStorageMacro))
+                OptimizationUtils.RunUserMacro(m_Context, XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.AfterStorageMacro))
             End If
             l_LocationReached = 290
 
@@ -1177,13 +1177,13 @@ Public Class OptQuestServer
         Dim l_Result As Short
 
         If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodBase.GetCurrentMethod.Name & ": about to check if Watcher marked status as EvRunStatusMarkToPause, RunInfo.popHandle=" & m_Context.OptRunInfo.PopHandle)
-        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.EvRunStatusMarkToPause Then
+        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToPause Then
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodBase.GetCurrentMethod.Name & ": marked status was EvRunStatusMarkToPause")
             OptimizationUtils.UpdateStatusBar(m_Context, False, False, True)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodBase.GetCurrentMethod.Name & ": about to call PopTimer")
             PopTimer(m_Context, m_Context.OptRunInfo.PopHandle, False)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodBase.GetCurrentMethod.Name & ": about to call set status to EvRunStatusPaused")
-            l_Result = EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, EvRunStatus.EvRunStatusPaused)
+            l_Result = EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, EvRunStatus.Paused)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodBase.GetCurrentMethod.Name & ": EvRunStatusPaused returned: " & l_Result)
             Optimize_OptQuest_Pausing = OptimizationUtils.WaitForWatcherToUnpause(m_Context, m_Context.OptRunInfo.PopHandle)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodBase.GetCurrentMethod.Name & ": WaitForWatcherToUnpause returned")
@@ -1199,13 +1199,13 @@ Public Class OptQuestServer
     ''' </summary>
     Private Function Optimize_OptQuest_PausingAndStopping() As Boolean
         Optimize_OptQuest_Pausing()
-        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.EvRunStatusCanceled Then
-            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedByUser
-        ElseIf EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.EvRunStatusAccelerated Then
-            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedByRnS
+        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToStop Then
+            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed
+        ElseIf EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToMoveToNextOptimization Then
+            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedByCompletionOfRankAndSelection
         Else
             If m_Context.OptRunInfo.StoppedThroughAutomation Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedThroughAutomation
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Automation
             ElseIf m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.ConstraintAnalysis Then
                 'This is an Efficient Frontier. Check the Runtime Limit criteria
                 With m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime
@@ -1213,20 +1213,20 @@ Public Class OptQuestServer
                         ' The EF trial limit covers the whole frontier: 100 trials per
                         ' constraining value with 5 values gives a limit of 500 trials.
                         Dim l_TotalTrialsInEF As Double = .EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count
-                        If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= l_TotalTrialsInEF Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TrialsLimitReached
+                        If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= l_TotalTrialsInEF Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
                     End If
 
                     If .EFTimeSpanStoppingConditionEnabled Then
-                        If m_Context.OptRunInfo.ElapsedTicks >= .EFTimeSpanInMilliseconds Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeoutReached
+                        If m_Context.OptRunInfo.ElapsedTicks >= .EFTimeSpanInMilliseconds Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
                     End If
 
                     If .EFProgressStoppingConditionEnabled Then
-                        If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.UpdateProgressCheckersWithBestValuesAndTellIfProgressStoppingConditionMet Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ProgressRateSufficientlyLow
+                        If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.UpdateProgressCheckersWithBestValuesAndTellIfProgressStoppingConditionMet Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                     End If
 
                     ' Moving on to the next constraining value is considered only when no other
                     ' stop reason applies.
-                    If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.DidNotStop Then
+                    If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.None Then
                         Optimize_OptQuest_Stopping_EFCheckIfTimeToMoveOnToNextConstrainingValue()
                     End If
 
@@ -1238,31 +1238,31 @@ Public Class OptQuestServer
                 With m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime
                     ' The comparison is exact: only a valid value equal to the target stops the
                     ' run.
-                    If m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.GoalTypeTargetValue AndAlso m_Context.OptRunInfo.LastSolutionIsValid AndAlso System.Math.Abs(m_Context.OptRunInfo.LastValueWithPenalties - m_Context.OptRunInfo.RuntimeTargetValue) <= 0 Then
+                    If m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.TargetValue AndAlso m_Context.OptRunInfo.LastSolutionIsValid AndAlso System.Math.Abs(m_Context.OptRunInfo.LastValueWithPenalties - m_Context.OptRunInfo.RuntimeTargetValue) <= 0 Then
                         'if goal is "Target" and goal cell matches target then stop execution
                         m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TargetReached
                     End If
 
                     If .TrialCountStoppingCondition Then
                         'Check if number of trials reaches limit for this optimization
-                        If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= .TrialCount Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TrialsLimitReached
+                        If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= .TrialCount Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
                     End If
                     'See if time exceeds limit
                     If .TimeSpanStoppingCondition Then
-                        If m_Context.OptRunInfo.ElapsedTicks >= .TimeSpanInMilliseconds Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeoutReached
+                        If m_Context.OptRunInfo.ElapsedTicks >= .TimeSpanInMilliseconds Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
                     End If
                     'This enables the user to stop the optimization when a formula evaluates to True
                     If .FormulaStoppingCondition Then
-                        If XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell) Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StopFunctionConditionMet
+                        If XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell) Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Formula
                     End If
                     If .ProgressStoppingCondition Then
-                        If IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ProgressRateSufficientlyLow
+                        If IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                     End If
 
                     If .StopOnErrors Then
                         'Stop Optimization as soon as we find an error
                         If Not XLRange.CellIsConvertibleToDouble(m_Context.OptRunInfo.OptimizeCell) Then
-                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ErrorSoStopped
+                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.AnError
                         End If
                     End If
 
@@ -1378,7 +1378,7 @@ Public Class OptQuestServer
                                     l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_AtomicConstraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(l_EvaluatedSolution.GetRequirementValueToPassToOptQuest(lAtomicConstraintIndex))
 
                                 Else
-                                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                                         l_EvaluatedSolution.OptQuestSolution.SetRequirementValue(m_Context.OptRunInfo.OptQuestRequirements(lAtomicConstraintIndex), l_EvaluatedSolution.GetRequirementValueToPassToOptQuest(lAtomicConstraintIndex))
                                     End If
                                 End If
@@ -1470,11 +1470,11 @@ Public Class OptQuestServer
 
 
     Private Function Optimize_OptQuest_Stopping_MultiCore_ToBeCalledFromEvaluateEvent() As Boolean
-        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.EvRunStatusCanceled Then
-            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedByUser
+        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToStop Then
+            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed
         Else
             If m_Context.OptRunInfo.StoppedThroughAutomation Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedThroughAutomation
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Automation
             ElseIf m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.ConstraintAnalysis Then
                 'This is an Efficient Frontier. Check the Runtime Limit criteria
                 With m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime
@@ -1482,7 +1482,7 @@ Public Class OptQuestServer
                         ' The timer is read directly because ElapsedTicks is refreshed only in the
                         ' monitor methods.
                         If EvPopGetTimerValue(m_Context, m_Context.OptRunInfo.PopHandle) >= .EFTimeSpanInMilliseconds Then
-                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeoutReached
+                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
                         End If
                     End If
                 End With
@@ -1492,7 +1492,7 @@ Public Class OptQuestServer
                     'see if time exceeds limit
                     If .TimeSpanStoppingCondition Then
                         If EvPopGetTimerValue(m_Context, m_Context.OptRunInfo.PopHandle) >= .TimeSpanInMilliseconds Then
-                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeoutReached
+                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
                         End If
                     End If
                 End With
@@ -1522,22 +1522,22 @@ Public Class OptQuestServer
                     If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("Checking EFTrialCountStoppingCondition, RunInfo.NumTrials=" & m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials & ", .EFTrialCountPerConstrainingValue * RunInfo.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count" & CInt(.EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count))
                     If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= .EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count Then
                         If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("Checking EFTrialCountStoppingCondition, condition met")
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TrialsLimitReached
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
                     End If
                 End If
 
-                If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.DidNotStop Then
+                If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.None Then
                     If .EFProgressStoppingConditionEnabled Then
-                        If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.UpdateProgressCheckersWithBestValuesAndTellIfProgressStoppingConditionMet Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ProgressRateSufficientlyLow
+                        If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.UpdateProgressCheckersWithBestValuesAndTellIfProgressStoppingConditionMet Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                     End If
                 End If
 
-                If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.DidNotStop Then
+                If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.None Then
                     ' This check uses completed trials, while Optimize_OptQuest_Evaluate_MultiCore
                     ' uses trials under way to start draining. Reaching the count for the current
                     ' constraining value is reported as a stop with ConstrainingValueReached.
                     If Optimize_OptQuest_Stopping_EFCheckIfTimeToMoveOnToNextConstrainingValue_Multicore(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFNumCompletedTrials) Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ConstrainingValueReached
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeToMoveOnToTheNextConstrainingValue
                     End If
                 End If
 
@@ -1546,7 +1546,7 @@ Public Class OptQuestServer
             'This section handles all optimizations other than efficient frontier analyses.
 
             With m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime
-                If m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.GoalTypeTargetValue AndAlso p_EvaluatedSolution.SolutionIsValid_ForNonEFOptimizations AndAlso System.Math.Abs(p_EvaluatedSolution.ObjectiveFunctionValueWithPenaltiesAsDouble(True, p_EvaluatedSolution.SolutionIsValid_ForNonEFOptimizations) - m_Context.OptRunInfo.RuntimeTargetValue) <= 0 Then
+                If m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.TargetValue AndAlso p_EvaluatedSolution.SolutionIsValid_ForNonEFOptimizations AndAlso System.Math.Abs(p_EvaluatedSolution.ObjectiveFunctionValueWithPenaltiesAsDouble(True, p_EvaluatedSolution.SolutionIsValid_ForNonEFOptimizations) - m_Context.OptRunInfo.RuntimeTargetValue) <= 0 Then
                     'if goal is "Target" and goal cell matches target then stop execution
                     m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TargetReached
                 End If
@@ -1554,17 +1554,17 @@ Public Class OptQuestServer
                 If .TrialCountStoppingCondition Then
                     'Check if number of trials reaches limit for this optimization
                     If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= .TrialCount Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TrialsLimitReached
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
                     End If
                 End If
 
                 'This enables the user to stop the optimization when a formula evaluates to True
                 If .FormulaStoppingCondition Then
-                    If p_EvaluatedSolution.FormulaInFormulaStoppingCondition_Value Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StopFunctionConditionMet
+                    If p_EvaluatedSolution.FormulaInFormulaStoppingCondition_Value Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Formula
                 End If
 
                 If .ProgressStoppingCondition Then
-                    If IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ProgressRateSufficientlyLow
+                    If IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                 End If
             End With
         End If
@@ -1649,7 +1649,7 @@ Public Class OptQuestServer
                     ReDim l_AtomicConstraintEvaluationResults(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
                     For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                         l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             l_LocationReached = 70
                             If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                                 l_LocationReached = 80
@@ -1723,7 +1723,7 @@ Public Class OptQuestServer
                 l_LocationReached = 280
                 With m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro
                     If .AfterStorageMacroEnabled Then
-                        OptimizationUtils.RunUserMacro(m_Context, m_Context.OptRunInfo.Wb.QualifyMacroName(.AfterStorageMacro))
+                        OptimizationUtils.RunUserMacro(m_Context, XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, .AfterStorageMacro))
                     End If
                 End With
                 l_LocationReached = 290
@@ -1733,7 +1733,7 @@ Public Class OptQuestServer
                 With l_EvaluatedSolution
                     m_Context.OptRunInfo.extraLogData.Iters = .NumIters
                     m_Context.OptRunInfo.extraLogData.Mean = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Mean)
-                    m_Context.OptRunInfo.extraLogData.Stdev = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Stdev)
+                    m_Context.OptRunInfo.extraLogData.Stdev = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.StdDeviation)
                     m_Context.OptRunInfo.extraLogData.Min = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Minimum)
                     m_Context.OptRunInfo.extraLogData.Max = .GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Maximum)
                 End With
@@ -1872,7 +1872,7 @@ Public Class OptQuestServer
 
                     For lAtomicConstraintIndex As Integer = 0 To .AtomicConstraintObjects.Count - 1
                         l_AtomicConstraint = .AtomicConstraintObjects(lAtomicConstraintIndex)
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             l_LocationReached = 100
                             l_AtomicConstraintEvaluationResults(lAtomicConstraintIndex) = IIf(p_Solution.IsFeasible(.OptQuestRequirements(lAtomicConstraintIndex)), -1, 0)
                             l_LocationReached = 110
@@ -1953,7 +1953,7 @@ Public Class OptQuestServer
                 If m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.AfterStorageMacroEnabled Then
                     RaiseEvent RequestUpdateOfSimulationResults(False)
                     l_LocationReached = 285
-                    OptimizationUtils.RunUserMacro(m_Context, m_Context.OptRunInfo.Wb.QualifyMacroName(m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.AfterStorageMacro))
+                    OptimizationUtils.RunUserMacro(m_Context, XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.AfterStorageMacro))
                 End If
                 l_LocationReached = 290
                 m_Context.OptRunInfo.extraLogData.ValidTrialCount = CInt(m_Context.OptRunInfo.CurrentOptModel.Results.NumValidTrials)
@@ -2021,7 +2021,7 @@ Public Class OptQuestServer
         ' Equality, not >=: the stop is requested on exactly the trial whose under-way count
         ' matches the per-value trial count for the current pass.
         If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFNumTrialUnderWay = m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFNumTrialsPerOptimizationInCurrentPass Then
-            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ConstrainingValueReached
+            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeToMoveOnToTheNextConstrainingValue
         End If
     End Sub
 
@@ -2072,7 +2072,7 @@ Public Class OptQuestServer
                         ReDim l_AtomicConstraintEvaluationResults(.AtomicConstraintObjects.Count - 1)
                         For lAtomicConstraintIndex As Integer = 0 To .AtomicConstraintObjects.Count - 1
                             l_AtomicConstraint = .AtomicConstraintObjects(lAtomicConstraintIndex)
-                            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                                 l_LocationReached = 100
                                 l_AtomicConstraintEvaluationResults(lAtomicConstraintIndex) = IIf(p_Solution.IsFeasible(.OptQuestRequirements(lAtomicConstraintIndex)), -1, 0)
                                 l_LocationReached = 110
@@ -2133,7 +2133,7 @@ Public Class OptQuestServer
                     With .CurrentOptModel.OptimizationSettings.Macro
                         l_LocationReached = 280
                         If .AfterStorageMacroEnabled Then
-                            OptimizationUtils.RunUserMacro(m_Context, m_Context.OptRunInfo.Wb.QualifyMacroName(.AfterStorageMacro))
+                            OptimizationUtils.RunUserMacro(m_Context, XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, .AfterStorageMacro))
                         End If
                     End With
                     l_LocationReached = 290
@@ -2147,7 +2147,7 @@ Public Class OptQuestServer
 
                     .extraLogData.Iters = l_EvaluatedSolution.NumIters
                     .extraLogData.Mean = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Mean)
-                    .extraLogData.Stdev = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Stdev)
+                    .extraLogData.Stdev = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.StdDeviation)
                     .extraLogData.Min = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Minimum)
                     .extraLogData.Max = l_EvaluatedSolution.GoalCellStatisticValue(Galvator.DT.Core.OptimizerStatistic.Maximum)
 
@@ -2205,7 +2205,7 @@ Public Class OptQuestServer
                         'We need this to ensure that StopOptimization gets called only once in multicore optimizations
                         Optimize_OptQuest_MonitorStatus_EF_Multicore = Optimize_OptQuest_PausingAndStopping_MultiCore_ToBeCalledFromMonitorStatusEvent(l_EvaluatedSolution)
                         If Optimize_OptQuest_MonitorStatus_EF_Multicore Then
-                            If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason <> OptimizerStopReason.ConstrainingValueReached Then
+                            If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason <> OptimizerStopReason.TimeToMoveOnToTheNextConstrainingValue Then
                                 'If we stopped for a reason other than a constraining value being reached, this is the last solution we process.
                                 m_IdOfLastSolutionToProcess = l_EvaluatedSolution.SolutionID_OptQuest
                             End If
@@ -2274,7 +2274,7 @@ Public Class OptQuestServer
             End If
 
             l_TerminationReason = GetTerminationReason()
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.ConstraintAnalysis OrElse m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.DidNotStop Then
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.ConstraintAnalysis OrElse m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.None Then
                 If l_TerminationReason = 5 Then    'The optimal solution was found
                     m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.OptimalSolutionFound
                 End If
@@ -2325,7 +2325,7 @@ Public Class OptQuestServer
             Dim l_NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine As Integer
             For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 With m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                    If .ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint AndAlso Not .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
+                    If .ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso Not .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
                         l_NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine += 1
                     End If
                 End With

@@ -121,11 +121,11 @@ Public Class OptQuestUtils
     Public Shared Function GetBadObjectiveFunctionValue(ByVal p_Context As RiskContext) As Double
         'get bad objective
         Select Case p_Context.OptRunInfo.RuntimeGoalType
-            Case OptimizerGoalType.eMaximize
+            Case OptimizerGoalType.Maximize
                 Return Galvator.DT.Core.DoubleUtil.VB6NegativeInfinity
-            Case OptimizerGoalType.eMinimize
+            Case OptimizerGoalType.Minimize
                 Return Galvator.DT.Core.DoubleUtil.VB6PositiveInfinity
-            Case OptimizerGoalType.eTargetValue
+            Case OptimizerGoalType.TargetValue
                 Return Galvator.DT.Core.DoubleUtil.VB6PositiveInfinity
         End Select
     End Function
@@ -139,7 +139,7 @@ Public Class OptQuestUtils
                                           ByVal p_Value As Double) As Object
         Dim datValue As Object
         With p_Context.OptRunInfo
-            If .RuntimeGoalType = OptimizerGoalType.eTargetValue Then
+            If .RuntimeGoalType = OptimizerGoalType.TargetValue Then
                 ' Infinity in either direction becomes plus infinity, the worst distance.
                 If Galvator.DT.Core.DoubleUtil.IsVB6PositiveInfinity(p_Value) Or _
                     Galvator.DT.Core.DoubleUtil.IsVB6NegativeInfinity(p_Value) Then
@@ -195,7 +195,7 @@ Public Class OptQuestUtils
                 boolOneSidedBounds = False
                 boolUpperSidedBounds = False
 
-                If .RuntimeMode = OptimizerConstraintEntryMode.eSimple Then
+                If .RuntimeMode = OptimizerConstraintEntryMode.Simple Then
 
                     Dim rightOper As OptimizerConstraintOperator
                     Dim leftOper As OptimizerConstraintOperator
@@ -205,12 +205,12 @@ Public Class OptQuestUtils
                     ' boolLeftArgIsVariable depends on the right operator and
                     ' boolRightArgIsVariable on the left operator. The blocks below rely on that
                     ' pairing.
-                    boolLeftArgIsVariable = (rightOper <> OptimizerConstraintOperator.eImmediateValue)
-                    boolRightArgIsVariable = (leftOper <> OptimizerConstraintOperator.eImmediateValue)
+                    boolLeftArgIsVariable = (rightOper <> OptimizerConstraintOperator.ImmediateValue)
+                    boolRightArgIsVariable = (leftOper <> OptimizerConstraintOperator.ImmediateValue)
                     'in at least one case, we need additional information on whether the function has precedents
                     ' in Excel dependents -- these are the cases where the left arg or the right arg is a variable
                     ' (means it is not an immediate value)
-                    If .ParentConstraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.eOSNotSpecified Then
+                    If .ParentConstraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic._NotDefined Then
                         ' With no statistic, the formula is the constrained cell's absolute A1
                         ' address including workbook and sheet.
                         sFormula = FormulaUtil.AddEqual(.SimpleEntry_ConstrainedCell.Address(, , Excel.XlReferenceStyle.xlA1, True))
@@ -242,21 +242,21 @@ Public Class OptQuestUtils
                     Select Case False
                         Case boolLeftArgIsVariable
                             Select Case leftOper
-                                Case OptimizerConstraintOperator.eGreaterThanOrEqualTo
+                                Case OptimizerConstraintOperator.GreaterOrEqual
                                     datLowBound = Double.NaN
                                     datHighBound = .SimpleEntry_LeftValue
-                                Case OptimizerConstraintOperator.eGreaterThan
+                                Case OptimizerConstraintOperator.Greater
                                     datLowBound = Double.NaN
                                     datHighBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_LeftValue)
                                     boolUpperSidedBounds = True
-                                Case OptimizerConstraintOperator.eLessThanOrEqualTo
+                                Case OptimizerConstraintOperator.LessOrEqual
                                     datLowBound = .SimpleEntry_LeftValue
                                     datHighBound = Double.NaN
-                                Case OptimizerConstraintOperator.eLessThan
+                                Case OptimizerConstraintOperator.Less
                                     datLowBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_LeftValue)
                                     datHighBound = Double.NaN
                                     boolOneSidedBounds = True
-                                Case OptimizerConstraintOperator.eEqualTo
+                                Case OptimizerConstraintOperator.Equal
                                     ' An equality value is recorded only for a trivial cell.
                                     ' Otherwise equality is carried by equal low and high bounds
                                     ' alone.
@@ -268,7 +268,7 @@ Public Class OptQuestUtils
                                         datHighBound = .SimpleEntry_LeftValue
                                         datEqualTo = .SimpleEntry_LeftValue
                                     End If
-                                Case OptimizerConstraintOperator.eNone
+                                Case OptimizerConstraintOperator.None
                                     'do nothing
                             End Select
                     End Select
@@ -279,21 +279,21 @@ Public Class OptQuestUtils
                     Select Case False
                         Case boolRightArgIsVariable
                             Select Case rightOper
-                                Case OptimizerConstraintOperator.eGreaterThanOrEqualTo
+                                Case OptimizerConstraintOperator.GreaterOrEqual
                                     datLowBound = .SimpleEntry_RightValue
                                     datHighBound = Double.NaN
-                                Case OptimizerConstraintOperator.eGreaterThan
+                                Case OptimizerConstraintOperator.Greater
                                     datLowBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_RightValue)
                                     datHighBound = Double.NaN
                                     boolOneSidedBounds = True
-                                Case OptimizerConstraintOperator.eLessThanOrEqualTo
+                                Case OptimizerConstraintOperator.LessOrEqual
                                     datLowBound = Double.NaN
                                     datHighBound = .SimpleEntry_RightValue
-                                Case OptimizerConstraintOperator.eLessThan
+                                Case OptimizerConstraintOperator.Less
                                     datLowBound = Double.NaN
                                     datHighBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_RightValue)
                                     boolUpperSidedBounds = True
-                                Case OptimizerConstraintOperator.eEqualTo
+                                Case OptimizerConstraintOperator.Equal
                                     If boolHasNonTrivialCellReference Then
                                         datLowBound = .SimpleEntry_RightValue
                                         datHighBound = .SimpleEntry_RightValue
@@ -302,7 +302,7 @@ Public Class OptQuestUtils
                                         datHighBound = .SimpleEntry_RightValue
                                         datEqualTo = .SimpleEntry_RightValue
                                     End If
-                                Case OptimizerConstraintOperator.eNone
+                                Case OptimizerConstraintOperator.None
                                     'do nothing
                             End Select
                     End Select
@@ -323,30 +323,30 @@ Public Class OptQuestUtils
                                 datEqualTo = .SimpleEntry_RightValue
                             End If
                         Else
-                            If (leftOper = OptimizerConstraintOperator.eGreaterThanOrEqualTo) _
-                               Or (leftOper = OptimizerConstraintOperator.eGreaterThan) Then
-                                If rightOper = OptimizerConstraintOperator.eGreaterThanOrEqualTo Then
+                            If (leftOper = OptimizerConstraintOperator.GreaterOrEqual) _
+                               Or (leftOper = OptimizerConstraintOperator.Greater) Then
+                                If rightOper = OptimizerConstraintOperator.GreaterOrEqual Then
                                     datLowBound = .SimpleEntry_RightValue
                                 Else
                                     datLowBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_RightValue)
                                     boolOneSidedBounds = True
                                 End If
 
-                                If leftOper = OptimizerConstraintOperator.eGreaterThanOrEqualTo Then
+                                If leftOper = OptimizerConstraintOperator.GreaterOrEqual Then
                                     datHighBound = .SimpleEntry_LeftValue
                                 Else
                                     datHighBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_LeftValue)
                                     boolUpperSidedBounds = True
                                 End If
                             Else
-                                If rightOper = OptimizerConstraintOperator.eLessThanOrEqualTo Then
+                                If rightOper = OptimizerConstraintOperator.LessOrEqual Then
                                     datHighBound = .SimpleEntry_RightValue
                                 Else
                                     datHighBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_RightValue)
                                     boolUpperSidedBounds = True
                                 End If
 
-                                If leftOper = OptimizerConstraintOperator.eLessThanOrEqualTo Then
+                                If leftOper = OptimizerConstraintOperator.LessOrEqual Then
                                     datLowBound = .SimpleEntry_LeftValue
                                 Else
                                     datLowBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_LeftValue)
@@ -362,8 +362,8 @@ Public Class OptQuestUtils
                     ' gives "=(5)-(A1)" with high bound 0, which holds when A1 is at least 5.
                     ' Strict operators use a high bound just below 0.
                     If OptUtilsConstraints.SeparateFormula(.RuntimeFormulaUS, sLeft, sRight, enumOp) Then
-                        If (enumOp = OptimizerConstraintOperator.eLessThan) _
-                           Or (enumOp = OptimizerConstraintOperator.eLessThanOrEqualTo) Then
+                        If (enumOp = OptimizerConstraintOperator.Less) _
+                           Or (enumOp = OptimizerConstraintOperator.LessOrEqual) Then
                             sFormula = "=(" & sLeft & ")-(" & sRight & ")"
                         Else
                             sFormula = "=(" & sRight & ")-(" & sLeft & ")"
@@ -371,21 +371,21 @@ Public Class OptQuestUtils
                         boolHasNonTrivialCellReference = objThisAtomicConstraint.HasRiskPrecedents_Get()
 
                         Select Case enumOp
-                            Case OptimizerConstraintOperator.eGreaterThanOrEqualTo
+                            Case OptimizerConstraintOperator.GreaterOrEqual
                                 datLowBound = Double.NaN
                                 datHighBound = 0
-                            Case OptimizerConstraintOperator.eGreaterThan
+                            Case OptimizerConstraintOperator.Greater
                                 datLowBound = Double.NaN
                                 datHighBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelySmallerValue(0)
                                 boolUpperSidedBounds = True
-                            Case OptimizerConstraintOperator.eLessThanOrEqualTo
+                            Case OptimizerConstraintOperator.LessOrEqual
                                 datLowBound = Double.NaN
                                 datHighBound = 0
-                            Case OptimizerConstraintOperator.eLessThan
+                            Case OptimizerConstraintOperator.Less
                                 datLowBound = Double.NaN
                                 datHighBound = Galvator.Risk.Main.OptUtilsGeneral.GetJustBarelySmallerValue(0)
                                 boolUpperSidedBounds = True
-                            Case OptimizerConstraintOperator.eEqualTo
+                            Case OptimizerConstraintOperator.Equal
                                 If boolHasNonTrivialCellReference Then
                                     datLowBound = 0
                                     datHighBound = 0
@@ -394,7 +394,7 @@ Public Class OptQuestUtils
                                     datHighBound = 0
                                     datEqualTo = 0
                                 End If
-                            Case OptimizerConstraintOperator.eNone
+                            Case OptimizerConstraintOperator.None
                                 'do nothing
                         End Select
                     Else
@@ -496,7 +496,7 @@ Public Class OptQuestUtils
             'recipe set has not been sampled: we can not check for precedents
             p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear = True
         ElseIf p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.SimpleEntry_StatisticToConstrain _
-                      <> OptimizerStatistic.eOSNotSpecified Then
+                      <> OptimizerStatistic._NotDefined Then
             'for values, we do not need to check for precedents
             p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.TheFunction.OQ_DecidedToNotTreatAsLinear = True
         Else 'we have a formula
@@ -521,7 +521,7 @@ Public Class OptQuestUtils
                                               ByVal p_Context As RiskContext, _
                                               ByVal p_SoftConstraintPenalties() As Double, _
                                               ByVal p_ObjectiveFunctionValueWithoutPenalties As Double, _
-                                              ByVal p_EvaluatedSolution As EvaluatedSolution) As Double
+                                              Optional ByVal p_EvaluatedSolution As EvaluatedSolution = Nothing) As Double
 
         Dim datTotalSoftConstraintPenalty As Double
         If p_EvaluatedSolution Is Nothing Then
@@ -545,14 +545,14 @@ Public Class OptQuestUtils
         Else
             With p_Context.OptRunInfo
                 Select Case .RuntimeGoalType
-                    Case OptimizerGoalType.eMaximize
+                    Case OptimizerGoalType.Maximize
                         Return p_ObjectiveFunctionValueWithoutPenalties - datTotalSoftConstraintPenalty
-                    Case OptimizerGoalType.eMinimize
+                    Case OptimizerGoalType.Minimize
                         Return p_ObjectiveFunctionValueWithoutPenalties + datTotalSoftConstraintPenalty
                     ' The penalty pushes the value further away from the target on the side it
                     ' already lies. With target 100 and penalty 5, 110 becomes 115 and 90 becomes
                     ' 85, both 15 from the target. A value exactly on target is decreased.
-                    Case OptimizerGoalType.eTargetValue
+                    Case OptimizerGoalType.TargetValue
                         If p_ObjectiveFunctionValueWithoutPenalties > .RuntimeTargetValue Then
                             Return p_ObjectiveFunctionValueWithoutPenalties + datTotalSoftConstraintPenalty
                         Else
@@ -576,7 +576,7 @@ Public Class OptQuestUtils
             For intPos = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 If p_Context.OptRunInfo.AtomicConstraintObjects.Item( _
                         intPos).ParentConstraint.ConstraintType = _
-                               OptimizerConstraintType.eSoftConstraint Then
+                               OptimizerConstraintType.Soft Then
 
                     ' One NaN penalty makes the total plus infinity and stops the sum, and the
                     ' caller turns that into the worst objective.
@@ -598,15 +598,15 @@ exitfunction:
     ''' of the evaluated solution.
     ''' </summary>
     Public Shared Function CalculateTotalPenalty_MultiCore(ByVal p_Context As RiskContext, _
-                                                         ByVal p_EvaluatedSolution As EvaluatedSolution) As Double
+                                                         Optional ByVal p_EvaluatedSolution As EvaluatedSolution = Nothing) As Double
         Dim intPos As Integer
         Dim arrPenalties() As Double = Nothing
         If p_Context.OptRunInfo.AtomicConstraintSoftCount <> 0 Then
-            p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.eFarRight, arrPenalties)
+            p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.SoftConstraintPenalty, arrPenalties)
             For intPos = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 If p_Context.OptRunInfo.AtomicConstraintObjects.Item( _
                     intPos).ParentConstraint.ConstraintType = _
-                               OptimizerConstraintType.eSoftConstraint Then
+                               OptimizerConstraintType.Soft Then
 
                     If Double.IsNaN(arrPenalties(intPos)) Then
                         CalculateTotalPenalty_MultiCore = Galvator.DT.Core.DoubleUtil.VB6PositiveInfinity
@@ -626,7 +626,7 @@ exitfunction:
                                                          ByRef p_OQSoftConstrainPenalties() As Double)
 
         If p_Context.OptRunInfo.AtomicConstraintSoftCount <> 0 Then
-            p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.eFarRight, p_OQSoftConstrainPenalties)
+            p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.SoftConstraintPenalty, p_OQSoftConstrainPenalties)
         End If
 
     End Sub

@@ -82,11 +82,11 @@ Partial Public Class OptimizationRunServer
 
             ' Any other stop reason, including NotAvailable, goes on to the next constraining
             ' value.
-            If p_CurrentModel.Results.StopReason = OptimizerStopReason.MaxTime Or
-                                p_CurrentModel.Results.StopReason = OptimizerStopReason.UserRequestedStop Or
+            If p_CurrentModel.Results.StopReason = OptimizerStopReason.Time Or
+                                p_CurrentModel.Results.StopReason = OptimizerStopReason.ButtonPressed Or
                                 p_CurrentModel.Results.StopReason = OptimizerStopReason.ConstraintCannotBeMet Or
-                                p_CurrentModel.Results.StopReason = OptimizerStopReason.NoImprovement Or
-                                p_CurrentModel.Results.StopReason = OptimizerStopReason.ProgressNotMade Then
+                                p_CurrentModel.Results.StopReason = OptimizerStopReason.Progress Or
+                                p_CurrentModel.Results.StopReason = OptimizerStopReason.Progress Then
                 Exit Do
             End If
 
@@ -120,7 +120,7 @@ Partial Public Class OptimizationRunServer
             m_Context.OptRunInfo.OptQuest_Multicore_CalledStopOptimization = False
             ' These are reset on every optimization so the stop check in the run loop sees
             ' only the reason from this pass.
-            .Results.StopReason = OptimizerStopReason.NotAvailable
+            .Results.StopReason = OptimizerStopReason.None
 
             If m_Context.DebugLog.Enabled Then _
                 m_Context.DebugLog.WriteText("EF_SetApplicationStateBeforeOptimization, RunInfo.NumTrials before starting next one: " & CStr(.Results.NumTrials), False)
@@ -206,7 +206,7 @@ Partial Public Class OptimizationRunServer
         End Try
 
         Try
-            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.Eng_GeneticAlgorithm Then
+            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                 ' The constraint section is cleared in the layout used by the engine that ran,
                 ' sized to the current number of atomic constraints.
                 m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_Clear(m_Context.OptRunInfo.AtomicConstraintObjects.Count)

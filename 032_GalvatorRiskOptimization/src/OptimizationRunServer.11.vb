@@ -98,7 +98,7 @@ Partial Public Class OptimizationRunServer
                 Dim xlCell As XL.Range
                 For Each xlCell In vRange.AdjustableCells.Cells
                     TotalNumCells += 1
-                    Rpt.AdjustableCellAddressStringsCol.Add(xlCell.GetWorkbookDequalifiedAddress(CType(m_Context.OptRunInfo.ModelInWorkbook, OptModel).ExcelWorkbook, True, False, True))
+                    Rpt.AdjustableCellAddressStringsCol.Add(XLRange.GetWorkbookDequalifiedAddress(xlCell, CType(m_Context.OptRunInfo.ModelInWorkbook, OptModel).ExcelWorkbook, True, False, True))
                     Rpt.AdjustableCellNumberFormatCol.Add(CStr(xlCell.NumberFormat))
                 Next xlCell
             Next vRange
@@ -131,8 +131,8 @@ Partial Public Class OptimizationRunServer
                 End If
             End If
 
-            If AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Penalty Then
-                Rpt.AtomicConstraintPenaltyFunctions.Add(AtomicConstraint.ParentConstraint.get_PenaltyFunctionFormula(True))
+            If AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
+                Rpt.AtomicConstraintPenaltyFunctions.Add(AtomicConstraint.ParentConstraint.PenaltyFunctionFormula(True))
             Else
                 ' An empty string keeps this list index-aligned with the other per-constraint
                 ' lists.
@@ -169,13 +169,13 @@ Partial Public Class OptimizationRunServer
                 Rpt.AtomicConstraintNumberFormatters.Add(Nothing)
             Else
                 ' This stores a clone, not the constraint's own formatter object.
-                Rpt.AtomicConstraintNumberFormatters.Add(CType(AtomicConstraint.NumberFormatter.Clone, OptimizationNumberFormatter))
+                Rpt.AtomicConstraintNumberFormatters.Add(CType(AtomicConstraint.NumberFormatter.Clone, DT.XLUtil.OptimizationNumberFormatter))
             End If
         Next i
 
         ' Graphs are only saved for single-objective runs; other analysis types get no target
         ' output graph files.
-        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Optimize_SingleObjective Then
+        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Standard Then
             'don't know how to make a graph for Advanced optimization without target out yet
             TargetOutputGraphs_SaveToTempFiles()
         End If
@@ -201,8 +201,8 @@ Partial Public Class OptimizationRunServer
         Try
             ' The same graph is written twice, once for each BestGraphPath variant (False, then
             ' True), with the flag passed through to the graph maker.
-            OptimizationUtils.MakeGraphForOptimizationTargetOutput(m_Context, WidthPX, HeightPX, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.get_BestGraphPath(False), False)
-            OptimizationUtils.MakeGraphForOptimizationTargetOutput(m_Context, WidthPX, HeightPX, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.get_BestGraphPath(True), True)
+            OptimizationUtils.MakeGraphForOptimizationTargetOutput(m_Context, WidthPX, HeightPX, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.BestGraphPath(False), False)
+            OptimizationUtils.MakeGraphForOptimizationTargetOutput(m_Context, WidthPX, HeightPX, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.BestGraphPath(True), True)
         Catch ex As Exception
         End Try
     End Sub

@@ -38,7 +38,7 @@ Partial Public Class OptimizationRunServer
 
         ' Only this method collects the group's cell sum, so that OptQuest can hold the total
         ' of the cells at its starting value.
-        Dim budgetSolving As Boolean = (p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.GrouCellSumOverConstrained)
+        Dim budgetSolving As Boolean = (p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.Budget)
 
         Dim adjustableGroupCellSum As Double
 
@@ -131,7 +131,7 @@ Partial Public Class OptimizationRunServer
                 adjustableCellAddresses.CopyTo(.GeneNames, 0)
             End With
 
-            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryEngine Then
+            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                 '-- create new chromosome of real-valued genes (unless this is a dummy run)
                 If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("EvPopDefineChromosome(" & m_Context.OptRunInfo.PopHandle & ", " & p_AdjustableGroupNum & ", """ & OptUtilsGeneral.SolvingMethodToEnglishString(p_AdjustableGroup.SolvingMethod) & """, " & iCellOverall & ", originalValues(1))", False)
                 ' The chromosome index is 0-based, while the debug log line above shows the
@@ -176,7 +176,7 @@ Partial Public Class OptimizationRunServer
             ' From here on, iConstrainedCellIndex starts at 0 and counts only this group's
             ' cells, in the same order as the first loop.
             Select Case .SolvingMethod
-                Case OptimizerSolvingMethod.AllCombinationsOfDiscreteValuesShareSameConstraints, OptimizerSolvingMethod.GrouCellSumOverConstrained
+                Case OptimizerSolvingMethod.Recipe, OptimizerSolvingMethod.Budget
                     For iRange = 0 To .AdjustableCellRanges.Count - 1
                         If .AdjustableCellRanges(iRange).Enabled Then
                             ' iCell restarts at 1 for each range. GetRangeEffectiveMinMax
@@ -231,7 +231,7 @@ Partial Public Class OptimizationRunServer
                                         .AdjustableCellMinMaxValues.Add(CStr(effectiveUpperLimit))
                                     End If
                                 End With
-                                If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryEngine Then
+                                If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                                     If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("EvGeneSetRange(" & m_Context.OptRunInfo.PopHandle & ", " & p_AdjustableGroupNum & ", " & iConstrainedCellIndex & ", " & effectiveLowerLimit & ", " & effectiveUpperLimit & ", " & CShort(If(.AdjustableCellRanges(iRange).IsInteger, 1, 0)) & ")", False)
                                     ' The gene index is the cell's 0-based position within
                                     ' this chromosome, not the run-wide gene index. The
@@ -270,7 +270,7 @@ Partial Public Class OptimizationRunServer
 
                 ' With the evolutionary engine, nothing beyond the chromosome defined above is
                 ' set for this method.
-                Case OptimizerSolvingMethod.AllCombinationsOfDiscreteValuesShareNewConstraints
+                Case OptimizerSolvingMethod.Order
                     If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                         For iRange = 0 To .AdjustableCellRanges.Count - 1
                             If .AdjustableCellRanges(iRange).Enabled Then
@@ -283,8 +283,8 @@ Partial Public Class OptimizationRunServer
                         Next
                     End If
 
-                Case OptimizerSolvingMethod.ProjectConstraintsMethod
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryEngine Then
+                Case OptimizerSolvingMethod.Project
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim projectConstraints As EvLib.ProjectConstraintsType
                         Dim tmpPrjConstraintArray As Double()
                         ' Without a constraint range, zero dimensions and no table are passed.
@@ -309,8 +309,8 @@ Partial Public Class OptimizationRunServer
                         Throw New PalException("The project solving method is not supported with OptQuest")
                     End If
 
-                Case OptimizerSolvingMethod.ScheduleConstraintsMethod
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryEngine Then
+                Case OptimizerSolvingMethod.Schedule
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim scheduleConstraints As EvLib.ScheduleConstraintsType
                         Dim tmpSchConstraintArray As Double()
                         scheduleConstraints.NumTimeBlocks = .NumTimeBlocks
@@ -329,7 +329,7 @@ Partial Public Class OptimizationRunServer
                         Throw New PalException("The schedule solving method is not supported with OptQuest")
                     End If
 
-                Case OptimizerSolvingMethod.ByGroupMethod
+                Case OptimizerSolvingMethod.Grouping
                     Dim groupIDs As List(Of Double) = Nothing
                     If .GroupNameRange Is Nothing Then
                         groupIDs = OptUtilsGeneral.GetGroupIDsFromAdjustableCells(p_AdjustableGroup)
@@ -340,7 +340,7 @@ Partial Public Class OptimizationRunServer
                         groupIDs = (groupConstraintValues.SkipWhile(Function(x) Double.IsNaN(x))).ToList
                     End If
 
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryEngine Then
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim groupConstraints As EvLib.GroupingConstraintsType
                         groupConstraints.NumGroups = groupIDs.Count 'assume that groupConstraints Is alway single column of IDs for now, In future determine from the size of group constraint array.
                         ' The flag is passed as 1 or 0.

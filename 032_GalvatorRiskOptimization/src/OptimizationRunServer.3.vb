@@ -212,7 +212,7 @@ Partial Public Class OptimizationRunServer
       Else
         ' Step sizes apply only to the GA_Discrete engine with a positive step. Any other case
         ' uses the continuous bounds below.
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GA_Discrete And .DiscreteStepSize > 0 Then
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm And .DiscreteStepSize > 0 Then
 
           ' In this branch ExcludeMinValue is not applied, so Min is always dMinValue.
           Min = dMinValue
@@ -306,7 +306,7 @@ Partial Public Class OptimizationRunServer
       Dim c As Main.OptAtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(i)
       Dim Hard As Integer
       ' Hard maps to 0 and soft to 1. InitRiskOpt uses the same coding when it adds constraints.
-      If c.ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Hard_Renamed Then
+      If c.ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Hard Then
         Hard = 0
       Else
         Hard = 1
@@ -354,12 +354,12 @@ Partial Public Class OptimizationRunServer
 
       With m_Context.OptRunInfo
 
-        FuncFormula = Main.OptUtilsGeneral.RiskOptCreateFuncFormula(m_Context, .CurrentOptModel.Goal.StatisticToOptimize, .CurrentOptModel.Goal.StatisticParameter, .CurrentOptModel.Goal.CellToOptimize(, , , True))
+        FuncFormula = Main.OptUtilsGeneral.RiskOptCreateFuncFormula(m_Context, .CurrentOptModel.Goal.StatisticToOptimize, .CurrentOptModel.Goal.StatisticParameter, .CurrentOptModel.Goal.CellToOptimize.Address(, , , True), False, False)
 
         ' The function text is built without a leading "=", so AddEqual is needed before it is
         ' assigned as a formula.
         .ModelInWorkbook.HiddenSheet.CellOrFormulaToOptimize_Internal.Formula = XLUtil.FormulaUtil.AddEqual(FuncFormula)
-        SimOutputCell = .ModelInWorkbook.HiddenSheet.CellToOptimize_StorageCell(, , )
+        SimOutputCell = .ModelInWorkbook.HiddenSheet.CellToOptimize_StorageCell.Address(External:=True)
         ' The mean, standard deviation, min and max cells are written only when a statistic is
         ' optimized rather than the raw cell value.
         If .ModelInWorkbook.Goal.StatisticToOptimize <> OptimizerStatistic.CellToOptimize Then
@@ -382,17 +382,17 @@ Partial Public Class OptimizationRunServer
           ' The loop index is 1-based to match the hidden-sheet row helpers, while
           ' AtomicConstraintObjects is 0-based, hence i - 1.
           For i As Integer = 1 To NumConstraints
-            If .AtomicConstraintObjects(i - 1).ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Hard_Renamed Then
+            If .AtomicConstraintObjects(i - 1).ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Hard Then
               ConstraintType = 0
             Else
               ConstraintType = 1
             End If
             ' Only GA_Continuous reads from the GA section. Every other engine, GA_Discrete
             ' included, reads from the OptQuest section.
-            If .RuntimeEngine = OptimizerEngine.GA_Continuous Then
-              rOutput = m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetCell(i, Main.OptimizerGAConstraintTempColumn.FuncFormula)
+            If .RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
+              rOutput = m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetCell(i, Main.OptimizerGAConstraintTempColumn.ConstraintValue)
             Else
-              rOutput = m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(i, Main.OptimizerOQConstraintTempColumn.FuncFormula)
+              rOutput = m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(i, Main.OptimizerOQConstraintTempColumn.RequirementValueFinal)
             End If
             XLUtil.Dtools.RiskOptAddConstraintVB(rOutput, ConstraintType, CInt(.AtomicConstraintObjects(i - 1).RuntimeEvaluationTime))
           Next i

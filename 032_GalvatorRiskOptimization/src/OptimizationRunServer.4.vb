@@ -231,7 +231,7 @@ Partial Public Class OptimizationRunServer
         Dim strDebugMsg As String = Nothing
 
         ' Any macro mode other than "do not use macros" blocks the run.
-        If m_Context.SimulationSettings.MacroMode <> Galvator.Risk.Main.MacroMode.[x_1_Do_Not_Use_Macros] Then
+        If m_Context.SimulationSettings.MacroMode <> Galvator.Risk.Main.MacroMode.DoNotUseMacros Then
             strErrorMsg = m_Context.ResourceString(LocalizedStringCategory.AllOther, "RISKOptimizer_S3418_MessageText_UnableToRunMacroToolDuringOptimization")
             strDebugMsg = "Unable to run macro tool during optimization."
         Else

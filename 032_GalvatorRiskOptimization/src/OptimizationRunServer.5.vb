@@ -26,7 +26,7 @@ Partial Public Class OptimizationRunServer
                 ' In constraint solver mode, at least one enabled constraint of the Simple
                 ' type must exist. Disabled constraints and constraints of other types do not
                 ' count.
-                If (From x As OptConstraint In .Constraints Where x.Enabled AndAlso x.ConstraintType = Global.Galvator.Risk.Main.OptimizerConstraintType.Simple).Count = 0 Then
+                If (From x As OptConstraint In .Constraints Where x.Enabled AndAlso x.ConstraintType = Global.Galvator.Risk.Main.OptimizerConstraintType.Hard).Count = 0 Then
                     ' This throws at once and skips end_of_sub, so it is always a displayable
                     ' exception, even when the run was not started from the GUI.
                     Throw New PalDisplayableException(m_Context.ResourceString(Global.Galvator.DT.Core.LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S4502_Message_NoConstraints"))
@@ -48,7 +48,7 @@ Partial Public Class OptimizationRunServer
                 exceptionMsg = "Invalid target value."
             ' This runs before any adjustable-cell check, so this engine conflict is reported
             ' even when the cell setup is also invalid.
-            ElseIf .AnalysisType = Global.Galvator.Risk.Main.OptimizerAnalysisType.EfficientFrontier AndAlso .OptimizationSettings.Engine.OptimizationEngine = Global.Galvator.Risk.Main.OptimizerEngine.GeneticSolver Then
+            ElseIf .AnalysisType = Global.Galvator.Risk.Main.OptimizerAnalysisType.EfficientFrontier AndAlso .OptimizationSettings.Engine.OptimizationEngine = Global.Galvator.Risk.Main.OptimizerEngine.GeneticAlgorithm Then
                 ' 8.0.32 [10686] Disable EF with GA, as unsupported (added by EF) [Q11R2X]
                 validationTitle = m_Context.ResourceString(Global.Galvator.DT.Core.LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_CannotRunEfficientFrontierWithGeneticAlgorithm")
                 exceptionMsg = "The Efficient Frontier analysis cannot be performed with the Genetic Algorithm selected as the optimization engine."

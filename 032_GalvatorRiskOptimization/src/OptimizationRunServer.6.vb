@@ -282,22 +282,22 @@ Partial Public Class OptimizationRunServer
             ' skipped.
             For Each constraint As OptConstraintInWorkbook In .Constraints
                 If constraint.Enabled AndAlso
-                       constraint.EntryMode = OptimizerConstraintEntryMode.SimpleFormat Then
+                       constraint.EntryMode = OptimizerConstraintEntryMode.Simple Then
 
                     ' Checks for the Simple format of Constraints entry mode
 
                     Dim rightOperatorIsInfinity As Boolean = (constraint.SimpleEntry_RightOperator =
-             OptimizerConstraintOperator.Infinity)
+             OptimizerConstraintOperator.None)
                     Dim leftOperatorIsInfinity As Boolean = (constraint.SimpleEntry_LeftOperator =
-             OptimizerConstraintOperator.Infinity)
+             OptimizerConstraintOperator.None)
                     ' A limit range counts only when its operator is not Infinity, so a range
                     ' left over from an earlier entry is ignored once the operator is set to
                     ' Infinity.
                     Dim hasLeftRange As Boolean =
-             (constraint.SimpleEntry_LeftOperator <> OptimizerConstraintOperator.Infinity) And
+             (constraint.SimpleEntry_LeftOperator <> OptimizerConstraintOperator.None) And
              (constraint.SimpleEntry_LeftRange IsNot Nothing)
                     Dim hasRightRange As Boolean =
-             (constraint.SimpleEntry_RightOperator <> OptimizerConstraintOperator.Infinity) And
+             (constraint.SimpleEntry_RightOperator <> OptimizerConstraintOperator.None) And
              (constraint.SimpleEntry_RightRange IsNot Nothing)
 
                     ' The Or does not short-circuit, so all three conditions are evaluated.
@@ -441,7 +441,7 @@ Partial Public Class OptimizationRunServer
                                 ' No answer throws OperationCanceledException so the caller
                                 ' can cancel the run.
                                 If m_Context.DisplayAppYesNoQuery(m_Context.ResourceString(LocalizedStringCategory.RISKOptimizer,
-       "RISKOptimizer_S2477_WarningMessage_AdjustableCellHidden", adjCell.AddressLocal(, , , True)), DisplayAlertsOffQueryAction.Proceed) Then
+       "RISKOptimizer_S2477_WarningMessage_AdjustableCellHidden", adjCell.AddressLocal(, , , True)), DisplayAlertsOffQueryAction.ReturnTrue) Then
                                     Exit Sub
                                 Else
                                     Throw New OperationCanceledException
@@ -451,7 +451,7 @@ Partial Public Class OptimizationRunServer
                             ' only once, because the row branch always exits or throws.
                             If CBool(adjCell.EntireColumn.Hidden) Then
                                 If m_Context.DisplayAppYesNoQuery(m_Context.ResourceString(LocalizedStringCategory.RISKOptimizer,
-     "RISKOptimizer_S2477_WarningMessage_AdjustableCellHidden", adjCell.AddressLocal(, , , True)), DisplayAlertsOffQueryAction.Proceed) Then
+     "RISKOptimizer_S2477_WarningMessage_AdjustableCellHidden", adjCell.AddressLocal(, , , True)), DisplayAlertsOffQueryAction.ReturnTrue) Then
                                     Exit Sub
                                 Else
                                     Throw New OperationCanceledException

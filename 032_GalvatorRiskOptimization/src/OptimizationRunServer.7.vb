@@ -15,7 +15,7 @@ Partial Public Class OptimizationRunServer
         ' The run status is set to optimizing before the progress window or any macro starts. A
         ' nonzero EvLib code stops the run through ThrowEvLibException. The matching stopped
         ' status is set near the end.
-        theError = Galvator.DT.Core.EvLib.EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, Galvator.DT.Core.EvLib.EvRunStatus.ev_run_optimizing)
+        theError = Galvator.DT.Core.EvLib.EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, Galvator.DT.Core.EvLib.EvRunStatus.Optimizing)
         If (theError <> 0) Then
             Galvator.DT.Core.EvLib.ThrowEvLibException(m_Context, "RunOptimization", "EvPopSetRunStatus", theError, False)
         End If
@@ -120,8 +120,8 @@ Partial Public Class OptimizationRunServer
 
         ' An error stop forces the cells to stay unchanged. The zero-trial case below can still
         ' replace this choice.
-        If (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = Main.OptimizerStopReason.optErrorWhileOptimizing) Then
-            m_Context.OptStoppingOptions.SolutionToKeep = Main.OptimizerWhichSolution.optDontChangeCells
+        If (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = Main.OptimizerStopReason.AnError) Then
+            m_Context.OptStoppingOptions.SolutionToKeep = Main.OptimizerWhichSolution.Original
         End If
 
         If (m_Context.OptRunInfo.StopRoutine <> "") Then
@@ -138,7 +138,7 @@ Partial Public Class OptimizationRunServer
         ' frontier, the original adjustable-cell values are always written back, whatever
         ' SolutionToKeep holds.
         If (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 0) Then
-            m_Context.OptStoppingOptions.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.optNoneBecauseNoTrials
+            m_Context.OptStoppingOptions.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.NoneBecauseNoTrials
             ' 14807
         ElseIf (m_Context.OptRunInfo.CurrentOptModel.AnalysisType = Galvator.Risk.Main.OptimizerAnalysisType.efficientFrontier) Then ' do it the old fashioned way
             '  have to find best hard and soft for each EF point, and it is unclear whether 
@@ -156,9 +156,9 @@ Partial Public Class OptimizationRunServer
                 End If
 
                 'the solution to keep couldn't be put into the model
-                m_Context.OptStoppingOptions.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.optNoneBecauseNoTrials
+                m_Context.OptStoppingOptions.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.NoneBecauseNoTrials
                 If Not (m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(m_Context.OptStoppingOptions.SolutionToKeep, False)) Then
-                    m_Context.OptStoppingOptions.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.optDontChangeCells
+                    m_Context.OptStoppingOptions.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.Original
                 End If
 
             End If
@@ -180,7 +180,7 @@ Partial Public Class OptimizationRunServer
             m_Context.DebugLog.WriteText("About to set EvLib RunStatus to Stopped.")
         End If
 
-        Galvator.DT.Core.EvLib.EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, Galvator.DT.Core.EvLib.EvRunStatus.ev_run_stopped)
+        Galvator.DT.Core.EvLib.EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, Galvator.DT.Core.EvLib.EvRunStatus.Stopped)
 
         ' This must run once per dictionary, after the stop reason is final and before StopTrace.
         ' It uses Add, so a second call would throw on duplicate keys.
@@ -273,7 +273,7 @@ Partial Public Class OptimizationRunServer
             If Not (m_Context.OptRunInfo.ConstraintSolverMode) And Not (m_Context.OptRunInfo.CurrentOptModel.AnalysisType = Galvator.Risk.Main.OptimizerAnalysisType.efficientFrontier) Then
                 ' This can be True only for a standard optimization outside constraint-solver
                 ' mode, and only when the most recent solution was kept.
-                p_AfterOptimizationShowSimulationResults = (.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.optMostRecentSolution)
+                p_AfterOptimizationShowSimulationResults = (.SolutionToKeep = Galvator.Risk.Main.OptimizerWhichSolution.Last)
             End If
         End With
 
@@ -293,20 +293,20 @@ Partial Public Class OptimizationRunServer
                 m_Context.Telemetry.RecordEvent_Optimizer_Optimize_SoftConstraintsEF(.Results.ReportInformation.AtomicConstraintSoftCount)
                 m_Context.Telemetry.RecordEvent_Optimizer_Optimize_HardConstraintsEF(.Results.ReportInformation.AtomicConstraintHardCount)
 
-                If .Results.StopReason = Main.OptimizerStopReason.optUserStoppedEarly Then
+                If .Results.StopReason = Main.OptimizerStopReason.ButtonPressed Then
                     m_Context.Telemetry.RecordEvent_Optimizer_Optimize_StopOptimizationEF()
                 Else
                     Dim stoppingReasonEF As String = ""
                     ' Efficient-frontier telemetry has no Formula or Error case. Those stop
                     ' reasons are sent as an empty string.
                     Select Case .Results.StopReason
-                        Case Main.OptimizerStopReason.optMaxTrialsReached
+                        Case Main.OptimizerStopReason.Trials
                             stoppingReasonEF = "Trials count"
 
-                        Case Main.OptimizerStopReason.optTimeLimitReached
+                        Case Main.OptimizerStopReason.Time
                             stoppingReasonEF = "Time"
 
-                        Case Main.OptimizerStopReason.optPctImprovementLimitReached
+                        Case Main.OptimizerStopReason.Progress
                             stoppingReasonEF = "Progress"
                     End Select
                     m_Context.Telemetry.RecordEvent_Optimizer_Optimize_EFStoppingConditions(stoppingReasonEF)
@@ -326,24 +326,24 @@ Partial Public Class OptimizationRunServer
                     m_Context.Telemetry.RecordEvent_Optimizer_Optimize_SoftConstraints(.Results.ReportInformation.AtomicConstraintSoftCount)
                     m_Context.Telemetry.RecordEvent_Optimizer_Optimize_HardConstraints(.Results.ReportInformation.AtomicConstraintHardCount)
 
-                    If .Results.StopReason = Main.OptimizerStopReason.optUserStoppedEarly Then
+                    If .Results.StopReason = Main.OptimizerStopReason.ButtonPressed Then
                         m_Context.Telemetry.RecordEvent_Optimizer_Optimize_StopOptimization()
                     Else
                         Dim stoppingReason As String = ""
                         Select Case .Results.StopReason
-                            Case Main.OptimizerStopReason.optMaxTrialsReached
+                            Case Main.OptimizerStopReason.Trials
                                 stoppingReason = "Trials count"
 
-                            Case Main.OptimizerStopReason.optPctImprovementLimitReached
+                            Case Main.OptimizerStopReason.Progress
                                 stoppingReason = "Progress"
 
-                            Case Main.OptimizerStopReason.optTimeLimitReached
+                            Case Main.OptimizerStopReason.Time
                                 stoppingReason = "Time"
 
-                            Case Main.OptimizerStopReason.optFormulaReached
+                            Case Main.OptimizerStopReason.Formula
                                 stoppingReason = "Formula"
 
-                            Case Main.OptimizerStopReason.optErrorWhileOptimizing
+                            Case Main.OptimizerStopReason.AnError
                                 stoppingReason = "Error"
 
                         End Select
@@ -393,7 +393,7 @@ Partial Public Class OptimizationRunServer
         ' is zero. For example, ranges (step 0), (step 0.5) and (step 0.5, integer) give 1
         ' continuous, 1 stepped and 1 integer.
         For Each adjustableCellGroup As Galvator.Risk.Main.OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
-            If adjustableCellGroup.SolvingMethod = Main.OptimizerSolvingMethod.floatSolvingMethod Or adjustableCellGroup.SolvingMethod = Main.OptimizerSolvingMethod.budgetSolvingMethod Then
+            If adjustableCellGroup.SolvingMethod = Main.OptimizerSolvingMethod.Recipe Or adjustableCellGroup.SolvingMethod = Main.OptimizerSolvingMethod.Budget Then
                 totalContinuousAdjCells += adjustableCellGroup.AdjustableCellRanges.Where(Function(x) (x.DiscreteStepSize = 0 And (x.IsInteger = False))).Count
                 totalDiscreteStepAdjCells += adjustableCellGroup.AdjustableCellRanges.Where(Function(x) (x.DiscreteStepSize <> 0 And (x.IsInteger = False))).Count
                 totalIntegerAdjCells += adjustableCellGroup.AdjustableCellRanges.Where(Function(x) (x.IsInteger = True)).Count
@@ -402,17 +402,17 @@ Partial Public Class OptimizationRunServer
             ' These count groups, not ranges. Float groups are reported as recipe. Budget groups
             ' also contribute to the range counts above.
             Select Case adjustableCellGroup.SolvingMethod
-                Case Main.OptimizerSolvingMethod.budgetSolvingMethod
+                Case Main.OptimizerSolvingMethod.Budget
                     totalBudgetAdjCells += 1
-                Case Main.OptimizerSolvingMethod.grouperSolvingMethod
+                Case Main.OptimizerSolvingMethod.Grouping
                     totalGroupingAdjCells += 1
-                Case Main.OptimizerSolvingMethod.orderSolvingMethod
+                Case Main.OptimizerSolvingMethod.Order
                     totalOrderAdjCells += 1
-                Case Main.OptimizerSolvingMethod.projectSolvingMethod
+                Case Main.OptimizerSolvingMethod.Project
                     totalProjectAdjCells += 1
-                Case Main.OptimizerSolvingMethod.floatSolvingMethod
+                Case Main.OptimizerSolvingMethod.Recipe
                     totalRecipeAdjCells += 1
-                Case Main.OptimizerSolvingMethod.scheduleSolvingMethod
+                Case Main.OptimizerSolvingMethod.Schedule
                     totalScheduleAdjCells += 1
             End Select
         Next
@@ -461,13 +461,13 @@ Partial Public Class OptimizationRunServer
 
             'Telemetry consumes Standard constraints , NOT EF constraints
             If (Not constraint.UseForEfficientFrontier) Then
-                If (constraint.ConstraintType = Main.OptimizerConstraintType.hardConstraint) Then
+                If (constraint.ConstraintType = Main.OptimizerConstraintType.Hard) Then
                     totalHardConstraints += 1
                 Else
                     totalSoftConstraints += 1
                 End If
             Else
-                If (constraint.ConstraintType = Main.OptimizerConstraintType.hardConstraint) Then
+                If (constraint.ConstraintType = Main.OptimizerConstraintType.Hard) Then
                     totalHardConstraintsEF += 1
                 Else
                     totalSoftConstraintsEF += 1

@@ -46,7 +46,7 @@ Partial Public Class OptimizationRunServer
                         Try
                             ' A cell is flagged integer only when its group uses one of the
                             ' two evolutionary methods and its range is marked integer.
-                            b = ((o.SolvingMethod = OptimizerSolvingMethod.StandardEvolutionaryMethod OrElse o.SolvingMethod = OptimizerSolvingMethod.EvolutionaryMethodWithWarmStart) AndAlso rng.IsInteger)
+                            b = ((o.SolvingMethod = OptimizerSolvingMethod.Recipe OrElse o.SolvingMethod = OptimizerSolvingMethod.Recipe) AndAlso rng.IsInteger)
                         Catch ex As Exception
 
                         End Try
@@ -74,7 +74,7 @@ Partial Public Class OptimizationRunServer
             .OptimizationStartedFromGUI = m_OptimizationStartedFromGUI
             .PopHandle = m_Context.OptRunInfo.PopHandle
             .PopulationSize = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Engine.GAPopulationSize
-            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Optimization Then
+            If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Standard Then
 
                 ' Each limit is sent only when its stopping condition is enabled. Otherwise
                 ' the configuration keeps whatever value it already holds.
@@ -165,7 +165,7 @@ Partial Public Class OptimizationRunServer
             ' Only hard constraints go to the constraint solver. The count sent equals the
             ' length of both lists.
             For Each cns As OptAtomicConstraint In m_Context.OptRunInfo.AtomicConstraintObjects
-                If cns.ParentConstraint.ConstraintType = OptimizerConstraintType.HardConstraint Then
+                If cns.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                     constraintSolver_HardConstraintsDescription.Add(cns.AtomicDescription)
                     constraintSolver_HardConstraintsFormula.Add(cns.AtomicFormula)
                 End If
@@ -294,7 +294,7 @@ Partial Public Class OptimizationRunServer
         Dim Seed As Integer
         With m_Context.OptRunInfo.CurrentOptModel
             ''create a population
-            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.BiG Then
+            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                 ' A seed of -1, meaning no fixed seed, is passed to EvPopCreate as 0.
                 If m_Context.SimulationSettings.RandomSeed = -1 Then
                     Seed = 0

@@ -242,14 +242,14 @@ Partial Public Class OptimizationRunServer
                     ' With no atomic constraints this array is never read and is passed to the log
                     ' writer as Nothing.
                     If m_Context.OptRunInfo.AtomicConstraintObjects.Count > 0 Then
-                        TempSimpleConstraintValues = XLRange.Read1DimensionalDoubleArrayFromRange(m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetColumn(m_Context.OptRunInfo.AtomicConstraintObjects.Count, OptimizerGAConstraintTempColumn.LHS))
+                        TempSimpleConstraintValues = XLRange.Read1DimensionalDoubleArrayFromRange(m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet.AtomicConstraintSection_GA_GetColumn(m_Context.OptRunInfo.AtomicConstraintObjects.Count, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue))
                     End If
                     .extraLogData.ValidTrialCount = CInt(.CurrentOptModel.Results.NumValidTrials)
 
                     If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("About to call EvLogWriteRecordVB with path=" & .CurrentOptModel.Results.ReportInformation.LogPath & ", newBest=" & If(BestSolutionHasChanged, -1, 0) & ", LastValueWithoutPenalties=" & .LastValueWithoutPenalties & ", LastValueWithPenalties" & .LastValueWithPenalties)
-                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(.CurrentGenes, ".CurrentGenes")
-                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(.constraintArray, ".constraintArray")
-                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(TempSimpleConstraintValues, "l_SimpleConstraints_ConstrainedCellValues")
+                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(.CurrentGenes, ".CurrentGenes", 20)
+                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(.constraintArray, ".constraintArray", 20)
+                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(TempSimpleConstraintValues, "l_SimpleConstraints_ConstrainedCellValues", 20)
                     ' The new-best flag is passed as -1 or 0. The timer is read fresh here rather
                     ' than reusing ElapsedTicks.
                     result = Galvator.DT.Core.EvLib.EvLogWriteRecordWVB(m_Context, .CurrentOptModel.Results.ReportInformation.LogPath, If(BestSolutionHasChanged, -1, 0), Galvator.DT.Core.EvLib.EvPopGetTimerValue(m_Context, m_Context.OptRunInfo.PopHandle), .LastValueWithoutPenalties, .LastValueWithPenalties, .constraintArray, TempSimpleConstraintValues, LastSolutionPopConstraintValues, .CurrentGenes, .extraLogData)
@@ -281,7 +281,7 @@ Partial Public Class OptimizationRunServer
 
                 'Check to see if the user clicked the stop button.
                 If (EvPopFlags And 4) <> 0 Then
-                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StopByUser
+                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed
                 End If
 
                 ' Trial count, time, formula and progress conditions do not apply in
@@ -290,25 +290,25 @@ Partial Public Class OptimizationRunServer
 
                     'Check for the Trials Condition.
                     If .TrialCountStoppingCondition And m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= .TrialCount Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.MaxTrialsReached
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
                     End If
 
                     'Check for the TimeSpan Condition.
                     If .TimeSpanStoppingCondition And m_Context.OptRunInfo.ElapsedTicks >= .TimeSpanInMilliseconds Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.MaxTimeElapsed
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
                     End If
 
                     'Check for the Formula Condition.
                     If .FormulaStoppingCondition Then
                         If XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell, False) Then
-                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.MetStopFormula
+                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Formula
                         End If
                     End If
 
                     'Check for the Progress Condition.
                     If .ProgressStoppingCondition Then
                         If IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then
-                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.MetProgressCondition
+                            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                         End If
                     End If
 
@@ -316,7 +316,7 @@ Partial Public Class OptimizationRunServer
                 'Check to see if Stop On Errors is enabled and there is indeed an error.
                 If .StopOnErrors Then
                     If XLRange.CellIsConvertibleToDouble(m_Context.OptRunInfo.OptimizeCell) = False Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedOnError
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.AnError
                     End If
                 End If
 
@@ -327,11 +327,11 @@ Partial Public Class OptimizationRunServer
             OptimizationUtils.CheckIfOptimizationMarkedToStop(m_Context)
 
             If m_Context.OptRunInfo.StoppedThroughAutomation Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StopThroughAutomation
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Automation
             End If
 
             ' This is the only exit from the loop, apart from exceptions.
-            If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason <> OptimizerStopReason.NotStoppedYet Then Exit Do
+            If m_Context.OptRunInfo.CurrentOptModel.Results.StopReason <> OptimizerStopReason.None Then Exit Do
 
         Loop
 
@@ -510,7 +510,7 @@ Partial Public Class OptimizationRunServer
 
             'Instantiate the class that provides the API to OptQuest.
             l_OptQuestServer = New OptQuestServer(m_Context, OptQuestSettings, m_MCoreManager, False)
-            l_OptQuestServer.PassSettings(p_PassLinearConstraintsToOptQuest, p_TightenSharpLinearConstraintsPassedToOptQuest, p_TightenNonSharpLinearConstraintsPassedToOptQuest)
+            l_OptQuestServer.PassSettings(p_PassLinearConstraintsToOptQuest, p_TightenSharpLinearConstraintsPassedToOptQuest, p_TightenNonSharpLinearConstraintsPassedToOptQuest, 0, 0)
 
             ' Assigned to the WithEvents field so its events are handled only while Optimize runs.
             ' Finally clears it on every path.

@@ -116,13 +116,13 @@ Partial Public Class OptimizationRunServer
 
             ' A GUI start without a model in the active workbook may first switch to another
             ' workbook. The check below therefore reads ActiveWorkbook again.
-            If Not m_Context.KnownWorkbooks(
+            If Not m_Context.KnownWorkbooks.Item(
                 m_Context.ExcelApplication.ActiveWorkbook).OptimizerModel.HiddenSheetExists AndAlso m_OptimizationStartedFromGUI Then
                 SwitchToWorkbookWithModelBasedOnReportTags()
             End If
 
             'Quirky things can happen if there are no risk data functions:
-            If Not m_Context.KnownWorkbooks(
+            If Not m_Context.KnownWorkbooks.Item(
                 m_Context.ExcelApplication.ActiveWorkbook).OptimizerModel.HiddenSheetExists Then
                 'for example, GAutils.AddConstraintsToEvlib has
                 'no function reference to hang a constraint on, so EVLIB fails.
@@ -152,7 +152,7 @@ Partial Public Class OptimizationRunServer
             PreOptimizationValidationWithOptModelInWorkbook()
 
             If m_OptimizationStartedFromGUI Then
-                If m_Context.ProductContext.DisplayAlerts Then
+                If m_Context.DisplayAlerts Then
                     PreOptimizationWarnings()
                 End If
             End If
@@ -219,10 +219,10 @@ Partial Public Class OptimizationRunServer
                 ' In constraint solver mode the target is the hard constraint count. No date
                 ' handling or cell number format is used.
                 m_Context.OptRunInfo.TargetCellNumberFormatter =
-                    New OptimizationNumberFormatter(m_Context, OptQuantityType.Target, False, False)
+                    New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.TargetCell, False, False)
             Else
                 Dim l_TargetCellNumberFormat As String
-                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Optimize _
+                If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.Standard _
                     AndAlso m_Context.OptRunInfo.CurrentOptModel.Goal.StatisticToOptimize _
                     <> OptimizerStatistic.Custom Then
                     ' A failed conversion is ignored. The check below decides whether the goal
@@ -256,14 +256,14 @@ Partial Public Class OptimizationRunServer
                     If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.SimpleEntry_StatisticToConstrain =
                        OptimizerStatistic.Custom Then
                         m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellNumberFormatter =
-                            New OptimizationNumberFormatter(m_Context, OptQuantityType.EFConstrained,
+                            New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.ConstrainedCell,
                                                             m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.
                                                                 EFConstrainedCellValuesTreatedAsDates, False,
                                                             l_EFCellNumberFormat)
                     Else
                         m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellNumberFormatter =
-                            New OptimizationNumberFormatter(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.
-                                SimpleEntry_StatisticToConstrain, m_Context, OptQuantityType.EFConstrained,
+                            New DT.XLUtil.OptimizationNumberFormatter(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.
+                                SimpleEntry_StatisticToConstrain, m_Context, OptQuantityType.ConstrainedCell,
                                                             m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.
                                                                 EFConstrainedCellValuesTreatedAsDates, Double.NaN,
                                                             l_EFCellNumberFormat)
@@ -274,14 +274,14 @@ Partial Public Class OptimizationRunServer
 
                 If m_Context.OptRunInfo.CurrentOptModel.Goal.StatisticToOptimize = OptimizerStatistic.Custom Then
                     m_Context.OptRunInfo.TargetCellNumberFormatter =
-                        New OptimizationNumberFormatter(m_Context, OptQuantityType.Target,
+                        New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.TargetCell,
                                                         m_Context.OptRunInfo.TargetCellValuesTreatedAsDates, False,
                                                         l_TargetCellNumberFormat)
                 Else
                     m_Context.OptRunInfo.TargetCellNumberFormatter =
-                        New OptimizationNumberFormatter(
+                        New DT.XLUtil.OptimizationNumberFormatter(
                             m_Context.OptRunInfo.CurrentOptModel.Goal.StatisticToOptimize, m_Context,
-                            OptQuantityType.Target, m_Context.OptRunInfo.TargetCellValuesTreatedAsDates, Double.NaN,
+                            OptQuantityType.TargetCell, m_Context.OptRunInfo.TargetCellValuesTreatedAsDates, Double.NaN,
                             l_TargetCellNumberFormat)
                 End If
             End If
@@ -327,13 +327,13 @@ Partial Public Class OptimizationRunServer
         ' value is AtomicConstraintHardCount, which this step fills in.
         CType(m_Context.OptRunInfo.CurrentOptModel.Constraints, OptConstraintsInMemory).
             StoreAtomicConstraintInformation(m_Context)
-        m_Context.ProductContext.DebugLog.WriteText(
+        m_Context.DebugLog.WriteText(
             "StoreAtomicConstraintInformation returned, number of atomic constraints:" &
             m_Context.OptRunInfo.AtomicConstraintObjects.Count, False)
 
         With m_Context.OptRunInfo
             If m_Context.OptRunInfo.ConstraintSolverMode Then
-                m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.CS_Solve
+                m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.Solve
                 ' The constraint solver goal is to reach a value equal to the number of hard
                 ' atomic constraints. For example, 5 hard constraints give a target of 5.
                 m_Context.OptRunInfo.RuntimeTargetValue = m_Context.OptRunInfo.AtomicConstraintHardCount
@@ -343,7 +343,7 @@ Partial Public Class OptimizationRunServer
             End If
         End With
 
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GA_Evolver Then
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
             InitializeEvolverPopulation()
         Else
             OptQuest_SomeInitializationTasks()
@@ -391,14 +391,14 @@ Partial Public Class OptimizationRunServer
         QuickScreenUpdate(m_Context)
 
         SetUpToWriteToAdjustableCells()
-        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.Optimize Then
+        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.Standard Then
             m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem =
                 New OptEFConstrainedItem(m_Context,
                                          CType(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint,
                                                OptConstraint))
         End If
 
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GA_Evolver Then
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
             ' In constraint solver mode, Evolver skips adding constraints to EvLib.
             ' SetUpConstraints_GA still runs in both modes.
             If Not m_Context.OptRunInfo.ConstraintSolverMode Then

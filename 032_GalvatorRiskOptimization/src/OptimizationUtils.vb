@@ -32,8 +32,8 @@ Public Class OptimizationUtils
     Public Shared Function WorkbookContainsOptimizationModel(ByVal p_Context As RiskContext, ByVal wb As Workbook) As Boolean
         ' The hidden sheet is checked first, and a model counts only if it also has a cell to
         ' optimize.
-        If Not p_Context.KnownWorkbooks(wb).OptimizerModel.HiddenSheetExists Then Return False
-        If DirectCast(p_Context.KnownWorkbooks(wb).OptimizerModel, OptModel).Goal.CellToOptimize Is Nothing Then Return False
+        If Not p_Context.KnownWorkbooks.Item(wb).OptimizerModel.HiddenSheetExists Then Return False
+        If DirectCast(p_Context.KnownWorkbooks.Item(wb).OptimizerModel, OptModel).Goal.CellToOptimize Is Nothing Then Return False
         Return True
     End Function
 
@@ -69,7 +69,7 @@ Public Class OptimizationUtils
             For l_IX = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 Dim l_AtomicConstraint As OptAtomicConstraint
                 l_AtomicConstraint = p_Context.OptRunInfo.AtomicConstraintObjects(l_IX)
-                If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.OptimizerConstraintType_SoftLimit Then
+                If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
                     If l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine Then
                         l_NumberOfSoftConstraintsMet += 1
                     End If
@@ -86,7 +86,7 @@ Public Class OptimizationUtils
                 For l_IX = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                     Dim l_AtomicConstraint As OptAtomicConstraint
                     l_AtomicConstraint = p_Context.OptRunInfo.AtomicConstraintObjects(l_IX)
-                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.OptimizerConstraintType_SoftLimit Then
+                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
                         l_Deviation = 0
                         If Not l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine Then
                             ' Deviation is relative to the first failed trial, so 1.0 means as far
@@ -206,7 +206,7 @@ Public Class OptimizationUtils
         Dim l_opResult As Short
 
         For l_OperCount As Integer = 1 To 11
-            If l_OperCount <= 4 Or p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.OptimizerSolvingMethod_GA_Path Then
+            If l_OperCount <= 4 Or p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.Recipe Then
                 p_Context.DebugLog.WriteText("opIndex = EvOperGetIndexFromName(" & OptUtilsGeneral.OperatorToEnglishString(CType(l_OperCount, OptimizerOperator)) & ")", False)
                 l_opIndex = EvLib.EvOperGetIndexFromName(p_Context, OptUtilsGeneral.OperatorToEnglishString(CType(l_OperCount, OptimizerOperator)))
                 If (l_opIndex < 0) Then
@@ -275,8 +275,8 @@ Public Class OptimizationUtils
             Else
                 l_in = l_in + 1
             End If
-        Loop While l_runStatus = EvLib.EvRunStatus.EvRunStatus_Paused
-        Return l_runStatus <> EvLib.EvRunStatus.EvRunStatus_Stopped And l_runStatus <> EvLib.EvRunStatus.EvRunStatus_Aborted
+        Loop While l_runStatus = EvLib.EvRunStatus.Paused
+        Return l_runStatus <> EvLib.EvRunStatus.Stopped And l_runStatus <> EvLib.EvRunStatus.MarkToStop
     End Function
 
     Public Shared Sub RunUserMacro(ByVal p_Context As RiskContext, ByRef macroName As String)
@@ -329,7 +329,7 @@ Public Class OptimizationUtils
     ''' mode.
     ''' </summary>
     Private Shared Function GetStatusString(ByVal p_Context As RiskContext, Optional ByVal numIterations As Integer = 0) As String
-        If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.OptimizerAnalysisType_EfficientFrontier Then
+        If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
             Return GetStatusString_EfficientFrontier(p_Context, numIterations)
         ElseIf p_Context.OptRunInfo.ConstraintSolverMode Then
             Return GetStatusString_ConstraintSolverMode(p_Context, numIterations)
@@ -346,22 +346,22 @@ Public Class OptimizationUtils
         Dim l_OriginalString As String = ""
 
         With p_Context.OptRunInfo
-            l_ElapsedString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2454_ProgressMessageComponent_Time", OptUtilsGeneral.StandardTimeSpanText(.ElapsedTicks))
+            l_ElapsedString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2454_ProgressMessageComponent_Time", OptUtilsGeneral.StandardTimeSpanText(.ElapsedTicks))
             ' When every trial is valid, only one count is shown; otherwise both the total and
             ' valid counts appear.
             If .CurrentOptModel.Results.NumValidTrials = .CurrentOptModel.Results.NumTrials Then
-                l_TrialStateString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2461_ProgressMessageComponent_Trials_OnlyValid", .CurrentOptModel.Results.NumValidTrials)
+                l_TrialStateString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2461_ProgressMessageComponent_Trials_OnlyValid", .CurrentOptModel.Results.NumValidTrials)
             Else
-                l_TrialStateString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2462_ProgressMessageComponent_Trials_Valid_And_Invalid", .CurrentOptModel.Results.NumTrials, .CurrentOptModel.Results.NumValidTrials)
+                l_TrialStateString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2462_ProgressMessageComponent_Trials_Valid_And_Invalid", .CurrentOptModel.Results.NumTrials, .CurrentOptModel.Results.NumValidTrials)
             End If
             If Double.IsNaN(.CurrentOptModel.Results.BestValueWithPenalties) Then
-                l_BestOrStopTryAgainString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2463_ProgressMessageComponent_Best_NA", p_Context.OptRunInfo.TargetCellNumberFormatter.FormatValue(.CurrentOptModel.Results.BestValueWithPenalties, True, False))
+                l_BestOrStopTryAgainString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2463_ProgressMessageComponent_Best_NA", p_Context.OptRunInfo.TargetCellNumberFormatter.FormatValue(.CurrentOptModel.Results.BestValueWithPenalties, True, False))
             Else
-                l_BestOrStopTryAgainString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2464_ProgressMessageComponent_BestValue", p_Context.OptRunInfo.TargetCellNumberFormatter.FormatValue(.CurrentOptModel.Results.BestValueWithPenalties, True, False), .CurrentOptModel.Results.BestTrialNumber)
+                l_BestOrStopTryAgainString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2464_ProgressMessageComponent_BestValue", p_Context.OptRunInfo.TargetCellNumberFormatter.FormatValue(.CurrentOptModel.Results.BestValueWithPenalties, True, False), .CurrentOptModel.Results.BestTrialNumber)
             End If
-            l_OriginalString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2465_ProgressMessageComponent_Original", p_Context.OptRunInfo.TargetCellNumberFormatter.FormatValue(.CurrentOptModel.Results.OriginalValueWithPenalties, True, False))
+            l_OriginalString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2465_ProgressMessageComponent_Original", p_Context.OptRunInfo.TargetCellNumberFormatter.FormatValue(.CurrentOptModel.Results.OriginalValueWithPenalties, True, False))
             l_ReturnString = l_BestOrStopTryAgainString & " " & l_OriginalString & " " & l_TrialStateString & " " & l_ElapsedString
-            If numIterations > 0 Then l_ReturnString = l_ReturnString & " " & p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2460_ProgressMessageComponent_Iterations", numIterations)
+            If numIterations > 0 Then l_ReturnString = l_ReturnString & " " & p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2460_ProgressMessageComponent_Iterations", numIterations)
         End With
         Return l_ReturnString
     End Function
@@ -375,20 +375,20 @@ Public Class OptimizationUtils
         Dim l_SimulationsString As String = ""
 
         With p_Context.OptRunInfo
-            l_TotalConstraintsString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S4510_ProgressMessage_TotalConstraints", .AtomicConstraintHardCount)
-            l_TimeString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2454_ProgressMessageComponent_Time", OptUtilsGeneral.StandardTimeSpanText(.ElapsedTicks))
-            l_SimulationsString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2455_ProgressMessageComponent_Simulations_OnlyValid", .CurrentOptModel.Results.NumValidTrials)
+            l_TotalConstraintsString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S4510_ProgressMessage_TotalConstraints", .AtomicConstraintHardCount)
+            l_TimeString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2454_ProgressMessageComponent_Time", OptUtilsGeneral.StandardTimeSpanText(.ElapsedTicks))
+            l_SimulationsString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2455_ProgressMessageComponent_Simulations_OnlyValid", .CurrentOptModel.Results.NumValidTrials)
             If Double.IsNaN(.CurrentOptModel.Results.BestValueWithPenalties) Then
-                l_BestValue = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2463_ProgressMessageComponent_Best_NA", _
+                l_BestValue = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2463_ProgressMessageComponent_Best_NA", _
                     ConstraintSolver_ObjFuncValToDisplayString(p_Context, .CurrentOptModel.Results.BestValueWithPenalties, True))
             Else
-                l_BestValue = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2464_ProgressMessageComponent_BestValue", _
+                l_BestValue = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2464_ProgressMessageComponent_BestValue", _
                      ConstraintSolver_ObjFuncValToDisplayString(p_Context, .CurrentOptModel.Results.BestValueWithPenalties, True), .CurrentOptModel.Results.BestTrialNumber)
             End If
-            l_OriginalValue = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2465_ProgressMessageComponent_Original", _
+            l_OriginalValue = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2465_ProgressMessageComponent_Original", _
                      ConstraintSolver_ObjFuncValToDisplayString(p_Context, .CurrentOptModel.Results.OriginalValueWithPenalties, True))
             l_ReturnString = l_TotalConstraintsString & "    " & l_BestValue & "    " & l_OriginalValue & "    " & l_SimulationsString & "    " & l_TimeString
-            If numIterations > 0 Then l_ReturnString = l_ReturnString & " " & p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2460_ProgressMessageComponent_Iterations", numIterations)
+            If numIterations > 0 Then l_ReturnString = l_ReturnString & " " & p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2460_ProgressMessageComponent_Iterations", numIterations)
         End With
         Return l_ReturnString
     End Function
@@ -402,7 +402,7 @@ Public Class OptimizationUtils
         Dim returnString As String = ""
         If Double.IsNaN(val) OrElse val = DoubleUtil.VB6NaN OrElse val = -1.001E+300 _
         OrElse val >= DoubleUtil.VB6PositiveInfinity OrElse val <= DoubleUtil.VB6NegativeInfinity Then
-            returnString = p_Context.CommonString(CommonString.CommonString_NA)
+            returnString = p_Context.CommonString(CommonString.NA)
         Else
             ' Fix truncates toward zero and drops the deviation fraction, so 3.75 displays as 3
             ' constraints met.
@@ -412,11 +412,11 @@ Public Class OptimizationUtils
                     ' Zero uses the plural message; only 1 takes the singular one. IIf evaluates
                     ' both arguments, so the resource string is looked up even when asAPhrase is
                     ' False, and the number is then returned as text.
-                    returnString = IIf(asAPhrase, p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S4509_ProgressMessage_MultipleConstraintsMet", val), val)
+                    returnString = IIf(asAPhrase, p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S4509_ProgressMessage_MultipleConstraintsMet", val), val)
                 Case 1
-                    returnString = IIf(asAPhrase, p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S4508_ProgressMessage_OneConstraintMet"), val)
+                    returnString = IIf(asAPhrase, p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S4508_ProgressMessage_OneConstraintMet"), val)
                 Case Else
-                    returnString = IIf(asAPhrase, p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S4509_ProgressMessage_MultipleConstraintsMet", val), val)
+                    returnString = IIf(asAPhrase, p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S4509_ProgressMessage_MultipleConstraintsMet", val), val)
             End Select
         End If
         Return returnString
@@ -431,9 +431,9 @@ Public Class OptimizationUtils
         With p_Context
             If .OptRunInfo.CurrentOptModel.EFRunInfo.EFNumOptimizationUnderWay > 0 Then
                 Dim l_TrialString As String = "Trials =" & .OptRunInfo.CurrentOptModel.Results.NumTrials
-                l_ElapsedString = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2454_ProgressMessageComponent_Time", OptUtilsGeneral.StandardTimeSpanText(.OptRunInfo.ElapsedTicks))
+                l_ElapsedString = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2454_ProgressMessageComponent_Time", OptUtilsGeneral.StandardTimeSpanText(.OptRunInfo.ElapsedTicks))
                 l_RetVal = l_TrialString & " " & l_ElapsedString
-                If numIterations > 0 Then l_RetVal = l_RetVal & " " & p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S2460_ProgressMessageComponent_Iterations", numIterations)
+                If numIterations > 0 Then l_RetVal = l_RetVal & " " & p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S2460_ProgressMessageComponent_Iterations", numIterations)
             End If
         End With
         Return l_RetVal
@@ -444,8 +444,8 @@ Public Class OptimizationUtils
     ''' stop reason.
     ''' </summary>
     Public Shared Function CheckIfOptimizationMarkedToStop(ByVal p_Context As RiskContext) As Boolean
-        If EvLib.EvPopGetRunStatus(p_Context, p_Context.OptRunInfo.PopHandle) = EvLib.EvRunStatus.EvRunStatus_Stopped Then
-            p_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.OptimizerStopReason_UserStopRequest
+        If EvLib.EvPopGetRunStatus(p_Context, p_Context.OptRunInfo.PopHandle) = EvLib.EvRunStatus.Stopped Then
+            p_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed
             Return True
         Else
             Return False
@@ -528,7 +528,7 @@ Public Class OptimizationUtils
                 l_Result = 5000
             Else
                 l_Result = 360000 / durationOfFirstTrialInMilliseconds
-                If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.OptimizerAnalysisType_EfficientFrontier Then
+                If p_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                     ' A time limit under one hour (3,600,000 ms) replaces the six-minute estimate
                     ' and can raise it: a 30-minute limit at 100 ms per trial gives 18000. A trial
                     ' count limit below the result then takes precedence.
@@ -614,16 +614,16 @@ Public Class OptimizationUtils
         Dim l_Graph As DistributionGraph
         Try
 
-            l_Graph = Graphs.SimResultDistributionGraph(p_Context.SimulationResults.SimulatedOutputResult(p_Context.SimulationResults.RISKOptimizerOutputIndex), GraphDefaultsMode.GraphDefaultsMode_Dialog, p_IncludeOriginalSimulation)
+            l_Graph = Graphs.SimResultDistributionGraph(p_Context.SimulationResults.SimulatedOutputResult(p_Context.SimulationResults.RISKOptimizerOutputIndex), GraphDefaultsMode.ApplyUserPreferences, p_IncludeOriginalSimulation)
 
             If p_IncludeOriginalSimulation Then
                 If l_Graph.Curves.Count < 2 Then Return False
 
                 l_Graph.Legend.Visible = True
-                l_Graph.Title.DescriptionText = p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RiskOptimizer_Message_CompareBestSimulationWithOriginal")
+                l_Graph.Title.DescriptionText = p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RiskOptimizer_Message_CompareBestSimulationWithOriginal")
             End If
 
-            l_Graph.SaveImageFile(p_FilePath, ImageFileFormat.ImageFileFormat_PNG, p_WidthInPixels, p_HeightInPixels, False)
+            l_Graph.SaveImageFile(p_FilePath, ImageFileFormat.PNG, p_WidthInPixels, p_HeightInPixels, False)
         Catch ex As Exception
             Return False
         End Try
@@ -645,28 +645,28 @@ Public Class OptimizationUtils
     ''' </summary>
     Public Shared Sub DetermineOptimizationEngineToUse(ByVal p_Context As RiskContext)
         Dim l_adjGroupsAreCompatibleWithOptQuest As Boolean = DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).AdjustableCellGroups.OptimizationSettingsAreCompatibleWithOptQuest()
-        If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptimizerEngine_OptTek_BestEngine_ForAdjustableGroupTypes Then
+        If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.Automatic Then
             If p_Context.OptRunInfo.ConstraintSolverMode Then
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptimizerEngine_OptTek_ConstraintSolver_ForMildlyConstrainedContinuousVariables
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
             ElseIf l_adjGroupsAreCompatibleWithOptQuest Then
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptimizerEngine_OptQuest
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest
             Else
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptimizerEngine_OptTek_ConstraintSolver_ForMildlyConstrainedContinuousVariables
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
             End If
         Else
             If p_Context.OptRunInfo.ConstraintSolverMode Then
-                If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptimizerEngine_OptQuest Then _
-                    Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S3407_ErrorMessage_OptQuestAndConstraintSolver"))
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptimizerEngine_OptTek_ConstraintSolver_ForMildlyConstrainedContinuousVariables
-            ElseIf DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptimizerEngine_OptQuest AndAlso _
+                If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest Then _
+                    Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S3407_ErrorMessage_OptQuestAndConstraintSolver"))
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
+            ElseIf DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest AndAlso _
             Not l_adjGroupsAreCompatibleWithOptQuest Then
-                Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.LSC_Risk, "RISKOptimizer_S3417_TheOptQuestOptimizationAlgorithmIsNotAvailableInTheFollowingSituations") & " " & OptUtilsGeneral.ListingOfSituationsInWhichOptQuestCannotBeUsed(p_Context))
+                Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S3417_TheOptQuestOptimizationAlgorithmIsNotAvailableInTheFollowingSituations") & " " & OptUtilsGeneral.ListingOfSituationsInWhichOptQuestCannotBeUsed(p_Context))
             Else
                 p_Context.OptRunInfo.RuntimeEngine = DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine
             End If
         End If
         ' The discrete adjustable cell warning applies only to the constraint solver engine.
-        If p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptimizerEngine_OptTek_ConstraintSolver_ForMildlyConstrainedContinuousVariables Then
+        If p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
             If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).AdjustableCellGroups.ThereAreDiscreteAdjustableCells Then WarnAboutDiscreteAdjustableCellsAndGeneticAlgorithmIfWarningNotTurnedOff(p_Context)
         End If
     End Sub
@@ -707,7 +707,7 @@ Public Class OptimizationUtils
         Dim dlg As OptimizationWarningDialog = Nothing
         On Error GoTo L0
         If p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).GeneticAlgorithmDiscreteVariableWarningShown = False Then
-            dlg = New OptimizationWarningDialog(p_Context, p_Context.License.Edition = DT.Core.ProductEdition.Industrial_Edition)
+            dlg = New OptimizationWarningDialog(p_Context, p_Context.License.Edition = DT.Core.ProductEdition.Industrial)
             Dim mdc As New AddinModalDialogController(p_Context, dlg)
             p_Context.DisplayModalDialog(mdc)
             If dlg.DialogResult = DialogResult.OK Then

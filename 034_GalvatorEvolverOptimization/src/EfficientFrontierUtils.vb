@@ -38,15 +38,15 @@ Public Class EfficientFrontierUtils
         ' greater-than-or-equal and equality map to positive infinity. Any other operator
         ' value leaves the Select without a Return, so the function returns 0.
         Select Case p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFOperator_Cached
-            Case OptimizerConstraintOperator.optLessThan
+            Case OptimizerConstraintOperator.Less
                 Return DoubleUtil.VB6NegativeInfinity
-            Case OptimizerConstraintOperator.optGreaterThan
+            Case OptimizerConstraintOperator.Greater
                 Return DoubleUtil.VB6PositiveInfinity
-            Case OptimizerConstraintOperator.optLessThanEqualTo
+            Case OptimizerConstraintOperator.LessOrEqual
                 Return DoubleUtil.VB6NegativeInfinity
-            Case OptimizerConstraintOperator.optGreaterThanEqualTo
+            Case OptimizerConstraintOperator.GreaterOrEqual
                 Return DoubleUtil.VB6PositiveInfinity
-            Case OptimizerConstraintOperator.optEquality
+            Case OptimizerConstraintOperator.Equal
                 Return DoubleUtil.VB6PositiveInfinity
         End Select
     End Function

@@ -172,13 +172,13 @@ Public Class EvaluatedSolution
 
             Dim l_Index As Integer
             Select Case whichStatistic
-                Case OptimizerStatistic.optMean
+                Case OptimizerStatistic.Mean
                     l_Index = l_Offset + 1
-                Case OptimizerStatistic.optStdDev
+                Case OptimizerStatistic.StdDeviation
                     l_Index = l_Offset + 2
-                Case OptimizerStatistic.optMinimum
+                Case OptimizerStatistic.Minimum
                     l_Index = l_Offset + 3
-                Case OptimizerStatistic.optMaximum
+                Case OptimizerStatistic.Maximum
                     l_Index = l_Offset + 4
                 Case Else
                     Throw New PalException("GoalCellStatisticValue: parameter not recognized")

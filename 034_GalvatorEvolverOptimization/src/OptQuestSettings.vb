@@ -213,7 +213,7 @@ Public Class OptQuestSettings
       End If
       ' A tolerance is set only for inequalities. For example, a precision of 0.01 with 10 genes
       ' gives 0.001.
-      If .CurrentOptModel.EFRunInfo.EFOperator_Cached <> OptimizerConstraintOperator.Equals Then
+      If .CurrentOptModel.EFRunInfo.EFOperator_Cached <> OptimizerConstraintOperator.Equal Then
         If m_Context.DebugLog.Enabled Then
           m_Context.DebugLog.WriteText("EFAddConstraint_Linear, about to SetConstraintTolerance to this value: " & m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem.ConstraintPrecision / m_Context.OptRunInfo.NumGenes, False)
         End If

@@ -132,7 +132,11 @@ namespace Galvator.Risk.SRA
         /// <summary>
         /// Manual
         /// </summary>
-        Manual = 13
+        Manual = 13,
+        /// <summary>
+        /// Keeps each task's own distribution (offered when a model is modified).
+        /// </summary>
+        Nondefault = 14
     }
 
     /// <summary>
@@ -155,7 +159,9 @@ namespace Galvator.Risk.SRA
         /// <summary>
         /// +/- Time Estimation around duration distribution specified
         /// </summary>
-        PlusMinusExplicitTimeEstimation = 3
+        PlusMinusExplicitTimeEstimation = 3,
+        // Template types whose three-point columns take plain numbers.
+        Beta, TruncGammaProb, StepLowHigh, StepLowHighProb
     }
 
     /// <summary>
@@ -207,6 +213,17 @@ namespace Galvator.Risk.SRA
         /// </summary>
         CustomRange = 0,
         All = -1
+    }
+
+    /// <summary>
+    /// Index and unique ID values of re-import change records that stand for no task: a side where the task does not
+    /// exist (added or deleted task), and the record of the project's own properties. Tasks use 0 and up.
+    /// </summary>
+    enum PlaceHolders
+    {
+        NoIndexUniqueID = -1,
+        ProjectPropertiesIndex = -2,
+        ProjectPropertiesUniqueID = -2
     }
 
     /// <summary>

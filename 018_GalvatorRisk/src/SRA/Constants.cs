@@ -235,6 +235,8 @@ namespace Galvator.Risk.SRA
         Param4,
         Param5,
         TruncationMin,
-        TruncationMax
+        TruncationMax,
+        // Further uncertainty columns of the model sheet.
+        Minimum, Maximum, MinimumPercentage, MostLikelyPercentage, MaximumPercentage, DistributionFormula, Truncate, TruncateMinimum, TruncateMaximum, Summary, Milestone
     }
 }

@@ -60,8 +60,8 @@ namespace Galvator.Risk.SRA
                 previousScrollingInfo?.RestoreScrolling(true);
                 // Clearing the print date bounds lets later prints of the window cover the whole
                 // chart again instead of the range the export dialog set.
-                p_GanttControl.GetGanttChartControl().OptionsPrint.ChartStartDate = null;
-                p_GanttControl.GetGanttChartControl().OptionsPrint.ChartFinishDate = null;
+                ((GanttControl)p_GanttControl.GetGanttChartControl()).OptionsPrint.ChartStartDate = null;
+                ((GanttControl)p_GanttControl.GetGanttChartControl()).OptionsPrint.ChartFinishDate = null;
                 // Invalidate alone only queues a repaint; Update paints at once, so the restored
                 // ruler shows before control returns to the window.
                 p_GanttControl.Invalidate();
@@ -104,7 +104,7 @@ namespace Galvator.Risk.SRA
 
             try
             {
-                if (p_ReportDestination == ReportDestinationType.Pdf)
+                if (p_ReportDestination == ReportDestinationType.PDF)
                 {
                     var ganttChartWindowPdfExtension = p_Context.ResourceString(LocalizedStringCategory.MiscText, "SRA_GanttChartWindow_MiscText_PDFExtension");
                     using (
@@ -125,7 +125,7 @@ namespace Galvator.Risk.SRA
                         }
                         // With no custom range, default options export every page.
                         var o = new PdfExportOptions();
-                        if (m_PreviewPageSettings.PagesToExportType == PagesToExportType.CustomPageRange)
+                        if (m_PreviewPageSettings.PagesToExportType == ReportPagesToExportType.CustomRange)
                         {
                             // A single page is written as "3" rather than "3-3"; a range such as
                             // pages 2 to 5 becomes "2-5".
@@ -141,7 +141,7 @@ namespace Galvator.Risk.SRA
                         report.ExportToPdf(saveFileDialog.FileName, o);
                     }
                 }
-                else if (p_ReportDestination == ReportDestinationType.Printer)
+                else if (p_ReportDestination == ReportDestinationType.Print)
                 {
                     using (var printTool = new PrintTool(report.PrintingSystem))
                     {
@@ -179,7 +179,7 @@ namespace Galvator.Risk.SRA
             // range.
             if (m_PreviewPageSettings == null) return;
 
-            if (m_PreviewPageSettings.PagesToExportType == PagesToExportType.CustomPageRange)
+            if (m_PreviewPageSettings.PagesToExportType == ReportPagesToExportType.CustomRange)
             {
                 // SomePages must be set, otherwise FromPage and ToPage are ignored and every page
                 // prints.

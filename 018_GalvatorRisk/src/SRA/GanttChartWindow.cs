@@ -28,6 +28,11 @@ namespace Galvator.Risk.SRA
     internal class GanttChartWindow : GalvatorWindow, IGanttChartWindow
     {
         private bool m_PreventEvents;
+
+        /// <summary>
+        /// The risk context of the window (the base class holds it as its product context).
+        /// </summary>
+        internal new RiskContext Context { get; private set; }
         private bool m_ProbabilisticModeEnabled;
         private GanttChartState m_ChartState;
         private bool m_SimulationSelectionEnabled;
@@ -129,7 +134,7 @@ namespace Galvator.Risk.SRA
 
             InitializeDropDownButton(DXDropDownButtonSimulation, SVGButtonImage.THIregression, Localizer.ControlToolTip(DXDropDownButtonSimulation));
             InitializeDropDownButton(DXDropDownButtonExport, SVGButtonImage.Print, Localizer.ControlToolTip(DXDropDownButtonExport));
-            InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.Options);
+            InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.Settings);
             InitializeCheckButton(DXCheckButtonStandardGantt, SVGButtonImage.THIGanttStandard, Localizer.ControlToolTip(DXCheckButtonStandardGantt));
             InitializeCheckButton(DXCheckButtonProbabilisticGantt, SVGButtonImage.THIGanttProbalistic, Localizer.ControlToolTip(DXCheckButtonProbabilisticGantt));
 
@@ -475,11 +480,11 @@ namespace Galvator.Risk.SRA
             {
                 case GanttChartState.Standard:
                 case GanttChartState.StandardIteration:
-                    Context.DisplayHelp(HelpContext.THIGanttChartWindow);
+                    Context.DisplayHelp(HelpContext.SRA_StandardGanttWindow);
                     break;
                 case GanttChartState.Probabilistic:
                 case GanttChartState.ProbabilisticIteration:
-                    Context.DisplayHelp(HelpContext.THIGanttChartWindowP);
+                    Context.DisplayHelp(HelpContext.SRA_ProbabilisticGanttWindow);
                     break;
                 default:
                     base.OnHelpClick(sender, e);
@@ -752,7 +757,7 @@ namespace Galvator.Risk.SRA
                         insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Median), statistics.StartDateMedian, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Median ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
                         // Standard deviations pass a range of 0 rather than probError. They are
                         // spreads, not positions on the date scale.
-                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StandardDeviation), statistics.StartDateStdDev, 0, ga.InvalidSimulationData);
+                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.StartDateStdDev, 0, ga.InvalidSimulationData);
                         // The left-tail icon goes on the start date's lower percentile, and the
                         // right-tail icon goes on the finish date's upper percentile (line 679).
                         // Each icon marks the outer end of the probabilistic bar.
@@ -771,7 +776,7 @@ namespace Galvator.Risk.SRA
                         insertDateRow(Context.EnumString(DistributionStatistic.Maximum), statistics.FinishDateMaximum, probError, ga.InvalidSimulationData);
                         insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Mean), statistics.FinishDateMean, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Mean ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
                         insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Median), statistics.FinishDateMedian, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Median ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
-                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StandardDeviation), statistics.FinishDateStdDev, 0, ga.InvalidSimulationData);
+                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.FinishDateStdDev, 0, ga.InvalidSimulationData);
                         insertDateRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.LowerPTail), statistics.FinishDateLowerP, probError, ga.InvalidSimulationData);
                         insertDateRowWithIcon(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.UpperPTail), statistics.FinishDateUpperP, probError, ga.InvalidSimulationData, probE95LegendIcon);
                         insertDateRowWithIcon(rowHeader("FinishDateOriginal"), statistics.FinishDateOriginal, probError, false, originalLegendIcon);                       
@@ -787,7 +792,7 @@ namespace Galvator.Risk.SRA
                         insertNumericRow(Context.EnumString(DistributionStatistic.Maximum), statistics.DurationMaximum, statistics.DurationUnit, probError, ga.InvalidSimulationData);
                         insertNumericRow(Context.EnumString(DistributionStatistic.Mean), statistics.DurationMean, statistics.DurationUnit, probError, ga.InvalidSimulationData);
                         insertNumericRow(Context.EnumString(DistributionStatistic.Median), statistics.DurationMedian, statistics.DurationUnit, probError, ga.InvalidSimulationData);
-                        insertNumericRow(Context.EnumString(DistributionStatistic.StandardDeviation), statistics.DurationStdDev, statistics.DurationUnit, 0, ga.InvalidSimulationData);
+                        insertNumericRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.DurationStdDev, statistics.DurationUnit, 0, ga.InvalidSimulationData);
                         insertNumericRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.LowerPTail), statistics.DurationLowerP, statistics.DurationUnit, probError, ga.InvalidSimulationData);
                         insertNumericRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.UpperPTail), statistics.DurationUpperP, statistics.DurationUnit, probError, ga.InvalidSimulationData);
                         insertNumericRow(rowHeader("DurationOriginal"), statistics.DurationOriginal, statistics.DurationUnit, probError, false);
@@ -923,7 +928,8 @@ namespace Galvator.Risk.SRA
                 SummaryTask,
                 Milestone,
                 Baseline,
-                BaselineMilestone
+                BaselineMilestone,
+                Unspecified
             }
 
             public GroupValue Group { get; set; }
@@ -999,7 +1005,7 @@ namespace Galvator.Risk.SRA
                 DisplayExportGanttChart?.Invoke(this,
                     new GanttChartExportEventArgs
                     {
-                        Destination = DTReporting.ReportDestinationType.Printer,
+                        Destination = DTReporting.ReportDestinationType.Print,
                         SRAGanttControl = SRAGanttChartMain
                     });
             });

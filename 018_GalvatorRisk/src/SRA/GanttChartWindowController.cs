@@ -86,7 +86,7 @@ namespace Galvator.Risk.SRA
             get
             {
                 // standard mode or reporting with iterations
-                if (m_Context.SimulationSettings.StdRecalcBehavior == StandardRecalcBehavior.Automatic ||
+                if (m_Context.SimulationSettings.StdRecalcBehavior == StandardRecalcBehavior.RandomValues ||
                     m_Context.SimulationResults != null && m_Context.SimulationResults.IterationStepSelection != null)
                 {
                     if (GanttChartMode != GanttChartMode.Probabilistic)
@@ -112,7 +112,7 @@ namespace Galvator.Risk.SRA
             }
         }
 
-        protected override FormPosition DefaultFormPosition => new FormPosition(Screen.FromHandle(m_Context.ExcelHwnd), minDimension: 0.7);
+        protected override FormPosition DefaultFormPosition => new FormPosition(Screen.FromHandle(m_Context.ExcelHwnd), p_PercentageSize: 0.7);
 
         #endregion
 
@@ -149,7 +149,7 @@ namespace Galvator.Risk.SRA
             var ws = SRASchedule.Settings.TaskTemplateWS.ws;
             // Get a range for the task rows. 
             // Use a zero-height range because we don't know how many rows there are
-            var taskRange = SRASchedule.TaskTemplateFields[0].GetXLRange(ws).Resize(Int32.MinValue, SRASchedule.TaskTemplateFields.Length);
+            var taskRange = SRASchedule.TaskTemplateFields[0].GetXLRange(ws).get_Resize(Int32.MinValue, SRASchedule.TaskTemplateFields.Length);
 
             // Check if the active cell is within a task row range
             var activeCell = m_Context.ExcelApplication.ActiveCell;
@@ -169,8 +169,8 @@ namespace Galvator.Risk.SRA
             {
                 // re-create the range as a row range so that Excel is more likely 
                 // to select the whole row rather than individual cells
-                var taskRowRange1R = taskRange.Resize(1, Int32.MinValue);
-                var taskRowOffset = taskRowRange1R.Offset(taskRow, 0);
+                var taskRowRange1R = taskRange.get_Resize(1, Int32.MinValue);
+                var taskRowOffset = taskRowRange1R.get_Offset(taskRow, 0);
                 taskRowOffset.SetAsSelection();
             }
         }
@@ -207,7 +207,7 @@ namespace Galvator.Risk.SRA
                 }
                 // Resize the taskRange to be a single-row and extended to all columns
                 // Then use the task ID to find the row and select it
-                var taskRangeVisible = taskRange.Resize(1, SRASchedule.TaskTemplateFields.Length).Offset(p_TaskId, 0);
+                var taskRangeVisible = taskRange.get_Resize(1, SRASchedule.TaskTemplateFields.Length).get_Offset(p_TaskId, 0);
                 taskRangeVisible.SetAsSelection();
             }
             catch
@@ -272,7 +272,7 @@ namespace Galvator.Risk.SRA
         private void UpdateDataSource(bool p_ThrowExeptionOnWrongMode = true,
             bool p_PreserveScrolling = true, bool p_ForceUpdateData = true)
         {
-            bool bSimulationResults = m_Context.get_KnownWorkbook(SRASchedule.Workbook).HasSimulationResults ||
+            bool bSimulationResults = m_Context[SRASchedule.Workbook].HasSimulationResults ||
                 (m_SRAMainObject.OperationState == OperationState.SimulationInProgress && m_Context.SimulationResults != null);
             bool bSimulationResultsIterations =
                 bSimulationResults && m_Context.SimulationResults.NumCompletedSimulations > 1;
@@ -299,7 +299,7 @@ namespace Galvator.Risk.SRA
                     else
                     {
                         // Otherwise switch the gantt chart back to non-probabilistic
-                        GanttChartMode = GanttChartMode.DeterministicWithMilestones;
+                        GanttChartMode = GanttChartMode.Standard;
                         m_TemporarilySwitchedToStandardMode = true;
                         p_ForceUpdateData = true;
                     }
@@ -341,7 +341,7 @@ namespace Galvator.Risk.SRA
                 // The middle point marker is passed twice; sourceRangeChanged comes back true when
                 // some tasks lack simulation data.
                 var data = SRASchedule.Schedule.GanttTasks(
-                    currentGanttChartState, ref sourceRangeChanged,
+                    currentGanttChartState, out sourceRangeChanged,
                     this.SimIndex,
                     SRASchedule.Settings.GanttChartOptions.LowerPTail,
                     SRASchedule.Settings.GanttChartOptions.UpperPTail,
@@ -402,7 +402,7 @@ namespace Galvator.Risk.SRA
             if (p_SimIndex >= m_Context.SimulationResults.NumCompletedSimulations)
             {
                 m_Context.DisplayFormError(Form, Localizer.Message("CantChangeSimulation"),
-                    control: null);
+                    p_ContextControl: null);
             }
             else
             {
@@ -425,7 +425,7 @@ namespace Galvator.Risk.SRA
             bool statsSelected;
             // Deterministic statistics ignore the simulation index; the other modes read
             // statistics of the selected simulation.
-            if (GanttChartMode == GanttChartMode.DeterministicWithMilestones)
+            if (GanttChartMode == GanttChartMode.Standard)
             {
                 p_EventArgs.Statistics = SRASchedule.GetTaskStatistics(p_EventArgs.TaskId, out statsSelected);
             }

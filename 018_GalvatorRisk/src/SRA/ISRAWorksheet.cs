@@ -49,7 +49,7 @@ namespace Galvator.Risk.SRA
                                string p_SheetName, Excel.XlSheetVisibility p_Visible = Excel.XlSheetVisibility.xlSheetVisible)
         {
 
-            Excel.Worksheet tempws = Utility.GetSRASheetByName(ref p_Workbook, p_SheetName, false);
+            Excel.Worksheet tempws = Utility.GetSRASheetByName(p_Workbook, p_SheetName, false);
             if (tempws != null) this.ws = tempws;
             else this.ws = Utility.CreateSRASheetByName(p_Context , p_Workbook, p_SheetName, p_Visible);
             this.WSType = p_WSType;
@@ -102,7 +102,7 @@ namespace Galvator.Risk.SRA
 
                 if (column.CalculationType == CalculationType.Formula)
                 {
-                    Excel.Range originalColumn = Utility.GetRangeByColumnName(this.ws, column.ColumnName, CalculationType.Normal);
+                    Excel.Range originalColumn = Utility.GetRangeByColumnName(this.ws, column.ColumnName, CalculationType.ImportExceptOutput);
                     // Formula columns give the row-1 cell of their Normal counterpart a reference
                     // name, when that counterpart exists on the sheet.
                     if (originalColumn != null) Utility.SetReferenceName(this.ws, originalColumn.EntireColumn.Rows[1], column.ColumnName, false);

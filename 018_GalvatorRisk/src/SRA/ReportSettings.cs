@@ -74,9 +74,9 @@ namespace Galvator.Risk.SRA
             m_SRAMain = p_SRAMain;
             // The registry path is built even for in-memory instances, so SaveAsDefaults and
             // ReadDefaults still reach the registry later.
-            m_DefaultsRegistryPath = p_SRAMain.Context.SettingDefaults.RegistryPersistencePath() + REGISTRY_ROOT;
+            m_DefaultsRegistryPath = p_SRAMain.Context.SettingDefaults[false] + REGISTRY_ROOT;
             DTCore.PersistenceStore l_Store = p_UseInternalDefaults
-                ? new DTCore.PersistenceStore(DTCore.PersistenceStore.StorageLocation.Memory)
+                ? new DTCore.PersistenceStore(DTCore.PersistenceStore.StorageLocation.InternalDefaults)
                 : new DTCore.PersistenceStore(DTCore.PersistenceStore.StorageLocation.Registry,
                         m_DefaultsRegistryPath);
             ReadProperties(l_Store);

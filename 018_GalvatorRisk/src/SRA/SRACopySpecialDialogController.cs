@@ -61,7 +61,7 @@ namespace Galvator.Risk.SRA
         {
             // The temporary copy lets Save As Defaults take the current dialog values without
             // changing the settings the dialog was opened with.
-            var settingsTemp = new CopySettings(m_Settings.m_SRAMain, fromCurrentSettings: true);
+            var settingsTemp = new CopySettings(m_Settings.m_SRAMain, p_UseInternalDefaults: false);
             m_View.GetDialogState(settingsTemp);
             settingsTemp.SaveAsDefaults();
         }
@@ -73,7 +73,7 @@ namespace Galvator.Risk.SRA
         {
             // Reset fills only the dialog; the caller's settings change only if the user then
             // confirms with OK.
-            var settingsTemp = new CopySettings(m_Settings.m_SRAMain, fromCurrentSettings: false);
+            var settingsTemp = new CopySettings(m_Settings.m_SRAMain, p_UseInternalDefaults: true);
             settingsTemp.ReadDefaults();
             m_View.SetDialogState(settingsTemp);
         }

@@ -163,7 +163,7 @@ namespace Galvator.Risk.SRA
                                     g_OutputTaskData[l_Counter, l_Column] = p_SRASchedule.Schedule.Tasks.Item(l_Counter).FinishDateOriginal.ToOADate();
                                     break;
                                 case "Cost":
-                                    g_OutputTaskData[l_Counter, l_Column] = p_SRASchedule.Schedule.Tasks.Item(l_Counter).CostOriginal;
+                                    g_OutputTaskData[l_Counter, l_Column] = (double)p_SRASchedule.Schedule.Tasks.Item(l_Counter).CostOriginal;
                                     break;
                                 case "CriticalPath":
                                     // CriticalPath and CriticalIndex both store 1 for a critical

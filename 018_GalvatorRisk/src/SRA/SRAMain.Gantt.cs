@@ -287,7 +287,7 @@ namespace Galvator.Risk.SRA
         void UpdateAutomaticColors()
         {
             foreach (AutomaticGraphColor color in s_AllColors)
-                m_Colors[color] = m_SRAMain.Context.Preferences.Graphing.get_AutomaticColor(color);
+                m_Colors[color] = m_SRAMain.Context.Preferences.Graphing[color];
         }
         void UpdateAutomaticCriticalPathOptions()
         {
@@ -338,7 +338,7 @@ namespace Galvator.Risk.SRA
             InterfaceState state = null;
             try
             {
-                state = p_Workbook.Application.SetInterfaceState();
+                state = XLApplication.SetInterfaceState(p_Workbook.Application);
 
                 // save all the data
 

@@ -14,6 +14,8 @@ using Galvator.DT.XLUtil;
 using Galvator.Risk.Main;
 using Galvator.Risk.Reporting;
 using Galvator.Risk.Schedule;
+using Workbook = Microsoft.Office.Interop.Excel.Workbook;
+using Worksheet = Microsoft.Office.Interop.Excel.Worksheet;
 
 namespace Galvator.Risk.SRA
 {
@@ -30,6 +32,8 @@ namespace Galvator.Risk.SRA
 		private OperationState m_OperationState = OperationState.Standard;
 
 		private AddinWindowManager WindowManager { get; set; }
+
+		internal RiskContext Context { get; private set; }
 
 		public OperationState OperationState
 		{
@@ -160,7 +164,7 @@ namespace Galvator.Risk.SRA
 		{
 			SRASchedule schedule = GetSRASchedule(((AddinContext) Context).ExcelApplication.ActiveWorkbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 			bool selOut = false;
-			schedule?.Schedule.GanttTasksReport(0, ref selOut, .5, .95, DistributionStatistic.Mean, DistributionStatistic.Mean);
+			schedule?.Schedule.GanttTasksReport(0, out selOut, .5, .95, DistributionStatistic.Mean, DistributionStatistic.Mean);
 		}
 
 		public static void ToggleMultiThreadCalc(RiskContext p_Context)
@@ -258,7 +262,7 @@ namespace Galvator.Risk.SRA
 				{
 					Context.DebugLog.WriteText("GetSRASchedule: " + p_wb.Name + " From: " + p_CallingLocation, false);
 
-					RiskWorkbook rwb = Context.get_KnownWorkbook(p_wb);
+					RiskWorkbook rwb = Context[p_wb];
 
 					try
 					{
@@ -333,7 +337,7 @@ namespace Galvator.Risk.SRA
 
 			try
 			{
-				GanttChartWindowController controller = new GanttChartWindowController(Context, this, WindowManager, GanttChartMode.StandardGantt, schedule);
+				GanttChartWindowController controller = new GanttChartWindowController(Context, this, WindowManager, GanttChartMode.Standard, schedule);
 				controller.Display(null);
 			}
 			catch (PalDisplayableException e)
@@ -361,7 +365,7 @@ namespace Galvator.Risk.SRA
 
 			try
 			{
-				GanttChartWindowController controller = new GanttChartWindowController(Context, this, WindowManager, GanttChartMode.ProbabilisticGantt, schedule);
+				GanttChartWindowController controller = new GanttChartWindowController(Context, this, WindowManager, GanttChartMode.Probabilistic, schedule);
 				controller.Display(null);
 			}
 			catch (PalDisplayableException e)
@@ -379,7 +383,7 @@ namespace Galvator.Risk.SRA
 				return false;
 			}
 
-			RiskWorkbook riskWorkbook = Context.get_KnownWorkbook(workbook);
+			RiskWorkbook riskWorkbook = Context[workbook];
 			// Results count as available either when stored results contain this workbook's
 			// statistics sheet, or live while a simulation is running.
 			return IsSRAWorkbook(workbook) && riskWorkbook != null && (riskWorkbook.HasSimulationResults && ProbabilisticResultsExist(workbook) ||
@@ -740,7 +744,7 @@ namespace Galvator.Risk.SRA
 						string oleName = $"ro_SRA_{uniqueKey}";
 						// The storage name embeds the unique key, so CleanupSchedule and
 						// reconstitution can find the stored schedule file for the same key.
-						new ExcelInternalDataStorage().WriteFileIntoStorage(wb, importSettings.TempFileLocation, oleName);
+						new ExcelInternalDataStorage().WriteFileIntoStorage(wb, importSettings.TempFileLocation, oleName, false);
 
 						UpdateProgress(7, Utility.LocalizeMessage(Context, "Finished"));
 
@@ -904,8 +908,8 @@ namespace Galvator.Risk.SRA
 
 				// evaluate changes
 				List<ReimportChangeLog> changeInfo = schedule.GetChangeLogDetails(newSchedule);
-				IEnumerable<int> addedTasks = changeInfo.Where(x => x.Action == ReimportAction.Added).Select(x => x.IndexNew);
-				IEnumerable<int> deletedTasks = changeInfo.Where(x => x.Action == ReimportAction.Deleted).Select(x => x.IndexOld);
+				IEnumerable<int> addedTasks = changeInfo.Where(x => x.Action == ReimportAction.Add).Select(x => x.IndexNew);
+				IEnumerable<int> deletedTasks = changeInfo.Where(x => x.Action == ReimportAction.Delete).Select(x => x.IndexOld);
 
 				bool newTasksExistInModel = Utility.AnyActiveTask(schedule, addedTasks);
 				bool deletedTasksExistInModel = Utility.AnyActiveTask(schedule, deletedTasks);
@@ -1007,7 +1011,7 @@ namespace Galvator.Risk.SRA
 
 				// package up the temp file as ole data store it in the Workbook
 				string oleName = $"ro_SRA_{uniqueKey}";
-				new ExcelInternalDataStorage().WriteFileIntoStorage(wb, importSettings.TempFileLocation, oleName);
+				new ExcelInternalDataStorage().WriteFileIntoStorage(wb, importSettings.TempFileLocation, oleName, false);
 
 				importSettings.SaveToWorkbook(wb);
 				settings.SaveToWorkbook(wb, true, false, false);
@@ -1074,7 +1078,7 @@ namespace Galvator.Risk.SRA
 				Worksheet templateWS = schedule.Settings.TaskTemplateWS.ws;
 				Worksheet templateSerializationWS = schedule.Settings.TaskInternalWS.ws;
 				Microsoft.Office.Interop.Excel.Range templateRange = schedule.TemplateRange;
-				TaskTemplateFields templateFields = schedule.TaskTemplateFields;
+				TaskColumn[] templateFields = schedule.TaskTemplateFields;
 				uniqueKey = schedule.UniqueKey;
 
 				// Turn off UI events
@@ -1381,7 +1385,7 @@ namespace Galvator.Risk.SRA
 			// Reconstitution from the workbook is only allowed when standard recalc is AutoRecalc,
 			// so a manual-recalc workbook whose schedule is not yet loaded returns null here and
 			// the function cell gets no result.
-			SRASchedule schedule = GetSRASchedule(workbook, Context.SimulationSettings.StdRecalcBehavior == StandardRecalcBehavior.AutoRecalc, System.Reflection.MethodBase.GetCurrentMethod().Name);
+			SRASchedule schedule = GetSRASchedule(workbook, Context.SimulationSettings.StdRecalcBehavior == StandardRecalcBehavior.RandomValues, System.Reflection.MethodBase.GetCurrentMethod().Name);
 
 			if (schedule != null)
 			{
@@ -1400,7 +1404,7 @@ namespace Galvator.Risk.SRA
 					{
 						isActiveWorkbook = true;
 					}
-					else if (userDisplayProgressData.Status == UserDisplayProgressData.State.Running)
+					else if (userDisplayProgressData.Status == UserDisplayProgressData.State.DoingIters)
 					{
 						// Iteration counting wraps at the configured iteration count: with 100
 						// iterations, the 101st call sets the iteration back to 1 and advances the
@@ -1418,7 +1422,7 @@ namespace Galvator.Risk.SRA
 					}
 					else
 					{
-						if (Context.SimulationSettings.StdRecalcBehavior == StandardRecalcBehavior.AutoRecalc)
+						if (Context.SimulationSettings.StdRecalcBehavior == StandardRecalcBehavior.RandomValues)
 						{
 							isActiveWorkbook = true;
 
@@ -1469,8 +1473,8 @@ namespace Galvator.Risk.SRA
 				}
 				p_SRASchedule.Schedule.CalculateProject(p_QuickScreenUpdateDelegate, p_SRASchedule.Settings.ScheduleColumnList.TaskInputs(), ref iterationData.g_InputTaskData,
 					p_SRASchedule.Settings.ScheduleColumnList.ResourceInputs(), ref iterationData.g_InputResourceData, p_SRASchedule.Settings.ScheduleColumnList.TaskOutputs(),
-					ref outputTaskData, p_SRASchedule.Settings.ScheduleColumnList.ResourceOutputs(),
-					ref outputResourceData, ref p_SRASchedule.InvalidIteration, ref p_ErrorString);
+					out outputTaskData, p_SRASchedule.Settings.ScheduleColumnList.ResourceOutputs(),
+					out outputResourceData, out p_SRASchedule.InvalidIteration, out p_ErrorString);
 			}
 
 			if (!p_SRASchedule.InvalidIteration)
@@ -1554,7 +1558,7 @@ namespace Galvator.Risk.SRA
 			// update Gantt views
 			foreach (GanttChartWindowController gCtrl in WindowManager.FindAllWindowsOfType<GanttChartWindowController>())
 			{
-				if (gCtrl.GanttChartMode == GanttChartMode.ProbabilisticGantt)
+				if (gCtrl.GanttChartMode == GanttChartMode.Probabilistic)
 				{
 					gCtrl.UpdateWindowAndRefreshData(false);
 				}
@@ -1600,7 +1604,7 @@ namespace Galvator.Risk.SRA
 			// update stats and Gantt windows
 			foreach (GanttChartWindowController c in WindowManager.FindAllWindowsOfType<GanttChartWindowController>())
 			{
-				if (p_LeaveWindowsOpen || c.GanttChartMode == GanttChartMode.StandardGantt)
+				if (p_LeaveWindowsOpen || c.GanttChartMode == GanttChartMode.Standard)
 				{
 					c.UpdateWindow();
 				}
@@ -2195,13 +2199,13 @@ namespace Galvator.Risk.SRA
 
 						switch (p_SwapState)
 						{
-							case FunctionSwapState.Restoring:
+							case FunctionSwapState.SwapIn:
 								// If no matching column has a range, rs is null and this throws;
 								// the catch below only logs it and protection is still restored.
 								rs.Locked = true;
 								Utility.SetFormatByLockState(rs, false);
 								break;
-							case FunctionSwapState.Backing:
+							case FunctionSwapState.SwapOut:
 								schedule.UpdateTemplateCells(rs, false, true);
 								break;
 							default:
@@ -2727,7 +2731,7 @@ namespace Galvator.Risk.SRA
 						// is cut to 3 rows.
 						if((destinationRows < sourceRows) || ((destinationRows > sourceRows) && ((destinationRows % sourceRows) != 0)))
 						{
-							arv = arv.Resize(sourceRows);
+							arv = arv.get_Resize(sourceRows, Type.Missing);
 							destinationRows = arv.Rows.Count;
 						}
 
@@ -2885,7 +2889,7 @@ namespace Galvator.Risk.SRA
 		{
 			try
 			{
-				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Denied)
+				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Refused)
 				{
 					return;
 				}
@@ -2983,7 +2987,7 @@ namespace Galvator.Risk.SRA
 		{
 			try
 			{
-				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Denied)
+				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Refused)
 				{
 					return;
 				}
@@ -2992,7 +2996,7 @@ namespace Galvator.Risk.SRA
 				{
 					Context.Telemetry.RecordEvent_SRA_Import_Primavera(stats.FileExtension);
 				}
-				else if (stats.ScheduleType == ScheduleType.MSProject)
+				else if (stats.ScheduleType == ScheduleType.MicrosoftProject)
 				{
 					Context.Telemetry.RecordEvent_SRA_Import_MS_Project(stats.FileExtension);
 				}
@@ -3016,7 +3020,7 @@ namespace Galvator.Risk.SRA
 		{
 			try
 			{
-				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Denied)
+				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Refused)
 				{
 					return;
 				}
@@ -3063,7 +3067,7 @@ namespace Galvator.Risk.SRA
 		{
 			try
 			{
-				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Denied)
+				if (Context.Telemetry.Permission == PrisalinTelemetryPermission.Refused)
 				{
 					return;
 				}
@@ -3113,7 +3117,7 @@ namespace Galvator.Risk.SRA
 					bool reportGenerated = false;
 					// The dialog's simulation index is one-based and the report expects
 					// zero-based, so result 1 is index 0.
-					List<IGanttTask> tasks = schedule.Schedule.GanttTasksReport(reportSettings.SimulationResultIndex - 1, ref reportGenerated, reportSettings.StartDatesPercentile, reportSettings.FinishDatesPercentile, reportSettings.StartDatesStatistic, reportSettings.FinishDatesStatistic);
+					List<IGanttTask> tasks = schedule.Schedule.GanttTasksReport(reportSettings.SimulationResultIndex - 1, out reportGenerated, reportSettings.StartDatesPercentile, reportSettings.FinishDatesPercentile, reportSettings.StartDatesStatistic, reportSettings.FinishDatesStatistic);
 					string projectName = string.Empty;
 					string filename = (!string.IsNullOrWhiteSpace(schedule.ImportSettings.FileLocation)) ? Path.GetFileName(schedule.ImportSettings.FileLocation) : null;
 

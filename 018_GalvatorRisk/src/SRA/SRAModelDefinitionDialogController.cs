@@ -90,7 +90,7 @@ namespace Galvator.Risk.SRA
             }
 
             // Default is None, so no distribution and no outputs
-            if (p_Settings.DistributionType == RiskDistributionType.None &&
+            if (p_Settings.DistributionType == TaskTemplateDistributionType.None &&
                 !p_Settings.OutputMilestoneTasks &&
                 !p_Settings.OutputSubTasks &&
                 !p_Settings.OutputSummaryTasks)

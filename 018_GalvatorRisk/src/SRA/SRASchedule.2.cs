@@ -290,9 +290,9 @@ namespace Galvator.Risk.SRA
             // Any attribute not listed here is reported as enabled.
             switch (p_SettingsAttribute)
             {
-                case SettingsAttribute.Use_Percent_Complete: return Settings.UsePercentComplete;
-                case SettingsAttribute.Calculate_Task_Cost: return Settings.CalculateTaskCost;
-                case SettingsAttribute.Calculate_Critical_Path: return Settings.CalculateCriticalPath;
+                case SettingsAttribute.UsePercentComplete: return Settings.UsePercentComplete;
+                case SettingsAttribute.CalculateTaskCost: return Settings.CalculateTaskCost;
+                case SettingsAttribute.CalculateCriticalPath: return Settings.CalculateCriticalPath;
                 // A new SettingsAttribute value is therefore on by default until a case is added.
                 default: return true;
             }

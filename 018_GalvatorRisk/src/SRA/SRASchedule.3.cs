@@ -60,12 +60,12 @@ namespace Galvator.Risk.SRA {
 			#endregion
 
 			#region 2 Update Tasks Details
-			foreach (var oldTask in this.Schedule.Tasks)
+			foreach (ITask oldTask in this.Schedule.Tasks)
 			{
 				// SingleOrDefault throws if the new schedule holds two tasks with this UniqueID,
 				// so UniqueIDs must be unique in both schedules; matching is by UniqueID only,
 				// never by position or name.
-				var newTask = p_SRAScheduleNew.Schedule.Tasks.SingleOrDefault(x => x.UniqueID == oldTask.UniqueID);
+				var newTask = p_SRAScheduleNew.Schedule.Tasks.Cast<ITask>().SingleOrDefault(x => x.UniqueID == oldTask.UniqueID);
 
 				if (newTask == null)
 				{
@@ -258,10 +258,10 @@ namespace Galvator.Risk.SRA {
 				}
 			}
 
-			foreach (var newTask in p_SRAScheduleNew.Schedule.Tasks)
+			foreach (ITask newTask in p_SRAScheduleNew.Schedule.Tasks)
 			{
 				// Check if any new task is added
-				if (this.Schedule.Tasks.SingleOrDefault(x => x.UniqueID == newTask.UniqueID) == null)
+				if (this.Schedule.Tasks.Cast<ITask>().SingleOrDefault(x => x.UniqueID == newTask.UniqueID) == null)
 				{
 					l_ChangeLog = new ReimportChangeLog();
 					l_ChangeLog.Action = ReimportAction.Add;

@@ -108,7 +108,7 @@ namespace Galvator.Risk.SRA
                 ts.StartDateMean = DoubleToDateSafe(cellRefFuncTargetSimResults.Statistics.Mean);
                 // Median uses Estimate_Method_1 while the tails use Excel PERCENTILE.INC, so the
                 // median may differ slightly from a 0.5 tail computed the other way.
-                ts.StartDateMedian = DoubleToDateSafe(cellRefFuncTargetSimResults.PtoX(PercentileMethod.Estimate_Method_1, 0.5));
+                ts.StartDateMedian = DoubleToDateSafe(cellRefFuncTargetSimResults.PtoX(PercentileMethod.WeightedAverageAtX_np, 0.5));
                 // Standard deviation stays a raw double in OA date units (days), not a date, so it
                 // is not passed through the NaN check.
                 ts.StartDateStdDev = cellRefFuncTargetSimResults.Statistics.StandardDeviation;
@@ -116,10 +116,10 @@ namespace Galvator.Risk.SRA
                 // Tails come from the Gantt chart options, so changing LowerPTail/UpperPTail
                 // changes these ranges on the next call.
                 ts.StartDateLowerP = DoubleToDateSafe(cellRefFuncTargetSimResults.PtoX(
-                    PercentileMethod.Excel_PERCENTILE_INC, Settings.GanttChartOptions.LowerPTail));
+                    PercentileMethod.Excel, Settings.GanttChartOptions.LowerPTail));
 
                 ts.StartDateUpperP = DoubleToDateSafe(cellRefFuncTargetSimResults.PtoX(
-                    PercentileMethod.Excel_PERCENTILE_INC, Settings.GanttChartOptions.UpperPTail));
+                    PercentileMethod.Excel, Settings.GanttChartOptions.UpperPTail));
                 // Probability that the simulated start is at or below the original planned start.
                 ts.StartDateOriginalXtoP = cellRefFuncTargetSimResults.XtoP(Schedule.Tasks[p_Index].StartDateOriginal.ToOADate());
 
@@ -131,14 +131,14 @@ namespace Galvator.Risk.SRA
                 ts.FinishDateMinimum = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.Statistics.Minimum);
                 ts.FinishDateMaximum = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.Statistics.Maximum);
                 ts.FinishDateMean = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.Statistics.Mean);
-                ts.FinishDateMedian = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.PtoX(PercentileMethod.Estimate_Method_1, 0.5));
+                ts.FinishDateMedian = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.PtoX(PercentileMethod.WeightedAverageAtX_np, 0.5));
                 ts.FinishDateStdDev = cellRefFuncTargetSimResultsFin.Statistics.StandardDeviation;
 
                 ts.FinishDateLowerP = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.PtoX(
-                    PercentileMethod.Excel_PERCENTILE_INC, Settings.GanttChartOptions.LowerPTail));
+                    PercentileMethod.Excel, Settings.GanttChartOptions.LowerPTail));
 
                 ts.FinishDateUpperP = DoubleToDateSafe(cellRefFuncTargetSimResultsFin.PtoX(
-                    PercentileMethod.Excel_PERCENTILE_INC, Settings.GanttChartOptions.UpperPTail));
+                    PercentileMethod.Excel, Settings.GanttChartOptions.UpperPTail));
                 ts.FinishDateOriginalXtoP = cellRefFuncTargetSimResultsFin.XtoP(Schedule.Tasks[p_Index].FinishDateOriginal.ToOADate());
 
                 // Next for durations
@@ -149,12 +149,12 @@ namespace Galvator.Risk.SRA
                 ts.DurationMinimum = cellRefFuncTargetSimResultsDura.Statistics.Minimum;
                 ts.DurationMaximum = cellRefFuncTargetSimResultsDura.Statistics.Maximum;
                 ts.DurationMean = cellRefFuncTargetSimResultsDura.Statistics.Mean;
-                ts.DurationMedian = cellRefFuncTargetSimResultsDura.PtoX(PercentileMethod.Estimate_Method_1, 0.5);
+                ts.DurationMedian = cellRefFuncTargetSimResultsDura.PtoX(PercentileMethod.WeightedAverageAtX_np, 0.5);
                 ts.DurationStdDev = cellRefFuncTargetSimResultsDura.Statistics.StandardDeviation;
                 ts.DurationLowerP = cellRefFuncTargetSimResultsDura.PtoX(
-                    PercentileMethod.Excel_PERCENTILE_INC, Settings.GanttChartOptions.LowerPTail);
+                    PercentileMethod.Excel, Settings.GanttChartOptions.LowerPTail);
                 ts.DurationUpperP = cellRefFuncTargetSimResultsDura.PtoX(
-                    PercentileMethod.Excel_PERCENTILE_INC, Settings.GanttChartOptions.UpperPTail);
+                    PercentileMethod.Excel, Settings.GanttChartOptions.UpperPTail);
                 ts.DurationOriginalXtoP = cellRefFuncTargetSimResultsDura.XtoP(Schedule.Tasks[p_Index].DurationOriginal);
 
                 // Next for Critical
@@ -222,7 +222,7 @@ namespace Galvator.Risk.SRA
             // The workbook is looked up by its native simulation index here, while
             // GetTaskStatistics looks it up by workbook name; both must resolve to the same
             // workbook.
-            int workbookTsIndex = Context.KnownWorkbooks[Galvator.DT.XLUtil.
+            int workbookTsIndex = Context[Galvator.DT.XLUtil.
                 XLWorkbook.FromName(Context.ExcelApplication, Settings.WorkbookName)].SimModelWorkbookNativeIndex;
             var excelSimWS = (Galvator.DT.Simulation.Excel.Worksheet)((ExcelModelData)Context.SimulationResults.NativeResults)
                 .Workbooks[workbookTsIndex].Worksheets[Settings.TaskStatisticsWS.Name];
@@ -250,7 +250,7 @@ namespace Galvator.Risk.SRA
                 results[j] = cellRefFuncTargetSimResultsStart.Statistics.Minimum; j++;
                 // Lower tail uses the start distribution and the upper tail uses the finish
                 // distribution, so each pair spans from early start to late finish.
-                results[j] = cellRefFuncTargetSimResultsStart.PtoX(PercentileMethod.Excel_PERCENTILE_INC, p_LowerPTail); j++;
+                results[j] = cellRefFuncTargetSimResultsStart.PtoX(PercentileMethod.Excel, p_LowerPTail); j++;
 
                 // Add middle marker item (used if only two tails drawn)
                 switch ((Galvator.DT.Core.DistributionStatistic)p_LowerMiddlePointMarker)
@@ -259,7 +259,7 @@ namespace Galvator.Risk.SRA
                         results[j] = cellRefFuncTargetSimResultsStart.Statistics.Mean; j++;
                         break;
                     case DistributionStatistic.Median:                                                            // statistics median
-                        results[j] = cellRefFuncTargetSimResultsStart.PtoX(PercentileMethod.Estimate_Method_1, 0.5); j++;
+                        results[j] = cellRefFuncTargetSimResultsStart.PtoX(PercentileMethod.WeightedAverageAtX_np, 0.5); j++;
                         break;
                 }
 
@@ -277,11 +277,11 @@ namespace Galvator.Risk.SRA
                         results[j] = cellRefFuncTargetSimResultsFin.Statistics.Mean; j++;
                         break;
                     case DistributionStatistic.Median:                                                            // statistics median
-                        results[j] = cellRefFuncTargetSimResultsFin.PtoX(PercentileMethod.Estimate_Method_1, 0.5); j++;
+                        results[j] = cellRefFuncTargetSimResultsFin.PtoX(PercentileMethod.WeightedAverageAtX_np, 0.5); j++;
                         break;
                 }
                 
-                results[j] = cellRefFuncTargetSimResultsFin.PtoX(PercentileMethod.Excel_PERCENTILE_INC, p_UpperPTail); j++;
+                results[j] = cellRefFuncTargetSimResultsFin.PtoX(PercentileMethod.Excel, p_UpperPTail); j++;
                 results[j] = cellRefFuncTargetSimResultsFin.Statistics.Maximum; j++;
 
 

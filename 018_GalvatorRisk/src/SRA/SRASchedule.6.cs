@@ -74,7 +74,7 @@ namespace Galvator.Risk.SRA
                 int columnIndex = 0;
 
                 var distributionType = taskTemplateSettings.DistributionType;
-                string postString = taskTemplateSettings.ShowParamInfo ? Utility.GetParametersDescription(this, distributionType, isExcelCell: false) : null;
+                string postString = taskTemplateSettings.ShowParamInfo ? Utility.GetParametersDescription(this, distributionType, p_SymbolFormat: false) : null;
 
                 Excel.Range activeSummaryRNG = null;
                 Excel.Range activeMilestoneRNG = null;

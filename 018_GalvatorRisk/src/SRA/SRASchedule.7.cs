@@ -90,7 +90,7 @@ namespace Galvator.Risk.SRA
 
                 interfaceState = XLApplication.SetInterfaceState(Context.ExcelApplication,
                     Utility.LocalizeExcelStatus(Context, "UpdatingModel"),
-                    hrglass: true, changeInternalFlag: true);
+                    p_ShowTimerCursor: true);
 
                 // Enable writing via code when task template is used for simulation model (part of the report).
                 alreadyUnprotected = XLWorksheet.IsProtectedFromChangesViaCode(taskTemplateWorksheet) &&
@@ -288,20 +288,20 @@ namespace Galvator.Risk.SRA
                                                 string truncationMaxStr = (usesTruncationMax ? string.Format("{0}{1}", truncationMaxLetter, currentRowNumber) : "");
 
                                                 columnValue = Utility.GetFormulaDistribution(
-                                                    Context  : Context,
-                                                    type     : distributionType,
-                                                    output   : referenceName,
-                                                    rows     : columnLetter + "$1",
-                                                    muCELL   : "$" + idLetter + currentRowNumber,
-                                                    param1   : param1Letter + currentRowNumber,
-                                                    param2   : param2Letter + currentRowNumber,
-                                                    param3   : param3Letter + currentRowNumber,
-                                                    param4   : param4Letter + currentRowNumber,
-                                                    param5   : param5Letter + currentRowNumber,
-                                                    truncationMinStr: truncationMinStr,
-                                                    truncationMaxStr: truncationMaxStr,
-                                                    correlation      : optimisticReferenceName,
-                                                    correlationMatrix: referenceNameTaskUID);
+                                                    Context,
+                                                    distributionType,
+                                                    referenceName,
+                                                    columnLetter + "$1",
+                                                    "$" + idLetter + currentRowNumber,
+                                                    param1Letter + currentRowNumber,
+                                                    param2Letter + currentRowNumber,
+                                                    param3Letter + currentRowNumber,
+                                                    param4Letter + currentRowNumber,
+                                                    param5Letter + currentRowNumber,
+                                                    truncationMinStr,
+                                                    truncationMaxStr,
+                                                    optimisticReferenceName,
+                                                    referenceNameTaskUID);
                                                 // Only manual distributions stay editable, so the
                                                 // user can type their own formula.
                                                 lockedStatus = (distributionType != TaskTemplateDistributionType.Manual);
@@ -559,7 +559,7 @@ namespace Galvator.Risk.SRA
 
                 // This restores the status bar, cursor and other interface settings changed above.
                 // The null check covers a failure before they were set.
-                interfaceState?.Restore(Context.ExcelApplication, abstinenceFromSecondApplicationStateFlag: true);
+                interfaceState?.Restore(Context.ExcelApplication);
 
                 // A forced collection releases the many COM Range objects created in the loop.
                 DT.Core.GCUtil.CollectAndRunFinalizers();

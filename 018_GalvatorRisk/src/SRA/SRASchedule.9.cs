@@ -35,9 +35,9 @@ namespace Galvator.Risk.SRA
 		/// </summary>
 		internal struct ColumnAttributeEx
 		{
-			internal SRASchedule.TaskColumn ColAttribute;
+			internal TaskColumn ColAttribute;
 			internal Range ColRange;
-			internal ColumnAttributeEx(SRASchedule.TaskColumn p_ColAttribute, Range p_ColRange)
+			internal ColumnAttributeEx(TaskColumn p_ColAttribute, Range p_ColRange)
 			{
 				this.ColAttribute = p_ColAttribute;
 				this.ColRange = p_ColRange;

@@ -73,6 +73,7 @@ namespace Galvator.Risk.SRA
         }
 
         internal SRASettings Settings { get; set; }
+        internal ISchedule Schedule { get; private set; }
         internal SRAImportSettings ImportSettings { get; set; }
 
 
@@ -102,10 +103,10 @@ namespace Galvator.Risk.SRA
 
                     // Workbook must be set before the first read, because the named cells are
                     // looked up on its main SRA read sheet.
-                    var Worksheet = Utility.GetSRASheetByName(this.Workbook, Constants.s_MainSRAReadWorkSheet);
+                    var Worksheet = Utility.GetSRASheetByName(this.Workbook, Constants.SERIALIZATION_WORKSHEET_NAME);
 
                     //1
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain1).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD1).Value2;
                     // Empty named cells are skipped, so the list can be shorter than 13 entries. A
                     // position in the list then does not match the slot number, but slot order is
                     // kept. Value2 is dynamic and is assigned to a string, so a cell holding a
@@ -113,51 +114,51 @@ namespace Galvator.Risk.SRA
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //2
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain2).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD2).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //3
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain3).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD3).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //4
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain4).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD4).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //5
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain5).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD5).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //6
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain6).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD6).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //7
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain7).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD7).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //8
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain8).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD8).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //9
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain9).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD9).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //10
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain10).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD10).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //11
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain11).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD11).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //12
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain12).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD12).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                     //13
-                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.s_CalcOutputMain13).Value2;
+                    cell = XLWorksheet.DefinedNameGetRange(Worksheet, Constants.CALC_OUTPUT_FIELD13).Value2;
                     if (cell != null)
                         m_EffectiveTaskOutputColumns.Add(cell);
                 }

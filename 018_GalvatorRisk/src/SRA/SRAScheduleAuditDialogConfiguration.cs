@@ -6,6 +6,21 @@ namespace Galvator.Risk.SRA;
 /// </summary>
 public class SRAScheduleAuditDialogConfiguration
 {
+    /// <summary>
+    /// The audit grid's columns: the finding's type (grouped), the task, the value found, the related task, and the
+    /// type's general description (shown in reports).
+    /// </summary>
+    public SRAScheduleAuditDialogConfiguration()
+    {
+        Fields = new Main.RiskFieldInfoCollection("ScheduleAudit", "Schedule Audit");
+        Fields.Add(new Main.RiskFieldInfo("IssueType", "Issue", 0));
+        Fields.Add(new Main.RiskFieldInfo("ID", "ID"));
+        Fields.Add(new Main.RiskFieldInfo("Name", "Task"));
+        Fields.Add(new Main.RiskFieldInfo("Value", "Value"));
+        Fields.Add(new Main.RiskFieldInfo("RelatedTaskName", "Related Task"));
+        Fields.Add(new Main.RiskFieldInfo("ErrorDescription", "Description") { Visible = false });
+    }
+
     #region Public Properties
 
     /// <summary>

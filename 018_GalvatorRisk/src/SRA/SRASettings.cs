@@ -45,7 +45,7 @@ namespace Galvator.Risk.SRA
         public SRASettings(SRAMain p_SRAMain, bool p_UseInternalDefaults = false)
         {
             m_SRAMain = p_SRAMain;
-            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults.RegistryPersistencePath() + REGISTRY_ROOT;
+            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults[false] + REGISTRY_ROOT;
 
             ScheduleAuditSettings = new ScheduleAuditSettings(m_SRAMain, p_UseInternalDefaults);
             TaskTemplateSettings = new TaskTemplateSettings(m_SRAMain, p_UseInternalDefaults);
@@ -57,7 +57,7 @@ namespace Galvator.Risk.SRA
 
             // ReadProperties runs after the child settings exist, but it only fills this class's
             // four flags.
-            PersistenceStore store = (p_UseInternalDefaults) ? new PersistenceStore(PersistenceStore.StorageLocation.RamSettings) :
+            PersistenceStore store = (p_UseInternalDefaults) ? new PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults) :
                 new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
 
             ReadProperties(store);
@@ -73,6 +73,8 @@ namespace Galvator.Risk.SRA
         internal string WorkbookName { get; private set; }							//workbook that caches our settings; DO NOT ALLOW USER TO BREAK NAME RELATIONSHIP
         internal TaskTemplateSettings TaskTemplateSettings { get; private set; }
         internal Excel.Worksheet TaskStatisticsWS { get; set; }
+        internal TaskWorksheet TaskInternalWS { get; set; }
+        internal TaskWorksheet TaskTemplateWS { get; set; }
         internal TaskTableSettings TaskTableSettings { get; private set; }
         internal ScheduleAuditSettings ScheduleAuditSettings { get; private set; }
         internal ColumnAttributeList ScheduleColumnList { get; set; }
@@ -179,7 +181,7 @@ namespace Galvator.Risk.SRA
             {
                 iState = XLApplication.SetInterfaceState(p_Workbook.Application, null, true, true, true, true, true, false);
 
-                Excel.Worksheet ws = Utility.GetSRASheetByName(ref p_Workbook, "ro_SRA_Main", false);
+                Excel.Worksheet ws = Utility.GetSRASheetByName(p_Workbook, "ro_SRA_Main", false);
                 if (ws == null)
                 { throw new PalDisplayableException("Serialization worksheet was not found in the active workbook."); }
 
@@ -204,7 +206,7 @@ namespace Galvator.Risk.SRA
         /// </summary>
         public void ReadFromWorkbook(Excel.Workbook p_Workbook, bool p_IncludeTemplateSettings = false, bool p_IncludeGanttChartOptions = false, bool p_IncludeReportSettings = false)
         {
-            Excel.Worksheet ws = Utility.GetSRASheetByName(ref p_Workbook, "ro_SRA_Main", false);
+            Excel.Worksheet ws = Utility.GetSRASheetByName(p_Workbook, "ro_SRA_Main", false);
             if (ws == null) throw new PalDisplayableException("Serialization worksheet was not found in the active workbook.");
 
             AddinPersistenceStore store = new AddinPersistenceStore((AddinContext)m_SRAMain.Context, ws, XLNAME_ROOT);
@@ -221,7 +223,7 @@ namespace Galvator.Risk.SRA
             if (isNewSheet || this.TaskTemplateWS == null) this.TaskTemplateWS = new TaskWorksheet(m_SRAMain.Context, ScheduleWorksheetType.TaskTemplate, p_Workbook, "Model");
             // May stay null if the workbook has no "ro_SRA_Statistics" sheet, because the lookup
             // does not create one.
-            if (isNewSheet || this.TaskStatisticsWS == null) this.TaskStatisticsWS = Utility.GetSRASheetByName(ref p_Workbook, "ro_SRA_Statistics", false);
+            if (isNewSheet || this.TaskStatisticsWS == null) this.TaskStatisticsWS = Utility.GetSRASheetByName(p_Workbook, "ro_SRA_Statistics", false);
             this.ScheduleAuditSettings.ReadFromWorkbook(p_Workbook);
             this.TaskTableSettings.ReadFromWorkbook(p_Workbook);
             if (p_IncludeTemplateSettings) this.TaskTemplateSettings.ReadFromWorkbook(p_Workbook);

@@ -29,9 +29,9 @@ namespace Galvator.Risk.SRA
         internal ScheduleAuditSettings(SRAMain p_SRAMain, bool p_UseInternalDefaults = false)
         {
             m_SRAMain = p_SRAMain;
-            m_DefaultsRegistryPath = p_SRAMain.Context.SettingDefaults.RegistryPersistencePath() + REGISTRY_ROOT;
+            m_DefaultsRegistryPath = p_SRAMain.Context.SettingDefaults[false] + REGISTRY_ROOT;
             DTCore.PersistenceStore l_Store = p_UseInternalDefaults
-                ? new DTCore.PersistenceStore(DTCore.PersistenceStore.StorageLocation.Memory)
+                ? new DTCore.PersistenceStore(DTCore.PersistenceStore.StorageLocation.InternalDefaults)
                 : new DTCore.PersistenceStore(DTCore.PersistenceStore.StorageLocation.Registry,
                         m_DefaultsRegistryPath);
             ReadProperties(l_Store);
@@ -137,17 +137,17 @@ namespace Galvator.Risk.SRA
         /// </summary>
         private void ReadProperties(DTCore.PersistenceStore p_Store)
         {
-            PositiveLagsEnabled = p_Store.ReadValue(nameof(PositiveLagsEnabled), null, defaultValue: true);
-            NegativeLagsEnabled = p_Store.ReadValue(nameof(NegativeLagsEnabled), null, defaultValue: true);
-            ConstraintsStartEnabled = p_Store.ReadValue(nameof(ConstraintsStartEnabled), null, defaultValue: true);
-            ConstraintsFinishEnabled =  p_Store.ReadValue(nameof(ConstraintsFinishEnabled), null, defaultValue: true);
-            NoPredecessorsEnabled = p_Store.ReadValue(nameof(NoPredecessorsEnabled), null, defaultValue: true);
-            NoSucessorsEnabled =  p_Store.ReadValue(nameof(NoSucessorsEnabled), null, defaultValue: true);
-            StartToFinishLinksEnabled = p_Store.ReadValue(nameof(StartToFinishLinksEnabled), null, defaultValue: true);
-            TaskOutOfSequenceEnabled = p_Store.ReadValue(nameof(TaskOutOfSequenceEnabled), null, defaultValue: true);
-            ContainsManualTaskEnabled = p_Store.ReadValue(nameof(ContainsManualTaskEnabled), null, defaultValue: true);
-            InProgressNonFlatEnabled = p_Store.ReadValue(nameof(InProgressNonFlatEnabled), null, defaultValue: true);
-            ContainsSubProjectEnabled = p_Store.ReadValue(nameof(ContainsSubProjectEnabled), null, defaultValue: true);
+            PositiveLagsEnabled = p_Store.ReadValue(nameof(PositiveLagsEnabled), null, p_DefaultValue: true);
+            NegativeLagsEnabled = p_Store.ReadValue(nameof(NegativeLagsEnabled), null, p_DefaultValue: true);
+            ConstraintsStartEnabled = p_Store.ReadValue(nameof(ConstraintsStartEnabled), null, p_DefaultValue: true);
+            ConstraintsFinishEnabled =  p_Store.ReadValue(nameof(ConstraintsFinishEnabled), null, p_DefaultValue: true);
+            NoPredecessorsEnabled = p_Store.ReadValue(nameof(NoPredecessorsEnabled), null, p_DefaultValue: true);
+            NoSucessorsEnabled =  p_Store.ReadValue(nameof(NoSucessorsEnabled), null, p_DefaultValue: true);
+            StartToFinishLinksEnabled = p_Store.ReadValue(nameof(StartToFinishLinksEnabled), null, p_DefaultValue: true);
+            TaskOutOfSequenceEnabled = p_Store.ReadValue(nameof(TaskOutOfSequenceEnabled), null, p_DefaultValue: true);
+            ContainsManualTaskEnabled = p_Store.ReadValue(nameof(ContainsManualTaskEnabled), null, p_DefaultValue: true);
+            InProgressNonFlatEnabled = p_Store.ReadValue(nameof(InProgressNonFlatEnabled), null, p_DefaultValue: true);
+            ContainsSubProjectEnabled = p_Store.ReadValue(nameof(ContainsSubProjectEnabled), null, p_DefaultValue: true);
             // The literal 0 is an int; the result lands in a double property.
             PositiveLagsThreshold = p_Store.ReadValue(nameof(PositiveLagsThreshold), null, 0);
             NegativeLagsThreshold = p_Store.ReadValue(nameof(NegativeLagsThreshold), null, 0);

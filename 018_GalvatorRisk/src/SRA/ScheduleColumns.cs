@@ -21,7 +21,7 @@ namespace Galvator.Risk.SRA
         /// calculation type, so the same ColumnNames value gets a different name when its
         /// calculation type differs.
         /// </summary>
-        private TaskColumn(ColumnNames p_ColumnName, CalculationType p_CalculationType = CalculationType.Normal)
+        private TaskColumn(ColumnNames p_ColumnName, CalculationType p_CalculationType = CalculationType.ImportExceptOutput)
         {
             base.Source = ScheduleSource.Input;
 
@@ -41,7 +41,7 @@ namespace Galvator.Risk.SRA
         /// <summary>
         /// Adds the localized header and description on top of the context-free constructor.
         /// </summary>
-        internal TaskColumn(WinFormsProductContext p_Context, ColumnNames p_ColumnName, CalculationType p_CalculationType = CalculationType.Normal) : this(p_ColumnName, p_CalculationType)
+        internal TaskColumn(WinFormsProductContext p_Context, ColumnNames p_ColumnName, CalculationType p_CalculationType = CalculationType.ImportExceptOutput) : this(p_ColumnName, p_CalculationType)
         {
             base.HeaderName = Utility.LocalizeEnumType(p_Context, p_ColumnName);
             this.Description = Utility.LocalizeColumnNameDescription(p_Context, p_ColumnName);

@@ -12,8 +12,8 @@ using Mo = Microsoft.Office.Interop;
 using Galvator.DT.Native;
 using Galvator.DT.XLUtil;
 using System.Reflection;
-using ReportSettings = Galvator.Risk.Reporting.SRAReportData.ReportSettings;
-using ReportPagesToExportType = Galvator.Risk.Reporting.SRAReportData.ReportPagesToExportType;
+using ReportSettings = Galvator.Risk.SRA.ReportSettings;
+using ReportPagesToExportType = Galvator.Risk.SRA.ReportPagesToExportType;
 using DevExpress.XtraGantt;
 
 namespace Galvator.Risk.SRA
@@ -30,17 +30,17 @@ namespace Galvator.Risk.SRA
         internal CopySettings(SRAMain p_SRAMain, bool p_UseInternalDefaults = false)
         {
             m_SRAMain = p_SRAMain;
-            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults.RegistryPersistencePath + REGISTRY_ROOT;
+            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults[false] + REGISTRY_ROOT;
             PersistenceStore defStore;
             if (p_UseInternalDefaults)
             {
                 // The internal store supplies the hard-coded defaults and ignores the stored user
                 // settings.
-                defStore = new PersistenceStore(PersistenceStore.StorageLocation.Internal, null); // use the hard coded defaults
+                defStore = new PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, null); // use the hard coded defaults
             }
             else
             {
-                defStore = new PersistenceStore(PersistenceStore.StorageLocation.UserSettings, m_DefaultsRegistryPath);
+                defStore = new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
             }
 
             // The selection is filled here. Before this call the dictionary is null.
@@ -136,13 +136,13 @@ namespace Galvator.Risk.SRA
         /// </summary>
         public void ReadDefaults()
         {
-            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.UserSettings, m_DefaultsRegistryPath);
+            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
             ReadProperties(defaultStore);
         }
 
         public void SaveAsDefaults()
         {
-            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.UserSettings, m_DefaultsRegistryPath);
+            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
             WriteProperties(defaultStore);
         }
 
@@ -467,15 +467,15 @@ namespace Galvator.Risk.SRA
         internal TaskTableSettings(SRAMain p_SRAMain, bool p_UseInternalDefaults = false)
         {
             m_SRAMain = p_SRAMain;
-            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults.RegistryPersistencePath + REGISTRY_ROOT;
+            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults[false] + REGISTRY_ROOT;
             PersistenceStore defStore;
             if (p_UseInternalDefaults)
             {
-                defStore = new PersistenceStore(PersistenceStore.StorageLocation.Internal, null); // use the hard coded defaults
+                defStore = new PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults, null); // use the hard coded defaults
             }
             else
             {
-                defStore = new PersistenceStore(PersistenceStore.StorageLocation.UserSettings, m_DefaultsRegistryPath);
+                defStore = new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
             }
 
             // Columns are filled here from defaults merged with the stored strings. No workbook
@@ -512,13 +512,13 @@ namespace Galvator.Risk.SRA
 
         public void ReadDefaults()
         {
-            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.UserSettings, m_DefaultsRegistryPath);
+            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
             ReadProperties(defaultStore);
         }
 
         public void SaveAsDefaults()
         {
-            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.UserSettings, m_DefaultsRegistryPath);
+            var defaultStore = new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
             WriteProperties(defaultStore);
         }
 
@@ -533,7 +533,7 @@ namespace Galvator.Risk.SRA
             {
                 // xlState stays null if this call throws, so the finally block restores only a
                 // state that was actually captured.
-                xlState = XLApplication.SetInterfaceState(p_Workbook.Application, checkXLCalcMode: false);
+                xlState = XLApplication.SetInterfaceState(p_Workbook.Application);
                 var wss = Utility.GetSRASheetByName(p_Workbook, "ro_SRA_Main");
                 if (wss == null)
                 {

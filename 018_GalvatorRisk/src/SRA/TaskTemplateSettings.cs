@@ -59,12 +59,12 @@ namespace Galvator.Risk.SRA
             m_SRAMain = p_SRAMain;
             // Both the constructor and the default-saving methods use this per-user registry path
             // under the context's persistence root.
-            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults.RegistryPersistencePath + REGISTRY_ROOT;
+            m_DefaultsRegistryPath = m_SRAMain.Context.SettingDefaults[false] + REGISTRY_ROOT;
 
             // With p_UseInternalDefaults, values come from the internal store rather than the
             // user's registry defaults. ReadDefaults always goes back to the registry.
             var persistStore = (p_UseInternalDefaults) ?
-                new PersistenceStore(PersistenceStore.StorageLocation.Internal) :
+                new PersistenceStore(PersistenceStore.StorageLocation.InternalDefaults) :
                 new PersistenceStore(PersistenceStore.StorageLocation.Registry, m_DefaultsRegistryPath);
 
             ReadProperties(persistStore);
@@ -255,7 +255,8 @@ namespace Galvator.Risk.SRA
                         tmax = 10;
                         break;
                     default:
-                        throw new IndexOutOfRangeException("TimeUnitType");
+                        // The enum also holds the engine's and the elapsed units, which have no truncation defaults.
+                        continue;
                 }
                 var tunit = new TimeUnitTruncation(returnValue, tmin, tmax);
                 timeUnitTruncationList.Add(tunit);
@@ -363,7 +364,7 @@ namespace Galvator.Risk.SRA
                 // Settings live in workbook names rooted at XLNAME_ROOT on the SRA main sheet.
                 // Without that sheet, nothing is written and a displayable error is raised
                 // instead.
-                Worksheet ws = Utility.GetSRASheetByName(p_Workbook, Utility.SHEETNAME_SRA_MAIN, false);
+                Worksheet ws = Utility.GetSRASheetByName(p_Workbook, Constants.SERIALIZATION_WORKSHEET_NAME, false);
                 if (ws == null)
                 {
                     throw new PalDisplayableException("Serialization worksheet was not found in the active workbook.");
@@ -390,7 +391,7 @@ namespace Galvator.Risk.SRA
         public void ReadFromWorkbook(Workbook p_Workbook)
         {
             // Reading leaves OperationState and interface state unchanged, unlike SaveToWorkbook.
-            Worksheet ws = Utility.GetSRASheetByName(p_Workbook, Utility.SHEETNAME_SRA_MAIN, false);
+            Worksheet ws = Utility.GetSRASheetByName(p_Workbook, Constants.SERIALIZATION_WORKSHEET_NAME, false);
             if (ws == null)
             {
                 throw new PalDisplayableException("Serialization worksheet was not found in the active workbook.");

@@ -625,13 +625,13 @@ namespace Galvator.Risk.SRA
 			{
 				switch (log.Action)
 				{
-					case ReimportAction.Ins:
+					case ReimportAction.Add:
 						insertRows.Add(log.IndexNew + offset);
 						break;
-					case ReimportAction.Upd:
+					case ReimportAction.Update:
 						updateRows.Add(log.IndexNew + offset);
 						break;
-					case ReimportAction.Del:
+					case ReimportAction.Delete:
 						// Deleted rows use IndexOld because they refer to the layout before
 						// re-import. Inserted and updated rows use IndexNew, the layout after
 						// re-import.

@@ -10,7 +10,7 @@ namespace Galvator.Risk.SRA
 		/// Returns the first worksheet in workbook order that matches. If two sheets carry the same
 		/// identifier, the later one is never found.
 		/// </summary>
-		internal static Excel.Worksheet GetSRASheetByName(Excel.Workbook p_Workbook, string p_InternalSheetName, bool p_IgnoreIdentifier = false)
+		internal static Excel.Worksheet GetSRASheetByName(this Excel.Workbook p_Workbook, string p_InternalSheetName, bool p_IgnoreIdentifier = false)
 		{
 			if (p_Workbook == null)
 			{
@@ -153,7 +153,7 @@ namespace Galvator.Risk.SRA
 			// The source range is looked up under the output prefix when simulated data is wanted
 			// and under the general column prefix otherwise; the input-only prefix is never used
 			// here. A missing source name gives null and nothing is defined.
-			Excel.Range v_Range = GetRangeByColumnName(p_SourceWS, p_ColName, ((p_HasSimulatedData) ? Schedule.CalculationType.SimulatedOutput : Schedule.CalculationType.ImportExceptOutput));
+			Excel.Range v_Range = GetRangeByColumnName(p_SourceWS, p_ColName, ((p_HasSimulatedData) ? Schedule.CalculationType.Output : Schedule.CalculationType.ImportExceptOutput));
 			if (v_Range != null)
 			{
 				// Names only the cell in the last row of the source column on the destination
@@ -194,11 +194,11 @@ namespace Galvator.Risk.SRA
 					{
 						return "__SRA_Col_" + v_ColName;
 					}
-				case Schedule.CalculationType.ImportOnly:
+				case Schedule.CalculationType.Input:
 					{
 						return "__SRA_InputCol_" + v_ColName;
 					}
-				case Schedule.CalculationType.SimulatedOutput:
+				case Schedule.CalculationType.Output:
 					{
 						return "__SRA_OutputCol_" + v_ColName;
 					}
@@ -617,6 +617,36 @@ namespace Galvator.Risk.SRA
 				case Schedule.ColumnNames.Column52:
 				case Schedule.ColumnNames.Column53:
 					throw new NotImplementedException("p_ColName " + p_ColName.ToString());
+				// Columns of the model sheet that keep their member name.
+				case Schedule.ColumnNames.Label:
+				case Schedule.ColumnNames.Pred:
+				case Schedule.ColumnNames.Succ:
+				case Schedule.ColumnNames.TaskDelay:
+				case Schedule.ColumnNames.TaskAdditionalCost:
+				case Schedule.ColumnNames.TaskBaselineStart:
+				case Schedule.ColumnNames.TaskBaselineFinish:
+				case Schedule.ColumnNames.ResumeDate:
+				case Schedule.ColumnNames.DeadlineDate:
+				case Schedule.ColumnNames.TaskName:
+				case Schedule.ColumnNames.TaskType:
+				case Schedule.ColumnNames.WBSElement:
+				case Schedule.ColumnNames.OBSElement:
+				case Schedule.ColumnNames.Resource:
+				case Schedule.ColumnNames.Resource2:
+				case Schedule.ColumnNames.Resource3:
+				case Schedule.ColumnNames.Title:
+				case Schedule.ColumnNames.CreatedBy:
+				case Schedule.ColumnNames.Description:
+				case Schedule.ColumnNames.TaskUniqueID:
+				case Schedule.ColumnNames.TaskID:
+				case Schedule.ColumnNames.TaskMode:
+				case Schedule.ColumnNames.TaskCriticalIndex:
+				case Schedule.ColumnNames.TaskCalendar:
+				case Schedule.ColumnNames.TaskAddedCost:
+				case Schedule.ColumnNames.TaskBaselineDuration:
+				case Schedule.ColumnNames.TaskCriticality:
+				case Schedule.ColumnNames.TaskCriticalityWeighted:
+					return p_ColName.ToString();
 				// Any member without a case, such as one newly added to the enum, throws here
 				// until it is mapped.
 				default:

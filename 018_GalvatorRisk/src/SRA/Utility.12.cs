@@ -13,7 +13,7 @@ using Galvator.Risk.Main;
 using Galvator.Risk.Reporting;
 using Galvator.DT.XLUtil;
 using Galvator.Risk.Schedule;
-using Settings = Galvator.Risk.Schedule.Settings;
+using Settings = Galvator.Risk.SRA.SRASettings;
 using Galvator.DT.Core;
 using Galvator.DT.CoreUI;
 using DevExpress.Utils;
@@ -431,7 +431,7 @@ namespace Galvator.Risk.SRA
             // import language rather than the context's current culture.
             if (p_DistributionType == TaskTemplateDistributionType.None || p_DistributionType == TaskTemplateDistributionType.Manual)
             {
-                return p_sraSchedule.Context.EnumStringEx(p_sraSchedule.ImportSettings.Language, p_DistributionType);
+                return p_sraSchedule.Context.EnumStringEx(p_sraSchedule.ImportSettings.Language, p_DistributionType, false);
             }
             else return p_DistributionType.ToString();
         }
@@ -489,6 +489,21 @@ namespace Galvator.Risk.SRA
                 case AuditIssueType.FinishWorkBeforeDataDate:
                 case AuditIssueType.ActualCostNotFinishEndDataDateTasks:
                     return null;
+                // The findings the schedule engine reports: the lag, constraint date or task value is placeholder {0}.
+                case AuditIssueType.StartToFinish:
+                case AuditIssueType.NegativeLags:
+                case AuditIssueType.PositiveLags:
+                case AuditIssueType.StartNoEarlierThan:
+                case AuditIssueType.MustStartOn:
+                case AuditIssueType.StartNoLaterThan:
+                case AuditIssueType.FinishNoEarlierThan:
+                case AuditIssueType.FinishNoLaterThan:
+                case AuditIssueType.MustFinishOn:
+                case AuditIssueType.OutOfSequence:
+                case AuditIssueType.InProgressNonFlat:
+                case AuditIssueType.ContainsSubProject:
+                case AuditIssueType.ContainsManualTask:
+                    return string.Format(retVal, p_Value);
                 default:
                     throw new ArgumentOutOfRangeException(nameof(p_IssueType));
             }
@@ -675,7 +690,7 @@ namespace Galvator.Risk.SRA
             else
             {
                 // Non-custom columns are resolved in the schedule's import language.
-                return p_sraSchedule.Context.EnumStringEx(p_sraSchedule.ImportSettings.Language, p_ColName);
+                return p_sraSchedule.Context.EnumStringEx(p_sraSchedule.ImportSettings.Language, p_ColName, false);
             }
         }
 

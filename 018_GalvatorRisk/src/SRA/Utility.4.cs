@@ -361,7 +361,7 @@ namespace Galvator.Risk.SRA
             Range range = p_Worksheet.Range[p_StartColumn, p_EndColumn];
 
             // Any existing name with the same prefixed name is replaced rather than duplicated.
-            XLRange.CreateDefinedName(range, "__SRA_" + p_DefinedName, p_Visible, deleteExisting: true);
+            XLRange.CreateDefinedName(range, "__SRA_" + p_DefinedName, p_Visible);
 
             return range;
         }
@@ -770,7 +770,7 @@ namespace Galvator.Risk.SRA
                             {
                                 // Closing parenthesis tokens are dropped so the argument list can
                                 // be rebuilt with exactly one final parenthesis.
-                                if (arg.Token.Types != ParsedExcelFormula.TokenType.RParen)
+                                if (arg.Token.Types != ParsedExcelFormula.Token.TokenTypes.Operator)
                                 {
                                     normalizedFormula += (arg.Text + separator);
                                 }

@@ -83,7 +83,7 @@ namespace Galvator.Risk.SRA
                 case Galvator.Risk.Schedule.ColumnNames.Custom_Start_Date10:
                     // Values greater than zero show as m/d/yyyy. Zero and negative values show the
                     // localized not-available text instead of a date.
-                    numberFormat = String.Format("[>0]m/d/yyyy;\"{0}\"", p_sraSchedule.Context.CommonStringEx(p_sraSchedule.ImportSettings.Language, CommonString.TextNA, null, null, null));
+                    numberFormat = String.Format("[>0]m/d/yyyy;\"{0}\"", p_sraSchedule.Context.CommonStringEx(p_sraSchedule.ImportSettings.Language, CommonString.NA, null, null, null));
                     break;
 
                 //Numeric

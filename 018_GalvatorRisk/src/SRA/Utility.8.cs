@@ -283,7 +283,7 @@ namespace Galvator.Risk.SRA
                     hasRiskDistributionFunction = pef.HasDistributionFunction;
                     if (pef.HasRiskOutputFunction)
                     {
-                        foreach (var outputToken in pef.FilterTokens(Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskOutput))
+                        foreach (var outputToken in pef.FilterTokens(Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskOutputFunction))
                         {
                             // The text is taken from the original formula by token position,
                             // because earlier replacements shift positions in the edited string.

@@ -9,7 +9,7 @@ namespace Galvator.Risk.SRA {
     using Galvator.DT.XLUtil;
     using Galvator.Risk.Main;
     using Galvator.Risk.Schedule;
-    using Logger = Galvator.DT.Core.Utility.Logger;
+    using Logger = Galvator.DT.Core.DebugLog;
 
     internal static partial class Utility {
 
@@ -142,7 +142,7 @@ namespace Galvator.Risk.SRA {
 
                 // The template cells are refreshed only after all the output flags are set, so the
                 // update reflects the new settings.
-                p_sraSchedule.UpdateTemplateCells();
+                p_sraSchedule.UpdateTemplateCells(false);
 
                 RemoveReferenceName(p_sraSchedule, "UsePercentComplete");
 

@@ -10,6 +10,7 @@ using System.Windows.Forms;
 using Galvator.DT.Core;
 using System.IO;
 using Galvator.Risk.Schedule;
+using ColumnStyle = Galvator.Risk.Schedule.ColumnStyle;
 
 
 namespace Galvator.Risk.SRA
@@ -29,7 +30,7 @@ namespace Galvator.Risk.SRA
 			// the target workbook is active. The indexer also requires the workbook to be already
 			// known.
 			var isSRAWorkbook = SRAMain.IsSRAWorkbook(p_SRAMain.Context.ExcelApplication.ActiveWorkbook);
-			var activeRiskWorkbook = p_SRAMain.Context.KnownWorkbooks[p_SRAMain.Context.ExcelApplication.ActiveWorkbook];
+			var activeRiskWorkbook = p_SRAMain.Context[p_SRAMain.Context.ExcelApplication.ActiveWorkbook];
 
 			// In an SRA workbook, settings are always rebuilt and stored; the flag only chooses
 			// the second constructor argument. Elsewhere, cached settings are reused and created
@@ -127,7 +128,7 @@ namespace Galvator.Risk.SRA
 			bool evaluationResult = true;
 			switch (p_AuditIssueType)
 			{
-				case AuditIssueType.StartToFinishLinks:
+				case AuditIssueType.StartToFinish:
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).StartToFinishLinksEnabled)
 						evaluationResult = false;
 					break;
@@ -139,11 +140,11 @@ namespace Galvator.Risk.SRA
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).PositiveLagsEnabled)
 						evaluationResult = false;
 					break;
-				case AuditIssueType.NoPredecessors:
+				case AuditIssueType.NoPredecessor:
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).NoPredecessorsEnabled)
 						evaluationResult = false;
 					break;
-				case AuditIssueType.NoSuccessors:
+				case AuditIssueType.NoSuccessor:
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).NoSucessorsEnabled)
 						evaluationResult = false;
 					break;
@@ -159,7 +160,7 @@ namespace Galvator.Risk.SRA
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).ConstraintsFinishEnabled)
 						evaluationResult = false;
 					break;
-				case AuditIssueType.AutoTaskOutOfSequence:
+				case AuditIssueType.OutOfSequence:
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).TaskOutOfSequenceEnabled)
 						evaluationResult = false;
 					break;
@@ -167,11 +168,11 @@ namespace Galvator.Risk.SRA
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).InProgressNonFlatEnabled)
 						evaluationResult = false;
 					break;
-				case AuditIssueType.SubProject:
+				case AuditIssueType.ContainsSubProject:
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).ContainsSubProjectEnabled)
 						evaluationResult = false;
 					break;
-				case AuditIssueType.ManualTask:
+				case AuditIssueType.ContainsManualTask:
 					// ContainsManualTaskEnabled is read here, as one more option flag of the cast
 					// audit settings.
 					if (!((ScheduleAuditSettings)p_ScheduleAuditSettings).ContainsManualTaskEnabled)
@@ -292,7 +293,7 @@ namespace Galvator.Risk.SRA
 
 		internal static string GetSRAFieldFormat(RiskContext p_Context, ColumnAttribute p_sraTaskField)
 		{
-			if (p_sraTaskField.ColumnNumberFormat == ColumnFormat.Date)
+			if (p_sraTaskField.ColumnNumberFormat == ColumnFormat.ScheduleDateFormat)
 			{
 				// The SRA global separators are hardcoded in the formula compilation code for this chart,
 				// so they must be hardcoded into these format strings too

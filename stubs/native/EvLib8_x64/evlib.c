@@ -65,3 +65,76 @@ short EvWriteTempData(short cnum, const void *data, short numBytes)
     memcpy(t + cnum * SLOT_BYTES, data, numBytes);
     return 0;
 }
+
+/* Populations: the run server creates one per optimization; the watcher and the run loop share its run status. */
+#define MAX_POPS 64
+static struct { int used; short runStatus; } pops[MAX_POPS];
+
+short EvPopCreate(int numOrganisms, int numAdjustableGroups, short minMaxClosest, double targetVal, int seed, int *thePopHandle)
+{
+    int i;
+    for (i = 1; i < MAX_POPS; i++)
+        if (!pops[i].used) {
+            pops[i].used = 1;
+            pops[i].runStatus = 0;
+            *thePopHandle = i;
+            return 0;
+        }
+    return 1;
+}
+
+static int valid_pop(int h) { return h > 0 && h < MAX_POPS && pops[h].used; }
+
+short EvPopDestroy(int popHandle)
+{
+    if (!valid_pop(popHandle))
+        return 1;
+    pops[popHandle].used = 0;
+    return 0;
+}
+
+short EvPopGetRunStatus(int popHandle)
+{
+    return valid_pop(popHandle) ? pops[popHandle].runStatus : 0;
+}
+
+short EvPopSetRunStatus(int popHandle, short runStatus)
+{
+    if (!valid_pop(popHandle))
+        return 1;
+    pops[popHandle].runStatus = runStatus;
+    return 0;
+}
+
+/* The watcher locks a population while it reads it; a lock on a population that does not exist is refused. */
+static int locks[MAX_POPS];
+
+short EvPopLock(int popHandle)
+{
+    if (!valid_pop(popHandle))
+        return 1;
+    locks[popHandle]++;
+    return 0;
+}
+
+short EvPopUnlock(int popHandle)
+{
+    if (!valid_pop(popHandle) || locks[popHandle] == 0)
+        return 1;
+    locks[popHandle]--;
+    return 0;
+}
+
+/* Milliseconds since the process first asked for a population's timer (the run timer of the stand-in). */
+#include <time.h>
+int EvPopGetTimerValue(int popHandle)
+{
+    static struct timespec start;
+    struct timespec now;
+    if (!valid_pop(popHandle))
+        return 0;
+    clock_gettime(CLOCK_MONOTONIC, &now);
+    if (start.tv_sec == 0 && start.tv_nsec == 0)
+        start = now;
+    return (int)((now.tv_sec - start.tv_sec) * 1000 + (now.tv_nsec - start.tv_nsec) / 1000000);
+}

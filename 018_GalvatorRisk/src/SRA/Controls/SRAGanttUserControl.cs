@@ -39,6 +39,7 @@ namespace Galvator.Risk.SRA.Controls
     private GanttChartMode m_ChartMode;
     private GanttChartState m_ChartState;
     private FormLocalizer m_Localizer;
+    private Galvator.Risk.Main.RiskContext m_Context;
     private GanttOptions m_GanttOptions;
     private bool m_StatsPanelWidthInitialized;
     private GanttTimescaleUnit m_LastUnit;
@@ -523,7 +524,7 @@ namespace Galvator.Risk.SRA.Controls
       {
         if (m_SimulationIsInvalid)
         {
-          e.CellText = m_Context.CommonString(CommonString.Unavailable);
+          e.CellText = m_Context.CommonString(CommonString.NotAvailable);
         }
         else if (e.CellValue?.ToString() == "-1")
         {
@@ -533,7 +534,7 @@ namespace Galvator.Risk.SRA.Controls
 
       if (m_IterationIsInvalid && e.Column.FieldName.StartsWith("Iteration"))
       {
-        e.CellText = m_Context.CommonString(CommonString.Unavailable);
+        e.CellText = m_Context.CommonString(CommonString.NotAvailable);
       }
     }
 
@@ -645,7 +646,7 @@ namespace Galvator.Risk.SRA.Controls
 
               // In probabilistic mode the baseline shows the P range with tails and midpoint
               // triangles. Otherwise the plain baseline is drawn.
-              if (m_ChartMode == GanttChartMode.Prob)
+              if (m_ChartMode == GanttChartMode.Probabilistic)
               {
                 //use the known task properties which includes the alt P values
                 IGanttTask task = ((List<IGanttTask>)((TreeListNode)e.Node).TreeList.DataSource)[((TreeListNode)e.Node).Id];
@@ -713,7 +714,7 @@ namespace Galvator.Risk.SRA.Controls
               baselineBounds.X = (float) e.GetPosition(e.Info.BaselineStartDate.Value);
               baselineBounds.Width = ((float) e.GetPosition(e.Info.BaselineFinishDate.Value) - baselineBounds.X);
 
-              if (m_ChartMode == GanttChartMode.Det)
+              if (m_ChartMode == GanttChartMode.Standard)
               {
                 DrawSkinElement(e.Cache, GanttControlSkins.SkinTaskBaseline, baselineBounds, e.Appearance.BaselineColor);
               }
@@ -814,7 +815,7 @@ namespace Galvator.Risk.SRA.Controls
       //preserve the existing brush color
       Color exitingBrushColor = e.Appearance.BaselineColor;
       //set the brush for the tails
-      e.Appearance.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticLineTail);
+      e.Appearance.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticTails);
 
       // p_BaselineBounds is a struct parameter, so narrowing it here changes only this local copy
       // and never the caller's bounds.
@@ -902,7 +903,7 @@ namespace Galvator.Risk.SRA.Controls
         };
 
         //Draw the triangle
-        e.Cache.FillPolygon(myMarkPoints, m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticMarker));
+        e.Cache.FillPolygon(myMarkPoints, m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticMarkers));
       }
     }
 
@@ -922,7 +923,7 @@ namespace Galvator.Risk.SRA.Controls
           DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalSummaryTask);
           DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalTask);
           DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalTask);
-          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalDependency);
+          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineOriginal);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
           DXGantt.AppearancePrint.Task.BackColor = DXGantt.Appearance.Task.BackColor;
@@ -942,7 +943,7 @@ namespace Galvator.Risk.SRA.Controls
 
           DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.IterationTask);
           DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverIteration);
-          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.IterationDependency);
+          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineIteration);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
           DXGantt.AppearancePrint.SummaryTask.BaselineColor = DXGantt.Appearance.SummaryTask.BaselineColor;
@@ -965,7 +966,7 @@ namespace Galvator.Risk.SRA.Controls
 
           DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.DefaultTask);
           DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
-          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.IterationDependency);
+          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineIteration);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
           DXGantt.AppearancePrint.SummaryTask.BaselineColor = DXGantt.Appearance.SummaryTask.BaselineColor;
@@ -988,7 +989,7 @@ namespace Galvator.Risk.SRA.Controls
 
           DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.SimulationTask);
           DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
-          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalDependency);
+          DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineOriginal);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
           DXGantt.AppearancePrint.SummaryTask.BaselineColor = DXGantt.Appearance.SummaryTask.BaselineColor;
@@ -1397,12 +1398,11 @@ namespace Galvator.Risk.SRA.Controls
         // Languages not listed keep the ruler's existing format provider.
         switch (m_Context?.Language)
         {
-          case Language.Englishus:
+          case Language.English:
             e.TimescaleRulers[index].FormatProvider = new System.Globalization.CultureInfo("en-US");
             break;
 
-          case Language.Spanishus:
-          case Language.Spanishsp:
+          case Language.Spanish:
             e.TimescaleRulers[index].FormatProvider = new System.Globalization.CultureInfo("es-ES");
             break;
 
@@ -1572,7 +1572,7 @@ namespace Galvator.Risk.SRA.Controls
               // The test returns 1 when too wide, and one is subtracted to get the longest prefix
               // that fits. A negative result leaves only the ellipsis.
               int idxNumChars = MathUtil.Bisection(p_NumChars => e.Cache.CalcTextSize(e.DisplayText.Substring(0, p_NumChars).TrimEnd(Array.Empty<char>()) + "…", e.Appearance.GetFont(), e.Appearance.GetStringFormat(), maxTextWidth + 10).Width > maxTextWidth ? 1 : 0,
-                                                     0, e.DisplayText.Length, 0.5) - 1;                
+                                                     0, e.DisplayText.Length, 0.5, false) - 1;                
              
               if (idxNumChars >= 0)
               {
@@ -1609,7 +1609,7 @@ namespace Galvator.Risk.SRA.Controls
                                new PointF(midXCoordinate, midYCoordinate), new PointF(midXCoordinate - halfWidth, midYCoordinate - markHeight), new PointF(midXCoordinate + halfWidth, midYCoordinate - markHeight)
                              };
           //Draw the triangle
-          p_Cache.FillPolygon(myMarkPoints, m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticMarker));
+          p_Cache.FillPolygon(myMarkPoints, m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticMarkers));
           break;
 
         case GanttChartWindow.StatsGridRecord.LegendIcon.ProbabilisticTailLeft:
@@ -1618,7 +1618,7 @@ namespace Galvator.Risk.SRA.Controls
             // With odd widths, the left tail gets the extra pixel: width 15 splits as 8 tail and 7
             // range. The right tail case below splits 7 and 8.
             int iMidPoint = ((p_Bounds.Width + 1)/2);
-            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X, p_Bounds.Y, iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticLineTail));
+            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X, p_Bounds.Y, iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticTails));
 
             DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X + iMidPoint, p_Bounds.Y, p_Bounds.Width - iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation));
           }
@@ -1630,7 +1630,7 @@ namespace Galvator.Risk.SRA.Controls
             int iMidPoint = ((p_Bounds.Width)/2);
             DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X, p_Bounds.Y, iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation));
 
-            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X + iMidPoint, p_Bounds.Y, p_Bounds.Width - iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticLineTail));
+            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X + iMidPoint, p_Bounds.Y, p_Bounds.Width - iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticTails));
           }
           break;
 
@@ -1762,7 +1762,7 @@ namespace Galvator.Risk.SRA.Controls
       GetCriticalPathPatternAndColor(out fillPattern, out columnarColor, p_UseIterationFormat);
 
       // Determine if we should use a solid fill
-      if (fillPattern == Galvator.DT.CoreUI.FillPattern.Solid)
+      if (fillPattern == Galvator.DT.CoreUI.FillPattern.SolidFill)
       {
         using (SolidBrush solidBrush = new SolidBrush(columnarColor))
         {
@@ -2037,12 +2037,12 @@ namespace Galvator.Risk.SRA.Controls
 
     internal Color GetTailsColor()
     {
-      return m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticLineTail);
+      return m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticTails);
     }
 
     internal Color GetMarkersColor()
     {
-      return m_GanttOptions.GetColor(AutomaticGraphColor.ProbabilisticMarker);
+      return m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticMarkers);
     }
 
     internal DateTime TasksMinDate

@@ -35,6 +35,7 @@ namespace Galvator.Risk.SRA.Forms
 		#region -  Variables  -
 
 		private bool m_IsInitializing;
+		private RiskContext m_Context;
 		private DXReportObject m_MainReport;
 		private SRAGanttUserControl m_SRAGanttControl;
 		private GanttControl m_GanttControl;
@@ -137,11 +138,11 @@ namespace Galvator.Risk.SRA.Forms
 			p_PageSettings.DateRangeType = PalRadioGroup_DatesRange.SelectedIndex == 0 ? ReportDateRangeType.EntireProject : ReportDateRangeType.CustomRange;
 			if (p_PageSettings.DateRangeType == ReportDateRangeType.CustomRange)
 			{
-				p_PageSettings.CustomStartDate = PalTextEdit_DateRangeStart.Manager().ReadDateFromControl().Value;
-				p_PageSettings.CustomFinishDate = PalTextEdit_DateRangeFinish.Manager().ReadDateFromControl().Value;
+				p_PageSettings.CustomStartDate = PalTextEdit_DateRangeStart.Manager.ReadDateFromControl().Value;
+				p_PageSettings.CustomFinishDate = PalTextEdit_DateRangeFinish.Manager.ReadDateFromControl().Value;
 			}
-			p_PageSettings.PagesToExportType = PalRadioGroup_PagesToExport.SelectedIndex == 0 ? ReportPagesToExportType.All : ReportPagesToExportType.Custom;
-			if (p_PageSettings.PagesToExportType == ReportPagesToExportType.Custom)
+			p_PageSettings.PagesToExportType = PalRadioGroup_PagesToExport.SelectedIndex == 0 ? ReportPagesToExportType.All : ReportPagesToExportType.CustomRange;
+			if (p_PageSettings.PagesToExportType == ReportPagesToExportType.CustomRange)
 			{
 				p_PageSettings.CustomStartPage = Convert.ToInt32(SpinEdit_PagesFrom.EditValue);
 				p_PageSettings.CustomEndPage = Convert.ToInt32(SpinEdit_PagesTo.EditValue);
@@ -170,15 +171,15 @@ namespace Galvator.Risk.SRA.Forms
 			PalEnumCombo_PaperSize.SelectedEnum = (int)p_PageSettings.PaperKind;
 			if (p_PageSettings.PaperKind == PaperKind.Custom)
 			{
-				PalTextEdit_PaperWidth.Manager().WriteIntegerToControl(p_PageSettings.PageWidth);
-				PalTextEdit_PaperHeight.Manager().WriteIntegerToControl(p_PageSettings.PageHeight);
+				PalTextEdit_PaperWidth.Manager.WriteIntegerToControl(p_PageSettings.PageWidth);
+				PalTextEdit_PaperHeight.Manager.WriteIntegerToControl(p_PageSettings.PageHeight);
 			}
 			PalTLPCheckEditLandscapeOrientation.Checked = p_PageSettings.PageOrientationLandscape;
 			PalTLPCheckEditPortraitOrientation.Checked = !p_PageSettings.PageOrientationLandscape;
-			PalTextEdit_MarginLeft.Manager().WriteDoubleToControl(p_PageSettings.MarginLeft);
-			PalTextEdit_MarginRight.Manager().WriteDoubleToControl(p_PageSettings.MarginRight);
-			PalTextEdit_MarginTop.Manager().WriteDoubleToControl(p_PageSettings.MarginTop);
-			PalTextEdit_MarginBottom.Manager().WriteDoubleToControl(p_PageSettings.MarginBottom);
+			PalTextEdit_MarginLeft.Manager.WriteDoubleToControl(p_PageSettings.MarginLeft);
+			PalTextEdit_MarginRight.Manager.WriteDoubleToControl(p_PageSettings.MarginRight);
+			PalTextEdit_MarginTop.Manager.WriteDoubleToControl(p_PageSettings.MarginTop);
+			PalTextEdit_MarginBottom.Manager.WriteDoubleToControl(p_PageSettings.MarginBottom);
 
 			PalEnumCombo_DateScale.SelectedEnum = (int)p_PageSettings.DatesScale;
 			PalRadioGroup_DatesRange.SelectedIndex = p_PageSettings.DateRangeType == ReportDateRangeType.EntireProject ? 0 : 1;
@@ -199,24 +200,24 @@ namespace Galvator.Risk.SRA.Forms
 			m_InitialStartDate = DateTime.FromOADate(61).CompareTo(m_InitialStartDate) > 0 ? DateTime.FromOADate(61).AddDays(1) : m_InitialStartDate;
 			m_InitialFinishDate = DateTime.FromOADate(61).CompareTo(m_InitialFinishDate) > 0 ? DateTime.FromOADate(61).AddDays(1) : m_InitialFinishDate;
 
-			PalTextEdit_DateRangeStart.Manager().ConfigureDateField(Context, PalTLPLabel_StartRange, m_InitialStartDate, false, PalTextEdit_DateRangeFinish.Manager(), true);
-			PalTextEdit_DateRangeFinish.Manager().ConfigureDateField(Context, PalTLPLabel_FinishRange, PalTextEdit_DateRangeStart.Manager(), true, m_InitialFinishDate, false);
+			PalTextEdit_DateRangeStart.Manager.ConfigureDateField(Context, PalTLPLabel_StartRange, m_InitialStartDate, false, PalTextEdit_DateRangeFinish.Manager, true);
+			PalTextEdit_DateRangeFinish.Manager.ConfigureDateField(Context, PalTLPLabel_FinishRange, PalTextEdit_DateRangeStart.Manager, true, m_InitialFinishDate, false);
 			if (p_PageSettings.DateRangeType == ReportDateRangeType.CustomRange)
 			{
-				PalTextEdit_DateRangeStart.Manager().WriteDateToControl(p_PageSettings.CustomStartDate);
-				PalTextEdit_DateRangeFinish.Manager().WriteDateToControl(p_PageSettings.CustomFinishDate);
+				PalTextEdit_DateRangeStart.Manager.WriteDateToControl(p_PageSettings.CustomStartDate);
+				PalTextEdit_DateRangeFinish.Manager.WriteDateToControl(p_PageSettings.CustomFinishDate);
 				m_LastCustomStartDate = p_PageSettings.CustomStartDate;
 				m_LastCustomFinishDate = p_PageSettings.CustomFinishDate;
 			}
 			else
 			{
-				PalTextEdit_DateRangeStart.Manager().WriteDateToControl(m_InitialStartDate);
-				PalTextEdit_DateRangeFinish.Manager().WriteDateToControl(m_InitialFinishDate);
+				PalTextEdit_DateRangeStart.Manager.WriteDateToControl(m_InitialStartDate);
+				PalTextEdit_DateRangeFinish.Manager.WriteDateToControl(m_InitialFinishDate);
 			}
 
 			PalRadioGroup_PagesToExport.SelectedIndex = (p_PageSettings.PagesToExportType == ReportPagesToExportType.All) ? 0 : 1;
 
-			if (p_PageSettings.PagesToExportType == ReportPagesToExportType.Custom)
+			if (p_PageSettings.PagesToExportType == ReportPagesToExportType.CustomRange)
 			{
 				int tmp_CustomStartPage = p_PageSettings.CustomStartPage;
 				int tmp_CustomEndPage = p_PageSettings.CustomEndPage;
@@ -321,31 +322,31 @@ namespace Galvator.Risk.SRA.Forms
 		{
 			if (PalEnumCombo_PaperSize.SelectedEnum == (int)PaperKind.Custom)
 			{
-				if (!PalTextEdit_PaperWidth.Manager().ValidateInteractive())
+				if (!PalTextEdit_PaperWidth.Manager.ValidateInteractive())
 					return true;
-				if (!PalTextEdit_PaperHeight.Manager().ValidateInteractive())
+				if (!PalTextEdit_PaperHeight.Manager.ValidateInteractive())
 					return true;
 			}
 			// The maximum margin is a quarter of the page dimension, in inches. A 1100-wide page
 			// in hundredths of an inch at 100 dpi allows up to 2.75 inches left and right. These
 			// limits are recomputed on every OK because paper and orientation may have changed.
-			PalTextEdit_MarginLeft.Manager().MaximumNumericValue = Math.Round((m_MainReport.PageWidth * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
-			PalTextEdit_MarginRight.Manager().MaximumNumericValue = Math.Round((m_MainReport.PageWidth * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
-			PalTextEdit_MarginTop.Manager().MaximumNumericValue = Math.Round((m_MainReport.PageHeight * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
-			PalTextEdit_MarginBottom.Manager().MaximumNumericValue = Math.Round((m_MainReport.PageHeight * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
-			if (!PalTextEdit_MarginLeft.Manager().ValidateInteractive())
+			PalTextEdit_MarginLeft.Manager.MaximumNumericValue = Math.Round((m_MainReport.PageWidth * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
+			PalTextEdit_MarginRight.Manager.MaximumNumericValue = Math.Round((m_MainReport.PageWidth * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
+			PalTextEdit_MarginTop.Manager.MaximumNumericValue = Math.Round((m_MainReport.PageHeight * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
+			PalTextEdit_MarginBottom.Manager.MaximumNumericValue = Math.Round((m_MainReport.PageHeight * 0.25) / m_MainReport.ReportUnit.ToDpi(), 2);
+			if (!PalTextEdit_MarginLeft.Manager.ValidateInteractive())
 				return true;
-			if (!PalTextEdit_MarginRight.Manager().ValidateInteractive())
+			if (!PalTextEdit_MarginRight.Manager.ValidateInteractive())
 				return true;
-			if (!PalTextEdit_MarginTop.Manager().ValidateInteractive())
+			if (!PalTextEdit_MarginTop.Manager.ValidateInteractive())
 				return true;
-			if (!PalTextEdit_MarginBottom.Manager().ValidateInteractive())
+			if (!PalTextEdit_MarginBottom.Manager.ValidateInteractive())
 				return true;
 			if (PalRadioGroup_DatesRange.SelectedIndex == 1)
 			{
-				if (!PalTextEdit_DateRangeStart.Manager().ValidateInteractive())
+				if (!PalTextEdit_DateRangeStart.Manager.ValidateInteractive())
 					return true;
-				if (!PalTextEdit_DateRangeFinish.Manager().ValidateInteractive())
+				if (!PalTextEdit_DateRangeFinish.Manager.ValidateInteractive())
 					return true;
 			}
 			if (PalRadioGroup_PagesToExport.SelectedIndex == 1)
@@ -430,8 +431,8 @@ namespace Galvator.Risk.SRA.Forms
 				m_PreventEvents = true;
 				int tmp_Width = Convert.ToInt32(PalTextEdit_PaperWidth.EditValue);
 				int tmp_Height = Convert.ToInt32(PalTextEdit_PaperHeight.EditValue);
-				PalTextEdit_PaperWidth.Manager().WriteDoubleToControl(tmp_Height);
-				PalTextEdit_PaperHeight.Manager().WriteDoubleToControl(tmp_Width);
+				PalTextEdit_PaperWidth.Manager.WriteDoubleToControl(tmp_Height);
+				PalTextEdit_PaperHeight.Manager.WriteDoubleToControl(tmp_Width);
 				m_PreventEvents = false;
 			}
 
@@ -461,10 +462,10 @@ namespace Galvator.Risk.SRA.Forms
 			m_PreventEvents = true;
 			try
 			{
-				PalTextEdit_MarginBottom.Manager().WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Bottom) / 100.0);
-				PalTextEdit_MarginTop.Manager().WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Top) / 100.0);
-				PalTextEdit_MarginLeft.Manager().WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Left) / 100.0);
-				PalTextEdit_MarginRight.Manager().WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Right) / 100.0);
+				PalTextEdit_MarginBottom.Manager.WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Bottom) / 100.0);
+				PalTextEdit_MarginTop.Manager.WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Top) / 100.0);
+				PalTextEdit_MarginLeft.Manager.WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Left) / 100.0);
+				PalTextEdit_MarginRight.Manager.WriteDoubleToControl(Convert.ToDouble(m_MainReport.PrintingSystem.PageMargins.Right) / 100.0);
 			}
 			finally
 			{
@@ -501,8 +502,8 @@ namespace Galvator.Risk.SRA.Forms
 				// The current custom dates become the baseline that the Leave handlers compare
 				// against. Switching to the custom range therefore does not count as a date
 				// change.
-				m_LastCustomStartDate = PalTextEdit_DateRangeStart.Manager().ReadDateFromControl().Value;
-				m_LastCustomFinishDate = PalTextEdit_DateRangeFinish.Manager().ReadDateFromControl().Value;
+				m_LastCustomStartDate = PalTextEdit_DateRangeStart.Manager.ReadDateFromControl().Value;
+				m_LastCustomFinishDate = PalTextEdit_DateRangeFinish.Manager.ReadDateFromControl().Value;
 			}
 
 			m_InvalidateReport = true;
@@ -512,10 +513,10 @@ namespace Galvator.Risk.SRA.Forms
 		private void PalTextEdit_StartDateRange_Leave(System.Object sender, System.EventArgs e)
 		{
 			if (IsInitializing || m_IsInitializing || m_PreventEvents) return;
-			if (!((PalTextEdit)sender).Manager().ReadDateFromControl().HasValue)
+			if (!((PalTextEdit)sender).Manager.ReadDateFromControl().HasValue)
 				return;
 
-			var l_NewRange = ((PalTextEdit)sender).Manager().ReadDateFromControl().Value;
+			var l_NewRange = ((PalTextEdit)sender).Manager.ReadDateFromControl().Value;
 
 			// Only do an update if the date is different then what we already have (haven't updated it due to it being invalid)
 			if (l_NewRange != m_LastCustomStartDate)
@@ -529,10 +530,10 @@ namespace Galvator.Risk.SRA.Forms
 		private void PalTextEdit_FinishDateRange_Leave(System.Object sender, System.EventArgs e)
 		{
 			if (IsInitializing || m_IsInitializing || m_PreventEvents) return;
-			if (!((PalTextEdit)sender).Manager().ReadDateFromControl().HasValue)
+			if (!((PalTextEdit)sender).Manager.ReadDateFromControl().HasValue)
 				return;
 
-			var l_NewRange = ((PalTextEdit)sender).Manager().ReadDateFromControl().Value;
+			var l_NewRange = ((PalTextEdit)sender).Manager.ReadDateFromControl().Value;
 
 			// Only do an update if the date is different then what we already have (haven't updated it due to it being invalid)
 			if (l_NewRange != m_LastCustomFinishDate)
@@ -562,21 +563,21 @@ namespace Galvator.Risk.SRA.Forms
 
 			// The custom paper width and height accept 3 to 10000, which keeps them above the ">
 			// 2" threshold used when applying them.
-			PalTextEdit_PaperWidth.Manager().ConfigureDoubleField(Context, PalTLPLabel_PaperWidth, TextManagerPercentSupport.None, 3, 10000, false, false);
-			PalTextEdit_PaperWidth.Manager().WriteDoubleToControl(2100);
-			PalTextEdit_PaperHeight.Manager().ConfigureDoubleField(Context, PalTLPLabel_PaperHeight, TextManagerPercentSupport.None, 3, 10000, false, false);
-			PalTextEdit_PaperHeight.Manager().WriteDoubleToControl(2970);
+			PalTextEdit_PaperWidth.Manager.ConfigureDoubleField(Context, PalTLPLabel_PaperWidth, TextManagerPercentSupport.DisallowPercent, 3, 10000, false, false);
+			PalTextEdit_PaperWidth.Manager.WriteDoubleToControl(2100);
+			PalTextEdit_PaperHeight.Manager.ConfigureDoubleField(Context, PalTLPLabel_PaperHeight, TextManagerPercentSupport.DisallowPercent, 3, 10000, false, false);
+			PalTextEdit_PaperHeight.Manager.WriteDoubleToControl(2970);
 			PalTLPCheckEditLandscapeOrientation.Checked = true;
 			PalTLPCheckEditPortraitOrientation.Checked = false;
 
-			PalTextEdit_MarginBottom.Manager().ConfigureDoubleField(Context, PalTLPLabel_MarginBottom, TextManagerPercentSupport.None, 0, null, false, false);
-			PalTextEdit_MarginTop.Manager().ConfigureDoubleField(Context, PalTLPLabel_MarginTop, TextManagerPercentSupport.None, 0, null, false, false);
-			PalTextEdit_MarginLeft.Manager().ConfigureDoubleField(Context, PalTLPLabel_MarginLeft, TextManagerPercentSupport.None, 0, null, false, false);
-			PalTextEdit_MarginRight.Manager().ConfigureDoubleField(Context, PalTLPLabel_MarginRight, TextManagerPercentSupport.None, 0, null, false, false);
-			PalTextEdit_MarginBottom.Manager().WriteDoubleToControl(0.25);
-			PalTextEdit_MarginTop.Manager().WriteDoubleToControl(0.25);
-			PalTextEdit_MarginLeft.Manager().WriteDoubleToControl(0.25);
-			PalTextEdit_MarginRight.Manager().WriteDoubleToControl(0.25);
+			PalTextEdit_MarginBottom.Manager.ConfigureDoubleField(Context, PalTLPLabel_MarginBottom, TextManagerPercentSupport.DisallowPercent, 0, null, false, false);
+			PalTextEdit_MarginTop.Manager.ConfigureDoubleField(Context, PalTLPLabel_MarginTop, TextManagerPercentSupport.DisallowPercent, 0, null, false, false);
+			PalTextEdit_MarginLeft.Manager.ConfigureDoubleField(Context, PalTLPLabel_MarginLeft, TextManagerPercentSupport.DisallowPercent, 0, null, false, false);
+			PalTextEdit_MarginRight.Manager.ConfigureDoubleField(Context, PalTLPLabel_MarginRight, TextManagerPercentSupport.DisallowPercent, 0, null, false, false);
+			PalTextEdit_MarginBottom.Manager.WriteDoubleToControl(0.25);
+			PalTextEdit_MarginTop.Manager.WriteDoubleToControl(0.25);
+			PalTextEdit_MarginLeft.Manager.WriteDoubleToControl(0.25);
+			PalTextEdit_MarginRight.Manager.WriteDoubleToControl(0.25);
 
 			PalRadioGroup_Scale.SelectedIndex = 0;
 			PalTextEdit_PagesWide.Properties.MinValue = 1;
@@ -726,8 +727,8 @@ namespace Galvator.Risk.SRA.Forms
 			{
 				// For a standard paper kind, the width/height boxes show the report's size in
 				// whole inches. Integer division truncates, so a width of 850 shows as 8.
-				PalTextEdit_PaperWidth.Manager().WriteDoubleToControl(m_MainReport.PageWidth / 100);
-				PalTextEdit_PaperHeight.Manager().WriteDoubleToControl(m_MainReport.PageHeight / 100);
+				PalTextEdit_PaperWidth.Manager.WriteDoubleToControl(m_MainReport.PageWidth / 100);
+				PalTextEdit_PaperHeight.Manager.WriteDoubleToControl(m_MainReport.PageHeight / 100);
 			}
 
 			if (m_SimpleProgress != null && tmp_ReflectorBar == null)
@@ -791,13 +792,13 @@ namespace Galvator.Risk.SRA.Forms
 			// number of days. At Day scale, 160 days are allowed on either side of
 			// m_InitialStartDate and m_InitialFinishDate.
 			double tmp_DateOffset = GetDaysOffset((GanttTimescaleUnit)PalEnumCombo_DateScale.SelectedEnum);
-			PalTextEdit_DateRangeStart.Manager().MinimumDate = m_InitialStartDate.AddDays(-tmp_DateOffset);
-			PalTextEdit_DateRangeFinish.Manager().MaximumDate = m_InitialFinishDate.AddDays(tmp_DateOffset);
+			PalTextEdit_DateRangeStart.Manager.MinimumDate = m_InitialStartDate.AddDays(-tmp_DateOffset);
+			PalTextEdit_DateRangeFinish.Manager.MaximumDate = m_InitialFinishDate.AddDays(tmp_DateOffset);
 
 			if (tmp_DatesScaleRangeEnabled)
 			{
-				DateTime? l_ParsedWhenFrom = PalTextEdit_DateRangeStart.Manager().ReadDateFromControl();
-				DateTime? l_ParsedWhenTo = PalTextEdit_DateRangeFinish.Manager().ReadDateFromControl();
+				DateTime? l_ParsedWhenFrom = PalTextEdit_DateRangeStart.Manager.ReadDateFromControl();
+				DateTime? l_ParsedWhenTo = PalTextEdit_DateRangeFinish.Manager.ReadDateFromControl();
 				if (l_ParsedWhenFrom.HasValue && l_ParsedWhenTo.HasValue)
 				{
 					bool isValid = true;
@@ -1336,21 +1337,21 @@ namespace Galvator.Risk.SRA.Forms
 								// Paint the same pattern used when making a critical task 
 								Color bgColor = m_SRAGanttControl.GetTaskFillColor();
 								Color patternColor = Color.Empty;
-								FillPattern l_Pattern = FillPattern.None;
+								FillPattern l_Pattern = FillPattern.Transparent;
 								GanttChartState l_ProbMode = m_SRAGanttControl.GetGanttState();
 								// The critical pattern depends on whether the chart is in
 								// Iteration or Probabilistic mode. Without a pattern, the bar is
 								// filled solid in the pattern color.
 								m_SRAGanttControl.GetCriticalPathPatternAndColor(out l_Pattern, out patternColor, l_ProbMode == GanttChartState.Iteration || l_ProbMode == GanttChartState.Probabilistic);
-								if (l_Pattern != FillPattern.None)
+								if (l_Pattern != FillPattern.Transparent)
 								{
 									HatchStyle l_Hatching;
 									switch (l_Pattern)
 									{
-										case FillPattern.Horizontal:
+										case FillPattern.HorizontalLines:
 											l_Hatching = HatchStyle.DarkHorizontal;
 											break;
-										case FillPattern.DiagonalCriss:
+										case FillPattern.DiagonalLines:
 											l_Hatching = HatchStyle.WideUpwardDiagonal;
 											break;
 										default:

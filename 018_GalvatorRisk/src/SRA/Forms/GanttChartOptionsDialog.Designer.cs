@@ -292,7 +292,7 @@ namespace Galvator.Risk.SRA.Forms
             this.DXFillStyleComboOriginalTasks.Name = "DXFillStyleComboOriginalTasks";
             this.DXFillStyleComboOriginalTasks.Properties.Buttons.AddRange(new DevExpress.XtraEditors.Controls.EditorButton[] {
             new DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)});
-            this.DXFillStyleComboOriginalTasks.SelectedFillPattern = Galvator.DT.CoreUI.FillPattern.Solid;
+            this.DXFillStyleComboOriginalTasks.SelectedFillPattern = Galvator.DT.CoreUI.FillPattern.SolidFill;
             this.DXFillStyleComboOriginalTasks.Size = new System.Drawing.Size(100, 20);
             this.DXFillStyleComboOriginalTasks.TabIndex = 49;
             // 
@@ -304,7 +304,7 @@ namespace Galvator.Risk.SRA.Forms
             this.DXFillStyleComboIterationTasks.Name = "DXFillStyleComboIterationTasks";
             this.DXFillStyleComboIterationTasks.Properties.Buttons.AddRange(new DevExpress.XtraEditors.Controls.EditorButton[] {
             new DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)});
-            this.DXFillStyleComboIterationTasks.SelectedFillPattern = Galvator.DT.CoreUI.FillPattern.Solid;
+            this.DXFillStyleComboIterationTasks.SelectedFillPattern = Galvator.DT.CoreUI.FillPattern.SolidFill;
             this.DXFillStyleComboIterationTasks.Size = new System.Drawing.Size(100, 20);
             this.DXFillStyleComboIterationTasks.TabIndex = 54;
             // 

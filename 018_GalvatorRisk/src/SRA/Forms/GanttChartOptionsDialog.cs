@@ -14,7 +14,7 @@ namespace Galvator.Risk.SRA.Forms
 	/// button is checked, the group's editors are disabled and GetDialogState leaves that group's
 	/// stored values untouched.
 	/// </summary>
-	internal class GanttChartOptionsDialog : SRABaseDialog, IGanttChartOptionsDialog
+	internal partial class GanttChartOptionsDialog : SRABaseDialog, IGanttChartOptionsDialog
 	{
 		/// <summary>
 		/// Set while the dialog writes to its own controls, so that their change events do not
@@ -36,7 +36,7 @@ namespace Galvator.Risk.SRA.Forms
 			Localizer.SetControlText(DXGroupColors, null, null, null, null, null);
 			// The designer caption "Automatic" is replaced with the localized common string. The
 			// same is done for each group.
-			DXGroupColors.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.StrAutomatic, null, null, null);
+			DXGroupColors.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.Automatic, null, null, null);
 			Localizer.SetControlText(DXLabelModeStandard, null, null, null, null, null);
 			Localizer.SetControlText(DXLabelModeStandardOriginal, null, null, null, null, null);
 			Localizer.SetControlText(DXLabelModeStandardIteration, null, null, null, null, null);
@@ -58,14 +58,14 @@ namespace Galvator.Risk.SRA.Forms
 			Localizer.SetControlText(DXLabelCriticalPathIterationTasks, null, null, null, null, null);
 			Localizer.SetControlText(DXLabelCriticalPathPattern, null, null, null, null, null);
 			Localizer.SetControlText(DXLabelCriticalPathColor, null, null, null, null, null);
-			DXGroupCriticalPath.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.StrAutomatic, null, null, null);
+			DXGroupCriticalPath.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.Automatic, null, null, null);
 			// Colour changes re-run UpdateDialog so that the fill-pattern previews follow the
 			// chosen colour.
 			PalColorCriticalPathOriginalTasks.ColorChanged += CriticalPath_ColorChanged;
 			PalColorCriticalPathIterationTasks.ColorChanged += CriticalPath_ColorChanged;
 
 			Localizer.SetControlText(DXGroupStatistics, null, null, null, null, null);
-			DXGroupStatistics.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.StrAutomatic, null, null, null);
+			DXGroupStatistics.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.Automatic, null, null, null);
 			Localizer.SetControlText(DXLabelMiddlePoint, null, null, null, null, null);
 			// Only Mean and Median are offered. Mean is selected here so that the combo holds a
 			// valid choice before SetDialogState overwrites it, since the designer leaves it at
@@ -76,14 +76,14 @@ namespace Galvator.Risk.SRA.Forms
 			PalComboStartPTail.Properties.Items.AddRange(new object[] { "1%", "5%", "10%", "25%", "50%" });
 			// The start tail accepts any fraction from 0 to 1. The listed items are only
 			// suggestions and are not required choices.
-			PalComboStartPTail.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboStartPTail, null, null, null, null), TextManagerPercentSupport.Required, 0, 1, false, false, double.NaN, double.NaN);
+			PalComboStartPTail.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboStartPTail, null, null, null, null), TextManagerPercentSupport.RequirePercent, 0, 1, false, false, double.NaN, double.NaN);
 			PalComboFinishPTail.Properties.Items.AddRange(new object[] { "50%", "75%", "90%", "95%", "99%" });
 			// The finish tail has the same 0-to-1 range as the start tail. Nothing here checks it
 			// against the start tail.
-			PalComboFinishPTail.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboFinishPTail, null, null, null, null), TextManagerPercentSupport.Required, 0, 1, false, false, double.NaN, double.NaN);
+			PalComboFinishPTail.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboFinishPTail, null, null, null, null), TextManagerPercentSupport.RequirePercent, 0, 1, false, false, double.NaN, double.NaN);
 
 			Localizer.SetControlText(DXGroupDisplay, null, null, null, null, null);
-			DXGroupDisplay.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.StrAutomatic, null, null, null);
+			DXGroupDisplay.CustomHeaderButtons[0].Properties.Caption = Context.CommonString(CommonString.Automatic, null, null, null);
 			Localizer.SetControlText(DXCheckDisplaySemiTransparentColors, null, null, null, null, null);
 			Localizer.SetControlText(DXCheckDisplayTaskNames, null, null, null, null, null);
 			Localizer.SetControlText(DXCheckDisplayCriticalPath, null, null, null, null, null);
@@ -104,18 +104,18 @@ namespace Galvator.Risk.SRA.Forms
 				// automatic controls for colors
 				DXGroupColors.CustomHeaderButtons[0].Properties.Checked = p_GanttOptions.ColorsAreAutomatic;
 				// standard mode colors
-				AutomaticColorElement(PalColorSummaryTaskStandardOriginal, AutomaticGraphColor.SummaryTaskStandardOriginal, p_GanttOptions);
-				AutomaticColorElement(PalColorSummaryTaskProbabilisticOriginal, AutomaticGraphColor.SummaryTaskProbabilisticOriginal, p_GanttOptions);
-				AutomaticColorElement(PalColorSummaryTaskStandardIteration, AutomaticGraphColor.SummaryTaskStandardIteration, p_GanttOptions);
-				AutomaticColorElement(PalColorSummaryTaskProbabilisticIteration, AutomaticGraphColor.SummaryTaskProbabilisticIteration, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskStandardOriginal, AutomaticGraphColor.TaskStandardOriginal, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskProbabilisticOriginal, AutomaticGraphColor.TaskProbabilisticOriginal, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskStandardIteration, AutomaticGraphColor.TaskStandardIteration, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskProbabilisticIteration, AutomaticGraphColor.TaskProbabilisticIteration, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskBaselineOriginal, AutomaticGraphColor.TaskBaselineOriginal, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskProbabilisticBar, AutomaticGraphColor.TaskProbabilisticBar, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskProbabilisticTails, AutomaticGraphColor.TaskProbabilisticTails, p_GanttOptions);
-				AutomaticColorElement(PalColorTaskProbabilisticMarkers, AutomaticGraphColor.TaskProbabilisticMarkers, p_GanttOptions);
+				AutomaticColorElement(PalColorSummaryTaskStandardOriginal, AutomaticGraphColor.GanttSummaryTaskStandardOriginal, p_GanttOptions);
+				AutomaticColorElement(PalColorSummaryTaskProbabilisticOriginal, AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal, p_GanttOptions);
+				AutomaticColorElement(PalColorSummaryTaskStandardIteration, AutomaticGraphColor.GanttSummaryTaskStandardIteration, p_GanttOptions);
+				AutomaticColorElement(PalColorSummaryTaskProbabilisticIteration, AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskStandardOriginal, AutomaticGraphColor.GanttTaskStandardOriginal, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskProbabilisticOriginal, AutomaticGraphColor.GanttTaskProbabilisticOriginal, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskStandardIteration, AutomaticGraphColor.GanttTaskStandardIteration, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskProbabilisticIteration, AutomaticGraphColor.GanttTaskProbabilisticIteration, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskBaselineOriginal, AutomaticGraphColor.GanttTaskBaselineOriginal, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskProbabilisticBar, AutomaticGraphColor.GanttTaskProbabilisticBar, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskProbabilisticTails, AutomaticGraphColor.GanttTaskProbabilisticTails, p_GanttOptions);
+				AutomaticColorElement(PalColorTaskProbabilisticMarkers, AutomaticGraphColor.GanttTaskProbabilisticMarkers, p_GanttOptions);
 
 				//Critical Path
 				DXGroupCriticalPath.CustomHeaderButtons[0].Properties.Checked = p_GanttOptions.CriticalPathOptionsAreAutomatic;
@@ -162,7 +162,7 @@ namespace Galvator.Risk.SRA.Forms
 			// Same opaque-default rule as the critical-path pickers. The automatic value comes
 			// from the graphing preferences, not from the options object, so it is the same for
 			// every chart.
-			p_ColorPicker.DefaultColor = Color.FromArgb(255, Context.Preferences.Graphing.get_AutomaticColor(p_Color, false));
+			p_ColorPicker.DefaultColor = Color.FromArgb(255, Context.Preferences.Graphing[p_Color, false]);
 			p_ColorPicker.Color = p_GanttOptions.GetColor(p_Color);
 		}
 
@@ -179,18 +179,18 @@ namespace Galvator.Risk.SRA.Forms
 			// again.
 			if (!p_GanttOptions.ColorsAreAutomatic)
 			{
-				p_GanttOptions.SetColor(AutomaticGraphColor.SummaryTaskStandardOriginal, PalColorSummaryTaskStandardOriginal.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.SummaryTaskProbabilisticOriginal, PalColorSummaryTaskProbabilisticOriginal.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.SummaryTaskStandardIteration, PalColorSummaryTaskStandardIteration.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.SummaryTaskProbabilisticIteration, PalColorSummaryTaskProbabilisticIteration.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskStandardOriginal, PalColorTaskStandardOriginal.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskProbabilisticOriginal, PalColorTaskProbabilisticOriginal.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskStandardIteration, PalColorTaskStandardIteration.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskProbabilisticIteration, PalColorTaskProbabilisticIteration.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskBaselineOriginal, PalColorTaskBaselineOriginal.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskProbabilisticBar, PalColorTaskProbabilisticBar.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskProbabilisticTails, PalColorTaskProbabilisticTails.Color);
-				p_GanttOptions.SetColor(AutomaticGraphColor.TaskProbabilisticMarkers, PalColorTaskProbabilisticMarkers.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttSummaryTaskStandardOriginal, PalColorSummaryTaskStandardOriginal.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal, PalColorSummaryTaskProbabilisticOriginal.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttSummaryTaskStandardIteration, PalColorSummaryTaskStandardIteration.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration, PalColorSummaryTaskProbabilisticIteration.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskStandardOriginal, PalColorTaskStandardOriginal.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskProbabilisticOriginal, PalColorTaskProbabilisticOriginal.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskStandardIteration, PalColorTaskStandardIteration.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskProbabilisticIteration, PalColorTaskProbabilisticIteration.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskBaselineOriginal, PalColorTaskBaselineOriginal.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskProbabilisticBar, PalColorTaskProbabilisticBar.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskProbabilisticTails, PalColorTaskProbabilisticTails.Color);
+				p_GanttOptions.SetColor(AutomaticGraphColor.GanttTaskProbabilisticMarkers, PalColorTaskProbabilisticMarkers.Color);
 			}
 
             //Critical Path
@@ -346,7 +346,7 @@ namespace Galvator.Risk.SRA.Forms
 		/// <param name="e"></param>
 		protected override void OnHelpClick(object sender, System.EventArgs e)
 		{
-            Context.DisplayHelp(HelpContext.DT_SIM_Graph_Options_dialog_box);
+            Context.DisplayHelp(HelpContext.SRA_GanttChartOptionsDialog);
         }
 
         /// <summary>

@@ -41,6 +41,22 @@ namespace Galvator.Risk.SRA.Forms
 
 		}
 
+		/// <summary>
+		/// The risk context of the dialog (the base class holds it as its product context).
+		/// </summary>
+		public new RiskContext Context { get; private set; }
+
+		/// <summary>
+		/// True until the dialog has been shown for the first time, while its controls are being filled.
+		/// </summary>
+		protected bool IsInitializing { get; private set; } = true;
+
+		protected override void OnShown(System.EventArgs e)
+		{
+			IsInitializing = false;
+			base.OnShown(e);
+		}
+
 		#endregion
 
 		#region "Component Designer generated code"

@@ -184,7 +184,7 @@ namespace Galvator.Risk.SRA.Forms
         //=========================================================================================
         protected override void OnHelpClick(object sender, EventArgs e)
         {
-            this.Context.DisplayHelp(Risk.Main.HelpContext.HID_SRA_SCHEDULE_DT_RISK_SETUP_CLEAR_MODEL);
+            this.Context.DisplayHelp(Risk.Main.HelpContext.SRA_ClearModelDialog);
         }
         //-----------------------------------------------------------------------------------------
         protected override void OnOKClick(object sender, EventArgs e)

@@ -39,7 +39,7 @@ namespace Galvator.Risk.SRA.Forms
             this.Localizer.SetControlText(PalCheckDelayStart, null, null, null, null, null);
             this.Localizer.SetControlText(PalCheckAdditionalCost, null, null, null, null, null);
 
-            base.InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.OpenMenu, null);
+            base.InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.Settings, null);
         }
         #endregion
 
@@ -177,7 +177,7 @@ namespace Galvator.Risk.SRA.Forms
 
         protected override void OnHelpClick(object sender, EventArgs e)
         {
-            Context.DisplayHelp(HelpContext.SraCopyCheckSchedule);
+            Context.DisplayHelp(HelpContext.SRA_CopySpecialDialog);
         }
 
         protected override void OnOKClick(object sender, EventArgs e)
@@ -197,11 +197,11 @@ namespace Galvator.Risk.SRA.Forms
             standardUnitsDropDown.Items.Clear();
 
             DXPopupMenuUtil.AddMenuItem(standardUnitsDropDown,
-                Context.CommonString(CommonString.GenericSetAsDefaults),
+                Context.CommonString(Galvator.DT.Core.CommonString.SetAsDefaults),
                 new EventHandler(DXMenuItemSetDefaults_Click), true);
 
             DXPopupMenuUtil.AddMenuItem(standardUnitsDropDown,
-                Context.CommonString(CommonString.GenericResetToDefaults),
+                Context.CommonString(Galvator.DT.Core.CommonString.ResetToDefaults),
                 new EventHandler(DXMenuItemResetDefaults_Click), true);
         }
 

@@ -96,7 +96,7 @@ namespace Galvator.Risk.SRA.Forms
       // The Updated grid gets a materialized list. The Created and Deleted grids get deferred
       // queries over p_ChangeLog, so those are re-enumerated whenever the grid reads its source.
       this.DXGridUpdated.DataSource = updateDetailList;
-      this.DXGridCreated.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Create);
+      this.DXGridCreated.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Add);
       this.DXGridDeleted.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Delete);
 
       this.DXGridUpdated.RefreshDataSource();
@@ -225,7 +225,7 @@ namespace Galvator.Risk.SRA.Forms
       }
     }
 
-    protected override void OnHelpClick(object sender, EventArgs e) => this.Context.DisplayHelp(HelpContext.SRA_ImportSummaryDialog);
+    protected override void OnHelpClick(object sender, EventArgs e) => this.Context.DisplayHelp(HelpContext.SRA_ReImportChangePreviewDialog);
 
     /// <summary>
     /// DialogResult.None keeps the dialog open when validation fails.
@@ -294,11 +294,11 @@ namespace Galvator.Risk.SRA.Forms
         }, pField.GroupEnabled, pField.Visible);
       }
 
-      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.CollapseAll), (s, ea) => activeGridView.CollapseAllGroups(), num1 != 0, true);
-      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.ExpandAll), (s, ea) => activeGridView.ExpandAllGroups(), num1 != 0, false);
+      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Collapse), (s, ea) => activeGridView.CollapseAllGroups(), num1 != 0, true);
+      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Expand), (s, ea) => activeGridView.ExpandAllGroups(), num1 != 0, false);
 
       //Search
-      DXPopupMenuUtil.AddCheckMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Search), (s, ea) =>
+      DXPopupMenuUtil.AddCheckMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Find), (s, ea) =>
       {
         if (activeGridView.IsFindPanelVisible)
         {
@@ -321,8 +321,8 @@ namespace Galvator.Risk.SRA.Forms
       dropDownControl.Items.Clear();
       SRAImportChangesPreviewDialogDisplayMode displayMode = this.DialogConfiguration.DisplayMode;
       GridView activeGridView = this.GetGridViewByDisplayMode(displayMode);
-      dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.CopySummary), (s, ea) => DXGridUtil.CopyGridView(ref activeGridView)));
-      dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.CopyFormattedSummary), (s, ea) => DXGridUtil.CopyGridView(ref activeGridView, true)));
+      dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.CopyData), (s, ea) => DXGridUtil.CopyGridView(ref activeGridView, false)));
+      dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.CopyDataWithHeaders), (s, ea) => DXGridUtil.CopyGridView(ref activeGridView, true)));
       dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.SendSummaryToPowerPoint), (s, ea) =>
       {
         // The delegate is copied to a local before the null check, so the check and the call see
@@ -339,7 +339,7 @@ namespace Galvator.Risk.SRA.Forms
           return;
         generateReportRequested(ReportDestinationType.Word);
       }));
-      dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.SendSummaryToExcel), (s, ea) =>
+      dropDownControl.Items.Add(new DXMenuItem(RiskTable.ExportMenu(this.Context, RiskTableExportMenu.ExportToExcel), (s, ea) =>
       {
         Action<ReportDestinationType> generateReportRequested = this.GenerateReportRequested;
         if (generateReportRequested == null)

@@ -126,17 +126,17 @@ namespace Galvator.Risk.SRA.Forms
             {
                 if (calcCpcOff && calcCpiOff)
                 {
-                    if(!Context.DisplayAppYesNoQuery(Localizer.Message("CriticalPathIndexCalculationDisabledBothColumns"), DisplayAlertsOffQueryAction.DefaultNo))
+                    if(!Context.DisplayAppYesNoQuery(Localizer.Message("CriticalPathIndexCalculationDisabledBothColumns"), DisplayAlertsOffQueryAction.ReturnFalse))
                         return false;
                 }
                 else if (calcCpcOff)
                 {
-                    if (!Context.DisplayAppYesNoQuery(Localizer.Message("CriticalPathIndexCalculationDisabledCriticalIndexColumn"), DisplayAlertsOffQueryAction.DefaultNo))
+                    if (!Context.DisplayAppYesNoQuery(Localizer.Message("CriticalPathIndexCalculationDisabledCriticalIndexColumn"), DisplayAlertsOffQueryAction.ReturnFalse))
                         return false;
                 }
                 else
                 {
-                    if (!Context.DisplayAppYesNoQuery(Localizer.Message("CriticalPathIndexCalculationDisabledCriticalPathColumn"), DisplayAlertsOffQueryAction.DefaultNo))
+                    if (!Context.DisplayAppYesNoQuery(Localizer.Message("CriticalPathIndexCalculationDisabledCriticalPathColumn"), DisplayAlertsOffQueryAction.ReturnFalse))
                         return false;
                 }
             }
@@ -190,7 +190,7 @@ namespace Galvator.Risk.SRA.Forms
         /// </summary>
         protected override void OnHelpClick(object sender, EventArgs e)
         {
-            Context.DisplayHelp(HelpContext.RASchedRiskDialog);
+            Context.DisplayHelp(HelpContext.SRA_ImportSettingsDialog);
         }
 
         /// <summary>

@@ -127,17 +127,17 @@ namespace Galvator.Risk.SRA.Forms
                 switch (PalRadioGroupTimeUnit.SelectedIndex)
                 {
                     case 0:
-                        return TaskTimeUnitType.TTUT_Hour;
+                        return TaskTimeUnitType.Hour;
                     case 1:
-                        return TaskTimeUnitType.TTUT_Day;
+                        return TaskTimeUnitType.Day;
                     case 2:
-                        return TaskTimeUnitType.TTUT_Week;
+                        return TaskTimeUnitType.Week;
                     case 3:
-                        return TaskTimeUnitType.TTUT_Month;
+                        return TaskTimeUnitType.Month;
                     case 4:
-                        return TaskTimeUnitType.TTUT_Year;
+                        return TaskTimeUnitType.Year;
                 }
-                return TaskTimeUnitType.TTUT_Hour;
+                return TaskTimeUnitType.Hour;
             }
             set
             {
@@ -145,19 +145,19 @@ namespace Galvator.Risk.SRA.Forms
                 int nIndex = 0;
                 switch (value)
                 {
-                    case TaskTimeUnitType.TTUT_Hour:
+                    case TaskTimeUnitType.Hour:
                         nIndex = 0;
                         break;
-                    case TaskTimeUnitType.TTUT_Day:
+                    case TaskTimeUnitType.Day:
                         nIndex = 1;
                         break;
-                    case TaskTimeUnitType.TTUT_Week:
+                    case TaskTimeUnitType.Week:
                         nIndex = 2;
                         break;
-                    case TaskTimeUnitType.TTUT_Month:
+                    case TaskTimeUnitType.Month:
                         nIndex = 3;
                         break;
-                    case TaskTimeUnitType.TTUT_Year:
+                    case TaskTimeUnitType.Year:
                         nIndex = 4;
                         break;
                 }
@@ -176,7 +176,7 @@ namespace Galvator.Risk.SRA.Forms
         /// <param name="e"></param>
         protected override void OnHelpClick(object sender, EventArgs e)
         {
-            Context.DisplayHelp(HelpContext.SRA_Import_Subject_Matter_Expert_Data_Options);
+            Context.DisplayHelp(HelpContext.SRA_ImportTimeUnitDialog);
         }
 
         /// <summary>

@@ -136,15 +136,15 @@ namespace Galvator.Risk.SRA.Forms
 
          // Bottom percentile is kept between 0 and the current top percentile, and the top between
          // the bottom and 1, so the pair can never cross.
-         PalComboBottomPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboBottomPercentile), TextManagerPercentSupport.Read0To100AsPercentage, 0, PalComboTopPercentile.Manager());
+         PalComboBottomPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboBottomPercentile), TextManagerPercentSupport.AllowPercentDefaultPercent, 0, PalComboTopPercentile.Manager());
          PalComboBottomPercentile.Manager().AddNumbersToList(true, 0, new double[5] { 0.01, 0.05, 0.1, 0.15, 0.2 });
 
-         PalComboTopPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboTopPercentile), TextManagerPercentSupport.Read0To100AsPercentage, PalComboBottomPercentile.Manager(), 1);
+         PalComboTopPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboTopPercentile), TextManagerPercentSupport.AllowPercentDefaultPercent, PalComboBottomPercentile.Manager(), 1);
          PalComboTopPercentile.Manager().AddNumbersToList(true, 0, new double[5] { 0.8, 0.85, 0.9, 0.95, 0.99 });
 
          // Standard deviation has only a floor of 0; the trailing flags differ from the percentile
          // fields and their meaning is set by the manager.
-         PalComboStdDev.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboStdDev), TextManagerPercentSupport.Read0To100AsPercentage, 0, null, false, false);
+         PalComboStdDev.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboStdDev), TextManagerPercentSupport.AllowPercentDefaultPercent, 0, null, false, false);
          PalComboStdDev.Manager().AddNumbersToList(true, 0, new double[5] { 0.01, 0.05, 0.1, 0.15, 0.2 });
 
          // M Output Columns combos configure
@@ -157,9 +157,9 @@ namespace Galvator.Risk.SRA.Forms
          // ------------------------------------------------------------------------------------------------------->
          DXPopupMenu DxPopupMenu = new DXPopupMenu();
          DxPopupMenu.Items.Clear();
-         DxPopupMenu.Items.Add(new DXMenuItem(Context.CommonString(CommonString.btnSetAsDefaults), DXMenuItemSetDefaults_Click));
-         DxPopupMenu.Items.Add(new DXMenuItem(Context.CommonString(CommonString.btnResetFactoryDefaults), DXMenuItemResetDefaults_Click));
-         InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.ResetSetDefaults, DxPopupMenu);
+         DxPopupMenu.Items.Add(new DXMenuItem(Context.CommonString(CommonString.SetAsDefaults), DXMenuItemSetDefaults_Click));
+         DxPopupMenu.Items.Add(new DXMenuItem(Context.CommonString(CommonString.ResetToDefaults), DXMenuItemResetDefaults_Click));
+         InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Settings, DxPopupMenu);
          // Saving or restoring defaults applies only when tasks are new, so the button is hidden
          // when modifying.
          DXDropDownButtonDefaults.Visible = m_HasNewTasks;
@@ -185,7 +185,7 @@ namespace Galvator.Risk.SRA.Forms
             var SelectedDistributionType = GetSelectedDistribution();
 
             //  Inputs group
-            TextManagerPercentSupport eTitlePercentSupport = SelectedTemplateType == TaskTemplateType.PlusMinusExplicitTimeEstimation ? TextManagerPercentSupport.None : TextManagerPercentSupport.Read0To100AsPercentage;
+            TextManagerPercentSupport eTitlePercentSupport = SelectedTemplateType == TaskTemplateType.PlusMinusExplicitTimeEstimation ? TextManagerPercentSupport.DisallowPercent : TextManagerPercentSupport.AllowPercentDefaultPercent;
             // Skip Manual is offered only when modifying existing tasks and writing a concrete
             // distribution, since it concerns tasks whose distribution is already manual.
             bool SkipManualNeeded = !m_HasNewTasks && SelectedDistributionType != TaskTemplateDistributionType.Nondefault && SelectedDistributionType != TaskTemplateDistributionType.Manual;
@@ -220,19 +220,19 @@ namespace Galvator.Risk.SRA.Forms
                // Each estimate is bounded by its neighbours' managers, so Optimistic is at most
                // Most Likely and Pessimistic is at least Most Likely; passing a number instead
                // gives a fixed bound.
-               PalTextOptimistic.Manager().ConfigureDoubleField(Context, PalTLPLabelOptimistic.Text, eTitlePercentSupport, Minimum, PalTextMostLikely.Manager());
+               PalTextOptimistic.Manager.ConfigureDoubleField(Context, PalTLPLabelOptimistic.Text, eTitlePercentSupport, Minimum, PalTextMostLikely.Manager);
                // When Optimistic is hidden the lower bound falls back to the template minimum,
                // which is 0 for percentage or explicit durations and unbounded otherwise.
-               PalTextMostLikely.Manager().ConfigureDoubleField(Context, PalTLPLabelMostLikely.Text, eTitlePercentSupport, OptimisticNeeded ? PalTextOptimistic.Manager() : (object)Minimum, PessimisticNeeded ? PalTextPessimistic.Manager() : null);
-               PalTextPessimistic.Manager().ConfigureDoubleField(Context, PalTLPLabelPessimistic.Text, eTitlePercentSupport, PalTextMostLikely.Manager());
+               PalTextMostLikely.Manager.ConfigureDoubleField(Context, PalTLPLabelMostLikely.Text, eTitlePercentSupport, OptimisticNeeded ? PalTextOptimistic.Manager : (object)Minimum, PessimisticNeeded ? PalTextPessimistic.Manager : null);
+               PalTextPessimistic.Manager.ConfigureDoubleField(Context, PalTLPLabelPessimistic.Text, eTitlePercentSupport, PalTextMostLikely.Manager);
             }
             else
             {
                // Without Most Likely, Optimistic and Pessimistic bound each other directly when
                // both are present.
-               PalTextOptimistic.Manager().ConfigureDoubleField(Context, PalTLPLabelOptimistic.Text, eTitlePercentSupport, Minimum, PessimisticNeeded ? PalTextPessimistic.Manager() : null);
-               PalTextMostLikely.Manager().ConfigureDoubleField(Context, PalTLPLabelMostLikely.Text, eTitlePercentSupport, null, null, false, false);
-               PalTextPessimistic.Manager().ConfigureDoubleField(Context, PalTLPLabelPessimistic.Text, eTitlePercentSupport, OptimisticNeeded ? PalTextOptimistic.Manager() : null);
+               PalTextOptimistic.Manager.ConfigureDoubleField(Context, PalTLPLabelOptimistic.Text, eTitlePercentSupport, Minimum, PessimisticNeeded ? PalTextPessimistic.Manager : null);
+               PalTextMostLikely.Manager.ConfigureDoubleField(Context, PalTLPLabelMostLikely.Text, eTitlePercentSupport, null, null, false, false);
+               PalTextPessimistic.Manager.ConfigureDoubleField(Context, PalTLPLabelPessimistic.Text, eTitlePercentSupport, OptimisticNeeded ? PalTextOptimistic.Manager : null);
             }
             if (ZBetaDistrib)
             {
@@ -243,9 +243,9 @@ namespace Galvator.Risk.SRA.Forms
                // Alpha values are free numbers, so the preset percentile list button is hidden and
                // the 0 to 1 limit is dropped.
                PalComboBottomPercentile.Properties.Buttons[0].Visible = false;
-               PalComboBottomPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboBottomPercentile, "Alpha1"), TextManagerPercentSupport.None, 0, null);
+               PalComboBottomPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboBottomPercentile, "Alpha1"), TextManagerPercentSupport.DisallowPercent, 0, null);
                PalComboTopPercentile.Properties.Buttons[0].Visible = false;
-               PalComboTopPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboTopPercentile, "Alpha2"), TextManagerPercentSupport.None, 0, null);
+               PalComboTopPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboTopPercentile, "Alpha2"), TextManagerPercentSupport.DisallowPercent, 0, null);
 
                // Alpha values are loaded only on the switch into Beta, so user edits to Alpha1 and
                // Alpha2 survive later refreshes while Beta stays selected.
@@ -264,9 +264,9 @@ namespace Galvator.Risk.SRA.Forms
                Localizer.SetControlText(PalTLPLabelStdDev);
                PalCheckStdDev.Text = PalTLPLabelStdDev.Text;
                PalComboBottomPercentile.Properties.Buttons[0].Visible = true;
-               PalComboBottomPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboBottomPercentile), TextManagerPercentSupport.Read0To100AsPercentage, 0, PalComboTopPercentile.Manager());
+               PalComboBottomPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboBottomPercentile), TextManagerPercentSupport.AllowPercentDefaultPercent, 0, PalComboTopPercentile.Manager());
                PalComboTopPercentile.Properties.Buttons[0].Visible = true;
-               PalComboTopPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboTopPercentile), TextManagerPercentSupport.Read0To100AsPercentage, PalComboBottomPercentile.Manager(), 1);
+               PalComboTopPercentile.Manager().ConfigureDoubleField(Context, Localizer.ValidationName(PalComboTopPercentile), TextManagerPercentSupport.AllowPercentDefaultPercent, PalComboBottomPercentile.Manager(), 1);
 
                // The mirror case: on the switch away from Beta the shared combos still show alpha
                // values, so the percentiles are restored once.
@@ -283,15 +283,15 @@ namespace Galvator.Risk.SRA.Forms
                // else.
                if (m_Settings.TemplateType == SelectedTemplateType)
                {
-                  PalTextOptimistic.Manager().WriteDoubleToControl(m_Settings.OptimisticValue);
-                  PalTextMostLikely.Manager().WriteDoubleToControl(m_Settings.MostLikelyValue);
-                  PalTextPessimistic.Manager().WriteDoubleToControl(m_Settings.PessimisticValue);
+                  PalTextOptimistic.Manager.WriteDoubleToControl(m_Settings.OptimisticValue);
+                  PalTextMostLikely.Manager.WriteDoubleToControl(m_Settings.MostLikelyValue);
+                  PalTextPessimistic.Manager.WriteDoubleToControl(m_Settings.PessimisticValue);
                }
                else
                {
-                  PalTextOptimistic.Manager().WriteDoubleToControl(TaskTemplateSettings.getDefaultOptimisticValue(SelectedTemplateType));
-                  PalTextMostLikely.Manager().WriteDoubleToControl(TaskTemplateSettings.getDefaultMostLikelyValue(SelectedTemplateType));
-                  PalTextPessimistic.Manager().WriteDoubleToControl(TaskTemplateSettings.getDefaultPessimisticValue(SelectedTemplateType));
+                  PalTextOptimistic.Manager.WriteDoubleToControl(TaskTemplateSettings.getDefaultOptimisticValue(SelectedTemplateType));
+                  PalTextMostLikely.Manager.WriteDoubleToControl(TaskTemplateSettings.getDefaultMostLikelyValue(SelectedTemplateType));
+                  PalTextPessimistic.Manager.WriteDoubleToControl(TaskTemplateSettings.getDefaultPessimisticValue(SelectedTemplateType));
                }
             }
 
@@ -368,9 +368,9 @@ namespace Galvator.Risk.SRA.Forms
 
          // Only enabled fields are validated, since disabled ones are not read back in modify
          // mode.
-         if (PalTextOptimistic.Enabled && !PalTextOptimistic.Manager().ValidateInteractive()) return false;
-         if (PalTextMostLikely.Enabled && !PalTextMostLikely.Manager().ValidateInteractive()) return false;
-         if (PalTextPessimistic.Enabled && !PalTextPessimistic.Manager().ValidateInteractive()) return false;
+         if (PalTextOptimistic.Enabled && !PalTextOptimistic.Manager.ValidateInteractive()) return false;
+         if (PalTextMostLikely.Enabled && !PalTextMostLikely.Manager.ValidateInteractive()) return false;
+         if (PalTextPessimistic.Enabled && !PalTextPessimistic.Manager.ValidateInteractive()) return false;
          if (PalComboBottomPercentile.Enabled && !PalComboBottomPercentile.Manager().ValidateInteractive()) return false;
          if (PalComboTopPercentile.Enabled && !PalComboTopPercentile.Manager().ValidateInteractive()) return false;
          if (PalComboStdDev.Enabled && !PalComboStdDev.Manager().ValidateInteractive()) return false;
@@ -398,9 +398,9 @@ namespace Galvator.Risk.SRA.Forms
             // the enum value is shifted by one when modifying; Nondefault is the one value not
             // shifted, matching the items built in the constructor.
             PalComboDistributionType.SelectedIndex = (int)p_Settings.DistributionType - (m_HasNewTasks || p_Settings.DistributionType == TaskTemplateDistributionType.Nondefault ? 0 : 1);
-            PalTextOptimistic.Manager().WriteDoubleToControl(p_Settings.OptimisticValue);
-            PalTextMostLikely.Manager().WriteDoubleToControl(p_Settings.MostLikelyValue);
-            PalTextPessimistic.Manager().WriteDoubleToControl(p_Settings.PessimisticValue);
+            PalTextOptimistic.Manager.WriteDoubleToControl(p_Settings.OptimisticValue);
+            PalTextMostLikely.Manager.WriteDoubleToControl(p_Settings.MostLikelyValue);
+            PalTextPessimistic.Manager.WriteDoubleToControl(p_Settings.PessimisticValue);
             PalComboBottomPercentile.Manager().WriteDoubleToControl(p_Settings.DistributionType == TaskTemplateDistributionType.BetaGeneral ? p_Settings.Alpha1 : p_Settings.BottomPercentile);
             PalComboTopPercentile.Manager().WriteDoubleToControl(p_Settings.DistributionType == TaskTemplateDistributionType.BetaGeneral ? p_Settings.Alpha2 : p_Settings.TopPercentile);
             PalComboStdDev.Manager().WriteDoubleToControl(p_Settings.StandardDeviation);
@@ -476,9 +476,9 @@ namespace Galvator.Risk.SRA.Forms
          if (p_Settings.DistributionTypeChanged) p_Settings.DistributionType = GetSelectedDistribution();
          // A new template type changes the meaning of the three estimates, so they are read back
          // even if their fields are disabled.
-         if (p_Settings.OptimisticValueChanged || TemplateTypeChanged) p_Settings.OptimisticValue = PalTextOptimistic.Manager().ReadDoubleFromControl();
-         if (p_Settings.MostLikelyValueChanged || TemplateTypeChanged) p_Settings.MostLikelyValue = PalTextMostLikely.Manager().ReadDoubleFromControl();
-         if (p_Settings.PessimisticValueChanged || TemplateTypeChanged) p_Settings.PessimisticValue = PalTextPessimistic.Manager().ReadDoubleFromControl();
+         if (p_Settings.OptimisticValueChanged || TemplateTypeChanged) p_Settings.OptimisticValue = PalTextOptimistic.Manager.ReadDoubleFromControl();
+         if (p_Settings.MostLikelyValueChanged || TemplateTypeChanged) p_Settings.MostLikelyValue = PalTextMostLikely.Manager.ReadDoubleFromControl();
+         if (p_Settings.PessimisticValueChanged || TemplateTypeChanged) p_Settings.PessimisticValue = PalTextPessimistic.Manager.ReadDoubleFromControl();
          if (p_Settings.BottomPercentileChanged) p_Settings.BottomPercentile = PalComboBottomPercentile.Manager().ReadDoubleFromControl();
          if (p_Settings.TopPercentileChanged) p_Settings.TopPercentile = PalComboTopPercentile.Manager().ReadDoubleFromControl();
          if (p_Settings.Alpha1Changed) p_Settings.Alpha1 = PalComboBottomPercentile.Manager().ReadDoubleFromControl();
@@ -514,16 +514,16 @@ namespace Galvator.Risk.SRA.Forms
          switch (DialogConfiguration.DisplayMode)
          {
             case SRAModelDefinitionDialogDisplayMode.NewModel:
-               Context.DisplayHelp(HelpContext.NewModel);
+               Context.DisplayHelp(HelpContext.SRA_ModelDefinitionDialog);
                break;
 
             case SRAModelDefinitionDialogDisplayMode.ModifyModel:
-               Context.DisplayHelp(HelpContext.ModifyModel);
+               Context.DisplayHelp(HelpContext.SRA_ModifyModelDialog);
                break;
 
             case SRAModelDefinitionDialogDisplayMode.NewTasks:
                // Adding tasks shares the new model help topic.
-               Context.DisplayHelp(HelpContext.NewModel);
+               Context.DisplayHelp(HelpContext.SRA_ModelDefinitionDialog);
                break;
 
             default:

@@ -35,24 +35,24 @@ namespace Galvator.Risk.SRA.Forms {
             PalComboEditStartPercentile.Properties.Items.AddRange(new object[] { "1%", "5%", "10%", "25%", "50%"});
             // Percent fields hold fractions in the range 0 to 1, so the "5%" item corresponds to
             // the 0.05 written below.
-            PalComboEditStartPercentile.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXLabelControlStartPercentile, TextManagerPercentSupport.PercentFactionAndNumbers, 0, 1, false, false, Double.NaN, Double.NaN);
+            PalComboEditStartPercentile.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXLabelControlStartPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
             PalComboEditStartPercentile.Manager().WriteDoubleToControl(0.05);
 
-            PalEnumStartMid.ConfigureLocalizedEnumItems((WinFormsProductContext)Context, DistributionStatistic.kDistributionStatisticMedian, DistributionStatistic.kDistributionStatisticMean);
+            PalEnumStartMid.ConfigureLocalizedEnumItems((WinFormsProductContext)Context, DistributionStatistic.Median, DistributionStatistic.Mean);
             // Convert.ToInt32 yields the enum's underlying value, the same form that
             // SetDialogState writes with an int cast.
-            PalEnumStartMid.SelectedEnum = Convert.ToInt32(DistributionStatistic.kDistributionStatisticMedian);
+            PalEnumStartMid.SelectedEnum = Convert.ToInt32(DistributionStatistic.Median);
 
             PalComboEditFinishPercentile.Properties.Items.AddRange(new object[] { "50%", "75%", "90%", "95%", "99%" });
-            PalComboEditFinishPercentile.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXLabelControlStartPercentile, TextManagerPercentSupport.PercentFactionAndNumbers, 0, 1, false, false, Double.NaN, Double.NaN);
+            PalComboEditFinishPercentile.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXLabelControlStartPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
             PalComboEditFinishPercentile.Manager().WriteDoubleToControl(0.95);
-            PalEnumFinishMid.ConfigureLocalizedEnumItems((WinFormsProductContext)Context, DistributionStatistic.kDistributionStatisticMedian, DistributionStatistic.kDistributionStatisticMean);
-            PalEnumFinishMid.SelectedEnum = Convert.ToInt32(DistributionStatistic.kDistributionStatisticMedian);
+            PalEnumFinishMid.ConfigureLocalizedEnumItems((WinFormsProductContext)Context, DistributionStatistic.Median, DistributionStatistic.Mean);
+            PalEnumFinishMid.SelectedEnum = Convert.ToInt32(DistributionStatistic.Median);
 
             DXCheckEditDisplayCriticalIndex.Checked = true;
             DXCheckEditHighlightTask.Checked = true;
             PalComboEditCriticalIndexLimit.Properties.Items.AddRange(new object[] { "50%", "75%", "90%", "95%", "99%" });
-            PalComboEditCriticalIndexLimit.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXCheckEditHighlightTask, TextManagerPercentSupport.PercentFactionAndNumbers, 0, 1, false, false, Double.NaN, Double.NaN);
+            PalComboEditCriticalIndexLimit.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXCheckEditHighlightTask, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
             PalComboEditCriticalIndexLimit.Manager().WriteDoubleToControl(0.95);       
             
             int completedSimulationCount = Context.SimulationResults.NumCompletedSimulations;
@@ -71,13 +71,13 @@ namespace Galvator.Risk.SRA.Forms {
 
             var defaultsPopupMenu = new DevExpress.Utils.Menu.DXPopupMenu {
                 Items = {
-                    new DevExpress.Utils.Menu.DXMenuItem(Context.CommonString(CommonString.CommonStringSetAsDefaults),
+                    new DevExpress.Utils.Menu.DXMenuItem(Context.CommonString(CommonString.SetAsDefaults),
                         DXMenuItemSetDefaults_Click),
-                    new DevExpress.Utils.Menu.DXMenuItem(Context.CommonString(CommonString.CommonStringRestoreDefaults),
+                    new DevExpress.Utils.Menu.DXMenuItem(Context.CommonString(CommonString.ResetToDefaults),
                         DXMenuItemResetDefaults_Click)
                 }
             };
-            InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Defaults, defaultsPopupMenu);
+            InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Settings, defaultsPopupMenu);
         }
 
         private void DXCheckEditDisplayCriticalIndex_CheckStateChanged(object sender, System.EventArgs e)
@@ -139,12 +139,12 @@ namespace Galvator.Risk.SRA.Forms {
 
         private bool ValidateDialog() {
 
-            if (!PalComboEditStartPercentile.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.Any, null, null)) { return false; }
-            if (!PalComboEditFinishPercentile.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.Any, null, null)) { return false; }
+            if (!PalComboEditStartPercentile.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.None, null, null)) { return false; }
+            if (!PalComboEditFinishPercentile.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.None, null, null)) { return false; }
             // The limit is validated only while enabled, because GetDialogState reads it only when
             // highlighting is on.
-            if (PalComboEditCriticalIndexLimit.Enabled && !PalComboEditCriticalIndexLimit.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.Any, null, null)) { return false; }
-            if (!PalComboEditSimulationResult.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.Any, null, null)) { return false; }
+            if (PalComboEditCriticalIndexLimit.Enabled && !PalComboEditCriticalIndexLimit.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.None, null, null)) { return false; }
+            if (!PalComboEditSimulationResult.Manager().ValidateInteractive("", null, TextManagerComparisonCriteria.None, null, null)) { return false; }
 
             return true;
         }
@@ -179,7 +179,7 @@ namespace Galvator.Risk.SRA.Forms {
             // Radio index 0 is the designer's "New Workbook" item, and any other index means the
             // active workbook. The item order here, in the designer and in LocalizeControls must
             // stay aligned.
-            p_ReportSettings.ReportPlacement = PalRadioGroupReportPlacement.SelectedIndex == 0 ?  ReportExcelWorkbookType.kReportExcelUniqueWorkbook : ReportExcelWorkbookType.kReportExcelActiveWorkbook;
+            p_ReportSettings.ReportPlacement = PalRadioGroupReportPlacement.SelectedIndex == 0 ?  ReportExcelWorkbookType.NewWorkbook : ReportExcelWorkbookType.ActiveWorkbook;
         }
 
         public void SetDialogState(ReportSettings p_ReportSettings) {
@@ -213,7 +213,7 @@ namespace Galvator.Risk.SRA.Forms {
                  
                 // This is the inverse of the mapping in GetDialogState. Any placement other than
                 // the active workbook selects item 0.
-                PalRadioGroupReportPlacement.SelectedIndex = p_ReportSettings.ReportPlacement == ReportExcelWorkbookType.kReportExcelActiveWorkbook ? 1 : 0;
+                PalRadioGroupReportPlacement.SelectedIndex = p_ReportSettings.ReportPlacement == ReportExcelWorkbookType.ActiveWorkbook ? 1 : 0;
             }
             finally
             {
@@ -258,7 +258,7 @@ namespace Galvator.Risk.SRA.Forms {
         }
 
         protected override void OnHelpClick(object sender, EventArgs e) {
-            Context.DisplayHelp(HelpContext.SRAProbabilisticReportOptionsDialog);
+            Context.DisplayHelp(HelpContext.SRA_ProbabilisticGanttDataReport);
         }
 
     }

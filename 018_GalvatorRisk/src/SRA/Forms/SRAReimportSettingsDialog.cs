@@ -42,7 +42,7 @@ namespace Galvator.Risk.SRA.Forms
 			this.Localizer.SetControlText(PalGroupControlDestination);
 			this.Localizer.SetControlText(PalScheduleSelector);
 			
-			this.InitializeStandardDropDownButton(DXDropDownButtonSettings);
+			this.InitializeStandardDropDownButton(DXDropDownButtonSettings, StandardDropDownButton.Settings);
 
 			PalScheduleSelector.ButtonCaption = this.Localizer.MiscText("BrowseButton");
 			PalScheduleSelector.FileDialogTitle = this.Localizer.MiscText("OpenFileDialogTitle");
@@ -117,7 +117,7 @@ namespace Galvator.Risk.SRA.Forms
 
 		protected override void OnHelpClick(object sender, EventArgs e)
 		{
-			Context.DisplayHelp(HelpContext.SRAReimportSchedule);
+			Context.DisplayHelp(HelpContext.SRA_ReImportSettingsDialog);
 		}
 
 		protected override void OnOKClick(object sender, System.EventArgs e)

@@ -227,7 +227,7 @@ namespace Galvator.Risk.SRA.Forms
             lMenu.Items.Clear();
 
             // Create the groups menu item...
-            var lGroupsMenuItem = DXPopupMenuUtil.AddSubMenu( lMenu, RiskTable.SettingsMenu( this.Context, RiskTableSettingsMenu.GroupBy ), true, true );
+            var lGroupsMenuItem = DXPopupMenuUtil.AddSubMenu( lMenu, RiskTable.SettingsMenu( this.Context, RiskTableSettingsMenu.GroupRowsBy ), true, true );
             var lGroupFields = this.DialogConfiguration.Fields.GroupFields;             // Used to ensure only one field can be active at a time...
             foreach ( var lField in lGroupFields )
             {
@@ -274,7 +274,7 @@ namespace Galvator.Risk.SRA.Forms
             // Show Hide Search Menu Item...
             DXPopupMenuUtil.AddCheckMenuItem(
                 lMenu,
-                RiskTable.SettingsMenu( this.Context, RiskTableSettingsMenu.Search ),
+                RiskTable.SettingsMenu( this.Context, RiskTableSettingsMenu.Find ),
                 delegate ( object s, EventArgs ea )
                 {
                     if ( this.DXGridViewMain.IsFindPanelVisible )
@@ -303,7 +303,7 @@ namespace Galvator.Risk.SRA.Forms
 
             // Copy All Menu Item...
             lMenu.Items.Add( new DXMenuItem(
-                RiskTable.ExportMenu( this.Context, RiskTableExportMenu.CopyAll ),
+                RiskTable.ExportMenu( this.Context, RiskTableExportMenu.CopyData ),
                 delegate ( object s, EventArgs ea ) { DXGridUtil.CopyGridView( ref this.DXGridViewMain, false ); } ) );
             
             // Copy Selection Menu Item.
@@ -317,7 +317,7 @@ namespace Galvator.Risk.SRA.Forms
                 delegate ( object s, EventArgs ea )
                 {
                     // Request the control to generate a report...
-                    this.GenerateReportRequested?.Invoke( ReportDestinationType.Native );
+                    this.GenerateReportRequested?.Invoke( ReportDestinationType.ExcelNative );
                 } ) { BeginGroup = true } );
         }
 
@@ -352,7 +352,7 @@ namespace Galvator.Risk.SRA.Forms
                 // After results exist, the dialog can only be closed. The OK button is hidden and
                 // Cancel is relabelled as Close.
                 this.OKButtonVisible = false;
-                this.CancelButtonText = this.Context.CommonString( DT.Core.CommonString.CommonString_Close );
+                this.CancelButtonText = this.Context.CommonString( DT.Core.CommonString.Close );
             }
 
             // Setup initialization for standard drop down buttons...
@@ -383,7 +383,7 @@ namespace Galvator.Risk.SRA.Forms
         // Overriden help click event.
         protected override void OnHelpClick( object sender, EventArgs e )
         {
-            this.Context.DisplayHelp( HelpContext.SideMenuDialog );
+            this.Context.DisplayHelp( HelpContext.SRA_ScheduleAuditDialog );
         }
 
         // Overriden OK click event.
@@ -413,7 +413,7 @@ namespace Galvator.Risk.SRA.Forms
         private void ApplyCustomizationsToGridView( ref GridView p_GridView, RiskFieldInfoCollection p_Fields )
         {
             // Apply some grid settings to the grid...
-            DXGridUtil.ApplyGridViewDefaults( ref p_GridView, table: false, forceRowColor: false, p_RightClickEnabled: true, p_PaintEvenRowStyle: true );
+            DXGridUtil.ApplyGridViewDefaults( ref p_GridView );
             // Row selection lets "Copy Selection" copy whole rows.
             p_GridView.OptionsSelection.MultiSelectMode = GridMultiSelectMode.RowSelect;
             p_GridView.FocusRectStyle = DrawFocusRectStyle.CellFocus;

@@ -1,0 +1,81 @@
+Imports Microsoft.Office.Interop
+
+''' <summary>
+''' The rules a RISKOptimizer run rests on: where GA constraint rows land on the hidden model sheet, when a run
+''' stops, and how trials are numbered and scored.
+''' </summary>
+Public Class RunRulesTests
+
+    ''' <summary>A Risk context whose run is set on a fresh model workbook, as SetUpOptimization leaves it.</summary>
+    Private Shared Function NewRunContext() As RiskContext
+        Dim l_Context As RiskContext = NewRiskContext()
+        Dim l_Workbook = l_Context.ExcelApplication.Workbooks.Add()
+        l_Context.SimulationSettings = New SimulationSettings(l_Context, l_Workbook)
+        l_Context.OptRunInfo = New OptRunInfo()
+        l_Context.OptRunInfo.Wb = l_Workbook
+        l_Context.OptRunInfo.ModelInWorkbook = New OptModelInWorkbook(l_Context, l_Workbook)
+        l_Context.OptRunInfo.ModelInWorkbook.CurrentOptModel = New OptModelInMemory(l_Context.OptRunInfo.ModelInWorkbook)
+        Return l_Context
+    End Function
+
+    <Fact>
+    Public Sub GAConstraintRowsLandInTheCellsTheModelReadsBack()
+        Dim l_Context = NewRunContext()
+        Dim l_Writer As New ConstraintWriterGA(2)
+        l_Writer.CacheValue(1, OptimizerGAConstraintTempColumn.AtomicFormula, "'A1<=3")
+        l_Writer.CacheValue(2, OptimizerGAConstraintTempColumn.ConstraintSolverValue, "=1+1")
+        l_Writer.WriteToHiddenSheet(l_Context)
+        Dim l_Sheet = l_Context.OptRunInfo.ModelInWorkbook.HiddenSheet
+        ' Row 0 is the header; rows 1..n are the atomic constraints, one column per member.
+        Assert.Equal("Constraint Solver Value", CStr(l_Sheet.AtomicConstraintSection_GA_GetCell(0, OptimizerGAConstraintTempColumn.ConstraintSolverValue).Value))
+        Assert.Equal("=1+1", CStr(l_Sheet.AtomicConstraintSection_GA_GetCell(2, OptimizerGAConstraintTempColumn.ConstraintSolverValue).Formula))
+        Assert.EndsWith("A1<=3", CStr(l_Sheet.AtomicConstraintSection_GA_GetCell(1, OptimizerGAConstraintTempColumn.AtomicFormula).Formula))
+        Assert.Throws(Of ArgumentOutOfRangeException)(Sub() l_Writer.CacheValue(3, OptimizerGAConstraintTempColumn.AtomicFormula, "x"))
+    End Sub
+
+    <Fact>
+    Public Sub RunStopsOnlyWhenTheEngineReportsStopped()
+        Dim l_Context = NewRunContext()
+        Dim l_Pop As Integer
+        Assert.Equal(0S, EvLib.EvPopCreate(l_Context, 10, 1, 0, 0, 1, l_Pop))
+        l_Context.OptRunInfo.PopHandle = l_Pop
+        Try
+            EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.Optimizing)
+            Assert.False(OptimizationUtils.CheckIfOptimizationMarkedToStop(l_Context))
+            Assert.True(OptimizationUtils.WaitForWatcherToUnpause(l_Context, l_Pop))
+            ' A stop request seen after a pause ends the run; it is not yet the stopped state.
+            EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.MarkToStop)
+            Assert.False(OptimizationUtils.WaitForWatcherToUnpause(l_Context, l_Pop))
+            Assert.False(OptimizationUtils.CheckIfOptimizationMarkedToStop(l_Context))
+            EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.Stopped)
+            Assert.True(OptimizationUtils.CheckIfOptimizationMarkedToStop(l_Context))
+            Assert.Equal(OptimizerStopReason.ButtonPressed, l_Context.OptRunInfo.CurrentOptModel.Results.StopReason)
+        Finally
+            EvLib.EvPopDestroy(l_Context, l_Pop)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TrialsAreNumberedFromOneAndScoredTowardsTheGoal()
+        ' OptQuest counts from 0; a forced first trial with the original values shifts the numbers by one.
+        Assert.Equal(4, OptQuestUtils.OptQuestSolutionID_To_DtoolsSolutionID(4, False))
+        Assert.Equal(5, OptQuestUtils.OptQuestSolutionID_To_DtoolsSolutionID(4, True))
+        Dim l_Context = NewRunContext()
+        With l_Context.OptRunInfo
+            .RuntimeGoalType = OptimizerGoalType.TargetValue
+            .RuntimeTargetValue = 100
+        End With
+        Assert.Equal(5.0, CDbl(OptQuestUtils.IfLookingForTargetValueConvertObjectiveFunctionBeforePassingToEngine(l_Context, 95)))
+        Assert.Equal(7.0, CDbl(OptQuestUtils.IfLookingForTargetValueConvertObjectiveFunctionBeforePassingToEngine(l_Context, 107)))
+        ' A trial without a valid result gets the worst value for the goal.
+        l_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.Maximize
+        Assert.Equal(DoubleUtil.VB6NegativeInfinity, OptQuestUtils.GetObjectiveFunctionValueWithPenalties(l_Context, New Double() {}, DoubleUtil.VB6PositiveInfinity))
+        Assert.Equal(12.5, OptQuestUtils.GetObjectiveFunctionValueWithPenalties(l_Context, New Double() {}, 12.5))
+    End Sub
+
+    <Fact>
+    Public Sub EfficientFrontierPassesGrowUntilTheFourthThenByAHundred()
+        Assert.Equal({20, 80, 150, 250, 400}, Enumerable.Range(1, 5).Select(Function(p) EfficientFrontierUtils.EF_DefaultTrialCountInPass(p)).ToArray())
+    End Sub
+
+End Class

@@ -1,0 +1,61 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using Galvator.DT.Core;
+using Galvator.DT.XLUtil;
+using Galvator.Risk.Main;
+using Galvator.Risk.SRA;
+using Excel = Microsoft.Office.Interop.Excel;
+
+/// <summary>The Risk context as the Risk manager builds it over an add-in workbook in the Excel stand-in, and the SRA layer on it.</summary>
+static class TestSupport
+{
+    public static readonly string SmallProject = Path.Combine(AppContext.BaseDirectory, "SmallProject.xml");
+
+    public static RiskContext NewRiskContext()
+    {
+        Microsoft.Win32.Registry.SetValue(@"HKEY_LOCAL_MACHINE\Software\" + (Environment.Is64BitProcess ? @"Wow6432Node\" : "") + "Galvator",
+            "System Directory", AppDomain.CurrentDomain.BaseDirectory);
+        Excel.Workbook wb = new Excel.ApplicationClass().Workbooks.Add();
+        Excel.Worksheet ws = (Excel.Worksheet)wb.Worksheets[1];
+        string[] strings = { "=1", "=#N/A", "=#NULL!", "=#DIV/0!", "=#NUM!", "=#REF!", "=#VALUE!", "=TRUE", "=FALSE" };
+        for (int i = 0; i < strings.Length; i++) ws.Range["B" + (i + 1)].Formula = strings[i];
+        ws.Range["C1"].Formula = "=DATE(2000,1,1)";
+        ws.Range["C2"].Formula = "=TIME(0,0,0)";
+        ws.Range["C3"].Formula = "=DATEVALUE(\"1/1/2000\")";
+        wb.Names.Add("Dtools5ExcelStrings", "=Sheet1!$B$1:$B$9");
+        wb.Names.Add("DateAndTimeExcelStrings", "=Sheet1!$C$1:$C$3");
+        wb.Names.Add("Formula2TestCell", "=Sheet1!$A$1");
+        return new RiskContext(wb, null, new DebugLog(Path.Combine(Path.GetTempPath(), "sra-tests.log"), LogEnabledState.Disabled), new ProductVersion("8.9.0"));
+    }
+
+    /// <summary>The SRA layer on a fresh context, with the add-in's calculator macros registered in Excel as the add-in workbook holds them.</summary>
+    public static SRAMain NewSRAMain(out RiskContext p_Context)
+    {
+        p_Context = NewRiskContext();
+        var app = (Excel.ApplicationClass)p_Context.ExcelApplication;
+        foreach (string macro in new[] { "Risk.xlam!SetupSRACalculatorMacroName", "Risk.xlam!RemoveSRACalculatorMacroName" })
+            app.RegisterMacro(macro, a => null);
+        return SRAMain.Instance(p_Context, new AddinWindowManager());
+    }
+
+    /// <summary>Runs p_Action while confirming every modal dialog that comes up with OK (as a user accepting its settings); their types go to p_Shown.</summary>
+    public static Exception AcceptingDialogs(Action p_Action, List<string> p_Shown)
+    {
+        using (var timer = new Timer { Interval = 200 })
+        {
+            timer.Tick += (s, e) =>
+            {
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.Visible && x.Modal).ToList())
+                {
+                    p_Shown.Add(f.GetType().Name);
+                    f.DialogResult = DialogResult.OK;
+                }
+            };
+            timer.Start();
+            return Xunit.Record.Exception(p_Action);
+        }
+    }
+}
