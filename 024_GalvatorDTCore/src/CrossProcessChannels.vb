@@ -4,19 +4,14 @@ Public Enum CrossProcessChannels
     CloseProgressWindowInProgressProcessRequested = 100
     CreateProgressWindowInProgressProcessRequested
     CreateWatcherViewInProgressProcessRequested
-    ProgressProcessDisposedOfOptimizationWindows
-    ProgressProcessOptimizationProgressWindowDisplayed
     ShutDownWatcherInProgressProcessRequested
     CloseProgressWindow
     CloseProgressWindowInProgressProcessResponseReceived
-    CloseSimulationProgressBar
-    ClosingOptimizationProgressWindows
     PopMessagesAddinMayExitFlag
     PopMessagesEndAddinFlag
     PrintPassed
     ProcessTerminatedIterationResults
     ProgressDlgPassword
-    ShowSimulationProgressBar
     ShutDownWatcherInProgressProcessResponseReceived
     ShutdownEvolverProgressProcess
     StartWatcherWindow
@@ -24,5 +19,4 @@ Public Enum CrossProcessChannels
     TerminateProgressProcess
     TerminateProgressProcessAckd
     WatcherInstantiatedInProgressProcessResponseReceived
-    XLSendOptimizationWatcherInfo
 End Enum

@@ -41,7 +41,7 @@ Partial Public Class OptimizationRunServer
 
             ' This flag must be raised only after the configuration has been written to the temp
             ' file. The progress process reads that file once it sees the flag.
-            Galvator.DT.Core.ChannelUtil.CrossProcessChannel_BooleanValue(Galvator.DT.Core.CrossProcessChannels.XLSendOptimizationWatcherInfo) = True
+            Galvator.DT.Core.ChannelUtil.CrossProcessChannel_BooleanValue(Galvator.DT.Core.CrossProcessChannels.CreateWatcherViewInProgressProcessRequested) = True
             If (m_Context.DebugLog.Enabled) Then
                 m_Context.DebugLog.WriteText("About to wait for ProgressProcessOptimizationProgressWindowDisplayed")
             End If
@@ -49,7 +49,7 @@ Partial Public Class OptimizationRunServer
             'wait for max of 30 seconds for the boolean flag to be set by the progress process.
             'If the flag isn't set in that amount of time, then assume that ProgressProcess is not running, or
             'else it is hung, and abort.
-            Dim resultOfWait = Galvator.DT.Core.ChannelUtil.WaitForBooleanFlag(Galvator.DT.Core.CrossProcessChannels.ProgressProcessOptimizationProgressWindowDisplayed, 30, True)
+            Dim resultOfWait = Galvator.DT.Core.ChannelUtil.WaitForBooleanFlag(Galvator.DT.Core.CrossProcessChannels.WatcherInstantiatedInProgressProcessResponseReceived, 30, True)
 
             m_OptimizationProgressWindowDisplayed = True
 

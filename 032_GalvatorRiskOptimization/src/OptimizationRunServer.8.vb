@@ -192,12 +192,12 @@ Partial Public Class OptimizationRunServer
             ' The progress process is told to close its windows over the cross-process
             ' channel. It then has up to 30, as passed to WaitForBooleanFlag, to report that
             ' it disposed of them.
-            ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.ClosingOptimizationProgressWindows) = True
+            ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.ShutDownWatcherInProgressProcessRequested) = True
             If m_Context.DebugLog.Enabled Then
                 m_Context.DebugLog.WriteText(
                     "About to wait for ProgressProcessDisposedOfOptimizationWindows", False)
             End If
-            ChannelUtil.WaitForBooleanFlag(CrossProcessChannels.ProgressProcessDisposedOfOptimizationWindows, 30, True)
+            ChannelUtil.WaitForBooleanFlag(CrossProcessChannels.ShutDownWatcherInProgressProcessResponseReceived, 30, True)
             If m_Context.DebugLog.Enabled Then
                 m_Context.DebugLog.WriteText(
                     "Done waiting for ProgressProcessDisposedOfOptimizationWindows", False)

@@ -68,7 +68,7 @@ Partial Public Class OptimizationRunServer
 
 
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("About to wait for ProgressProcessOptimizationProgressWindowDisplayed")
-            ChannelUtil.WaitForBooleanFlag(CrossProcessChannels.ProgressProcessOptimizationProgressWindowDisplayed, 30)
+            ChannelUtil.WaitForBooleanFlag(CrossProcessChannels.WatcherInstantiatedInProgressProcessResponseReceived, 30)
             ' This is set only when the window path is taken. When windows are suppressed it
             ' keeps its previous value.
             m_OptimizationProgressWindowDisplayed = True
@@ -467,7 +467,7 @@ Partial Public Class OptimizationRunServer
             If (m_Context.DebugLog.Enabled) Then m_Context.DebugLog.WriteText("About to wait for ProgressProcessDisposedOfOptimizationWindows")
             ' This blocks until the progress process reports that it disposed of its windows,
             ' bounded by the limit of 30 passed to WaitForBooleanFlag.
-            ChannelUtil.WaitForBooleanFlag(CrossProcessChannels.ProgressProcessDisposedOfOptimizationWindows, 30)
+            ChannelUtil.WaitForBooleanFlag(CrossProcessChannels.ShutDownWatcherInProgressProcessResponseReceived, 30)
             If (m_Context.DebugLog.Enabled) Then m_Context.DebugLog.WriteText("Done waiting for ProgressProcessDisposedOfOptimizationWindows")
             m_ClosedOptimizationProgressWindows = True
         End If
