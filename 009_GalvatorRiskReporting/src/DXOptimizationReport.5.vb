@@ -125,7 +125,7 @@ Partial Public Class DXOptimizationReport
                             ' divided by 100 before a %-style pattern scales it back: a
                             ' setting of 2 becomes 0.02 and shows as 2%. The pattern asks for
                             ' at least one and at most three decimal digits.
-                            Dim numFormatPercent As New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, "#" & Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & "0##%")
+                            Dim numFormatPercent As New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.Percent, False, False, "#" & Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & "0##%")
                             ' This overload takes Object values and a parallel formatter
                             ' array. Nothing leaves the label cell unformatted, and
                             ' numFormatPercent applies to the value cell only.
@@ -247,7 +247,7 @@ Partial Public Class DXOptimizationReport
                             ' This is the same percent handling as the standard runtime
                             ' section: EFProgressMaxChange is a percentage number divided by
                             ' 100, so 2 shows as 2%.
-                            Dim numFormatPercent As New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, "#" & Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & "0##%")
+                            Dim numFormatPercent As New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.Percent, False, False, "#" & Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & "0##%")
                             .Rows.Add(GenerateGenericRowVerticalTable(New Object() {
                                     GetReportLocalizedString("TableItem_MaximumChange"),
                                     __optSettings.EfficientFrontierRuntime.EFProgressMaxChange / 100

@@ -59,7 +59,7 @@ Partial Public Class DXOptimizationReport
         Dim numberOfCells As Integer = ModelResults.ReportInformation.AdjustableCellAddressStringsCol.Count
         Dim numberOfConstraintValues = ModelResults.ReportInformation.AtomicConstraintHardCount + ModelResults.ReportInformation.AtomicConstraintSoftCount
         ' A regression goal has no mean, std dev, min or max columns.
-        Dim hasStatistics As Boolean = ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Value
+        Dim hasStatistics As Boolean = ModelInMemory.Goal.StatisticToOptimize <> OptimizerStatistic.Regression
         ' Worked example with statistics, 3 adjustable cells, 2 constraints and no frontier:
         ' 100*4 + 120*4 + 105*3 + 105*2 = 1405.
         Dim tableWidth As Single = descriptiveColumnsWidth * 4 + resultsColumnsWidth * If(hasStatistics, 4, 0) + 105.0 * numberOfCells + numberOfConstraintValues * 105.0 + If(ModelInMemory.AnalysisType = OptimizerAnalysisType.EfficientFrontier, 105.0, 0.0)

@@ -514,7 +514,7 @@ Partial Public Class DXOptimizationReport
 
             ' A parameter row is added only for Percentile and CVaR goals. Percentile shows its
             ' parameter with the "0.0%" format, so 0.95 displays as 95.0%.
-            If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Or ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
+            If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Or ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.CVaR Then
                 If ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
                     Dim percentileDisplayFormatter As DT.XLUtil.OptimizationNumberFormatter =
                         New DT.XLUtil.OptimizationNumberFormatter(Context, OptQuantityType.TargetCell, False, False, percentFormat)

@@ -33,4 +33,7 @@ Public Enum OptimizerStatistic
   CertaintyToMaximum = 24
   CellToOptimize = 25
   Custom = 26
+  ' Statistics the RISKOptimizer report (009) names.
+  CVaR = 27
+  Regression = 28
 End Enum
