@@ -205,7 +205,7 @@ Public Class FitCopulaResultWindow
 
                 'Build the new CopulaInputs
                 Try
-                    Dim lGeneratedData(,) As Double = m_GeneratedCopula.GenerateSamples(NUM_GENERATED_SAMPLES, RandomNumberGenerator.Mersenne, 1, True)
+                    Dim lGeneratedData(,) As Double = m_GeneratedCopula.GenerateSamples(NUM_GENERATED_SAMPLES, RandomNumberGenerator.MersenneTwister, 1, True)
                     ' The generated samples are wrapped as a fit input so that GetDataPair can
                     ' pull pairs in the same way as from the real data.
                     m_GeneratedInput = New CopulaFitInput(lGeneratedData, Nothing, True)
@@ -240,7 +240,7 @@ Public Class FitCopulaResultWindow
         DXDropDownButtonFitRanking_AddOneMenuItem(m_RankingMenu, CopulaFitRankingMethod.Name)
         DXDropDownButtonFitRanking_AddOneMenuItem(m_RankingMenu, CopulaFitRankingMethod.AIC)
         DXDropDownButtonFitRanking_AddOneMenuItem(m_RankingMenu, CopulaFitRankingMethod.BIC)
-        DXDropDownButtonFitRanking_AddOneMenuItem(m_RankingMenu, CopulaFitRankingMethod.LogLikelihood)
+        DXDropDownButtonFitRanking_AddOneMenuItem(m_RankingMenu, CopulaFitRankingMethod.AvLogLikelihood)
         DXDropDownButtonFitRanking.DropDownControl = m_RankingMenu
 
         AddHandler m_RankingMenu.ItemClick, AddressOf HandleRankingMenuClick
@@ -257,14 +257,14 @@ Public Class FitCopulaResultWindow
                 lCaption = Localizer.MenuItemText(DXDropDownButtonFitRanking, "AIC")
             Case CopulaFitRankingMethod.BIC
                 lCaption = Localizer.MenuItemText(DXDropDownButtonFitRanking, "BIC")
-            Case CopulaFitRankingMethod.LogLikelihood
+            Case CopulaFitRankingMethod.AvLogLikelihood
                 lCaption = Localizer.MenuItemText(DXDropDownButtonFitRanking, "LogL")
         End Select
         Dim lMenuItem As New DXMenuCheckItem
         lMenuItem.Tag = p_CopulaFitRankingMethod
         lMenuItem.Caption = lCaption
         ' A separator starts the AIC/BIC group and the log-likelihood group.
-        lMenuItem.BeginGroup = (p_CopulaFitRankingMethod = CopulaFitRankingMethod.AIC) Or (p_CopulaFitRankingMethod = CopulaFitRankingMethod.LogLikelihood)
+        lMenuItem.BeginGroup = (p_CopulaFitRankingMethod = CopulaFitRankingMethod.AIC) Or (p_CopulaFitRankingMethod = CopulaFitRankingMethod.AvLogLikelihood)
 
         p_Menu.Items.Add(lMenuItem)
     End Sub
@@ -380,7 +380,7 @@ Public Class FitCopulaResultWindow
             Next
 
             'sort the rows
-            GridFits_RankingColumn(CopulaFitRankingMethod.LogLikelihood).Visible = (m_CopulaFitRankingMethod = CopulaFitRankingMethod.LogLikelihood)
+            GridFits_RankingColumn(CopulaFitRankingMethod.AvLogLikelihood).Visible = (m_CopulaFitRankingMethod = CopulaFitRankingMethod.AvLogLikelihood)
             GridFits_RankingColumn(CopulaFitRankingMethod.AIC).Visible = (m_CopulaFitRankingMethod = CopulaFitRankingMethod.AIC)
             GridFits_RankingColumn(CopulaFitRankingMethod.BIC).Visible = (m_CopulaFitRankingMethod = CopulaFitRankingMethod.BIC)
 
@@ -404,7 +404,7 @@ Public Class FitCopulaResultWindow
         Get
             Select Case p_CopulaFitRankingMethod
                 Case CopulaFitRankingMethod.Name : Return GridFits.Columns(1)
-                Case CopulaFitRankingMethod.LogLikelihood : Return GridFits.Columns(2)
+                Case CopulaFitRankingMethod.AvLogLikelihood : Return GridFits.Columns(2)
                 Case CopulaFitRankingMethod.AIC : Return GridFits.Columns(3)
                 Case CopulaFitRankingMethod.BIC : Return GridFits.Columns(4)
                 ' Any value outside the four ranking methods is rejected.
@@ -461,13 +461,13 @@ Public Class FitCopulaResultWindow
     ''' and for graph control in the 2 variable case (where only one bivariate graph is used).</summary>
     Private Function CreateBlankBaseGraph(p_ForMasterGraph As Boolean) As ScatterGraph
         'Start with a regular ScatterGraph so that the graph is optimal for bivariate fits
-        Dim lScatterGraph As New ScatterGraph(GraphUsage.Other, "", m_RiskContext)
+        Dim lScatterGraph As New ScatterGraph(GraphUsage.Unspecified, "", m_RiskContext)
 
         'Add Curves 
-        lScatterGraph.Curves.AddEx(CurveType.XY_Paired, CurveClassification.Output, Nothing, Localizer.MiscText("GraphCurveDescriptionFit")).AutomaticColor = m_RiskContext.Preferences.Graphing.GraphOutputColor
+        lScatterGraph.Curves.AddEx(CurveType.ScatterCurve, CurveClassification.Output, Nothing, Localizer.MiscText("GraphCurveDescriptionFit")).AutomaticColor = m_RiskContext.Preferences.Graphing.GraphOutputColor
         ' This curve is added second, so it is Curves(1). AttachInputDataToGraph relies on that
         ' index.
-        lScatterGraph.Curves.AddEx(CurveType.XY_Paired, CurveClassification.Input, Nothing, Localizer.MiscText("GraphCurveDescriptionData")).AutomaticColor = m_RiskContext.Preferences.Graphing.GraphInputColor
+        lScatterGraph.Curves.AddEx(CurveType.ScatterCurve, CurveClassification.Input, Nothing, Localizer.MiscText("GraphCurveDescriptionData")).AutomaticColor = m_RiskContext.Preferences.Graphing.GraphInputColor
 
         lScatterGraph.StandardizationAllowed = False
         lScatterGraph.ConfidenceEllipsesAllowed = False
@@ -499,7 +499,7 @@ Public Class FitCopulaResultWindow
     End Sub
 
     Private Function CreateDummyDiagonalGraph() As DistributionGraph
-        Dim g As New DistributionGraph(GraphUsage.ImageGrid, LanguageID.English_US, "")
+        Dim g As New DistributionGraph(GraphUsage.Normal, LanguageID.English, "")
 
         CType(g.Legend, StandardLegend).DisplayStatisticsTable = False
         g.Delimiters.Visible = False
@@ -523,8 +523,8 @@ Public Class FitCopulaResultWindow
         If p_ForImageGrid Then
             'show the matrix argument in graph title for normal and t, clear it otherwise
             If (m_SelectedFit IsNot Nothing) AndAlso (m_SelectedFit.Copula IsNot Nothing) AndAlso
-                ((m_SelectedFit.CopulaType = CopulaType.Normal) Or
-                 (m_SelectedFit.CopulaType = CopulaType.Student)) Then
+                ((m_SelectedFit.CopulaType = CopulaType.Gaussian) Or
+                 (m_SelectedFit.CopulaType = CopulaType.t)) Then
                 ' Each cell's title shows the matrix entry for that pair, but only for Normal and
                 ' Student copulas.
                 p_Graph.Title.MainText = Format(m_SelectedFit.Copula.MatrixArgument(p_RowIndex, p_ColumnIndex), "N4")
@@ -614,7 +614,7 @@ Public Class FitCopulaResultWindow
 
             Case CopulaClassification.Elliptical
 
-                If m_SelectedFit.CopulaType = CopulaType.Student Then
+                If m_SelectedFit.CopulaType = CopulaType.t Then
                     ' ν is appended unformatted, while the other arguments use N5.
                     lResult &= "(ν=" & m_SelectedFit.Copula.StandardArgument(0)
 
@@ -627,7 +627,7 @@ Public Class FitCopulaResultWindow
                     End If
 
                     lResult &= ")"
-                ElseIf m_SelectedFit.CopulaType = CopulaType.Normal AndAlso m_BivariateMode Then
+                ElseIf m_SelectedFit.CopulaType = CopulaType.Gaussian AndAlso m_BivariateMode Then
                     lResult &= "(" & Localizer.MiscText("GraphTitleCoefficientArgumentString",
                                                            Format(m_SelectedFit.Copula.MatrixArgument(0, 1), "N5")) & ")"
                 End If
@@ -657,13 +657,13 @@ Public Class FitCopulaResultWindow
     Private Sub PalImageGridResults_ImageRequest(p_Sender As Object, p_EventArgs As ImageGridRequestEventArgs) Handles PalImageGridResults.ImageRequest
         If p_EventArgs.RowIndex = p_EventArgs.ColumnIndex Then
             ' A new bitmap is built on every request, and the grid is told to dispose it.
-            p_EventArgs.Image = m_DummyDiagonalGraph.ConstructBitmap(New Size(p_EventArgs.Width, p_EventArgs.Height))
+            p_EventArgs.Image = m_DummyDiagonalGraph.ConstructBitmap(New Size(p_EventArgs.Width, p_EventArgs.Height), True)
             p_EventArgs.ImageShouldBeDisposed = True
         Else
             ' The single master graph is reused for every off-diagonal cell, so it is updated and
             ' rendered here before the next request overwrites its data.
             UpdateGraph(m_MasterGraph, p_EventArgs.RowIndex, p_EventArgs.ColumnIndex, True)
-            p_EventArgs.Image = m_MasterGraph.ConstructBitmap(New Size(p_EventArgs.Width, p_EventArgs.Height))
+            p_EventArgs.Image = m_MasterGraph.ConstructBitmap(New Size(p_EventArgs.Width, p_EventArgs.Height), True)
             p_EventArgs.ImageShouldBeDisposed = True
         End If
     End Sub
@@ -819,7 +819,7 @@ Public Class FitCopulaResultWindow
                     Case CopulaFitRankingMethod.BIC
                         lValue1 = lFit1.BIC
                         lValue2 = lFit2.BIC
-                    Case CopulaFitRankingMethod.LogLikelihood
+                    Case CopulaFitRankingMethod.AvLogLikelihood
                         lValue1 = lFit1.AvLogLikelihood
                         lValue2 = lFit2.AvLogLikelihood
                 End Select
@@ -834,7 +834,7 @@ Public Class FitCopulaResultWindow
                     Dim lFlip As Integer
                     ' A higher log-likelihood is better, so that column sorts descending. AIC and
                     ' BIC sort ascending because lower is better.
-                    If m_CopulaFitRankingMethod = CopulaFitRankingMethod.LogLikelihood Then
+                    If m_CopulaFitRankingMethod = CopulaFitRankingMethod.AvLogLikelihood Then
                         lFlip = -1
                     Else
                         lFlip = 1

@@ -45,16 +45,16 @@ Public Class FunctionSwapOutDialog
             .Properties.Items.Clear()
             ' Items are added in enum order, so SelectedIndex equals the StaticValueType value
             ' (Nothing at 0 … Percentile at 3).
-            .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.Nothing))
-            .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.Mean))
-            .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.Median))
+            .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.CorrectedExpectedValue))
+            .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.TrueExpectedValue))
+            .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.Mode))
             .Properties.Items.Add(Galvator.Risk.Main.EnumText.StaticValueType(Context, StaticValueType.Percentile))
         End With
 
         With DXComboSwapWithoutRiskStaticPercentile
             .Properties.Items.Clear()
             ' Limits the percentile to the range 0 to 1. The next lines also reject infinities.
-            .Manager.ConfigureDoubleField(Context, DXLabelRiskStaticPercentile, TextManagerPercentSupport.PercentActualForEditActualForDisplay, 0, 1)
+            .Manager.ConfigureDoubleField(Context, DXLabelRiskStaticPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1)
             .Manager.AllowNegativeInfinity = False
             .Manager.AllowPositiveInfinity = False
             .Manager.AddNumbersToList(True, 0, Utilities.GetDefaultPercentiles())
@@ -69,7 +69,7 @@ Public Class FunctionSwapOutDialog
             .Items.Add(New DXMenuItem(Context.CommonString(Galvator.DT.Core.CommonString.ResetToDefaults), New EventHandler(AddressOf DXMenuItemResetDefaults_Click)))
         End With
 
-        InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Standard, DropDownMenu)
+        InitializeStandardDropDownButton(DXDropDownButtonDefaults, StandardDropDownButton.Settings, DropDownMenu)
 
         ApplySVGButtonImage(DXButtonSwapColorCellOptions.ImageOptions, SVGButtonImage.GearWheel)
         ApplySVGButtonImage(DXButtonSwapThumbnailOptions.ImageOptions, SVGButtonImage.GearWheel)

@@ -13,8 +13,9 @@ Public Class OptimizationConstraintDialog
     '---------------------------------------------------------------------------------------------------------------------
 #Region "Declarations"
     'Members
-    Private m_PreventEvents As Boolean
+    Private m_PreventEvents As Boolean = True
     Private m_IsEfficientFrontierModel As Boolean
+    Private m_Constraint As OptConstraint
 
     'Form & Table Layout Panel heights
     Private m_FormOriginalHeight As Integer
@@ -161,26 +162,26 @@ Public Class OptimizationConstraintDialog
         Try
             PalTextEditDescription.Text = p_Constraint.Description
             ' Format
-            Dim lFormat As OptimizerConstraintFormat = OptimizerConstraintFormat.SingleSimpleEntry
+            Dim lFormat As OptimizerConstraintFormat = OptimizerConstraintFormat.OneSided
 
             ' The checks run in priority order: Formula first, then efficient frontier, then
             ' Double entry when both operators are set. A formula constraint that is also flagged
             ' for EF is therefore shown as Formula.
             If p_Constraint.EntryMode = OptimizerConstraintEntryMode.Formula Then
-                lFormat = OptimizerConstraintFormat.FormulaEntry
+                lFormat = OptimizerConstraintFormat.Formula
             ElseIf p_Constraint.UseForEfficientFrontier Then
                 lFormat = OptimizerConstraintFormat.EfficientFrontier
             ElseIf p_Constraint.SimpleEntry_LeftOperator <> OptimizerConstraintOperator.None And p_Constraint.SimpleEntry_RightOperator <> OptimizerConstraintOperator.None Then
-                lFormat = OptimizerConstraintFormat.DoubleSimpleEntry
+                lFormat = OptimizerConstraintFormat.TwoSided
             Else
-                lFormat = OptimizerConstraintFormat.SingleSimpleEntry
+                lFormat = OptimizerConstraintFormat.OneSided
             End If
             PalEnumComboConstraintFormat.SelectedEnum = lFormat
 
-            If lFormat <> OptimizerConstraintFormat.FormulaEntry Then
-                PalTLPCheckEditValueInCells.Checked = p_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.OptimizerSimulationValue
-                PalTLPCheckEditSimulationStatistic.Checked = Not (p_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.OptimizerSimulationValue)
-                If p_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.OptimizerSimulationValue Then
+            If lFormat <> OptimizerConstraintFormat.Formula Then
+                PalTLPCheckEditValueInCells.Checked = p_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.Value
+                PalTLPCheckEditSimulationStatistic.Checked = Not (p_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.Value)
+                If p_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.Value Then
                     ' When the constraint applies to cell values, Mean is placed in the statistic
                     ' combo so that switching to Simulation Statistic starts with a valid choice.
                     PalEnumComboSimulationStatistic.SelectedEnum = OptimizerStatistic.Mean
@@ -229,7 +230,7 @@ Public Class OptimizationConstraintDialog
                 PalTextEditStatisticParameter.Manager.WriteDoubleToControl(0.0)
 
                 'Write formula parameters
-                DefineFormulaFlexibleValueForControl(ExcelTextEditFormula, p_Constraint.Formula_FormulaEntryMode())
+                DefineFormulaFlexibleValueForControl(ExcelTextEditFormula, p_Constraint.Formula_FormulaEntryMode(True))
             End If
 
             'EF Values
@@ -274,19 +275,19 @@ Public Class OptimizationConstraintDialog
         'Constraint Format
         Dim lSelectedFormat = CType(PalEnumComboConstraintFormat.SelectedEnum, OptimizerConstraintFormat)
         Select Case lSelectedFormat
-            Case OptimizerConstraintFormat.DoubleSimpleEntry, OptimizerConstraintFormat.SingleSimpleEntry, OptimizerConstraintFormat.EfficientFrontier
-                lThisConstraint.EntryMode = OptimizerConstraintEntryMode.SimpleEntry
-            Case OptimizerConstraintFormat.FormulaEntry
+            Case OptimizerConstraintFormat.TwoSided, OptimizerConstraintFormat.OneSided, OptimizerConstraintFormat.EfficientFrontier
+                lThisConstraint.EntryMode = OptimizerConstraintEntryMode.Simple
+            Case OptimizerConstraintFormat.Formula
                 lThisConstraint.EntryMode = OptimizerConstraintEntryMode.Formula
         End Select
         ' An efficient frontier constraint is stored as simple entry with this flag set;
         ' SetDialogState reverses that mapping.
         lThisConstraint.UseForEfficientFrontier = lSelectedFormat = OptimizerConstraintFormat.EfficientFrontier
 
-        If Not lSelectedFormat = OptimizerConstraintFormat.FormulaEntry Then
+        If Not lSelectedFormat = OptimizerConstraintFormat.Formula Then
             'Simulation Statistic Value
             If PalTLPCheckEditValueInCells.Checked Then
-                lThisConstraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.OptimizerSimulationValue
+                lThisConstraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.Value
             Else
                 lThisConstraint.SimpleEntry_StatisticToConstrain = CType(PalEnumComboSimulationStatistic.SelectedEnum, OptimizerStatistic)
             End If
@@ -303,7 +304,7 @@ Public Class OptimizationConstraintDialog
                 Dim lLeftRange = ExcelTextEditLeftValue.Manager.ReadRangeFromControl()
                 Dim lRightRange = ExcelTextEditRightValue.Manager.ReadRangeFromControl()
                 Select Case lSelectedFormat
-                    Case OptimizerConstraintFormat.SingleSimpleEntry
+                    Case OptimizerConstraintFormat.OneSided
                         lThisConstraint.SimpleEntry_RightOperator = CType(PalEnumComboRightOperator.SelectedEnum, OptimizerConstraintOperator)
                         If lRightRange IsNot Nothing Then
                             lThisConstraint.SimpleEntry_RightValueOrRange_Set(lRightRange)
@@ -313,7 +314,7 @@ Public Class OptimizationConstraintDialog
                         ' Single entry stores only the right bound and sets the left operator to
                         ' None, which is how SetDialogState detects Single entry.
                         lThisConstraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.None
-                    Case OptimizerConstraintFormat.DoubleSimpleEntry
+                    Case OptimizerConstraintFormat.TwoSided
                         If lLeftRange IsNot Nothing Then
                             lThisConstraint.SimpleEntry_LeftValueOrRange_Set(lLeftRange)
                         Else
@@ -334,16 +335,16 @@ Public Class OptimizationConstraintDialog
                 ' stored in EF mode, only its operator.
                 lThisConstraint.EF_LocationOfConstrainingValues = CType(PalEnumComboEFConstrainingValues.SelectedEnum, OptimizerLocationOfEfficientFrontierConstrainingValues)
                 Select Case lThisConstraint.EF_LocationOfConstrainingValues
-                    Case OptimizerLocationOfEfficientFrontierConstrainingValues.MinMaxNumbers
+                    Case OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax
                         lThisConstraint.EF_MinimumConstrainingValue = PalTextEditEFMinimumValue.Manager.ReadDoubleFromControl()
                         lThisConstraint.EF_MaximumConstrainingValue = PalTextEditEFMaximumValue.Manager.ReadDoubleFromControl()
                         lThisConstraint.EF_NumberOfConstrainingValuesBetweenMinAndMax = PalTextEditEFNumValues.Manager.ReadIntegerFromControl
-                    Case OptimizerLocationOfEfficientFrontierConstrainingValues.List
+                    Case OptimizerLocationOfEfficientFrontierConstrainingValues.Listed
                         lThisConstraint.EF_ConstrainingValuesFromList = m_TempEFListedValues
                         ' The listed count is taken from the list itself, so the two never
                         ' disagree.
                         lThisConstraint.EF_NumberOfConstrainingValuesListed = m_TempEFListedValues.Count
-                    Case OptimizerLocationOfEfficientFrontierConstrainingValues.ExcelRange
+                    Case OptimizerLocationOfEfficientFrontierConstrainingValues.InExcelRange
                         lThisConstraint.EF_ExcelRangeWithConstrainingValues = ExcelTextEditEFRange.Manager.ReadRangeFromControl()
                 End Select
                 lThisConstraint.EF_SettingsHaveBeenDefined = True
@@ -351,7 +352,7 @@ Public Class OptimizationConstraintDialog
         Else
             ' Formula mode writes only the formula text; statistic and range fields keep their
             ' earlier values.
-            lThisConstraint.Formula_FormulaEntryMode() = ExcelTextEditFormula.Text
+            lThisConstraint.Formula_FormulaEntryMode(True) = ExcelTextEditFormula.Text
         End If
 
         lThisConstraint.Description = Trim(PalTextEditDescription.Text)
@@ -360,7 +361,7 @@ Public Class OptimizationConstraintDialog
         lThisConstraint.ConstraintType = m_Constraint.ConstraintType
         lThisConstraint.Precision = m_Constraint.Precision
         lThisConstraint.EvaluationTime = m_Constraint.EvaluationTime
-        lThisConstraint.PenaltyFunctionFormula() = m_Constraint.PenaltyFunctionFormula()
+        lThisConstraint.PenaltyFunctionFormula(True) = m_Constraint.PenaltyFunctionFormula(True)
 
         'Clean resources.
         lThisConstraint = Nothing
@@ -393,11 +394,11 @@ Public Class OptimizationConstraintDialog
         Dim lSelectedFormat As OptimizerConstraintFormat = CType(PalEnumComboConstraintFormat.SelectedEnum, OptimizerConstraintFormat)
 
         'Enable or disable controls according to selected values
-        PalTLPCheckEditValueInCells.Enabled = Not (lSelectedFormat = OptimizerConstraintFormat.FormulaEntry)
-        PalTLPCheckEditSimulationStatistic.Enabled = Not (lSelectedFormat = OptimizerConstraintFormat.FormulaEntry)
+        PalTLPCheckEditValueInCells.Enabled = Not (lSelectedFormat = OptimizerConstraintFormat.Formula)
+        PalTLPCheckEditSimulationStatistic.Enabled = Not (lSelectedFormat = OptimizerConstraintFormat.Formula)
         ' The statistic combo is active only when Simulation Statistic is chosen and the format is
         ' not Formula.
-        PalEnumComboSimulationStatistic.Enabled = PalTLPCheckEditSimulationStatistic.Checked AndAlso Not (lSelectedFormat = OptimizerConstraintFormat.FormulaEntry)
+        PalEnumComboSimulationStatistic.Enabled = PalTLPCheckEditSimulationStatistic.Checked AndAlso Not (lSelectedFormat = OptimizerConstraintFormat.Formula)
 
         PalTextEditStatisticParameter.Enabled = PalEnumComboSimulationStatistic.Enabled And
                                                 (PalEnumComboSimulationStatistic.SelectedEnum = OptimizerStatistic.Target Or
@@ -409,16 +410,16 @@ Public Class OptimizationConstraintDialog
             ' while Percentile is limited to 0..1 and shown as a percent. Each statistic writes
             ' back its own cached value, so switching Target to Percentile and back restores the
             ' earlier Target value.
-            PalTextEditStatisticParameter.Manager.ConfigureDoubleField(Me.Context, Localizer.MiscText("Target"), TextManagerPercentSupport.NoPercent, Double.MinValue, Double.MaxValue, True, True, Double.NaN, Double.NaN)
+            PalTextEditStatisticParameter.Manager.ConfigureDoubleField(Me.Context, Localizer.MiscText("Target"), TextManagerPercentSupport.DisallowPercent, Double.MinValue, Double.MaxValue, True, True, Double.NaN, Double.NaN)
             PalTextEditStatisticParameter.Manager.WriteDoubleToControl(m_StatisticTargetValue)
         ElseIf PalEnumComboSimulationStatistic.SelectedEnum = OptimizerStatistic.Percentile Then
-            PalTextEditStatisticParameter.Manager.ConfigureDoubleField(Me.Context, Localizer.MiscText("Percentile"), TextManagerPercentSupport.PercentOnly, 0, 1, False, False, Double.NaN, Double.NaN)
+            PalTextEditStatisticParameter.Manager.ConfigureDoubleField(Me.Context, Localizer.MiscText("Percentile"), TextManagerPercentSupport.RequirePercent, 0, 1, False, False, Double.NaN, Double.NaN)
             PalTextEditStatisticParameter.Manager.WriteDoubleToControl(m_StatisticPercentileValue)
         End If
 
         'Default for Double Simple Entry is Greather than or equal to...
-        If lSelectedFormat = OptimizerConstraintFormat.DoubleSimpleEntry AndAlso PalEnumComboLeftOperator.SelectedIndex = -1 Then
-            PalEnumComboLeftOperator.SelectedEnum = OptimizerConstraintOperator.GreaterThanOrEqualTo
+        If lSelectedFormat = OptimizerConstraintFormat.TwoSided AndAlso PalEnumComboLeftOperator.SelectedIndex = -1 Then
+            PalEnumComboLeftOperator.SelectedEnum = OptimizerConstraintOperator.GreaterOrEqual
         End If
 
         'Change controls visibility
@@ -463,19 +464,19 @@ Public Class OptimizationConstraintDialog
 
         ' Each format turns on its own set of columns. Any value outside these four throws.
         Select Case p_SelectedConstraintFormat
-            Case OptimizerConstraintFormat.SingleSimpleEntry
+            Case OptimizerConstraintFormat.OneSided
                 lLeftConstraintText = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Value")
                 lShowRangeToConstrain = True
                 lShowRightOperator = True
                 lShowRightValue = True
-            Case OptimizerConstraintFormat.DoubleSimpleEntry
+            Case OptimizerConstraintFormat.TwoSided
                 lLeftConstraintText = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Value")
                 lShowLeftValue = True
                 lShowLeftOperator = True
                 lShowRangeToConstrain = True
                 lShowRightOperator = True
                 lShowRightValue = True
-            Case OptimizerConstraintFormat.FormulaEntry
+            Case OptimizerConstraintFormat.Formula
                 lLeftConstraintText = Localizer.ControlText(PalTLPLabelLeftConstrainingValues, "Formula")
                 lShowFormulaEntry = True
             Case OptimizerConstraintFormat.EfficientFrontier
@@ -600,15 +601,15 @@ Public Class OptimizationConstraintDialog
             lEFTitleMinHeight = m_StandardRowHeight
 
             Select Case CType(PalEnumComboEFConstrainingValues.SelectedEnum, OptimizerLocationOfEfficientFrontierConstrainingValues)
-                Case OptimizerLocationOfEfficientFrontierConstrainingValues.MinMaxNumbers
+                Case OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax
                     lShowMinMaxControls = True
                     lShowTableValues = False
                     lShowRangeOrList = False
-                Case OptimizerLocationOfEfficientFrontierConstrainingValues.List
+                Case OptimizerLocationOfEfficientFrontierConstrainingValues.Listed
                     lShowMinMaxControls = False
                     lShowTableValues = True
                     lShowRangeOrList = False
-                Case OptimizerLocationOfEfficientFrontierConstrainingValues.ExcelRange
+                Case OptimizerLocationOfEfficientFrontierConstrainingValues.InExcelRange
                     lShowMinMaxControls = False
                     lShowTableValues = False
                     lShowRangeOrList = True
@@ -639,7 +640,7 @@ Public Class OptimizationConstraintDialog
         PalTextEditEFNumValues.Enabled = lShowMinMaxControls
 
         'Write default Min Max values if required
-        If m_EFValuesRequireUpdate And PalEnumComboEFConstrainingValues.SelectedEnum = OptimizerLocationOfEfficientFrontierConstrainingValues.MinMaxNumbers Then
+        If m_EFValuesRequireUpdate And PalEnumComboEFConstrainingValues.SelectedEnum = OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax Then
 
             Dim lRightValue As Double = Double.NaN
             ' A range takes precedence over a typed number. Only the first visible cell is used,
@@ -859,7 +860,7 @@ Public Class OptimizationConstraintDialog
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Protected Overrides Sub OnHelpClick(sender As Object, e As EventArgs)
-        Context.DisplayHelp(HelpContext.RiskOptimizer_Constraints_DefineConstraintsSimpleEntry)
+        Context.DisplayHelp(HelpContext.IDH_constraints1)
     End Sub
 
 #Region " Validation "
@@ -885,13 +886,13 @@ Public Class OptimizationConstraintDialog
         End If
         Dim lSelectedFormat = CType(PalEnumComboConstraintFormat.SelectedEnum, OptimizerConstraintFormat)
 
-        If Not lSelectedFormat = OptimizerConstraintFormat.FormulaEntry Then
+        If Not lSelectedFormat = OptimizerConstraintFormat.Formula Then
             'Validate ranges
             Dim lRangeToConstrain = ExcelTextEditRangeToConstrain.Manager.ReadRangeFromControl()
             Dim lLeftRange = ExcelTextEditLeftValue.Manager.ReadRangeFromControl()
             Dim lRightRange = ExcelTextEditRightValue.Manager.ReadRangeFromControl()
             Select Case lSelectedFormat
-                Case OptimizerConstraintFormat.SingleSimpleEntry
+                Case OptimizerConstraintFormat.OneSided
 
                     If lRightRange IsNot Nothing Then
                         ' CountLarge comes back as Object, so both sides are compared as doubles.
@@ -903,7 +904,7 @@ Public Class OptimizationConstraintDialog
                         End If
                     End If
 
-                Case OptimizerConstraintFormat.DoubleSimpleEntry
+                Case OptimizerConstraintFormat.TwoSided
 
                     If lLeftRange IsNot Nothing Then
                         If Not CDbl(lRangeToConstrain.CountLarge) = CDbl(lLeftRange.CountLarge) Then
@@ -1022,7 +1023,7 @@ Public Class OptimizationConstraintDialog
                     Return lResult
                 End If
             Case Else
-                If lConstraint.ConstraintType = OptimizerConstraintType.Hard And lConstraint.Precision = -1 And lConstraint.EvaluationTime = OptimizerConstraintEvaluationTime.ConstraintValueSelectedFromSimulation Then
+                If lConstraint.ConstraintType = OptimizerConstraintType.Hard And lConstraint.Precision = -1 And lConstraint.EvaluationTime = OptimizerConstraintEvaluationTime.EachSimulation Then
                     Return lResult
                 End If
         End Select
@@ -1033,7 +1034,7 @@ Public Class OptimizationConstraintDialog
             If lConstraint.Precision <> -1.0 Then
                 lResult &= ", " & Localizer.MiscText("AdvancedOptionsSummary_Precision", FormatUtil.FormatSimpleValue(lConstraint.Precision, False, Me.Context))
             End If
-            If lConstraint.EvaluationTime <> OptimizerConstraintEvaluationTime.ConstraintValueSelectedFromSimulation Then
+            If lConstraint.EvaluationTime <> OptimizerConstraintEvaluationTime.EachSimulation Then
                 lResult &= ", " & Localizer.MiscText("AdvancedOptionsSummary_EvaluationTime", OptUtilsGeneral.EvaluationTimeShortToDisplayString(Context, lConstraint.EvaluationTime))
             End If
         Else

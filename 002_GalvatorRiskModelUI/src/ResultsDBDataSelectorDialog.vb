@@ -79,7 +79,7 @@ Public Class ResultsDBDataSelectorDialog
 
         ' initialize dropdown buttons
         Me.InitializeDropDownButton(Me.DXDropDownButtonSimulation, SVGButtonImage.Simulation, Me.Localizer.ControlToolTip(Me.DXDropDownButtonSimulation, Nothing, Nothing, Nothing, Nothing), Nothing)
-        Me.InitializeStandardDropDownButton(Me.DXDropDownButtonSettings, StandardDropDownButton.SettingsMenu, Nothing)
+        Me.InitializeStandardDropDownButton(Me.DXDropDownButtonSettings, StandardDropDownButton.Settings, Nothing)
         Me.Localizer.SetWindowCaption(Nothing, Nothing, Nothing, Nothing)
 
         ' localize tab captions
@@ -693,7 +693,7 @@ Public Class ResultsDBDataSelectorDialog
         Dim fields As RiskFieldInfoCollection = Me.DialogConfiguration.ActiveFields
         Dim displayMode = Me.DialogConfiguration.DisplayMode
 
-        Dim groupSubMenu = DXPopupMenuUtil.AddSubMenu(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.GroupBy, Nothing, Nothing, Nothing), fields.AllowGroup, True, Nothing)
+        Dim groupSubMenu = DXPopupMenuUtil.AddSubMenu(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.GroupRowsBy, Nothing, Nothing, Nothing), fields.AllowGroup, True, Nothing)
 
         For Each groupField In fields.GroupFields
             DXPopupMenuUtil.AddCheckMenuItem(groupSubMenu, groupField.Caption, Sub()
@@ -706,9 +706,9 @@ Public Class ResultsDBDataSelectorDialog
 
         ' Collapse and expand act on whichever grid is active when the item is clicked, not when
         ' the menu was built.
-        DXPopupMenuUtil.AddMenuItem(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.CollapseAll, Nothing, Nothing, Nothing), Sub() GetActiveGridView.CollapseAllGroups(), fields.AllowGroup, False, Nothing, Nothing)
-        DXPopupMenuUtil.AddMenuItem(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.ExpandAll, Nothing, Nothing, Nothing), Sub() GetActiveGridView.ExpandAllGroups(), fields.AllowGroup, False, Nothing, Nothing)
-        DXPopupMenuUtil.AddCheckMenuItem(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.SearchPanel, Nothing, Nothing, Nothing), Sub()
+        DXPopupMenuUtil.AddMenuItem(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.Collapse, Nothing, Nothing, Nothing), Sub() GetActiveGridView.CollapseAllGroups(), fields.AllowGroup, False, Nothing, Nothing)
+        DXPopupMenuUtil.AddMenuItem(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.Expand, Nothing, Nothing, Nothing), Sub() GetActiveGridView.ExpandAllGroups(), fields.AllowGroup, False, Nothing, Nothing)
+        DXPopupMenuUtil.AddCheckMenuItem(dxmenu, RiskTable.SettingsMenu(Me.Context, RiskTableSettingsMenu.Find, Nothing, Nothing, Nothing), Sub()
 
                                                                                                                                           Dim gv As GridView = Me.GetActiveGridView()
 
@@ -766,7 +766,7 @@ Public Class ResultsDBDataSelectorDialog
                 ' Only the Percentile statistic raises an event. Clicks on other statistics'
                 ' options do nothing, and exceptions are swallowed.
                 Select Case customStat.Id
-                    Case RiskStatisticType.Percentile
+                    Case RiskStatisticType.Percentiles
                         RaiseEvent DisplayPercentileDefaultsDialog()
                 End Select
             End If
@@ -1034,14 +1034,14 @@ Public Class ResultsDBDataSelectorDialog
 
                     ' When NativeInput is set, it must be an Excel Input, or the CType throws.
                     If Not .NativeInput Is Nothing AndAlso CType(.NativeInput, Galvator.DT.Simulation.Excel.Input).HasRiskLock Then
-                        statuses.Add(New RiskTableStatusItem(Me.Context, RiskTableStatusItemType.Distribution, Nothing))
+                        statuses.Add(New RiskTableStatusItem(Me.Context, RiskTableStatusItemType.Lock, Nothing))
                     End If
 
                     ' Nothing, rather than an empty collection, means no status icons.
                     Return If(statuses.Count = 0, Nothing, statuses)
 
                 Case "Workbook"
-                    Return .ExcelCellAddressDisplayText(ExcelCellAddressQualification.AbbreviatedWorkBook)
+                    Return .ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.AutoWorkbook)
 
                 Case "Category"
                     Dim categoryName = If(.IsOutput, .OutputRangeName(Me.DialogConfiguration.DefaultOutputRangeType), .InputCategoryName(Me.DialogConfiguration.DefaultInputCategoryType))
@@ -1064,10 +1064,10 @@ Public Class ResultsDBDataSelectorDialog
                     Return .Name(True)
 
                 Case "Worksheet"
-                    Return .ExcelCellAddressDisplayText(ExcelCellAddressQualification.AbbreviatedWorkSheet)
+                    Return .ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.AutoWorksheet)
 
                 Case "Cell"
-                    Return .ExcelCellAddressDisplayText(ExcelCellAddressQualification.None)
+                    Return .ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell)
 
                 Case "Simulation"
                     ' Shown 1-based: SimulationIndex 0 displays as 1.
@@ -1084,7 +1084,7 @@ Public Class ResultsDBDataSelectorDialog
                     ' The thumbnail is 50 px high scaled by the grid's DPI factor, so 1.5 gives 75
                     ' px. Its width is the column's current width.
                     Dim height As Integer = CInt(p_GridColumn.View.GridControl.ScaleFactor.Height * 50)
-                    Dim size = New Drawing.Size(p_GridColumn.VisibleWidth, height)
+                    Dim size = New System.Drawing.Size(p_GridColumn.VisibleWidth, height)
                     Return .BrowseThumbnail(size)
 
                 Case "Function"
@@ -1193,7 +1193,7 @@ Public Class ResultsDBDataSelectorDialog
         ' Numeric cases fall through to here. NaN, including missing six sigma statistics and
         ' unrecognized field names, shows the unavailable text.
         If Double.IsNaN(numericValue) Then
-            value = Me.Context.CommonString(CommonString.UnavailableText, Nothing, Nothing, Nothing)
+            value = Me.Context.CommonString(CommonString.NotAvailable, Nothing, Nothing, Nothing)
         Else
             value = numericValue
         End If
@@ -1251,8 +1251,8 @@ Public Class ResultsDBDataSelectorDialog
             Dim numOutputs As Integer = p_Results.NumOutputs
 
             Return If(dataIndex < numOutputs,
-                New SimulatedResultReference(SimulatedResultReferenceType.Output, dataIndex, simIndex),
-                New SimulatedResultReference(SimulatedResultReferenceType.Input, dataIndex - numOutputs, simIndex))
+                New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, dataIndex, simIndex),
+                New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, dataIndex - numOutputs, simIndex))
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1272,8 +1272,8 @@ Public Class ResultsDBDataSelectorDialog
             Dim numSimStatFunctions As Integer = p_Results.NumSimResultStatFunctions
 
             Return If(dataIndex < numSimStatFunctions,
-                New SimulatedResultReference(SimulatedResultReferenceType.SimResultStatFunction, dataIndex, simIndex),
-                New SimulatedResultReference(SimulatedResultReferenceType.SimResultStatFunctionInput, dataIndex - numSimStatFunctions, simIndex))
+                New SimulatedResultReference(SimulatedResultReferenceType.SimResultFunction, dataIndex, simIndex),
+                New SimulatedResultReference(SimulatedResultReferenceType.SixSigmaFunction, dataIndex - numSimStatFunctions, simIndex))
         Catch ex As Exception
             Return Nothing
         End Try

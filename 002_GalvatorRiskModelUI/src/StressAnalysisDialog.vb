@@ -45,6 +45,7 @@ Partial Public Class StressAnalysisDialog
     ''' </summary>
     Private m_ActionToPerform As IStressAnalysisDialog.Action = 0
     Private m_GridRecords As List(Of GridInputRecord)
+    Private m_Groups As List(Of StressAnalysisSetup.InputGroup)
 
     Private Event AddInputGroup(ByRef obj As StressAnalysisSetup.InputGroup) Implements IStressAnalysisDialog.AddInputGroup
     Private Event EditInputGroup(ByRef obj As StressAnalysisSetup.InputGroup) Implements IStressAnalysisDialog.EditInputGroup
@@ -100,9 +101,9 @@ Partial Public Class StressAnalysisDialog
         Localizer.SetControlText(DXCheckIncludeHistogramsAndCDFs, Nothing, Nothing, Nothing, Nothing, Nothing) 'Include Histograms and CDFs
         Localizer.SetControlText(DXLabelReportDestination, Nothing, Nothing, Nothing, Nothing, Nothing) 'Report Destination
         ' Only these two destinations are offered.
-        Me.PalEnumComboReportDestination.ConfigureLocalizedEnumItems(Context, New Object() {DTReporting.ReportExcelWorkbookType.MultipleRange, _
-                                                            DTReporting.ReportExcelWorkbookType.DefaultNewWorkbook})
-        Me.PalEnumComboReportDestination.SelectedEnum = DTReporting.ReportExcelWorkbookType.DefaultNewWorkbook
+        Me.PalEnumComboReportDestination.ConfigureLocalizedEnumItems(Context, New Object() {DTReporting.ReportExcelWorkbookType.ActiveWorkbook, _
+                                                            DTReporting.ReportExcelWorkbookType.NewWorkbook})
+        Me.PalEnumComboReportDestination.SelectedEnum = DTReporting.ReportExcelWorkbookType.NewWorkbook
 
         Localizer.SetAlternateButtonOKText(Nothing, Nothing, Nothing, Nothing) 'Save and &Exit
         Localizer.SetControlText(DXButtonSaveExit, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -180,9 +181,9 @@ Partial Public Class StressAnalysisDialog
                 DXCheckIncludeSummaryReport.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.SummaryReport) <> StressAnalysisSetup.ReportType.None
                 DXCheckIncludeBoxWhiskerPlot.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.BoxWhiskerPlot) <> StressAnalysisSetup.ReportType.None
                 ' The Compact Report check box stands for IterationLinkReport.
-                DXCheckIncludeQuickReport.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.IterationLinkReport) <> StressAnalysisSetup.ReportType.None
-                DXCheckIncludeComparisonGraphs.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.ComparisonGraphsReport) <> StressAnalysisSetup.ReportType.None
-                DXCheckIncludeHistogramsAndCDFs.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.HistogramCDFReport) <> StressAnalysisSetup.ReportType.None
+                DXCheckIncludeQuickReport.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.QuickReport) <> StressAnalysisSetup.ReportType.None
+                DXCheckIncludeComparisonGraphs.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.ComparisonGraphs) <> StressAnalysisSetup.ReportType.None
+                DXCheckIncludeHistogramsAndCDFs.Checked = (.IncludedReports And StressAnalysisSetup.ReportType.HistogramsAndCDFs) <> StressAnalysisSetup.ReportType.None
                 PalEnumComboReportDestination.SelectedEnum = .ReportDestination
             End With
         Finally
@@ -206,9 +207,9 @@ Partial Public Class StressAnalysisDialog
             .IncludedReports = Nothing
             If DXCheckIncludeSummaryReport.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.SummaryReport
             If DXCheckIncludeBoxWhiskerPlot.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.BoxWhiskerPlot
-            If DXCheckIncludeQuickReport.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.IterationLinkReport
-            If DXCheckIncludeComparisonGraphs.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.ComparisonGraphsReport
-            If DXCheckIncludeHistogramsAndCDFs.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.HistogramCDFReport
+            If DXCheckIncludeQuickReport.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.QuickReport
+            If DXCheckIncludeComparisonGraphs.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.ComparisonGraphs
+            If DXCheckIncludeHistogramsAndCDFs.Checked Then .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.HistogramsAndCDFs
 
             .ReportDestination = CType(PalEnumComboReportDestination.SelectedEnum, DTReporting.ReportExcelWorkbookType)
         End With
@@ -662,7 +663,7 @@ Partial Public Class StressAnalysisDialog
             Return
         End If
 
-        m_ActionToPerform = IStressAnalysisDialog.Action.ExecuteAnalysis
+        m_ActionToPerform = IStressAnalysisDialog.Action.PerformAnalysis
         DialogResult = DialogResult.OK
     End Sub
 

@@ -47,17 +47,17 @@ Partial Public Class StressInputDialog
         Me.Localizer.SetControlText(Me.PalTLPLabelVariationMethod)
         ' Only these two variation methods are offered.
         Me.PalEnumComboVariationMethod.ConfigureEnumItems(Function(p_Value As Integer) Me.Localizer.ComboBoxItem(Me.PalEnumComboVariationMethod, CType(p_Value, VariationMethodEnum).ToString()),
-                                                          New Integer() {VariationMethodEnum.CustomPercentiles, VariationMethodEnum.UserDefinedCrossSiteFunctions})
-        Me.PalEnumComboVariationMethod.SelectedEnum = VariationMethodEnum.CustomPercentiles
+                                                          New Integer() {VariationMethodEnum.PercentileRange, VariationMethodEnum.SubstituteFunction})
+        Me.PalEnumComboVariationMethod.SelectedEnum = VariationMethodEnum.PercentileRange
 
         Me.Localizer.SetControlText(Me.PalTLPLabelLowerPercentile)
         Me.Localizer.SetControlText(Me.PalTLPLabelUpperPercentile)
 
-        Me.PalComboLowerPercentile.Manager.ConfigureDoubleField(Me.Context, Me.PalTLPLabelLowerPercentile, DT.CoreUI.TextManagerPercentSupport.Percent, 0, 1, False, False, Double.NaN, Double.NaN)
+        Me.PalComboLowerPercentile.Manager.ConfigureDoubleField(Me.Context, Me.PalTLPLabelLowerPercentile, DT.CoreUI.TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False, False, Double.NaN, Double.NaN)
         Me.PalComboLowerPercentile.Manager.WriteDoubleToControl(0)
         ' The upper field gets the lower field's manager where the lower field has the fixed
         ' minimum 0. The maximum is 1 in both.
-        Me.PalComboUpperPercentile.Manager.ConfigureDoubleField(Me.Context, Me.PalTLPLabelUpperPercentile, DT.CoreUI.TextManagerPercentSupport.Percent, Me.PalComboLowerPercentile.Manager, 1, False, False, Double.NaN, Double.NaN)
+        Me.PalComboUpperPercentile.Manager.ConfigureDoubleField(Me.Context, Me.PalTLPLabelUpperPercentile, DT.CoreUI.TextManagerPercentSupport.AllowPercentDefaultPercent, Me.PalComboLowerPercentile.Manager, 1, False, False, Double.NaN, Double.NaN)
         ' Default range is 0 to 0.05, that is 0% to 5%.
         Me.PalComboUpperPercentile.Manager.WriteDoubleToControl(0.05)
 
@@ -175,11 +175,11 @@ Partial Public Class StressInputDialog
                 Me.PalEnumComboVariationMethod.SelectedEnum = .VariationMethod
 
                 Select Case .VariationMethod
-                    Case VariationMethodEnum.CustomPercentiles
+                    Case VariationMethodEnum.PercentileRange
                         Me.PalComboLowerPercentile.Manager.WriteDoubleToControl(.LowerPercentile)
                         Me.PalComboUpperPercentile.Manager.WriteDoubleToControl(.UpperPercentile)
 
-                    Case VariationMethodEnum.UserDefinedCrossSiteFunctions
+                    Case VariationMethodEnum.SubstituteFunction
                         If .UseIndividualSubstitutionFunctions Then
                             Dim temp1 As Boolean
                             Dim temp2 As Boolean
@@ -235,7 +235,7 @@ Partial Public Class StressInputDialog
 
     Private Sub StoreInputsInDictionary(ByVal p_Inputs As IEnumerable(Of AnalysisInput))
         If p_Inputs IsNot Nothing Then
-            For Each input In p_Inputs
+            For Each input As AnalysisInput In p_Inputs
                 Dim key = New Tuple(Of String, Integer)(
                                     input.Cell?.Address(External:=True),
                                     input.DistributionPosition)
@@ -258,11 +258,11 @@ Partial Public Class StressInputDialog
             .VariationMethod = CType(Me.PalEnumComboVariationMethod.SelectedEnum, VariationMethodEnum)
 
             Select Case .VariationMethod
-                Case VariationMethodEnum.CustomPercentiles
+                Case VariationMethodEnum.PercentileRange
                     .LowerPercentile = Me.PalComboLowerPercentile.Manager.ReadDoubleFromControl()
                     .UpperPercentile = Me.PalComboUpperPercentile.Manager.ReadDoubleFromControl()
 
-                Case VariationMethodEnum.UserDefinedCrossSiteFunctions
+                Case VariationMethodEnum.SubstituteFunction
                     .UseIndividualSubstitutionFunctions = Me.m_UseIndividualSubstitutionFunctions
                     If Me.m_UseIndividualSubstitutionFunctions Then
                         For Each input As AnalysisInput In .SingleInputs
@@ -336,7 +336,7 @@ Partial Public Class StressInputDialog
 
     Private Sub UpdateInputsWithDictionary(ByVal p_Inputs As IEnumerable(Of AnalysisInput))
         If p_Inputs IsNot Nothing Then
-            For Each input In p_Inputs
+            For Each input As AnalysisInput In p_Inputs
                 Dim key = New Tuple(Of String, Integer)(
                                     input.Cell?.Address(External:=True),
                                     input.DistributionPosition)
@@ -365,9 +365,9 @@ Partial Public Class StressInputDialog
         Dim showSubstitutionsFunctions As Boolean = False
 
         Select Case method
-            Case VariationMethodEnum.CustomPercentiles
+            Case VariationMethodEnum.PercentileRange
                 showDistributions = True
-            Case VariationMethodEnum.UserDefinedCrossSiteFunctions
+            Case VariationMethodEnum.SubstituteFunction
                 showSubstitutionsFunctions = True
         End Select
 
@@ -414,7 +414,7 @@ Partial Public Class StressInputDialog
 
 
         Select Case CType(Me.PalEnumComboVariationMethod.SelectedEnum, VariationMethodEnum)
-            Case VariationMethodEnum.CustomPercentiles
+            Case VariationMethodEnum.PercentileRange
                 If Not Me.PalComboLowerPercentile.Manager.ValidateInteractive("", Nothing, DT.CoreUI.TextManagerComparisonCriteria.None, Nothing, Nothing, False) Then
                     Return False
                 End If
@@ -422,7 +422,7 @@ Partial Public Class StressInputDialog
                 If Not Me.PalComboUpperPercentile.Manager.ValidateInteractive("", Nothing, DT.CoreUI.TextManagerComparisonCriteria.None, Nothing, Nothing, False) Then
                     Return False
                 End If
-            Case VariationMethodEnum.UserDefinedCrossSiteFunctions
+            Case VariationMethodEnum.SubstituteFunction
                 If Me.m_UseIndividualSubstitutionFunctions Then
                     'get the correct inputs and the respective individual functions
                     Dim inputs As List(Of AnalysisInput) = Me.PrepareListOfInputs()
@@ -456,7 +456,7 @@ Partial Public Class StressInputDialog
                     Next
 
                     ' All inputs must contain a VALID substitution
-                    For Each Input In inputs
+                    For Each Input As AnalysisInput In inputs
                         'EmptyFunction
                         If String.IsNullOrWhiteSpace(Input.SubstitutionFunctionIndividualLocal) Then
                             Context.DisplayFormError(Me,
@@ -617,7 +617,7 @@ Partial Public Class StressInputDialog
 
     Private Sub PalEnumComboVariationMethod_SelectedIndexChanged(sender As Object, e As EventArgs) Handles PalEnumComboVariationMethod.SelectedIndexChanged
         ' The prefill runs before PerformEvent, so it is not blocked by m_PreventEvents.
-        If Me.PalEnumComboVariationMethod.SelectedEnum = VariationMethodEnum.UserDefinedCrossSiteFunctions AndAlso
+        If Me.PalEnumComboVariationMethod.SelectedEnum = VariationMethodEnum.SubstituteFunction AndAlso
                     Not Me.m_UseIndividualSubstitutionFunctions AndAlso
                     String.IsNullOrWhiteSpace(Me.PalTextSubstitutionFunction.Text) Then
 

@@ -45,18 +45,18 @@ Partial Public Class WhatIfAnalysisSettingsDialog
                 PalEnumComboDistribution.SelectedEnum = CType( .DistributionType, Integer)
                 ' Percent support is set before the value is written, so the value is written
                 ' under the same percent mode it was formatted with.
-                ExcelComboEditMinChange.Manager.PercentSupport = If( .MinChange.NumberFormattedAsPercentage, TextManagerPercentSupport.PercentSupportOn, TextManagerPercentSupport.PercentSupportOff)
+                ExcelComboEditMinChange.Manager.PercentSupport = If( .MinChange.NumberFormattedAsPercentage, TextManagerPercentSupport.AllowPercentDefaultPercent, TextManagerPercentSupport.AllowPercentDefaultNonPercent)
                 ExcelComboEditMinChange.Manager.WriteFlexibleValueToControl( .MinChange)
-                ExcelComboEditMaxChange.Manager.PercentSupport = If( .MaxChange.NumberFormattedAsPercentage, TextManagerPercentSupport.PercentSupportOn, TextManagerPercentSupport.PercentSupportOff)
+                ExcelComboEditMaxChange.Manager.PercentSupport = If( .MaxChange.NumberFormattedAsPercentage, TextManagerPercentSupport.AllowPercentDefaultPercent, TextManagerPercentSupport.AllowPercentDefaultNonPercent)
                 ExcelComboEditMaxChange.Manager.WriteFlexibleValueToControl( .MaxChange)
                 ExcelComboEditStepsPerInput.Manager.WriteFlexibleValueToControl( .StepsPerInput)
 
                 PalTLPCheckEditPerformPrecedentScanAtStart.Checked = .PerformPrecedentScanAtStart
                 PalTLPCheckEditPerformPrecedentScanAddOutput.Checked = .PerformPrecedentScanAddOutput
 
-                PalTLPCheckEditScanSingleCellValues.Checked = .PrecedentScanType.HasFlag( Main.PrecedentScanType.ScanForValues)
-                PalTLPCheckEditScanValuesInFormulas.Checked = .PrecedentScanType.HasFlag( Main.PrecedentScanType.ScanForValuesInsideFormulas)
-                PalTLPCheckEditScanFunctionArguments.Checked = .PrecedentScanType.HasFlag( Main.PrecedentScanType.ScanForFunctionsArguments)
+                PalTLPCheckEditScanSingleCellValues.Checked = .PrecedentScanType.HasFlag( Main.PrecedentScanType.ScanSingleCellValues)
+                PalTLPCheckEditScanValuesInFormulas.Checked = .PrecedentScanType.HasFlag( Main.PrecedentScanType.ScanValuesInFormulas)
+                PalTLPCheckEditScanFunctionArguments.Checked = .PrecedentScanType.HasFlag( Main.PrecedentScanType.ScanFunctionArguments)
 
                 PalTLPCheckEditShowProgress.Checked = .ShowProgressWindow
                 PalTLPCheckEditShowStatusDialog.Checked = .ShowStatusDialogBeforeRunning
@@ -123,9 +123,9 @@ Partial Public Class WhatIfAnalysisSettingsDialog
                 .PrecedentScanType = Nothing
                 ' Plain assignment is enough here because the flags were just cleared on the
                 ' line above.
-                If PalTLPCheckEditScanSingleCellValues.Checked Then .PrecedentScanType = Main.PrecedentScanType.ScanForValues
-                If PalTLPCheckEditScanValuesInFormulas.Checked Then .PrecedentScanType = .PrecedentScanType Or Main.PrecedentScanType.ScanForValuesInsideFormulas
-                If PalTLPCheckEditScanFunctionArguments.Checked Then .PrecedentScanType = .PrecedentScanType Or Main.PrecedentScanType.ScanForFunctionsArguments
+                If PalTLPCheckEditScanSingleCellValues.Checked Then .PrecedentScanType = Main.PrecedentScanType.ScanSingleCellValues
+                If PalTLPCheckEditScanValuesInFormulas.Checked Then .PrecedentScanType = .PrecedentScanType Or Main.PrecedentScanType.ScanValuesInFormulas
+                If PalTLPCheckEditScanFunctionArguments.Checked Then .PrecedentScanType = .PrecedentScanType Or Main.PrecedentScanType.ScanFunctionArguments
             End If
 
             .ShowProgressWindow = PalTLPCheckEditShowProgress.Checked

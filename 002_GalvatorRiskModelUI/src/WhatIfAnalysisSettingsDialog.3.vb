@@ -40,19 +40,19 @@ Partial Public Class WhatIfAnalysisSettingsDialog
             oExcelLink = CType(Context.ExcelApplication.ActiveWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
 
             ' Populate the Excel range type combo with the choices of range type.
-            PalEnumComboRangeType.ConfigureLocalizedEnumItems(Context, RiskVaryRangeType.RangePlusMinusGuiValue, _
-                                                                       RiskVaryRangeType.RangePlusMinusPctGuiValue, _
-                                                                       RiskVaryRangeType.AbsoluteRange)
+            PalEnumComboRangeType.ConfigureLocalizedEnumItems(Context, RiskVaryRangeType.RelativeDifference, _
+                                                                       RiskVaryRangeType.AbsoluteDifference, _
+                                                                       RiskVaryRangeType.AbsoluteValue)
 
             ' Populate the Excel range distribution combo with the choices of distribution types.
             PalEnumComboDistribution.ConfigureLocalizedEnumItems(Context, RiskVaryDistributionType.Discrete, _
                                                                           RiskVaryDistributionType.Normal, _
                                                                           RiskVaryDistributionType.Uniform, _
-                                                                          RiskVaryDistributionType.Triangular)
+                                                                          RiskVaryDistributionType.Triang)
 
             ' Make the range min/max change numeric fields, allow ranges or flexible values
             ExcelComboEditMinChange.Manager.ConfigureDoubleField(Context, PalTLPLabelMinChange, _
-                                                      TextManagerPercentSupport.RepresentPercentAsNumberOnly, _
+                                                      TextManagerPercentSupport.AllowPercentDefaultNonPercent, _
                                                       Nothing, 0, False, True, _
                                                       Double.NaN, Double.NaN)
             ' Compared with the max field below, the 0 bound and the pair of flags sit on the
@@ -62,7 +62,7 @@ Partial Public Class WhatIfAnalysisSettingsDialog
                                                            False, False,
                                                            True, True, 1, 1, False, False)
             ExcelComboEditMaxChange.Manager.ConfigureDoubleField(Context, PalTLPLabelMaxChange, _
-                                                      TextManagerPercentSupport.RepresentPercentAsNumberOnly, _
+                                                      TextManagerPercentSupport.AllowPercentDefaultNonPercent, _
                                                       0, Nothing, True, False, _
                                                       Double.NaN, Double.NaN)
             ExcelComboEditMaxChange.Manager.ConfigureForExcelRangeSupport(Context, PalTLPLabelMaxChange,
@@ -97,8 +97,8 @@ Partial Public Class WhatIfAnalysisSettingsDialog
 
             ' Init the DestinationLocationType options.
             PalEnumComboReportDestination.ConfigureLocalizedEnumItems(Context, _
-                                                           ReportExcelWorkbookType.CreateNewWorkbook, _
-                                                           ReportExcelWorkbookType.UseSpecifiedWorkbook)
+                                                           ReportExcelWorkbookType.NewWorkbook, _
+                                                           ReportExcelWorkbookType.ActiveWorkbook)
 
             'Initialize the input change text editors
             PalTextEditMaxInputsPerGraph.Manager.ConfigureIntegerField(Context, "MaxInputsPerGraph", _
@@ -106,7 +106,7 @@ Partial Public Class WhatIfAnalysisSettingsDialog
                                                                        32)
             ' The threshold is bounded to 0 to 1 with percent entry allowed.
             PalTextEditInputsChangeThreshold.Manager.ConfigureDoubleField(Context, "InputsChangeThreshold", _
-                                                                     TextManagerPercentSupport.PercentsAllowed, _
+                                                                     TextManagerPercentSupport.AllowPercentDefaultPercent, _
                                                                      0, 1, True, True, _
                                                                      Double.NaN, Double.NaN)
 
@@ -119,11 +119,11 @@ Partial Public Class WhatIfAnalysisSettingsDialog
             ' the menu.
             With popup.Items
                 .Clear()
-                .Add(New DXMenuItem(Context.CommonString(CommonString.SetAsDefault), AddressOf DXMenuItemSetDefaults_Click))
-                .Add(New DXMenuItem(Context.CommonString(CommonString.ResetToDefault), AddressOf DXMenuItemResetDefaults_Click))
+                .Add(New DXMenuItem(Context.CommonString(CommonString.SetAsDefaults), AddressOf DXMenuItemSetDefaults_Click))
+                .Add(New DXMenuItem(Context.CommonString(CommonString.ResetToDefaults), AddressOf DXMenuItemResetDefaults_Click))
             End With
             InitializeStandardDropDownButton(DXDropDownButtonDefaults, _
-                                             StandardDropDownButton.SetAsDefaultsResetDefaultsPrintHelp, _
+                                             StandardDropDownButton.Settings, _
                                              popup)
 
         Finally
@@ -191,10 +191,10 @@ Partial Public Class WhatIfAnalysisSettingsDialog
         Try
             ' This flag picks both the percent mode and which preset list is used: 0.1 to 0.5
             ' when it is set, 10 to 50 otherwise.
-            Dim bPctOfEndValues As Boolean = (PalEnumComboRangeType.SelectedEnum = RiskVaryRangeType.RangePlusMinusGuiValue)
+            Dim bPctOfEndValues As Boolean = (PalEnumComboRangeType.SelectedEnum = RiskVaryRangeType.RelativeDifference)
             Dim eRangeType As TextManagerPercentSupport = If(bPctOfEndValues, _
-                                                                 TextManagerPercentSupport.PercentsAllowed, _
-                                                                 TextManagerPercentSupport.RepresentPercentAsNumberOnly)
+                                                                 TextManagerPercentSupport.AllowPercentDefaultPercent, _
+                                                                 TextManagerPercentSupport.AllowPercentDefaultNonPercent)
             ' PercentSupport still holds the old mode here, because it is only reassigned
             ' further down. The comparison therefore tells whether the range type switched
             ' between percent and plain-number display. This line and the next compute the
@@ -322,7 +322,7 @@ Partial Public Class WhatIfAnalysisSettingsDialog
 
     Private Function Validate() As Boolean
 
-        Dim bIsPctOfEndValues As Boolean = (PalEnumComboRangeType.SelectedEnum = RiskVaryRangeType.AbsoluteRange)
+        Dim bIsPctOfEndValues As Boolean = (PalEnumComboRangeType.SelectedEnum = RiskVaryRangeType.AbsoluteValue)
         If Not ExcelComboEditMinChange.Manager.ValidateInteractive("", Nothing, 0, Nothing, Nothing, bIsPctOfEndValues) Then Return False
 
         ' The min field's current text is passed into the max field's check, so the max is

@@ -58,6 +58,7 @@ Partial Public Class WhatIfAnalysisSettingsDialog
     ''' </summary>
     ''' <remarks></remarks>
     Private m_ControlToReceiveCellAddress As Object
+    Private m_ExcelRangeSelectorValidationCallback As DT.XLUtil.ExcelRangeSelectorValidationCallback
 #End Region
 
 #Region "Events"

@@ -52,6 +52,14 @@ Friend Class AddOutputRangeDialogController : Inherits DialogController
   ' Is this cell part of the sra model (has a TaskOutputs worksheet)
   Private m_IsSRACell As Boolean
 
+  ' The range name as it was when an existing range was identified (Nothing for a new range),
+  ' the name and per-output settings read back from the view on OK, and the output whose
+  ' properties dialog is open
+  Private m_IdentifiedOutputRangeName As FlexibleValue
+  Private m_OutputRangeName As FlexibleValue
+  Private m_OutputsWithNonDefaultSettings As Dictionary(Of String, RiskOutputDefinition)
+  Private m_OutputDefinition As RiskOutputDefinition
+
 #End Region
 
 #Region "Construction/initialization"
@@ -145,7 +153,7 @@ Friend Class AddOutputRangeDialogController : Inherits DialogController
     End If
 
     ' Initialize the view
-    m_View.SetDialogState(p_OutputRangeName, p_ExcelRange, p_OutputsWithNonDefaultSettings)
+    DirectCast(Form, ModelUI.AddOutputRangeDialog).SetDialogState(p_OutputRangeName, p_ExcelRange, p_OutputsWithNonDefaultSettings)
 
     ' Display form
     Select Case g_Context.DisplayModalDialog(Me, Nothing, pos)
@@ -154,7 +162,7 @@ Friend Class AddOutputRangeDialogController : Inherits DialogController
       ' m_ExcelRange unset, so only the OK path may use it.
       Case DialogResult.OK
         ' Pull info from view - most of info should already be there but we need the name in case they changed the range name
-        m_View.GetDialogState(m_OutputRangeName, m_ExcelRange, m_OutputsWithNonDefaultSettings)
+        DirectCast(Form, ModelUI.AddOutputRangeDialog).GetDialogState(m_OutputRangeName, m_ExcelRange, m_OutputsWithNonDefaultSettings)
         rtn = AddOutputRangeDialogResult.OK
 
       Case DialogResult.Abort

@@ -18,6 +18,7 @@ Friend Class AddOutputSimpleDialogController
         Cancel
     End Enum
     Private WithEvents m_View As IAddOutputSimpleDialog
+    Private m_OutputDefinition As RiskOutputDefinition
     Private Sub New(p_Dialog As AddOutputSimpleDialog)
         MyBase.New(p_Dialog)
         m_View = p_Dialog

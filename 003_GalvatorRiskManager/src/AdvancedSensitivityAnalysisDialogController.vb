@@ -14,6 +14,7 @@ Friend Class AdvancedSensitivityAnalysisDialogController
     Inherits DialogController
 
     Private WithEvents m_View As IAdvancedSensitivityAnalysisDialog
+    Private m_Callout As CellCallout = Nothing
 
 
     ''' <summary>
@@ -72,7 +73,7 @@ Friend Class AdvancedSensitivityAnalysisDialogController
                 Case DialogResult.OK
                     m_View.GetDialogState(p_Settings)
                     Select Case m_View.ActionToPerform
-                        Case IAdvancedSensitivityAnalysisDialog.Action.SaveSettings
+                        Case IAdvancedSensitivityAnalysisDialog.Action.SaveAndExit
                             p_SaveSetting = True
                             p_PerformAnalysis = False
                         Case IAdvancedSensitivityAnalysisDialog.Action.PerformAnalysis
@@ -101,14 +102,14 @@ Friend Class AdvancedSensitivityAnalysisDialogController
                 For Each input As AdvSensitivityAnalysisSetup.AnalysisInput In group.SingleInputs
                     If Double.IsNaN(input.ResolvedBaseValue) Then
                         ' If we have already calculated the base value of this row/distribution, lookup the result in the cache.
-                        Dim cacheKey As New Tuple(Of String, Integer)(input.Cell?.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, True), If(group.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.Cell, 0, input.DistributionPosition)) ' A template cell's "base value" is the same across all a row's distributions (since the same value is going into all of them), so we can use 0 as a sentinel value and calculate the base value only once
+                        Dim cacheKey As New Tuple(Of String, Integer)(input.Cell?.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, True), If(group.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.CellBasedInput, 0, input.DistributionPosition)) ' A template cell's "base value" is the same across all a row's distributions (since the same value is going into all of them), so we can use 0 as a sentinel value and calculate the base value only once
 
                         Dim value As Double
                         If m_BaseValuesCache.TryGetValue(cacheKey, value) Then
                             input.ResolvedBaseValue = value
                         Else
                             ' This row/distribution's base value has not been calculated before. Calculate and store it.
-                            If group.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.Cell Then
+                            If group.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.CellBasedInput Then
                                 ' If it is a template cell, its base value is read from the cell.
                                 input.ResolvedBaseValue = BaseValueForCell(input.Cell)
 

@@ -48,7 +48,7 @@ Public Class AdvancedToolsCommands
         ' 45000.75 becomes 45000. This is skipped when the settings say a rerun is needed.
         If Not l_NeedsRerun AndAlso (l_Settings.GoalCell IsNot Nothing) AndAlso XLRange.IsDateType(l_Settings.GoalCell) Then
             Select Case l_Settings.GoalStatistic
-                Case DistributionStatistic.Mean, DistributionStatistic.RiskMin, DistributionStatistic.RiskMax, DistributionStatistic.SimError, DistributionStatistic.Median, _
+                Case DistributionStatistic.Mean, DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.SimError, DistributionStatistic.Median, _
                     DistributionStatistic.Mode
                     Dim l_CurrentDateSerial As Double
                     If DateUtil.TryConvertToOADate(DateTime.Now, l_CurrentDateSerial) AndAlso DateUtil.IsValidDateSerial(l_CurrentDateSerial) Then

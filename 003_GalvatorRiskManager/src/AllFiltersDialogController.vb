@@ -66,7 +66,7 @@ Friend Class AllFiltersDialogController
             .Fields = New Main.RiskFieldInfoCollection(Me.Form.Name, Me.Form.Text)
             With .Fields
                 .Add(New Main.RiskFieldInfo(Globals.g_Context,
-                                            Main.RiskFieldCommonType.OutputOrInput))
+                                            Main.RiskFieldCommonType.DataType))
 
                 If Globals.g_Context.SimulationResults.IsMultiWorkbookEnabled Then
                     .Add(New Main.RiskFieldInfo(Globals.g_Context,
@@ -74,23 +74,23 @@ Friend Class AllFiltersDialogController
                 End If
 
                 .Add(New Main.RiskFieldInfo(Globals.g_Context,
-                                            Main.RiskFieldCommonType.Location) With
+                                            Main.RiskFieldCommonType.Cell) With
                                                 {.AllowShowHide = False})
 
                 ' Depends on MultipleSimsEnabled, which is set above, so that assignment must come
                 ' first.
                 If Me.m_View.DialogConfiguration.MultipleSimsEnabled Then
                     .Add(New Main.RiskFieldInfo(Globals.g_Context,
-                                                Main.RiskFieldCommonType.SimulationNumber))
+                                                Main.RiskFieldCommonType.Simulation))
                 End If
 
                 If Globals.g_Context.SimulationResults.IsMultiWorksheetEnabled Then
                     .Add(New Main.RiskFieldInfo(Globals.g_Context,
-                                                Main.RiskFieldCommonType.WorksheetName))
+                                                Main.RiskFieldCommonType.Worksheet))
                 End If
 
                 .Add(New Main.RiskFieldInfo(Globals.g_Context,
-                                            Main.RiskFieldCommonType.CategoryName))
+                                            Main.RiskFieldCommonType.Category))
 
                 .Add(New Main.RiskFieldInfo(Globals.g_Context,
                                             Main.RiskFieldCommonType.ReferencePeriod))
@@ -108,7 +108,7 @@ Friend Class AllFiltersDialogController
 
         ' Get the maximum number of fields allowed for grouping/sorting.
         ' Note:  This value may be defined in the registry for purposes of testing.
-        Dim l_RegistryPath As String = $"{Globals.g_Context.SettingDefaults.RegistryPersistencePath}\{Me.Form.Name}"
+        Dim l_RegistryPath As String = $"{Globals.g_Context.SettingDefaults.RegistryPersistencePath(False)}\{Me.Form.Name}"
         ' The registry value overrides the constant. The form name in the path keeps it per
         ' dialog.
         Me.m_MaxNumItemsToGroupOrSort = DT.Core.RegistryUtil.ReadValue(l_RegistryPath,

@@ -23,7 +23,7 @@ Public Class AutomaticResultsMenu
                           False, True, True, p_Mode = AutomaticResultsDisplay.SummaryWindow,
                           "ShowSummaryWindowAfterSimulation", "ShowSummaryWindowAfterSimulation", "")
     p_Menu.AddLocalizedCommand(Nothing, "RiskCommand_DemoMode", DemoModeKey, DemoModeTipKey,
-                          False, True, True, p_Mode = AutomaticResultsDisplay.Demo, "DemoMode", "DemoMode", "")
+                          False, True, True, p_Mode = AutomaticResultsDisplay.DemoMode, "DemoMode", "DemoMode", "")
     p_Menu.AddLocalizedCommand(Nothing, "RiskCommand_AutomaticallyShowNone", NoneKey, NoneTipKey,
                           False, True, True, p_Mode = AutomaticResultsDisplay.None, "AutoDisplayNone", "AutoDisplayNone", "")
 

@@ -49,13 +49,13 @@ Partial Friend Class BrowseResultsWindowController
 		' The private constructor deserializes saved state first. The values set below override it
 		' for this single-use window.
 		Me.New(p_PrimarySimResult)
-		m_DisplayMode = BrowseWindowDisplayMode.SensitivityGraphs
+		m_DisplayMode = BrowseWindowDisplayMode.Sensitivity
 		m_SensitivityGraphType = p_InitialSensitivityGraphType
 		' A clone is kept rather than the caller's instance, so edits made in this window do not
 		' reach the caller's settings object.
 		Me.m_SensitivitySettings = If(m_SensitivitySettings Is Nothing, New SensitivitySettings(g_Context, False), m_SensitivitySettings.Clone())
 
-		If p_InitialSensitivityGraphType = SensitivityGraphType.Spider Then
+		If p_InitialSensitivityGraphType = SensitivityGraphType.SpiderChangeInOutputStatistic Then
 
 			UpdateSensitivitySpiderManager()
 
@@ -634,7 +634,7 @@ Partial Friend Class BrowseResultsWindowController
 			'.. and can't be displaying two + simulations on the graph.
 			If m_DistributionManager.CurveSources.Count = 2 Then
 
-				If m_DistributionManager.CurveSources(1).Type <> SimulatedResultReferenceType.SimulatedOutputOfMostRecentRISKOptimizerRun Then
+				If m_DistributionManager.CurveSources(1).Type <> SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation Then
 
 					Exit Sub
 
@@ -764,9 +764,9 @@ Partial Friend Class BrowseResultsWindowController
 		'Overlays are not applicable to the spider and scatter sensitivity graphs
 		'and make no sense when the primary iteration index is "average", "min", or "max."
 		If (m_PrimarySimIndex = -1 OrElse _
-		  (m_DisplayMode = BrowseWindowDisplayMode.SensitivityGraphs AndAlso _
+		  (m_DisplayMode = BrowseWindowDisplayMode.Sensitivity AndAlso _
 		  (m_SensitivityGraphType = SensitivityGraphType.Scatter OrElse _
-		  m_SensitivityGraphType = SensitivityGraphType.Spider))) Then
+		  m_SensitivityGraphType = SensitivityGraphType.SpiderChangeInOutputStatistic))) Then
 
 			l_View.OverlayButtonEnabled = False
 
@@ -794,7 +794,7 @@ Partial Friend Class BrowseResultsWindowController
 	Private Sub ConfigureSettingsMenu()
 
 		Dim l_View As BrowseResultWindowConfiguration = m_View.WindowConfiguration
-		l_View.SensitivitySettingsVisible = (m_DisplayMode = BrowseWindowDisplayMode.SensitivityGraphs)
+		l_View.SensitivitySettingsVisible = (m_DisplayMode = BrowseWindowDisplayMode.Sensitivity)
 		l_View.ScenarioSettingsVisible = (m_DisplayMode = BrowseWindowDisplayMode.Scenarios)
 		l_View.ScenarioDisplayMode = m_ScenarioSettings.DisplayMode
 
@@ -819,7 +819,7 @@ Partial Friend Class BrowseResultsWindowController
 		If (m_DistributionManager Is Nothing OrElse m_DistributionManager.DistributionGraph Is Nothing) Then
 
 			'No distribution - go with the default this new graph will have in the future.
-			l_View.DistributionDisplayFormat = DistDisplayFormat.Auto
+			l_View.DistributionDisplayFormat = DistDisplayFormat.Automatic
 			l_View.DistributionResolvedDisplayFormat = g_Context.Preferences.Graphing.DistPreferredFormat
 			l_View.DistributionSecondaryAxisOverlay = DistSecondaryAxisOverlay.None
 
@@ -872,12 +872,12 @@ Partial Friend Class BrowseResultsWindowController
 				l_View.DistributionSecondaryAxisOverlay = DistSecondaryAxisOverlay.None
 
 			End If
-			l_View.DistributionDisplayFormat = DistDisplayFormat.Auto
-			l_View.DistributionResolvedDisplayFormat = DistDisplayFormat.Histogram
+			l_View.DistributionDisplayFormat = DistDisplayFormat.Automatic
+			l_View.DistributionResolvedDisplayFormat = DistDisplayFormat.RelativeFrequency
 
 		End If
 		'UNCOVERED CONTROL LOGIC: anything other than sensitivities resets the selected sensitivity type.
-		If (m_DisplayMode <> BrowseWindowDisplayMode.SensitivityGraphs) Then
+		If (m_DisplayMode <> BrowseWindowDisplayMode.Sensitivity) Then
 
 			l_View.SelectedSensitivityType = SensitivityGraphType.Scatter
 
@@ -1056,7 +1056,7 @@ Partial Friend Class BrowseResultsWindowController
 			' Spider graphs have no drag source, so they fall through to the final branch.
 			e.DragOccurred = DistributionDragStart(e.Location)
 
-		ElseIf m_DisplayMode = BrowseWindowDisplayMode.SensitivityGraphs And Not (m_SensitivityGraphType = SensitivityGraphType.Spider) Then
+		ElseIf m_DisplayMode = BrowseWindowDisplayMode.Sensitivity And Not (m_SensitivityGraphType = SensitivityGraphType.SpiderChangeInOutputStatistic) Then
 
 			'Spider graphs are not supported here.
 			e.DragOccurred = SensitivityTornadoDragStart(e.Location)
@@ -1210,7 +1210,7 @@ Partial Friend Class BrowseResultsWindowController
 
 		' Only a hit on a datum yields a drag source. Hits on axes, labels or empty space return
 		' Nothing.
-		If p_Graph.HitTest(p_Location.X, p_Location.Y, l_HitCurve, l_HitDatum) <> HitTestType.Datum Then _
+		If p_Graph.HitTest(p_Location.X, p_Location.Y, l_HitCurve, l_HitDatum) <> HitTestType.TornadoBar Then _
 		 Return Nothing
 
 		Dim l_Curve = DirectCast(l_HitCurve, TornadoMultiCurve)
@@ -1230,12 +1230,12 @@ Partial Friend Class BrowseResultsWindowController
 			e.UseDefaultCursors = False
 			' The Copy effect is granted only by GraphControl_DragEnter over another distribution
 			' window. Anywhere else the not-draggable pointer is shown.
-			Cursor.Current = If((e.Effect = DragDropEffects.Copy), CustomCursors.GetCustomCursor(CustomCursor.PointerSimulatedResult), CustomCursors.GetCustomCursor(CustomCursor.PointerNotDraggable))
+			Cursor.Current = If((e.Effect = DragDropEffects.Copy), CustomCursors.GetCustomCursor(CustomCursor.DistributionOverlay), CustomCursors.GetCustomCursor(CustomCursor.NoDrop))
 
-		ElseIf m_DisplayMode = BrowseWindowDisplayMode.SensitivityGraphs Or m_DisplayMode = BrowseWindowDisplayMode.Scenarios Then
+		ElseIf m_DisplayMode = BrowseWindowDisplayMode.Sensitivity Or m_DisplayMode = BrowseWindowDisplayMode.Scenarios Then
 
 			e.UseDefaultCursors = False
-			Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.Pointer2DSimulatedResult)
+			Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.Scatter)
 
 		Else
 
@@ -1310,7 +1310,7 @@ Partial Friend Class BrowseResultsWindowController
 				If (l_SingleTestSource.Type = SimulatedResultReferenceType.SimulatedInput) Then
 
 					l_SingleTestSource = l_IncomingSources(1)
-					If (l_SingleTestSource.Type = SimulatedResultReferenceType.InputDistribution) Then
+					If (l_SingleTestSource.Type = SimulatedResultReferenceType.SimulatedInput) Then
 
 						'This should guarantee that the two sources are in the correct relative position
 						l_SingleTestSource = l_IncomingSources(0)
@@ -1344,7 +1344,7 @@ Partial Friend Class BrowseResultsWindowController
 				 Function(p) SimulatedResultReference.Equivalent(p, l_IncomingSource, m_PrimarySimIndex)))
 
 				' The RISKOptimizer overlay is never copied from another window.
-				If (Not l_SingleTestSource.IsEmpty) OrElse (l_IncomingSource.Type = SimulatedResultReferenceType.SimulatedOutputOfMostRecentRISKOptimizerRun) Then
+				If (Not l_SingleTestSource.IsEmpty) OrElse (l_IncomingSource.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation) Then
 
 					'Data source is already in overlay list, do nothing.
 
@@ -1474,7 +1474,7 @@ AddPhase:
 	''' <param name="p_SensitivityGraphType">New sensitivity graph type.</param>
 	Private Sub SensitivityGraphTypeSelected(ByVal p_SensitivityGraphType As SensitivityGraphType) Handles m_View.SensitivityGraphTypeSelected
 
-		m_DisplayMode = BrowseWindowDisplayMode.SensitivityGraphs
+		m_DisplayMode = BrowseWindowDisplayMode.Sensitivity
 		m_SensitivityGraphType = p_SensitivityGraphType
 		UpdateWindowInternal(UpdateWindowMode.Full, False)
 
@@ -1526,13 +1526,13 @@ AddPhase:
 	Private Sub DisplaySensitivitySettings() Handles m_View.DisplaySensitivitySettings
 
 		Dim l_Mode As ISensitivitySettingsDialog.DisplayMode
-		l_Mode = If((m_SensitivityGraphType = SensitivityGraphType.Spider), ISensitivitySettingsDialog.DisplayMode.Spider, ISensitivitySettingsDialog.DisplayMode.TornadoScatter)
+		l_Mode = If((m_SensitivityGraphType = SensitivityGraphType.SpiderChangeInOutputStatistic), ISensitivitySettingsDialog.DisplayMode.SpiderGraph, ISensitivitySettingsDialog.DisplayMode.TornadoGraph)
 
 		If SensitivitySettingsDialogController.Display(m_SensitivitySettings, l_Mode, Form) Then
 
 			' In tornado and scatter mode the dialog can change the calculation method, and the
 			' selected graph type follows it. Spider keeps its type.
-			If (l_Mode = ISensitivitySettingsDialog.DisplayMode.TornadoScatter) Then
+			If (l_Mode = ISensitivitySettingsDialog.DisplayMode.TornadoGraph) Then
 
 				m_SensitivityGraphType = m_SensitivitySettings.CalculationMethod
 
@@ -1719,7 +1719,7 @@ AddPhase:
 			' Find returns an empty reference when nothing matches, so a non-empty result means
 			' the overlay is present.
 			Return Not p_List.Find(New Predicate(Of SimulatedResultReference _
-			 )(Function(p) p.Type = SimulatedResultReferenceType.SimulatedOutputOfMostRecentRISKOptimizerRun)).IsEmpty
+			 )(Function(p) p.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation)).IsEmpty
 
 		End If
 
@@ -1775,11 +1775,11 @@ AddPhase:
 
 					End If
 
-				Case BrowseWindowDisplayMode.SensitivityGraphs
+				Case BrowseWindowDisplayMode.Sensitivity
 
 					' Only the manager for the active view is disposed. The managers for other
 					' views keep their state.
-					If m_SensitivityGraphType = SensitivityGraphType.Spider Then
+					If m_SensitivityGraphType = SensitivityGraphType.SpiderChangeInOutputStatistic Then
 
 						If m_SensitivitySpiderManager IsNot Nothing Then
 
@@ -1796,7 +1796,7 @@ AddPhase:
 					End If
 
 					m_SensitivitySettings = New SensitivitySettings(g_Context, False)
-					If m_SensitivityGraphType <> SensitivityGraphType.Spider Then
+					If m_SensitivityGraphType <> SensitivityGraphType.SpiderChangeInOutputStatistic Then
 
 						' For tornado and scatter views the graph type follows the default
 						' calculation method, keeping the two in step after the reset.
@@ -1881,7 +1881,7 @@ AddPhase:
 
 			' Browsing stops while Excel's Backstage view is open. Errors from querying Excel are
 			' ignored so the timer keeps running.
-			If g_ExcelInterface.UIMode = InterfaceMode.Browse AndAlso XLWindow.BackstageViewIsOpen(g_ExcelApplication.ActiveWindow) Then
+			If g_ExcelInterface.UIMode = InterfaceMode.BrowsingResults AndAlso XLWindow.BackstageViewIsOpen(g_ExcelApplication.ActiveWindow) Then
 
 				g_ExcelInterface.StopBrowsingResults(False)
 
@@ -1966,9 +1966,9 @@ AddPhase:
 
 					Return m_DistributionManager
 
-				Case BrowseWindowDisplayMode.SensitivityGraphs
+				Case BrowseWindowDisplayMode.Sensitivity
 
-					If m_SensitivityGraphType = SensitivityGraphType.Spider Then
+					If m_SensitivityGraphType = SensitivityGraphType.SpiderChangeInOutputStatistic Then
 
 						Return m_SensitivitySpiderManager
 
@@ -2006,9 +2006,9 @@ AddPhase:
 				' are skipped.
 				If l_CurveSource.Type = SimulatedResultReferenceType.SimulatedInput Or _
 				 l_CurveSource.Type = SimulatedResultReferenceType.SimulatedOutput Or _
-				 l_CurveSource.Type = SimulatedResultReferenceType.SimulatedOutputOfMostRecentRISKOptimizerRun Then
+				 l_CurveSource.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation Then
 
-					If l_CurveSource.Type = SimulatedResultReferenceType.SimulatedOutputOfMostRecentRISKOptimizerRun Then
+					If l_CurveSource.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation Then
 
 						' The RISKOptimizer overlay is exported only when its first-simulation
 						' snapshot exists.

@@ -634,7 +634,7 @@ Friend Class ColorCellsManager
             Try
                 'If function swap is in progress then go through all the known workbooks to clear colour cell formats
                 'if function swap not in progress then skip the workbooks whose functions are swapped out
-                If m_FunctionSwapOutInProgress = False AndAlso aRiskWB.FunctionSwapState = Galvator.Risk.Main.FunctionSwapState.SWAP_COMPLETE Then
+                If m_FunctionSwapOutInProgress = False AndAlso aRiskWB.FunctionSwapState = Galvator.Risk.Main.FunctionSwapState.SwapOut Then
                     Continue For
                 End If
 
@@ -754,7 +754,7 @@ Friend Class ColorCellsManager
             AddCellHighlightingDefinedNameToWorkbook(ParentWB)
 
             ' The highlight style and color are fixed and do not follow the user's preferences.
-            AddFormatCondition(p_CellsToHighlight, HIGHLIGHT_DEFINED_NAME, Galvator.Risk.Main.CellFormattingStyle.Interior, Color.Cornsilk)
+            AddFormatCondition(p_CellsToHighlight, HIGHLIGHT_DEFINED_NAME, Galvator.Risk.Main.CellFormattingStyle.BackgroundColor, Color.Cornsilk)
 
             ' Turning ScreenUpdating off and on again forces a repaint. This is skipped when
             ' updating is already off, so that state is kept.
@@ -1070,7 +1070,7 @@ Friend Class ColorCellsManager
     Private Function GetStatListFormula() As String
 
         Dim statsListNames As New List(Of String)
-        statsListNames.AddRange(Galvator.Risk.Main.RiskFunctions.List(Globals.g_Context, Galvator.Risk.Main.RiskFunctions.Category.SimStat))
+        statsListNames.AddRange(Galvator.Risk.Main.RiskFunctions.List(Globals.g_Context, Galvator.Risk.Main.RiskFunctions.Category.StatisticsSimResult))
 
         Dim StatListFunctions As String = "|" & String.Join("|", statsListNames) & "|"
 
@@ -1217,15 +1217,15 @@ Friend Class ColorCellsManager
                                                                        System.Reflection.Missing.Value), Microsoft.Office.Interop.Excel.FormatCondition)
 
             Select Case p_Style
-                Case Galvator.Risk.Main.CellFormattingStyle.Interior
+                Case Galvator.Risk.Main.CellFormattingStyle.BackgroundColor
                     fc.Interior.Color = p_Color
                     ' The font gets a contrasting color so text stays readable on the fill.
                     fc.Font.Color = DTCore.ColorUtil.TextConstrastColor(p_Color)
-                Case Galvator.Risk.Main.CellFormattingStyle.Text
+                Case Galvator.Risk.Main.CellFormattingStyle.FontColor
                     fc.Font.Color = p_Color
-                Case Galvator.Risk.Main.CellFormattingStyle.Border
+                Case Galvator.Risk.Main.CellFormattingStyle.BorderColor
                     fc.Borders.Color = p_Color
-                Case Galvator.Risk.Main.CellFormattingStyle.Bold
+                Case Galvator.Risk.Main.CellFormattingStyle.FontAndBorderColor
                     fc.Borders.Color = p_Color
                     fc.Font.Color = p_Color
                 Case Else
@@ -1354,10 +1354,10 @@ Friend Class ColorCellsManager
                             End If
                         End If
 
-                        For Each rt As DTSimulation.Excel.SimFormula In currentCell.CellRefFuncs
+                        For Each rt As DTSimulation.Excel.CellRefFunc In currentCell.CellRefFuncs
 
                             Select Case rt.TokenType
-                                Case DTParseExcel.ParsedExcelFormula.Token.TokenTypes.StatFunc,
+                                Case DTParseExcel.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction,
                                      DTParseExcel.ParsedExcelFormula.Token.TokenTypes.Percentile,
                                      DTParseExcel.ParsedExcelFormula.Token.TokenTypes.ArrayFunc
 

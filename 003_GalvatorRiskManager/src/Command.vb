@@ -322,15 +322,15 @@ Friend Class Command
                 ' Commands defined in RiskMenus_Correlate.vb -------------------------------------------------------
 
             Case "RiskCommand_DefineCorrelationMatrix"
-                CorrelationCommands.DisplayCorrelationEditor(CorrelationMethod.RankOrder, TypeOfCorrelatedFunctions.Inputs)
+                CorrelationCommands.DisplayCorrelationEditor(CorrelationMethod.Matrix, TypeOfCorrelatedFunctions.RegularDistribution)
             Case "RiskCommand_DefineRepeatedCorrelation"
                 CorrelationCommands.HandleAddRepeatedCorrelationCommand()
             Case "RiskCommand_DefineTimeSeriesCorrelation"
-                CorrelationCommands.DisplayCorrelationEditor(CorrelationMethod.RankOrder, TypeOfCorrelatedFunctions.TimeSeries)
+                CorrelationCommands.DisplayCorrelationEditor(CorrelationMethod.Matrix, TypeOfCorrelatedFunctions.TimeSeries)
             Case "RiskCommand_FitCopula"
                 CorrelationCommands.DisplayFitCopulaDialog(Nothing)
             Case "RiskCommand_DefineCopula"
-                CorrelationCommands.DisplayCorrelationEditor(CorrelationMethod.Copula, TypeOfCorrelatedFunctions.Inputs)
+                CorrelationCommands.DisplayCorrelationEditor(CorrelationMethod.Copula, TypeOfCorrelatedFunctions.RegularDistribution)
             Case "RiskCommand_DisableAllCorrelations"
                 CorrelationCommands.ToggleDisableAllCorrelations()
             Case "RiskCommand_RemoveCorrelation"
@@ -355,7 +355,7 @@ Friend Class Command
             Case "RiskCommand_TimeSeries_Define"
                 DefineTSDialogController.Display(g_ExcelApplication.ActiveCell, XLApplication.SelectionRange(g_ExcelApplication))
             Case "RiskCommand_TimeSeries_Fit"
-                TSFittingSetupDialogController.Display(Nothing, TSFittingSetup.FittingModeEnum.Interactive)
+                TSFittingSetupDialogController.Display(Nothing, TSFittingSetup.FittingModeEnum.Normal)
             Case "RiskCommand_TimeSeries_BatchFit"
                 TSFittingSetupDialogController.Display(Nothing, TSFittingSetup.FittingModeEnum.Batch)
             Case "RiskCommand_TimeSeries_Remove"
@@ -375,19 +375,19 @@ Friend Class Command
             Case "RiskCommand_StandardRecalc"
                 SimulationCommands.ToggleStandardRecalcMode()
             Case "RiskCommand_MultipleCPU_Automatic"
-                SimulationCommands.ChangeMultipleCPUMode(MultipleCPUMode.AutoDetectMultipleCPUs)
+                SimulationCommands.ChangeMultipleCPUMode(MultipleCPUMode.Automatic)
             Case "RiskCommand_MultipleCPU_Enabled"
-                SimulationCommands.ChangeMultipleCPUMode(MultipleCPUMode.EnableMultipleCPUs)
+                SimulationCommands.ChangeMultipleCPUMode(MultipleCPUMode.Enabled)
             Case "RiskCommand_MultipleCPU_Disabled"
-                SimulationCommands.ChangeMultipleCPUMode(MultipleCPUMode.DisableMultipleCPUs)
+                SimulationCommands.ChangeMultipleCPUMode(MultipleCPUMode.Disabled)
             Case "RiskCommand_AutomaticallyShowOutputGraph"
-                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.AutoGraph)
+                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.OutputGraph)
             Case "RiskCommand_AutomaticallyShowSummary"
-                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.AutoSummary)
+                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.SummaryWindow)
             Case "RiskCommand_DemoMode"
-                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.Demo)
+                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.DemoMode)
             Case "RiskCommand_AutomaticallyShowNone"
-                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.AutoNone)
+                SimulationCommands.ChangeAutomaticResultsDisplay(AutomaticResultsDisplay.None)
             Case "RiskComboBox_Iterations"
                 SimulationCommands.ChangeIterationsViaComboBox(p_Parameter)
             Case "RiskComboBox_Simulations"
@@ -407,7 +407,7 @@ Friend Class Command
                 ' Commands defined in RiskMenus_Selection_SRAMenu.vb -----------------------------------------------------
 
             Case "RiskCommand_SRA_AuditSettings"
-                ScheduleCommands.DisplaySettingsDialog(SRA.SRASettingsDialogTab.Audit)
+                ScheduleCommands.DisplaySettingsDialog(SRA.SRASettingsDialogTab.ScheduleAudit)
             Case "RiskCommand_SRA_ImportScheduleFile"
                 ScheduleCommands.ImportSchedule()
                 RepairRibbon()
@@ -431,7 +431,7 @@ Friend Class Command
             Case "RiskCommand_SRA_Settings"
                 ScheduleCommands.DisplaySettingsDialog(SRA.SRASettingsDialogTab.General)
             Case "RiskCommand_SRA_ColumnsSettings"
-                ScheduleCommands.DisplaySettingsDialog(SRA.SRASettingsDialogTab.TaskMode)
+                ScheduleCommands.DisplaySettingsDialog(SRA.SRASettingsDialogTab.Columns)
             Case "RiskCommand_SRAUnprotect"
                 g_SRAMain.Test_Unprotect()
             Case "RiskCommand_SRA_ScheduleStatistics"
@@ -472,9 +472,9 @@ Friend Class Command
             Case "RiskCommand_AutomaticDistributionGraph"
                 ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.None, Nothing, False)
             Case "RiskCommand_ProbabilityDensityGraph"
-                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.PDF, DistSecondaryAxisOverlay.None, Nothing, False)
+                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Density, DistSecondaryAxisOverlay.None, Nothing, False)
             Case "RiskCommand_RelativeFrequencyGraph"
-                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Histogram, DistSecondaryAxisOverlay.None, Nothing, False)
+                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.RelativeFrequency, DistSecondaryAxisOverlay.None, Nothing, False)
             Case "RiskCommand_DiscreteProbabilityGraph"
                 ResultCommands.DisplayDistributionGraph(DistDisplayFormat.DiscreteProbability, DistSecondaryAxisOverlay.None, Nothing, False)
             Case "RiskCommand_CumulativeAscendingGraph"
@@ -482,21 +482,21 @@ Friend Class Command
             Case "RiskCommand_CumulativeDescendingGraph"
                 ResultCommands.DisplayDistributionGraph(DistDisplayFormat.CumulativeDescending, DistSecondaryAxisOverlay.None, Nothing, False)
             Case "RiskCommand_CumulativeOverlayAscendingGraph"
-                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.AscendingCdf, Nothing, False)
+                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.CumulativeAscending, Nothing, False)
             Case "RiskCommand_CumulativeOverlayDescendingGraph"
-                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.DescendingCdf, Nothing, False)
+                ResultCommands.DisplayDistributionGraph(DistDisplayFormat.Automatic, DistSecondaryAxisOverlay.CumulativeDescending, Nothing, False)
             Case "RiskCommand_ChangeInOutputStatisticTornadoGraph"
-                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.ChangeInStatistic, Nothing, Nothing, False)
+                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.TornadoChangeInOutputStatistic, Nothing, Nothing, False)
             Case "RiskCommand_RegressionCoefficientTornadoGraph"
-                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.RegressionCoefficients, Nothing, Nothing, False)
+                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.TornadoRegressionCoefficients, Nothing, Nothing, False)
             Case "RiskCommand_RegressionMappedValuesTornadoGraph"
-                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.RegressionMappedValues, Nothing, Nothing, False)
+                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.TornadoRegressionMappedValues, Nothing, Nothing, False)
             Case "RiskCommand_CorrelationCoefficientTornadoGraph"
-                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.CorrelationCoefficients, Nothing, Nothing, False)
+                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.TornadoCorrelationCoefficients, Nothing, Nothing, False)
             Case "RiskCommand_ContributionToVarianceTornado"
-                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.ContributionToVariance, Nothing, Nothing, False)
+                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.TornadoContributionToVariance, Nothing, Nothing, False)
             Case "RiskCommand_ChangeInOutputStatisticSpiderGraph"
-                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.Spider, Nothing, Nothing, False)
+                ResultCommands.DisplaySensitivityGraph(SensitivityGraphType.SpiderChangeInOutputStatistic, Nothing, Nothing, False)
             Case "RiskCommand_ScenarioGraph"
                 ' The parameter is 1-based and the call takes a 0-based index. For example, "1"
                 ' selects index 0.
@@ -505,11 +505,11 @@ Friend Class Command
                 ' An empty array is passed, not Nothing.
                 ResultCommands.DisplayScatterGraphWindow(New SimulatedResultReference() {})
             Case "RiskCommand_SummaryTrendGraph"
-                ResultCommands.DisplaySummaryGraphWindow(SummaryGraphWindowDisplayMode.Trend, New SimulatedResultReference() {})
+                ResultCommands.DisplaySummaryGraphWindow(SummaryGraphWindowDisplayMode.SummaryTrend, New SimulatedResultReference() {})
             Case "RiskCommand_SummaryBoxPlot"
-                ResultCommands.DisplaySummaryGraphWindow(SummaryGraphWindowDisplayMode.BoxPlot, New SimulatedResultReference() {})
+                ResultCommands.DisplaySummaryGraphWindow(SummaryGraphWindowDisplayMode.SummaryBoxPlot, New SimulatedResultReference() {})
             Case "RiskCommand_SummaryLetterValue"
-                ResultCommands.DisplaySummaryGraphWindow(SummaryGraphWindowDisplayMode.LetterValuePlot, New SimulatedResultReference() {})
+                ResultCommands.DisplaySummaryGraphWindow(SummaryGraphWindowDisplayMode.SummaryLetterValue, New SimulatedResultReference() {})
             Case "RiskCommand_ShowSimulationDetailsWindow"
                 ResultCommands.DisplayDetailedStatisticsWindow()
             Case "RiskCommand_ShowSimulationDataWindow"
@@ -522,23 +522,23 @@ Friend Class Command
                 ' Commands defined in RiskMenus_Results_Excel.vb -------------------------------------------------------
 
             Case "RiskCommand_Reports_OutputReport"
-                QuickReport.Start(ReportType.Output)
+                QuickReport.Start(ReportType.OutputsV8)
             Case "RiskCommand_Reports_InputReport"
-                QuickReport.Start(ReportType.Input)
+                QuickReport.Start(ReportType.InputsV8)
             Case "RiskCommand_Reports_SimulationSummary"
-                QuickReport.Start(ReportType.Summary)
+                QuickReport.Start(ReportType.SummaryStatisticsV8)
             Case "RiskCommand_Reports_DetailedStatistics"
-                QuickReport.Start(ReportType.DetailedStatistics)
+                QuickReport.Start(ReportType.DetailedStatisticsV8)
             Case "RiskCommand_Reports_Sensitivities"
-                QuickReport.Start(ReportType.SensitivityAnalysis)
+                QuickReport.Start(ReportType.SensitivitiesV8)
             Case "RiskCommand_Reports_Scenarios"
-                QuickReport.Start(ReportType.ScenarioAnalysis)
+                QuickReport.Start(ReportType.ScenariosV8)
             Case "RiskCommand_Reports_SimulationData"
-                QuickReport.Start(ReportType.Data)
+                QuickReport.Start(ReportType.SimulationData)
             Case "RiskCommand_Reports_TemplateSheets"
                 TemplateSheetDialogController.Display(CType(Nothing, Form))
             Case "RiskCommand_Reports_Multiple"
-                QuickReport.Start(ReportType.Multiple)
+                QuickReport.Start(ReportType.MultipleV8)
 
                 ' Commands defined in RiskMenus_Results...BI ---------------------------------------------------------
 
@@ -629,7 +629,7 @@ Friend Class Command
                 g_Context.OpenWebLocation(GalvatorHTTP.Webinars, False)
                 RepairRibbon()
             Case "ResourcesCommand_VideoLibrary"
-                g_Context.OpenWebLocation(GalvatorHTTP.Video, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.Videos, False)
                 RepairRibbon()
             Case "ResourcesCommand_KnowledgeBase"
                 g_Context.OpenWebLocation(GalvatorHTTP.Knowledgebase, False)

@@ -87,7 +87,7 @@ Friend Class AtRiskMenu
         p_Menu.AddCommand(subMenu, "RiskCommand_OpenUnitTester", "Open Unit Tester...")
         p_Menu.AddCommand(subMenu, "RiskCommand_GenericTest", "Generic Test")
 
-        If FeatureCodeUtil.FeatureCodeEnabled(g_Context.FeatureCodes, Main.FeatureCodes.SRA) Then
+        If FeatureCodeUtil.FeatureCodeEnabled(g_Context.FeatureCodes, Main.FeatureCodes.ScheduleRiskAnalysis) Then
             Dim sraMenu = p_Menu.AddSubMenu(Nothing, "RiskMenu_DevModeSRA", "Schedule Risk Analysis")
             p_Menu.AddCommand(sraMenu, "RiskCommand_SRAImport", "Import")
         End If
@@ -110,7 +110,7 @@ Friend Class AtRiskMenu
         AddOneDTSItem(p_Menu, p_SubMenu, Product.dtFit)
         AddOneDTSItem(p_Menu, p_SubMenu, Product.dtPro)
         AddOneDTSItem(p_Menu, p_SubMenu, Product.dtViewer)
-        AddOneDTSItem(p_Menu, p_SubMenu, Product.evo)
+        AddOneDTSItem(p_Menu, p_SubMenu, Product.Evolver)
     End Sub
 
     Private Shared Sub AddOneDTSItem(p_Menu As GeneralizedMenu, p_SubMenu As GeneralizedMenuItem, p_Product As Product)
@@ -148,7 +148,7 @@ Public Class DeveloperKitHelpMenu
         retVal.AddLocalizedCommand(Nothing, "RiskCommand_ShowDeveloperKitHelp", "ShowDeveloperKitHelp_Caption", "ShowDeveloperKitHelp_ToolTip", True)
         retVal.AddLocalizedCommand(Nothing, "RiskCommand_ShowRISKOptimizerDeveloperKitHelp", "ShowRISKOptimizerDeveloperKitHelp_Caption", "ShowRISKOptimizerDeveloperKitHelp_ToolTip")
 
-        If s_XDKExamples IsNot Nothing Then s_XDKExamples.AppendToExistingMenu("RiskCommand_OpenXDKExampleFile", retVal)
+        If s_XDKExamples IsNot Nothing Then s_XDKExamples.AppendToExistingMenu(g_Context, "RiskCommand_OpenXDKExampleFile", retVal)
 
         Return retVal
     End Function
@@ -191,7 +191,7 @@ Friend Class WelcomeScreenContentNotification
             ' New content stays flagged until the registry records the fetched version as
             ' seen. After that the flag clears, and only the 24-hour timer can start another
             ' fetch.
-            If m_ContentVersion = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.User), "Welcome Screen Content Version", String.Empty) Then
+            If m_ContentVersion = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "Welcome Screen Content Version", String.Empty) Then
                 m_NewContentAvailable = False
                 Return False
             End If
@@ -225,7 +225,7 @@ Friend Class WelcomeScreenContentNotification
             If p_status Then
                 m_ContentVersion = XMLUtil.GetElement(p_XMLContent, "FileVersion")
 
-                If m_ContentVersion <> RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.User), "Welcome Screen Content Version", String.Empty) Then
+                If m_ContentVersion <> RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "Welcome Screen Content Version", String.Empty) Then
                     m_NewContentAvailable = True
                 Else
                     m_NewContentAvailable = False
@@ -247,7 +247,7 @@ Friend Class WelcomeScreenContentNotification
     End Property
 
     Public Overrides Sub Invoke()
-        RiskMenuCommands.DisplayWelcomeScreen(False)
+        RiskMenuCommands.DisplayWelcomeScreen()
     End Sub
 End Class
 
@@ -364,7 +364,7 @@ Friend Class SoftwareUpdateAvailableNotification
         ' the registry is not read again.
         If m_Postponed Then Return False
 
-        If SoftwareUpdateUtil.IsPostponed(g_Context.RootRegistryKey(RegistryBranch.User), "SuppressProductUpdateMessages2") Then
+        If SoftwareUpdateUtil.IsPostponed(g_Context.RootRegistryKey(RegistryBranch.CurrentUser), "SuppressProductUpdateMessages2") Then
             m_Postponed = True
             Return False
         End If

@@ -43,11 +43,11 @@ Public Class CorrelationCommands
                 l_PreMessage = sr.ResourceString("AtMostXInputsCanBeCorrelatedUsingCopulaDialog", l_MaxCorrelations.ToString("N0"))
             Else
                 Select Case p_TypeOfCorrelatedFunctions
-                    Case TypeOfCorrelatedFunctions.Normal
+                    Case TypeOfCorrelatedFunctions.RegularDistribution
                         l_PreMessage = sr.ResourceString("AtMostXInputsCanBeCorrelatedUsingMatrixDialog", l_MaxCorrelations.ToString("N0"))
                     Case TypeOfCorrelatedFunctions.TimeSeries
                         l_PreMessage = sr.ResourceString("AtMostXInputsCanBeCorrelatedUsingTimeSeriesCorrelationDialog", l_MaxCorrelations.ToString("N0"))
-                    Case TypeOfCorrelatedFunctions.Undefined
+                    Case TypeOfCorrelatedFunctions.Unspecified
                         l_PreMessage = sr.ResourceString("AtMostXInputsCanBeCorrelatedUsingDialog", l_MaxCorrelations.ToString("N0"))
                 End Select
             End If
@@ -73,7 +73,7 @@ Public Class CorrelationCommands
             ' Index 0 is the first attachment and stays the default unless the selection matches a
             ' later one.
             Dim l_AttachmentIndex As Integer = 0    ' which attachment was selected
-            If p_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Undefined Then Throw New PalException("The type of correlated functions must be specified.")
+            If p_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Unspecified Then Throw New PalException("The type of correlated functions must be specified.")
 
             Dim sr As New StringServer(LocalizedStringCategory.DialogsM, _
                                        "Correlation_CorrelationCommands", _
@@ -102,7 +102,7 @@ Public Class CorrelationCommands
             If l_CorrDef Is Nothing Then
                 l_NewAttachmentSpecificationList = Nothing
             Else
-                If p_CorrelationMethod = CorrelationMethod.CorrelationMatrix AndAlso l_CorrDef.CorrelationMethod = CorrelationMethod.Copula Then
+                If p_CorrelationMethod = CorrelationMethod.Matrix AndAlso l_CorrDef.CorrelationMethod = CorrelationMethod.Copula Then
                     '' confirm with user, switch from Copula to 
                     If g_Context.DisplayAppYesNoQuery(sr.ResourceString("ConfirmSwitchToUseMatrix")) Then
                         ' Only the old definition is dropped. The attachment list from the
@@ -112,7 +112,7 @@ Public Class CorrelationCommands
                     Else
                         Return (False)
                     End If
-                ElseIf p_CorrelationMethod = CorrelationMethod.Copula AndAlso l_CorrDef.CorrelationMethod = CorrelationMethod.CorrelationMatrix Then
+                ElseIf p_CorrelationMethod = CorrelationMethod.Copula AndAlso l_CorrDef.CorrelationMethod = CorrelationMethod.Matrix Then
                     'Confirm with user, switch from Matrix to Copula
                     If g_Context.DisplayAppYesNoQuery(sr.ResourceString("ConfirmSwitchToUseCopula")) Then
                         l_CorrDef = Nothing
@@ -143,7 +143,7 @@ Public Class CorrelationCommands
                 '' populating info for creating a new correlation definition, but have
                 '' nothing yet to populate (i.e. no list.)
                 Select Case _
-                    CopulaOptionsDialogController.Display(CopulaOptionsDialogMode.CreateNew, currentSelection, Nothing, _
+                    CopulaOptionsDialogController.Display(CopulaOptionsDialogMode.NewCopula, currentSelection, Nothing, _
                                 CorrelationDefinition.MaxNumAttachmentsInInterface(p_CorrelationMethod), _
                                 p_CorrelationMethod, _
                                 p_TypeOfCorrelatedFunctions, _
@@ -152,7 +152,7 @@ Public Class CorrelationCommands
                     Case CopulaOptionsDialogResult.Cancelled
                         Return (False)
 
-                    Case CopulaOptionsDialogResult.NewNameUnusedToOK_DoNotAddInputs
+                    Case CopulaOptionsDialogResult.NewDefitionWithoutInputsRequested
                         ' if there is no specific attachment passed in, create an empty list to pass inputs to.
                         ' (Does not apply to reopening an existing copula def for editing.)
                         l_NewAttachmentSpecificationList = New List(Of CorrelationAttachmentInput)
@@ -175,7 +175,7 @@ Public Class CorrelationCommands
                 l_DefaultCorrelationName = CorrelationDefinition.UnusedDefaultCorrelationName(g_Context, p_CorrelationMethod, _
                                                                  g_Context.ExcelApplication.ActiveWorkbook)
 
-                If p_CorrelationMethod = CorrelationMethod.CorrelationMatrix Then
+                If p_CorrelationMethod = CorrelationMethod.Matrix Then
                     ' The matrix size is the number of inputs, but never less than 2. For example,
                     ' 1 input gives a 2 x 2 matrix and 5 inputs give 5 x 5.
                     l_CorrDef = CorrelationDefinition.CreateNewCorrelationMatrix(g_Context, p_TypeOfCorrelatedFunctions, l_DefaultCorrelationName, _
@@ -238,7 +238,7 @@ Public Class CorrelationCommands
             Dim l_NewAttachmentSpecificationList As List(Of CorrelationAttachmentInput) = Nothing
             If Not CorrelationDefinition.TestCompatibilityOfSelectedRangeWithTypeOfRequestedCorrelationDialog_ShowMessages _
                         _
-                        (g_Context, l_CurrentSelection, CorrelationMethod.CorrelationMatrix, TypeOfCorrelatedFunctions.Normal, _
+                        (g_Context, l_CurrentSelection, CorrelationMethod.Matrix, TypeOfCorrelatedFunctions.RegularDistribution, _
                          False, _
                          l_NewAttachmentSpecificationList, l_CorrDef) Then Return
 
@@ -246,7 +246,7 @@ Public Class CorrelationCommands
             ' correlation is never built over inputs that are already correlated.
             If Not (l_CorrDef Is Nothing) Then
                 ' call the add copula dialog instead
-                DefineCopulaDialogController.Display(l_CorrDef, TypeOfCorrelatedFunctions.Normal)
+                DefineCopulaDialogController.Display(l_CorrDef, TypeOfCorrelatedFunctions.RegularDistribution)
                 Return
             End If
 
@@ -265,7 +265,7 @@ Public Class CorrelationCommands
 
             ' Use the repeated correlation dialog to decide on a set of attachment ranges
             l_AttachmentRange = RepeatedCorrelationOptionsDialogController.Display(l_CurrentSelection, 2000, _
-                                                                                  CorrelationMethod.CorrelationMatrix, _
+                                                                                  CorrelationMethod.Matrix, _
                                                                                   Nothing, _
                                                                                   l_RepeatedCorrelationLayout, _
                                                                                   l_RepeatedCorrelationInstanceNames, _
@@ -282,7 +282,7 @@ Public Class CorrelationCommands
             For i = 0 To l_AttachmentRange.Count - 1
                 ' Auto names count up from "1" in group order, because l_IndexOffset starts at 0.
                 ' Otherwise l_INamesAsStr needs at least as many entries as there are groups.
-                If l_RepeatedCorrelationInstanceNames = RepeatedCorrelationInstanceNames.Auto Then
+                If l_RepeatedCorrelationInstanceNames = RepeatedCorrelationInstanceNames.Integers Then
                     l_IndexOffset = l_IndexOffset + 1
                     l_NewAttachmentInstanceName = (l_IndexOffset).ToString()
                 Else
@@ -296,17 +296,17 @@ Public Class CorrelationCommands
 
             ' Create the correlation definition
             Dim l_DefaultCorrelationName As String
-            l_DefaultCorrelationName = CorrelationDefinition.UnusedDefaultCorrelationName(g_Context, CorrelationMethod.CorrelationMatrix, _
+            l_DefaultCorrelationName = CorrelationDefinition.UnusedDefaultCorrelationName(g_Context, CorrelationMethod.Matrix, _
                                                                                           g_Context.ExcelApplication.ActiveWorkbook)
             ' The matrix dimension comes from the first group alone. For example, groups of 3
             ' inputs give a 3 x 3 matrix, so every group is expected to hold that many inputs.
-            l_CorrDef = CorrelationDefinition.CreateNewCorrelationMatrix(g_Context, TypeOfCorrelatedFunctions.Normal, l_DefaultCorrelationName, _
+            l_CorrDef = CorrelationDefinition.CreateNewCorrelationMatrix(g_Context, TypeOfCorrelatedFunctions.RegularDistribution, l_DefaultCorrelationName, _
                                                                          False, l_AttachmentRange(0).Count, _
                                                                          l_NewAttachmentInstanceCollection, Nothing, Nothing, _
                                                                          Nothing, Nothing, _
                                                                          True, "")
             ' Edit the correlation definition accordingly
-            DefineCopulaDialogController.Display(l_CorrDef, TypeOfCorrelatedFunctions.Normal)
+            DefineCopulaDialogController.Display(l_CorrDef, TypeOfCorrelatedFunctions.RegularDistribution)
         Catch ex As Exception
             Throw
 
@@ -343,7 +343,7 @@ Public Class CorrelationCommands
         If p_CorrDefinition Is Nothing Then
             g_Context.DisplayAppMessage(sr.ResourceString("NoCorrelationInfoFound"))
         Else
-            If p_CorrDefinition.CorrelationMethod = CorrelationMethod.CorrelationMatrix Then
+            If p_CorrDefinition.CorrelationMethod = CorrelationMethod.Matrix Then
                 message = sr.ResourceString("ConfirmRemoveMatrixX", p_CorrDefinition.Name)
             Else
                 message = sr.ResourceString("ConfirmRemoveCopulaX", p_CorrDefinition.Name)
@@ -377,20 +377,20 @@ Public Class CorrelationCommands
                 Dim l_corrName As String = Nothing
 
                 ' If that isn't found, try the other
-                g_Context.ModelScan.ConstructNewCorrelationAttachments(CorrelationMethod.CorrelationMatrix, _
-                                                                       TypeOfCorrelatedFunctions.Normal, _
+                g_Context.ModelScan.ConstructNewCorrelationAttachments(CorrelationMethod.Matrix, _
+                                                                       TypeOfCorrelatedFunctions.RegularDistribution, _
                                                                        p_Range, _
                                                                        1, _
-                                                                       CorrelationDefinition.MaxNumAttachmentsInInterface(CorrelationMethod.CorrelationMatrix), _
+                                                                       CorrelationDefinition.MaxNumAttachmentsInInterface(CorrelationMethod.Matrix), _
                                                                        False, _
                                                                        l_CorrDef, l_corrName)
 
                 If l_CorrDef Is Nothing Then
-                    g_Context.ModelScan.ConstructNewCorrelationAttachments(CorrelationMethod.CorrelationMatrix, _
+                    g_Context.ModelScan.ConstructNewCorrelationAttachments(CorrelationMethod.Matrix, _
                                                                            TypeOfCorrelatedFunctions.TimeSeries, _
                                                                            p_Range, _
                                                                            1, _
-                                                                           CorrelationDefinition.MaxNumAttachmentsInInterface(CorrelationMethod.CorrelationMatrix), _
+                                                                           CorrelationDefinition.MaxNumAttachmentsInInterface(CorrelationMethod.Matrix), _
                                                                            False, _
                                                                            l_CorrDef, l_corrName)
                 End If
@@ -475,8 +475,8 @@ Public Class CorrelationCommands
     ''' Any state other than Enabled, not only Disabled, is switched to Enabled.
     ''' </summary>
     Public Shared Sub ToggleDisableAllCorrelations()
-        Dim l_IsEnabled As Boolean = g_Context.SimulationSettings.CorrelationEnabledState = CorrelationEnabledState.Enabled
-        g_Context.SimulationSettings.CorrelationEnabledState = If(l_IsEnabled, CorrelationEnabledState.Disabled, CorrelationEnabledState.Enabled)
+        Dim l_IsEnabled As Boolean = g_Context.SimulationSettings.CorrelationEnabledState = CorrelationEnabledState.AllCorrelationsEnabled
+        g_Context.SimulationSettings.CorrelationEnabledState = If(l_IsEnabled, CorrelationEnabledState.AllCorrelationsDisabled, CorrelationEnabledState.AllCorrelationsEnabled)
     End Sub
 
 End Class

@@ -39,7 +39,7 @@ Friend Class DataViewerSingleGraphWindowController
 #Region "Methods Implementing Events"
 
     Private Sub DisplayHelp() Handles m_View.DisplayHelp
-        g_Context.DisplayHelp(HelpContext.Results_DataViewer_SimpleGraph)
+        g_Context.DisplayHelp(HelpContext.SingleDataViewerWindow)
     End Sub
 
     Private Sub ChartInExcel(p_Graph As Graph) Handles m_View.ChartInExcel

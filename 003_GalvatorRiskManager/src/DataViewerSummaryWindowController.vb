@@ -114,12 +114,12 @@ Friend Class DataViewerSummaryWindowController
 
     Private Sub DisplayHelp() Handles m_View.DisplayHelp
 
-        g_Context.DisplayHelp(HelpContext.DataViewerOverview)
+        g_Context.DisplayHelp(HelpContext.MultiDataViewerWindow)
 
     End Sub
 
     Private Sub DisplaySummaryColumnConfigurationDialogHelp() Handles m_View.DisplaySummaryColumnConfigurationDialogHelp
-        g_Context.DisplayHelp(HelpContext.DataViewerOverview)
+        g_Context.DisplayHelp(HelpContext.MultiDataViewerWindow)
     End Sub
 
     Private Sub GraphControl_ChartInExcelRequest(sender As Object, e As EventArgs) Handles m_GraphControl.ChartInExcelRequest

@@ -52,7 +52,7 @@ Friend Class DataWindowController
 
 
             .GeneralGroupFields = New RiskFieldInfoCollection("GeneralGroup", Localizer.GridSectionHeader("DXGridData", "General"))
-            .GeneralGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.DisplayName))
+            .GeneralGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Name))
             .GeneralGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Function))
 
             .DataGroupFields = New RiskFieldInfoCollection("DataGroup", Localizer.GridSectionHeader("DXGridData", "Data"))
@@ -263,7 +263,7 @@ Friend Class DataWindowController
         If Not m_View.FocusedResult.Equals(p_SimResultRef) Then
             m_View.FocusedResult = p_SimResultRef
             ' Explore is available only while an actual result is focused.
-            m_View.WindowConfiguration.ExploreEnabled = p_SimResultRef.Type <> SimulatedResultReferenceType.None
+            m_View.WindowConfiguration.ExploreEnabled = p_SimResultRef.Type <> SimulatedResultReferenceType.Unspecified
 
             If m_View.IterationStepModeEnabled Then UpdateIterationStepInfo()
         End If
@@ -327,7 +327,7 @@ Friend Class DataWindowController
 
     Private Sub DisplayFilterDialog() Handles m_View.DisplayFilterDialog
 
-        If m_View.FocusedResult.Type = SimulatedResultReferenceType.None Then
+        If m_View.FocusedResult.Type = SimulatedResultReferenceType.Unspecified Then
 
             'View the filters screen so we can start working with filters
             AllFiltersDialogController.Display(Form)
@@ -413,7 +413,7 @@ Friend Class DataWindowController
         With selection
             .Iteration = m_View.FocusedIteration
 
-            If m_View.FocusedResult.Type = SimulatedResultReferenceType.None Then
+            If m_View.FocusedResult.Type = SimulatedResultReferenceType.Unspecified Then
                 ' With no result focused, nothing is highlighted and the simulation comes from
                 ' the reference itself.
                 .Simulation = m_View.FocusedResult.SimIndex
@@ -545,7 +545,7 @@ Friend Class DataWindowController
         ' Default cursors must be turned off, or Cursor.Current would be overridden.
         e.UseDefaultCursors = False
         If (e.Effect = DragDropEffects.Copy) Then
-            Cursor.Current = If(IsInForm, CustomCursors.GetCustomCursor(CustomCursor.CopyCursor), CustomCursors.GetCustomCursor(CustomCursor.CopyNoDropCursor))
+            Cursor.Current = If(IsInForm, CustomCursors.GetCustomCursor(CustomCursor.CopyCursor), CustomCursors.GetCustomCursor(CustomCursor.NoDrop))
         ElseIf (e.Effect = DragDropEffects.None) Then
             Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.CopyCursor)
         End If

@@ -83,7 +83,7 @@ Public Class DebuggingCommands
             Case "HKCU"
                 l_StartKey = g_Context.RootRegistryKey(RegistryBranch.CurrentUser)
             Case "HKLM"
-                l_StartKey = g_Context.RootRegistryKey(RegistryBranch.HKLM)
+                l_StartKey = g_Context.RootRegistryKey(RegistryBranch.LocalMachine)
             Case Else
                 ' Only the exact, case-sensitive strings "HKCU" and "HKLM" are accepted.
                 ' Nothing and any other text end up here.

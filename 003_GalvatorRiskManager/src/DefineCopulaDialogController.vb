@@ -55,14 +55,14 @@ Friend Class DefineCopulaDialogController : Inherits DialogController
 					' the query text is blank.
 					Dim deletedMessage As String = ""
 					Select Case p_SourceDefinition.CorrelationMethod
-						Case CorrelationMethod.CorrelationMatrix
+						Case CorrelationMethod.Matrix
 							deletedMessage = copulaDialog.Localizer.Message("CorrelationHasBeenDeleted", p_SourceDefinition.Name, Nothing, Nothing)
 						Case CorrelationMethod.Copula
 							deletedMessage = copulaDialog.Localizer.Message("CopulaHasBeenDeleted", p_SourceDefinition.Name, Nothing, Nothing)
 					End Select
-					' DisplayAlertsOffQueryAction.ReturnNo is passed for when alerts are off.
+					' DisplayAlertsOffQueryAction.ReturnFalse is passed for when alerts are off.
 					' A No answer leaves the definition in the model and returns Cancel.
-					If g_Context.DisplayAppYesNoQuery(deletedMessage, DisplayAlertsOffQueryAction.ReturnNo, Nothing) Then
+					If g_Context.DisplayAppYesNoQuery(deletedMessage, DisplayAlertsOffQueryAction.ReturnFalse, Nothing) Then
 						p_SourceDefinition.DeleteFromModel()
 						Return DefineCopulaDialogResult.RemoveExistingCopula
 					End If
@@ -190,7 +190,7 @@ Friend Class DefineCopulaDialogController : Inherits DialogController
 
 									Dim newInputs As List(Of CorrelationAttachmentInput) = Nothing
 									Dim newInstance As CorrelationDefinition = Nothing
-									Dim optionsResult As CopulaOptionsDialogResult = CopulaOptionsDialogController.Display(CopulaOptionsDialogMode.AttachingInputsToExistingDefinition,
+									Dim optionsResult As CopulaOptionsDialogResult = CopulaOptionsDialogController.Display(CopulaOptionsDialogMode.NewInstance,
 																															Nothing, p_InputsAlreadyInDialog,
 																															p_MaxAttachmentCount, m_SourceDefinition.CorrelationMethod, m_TypeOfCorrelatedFunctions, newInputs, newInstance)
 									m_View.CopulaOptionsDialogClosed(optionsResult, newInputs)

@@ -49,6 +49,8 @@ Partial Friend Class DefineDistributionDialogController
     Private m_DistributionRecordDisplayedInGraphManager As Integer = -1
     Private m_PreventEvents As Boolean
     Private m_AllowCheckingFuntionErrorsInCell As Boolean
+    Private m_Callout As CellCallout = Nothing
+    Private m_SerializationRecord As DefineDistributionSerializationRecord
     Private m_ExcelNameInCell As String ' EXAMPLE:    formula has riskuniform(riskname("uniname"), 1, 2) -->  m_ExcelNameInCell = "uniname"
 
 
@@ -65,7 +67,7 @@ Partial Friend Class DefineDistributionDialogController
         Dim isDisplayed As Boolean = False
         Globals.g_ExcelInterface.StopBrowsingResults( False)
         If p_Cell.HasArray AndAlso New Main.ModelFormula(g_Context, p_Cell).IsTimeSeries Then
-            If g_Context.DisplayAppYesNoQuery(g_Context.ResourceString(LocalizedStringCategory.Risk, "Distribution_DefineDistribution_Message_SelectedCellHasTimeSeries"), DisplayAlertsOffQueryAction.ReturnDefaultResponse) = False Then Return False
+            If g_Context.DisplayAppYesNoQuery(g_Context.ResourceString(LocalizedStringCategory.Risk, "Distribution_DefineDistribution_Message_SelectedCellHasTimeSeries"), DisplayAlertsOffQueryAction.UseDefault) = False Then Return False
             isDisplayed = DefineTSDialogController.Display(p_Cell, XLApplication.SelectionRange(g_ExcelApplication))
         Else
             Dim cellContainsDistribution As Boolean = FunctionUtilities.CellContainsRiskDistribution(g_Context, p_Cell)
@@ -291,7 +293,7 @@ Partial Friend Class DefineDistributionDialogController
                     ' Check for untyped input number 
                     ' Ignore numbers used as array indices or in date formulas
                     If ParsedExcelFormulaHelper.FindEncompassingToken(m_ParsedFormula, token.Position.Start,
-                                  ParsedExcelFormula.Token.TokenTypes.Function Or ParsedExcelFormula.Token.TokenTypes.Paren Or ParsedExcelFormula.Token.TokenTypes.LiteralString) Is Nothing Then
+                                  ParsedExcelFormula.Token.TokenTypes.Function Or ParsedExcelFormula.Token.TokenTypes.Expression Or ParsedExcelFormula.Token.TokenTypes.String) Is Nothing Then
                         ' Let me use that numeric value if the selection gets lost
                         Return New FormulaSelectionInformation(TextSegmentFromToken(token), FormulaSelectionType.Number, -1)
                     End If
@@ -317,9 +319,9 @@ Partial Friend Class DefineDistributionDialogController
             Dim selectedToken As ParsedExcelFormula.Token = Nothing
             Dim allowedTokens As ParsedExcelFormula.Token.TokenTypes = ParsedExcelFormula.Token.TokenTypes.Number Or
                                                                        ParsedExcelFormula.Token.TokenTypes.Operator Or
-                                                                       ParsedExcelFormula.Token.TokenTypes.RangeName Or
-                                                                       ParsedExcelFormula.Token.TokenTypes.ReservedWord Or
-                                                                       ParsedExcelFormula.Token.TokenTypes.TextSegment Or
+                                                                       ParsedExcelFormula.Token.TokenTypes.Reference Or
+                                                                       ParsedExcelFormula.Token.TokenTypes.ExcelConstant Or
+                                                                       ParsedExcelFormula.Token.TokenTypes.String Or
                                                                        ParsedExcelFormula.Token.TokenTypes.Unknown Or
                                                                        ParsedExcelFormula.Token.TokenTypes.WhiteSpace
             If p_UserSelection.Length > 0 Then
@@ -584,9 +586,9 @@ Partial Friend Class DefineDistributionDialogController
                 If m_FreeEditingEnabled Then
                     .UIMode = DefineDistributionDialogConfiguration.InterfaceMode.FreeEdit
                 ElseIf m_FormulaSelection Is Nothing OrElse m_FormulaSelection.InputRecordIndex < 0 Then
-                    .UIMode = DefineDistributionDialogConfiguration.InterfaceMode.DistributionSelector
+                    .UIMode = DefineDistributionDialogConfiguration.InterfaceMode.FunctionSelector
                 Else
-                    .UIMode = DefineDistributionDialogConfiguration.InterfaceMode.DistributionPanelEditor
+                    .UIMode = DefineDistributionDialogConfiguration.InterfaceMode.PanelEdit
                 End If
 
                 If Not m_AutoNameHighlightCells Is Nothing Then
@@ -612,9 +614,9 @@ Partial Friend Class DefineDistributionDialogController
                 Select Case .UIMode
                     Case DefineDistributionDialogConfiguration.InterfaceMode.FreeEdit
                         UpdateDialog_FreeEdit(p_UpdateMode)
-                    Case DefineDistributionDialogConfiguration.InterfaceMode.DistributionSelector
+                    Case DefineDistributionDialogConfiguration.InterfaceMode.FunctionSelector
                         UpdateDialog_FunctionSelector(p_UpdateMode, lastUIMode)
-                    Case DefineDistributionDialogConfiguration.InterfaceMode.DistributionPanelEditor
+                    Case DefineDistributionDialogConfiguration.InterfaceMode.PanelEdit
                         UpdateDialog_PanelEdit(p_UpdateMode)
                 End Select
             End With
@@ -663,7 +665,7 @@ Partial Friend Class DefineDistributionDialogController
         End If
         m_View.DistributionSelector.Prompt = prompt
 
-        If p_OLDUIMode <> DefineDistributionDialogConfiguration.InterfaceMode.DistributionSelector Then
+        If p_OLDUIMode <> DefineDistributionDialogConfiguration.InterfaceMode.FunctionSelector Then
             m_View.SetFocusToDistSelector()
         End If
     End Sub
@@ -700,7 +702,7 @@ Partial Friend Class DefineDistributionDialogController
         With m_View.Configuration
             .ReplaceFormulaSelectionEnabled = (m_FormulaSelection IsNot Nothing)
             .AppendDistributionEnabled = (.UIMode <> DefineDistributionDialogConfiguration.InterfaceMode.FreeEdit)
-            .RemoveSelectedDistributionEnabled = (inputRecord IsNot Nothing) AndAlso (.UIMode = DefineDistributionDialogConfiguration.InterfaceMode.DistributionPanelEditor)
+            .RemoveSelectedDistributionEnabled = (inputRecord IsNot Nothing) AndAlso (.UIMode = DefineDistributionDialogConfiguration.InterfaceMode.PanelEdit)
         End With
     End Sub
 
@@ -799,7 +801,7 @@ Partial Friend Class DefineDistributionDialogController
             ' riskname("Cell9") + riskMakeInput( riskExponential()) 
             If p_Index = 0 Then
                 If p_ReplaceWholeExpression AndAlso Not m_DistPanel.Distribution(0) Is Nothing AndAlso
-                   m_DistPanel.Distribution(0).Parameterization.DistributionType = DT.Core.FitLib.DistributionType.RiskMAKEINPUT Then
+                   m_DistPanel.Distribution(0).Parameterization.DistributionType = DT.Core.FitLib.DistributionType.MakeInput Then
                     If String.IsNullOrEmpty(m_Formula) Then Exit Sub
 
                     Dim outerFunctionText As String = StringUtil.RemoveLeadingString(m_Formula, "=")
@@ -1190,7 +1192,7 @@ Partial Friend Class DefineDistributionDialogController
             If XLApplication.IsExcelErrorValue(m_Cell.Value) Then
                 ' Declining restores the original formula and leaves the window open, because
                 ' p_ActuallyCloseWindow is still False.
-                If Not g_Context.DisplayAppYesNoQuery(Localizer.Message("ThisFormulaGeneratesError"), DisplayAlertsOffQueryAction.ReturnDefaultResponse) Then
+                If Not g_Context.DisplayAppYesNoQuery(Localizer.Message("ThisFormulaGeneratesError"), DisplayAlertsOffQueryAction.UseDefault) Then
                     'Replace the formula if they click no, because the attempted write will usually clear it or replace it with an unparsable version
                     XLRange.SetFormulaXLocal(g_Context, m_Cell, m_OriginalFormula)
                     Exit Sub
@@ -1231,7 +1233,7 @@ Partial Friend Class DefineDistributionDialogController
             Dim isMakeInput As Boolean = False
             For Each ir As Main.DefineDistributionInputRecord In m_SerializationRecord.InputRecords
                 serialTakenFromSerializationRecord.Add(ir.Input.FunctionName)
-                If ir.Input.Definition.Parameterization.DistributionType = DT.Core.FitLib.DistributionType.RiskMAKEINPUT Then
+                If ir.Input.Definition.Parameterization.DistributionType = DT.Core.FitLib.DistributionType.MakeInput Then
                     isMakeInput = True
                 End If
             Next

@@ -68,7 +68,7 @@ Friend Class DefineTSDialogController
 
     Public Shared Function Display(ByVal p_SourceCell As ExcelApp.Range, ByRef p_SeriesRange As ExcelApp.Range) As Boolean
         Dim validForPdfReport As Boolean = If(g_SRAMain IsNot Nothing, g_SRAMain.ValidateInputRange(p_SourceCell, True), False)
-        Using l_Form As New ModelUI.DefineTimeSeriesDialog(g_Context, MainUI.IDefineTSDialog.InterfaceMode.[New], p_SeriesRange)
+        Using l_Form As New ModelUI.DefineTimeSeriesDialog(g_Context, MainUI.IDefineTSDialog.InterfaceMode.FunctionSelector, p_SeriesRange)
             Return (New DefineTSDialogController(l_Form, p_SourceCell, p_SeriesRange)).DisplayDialog(p_SeriesRange)
         End Using ' l_Form
     End Function
@@ -130,7 +130,7 @@ Friend Class DefineTSDialogController
         End Try
         ' Only the first time-series function in the cell's formula is edited. A formula that
         ' fails to parse or has none leaves the dialog in create mode.
-        Dim l_RS = l_OriginalFormula.RiskFunctions.FirstOrDefault(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.TimeSeriesFunction))
+        Dim l_RS = l_OriginalFormula.RiskFunctions.FirstOrDefault(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction))
         If l_RS Is Nothing Then
             Return
         End If
@@ -143,7 +143,7 @@ Friend Class DefineTSDialogController
             Dim l_Redraw As Boolean = m_View.Redraw
             Try
                 m_View.Redraw = False
-                m_View.UIMode = MainUI.IDefineTSDialog.InterfaceMode.Edit
+                m_View.UIMode = MainUI.IDefineTSDialog.InterfaceMode.PanelEdit
                 ' The definition is cached under its ModelId so reselecting the same model
                 ' later reuses it.
                 m_Definitions.Add(m_CurrentDefinition.ModelId, m_CurrentDefinition)
@@ -276,7 +276,7 @@ Friend Class DefineTSDialogController
                 m_SyncData = m_CurrentDefinition.GetResolvedSyncData(False, l_SyncIndex, l_DoNotPromptAboutLargeSyncRanges.GetValueOrDefault(), l_IsOutOfSync) ' We don't want to actually recalc
             Catch ex As Exception
                 If l_DoNotPromptAboutLargeSyncRanges Is Nothing AndAlso l_IsOutOfSync Then ' tell user sync range is large, asking for confirmation, and giving option of not asking again
-                    Dim l_ConfirmSelection = Context.DisplayAppYesNoQuery(Localizer.Message("AllowLargeSyncRanges", 250000, Integer.MaxValue), DisplayAlertsOffQueryAction.Allow)
+                    Dim l_ConfirmSelection = Context.DisplayAppYesNoQuery(Localizer.Message("AllowLargeSyncRanges", 250000, Integer.MaxValue), DisplayAlertsOffQueryAction.ReturnTrue)
                     Select Case l_ConfirmSelection
                         Case True
                             l_DoNotPromptAboutLargeSyncRanges = True
@@ -383,7 +383,7 @@ Friend Class DefineTSDialogController
         Dim l_Redraw As Boolean = m_View.Redraw
         Try
             m_View.Redraw = False
-            m_View.UIMode = MainUI.IDefineTSDialog.InterfaceMode.Edit
+            m_View.UIMode = MainUI.IDefineTSDialog.InterfaceMode.PanelEdit
 
             ' UIMode is still switched to Edit when the same model is reselected. The Finally
             ' restores Redraw on this early return.
@@ -437,7 +437,7 @@ Friend Class DefineTSDialogController
     End Sub
 
     Private Function ValidateSeriesRange(p_SeriesRange As ExcelApp.Range, ByRef errorMsg As String) As Boolean
-        errorMsg = XLRange.ValidateSelection(g_Context, XLRange.ToDialogDisplayString(p_SeriesRange), 1, 0, 1, 0, 0, 0, strictTestingForOverfilledRange:=False, checkForConditionalFormulaCols:=False, ignoreLeadingMissing:=False)
+        errorMsg = XLRange.ValidateSelection(g_Context, XLRange.ToDialogDisplayString(p_SeriesRange), 1, 0, 1, 0, 0, 0)
         ' An empty or whitespace message means the range is valid.
         Return String.IsNullOrWhiteSpace(errorMsg)
     End Function
@@ -625,7 +625,7 @@ Friend Class DefineTSDialogController
     Private Sub View_DisplayHelp(ByVal p_HelpContext As Main.HelpContext) Handles m_View.DisplayHelp
         ' A non-positive help context falls back to the dialog's own help topic.
         If (p_HelpContext <= 0) Then
-            p_HelpContext = HelpContext.DefineTimeSeries
+            p_HelpContext = HelpContext.TimeSeriesDefine
         End If
         g_Context.DisplayHelp(p_HelpContext)
     End Sub

@@ -15,6 +15,10 @@ Friend Class DeprecatedFunctionalityNotification
 
   Private m_DeprecatedFunctionalities As IEnumerable(Of DeprecatedFuntionality)
 
+  Public Sub New(p_DeprecatedFunctionalities As IEnumerable(Of DeprecatedFuntionality))
+    m_DeprecatedFunctionalities = p_DeprecatedFunctionalities
+  End Sub
+
   ''' <summary>
   ''' Always returns True, whatever the update source, so this notification counts as active on
   ''' every update.
@@ -50,7 +54,7 @@ Friend Class DeprecatedFunctionalityNotification
       Else
 
         p_Message += vbCrLf + p_StringServer.ResourceString("ConfirmHideNotification", Nothing, Nothing, Nothing)
-        p_DisableAllMessages = g_Context.DisplayAppYesNoQuery(p_Message, DisplayAlertsOffQueryAction.AutoCancel, Nothing)
+        p_DisableAllMessages = g_Context.DisplayAppYesNoQuery(p_Message, DisplayAlertsOffQueryAction.ReturnCancel, Nothing)
 
         If p_DisableAllMessages Then
           Dim p_BlockList As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.UserPreferences),

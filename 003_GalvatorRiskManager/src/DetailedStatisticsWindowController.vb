@@ -34,20 +34,20 @@ Class DetailedStatisticsWindowController
             .GeneralGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.SimCount))
 
             .StatisticGroupFields = New RiskFieldInfoCollection("StatisticGroup", Localizer.GridSectionHeader("DXGridStats", "Statistics"))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskMean))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskStdDev))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskVar))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Mean))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.StdDeviation))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Variance))
             .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskCoeffOfVar))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskMedian))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskMode))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskSkewness))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskKurtosis))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Median))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Mode))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Skewness))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Kurtosis))
             .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskErrorMean))
-            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.RiskMin))
+            .StatisticGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Minimum))
 
             .FilterGroupFields = New RiskFieldInfoCollection("FilterGroup", Localizer.GridSectionHeader("DXGridStats", "Filters"))
             .FilterGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.FilterCount) With {.AllowEdit = False})
-            .FilterGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.FilterPtsExcl) With {.AllowEdit = False})
+            .FilterGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.FilteredValues) With {.AllowEdit = False})
             .FilterGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.FilterIsEmpty) With {.AllowEdit = False})
             .FilterGroupFields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.FilterDesc))
 
@@ -56,7 +56,7 @@ Class DetailedStatisticsWindowController
 
         ' Focuses the first output of simulation 0, or the first input when there are no
         ' outputs.
-        m_View.FocusedResult = New SimulatedResultReference(If(g_Context.SimulationResults.NumOutputs > 0, SimulatedResultReferenceType.Output, SimulatedResultReferenceType.Input), 0, 0)
+        m_View.FocusedResult = New SimulatedResultReference(If(g_Context.SimulationResults.NumOutputs > 0, SimulatedResultReferenceType.SimulatedOutput, SimulatedResultReferenceType.SimulatedInput), 0, 0)
     End Sub
 
     Private WithEvents m_View As IDetailedStatisticsWindow
@@ -166,7 +166,7 @@ Class DetailedStatisticsWindowController
 
                 'We do not have (or no longer have) a simulated result object
                 ' to display so just reset the window to display the "Display Result" message.
-                m_View.FocusedResult = New SimulatedResultReference(SimulatedResultReferenceType.Output, 0, 0)
+                m_View.FocusedResult = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, 0, 0)
                 ' Falls back to output 0 of simulation 0 when the previous result cannot be
                 ' found.
                 Return False
@@ -243,7 +243,7 @@ Class DetailedStatisticsWindowController
         ' ExploreEnabled is recomputed only when the focused result changes.
         If Not m_View.FocusedResult.Equals(p_SimResultRef) Then
             m_View.FocusedResult = p_SimResultRef
-            m_View.WindowConfiguration.ExploreEnabled = p_SimResultRef.Type <> SimulatedResultReferenceType.None
+            m_View.WindowConfiguration.ExploreEnabled = p_SimResultRef.Type <> SimulatedResultReferenceType.Unspecified
         End If
     End Sub
 
@@ -253,7 +253,7 @@ Class DetailedStatisticsWindowController
 
     Private Sub DisplayFilterDialog() Handles m_View.DisplayFilterDialog
         ' With no focused result the dialog covers all filters, not one result.
-        If m_View.FocusedResult.Type = SimulatedResultReferenceType.None Then
+        If m_View.FocusedResult.Type = SimulatedResultReferenceType.Unspecified Then
             AllFiltersDialogController.Display(Form)
         Else
             SingleFilterDialogController.Display(g_Context.SimulationResults.SimulatedResult(m_View.FocusedResult), Form)
@@ -292,7 +292,7 @@ Class DetailedStatisticsWindowController
                 g_ExcelInterface.StopBrowsingResults(False)
             End If
             ' A static colour scheme exports cell values.
-            .DevExReport.ExportAsValue = (l_ReportObject.DevExReport.ColorScheme = ReportColorScheme.Static)
+            .DevExReport.ExportAsValue = (l_ReportObject.DevExReport.ColorScheme = ReportColorScheme.Plain)
         End With
 
         m_View.GenerateReport(l_ReportObject)

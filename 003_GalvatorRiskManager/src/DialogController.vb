@@ -25,6 +25,12 @@ Friend Class DialogController
     Protected Overridable Sub OnFormClosed()
     End Sub
 
+    ''' <summary>Ends the modal dialog with the given result (what DisplayModalDialog returns).</summary>
+    Protected Sub Close(ByVal p_Result As DialogResult)
+        Form.DialogResult = p_Result
+        If Form.Visible AndAlso Not Form.Modal Then Form.Close()
+    End Sub
+
     ''' <summary>Redraws the dialog after its data changed.</summary>
     Public Overridable Sub UpdateWindow()
         Form.Refresh()

@@ -304,14 +304,14 @@ Friend Class DistributionArtistWindowController
                     Exit Sub
 
                     ' General, Cumul, Discrete and AntiCumul
-                Case DistributionType.RiskCumul, DistributionType.RiskDiscrete, DistributionType.RiskGeneral,
-                        DistributionType.RiskAntiCumul
+                Case DistributionType.Cumul, DistributionType.Discrete, DistributionType.General,
+                        DistributionType.CumulD
 
                     Select Case l_Definition.Parameterization.DistributionType
-                        Case DistributionType.RiskGeneral : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.General
-                        Case DistributionType.RiskCumul : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.CDF
-                        Case DistributionType.RiskAntiCumul : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.CCDF
-                        Case DistributionType.RiskDiscrete : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.Discrete
+                        Case DistributionType.General : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.General
+                        Case DistributionType.Cumul : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.Cumul
+                        Case DistributionType.CumulD : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.CumulD
+                        Case DistributionType.Discrete : m_DistributionArtistConfiguration.DistributionFormat = ArtistCurveFormat.Discrete
                     End Select
 
                     ' Arguments 0 and 1 of these table types are taken as the minimum and maximum.
@@ -334,7 +334,7 @@ Friend Class DistributionArtistWindowController
                     Next
 
                     ' Discrete uniform
-                Case DistributionType.RiskDUniform
+                Case DistributionType.DUniform
 
                     If l_TableX.Length <= 0 Then
                         Throw New PalDisplayableException("Empty X-Table")
@@ -354,7 +354,7 @@ Friend Class DistributionArtistWindowController
                     Next
 
                 ' Histogram
-                Case DistributionType.RiskRelative
+                Case DistributionType.Histogram
 
                     If l_TableP.Length <= 0 Then
                         Throw New PalDisplayableException("Empty P-Table")
@@ -651,7 +651,7 @@ Friend Class DistributionArtistWindowController
                 Select Case m_CDFCacheFormat
                     Case ArtistCurveFormat.General : Me.ChangeDistributionFormat_GeneralSource(p_NewFormat)
                     Case ArtistCurveFormat.Histogram : Me.ChangeDistributionFormat_HistogramSource(p_NewFormat)
-                    Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF : Me.ChangeDistributionFormat_CumulativeSource(p_NewFormat)
+                    Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD : Me.ChangeDistributionFormat_CumulativeSource(p_NewFormat)
                     Case ArtistCurveFormat.Discrete : Me.ChangeDistributionFormat_DiscreteSource(p_NewFormat)
                     Case Else : Throw New ArgumentOutOfRangeException("CDFCacheFormat")
                 End Select
@@ -740,7 +740,7 @@ Friend Class DistributionArtistWindowController
     ''' <param name="p_Height">Display height which can be sent to the drawing function</param>
     Private Sub GetBackgroundImage(p_Width As Integer, p_Height As Integer) Handles m_View.UpdateArtistBackgroundImage
         With m_View.DialogConfiguration()
-            Using l_RiskDistributionGraph As New DistributionGraph(GraphUsage.DistributionArtist, String.Empty, g_Context)
+            Using l_RiskDistributionGraph As New DistributionGraph(GraphUsage.Normal, String.Empty, g_Context)
                 l_RiskDistributionGraph.Title.MainText = .DistributionName
                 If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess Then
                     l_RiskDistributionGraph.Title.DescriptionText = Localizer.MiscText("EmptyGraphDescription", Nothing, Nothing, Nothing)
@@ -767,14 +767,14 @@ Friend Class DistributionArtistWindowController
                     GraphAxis.NiceTickSpacing(.Minimum, .Maximum, True, True, m_GraphMinimumX, m_GraphMaximumX, m_GraphNumTicks)
                     m_GraphTickInterval = (m_GraphMaximumX - m_GraphMinimumX) / (m_GraphNumTicks - 1)
                 End If
-                Dim l_ScaleX As ScaleFactor = ScaleFactor.NoScaling
+                Dim l_ScaleX As ScaleFactor = ScaleFactor.None
                 ' A temporary uniform curve over the range lets the graph compute an X scale
                 ' factor. The curve is removed again before drawing. Date axes skip this and use
                 ' no scaling.
                 If Not .DateMode Then
                     ' Put in some dummy curves so GetOptimalScale can work.
                     Dim l_ParentCurveShadow As New DistributionDataSource(String.Format("RiskUniform({0}, {1})", .Minimum, .Maximum))
-                    l_RiskDistributionGraph.Curves.Add(CurveType.Linear, l_ParentCurveShadow, "", -1)
+                    l_RiskDistributionGraph.Curves.Add(CurveType.LineCurve, l_ParentCurveShadow, "", -1)
                     l_RiskDistributionGraph.CalculateManually()
                     l_ScaleX = l_RiskDistributionGraph.XAxis.ScaleFactor
                     l_RiskDistributionGraph.Curves.RemoveAt(0)
@@ -789,7 +789,7 @@ Friend Class DistributionArtistWindowController
                 ' The Y axis runs from 0 to 1 for every format except histograms.
                 l_RiskDistributionGraph.YAxis.Maximum = If(.DistributionFormat = ArtistCurveFormat.Histogram, MAX_NUM_ARTIST_POINTS, 1)
                 l_RiskDistributionGraph.YAxis.NumTicks = 5
-                l_RiskDistributionGraph.YAxis.ScaleFactor = ScaleFactor.NoScaling
+                l_RiskDistributionGraph.YAxis.ScaleFactor = ScaleFactor.None
 
                 l_RiskDistributionGraph.Delimiters.Visible = False
 
@@ -824,7 +824,7 @@ Friend Class DistributionArtistWindowController
         Dim l_Index As Integer
         Select Case m_View.DialogConfiguration.DistributionFormat
             ' CDF and CCDF values are probabilities and are never rescaled.
-            Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF : Exit Sub
+            Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD : Exit Sub
             Case ArtistCurveFormat.General, ArtistCurveFormat.Discrete
 
                 ' The largest value is scaled to 1.0, e.g. 0.2, 0.5, 0.25 become 0.4, 1.0, 0.5. A
@@ -930,7 +930,7 @@ Friend Class DistributionArtistWindowController
                     End If
                 End If
 
-            Case ArtistCurveFormat.General, ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+            Case ArtistCurveFormat.General, ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
 
                 ' Is the cursor near a data point?
                 '---------------------------------
@@ -949,12 +949,12 @@ Friend Class DistributionArtistWindowController
                     ' Boundary_Max, which moves only the bound. Otherwise Boundary_Min, which
                     ' stretches all points with the bound.
                     p_SelectionIndex = 1
-                    p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF, 1, 0)))) <= closestSelectionMargin,
+                    p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)))) <= closestSelectionMargin,
                                         DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max, DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min))
                     Return (CInt(p_SelectionMode) <> 0)
                 ElseIf Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Maximum)) <= closestSelectionMargin Then
                     p_SelectionIndex = 2
-                    p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF, 1, 0)))) <= closestSelectionMargin,
+                    p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)))) <= closestSelectionMargin,
                                         DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max, DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min))
                     Return (CInt(p_SelectionMode) <> 0)
                 End If
@@ -1108,14 +1108,14 @@ Friend Class DistributionArtistWindowController
     ''' </summary>
     Private Sub EnforceMonotonicity(p_ReferencePoint As Integer)
         Dim l_Reference As Double = m_DataValues(1, p_ReferencePoint - 1)
-        If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF Then
+        If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Then
             For index As Integer = 1 To p_ReferencePoint - 1
                 If m_DataValues(1, index - 1) > l_Reference Then m_DataValues(1, index - 1) = l_Reference
             Next index
             For index As Integer = p_ReferencePoint + 1 To m_View.DialogConfiguration.NumberOfPoints
                 If m_DataValues(1, index - 1) < l_Reference Then m_DataValues(1, index - 1) = l_Reference
             Next index
-        ElseIf m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF Then
+        ElseIf m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD Then
             For index As Integer = 1 To p_ReferencePoint - 1
                 If m_DataValues(1, index - 1) < l_Reference Then m_DataValues(1, index - 1) = l_Reference
             Next index
@@ -1245,16 +1245,16 @@ Friend Class DistributionArtistWindowController
                         ' Each histogram row is bar start, bar end and height.
                         l_ClipText += l_MinX & vbTab & l_MaxX & vbTab & Math.Round(m_DataValues(0, index - 1), 3)
                     Next
-                Case ArtistCurveFormat.General, ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+                Case ArtistCurveFormat.General, ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                     ' Curves add an end row on each side: (Minimum, 1 for CCDF else 0) and
                     ' (Maximum, 1 for CDF else 0).
-                    l_ClipText = m_View.DialogConfiguration.Minimum & vbTab & CStr(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF, 1, 0))
+                    l_ClipText = m_View.DialogConfiguration.Minimum & vbTab & CStr(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD, 1, 0))
                     For index As Integer = 1 To m_View.DialogConfiguration.NumberOfPoints
                         l_ClipText += vbNewLine
                         l_ClipText += m_DataValues(0, index - 1) & vbTab & Math.Round(m_DataValues(1, index - 1), 3)
                     Next
                     l_ClipText += vbNewLine
-                    l_ClipText += m_View.DialogConfiguration.Maximum & vbTab & CStr(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF, 1, 0))
+                    l_ClipText += m_View.DialogConfiguration.Maximum & vbTab & CStr(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0))
                 Case ArtistCurveFormat.Discrete
                     For index As Integer = 1 To m_View.DialogConfiguration.NumberOfPoints
                         If index <> 1 Then l_ClipText += vbNewLine
@@ -1293,8 +1293,8 @@ Friend Class DistributionArtistWindowController
             ' the plot bottom; CCDF starts at 1, the plot top. Discrete starts at the press Y. The
             ' first step then interpolates from this anchor to the press point.
             Case ArtistCurveFormat.General : m_DrawingData.SetValue(m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height, m_CurrentDrawingPosition)
-            Case ArtistCurveFormat.CDF : m_DrawingData.SetValue(m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height, m_CurrentDrawingPosition)
-            Case ArtistCurveFormat.CCDF : m_DrawingData.SetValue(m_PlotAreaRectangle.Top, m_CurrentDrawingPosition)
+            Case ArtistCurveFormat.Cumul : m_DrawingData.SetValue(m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height, m_CurrentDrawingPosition)
+            Case ArtistCurveFormat.CumulD : m_DrawingData.SetValue(m_PlotAreaRectangle.Top, m_CurrentDrawingPosition)
             Case ArtistCurveFormat.Histogram : m_DrawingData.SetValue(m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height, m_CurrentDrawingPosition)
             Case ArtistCurveFormat.Discrete : m_DrawingData.SetValue(vbY, m_CurrentDrawingPosition)
         End Select
@@ -1322,7 +1322,7 @@ Friend Class DistributionArtistWindowController
             Select Case m_View.InteractionState
                 Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand, DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess
                     Select Case m_View.DialogConfiguration.DistributionFormat
-                        Case ArtistCurveFormat.General, ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+                        Case ArtistCurveFormat.General, ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                             Me.DrawingPane_PaintXYCurve()
                         Case ArtistCurveFormat.Histogram
                             Me.DrawingPane_PaintHistogram()
@@ -1578,9 +1578,9 @@ Friend Class DistributionArtistWindowController
             l_PointCount = m_View.DialogConfiguration.NumberOfPoints + 2
             ReDim p_DrawingPoints(1, l_PointCount - 1)
             p_DrawingPoints(0, 0) = Me.DataXToDrawingX(m_View.DialogConfiguration.Minimum)
-            p_DrawingPoints(1, 0) = Me.DataYtoDrawingY(If(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF, 1, 0))
+            p_DrawingPoints(1, 0) = Me.DataYtoDrawingY(If(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD, 1, 0))
             p_DrawingPoints(0, l_PointCount - 1) = Me.DataXToDrawingX(m_View.DialogConfiguration.Maximum)
-            p_DrawingPoints(1, l_PointCount - 1) = Me.DataYtoDrawingY(If(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF, 1, 0))
+            p_DrawingPoints(1, l_PointCount - 1) = Me.DataYtoDrawingY(If(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0))
         Else
             ' Without end points, column 0 is left unused, so point i stays at index i, the same
             ' 1-based numbering as selections. Returns n.
@@ -1653,11 +1653,11 @@ Friend Class DistributionArtistWindowController
         If vbY > m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height Then vbY = m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height
         ' CDF: the Y pixel may not move below the previous one, so the drawn CDF never decreases.
         ' CCDF: it may not move above it, so the drawn CCDF never increases.
-        If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF Then
+        If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Then
             ' CDF; Fill-in
             '-------------
             If vbY > CInt(m_DrawingData.GetValue(m_CurrentDrawingPosition)) Then vbY = CInt(m_DrawingData.GetValue(m_CurrentDrawingPosition))
-        ElseIf m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF Then
+        ElseIf m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD Then
             ' CCDF; Fill-in
             '-------------
             If vbY < CInt(m_DrawingData.GetValue(m_CurrentDrawingPosition)) Then vbY = CInt(m_DrawingData.GetValue(m_CurrentDrawingPosition))
@@ -1690,9 +1690,9 @@ Friend Class DistributionArtistWindowController
         ' The curve is closed at the maximum: density, CCDF and histogram fall to 0 at the plot
         ' bottom, CDF reaches 1 at the plot top, and discrete keeps the release Y.
         Select Case m_View.DialogConfiguration.DistributionFormat
-            Case ArtistCurveFormat.General, ArtistCurveFormat.CCDF, ArtistCurveFormat.Histogram
+            Case ArtistCurveFormat.General, ArtistCurveFormat.CumulD, ArtistCurveFormat.Histogram
                 m_DrawingData.SetValue(m_PlotAreaRectangle.Top + m_PlotAreaRectangle.Height, m_DrawingMaxIndex)
-            Case ArtistCurveFormat.CDF : m_DrawingData.SetValue(m_PlotAreaRectangle.Top, m_DrawingMaxIndex)
+            Case ArtistCurveFormat.Cumul : m_DrawingData.SetValue(m_PlotAreaRectangle.Top, m_DrawingMaxIndex)
             Case ArtistCurveFormat.Discrete : m_DrawingData.SetValue(vbY, m_DrawingMaxIndex)
             Case Else
                 Throw New PalException("Distribution Artist unexpected DistributionFormat enum at DrawingOperation_End")
@@ -1702,7 +1702,7 @@ Friend Class DistributionArtistWindowController
 
         Dim l_DrawingDataIndex As Integer
         Select Case m_View.DialogConfiguration.DistributionFormat
-            Case ArtistCurveFormat.General, ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+            Case ArtistCurveFormat.General, ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                 ReDim m_DataValues(1, m_View.DialogConfiguration.NumberOfPoints - 1)
                 For l_Index As Integer = 1 To m_View.DialogConfiguration.NumberOfPoints
                     ' Curves take n samples at interior positions i / (n + 1); the ends are the
@@ -1749,8 +1749,8 @@ Friend Class DistributionArtistWindowController
 
         ' The boundary dots sit at Y = 1 for the CCDF minimum and the CDF maximum, and at 0
         ' otherwise.
-        Dim l_MinY As Double = IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF, 1, 0)
-        Dim l_MaxY As Double = IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF, 1, 0)
+        Dim l_MinY As Double = IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD, 1, 0)
+        Dim l_MaxY As Double = IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)
 
         Using l_SysBrush As New SolidBrush(Drawing.Color.Gray)
             Using l_Brush As New SolidBrush(p_Color)
@@ -2029,7 +2029,7 @@ Friend Class DistributionArtistWindowController
                 ' point.
                 Me.EnforceMonotonicity(m_SelectionIndex)
                 m_DragTooltipText = Localizer.MiscText("GraphDragXCoordinate", Me.XDisplayText(Me.RoundValueToScaler(l_DragX, -1)), Nothing, Nothing) + "    "
-                If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF Or m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF Then
+                If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Or m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD Then
                     m_DragTooltipText += Localizer.MiscText("GraphDragPCoordinate", CStr(Math.Round(l_DragY, 3)), Nothing, Nothing)
                 Else
                     m_DragTooltipText += Localizer.MiscText("GraphDragYCoordinate", CStr(Math.Round(l_DragY, 3)), Nothing, Nothing)
@@ -2050,7 +2050,7 @@ Friend Class DistributionArtistWindowController
 
                 m_DragTooltipText = Localizer.MiscText("GraphDragXCoordinate", Me.XDisplayText(Me.RoundValueToScaler(l_DragX, -1)), Nothing, Nothing) + "    "
 
-                If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF Or m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF Then
+                If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Or m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD Then
                     m_DragTooltipText += Localizer.MiscText("GraphDragPCoordinate", CStr(Math.Round(l_DragY, 3)), Nothing, Nothing)
                 Else
                     m_DragTooltipText += Localizer.MiscText("GraphDragYCoordinate", CStr(Math.Round(l_DragY, 3)), Nothing, Nothing)
@@ -2148,7 +2148,7 @@ Friend Class DistributionArtistWindowController
                 For index As Integer = 1 To m_CDFCacheNumPoints
                     m_DataValues(0, index - 1) = m_CDFCacheData(1, index - 1)
                 Next index
-            Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+            Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                 ReDim m_DataValues(1, m_CDFCacheNumPoints - 1)
                 Dim l_PreviousX As Double
                 Dim l_PreviousY As Double
@@ -2178,7 +2178,7 @@ Friend Class DistributionArtistWindowController
                 l_Sum = l_Sum + (Me.m_View.DialogConfiguration.Maximum - l_CurrentX) * (l_CurrentY / 2.0)
                 For index As Integer = 0 To m_CDFCacheNumPoints - 1
                     m_DataValues(1, index) = m_DataValues(1, index) / l_Sum
-                    If p_NewFormat = ArtistCurveFormat.CCDF Then
+                    If p_NewFormat = ArtistCurveFormat.CumulD Then
                         m_DataValues(1, index) = 1.0 - m_DataValues(1, index)
                     End If
                 Next index
@@ -2204,7 +2204,7 @@ Friend Class DistributionArtistWindowController
                     m_DataValues(0, index) = (l_Min + l_Max) / 2.0
                     m_DataValues(1, index) = m_CDFCacheData(0, index)
                 Next index
-            Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+            Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                 ' A single bar becomes one point at the midpoint with probability 0.5.
                 If m_CDFCacheNumPoints <= 1 Then
                     m_View.DialogConfiguration.NumberOfPoints = 1
@@ -2232,7 +2232,7 @@ Friend Class DistributionArtistWindowController
                         m_DataValues(1, index) = m_DataValues(1, index) / l_Sum
                     Next
                 End If
-                If p_NewFormat = ArtistCurveFormat.CCDF Then
+                If p_NewFormat = ArtistCurveFormat.CumulD Then
                     For index As Integer = 0 To m_View.DialogConfiguration.NumberOfPoints - 1
                         m_DataValues(1, index) = 1.0 - m_DataValues(1, index)
                     Next
@@ -2263,7 +2263,7 @@ Friend Class DistributionArtistWindowController
         Select Case p_NewFormat
             ' The target here always differs from the snapshot format, so this branch only
             ' converts between CDF and CCDF, using 1 - p.
-            Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+            Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                 ReDim m_DataValues(1, m_CDFCacheNumPoints - 1)
                 For index As Integer = 0 To m_CDFCacheNumPoints - 1
                     m_DataValues(0, index) = m_CDFCacheData(0, index)
@@ -2318,7 +2318,7 @@ Friend Class DistributionArtistWindowController
                     m_DataValues(0, index) = m_CDFCacheData(1, index)
                 Next
                 Me.FunctionPoints_Normalize()
-            Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+            Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
 
                 ' If we can, fill out the distribution with extra points to give steps.
                 '-----------------------------------------------
@@ -2360,7 +2360,7 @@ Friend Class DistributionArtistWindowController
                     ' Dividing by the total makes the last step reach 1.0 even when the
                     ' probabilities do not sum to 1.
                     m_DataValues(1, index) = m_DataValues(1, index) / l_Sum
-                    If p_NewFormat = ArtistCurveFormat.CCDF Then
+                    If p_NewFormat = ArtistCurveFormat.CumulD Then
                         m_DataValues(1, index) = 1.0 - m_DataValues(1, index)
                     End If
                 Next
@@ -2390,7 +2390,7 @@ Friend Class DistributionArtistWindowController
                         If m_DataValues(1, index) <> 0.0 Then Return False
                     Next
                     l_Degenerate = True
-                Case ArtistCurveFormat.CDF, ArtistCurveFormat.CCDF
+                Case ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                     l_Degenerate = False
                 Case Else
                     Throw New ArgumentOutOfRangeException("DistributionFormat")
@@ -2404,15 +2404,15 @@ Friend Class DistributionArtistWindowController
         Dim l_Handle As IntPtr = FitLib.DistNew()
         Select Case m_View.DialogConfiguration.DistributionFormat
             Case ArtistCurveFormat.General
-                FitLib.DistDefault(l_Handle, DistributionType.RiskGeneral)
-            Case ArtistCurveFormat.CDF
-                FitLib.DistDefault(l_Handle, DistributionType.RiskCumul)
-            Case ArtistCurveFormat.CCDF
-                FitLib.DistDefault(l_Handle, DistributionType.RiskAntiCumul)
+                FitLib.DistDefault(l_Handle, DistributionType.General)
+            Case ArtistCurveFormat.Cumul
+                FitLib.DistDefault(l_Handle, DistributionType.Cumul)
+            Case ArtistCurveFormat.CumulD
+                FitLib.DistDefault(l_Handle, DistributionType.CumulD)
             Case ArtistCurveFormat.Histogram
-                FitLib.DistDefault(l_Handle, DistributionType.RiskRelative)
+                FitLib.DistDefault(l_Handle, DistributionType.Histogram)
             Case ArtistCurveFormat.Discrete
-                FitLib.DistDefault(l_Handle, DistributionType.RiskDiscrete)
+                FitLib.DistDefault(l_Handle, DistributionType.Discrete)
             Case Else
                 Throw New PalException("Distribution Artist unexpected RiskArtistCurveFormat enum at ConstructRiskFunction")
         End Select
@@ -2538,8 +2538,8 @@ Friend Class DistributionArtistWindowController
 
             ' Should we add a new point?
             If (m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.General Or
-                m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF Or
-                m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CCDF) And
+                m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Or
+                m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD) And
                 m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.None And
                 l_Inbounds And
                 m_View.DialogConfiguration.NumberOfPoints < MAX_NUM_ARTIST_POINTS Then
@@ -2653,7 +2653,7 @@ Friend Class DistributionArtistWindowController
     Private Sub FitCurve()
         If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then
             ' Only the zero-valued format and CDF can be fitted. Any other format shows a warning.
-            If CInt(m_View.DialogConfiguration.DistributionFormat) <> 0 And Not m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF Then
+            If CInt(m_View.DialogConfiguration.DistributionFormat) <> 0 And Not m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Then
                 DirectCast(g_Context, WinFormsProductContext).DisplayFormMessage(CType(m_View, System.Windows.Forms.Form), Me.Localizer.Message("FitDataPointsWarning", Nothing, Nothing, Nothing), Nothing)
             Else
                 Try
@@ -2667,7 +2667,7 @@ Friend Class DistributionArtistWindowController
                         l_ActiveFormPoints(1, i) = m_DataValues(1, i - 1)
                     Next
                     l_ActiveFormPoints(0, m_View.DialogConfiguration.NumberOfPoints + 1) = m_View.DialogConfiguration.Maximum
-                    l_ActiveFormPoints(1, m_View.DialogConfiguration.NumberOfPoints + 1) = CType(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CDF, 1, 0), Double)
+                    l_ActiveFormPoints(1, m_View.DialogConfiguration.NumberOfPoints + 1) = CType(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0), Double)
                     ' X values are made strictly increasing by nudging repeats to the previous
                     ' value plus range / 1e8. For example, 0..10 gives a step of 1e-7.
                     For index As Integer = 2 To m_View.DialogConfiguration.NumberOfPoints + 2

@@ -45,7 +45,7 @@ Public Class DistributionFitting
 
             ' Yes keeps the existing definition and No drops it so a new one is built below.
             ' Cancel abandons the command, and any other result keeps the existing one.
-            Select Case g_Context.DisplayAppYesNoCancelQuery(msg, DT.CoreUI.DisplayAlertsOffQueryAction.Cancel, Nothing)
+            Select Case g_Context.DisplayAppYesNoCancelQuery(msg, DT.CoreUI.DisplayAlertsOffQueryAction.ReturnCancel, Nothing)
                 Case DialogResult.Cancel
                     Return
                 Case DialogResult.Yes

@@ -33,7 +33,7 @@ Friend Class ExcelAutoSaveNotification
   Public Overrides Sub Invoke()
     ' A Yes opens the auto-save help topic. Any other answer does nothing.
     If g_Context.DisplayAppYesNoQuery(g_Context.ResourceString(LocalizedStringCategory.RiskNotification, "Notification_AutoSaveOn_QueryForMoreInfo", Nothing, Nothing, Nothing, Nothing),
-                                       DisplayAlertsOffQueryAction.AutoCancel, Nothing) Then
+                                       DisplayAlertsOffQueryAction.ReturnCancel, Nothing) Then
       g_Context.DisplayHelp(HelpContext.ExcelAutoSave)
     End If
   End Sub

@@ -264,7 +264,7 @@ Friend Class ExcelEventHandler : Implements IDisposable
             ' 'Save user color formatting preferences here if have
             ' any changes to be saved.
 
-            If Globals.g_ExcelInterface?.UIMode = InterfaceMode.Normal Then
+            If Globals.g_ExcelInterface?.UIMode = InterfaceMode.StandardOperation Then
                 ' Colour formatting is saved only in Normal mode. When the interface is Nothing,
                 ' the comparison yields Nothing, which If treats as False.
                 Globals.g_ExcelInterface.ColorCellsManager.HandleBeforeSaveEvent(Wb)
@@ -399,7 +399,7 @@ Friend Class ExcelEventHandler : Implements IDisposable
             ' Selection changes are handled only in the Disabled or Normal modes. In any other
             ' mode, such as Blocking, they are dropped.
             If (Globals.g_ExcelInterface.UIMode <> InterfaceMode.Disabled) And
-              (Globals.g_ExcelInterface.UIMode <> InterfaceMode.Normal) Then
+              (Globals.g_ExcelInterface.UIMode <> InterfaceMode.StandardOperation) Then
                 Exit Sub
             End If
 

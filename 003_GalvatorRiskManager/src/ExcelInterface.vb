@@ -86,7 +86,7 @@ Public Class ExcelInterface
 
 	Friend Sub Shutdown()
 		' Closed is set first so any Update triggered during teardown returns immediately.
-		m_UIMode = InterfaceMode.Closed
+		m_UIMode = InterfaceMode.ApplicationTerminating
 		g_Context.UIMode = m_UIMode
 		If m_EventHandler IsNot Nothing Then
 			m_EventHandler.Dispose()
@@ -192,7 +192,7 @@ Public Class ExcelInterface
 			g_Context.UIMode = p_NewMode
 			' Leaving BrowseResults closes the browse window, except when moving to
 			' MutedPostSimulationPreResponse, which keeps the controller alive.
-			If oldMode = InterfaceMode.BrowseResults And m_BrowseWindowController IsNot Nothing And p_NewMode <> InterfaceMode.MutedPostSimulationPreResponse Then
+			If oldMode = InterfaceMode.BrowsingResults And m_BrowseWindowController IsNot Nothing And p_NewMode <> InterfaceMode.MutedPostSimulationPreResponse Then
 				StopBrowsingResultsInternal()
 			End If
 			Update(False, True, p_DoNotRecalculateExcel)
@@ -212,7 +212,7 @@ Public Class ExcelInterface
 		Select Case m_UIMode
 			Case InterfaceMode.Disabled, _
 			InterfaceMode.MutedPostSimulationPreResponse, _
-			InterfaceMode.Closed
+			InterfaceMode.ApplicationTerminating
 				'--- Do nothing
 			Case Else
 
@@ -235,7 +235,7 @@ Public Class ExcelInterface
 					' Notifications and ribbon are refreshed only while Excel's main window is
 					' in the foreground.
 					If WindowAPI.GetForegroundWindow() = XLApplication.Hwnd(g_ExcelApplication) Then
-						ribbonPendingUpdate = m_Notifications.Update(XLUtil.NotificationCollection.UpdateSource.Excel)
+						ribbonPendingUpdate = m_Notifications.Update(NotificationCollection.UpdateSource.AsynchronousTimer)
 						m_Ribbon.Update(ribbonPendingUpdate)
 					End If
 				End If
@@ -254,7 +254,7 @@ Public Class ExcelInterface
 	   Optional ByVal p_DoNotRecalculateExcel As Boolean = False)
 		' Update does nothing while Disabled or Closed, which covers construction before
 		' SetUIMode and everything after Shutdown.
-		If m_UIMode = InterfaceMode.Disabled Or m_UIMode = InterfaceMode.Closed Then
+		If m_UIMode = InterfaceMode.Disabled Or m_UIMode = InterfaceMode.ApplicationTerminating Then
 			Return
 		End If
 
@@ -277,7 +277,7 @@ Public Class ExcelInterface
 
 			If m_Hidden = False Then
 				' Update notifications
-				m_Notifications.Update(XLUtil.NotificationCollection.UpdateSource.Force)
+				m_Notifications.Update(NotificationCollection.UpdateSource.ProductUIUpdate)
 			End If
 
 			'--- Update all menus / ribbon
@@ -319,7 +319,7 @@ Public Class ExcelInterface
 		g_DebugLog.WriteText("UpdateStandardRecalc")
 		'--- Clear all results if necessary
 		Select Case m_UIMode
-			Case InterfaceMode.Standard, InterfaceMode.BrowseResults
+			Case InterfaceMode.StandardOperation, InterfaceMode.BrowsingResults
 				' Only Standard and BrowseResults touch the native recalc settings. Every
 				' other mode reports that no recalculation is needed.
 				Return If(IterationStepMode, UpdateStandardRecalc_StepMode(), UpdateStandardRecalc_NonStepMode())
@@ -333,12 +333,12 @@ Public Class ExcelInterface
 
 		Dim cur As RSK5_NORMAL_EXCEL_RECALC_SETTINGS = RSK5_GetNormalExcelRecalcSettings(g_Context.HVars)
 		Dim req As RSK5_NORMAL_EXCEL_RECALC_SETTINGS
-		req.UseRandomSamples = CInt(IIf(g_Simulation.Settings.StdRecalcBehavior = StandardRecalcBehavior.UseSampledValues, 1, 0))
+		req.UseRandomSamples = CInt(IIf(g_Simulation.Settings.StdRecalcBehavior = StandardRecalcBehavior.RandomValues, 1, 0))
 		Select Case g_Simulation.Settings.StdRecalcWithoutRiskStatic
 			Case StaticValueType.CurrentValue : req.StaticValuesSamplingType = SamplingTypes.CurrentValue
 			Case StaticValueType.DefinedValue : req.StaticValuesSamplingType = SamplingTypes.DefinedValue
-			Case StaticValueType.Mean : req.StaticValuesSamplingType = SamplingTypes.Mean
-			Case StaticValueType.Percentile : req.StaticValuesSamplingType = SamplingTypes.Percentile
+			Case StaticValueType.TrueExpectedValue : req.StaticValuesSamplingType = SamplingTypes.TrueExpectedValue
+			Case StaticValueType.Percentile : req.StaticValuesSamplingType = SamplingTypes.PDF_P_TO_X
 			' An unmapped value throws out of Update. The Finally block there still closes the
 			' log indent.
 			Case Else : Throw New InvalidOperationException("Unexpected Standard Recalc Mode")
@@ -416,7 +416,7 @@ Public Class ExcelInterface
 			doEnable = False
 		Else
 			Select Case m_UIMode
-				Case InterfaceMode.DuringSimulation, InterfaceMode.Standard, InterfaceMode.BrowseResults, InterfaceMode.TableView
+				Case InterfaceMode.Simulating, InterfaceMode.StandardOperation, InterfaceMode.BrowsingResults, InterfaceMode.TableView
 					'--- Responds to SimulationStateChanged = Running or not-running
 					doEnable = True
 				Case InterfaceMode.MutedPreSimulationPreResponse, InterfaceMode.MutedPostSimulationPreResponse
@@ -488,7 +488,7 @@ Public Class ExcelInterface
 		' In MutedPostSimulationPreResponse the window is shown but the mode is left
 		' unchanged.
 		If Me.m_UIMode <> InterfaceMode.MutedPostSimulationPreResponse Then
-			SetUIMode(InterfaceMode.BrowseResults)
+			SetUIMode(InterfaceMode.BrowsingResults)
 		End If
 	End Sub
 
@@ -501,7 +501,7 @@ Public Class ExcelInterface
 	Private Function PreferredInitialBrowseResult(ByVal p_Cell As Excel.Range) As SimulatedResult
 		Try
 			' A result referenced directly by the cell takes precedence over the sheet search.
-			Dim resultRef As SimulatedResultReference? = g_Context.SimulationResults.SimulatedResultReferenceFromCell(p_Cell, SimulatedResultReferenceType.Any, -1, 0, False)
+			Dim resultRef As SimulatedResultReference? = g_Context.SimulationResults.SimulatedResultReferenceFromCell(p_Cell, SimulatedResultReferenceType.Auto, -1, 0, False)
 			If resultRef.HasValue Then
 				Return g_Context.SimulationResults.SimulatedResult(resultRef.Value, -1)
 			End If
@@ -509,8 +509,8 @@ Public Class ExcelInterface
 			'--- Create an initial browse mode result in the vicinity of the selected cell
 			'--- If there is more than one output on the sheet we cannot know which is best
 			'--- choose the first.
-			Dim allResults As DT.RunResults = g_Context.SimulationResults.NativeResults
-			Dim book As DT.Workbook = allResults.Workbooks(XLRange.ParentWorkbook(p_Cell).Name)
+			Dim allResults As DT.Simulation.Excel.RunResults = g_Context.SimulationResults.NativeResults
+			Dim book As DT.Simulation.Excel.Workbook = allResults.Workbooks(XLRange.ParentWorkbook(p_Cell).Name)
 			Dim curBookIdx As Integer = book.Index
 			Dim curSheetIdx As Integer = book.Worksheets(XLRange.ParentWorksheet(p_Cell).Name).Index
 			Dim bestGuessOutputIdx As Integer = -1
@@ -518,8 +518,8 @@ Public Class ExcelInterface
 			' same workbook is kept, e.g. outputs 0 and 2 in this workbook, neither on this
 			' sheet, yield output 2.
 			For outputIdx As Integer = 0 To g_Context.SimulationResults.NumOutputs - 1
-				Dim nativeOutput As DT.OutputWithRunResults = allResults.Outputs(outputIdx)
-				If DirectCast(nativeOutput, DT.Output).WorkbookIndex = curBookIdx Then
+				Dim nativeOutput As DT.Simulation.Excel.OutputWithRunResults = allResults.Outputs(outputIdx)
+				If DirectCast(nativeOutput, DT.Simulation.Excel.Output).WorkbookIndex = curBookIdx Then
 					bestGuessOutputIdx = outputIdx
 					If nativeOutput.WorksheetIndex = curSheetIdx Then
 						'--- A better estimate
@@ -550,8 +550,8 @@ Public Class ExcelInterface
 		' The controller is cleared first, so SetUIMode below finds no controller and does not
 		' try to close the window again.
 		StopBrowsingResultsInternal(p_FromWindowCloseEvent)
-		If m_UIMode = InterfaceMode.BrowseResults Then
-			g_ExcelInterface.SetUIMode(InterfaceMode.Standard)
+		If m_UIMode = InterfaceMode.BrowsingResults Then
+			g_ExcelInterface.SetUIMode(InterfaceMode.StandardOperation)
 		End If
 	End Sub
 
@@ -580,7 +580,7 @@ Public Class ExcelInterface
 				' controller is marked as the browse mode controller.
 				m_BrowseWindowController.BrowseModeController = False
 				m_BrowseWindowController = Nothing
-				g_ExcelInterface.SetUIMode(InterfaceMode.Standard)
+				g_ExcelInterface.SetUIMode(InterfaceMode.StandardOperation)
 			End If
 		Else
 			If m_BrowseWindowController IsNot Nothing Then
@@ -588,7 +588,7 @@ Public Class ExcelInterface
 			End If
 			p_NewBrowseWindowController.BrowseModeController = True
 			m_BrowseWindowController = p_NewBrowseWindowController
-			g_ExcelInterface.SetUIMode(InterfaceMode.BrowseResults)
+			g_ExcelInterface.SetUIMode(InterfaceMode.BrowsingResults)
 		End If
 	End Sub
 
@@ -598,13 +598,13 @@ Public Class ExcelInterface
 
 	Friend Sub ProcessSelectionChange(ByVal p_Cell As Excel.Range)
 		Select Case UIMode
-			Case InterfaceMode.Standard
+			Case InterfaceMode.StandardOperation
 
 				'--- Update window windows
 				If g_SRAMain IsNot Nothing Then g_SRAMain.ExcelSelectionChanged(p_Cell)
 				CheckFunctionErrorsInCell(p_Cell)
 
-			Case InterfaceMode.BrowseResults
+			Case InterfaceMode.BrowsingResults
 				'--- Update browse results window
 				If m_BrowseWindowController IsNot Nothing Then m_BrowseWindowController.BrowseModeSelectedCellChanged(p_Cell)
 
@@ -617,10 +617,10 @@ Public Class ExcelInterface
 
 	Friend Sub ProcessCellChange(ByVal p_Cell As Excel.Range)
 		Select Case UIMode
-			Case InterfaceMode.Standard
+			Case InterfaceMode.StandardOperation
 				CheckFunctionErrorsInCell(p_Cell)
 				UpdateSRATemplateCells(p_Cell)
-			Case InterfaceMode.BrowseResults
+			Case InterfaceMode.BrowsingResults
 				CheckFunctionErrorsInCell(p_Cell)
 				UpdateSRATemplateCells(p_Cell)
 		End Select
@@ -673,7 +673,7 @@ Public Class ExcelInterface
 		m_PreventRecursion = True
 
 		'--- Determine and set the status bar message (if any)  
-		Dim statusBarText As String = ModelUI.ModelCommands.CheckFunctionErrorsInCell(p_Cell)
+		Dim statusBarText As String = ModelCommands.CheckFunctionErrorsInCell(p_Cell)
 		If Not String.IsNullOrEmpty(statusBarText) Then
 			g_Context.DebugLog.WriteText("About to set Status Bar with text: " + statusBarText)
 			XLApplication.SetStatusBar(g_ExcelApplication, statusBarText)

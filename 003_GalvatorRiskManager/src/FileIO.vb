@@ -77,7 +77,7 @@ Friend Class FileIO
 
         ' Only an explicit False counts as having no settings; any other result goes on to read
         ' them.
-        If SimulationSettings.WorkbookContainsSettings(g_Context, p_RiskWB.Workbook) = Galvator.DT.SimulationCore.ThreeStateBoolean.kBooleanFalse Then
+        If SimulationSettings.WorkbookContainsSettings(g_Context, p_RiskWB.Workbook) = Galvator.DT.Native.TriBool.no Then
             If wbOrderringIrrelevant Then
                 ' A lone workbook without settings gets defaults. The flag then lets the next
                 ' workbook's settings load without asking.
@@ -191,7 +191,7 @@ doneWhatIfSettings:
 
             g_Context.DebugLog.WriteText("RunResults object created.", False)
 
-            Dim results As New SimulationResults(g_Context, runResults, ResultsRunStatus.kResultsFromGoodRun, Nothing, False)
+            Dim results As New SimulationResults(g_Context, runResults, ResultsRunStatus.SavedData, Nothing, False)
 
             g_Context.DebugLog.WriteText("SimulationResults object created.", False)
 
@@ -207,7 +207,7 @@ doneWhatIfSettings:
 
             Dim runResults As New ExcelDataTools.RunResults(g_Context.NativeContext)
 
-            Dim results As New SimulationResults(g_Context, runResults, ResultsRunStatus.kResultsFromGoodRun, Nothing, False)
+            Dim results As New SimulationResults(g_Context, runResults, ResultsRunStatus.SavedData, Nothing, False)
 
             Return results
         End If
@@ -239,13 +239,13 @@ doneWhatIfSettings:
                               stringServer.ResourceString("SavingWorkbookInformation"))
         errorMessage = ""
         Try
-            g_Simulation.Settings.SaveToWorkbook(p_RiskWB.Workbook)
+            g_Simulation.Settings.SaveToWorkbook(p_RiskWB.Workbook, True)
         Catch ex As Exception
             errorMessage &= stringServer.ResourceString("UnableToWriteSimulationSettings")
         End Try
 
         Try
-            g_Simulation.WhatIfAnalysisSettings.SaveToWorkbook(p_RiskWB.Workbook)
+            g_Simulation.WhatIfAnalysisSettings.SaveToWorkbook(p_RiskWB.Workbook, True)
         Catch ex As Exception
             errorMessage &= stringServer.ResourceString("UnableToWriteWhatIfAnalysisSettings")
         End Try
@@ -273,10 +273,10 @@ doneWhatIfSettings:
                     ' For caller-supplied settings, 200 * 1024 * 1024 = 209,715,200 bytes is the
                     ' limit for storing in the workbook. A larger estimate throws and is reported
                     ' as a results-write failure.
-                    If (p_SimDataStorageSettings.Location = ResultsStorage.kResultsStorageWorkbook) AndAlso (g_Context.NativeContext.EstimateResultsFileSize() >= 200 * 1024 * 1024) Then
+                    If (p_SimDataStorageSettings.Location = ResultsStorage.SaveInWorkbook) AndAlso (g_Context.NativeContext.EstimateResultsFileSize() >= 200 * 1024 * 1024) Then
                         Throw New InvalidOperationException("Simulation results too large to save in workbook.")
                     End If
-                    If (p_SimDataStorageSettings.Location = ResultsStorage.kResultsStorageExternalFile) AndAlso (String.IsNullOrEmpty(p_SimDataStorageSettings.ExternalFileName)) Then
+                    If (p_SimDataStorageSettings.Location = ResultsStorage.SaveToExternalFile) AndAlso (String.IsNullOrEmpty(p_SimDataStorageSettings.ExternalFileName)) Then
                         ' This is the same path LoadSimulationDataIfAppropriate checks when the
                         ' workbook opens.
                         p_SimDataStorageSettings.ExternalFileName = p_RiskWB.DefaultExternalSimFilePath
@@ -285,14 +285,14 @@ doneWhatIfSettings:
                 ' The interactive path returns Nothing when no results should be saved.
                 If (p_SimDataStorageSettings IsNot Nothing) Then
                     Select Case p_SimDataStorageSettings.Location
-                        Case ResultsStorage.kResultsStorageNothing
+                        Case ResultsStorage.NeverSave
                             ' nop
-                        Case ResultsStorage.kResultsStorageExternalFile
+                        Case ResultsStorage.SaveToExternalFile
                             RskLib.RSK7_SaveReviewFile(g_Context.HVars, p_SimDataStorageSettings.ExternalFileName)
                             ' Once set, later interactive saves return Nothing instead of asking
                             ' again.
                             g_Context.SimulationResults.HasBeenSavedToExternalFile = True
-                        Case ResultsStorage.kResultsStorageWorkbook
+                        Case ResultsStorage.SaveInWorkbook
                             p_RiskWB.SimulationDataWriteToWorkbook(g_Simulation.Results)
                         Case Else
                             ' Caught below and reported as a results-write failure, like any other
@@ -334,15 +334,15 @@ doneWhatIfSettings:
         If Not g_Simulation.Results.WorkbookHasResults(p_RiskWB.Workbook) Then Return Nothing
         If g_Simulation.Results.HasBeenSavedToExternalFile Then Return Nothing
 
-        If g_Context.Preferences.ResultsStorage = ResultsStorage.kResultsStorageNothing Then Return Nothing
+        If g_Context.Preferences.ResultsStorage = ResultsStorage.NeverSave Then Return Nothing
 
         ' A decline is remembered per simulation GUID, so repeated saves of the same run do not
         ' ask again.
         If p_RiskWB.UserDeclineSaveResultsForSimulationGUID = p_SimResults.SimulationGUID Then Return Nothing
         Dim ResultsSize As Long = g_Context.NativeContext.EstimateResultsFileSize()
         '   If the results are smaller than the maximum file size, save to the workbook
-        If (g_Context.Preferences.ResultsStorage = ResultsStorage.kResultsStorageWorkbook) And (ResultsSize < 200 * 1024 * 1024) Then
-            Return New SimulationDataStorageSettings(p_RiskWB.Workbook, ResultsStorage.kResultsStorageWorkbook, Nothing, ResultsSize)
+        If (g_Context.Preferences.ResultsStorage = ResultsStorage.SaveInWorkbook) And (ResultsSize < 200 * 1024 * 1024) Then
+            Return New SimulationDataStorageSettings(p_RiskWB.Workbook, ResultsStorage.SaveInWorkbook, Nothing, ResultsSize)
         End If
 
         '   Case 1: Simulation potentially modifies the location
@@ -354,18 +354,18 @@ doneWhatIfSettings:
         '           If current size < 200MB, make location Workbook, save
         '           If current size >=200MB, make location External file, ask for file after save dialog and save
         If p_RiskWB.SimulationDataExistsInWorkbook(p_SimResults.NativeResults.SimulationGUID) Then
-            Return New SimulationDataStorageSettings(p_RiskWB.Workbook, ResultsStorage.kResultsStorageWorkbook, Nothing, ResultsSize)
+            Return New SimulationDataStorageSettings(p_RiskWB.Workbook, ResultsStorage.SaveInWorkbook, Nothing, ResultsSize)
         End If
 
         Dim simDataStorageSettings As SimulationDataStorageSettings = p_RiskWB.SimulationDataStorageSettings
         ' Results too large for the workbook default to an external file before the dialog opens.
-        If (ResultsSize >= 200 * 1024 * 1024) And (simDataStorageSettings.Location = ResultsStorage.kResultsStorageWorkbook) Then
-            simDataStorageSettings.Location = ResultsStorage.kResultsStorageExternalFile
+        If (ResultsSize >= 200 * 1024 * 1024) And (simDataStorageSettings.Location = ResultsStorage.SaveInWorkbook) Then
+            simDataStorageSettings.Location = ResultsStorage.SaveToExternalFile
         End If
         '   Perform the dialog that determines where to save the results.
         SaveSimulationDataDialogController.Display(simDataStorageSettings, ResultsSize)
         ' The dialog's choice is read back from the same settings object it was given.
-        If simDataStorageSettings.Location = ResultsStorage.kResultsStorageNothing Then
+        If simDataStorageSettings.Location = ResultsStorage.NeverSave Then
             p_RiskWB.UserDeclineSaveResultsForSimulationGUID = p_SimResults.SimulationGUID
         End If
         ' Stored on the workbook so the next dialog starts from this choice.

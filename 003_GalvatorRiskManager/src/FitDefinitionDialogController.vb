@@ -26,7 +26,7 @@ Partial Friend Class FitDefinitionDialogController
         Using l_Form = New ModelUI.FitDefinitionDialog(g_Context)
             ' Without the fitting licence a predefined-distribution fit cannot be edited. The
             ' user gets a message, and the dialog is never shown.
-            If Not g_Context.PackFeatureIsLicensed(PackFeature.enumPackFeatureDistributionFitting) AndAlso p_FitDefinition.FitMethod = FitMethod.Predefined Then
+            If Not g_Context.PackFeatureIsLicensed(PackFeature.DistributionFitting) AndAlso p_FitDefinition.FitMethod = FitMethod.PredefinedDistributions Then
                 g_Context.DisplayAppMessage(l_Form.Localizer.Message("CannotDisplayDialogForPredefinedDistributions", Nothing, Nothing, Nothing), False, Nothing)
                 Return FitDefinitionDialogResult.ValidationFailedBeforeDisplaying
             End If
@@ -46,6 +46,7 @@ Partial Friend Class FitDefinitionDialogController
 #Region "Private members"
     Private WithEvents m_View As IFitDefinitionDialog
     Private m_DeleteExistingFit As Boolean = False
+    Private m_FitDefinition As FitDefinition = Nothing
 #End Region
 
 #Region "FitDefinitionDialogController overrides"

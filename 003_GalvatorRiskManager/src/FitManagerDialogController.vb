@@ -23,6 +23,8 @@ Partial Class FitManagerDialogController
     ''' </summary>
     ''' <remarks></remarks>
     Private m_CreateBatchFit As Boolean
+    ' The fit chosen for the action that runs after the dialog closes (go to an existing fit).
+    Private m_ActionFitDefinition As FitDefinition
 
     ''' <summary>
     ''' Holds the <see cref="IFitManagerDialog"/> view assigned to this controller.
@@ -162,7 +164,7 @@ Partial Class FitManagerDialogController
 
             ' If the fit is in a different workbook and we can switch active workbooks via excel apis, 
             '  we do that. Otherwise we need to set the range and make the dialog modal again.
-            Dim _CanSwitchWBs As Boolean = XLApplication.VersionNaive(_App) >= XLApplication.ExcelVersion.Excel2013
+            Dim _CanSwitchWBs As Boolean = XLApplication.VersionNaive(_App) >= XLMajorVersion.Excel2013
             ' The selection is deferred through CloseTemporarily only on Excel 2013 or later
             ' and only when the fit's workbook is not the active one. Otherwise the range is
             ' selected directly with the dialog open.

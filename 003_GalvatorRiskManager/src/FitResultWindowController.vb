@@ -58,9 +58,9 @@ Friend Class FitResultWindowController
         m_ViewConfiguration = m_View.WindowConfiguration
         With m_ViewConfiguration
             .FitResults = p_FitResults
-            .RefitOptionAvailable = (p_FitResults.FitDefinition.DataSource = FitDataSource.UserDistribution)
-            .ActiveView = FitResultWindowView.FitComparisonGraph
-            .DistributionDisplayFormat = DistDisplayFormat.Pdf
+            .RefitOptionAvailable = (p_FitResults.FitDefinition.DataSource = FitDataSource.ArtistWindowData)
+            .ActiveView = FitResultWindowView.FitComparison
+            .DistributionDisplayFormat = DistDisplayFormat.Density
             .FitRankingMethod = m_FitResults.FitDefinition.BestFitSelectorStatistic
             .BootstrapResultsAvailable = m_FitResults.BootstrapEnabled
         End With
@@ -229,7 +229,7 @@ Friend Class FitResultWindowController
             ' The bootstrap views show only the first selected fit, so multiple selection is
             ' turned off for them. This runs while m_PreventEvents is True, so any selection
             ' change it triggers does not re-enter this method.
-            m_FitSelector.AllowMultipleSelections = Not (activeView = FitResultWindowView.BootstrapParameter Or activeView = FitResultWindowView.BootstrapGOF)
+            m_FitSelector.AllowMultipleSelections = Not (activeView = FitResultWindowView.BootstrapConfidenceIntervals Or activeView = FitResultWindowView.BootstrapGoodnessOfFit)
 
             '-------------------------------------------------------------------------
             ' Get a list of fit results that we want to show
@@ -245,15 +245,15 @@ Friend Class FitResultWindowController
             ' and then validate the UI for the mode.
             '-----------------------------------------------------------------------
             Select Case m_View.WindowConfiguration.ActiveView
-                Case FitResultWindowView.FitComparisonGraph
+                Case FitResultWindowView.FitComparison
                     UpdateWindow_FitComparison(selectedFits)
-                Case FitResultWindowView.PPPlotGraph
+                Case FitResultWindowView.PPGraph
                     UpdateWindow_PPGraph(selectedFits)
-                Case FitResultWindowView.QQPlotGraph
+                Case FitResultWindowView.QQGraph
                     UpdateWindow_QQGraph(selectedFits)
-                Case FitResultWindowView.BootstrapGOF
+                Case FitResultWindowView.BootstrapGoodnessOfFit
                     UpdateWindow_BootstrapGOF(firstFit)
-                Case FitResultWindowView.BootstrapParameter
+                Case FitResultWindowView.BootstrapConfidenceIntervals
                     UpdateWindow_BootstrapConfidenceIntervals(firstFit)
                 Case Else
                     ' This exception is caught by the handler below and shown as an update
@@ -279,6 +279,34 @@ Friend Class FitResultWindowController
     End Sub
 
     ''' <summary>
+    ''' Update GUI from FitResults object for the fit comparison view
+    ''' </summary>
+    ''' <param name="p_SelectedFits">Full set of selected fits</param>
+    ''' <remarks></remarks>
+    Private Sub UpdateWindow_FitComparison(ByVal p_SelectedFits As IEnumerable(Of FitResult))
+        '-----------------------------------------------------------------------
+        ' Create the specialized view if we haven't yet
+        '-----------------------------------------------------------------------
+        If (m_ComparisonGraphManager Is Nothing) Then
+            m_ComparisonGraphManager = New FitComparisonGraphManager(g_Context, _
+                    m_FitResults.FitInput, _
+                    m_ComparisonGraphSerialization, _
+                    True, False)
+        End If
+
+        '-----------------------------------------------------------------------
+        ' Update the specialized view with our selected results (plural now)
+        '-----------------------------------------------------------------------
+        m_ComparisonGraphManager.FitResults = p_SelectedFits
+        m_ComparisonGraphManager.Update()
+
+        '-----------------------------------------------------------------------
+        ' Install this graph into the window
+        '-----------------------------------------------------------------------
+        m_GraphControl.Graph = m_ComparisonGraphManager.DistributionGraph
+    End Sub
+
+    ''' <summary>
     ''' Update GUI from FitResults object for PP Plot view
     ''' </summary>
     ''' <param name="p_SelectedFits">Full set of selected fits</param>
@@ -291,7 +319,7 @@ Friend Class FitResultWindowController
             ' The PP manager is created once and takes m_PPGraphSerialization at that moment.
             ' Changing that field later has no effect until a reset disposes the manager.
             m_PPGraphManager = New FitPPQQGraphManager(g_Context, _
-                    FitPPQQGraphManager.PlotType.PP, _
+                    FitPPQQGraphManager.PlotType.PPPlot, _
                     m_FitResults.FitInput, _
                     m_PPGraphSerialization, _
                     True, False)
@@ -322,7 +350,7 @@ Friend Class FitResultWindowController
             ' The QQ manager is created once and takes m_QQGraphSerialization at that moment.
             ' Changing that field later has no effect until a reset disposes the manager.
             m_QQGraphManager = New FitPPQQGraphManager(g_Context, _
-                    FitPPQQGraphManager.PlotType.QQ, _
+                    FitPPQQGraphManager.PlotType.QQPlot, _
                     m_FitResults.FitInput, _
                     m_QQGraphSerialization, _
                     True, False)
@@ -430,7 +458,7 @@ Friend Class FitResultWindowController
         m_GraphControl.Graph = Nothing
 
         Select Case m_ViewConfiguration.ActiveView
-            Case FitResultWindowView.FitComparisonGraph
+            Case FitResultWindowView.FitComparison
                 If (Not m_ComparisonGraphManager Is Nothing) Then
                     m_ComparisonGraphManager.Dispose()
                     m_ComparisonGraphManager = Nothing
@@ -439,7 +467,7 @@ Friend Class FitResultWindowController
                 ' and so closing the window saves Nothing for this view.
                 m_ComparisonGraphSerialization = Nothing
 
-            Case FitResultWindowView.PPPlotGraph
+            Case FitResultWindowView.PPGraph
                 If (Not m_PPGraphManager Is Nothing) Then
                     m_PPGraphManager.Dispose()
                     m_PPGraphManager = Nothing
@@ -448,7 +476,7 @@ Friend Class FitResultWindowController
                 ' defaults, and so Nothing is saved on close.
                 m_PPGraphSerialization = Nothing
 
-            Case FitResultWindowView.QQPlotGraph
+            Case FitResultWindowView.QQGraph
                 If (Not m_QQGraphManager Is Nothing) Then
                     m_QQGraphManager.Dispose()
                     m_QQGraphManager = Nothing
@@ -457,7 +485,7 @@ Friend Class FitResultWindowController
                 ' defaults, and so Nothing is saved on close.
                 m_QQGraphSerialization = Nothing
 
-            Case FitResultWindowView.BootstrapParameter
+            Case FitResultWindowView.BootstrapConfidenceIntervals
                 If (Not m_ParamConfidenceGraphManager Is Nothing) Then
                     m_ParamConfidenceGraphManager.Dispose()
                     m_ParamConfidenceGraphManager = Nothing
@@ -466,7 +494,7 @@ Friend Class FitResultWindowController
                 ' defaults, and so Nothing is saved on close.
                 m_BootstrapParamGraphSerialization = Nothing
 
-            Case FitResultWindowView.BootstrapGOF
+            Case FitResultWindowView.BootstrapGoodnessOfFit
                 If (Not m_GOFGraphManager Is Nothing) Then
                     m_GOFGraphManager.Dispose()
                     m_GOFGraphManager = Nothing
@@ -526,7 +554,7 @@ Friend Class FitResultWindowController
     Handles m_View.DistributionDisplayFormatChanged
         ' The display format applies to the comparison graph, so changing it also switches to
         ' that view.
-        m_View.WindowConfiguration.ActiveView = FitResultWindowView.FitComparisonGraph
+        m_View.WindowConfiguration.ActiveView = FitResultWindowView.FitComparison
         m_View.WindowConfiguration.DistributionDisplayFormat = p_DisplayFormat
         UpdateWindowInternal()
     End Sub
@@ -570,9 +598,9 @@ Friend Class FitResultWindowController
                 .SelectorStatistic = m_ViewConfiguration.FitRankingMethod
                 ' The ranking statistic is kept only when the chosen fit is the best fit by
                 ' that statistic. Otherwise it is set to NotSupported.
-                If (.SelectorStatistic <> FitStatistic.NotSupported) Then
+                If (.SelectorStatistic <> FitStatistic.None) Then
                     If selectedResult IsNot m_FitResults.BestFit(.SelectorStatistic) Then
-                        .SelectorStatistic = FitStatistic.NotSupported
+                        .SelectorStatistic = FitStatistic.None
                     End If
                 End If
                 optsDialog.FitName = selectedResult.FitName

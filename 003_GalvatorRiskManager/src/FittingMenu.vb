@@ -18,7 +18,7 @@ Friend Class FittingMenu
 
         ' The review command is offered only with a licensed edition and an active cell. It is
         ' enabled only when the Distributions pack is licensed.
-        If Not (Globals.g_Context.License.Edition = GalvatorLicense.LicenseEdition.None) Then
+        If Not (Globals.g_Context.License.Edition = ProductEdition.None) Then
             If Not (Globals.g_Context.ExcelApplication.ActiveCell Is Nothing) Then
                 ' A case-sensitive substring test on the formula text, so the function may
                 ' appear anywhere in the formula.

@@ -39,7 +39,7 @@ Public Class FunctionSwapCommands
         ' With alerts on, the dialog collects the settings and runs the swap. Otherwise
         ' default settings are used and nothing is shown.
         If g_Context.DisplayAlerts Then
-            FunctionSwapOutDialogController.Display(Nothing)
+            FunctionSwapOutDialogController.Display(CType(Nothing, Form))
         Else
             ' Alerts are off (XDK library called while unconnected), so just set up for in-code swapping);
             SwapRiskFunctionsOut(New FunctionSwapOutSettings(g_Context, False))
@@ -50,14 +50,14 @@ Public Class FunctionSwapCommands
         ' Called from 1) /RawFunction Command via SwapIn Toolbar button; 2) XDK Command Library (if unconnected);
         '             3) Risk.SwapInFunctions API
 
-        If g_ExcelInterface.UIMode <> Risk.Main.InterfaceMode.ModelFunctionsAreActuallyStaticValues Then
+        If g_ExcelInterface.UIMode <> Risk.Main.InterfaceMode.FunctionsRemoved Then
             ' Swap-in is only allowed while the interface is in static-value mode, which is
             ' set after a successful swap-out.
             Throw New InvalidOperationException(GetResourceString("Message_UnableToSwapIn"))
         End If
 
         If g_Context.DisplayAlerts Then
-            FunctionSwapInDialogController.Display(Nothing)
+            FunctionSwapInDialogController.Display(CType(Nothing, Form))
         Else
             ' Alerts are off (XDK library called while unconnected), so just set up for in-code swapping)
             SwapRiskFunctionsIn(New FunctionSwapInSettings(g_Context, False))
@@ -81,18 +81,18 @@ Public Class FunctionSwapCommands
                 g_Context.PerformModelScan(True, True, False, False)
 
             ' Determine static value type
-            Dim l_SwapOutStaticType As SamplingType
+            Dim l_SwapOutStaticType As Native.SamplingType
             Select Case p_Settings.RiskStaticReplacement
                 Case StaticValueType.NoChange
                     ' NoChange maps to Latin sampling, so each cell receives a sampled value
                     ' rather than a fixed statistic.
-                    l_SwapOutStaticType = SamplingType.SampleTypeLatin
-                Case StaticValueType.Mean
-                    l_SwapOutStaticType = SamplingType.SampleTypeMean
+                    l_SwapOutStaticType = Native.SamplingType.LatinHypercube
+                Case StaticValueType.TrueExpectedValue
+                    l_SwapOutStaticType = Native.SamplingType.TrueEv
                 Case StaticValueType.Median
-                    l_SwapOutStaticType = SamplingType.SampleTypeMedian
+                    l_SwapOutStaticType = Native.SamplingType.Median
                 Case StaticValueType.Percentile
-                    l_SwapOutStaticType = SamplingType.SampleTypePercentile
+                    l_SwapOutStaticType = Native.SamplingType.PToX
                 Case Else
                     Throw New ArgumentOutOfRangeException("RiskStaticReplacement")
             End Select
@@ -115,9 +115,9 @@ Public Class FunctionSwapCommands
                 l_InterfaceState = Nothing
             End If
 
-            Dim l_AllSucceeded As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.Succeeded)
-            Dim l_NoFunctionsToSwap As Boolean = l_SwapResults.All(Function(x) x.Item2 = SwapAttemptResult.NoFunctionsToSwap)
-            Dim l_SomeFailed As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.Failed)
+            Dim l_AllSucceeded As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.SwappedOk)
+            Dim l_NoFunctionsToSwap As Boolean = l_SwapResults.All(Function(x) x.Item2 = SwapAttemptResult.NothingToDo)
+            Dim l_SomeFailed As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.ThrewException)
 
             ' This is checked before any success handling. All() is also True for an empty
             ' result array, so a swap that reports no workbooks ends here too.
@@ -128,10 +128,10 @@ Public Class FunctionSwapCommands
             ' This runs when any workbook succeeded. A partly failed swap therefore still gets
             ' its post-processing before the failure message below is raised.
             If l_AllSucceeded Then
-                UpdateInterface(FunctionSwapState.SwappedOut)
+                UpdateInterface(FunctionSwapState.SwapOut)
                 ' UpdateSwapState must run before AddThumbnails and AddSummaryReport, because
                 ' both only act on workbooks whose FunctionSwapState is already SwappedOut.
-                UpdateSwapState(l_SwapResults, FunctionSwapState.SwappedOut)
+                UpdateSwapState(l_SwapResults, FunctionSwapState.SwapOut)
 
                 ' Do post swap-out processing
                 If p_Settings.IncludeColorCells Then
@@ -165,7 +165,7 @@ Public Class FunctionSwapCommands
             ' workbook built from Item3.
             If l_SomeFailed Then
                 Dim l_FailureMessage As String = ""
-                For Each l_Results In (From x In l_SwapResults Where x.Item2 = SwapAttemptResult.Failed)
+                For Each l_Results In (From x In l_SwapResults Where x.Item2 = SwapAttemptResult.ThrewException)
                     l_FailureMessage = l_FailureMessage & l_Results.Item3 & System.Environment.NewLine
                 Next
                 Throw New InvalidOperationException(l_FailureMessage)
@@ -200,19 +200,19 @@ Public Class FunctionSwapCommands
             ' DontPrompt whatever the settings say.
             If g_Context.DisplayAlerts Then
                 Select Case p_Settings.PreviewChanges
-                    Case FunctionSwapPreviewChanges.Always
-                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.PromptAll
-                    Case FunctionSwapPreviewChanges.IfBeforeAndCurrentAreDifferent
-                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.PromptIfCurrentDiffers
-                    Case FunctionSwapPreviewChanges.IfBeforeAndAfterAreDifferent
-                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.PromptIfAfterDiffers
-                    Case FunctionSwapPreviewChanges.Never
-                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.DontPrompt
+                    Case FunctionSwapPreviewChanges.All
+                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.Always
+                    Case FunctionSwapPreviewChanges.ModifiedFormulasAndStaticValues
+                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.AnyChange
+                    Case FunctionSwapPreviewChanges.ModifiedFormulas
+                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.AnyChangeExceptStaticValue
+                    Case FunctionSwapPreviewChanges.None
+                        l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.Never
                     Case Else
                         Throw New ArgumentOutOfRangeException("FunctionSwapPreviewChanges")
                 End Select
             Else
-                l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.DontPrompt
+                l_SwapInChangePromptMode = RunningExcelSimLibContext.SwapInChangePromptMode.Never
             End If
 
             ' The callback is passed by name as a string, so FunctionSwapPreviewCallback must
@@ -221,18 +221,18 @@ Public Class FunctionSwapCommands
             Dim l_SwapResults() As Tuple(Of String, SwapAttemptResult, String) =
                 RunningExcelSimLibContext.SwapRiskFunctionsIn(g_Interop, "FunctionSwapPreviewCallback", l_SwapInChangePromptMode)
 
-            Dim l_AnySucceeded As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.Succeeded)
-            Dim l_AllFailedToSwap As Boolean = l_SwapResults.All(Function(x) x.Item2 = SwapAttemptResult.NoFunctionsToSwap)
-            Dim l_SomeFailed As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.Failed)
+            Dim l_AnySucceeded As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.SwappedOk)
+            Dim l_AllFailedToSwap As Boolean = l_SwapResults.All(Function(x) x.Item2 = SwapAttemptResult.NothingToDo)
+            Dim l_SomeFailed As Boolean = l_SwapResults.Any(Function(x) x.Item2 = SwapAttemptResult.ThrewException)
 
             ' Post-processing runs when any workbook succeeded, or when every result is
             ' NoFunctionsToSwap. An empty result array also counts as the second case.
             If l_AnySucceeded Or l_AllFailedToSwap Then
-                UpdateInterface(FunctionSwapState.SwappedIn)
+                UpdateInterface(FunctionSwapState.SwapIn)
                 ' UpdateSwapState must run before RemoveThumbnails and RemoveSummaryReport,
                 ' because both only touch workbooks whose FunctionSwapState is already
                 ' SwappedIn.
-                UpdateSwapState(l_SwapResults, FunctionSwapState.SwappedIn)
+                UpdateSwapState(l_SwapResults, FunctionSwapState.SwapIn)
 
                 ' Do post swap-in processing
                 g_Context.Preferences.CellFormatting.Enabled = False
@@ -243,7 +243,7 @@ Public Class FunctionSwapCommands
 
             If l_SomeFailed Then
                 Dim l_FailureMessage As String = ""
-                For Each l_Results In (From x In l_SwapResults Where x.Item2 = SwapAttemptResult.Failed)
+                For Each l_Results In (From x In l_SwapResults Where x.Item2 = SwapAttemptResult.ThrewException)
                     l_FailureMessage = l_FailureMessage & l_Results.Item3 & System.Environment.NewLine
                 Next
                 Throw New InvalidOperationException(l_FailureMessage)
@@ -321,9 +321,9 @@ Public Class FunctionSwapCommands
 
                 For l_i As Integer = 0 To l_ReturnArrayEnd
                     Select Case l_PreviewResults(l_i).Selection
-                        Case FunctionSwapPreviewFormula.Before
+                        Case FunctionSwapPreviewFormula.BeforeSwap
                             l_ReturnArray(l_i) = l_PreviewResults(l_i).BeforeSwap
-                        Case FunctionSwapPreviewFormula.After
+                        Case FunctionSwapPreviewFormula.AfterSwap
                             l_ReturnArray(l_i) = l_PreviewResults(l_i).AfterSwap
                         Case FunctionSwapPreviewFormula.Current
                             l_ReturnArray(l_i) = l_PreviewResults(l_i).Current
@@ -426,32 +426,32 @@ Public Class FunctionSwapCommands
                                                                               ' Finally block.
                                                                               Dim l_Report As New Report(New DXReportObject)
                                                                               With l_Report
-                                                                                  .DevExReport.ReportOutput = ReportDestinationType.wdRptExcel
+                                                                                  .DevExReport.ReportOutput = ReportDestinationType.Excel
                                                                                   .DevExReport.ReportName = GetResourceString("SummaryReport_Title")
                                                                                   .DevExReport.ColorScheme = p_SummaryReportSettings.ColorScheme
                                                                                   .DevExReport.ReportWhichExcelWorkbook = p_SummaryReportSettings.ReportWhichExcelWorkbook
                                                                                   ' Report values are exported as plain values only
                                                                                   ' for the black-and-white colour scheme.
-                                                                                  .DevExReport.ExportAsValue = (.DevExReport.ColorScheme = ReportColorScheme.wdRptColorSchemeBlackAndWhite)
+                                                                                  .DevExReport.ExportAsValue = (.DevExReport.ColorScheme = ReportColorScheme.Plain)
                                                                                   .ProgressDialog = g_Context.ShowSimpleProgressWindow(p_ProgressText, l_ProgressTitle, Nothing, Nothing, True)
                                                                               End With
                                                                               Return l_Report
                                                                           End Function
 
             Dim l_Reports() As FunctionSwapReportType = New FunctionSwapReportType() {
-                FunctionSwapReportType.Simulation,
-                FunctionSwapReportType.Distribution,
-                FunctionSwapReportType.Statistics
+                FunctionSwapReportType.SwappedOutputs,
+                FunctionSwapReportType.SwappedInputs,
+                FunctionSwapReportType.SwappedStatisticFunctions
             }
 
             Dim l_WorkbooksAdded As New List(Of Excel.Workbook)
 
             ' Handle report for each workbook
             Select Case p_SummaryReportSettings.ReportWhichExcelWorkbook
-                Case ReportExcelWorkbookType.wdRptSheetsCurrentWorkbook
+                Case ReportExcelWorkbookType.ActiveWorkbook
                     For Each l_Workbook As Excel.Workbook In g_Context.ModelScan.Workbooks
                         Dim l_RiskWorkbook As RiskWorkbook = g_Context.KnownWorkbooks.Item(l_Workbook)
-                        If Not (l_RiskWorkbook Is Nothing) AndAlso l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwappedOut Then
+                        If Not (l_RiskWorkbook Is Nothing) AndAlso l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwapOut Then
 
                             'Activate the workbook; do this to ensure that an individual summary report is placed into the right workbook.
                             l_Workbook.Activate()
@@ -479,7 +479,7 @@ Public Class FunctionSwapCommands
                         End If
                     Next l_Workbook
 
-                Case ReportExcelWorkbookType.wdRptSheetsNewWorkbook
+                Case ReportExcelWorkbookType.NewWorkbook
                     Dim l_Report As Report = l_GetNewProgressDialogReport(l_ProgressText)
                     l_WindowHandle = l_Report.ProgressDialog
                     If Not (g_Context.SimulationResults Is Nothing) Then
@@ -542,7 +542,7 @@ Public Class FunctionSwapCommands
                 Try
                     Dim l_Workbook As Excel.Workbook = l_RiskWorkbook.Workbook
 
-                    If l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwappedIn Then
+                    If l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwapIn Then
 
                         ' If defined name doesn't point to a worksheet (summary report tab in UI), there's nothing to delete
                         Dim l_RangeOnSheet As Excel.Range = XLWorkbook.DefinedNameGetRange(l_Workbook, SWAP_REPORT_DEFINED_NAME)
@@ -588,7 +588,7 @@ Public Class FunctionSwapCommands
                 Dim l_ExcelWorkbook As Excel.Workbook = XLWorkbook.FromName(g_Context.ExcelApplication, l_WW.Name)
                 If Not (l_ExcelWorkbook Is Nothing) Then
                     Dim l_RiskWorkbook As RiskWorkbook = g_Context.KnownWorkbooks.Item(l_ExcelWorkbook)
-                    If Not (l_RiskWorkbook Is Nothing) AndAlso l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwappedOut Then
+                    If Not (l_RiskWorkbook Is Nothing) AndAlso l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwapOut Then
 
                         For l_WS As Integer = 0 To l_WW.Worksheets.Length - 1
                             Dim l_WSWS As Galvator.DT.Simulation.Excel.Worksheet = l_WW.Worksheets(l_WS)
@@ -614,7 +614,7 @@ Public Class FunctionSwapCommands
                                     Dim l_CommentSpecified As Boolean = CreateThumbnailComment(l_WSWSWS, RiskFunctionType.Output, p_ThumbnailSettings)
                                     ' Try Graph for distributions
                                     If Not l_CommentSpecified Then
-                                        If p_ThumbnailSettings.FunctionType = FunctionSwapThumbnailFunctionType.OutputDistributionAndStatistic Then
+                                        If p_ThumbnailSettings.FunctionType = FunctionSwapThumbnailFunctionType.OutputsAndInputs Then
                                             l_CommentSpecified = CreateThumbnailComment(l_WSWSWS, RiskFunctionType.Input, p_ThumbnailSettings)
                                         End If
                                     End If
@@ -661,7 +661,7 @@ Public Class FunctionSwapCommands
             For Each l_RiskWorkbook In g_Context.KnownWorkbooks
                 Try
                     Dim l_Workbook As Excel.Workbook = l_RiskWorkbook.Workbook
-                    If l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwappedIn Then
+                    If l_RiskWorkbook.FunctionSwapState = FunctionSwapState.SwapIn Then
                         For Each l_Worksheet As Excel.Worksheet In l_Workbook.Worksheets
                             If l_Worksheet.ProtectContents Then
                                 ' Continue For skips this worksheet when it cannot be
@@ -698,7 +698,7 @@ Public Class FunctionSwapCommands
     End Sub
     Private Shared Function CreateThumbnailComment(ByVal p_Cell As Cell, ByVal p_FuncType As RiskFunctionType, ByVal p_ThumbnailSettings As FunctionSwapThumbnailSettings) As Boolean
         ' return True if thumbnail comment was created
-        If p_FuncType = RiskFunctionType.Input And p_ThumbnailSettings.FunctionType = FunctionSwapThumbnailFunctionType.OutputAndStatistic Then Return False
+        If p_FuncType = RiskFunctionType.Input And p_ThumbnailSettings.FunctionType = FunctionSwapThumbnailFunctionType.Outputs Then Return False
         Try
             Dim l_ExcelRange As Excel.Range = XLRange.FromFullyQualifiedString(p_Cell.FullyQualifiedAddress, g_ExcelApplication)
             If l_ExcelRange Is Nothing Then Return False
@@ -771,9 +771,9 @@ Public Class FunctionSwapCommands
                     If (p_Cell.CellRefFuncs Is Nothing) OrElse (p_Cell.CellRefFuncs.Length = 0) Then Return False
                     For l_Function As Integer = 0 To p_Cell.CellRefFuncs.Length - 1
                         Select Case p_Cell.CellRefFuncs(l_Function).TokenType
-                            Case ParsedExcelFormula.Token.TokenTypes.RiskStatFunction,
+                            Case ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction,
                                  ParsedExcelFormula.Token.TokenTypes.RiskOptimizer,
-                                 ParsedExcelFormula.Token.TokenTypes.RiskTheoreticalFunction
+                                 ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction
                                 l_StatFunc = p_Cell.CellRefFuncs(l_Function)
                                 Exit For
                         End Select
@@ -855,20 +855,20 @@ Public Class FunctionSwapCommands
                     l_StatTarget = l_OptimizerCellRefFunc.TargetName(True)
                     l_ResultAsString = l_OptimizerCellRefFunc.FormattedValue
 
-                Case Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatFunction,
-                     Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoreticalFunction
+                Case Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction,
+                     Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction
                     If Not (g_Context.SimulationResults Is Nothing) Then
                         ' The DirectCast to InputOrOutput throws for any other type, and the
                         ' outer Catch then returns Nothing.
                         Dim l_CellRefFunc As New CellRefFuncWithRunResults(g_Context.SimulationResults.NativeResults, DirectCast(p_CellRefFunc, InputOrOutput).Index)
 
                         Dim l_StatCellRefFunc As Main.SimulatedStatFunction
-                        If p_CellRefFunc.TokenType = Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatFunction Then
+                        If p_CellRefFunc.TokenType = Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction Then
                             ' StdRecalcActiveSimulationNumber minus 1 is passed as the
                             ' simulation index, so the setting is treated as one-based.
-                            l_StatCellRefFunc = New Main.SimulatedStatFunction(g_Context.SimulationResults, StatFunctionCategory.SimulatedOutputStatistic, l_CellRefFunc, 0, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1)
+                            l_StatCellRefFunc = New Main.SimulatedStatFunction(g_Context.SimulationResults, StatFunctionCategory.SimResult, l_CellRefFunc, 0, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1)
                         Else
-                            l_StatCellRefFunc = New Main.SimulatedStatFunction(g_Context.SimulationResults, StatFunctionCategory.SimulatedInputStatistic, l_CellRefFunc, 0, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1)
+                            l_StatCellRefFunc = New Main.SimulatedStatFunction(g_Context.SimulationResults, StatFunctionCategory.SimResult, l_CellRefFunc, 0, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1)
                         End If
                         p_StatName = l_StatCellRefFunc.Name
                         p_StatFunc = l_StatCellRefFunc.LocalFunction
@@ -880,10 +880,10 @@ Public Class FunctionSwapCommands
                         ' Without simulation results, the statistic is described from the
                         ' scanned model instead of run data.
                         Dim l_StatCellRefFunc As Main.ScannedModelStatFunction
-                        If p_CellRefFunc.TokenType = Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatFunction Then
-                            l_StatCellRefFunc = New Main.ScannedModelStatFunction(g_Context, StatFunctionCategory.SimulatedOutputStatistic, p_CellRefFunc)
+                        If p_CellRefFunc.TokenType = Galvator.DT.ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction Then
+                            l_StatCellRefFunc = New Main.ScannedModelStatFunction(g_Context, StatFunctionCategory.SimResult, p_CellRefFunc)
                         Else
-                            l_StatCellRefFunc = New Main.ScannedModelStatFunction(g_Context, StatFunctionCategory.SimulatedInputStatistic, p_CellRefFunc)
+                            l_StatCellRefFunc = New Main.ScannedModelStatFunction(g_Context, StatFunctionCategory.SimResult, p_CellRefFunc)
                         End If
                         p_StatName = l_StatCellRefFunc.Name
                         p_StatFunc = l_StatCellRefFunc.LocalFunction
@@ -912,7 +912,7 @@ Public Class FunctionSwapCommands
         Try
             ' Temp Directory
             Dim l_TempFolder As String = Path.GetTempPath 'Set the Temp Workspace.
-            Dim l_FileFormat As Galvator.DT.Graphing.ImageFileFormat = Galvator.DT.Graphing.ImageFileFormat.wdPNG
+            Dim l_FileFormat As Galvator.DT.Graphing.ImageFileFormat = Galvator.DT.Graphing.ImageFileFormat.PNG
             Dim l_IsOutput As Boolean = (TypeOf p_InputOutput Is Galvator.DT.Simulation.Output)
             ' Enum ToString gives the member name, so the file is "RiskOutput.wdPNG" or
             ' "RiskInput.wdPNG". The same two paths are written over for every cell.
@@ -925,14 +925,14 @@ Public Class FunctionSwapCommands
                     Dim l_GraphRefs() As SimulatedResultReference = Nothing
                     If l_IsOutput Then
                         Dim l_ExcelRange As Excel.Range = XLRange.FromFullyQualifiedString(DirectCast(p_InputOutput, Galvator.DT.Simulation.Excel.Output).Cell.FullyQualifiedAddress, g_ExcelApplication)
-                        Dim l_ResultRef As SimulatedResultReference = g_Context.SimulationResults.SimulatedResultReferenceFromCell(l_ExcelRange, SimulatedResultReferenceType.Output, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1, 0, False).Value
+                        Dim l_ResultRef As SimulatedResultReference = g_Context.SimulationResults.SimulatedResultReferenceFromCell(l_ExcelRange, SimulatedResultReferenceType.SimulatedOutput, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1, 0, False).Value
                         l_GraphRefs = New SimulatedResultReference() {l_ResultRef}
                     Else
                         Dim l_ExcelRange As Excel.Range = XLRange.FromFullyQualifiedString(DirectCast(p_InputOutput, Galvator.DT.Simulation.Excel.Input).Cell.FullyQualifiedAddress, g_ExcelApplication)
-                        Dim l_ResultRef As SimulatedResultReference = g_Context.SimulationResults.SimulatedResultReferenceFromCell(l_ExcelRange, SimulatedResultReferenceType.Input, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1, 0, False).Value
+                        Dim l_ResultRef As SimulatedResultReference = g_Context.SimulationResults.SimulatedResultReferenceFromCell(l_ExcelRange, SimulatedResultReferenceType.SimulatedInput, g_Simulation.Settings.StdRecalcActiveSimulationNumber - 1, 0, False).Value
                         ' The input graph overlays the simulated input and its SimInput
                         ' counterpart, which share the same item and simulation index.
-                        Dim l_ResultRef2 As SimulatedResultReference = New SimulatedResultReference(SimulatedResultReferenceType.SimInput, l_ResultRef.ItemIndex, l_ResultRef.SimIndex)
+                        Dim l_ResultRef2 As SimulatedResultReference = New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, l_ResultRef.ItemIndex, l_ResultRef.SimIndex)
 
                         l_GraphRefs = New SimulatedResultReference() {l_ResultRef, l_ResultRef2}
                     End If
@@ -1009,29 +1009,29 @@ Public Class FunctionSwapCommands
 
                 Case InterfaceMode.Clean
 
-                    If l_SwapState = FunctionSwapState.SwappedOut Then
+                    If l_SwapState = FunctionSwapState.SwapOut Then
                         ' A swapped-out workbook opened while the interface is Clean first
                         ' switches the interface to static-value mode, then offers the swap-in
                         ' dialog.
-                        UpdateInterface(FunctionSwapState.SwappedOut)
+                        UpdateInterface(FunctionSwapState.SwapOut)
 
-                        FunctionSwapInDialogController.Display(Nothing)
+                        FunctionSwapInDialogController.Display(CType(Nothing, Form))
                     End If
 
                 Case InterfaceMode.ModelFunctionsAreActuallyFunctions
 
-                    If l_SwapState = FunctionSwapState.SwappedOut Then
-                        FunctionSwapInDialogController.Display(Nothing)
+                    If l_SwapState = FunctionSwapState.SwapOut Then
+                        FunctionSwapInDialogController.Display(CType(Nothing, Form))
                     End If
 
                 ' The interface is already in static-value mode, so a newly opened workbook
                 ' decides whether to swap everything back in.
-                Case InterfaceMode.ModelFunctionsAreActuallyStaticValues
+                Case InterfaceMode.FunctionsRemoved
 
                     Dim l_RunSwapInFromVBATrue As Boolean = False
 
                     Select Case l_SwapState
-                        Case FunctionSwapState.Clean
+                        Case FunctionSwapState.None
 
                             ' A clean workbook that is the only one open always triggers the
                             ' swap-in. With more workbooks open, only a workbook the model
@@ -1044,15 +1044,15 @@ Public Class FunctionSwapCommands
                                 If g_Context.ModelScan.Workbooks.Contains(l_ExcelWorkbook) Then l_RunSwapInFromVBATrue = True
                             End If
 
-                        Case FunctionSwapState.SwappedOut, FunctionSwapState.SwappedOutSpreadsheetLevel
+                        Case FunctionSwapState.SwapOut, FunctionSwapState.SwappedOutSpreadsheetLevel
 
                             ' A second swapped-out workbook does not prompt. The dialog
                             ' appears only when this is the only known workbook.
                             If g_Context.KnownWorkbooks.Count = 1 Then
-                                FunctionSwapInDialogController.Display(Nothing)
+                                FunctionSwapInDialogController.Display(CType(Nothing, Form))
                             End If
 
-                        Case FunctionSwapState.SwappedIn
+                        Case FunctionSwapState.SwapIn
                             l_RunSwapInFromVBATrue = True
 
                     End Select
@@ -1067,7 +1067,7 @@ Public Class FunctionSwapCommands
                             Dim s As New Main.FunctionSwapInSettings(g_Context, False)
                             ' The automatic swap-in never shows the preview, whatever the
                             ' preferences say.
-                            s.PreviewChanges = FunctionSwapPreviewChanges.Never
+                            s.PreviewChanges = FunctionSwapPreviewChanges.None
                             SwapRiskFunctionsIn(s)
                         End If
 
@@ -1092,7 +1092,7 @@ Public Class FunctionSwapCommands
                     ' Workbooks are matched by name against Item1, and only Succeeded results
                     ' change the state. Errors for one workbook are swallowed so the rest are
                     ' still updated.
-                    If p_WBSwapResults.Any(Function(x) x.Item1 = l_RiskWorkbook.Workbook.Name AndAlso x.Item2 = SwapAttemptResult.Succeeded) Then
+                    If p_WBSwapResults.Any(Function(x) x.Item1 = l_RiskWorkbook.Workbook.Name AndAlso x.Item2 = SwapAttemptResult.SwappedOk) Then
                         l_RiskWorkbook.FunctionSwapState = p_SwapState
                     End If
                 Catch ex As Exception
@@ -1107,7 +1107,7 @@ Public Class FunctionSwapCommands
     ''' </summary>
     Private Shared Sub UpdateInterface(ByVal p_SwapState As Main.FunctionSwapState)
         Select Case p_SwapState
-            Case Main.FunctionSwapState.SwappedOut
+            Case Main.FunctionSwapState.SwapOut
                 ' Do post swap-out processing
 
                 ' Set the simlib running context up for function swapping if needed
@@ -1115,7 +1115,7 @@ Public Class FunctionSwapCommands
 
                 ' The XDK entry points check this mode, so after this call only swap-in is
                 ' accepted.
-                g_ExcelInterface.SetUIMode(InterfaceMode.ModelFunctionsAreActuallyStaticValues, False)
+                g_ExcelInterface.SetUIMode(InterfaceMode.FunctionsRemoved, False)
                 g_Context.KnownWorkbooks.CleanUpSerializationRecords()
 
                 g_ExcelInterface.StopCheckingFunctionErrorsInCell()
@@ -1123,7 +1123,7 @@ Public Class FunctionSwapCommands
                     g_SRAMain.PrepareForFunctionSwap(p_SwapState)
 
 
-            Case Main.FunctionSwapState.SwappedIn
+            Case Main.FunctionSwapState.SwapIn
                 ' Do post swap-in processing
 
                 ' Set the simlib running context up for function swapping if needed

@@ -91,7 +91,7 @@ Friend Class FunctionSwapInDialogController
 			m_View.GetDialogState(l_Prefs)
 			l_Prefs.SaveAsDefaults()
 		Catch ex As Exception
-			g_Context.DisplayAppException(ex, g_Context.CommonString(Core.CommonString.ErrorSettingDefaults))
+			g_Context.DisplayAppException(ex, g_Context.CommonString(DT.Core.CommonString.ErrorSettingDefaults))
 		End Try
 	End Sub
 
@@ -101,7 +101,7 @@ Friend Class FunctionSwapInDialogController
 			Dim l_Prefs As New FunctionSwapInSettings(g_Context, False)
 			m_View.SetDialogState(l_Prefs)
 		Catch ex As Exception
-			g_Context.DisplayAppException(ex, g_Context.CommonString(Core.CommonString.ErrorResettingDefaults))
+			g_Context.DisplayAppException(ex, g_Context.CommonString(DT.Core.CommonString.ErrorResettingDefaults))
 		End Try
 	End Sub
 

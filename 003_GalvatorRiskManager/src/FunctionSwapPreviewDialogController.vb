@@ -77,7 +77,7 @@ Friend Class FunctionSwapPreviewDialogController
 
         ' Make sure the corresponding model is active and selected
         ' This prevents the problem of trying to view something from an inactive workbook
-        Dim xlWorkbook As XL.Workbook = XLWorkbook.FromName(g_Context.ExcelApplication, p_Workbook)
+        Dim xlWorkbook As XL.Workbook = Galvator.DT.XLUtil.XLWorkbook.FromName(g_Context.ExcelApplication, p_Workbook)
 
         ' The workbook is looked up before the dialog opens so that the same workbook can be
         ' activated again after OK.
@@ -117,7 +117,7 @@ Friend Class FunctionSwapPreviewDialogController
             If Not ExcelReportDestinationQueryDialog.QueryUser(g_Context, _
                                                                 Form, _
                                                                 report.DevExReport.ColorScheme, _
-                                                                report.DevExReport.ReportWhichExcelWorkbook) Then
+                                                                report.DevExReport.ReportWhichExcelWorkbook, True) Then
                 Return
             End If
             ' Otherwise, the report will erase some Excel data that was displayed

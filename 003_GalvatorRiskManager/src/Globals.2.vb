@@ -66,7 +66,7 @@ Public Class Interop
 
            ' Browsing is allowed only in the Default and DetailedResults modes. Both exceptions
            ' go back to the automation caller.
-           If (g_ExcelInterface.UIMode <> Main.InterfaceMode.Default And g_ExcelInterface.UIMode <> Main.InterfaceMode.DetailedResults) Then _
+           If (g_ExcelInterface.UIMode <> Main.InterfaceMode.StandardOperation And g_ExcelInterface.UIMode <> Main.InterfaceMode.BrowsingResults) Then _
              Throw New Exception("Unable to browse result in current application state.")
            If (g_Simulation.Results Is Nothing) Then _
              Throw New Exception("There are no @RISK results to browse.")
@@ -83,7 +83,7 @@ Public Class Interop
            Get
                ' With no interface loaded, the mode is reported as Closed instead of throwing.
                If (g_ExcelInterface Is Nothing) Then _
-                 Return CInt(Main.InterfaceMode.Closed)
+                 Return CInt(Main.InterfaceMode.ApplicationTerminating)
 
                Return CInt(g_ExcelInterface.UIMode)
            End Get
@@ -261,7 +261,7 @@ Public Class Interop
            Dim elibStatus As DT.Core.EvLib.EvRunStatus = DT.Core.EvLib.EvPopGetRunStatus(g_Context, g_Context.OptRunInfo.PopHandle)
            ' Return 1 tells the caller to stop and 0 to continue. A stop requested through
            ' automation wins over any engine status.
-           If g_Context.OptRunInfo.StoppedThroughAutomation Or elibStatus = DT.Core.EvLib.EvRunStatus.EVR_STOPPED Or elibStatus = DT.Core.EvLib.EvRunStatus.EVR_FINISHED Then
+           If g_Context.OptRunInfo.StoppedThroughAutomation Or elibStatus = DT.Core.EvLib.EvRunStatus.Stopped Or elibStatus = DT.Core.EvLib.EvRunStatus.EvRunStatusComplete Then
                Return 1 'optimization stopped
            End If
            g_Context.OptRunInfo.ElapsedTicks = DT.Core.EvLib.EvPopGetTimerValue(g_Context, g_Context.OptRunInfo.PopHandle)
@@ -286,7 +286,7 @@ Public Class Interop
 
 	Public ReadOnly Property Language() As DT.Core.Language
 		Get
-			If (g_Context Is Nothing) Then Return DT.Core.Language.Unknown
+			If (g_Context Is Nothing) Then Return DT.Core.Language.None
 			Return g_Context.Language
 		End Get
 	End Property

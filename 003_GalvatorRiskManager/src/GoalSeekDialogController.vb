@@ -15,6 +15,7 @@ Class GoalSeekDialogController
     ''' Holds the <see cref="IGoalSeekDialog"/> view assigned to this controller.
     ''' </summary>
     Private WithEvents m_View As IGoalSeekDialog
+    Private m_Callout As CellCallout = Nothing
 
     ''' <summary>
     ''' Constructor.
@@ -85,11 +86,11 @@ Class GoalSeekDialogController
 
                         ' Save-only still reports that the settings were saved but requests no
                         ' analysis.
-                        Case IGoalSeekDialog.Action.JustSaveSettings
+                        Case IGoalSeekDialog.Action.SaveAndExit
                             p_SaveSetting = True
                             p_PerformAnalysis = False
 
-                        Case IGoalSeekDialog.Action.PerformTheAnalysis
+                        Case IGoalSeekDialog.Action.PerformAnalysis
                             p_SaveSetting = True
                             p_PerformAnalysis = True
 

@@ -19,7 +19,7 @@ Friend Class GraphingPreferencesDialogController
         Using l_Form = New GraphingPreferencesDialog(g_Context, DefaultTabName)
             ' Captured before the dialog and compared after OK to decide which change-specific
             ' telemetry events to record.
-            Dim l_BeforeComplementaryColor = p_Preferences.AutomaticColor(AutomaticGraphColor.SensitivityComplementary, False)
+            Dim l_BeforeComplementaryColor = p_Preferences.AutomaticColor(AutomaticGraphColor.TornadoSensitivityBarComplementary, False)
             Dim l_BeforeOutliers = p_Preferences.BoxPlotDisplayOutliers
 
             Dim l_Dlg As GraphingPreferencesDialogController = New GraphingPreferencesDialogController(l_Form)
@@ -31,7 +31,7 @@ Friend Class GraphingPreferencesDialogController
                 If DefaultTabName = "DXTabPageGantt" Then
                     g_Context.Telemetry.RecordEvent_SRA_Graphing_Preferences_Edit()
                 End If
-                If p_Preferences.AutomaticColor(AutomaticGraphColor.SensitivityComplementary, False) <> l_BeforeComplementaryColor Then
+                If p_Preferences.AutomaticColor(AutomaticGraphColor.TornadoSensitivityBarComplementary, False) <> l_BeforeComplementaryColor Then
                     g_Context.Telemetry.RecordEvent_GraphingPreferences_ComplementaryColor()
                 End If
                 ' Recorded only when outlier display goes from on to off. Turning it on

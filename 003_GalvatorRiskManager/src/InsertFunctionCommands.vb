@@ -62,15 +62,15 @@ Public Class InsertFunctionCommands
         Try
             Dim category = RiskFunctions.IdentifyFunctionMainCategory(g_Context, p_FunctionName, predefined)
             Select Case category
-                Case RiskFunctions.Category.UnknownFunction
+                Case RiskFunctions.Category.None
                     Throw New DT.Core.PalDisplayableException(GetMessageString("UnableToIdentifyFunction"))
 
-                Case RiskFunctions.Category.TimeSeries
+                Case RiskFunctions.Category.TimeSeriesAll
                     ' Time series fill the first area of a multi-area selection. All other
                     ' kinds use only its first cell.
                     success = InsertTimeSeriesArrayFormula(p_Range.Areas(1), p_FunctionName)
 
-                Case RiskFunctions.Category.Property
+                Case RiskFunctions.Category.PropertyFunctions
                     success = InsertPropertyFunction(DT.XLUtil.XLRange.Cell(p_Range, 1), p_FunctionName)
 
                 Case Else
@@ -209,13 +209,13 @@ Public Class InsertFunctionCommands
         Dim currentEventsState As Boolean
 
         Select Case p_FunctionCategory
-            Case RiskFunctions.Category.Distribution
+            Case RiskFunctions.Category.DistributionsAll
                 function_xl = InsertStandardFormula_Distribution(p_Cell, p_FunctionName)
 
-            Case RiskFunctions.Category.Output
+            Case RiskFunctions.Category.OutputFunctions
                 function_xl = InsertStandardFormula_OutputFunction(p_Cell, p_FunctionName)
 
-            Case RiskFunctions.Category.WhatIfAnalysis
+            Case RiskFunctions.Category.WhatIfAnalysisFunctions
                 function_xl = InsertStandardFormula_WhatIfAnalysisFunction(p_Cell, p_FunctionName)
 
             Case Else
@@ -522,15 +522,15 @@ Public Class InsertFunctionCommands
 
         Dim usage = RiskFunctions.IdentifyPropertyFunctionUsage(g_Context, p_FunctionName)
         Select Case usage
-            Case RiskFunctions.PropertyFunctionUsage.AppliesToOutput
+            Case RiskFunctions.PropertyFunctionUsage.Output
                 If Not isOutputCell Then
                     Throw New DT.Core.PalDisplayableException(GetMessageString("PropertyFunctionMustBeAddedToOutput"))
                 End If
-            Case RiskFunctions.PropertyFunctionUsage.AppliesToInput
+            Case RiskFunctions.PropertyFunctionUsage.Input
                 If Not isInputCell Then
                     Throw New DT.Core.PalDisplayableException(GetMessageString("PropertyFunctionMustBeAddedToDistribution"))
                 End If
-            Case RiskFunctions.PropertyFunctionUsage.AppliesToInputAndOutput
+            Case RiskFunctions.PropertyFunctionUsage.InputOrOutput
                 ' Inputs-and-outputs properties need at least one of the two in the cell.
                 If (Not isInputCell) And (Not isOutputCell) Then
                     Throw New DT.Core.PalDisplayableException(GetMessageString("PropertyFunctionMustBeAddedToOutputOrDistribution"))
@@ -544,8 +544,8 @@ Public Class InsertFunctionCommands
         Dim isOutput As Boolean
         ' When the function applies to both and the cell has an output, the output is chosen
         ' over any input.
-        If (usage = RiskFunctions.PropertyFunctionUsage.AppliesToOutput) OrElse
-          ((usage = RiskFunctions.PropertyFunctionUsage.AppliesToInputAndOutput) And (isOutputCell)) Then
+        If (usage = RiskFunctions.PropertyFunctionUsage.Output) OrElse
+          ((usage = RiskFunctions.PropertyFunctionUsage.InputOrOutput) And (isOutputCell)) Then
             Dim firstOutput = cellFormula.Outputs(0)
             function_Segment = firstOutput.FormulaSegment
             functionText = firstOutput.LocalFunction

@@ -24,7 +24,7 @@ Friend Class InsertFunctionMenu
 			Try
 				Dim isEnabled As Boolean = True
 
-				Dim showPredefinedDistributions As Boolean = p_Category = RiskFunctions.Category.Distributions OrElse p_Category = RiskFunctions.Category.CustomDistributions OrElse p_Category = RiskFunctions.Category.StudioDistributions OrElse p_Category = RiskFunctions.Category.GenerateDistributions
+				Dim showPredefinedDistributions As Boolean = p_Category = RiskFunctions.Category.DistributionsAll OrElse p_Category = RiskFunctions.Category.CustomDistributions OrElse p_Category = RiskFunctions.Category.StudioDistributions OrElse p_Category = RiskFunctions.Category.GenerateDistributions
 				Dim displayName As String
 				Dim description As String
 				Dim insertString As String
@@ -51,16 +51,16 @@ Friend Class InsertFunctionMenu
 					' description.
 					If functionName = "RiskOutputSixSigma" Then
 						displayName = "RiskOutput " & p_SubMenu.StringServer.ResourceString("SixSigmaSuffix")
-						description &= RiskFunctions.FunctionDescription(g_Context, "RiskOutput")
+						description &= RiskFunctions.FunctionDescription(g_Context, "RiskOutput", False, False)
 					Else
-						If p_Category = RiskFunctions.Category.Statistics Then
+						If p_Category = RiskFunctions.Category.StatisticsAll Then
 							If functionName.Equals("RiskAutoVary", StringComparison.InvariantCultureIgnoreCase) Then
 								Continue For
 							Else
 								displayName = functionName
 								' In Statistics the description replaces the domain text
 								' rather than being appended to it.
-								description = RiskFunctions.FunctionDescription(g_Context, functionName, False, False, RiskFunctions.Category.Statistics)
+								description = RiskFunctions.FunctionDescription(g_Context, functionName, False, False, RiskFunctions.Category.StatisticsAll)
 								If functionName.Equals("RiskVary", StringComparison.InvariantCultureIgnoreCase) Then
 									' The label keeps RiskVary, but the command id, license
 									' lookup and icon use RiskAutoVary. RiskAutoVary itself is
@@ -70,7 +70,7 @@ Friend Class InsertFunctionMenu
 							End If
 						Else
 							displayName = functionName
-							description &= RiskFunctions.FunctionDescription(g_Context, functionName, False)
+							description &= RiskFunctions.FunctionDescription(g_Context, functionName, False, False)
 						End If
 					End If
 					insertString = functionName
@@ -121,15 +121,15 @@ Friend Class InsertFunctionMenu
 				' not it is licensed. Named categories gate every item, and other categories
 				' gate only the functions listed by name.
 				Select Case p_Category
-					Case RiskFunctions.Category.Distributions
+					Case RiskFunctions.Category.DistributionsAll
 						description &= g_Context.CommonString(CommonString.LicenseReqdString)
 						isEnabled = g_Context.PackFeatureIsLicensed(PackFeature.DT_SimulationModelExploration)
 						Exit Select
-					Case RiskFunctions.Category.Fitting
+					Case RiskFunctions.Category.FittingFunctions
 						description &= g_Context.CommonString(CommonString.LicenseReqdString)
-						isEnabled = g_Context.PackFeatureIsLicensed(PackFeature.Rt_DistributionFitting)
+						isEnabled = g_Context.PackFeatureIsLicensed(PackFeature.DistributionFitting)
 						Exit Select
-					Case RiskFunctions.Category.SixSigma
+					Case RiskFunctions.Category.StatisticsSixSigma
 						description &= g_Context.CommonString(CommonString.LicenseReqdString)
 						isEnabled = g_Context.PackFeatureIsLicensed(PackFeature.Rt_CustomDistributionDefinitions)
 						Exit Select
@@ -163,7 +163,7 @@ Friend Class InsertFunctionMenu
 								Exit Select
 							Case "riskfit"
 								description &= g_Context.CommonString(CommonString.LicenseReqdString)
-								isEnabled = g_Context.PackFeatureIsLicensed(PackFeature.Rt_DistributionFitting)
+								isEnabled = g_Context.PackFeatureIsLicensed(PackFeature.DistributionFitting)
 								Exit Select
 							Case "riskcopula"
 								description &= g_Context.CommonString(CommonString.LicenseReqdString)

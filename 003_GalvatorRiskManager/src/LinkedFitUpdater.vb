@@ -22,6 +22,8 @@ Friend Partial Class LinkedFitUpdater
     Private m_ErrorHandlingOptions As LinkedFitErrorHandlingOptions
     Private m_ProgressWindow As ISimpleProgressWindow
     Private m_StringServer As StringServer
+    ' Fit results per definition for this update; a definition whose fit failed holds Nothing.
+    Private m_ResultCache As Dictionary(Of Risk.Main.FitDefinition, Risk.Main.FitResultCollection)
 
     ''' <summary>
     ''' Dead definitions are cleared before any name lookup. With alerts off no dialog ever
@@ -206,7 +208,7 @@ Friend Partial Class LinkedFitUpdater
                 End If
 
                 Select Case Risk.ModelUI.LinkedFitCorrectionQuery.DisplayQuery(g_Context, query)
-                    Case Risk.Main.YesNoToAllQuery.No_to_all
+                    Case Risk.Main.YesNoToAllQuery.NoToAll
                         removeLink = False
                         p_ErrorHandling = LinkedFitErrorHandling.NoToAll
 
@@ -216,11 +218,11 @@ Friend Partial Class LinkedFitUpdater
                     Case Risk.Main.YesNoToAllQuery.Yes
                         removeLink = True
 
-                    Case Risk.Main.YesNoToAllQuery.Yes_to_all
+                    Case Risk.Main.YesNoToAllQuery.YesToAll
                         removeLink = True
                         p_ErrorHandling = LinkedFitErrorHandling.YesToAll
 
-                    Case Risk.Main.YesNoToAllQuery.Cancel_query
+                    Case Risk.Main.YesNoToAllQuery.Cancel
                         Throw New System.OperationCanceledException
 
                     Case Else
@@ -260,7 +262,7 @@ Friend Partial Class LinkedFitUpdater
                 Dim cellAddress As String = p_UpdateInfo.CellLocation.ToDialogDisplayString
                 Dim query As String = m_StringServer.ResourceString("CellRefersToAFitThatCouldNotBeCalculated", cellAddress, Nothing, Nothing)
                 Select Case Risk.ModelUI.LinkedFitCorrectionQuery.DisplayQuery(g_Context, query)
-                    Case Risk.Main.YesNoToAllQuery.No_to_all
+                    Case Risk.Main.YesNoToAllQuery.NoToAll
                         changeErrorToRefError = False
                         p_ErrorHandling = LinkedFitErrorHandling.NoToAll
 
@@ -270,11 +272,11 @@ Friend Partial Class LinkedFitUpdater
                     Case Risk.Main.YesNoToAllQuery.Yes
                         changeErrorToRefError = True
 
-                    Case Risk.Main.YesNoToAllQuery.Yes_to_all
+                    Case Risk.Main.YesNoToAllQuery.YesToAll
                         changeErrorToRefError = True
                         p_ErrorHandling = LinkedFitErrorHandling.YesToAll
 
-                    Case Risk.Main.YesNoToAllQuery.Cancel_query
+                    Case Risk.Main.YesNoToAllQuery.Cancel
                         Throw New System.OperationCanceledException
 
                     Case Else

@@ -37,7 +37,7 @@ Public Class ModelCommands
                                         Optional ByVal p_QuietMode As Boolean = Nothing)
     Dim rngSel As Excel.Range
     If p_Distributions Is Nothing Then
-      rngSel = XLApplication.SelectionModified(g_ExcelApplication)
+      rngSel = XLApplication.SelectionModified(g_ExcelApplication, True, False, False, False)
     Else
       rngSel = p_Distributions
     End If
@@ -56,7 +56,7 @@ Public Class ModelCommands
     Next
     ' The property argument is read only for EditDistributions, so Lock has no effect in this
     ' removal.
-    If UpdateFunctionsInCells(modifiedRange, FunctionUpdateType.RemoveAndKeepDistributions, DistributionProperty.Lock, Nothing, p_QuietMode) Then
+    If UpdateFunctionsInCells(modifiedRange, FunctionUpdateType.RemoveDistribution, DistributionProperty.Lock, Nothing, p_QuietMode) Then
       g_Context.Telemetry.RecordEvent_Distribution_Remove()
     End If
   End Sub
@@ -65,7 +65,7 @@ Public Class ModelCommands
   '''   Removes selected time series functions.
   ''' </summary>
   Public Shared Sub RemoveTimeSeries()
-    Dim rngBounds As Excel.Range = XLApplication.SelectionModified(g_ExcelApplication)
+    Dim rngBounds As Excel.Range = XLApplication.SelectionModified(g_ExcelApplication, True, False, False, False)
 
     Dim wks As Excel.Worksheet
     wks = rngBounds.Worksheet
@@ -90,7 +90,7 @@ Public Class ModelCommands
         End If
       End If
     Next
-    If UpdateFunctionsInCells(modRange, FunctionUpdateType.RemoveAndKeepInputs) Then
+    If UpdateFunctionsInCells(modRange, FunctionUpdateType.RemoveTimeSeries) Then
       g_Context.Telemetry.RecordEvent_TimeSeries_Remove()
     End If
   End Sub
@@ -102,8 +102,8 @@ Public Class ModelCommands
   Public Shared Function LockDistributions() As Boolean
     ' The whole selection is passed, formula or not. Telemetry is recorded only when
     ' UpdateFunctionsInCells reports a change.
-    Dim locked As Boolean = UpdateFunctionsInCells(XLApplication.SelectionModified(g_ExcelApplication),
-                                           FunctionUpdateType.EditDistributions, DistributionProperty.Lock)
+    Dim locked As Boolean = UpdateFunctionsInCells(XLApplication.SelectionModified(g_ExcelApplication, True, False, False, False),
+                                           FunctionUpdateType.EditDistributionProperty, DistributionProperty.Lock)
     If locked Then
       g_Context.Telemetry.RecordEvent_Distribution_Lock()
     End If
@@ -115,8 +115,8 @@ Public Class ModelCommands
   ''' </summary>
   ''' <returns>True if the command was successful; false otherwise.</returns>
   Public Shared Function CollectDistributions() As Boolean
-    Return UpdateFunctionsInCells(XLApplication.SelectionModified(g_ExcelApplication),
-                                  FunctionUpdateType.EditDistributions, DistributionProperty.Collect)
+    Return UpdateFunctionsInCells(XLApplication.SelectionModified(g_ExcelApplication, True, False, False, False),
+                                  FunctionUpdateType.EditDistributionProperty, DistributionProperty.Collect)
   End Function
 
   ''' <summary>
@@ -580,7 +580,7 @@ Public Class ModelCommands
   '''   Removes selected output functions.
   ''' </summary>
   Public Shared Sub RemoveOutput()
-    If UpdateFunctionsInCells(XLApplication.SelectionModified(g_ExcelApplication), FunctionUpdateType.RemoveOutput) Then
+    If UpdateFunctionsInCells(XLApplication.SelectionModified(g_ExcelApplication, True, False, False, False), FunctionUpdateType.RemoveOutput) Then
       g_Context.Telemetry.RecordEvent_Output_Remove()
     End If
   End Sub
@@ -614,14 +614,14 @@ Public Class ModelCommands
         ' Removed functions are replaced by a static value. The setting picks which sampled value
         ' is used.
         Select Case g_Simulation.Settings.StdRecalcWithoutRiskStatic
-          Case StaticValueType.Base
-            samplingType = Native.SamplingType.SAMPLING_MEAN
+          Case StaticValueType.TrueExpectedValue
+            samplingType = Native.SamplingType.TrueEv
           Case Main.StaticValueType.Min
-            samplingType = Native.SamplingType.SAMPLING_MIN
+            samplingType = Native.SamplingType.Minimum
           Case Main.StaticValueType.Max
-            samplingType = Native.SamplingType.SAMPLING_MAX
+            samplingType = Native.SamplingType.Maximum
           Case Main.StaticValueType.Percentile
-            samplingType = Native.SamplingType.SAMPLING_FIXED
+            samplingType = Native.SamplingType.PToX
           Case Else
             ' Thrown inside the Try before any function is removed, so the interface is still
             ' restored.
@@ -635,7 +635,7 @@ Public Class ModelCommands
         End If
         'Must move the below two statements together as later execution of Distribution members relies on the collected distributions
         'which needs to be accessed before removing the distributions and therefore before these statements are executed
-        Simulation.Excel.RunningExcelSimLibContext.RemoveRiskFunctions(samplingType)
+        DT.Simulation.Excel.RunningExcelSimLibContext.RemoveRiskFunctions(samplingType)
         ' Must come after RemoveRiskFunctions, which still reads the collected distribution
         ' records.
         g_Context.KnownWorkbooks.ClearDistributionRecords()
@@ -706,7 +706,7 @@ Public Class ModelCommands
       Dim formula As String = XLRange.GetFormulaXLocal(g_Context, firstCell, True)
 
       Select Case p_UpdateType
-        Case FunctionUpdateType.EditDistributions
+        Case FunctionUpdateType.EditDistributionProperty
           operationStatus = GetExcelStatusString("EditingDistributions")
 
           ' Unlike the remove cases, a single cell with no distribution ends silently with False,
@@ -776,7 +776,7 @@ Public Class ModelCommands
             Case Else
               Throw New ArgumentException("PropertyToEdit is invalid.")
           End Select
-        Case FunctionUpdateType.RemoveInputs
+        Case FunctionUpdateType.RemoveInput
           If onlyOneCellContainsMultipleCells Then
             Using parsedFormula As New ParsedExcelFormula(g_Context.NativeContext, True, formula)
               If Not parsedFormula.HasDistributionFunction AndAlso Not parsedFormula.HasTimeSeriesFunction Then
@@ -788,7 +788,7 @@ Public Class ModelCommands
           actionPrompt = If(onlyOneCellContainsMultipleCells,
                                             GetMessageString("ConfirmRemoveInput"),
                                             GetMessageString("ConfirmRemoveInputs"))
-        Case FunctionUpdateType.RemoveAndKeepDistributions
+        Case FunctionUpdateType.RemoveDistribution
           If onlyOneCellContainsMultipleCells Then
             Using parsedFormula As New ParsedExcelFormula(g_Context.NativeContext, True, formula)
               If Not parsedFormula.HasDistributionFunction Then
@@ -800,7 +800,7 @@ Public Class ModelCommands
           actionPrompt = If(onlyOneCellContainsMultipleCells,
                                         GetMessageString("ConfirmRemoveDistribution"),
                                         GetMessageString("ConfirmRemoveDistributions"))
-        Case FunctionUpdateType.RemoveAndKeepInputs
+        Case FunctionUpdateType.RemoveTimeSeries
           If onlyOneCellContainsMultipleCells Then
             Using parsedFormula As New ParsedExcelFormula(g_Context.NativeContext, True, formula)
               If Not parsedFormula.HasTimeSeriesFunction Then
@@ -824,12 +824,12 @@ Public Class ModelCommands
           actionPrompt = If(onlyOneCellContainsMultipleCells,
                                           GetMessageString("ConfirmRemoveOutput"),
                                           GetMessageString("ConfirmRemoveOutputs"))
-        Case FunctionUpdateType.RemoveStatisticFunction
+        Case FunctionUpdateType.RemoveStatFunction
           operationStatus = GetExcelStatusString("RemovingStatisticFunctions")
           actionPrompt = If(onlyOneCellContainsMultipleCells,
                                           GetMessageString("ConfirmRemoveStatisticFunction"),
                                           GetMessageString("ConfirmRemoveStatisticFunctions"))
-        Case FunctionUpdateType.RemoveCorrelationFunction
+        Case FunctionUpdateType.RemoveCorrelation
           operationStatus = GetExcelStatusString("RemovingCorrelationFunctions")
           actionPrompt = If(onlyOneCellContainsMultipleCells,
                                           GetMessageString("ConfirmRemoveCorrelationFunction"),
@@ -877,13 +877,13 @@ Public Class ModelCommands
           End If
 
           Select Case p_UpdateType
-            Case FunctionUpdateType.EditDistributions
+            Case FunctionUpdateType.EditDistributionProperty
               FunctionUtilities.EditDistributionsInCell(g_Context, rngTarget, p_PropertyToEdit, p_PropertyValue)
-            Case FunctionUpdateType.RemoveInputs
+            Case FunctionUpdateType.RemoveInput
               FunctionUtilities.RemoveInputsInCell(g_Context, rngTarget, True, True)
-            Case FunctionUpdateType.RemoveAndKeepDistributions
+            Case FunctionUpdateType.RemoveDistribution
               FunctionUtilities.RemoveInputsInCell(g_Context, rngTarget, False, True)
-            Case FunctionUpdateType.RemoveAndKeepInputs
+            Case FunctionUpdateType.RemoveTimeSeries
               FunctionUtilities.RemoveInputsInCell(g_Context, rngTarget, True, False)
             Case FunctionUpdateType.RemoveOutput
               FunctionUtilities.RemoveRiskOutputFromCell(g_Context, rngTarget)
@@ -959,9 +959,9 @@ Public Class ModelCommands
             ' If the formula has any time-series function, only those tokens are checked, and
             ' distribution functions in it are skipped.
             If parsedFormula.HasTimeSeriesFunction Then
-              filterByFlags = ParsedExcelFormula.Token.TokenTypes.Function_TimeSeries
+              filterByFlags = ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction
             Else
-              filterByFlags = ParsedExcelFormula.Token.TokenTypes.Function_Distribution
+              filterByFlags = ParsedExcelFormula.Token.TokenTypes.RiskDistributionFunction
             End If
 
             Dim filteredTokens() As ParsedExcelFormula.Token = parsedFormula.FilterTokens(filterByFlags)
@@ -974,22 +974,22 @@ Public Class ModelCommands
               Dim isInArray As Boolean = CBool(cell.HasArray) AndAlso parsedFormula.HasTimeSeriesFunction
 
               g_Context.DebugLog.WriteText(String.Format("About to call CheckDistributionForErrors passing args:  SourceCell:={0}, Formula:={1}, FormulaIsInLocalLanguage:={2}", cellAddress, functionText, parseInCurrentLocal))
-              Dim errInfo As Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo = Simulation.Excel.RunningExcelSimLibContext.CheckDistributionForErrors(cell, functionText, parseInCurrentLocal)
+              Dim errInfo As DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo = DT.Simulation.Excel.RunningExcelSimLibContext.CheckDistributionForErrors(cell, functionText, parseInCurrentLocal)
 
               g_Context.DebugLog.WriteText("CheckDistributionForErrors returned an error: " & CStr(errInfo IsNot Nothing))
               If Not errInfo Is Nothing Then
-                If errInfo.ErrType = Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.ErrorType.arg Then
-                  Dim badArgInfo As Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo = errInfo.BadArgsInfo.FirstOrDefault
+                If errInfo.ErrType = DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.ErrorType.BadArgs Then
+                  Dim badArgInfo As DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo = errInfo.BadArgsInfo.FirstOrDefault
                   Select Case badArgInfo.ErrType
-                    Case Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.missing
+                    Case DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.missing
                       ' ArgNum counts from zero; the message counts from one. Example: ArgNum 0 is
                       ' shown as argument 1.
                       errorMessage = GetExcelStatusString("InputArgumentXisMissing", (badArgInfo.ArgNum + 1).ToString, _
                                                           badArgInfo.Name, badArgInfo.Description)
-                    Case Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.type
+                    Case DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.InvalidType
                       errorMessage = GetExcelStatusString("InputArgumentXisInvalidType", _
                                                          (badArgInfo.ArgNum + 1).ToString, badArgInfo.Name, badArgInfo.Description)
-                    Case Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.value
+                    Case DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.InvalidValue
                       errorMessage = GetExcelStatusString("InputArgumentXisInvalidValue", (badArgInfo.ArgNum + 1).ToString, _
                                                           badArgInfo.Name, badArgInfo.Description)
                     Case Else
@@ -1037,7 +1037,7 @@ Public Class ModelCommands
                                            Optional ByVal p_SubstitutionArg3 As String = Nothing) As String
     ' Keys get the ModelCommands_Message_ prefix. Example: OutputRangeTooLarge looks up
     ' ModelCommands_Message_OutputRangeTooLarge; up to four substitution arguments.
-    Return g_Context.ResourceString(LocalizedStringCategory.Messages, _
+    Return g_Context.ResourceString(LocalizedStringCategory.Message, _
                                     "ModelCommands_Message_" & p_PartialResourceKey, _
                                     p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, p_SubstitutionArg3)
   End Function
@@ -1049,7 +1049,7 @@ Public Class ModelCommands
                                            Optional ByVal p_SubstitutionArg3 As String = Nothing) As String
     ' Same lookup in the Messages category with the ModelCommands_ExcelStatus_ prefix. The
     ' argument-error texts above are stored under this prefix too.
-    Return g_Context.ResourceString(LocalizedStringCategory.Messages, _
+    Return g_Context.ResourceString(LocalizedStringCategory.Message, _
                                     "ModelCommands_ExcelStatus_" & p_PartialResourceKey, _
                                     p_SubstitutionArg0, p_SubstitutionArg1, p_SubstitutionArg2, p_SubstitutionArg3)
   End Function

@@ -139,8 +139,8 @@ Friend Class ModelListDialogController
                 ' added as it stands.
                 For Each l_Field As RiskFieldInfo In s_OutputTableSettings.TableFields
                     Select Case l_Field.CommonType
-                        Case RiskFieldCommonType.ModelName
-                            l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.ModelName) With {
+                        Case RiskFieldCommonType.Name
+                            l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Name) With {
                                 .AllowMerge = True
                             })
                         Case RiskFieldCommonType.Function
@@ -164,13 +164,13 @@ Friend Class ModelListDialogController
                 .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Mean))
                 .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Minimum))
                 .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Maximum))
-                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.StandardDeviation))
+                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.StdDeviation))
                 ' Percentile captions come from the first and last preferred percentiles.
                 ' FirstOrDefault and LastOrDefault give the type's default when the list is
                 ' empty. UpdateDialog fills in any caption that is still empty.
-                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Percentile1) With {.Visible = False,
+                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.LPercentile) With {.Visible = False,
                                                                                          .Caption = FormatUtil.FormatPercentileLabel(g_Context.Preferences.Percentiles.FirstOrDefault(), False)})
-                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Percentile2) With {.Visible = False,
+                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.UPercentile) With {.Visible = False,
                                                                                          .Caption = FormatUtil.FormatPercentileLabel(g_Context.Preferences.Percentiles.LastOrDefault(), False)})
             End With
 
@@ -190,10 +190,10 @@ Friend Class ModelListDialogController
         If s_CorrelationTableSettings Is Nothing Then
             l_Fields = New RiskFieldInfoCollection("Correlations", Me.Localizer.ControlText("DXGridCorrelations", "Report"))
             l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Workbook))
-            l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.WorksheetHandle))
+            l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Worksheet))
 
             With l_Fields
-                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.ModelName) With
+                .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Name) With
                     {
                         .AllowMerge = False,
                         .AllowGroup = True,
@@ -254,7 +254,7 @@ Friend Class ModelListDialogController
             .DefaultOutputRangeType = l_DefaultHeadingType ' must come before any call to UpdateDialog
         End With
 
-        Dim l_RegistryPath As String = String.Format("{0}\{1}", g_Context.SettingDefaults.RegistryPersistencePath,
+        Dim l_RegistryPath As String = String.Format("{0}\{1}", g_Context.SettingDefaults.RegistryPersistencePath(False),
                 MyBase.Form.Name)
         ' The row limit comes from the registry under this form's persistence path. When no
         ' value is stored there, MAX_NUM_ITEMS_TO_GROUP_OR_SORT (10,000) is used.
@@ -408,8 +408,8 @@ Friend Class ModelListDialogController
                     End If
 
                     'Notes for Correlations
-                    If (ModeType = ModelListDialogDisplayMode.Inputs Or ModeType = ModelListDialogDisplayMode.CorrelationDetails) AndAlso
-                            l_CorrelationsEnabledState = CorrelationEnabledState.Disable AndAlso
+                    If (ModeType = ModelListDialogDisplayMode.Inputs Or ModeType = ModelListDialogDisplayMode.Correlations) AndAlso
+                            l_CorrelationsEnabledState = CorrelationEnabledState.AllCorrelationsDisabled AndAlso
                             l_ModelScan.HasCorrelations() Then
                         l_Notes.Add(Me.Localizer.MiscText("CorrelationsDisabledNote"))
                     End If
@@ -446,7 +446,7 @@ Friend Class ModelListDialogController
                         l_FunctionToolTip = Me.Localizer.GridColumnToolTip("DXGridStatisticFunctions", "Function")
                         ' Field lookups by common type are checked for Nothing, because a
                         ' table need not contain every field type.
-                        Dim l_NameField = l_CurrentFields(RiskFieldCommonType.ModelName)
+                        Dim l_NameField = l_CurrentFields(RiskFieldCommonType.Name)
                         If l_NameField IsNot Nothing Then
                             l_NameField.Note = Me.Localizer.GridColumnToolTip("DXGridStatisticFunctions", "Name")
                         End If
@@ -456,8 +456,8 @@ Friend Class ModelListDialogController
                             ' contains statistic functions in the NonEmbeddedRISK category.
                             l_Field.Visible = l_ModelScan.NumStatFunctions(StatFunctionCategory.NonEmbeddedRISK) > 0
                         End If
-                    Case ModelListDialogDisplayMode.CorrelationDetails
-                        Dim l_Field As RiskFieldInfo = l_CurrentFields(RiskFieldCommonType.ModelName)
+                    Case ModelListDialogDisplayMode.Correlations
+                        Dim l_Field As RiskFieldInfo = l_CurrentFields(RiskFieldCommonType.Name)
                         If l_Field IsNot Nothing Then
                             ' Grouping by name is offered only when at least one correlation
                             ' has more than one instance.
@@ -478,7 +478,7 @@ Friend Class ModelListDialogController
                 ' limit. Above the limit, the category field keeps its current visibility and
                 ' grouping state.
                 Dim l_ShouldCountCategory = .NumGridRows <= m_MaxNumItemsToGroupOrSort
-                Dim l_CategoryField = l_CurrentFields(RiskFieldCommonType.CategoryHandle)
+                Dim l_CategoryField = l_CurrentFields(RiskFieldCommonType.Category)
                 If l_CategoryField IsNot Nothing Then
                     With l_CategoryField
                         .Caption = l_CategoryFieldCaption
@@ -522,7 +522,7 @@ Friend Class ModelListDialogController
                 End If
 
                 'Set Caption for Default Percentiles 
-                Dim l_Field1 = l_CurrentFields(RiskFieldCommonType.Percentile1)
+                Dim l_Field1 = l_CurrentFields(RiskFieldCommonType.LPercentile)
                 If l_Field1 IsNot Nothing Then
                     ' Only an empty caption is filled in, so a caption already set when the
                     ' field was built or changed is kept.
@@ -532,7 +532,7 @@ Friend Class ModelListDialogController
                     End If
                 End If
 
-                Dim l_Field2 = l_CurrentFields(RiskFieldCommonType.Percentile2)
+                Dim l_Field2 = l_CurrentFields(RiskFieldCommonType.UPercentile)
                 If l_Field2 IsNot Nothing Then
                     If String.IsNullOrEmpty(l_Field2.Caption) Then
                         Dim l_Percentile = g_Context.Preferences.Percentiles.LastOrDefault()
@@ -564,14 +564,14 @@ Friend Class ModelListDialogController
 
                 ' The WorksheetHandle column goes to index 1, after Workbook, and exists only
                 ' while the scan covers several worksheets.
-                Dim l_Worksheet = l_CurrentFields(RiskFieldCommonType.WorksheetHandle)
+                Dim l_Worksheet = l_CurrentFields(RiskFieldCommonType.Worksheet)
                 If l_Worksheet IsNot Nothing Then
                     If Not l_ModelScan.IsMultiWorksheetEnabled Then
                         l_CurrentFields.Remove(l_Worksheet)
                     End If
                 Else
                     If l_ModelScan.IsMultiWorksheetEnabled Then
-                        l_Worksheet = New RiskFieldInfo(g_Context, RiskFieldCommonType.WorksheetHandle)
+                        l_Worksheet = New RiskFieldInfo(g_Context, RiskFieldCommonType.Worksheet)
                         l_CurrentFields.Insert(1, l_Worksheet)
                     End If
                 End If
@@ -600,11 +600,11 @@ Friend Class ModelListDialogController
         Dim l_Fields As New RiskFieldInfoCollection(p_Name, p_Caption)
 
         l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Workbook))
-        l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.WorksheetHandle))
-        l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.CategoryHandle))
+        l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Worksheet))
+        l_Fields.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Category))
 
         With l_Fields
-            .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.ModelName) With
+            .Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Name) With
                 {
                 .AllowMerge = False
                 })
@@ -633,7 +633,7 @@ Friend Class ModelListDialogController
                 Return p_ModelScan.NumOutputs
             Case ModelListDialogDisplayMode.StatisticFunctions
                 Return p_ModelScan.NumStatFunctions
-            Case ModelListDialogDisplayMode.CorrelationDetails
+            Case ModelListDialogDisplayMode.Correlations
                 Return p_ModelScan.NumCorrelationInstances
             Case Else
                 Throw New ArgumentOutOfRangeException("DisplayMode")
@@ -836,9 +836,9 @@ Friend Class ModelListDialogController
                     Exit Sub
                 End If
 
-            Case ModelListDialogDisplayMode.CorrelationDetails
+            Case ModelListDialogDisplayMode.Correlations
                 Dim l_SelectedIndices = m_View.SelectedCorrInstanceIndices
-                If ValidateSelection(ModelListDialogDisplayMode.CorrelationDetails, l_SelectedIndices, l_ExcelRange) Then
+                If ValidateSelection(ModelListDialogDisplayMode.Correlations, l_SelectedIndices, l_ExcelRange) Then
                     l_Index = l_SelectedIndices.FirstOrDefault()
                 Else
                     Exit Sub
@@ -1000,7 +1000,7 @@ Friend Class ModelListDialogController
                     l_ExcelRange = l_ModelOutput.Cell
                     l_ShouldFlagCellAsEditable = True
 
-                Case ModelListDialogDisplayMode.CorrelationDetails
+                Case ModelListDialogDisplayMode.Correlations
                     If (p_SelectedIndices Is Nothing OrElse p_SelectedIndices.Count = 0) Then
                         Throw New InvalidOperationException(Me.Localizer.Message("SelectCorrelationsFirst"))
                     End If
@@ -1098,7 +1098,7 @@ Friend Class ModelListDialogController
         ' The settings dialog edits the active table's field collection. The table is
         ' refreshed only when that dialog returns True.
         Dim l_TableSettings As New TableSettings(g_Context, m_View.DialogConfiguration.ActiveFields,
-                MyBase.Form.Name, True) With {.Help = HelpContext.ParameterTableSettingDialog}
+                MyBase.Form.Name, True) With {.Help = HelpContext.ModelWindowTableSettingsDialog}
         If TableSettingsDialogController.Display(l_TableSettings, MyBase.Form) Then
             Me.UpdateDialog(, True)
         End If
@@ -1166,7 +1166,7 @@ Friend Class ModelListDialogController
             ' Only the first selected input is validated, but the lock change applies to every
             ' selected index.
             If (g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndices,
-                FunctionUpdateType.ChangeInputSettings,
+                FunctionUpdateType.EditDistributionProperty,
                 DistributionProperty.Lock, p_IsLocking, True)) Then
                 UpdateDialog(g_Context.ModelScan.IsReadOnly, True)
             End If
@@ -1183,8 +1183,8 @@ Friend Class ModelListDialogController
         'Change Collection setting to selected Function(s)
         If ValidateSelection(ModelListDialogDisplayMode.Inputs, l_SelectedInputIndices, l_ExcelRange) Then
             If (g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndices,
-                FunctionUpdateType.ChangeInputSettings,
-                DistributionProperty.Collected,
+                FunctionUpdateType.EditDistributionProperty,
+                DistributionProperty.Collect,
                 p_IsCollecting, True)) Then
                 UpdateDialog(g_Context.ModelScan.IsReadOnly, True)
             End If
@@ -1217,7 +1217,7 @@ Friend Class ModelListDialogController
             Sub()
                 Try
                     If CorrelationCommands.HandleAddOrEditCorrelationCommandForSelectedRange(p_CorrelationMethod,
-                        l_CellRangesToCorrelate, TypeOfCorrelatedFunctions.Inputs) Then
+                        l_CellRangesToCorrelate, TypeOfCorrelatedFunctions.RegularDistribution) Then
                         ' After correlating, the model is always rescanned, with category
                         ' counting skipped.
                         UpdateDialog(True, True)
@@ -1239,7 +1239,7 @@ Friend Class ModelListDialogController
         'Removed Correlation for Selected Input(s)
         If ValidateSelection(ModelListDialogDisplayMode.Inputs, l_SelectedInputIndices, l_ExcelRange) Then
             If (g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndices,
-                FunctionUpdateType.RemoveCorrelations,
+                FunctionUpdateType.RemoveCorrelation,
                 DistributionProperty.Lock, Nothing, True)) Then
                 UpdateDialog(g_Context.ModelScan.IsReadOnly, True)
             End If
@@ -1264,7 +1264,7 @@ Friend Class ModelListDialogController
                             Dim l_CellRange As ExcelRange = l_ModelInput.Cell
                             Dim l_IsAuto As Boolean
                             Dim l_AutoName As FlexibleValue = FunctionUtilities.ReadPropertyFunctionArgument(g_Context,
-                                        l_CellRange, l_ModelInput.LocalFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.CategoryString, 0)
+                                        l_CellRange, l_ModelInput.LocalFunction, ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Category, 0)
 
                             ' No category argument in the input's property function means an
                             ' automatic category. The name shown is then taken from the input
@@ -1284,8 +1284,8 @@ Friend Class ModelListDialogController
                                 ' The chosen category is applied to every selected input, not
                                 ' only the first.
                                 If (g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndices,
-                                    FunctionUpdateType.ChangeInputSettings,
-                                    DistributionProperty.CategoryString,
+                                    FunctionUpdateType.EditDistributionProperty,
+                                    DistributionProperty.Category,
                                     l_FlexibleValueAutoCategoryName, True)) Then
                                     UpdateDialog(g_Context.ModelScan.IsReadOnly)
                                 End If
@@ -1307,7 +1307,7 @@ Friend Class ModelListDialogController
                 Me.EditInputs()
             Case ModelListDialogDisplayMode.Outputs
                 Me.EditOutputs()
-            Case ModelListDialogDisplayMode.CorrelationDetails
+            Case ModelListDialogDisplayMode.Correlations
                 Me.EditCorrelations()
             Case ModelListDialogDisplayMode.StatisticFunctions
                 Me.EditStatisticFuntions()
@@ -1332,7 +1332,7 @@ Friend Class ModelListDialogController
         Select Case p_DisplayMode
             ' Correlation-detail mode edits the function of the selected input, so the input
             ' selection is used for both modes.
-            Case ModelListDialogDisplayMode.Inputs, ModelListDialogDisplayMode.CorrelationDetails
+            Case ModelListDialogDisplayMode.Inputs, ModelListDialogDisplayMode.Correlations
                 l_SelectedIndices = m_View.SelectedInputIndices
                 If ValidateSelection(ModelListDialogDisplayMode.Inputs, l_SelectedIndices, l_ExcelRange) = False Then Exit Sub
 
@@ -1441,22 +1441,22 @@ Friend Class ModelListDialogController
                     Dim l_SelectedInputIndicesCleaned As IEnumerable(Of Integer)
                     ' Embedded items are dropped from the selection before deletion. Only the
                     ' cleaned indices are passed on.
-                    l_SelectedInputIndicesCleaned = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectedIndices, RiskFunctionType.InputFunction)
-                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndicesCleaned, FunctionUpdateType.DeleteFunction, Nothing, Nothing, Not l_IsSRAWorkbook2)
+                    l_SelectedInputIndicesCleaned = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectedIndices, RiskFunctionType.Input)
+                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndicesCleaned, FunctionUpdateType.RemoveInput, Nothing, Nothing, Not l_IsSRAWorkbook2)
                 Case ModelListDialogDisplayMode.Outputs
                     l_SelectedIndices = m_View.SelectedOutputIndices
                     If Not ValidateSelection(p_DisplayMode, l_SelectedIndices, l_ExcelRange) Then Exit Sub
                     Dim l_IsSRAWorkbook2 As Boolean
                     CheckIfRangeIsInSRAModel(l_ExcelRange, l_IsSRAWorkbook2)
 
-                    Dim l_SelctdIndicesOutputsCleaned As IEnumerable(Of Integer) = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectedIndices, RiskFunctionType.OutputFunction)
-                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelctdIndicesOutputsCleaned, FunctionUpdateType.DeleteOutput, Nothing, Nothing, Not l_IsSRAWorkbook2)
+                    Dim l_SelctdIndicesOutputsCleaned As IEnumerable(Of Integer) = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectedIndices, RiskFunctionType.Output)
+                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelctdIndicesOutputsCleaned, FunctionUpdateType.RemoveOutput, Nothing, Nothing, Not l_IsSRAWorkbook2)
                 Case ModelListDialogDisplayMode.StatisticFunctions
                     Dim l_SelectdIndicesFunctions = m_View.SelectedStatFunctionIndices
                     If Not ValidateSelection(p_DisplayMode, l_SelectdIndicesFunctions, l_ExcelRange) Then Exit Sub
-                    Dim l_SelectdIndicesFunctionsCleaned As IEnumerable(Of Integer) = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectdIndicesFunctions, RiskFunctionType.StatFunction)
-                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelectdIndicesFunctionsCleaned, FunctionUpdateType.DeleteStatFunction, Nothing, Nothing, True)
-                Case ModelListDialogDisplayMode.CorrelationDetails
+                    Dim l_SelectdIndicesFunctionsCleaned As IEnumerable(Of Integer) = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectdIndicesFunctions, RiskFunctionType.Statistic)
+                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelectdIndicesFunctionsCleaned, FunctionUpdateType.RemoveStatFunction, Nothing, Nothing, True)
+                Case ModelListDialogDisplayMode.Correlations
                     Dim l_SelectedCorrIndices = m_View.SelectedCorrInstanceIndices
                     If Not ValidateSelection(p_DisplayMode, l_SelectedCorrIndices, l_ExcelRange) Then Exit Sub
                     Dim l_CorrInstance As CorrelationAttachmentInstance = g_Context.ModelScan.GetModelCorrelationInstance(l_SelectedCorrIndices.FirstOrDefault())
@@ -1565,8 +1565,8 @@ Friend Class ModelListDialogController
             ' As with locking, only the first selected input is validated, but the multi-way
             ' setting applies to all selected indices.
             If (g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndices,
-                FunctionUpdateType.ChangeInputSettings,
-                DistributionProperty.MultiwayConst, p_IsMultiWay, True)) Then
+                FunctionUpdateType.EditDistributionProperty,
+                DistributionProperty.MultiWay, p_IsMultiWay, True)) Then
                 UpdateDialog(g_Context.ModelScan.IsReadOnly, True)
             End If
         End If

@@ -87,19 +87,19 @@ Friend Class ModelSelection
 		If String.IsNullOrEmpty(p_Prompt) Then
 			' Default prompt
 			Select Case p_Type
-				Case SimulatedResultReferenceType.Output
+				Case SimulatedResultReferenceType.SimulatedOutput
 					If p_MaxCount = 1 Then
 						p_Prompt = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_SelectOutputCell")
 					Else
 						p_Prompt = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_SelectOutputCells")
 					End If
-				Case SimulatedResultReferenceType.InputDistribution, SimulatedResultReferenceType.InputCorrelation
+				Case SimulatedResultReferenceType.SimulatedInput, SimulatedResultReferenceType.InputCorrelation
 					If p_MaxCount = 1 Then
 						p_Prompt = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_SelectInputCell")
 					Else
 						p_Prompt = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_SelectInputCells")
 					End If
-				Case SimulatedResultReferenceType.InputAndOrOutput
+				Case SimulatedResultReferenceType.Auto
 					If p_MaxCount = 1 Then
 						p_Prompt = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_SelectInputOutputCell")
 					Else
@@ -148,7 +148,9 @@ Friend Class ModelSelection
 	''' </summary>
 	''' <param name="p_Range">Range to process</param>
 	''' <param name="p_Type">Type of reference sought</param>
-	Public Shared Function GetSimulatedResultReferencesFromRange(ByVal p_Range As Excel.Range, ByVal p_Type As SimulatedResultReferenceType, ByVal p_MinCount As Integer, ByVal p_MaxCount As Integer, ByVal p_SimIndex As Integer) As List(Of SimulatedResultReference)
+	''' <param name="p_MinCount">Fewest references accepted (1 by default)</param>
+	''' <param name="p_MaxCount">Most references accepted (1 by default: a single result)</param>
+	Public Shared Function GetSimulatedResultReferencesFromRange(ByVal p_Range As Excel.Range, Optional ByVal p_Type As SimulatedResultReferenceType = SimulatedResultReferenceType.Auto, Optional ByVal p_MinCount As Integer = 1, Optional ByVal p_MaxCount As Integer = 1, Optional ByVal p_SimIndex As Integer = 0) As List(Of SimulatedResultReference)
 		If p_Range Is Nothing Then Throw New ArgumentNullException("Range")
 
 		' Merged cells are processed before the size check and the scan, so both work on the
@@ -177,22 +179,22 @@ Friend Class ModelSelection
 		' result.
 		If references.Count = 0 Then
 			Select Case p_Type
-				Case SimulatedResultReferenceType.Output
+				Case SimulatedResultReferenceType.SimulatedOutput
 					errMessage = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_NoOutputResults")
-				Case SimulatedResultReferenceType.InputDistribution, SimulatedResultReferenceType.InputCorrelation
+				Case SimulatedResultReferenceType.SimulatedInput, SimulatedResultReferenceType.InputCorrelation
 					errMessage = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_NoInputResults")
-				Case SimulatedResultReferenceType.InputAndOrOutput
+				Case SimulatedResultReferenceType.Auto
 					errMessage = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_NoInputOutputResults")
 				Case Else
 					Throw New ArgumentOutOfRangeException("ReferenceType")
 			End Select
 		ElseIf references.Count < p_MinCount Then
 			Select Case p_Type
-				Case SimulatedResultReferenceType.Output
+				Case SimulatedResultReferenceType.SimulatedOutput
 					errMessage = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_TooFewOutputs")
-				Case SimulatedResultReferenceType.InputDistribution, SimulatedResultReferenceType.InputCorrelation
+				Case SimulatedResultReferenceType.SimulatedInput, SimulatedResultReferenceType.InputCorrelation
 					errMessage = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_TooFewInputs")
-				Case SimulatedResultReferenceType.InputAndOrOutput
+				Case SimulatedResultReferenceType.Auto
 					errMessage = g_Context.ResourceString(LocalizedStringCategory.RiskManager, "ModelSelection_Message_TooFewResults")
 				Case Else
 					Throw New ArgumentOutOfRangeException("ReferenceType")

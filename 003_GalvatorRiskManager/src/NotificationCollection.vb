@@ -1,6 +1,7 @@
 Imports Galvator.DT.Core
 
 Friend Class NotificationCollection
+  Implements IEnumerable(Of Notification)
 
   Public Enum UpdateSource
     AsynchronousTimer
@@ -9,6 +10,30 @@ Friend Class NotificationCollection
   End Enum
 
   Private m_Items As New List(Of Notification)
+  Private m_Context As RiskContext = Nothing
+
+  ''' <summary>
+  ''' The collection of the add-in's context (RiskNotificationCollection logs through it).
+  ''' </summary>
+  Public Sub New(p_Context As RiskContext)
+    Me.New()
+    m_Context = p_Context
+  End Sub
+
+  Protected ReadOnly Property Context As RiskContext
+    Get
+      Return m_Context
+    End Get
+  End Property
+
+  Public Function GetEnumerator() As IEnumerator(Of Notification) Implements IEnumerable(Of Notification).GetEnumerator
+    Return m_Items.GetEnumerator()
+  End Function
+
+  Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+    Return m_Items.GetEnumerator()
+  End Function
+
   Public Sub New()
     ' Comma-separated list of notification names to suppress. A missing value reads as "None",
     ' which matches no name and so blocks nothing.

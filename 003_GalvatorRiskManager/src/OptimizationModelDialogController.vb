@@ -44,7 +44,7 @@ Friend Class OptimizationModelDialogController
             theOptimizationModel = New OptModelInMemory(g_Context(),
                                                         g_Context().ExcelApplication.ActiveWorkbook,
                                                         True,
-                                                        OptimizerDefaultsType.UserDefaults)
+                                                        OptimizerDefaultsType.User)
 
         End If
 

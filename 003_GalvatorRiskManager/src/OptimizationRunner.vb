@@ -21,6 +21,17 @@ Friend Class OptimizationRunner
    Inherits SimRunner
    Private WithEvents m_RISKOptimizer As RISKOptimizerNET
 
+   ' Run state: the calculation mode restored in CleanupRun2, the mode and main output cell from
+   ' setup phase 1, the user's answers from RunOptimization, and whether RISKOptimizerCleanup is
+   ' still owed.
+   Private m_OriginalExcelCalcMode As Excel.XlCalculation
+   Private m_OptimizationMode As OptimizationMode
+   Private m_MainOutputCell As Excel.Range = Nothing
+   Private m_MainOutputCellSelected As Boolean = False
+   Private m_OptimizationReportsRequested As Boolean = False
+   Private m_UserSelectedToKeepBestSolution As Boolean = False
+   Private m_NeedToCallRiskOptimizerCleanup As Boolean = False
+
 
    Public Sub New(ByVal p_SimulationSettings As SimulationSettings)
       MyBase.New(p_SimulationSettings)
@@ -85,7 +96,7 @@ Friend Class OptimizationRunner
    Protected Overrides Sub DisplayResultsAndReports()
 
 
-      If m_OptimizationMode = OptimizationMode.RISKOptimizerMode Then
+      If m_OptimizationMode = OptimizationMode.StandardOptimization Then
 
          ' The output cell is selected only when the best solution is kept and live updating
          ' has not already selected it.
@@ -139,7 +150,7 @@ Friend Class OptimizationRunner
       If Not SimulationSettings.MinimizeExcel AndAlso _
    SimulationSettings.LiveUpdate AndAlso _
    SimulationSettings.AutomaticResultsDisplay <> AutomaticResultsDisplay.None AndAlso _
-   m_OptimizationMode = OptimizationMode.RISKOptimizerMode AndAlso _
+   m_OptimizationMode = OptimizationMode.StandardOptimization AndAlso _
    Not m_MainOutputCell Is Nothing Then
 
          ' A Static local keeps its value between calls. Only the first live update selects the
@@ -198,7 +209,7 @@ Friend Class OptimizationRunner
    Private Sub UpdateResults(ByVal p_OptimizationCompleted As Boolean)
 
       Dim l_RunStatus As ResultsRunStatus = _
-         If(p_OptimizationCompleted, ResultsRunStatus.rrsComplete, ResultsRunStatus.rrsInProgress)
+         If(p_OptimizationCompleted, ResultsRunStatus.RunCompleted, ResultsRunStatus.InProgress)
 
       ' The first update creates the results object and finds the optimizer output item. Later
       ' updates refresh the existing results for the next simulation.
@@ -215,7 +226,7 @@ Friend Class OptimizationRunner
             l_SimulatedResultReference = _
                g_Context.SimulationResults.SimulatedResultReferenceFromCell( _
                   m_MainOutputCell, _
-                  SimulatedResultReferenceType.srrtOutput, -1, 0, False)
+                  SimulatedResultReferenceType.SimulatedOutput, -1, 0, False)
             If l_SimulatedResultReference.HasValue Then
                g_Context.SimulationResults.RISKOptimizerOutputIndex = l_SimulatedResultReference.Value.ItemIndex
             End If
@@ -232,13 +243,13 @@ Friend Class OptimizationRunner
          Dim l_SimulatedResult As SimulatedResult = g_Context.SimulationResults.SimulatedResult(True, g_Context.SimulationResults.RISKOptimizerOutputIndex, 0)
          Try
             g_Context.SimulationResults.RISKOptimizerFirstSimulationDataSnapshot = _
-               RiskOptimizer.MakeDataSnapshot(1, l_SimulatedResult.ExcelCell(Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, True, Type.Missing))
+               RiskOptimizer.MakeDataSnapshot(1, l_SimulatedResult.ExcelCell.Address(Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, True, Type.Missing))
          Catch ex As Exception
          End Try
       End If
       ' Moves the results to complete only from in-progress, so repeated completed updates call
       ' RunComplete at most once.
-      If g_Context.SimulationResults.RunStatus = ResultsRunStatus.rrsInProgress And p_OptimizationCompleted Then
+      If g_Context.SimulationResults.RunStatus = ResultsRunStatus.InProgress And p_OptimizationCompleted Then
          g_Context.SimulationResults.RunComplete(False)
       End If
    End Sub

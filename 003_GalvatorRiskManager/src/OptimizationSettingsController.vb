@@ -41,7 +41,7 @@ Friend Class OptimizationSettingsController
             m_OptimizationModel = New OptModelInMemory(g_Context(),
                                                        g_Context().ExcelApplication.ActiveWorkbook,
                                                        True,
-                                                       OptimizerDefaultsType.UserDefaults)
+                                                       OptimizerDefaultsType.User)
         End If
 
         m_View.SetDialogState(m_OptimizationModel, False)
@@ -57,7 +57,7 @@ Friend Class OptimizationSettingsController
 
     Private Sub ResetToDefaults(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_View.ResetToDefaults
         ' Only the dialog is refilled; nothing is stored until the user presses OK.
-        Dim defaults As New OptModelInMemory(g_Context(), g_Context().ExcelApplication.ActiveWorkbook, True, OptimizerDefaultsType.UserDefaults)
+        Dim defaults As New OptModelInMemory(g_Context(), g_Context().ExcelApplication.ActiveWorkbook, True, OptimizerDefaultsType.User)
         m_View.SetDialogState(defaults, True)
 
     End Sub
@@ -65,7 +65,7 @@ Friend Class OptimizationSettingsController
     Private Sub SaveAsDefaults(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_View.SaveAsDefaults
         ' Reads the current dialog values into a fresh model and saves them as user defaults,
         ' leaving the workbook model untouched.
-        Dim newDefaults As New OptModelInMemory(g_Context(), g_Context().ExcelApplication.ActiveWorkbook, True, OptimizerDefaultsType.UserDefaults)
+        Dim newDefaults As New OptModelInMemory(g_Context(), g_Context().ExcelApplication.ActiveWorkbook, True, OptimizerDefaultsType.User)
         m_View.GetDialogState(newDefaults)
         newDefaults.SaveAsUserDefaults()
 

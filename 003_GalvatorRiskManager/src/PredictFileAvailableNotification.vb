@@ -27,7 +27,7 @@ Friend Class PredictFileAvailableNotification
     ' The argument is the negated answer. It is True when the user does not answer Yes to
     ' opening the file.
     PredictIntegrationCommands.OpenPredictFile(Not g_Context.DisplayAppYesNoQuery(g_Context.ResourceString(LocalizedStringCategory.RiskNotification, "Notification_PredictFileAvailable_ConfirmOpenFile", Nothing, Nothing, Nothing, Nothing),
-                                                            DisplayAlertsOffQueryAction.AutoCancel, Nothing))
+                                                            DisplayAlertsOffQueryAction.ReturnCancel, Nothing))
   End Sub
 
 #End Region

@@ -42,7 +42,7 @@ Friend Class PredictImportCRAModelDialogController
                 ' parentId stays in the field set but is hidden from the grid.
                 .Add(New RiskFieldInfo("parentId", "ParentId", -1) With {.DataType = PalFieldDataType.Integer, .Visible = False})
                 ' Folder names and risk counts are read-only in the tree.
-                .Add(New RiskFieldInfo("name", Localizer.GridColumnHeader("DXTreeList", "FolderName"), -1) With {.DataType = PalFieldDataType.Text, .AllowEdit = False})
+                .Add(New RiskFieldInfo("name", Localizer.GridColumnHeader("DXTreeList", "FolderName"), -1) With {.DataType = PalFieldDataType.[String], .AllowEdit = False})
                 .Add(New RiskFieldInfo("riskCount", Localizer.GridColumnHeader("DXTreeList", "NumberOfRisks"), -1) With {.DataType = PalFieldDataType.Integer, .AllowEdit = False, .Width = 50})
             End With
         End With

@@ -85,7 +85,7 @@ Public Class PredictIntegrationCommands
             If putReturn?.etag IsNot Nothing Then
                 'write out metadata
                 helper.WriteUploadMetadata(xlConfigSheet, putReturn)
-                g_Context.DisplayAppMessage(g_Context.ResourceString(LocalizedStringCategory.General, "PredictIntegrationCommands_Update_Successful"), giveProductNamePrefix:=False)
+                g_Context.DisplayAppMessage(g_Context.ResourceString(LocalizedStringCategory.General, "PredictIntegrationCommands_Update_Successful"))
                 g_Context.Telemetry.RecordEvent_PredictUpload()
             End If
 
@@ -146,7 +146,7 @@ Public Class PredictIntegrationCommands
             End If
 
             'the asynchronous version is enqueued - user is to check message to see when it comes down
-            g_Context.DisplayAppMessage($"{g_Context.ResourceString(LocalizedStringCategory.General, "PredictIntegrationCommands_Message_ImportWillBeQueued")}", giveProductNamePrefix:=False)
+            g_Context.DisplayAppMessage($"{g_Context.ResourceString(LocalizedStringCategory.General, "PredictIntegrationCommands_Message_ImportWillBeQueued")}")
             ' This task is not awaited, so the command returns before the download finishes. Its
             ' errors are reported only by the continuation below and never reach the Catch blocks
             ' of this method.
@@ -165,7 +165,7 @@ Public Class PredictIntegrationCommands
                                         If x.IsFaulted Then
                                             s_SkipPredictFileNotification = True
                                             Dim ex = PredictApiClient.CustomizeException(g_Context, x.Exception.GetBaseException)
-                                            g_Context.DisplayAppMessage(ex.Message, giveProductNamePrefix:=False)
+                                            g_Context.DisplayAppMessage(ex.Message)
                                         Else
                                             s_SkipPredictFileNotification = False
                                             g_Context.Telemetry.RecordEvent_PredictImport()
@@ -285,7 +285,7 @@ Public Class PredictIntegrationCommands
             For Each sheetRef As PredictIntegrationSheet In [Enum].GetValues(GetType(PredictIntegrationSheet))
                 Dim xlSheet = PredictExcelHelper.GetXLSheet(p_WB, sheetRef)
                 If xlSheet IsNot Nothing Then
-                    Dim xlSheetRange As Xls.Range = XLWorksheet.UsedRange(xlSheet)
+                    Dim xlSheetRange As Xls.Range = XLWorksheet.UsedRange(xlSheet, False)
                     If xlSheetRange IsNot Nothing Then
                         ' Reading the used range's formulas and writing them straight back
                         ' rewrites every formula on the sheet in one pass.
@@ -323,7 +323,7 @@ Public Class PredictIntegrationCommands
         'ensure that each Output Cell has a simulated Result 
         For Each xlCell As Xls.Range In xlOutputRange.Cells
             If p_SimResults.SimulatedResultReferenceFromCell(xlCell,
-                                                             SimulatedResultReferenceType.Simulation,
+                                                             SimulatedResultReferenceType.SimulatedOutput,
                                                              -1, 0, False) Is Nothing Then
                 Dim exMsg = GetMessageString("NoOutputResults")
                 Throw New PalDisplayableException(exMsg)

@@ -67,14 +67,14 @@ Friend Class PreferencesCommands
             g_ExcelInterface.WindowControllers.ClearPositionMemory()
 
             ' Clear any session setting for Model Summary and Results Summary windows
-            Call DT.Reporting.ModelListDialogController.ResetSessionSettings()
-            Call Risk.Reporting.ResultsSummaryWindowController.ResetSessionSettings()
-            Call Risk.Reporting.SensitivityAnalysisWindowController.ResetSessionSettings()
+            Call ModelListDialogController.ResetSessionSettings()
+            Call ResultsSummaryWindowController.ResetSessionSettings()
+            Call SensitivityAnalysisWindowController.ResetSessionSettings()
 
             ' Clear any session setting for scenario results
-            Call Risk.Reporting.ScenarioAnalysisWindowController.ResetSessionSettings()
-            Call Risk.Reporting.FunctionSwapOutDialogController.ResetSessionSettings()
-            Call Risk.Reporting.FunctionSwapInDialogController.ResetSessionSettings()
+            Call ScenarioAnalysisWindowController.ResetSessionSettings()
+            Call FunctionSwapOutDialogController.ResetSessionSettings()
+            Call FunctionSwapInDialogController.ResetSessionSettings()
 
             ' Reset Excel ranges for reports
             Call Settings.ResetAllSelectedExcelRanges(g_Context)

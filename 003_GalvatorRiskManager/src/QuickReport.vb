@@ -45,11 +45,11 @@ Class QuickReport
         Dim setup As New ReportSetup(g_Context, "Jordan", p_ReportType, g_Context.ExcelApplication.ActiveWorkbook, False)
         If p_ReportType <> ReportType.ShortForm Then
             ' If the user cancels either setup dialog, the method returns without a report.
-            If Not DT.Reporting.ReportSetupDialogController.Display(g_Simulation.Results, setup) Then
+            If Not ReportSetupDialogController.Display(g_Simulation.Results, setup) Then
                 Exit Sub
             End If
         Else
-            If Not DT.Reporting.ReportSetupMultipleDialogController.Display(g_Simulation.Results, setup) Then
+            If Not ReportSetupMultipleDialogController.Display(g_Simulation.Results, setup) Then
                 Exit Sub
             End If
         End If
@@ -87,7 +87,7 @@ Class QuickReport
 
             ' Types not listed here record no telemetry, but the report is still created.
             Select Case p_OptimizationReportType
-                Case DT.Reporting.OptimizationReport.OptimizationSummary
+                Case DT.Reporting.OptimizationReport.Summary
                     ' Telemetry reporting.
                     g_Context.Telemetry.RecordEvent_OptimizerReports_OptimizationSummary()
                 Case DT.Reporting.OptimizationReport.LogAllTrials

@@ -108,7 +108,7 @@ Friend Class RiskMenu
     Public Overrides Sub ConstructNotificationSection()
         ' Refresh first so HasActiveNotifications reflects the current state. With none active,
         ' the section heading is not added either.
-        g_ExcelInterface.Notifications.Update(NotificationCollection.UpdateSource.ApplicationMenu)
+        g_ExcelInterface.Notifications.Update(NotificationCollection.UpdateSource.MenuDisplayEvent)
         If g_ExcelInterface.Notifications.HasActiveNotifications Then
             MyBase.ConstructNotificationSection()
             g_ExcelInterface.Notifications.ConstructMenuItems(Me)

@@ -101,7 +101,7 @@ Public Class RISKOptimizerNET
 
         If m_FeatureAvailable = False Then Throw New PalDisplayableException(g_Context.CommonString(CommonString.RESID_RISKOPTIMIZER_FEATURENOTLICENSED, Nothing, Nothing, Nothing))
         ' Restore the application until we're done loading
-        Dim Restore As XLApplicationState = Nothing
+        Dim Restore As InterfaceState = Nothing
         Dim lastState As AppEnabledState
         Dim fDisableCalled As Boolean
         Try
@@ -247,11 +247,11 @@ Public Class RISKOptimizerNET
             Exit Sub
         ElseIf p_CommandName.EndsWith("Log_All") Then
             Dim QReport As New QuickReport()
-            QReport.OptimizationReport(OptimizationReport.WriteLogOfAllTrials)
+            QReport.OptimizationReport(OptimizationReport.LogAllTrials)
             Exit Sub
         ElseIf p_CommandName.EndsWith("Log_Best") Then
             Dim QReport As New QuickReport()
-            QReport.OptimizationReport(OptimizationReport.WriteLogOfProgressSteps)
+            QReport.OptimizationReport(OptimizationReport.LogProgressSteps)
             Exit Sub
         ElseIf p_CommandName.EndsWith("EfficientFrontierSolutions") Then
             ' This uses the OptUtilsGeneral check, not EfficientFrontierSolutionsDialogCanBeShown
@@ -338,7 +338,7 @@ Public Class RISKOptimizerNET
     ''' <param name="AtEndWriteLogOfAllTrials"></param>
     ''' <param name="AtEndWriteLogOfProgressSteps"></param>
     ''' <param name="SolutionToKeep"></param>
-    Public Sub Optimize(Optional AtEndShowOptionsToUser As Boolean = False, Optional StopRoutine As String = "", Optional AtEndGenerateOptimizationSummary As Boolean = False, Optional AtEndWriteLogOfAllTrials As Boolean = False, Optional AtEndWriteLogOfProgressSteps As Boolean = False, Optional SolutionToKeep As OptimizerWhichSolution = OptimizerWhichSolution.None, Optional p_ConstraintSolverMode As Boolean = False)
+    Public Sub Optimize(Optional AtEndShowOptionsToUser As Boolean = False, Optional StopRoutine As String = "", Optional AtEndGenerateOptimizationSummary As Boolean = False, Optional AtEndWriteLogOfAllTrials As Boolean = False, Optional AtEndWriteLogOfProgressSteps As Boolean = False, Optional SolutionToKeep As OptimizerWhichSolution = OptimizerWhichSolution.Undefined, Optional p_ConstraintSolverMode As Boolean = False)
 
         ' A new run server is built for every run and dropped in the Finally below.
         ' SetupOptimizationPhase1, SetupOptimizationPhase2, RunOptimization and
@@ -369,7 +369,7 @@ Public Class RISKOptimizerNET
             .AtEndGenerateOptimizationSummary = False
             .AtEndWriteLogOfAllTrials = False
             .AtEndWriteLogOfProgressSteps = False
-            .SolutionToKeep = OptimizerWhichSolution.None
+            .SolutionToKeep = OptimizerWhichSolution.Undefined
         End With
 
     End Sub
@@ -390,8 +390,8 @@ Public Class RISKOptimizerNET
         ' whatever the run left there, not the values cleared before it.
         If m_GenerateReportsAfterOptimization Then
             If g_Context.OptStoppingOptions.AtEndGenerateOptimizationSummary Then reportOptions = reportOptions Or OptimizationReport.Summary
-            If g_Context.OptStoppingOptions.AtEndWriteLogOfAllTrials Then reportOptions = reportOptions Or OptimizationReport.WriteLogOfAllTrials
-            If g_Context.OptStoppingOptions.AtEndWriteLogOfProgressSteps Then reportOptions = reportOptions Or OptimizationReport.WriteLogOfProgressSteps
+            If g_Context.OptStoppingOptions.AtEndWriteLogOfAllTrials Then reportOptions = reportOptions Or OptimizationReport.LogAllTrials
+            If g_Context.OptStoppingOptions.AtEndWriteLogOfProgressSteps Then reportOptions = reportOptions Or OptimizationReport.LogProgressSteps
             GenerateReport(g_Context.OptRunInfo.ModelInWorkbook, reportOptions, g_Context.OptStoppingOptions.ReportsGenerateIn, g_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook)
         End If
     End Sub
@@ -438,7 +438,7 @@ Public Class RISKOptimizerNET
         m_OptimizationRunServer.RISKOptimizerCleanup(p_ErrorOrCanceledMessage)
 
         ' If we got an error or cancel during optimization, make sure we clear the simulation data from the workbook
-        If Not Globals.g_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.None Or analysisTypeBeforeCleanup = OptimizerAnalysisType.Sequential Then
+        If Not Globals.g_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.Undefined Or analysisTypeBeforeCleanup = OptimizerAnalysisType.Sequential Then
             ' Bug# 5869. Setting to clear all simulation data.
             Globals.g_Application.Simulation.ClearResults(False, True)
         End If
@@ -539,7 +539,7 @@ Public Class RISKOptimizerNET
                 Else
 
                     If DisplayAlerts Then
-                        Response = g_Context.DisplayAppOKCancelQuery(DisplayMessage, DisplayAlertsOffQueryAction.ContinueOK, Nothing)
+                        Response = g_Context.DisplayAppOKCancelQuery(DisplayMessage, DisplayAlertsOffQueryAction.ReturnTrue, Nothing)
                     Else
                         ' With alerts off nobody can answer the query, so the reset goes ahead as
                         ' if OK were chosen.

@@ -48,7 +48,7 @@ Friend Class RepeatedCorrelationOptionsDialogController
 
         ' The dialog always opens with the in-rows layout, whatever value p_InRowsOrColumnsOut
         ' holds on entry.
-        m_View.SetDialogState(p_Range, RepeatedCorrelationLayout.InRows)
+        m_View.SetDialogState(p_Range, RepeatedCorrelationLayout.InstancesInRows)
 
         Dim result As DialogResult = g_Context.DisplayModalDialog(Me)
         Select Case result

@@ -69,27 +69,27 @@ Friend Class ReportSetupDialogController
             ' The >= comparison downgrades every subtype ordered at or after
             ' TornadoScatterPlots, so a new enum member placed after it would also fall back
             ' to TornadoCharts.
-            If p_settings.ReportType = ReportType.Sensitivities And
-                p_settings.SubTypeSensitivities >= ReportSensitivitiesSubType.TornadoScatterPlots Then
-                p_settings.SubTypeSensitivities = ReportSensitivitiesSubType.TornadoCharts
-            ElseIf p_settings.ReportType = ReportType.Scenarios And
-                   p_settings.SubTypeScenarios >= ReportScenariosSubType.GraphsScatterPlots Then
-                p_settings.SubTypeScenarios = ReportScenariosSubType.GraphsCharts
+            If p_settings.ReportType = ReportType.SensitivitiesV8 And
+                p_settings.SubTypeSensitivities >= ReportSensitivitiesSubType.SensitivityScatters Then
+                p_settings.SubTypeSensitivities = ReportSensitivitiesSubType.SensitivityAndGraph
+            ElseIf p_settings.ReportType = ReportType.ScenariosV8 And
+                   p_settings.SubTypeScenarios >= ReportScenariosSubType.ScenariosScatters Then
+                p_settings.SubTypeScenarios = ReportScenariosSubType.ScenariosAndGraph
             End If
         End If
         ' JIRA 1109 -- some licence holders have access to scatter plots but not scenario analysis graphs
         If Not m_View.DialogConfiguration.SupportsScenarioGraphs() Then
             ' This runs after the scatter-plot check. With neither feature licensed,
             ' GraphsScatterPlots first becomes GraphsCharts and then Summary here.
-            If p_settings.ReportType = ReportType.Scenarios And
-               (p_settings.SubTypeScenarios = ReportScenariosSubType.GraphsCharts) Then
-                p_settings.SubTypeScenarios = ReportScenariosSubType.Summary
+            If p_settings.ReportType = ReportType.ScenariosV8 And
+               (p_settings.SubTypeScenarios = ReportScenariosSubType.ScenariosAndGraph) Then
+                p_settings.SubTypeScenarios = ReportScenariosSubType.Scenarios
             End If
         End If
 
         ' JIRA Bug 1833 - to ensure settings with time series enabled  are not used without a valid license
         If Not m_View.DialogConfiguration.SupportsTimeSeries AndAlso
-           (p_settings.ReportType = ReportType.Inputs) And
+           (p_settings.ReportType = ReportType.InputsV8) And
            (p_settings.SubTypeInputs.HasFlag(ReportInputsSubType.TimeSeries)) Then
             ' SubTypeInputs is a flag set. The whole value is replaced, so any flags combined
             ' with TimeSeries are dropped as well, not just TimeSeries.
@@ -114,13 +114,13 @@ Friend Class ReportSetupDialogController
     ' ***************************************************************************************************************
     Public Sub DisplaySensitivitySettingsDialogForOutputReport() Handles m_View.DisplaySensitivitySettingsDialogForOutputReport
         With m_View
-            SensitivitySettingsDialogController.Display(.SensitivitySettings, ISensitivitySettingsDialog.DisplayMode.SensitivitySettingsForOutputReports, MyBase.Form)
+            SensitivitySettingsDialogController.Display(.SensitivitySettings, ISensitivitySettingsDialog.DisplayMode.ReportsDialogOutputReport, MyBase.Form)
         End With
     End Sub
     ' ***************************************************************************************************************
     Public Sub DisplaySensitivitySettingsDialogForSensitivityReport() Handles m_View.DisplaySensitivitySettingsDialogForSensitivityReport
         With m_View
-            SensitivitySettingsDialogController.Display(.SensitivitySettings, ISensitivitySettingsDialog.DisplayMode.SensitivitySettingsForSensitivityReports, MyBase.Form)
+            SensitivitySettingsDialogController.Display(.SensitivitySettings, ISensitivitySettingsDialog.DisplayMode.ReportsDialogSensitivityReport, MyBase.Form)
         End With
     End Sub
     ' ***************************************************************************************************************

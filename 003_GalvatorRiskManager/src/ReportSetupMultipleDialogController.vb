@@ -63,13 +63,13 @@ Friend Class ReportSetupMultipleDialogController
         Dim okeyed As Boolean = ReportSetupDialogController.DisplayForOptions(p_Settings, m_View, p_SimulationResults, reportOption)
         If okeyed = True Then
             'Update the cells and return the value
-            m_View.UpdateReportCellRef(p_ReportType, p_Settings, reportOption)
+            m_View.UpdateReportRangeReferences(p_ReportType, p_Settings, reportOption)
             ' Reload the form so the changed cell reference and options appear at once.
             m_View.SetDialogState(p_Settings)
         End If
         ' Restored whether or not OK was pressed, so the shared settings object always returns
         ' to multiple-report mode.
-        p_Settings.ReportType = ReportType.MultipleReport
+        p_Settings.ReportType = ReportType.MultipleV8
     End Sub
 
     Private Sub ResetSettingsToDefaults(ByVal p_Settings As ReportSetup) Handles m_View.ResetSettingsToDefault

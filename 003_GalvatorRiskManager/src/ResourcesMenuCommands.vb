@@ -10,7 +10,7 @@ Imports Galvator.DT.XLUtil
 Public Class ResourcesMenuCommands
 
     Public Shared Sub DisplayHelp()
-        g_Context.DisplayHelp(Main.HelpContext.RISK)
+        g_Context.DisplayHelp(Main.HelpContext.None)
     End Sub
 
     Public Shared Sub DisplayGettingStartedGuide()

@@ -90,7 +90,7 @@ Public Class ResultCommands
         Try
             If p_Results Is Nothing OrElse p_Results.Count = 0 Then
                 ' Browse a distribution graph.
-                Dim ref = ModelSelection.QueryUserForSimulatedResultReference(SimulatedResultReferenceType.Any, True)
+                Dim ref = ModelSelection.QueryUserForSimulatedResultReference(SimulatedResultReferenceType.Auto, True)
                 If Not ref.HasValue Then Return
 
                 ' Display the graph.
@@ -168,7 +168,7 @@ Public Class ResultCommands
         Try
             If p_Results Is Nothing OrElse p_Results.Count = 0 Then
                 ' Browse a graph.
-                Dim ref = ModelSelection.QueryUserForSimulatedResultReference(SimulatedResultReferenceType.Output, True)
+                Dim ref = ModelSelection.QueryUserForSimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, True)
                 If Not ref.HasValue Then Return
 
                 ' Display the graph.
@@ -238,7 +238,7 @@ Public Class ResultCommands
         Try
             If p_Results Is Nothing OrElse p_Results.Count = 0 Then
                 ' Get an individual Output for the user.
-                Dim ref = ModelSelection.QueryUserForSimulatedResultReference(SimulatedResultReferenceType.Output, True)
+                Dim ref = ModelSelection.QueryUserForSimulatedResultReference(SimulatedResultReferenceType.SimulatedOutput, True)
                 If Not ref.HasValue Then Return
 
                 ' Display the graph for this Output.
@@ -308,7 +308,7 @@ Public Class ResultCommands
                 Try
                     ' Errors while reading references from the selection are ignored, so an
                     ' unreadable selection falls through to the dialog.
-                    par = ModelSelection.GetSimulatedResultReferencesFromRange(selection, SimulatedResultReferenceType.Any, 1, Integer.MaxValue, 0)
+                    par = ModelSelection.GetSimulatedResultReferencesFromRange(selection, SimulatedResultReferenceType.Auto, 1, Integer.MaxValue, 0)
                 Catch ex As Exception
                     'Do nothing 
                 End Try
@@ -361,7 +361,7 @@ Public Class ResultCommands
             If p_Results Is Nothing OrElse p_Results.Count < 1 Then
                 ' Get the desired result from the user.
                 Dim message = GetMessageString("SelectResultsForSummaryGraph")
-                Dim outputs As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.Any, message, Nothing, 1, 500, 0, True)
+                Dim outputs As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.Auto, message, Nothing, 1, 500, 0, True)
                 ' Nothing means the user cancelled, so nothing is shown and no telemetry is
                 ' recorded.
                 If outputs Is Nothing Then Return
@@ -814,7 +814,7 @@ Public Class ResultCommands
                 With p_Report
                     ' Not user selectable at this time...Note
                     ' a print preview is not made for Excel, only for user-selected forms of PDF print options and the like
-                    .DevExReport.ReportOutput = ReportDestinationType.ExcelSpreadsheet
+                    .DevExReport.ReportOutput = ReportDestinationType.Excel
                     .DevExReport.ReportName = Globals.g_Context.ProductName & " - " & GetExportDataString("ReportName")
                     .DevExReport.ExportAsValue = True
 
@@ -822,7 +822,7 @@ Public Class ResultCommands
                     ' that we wish to add a new worksheet on the current Excel workbook.
                     If Not ExcelReportDestinationQueryDialog.QueryUser(Globals.g_Context, p_Form,
                       .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook,
-                      True, ReportExcelWorkbookType.ExistingWorkbook) Then
+                      True, ReportExcelWorkbookType.ActiveWorkbook) Then
 
                         Return False
                     End If
@@ -857,7 +857,7 @@ Public Class ResultCommands
             ' 10 rows and 3 columns spare. Example: a 1,048,576 x 16,384 sheet allows
             ' 1,048,566 rows and 16,381 columns. Rows stay at the 1,000,000 cap, but 16,382 or
             ' more results are cut to 16,381 and the sheet-limit message is used.
-            If p_Report.DevExReport.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ExistingWorkbook Then
+            If p_Report.DevExReport.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
                 Dim excelWorksheet As Excel.Worksheet
                 excelWorksheet = CType(Globals.g_Context.ExcelApplication.ActiveSheet, Excel.Worksheet)
 
@@ -981,11 +981,11 @@ Public Class ResultCommands
                 End If
             Next
 
-            reportSheet.FormatTable(TotalRange, p_Report.DevExReport.ColorScheme = ReportColorScheme.White, NUM_ROWS_NAME_DESC_CELL_AND_FUNCTION, 1, False)
+            reportSheet.FormatTable(TotalRange, p_Report.DevExReport.ColorScheme = ReportColorScheme.Plain, NUM_ROWS_NAME_DESC_CELL_AND_FUNCTION, 1, False)
 
             wb.ActivateFirstWorksheetCreated()
 
-            If p_Report.DevExReport.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWindow Then
+            If p_Report.DevExReport.ReportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook Then
 
                 ' Place the browse results window in the foreground
                 Globals.g_Context.ReparentModelessWindowsIfAppropriate(False, IntPtr.Zero)
@@ -1132,7 +1132,7 @@ Public Class ResultCommands
             ' A tornado output/input reference is graphed together with the input that has the
             ' same ItemIndex and SimIndex. Every other type is graphed alone.
             If p_Result.Type = SimulatedResultReferenceType.TornadoOutputInput Then
-                Dim tornadoResult As New SimulatedResultReference(SimulatedResultReferenceType.Input, p_Result.ItemIndex, p_Result.SimIndex)
+                Dim tornadoResult As New SimulatedResultReference(SimulatedResultReferenceType.SimulatedInput, p_Result.ItemIndex, p_Result.SimIndex)
                 ResultsToGraph = New SimulatedResultReference() {p_Result, tornadoResult}
             Else
                 ResultsToGraph = New SimulatedResultReference() {p_Result}
@@ -1227,7 +1227,7 @@ Public Class ResultCommands
         ' are replaced by the snapshot's raw data and the description gets a suffix.
         ' numValidSamples was measured on the first samples array, so the loops below read
         ' that many values from the snapshot. The snapshot must hold at least that many.
-        Dim isRiskOptimizerOriginalSimulationData = p_ResultRef.Type = SimulatedResultReferenceType.OutputComparison AndAlso Globals.g_Context.SimulationResults.RISKOptimizerFirstSimulationDataSnapshot IsNot Nothing
+        Dim isRiskOptimizerOriginalSimulationData = p_ResultRef.Type = SimulatedResultReferenceType.RISKOptimizerOutputFirstSimulation AndAlso Globals.g_Context.SimulationResults.RISKOptimizerFirstSimulationDataSnapshot IsNot Nothing
         If isRiskOptimizerOriginalSimulationData Then
             samples = Globals.g_Context.SimulationResults.RISKOptimizerFirstSimulationDataSnapshot.RawData(0, -1)
         End If
@@ -1237,8 +1237,8 @@ Public Class ResultCommands
         With cvi
             ' Get the variable name, description, cell reference, and formula out first
             .Name = result.Name(True)
-            .Description = result.Description(SimResultDescriptionStyle.Standard, True) & If(isRiskOptimizerOriginalSimulationData, " - " & Globals.g_Context.ResourceString(LocalizedStringCategory.RiskManagerCustomString, "RiskOptimizer_Original", Nothing, Nothing, Nothing, Nothing), "")
-            .Cell = result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Full)
+            .Description = result.Description(SimResultDescriptionStyle.InputOutputTableHeader, True) & If(isRiskOptimizerOriginalSimulationData, " - " & Globals.g_Context.ResourceString(LocalizedStringCategory.RiskManagerCustomString, "RiskOptimizer_Original", Nothing, Nothing, Nothing, Nothing), "")
+            .Cell = result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)
             .FunctionText = result.FormulaLocal
             .NumberFormatLocal = result.ExcelCell?.NumberFormatLocal?.ToString()
             .CategoryOrRange = If(result.IsOutput, result.OutputRangeName(HeadingType.Detailed), result.InputCategoryName(HeadingType.Standard))

@@ -135,9 +135,9 @@ Friend Class ResultsDBDataSelectorDialogController
         Dim riskFields As New RiskFieldInfoCollection(p_Name, p_Caption)
 
         riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Name))
-        riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Worksheetname))
-        riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.AddressWithColorCoding))
-        riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Workbookname))
+        riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Worksheet))
+        riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Cell))
+        riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Workbook))
         riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Description))
         riskFields.Add(New RiskFieldInfo(g_Context(), RiskFieldCommonType.Tag))
 

@@ -88,21 +88,21 @@ Friend Class ResultsSummaryWindowController
       Dim fields As RiskFieldInfoCollection = GetCommonFields("Inputs", Localizer.ControlText("DXGridInputs", "Report"))
       ' Status is inserted at 0 so it always leads the table, ahead of the common fields.
       fields.Insert(0, New RiskFieldInfoStatus(Globals.g_Context))
-      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.LinkIcon))
+      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Graph))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Minimum))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Mean))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Maximum))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Median))
-      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.StdDev))
+      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.StdDeviation))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Variance))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Skewness))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Kurtosis))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Range))
       ' If the preference list is empty, FirstOrDefault/LastOrDefault pass the element type's
       ' default value to the label formatter.
-      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.FirstPercentile) With {
+      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.LPercentile) With {
                    .Caption = FormatUtil.FormatPercentileLabel(Globals.g_Context.Preferences.Percentiles.FirstOrDefault())})
-      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.LastPercentile) With {
+      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.UPercentile) With {
                    .Caption = FormatUtil.FormatPercentileLabel(Globals.g_Context.Preferences.Percentiles.LastOrDefault())})
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.CriticalityIndex))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.ContributionToVariance))
@@ -168,7 +168,7 @@ Friend Class ResultsSummaryWindowController
       Dim fields As RiskFieldInfoCollection = GetCommonFields("StatisticFunctions", Localizer.ControlText("DXGridStatisticFunctions", "Report"))
       fields.Insert(0, New RiskFieldInfoStatus(Globals.g_Context))
       fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.FunctionType))
-      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.FunctionResult))
+      fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Value))
       s_StatisticFunctionTableSettings = New TableSettings(Globals.g_Context, fields, MyBase.Form.Name, False)
       s_StatisticFunctionTableSettings.SaveAsDefaults()
     End If
@@ -227,7 +227,7 @@ Friend Class ResultsSummaryWindowController
   ''' <inheritdoc/>
   Public Overrides Sub UpdateWindow()
     MyBase.UpdateWindow()
-    Dim isLiveUpdateRequest As Boolean = (Globals.g_Application.ExcelInterface.UIMode = InterfaceMode.Dynamic)
+    Dim isLiveUpdateRequest As Boolean = (Globals.g_Application.ExcelInterface.UIMode = InterfaceMode.Simulating)
     ' Category visibility is not recomputed on these external refreshes.
     UpdateWindowInternal(isLiveUpdateRequest, True)
   End Sub
@@ -315,7 +315,7 @@ Friend Class ResultsSummaryWindowController
       ' Shown only on the inputs table, and only when the model has correlations that are
       ' currently disabled.
       If mode = ResultsSummaryWindowDisplayMode.Inputs AndAlso _
-         correlationsEnabledState = CorrelationEnabledState.Disabled AndAlso _
+         correlationsEnabledState = CorrelationEnabledState.AllCorrelationsDisabled AndAlso _
          simResults.HasCorrelations Then
         notes.Add(Localizer.MiscText("CorrelationsDisabledNote"))
       End If
@@ -337,8 +337,8 @@ Friend Class ResultsSummaryWindowController
     config.NumGridColumns = activeFields.Count
     config.FilterActive = simResults.HasActiveFilter
     ' Filtering and exploring are not offered for statistic functions.
-    config.FilterEnabled = (displayMode <> ResultsSummaryWindowDisplayMode.Statistics)
-    config.ExploreEnabled = (displayMode <> ResultsSummaryWindowDisplayMode.Statistics)
+    config.FilterEnabled = (displayMode <> ResultsSummaryWindowDisplayMode.StatisticFunctions)
+    config.ExploreEnabled = (displayMode <> ResultsSummaryWindowDisplayMode.StatisticFunctions)
 
     ' NumSimulations is at least 1, so a single simulation always disables the selector.
     config.MultipleSimsEnabled = (config.NumSimulations > 1)
@@ -370,7 +370,7 @@ Friend Class ResultsSummaryWindowController
         categoryDescription = Localizer.MiscText("OutputCategoryDescription")
         functionDescription = Localizer.MiscText("OutputFunctionDescription")
         graphToolTip = Localizer.MiscText("OutputGraph")
-      Case ResultsSummaryWindowDisplayMode.Statistics
+      Case ResultsSummaryWindowDisplayMode.StatisticFunctions
         categoryCaption = Localizer.MiscText("StatisticCategory")
         categoryDescription = Localizer.MiscText("StatisticCategoryDescription")
         functionDescription = Localizer.MiscText("StatisticFunctionDescription")
@@ -394,7 +394,7 @@ Friend Class ResultsSummaryWindowController
               useCategory = simResults.HasInputCategoryNames(m_View.WindowConfiguration.DefaultInputCategoryType)
             Case ResultsSummaryWindowDisplayMode.Outputs
               useCategory = simResults.HasOutputRangeNames(m_View.WindowConfiguration.DefaultOutputRangeType)
-            Case ResultsSummaryWindowDisplayMode.Statistics
+            Case ResultsSummaryWindowDisplayMode.StatisticFunctions
               ' Statistic functions always show and allow grouping by category.
               useCategory = True
           End Select
@@ -415,17 +415,17 @@ Friend Class ResultsSummaryWindowController
     If functionField IsNot Nothing Then functionField.Note = functionDescription
 
     'Configure input and output link field...
-    Dim linkIconField As RiskFieldInfo = activeFields(RiskFieldCommonType.LinkIcon)
+    Dim linkIconField As RiskFieldInfo = activeFields(RiskFieldCommonType.Graph)
     If linkIconField IsNot Nothing Then linkIconField.Note = graphToolTip
 
     'Configure first percentile field...
-    Dim firstPercentileField As RiskFieldInfo = activeFields(RiskFieldCommonType.FirstPercentile)
+    Dim firstPercentileField As RiskFieldInfo = activeFields(RiskFieldCommonType.LPercentile)
     ' Filled only when empty, so a caption already on the field is kept.
     If firstPercentileField IsNot Nothing AndAlso String.IsNullOrEmpty(firstPercentileField.Caption) Then firstPercentileField.Caption = FormatUtil.FormatPercentileLabel( _
       Globals.g_Context.Preferences.Percentiles.FirstOrDefault())
 
     'Configure last percentile field...
-    Dim lastPercentileField As RiskFieldInfo = activeFields(RiskFieldCommonType.LastPercentile)
+    Dim lastPercentileField As RiskFieldInfo = activeFields(RiskFieldCommonType.UPercentile)
     If lastPercentileField IsNot Nothing AndAlso String.IsNullOrEmpty(lastPercentileField.Caption) Then lastPercentileField.Caption = FormatUtil.FormatPercentileLabel( _
       Globals.g_Context.Preferences.Percentiles.LastOrDefault())
 
@@ -456,7 +456,7 @@ Friend Class ResultsSummaryWindowController
 
     config.SupportsSummaryBoxPlots = Globals.g_Context.PackFeatureIsLicensed(PackFeature.SummaryBoxPlots)
     config.SupportsSummaryLetterValueGraphs = Globals.g_Context.PackFeatureIsLicensed(PackFeature.SummaryLetterValueGraphs)
-    config.SupportsScenarioGraphs = Globals.g_Context.PackFeatureIsLicensed(PackFeature.ScenarioGraphs)
+    config.SupportsScenarioGraphs = Globals.g_Context.PackFeatureIsLicensed(PackFeature.ScenarioGraph)
 
     config = Nothing
 
@@ -569,7 +569,7 @@ Friend Class ResultsSummaryWindowController
         Return p_SimResults.NumInputsWithSavedSamples
       Case ResultsSummaryWindowDisplayMode.Outputs
         Return p_SimResults.NumOutputs
-      Case ResultsSummaryWindowDisplayMode.Statistics
+      Case ResultsSummaryWindowDisplayMode.StatisticFunctions
         ' Both kinds of statistic function share the statistics table.
         Return p_SimResults.NumSimResultStatFunctions + p_SimResults.NumSixSigmaStatFunctions
       Case Else
@@ -641,7 +641,7 @@ Friend Class ResultsSummaryWindowController
 
   ''' <summary>Called when a table settings dialog was requested.</summary>
   Private Sub DisplayTableSettingsDialog() Handles m_View.DisplayTableSettingsDialog
-    Dim settings As TableSettings = New TableSettings(Globals.g_Context, m_View.WindowConfiguration.ActiveFields, MyBase.Form.Name, True) With {.Help = HelpContext.ResultsSummaryTableSettings}
+    Dim settings As TableSettings = New TableSettings(Globals.g_Context, m_View.WindowConfiguration.ActiveFields, MyBase.Form.Name, True) With {.Help = HelpContext.ResultsSummaryWindowTableSettingsDialog}
     TableSettingsDialogController.Display(settings, MyBase.Form)
   End Sub
 
@@ -649,7 +649,7 @@ Friend Class ResultsSummaryWindowController
   Public Sub FocusResultChanged(p_SimResultRef As SimulatedResultReference) Handles m_View.FocusResultChanged
 
     ' Worksheet cells are not selected while the Excel interface is in Dynamic mode.
-    If Not Globals.g_ExcelInterface.UIMode = InterfaceMode.Dynamic Then
+    If Not Globals.g_ExcelInterface.UIMode = InterfaceMode.Simulating Then
 
       Dim excelCell As Microsoft.Office.Interop.Excel.Range
       ' The view's selection is set to the focused result while its cell is found, and cleared
@@ -658,17 +658,17 @@ Friend Class ResultsSummaryWindowController
 
       Select Case p_SimResultRef.Type
 
-        Case SimulatedResultReferenceType.Input, SimulatedResultReferenceType.Output
+        Case SimulatedResultReferenceType.SimulatedInput, SimulatedResultReferenceType.SimulatedOutput
           Dim simResult As SimulatedResult = Globals.g_Context.SimulationResults.SimulatedResult(p_SimResultRef)
           If simResult Is Nothing Then Return
           excelCell = simResult.ExcelCell
 
-        Case SimulatedResultReferenceType.SimResultStatFunction
+        Case SimulatedResultReferenceType.SimResultFunction
           Dim statFunction As SimulatedStatFunction = Globals.g_Context.SimulationResults.SimResultStatFunction(p_SimResultRef.ItemIndex, p_SimResultRef.SimIndex)
           If statFunction Is Nothing Then Return
           excelCell = statFunction.ExcelCell
 
-        Case SimulatedResultReferenceType.SixSigmaStatFunction
+        Case SimulatedResultReferenceType.SixSigmaFunction
           Dim statFunction As SimulatedStatFunction = Globals.g_Context.SimulationResults.SixSigmaStatFunction(p_SimResultRef.ItemIndex, p_SimResultRef.SimIndex)
           If statFunction Is Nothing Then Return
           excelCell = statFunction.ExcelCell
@@ -740,7 +740,7 @@ Friend Class ResultsSummaryWindowController
                                                                       Localizer.Message("ExportActiveTableConfirmation"))
         End If
         ' Values only are exported when the values-only colour scheme is chosen.
-        .DevExReport.ExportAsValue = (.DevExReport.ColorScheme = ReportColorScheme.ValuesOnly)
+        .DevExReport.ExportAsValue = (.DevExReport.ColorScheme = ReportColorScheme.Plain)
       End With
 
       'If user wants to export the entire tree to reports, we must change the display mode and its associated table column headers at run-time
@@ -859,12 +859,12 @@ Friend Class ResultsSummaryWindowController
       Select Case displayMode
 
         Case BrowseWindowDisplayMode.Distribution
-          browseController = New BrowseResultsWindowController(simResult, DistDisplayFormat.PDF, DistSecondaryAxisOverlay.None)
+          browseController = New BrowseResultsWindowController(simResult, DistDisplayFormat.Density, DistSecondaryAxisOverlay.None)
 
         Case BrowseWindowDisplayMode.Sensitivity
           browseController = New BrowseResultsWindowController(simResult, record.SensitivityGraphType, record.ConditionalSensitivitySettings)
 
-        Case BrowseWindowDisplayMode.ScenarioAnalysis
+        Case BrowseWindowDisplayMode.Scenarios
           browseController = New BrowseResultsWindowController(simResult, record.SelectedScenario, record.ScenarioAnalysisSettings)
 
         Case Else
@@ -927,9 +927,9 @@ Friend Class ResultsSummaryWindowController
       ElseIf windowUnderCursor Is MyBase.Form Then
         Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.NoDrop)
       ElseIf GetType(IBrowseResultWindow).IsAssignableFrom(windowUnderCursor.GetType()) Then
-        Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.AddBrowseResultWindow)
+        Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.DistributionOverlay)
       ElseIf GetType(IScatterGraphWindow).IsAssignableFrom(windowUnderCursor.GetType()) Then
-        Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.AddScatterResultWindow)
+        Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.ScatterOverlay)
       End If
     ElseIf e.Effect = DragDropEffects.None Then
       Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.NoDrop)

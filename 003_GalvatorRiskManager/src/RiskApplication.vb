@@ -298,7 +298,7 @@ Public Class RiskApplication
             g_Context.AppEnabledState = AppEnabledState.FullyEnabled
             ' The interface starts in function-swapped mode if any known workbook has its
             ' functions swapped out.
-            g_ExcelInterface.SetUIMode(If(g_Context.KnownWorkbooks.HasFunctionSwappedOutWorkbook, InterfaceMode.FunctionSwapped, InterfaceMode.Enabled), True)
+            g_ExcelInterface.SetUIMode(If(g_Context.KnownWorkbooks.HasFunctionSwappedOutWorkbook, InterfaceMode.FunctionsRemoved, InterfaceMode.StandardOperation), True)
 
             If g_Context.Preferences.ShowWelcomeScreenAtStartup Then
                 RiskMenuCommands.DisplayWelcomeScreen()
@@ -309,7 +309,7 @@ Public Class RiskApplication
             ' manager.
             If Not g_Context.NeedRebootAfterLicenseSystemChange Then
 
-                If g_Context.Telemetry.Permission <> PrisalinTelemetryPermission.Undefined Then
+                If g_Context.Telemetry.Permission <> PrisalinTelemetryPermission.NotYetAsked Then
                     XLApplication.SetStatusBar(g_ExcelApplication, g_Context.ResourceString(LocalizedStringCategory.XLGeneral, "RiskApplication_Message_InitializingTelemetry"))
                 End If
 
@@ -383,12 +383,12 @@ Public Class RiskApplication
                 ' either way.
                 If g_Context.Preferences.LanguageOnNextBootup <> g_Context.Language Then
                     Try
-                        ProductInfo.ChangeProductLanguage(g_Context.Product, g_Context.Preferences.LanguageOnNextBootup, g_Context.Version.Major)
+                        ProductInfo.ChangeProductLanguage(g_Context.Product, g_Context.Preferences.LanguageOnNextBootup, g_Context.Version.Major, False)
                     Catch
                     End Try
                 End If
                 ' changing lang in manager for later restarts. sucks. change it here now.
-                g_Context.Preferences.PersistChanges()
+                g_Context.Preferences.PersistChanges(False)
             End If
 
             g_Context.CloseAllModelessWindows()
@@ -683,7 +683,7 @@ Public Class RiskApplication
             For Each l_KnownWorkbook As RiskWorkbook In g_Context.KnownWorkbooks
                 ' Only the first workbook whose functions the user swapped out is checked; the
                 ' loop stops there.
-                If l_KnownWorkbook.FunctionSwapState = FunctionSwapState.UserSwapOutFunctions Then
+                If l_KnownWorkbook.FunctionSwapState = FunctionSwapState.SwapOut Then
                     FunctionSwapCommands.CheckIfSwapInRequired(l_KnownWorkbook)
                     Exit For
                 End If
@@ -884,13 +884,13 @@ Public Class RiskApplication
                 l_ExcelInterfaceState = XLApplication.SetInterfaceState(g_ExcelApplication, g_Context.ResourceString(LocalizedStringCategory.XLGeneral, "RiskApplication_Message_ClearingRiskData"), True, True, True, True, True)
 
                 ' previous settings need to be explicitly cleared as well. 
-                If p_ItemsToClear.HasFlag(ClearDataItem.AssumptionsInputsResponsesPrevious) Then
+                If p_ItemsToClear.HasFlag(ClearDataItem.FitDefinitions) Then
                     For Each l_KnownWorkbook As RiskWorkbook In g_Context.KnownWorkbooks
                         l_KnownWorkbook.ClearFitDefinitions(True)
                     Next
                 End If
 
-                If p_ItemsToClear.HasFlag(ClearDataItem.SimulationOptimizationSettings) Then
+                If p_ItemsToClear.HasFlag(ClearDataItem.Settings) Then
                     g_Simulation.Settings = New SimulationSettings(g_Context, Nothing)
                     g_Simulation.WhatIfAnalysisSettings = New WhatIfAnalysisSettings(g_Context)
 

@@ -56,16 +56,24 @@ Friend Class RiskContextMenu
 
 
     ''' <summary>
+    ''' A click on a menu button runs the add-in workbook's macro, which passes the button's
+    ''' parameter (the command name) to RiskApplication.ExecuteContextMenuCommand.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New(g_Context, g_Context.AddinWorkbook.Name & "!RiskEvent_ContextMenuCommand")
+    End Sub
+
+    ''' <summary>
     ''' Each licensed pack feature gates the items that use it. Features tied to a single item are
     ''' queried inline instead of through a local flag.
     ''' </summary>
     Private Sub EnableDisableMenuItemsBasedOnLicense()
         Try
             'Getting the license information
-            Dim isDistributionFitLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.DistributionFit)
+            Dim isDistributionFitLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.DistributionFitting)
             Dim isDistributionArtistLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.DistributionArtist)
             Dim isTimeSeriesLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.TimeSeries)
-            Dim isCopulaLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.Copula)
+            Dim isCopulaLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.Copulas)
             ' This one flag covers all three scenario graph items.
             Dim isScenarioAnalysisLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.RiskScenarioGraph)
             Dim isSRAEditionLicensed As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).PackFeatureIsLicensed(PackFeature.SRAAdvancedScheduling)
@@ -216,6 +224,27 @@ Friend Class RiskContextMenu
         p_Menu.AddLocalizedCommand(m_RiskMenuSRA, "RiskCommand_SRA_PasteTasks", "SRAModel_PasteTasks", Lockable:=True)
     End Sub
 
+    ''' <summary>
+    ''' Items built with Lockable:=True are disabled while the add-in is not fully enabled, items
+    ''' with CheckExpired:=True while the licence is exhausted; they are enabled again on the next
+    ''' display once the state has passed.
+    ''' </summary>
+    Private ReadOnly m_DisabledForState As New List(Of GeneralizedMenuItem)
+
+    Private Sub DisableItemsForState(ByVal p_Items As IEnumerable(Of GeneralizedMenuItem))
+        Dim l_Locked As Boolean = CType(g_Context, Galvator.DT.XLUtil.AddinContext).AppEnabledState <> Galvator.DT.CoreUI.AppEnabledState.FullyEnabled
+        Dim l_LicenseType As ProductLicenseType = g_Context.License.LicenseType
+        Dim l_Expired As Boolean = (l_LicenseType = ProductLicenseType.TimeLimited_Exhausted) OrElse (l_LicenseType = ProductLicenseType.UseLimited_Exhausted)
+        For Each l_Item As GeneralizedMenuItem In p_Items
+            If l_Item.Enabled AndAlso ((l_Locked AndAlso l_Item.StyleTags.ContainsKey("Lockable")) OrElse
+                                       (l_Expired AndAlso l_Item.StyleTags.ContainsKey("CheckExpired"))) Then
+                l_Item.Enabled = False
+                m_DisabledForState.Add(l_Item)
+            End If
+            DisableItemsForState(l_Item.ChildItems)
+        Next
+    End Sub
+
     Public Overrides Sub PrepareForDisplay()
         'markers
         Dim formula As String, isLocked As Boolean
@@ -246,7 +275,7 @@ Friend Class RiskContextMenu
         ' The Explore submenu shows only when results exist, are not a what-if analysis, and the
         ' active cell maps to a simulated result. AndAlso short-circuits, so SimulationResults is
         ' never dereferenced when it is Nothing.
-        m_RootResultsMenu.Visible = result AndAlso g_Context.SimulationResults.SimulatedResultReferenceFromCell(g_ExcelApplication.ActiveCell).HasValue
+        m_RootResultsMenu.Visible = result AndAlso g_Context.SimulationResults.SimulatedResultReferenceFromCell(g_ExcelApplication.ActiveCell, SimulatedResultReferenceType.Auto).HasValue
 
         ' The lock command works as a toggle, and its check mark mirrors whether the active cell's
         ' formula already carries a Lock property.
@@ -255,7 +284,12 @@ Friend Class RiskContextMenu
         ' This runs on every display rather than once at construction, so a license change shows
         ' up the next time the menu opens. It relies on the item fields that ConstructMenu
         ' assigns.
+        For Each l_Item As GeneralizedMenuItem In m_DisabledForState
+            l_Item.Enabled = True
+        Next
+        m_DisabledForState.Clear()
         EnableDisableMenuItemsBasedOnLicense()
+        DisableItemsForState(Menu.RootItems)
 
         'ascend
         MyBase.PrepareForDisplay()

@@ -19,7 +19,7 @@ Public Class RiskMenuCommands
             Dim whatClicked As DT.CoreUI.AboutDialogResult = aboutDialog.DisplayDialog()
             ' The license manager opens while the about dialog is still inside its Using
             ' block, before it is disposed.
-            If (whatClicked = DT.CoreUI.AboutDialogResult.LicenseButtonClick) Then
+            If (whatClicked = DT.CoreUI.AboutDialogResult.DisplayLicenseManager) Then
                 Call DisplayLicenseManager()
             End If
         End Using
@@ -57,8 +57,8 @@ Public Class RiskMenuCommands
     Public Shared Sub CheckForUpdates(p_AllowPostpone As Boolean)
         ' Always reported as user-initiated; p_AllowPostpone only decides whether a postpone
         ' button is offered. The dialog is owned by the Excel window.
-        SoftwareUpdateUtil.CheckForUpdates(context:=g_Context, initiatedByUser:=True, allowPostponeButton:=p_AllowPostpone,
-            owningWindow:=g_Context.ExcelHwnd)
+        SoftwareUpdateUtil.CheckForUpdates(p_ProductContext:=g_Context, p_ExplicitCallingMode:=True, p_AllowPostpone:=p_AllowPostpone,
+            p_ParentHwnd:=g_Context.ExcelHwnd)
 
         ' Telemetry recording
         g_Context.Telemetry.RecordEvent_Application_CheckForUpdates()
@@ -142,7 +142,7 @@ Public Class RiskMenuCommands
                 ' Functions are re-registered for the newly licensed features before the full
                 ' recalculation. If the order were swapped, cells would recalculate against
                 ' the old registration.
-                DT.Simulation.Excel.RunningExcelSimLibContext.ReregisterFunctions(DT.Native.GalvatorApp.Risk, g_Context.PackFeatureIsLicensed(DT.Core.PackFeature.IndustrialFunctions))
+                DT.Simulation.Excel.RunningExcelSimLibContext.ReregisterFunctions(DT.Native.GalvatorApp.AtRisk, g_Context.PackFeatureIsLicensed(DT.Core.PackFeature.IndustrialFunctions))
                 g_RISKOptimizer.UpdateStatus()
                 g_ExcelInterface.Update(True, True, True)
                 g_Context.ExcelApplication.CalculateFull()
@@ -172,10 +172,10 @@ Public Class RiskMenuCommands
     Private Shared Sub DisplayLicenseManagerFromDotNet()
 
         Dim DialogStatus As DT.Core.LicenseDialogReturnStatus
-        DialogStatus = DT.Licensing.LicenseDisplayDialogController.Display(product:=g_Context, owningWindow:=g_Context.ExcelHwnd, exceptionOrNothing:=Nothing)
+        DialogStatus = DT.Licensing.LicenseDisplayDialogController.Display(p_Context:=g_Context, p_ParentHwnd:=g_Context.ExcelHwnd, p_CheckoutFailure:=Nothing)
         Select Case DialogStatus
             Case DT.Core.LicenseDialogReturnStatus.LicenseChanged
-                DT.Simulation.Excel.RunningExcelSimLibContext.ReregisterFunctions(DT.Native.GalvatorApp.Risk, g_Context.PackFeatureIsLicensed(DT.Core.PackFeature.IndustrialFunctions))
+                DT.Simulation.Excel.RunningExcelSimLibContext.ReregisterFunctions(DT.Native.GalvatorApp.AtRisk, g_Context.PackFeatureIsLicensed(DT.Core.PackFeature.IndustrialFunctions))
                 g_RISKOptimizer.UpdateStatus()
                 g_ExcelInterface.Update(True, True, True)
                 g_Context.ExcelApplication.CalculateFull()
@@ -183,7 +183,7 @@ Public Class RiskMenuCommands
             Case DT.Core.LicenseDialogReturnStatus.UserQuit
                 UnloadAddin(False)
 
-            Case DT.Core.LicenseDialogReturnStatus.LicenseSystemChanged
+            Case DT.Core.LicenseDialogReturnStatus.ChangeLicenseSystem
                 ' set flag so close leaves Excel open
                 g_Context.NeedRebootAfterLicenseSystemChange = True
 

@@ -6,6 +6,10 @@ Friend Class RiskNotificationCollection
 
 #Region "Public methods and properties"
 
+  Public Sub New(p_Context As RiskContext)
+    MyBase.New(p_Context)
+  End Sub
+
   ''' <summary>
   ''' Shadows, not Overrides, so this runs only through a RiskNotificationCollection reference. A
   ''' call through NotificationCollection runs the base Update.

@@ -146,7 +146,7 @@ Friend Class RiskResultsGraphs
         filename = System.IO.Path.GetTempPath & "\GalvatorRiskResultGraph" & ".bmp"
         Try
             gd.SaveImageFile(filename,
-                             ImageFileFormat.kImageFileFormatBmp,
+                             ImageFileFormat.BMP,
                              size.Width, size.Height, False)
             CreateRiskResultsGraph = ws.Shapes.AddPicture _
                                   (filename, mssForms.MsoTriState.msoFalse,

@@ -47,7 +47,7 @@ Friend Class RiskRibbon
         state.Add("RiskMenu_TimeSeries", dataAtRisk, False, g_Context.License.Edition = ProductEdition.Professional)
 
         ' A checked toggle means correlations are disabled. It stays enabled in every mode.
-        state.Add("RiskCommand_DisableAllCorrelations", True, g_Context.SimulationSettings.CorrelationEnabledState = CorrelationEnabledState.Disabled)
+        state.Add("RiskCommand_DisableAllCorrelations", True, g_Context.SimulationSettings.CorrelationEnabledState = CorrelationEnabledState.AllCorrelationsDisabled)
 
         state.Add("RiskMenu_InsertFunction", dataAtRisk, False, True)
         state.Add("RiskSplitButton_Correlation", dataAtRisk, False, True)
@@ -71,14 +71,14 @@ Friend Class RiskRibbon
         state.Add("RiskComboBox_Iterations", dataAtRisk, False, True, iterations)
         ' The simulations combo is greyed out whenever iterations are unlimited.
         state.Add("RiskComboBox_Simulations", dataAtRisk And Not iMaxIterValue, False, True, sims)
-        state.Add("RiskCommand_StandardRecalc", dataAtRisk, simset.StdRecalcBehavior = StandardRecalcBehavior.UseSimulationSettings)
+        state.Add("RiskCommand_StandardRecalc", dataAtRisk, simset.StdRecalcBehavior = StandardRecalcBehavior.RandomValues)
         ' The three CPU modes and the four result display options are each shown as a group
         ' where only the current setting is visible.
         state.Add("RiskMenu_MultipleCPU_Automatic", dataAtRisk, False, mcpum = MultipleCPUMode.Automatic)
         state.Add("RiskMenu_MultipleCPU_Enabled", dataAtRisk, False, mcpum = MultipleCPUMode.Enabled)
         state.Add("RiskMenu_MultipleCPU_Disabled", dataAtRisk, False, mcpum = MultipleCPUMode.Disabled)
         state.Add("RiskMenu_AutomaticResultsView_AutomaticallyShowOutputGraph", dataAtRisk, False, ardis = AutomaticResultsDisplay.CumulativeGraph)
-        state.Add("RiskMenu_AutomaticResultsView_AutomaticallyShowSummary", dataAtRisk, False, ardis = AutomaticResultsDisplay.Summary)
+        state.Add("RiskMenu_AutomaticResultsView_AutomaticallyShowSummary", dataAtRisk, False, ardis = AutomaticResultsDisplay.SummaryWindow)
         state.Add("RiskMenu_AutomaticResultsView_DemoMode", dataAtRisk, False, ardis = AutomaticResultsDisplay.DemoMode)
         state.Add("RiskMenu_AutomaticResultsView_None", dataAtRisk, False, ardis = AutomaticResultsDisplay.None)
         ' Start stays enabled during optimization, unlike the other dataAtRisk commands.

@@ -35,7 +35,7 @@ Friend Class RiskRibbon
         ' Multi-way recalcs are checked only for what-if results that carry a WhatIfAnalysis
         ' object.
         Dim hasMultiResults As Boolean = isWhatIfAnalysis AndAlso g_Simulation.Results.WhatIfAnalysis IsNot Nothing AndAlso g_Simulation.Results.WhatIfAnalysis.HasMultiWayRecalcs
-        Dim isIdleMode As Boolean = loInterfaceMode = InterfaceMode.Idle
+        Dim isIdleMode As Boolean = loInterfaceMode = InterfaceMode.StandardOperation
         Dim isPausedMode As Boolean = loInterfaceMode = InterfaceMode.Paused
         Dim isCollapsedSimMode As Boolean = loInterfaceMode = InterfaceMode.CollapsedSimulation
         Dim isSimulatingMode As Boolean = (loInterfaceMode = InterfaceMode.Simulating)
@@ -101,12 +101,12 @@ Friend Class RiskRibbon
             .Add("RiskSplitButton_Model", enabledInIdlePaused, False, True)
             .Add("RiskCommand_DistributionArtist", enabledInIdlePaused AndAlso isDistributionArtistLicensed, False, True)
             ' Always enabled. It shows as pressed when no correlations are enabled.
-            .Add("RiskCommand_DisableAllCorrelations", True, g_Context.SimulationSettings.CorrelationEnabledState = CorrelationEnabledState.None, True)
+            .Add("RiskCommand_DisableAllCorrelations", True, g_Context.SimulationSettings.CorrelationEnabledState = Main.CorrelationEnabledState.AllCorrelationsDisabled, True)
             .Add("RiskCommand_DefineTimeSeriesCorrelation", enabledInIdlePaused AndAlso isTimeSeriesLicensed, False, True)
             ' A NumIterations of -1 means an infinite run. The combo then shows the localized
             ' Infinite text, and the simulations combo is disabled.
             Dim infinteSim As Boolean = loSimSettings.NumIterations = -1
-            Dim numIterationText As String = If(infinteSim, g_Context.CommonString(DT.Core.CommonString.LtxtInfinite), CStr(loSimSettings.NumIterations))
+            Dim numIterationText As String = If(infinteSim, g_Context.CommonString(DT.Core.CommonString.Infinite), CStr(loSimSettings.NumIterations))
             Dim numSimulationsText As String = CStr(loSimSettings.NumSimulations)
             Dim multicpuMode As MultipleCPUMode = loSimSettings.MultipleCPUMode
             Dim automaticResultsDisplay As AutomaticResultsDisplay = loSimSettings.AutomaticResultsDisplay
@@ -114,16 +114,16 @@ Friend Class RiskRibbon
             .Add("RiskComboBox_Iterations", enabledInIdlePaused, False, True, numIterationText)
             .Add("RiskComboBox_Simulations", enabledInIdlePaused AndAlso isSensitivityAnalysisLicensed AndAlso Not infinteSim, False, True, numSimulationsText)
             ' Pressed when standard recalc steps through iterations.
-            .Add("RiskCommand_StandardRecalc", enabledInIdlePaused, loSimSettings.StdRecalcBehavior = StandardRecalcBehavior.Iteration, True)
+            .Add("RiskCommand_StandardRecalc", enabledInIdlePaused, loSimSettings.StdRecalcBehavior = StandardRecalcBehavior.RandomValues, True)
             ' The last flag matches the current CPU mode, so only the entry for that mode is
             ' shown. GetDynamicMenu gives each of these ids the same full menu.
-            .Add("RiskMenu_MultipleCPU_Automatic", enabledInIdlePaused, False, multicpuMode = MultipleCPUMode.ModeAutomatic)
+            .Add("RiskMenu_MultipleCPU_Automatic", enabledInIdlePaused, False, multicpuMode = MultipleCPUMode.Automatic)
             .Add("RiskMenu_MultipleCPU_Enabled", enabledInIdlePaused, False, multicpuMode = MultipleCPUMode.[Enabled])
             .Add("RiskMenu_MultipleCPU_Disabled", enabledInIdlePaused, False, multicpuMode = MultipleCPUMode.[Disabled])
             ' As with the CPU entries, only the item for the current results display mode is
             ' visible.
-            .Add("RiskMenu_AutomaticResultsView_AutomaticallyShowOutputGraph", enabledInIdlePaused, False, automaticResultsDisplay = AutomaticResultsDisplay.ModeAutomatic)
-            .Add("RiskMenu_AutomaticResultsView_AutomaticallyShowSummary", enabledInIdlePaused, False, automaticResultsDisplay = AutomaticResultsDisplay.Summary)
+            .Add("RiskMenu_AutomaticResultsView_AutomaticallyShowOutputGraph", enabledInIdlePaused, False, automaticResultsDisplay = AutomaticResultsDisplay.OutputGraph)
+            .Add("RiskMenu_AutomaticResultsView_AutomaticallyShowSummary", enabledInIdlePaused, False, automaticResultsDisplay = AutomaticResultsDisplay.SummaryWindow)
             .Add("RiskMenu_AutomaticResultsView_DemoMode", enabledInIdlePaused, False, automaticResultsDisplay = AutomaticResultsDisplay.DemoMode)
             .Add("RiskMenu_AutomaticResultsView_None", enabledInIdlePaused, False, automaticResultsDisplay = AutomaticResultsDisplay.None)
             ' A collapsed simulation also allows starting, unlike the other idle/paused
@@ -253,32 +253,32 @@ Friend Class RiskRibbon
             Case "RiskMenu_MultipleCPU_Automatic", "RiskMenu_MultipleCPU_Enabled", "RiskMenu_MultipleCPU_Disabled"
                 Return MultipleCPUMenu.ConstructMenu
             Case "RiskMenu_InsertFunction_Special"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Special)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.DistributionsSpecial)
             Case "RiskMenu_InsertFunction_Favorites"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Favorites)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.DistributionsFavorites)
             Case "RiskMenu_InsertFunction_Predefined"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Predefined)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.DistributionsPredefined)
             Case "RiskMenu_InsertFunction_RecentlyUsed"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.RecentlyUsed)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.DistributionsRecent)
             Case "RiskMenu_InsertFunction_Theoretical"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Theoretical)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.StatisticsTheoretical)
             Case "RiskMenu_InsertFunction_SimulationResult"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.SimulationResult)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.StatisticsSimResult)
             Case "RiskMenu_InsertFunction_SixSigma"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.SixSigma)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.StatisticsSixSigma)
             Case "RiskMenu_InsertFunction_Output"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Output)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.OutputFunctions)
             Case "RiskMenu_InsertFunction_Fitting"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Fitting)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.FittingFunctions)
             Case "RiskMenu_InsertFunction_TimeSeries"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.TimeSeries)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.TimeSeriesAll)
             Case "RiskMenu_InsertFunction_WhatIfAnalysis"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.WhatIfAnalysis)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.WhatIfAnalysisFunctions)
             Case "RiskMenu_InsertFunction_Property"
                 ' The Property id maps to the Properties category.
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Properties)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.PropertyFunctions)
             Case "RiskMenu_InsertFunction_Miscellaneous"
-                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.Miscellaneous)
+                Return InsertFunctionMenu.ConstructMenu(RiskFunctions.Category.MiscellaneousFunctions)
         End Select
 
         Return Nothing

@@ -220,7 +220,7 @@ Friend Class ScatterGraphWindowController
 
         If (theCurves.Count = 1) Then
             ' The caption names Y before X and is only specific when a single curve is shown.
-            Me.Form.Text = Me.Localizer.WindowCaption("ScatterComparison", source0Y.Description(SimResultDescriptionStyle.WindowCaption, False), source0X.Description(SimResultDescriptionStyle.WindowCaption, False), Nothing)
+            Me.Form.Text = Me.Localizer.WindowCaption("ScatterComparison", source0Y.Description(SimResultDescriptionStyle.GraphTitle, False), source0X.Description(SimResultDescriptionStyle.GraphTitle, False), Nothing)
         Else
             Me.Form.Text = Me.Localizer.WindowCaption("ScatterPlot", Nothing, Nothing, Nothing)
         End If
@@ -314,7 +314,7 @@ Friend Class ScatterGraphWindowController
 
         ' feedback for copy 
         e.UseDefaultCursors = False
-        Cursor.Current = If(e.Effect = DragDropEffects.Copy, CustomCursors.GetCustomCursor(CustomCursor.CopyCurve), CustomCursors.GetCustomCursor(CustomCursor.CannotDragCurve))
+        Cursor.Current = If(e.Effect = DragDropEffects.Copy, CustomCursors.GetCustomCursor(CustomCursor.ScatterOverlay), CustomCursors.GetCustomCursor(CustomCursor.NoDrop))
 
     End Sub
 
@@ -443,7 +443,7 @@ Friend Class ScatterGraphWindowController
         ' launch tri-state model selection dlg, and pass the references along as
         ' new scenarios into the graph manager
         Dim instruction As String = Localizer.Message("ChoseResultsToOverlay", Nothing, Nothing, Nothing)
-        Dim newModelRefs As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.Any, instruction, "", 1, 100, -1, False)
+        Dim newModelRefs As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.Auto, instruction, "", 1, 100, -1, False)
         ' Nothing means no results were chosen; the window is left as it was.
         If newModelRefs Is Nothing Then Return
 

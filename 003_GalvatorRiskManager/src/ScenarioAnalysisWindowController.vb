@@ -43,8 +43,8 @@ Inherits SimResultWindowController
                 .Fields = New RiskFieldInfoCollection("Scenarios", Localizer.MiscText("TableNameInReport"))
                 With .Fields
                     .Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Scenario))
-                    .Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.DisplayRank) With {.AllowSort = False})
-                    .Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.MeasureValue) With {.AllowSort = False})
+                    .Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Rank) With {.AllowSort = False})
+                    .Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Value) With {.AllowSort = False})
                     .Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.ScenarioValue) With {.AllowSort = False})
                 End With
             End With
@@ -127,7 +127,7 @@ Inherits SimResultWindowController
 
                 ' Configure supported output graph forms
                 .SupportsScatterPlots = Globals.g_Context.PackFeatureIsLicensed(PackFeature.ScatterGraph)
-                .SupportsSpiderGraphs = Globals.g_Context.PackFeatureIsLicensed(PackFeature.SpiderGraph)
+                .SupportsSpiderGraphs = Globals.g_Context.PackFeatureIsLicensed(PackFeature.SpiderGraphs)
                 .SupportsRegressionMappedValues = Globals.g_Context.PackFeatureIsLicensed(PackFeature.RegressionMappedValues)
                 .SupportsContributionToVariance = Globals.g_Context.PackFeatureIsLicensed(PackFeature.ContributionToVariance)
                 .SupportsScenarioGraphs = Globals.g_Context.PackFeatureIsLicensed(PackFeature.ScenarioGraph)
@@ -278,7 +278,7 @@ Inherits SimResultWindowController
 
             ' A Sheet destination needs a workbook choice. If the user cancels, the method exits
             ' before any report is generated.
-            If .DevExReport.ReportOutput = ReportDestinationType.Sheet Then
+            If .DevExReport.ReportOutput = ReportDestinationType.Excel Then
                 If Not ExcelReportDestinationQueryDialog.QueryUser(Globals.g_Context, Form,
                                                                    .DevExReport.ColorScheme,
                                                                    .DevExReport.ReportWhichExcelWorkbook,
@@ -370,7 +370,7 @@ Inherits SimResultWindowController
         ' The cursor for Copy differs depending on whether it is inside this window's bounds.
         If e.Effect = DragDropEffects.Copy Then
             Cursor.Current = If(isOverForm, CustomCursors.GetCustomCursor(CustomCursor.PieCircle),
-                                            CustomCursors.GetCustomCursor(CustomCursor.PieNoCircle))
+                                            CustomCursors.GetCustomCursor(CustomCursor.NoDrop))
             Exit Sub
         End If
 

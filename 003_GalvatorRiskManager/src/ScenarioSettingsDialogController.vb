@@ -17,7 +17,7 @@ Friend Class ScenarioSettingsDialogController
 
     ' ***************************************************************************************************************
     Public Shared Function Display(ByRef p_Settings As ScenarioSettings, Optional p_Parent As Form = Nothing,
-                                   Optional p_DisplayMode As IScenarioSettingsDialog.DisplayMode = IScenarioSettingsDialog.DisplayMode.AllSettings) As Boolean
+                                   Optional p_DisplayMode As IScenarioSettingsDialog.DisplayMode = IScenarioSettingsDialog.DisplayMode.Standard) As Boolean
         Using dialog As New ScenarioSettingsDialog(Globals.g_Context, p_DisplayMode)
             Dim controller As New ScenarioSettingsDialogController(dialog)
             Return controller.DisplayDialog(p_Settings, p_Parent)

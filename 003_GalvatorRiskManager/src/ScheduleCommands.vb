@@ -87,7 +87,7 @@ Public Class ScheduleCommands
             ' cleared here without asking.
             If CopyDone Then
                 ' Clear simulation results, if any
-                g_Simulation.ClearResults(showStatusMessage:=False)
+                g_Simulation.ClearResults()
 
                 ' clear browse records
                 g_Context.KnownWorkbooks.ClearBrowseRecords()
@@ -113,7 +113,7 @@ Public Class ScheduleCommands
             Dim CopyDone As Boolean = g_SRAMain.ClearSchedule
             If CopyDone Then
                 ' Clear simulation results, if any
-                g_Simulation.ClearResults(showStatusMessage:=False)
+                g_Simulation.ClearResults()
 
                 ' clear browse records
                 g_Context.KnownWorkbooks.ClearBrowseRecords()

@@ -49,8 +49,8 @@ Class SensitivityAnalysisWindowController
 				With .Fields
 					.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.InputRowIndex))
 					.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Rank) With {.AllowSort = False})
-					.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.InputResultDescription) With {.AllowSort = False})
-					.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.InputResultSensitivityValue) With {.AllowSort = False})
+					.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Description) With {.AllowSort = False})
+					.Add(New RiskFieldInfo(g_Context, RiskFieldCommonType.Value) With {.AllowSort = False})
 				End With
 			End With
 
@@ -141,7 +141,7 @@ Class SensitivityAnalysisWindowController
 
 			End With
 
-			.WindowConfiguration.Fields("Rank").Caption = Localizer.MiscText("RankFor", .SelectedOutput.ExcelCellAddressDisplayText(ExcelCellAddressQualification.None))
+			.WindowConfiguration.Fields("Rank").Caption = Localizer.MiscText("RankFor", .SelectedOutput.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell))
 			' Handlers clear the focused output when the selection changes; an empty one is reset
 			' to the selected output here.
 			If .FocusedOutput.IsEmpty Then
@@ -304,7 +304,7 @@ Class SensitivityAnalysisWindowController
 			.DevExReport.ExportAsValue = True
 			If .DevExReport.ReportOutput = ReportDestinationType.Excel Then
 				' Cancelling the destination query ends without producing a report.
-				If Not ExcelReportDestinationQueryDialog.QueryUser(g_Context, Form, .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook) Then
+				If Not ExcelReportDestinationQueryDialog.QueryUser(g_Context, Form, .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook, True) Then
 					Return
 				End If
 				g_ExcelInterface.StopBrowsingResults()
@@ -400,11 +400,11 @@ Class SensitivityAnalysisWindowController
 		' Custom cursors replace the defaults for the whole drag.
 		e.UseDefaultCursors = False
 		If e.Effect = DragDropEffects.Copy Then
-			Cursor.Current = If(isCursorOverWindow, CustomCursors.GetCustomCursor(CustomCursor.GraphDropOK), CustomCursors.GetCustomCursor(CustomCursor.GraphDropRemoveDataPoint))
+			Cursor.Current = If(isCursorOverWindow, CustomCursors.GetCustomCursor(CustomCursor.Distribution), CustomCursors.GetCustomCursor(CustomCursor.GraphDropRemoveDataPoint))
 		ElseIf e.Effect = DragDropEffects.None Then
 			' An unaccepted drop still opens a window (see GraphDragStart), so the drop-OK cursor
 			' is shown here too.
-			Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.GraphDropOK)
+			Cursor.Current = CustomCursors.GetCustomCursor(CustomCursor.Distribution)
 		End If
 	End Sub
 

@@ -40,7 +40,7 @@ Friend Class SensitivitySettingsDialogController
         Catch ex As Exception
             ' Failures are reported and the dialog stays open; nothing propagates to the event
             ' source.
-            g_Context.DisplayAppException(ex, g_Context.CommonString(CommonString.ErrorSavingDefaults, Nothing, Nothing, Nothing), False)
+            g_Context.DisplayAppException(ex, g_Context.CommonString(DT.Core.CommonString.ErrorSavingDefaults, Nothing, Nothing, Nothing), False)
         End Try
     End Sub
 
@@ -52,7 +52,7 @@ Friend Class SensitivitySettingsDialogController
             Dim settings As New SensitivitySettings(g_Context, False)
             m_View.SetDialogState(settings)
         Catch ex As Exception
-            g_Context.DisplayAppException(ex, g_Context.CommonString(CommonString.ErrorResettingDefaults, Nothing, Nothing, Nothing), False)
+            g_Context.DisplayAppException(ex, g_Context.CommonString(DT.Core.CommonString.ErrorResettingDefaults, Nothing, Nothing, Nothing), False)
         End Try
     End Sub
 

@@ -34,7 +34,7 @@ Friend MustInherit Class SimRunner
     Protected Sub New(ByVal p_Settings As SimulationSettings)
         ' Both preconditions are checked when the runner is built, so a caller gets
         ' InvalidOperationException before Start changes any state.
-        If g_ExcelInterface.UIMode = InterfaceMode.InterfaceFunctionsSwappedOutForBatchMode Then
+        If g_ExcelInterface.UIMode = InterfaceMode.FunctionsRemoved Then
             Throw New InvalidOperationException(g_Context.ResourceString(LocalizedStringCategory.RiskManager, "SimRunner_Message_FunctionsAreSwappedOut", Nothing, Nothing, Nothing, Nothing))
         End If
         If Not XLApplication.HasActiveWorkbook(g_ExcelApplication) Then
@@ -67,17 +67,17 @@ Friend MustInherit Class SimRunner
 
             If SRA.SRAMain.SRAModelExists(g_Context) Then
                 m_TelemetryDataForSRA = True
-                If g_Simulation.Settings.MultipleCPUMode <> Main.MultipleCPUMode.SingleCPUOnly Then
+                If g_Simulation.Settings.MultipleCPUMode <> Main.MultipleCPUMode.Disabled Then
                     ' Cancelling here throws OperationCanceledException. It then goes through
                     ' HandleRunException and the Finally block like any other aborted run.
                     ' With alerts off, the answer is taken as OK.
-                    If Not g_Context.DisplayAppOKCancelQuery(g_Context.ResourceString(LocalizedStringCategory.RiskManager, "SimRunner_Message_SRAMultiCPUNotSupported", Nothing, Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.AnswerOK, Nothing) Then
+                    If Not g_Context.DisplayAppOKCancelQuery(g_Context.ResourceString(LocalizedStringCategory.RiskManager, "SimRunner_Message_SRAMultiCPUNotSupported", Nothing, Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then
                         Throw New OperationCanceledException
                     End If
                 End If
             End If
 
-            g_ExcelInterface.SetUIMode(InterfaceMode.BatchMode, True)
+            g_ExcelInterface.SetUIMode(InterfaceMode.Simulating, True)
 
             m_OriginalEnableEvents = g_ExcelApplication.EnableEvents
             g_ExcelApplication.EnableEvents = False
@@ -196,7 +196,7 @@ Friend MustInherit Class SimRunner
             g_ExcelInterface.BrowseModeController?.ActivateWindow()
             ' The mode is chosen by whether a browse window exists now, not by the mode in
             ' force before the run.
-            g_ExcelInterface.SetUIMode(If(g_ExcelInterface.BrowseModeController Is Nothing, InterfaceMode.NormalMode, InterfaceMode.BrowseMode), False)
+            g_ExcelInterface.SetUIMode(If(g_ExcelInterface.BrowseModeController Is Nothing, InterfaceMode.StandardOperation, InterfaceMode.BrowsingResults), False)
 
             ' Callout updating ends enabled whatever value was saved at the start.
             g_Context.CellCalloutUpdatingEnabled = True
@@ -317,10 +317,10 @@ Friend MustInherit Class SimRunner
     Protected Sub CreateAutomaticResultWindows(ByVal p_CreatedForLiveUpdate As Boolean, Optional ByVal p_SuppressBrowseWindow As Boolean = False, Optional ByVal p_SuppressSummaryResultsWindow As Boolean = False)
         ' A summary-only setting, or suppressing browse, closes any browse window. List or
         ' Live display opens one only if none is already open.
-        If p_SuppressBrowseWindow OrElse m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.AutomaticallyDisplayResultsSummary Then
+        If p_SuppressBrowseWindow OrElse m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.SummaryWindow Then
             g_ExcelInterface.StopBrowsingResults(False)
-        ElseIf (m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.AutomaticallyDisplayListResults Or
-                m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.AutomaticallyDisplayLiveResults) AndAlso
+        ElseIf (m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.OutputGraph Or
+                m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.OutputGraph) AndAlso
                g_ExcelInterface.BrowseModeController Is Nothing Then
             'Ensure that the live update isn't happening at moment when user makes the automatic browse window
             g_Context.CellCalloutUpdatingEnabled = True
@@ -349,7 +349,7 @@ Friend MustInherit Class SimRunner
                 l_SummaryResultsWindow.CloseWindow()
             End If
         ElseIf g_ExcelInterface.WindowControllers.FindWindowOfType(Of ResultsSummaryWindowController)() Is Nothing Then 'Make sure not already present
-            If m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.AutomaticallyDisplayResultsSummary OrElse
+            If m_Settings.AutomaticResultsDisplay = AutomaticResultsDisplay.SummaryWindow OrElse
                 (m_Settings.ConvergenceTestingEnabled AndAlso p_CreatedForLiveUpdate) Then
                 ' An empty result set, with no saved input samples and no outputs, gets no
                 ' summary window.

@@ -158,23 +158,23 @@ Imports Galvator.Risk.Optimization
             ' SimulationResults is read with no Nothing check, so a run that returns normally
             ' must have left results in the context.
             If g_Context.SimulationResults.PartialResults = True Then
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationPartial
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CanceledPartialResults
             Else
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationCompleted
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CompletedSuccessfully
             End If
 
         Catch ex As OperationCanceledException
 
             ' Whatever results the context holds after a cancellation are reported as partial.
             If g_Context.SimulationResults IsNot Nothing Then
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationPartial
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CanceledPartialResults
             Else
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationCancelled
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CanceledNoResults
             End If
 
         Catch ex As Exception
 
-            Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationError
+            Return Galvator.Risk.Main.SimulationCompletionStatus.ErrorOccurred
 
         End Try
 
@@ -243,17 +243,17 @@ Imports Galvator.Risk.Optimization
             m_Runner = Nothing
 
             If g_Context.SimulationResults.PartialResults = True Then
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationPartial
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CanceledPartialResults
             Else
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationCompleted
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CompletedSuccessfully
             End If
 
         Catch ex As OperationCanceledException
 
             If g_Context.SimulationResults IsNot Nothing Then
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationPartial
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CanceledPartialResults
             Else
-                Return Galvator.Risk.Main.SimulationCompletionStatus.SimulationCancelled
+                Return Galvator.Risk.Main.SimulationCompletionStatus.CanceledNoResults
             End If
 
         Finally
@@ -340,7 +340,7 @@ Imports Galvator.Risk.Optimization
 
         ' The standard generator is always allowed. Any other generator needs
         ' AdvancedRandomNumbers.
-        If g_Context.PackFeatureIsLicensed(PackFeature.AdvancedRandomNumbers) = False AndAlso g_Context.SimulationSettings.RandomNumberGenerator <> RandomNumberGenerator.StandardRandomNumberGenerator Then
+        If g_Context.PackFeatureIsLicensed(PackFeature.AdvancedRandomNumbers) = False AndAlso g_Context.SimulationSettings.RandomNumberGenerator <> RandomNumberGenerator.MersenneTwister Then
             l_ErrorToShow = g_Context.ResourceString(LocalizedStringCategory.LocMes, "LicensingMessage_RandomNumberGeneratorNotAvailable")
         End If
 
@@ -353,7 +353,7 @@ Imports Galvator.Risk.Optimization
         If g_Context.PackFeatureIsLicensed(PackFeature.Macros) = False Then
             ' no macros
 
-            If g_Context.SimulationSettings.MacroMode = MacroMode.MacrosOff Then
+            If g_Context.SimulationSettings.MacroMode = MacroMode.DoNotUseMacros Then
                 ' macros off
 
                 If g_Context.SimulationSettings.MacroBeforeSimulationEnabled = True OrElse
@@ -380,7 +380,7 @@ Imports Galvator.Risk.Optimization
 
         ' A single simulation is always allowed. Only NumSimulations above 1 needs
         ' MultipleSims.
-        If g_Context.PackFeatureIsLicensed(PackFeature.MultipleSims) = False AndAlso g_Context.SimulationSettings.NumSimulations > 1 Then
+        If g_Context.PackFeatureIsLicensed(PackFeature.MultipleSimulations) = False AndAlso g_Context.SimulationSettings.NumSimulations > 1 Then
 
             ' Too many simulations for licensing
             l_ErrorToShow = g_Context.ResourceString(LocalizedStringCategory.LocMes, "LicensingMessage_MultipleSimulationsNotAvailable")
@@ -400,7 +400,7 @@ Imports Galvator.Risk.Optimization
         OrElse g_Context.PackFeatureIsLicensed(PackFeature.MultiCoreSupport) = False Then
             ' standalone or no parallel processing support
 
-            If g_Context.SimulationSettings.MultipleCPUMode = MultipleCPUMode.ManualMultipleCPU AndAlso g_Context.SimulationSettings.MultipleCPUCount > 2 Then
+            If g_Context.SimulationSettings.MultipleCPUMode = MultipleCPUMode.Enabled AndAlso g_Context.SimulationSettings.MultipleCPUCount > 2 Then
                 ' Under a Standalone edition or without multi-core support, manual mode allows
                 ' at most 2 CPUs. A count of 3 fails, and automatic mode never fails here.
                 l_ErrorToShow = g_Context.ResourceString(LocalizedStringCategory.LocMes, "LicensingMessage_TooManyCPUs")

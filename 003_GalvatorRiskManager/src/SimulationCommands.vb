@@ -112,7 +112,7 @@ Public Class SimulationCommands
 
                 ' Leaving Down stops results browsing before the new setting is stored, and
                 ' shows no status message.
-                g_ExcelInterface.StopBrowsingResults(ShowStatusMessage:=False)
+                g_ExcelInterface.StopBrowsingResults()
             End If
 
             ' Make the change

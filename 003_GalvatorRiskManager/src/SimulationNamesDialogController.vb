@@ -24,7 +24,7 @@ Friend Class SimulationNamesDialogController
             'simulation index column
             .Add(New RiskFieldInfo("Index", Localizer.GridColumnHeader("DXGridSimNames", "Sim#", Nothing, Nothing, Nothing), -1) With {.IsFixed = True, .Width = .Width / 2, .AllowFocus = False, .CellBackColor = Color.Beige})
             'sim name column
-            .Add(New RiskFieldInfo("Name", Localizer.GridColumnHeader("DXGridSimNames", "Name", Nothing, Nothing, Nothing), -1) With {.AllowEdit = True, .HeaderHorzAlignment = PalFieldHorzAlignment.Left, .CellHorzAlignment = PalFieldHorzAlignment.Left})
+            .Add(New RiskFieldInfo("Name", Localizer.GridColumnHeader("DXGridSimNames", "Name", Nothing, Nothing, Nothing), -1) With {.AllowEdit = True, .HeaderHorzAlignment = PalFieldHorzAlignment.Near, .CellHorzAlignment = PalFieldHorzAlignment.Near})
 
         End With
     End Sub

@@ -69,7 +69,7 @@ Friend Class SimulationRunner
 			Globals.g_ExcelInterface.Update(False, True, False)
 		Else
 			'Turn off browsing of results before simulation - we don't want to start any more browsing 
-			If (SimulationSettings.MinimizeExcel Or AutomaticResultsDisplay.Summary = SimulationSettings.AutomaticResultsDisplay) Then
+			If (SimulationSettings.MinimizeExcel Or AutomaticResultsDisplay.SummaryWindow = SimulationSettings.AutomaticResultsDisplay) Then
 				Globals.g_ExcelInterface.StopBrowsingResults(False)
 			End If
 

@@ -105,7 +105,7 @@ Partial Friend Class SimulationRunner
         Else
             ' Browsing stops before the run whenever Excel will be minimized or browse mode is
             ' active.
-            If SimulationSettings.MinimizeExcel Or (SimulationSettings.AutomaticResultsDisplay = AutomaticResultsDisplay.BrowseMode) Then
+            If SimulationSettings.MinimizeExcel Or (SimulationSettings.AutomaticResultsDisplay = AutomaticResultsDisplay.OutputGraph) Then
 				'this will happen quickly in VBA
 				g_ExcelInterface.StopBrowsingResults(False)
 			End If
@@ -210,7 +210,7 @@ Partial Friend Class SimulationRunner
                                     If(m_IsAdvancedAnalysis, 1, 0),
                                     l_EnableSmartSensitivityAnalysis, 'SmartSensitivityAnalysisFlag
                                     l_Settings.StatisticFunctionUpdating,
-                                    If(Me.SimulationSettings.MacroMode = MacroMode.RunExcelMacroAfterEachIteration, l_Settings.MacroRecalculationBehavior, 1),
+                                    If(Me.SimulationSettings.MacroMode = MacroMode.VBAMacro, l_Settings.MacroRecalculationBehavior, 1),
                                     If(showProgressBar, 0, 1),
                                     l_Settings.CorrelationEnabledState,
                                     l_UserCancelSim)
@@ -225,7 +225,7 @@ Partial Friend Class SimulationRunner
         ElseIf l_UserCancelSim Then
             Throw New OperationCanceledException
         End If
-        g_Context.AppEnabledState = AppEnabledState.SimulationRunning
+        g_Context.AppEnabledState = AppEnabledState.HostAppDisabledChildWindowsEnabled
 
         Try
 
@@ -236,7 +236,7 @@ Partial Friend Class SimulationRunner
 
             'we want the results to tell the native results object (that we just created)
             'to update its own status flags
-            g_Context.ChangeSimulationResults(New SimulationResults(g_Context, results, ResultsRunStatus.Running, g_Simulation.StoredFilters, False))
+            g_Context.ChangeSimulationResults(New SimulationResults(g_Context, results, ResultsRunStatus.InProgress, g_Simulation.StoredFilters, False))
 
             Dim funcLicensingMessage As String = Nothing
             If Not g_Simulation.Results.CheckIfFunctionsAreLicensed(funcLicensingMessage) Then
@@ -277,7 +277,7 @@ Partial Friend Class SimulationRunner
                 If NumSimResultStatFunctions > 0 Then
                     TelemetryCustomData.Add("statistic_functions", NumSimResultStatFunctions.ToString)
                 End If
-                If simulationResults.CorrelationEnabledState = CorrelationEnabledState.Disabled Then
+                If simulationResults.CorrelationEnabledState = CorrelationEnabledState.AllCorrelationsDisabled Then
                     TelemetryCustomData.Add("simulation_setting_disabling_correlations", "true")
                 End If
                 g_Context.Telemetry.RecordEvent_Simulate_Run(TelemetryCustomData)
@@ -289,7 +289,7 @@ Partial Friend Class SimulationRunner
             'if we aren't showing interative results during the simulation,
             'then we should show the progress window (so that the user isn't "distracted" by Excel updates)
             If (showProgressBar) Then
-				Dim isSRA = (g_SRAMain IsNot Nothing) AndAlso (g_SRAMain.OperationState = SRA.OperationState.ExecutingPhaseReports)
+				Dim isSRA = (g_SRAMain IsNot Nothing) AndAlso (g_SRAMain.OperationState = SRA.OperationState.GeneratingReport)
                 ' The startup configuration is written before the cross-process show flag is
                 ' raised. The first argument is True when iterations are automatic, and the window
                 ' is flagged as advanced for advanced analysis or while SRA phase reports run.
@@ -451,8 +451,8 @@ Partial Friend Class SimulationRunner
     Private Function DetermineMultiCoreUsage() As Integer
 		' only allow multicore usage if not showing results (during simulation) and not running optimizations (after each iteration) and not an SRA model (since it has custom .mc2)
         Return If(SimulationSettings.AutomaticResultsDisplay = AutomaticResultsDisplay.DuringSimulation, 0, If(m_IsAdvancedAnalysis, 0,
-               If(SimulationSettings.MacroMode = MacroMode.RunOptimizationAfterEachIteration, 0, If(SRAMain.SRAModelExists(g_Context), 0,
-               If(SimulationSettings.MultipleCPUMode = MultipleCPUMode.AllProcessors, -1, If(SimulationSettings.MultipleCPUMode = MultipleCPUMode.UserSpecifiedCPU,
+               If(SimulationSettings.MacroMode = MacroMode.EvolverTool, 0, If(SRAMain.SRAModelExists(g_Context), 0,
+               If(SimulationSettings.MultipleCPUMode = MultipleCPUMode.Automatic, -1, If(SimulationSettings.MultipleCPUMode = MultipleCPUMode.Enabled,
                If(SimulationSettings.MultipleCPUCount = 1, 0, If(SimulationSettings.MultipleCPUCount = -1, -2, SimulationSettings.MultipleCPUCount)), 0))))))
     End Function
 
@@ -462,7 +462,7 @@ Partial Friend Class SimulationRunner
     ''' every other slot gets "".
     ''' </summary>
     Private Function PrepareMacroDefinition(ByVal p_UserSettingMacroEnabled As Boolean, ByVal p_UserSettingMacroName As String, ByVal p_IsAfterIterMacro As Boolean) As String
-		If (Me.SimulationSettings.MacroMode = MacroMode.RunExcelMacroAfterEachIteration) Then
+		If (Me.SimulationSettings.MacroMode = MacroMode.VBAMacro) Then
 			If (p_UserSettingMacroEnabled = True) Then
 				Return QualifyMacroName(g_ExcelApplication.ActiveWorkbook, p_UserSettingMacroName)
 			Else
@@ -470,21 +470,21 @@ Partial Friend Class SimulationRunner
 			End If
         ElseIf p_IsAfterIterMacro Then
             Select Case Me.SimulationSettings.MacroMode
-                Case MacroMode.RunGoalSeekAfterEachIteration
+                Case MacroMode.GoalSeekTool
                     Dim results As String
                     ' Fields are tab-separated and each is followed by a tab: changing cell,
                     ' target cell, then target value. The value is formatted through
                     ' DoubleToInvariantText.
                     results = "PalGoalSeekMacro:" & vbTab
-                    results &= Me.SimulationSettings.GoalSeekChangingCell() & vbTab
-                    results &= Me.SimulationSettings.GoalSeekTargetCell() & vbTab
+                    results &= Me.SimulationSettings.GoalSeekChangingCell().Address(External:=True) & vbTab
+                    results &= Me.SimulationSettings.GoalSeekTargetCell().Address(External:=True) & vbTab
                     results &= StringUtil.DoubleToInvariantText(Me.SimulationSettings.GoalSeekTargetValue) & vbTab
                     Return results
 
-                Case MacroMode.RunOptimizationAfterEachIteration
+                Case MacroMode.EvolverTool
                     Return "PalEvolverMacro:" & vbTab
 
-                Case MacroMode.RunSolverAfterEachIteration
+                Case MacroMode.SolverTool
                     Return "PalSolverMacro:" & vbTab
 
                 Case Else
@@ -581,16 +581,16 @@ Partial Friend Class SimulationRunner
 
 	Private Sub RunningSimulationUpdate_HandlePause(p_PauseState As PauseState)
 		'Minimize Excel windows if that option was selected by the user
-		If p_PauseState.HasFlag(PauseState.FlagHide) Then
+		If p_PauseState.HasFlag(PauseState.MinimizeExcel) Then
 			MinimizeExcelWindows(True)
 
 			' Unminimize Excel windows if that option was selected by the user
-		ElseIf p_PauseState.HasFlag(PauseState.FlagShow) Then
+		ElseIf p_PauseState.HasFlag(PauseState.UnminimizeExcel) Then
 			UnminimizeExcelWindows(True)
 		End If
 
 		'pause the simulation if the user selected the pause button.
-		If p_PauseState.HasFlag(PauseState.FlagPause) Then
+		If p_PauseState.HasFlag(PauseState.StandardPause) Then
 
 			RunningSimulationUpdate_PauseSimulation()
 
@@ -622,11 +622,11 @@ Partial Friend Class SimulationRunner
         ' the message pump running so the pause can be released.
         While True
 			Dim l_PauseState As Galvator.Risk.Progress.PauseState = CType(RskLib.RSK5_GetRealTimeResultsPause(g_Context.HVars), Galvator.Risk.Progress.PauseState)
-			If l_PauseState.HasFlag(PauseState.FlagPause) Then
-				If l_PauseState.HasFlag(PauseState.FlagHide) Then
+			If l_PauseState.HasFlag(PauseState.StandardPause) Then
+				If l_PauseState.HasFlag(PauseState.MinimizeExcel) Then
 					MinimizeExcelWindows(True)
 					RskLib.RSK5_SetRealTimeResultsPause(g_Context.HVars, 1)
-				ElseIf l_PauseState.HasFlag(PauseState.FlagShow) Then
+				ElseIf l_PauseState.HasFlag(PauseState.UnminimizeExcel) Then
 					UnminimizeExcelWindows(True)
 					RskLib.RSK5_SetRealTimeResultsPause(g_Context.HVars, 1)
 				End If
@@ -640,7 +640,7 @@ Partial Friend Class SimulationRunner
 		g_ExcelApplication.ScreenUpdating = l_ScreenUpdatingState
 
         'Re-enable the running state now that the simulation resumes
-        g_Context.AppEnabledState = AppEnabledState.SimulationRunning
+        g_Context.AppEnabledState = AppEnabledState.HostAppDisabledChildWindowsEnabled
         g_Context.CellCalloutUpdatingEnabled = False
     End Sub
 

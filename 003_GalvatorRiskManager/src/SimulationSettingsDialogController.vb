@@ -42,7 +42,7 @@ Friend Class SimulationSettingsDialogController
   End Sub
 
   Private Function DisplayDialog(p_Settings As SimulationSettings) As Boolean
-    m_View.ActiveTab = ISimulationSettingsDialog.Tab.TrialData 'set initial tab
+    m_View.ActiveTab = ISimulationSettingsDialog.Tab.General 'set initial tab
     m_View.SetDialogState(p_Settings)
     If (g_Context.DisplayModalDialog(Me, Nothing, Nothing) <> DialogResult.OK) Then Return False
     ' Settings are copied back only on OK, so Cancel leaves g_Simulation.Settings untouched.
@@ -55,10 +55,10 @@ Friend Class SimulationSettingsDialogController
     Dim helpId As HelpContext
 
     Select Case m_View.ActiveTab
-      Case ISimulationSettingsDialog.Tab.TrialData
-        helpId = HelpContext.idSimulationSettingsTrialData
-      Case ISimulationSettingsDialog.Tab.Random
-        helpId = HelpContext.idSimulationSettingsRandom
+      Case ISimulationSettingsDialog.Tab.General
+        helpId = HelpContext.SimulationSettingsDialog_GeneralTab
+      Case ISimulationSettingsDialog.Tab.Sampling
+        helpId = HelpContext.SimulationSettingsDialog_SamplingTab
       Case ISimulationSettingsDialog.Tab.Sensitivity
         helpId = HelpContext.idSimulationSettingsSensitivity
       Case ISimulationSettingsDialog.Tab.Correlation

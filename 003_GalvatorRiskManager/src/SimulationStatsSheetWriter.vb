@@ -202,25 +202,25 @@ Friend Module SimulationStatsSheetWriter
     ' Name is the first key, so it is written without a leading comma.
     AppendJsonString(sb, "name", p_Result.Name(True), True)
     AppendJsonString(sb, "formula", p_Result.FormulaLocal)
-    AppendJsonString(sb, "address", p_Result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.WorkbookAndSheet))
+    AppendJsonString(sb, "address", p_Result.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook))
 
     ' Distribution statistics
-    AppendJsonDouble(sb, "mean", p_Result.Statistic(DistributionStatistic.ddStatMean, Double.NaN))
-    AppendJsonDouble(sb, "median", p_Result.Statistic(DistributionStatistic.ddStatMedian, Double.NaN))
-    AppendJsonDouble(sb, "stdDev", p_Result.Statistic(DistributionStatistic.ddStatStdDev, Double.NaN))
-    AppendJsonDouble(sb, "skewness", p_Result.Statistic(DistributionStatistic.ddStatSkewness, Double.NaN))
-    AppendJsonDouble(sb, "kurtosis", p_Result.Statistic(DistributionStatistic.ddStatKurtosis, Double.NaN))
-    AppendJsonDouble(sb, "min", p_Result.Statistic(DistributionStatistic.ddStatMin, Double.NaN))
-    AppendJsonDouble(sb, "max", p_Result.Statistic(DistributionStatistic.ddStatMax, Double.NaN))
+    AppendJsonDouble(sb, "mean", p_Result.Statistic(DistributionStatistic.Mean, Double.NaN))
+    AppendJsonDouble(sb, "median", p_Result.Statistic(DistributionStatistic.Median, Double.NaN))
+    AppendJsonDouble(sb, "stdDev", p_Result.Statistic(DistributionStatistic.StdDeviation, Double.NaN))
+    AppendJsonDouble(sb, "skewness", p_Result.Statistic(DistributionStatistic.Skewness, Double.NaN))
+    AppendJsonDouble(sb, "kurtosis", p_Result.Statistic(DistributionStatistic.Kurtosis, Double.NaN))
+    AppendJsonDouble(sb, "min", p_Result.Statistic(DistributionStatistic.Minimum, Double.NaN))
+    AppendJsonDouble(sb, "max", p_Result.Statistic(DistributionStatistic.Maximum, Double.NaN))
     AppendJsonInt(sb, "errors", p_Result.NumSamplesError)
 
     ' Percentiles
-    AppendJsonDouble(sb, "p5", p_Result.Statistic(DistributionStatistic.ddStatPercentile, 0.05))
-    AppendJsonDouble(sb, "p10", p_Result.Statistic(DistributionStatistic.ddStatPercentile, 0.1))
-    AppendJsonDouble(sb, "p25", p_Result.Statistic(DistributionStatistic.ddStatPercentile, 0.25))
-    AppendJsonDouble(sb, "p75", p_Result.Statistic(DistributionStatistic.ddStatPercentile, 0.75))
-    AppendJsonDouble(sb, "p90", p_Result.Statistic(DistributionStatistic.ddStatPercentile, 0.9))
-    AppendJsonDouble(sb, "p95", p_Result.Statistic(DistributionStatistic.ddStatPercentile, 0.95))
+    AppendJsonDouble(sb, "p5", p_Result.Statistic(DistributionStatistic.Percentile, 0.05))
+    AppendJsonDouble(sb, "p10", p_Result.Statistic(DistributionStatistic.Percentile, 0.1))
+    AppendJsonDouble(sb, "p25", p_Result.Statistic(DistributionStatistic.Percentile, 0.25))
+    AppendJsonDouble(sb, "p75", p_Result.Statistic(DistributionStatistic.Percentile, 0.75))
+    AppendJsonDouble(sb, "p90", p_Result.Statistic(DistributionStatistic.Percentile, 0.9))
+    AppendJsonDouble(sb, "p95", p_Result.Statistic(DistributionStatistic.Percentile, 0.95))
 
     ' Extra scalars and sensitivity for outputs only
     If p_IsOutput Then
@@ -264,7 +264,7 @@ Friend Module SimulationStatsSheetWriter
           sb.Append("{")
           AppendJsonInt(sb, "rank", count + 1, True)
           AppendJsonString(sb, "input", inp.Name(True))
-          AppendJsonString(sb, "cell", inp.ExcelCellAddressDisplayText(ExcelCellAddressQualification.WorkbookAndSheet))
+          AppendJsonString(sb, "cell", inp.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook))
           AppendJsonDouble(sb, "value", c.CorrCoeff)
           sb.Append("}")
           count += 1
@@ -278,7 +278,7 @@ Friend Module SimulationStatsSheetWriter
   Private Sub AppendRegressionArray(sb As System.Text.StringBuilder, p_Output As SimulatedResult)
     sb.Append("[")
     Try
-      Dim regr = p_Output.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.ddRegressSS)
+      Dim regr = p_Output.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.sssrFraction)
       If regr IsNot Nothing AndAlso regr.Coeffs IsNot Nothing Then
         Dim rSquared As Double = regr.RSquared
         Dim firstEntry As Boolean = True
@@ -293,7 +293,7 @@ Friend Module SimulationStatsSheetWriter
           sb.Append("{")
           AppendJsonInt(sb, "rank", count + 1, True)
           AppendJsonString(sb, "input", inp.Name(True))
-          AppendJsonString(sb, "cell", inp.ExcelCellAddressDisplayText(ExcelCellAddressQualification.WorkbookAndSheet))
+          AppendJsonString(sb, "cell", inp.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook))
           AppendJsonDouble(sb, "stdB", coeff.StandardizedB)
           AppendJsonDouble(sb, "mapped", coeff.Mapped)
           AppendJsonDouble(sb, "rSquared", rSquared)
@@ -311,7 +311,7 @@ Friend Module SimulationStatsSheetWriter
     ' Failures are swallowed so the closing bracket is still appended and the rest of the output
     ' object is written.
     Try
-      Dim regr = p_Output.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.ddRegressSRC)
+      Dim regr = p_Output.GetStepwiseRegressionResults(OutputSimResults.StepwiseRegressionResults.OrderMethod.stdBCoeff)
       If regr IsNot Nothing AndAlso regr.Coeffs IsNot Nothing Then
         Dim rSquared As Double = regr.RSquared
         Dim firstEntry As Boolean = True
@@ -330,7 +330,7 @@ Friend Module SimulationStatsSheetWriter
           sb.Append("{")
           AppendJsonInt(sb, "rank", count + 1, True)
           AppendJsonString(sb, "input", inp.Name(True))
-          AppendJsonString(sb, "cell", inp.ExcelCellAddressDisplayText(ExcelCellAddressQualification.WorkbookAndSheet))
+          AppendJsonString(sb, "cell", inp.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook))
           AppendJsonDouble(sb, "fraction", coeff.SssrFraction)
           ' Math.Sign throws on NaN, so a NaN coefficient is reported as direction 0 instead of
           ' aborting the array.
@@ -367,9 +367,9 @@ Friend Module SimulationStatsSheetWriter
       Catch
       End Try
 
-      Dim baselineMean As Double = p_Output.Statistic(DistributionStatistic.ddStatMean, Double.NaN)
+      Dim baselineMean As Double = p_Output.Statistic(DistributionStatistic.Mean, Double.NaN)
       Dim sensResults() As OutputSimResults.ConditionalSensitivityResults = _
-        p_Output.GetConditionalSensitivityResults(SENSITIVITY_TOP_N, DistributionStatistic.ddStatMean, 0, SENSITIVITY_TOP_N)
+        p_Output.GetConditionalSensitivityResults(SENSITIVITY_TOP_N, DistributionStatistic.Mean, 0, SENSITIVITY_TOP_N)
       If sensResults IsNot Nothing Then
         Dim firstEntry As Boolean = True
         Dim count As Integer = 0
@@ -384,7 +384,7 @@ Friend Module SimulationStatsSheetWriter
           sb.Append("{")
           AppendJsonInt(sb, "rank", count, True)
           AppendJsonString(sb, "input", simInput.Name(True))
-          AppendJsonString(sb, "cell", simInput.ExcelCellAddressDisplayText(ExcelCellAddressQualification.WorkbookAndSheet))
+          AppendJsonString(sb, "cell", simInput.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook))
           ' The output mean is repeated in every entry so that each entry can be read on its
           ' own.
           AppendJsonDouble(sb, "baseline", baselineMean)

@@ -14,6 +14,7 @@ Class StressAnalysisDialogController
     '= Construction
 
 	Private WithEvents m_View As IStressAnalysisDialog
+	Private m_Callout As CellCallout = Nothing
 
 	Private Sub New(p_Dialog As StressAnalysisDialog)
         MyBase.New(p_Dialog)
@@ -61,11 +62,11 @@ Class StressAnalysisDialogController
 					' Only these two actions set the flags. Any other action leaves both ByRef
 					' flags as the caller passed them.
 					Select Case m_View.ActionToPerform
-						Case IStressAnalysisDialog.Action.SaveSettings
+						Case IStressAnalysisDialog.Action.SaveAndExit
 							p_SaveSetting = True
 							p_PerformAnalysis = False
 
-						Case IStressAnalysisDialog.Action.GoAndSaveSettings
+						Case IStressAnalysisDialog.Action.PerformAnalysis
 							p_SaveSetting = True
 							p_PerformAnalysis = True
 

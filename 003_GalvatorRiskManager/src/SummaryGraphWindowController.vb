@@ -51,9 +51,9 @@ Friend Class SummaryGraphWindowController
             .SupportsSummaryLetterValueGraphs = g_Context.PackFeatureIsLicensed(PackFeature.SummaryLetterValueGraphs)
             .SupportsScenarioGraphs = g_Context.PackFeatureIsLicensed(PackFeature.SimBrinkScenarioSummary)
             ' A mode that is not licensed falls back to the trend display.
-            If (Not (.SupportsSummaryBoxPlots) AndAlso m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryBoxplots) _
-                Or (Not (.SupportsSummaryLetterValueGraphs) AndAlso m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryLetterValueGraphs) Then
-                m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrends
+            If (Not (.SupportsSummaryBoxPlots) AndAlso m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryBoxPlot) _
+                Or (Not (.SupportsSummaryLetterValueGraphs) AndAlso m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryLetterValue) Then
+                m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrend
             End If
         End With
     End Sub
@@ -173,23 +173,23 @@ Friend Class SummaryGraphWindowController
             End If
 
             Select Case m_DisplayMode
-                Case SummaryGraphWindowDisplayMode.SummaryTrends
+                Case SummaryGraphWindowDisplayMode.SummaryTrend
                     Me.Form.Text = Me.Localizer.WindowCaption("SummaryTrend", Nothing, Nothing, Nothing)
-                Case SummaryGraphWindowDisplayMode.SummaryBoxplots
+                Case SummaryGraphWindowDisplayMode.SummaryBoxPlot
                     Me.Form.Text = Me.Localizer.WindowCaption("SummaryBoxplot", Nothing, Nothing, Nothing)
-                Case SummaryGraphWindowDisplayMode.SummaryLetterValueGraphs
+                Case SummaryGraphWindowDisplayMode.SummaryLetterValue
                     Me.Form.Text = Me.Localizer.WindowCaption("SummaryLetterValue", Nothing, Nothing, Nothing)
             End Select
 
             Dim graph As Graph = Nothing
             Select Case m_DisplayMode
-                Case SummaryGraphWindowDisplayMode.SummaryTrends
+                Case SummaryGraphWindowDisplayMode.SummaryTrend
                     ' Each accessor creates its manager on first use and then pushes the
                     ' current simulation and settings into it before returning it.
                     graph = UpdatedSummaryTrendManager.Graph
-                Case SummaryGraphWindowDisplayMode.SummaryBoxplots
+                Case SummaryGraphWindowDisplayMode.SummaryBoxPlot
                     graph = UpdatedSummaryBoxplotManager.Graph
-                Case SummaryGraphWindowDisplayMode.SummaryLetterValueGraphs
+                Case SummaryGraphWindowDisplayMode.SummaryLetterValue
                     graph = UpdatedSummaryLetterValueManager.Graph
                 Case Else
                     Throw New ArgumentOutOfRangeException("DisplayMode")
@@ -197,7 +197,7 @@ Friend Class SummaryGraphWindowController
             m_View.GraphControl.InfoPanelRememberView = False
             m_View.GraphControl.Graph = graph
             ' Chart in Excel is not offered for letter-value graphs.
-            m_View.GraphControl.ChartInExcelEnabled = (m_DisplayMode <> SummaryGraphWindowDisplayMode.SummaryLetterValueGraphs)
+            m_View.GraphControl.ChartInExcelEnabled = (m_DisplayMode <> SummaryGraphWindowDisplayMode.SummaryLetterValue)
 
             Dim filterActive As Boolean = False
             For Each simResultReference As SimulatedResultReference In m_SimResultReferences
@@ -220,7 +220,7 @@ Friend Class SummaryGraphWindowController
                 ' In trend mode m_SummaryTrendManager is never Nothing here because
                 ' UpdatedSummaryTrendManager ran above; AndAlso skips the member access in the
                 ' other modes.
-                .ShowSimulationPathEnabled = (m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrends _
+                .ShowSimulationPathEnabled = (m_DisplayMode = SummaryGraphWindowDisplayMode.SummaryTrend _
                                               AndAlso m_SummaryTrendManager.ShowSimulationPathEnabled)
                 .DisableGraphAnimationControls = m_SimulationIsRunning
                 ' The view shows 1-based iteration numbers; m_SimulationPathIndex is 0-based.
@@ -330,17 +330,17 @@ Friend Class SummaryGraphWindowController
             ' Only the current mode's manager is discarded; the update below creates a fresh
             ' one with default settings, and the other modes keep theirs.
             Select Case m_DisplayMode
-                Case SummaryGraphWindowDisplayMode.SummaryTrends
+                Case SummaryGraphWindowDisplayMode.SummaryTrend
                     If m_SummaryTrendManager IsNot Nothing Then
                         m_SummaryTrendManager.Dispose()
                         m_SummaryTrendManager = Nothing
                     End If
-                Case SummaryGraphWindowDisplayMode.SummaryBoxplots
+                Case SummaryGraphWindowDisplayMode.SummaryBoxPlot
                     If m_SummaryBoxplotManager IsNot Nothing Then
                         m_SummaryBoxplotManager.Dispose()
                         m_SummaryBoxplotManager = Nothing
                     End If
-                Case SummaryGraphWindowDisplayMode.SummaryLetterValueGraphs
+                Case SummaryGraphWindowDisplayMode.SummaryLetterValue
                     If m_SummaryLetterValueManager IsNot Nothing Then
                         m_SummaryLetterValueManager.Dispose()
                         m_SummaryLetterValueManager = Nothing
@@ -387,7 +387,7 @@ Friend Class SummaryGraphWindowController
         ' to MAX_NUM_RESULTS picks, so the loop below stops once that room is used.
         Dim maxAddedResults As Integer = MAX_NUM_RESULTS - m_SimResultReferences.Count
         If maxAddedResults <= 0 Then Exit Sub
-        Dim newResults As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.None, Me.Localizer.Message("SelectResults", Nothing, Nothing, Nothing), "", 1, MAX_NUM_RESULTS, -1, False)
+        Dim newResults As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.Unspecified, Me.Localizer.Message("SelectResults", Nothing, Nothing, Nothing), "", 1, MAX_NUM_RESULTS, -1, False)
         If newResults Is Nothing Then Exit Sub
         Dim addedResults As New List(Of SimulatedResultReference)
         For Each newResult As SimulatedResultReference In newResults
@@ -405,7 +405,7 @@ Friend Class SummaryGraphWindowController
     End Sub
 
     Private Sub ReplaceResults() Handles m_View.ReplaceResults
-        Dim newResults As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.None, Me.Localizer.Message("SelectResults", Nothing, Nothing, Nothing), "", 1, MAX_NUM_RESULTS, -1, False)
+        Dim newResults As List(Of SimulatedResultReference) = ModelSelection.QueryUserForModelReferences(SimulatedResultReferenceType.Unspecified, Me.Localizer.Message("SelectResults", Nothing, Nothing, Nothing), "", 1, MAX_NUM_RESULTS, -1, False)
         If newResults Is Nothing Then Exit Sub
         ' The whole list is replaced and handed to every existing manager by the update.
         m_SimResultReferences = newResults
@@ -440,11 +440,11 @@ Friend Class SummaryGraphWindowController
     Private ReadOnly Property ActiveGraphManager As GraphManager
         Get
             Select Case m_DisplayMode
-                Case SummaryGraphWindowDisplayMode.SummaryTrends
+                Case SummaryGraphWindowDisplayMode.SummaryTrend
                     Return m_SummaryTrendManager
-                Case SummaryGraphWindowDisplayMode.SummaryBoxplots
+                Case SummaryGraphWindowDisplayMode.SummaryBoxPlot
                     Return m_SummaryBoxplotManager
-                Case SummaryGraphWindowDisplayMode.SummaryLetterValueGraphs
+                Case SummaryGraphWindowDisplayMode.SummaryLetterValue
                     Return m_SummaryLetterValueManager
                 Case Else
                     Throw New ArgumentOutOfRangeException("DisplayMode")

@@ -14,10 +14,10 @@ Friend Partial Class TSFittingSetupDialogController
     ''' Shows the setup dialog in the requested mode and disposes the view when it returns. The
     ''' result is False only when the setup dialog is dismissed without OK.
     ''' </summary>
-    Public Shared Function Display(Optional p_Parent As System.Windows.Forms.Form = Nothing, Optional p_Mode As TSFittingSetup.FittingModeEnum = TSFittingSetup.FittingModeEnum.Single) As Boolean
+    Public Shared Function Display(Optional p_Parent As System.Windows.Forms.Form = Nothing, Optional p_Mode As TSFittingSetup.FittingModeEnum = TSFittingSetup.FittingModeEnum.Normal) As Boolean
         Using View As New TSFittingSetupDialog(Globals.g_Context, p_Mode)
             Dim DialogController As New TSFittingSetupDialogController(View)
-            If p_Mode = TSFittingSetup.FittingModeEnum.Single Then
+            If p_Mode = TSFittingSetup.FittingModeEnum.Normal Then
                 Return DialogController.DisplayDialog(p_Parent)
             Else
                 Return DialogController.DisplayDialogBatch(p_Parent)
@@ -38,11 +38,11 @@ Friend Partial Class TSFittingSetupDialogController
     ''' </summary>
     Private Function DisplayDialog(p_Parent As System.Windows.Forms.Form) As Boolean
 
-        m_Mode = TSFittingSetup.FittingModeEnum.Single
+        m_Mode = TSFittingSetup.FittingModeEnum.Normal
 
         Dim CurrentSelection = DT.XLUtil.XLApplication.SelectionRange(Globals.g_Context.ExcelApplication)
 
-        Dim InitialSetupObject As TSFittingSetup = New TSFittingSetup(Globals.g_Context, TSFittingSetup.FittingModeEnum.Single, "", CurrentSelection, False)
+        Dim InitialSetupObject As TSFittingSetup = New TSFittingSetup(Globals.g_Context, TSFittingSetup.FittingModeEnum.Normal, "", CurrentSelection, False)
         While True
             m_View.SetDialogState(InitialSetupObject, False)
             Dim DialogResult = Globals.g_Context.DisplayModalDialog(Me, p_Parent, Nothing)
@@ -156,6 +156,8 @@ Friend Partial Class TSFittingSetupDialogController
     Private WithEvents m_View As ITSFittingSetupDialog
 
     Private m_ProgressWindow As ISimpleProgressWindow
+    ' Single series or batch fitting, set by the Display function that opened the dialog.
+    Private m_Mode As TSFittingSetup.FittingModeEnum
 
     Private Sub RefreshUI(p_Status As String, p_Progress As Double)
         ' This persists across calls and starts at Date.MinValue, so the first call pumps

@@ -96,7 +96,7 @@ Friend Class TableSettingsDialogController
 		Catch ex As Exception
 			' The error is reported and swallowed, so the dialog stays open and the user can
 			' carry on.
-			g_Context.DisplayAppException(ex, g_Context.CommonString(Core.CommonString.ErrorSettingDefaults))
+			g_Context.DisplayAppException(ex, g_Context.CommonString(DT.Core.CommonString.ErrorSettingDefaults))
 		End Try
 	End Sub
 
@@ -110,7 +110,7 @@ Friend Class TableSettingsDialogController
 			' user then clicks OK.
 			m_View.SetDialogState(l_Prefs.TableFields)
 		Catch ex As Exception
-			g_Context.DisplayAppException(ex, g_Context.CommonString(Core.CommonString.ErrorResettingDefaults))
+			g_Context.DisplayAppException(ex, g_Context.CommonString(DT.Core.CommonString.ErrorResettingDefaults))
 		End Try
 	End Sub
 

@@ -20,6 +20,7 @@ Class TemplateSheetDialogController
     ''' Holds the <see cref="ITemplateSheetDialog"/> view assigned to this controller.
     ''' </summary>
     Private WithEvents m_View As ITemplateSheetDialog
+    Private m_RiskWB As RiskWorkbook
 
 #Region "Constructor"
 

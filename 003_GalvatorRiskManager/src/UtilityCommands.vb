@@ -69,7 +69,7 @@ Public Class UtilityCommands
             ' The results object is built only after the load, from the native context's run
             ' results, and is marked as a succeeded run.
             g_Simulation.SetResults(New SimulationResults(g_Context, New DT.Simulation.Excel.RunResults(g_Context.NativeContext),
-                                                          ResultsRunStatus.Succeeded, Nothing, False))
+                                                          ResultsRunStatus.RunCompleted, Nothing, False))
             ' The Excel interface is updated before the workbook recalculates, so the
             ' recalculation runs against the newly loaded results.
             g_ExcelInterface.Update(True, True, True)
@@ -145,7 +145,7 @@ Public Class UtilityCommands
         ' Update report options :- 
         l_Report.DevExReport.ReportOutput = p_Settings.ApplicationType
         l_Report.DevExReport.ReportName = GetResourceString("MiscText_TemplateReportName")
-        l_Report.DevExReport.ColorScheme = DT.Reporting.ReportColorScheme.Color
+        l_Report.DevExReport.ColorScheme = DT.Reporting.ReportColorScheme.ActualColors
         l_Report.DevExReport.ReportWhichExcelWorkbook = p_Settings.ExcelWorkbookType
 
         ' Progress is shown only when there is more than one template sheet.

@@ -195,7 +195,7 @@ Friend Class WhatIfAnalysisDataMultiWindowController
                 .MultipleSimsSelectedIndex = 0
                 .MultipleSimsAllOptionAvailable = False
 
-                .GeneralFields = New Main.RiskFieldInfoCollection("General")
+                .GeneralFields = New Main.RiskFieldInfoCollection("General", "General")
                 .GeneralFields.Add(New Main.RiskFieldInfo(g_Context, RiskFieldCommonType.Rank) With {.IsFixed = True, .CellBackColor = Color.Beige})
                 .OutputFields = New Main.RiskFieldInfoCollection("Output", Localizer.GridColumnHeader("DXGridMulti", "Output"))
                 With .OutputFields
@@ -314,7 +314,7 @@ Friend Class WhatIfAnalysisDataMultiWindowController
     End Sub
 
     Public Shadows Sub GenerateReportRequested(p_ReportType As DT.Reporting.ReportDestinationType) Handles m_View.GenerateReportRequested
-        Dim l_Report = New Reporting.Report(New Reporting.DXReportObject)
+        Dim l_Report = New DT.Reporting.Report(New DT.Reporting.DXReportObject)
         With l_Report
             .DevExReport.ReportOutput = p_ReportType
             .DevExReport.ReportName = Form.Text
@@ -323,7 +323,7 @@ Friend Class WhatIfAnalysisDataMultiWindowController
             If (.DevExReport.ReportOutput = DT.Reporting.ReportDestinationType.Excel) Then
                 ' Cancelling the Excel destination prompt abandons the report before anything
                 ' is generated.
-                If Not Reporting.ExcelReportDestinationQueryDialog.QueryUser(g_Context, Form, .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook) Then
+                If Not DT.Reporting.ExcelReportDestinationQueryDialog.QueryUser(g_Context, Form, .DevExReport.ColorScheme, .DevExReport.ReportWhichExcelWorkbook, True) Then
                     Exit Sub
                 End If
                 ' Results browsing in Excel is stopped before the report is written to a

@@ -202,19 +202,19 @@ Public Class WhatIfAnalysisCommands
         ' Any other scan type leaves Query as Nothing, which is then passed as the substitution
         ' argument below.
         Select Case p_Settings.PrecedentScanType
-            Case PrecedentScanType.ReplaceSingleValues
+            Case PrecedentScanType.ScanSingleCellValues
                 Query = GetMessageString("ReplaceSingleValues")
-            Case PrecedentScanType.ReplaceSingleValuesAndFormulaValues
+            Case PrecedentScanType.ScanSingleCellValues Or PrecedentScanType.ScanValuesInFormulas
                 Query = GetMessageString("ReplaceSingleValuesAndFormulaValues")
-            Case PrecedentScanType.ReplaceSingleValuesAndFuncArgs
+            Case PrecedentScanType.ScanSingleCellValues Or PrecedentScanType.ScanFunctionArguments
                 Query = GetMessageString("ReplaceSingleValuesAndFuncArgs")
-            Case PrecedentScanType.ReplaceSingleValuesAndFormulaValuesAndFuncArgs
+            Case PrecedentScanType.ScanSingleCellValues Or PrecedentScanType.ScanValuesInFormulas Or PrecedentScanType.ScanFunctionArguments
                 Query = GetMessageString("ReplaceSingleValuesAndFormulaValuesAndFuncArgs")
-            Case PrecedentScanType.ReplaceFormulaValues
+            Case PrecedentScanType.ScanValuesInFormulas
                 Query = GetMessageString("ReplaceFormulaValues")
-            Case PrecedentScanType.ReplaceFormulaValuesAndFuncArgs
+            Case PrecedentScanType.ScanValuesInFormulas Or PrecedentScanType.ScanFunctionArguments
                 Query = GetMessageString("ReplaceFormulaValuesAndFuncArgs")
-            Case PrecedentScanType.ReplaceFuncArgs
+            Case PrecedentScanType.ScanFunctionArguments
                 Query = GetMessageString("ReplaceFuncArgs")
             Case Else
                 'do nothing
@@ -241,13 +241,13 @@ Public Class WhatIfAnalysisCommands
         Select Case p_WhenRemoved
             Case AutoVaryRemoval.ByUser
                 channel = Dtools.Channel.All
-                flags = Dtools.FunctionFlag.AutoVaryOnly
+                flags = Dtools.FunctionFlag.RemoveRiskAutoVary
             Case AutoVaryRemoval.StatusDialog
                 channel = Dtools.Channel.All
-                flags = Dtools.FunctionFlag.AutoVaryTmpOnly
+                flags = Dtools.FunctionFlag.RemoveRiskAutoVaryTemp
             Case AutoVaryRemoval.AfterRun
                 channel = Dtools.Channel.Raw
-                flags = Dtools.FunctionFlag.AutoVaryTmpOnly
+                flags = Dtools.FunctionFlag.RemoveRiskAutoVaryTemp
         End Select
         Dtools.RiskProcessVaryFuncs2(channel, flags)
     End Sub

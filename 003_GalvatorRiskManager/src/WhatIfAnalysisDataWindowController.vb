@@ -40,27 +40,27 @@ Friend Class WhatIfAnalysisDataWindowController
         config.InputFields = New RiskFieldInfoCollection("Input", Localizer.GridColumnHeader("DXGridData", "Input"))
         Dim fields As RiskFieldInfoCollection = config.InputFields
         If Globals.g_Context.SimulationResults.IsMultiWorkbookEnabled Then
-            fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.WorkbookName) With {
+            fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Workbook) With {
                                          .MergeEnabled = True})
         End If
         If Globals.g_Context.SimulationResults.IsMultiWorksheetEnabled Then
-            fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.WorksheetName) With {
+            fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Worksheet) With {
                                          .MergeEnabled = True})
         End If
-        fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.InputCategory) With {
+        fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Category) With {
                                          .Caption = Localizer.GridColumnHeader("DXGridData", "Category")})
         fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.InputSubCategory) With {
                                          .MergeEnabled = True})
-        fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.InputName) With {
+        fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Name) With {
                                          .AllowMerge = True,
                                          .MergeEnabled = True})
-        fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.InputCell) With {
+        fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Cell) With {
                                          .MergeEnabled = True})
 
         ' The Run column sorts ascending, so the rows of each run stay together under a merged
         ' cell.
         If multipleSimsEnabled Then
-            fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Run) With {
+            fields.Add(New RiskFieldInfo(Globals.g_Context, RiskFieldCommonType.Simulation) With {
                                          .Caption = Localizer.GridColumnHeader("DXGridData", "Run"),
                                          .AllowMerge = True,
                                          .MergeEnabled = True,
@@ -89,8 +89,8 @@ Friend Class WhatIfAnalysisDataWindowController
         ' simulation 0.
         m_View.FocusedResult = New SimulatedResultReference(
             If(Globals.g_Context.SimulationResults.NumOutputs > 0,
-            SimulatedResultReferenceType.Output,
-            SimulatedResultReferenceType.Input), 0, 0)
+            SimulatedResultReferenceType.SimulatedOutput,
+            SimulatedResultReferenceType.SimulatedInput), 0, 0)
         m_View.FocusedIteration = 0
         ' make the form wider since there are so many columns (CC-1155)
         Form.Width = CInt(1.3 * Form.Width)
@@ -164,7 +164,7 @@ Friend Class WhatIfAnalysisDataWindowController
         config.NumGridRows = Math.Min(gridRowCount, MAX_GRID_ROW_LIMIT)
         config.NumGridColumns = Math.Min(gridColumnCount, MAX_COLUMNS_LIMIT)
         config.InputFields.Note = rowLimitMessage & columnLimitMessage
-        Dim catField = config.InputFields(RiskFieldCommonType.InputCategory)
+        Dim catField = config.InputFields(RiskFieldCommonType.Category)
         ' The category column is shown and groupable only when names exist for the current heading
         ' type.
         catField.AllowGroup = hasInputCategoryNames
@@ -193,7 +193,7 @@ Friend Class WhatIfAnalysisDataWindowController
     Private Sub FocusedResultChanged(p_SimResultRef As SimulatedResultReference) Handles m_View.FocusedResultChanged
         If Not m_View.FocusedResult.Equals(p_SimResultRef) Then
             m_View.FocusedResult = p_SimResultRef
-            m_View.WindowConfiguration.ExploreEnabled = p_SimResultRef.Type <> SimulatedResultReferenceType.None
+            m_View.WindowConfiguration.ExploreEnabled = p_SimResultRef.Type <> SimulatedResultReferenceType.Unspecified
             ' Update the iteration stepping if active
             If m_View.IterationStepModeEnabled Then
                 UpdateIterationStepInfo()
@@ -249,14 +249,14 @@ Friend Class WhatIfAnalysisDataWindowController
             .ReportName = Form.Text
             If .ReportOutput = ReportDestinationType.Excel Then
                 ' If the user cancels the destination dialog, no report is generated.
-                If Not ExcelReportDestinationQueryDialog.QueryUser(Globals.g_Context, Form, .ColorScheme, .ReportWhichExcelWorkbook) Then
+                If Not ExcelReportDestinationQueryDialog.QueryUser(Globals.g_Context, Form, .ColorScheme, .ReportWhichExcelWorkbook, True) Then
                     Return
                 End If
                 ' these reports will lazy generate and we need to save the modified workbooks before hand
                 Globals.g_ExcelInterface.StopBrowsingResults()
             End If
             ' A static color scheme exports values only.
-            .ExportAsValue = (.ColorScheme = ReportColorScheme.Static)
+            .ExportAsValue = (.ColorScheme = ReportColorScheme.Plain)
         End With
         m_View.GenerateReport(report)
     End Sub
@@ -268,7 +268,7 @@ Friend Class WhatIfAnalysisDataWindowController
         With iterationStepInfo
             .Iteration = m_View.FocusedIteration
             ' A reference of type None has no result to highlight, so only its sim index is used.
-            If m_View.FocusedResult.Type = SimulatedResultReferenceType.None Then
+            If m_View.FocusedResult.Type = SimulatedResultReferenceType.Unspecified Then
                 .Simulation = m_View.FocusedResult.SimIndex
                 .HighlightedItem = Nothing
             Else

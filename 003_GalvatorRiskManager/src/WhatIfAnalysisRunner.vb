@@ -100,8 +100,8 @@ Friend Class WhatIfAnalysisRunner
         Dim l_UserComments As String = ""
         Dim l_UserName As String = ""
         Dim l_RandomNumberGenerator As RandomNumberGenerator = RandomNumberGenerator.MersenneTwister
-        Dim l_SamplingType As SamplingTypes = SamplingTypes.rskSampTypeMonteCarlo
-        Dim l_ArraySamplingType As CollectDistributionSamples = CollectDistributionSamples.rskCollectDistSamplesNone
+        Dim l_SamplingType As SamplingTypes = SamplingTypes.MonteCarlo
+        Dim l_ArraySamplingType As CollectDistributionSamples = CollectDistributionSamples.None
         Dim l_CollectArrayBins As Integer = 0
         Dim l_Seed As Integer = 0
         Dim l_SeedOption As Integer = 1
@@ -147,12 +147,12 @@ Friend Class WhatIfAnalysisRunner
             Throw New OperationCanceledException
         End If
 
-        g_Context.AppEnabledState = AppEnabledState.Busy
+        g_Context.AppEnabledState = AppEnabledState.HostAppDisabledChildWindowsEnabled
 
         Try
             Dim l_RiskResults As New RunResults(g_Context.NativeContext)
             g_DebugLog.WriteText("Created New DT.Simulation.Excel.RunResults object")
-            g_Context.ChangeSimulationResults(New SimulationResults(g_Context, l_RiskResults, ResultsRunStatus.PausedSimResults, g_Simulation.StoredFilters, False))
+            g_Context.ChangeSimulationResults(New SimulationResults(g_Context, l_RiskResults, ResultsRunStatus.InProgress, g_Simulation.StoredFilters, False))
             'Make sure we have a license to run the simulation
             Dim l_messageAboutFailures As String = Nothing
             If g_Simulation.Results.CheckIfFunctionsAreLicensed(l_messageAboutFailures) = False Then
@@ -482,13 +482,13 @@ Friend Class WhatIfAnalysisRunner
     Private Sub RunningSimulationUpdate_HandlePause(ByVal p_PauseState As PauseState)
         ' Minimize wins when both Minimize and Restore are set. A Pause flag is still handled
         ' after either one.
-        If p_PauseState.HasFlag(PauseState.Minimize) Then
+        If p_PauseState.HasFlag(PauseState.MinimizeExcel) Then
             MinimizeExcelWindows(True)
-        ElseIf p_PauseState.HasFlag(PauseState.Restore) Then
+        ElseIf p_PauseState.HasFlag(PauseState.UnminimizeExcel) Then
             UnminimizeExcelWindows(True)
         End If
 
-        If p_PauseState.HasFlag(PauseState.Pause) Then
+        If p_PauseState.HasFlag(PauseState.StandardPause) Then
             RunningSimulationUpdate_PauseSimulation()
         End If
 
@@ -508,20 +508,20 @@ Friend Class WhatIfAnalysisRunner
         Do
             'keep pausing until told to stop
             Dim l_PauseState As PauseState = CType(RSK5_GetRealTimeResultsPause(g_Context.HVars), PauseState)
-            If Not l_PauseState.HasFlag(PauseState.Pause) Then
+            If Not l_PauseState.HasFlag(PauseState.StandardPause) Then
                 Exit Do
             End If
 
             'Changed the pause status while we are still in pause mode
-            If l_PauseState.HasFlag(PauseState.Minimize) Then
+            If l_PauseState.HasFlag(PauseState.MinimizeExcel) Then
                 MinimizeExcelWindows(True)
                 ' Writing back plain Pause clears the one-shot Minimize/Restore flag. Without
                 ' it the windows would be minimized or restored again on every pass of the
                 ' loop.
-                RSK5_SetRealTimeResultsPause(g_Context.HVars, CType(PauseState.Pause, Integer))
-            ElseIf l_PauseState.HasFlag(PauseState.Restore) Then
+                RSK5_SetRealTimeResultsPause(g_Context.HVars, CType(PauseState.StandardPause, Integer))
+            ElseIf l_PauseState.HasFlag(PauseState.UnminimizeExcel) Then
                 UnminimizeExcelWindows(True)
-                RSK5_SetRealTimeResultsPause(g_Context.HVars, CType(PauseState.Pause, Integer))
+                RSK5_SetRealTimeResultsPause(g_Context.HVars, CType(PauseState.StandardPause, Integer))
             End If
 
             'Let DoEvents() run to start interrupting the pause status
@@ -530,7 +530,7 @@ Friend Class WhatIfAnalysisRunner
         Loop
 
         g_ExcelApplication.ScreenUpdating = l_CurrentScreenUpdateState
-        g_Context.AppEnabledState = AppEnabledState.Busy
+        g_Context.AppEnabledState = AppEnabledState.HostAppDisabledChildWindowsEnabled
 
         g_Context.CellCalloutUpdatingEnabled = False
     End Sub

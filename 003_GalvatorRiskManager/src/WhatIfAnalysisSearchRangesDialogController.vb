@@ -27,9 +27,9 @@ Friend Class WhatIfAnalysisSearchRangesDialogController
             ' The first five columns are hidden. They carry each row's data through the grid,
             ' and only Name is shown and can be edited.
             .Add(New RiskFieldInfo("Checked", "Checked", -1) With {.DataType = PalFieldDataType.Boolean, .Visible = False})
-            .Add(New RiskFieldInfo("Id", "Id", -1) With {.DataType = PalFieldDataType.Int, .Visible = False})
-            .Add(New RiskFieldInfo("ParentId", "ParentId", -1) With {.DataType = PalFieldDataType.Int, .Visible = False})
-            .Add(New RiskFieldInfo("SearchLevel", "SearchLevel", -1) With {.DataType = PalFieldDataType.Int, .Visible = False})
+            .Add(New RiskFieldInfo("Id", "Id", -1) With {.DataType = PalFieldDataType.[Integer], .Visible = False})
+            .Add(New RiskFieldInfo("ParentId", "ParentId", -1) With {.DataType = PalFieldDataType.[Integer], .Visible = False})
+            .Add(New RiskFieldInfo("SearchLevel", "SearchLevel", -1) With {.DataType = PalFieldDataType.[Integer], .Visible = False})
             .Add(New RiskFieldInfo("ExcelRange", "ExcelRange", -1) With {.DataType = PalFieldDataType.XLRange, .Visible = False})
             .Add(New RiskFieldInfo("Name", "Name", -1) With {.DataType = PalFieldDataType.DisplayString, .AllowEdit = True})
         End With
@@ -79,7 +79,7 @@ Friend Class WhatIfAnalysisSearchRangesDialogController
 
         ' On Excel 2013 and later, when the current range lies in another workbook, the range
         ' is selected and the selector is invoked only while the dialog is temporarily closed.
-        If XLApplication.VersionNaive(xlApp) >= XLVersions.v2013 AndAlso _
+        If XLApplication.VersionNaive(xlApp) >= XLMajorVersion.Excel2013 AndAlso _
            Not XLWorkbook.Equivalent(activeWorkbook, rangeWorkbook) Then
             ' case where we are at a later version and we are selecting a range
             ' from a workbook that is not our own.

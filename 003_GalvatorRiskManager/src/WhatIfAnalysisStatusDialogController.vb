@@ -10,6 +10,7 @@ Friend Class WhatIfAnalysisStatusDialogController
     Inherits DialogController
 
     Private m_ModelData As WhatIfAnalysisModelData
+    Private m_Settings As WhatIfAnalysisSettings
 
     Private WithEvents m_View As IWhatIfAnalysisStatusDialog
 

@@ -32,6 +32,8 @@ Public Interface IDistributionPanel
     Property AllowCollectIfReadOnly As Boolean
     Property AllowMultiWay As Boolean
     Property IsRiskMakeInput As Boolean
+    ''' <summary>The distribution shown in slot p_Index (0 the main one, then overlays); Nothing for an empty slot.</summary>
+    Property Distribution(ByVal p_Index As Integer) As Galvator.Risk.Main.RiskDistributionDefinition
 #End Region
 
 #Region "Public Methods"

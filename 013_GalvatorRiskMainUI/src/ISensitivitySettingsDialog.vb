@@ -13,6 +13,7 @@ Public Interface ISensitivitySettingsDialog
 		PreferencesDialog = 3
 		ReportsDialogOutputReport = 4
 		ReportsDialogSensitivityReport = 5
+		SensitivityAnalysis = 6
 	End Enum        '--  DisplayMode
 
 	Delegate Sub SetAsDefaultsEventHandler ()

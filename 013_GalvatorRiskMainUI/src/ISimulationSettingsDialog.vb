@@ -9,6 +9,9 @@ Public Interface ISimulationSettingsDialog
 		Sampling
 		Macro
 		Convergence
+		Sensitivity
+		Correlation
+		Options
 	End Enum
 
 	Event ResetToDefaults as ResetToDefaultsEventHandler

@@ -109,7 +109,7 @@ Public Partial Class PalDistributionPanel
     ''' Slots run from 0 to MAX_NUM_DISTRIBUTIONS - 1; any other index throws
     ''' IndexOutOfRangeException.
     ''' </summary>
-    Public Property Distribution(p_Index As Integer) As RiskDistributionDefinition
+    Public Property Distribution(p_Index As Integer) As RiskDistributionDefinition Implements IDistributionPanel.Distribution
         Get
             Return m_Distributions(p_Index)
         End Get

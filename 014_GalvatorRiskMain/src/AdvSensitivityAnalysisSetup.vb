@@ -93,6 +93,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
         ValuesFromTable = 4
         ValuesFromExcelRange = 5
         NoVariation = 6
+        Continuous = 7
     End Enum
 
     ''' <summary>

@@ -447,6 +447,9 @@ Public Enum HelpContext
   PredictLoginDialog = 27040
   MSO_MLO_DT_RT_SampleKleijnenTests = 27041
   PSIAP_SendToTemplateDlg = 27042
+  idSimulationSettingsSensitivity = 80003
+  idSimulationSettingsCorrelation = 80004
+  idSimulationSettingsOptions = 80005
 
 End Enum
 
@@ -463,6 +466,16 @@ Public Enum InterfaceMode
   ApplicationTerminating = 5
   FunctionsRemoved = 6
   Contextual = 7
+  Paused = 8
+  CollapsedSimulation = 9
+  MutedPreSimulationPreResponse = 10
+  MutedPostSimulationPreResponse = 11
+  TableView = 12
+  Blocking = 13
+  Utility = 14
+  Input = 15
+  Clean = 16
+  ModelFunctionsAreActuallyFunctions = 17
 
 End Enum
 
@@ -492,6 +505,7 @@ Public Enum MacroRecalculationBehavior
 
   ChangingSamples
   FixedSamples
+  RecalcYesDisplaySimResults
 
 End Enum
 
@@ -532,6 +546,7 @@ Public Enum OptimizerAnalysisType
   ValueAnalysis
   ExcelFunctions
   Maximization
+  Sequential
 
 End Enum
 
@@ -592,6 +607,9 @@ Public Enum OptimizerConstraintType
   ''' </summary>
   Hard = 2
   Soft
+  Objective
+  SideConstraint
+  Simple
 
 End Enum
 
@@ -756,6 +774,11 @@ Public Enum OptimizerSolvingMethod
   Recipe
   Schedule
   OptQuest
+  AllCombinationsOfDiscreteValuesShareSameConstraints
+  AllCombinationsOfDiscreteValuesShareNewConstraints
+  OptimizerSolvingMethod_GA_Path
+  StandardEvolutionaryMethod
+  EvolutionaryMethodWithWarmStart
 
 End Enum
 
@@ -903,6 +926,7 @@ Public Enum ReportInputsSubType
   OverlayResults = 3
   OverlaySimulations
   TimeSeries
+  Summary
 End Enum
 
 Public Enum ReportOutputsSubType
@@ -1048,6 +1072,7 @@ Public Enum ReportType
   TemplateSheetV8
   SimulationData
   WhatIfAnalysis
+  ShortForm
 
 
 End Enum
@@ -1086,6 +1111,7 @@ Public Enum ResultsSummaryWindowDisplayMode
   Inputs
   Outputs
   StatisticFunctions
+  Normal
 
 End Enum
 
@@ -1132,6 +1158,38 @@ Public Enum RiskFieldCommonType
   ''' Step is also a keyword and must stay bracketed.
   ''' </summary>
   [Step]
+  ID
+  SimCount
+  RiskCoeffOfVar
+  RiskErrorMean
+  FilterCount
+  FilterIsEmpty
+  Range
+  CriticalityIndex
+  ContributionToVariance
+  FunctionType
+  Description
+  ReferencePeriod
+  AdditionalInfo
+  Comment
+  Gradient
+  InputSubCategory
+  Scenario
+  ScenarioValue
+  InputRowIndex
+  RangeName
+  FunctionCategory
+  FormulaName
+  Formula
+  TimeSeries
+  Lock
+  Collect
+  Correlate
+  MultiWay
+  Tag
+  CustomStatFunctions
+  FilterDesc
+  Iteration
 
 End Enum
 
@@ -1319,12 +1377,16 @@ Public Enum RiskVaryDistributionType
   Triang
   Normal
   Trigen
+  ' The what-if settings dialog (002) offers a discrete spread of values too.
+  Discrete
 End Enum
 
 Public Enum RiskVaryRangeType
   RelativeDifference
   AbsoluteDifference
   AbsoluteValue
+  Std
+  DiscreteRange
 End Enum
 
 Public Enum SamplingType
@@ -1365,6 +1427,7 @@ Public Enum SensitivityGraphType
   TornadoChangeInOutputStatistic
   TornadoContributionToVariance
   SpiderChangeInOutputStatistic
+  Scatter
 End Enum
 
 Public Enum SensitivityTornadoFormat
@@ -1406,6 +1469,10 @@ Public Enum SimulatedResultReferenceType
   SixSigmaFunction
   RISKOptimizerOutputFirstSimulation
   SimulatedCellRefFuncTarget
+  TornadoOutputInput
+  INVALID
+  InputCorrelation
+  StaticModelReference
 End Enum
 
 
@@ -1420,4 +1487,8 @@ End Enum
 Public Enum StandardRecalcBehavior
   StaticValues
   RandomValues
+  DoNotInterfere
+  AlwaysCalculate
+  ExcludeSimOutputsThroughEndOfBatch
+  ExcludeSimOutputsImmediatelyAfterChange
 End Enum

@@ -77,6 +77,8 @@ Public Enum AutomaticResultsDisplay
     SummaryWindow
     None
     DemoMode
+    Down
+    DuringSimulation
 End Enum
 
 Public Enum BatchFitReportStyle
@@ -198,6 +200,9 @@ Public Enum DistDisplayFormat
     Tornado
     CumulativeOverlay
     BoxPlot
+    Bar
+    BubbleHistogram
+    ContinuousFitted
     ''' <summary>
     ''' None stands apart at 255, so formats added after CumulativeDescending (5) can count on
     ''' from 6 without meeting it.
@@ -261,6 +266,7 @@ Public Enum FitDataSource
     ExcelRange = 0
     DataSnapshot
     ArtistWindowData
+    Datasets
 End Enum
 
 Public Enum FitDataType
@@ -372,6 +378,7 @@ Public Enum FunctionSwapState
     SwapIn
     MissingFunctions
     [Partial]
+    SwappedOutSpreadsheetLevel
 End Enum
 
 Public Enum FunctionSwapThumbnailFunctionType
@@ -424,4 +431,11 @@ Public Enum HeadingType
     RowHeading = 0
     ColumnHeading
     UserDefined
+    RangeNameAsString
+    Category
+    Detailed
+    Standard
+    Model
+    SimulationOutput
+    Name
 End Enum

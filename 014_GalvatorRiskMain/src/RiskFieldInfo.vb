@@ -124,6 +124,24 @@ Public Class RiskFieldInfo
             Case RiskFieldCommonType.Step
                 Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Double)
 
+            Case RiskFieldCommonType.ID, RiskFieldCommonType.InputRowIndex, RiskFieldCommonType.Iteration
+                Initialize(p_GroupIndex:=-1, p_IsFixed:=True, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Double)
+
+            Case RiskFieldCommonType.SimCount, RiskFieldCommonType.FilterCount
+                Initialize(p_GroupIndex:=-1, p_Width:=50)
+
+            Case RiskFieldCommonType.RiskCoeffOfVar, RiskFieldCommonType.RiskErrorMean, RiskFieldCommonType.Range, RiskFieldCommonType.CriticalityIndex, RiskFieldCommonType.ContributionToVariance, RiskFieldCommonType.ScenarioValue
+                Initialize(p_GroupIndex:=-1, p_Width:=100)
+
+            Case RiskFieldCommonType.FilterIsEmpty, RiskFieldCommonType.FunctionType, RiskFieldCommonType.Description, RiskFieldCommonType.ReferencePeriod, RiskFieldCommonType.AdditionalInfo, RiskFieldCommonType.Comment, RiskFieldCommonType.Gradient, RiskFieldCommonType.InputSubCategory, RiskFieldCommonType.Scenario, RiskFieldCommonType.FilterDesc
+                Initialize(p_GroupIndex:=-1, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
+
+            Case RiskFieldCommonType.Lock, RiskFieldCommonType.Collect, RiskFieldCommonType.Correlate, RiskFieldCommonType.MultiWay, RiskFieldCommonType.TimeSeries
+                Initialize(p_GroupIndex:=-1, p_AllowSort:=True, p_Width:=50, p_DataType:=PalFieldDataType.Boolean, p_HeaderHorzAlignment:=PalFieldHorzAlignment.Center, p_CellHorzAlignment:=PalFieldHorzAlignment.Center)
+
+            Case RiskFieldCommonType.RangeName, RiskFieldCommonType.FunctionCategory, RiskFieldCommonType.FormulaName, RiskFieldCommonType.Formula, RiskFieldCommonType.Tag, RiskFieldCommonType.CustomStatFunctions
+                Initialize(p_GroupIndex:=-1, p_AllowSort:=True, p_Width:=100, p_DataType:=PalFieldDataType.String)
+
             ' None and any member without a case here throw, so each new common type needs its
             ' own case.
             Case Else

@@ -51,6 +51,9 @@ Public Class RiskFunctions
     ''' </summary>
     DistributionsNonEditableInUI = 13
     DistributionsNonCorrelatable = 14
+    StudioDistributions = 15
+    GenerateDistributions = 16
+    CustomDistributions = 17
 
     StatisticsAll = 101
     StatisticsTheoretical = 102
@@ -64,6 +67,10 @@ Public Class RiskFunctions
     MiscellaneousFunctions = 205
     PropertyFunctions = 206
     WhatIfAnalysisFunctions = 207
+    Reporting = 208
+    Constant = 209
+    HybridSimOutputs = 210
+    [Function] = 211
 
     TimeSeriesAll = 301
     TimeSeriesCommon = 302
@@ -73,6 +80,7 @@ Public Class RiskFunctions
     TimeSeriesFavorites = 306
     TimeSeriesFavoritesDefaults = 307
     TimeSeriesRecent = 308
+    StochasticFitting = 309
   End Enum
 
 #End Region

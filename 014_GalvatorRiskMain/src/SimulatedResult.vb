@@ -1311,4 +1311,31 @@ Public MustInherit Class SimulatedResult
 #End Region
 
 
+#Region " Summary table field names "
+
+    ''' <summary>Names of the distribution statistic columns of the results summary table (the RiskFieldCommonType names).</summary>
+    Public NotInheritable Class DistributionFieldNames
+        Public Const Minimum As String = "Minimum", Maximum As String = "Maximum", Mean As String = "Mean", Mode As String = "Mode",
+                     Median As String = "Median", StdDeviation As String = "StdDeviation", Variance As String = "Variance",
+                     Skewness As String = "Skewness", Kurtosis As String = "Kurtosis", LPercentile As String = "LPercentile",
+                     UPercentile As String = "UPercentile"
+    End Class
+
+    ''' <summary>Names of the count columns of the results summary table (the RiskFieldCommonType names).</summary>
+    Public NotInheritable Class OtherFieldNames
+        Public Const Errors As String = "Errors", FilteredValues As String = "FilteredValues"
+    End Class
+
+    ''' <summary>Names of the six sigma columns of the results summary table.</summary>
+    Public NotInheritable Class SixSigmaFieldNames
+        Public Const CapabilityIndex As String = "CapabilityIndex", CapabilityIndexMin As String = "CapabilityIndexMin",
+                     CapabilityIndexModified As String = "CapabilityIndexModified", Cp As String = "Cp", CpkLower As String = "CpkLower",
+                     CpkUpper As String = "CpkUpper", DefectsPerMillion As String = "DefectsPerMillion", K As String = "K",
+                     LowerXBound As String = "LowerXBound", PNC As String = "PNC", PNCLower As String = "PNCLower", PNCUpper As String = "PNCUpper",
+                     PPMLower As String = "PPMLower", PPMUpper As String = "PPMUpper", SigmaLevel As String = "SigmaLevel",
+                     UpperXBound As String = "UpperXBound", YV As String = "YV", ZLower As String = "ZLower", ZUpper As String = "ZUpper"
+    End Class
+
+#End Region
+
 End Class

@@ -601,6 +601,7 @@ Partial Public Class Preferences
         Me.m_InsertRiskStaticValues = p_Store.ReadValue("InsertRiskStaticValues", Nothing, True)
         Me.m_ShowWelcomeScreenAtStartup = p_Store.ReadValue("ShowWelcomeScreenAtStartup", Nothing, True)
         Me.m_EnableAtRiskAgentUsage = p_Store.ReadValue("EnableAtRiskAgentUsage", Nothing, False)
+        Me.m_UseOnlineHelp = p_Store.ReadValue("UseOnlineHelp", Nothing, True)
 
     End Sub
 
@@ -613,6 +614,7 @@ Partial Public Class Preferences
         p_Store.WriteValue("InsertRiskStaticValues", Nothing, Me.m_InsertRiskStaticValues)
         p_Store.WriteValue("ShowWelcomeScreenAtStartup", Nothing, Me.m_ShowWelcomeScreenAtStartup)
         p_Store.WriteValue("EnableAtRiskAgentUsage", Nothing, Me.m_EnableAtRiskAgentUsage)
+        p_Store.WriteValue("UseOnlineHelp", Nothing, Me.m_UseOnlineHelp)
 
         ' Due to a bug, this value is incorrectly written in the registry for certain settings - save a flag to 
         ' identify that these other properties should be auto-reset
@@ -767,6 +769,19 @@ Partial Public Class Preferences
         End Set
     End Property
     Private m_EnableAtRiskAgentUsage As Boolean
+
+    ''' <summary>
+    ''' Help is shown from the web site (True) or from the help files installed with the product.
+    ''' </summary>
+    Public Property UseOnlineHelp As Boolean
+        Get
+            Return Me.m_UseOnlineHelp
+        End Get
+        Set(value As Boolean)
+            Me.m_UseOnlineHelp = value
+        End Set
+    End Property
+    Private m_UseOnlineHelp As Boolean = True
 
     Public Property ShowWelcomeScreenAtStartup As Boolean
         Get

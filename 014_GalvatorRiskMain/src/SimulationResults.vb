@@ -349,6 +349,32 @@ Public Class SimulationResults
         End Get
     End Property
 
+    ''' <summary>
+    ''' Checks the model's Risk functions against the licence after the model scan: RiskCompound
+    ''' needs CompoundDist, RiskSplice needs SpliceDist and six sigma statistic functions need
+    ''' SixSigma. Returns False, with one line per refused function in p_Message, when any is not
+    ''' licensed (the run must then stop).
+    ''' </summary>
+    Public Function CheckIfFunctionsAreLicensed(ByRef p_Message As String) As Boolean
+        p_Message = Nothing
+        Dim l_Rules As New Dictionary(Of String, PackFeature) From {{"COMPOUND", PackFeature.CompoundDist}, {"SPLICE", PackFeature.SpliceDist}}
+        Dim l_Refused As New List(Of String)
+        For l_Index As Integer = 0 To Me.NumInputs - 1
+            Dim l_Name As String = Me.SimulatedInputResult(l_Index, 0).FunctionName
+            Dim l_Feature As PackFeature
+            If l_Rules.TryGetValue(l_Name, l_Feature) AndAlso Not l_Refused.Contains("Risk" & l_Name) AndAlso
+               Not m_Context.PackFeatureIsLicensed(l_Feature) Then
+                l_Refused.Add("Risk" & l_Name)
+            End If
+        Next
+        If Me.NumSixSigmaStatFunctions > 0 AndAlso Not m_Context.PackFeatureIsLicensed(PackFeature.SixSigma) Then
+            l_Refused.Add("RiskSixSigma")
+        End If
+        If l_Refused.Count = 0 Then Return True
+        p_Message = String.Join(vbCrLf, l_Refused.Select(Function(f) m_Context.ResourceString(LocalizedStringCategory.LocMes, "LicensingMessage_FunctionNotLicensed", f)))
+        Return False
+    End Function
+
     Private m_IncludeHiddenSRAFunctions As Boolean
 
     Private m_StatisticFuncsNonSRAIndices As Integer()

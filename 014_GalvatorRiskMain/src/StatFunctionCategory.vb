@@ -10,4 +10,6 @@ Public Enum StatFunctionCategory
 	SixSigma
 	Theoretical
 	ResultsGraph
+	SimulatedOptimizerStatistic
+	NonEmbeddedRISK
 End Enum

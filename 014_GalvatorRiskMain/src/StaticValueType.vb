@@ -9,4 +9,10 @@ Public Enum StaticValueType
 	TrueExpectedValue
 	Mode
 	Percentile
+	Min
+	Max
+	CurrentValue
+	DefinedValue
+	NoChange
+	Median
 End Enum

@@ -568,6 +568,8 @@ Public Class TSDefinition
         FirstValue
         LastValue
         AnyValue
+        Sequential
+        Range
     End Enum
     ''' <summary>synchronization type</summary>
     Public Property Synchronization As SynchronizationType

@@ -102,6 +102,7 @@ Public Class TimeSeriesDefinitionGraphManager
         None
         NameModelTransformations
         NameFunction
+        [Default]
     End Enum
 
     ''' <summary>

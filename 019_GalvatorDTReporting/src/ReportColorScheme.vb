@@ -7,4 +7,5 @@ Public Enum ReportColorScheme
     ActualColors
     ''' <summary>No colours: the summary table is exported as plain values.</summary>
     Plain
+    Editable
 End Enum

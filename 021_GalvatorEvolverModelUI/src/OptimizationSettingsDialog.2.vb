@@ -202,7 +202,7 @@ Partial Public Class OptimizationSettingsDialog : Inherits GalvatorDialog
 
             ' For Nomad and Ensemble the GA editors and their labels are hidden and disabled. This
             ' also takes them out of validation.
-            If (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.OptQuest) Or (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.Automatic) Then
+            If (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.Nomad) Or (PalEnumComboOptimizationEngine.SelectedEnum = OptimizerEngine.Ensemble) Then
                 PalTextEditGAPopulationSize.Enabled = False
                 PalTextEditGACrossoverRate.Enabled = False
                 PalComboEditGAMutationRate.Enabled = False

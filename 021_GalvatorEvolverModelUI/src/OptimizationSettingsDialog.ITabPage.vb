@@ -116,9 +116,9 @@ Partial Public Class OptimizationSettingsDialog
             ' already uses it; otherwise the list holds GRG and Classic alone.
             If (m_EvolverContext.License.Edition = DTC.ProductEdition.PlatformMath AndAlso
                 m_settings.Engine.OptimizationEngine <> Main.OptimizerEngine.GeneticAlgorithm) Then
-                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.OptQuest, Main.OptimizerEngine.Automatic)
+                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.GRG, Main.OptimizerEngine.Classic)
             Else
-                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.OptQuest, Main.OptimizerEngine.GeneticAlgorithm, Main.OptimizerEngine.Automatic)
+                PalEnumComboOptimizationEngine.ConfigureEnumItems(Function(p_value) Main.OptUtilsGeneral.OptimizationEngineToDisplayString(m_EvolverContext, CType(p_value, Main.OptimizerEngine)), Main.OptimizerEngine.GRG, Main.OptimizerEngine.GeneticAlgorithm, Main.OptimizerEngine.Classic)
             End If
 
             ' Set only after the item list is configured, so the saved engine is among the

@@ -184,17 +184,17 @@ Public MustInherit Class AddinContext
     ' AddinCallbacks properties return Nothing.
     If m_DisposedValue = False Then
       If m_ExcelApplication IsNot Nothing Then
-        Runtime.InteropServices.Marshal.ReleaseComObject(m_ExcelApplication)
+        If Runtime.InteropServices.Marshal.IsComObject(m_ExcelApplication) Then Runtime.InteropServices.Marshal.ReleaseComObject(m_ExcelApplication)
         m_ExcelApplication = Nothing
       End If
 
       If m_AddinWorkbook IsNot Nothing Then
-        Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinWorkbook)
+        If Runtime.InteropServices.Marshal.IsComObject(m_AddinWorkbook) Then Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinWorkbook)
         m_AddinWorkbook = Nothing
       End If
 
       If m_AddinCallbacks IsNot Nothing Then
-        Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinCallbacks)
+        If Runtime.InteropServices.Marshal.IsComObject(m_AddinCallbacks) Then Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinCallbacks)
         m_AddinCallbacks = Nothing
       End If
 

@@ -27,6 +27,8 @@ Partial Public Class Dtools
     Public Enum Channel As Short
         ModelScan = 0
         Simulation = 1
+        All = 2
+        Raw = 3
     End Enum
 
     ''' <summary>
@@ -40,6 +42,8 @@ Partial Public Class Dtools
         RemoveRiskAll = 3
         RemoveRiskAutoVaryTemp = 4
         UpdateRiskAutoVary = 5
+        All = 6
+        VaryFuncsOnly = 7
     End Enum
 
 #End Region
@@ -1245,6 +1249,24 @@ Partial Public Class Dtools
 #End Region
 
 #Region "API wrappers"
+
+    ''' <summary>
+    ''' Has the engine replace the RiskAutoVary functions that feed the given output cells
+    ''' (external addresses) for the product. The two integers go to the XLL as its
+    ''' replace-constant and function flags. Any nonzero code throws.
+    ''' </summary>
+    Public Shared Function RiskSubstituteRiskAutoVarys2(p_Product As Product, p_OutputCells As String(), p_ReplaceConstFlag As Integer, p_FuncFlag As Integer) As Integer
+        Dim l_ReturnCode As Integer
+        If Environment.Is64BitProcess Then
+            l_ReturnCode = RiskSubstituteRiskAutoVarys264(CShort(p_Product), p_OutputCells, p_ReplaceConstFlag, p_FuncFlag)
+        Else
+            l_ReturnCode = RiskSubstituteRiskAutoVarys286(CShort(p_Product), p_OutputCells, p_ReplaceConstFlag, p_FuncFlag)
+        End If
+        If (l_ReturnCode <> 0) Then
+            Throw New DtoolsException(l_ReturnCode)
+        End If
+        Return l_ReturnCode
+    End Function
 
     Public Shared Function RiskProcessVaryFuncs2(p_ChannelNum As Channel, p_FuncFlag As FunctionFlag) As Integer
         Dim l_ReturnCode As Integer

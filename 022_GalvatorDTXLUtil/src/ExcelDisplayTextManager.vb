@@ -227,7 +227,7 @@ Public Class ExcelDisplayTextManager
                            Case BasicValueType.Date
                                Return DateToDisplayText(p_Value.ValueAsDate)
 
-                           Case BasicValueType.Double
+                           Case BasicValueType.Double, BasicValueType.Number
                                ' Percentages are formatted as percent again, so "5%" shows as
                                ' "5%" rather than 0.05.
                                Return ValueToDisplayString_Double(p_Value.ValueAsDouble, p_Value.NumberFormattedAsPercentage, Not p_Value.NumberFormattedAsPercentage)

@@ -21,4 +21,19 @@ Public Module GeneralizedMenuExtensions
     Return l_Item
   End Function
 
+  ''' <summary>
+  ''' A localized command marked for the add-in's own checks before the menu shows: a Lockable item is
+  ''' disabled while the add-in is not fully enabled, a CheckExpired item while its licence is exhausted
+  ''' (style tags "Lockable" and "CheckExpired"). CommandParameter1 is the command parameter.
+  ''' </summary>
+  <Extension>
+  Public Function AddLocalizedCommand(p_Menu As GeneralizedMenu, p_Parent As GeneralizedMenuItem, p_InternalName As String, p_CaptionResourceKey As String,
+                                      Optional CheckExpired As Boolean = False, Optional Lockable As Boolean = False,
+                                      Optional CommandParameter1 As String = "") As GeneralizedMenuItem
+    Dim l_Item As GeneralizedMenuItem = p_Menu.AddLocalizedCommand(p_Parent, p_InternalName, p_CaptionResourceKey, p_Parameter:=CommandParameter1)
+    If CheckExpired Then l_Item.StyleTags("CheckExpired") = True
+    If Lockable Then l_Item.StyleTags("Lockable") = True
+    Return l_Item
+  End Function
+
 End Module

@@ -28,6 +28,26 @@ Public Module XLExtensions
     End Function
 
     <Extension>
+    Public Function ParentWorkbook(p_Range As Range) As Workbook
+        Return XLRange.ParentWorkbook(p_Range)
+    End Function
+
+    <Extension>
+    Public Function IsLarge(p_Range As Range) As Boolean
+        Return XLRange.IsLarge(p_Range)
+    End Function
+
+    <Extension>
+    Public Function ContainsMultipleCells(p_Range As Range) As Boolean
+        Return XLRange.ContainsMultipleCells(p_Range)
+    End Function
+
+    <Extension>
+    Public Sub SetAsSelection(p_Range As Range, Optional p_PreventEvents As Boolean = False)
+        XLRange.SetAsSelection(p_Range, p_PreventEvents)
+    End Sub
+
+    <Extension>
     Public Function ToDialogDisplayString(p_Range As Range) As String
         Return XLRange.ToDialogDisplayString(p_Range)
     End Function

@@ -29,6 +29,10 @@ Public Class EvLib
         Paused = 5
         Stopped = 6
         MarkToMoveToNextOptimization = 7    'the user choose to move to the next optimization, and we are waiting for it to stop
+        EvRunStatusComplete = 8
+        EvRunStatusFailed = 9
+        EvRunStatus_Aborted = 10
+        EvRunStatusAccelerated = 11
     End Enum
 
     ''' <remarks>Ocde in this file must be EXACTLY aligned with code in evlib_sdk.h, EvLib.vb, and EvolverDLL.vb!</remarks>

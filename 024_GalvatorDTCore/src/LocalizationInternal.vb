@@ -170,7 +170,16 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.UI, LocalizedStringCategory.Reports, LocalizedStringCategory.Reports_Message,
                  LocalizedStringCategory.ReportSpecific, LocalizedStringCategory.StringCategoryReporting,
                  LocalizedStringCategory.WPFUI_SchedulingSRAMainUI,
-                 LocalizedStringCategory.InfoMessage, LocalizedStringCategory.EnumDescription, LocalizedStringCategory.MiscText
+                 LocalizedStringCategory.InfoMessage, LocalizedStringCategory.EnumDescription, LocalizedStringCategory.MiscText,
+                 LocalizedStringCategory.DTMisc, LocalizedStringCategory.DialogsM, LocalizedStringCategory.ErrorMessage,
+                 LocalizedStringCategory.Excel, LocalizedStringCategory.Failures, LocalizedStringCategory.GalvatorCommon,
+                 LocalizedStringCategory.GoalSeekAnalysis, LocalizedStringCategory.LinkedFit, LocalizedStringCategory.LocMes,
+                 LocalizedStringCategory.MainUI, LocalizedStringCategory.Menu_commands, LocalizedStringCategory.MessageString,
+                 LocalizedStringCategory.ModelSelection, LocalizedStringCategory.Ribbon, LocalizedStringCategory.RibbonMenu,
+                 LocalizedStringCategory.RiskManager, LocalizedStringCategory.RiskManagerCustomString,
+                 LocalizedStringCategory.RiskNotification, LocalizedStringCategory.RiskRibbonMenus, LocalizedStringCategory.SimRunner,
+                 LocalizedStringCategory.Tooltip, LocalizedStringCategory.XLGeneral,
+                 LocalizedStringCategory.kLocalizedStringCategoryUserDialogMessage, LocalizedStringCategory.wdGeneratedMessages
                 Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")

@@ -627,6 +627,9 @@ Public Class RskLib
         PDF_X_TO_Q
         PDF_Q_TO_X
         SIM_RESULTS
+        CurrentValue
+        DefinedValue
+        Noop
     End Enum
     ''' <summary>
     ''' Model is 0 and Simulation is 1. Each is cast to Short and passed to the engine as the

@@ -289,7 +289,7 @@ Public Class WebUtil
             Case GalvatorHTTP.WelcomeNewsContent
                 result = welcomeSystemRoot & "welcome2.html?prod={0}&ver={1}&lang={LA}"
 
-            Case GalvatorHTTP.WelcomeNews, GalvatorHTTP.News
+            Case GalvatorHTTP.WelcomeNews, GalvatorHTTP.News, GalvatorHTTP.NewsFeed
                 result = welcomeSystemRoot
             Case GalvatorHTTP.None
                 result = "https://vendor.example/"

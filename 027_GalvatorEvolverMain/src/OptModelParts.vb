@@ -136,6 +136,19 @@ Partial Public Class OptAdjustableCellGroupsInMemory
 	End Function
 End Class
 
+' The Evolver's edition check counts the adjustable cells of a model (Professional allows at most 250).
+Partial Public Class OptAdjustableCellGroups
+	Public Function CountAdjustableCells(p_EnabledOnly As Boolean) As Integer
+		Dim l_Count As Integer
+		For Each l_Group In Me
+			For Each l_Range In l_Group.AdjustableCellRanges
+				If (Not p_EnabledOnly OrElse (l_Group.Enabled AndAlso l_Range.Enabled)) AndAlso l_Range.AdjustableCells IsNot Nothing Then l_Count += CInt(l_Range.AdjustableCells.Count)
+			Next
+		Next
+		Return l_Count
+	End Function
+End Class
+
 ' The fields of this folder's partial classes that their files leave out.
 Partial Public Class OptFunctionOfAdjustableCells
 	Private m_Context As EvolverContext

@@ -311,6 +311,10 @@ Public Class OptUtilsGeneral
                 Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_OptQuest")
             Case OptimizerEngine.GeneticAlgorithm
                 Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_GeneticAlgorithm")
+            Case OptimizerEngine.GRG
+                Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_GRG")
+            Case OptimizerEngine.Classic
+                Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_Classic")
             Case Else
                 Throw New PalException("Optimization Engine not recognized")
         End Select
@@ -583,6 +587,26 @@ Public Class OptUtilsGeneral
                 Return GetOptimizerLocalizedString(p_Context, "StoppingReason_ButtonPressedNextOptimization")
             Case OptimizerStopReason.TimeToMoveOnToTheNextConstrainingValue
                 Return GetOptimizerLocalizedString(p_Context, "StoppingReason_TimeMoveNextConstrainingValue")
+            Case OptimizerStopReason.NoSolutionsSatisfyConstraints
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_NoSolutionsSatisfyConstraints")
+            Case OptimizerStopReason.SystemRanOutOfMemory
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_SystemRanOutOfMemory")
+            Case OptimizerStopReason.StoppedDueToException
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_StoppedDueToException")
+            Case OptimizerStopReason.StoppedByAnotherProcess
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_StoppedByAnotherProcess")
+            Case OptimizerStopReason.UserCanceled
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_UserCanceled")
+            Case OptimizerStopReason.OptimizationConverged
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_OptimizationConverged")
+            Case OptimizerStopReason.OptimizationStop_LinearModel_LittleImprovement
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_OptimizationStop_LinearModel_LittleImprovement")
+            Case OptimizerStopReason.OptimizationStop_LimitReached
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_OptimizationStop_LimitReached")
+            Case OptimizerStopReason.OptimizationStop_MaxFailsReached
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_OptimizationStop_MaxFailsReached")
+            Case OptimizerStopReason.OptimizationStop_InCallback
+                Return GetOptimizerLocalizedString(p_Context, "StoppingReason_OptimizationStop_InCallback")
             Case Else
                 Throw New PalException("Stop reason not recognized.")
         End Select

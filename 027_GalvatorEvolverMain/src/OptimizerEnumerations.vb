@@ -14,6 +14,10 @@ End Enum
 Public Enum OptimizerAnalysisType
 	Standard
 	EfficientFrontier
+	optTolerance
+	Simulation
+	ExponentialGrowth
+	TargetRecalcAndMonteCarlo
 End Enum
 
 Public Enum OptimizerConstraintEntryMode
@@ -41,11 +45,15 @@ Public Enum OptimizerConstraintOperator
 	GreaterOrEqual
 	Equal
 	None
+	Constant
 End Enum
 
 Public Enum OptimizerConstraintType
 	Hard = 2
 	Soft
+	[Default]
+	Effort
+	optEquality
 End Enum
 
 Public Enum OptimizerDefaultsType
@@ -57,6 +65,13 @@ Public Enum OptimizerEngine
 	Automatic
 	GeneticAlgorithm
 	OptQuest
+	GRG
+	kOptimizerEngineMultistart
+	ReactivEvolver
+	OptimizerLP
+	Classic
+	Nomad
+	Ensemble
 End Enum
 
 Public Enum OptimizerGAConstraintTempColumn
@@ -76,6 +91,7 @@ Public Enum OptimizerGoalType
 	Minimize = 1
 	Maximize
 	TargetValue
+	ConstraintSolver
 End Enum
 
 Public Enum OptimizerLocationOfEfficientFrontierConstrainingValues
@@ -111,6 +127,7 @@ Public Enum OptimizerOQConstraintTempColumn
 	Deviation
 	SoftConstraintPenalty
 	OriginalValueOfEqualityConstraint
+	Unused
 End Enum
 
 Public Enum OptimizerOperator
@@ -140,6 +157,10 @@ Public Enum OptimizerSolvingMethod
 	Project
 	Recipe
 	Schedule
+	Permutation
+	GA
+	IAO
+	OptQuestNonlinear
 End Enum
 
 Public Enum OptimizerStopReason
@@ -157,6 +178,16 @@ Public Enum OptimizerStopReason
 	NewDifferentSolutionsCannotBeFound
 	NextOptimizationButtonPressed
 	TimeToMoveOnToTheNextConstrainingValue
+	NoSolutionsSatisfyConstraints
+	SystemRanOutOfMemory
+	StoppedDueToException
+	StoppedByAnotherProcess
+	UserCanceled
+	OptimizationConverged
+	OptimizationStop_LinearModel_LittleImprovement
+	OptimizationStop_LimitReached
+	OptimizationStop_MaxFailsReached
+	OptimizationStop_InCallback
 End Enum
 
 Public Enum OptimizerTimeSpanUnit
@@ -169,6 +200,8 @@ Public Enum OptimizerWhichSolution
 	Best = -1
 	Original = -2
 	Last = -5
+	NoValuesEntered = -6
+	UserChooses = -7
 End Enum
 
 ' How a run goes: a standard optimization, the efficient frontier, or the constraint solver.

@@ -27,6 +27,7 @@ namespace Galvator.DT.Native
         XToQ = 17,                 /*  X to Quantile conversion. */
         QToX = 18,                 /*  Quantile to X conversion. */
         SimResults = 19,                 /*  Sim Results */  
+        Median = 20,
 
 
         /// <summary>

@@ -279,7 +279,7 @@ Public Class OptQuestServer
         End If
         For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
             l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                 AddAtomicConstraintToOptQuest(lAtomicConstraintIndex, l_AtomicConstraint.OQ_LowerRequirementLimit, l_AtomicConstraint.OQ_UpperRequirementLimit)
             End If
         Next
@@ -310,7 +310,7 @@ Public Class OptQuestServer
         If m_Context.OptRunInfo.AtomicConstraints_NumPotentialLinear <> 0 Then
             'Add Atomic constraints
             For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
-                If m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso _
+                If m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint AndAlso _
                         Not m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).TheFunction.OQ_DecidedToNotTreatAsLinear Then
                     m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).OQ_AddLinearConstraintsToOptQuest(Me, m_Variables, p_TightenSharpLinearConstraintsPassedToOptQuest, p_TightenNonSharpLinearConstraintsPassedToOptQuest, p_UseLinearProgramming, p_MILPTighteningDegreeForSharpConstraints, p_MILPTighteningDegreeForNonsharpConstraints)
                     m_Context.OptRunInfo.OQLinearConstraintsAddedBasedOnLinearityTesting = True
@@ -854,7 +854,7 @@ Public Class OptQuestServer
                     If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                         l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_AtomicConstraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(lConf)
                     Else
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                             p_Solution.SetRequirementValue(m_Context.OptRunInfo.OptQuestRequirements(lAtomicConstraintIndex), lConf)
                         End If
                     End If
@@ -1007,7 +1007,7 @@ Public Class OptQuestServer
                 ' exactly 0.
                 For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                     l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                         l_LocationReached = 70
                         If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                             l_LocationReached = 80
@@ -1201,7 +1201,7 @@ Public Class OptQuestServer
         Optimize_OptQuest_Pausing()
         If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToStop Then
             m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed
-        ElseIf EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToMoveToNextOptimization Then
+        ElseIf EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.EvRunStatusAccelerated Then
             m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedByCompletionOfRankAndSelection
         Else
             If m_Context.OptRunInfo.StoppedThroughAutomation Then
@@ -1378,7 +1378,7 @@ Public Class OptQuestServer
                                     l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_AtomicConstraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(l_EvaluatedSolution.GetRequirementValueToPassToOptQuest(lAtomicConstraintIndex))
 
                                 Else
-                                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+                                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                                         l_EvaluatedSolution.OptQuestSolution.SetRequirementValue(m_Context.OptRunInfo.OptQuestRequirements(lAtomicConstraintIndex), l_EvaluatedSolution.GetRequirementValueToPassToOptQuest(lAtomicConstraintIndex))
                                     End If
                                 End If
@@ -1649,7 +1649,7 @@ Public Class OptQuestServer
                     ReDim l_AtomicConstraintEvaluationResults(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
                     For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                         l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                             l_LocationReached = 70
                             If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                                 l_LocationReached = 80
@@ -1872,7 +1872,7 @@ Public Class OptQuestServer
 
                     For lAtomicConstraintIndex As Integer = 0 To .AtomicConstraintObjects.Count - 1
                         l_AtomicConstraint = .AtomicConstraintObjects(lAtomicConstraintIndex)
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                             l_LocationReached = 100
                             l_AtomicConstraintEvaluationResults(lAtomicConstraintIndex) = IIf(p_Solution.IsFeasible(.OptQuestRequirements(lAtomicConstraintIndex)), -1, 0)
                             l_LocationReached = 110
@@ -2072,7 +2072,7 @@ Public Class OptQuestServer
                         ReDim l_AtomicConstraintEvaluationResults(.AtomicConstraintObjects.Count - 1)
                         For lAtomicConstraintIndex As Integer = 0 To .AtomicConstraintObjects.Count - 1
                             l_AtomicConstraint = .AtomicConstraintObjects(lAtomicConstraintIndex)
-                            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
+                            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
                                 l_LocationReached = 100
                                 l_AtomicConstraintEvaluationResults(lAtomicConstraintIndex) = IIf(p_Solution.IsFeasible(.OptQuestRequirements(lAtomicConstraintIndex)), -1, 0)
                                 l_LocationReached = 110
@@ -2325,7 +2325,7 @@ Public Class OptQuestServer
             Dim l_NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine As Integer
             For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 With m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                    If .ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso Not .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
+                    If .ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint AndAlso Not .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
                         l_NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine += 1
                     End If
                 End With

@@ -176,7 +176,7 @@ Partial Public Class OptimizationRunServer
             ' From here on, iConstrainedCellIndex starts at 0 and counts only this group's
             ' cells, in the same order as the first loop.
             Select Case .SolvingMethod
-                Case OptimizerSolvingMethod.Recipe, OptimizerSolvingMethod.Budget
+                Case OptimizerSolvingMethod.AllCombinationsOfDiscreteValuesShareSameConstraints, OptimizerSolvingMethod.Budget
                     For iRange = 0 To .AdjustableCellRanges.Count - 1
                         If .AdjustableCellRanges(iRange).Enabled Then
                             ' iCell restarts at 1 for each range. GetRangeEffectiveMinMax
@@ -270,7 +270,7 @@ Partial Public Class OptimizationRunServer
 
                 ' With the evolutionary engine, nothing beyond the chromosome defined above is
                 ' set for this method.
-                Case OptimizerSolvingMethod.Order
+                Case OptimizerSolvingMethod.AllCombinationsOfDiscreteValuesShareNewConstraints
                     If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                         For iRange = 0 To .AdjustableCellRanges.Count - 1
                             If .AdjustableCellRanges(iRange).Enabled Then

@@ -46,7 +46,7 @@ Partial Public Class OptimizationRunServer
                         Try
                             ' A cell is flagged integer only when its group uses one of the
                             ' two evolutionary methods and its range is marked integer.
-                            b = ((o.SolvingMethod = OptimizerSolvingMethod.Recipe OrElse o.SolvingMethod = OptimizerSolvingMethod.Recipe) AndAlso rng.IsInteger)
+                            b = ((o.SolvingMethod = OptimizerSolvingMethod.StandardEvolutionaryMethod OrElse o.SolvingMethod = OptimizerSolvingMethod.EvolutionaryMethodWithWarmStart) AndAlso rng.IsInteger)
                         Catch ex As Exception
 
                         End Try
@@ -288,7 +288,7 @@ Partial Public Class OptimizationRunServer
 
 #Region "Evolver asks us to solve problem"
     ''' <summary>
-    ''' Only the BiG engine gets a population here. For any other engine the call does nothing.
+    ''' Only the genetic-algorithm engine gets a population here. For any other engine the call does nothing.
     ''' </summary>
     Public Sub InitializeEvolverPopulation()
         Dim Seed As Integer

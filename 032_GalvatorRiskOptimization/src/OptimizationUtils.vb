@@ -206,7 +206,7 @@ Public Class OptimizationUtils
         Dim l_opResult As Short
 
         For l_OperCount As Integer = 1 To 11
-            If l_OperCount <= 4 Or p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.Recipe Then
+            If l_OperCount <= 4 Or p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.OptimizerSolvingMethod_GA_Path Then
                 p_Context.DebugLog.WriteText("opIndex = EvOperGetIndexFromName(" & OptUtilsGeneral.OperatorToEnglishString(CType(l_OperCount, OptimizerOperator)) & ")", False)
                 l_opIndex = EvLib.EvOperGetIndexFromName(p_Context, OptUtilsGeneral.OperatorToEnglishString(CType(l_OperCount, OptimizerOperator)))
                 If (l_opIndex < 0) Then
@@ -276,7 +276,7 @@ Public Class OptimizationUtils
                 l_in = l_in + 1
             End If
         Loop While l_runStatus = EvLib.EvRunStatus.Paused
-        Return l_runStatus <> EvLib.EvRunStatus.Stopped And l_runStatus <> EvLib.EvRunStatus.MarkToStop
+        Return l_runStatus <> EvLib.EvRunStatus.Stopped And l_runStatus <> EvLib.EvRunStatus.EvRunStatus_Aborted
     End Function
 
     Public Shared Sub RunUserMacro(ByVal p_Context As RiskContext, ByRef macroName As String)
@@ -647,17 +647,17 @@ Public Class OptimizationUtils
         Dim l_adjGroupsAreCompatibleWithOptQuest As Boolean = DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).AdjustableCellGroups.OptimizationSettingsAreCompatibleWithOptQuest()
         If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.Automatic Then
             If p_Context.OptRunInfo.ConstraintSolverMode Then
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.ConstraintsOnly
             ElseIf l_adjGroupsAreCompatibleWithOptQuest Then
                 p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest
             Else
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.ConstraintsOnly
             End If
         Else
             If p_Context.OptRunInfo.ConstraintSolverMode Then
                 If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest Then _
                     Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S3407_ErrorMessage_OptQuestAndConstraintSolver"))
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.ConstraintsOnly
             ElseIf DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest AndAlso _
             Not l_adjGroupsAreCompatibleWithOptQuest Then
                 Throw New PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S3417_TheOptQuestOptimizationAlgorithmIsNotAvailableInTheFollowingSituations") & " " & OptUtilsGeneral.ListingOfSituationsInWhichOptQuestCannotBeUsed(p_Context))
@@ -666,7 +666,7 @@ Public Class OptimizationUtils
             End If
         End If
         ' The discrete adjustable cell warning applies only to the constraint solver engine.
-        If p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
+        If p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.ConstraintsOnly Then
             If DirectCast(p_Context.OptRunInfo.ModelInWorkbook, OptModel).AdjustableCellGroups.ThereAreDiscreteAdjustableCells Then WarnAboutDiscreteAdjustableCellsAndGeneticAlgorithmIfWarningNotTurnedOff(p_Context)
         End If
     End Sub

@@ -8,22 +8,22 @@ Partial Public Class ConstraintWriterGA
 
         ' The array is indexed by column enum value, so the enum's values must run from zero with
         ' no gaps. Only the columns set True below are flagged for min-max scaling.
-        Dim RequireMinMaxScaling(0 To [Enum].GetNames(GetType(OptimizerGAConstraintTempColumn)).Count - 1) As Boolean
+        Dim RequireMinMaxScaling(0 To [Enum].GetNames(GetType(OptimizerGAConstraintTempColumn)).Count) As Boolean
         m_NumAtomicConstraints = p_NumAtomicConstraints
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.OriginalFormula) = False
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.EvaluatedCurrent) = False
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.Penalty) = False
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.SolverKey) = False
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.UpperBound) = False
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.AdjustedCurrent) = True
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.ConstraintOptimum) = True
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.Gradient) = True
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.LowerBound) = True
-        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.PenaltyGradient) = True
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.InterfaceConstraintIndex) = False
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.AtomicConstraintIndex) = False
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.AtomicFormula) = False
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.SimpleFormatLeftValue) = False
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.SimpleFormatRightValue) = False
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue) = True
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.Deviation) = True
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.ConstraintValue) = True
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.RISKOptimizerValue) = True
+        RequireMinMaxScaling(OptimizerGAConstraintTempColumn.ConstraintSolverValue) = True
 
 
         ' The writer gets one row per atomic constraint and one column per enum member.
-        m_ColumnWriter = New ExcelColumnWriter(p_NumAtomicConstraints, [Enum].GetNames(GetType(OptimizerGAConstraintTempColumn)).Count, RequireMinMaxScaling)
+        m_ColumnWriter = New ExcelColumnWriter(p_NumAtomicConstraints, [Enum].GetNames(GetType(OptimizerGAConstraintTempColumn)).Count, RequireMinMaxScaling.Skip(1).ToArray())
 
     End Sub
 

@@ -29,27 +29,27 @@ Partial Public Class ConstraintWriterOQ
         ' integer value. Every member value must lie in 0 to count-1, or the assignments below
         ' throw. Members not listed here, such as COLUMN_P_AlternateEqualityFormulaRawValue,
         ' keep the default False.
-        Dim l_IsDoubleArray(System.Enum.GetNames(GetType(OptimizerOQConstraintTempColumn)).Count - 1) As Boolean
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_C_Unused) = False
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_A_AtomicConstraintIndex) = False 'Integer
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_B_ConstraintID) = False 'string
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_D_BodyFormulaInteriorOnly) = False 'string
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_E_LowerLimit) = False 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_F_UpperLimit) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_G_FormulaForOptQuest) = True
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_H_ExtendedFormula) = True
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_I_OQLowerDeviationFromExtendedFormula) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_J_OQUpperDeviationFromExtendedFormula) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_K_OqLowerDeviationFromExtendedFormula_RawValue) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_L_OqUpperDeviationFromExtendedFormula_RawValue) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_Q_PenaltyFunctionRawValue) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_M_MaxOfOqLowerAndUpperDeviations) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_N_MaxOfOqLowerAndUpperDeviations_RawDeviations) = True 'double
-        l_IsDoubleArray(OptimizerOQConstraintTempColumn.COLUMN_O_ExtendedFormulaRawValue) = False
+        Dim l_IsDoubleArray(System.Enum.GetNames(GetType(OptimizerOQConstraintTempColumn)).Count) As Boolean
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.Unused) = False
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.InterfaceConstraintIndex) = False 'Integer
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.AtomicConstraintIndex) = False 'string
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.AtomicFormula) = False 'string
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.RequirementLowerLimit) = False 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.RequirementUpperLimit) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.RequirementValueInitial) = True
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.RequirementValueAverage) = True
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.LowerDeviation) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.UpperDeviation) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.LowerDeviationAverage) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.UpperDeviationAverage) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.RequirementValueFinal) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.Delta) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.Deviation) = True 'double
+        l_IsDoubleArray(OptimizerOQConstraintTempColumn.SoftConstraintPenalty) = False
 
         ' The grid has one row per atomic constraint and one column per enum member. The flags
         ' tell the writer which columns hold doubles.
-        m_ColumnWriter = New ExcelColumnWriter(p_NumAtomicConstraints, System.Enum.GetNames(GetType(OptimizerOQConstraintTempColumn)).Count, l_IsDoubleArray)
+        m_ColumnWriter = New ExcelColumnWriter(p_NumAtomicConstraints, System.Enum.GetNames(GetType(OptimizerOQConstraintTempColumn)).Count, l_IsDoubleArray.Skip(1).ToArray())
     End Sub
 #End Region
 
@@ -100,47 +100,47 @@ Partial Public Class ConstraintWriterOQ
         Dim l_AtomicConstraintIndex As Integer = p_AtomicConstraint.AtomicConstraintIndex
         Dim l_HiddenSheet As OptHiddenSheet = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True)
         'J & K 
-        Dim lastConstraintRowXLR_ColJ As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_E_LowerLimit)
+        Dim lastConstraintRowXLR_ColJ As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementLowerLimit)
         ' The variable suffixes do not follow the enum letters. ColJ is the lower-limit cell
         ' (E), ColK the upper-limit cell (F), ColL the OptQuest formula cell (G) and ColR the
         ' penalty raw-value cell (Q), all on this constraint's row.
-        Dim lastConstraintRowXLR_ColK As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_F_UpperLimit)
-        Dim lastConstraintRowXLR_ColL As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_G_FormulaForOptQuest)
-        Dim lastConstraintRowXLR_ColR As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_Q_PenaltyFunctionRawValue)
+        Dim lastConstraintRowXLR_ColK As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementUpperLimit)
+        Dim lastConstraintRowXLR_ColL As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementValueInitial)
+        Dim lastConstraintRowXLR_ColR As Excel.Range = l_HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementValueFinal)
 
         'Write out Column B
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_A_AtomicConstraintIndex, p_AtomicConstraint.ParentConstraint.CollectionIndex)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.InterfaceConstraintIndex, p_AtomicConstraint.ParentConstraint.CollectionIndex)
 
         'Write out Column C
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_B_ConstraintID, l_AtomicConstraintIndex)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.AtomicConstraintIndex, l_AtomicConstraintIndex)
 
         'Write out Column D
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_D_BodyFormulaInteriorOnly, "'" & p_AtomicConstraint.AtomicFormula)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.AtomicFormula, "'" & p_AtomicConstraint.AtomicFormula)
 
         'Write out Column E, Lower Deviation Formula, fixed 
         Dim l_OQ_LowerLimit As Double = If(Double.IsNaN(p_LowerRequirementLimit), DoubleUtil.VB6NaN, p_LowerRequirementLimit)
         ' A Double.NaN limit is stored as DoubleUtil.VB6NaN instead. Any other limit is stored
         ' unchanged. The upper limit below follows the same rule.
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_E_LowerLimit, l_OQ_LowerLimit)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementLowerLimit, l_OQ_LowerLimit)
 
         'Write out Column F, Upper Deviation Formula, fixed
         Dim l_OQ_UpperLimit As Double = If(Double.IsNaN(p_UpperRequirementLimit), DoubleUtil.VB6NaN, p_UpperRequirementLimit)
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_F_UpperLimit, l_OQ_UpperLimit)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementUpperLimit, l_OQ_UpperLimit)
 
         'write out column G
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_G_FormulaForOptQuest, p_FormulaForOptQuest)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementValueInitial, p_FormulaForOptQuest)
 
         'Write out Column L
         l_ConFormula = "=" & lastConstraintRowXLR_ColL.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1)
         ' Column Q gets a formula pointing at this row's column G cell, such as =$G$5. Address
         ' returns absolute references by default. EvaluatedSolution.ReadConstraintValues reads
         ' this column back as each constraint's requirement value.
-        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_Q_PenaltyFunctionRawValue, l_ConFormula)
+        CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.RequirementValueFinal, l_ConFormula)
 
         'Write the original value of the equality constraint. 
         If Not Double.IsNaN(p_OriginalValueOfEqualityConstraint) Then
             ' A NaN argument means there is no original value, and this cell is not cached.
-            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_P_AlternateEqualityFormulaRawValue, p_OriginalValueOfEqualityConstraint)
+            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.OriginalValueOfEqualityConstraint, p_OriginalValueOfEqualityConstraint)
         End If
 
         'if equality requirement
@@ -150,11 +150,11 @@ Partial Public Class ConstraintWriterOQ
             Dim l_HiddenExcelSheet As OptHiddenSheet = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True)
 
             'write result into col i
-            Dim xlr_ColI As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_I_OQLowerDeviationFromExtendedFormula)
-            Dim xlr_ColJ As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_J_OQUpperDeviationFromExtendedFormula)
-            Dim xlr_ColK As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_K_OqLowerDeviationFromExtendedFormula_RawValue)
-            Dim xlr_ColL As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_L_OqUpperDeviationFromExtendedFormula_RawValue)
-            Dim xlr_ColN As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_N_MaxOfOqLowerAndUpperDeviations_RawDeviations)
+            Dim xlr_ColI As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.LowerDeviation)
+            Dim xlr_ColJ As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.UpperDeviation)
+            Dim xlr_ColK As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.LowerDeviationAverage)
+            Dim xlr_ColL As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.UpperDeviationAverage)
+            Dim xlr_ColN As Excel.Range = l_HiddenExcelSheet.AtomicConstraintSection_OptQuest_GetCell(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.Deviation)
 
             '--- col i formula, in the Model sheet, OQ370Constraint section -----
             l_DeviationObtainFormula = "=OptQuest_LowerDeviation(" & lastConstraintRowXLR_ColJ.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) & "," & lastConstraintRowXLR_ColL.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) & ")"
@@ -162,18 +162,18 @@ Partial Public Class ConstraintWriterOQ
             ' and the formula cell second. The upper deviation, below, takes the formula cell
             ' first and the upper-limit cell second.
             Call OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, l_DeviationObtainFormula)
-            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_I_OQLowerDeviationFromExtendedFormula, l_DeviationObtainFormula)
+            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.LowerDeviation, l_DeviationObtainFormula)
 
             '--- col j formula, in the Model sheet, OQ370Constraint section -----
             l_DeviationUpperFormula = "=OptQuest_UpperDeviation(" & lastConstraintRowXLR_ColL.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) & "," & lastConstraintRowXLR_ColK.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) & ")"
             Call OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, l_DeviationUpperFormula)
-            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_J_OQUpperDeviationFromExtendedFormula, l_DeviationUpperFormula)
+            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.UpperDeviation, l_DeviationUpperFormula)
 
             '--- max of the lower and upper deviations -----
             l_MaxDeviationFormula = "=MAX(" & xlr_ColI.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) & "," & xlr_ColJ.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1) & ")"
             ' Column N holds the larger of the two deviations. For example, a lower deviation
             ' of 0 and an upper deviation of 2.5 give 2.5.
-            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_N_MaxOfOqLowerAndUpperDeviations_RawDeviations, l_MaxDeviationFormula)
+            CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.Deviation, l_MaxDeviationFormula)
 
             '--- penalty function formula -----
             ' the Max function takes into account any floating point fuzziness around zero
@@ -187,7 +187,7 @@ Partial Public Class ConstraintWriterOQ
 
                 ' Only equality constraints get a penalty formula in column O. For other
                 ' constraint types, columns I, J, N and O are not cached by this method.
-                CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.COLUMN_O_ExtendedFormulaRawValue, l_PenaltyFunctionFormula)
+                CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.SoftConstraintPenalty, l_PenaltyFunctionFormula)
             End If
 
         End If

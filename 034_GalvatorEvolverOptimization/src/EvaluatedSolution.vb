@@ -60,7 +60,7 @@ Public Class EvaluatedSolution
         ReDim m_RequirementValuesToPassToOptQuest(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
         ReDim m_RequirementValuesToSendToLog(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
 
-        GetConstraintValues(OptimizerOQConstraintTempColumn.COLUMN_Q_PenaltyFunctionRawValue, l_ConstraintTargetValues)
+        GetConstraintValues(OptimizerOQConstraintTempColumn.RequirementValueFinal, l_ConstraintTargetValues)
         m_RequirementsEvaluateToError = False
 
         Dim l_AtomicConstraintN As Integer

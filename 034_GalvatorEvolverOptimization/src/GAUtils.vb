@@ -23,7 +23,7 @@ Public Class GAUtils
             With p_Context.OptRunInfo.AtomicConstraintObjects.Item(x)
 
                 ' Set equality
-                If (.ParentConstraint.ConstraintType = OptimizerConstraintType.HardConstraint) Then
+                If (.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard) Then
                     ' Hard constraints are registered with 0. Every other type, soft included,
                     ' gets 1.
                     plcedef = 0
@@ -74,34 +74,34 @@ Public Class GAUtils
             Dim pcons As OptAtomicConstraint = p_Context.OptRunInfo.AtomicConstraintObjects(I - 1)
             With pcons
                 ' Prepare devbord cell
-                If p_Context.OptRunInfo.ConstraintSolverMode Or .ParentConstraint.ConstraintType = OptimizerConstraintType.SoftConstraint Then
+                If p_Context.OptRunInfo.ConstraintSolverMode Or .ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
                     ' This address is read only by the function-column and penalty formulas, which
                     ' are built only under these same conditions. It is never read while stale
                     ' from an earlier row.
-                    sDevColSifgtemp = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.DevBoundaryTemp).AddressLocal
+                    sDevColSifgtemp = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.Deviation).AddressLocal
                 End If
 
                 ' Converts the parent's 0-based collection index to the 1-based numbering used on
                 ' the sheet.
-                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.cons_indextI, pcons.ParentConstraint.CollectionIndex + 1)
-                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.cons_index, I)
+                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.InterfaceConstraintIndex, pcons.ParentConstraint.CollectionIndex + 1)
+                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.AtomicConstraintIndex, I)
                 ' The leading apostrophe makes Excel store the constraint as literal text instead
                 ' of evaluating it.
-                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.cons_text, "'" & pcons.AtomicFormula)
+                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.AtomicFormula, "'" & pcons.AtomicFormula)
 
                 If pcons.RuntimeMode = OptimizerConstraintEntryMode.Simple Then
-                    CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.LValue, pcons.SimpleEntry_LeftValue)
-                    CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.RValue, pcons.SimpleEntry_RightValue)
+                    CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SimpleFormatLeftValue, pcons.SimpleEntry_LeftValue)
+                    CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SimpleFormatRightValue, pcons.SimpleEntry_RightValue)
                     ' The left and right side addresses are set only for simple entries, and only
                     ' the simple branches below read them.
-                    sLeftSifgtemp = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.LValue).AddressLocal
-                    sRightSideTemp = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.RValue).AddressLocal
+                    sLeftSifgtemp = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatLeftValue).AddressLocal
+                    sRightSideTemp = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatRightValue).AddressLocal
 
                     ' External:=True qualifies the address with workbook and sheet, so the
                     ' hidden-sheet formula still reaches the model cell.
                     Formula = "=" & pcons.SimpleEntry_ConstrainedCell.AddressLocal(ReferenceStyle:=Excel.XlReferenceStyle.xlA1, External:=True)
-                    CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SingleCon, Formula)
-                    sSingleConAddr = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SingleCon).Address
+                    CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue, Formula)
+                    sSingleConAddr = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue).Address
                 End If
 
                 ' Types other than hard and soft fall through with only the index, text and
@@ -109,14 +109,14 @@ Public Class GAUtils
                 Select Case pcons.ParentConstraint.ConstraintType
                     ' -------------------------------------------------------
                     ' Hard constraints
-                    Case OptimizerConstraintType.HardConstraint
+                    Case OptimizerConstraintType.Hard
                         ' Format constraint and write to sheet
                         If pcons.RuntimeMode = OptimizerConstraintEntryMode.Simple Then
                             Formula = "=EvConstSHAtomic(" & sLeftSifgtemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
                                 & "," & sSingleConAddr & "," & pcons.ParentConstraint.SimpleEntry_RightOperator & "," &
                                 sRightSideTemp & ")"
                             OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
-                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.cons_formula, Formula)
+                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.ConstraintValue, Formula)
 
                             ' Prepare devbord cell
                             If p_Context.OptRunInfo.ConstraintSolverMode Then
@@ -124,7 +124,7 @@ Public Class GAUtils
                                             & "," & sSingleConAddr & "," & pcons.ParentConstraint.SimpleEntry_RightOperator _
                                             & "," & sRightSideTemp & ")"
                                 OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
-                                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.DevBoundaryTemp, Formula)
+                                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.Deviation, Formula)
                             End If
                         Else
                             If pcons.ParentConstraint.EntryMode = OptimizerConstraintEntryMode.Formula Then
@@ -137,7 +137,7 @@ Public Class GAUtils
                                 Formula = IIf(pcons.RuntimeFormulaUS.StartsWith("="), "", "=") & pcons.RuntimeFormulaUS
                             End If
 
-                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.cons_formula, Formula)
+                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.ConstraintValue, Formula)
 
                             ' Prepare devbord cell
                             If p_Context.OptRunInfo.ConstraintSolverMode Then
@@ -149,30 +149,30 @@ Public Class GAUtils
                                     ' the parent's formula cell is TRUE, 1 otherwise.
                                     Formula = "=IF(" & plcShtHidden.Constraints_FormulaCell(pcons.ParentConstraint.CollectionIndex + 1).Address & ",0,1)"
                                 End If
-                                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.DevBoundaryTemp, Formula)
+                                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.Deviation, Formula)
                             End If
                         End If
 
                         ' Prepare functioncol cell
                         If p_Context.OptRunInfo.ConstraintSolverMode Then
                             Formula = "=" & sDevColSifgtemp
-                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.FunctionColTemp, Formula)
+                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.ConstraintSolverValue, Formula)
                         End If
 
                         ' -------------------------------------------------------
                         ' Soft constraints 
-                    Case OptimizerConstraintType.SoftConstraint
+                    Case OptimizerConstraintType.Soft
                         If pcons.RuntimeMode = OptimizerConstraintEntryMode.Simple Then
                             Formula = "=EvDevSSAtomic(" & sLeftSifgtemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
                                             & "," & sSingleConAddr & "," & pcons.ParentConstraint.SimpleEntry_RightOperator _
                                             & "," & sRightSideTemp & ")"
                             OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
-                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.DevBoundaryTemp, Formula)
+                            CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.Deviation, Formula)
                         Else
                             If OptUtilsConstraints.SeparateFormula(pcons.RuntimeFormulaUS, sFirstCellAddr, sSecondCellAddr, eConsOp) Then
                                 Formula = "=EvDevFS(" & sFirstCellAddr & "," & eConsOp & "," & sSecondCellAddr & ")"
                                 OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
-                                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.DevBoundaryTemp, Formula)
+                                CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.Deviation, Formula)
                             Else
                                 ' Soft constraints have no 0/1 fallback like hard ones, so a
                                 ' formula that cannot be split aborts the setup before
@@ -181,7 +181,7 @@ Public Class GAUtils
                             End If
                         End If
                         ' Get worksheet address of constraint formula cell
-                        sSoftConsFormula = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.cons_formula).AddressLocal
+                        sSoftConsFormula = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.ConstraintValue).AddressLocal
                         ' Format constraint with penalty formula, deviation taken from devbord cell
                         sPenaltyFormula = UCase(pcons.ParentConstraint.PenaltyFunctionFormula(False))
                         ' The penalty text is upper-cased first so every "deviation" token matches
@@ -191,13 +191,13 @@ Public Class GAUtils
                         ' Remove leading = if necessary and add it back on
                         Formula = "=EvConstSoft(" & DT.Core.StringUtil.RemoveLeadingString(sPenaltyFormula, "=") & ")"
                         OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
-                        CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.cons_formula, Formula)
+                        CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.ConstraintValue, Formula)
 
                         ' Prepare functioncol cell
                         Formula = "=" & sSoftConsFormula
                         ' Unlike hard constraints, the soft function column points at the
                         ' cons_formula cell holding EvConstSoft, not at the devbord cell.
-                        CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SoftFunctionColTemp, Formula)
+                        CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.RISKOptimizerValue, Formula)
 
                 End Select
             End With

@@ -47,7 +47,7 @@ Public Class OptQuestLinearityTester
             Dim l_StatusBarMessage As String = m_Context.ResourceString(LocalizedStringCategory.EvolverApplication, "EvolverApplication_S5000_StatusBarMessage_PreparingConstraints", Nothing, Nothing, Nothing, Nothing)
             XLApplication.SetStatusBar(m_Context.ExcelApplication, l_StatusBarMessage)
             '
-            l_LinearToNonlinearConversionRowIndex = CType(IIf(CType(m_Context.OptRunInfo.CurrentOptModel, OptModel).OptimizationSettings.Macro.ThereAreMacrosNotCountingFinishMacro, OptimizerOQConstraintTempColumn.OQMacroAfterIteration, OptimizerOQConstraintTempColumn.OQRangeSetDuringPause), OptimizerOQConstraintTempColumn)
+            l_LinearToNonlinearConversionRowIndex = CType(IIf(CType(m_Context.OptRunInfo.CurrentOptModel, OptModel).OptimizationSettings.Macro.ThereAreMacrosNotCountingFinishMacro, OptimizerOQConstraintTempColumn.RequirementValueInitial, OptimizerOQConstraintTempColumn.RequirementValueFinal), OptimizerOQConstraintTempColumn)
 
             ' The precondition is at least one budget cell. The exception is caught below, so it
             ' only marks everything nonlinear and is not seen by the caller. It fires before the

@@ -367,7 +367,7 @@ Public Class OptQuestServer
 
                         ' The status bar is cleared before the query is shown.
                         Galvator.DT.XLUtil.XLApplication.ClearStatusBar(m_Context.ExcelApplication)
-                        If m_Context.DisplayAppYesNoQuery(l_Message & " " & m_Context.ResourceString(LocalizedStringCategory.EvolverApplication, "EvolverApplication_S5305_Query_PerformEFWithRemainingValues", Nothing, Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.AssumeYes, Nothing) Then
+                        If m_Context.DisplayAppYesNoQuery(l_Message & " " & m_Context.ResourceString(LocalizedStringCategory.EvolverApplication, "EvolverApplication_S5305_Query_PerformEFWithRemainingValues", Nothing, Nothing, Nothing, Nothing), DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then
                             ' Removes the constraining values before l_FirstUsableIndex from
                             ' the list that the frontier runs over.
                             .ModifyFinalCollectionOfConstrainingValues(l_FirstUsableIndex)
@@ -714,7 +714,7 @@ Public Class OptQuestServer
 
             If m_Context.OptRunInfo.AtomicConstraintObjects.Count > 0 AndAlso m_Context.OptRunInfo.OQRunningLinearProgrammingInInterface = False Then
                 ' read the penalties of the soft constraints
-                OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.opoqctcSoftConstraintPenalties, m_SoftConstraintPenalties)
+                OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.SoftConstraintPenalty, m_SoftConstraintPenalties)
 
             End If
             ' used in linearity testing and constraints
@@ -727,7 +727,7 @@ Public Class OptQuestServer
                 ReDim m_Context.OptRunInfo.OQRequirementValuesToSendToLog(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
 
                 ' LB12-915, 3/3/2014:  This now actually gets return values
-                OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.opoqctcReturnValues, l_RequirementValues)
+                OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.RequirementValueFinal, l_RequirementValues)
 
                 m_Context.DebugLog.WriteEnumerable(l_RequirementValues, "l_RequirementValues (final values of constraints)", 100)
 
@@ -741,7 +741,7 @@ Public Class OptQuestServer
                     ' When macros other than the finish macro exist, linearity is tested
                     ' against the normal-feasible column rather than the return values.
                     If m_Context.OptRunInfo.ModelInWorkbook.OptimizationSettings.Macro.ThereAreMacrosNotCountingFinishMacro Then
-                        OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.opoqctcNormalFeasible, l_AtomicConstraintEvaluationResults)
+                        OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.RequirementValueInitial, l_AtomicConstraintEvaluationResults)
                         OptQuestUtils.TestIfRequirementValuesCorrespondToLinearFunctions(m_Context, m_Context.OptRunInfo.CurrentGenes, l_AtomicConstraintEvaluationResults, True, Me)
                     Else
                         OptQuestUtils.TestIfRequirementValuesCorrespondToLinearFunctions(m_Context, m_Context.OptRunInfo.CurrentGenes, l_RequirementValues, True, Me)
@@ -1160,10 +1160,10 @@ Public Class OptQuestServer
             If l_FirstLastSolutionIsValid = True Then
                 ' A new best redraws the screen when all improvements are shown, or on trial
                 ' 1. Other trials redraw only when every trial is shown.
-                If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.AllImprovements Or m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 1 Then
+                If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcBest Or m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 1 Then
                     OptimizationUtils.QuickScreenUpdate(m_Context)
                 End If
-            ElseIf m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.AllTrials Then
+            ElseIf m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcOn Then
                 OptimizationUtils.QuickScreenUpdateEveryTrial(m_Context)
             End If
 
@@ -1195,7 +1195,7 @@ Public Class OptQuestServer
 
         ' Pauses only if the Watcher has marked the run to pause. Otherwise the function
         ' returns the Boolean default, False.
-        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.EvRunStatusMarkToPause Then
+        If EvPopGetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle) = EvRunStatus.MarkToPause Then
             Dim l_EvRetVal As Short
             Dim l_UserStoppedWhilePaused As Boolean
 
@@ -1207,7 +1207,7 @@ Public Class OptQuestServer
             PopTimer(m_Context, m_Context.OptRunInfo.PopHandle, False)
             ' Marks the run as paused before waiting for the Watcher.
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodInfo.GetCurrentMethod.Name() & ": about to call set status to EvRunStatusPaused", False)
-            l_EvRetVal = EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, EvRunStatus.EvRunStatusPaused)
+            l_EvRetVal = EvPopSetRunStatus(m_Context, m_Context.OptRunInfo.PopHandle, EvRunStatus.Paused)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(System.Reflection.MethodInfo.GetCurrentMethod.Name() & ": EvRunStatusPaused returned: " & CStr(l_EvRetVal), False)
             ' Blocks until the Watcher unpauses or the user stops.
             l_UserStoppedWhilePaused = OptimizationUtils.WaitForWatcherToUnpause(m_Context, m_Context.OptRunInfo.PopHandle)
@@ -1238,17 +1238,17 @@ Public Class OptQuestServer
 
             If lL1.EFTrialCountStoppingConditionEnabled AndAlso
                 (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= (lL1.EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count)) Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.NumTrialsRunExceedsSpecifiedNumberTrials
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
             End If
 
             If lL1.EFTimeSpanStoppingConditionEnabled AndAlso m_Context.OptRunInfo.ElapsedTicks >= lL1.EFTimeSpanInMilliseconds Then
                 ' LB11-913
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeSpanExceedsSpecifiedRuntimeLimitInMilliseconds
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
             End If
 
             If lL1.EFProgressStoppingConditionEnabled Then
                 If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.UpdateProgressCheckersWithBestValuesAndTellIfProgressStoppingConditionMet() Then
-                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ProgressStopCriteriaMet
+                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                 End If
             End If
 
@@ -1261,7 +1261,7 @@ Public Class OptQuestServer
             Dim lL1 As OptRunTimeSettings = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime
 
             ' LB13845:  Automatically Stop Optimization if the last valid solution is the target value
-            If (m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.Target AndAlso m_Context.OptRunInfo.LastSolutionIsValid) Then
+            If (m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.TargetValue AndAlso m_Context.OptRunInfo.LastSolutionIsValid) Then
 
                 ' Stops only on an exact match with the target.
                 If Math.Abs(m_Context.OptRunInfo.LastValueWithPenalties - m_Context.OptRunInfo.RuntimeTargetValue) <= 0 Then
@@ -1273,28 +1273,28 @@ Public Class OptQuestServer
             ' The count includes every completed trial, valid or not.
             If lL1.TrialCountStoppingCondition AndAlso
                 (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= lL1.TrialCount) Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.NumTrialsRunExceedsSpecifiedNumberTrials
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
             End If
 
             If lL1.TimeSpanStoppingCondition AndAlso m_Context.OptRunInfo.ElapsedTicks >= lL1.TimeSpanInMilliseconds Then
                 ' LB11-913
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeSpanExceedsSpecifiedRuntimeLimitInMilliseconds
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
             End If
 
             ' The stop formula cell is read as a Boolean. If it cannot be read, the default is
             ' False.
             If lL1.FormulaStoppingCondition AndAlso XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell, False) Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.RuntimeStopFormulaReturnedTrue
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Formula
             End If
 
             ' note that the progress checker is updated with the current best solution
             If lL1.ProgressStoppingCondition AndAlso IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ProgressStopCriteriaMet
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
             End If
 
             ' Checks the optimize cell as it stands after this trial's recalculation.
             If lL1.StopOnErrors AndAlso Not XLRange.CellIsConvertibleToDouble(m_Context.OptRunInfo.OptimizeCell) Then
-                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.OptimizeCellNotDouble
+                m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.AnError
             End If
 
         End If
@@ -1512,11 +1512,11 @@ Public Class OptQuestServer
 
                 l_LocationReached = 380
                 If l_NewBestWasFound = True Then
-                    If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.AllImprovements Or m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 1 Then
+                    If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcBest Or m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 1 Then
                         OptimizationUtils.QuickScreenUpdate(m_Context)
                     End If
                 Else
-                    If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.AllTrials Then
+                    If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcOn Then
                         OptimizationUtils.QuickScreenUpdateEveryTrial(m_Context)
                     End If
                 End If
@@ -1548,7 +1548,7 @@ Public Class OptQuestServer
         ' Uses equality, so the reason is set only on the exact trial that reaches the
         ' per-optimization count.
         If (m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFNumTrialUnderWay = m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFNumTrialsPerOptimizationInCurrentPass) Then
-            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.NumTrialsRunExceedsSpecifiedNumberTrialsPerConstrainingValue
+            m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.TimeToMoveOnToTheNextConstrainingValue
         End If
     End Sub
 

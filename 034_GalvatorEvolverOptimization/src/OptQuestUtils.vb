@@ -90,12 +90,12 @@ Public Class OptQuestUtils
     ' OK 4/2/07
     Public Shared Function GetBadObjectiveFunctionValue(ByVal p_Context As EvolverContext) As Double
         Select Case p_Context.OptRunInfo.RuntimeGoalType
-            Case OptimizerGoalType.Max
+            Case OptimizerGoalType.Maximize
                 GetBadObjectiveFunctionValue = DoubleUtil.VB6NegativeInfinity
-            Case OptimizerGoalType.Min
+            Case OptimizerGoalType.Minimize
                 GetBadObjectiveFunctionValue = DoubleUtil.VB6PositiveInfinity
             ' Target counts as minimizing, because the engine works with distance from the target.
-            Case OptimizerGoalType.Target
+            Case OptimizerGoalType.TargetValue
                 GetBadObjectiveFunctionValue = DoubleUtil.VB6PositiveInfinity
         End Select
     End Function
@@ -107,7 +107,7 @@ Public Class OptQuestUtils
         With p_Context.OptRunInfo
             ' For Target, the engine gets the distance to the target: a value of 7 against a
             ' target of 10 passes 3. An infinite value passes +infinity, the worst distance.
-            If .RuntimeGoalType = OptimizerGoalType.Target Then
+            If .RuntimeGoalType = OptimizerGoalType.TargetValue Then
 
                 If DoubleUtil.IsVB6PositiveInfinity(p_Value) Or DoubleUtil.IsVB6NegativeInfinity(p_Value) Then
                     Return DoubleUtil.VB6PositiveInfinity
@@ -151,7 +151,7 @@ Public Class OptQuestUtils
                 Dim l_GeneratedLowerLimitFromStrictComparison As Boolean = False
                 Dim l_GeneratedUpperLimitFromStrictComparison As Boolean = False
 
-                If .RuntimeMode = OptimizerConstraintEntryMode.SimpleEntry Then
+                If .RuntimeMode = OptimizerConstraintEntryMode.Simple Then
                     Dim l_LeftOperator As OptimizerConstraintOperator = .ParentConstraint.SimpleEntry_LeftOperator
                     Dim l_RightOperator As OptimizerConstraintOperator = .ParentConstraint.SimpleEntry_RightOperator
                     Dim l_LeftOperatorIsConstant As Boolean
@@ -179,26 +179,26 @@ Public Class OptQuestUtils
 
                     If l_LeftOperatorIsConstant Then
                         Select Case l_LeftOperator
-                            Case OptimizerConstraintOperator.IsGreaterOrEqual
+                            Case OptimizerConstraintOperator.GreaterOrEqual
                                 l_ReqLower = Double.NaN
                                 l_ReqUpper = .SimpleEntry_LeftValue
                             ' A strict comparison becomes an inclusive one by moving the limit
                             ' just inside the value. The flag records that the limit was generated
                             ' this way.
-                            Case OptimizerConstraintOperator.IsGreater
+                            Case OptimizerConstraintOperator.Greater
                                 l_ReqLower = Double.NaN
                                 l_ReqUpper = OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_LeftValue)
                                 l_GeneratedUpperLimitFromStrictComparison = True
-                            Case OptimizerConstraintOperator.IsLessOrEqual
+                            Case OptimizerConstraintOperator.LessOrEqual
                                 l_ReqLower = .SimpleEntry_LeftValue
                                 l_ReqUpper = Double.NaN
-                            Case OptimizerConstraintOperator.IsLess
+                            Case OptimizerConstraintOperator.Less
                                 l_ReqLower = OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_LeftValue)
                                 l_ReqUpper = Double.NaN
                                 l_GeneratedLowerLimitFromStrictComparison = True
                             ' Equality always gives lower = upper. The objective requirement value
                             ' is set only outside the identical range.
-                            Case OptimizerConstraintOperator.IsEqual
+                            Case OptimizerConstraintOperator.Equal
                                 If l_PutInIdenticalRange Then
                                     l_ReqLower = .SimpleEntry_LeftValue
                                     l_ReqUpper = .SimpleEntry_LeftValue
@@ -212,21 +212,21 @@ Public Class OptQuestUtils
 
                     If l_RightOperatorIsConstant Then
                         Select Case l_RightOperator
-                            Case OptimizerConstraintOperator.IsGreaterOrEqual
+                            Case OptimizerConstraintOperator.GreaterOrEqual
                                 l_ReqLower = .SimpleEntry_RightValue
                                 l_ReqUpper = Double.NaN
-                            Case OptimizerConstraintOperator.IsGreater
+                            Case OptimizerConstraintOperator.Greater
                                 l_ReqLower = OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_RightValue)
                                 l_ReqUpper = Double.NaN
                                 l_GeneratedLowerLimitFromStrictComparison = True
-                            Case OptimizerConstraintOperator.IsLessOrEqual
+                            Case OptimizerConstraintOperator.LessOrEqual
                                 l_ReqLower = Double.NaN
                                 l_ReqUpper = .SimpleEntry_RightValue
-                            Case OptimizerConstraintOperator.IsLess
+                            Case OptimizerConstraintOperator.Less
                                 l_ReqLower = Double.NaN
                                 l_ReqUpper = OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_RightValue)
                                 l_GeneratedUpperLimitFromStrictComparison = True
-                            Case OptimizerConstraintOperator.IsEqual
+                            Case OptimizerConstraintOperator.Equal
                                 If l_PutInIdenticalRange Then
                                     l_ReqLower = .SimpleEntry_RightValue
                                     l_ReqUpper = .SimpleEntry_RightValue
@@ -251,27 +251,27 @@ Public Class OptQuestUtils
                                 l_ReqUpper = .SimpleEntry_RightValue
                                 l_ObjectiveRequirementValue = .SimpleEntry_RightValue
                             End If
-                        ElseIf l_LeftOperator = OptimizerConstraintOperator.IsGreaterOrEqual Or l_LeftOperator = OptimizerConstraintOperator.IsGreater Then
-                            If l_RightOperator = OptimizerConstraintOperator.IsGreaterOrEqual Then
+                        ElseIf l_LeftOperator = OptimizerConstraintOperator.GreaterOrEqual Or l_LeftOperator = OptimizerConstraintOperator.Greater Then
+                            If l_RightOperator = OptimizerConstraintOperator.GreaterOrEqual Then
                                 l_ReqLower = .SimpleEntry_RightValue
                             Else
                                 l_ReqLower = OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_RightValue)
                                 l_GeneratedLowerLimitFromStrictComparison = True
                             End If
-                            If l_LeftOperator = OptimizerConstraintOperator.IsGreaterOrEqual Then
+                            If l_LeftOperator = OptimizerConstraintOperator.GreaterOrEqual Then
                                 l_ReqUpper = .SimpleEntry_LeftValue
                             Else
                                 l_ReqUpper = OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_LeftValue)
                                 l_GeneratedUpperLimitFromStrictComparison = True
                             End If
-                        Else    ' l_LeftOperator = OptimizerConstraintOperator.IsLessOrEqual Or l_LeftOperator = OptimizerConstraintOperator.IsLess
-                            If l_RightOperator = OptimizerConstraintOperator.IsLessOrEqual Then
+                        Else    ' l_LeftOperator = OptimizerConstraintOperator.LessOrEqual Or l_LeftOperator = OptimizerConstraintOperator.Less
+                            If l_RightOperator = OptimizerConstraintOperator.LessOrEqual Then
                                 l_ReqUpper = .SimpleEntry_RightValue
                             Else
                                 l_ReqUpper = OptUtilsGeneral.GetJustBarelySmallerValue(.SimpleEntry_RightValue)
                                 l_GeneratedUpperLimitFromStrictComparison = True
                             End If
-                            If l_LeftOperator = OptimizerConstraintOperator.IsLessOrEqual Then
+                            If l_LeftOperator = OptimizerConstraintOperator.LessOrEqual Then
                                 l_ReqLower = .SimpleEntry_LeftValue
                             Else
                                 l_ReqLower = OptUtilsGeneral.GetJustBarelyGreaterValue(.SimpleEntry_LeftValue)
@@ -296,7 +296,7 @@ Public Class OptQuestUtils
                     ' 0" or "difference < 0". For A1 >= 5 the formula is =(5)-(A1), which must
                     ' stay at or below 0. That is why the less and greater cases below both set
                     ' only an upper limit.
-                    If l_Operator = OptimizerConstraintOperator.IsLessOrEqual Or l_Operator = OptimizerConstraintOperator.IsLess Then
+                    If l_Operator = OptimizerConstraintOperator.LessOrEqual Or l_Operator = OptimizerConstraintOperator.Less Then
                         l_OQFormula = "=(" & l_LHS & ")-(" & l_RHS & ")"
                     Else
                         l_OQFormula = "=(" & l_RHS & ")-(" & l_LHS & ")"
@@ -306,21 +306,21 @@ Public Class OptQuestUtils
                     l_PutInIdenticalRange = False
 
                     Select Case l_Operator
-                        Case OptimizerConstraintOperator.IsLessOrEqual
+                        Case OptimizerConstraintOperator.LessOrEqual
                             l_ReqLower = Double.NaN
                             l_ReqUpper = 0
-                        Case OptimizerConstraintOperator.IsLess
+                        Case OptimizerConstraintOperator.Less
                             l_ReqLower = Double.NaN
                             l_ReqUpper = OptUtilsGeneral.GetJustBarelySmallerValue(0)
                             l_GeneratedUpperLimitFromStrictComparison = True
-                        Case OptimizerConstraintOperator.IsGreaterOrEqual
+                        Case OptimizerConstraintOperator.GreaterOrEqual
                             l_ReqLower = Double.NaN
                             l_ReqUpper = 0
-                        Case OptimizerConstraintOperator.IsGreater
+                        Case OptimizerConstraintOperator.Greater
                             l_ReqLower = Double.NaN
                             l_ReqUpper = OptUtilsGeneral.GetJustBarelySmallerValue(0)
                             l_GeneratedUpperLimitFromStrictComparison = True
-                        Case OptimizerConstraintOperator.IsEqual
+                        Case OptimizerConstraintOperator.Equal
                             If l_PutInIdenticalRange Then
                                 l_ReqLower = 0
                                 l_ReqUpper = 0
@@ -330,7 +330,7 @@ Public Class OptQuestUtils
                                 l_ObjectiveRequirementValue = 0
                             End If
                     End Select
-                End If      ' If .RuntimeMode = OptimizerConstraintEntryMode.SimpleEntry then... else...
+                End If      ' If .RuntimeMode = OptimizerConstraintEntryMode.Simple then... else...
 
 L_After_Formula_Was_Translated:
 
@@ -386,7 +386,7 @@ L_After_Formula_Was_Translated:
                 Exit Sub
             End If
 
-            If DirectCast(p_Context.OptRunInfo.CurrentOptModel, OptModel).Goal.GoalType = OptimizerGoalType.Target Then
+            If DirectCast(p_Context.OptRunInfo.CurrentOptModel, OptModel).Goal.GoalType = OptimizerGoalType.TargetValue Then
                 .OptRunInfo.OptQuestObjectiveFunction.TheFunction.OQ_DecidedToNotTreatAsLinear = True
                 Exit Sub
             End If
@@ -462,11 +462,11 @@ L_After_Formula_Was_Translated:
                 Select Case .RuntimeGoalType
                     ' Penalties always worsen the value: they are subtracted when maximizing and
                     ' added when minimizing.
-                    Case OptimizerGoalType.Max
+                    Case OptimizerGoalType.Maximize
                         GetObjectiveFunctionValueWithPenalties = p_ObjectiveFunctionValueWithoutPenalties - l_TotalPenalty
-                    Case OptimizerGoalType.Min
+                    Case OptimizerGoalType.Minimize
                         GetObjectiveFunctionValueWithPenalties = p_ObjectiveFunctionValueWithoutPenalties + l_TotalPenalty
-                    Case OptimizerGoalType.Target
+                    Case OptimizerGoalType.TargetValue
                         ' A penalty always moves the value further from the target. With target 10
                         ' and penalty 3, a value of 12 becomes 15 and a value of 8 becomes 5, so
                         ' the distance grows from 2 to 5 either way.
@@ -508,7 +508,7 @@ L_After_Formula_Was_Translated:
         Dim l_SoftConstraintPenalties() As Double = Nothing
         ' As in CalculateTotalPenalty, no soft constraints gives a total of 0 and nothing is read.
         If p_Context.OptRunInfo.AtomicConstraintSoftCount = 0 Then Exit Function
-        p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.OQConstraintSoftPenalty, l_SoftConstraintPenalties)
+        p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.SoftConstraintPenalty, l_SoftConstraintPenalties)
         For i = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
             If p_Context.OptRunInfo.AtomicConstraintObjects(i).ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
                 If Double.IsNaN(l_SoftConstraintPenalties(i)) Then
@@ -526,7 +526,7 @@ L_After_Formula_Was_Translated:
     Public Shared Sub ReadSoftConstraintPenalties_MultiCore(ByVal p_Context As EvolverContext, ByVal p_EvaluatedSolution As EvaluatedSolution, ByRef p_OQSoftConstrainPenalties() As Double)
         ' With no soft constraints, the array is left exactly as passed in.
         If p_Context.OptRunInfo.AtomicConstraintSoftCount = 0 Then Exit Sub
-        p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.OQConstraintSoftPenalty, p_OQSoftConstrainPenalties)
+        p_EvaluatedSolution.GetConstraintValues(OptimizerOQConstraintTempColumn.SoftConstraintPenalty, p_OQSoftConstrainPenalties)
     End Sub
 
     ' 6/10/11

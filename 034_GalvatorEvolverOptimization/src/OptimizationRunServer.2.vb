@@ -75,7 +75,7 @@ Partial Public Class OptimizationRunServer
         Dim CellRangeRange As Excel.Range = Nothing
         Dim AllCellRangeRange As Excel.Range = Nothing
 
-        IsSumSolving = (p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.Sum)
+        IsSumSolving = (p_AdjustableGroup.SolvingMethod = OptimizerSolvingMethod.Budget)
 
         TotalCellsInGroup = 0
 
@@ -175,7 +175,7 @@ Partial Public Class OptimizationRunServer
                 AdjustableCellAddresses.CopyTo(.GeneNames, 0)
             End With
 
-            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.Premium Then
+            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                 If m_Context.DebugLog.Enabled Then
                     m_Context.DebugLog.WriteText( _
                          "EvPopDefineChromosome(" & CStr(m_Context.OptRunInfo.PopHandle) & ", " & CStr(p_AdjustableGroupNum) & _
@@ -225,7 +225,7 @@ Partial Public Class OptimizationRunServer
             Select Case .SolvingMethod
                 ' Permutation and Sum groups both set per-cell bounds. With OptQuest, Sum groups
                 ' also tie each cell to its budget group.
-                Case OptimizerSolvingMethod.Permutation, OptimizerSolvingMethod.Sum
+                Case OptimizerSolvingMethod.Permutation, OptimizerSolvingMethod.Budget
                     For AdjustableCellRangeNum = 0 To .AdjustableCellRanges.Count - 1
                         If Not .AdjustableCellRanges(AdjustableCellRangeNum).Enabled Then
                             Continue For
@@ -280,7 +280,7 @@ Partial Public Class OptimizationRunServer
                             End With
 
 
-                            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.Premium Then
+                            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                                 If m_Context.DebugLog.Enabled Then
                                     m_Context.DebugLog.WriteText( _
                                          "EvGeneSetRange(" & CStr(m_Context.OptRunInfo.PopHandle) & ", " & CStr(p_AdjustableGroupNum) & ", " & CStr(ColNum) & ", " & CStr(CurrentRoundedMin) & ", " & CStr(CurrentRoundedMax) & _
@@ -312,7 +312,7 @@ Partial Public Class OptimizationRunServer
                         Next RowNum
                     Next AdjustableCellRangeNum
 
-                Case OptimizerSolvingMethod.OptQuestPermutation
+                Case OptimizerSolvingMethod.Order
                     If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                         For AdjustableCellRangeNum = 0 To .AdjustableCellRanges.Count - 1
                             If Not .AdjustableCellRanges(AdjustableCellRangeNum).Enabled Then
@@ -328,8 +328,8 @@ Partial Public Class OptimizationRunServer
 
                         Next AdjustableCellRangeNum
                     End If
-                Case OptimizerSolvingMethod.GeneralConstrainedProject
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.Premium Then
+                Case OptimizerSolvingMethod.Project
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim projectSpecification As ProjectConstraintsType
                         ' Without a constraint range, a 0 x 0 specification and no values are
                         ' passed.
@@ -359,7 +359,7 @@ Partial Public Class OptimizationRunServer
                     End If
 
                 Case OptimizerSolvingMethod.Schedule
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.Premium Then
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim theSchedule As ScheduleConstraintsType
                         theSchedule.NumTimeBlocks = .NumTimeBlocks
                         If .ConstraintRange Is Nothing Then
@@ -395,7 +395,7 @@ Partial Public Class OptimizationRunServer
                         iIDtoAdd = (From x In RangeValues Skip While Double.IsNaN(x)).ToList
                     End If
 
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.Premium Then
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim groupingSpecification As GroupingConstraintsType
                         ' The number of groups equals the number of IDs passed, including any NaN
                         ' kept above.

@@ -112,7 +112,7 @@ Partial Public Class OptimizationRunServer
 		For i As Int32 = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
 			Dim opc As OptAtomicConstraint = CType(m_Context.OptRunInfo.AtomicConstraintObjects(i), OptAtomicConstraint)
 			' The log records hard constraints as 0 and any other type as 1.
-			If opc.ParentConstraint.ConstraintType = OptimizerConstraintType.kOptimizerConstraintTypeHard Then
+			If opc.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
 				myConstraintType = 0
 			Else
 				myConstraintType = 1

@@ -57,7 +57,7 @@ Partial Public Class OptimizationRunServer
         ' is allowed), and no Efficient Frontier.
         If m_Context.License.Edition = ProductEdition.StandardAcademic Then 'Professional Edition
 
-            If DirectCast(modelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuestTabuSearch Then
+            If DirectCast(modelInWorkbook, OptModel).OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest Then
                 userErrMsg = m_Context.ResourceString(LocalizedStringCategory.EvolverApplication,
                     "EvolverApplication_S3412_LicenseDoesNotIncludeOptQuest", Nothing, Nothing, Nothing, Nothing)
                 exceptionTxt = "This Evolver license does not include the OptQuest optimization algorithm.  To perform the optimization " &
@@ -260,7 +260,7 @@ Partial Public Class OptimizationRunServer
 
                             ' The integer check depends on the runtime engine, not on the engine
                             ' chosen in the settings.
-                            If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestTabuSearch Then
+                            If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                                 If Not PreOptimizationValidation_CheckMinMaxWithIntegerRange_OptQuest(adjustableRange, XLRange.CellToDouble(adjustableRange.MinRange.Cells(k), Double.NaN), XLRange.CellToDouble(adjustableRange.MaxRange.Cells(k), Double.NaN), userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                             End If
 
@@ -278,7 +278,7 @@ Partial Public Class OptimizationRunServer
                                 If Not PreOptimizationValidation_CheckMinMaxWithDiscreteRange(adjustableRange, adjustableRange.MinValue, XLRange.CellToDouble(adjustableRange.MaxRange.Cells(k), Double.NaN), userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                             End If
 
-                            If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestTabuSearch Then
+                            If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                                 If Not PreOptimizationValidation_CheckMinMaxWithIntegerRange_OptQuest(adjustableRange, adjustableRange.MinValue, XLRange.CellToDouble(adjustableRange.MaxRange.Cells(k), Double.NaN), userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                             End If
                         Next
@@ -295,7 +295,7 @@ Partial Public Class OptimizationRunServer
                                 If Not PreOptimizationValidation_CheckMinMaxWithDiscreteRange(adjustableRange, XLRange.CellToDouble(adjustableRange.MinRange.Cells(k), Double.NaN), adjustableRange.MaxValue, userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                             End If
 
-                            If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestTabuSearch Then
+                            If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                                 If Not PreOptimizationValidation_CheckMinMaxWithIntegerRange_OptQuest(adjustableRange, XLRange.CellToDouble(adjustableRange.MinRange.Cells(k), Double.NaN), adjustableRange.MaxValue, userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                             End If
                         Next
@@ -311,7 +311,7 @@ Partial Public Class OptimizationRunServer
                             If Not PreOptimizationValidation_CheckMinMaxWithDiscreteRange(adjustableRange, adjustableRange.MinValue, adjustableRange.MaxValue, userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                         End If
 
-                        If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestTabuSearch Then
+                        If adjustableRange.IsInteger And m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                             If Not PreOptimizationValidation_CheckMinMaxWithIntegerRange_OptQuest(adjustableRange, adjustableRange.MinValue, adjustableRange.MaxValue, userErrMsg, exceptionTxt) Then GoTo GOTO_ThrowPreOptimizationValidationException
                         End If
                     End If

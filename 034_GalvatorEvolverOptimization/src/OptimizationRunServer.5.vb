@@ -22,7 +22,7 @@ Partial Public Class OptimizationRunServer
     Private Function PreOptimizationValidation_CheckFormulaConstraints(ByRef userErrMsg As String, ByRef exceptionTxt As String) As Boolean
 
         For Each optconstraint As OptConstraintInWorkbook In m_Context.OptRunInfo.ModelInWorkbook.Constraints
-            If optconstraint.Enabled AndAlso optconstraint.EntryMode = OptimizerConstraintEntryMode.FormulaEntry Then
+            If optconstraint.Enabled AndAlso optconstraint.EntryMode = OptimizerConstraintEntryMode.Formula Then
                 If optconstraint.FormulaHasMissingReference Then
                     userErrMsg = m_Context.ResourceString(LocalizedStringCategory.UserErrorMessage, "EvolverApplication_S2423_ValidationError_ConstraintWithDeletedRange")
                     exceptionTxt = "Model contains constraint with range that has been deleted."
@@ -43,7 +43,7 @@ Partial Public Class OptimizationRunServer
 
         For Each adjCellGroup As OptAdjustableCellGroupInWorkbook In m_Context.OptRunInfo.ModelInWorkbook.AdjustableCellGroups
             If adjCellGroup.Enabled Then
-                If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.ProjectManagement Then
+                If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Project Then
                     ' A group with no constraint range has nothing to validate and passes.
                     If adjCellGroup.ConstraintRange IsNot Nothing Then
                         ' A multi-area range is rejected before its columns are counted.
@@ -105,7 +105,7 @@ Partial Public Class OptimizationRunServer
                     End If
                 End If
 
-                If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.GroupPermutation Then
+                If adjCellGroup.SolvingMethod = OptimizerSolvingMethod.Grouping Then
                     If adjCellGroup.GroupNameRange IsNot Nothing Then
                         If adjCellGroup.GroupNameRange.Areas.Count > 1 Then
                             userErrMsg = m_Context.ResourceString(LocalizedStringCategory.UserErrorMessage, "EvolverApplication_S2419_ValidationError_GroupNameRangeNonDisjoint")
@@ -244,19 +244,19 @@ Partial Public Class OptimizationRunServer
         Dim rng As Range
 
         For Each optconstraint As OptConstraintInWorkbook In m_Context.OptRunInfo.ModelInWorkbook.Constraints
-            If optconstraint.Enabled AndAlso optconstraint.EntryMode = OptimizerConstraintEntryMode.SimpleEntry Then
+            If optconstraint.Enabled AndAlso optconstraint.EntryMode = OptimizerConstraintEntryMode.Simple Then
 
                 leftHandSideLimitIsDefinedInTermsOfAnotherRange = False
                 rightHandSideLimitIsDefinedInTermsOfAnotherRange = False
-                Dim leftHandSideConstraintIsSpecified As Boolean = optconstraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.NotConstrained
-                Dim rightHandSideConstraintIsSpecified As Boolean = optconstraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.NotConstrained
+                Dim leftHandSideConstraintIsSpecified As Boolean = optconstraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.None
+                Dim rightHandSideConstraintIsSpecified As Boolean = optconstraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.None
                 ' A limit counts as range-based only when its operator is constrained and a
                 ' range is set. A range left behind with a NotConstrained operator is ignored
                 ' by all checks below.
-                If Not (optconstraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.NotConstrained) And (optconstraint.SimpleEntry_LeftRange IsNot Nothing) Then
+                If Not (optconstraint.SimpleEntry_LeftOperator = OptimizerConstraintOperator.None) And (optconstraint.SimpleEntry_LeftRange IsNot Nothing) Then
                     leftHandSideLimitIsDefinedInTermsOfAnotherRange = True
                 End If
-                If Not (optconstraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.NotConstrained) And (optconstraint.SimpleEntry_RightRange IsNot Nothing) Then
+                If Not (optconstraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.None) And (optconstraint.SimpleEntry_RightRange IsNot Nothing) Then
                     rightHandSideLimitIsDefinedInTermsOfAnotherRange = True
                 End If
 
@@ -384,7 +384,7 @@ Partial Public Class OptimizationRunServer
                                 m_Context.ResourceString(LocalizedStringCategory.UserErrorMessage,
                                                          "EvolverApplication_S2477_WarningMessage_AdjustableCellHidden",
                                                          cell.AddressLocal(System.Reflection.Missing.Value, System.Reflection.Missing.Value, XlReferenceStyle.xlA1, True, Type.Missing)),
-                                DisplayAlertsOffQueryAction.DoNotDisplay) Then
+                                DisplayAlertsOffQueryAction.ReturnTrue) Then
                                 ' The user chose "Yes": go on with the run.
                                 Return
                             Else
@@ -397,7 +397,7 @@ Partial Public Class OptimizationRunServer
                                 m_Context.ResourceString(LocalizedStringCategory.UserErrorMessage,
                                                          "EvolverApplication_S2477_WarningMessage_AdjustableCellHidden",
                                                          cell.AddressLocal(System.Reflection.Missing.Value, System.Reflection.Missing.Value, XlReferenceStyle.xlA1, True, Type.Missing)),
-                                DisplayAlertsOffQueryAction.DoNotDisplay) Then
+                                DisplayAlertsOffQueryAction.ReturnTrue) Then
                                 ' The user chose "Yes": go on with the run.
                                 Return
                             Else

@@ -34,7 +34,7 @@ Partial Public Class OptimizationRunServer
         Dim l_Status As Short = EvLib.EvPopSetRunStatus(
             m_Context,
             m_Context.OptRunInfo.PopHandle,
-            EvLib.EvRunStatus.Running)
+            EvLib.EvRunStatus.Optimizing)
         ' A non-zero status throws, so no watcher, macro or engine step runs. The status
         ' returned when setting Stopped at the end is not checked.
         If l_Status <> 0 Then
@@ -93,7 +93,7 @@ Partial Public Class OptimizationRunServer
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         ' Run the optimization
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GA Then
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
             Optimize_GeneticAlgorithm()
 
         Else
@@ -128,7 +128,7 @@ Partial Public Class OptimizationRunServer
             ' linear attempt succeeded, and only RunLinearProgrammingInInterface runs. True
             ' means either OptQuest routine runs, chosen by analysis type.
             If (m_Context.OptRunInfo.OptQuestObjectiveFunction.TheFunction.OQ_DecidedToNotTreatAsLinear) Then
-                If (m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EF) Then
+                If (m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier) Then
                     Optimize_OptQuest_EFRun()
                 Else
                     Optimize_OptQuest()
@@ -171,8 +171,8 @@ Partial Public Class OptimizationRunServer
         ' This must stay before the stop macro and before values are put into the model. A
         ' cancelled run always keeps the best solution found so far, whatever SolutionToKeep
         ' was before.
-        If (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Cancelled) Then
-            m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.BestAsOfCurrentTrialNumber
+        If (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed) Then
+            m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.Best
         End If
 
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -194,14 +194,14 @@ Partial Public Class OptimizationRunServer
         ' BestAsOfCurrentTrialNumber, and no third write is made here.
         If (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 0) Then
             m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.NoValuesEntered
-        ElseIf (m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EF) Then
+        ElseIf (m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier) Then
             ' This really should be happening some other way - not by using AllAdjustableCells_OriginalValues
             m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel2(m_Context.OptRunInfo.AllAdjustableCells_OriginalValues)
-        ElseIf (m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(m_Context.OptStoppingOptions.SolutionToKeep) = False) Then
+        ElseIf (m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(m_Context.OptStoppingOptions.SolutionToKeep, False) = False) Then
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OptApplication.Optimize_Proper: could not put the first selected set of values into model")
             m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.NoValuesEntered
-            If (m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(m_Context.OptStoppingOptions.SolutionToKeep) = False) Then
-                m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.BestAsOfCurrentTrialNumber
+            If (m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(m_Context.OptStoppingOptions.SolutionToKeep, False) = False) Then
+                m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.Best
             End If
         End If
         If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OptApplication.Optimize_Proper: done putting values into model")
@@ -413,7 +413,7 @@ Partial Public Class OptimizationRunServer
 
         ' The EF fields are filled only for EF analysis. Standard runs leave them at their
         ' defaults.
-        If WatcherConfiguration.AnalysisType = OptimizerAnalysisType.EF Then
+        If WatcherConfiguration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
             WatcherConfiguration.EFConstraintDisplayFormula_LHSide = m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.EFDisplayFormula_LHSide(True, True)
 
             WatcherConfiguration.EFConstrainingValues = m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count
@@ -483,7 +483,7 @@ Partial Public Class OptimizationRunServer
         Dim Seed As Integer
 
         With m_Context.OptRunInfo.CurrentOptModel
-            If (m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GA) Then
+            If (m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm) Then
                 ' ----------------------------------------------
                 ' Create Evolver population with specified
                 ' random number seed

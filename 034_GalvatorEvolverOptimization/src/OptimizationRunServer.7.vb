@@ -115,7 +115,7 @@ Partial Public Class OptimizationRunServer
                     XLRange.Read1DimensionalDoubleArrayFromRange( _
                     m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetColumn( _
                     m_Context.OptRunInfo.AtomicConstraintObjects.Count, _
-                    OptimizerGAConstraintTempColumn.ColumnAConstraintValueIsMetOrConstraintIsInactive))
+                    OptimizerGAConstraintTempColumn.ConstraintValue))
             End If
 
             ' Atomic constraint flags are stored before the parent constraint objects are updated.
@@ -284,12 +284,12 @@ Partial Public Class OptimizationRunServer
             If bestTrial Then
                 ' A new best on the first trial always refreshes the screen, whatever the refresh
                 ' option says.
-                If (m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcsOnNewBest Or _
+                If (m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcBest Or _
                             m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 1) Then
                     OptimizationUtils.QuickScreenUpdate(m_Context)
                 End If
             Else
-                If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowEveryTrial Then
+                If m_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcOn Then
                     OptimizationUtils.QuickScreenUpdateEveryTrial(m_Context)
                 End If
             End If
@@ -305,7 +305,7 @@ Partial Public Class OptimizationRunServer
                     constraintFlags = XLRange.Read1DimensionalDoubleArrayFromRange( _
                         m_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetColumn( _
                         m_Context.OptRunInfo.AtomicConstraintObjects.Count, _
-                        OptimizerGAConstraintTempColumn.ColumnSimpleConstraintFlag))
+                        OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue))
                 End If
 
                 .extraLogData.ValidTrialCount = CType(.CurrentOptModel.Results.NumValidTrials, Int32)
@@ -371,22 +371,22 @@ Partial Public Class OptimizationRunServer
             ' watcher, or an exception.
             If Not m_Context.OptRunInfo.ConstraintSolverMode Then
                 If runtimeSettings.TrialCountStoppingCondition And m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= runtimeSettings.TrialCount Then
-                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.NumTrials 'reached max # of trials or time limit
+                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials 'reached max # of trials or time limit
                 End If
 
                 If runtimeSettings.TimeSpanStoppingCondition And m_Context.OptRunInfo.ElapsedTicks >= runtimeSettings.TimeSpanInMilliseconds Then
-                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ElapsedTime 'reached max # of trials or time limit
+                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time 'reached max # of trials or time limit
                 End If
 
                 If runtimeSettings.FormulaStoppingCondition Then
                     If XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell, False) Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.CompletionFormula
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Formula
                     End If
                 End If
 
                 If runtimeSettings.ProgressStoppingCondition Then
                     If IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then
-                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.NoProgress 'no progress 
+                        m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress 'no progress 
                     End If
                 End If
             End If
@@ -395,7 +395,7 @@ Partial Public Class OptimizationRunServer
             ' and recalculations.
             If runtimeSettings.StopOnErrors Then
                 If Not XLRange.CellIsConvertibleToDouble(m_Context.OptRunInfo.OptimizeCell) Then
-                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StopOnErrorsCondition
+                    m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.AnError
                 End If
             End If
 
@@ -410,7 +410,7 @@ Partial Public Class OptimizationRunServer
             ' StopReason already holds a value on entry. Each stop check above overwrites the
             ' previous one, so the last one that fires wins. UserCanceled beats
             ' StopOnErrorsCondition, which beats NoProgress, and so on back to Automation.
-            If (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason <> OptimizerStopReason.NotStopped) Then
+            If (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason <> OptimizerStopReason.None) Then
                 Exit Do
             End If
         Loop

@@ -99,7 +99,7 @@ Partial Public Class OptimizationRunServer
             ReDim m_AllAdjustableCells_LinearSolution(m_Context.OptRunInfo.NumGenes - 1)
             l_OptQuestServerWithoutEvents.GetSolutionVariableValues(l_OptQuestServerWithoutEvents.GetBestSolution(), m_AllAdjustableCells_LinearSolution)
             m_Context.OptRunInfo.AllAdjustableCells_LinearSolution = m_AllAdjustableCells_LinearSolution
-            If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(m_AllAdjustableCells_LinearSolution, "m_AllAdjustableCells_LinearSolution")
+            If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteEnumerable(m_AllAdjustableCells_LinearSolution, "m_AllAdjustableCells_LinearSolution", 100)
         End If
 
         If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OptQuest_PerformLinearOptimization returning " & l_Success)
@@ -235,8 +235,8 @@ Partial Public Class OptimizationRunServer
             ' Only these stop reasons end the whole efficient-frontier run. Any other value,
             ' including an unset StopReason, moves on to the next constraining value.
             If (l_OptModel.Results.StopReason = OptimizerStopReason.OptimizationStop_LimitReached) _
-               Or (l_OptModel.Results.StopReason = OptimizerStopReason.OptimizationStop_UserStopped) _
-               Or (l_OptModel.Results.StopReason = OptimizerStopReason.OptimizationStop_SolutionNotImproved) _
+               Or (l_OptModel.Results.StopReason = OptimizerStopReason.ButtonPressed) _
+               Or (l_OptModel.Results.StopReason = OptimizerStopReason.Progress) _
                Or (l_OptModel.Results.StopReason = OptimizerStopReason.OptimizationStop_MaxFailsReached) _
                Or (l_OptModel.Results.StopReason = OptimizerStopReason.OptimizationStop_InCallback) Then
                 Exit Do
@@ -361,8 +361,8 @@ Partial Public Class OptimizationRunServer
         End Try
         Try
             ' This writes the best solution back before the results may be disposed below.
-            If m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.BestEverSolution Then
-                m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(OptimizerWhichSolution.BestEverSolution)
+            If m_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.Best Then
+                m_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(OptimizerWhichSolution.Best, False)
             End If
         Catch exception As Exception
         End Try
@@ -419,7 +419,7 @@ Partial Public Class OptimizationRunServer
         End Try
 
         Try
-            m_Context.AppEnabledState = AppEnabledState.OutOfOptimization
+            m_Context.AppEnabledState = AppEnabledState.FullyEnabled
         Catch exception As Exception
         End Try
 

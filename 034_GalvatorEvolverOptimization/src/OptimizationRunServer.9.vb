@@ -45,7 +45,7 @@ Partial Public Class OptimizationRunServer
             ' address and format columns built below.
             If OptUtilsGeneral.Log_GetAdjustableCellValuesForBestOriginalLast(m_Context, _
                     m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.LogPath, _
-                    OptimizerWhichSolution.OptimizerOriginal, l_values) = True Then
+                    OptimizerWhichSolution.Original, l_values) = True Then
                 .AdjustableCellOriginalValCol.AddRange(l_values)
             End If
 
@@ -53,7 +53,7 @@ Partial Public Class OptimizationRunServer
             l_values = Nothing
             If OptUtilsGeneral.Log_GetAdjustableCellValuesForBestOriginalLast(m_Context, _
                     m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.LogPath, _
-                    OptimizerWhichSolution.OptimizerBest, l_values) = True Then
+                    OptimizerWhichSolution.Best, l_values) = True Then
                 .AdjustableCellBestValCol.AddRange(l_values)
             End If
 
@@ -110,7 +110,7 @@ Partial Public Class OptimizationRunServer
                     ' Reached only when NumTrials > 0. With zero trials nothing is added, so this
                     ' column ends up shorter than the other per-constraint columns. The value is a
                     ' fraction, e.g. 45 met out of 60 trials gives 0.75.
-                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptimizerEvolver Then
+                    If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         ' The Evolver count is looked up by list position (objCtr), so the order
                         ' of AtomicConstraintObjects decides which count each constraint gets.
                         .AtomicConstraintSatisfiedPercentTrials.Add( _
@@ -123,7 +123,7 @@ Partial Public Class OptimizationRunServer
                 End If
 
                 ' penalty function...
-                If ac.ParentConstraint.ConstraintType = OptimizerConstraintType.Penalty Then
+                If ac.ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
                     .AtomicConstraintPenaltyFunctions.Add(ac.ParentConstraint.PenaltyFunctionFormula(True))
                 Else
                     ' An entry is added even without a penalty so that index i stays the same

@@ -125,7 +125,7 @@ Partial Public Class OptimizationRunServer
             ' On a first pass in Evolver Pro the method never returns normally when the engine is
             ' GA or OptQuestNLP. The exception message is one of the public constants above, so
             ' callers can match it by value.
-            If (m_FirstPassInEvolverPro AndAlso m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvoluationaryGA) _
+            If (m_FirstPassInEvolverPro AndAlso m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm) _
             Then Throw New PalException(LINEAR_CONSTRAINTS_NOT_DETECTED_IN_EVOLVER_PRO)
 
             PreOptimizationValidationWithOptModelInWorkbook()
@@ -157,7 +157,7 @@ Partial Public Class OptimizationRunServer
 
             InitializeRun()  'Redim'd here
 
-            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestNLP Then
+            If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                 OptQuest_TestPreconditionsForTreatingObjectiveFunctionAsLinear(m_Context)
                 If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier _
                 Then OptQuest_TestPreconditionsForTreatingEfficientConstraintFunctionAsLinear(m_Context)
@@ -199,7 +199,7 @@ Partial Public Class OptimizationRunServer
             If m_Context.OptRunInfo.ConstraintSolverMode Then
                 ' In constraint solver mode the target is the count of hard constraints, not a
                 ' cell value. No date handling or cell format is passed.
-                m_Context.OptRunInfo.TargetCellNumberFormatter = New OptimizationNumberFormatter(m_Context, OptQuantityType.ObjectiveFunction, False, False, Nothing)
+                m_Context.OptRunInfo.TargetCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.TargetCell, False, False, Nothing)
             Else
                 m_Context.OptRunInfo.TargetCellValuesTreatedAsDates = XLRange.IsDateType(CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).Goal.CellToOptimize)
 
@@ -207,11 +207,11 @@ Partial Public Class OptimizationRunServer
                     m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellValuesTreatedAsDates = XLRange.IsDateType(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.SimpleEntry_ConstrainedRange)
                     Dim EFConstrainedCellNumberFormat As String = CType(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.SimpleEntry_ConstrainedRange.NumberFormat,
                                                         String)
-                    m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellNumberFormatter = New OptimizationNumberFormatter(m_Context, OptQuantityType.EFConstrainedFunction, m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellValuesTreatedAsDates, False, EFConstrainedCellNumberFormat)
+                    m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.ConstrainedCell, m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellValuesTreatedAsDates, False, EFConstrainedCellNumberFormat)
                 End If
 
                 Dim TargetCellNumberFormat As String = CType(CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).Goal.CellToOptimize.NumberFormat, String)
-                m_Context.OptRunInfo.TargetCellNumberFormatter = New OptimizationNumberFormatter(m_Context, OptQuantityType.ObjectiveFunction, m_Context.OptRunInfo.TargetCellValuesTreatedAsDates, False, TargetCellNumberFormat)
+                m_Context.OptRunInfo.TargetCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.TargetCell, m_Context.OptRunInfo.TargetCellValuesTreatedAsDates, False, TargetCellNumberFormat)
             End If
 
             If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
@@ -265,7 +265,7 @@ Partial Public Class OptimizationRunServer
             End If
         End With
 
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvoluationaryGA _
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm _
         Then InitializeEvolverPopulation() _
         Else OptQuest_SomeInitializationTasks()
 
@@ -279,7 +279,7 @@ Partial Public Class OptimizationRunServer
                             OptModelInMemory).AdjustableCellGroups.CountEnabled - 1),
               m_Context.OptRunInfo.GroupStartingIndices(CType(m_Context.OptRunInfo.CurrentOptModel,
                             OptModelInMemory).AdjustableCellGroups.CountEnabled - 1)
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestNLP _
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest _
         Then m_Context.OptRunInfo.GroupingManager = New OptGroupingManager(m_Context,
                   CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).AdjustableCellGroups.CountEnabled)
 
@@ -302,7 +302,7 @@ Partial Public Class OptimizationRunServer
 
         End With  'With theOptimizerModelInMemory
 
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuestNLP Then
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
             ' Created only for OptQuestNLP. SetUpOptimization reads OptQuestObjectiveFunction only
             ' in its OptQuestNLP branch.
             m_Context.OptRunInfo.OptQuestObjectiveFunction = New OptObjectiveFunction(m_Context)
@@ -318,7 +318,7 @@ Partial Public Class OptimizationRunServer
         If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.TargetRecalcAndMonteCarlo _
         Then m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem = New OptEFConstrainedItem(m_Context, m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint)
 
-        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvoluationaryGA Then
+        If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
             ' The GA engine passes constraints to EvLib only outside constraint solver mode.
             ' SetUpConstraints_GA runs in both cases.
             If Not m_Context.OptRunInfo.ConstraintSolverMode Then AddConstraintsToEvLib(m_Context)

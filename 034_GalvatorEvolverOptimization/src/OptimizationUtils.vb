@@ -231,11 +231,11 @@ Public Class OptimizationUtils
         Dim l_iOper As Integer
         Dim opIndex As Short
 
-        For l_iOper = 1 To OptimizerOperator.GenitorOperator
+        For l_iOper = 1 To OptimizerOperator.LocalSearch
             ' This relies on the enum order: operators numbered above BlendCrossoverOperator,
             ' up to GenitorOperator, are added only for the Genitor solver. Reordering
             ' OptimizerOperator changes which operators every group receives.
-            If l_iOper > OptimizerOperator.BlendCrossoverOperator And p_AdjustableGroup.SolvingMethod <> OptimizerSolvingMethod.GenitorSolver Then
+            If l_iOper > OptimizerOperator.DefaultBacktrack And p_AdjustableGroup.SolvingMethod <> OptimizerSolvingMethod.Recipe Then
                 Continue For
             End If
             p_Context.DebugLog.WriteText("opIndex = EvOperGetIndexFromName(" & OptUtilsGeneral.OperatorToEnglishString(CType(l_iOper, OptimizerOperator)) & ")")
@@ -355,8 +355,8 @@ Public Class OptimizationUtils
             Else
                 l_Counter += 1
             End If
-        Loop While l_RunStatus = EvLib.EvRunStatus.EvRunPaused
-        Return Not (l_RunStatus = EvLib.EvRunStatus.EvRunCanceled) And Not (l_RunStatus = EvLib.EvRunStatus.EvRunStopped)
+        Loop While l_RunStatus = EvLib.EvRunStatus.Paused
+        Return Not (l_RunStatus = EvLib.EvRunStatus.MarkToStop) And Not (l_RunStatus = EvLib.EvRunStatus.Stopped)
     End Function
     Public Shared Sub RunUserMacro(ByVal p_Context As EvolverContext, ByRef macroName As String)
         ' The caller's DisplayAlerts setting is restored even if the macro changes it or
@@ -490,7 +490,7 @@ Public Class OptimizationUtils
            val >= DoubleUtil.VB6PositiveInfinity OrElse
            val <= DoubleUtil.VB6NegativeInfinity Then
             'Too large to display.
-            l_Result = p_Context.CommonString(CommonString.NotApplicable)
+            l_Result = p_Context.CommonString(CommonString.NA)
         Else
             ' Fix drops the deviation fraction, so only the count of constraints met is shown.
             ' Example: 2.625 shows as 2, and -0.4 shows as 0.
@@ -549,8 +549,8 @@ Public Class OptimizationUtils
     ''' </summary>
     Public Shared Function CheckIfOptimizationMarkedToStop(ByVal p_Context As EvolverContext) As Boolean
 
-        If EvLib.EvPopGetRunStatus(p_Context, p_Context.OptRunInfo.PopHandle) = EvLib.EvRunStatus.EvRunCanceled Then
-            p_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StopNow
+        If EvLib.EvPopGetRunStatus(p_Context, p_Context.OptRunInfo.PopHandle) = EvLib.EvRunStatus.MarkToStop Then
+            p_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.ButtonPressed
             Return True
         End If
         Return False
@@ -758,17 +758,17 @@ Public Class OptimizationUtils
         ' Compatibility is read from the model in the workbook, as the note below explains for
         ' the explicit engine choice.
         optQuestCanBeUsed = p_Context.OptRunInfo.ModelInWorkbook.AdjustableCellGroups.OptimizationSettingsAreCompatibleWithOptQuest()
-        If p_Context.OptRunInfo.ModelInWorkbook.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.DefaultValue Then
+        If p_Context.OptRunInfo.ModelInWorkbook.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.Automatic Then
             ' Determine default engine to use
             If p_Context.OptRunInfo.ConstraintSolverMode Then
                 ' Constraint solver mode always runs the evolutionary engine by default;
                 ' OptQuest is chosen only when the settings allow it.
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryTrial
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
             Else
                 If optQuestCanBeUsed Then
                     p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest
                 Else
-                    p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryTrial
+                    p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
                 End If
             End If
             ' The Addin edition overrides the default choice unless p_FirstPassInEvolverPro is
@@ -776,7 +776,7 @@ Public Class OptimizationUtils
             If (p_Context.License.Edition = DT.Core.ProductEdition.Addin) AndAlso
                         Not p_FirstPassInEvolverPro Then
                 ' Always use one method for the Evolver Addin product.
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryTrial
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
             End If
         Else
             ' Use the specified engine.
@@ -791,7 +791,7 @@ Public Class OptimizationUtils
                 If p_Context.OptRunInfo.ModelInWorkbook.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest Then
                     Throw New Galvator.DT.Core.PalDisplayableException(p_Context.ResourceString(LocalizedStringCategory.Evolver, "EvolverApplication_S3407_ErrorMessage_OptQuestAndConstraintSolver"))
                 End If
-                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryTrial
+                p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm
             Else
                 If (p_Context.OptRunInfo.ModelInWorkbook.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest) AndAlso
                     Not optQuestCanBeUsed Then
@@ -804,7 +804,7 @@ Public Class OptimizationUtils
 
 
         ' The discrete-cell warning applies whichever way the evolutionary engine was chosen.
-        If p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.EvolutionaryTrial Then
+        If p_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
             If (p_Context.OptRunInfo.ModelInWorkbook _
                    .AdjustableCellGroups _
                    .ThereAreDiscreteAdjustableCells()) Then
@@ -882,7 +882,7 @@ Cleanup:
         If (wSREValue > 0) AndAlso (wSREValue <> p_Context.OptRunInfo.ShowExcelRecalculations) Then
             ' When leaving WhileOptimizing, screen updating is turned off before the new
             ' option is stored. Switching to WhileOptimizing does not turn it back on here.
-            If p_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.WhileOptimizing Then
+            If p_Context.OptRunInfo.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcOn Then
                 p_Context.ExcelApplication.ScreenUpdating = False
             End If
             p_Context.OptRunInfo.ShowExcelRecalculations = CType(wSREValue, OptimizerShowRecalculations)

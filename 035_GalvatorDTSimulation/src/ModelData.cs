@@ -17,7 +17,7 @@ namespace Galvator.DT.Simulation {
         /// Gives access to channel items by position or by name, building each item through
         /// RetrieveFunc on every read.
         /// </summary>
-        public class IndexedNamedChannelDataIndexer<T> where T : IIndexedNamedChannelData {
+        public class IndexedNamedChannelDataIndexer<T> : System.Collections.Generic.IEnumerable<T> where T : IIndexedNamedChannelData {
             protected readonly ModelData ModelData;
             protected readonly int       N;
             private readonly   Func<int, T>  RetrieveFunc;
@@ -42,6 +42,13 @@ namespace Galvator.DT.Simulation {
                 // KeyNotFoundException from the lookup table.
                 get { return this[IndexFromName[name.ToLower()]]; }
             }
+
+            /// <summary>Items in index order (callers walk the cells or functions of a scan with For Each).</summary>
+            public System.Collections.Generic.IEnumerator<T> GetEnumerator() {
+                for (int i = 0; i < N; i++) yield return this[i];
+            }
+
+            System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }
         }
     }
 }

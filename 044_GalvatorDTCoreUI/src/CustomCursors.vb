@@ -7,6 +7,12 @@ Public Enum CustomCursor
   DistributionOverlay
   Scatter
   ScatterOverlay
+  NoDrop
+  Accept
+  Open
+  CopyCursor
+  GraphDropRemoveDataPoint
+  PieCircle
 End Enum
 
 Public Class CustomCursors
@@ -35,6 +41,20 @@ Public Class CustomCursors
         l_Bytes = My.Resources.ScatterCursor
       Case CustomCursor.ScatterOverlay
         l_Bytes = My.Resources.ScatterOverlayCursor
+      Case CustomCursor.Accept
+        l_Bytes = My.Resources.AcceptCursor
+      Case CustomCursor.Open
+        l_Bytes = My.Resources.OpenCursor
+      Case CustomCursor.CopyCursor
+        l_Bytes = My.Resources.CopyCursor
+      Case CustomCursor.GraphDropRemoveDataPoint
+        l_Bytes = My.Resources.GraphDropRemoveDataPointCursor
+      Case CustomCursor.PieCircle
+        l_Bytes = My.Resources.PieCircleCursor
+      Case CustomCursor.NoDrop
+        ' The system's no-drop cursor serves; it needs no resource.
+        s_CachedCursors.Add(p_WhichCursor, Cursors.No)
+        Return Cursors.No
       Case Else
         ' Any value outside the four named cursors throws rather than returning a cursor.
         Throw New ArgumentOutOfRangeException("CustomCursor")

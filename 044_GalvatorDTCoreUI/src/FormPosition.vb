@@ -11,6 +11,7 @@ Public Class FormPosition
         LowerRight
         Center
         UpperRight
+        LowerLeft
     End Enum
 
     'Initializes the FormPosition from a Form object.
@@ -90,6 +91,8 @@ Public Class FormPosition
                 m_Location = New Point(l_windows_rect.X + 10, l_windows_rect.Y + 10)
             Case AnchorPoint.UpperRight
                 m_Location = New Point(l_windows_rect.Right - 10, l_windows_rect.Y + 10)
+            Case AnchorPoint.LowerLeft
+                m_Location = New Point(l_windows_rect.X + 10, l_windows_rect.Bottom - 10)
         End Select
 
         m_AnchorPoint = p_AnchorPoint
@@ -108,6 +111,8 @@ Public Class FormPosition
                 m_Location = DrawingUtil.RectBottomRight(l_screen_rect)
             Case AnchorPoint.UpperRight
                 m_Location = New Point(l_screen_rect.Right, l_screen_rect.Top)
+            Case AnchorPoint.LowerLeft
+                m_Location = New Point(l_screen_rect.Left, l_screen_rect.Bottom)
         End Select
         m_AnchorPoint = p_AnchorPoint
         m_UseSizeInformation = False
@@ -172,6 +177,10 @@ Public Class FormPosition
             Case AnchorPoint.UpperRight
                 l_final_location = m_Location
                 l_final_location.X -= l_proposed_size.Width
+
+            Case AnchorPoint.LowerLeft
+                l_final_location = m_Location
+                l_final_location.Y -= l_proposed_size.Height
 
             Case Else
                 ' Reached only if an integer outside the declared enum values is stored in

@@ -491,6 +491,7 @@ Public Enum DisplayAlertsOffQueryAction
 
 	''' <summary>Display the query.</summary>
 	StillDisplayQuery = 3
+	UseDefault = 4
 End Enum
 
 ''' <summary>
@@ -509,6 +510,16 @@ Public Enum AppEnabledState
 
 	''' <summary>All related windows are disabled after activation and enabled after deactivation.</summary>
 	FullyDisabled = 3
+
+	''' <summary>Set while an optimization runs.</summary>
+	EnabledWhileRunning = 4
+	WindowOpen = 5
+	WizardOpen = 6
+	SimulationPaused = 7
+	AllowedIfNonAppRelatedModalDialogShown = 8
+	RibbonAndMenuOnly = 9
+	[Partial] = 10
+	ConvOptDialogBox = 11
 End Enum
 
 Public Enum DTSFeatureCodes

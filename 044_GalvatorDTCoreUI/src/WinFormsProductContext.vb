@@ -210,7 +210,7 @@ Public Class WinFormsProductContext
         End If
     End Function
 
-    Public Overridable Sub DisplayAppException(p_Exception As Exception, p_DescriptionOfHighLevelFailure As String, Optional p_IgnoreDisplayAlertsOff As Boolean = False)
+    Public Overridable Sub DisplayAppException(p_Exception As Exception, Optional p_DescriptionOfHighLevelFailure As String = Nothing, Optional p_IgnoreDisplayAlertsOff As Boolean = False)
         If Not (Not DisplayAlerts And Not p_IgnoreDisplayAlertsOff) Then
             ' Cancellation is neither shown nor sent to telemetry, because this exit comes
             ' before RecordException.

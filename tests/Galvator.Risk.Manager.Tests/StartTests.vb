@@ -8,10 +8,17 @@ Public Class StartTests
     Public Sub StartIsRefusedAtTheLicenceCheckAndLeavesNothingBehind()
         Dim l_Workbook = NewAddinWorkbook()
         Dim l_Excel = l_Workbook.Application
+        ' Risk.xlam sits in its folder beside the ribbon workbook, whose VBA hands back the ribbon controller.
+        Dim l_Folder = IO.Path.Combine(IO.Path.GetTempPath(), "RiskStartTest")
+        IO.Directory.CreateDirectory(l_Folder)
+        l_Workbook.SaveAs(IO.Path.Combine(l_Folder, "Risk.xlam"))
+        l_Excel.Workbooks.Add().SaveAs(IO.Path.Combine(l_Folder, "RiskRibbon_EN.xlam"))
+        CType(l_Excel, Microsoft.Office.Interop.Excel.ApplicationClass).RegisterMacro("RiskInitializeRibbonController", Function(a) New Object())
         l_Excel.EnableEvents = True
         l_Excel.DisplayAlerts = True
         Dim l_Shown As New List(Of String)
-        Dim l_Error = ClosingWindows(Sub() Dim l_App As New RiskApplication(l_Workbook, Nothing), l_Shown)
+        Dim l_App As RiskApplication = Nothing
+        Dim l_Error = ClosingWindows(Sub() l_App = New RiskApplication(l_Workbook, Nothing), l_Shown)
         ' The refusal opens the licence manager; closing it cancels the start (under Mono the manager may stop
         ' before its window, inside the licence dialog controller).
         Assert.NotNull(l_Error)

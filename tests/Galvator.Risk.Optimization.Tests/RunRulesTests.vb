@@ -43,10 +43,12 @@ Public Class RunRulesTests
             EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.Optimizing)
             Assert.False(OptimizationUtils.CheckIfOptimizationMarkedToStop(l_Context))
             Assert.True(OptimizationUtils.WaitForWatcherToUnpause(l_Context, l_Pop))
-            ' A stop request seen after a pause ends the run; it is not yet the stopped state.
+            ' After a pause only a stopped or aborted run ends; a stop request is not yet the stopped state.
             EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.MarkToStop)
-            Assert.False(OptimizationUtils.WaitForWatcherToUnpause(l_Context, l_Pop))
+            Assert.True(OptimizationUtils.WaitForWatcherToUnpause(l_Context, l_Pop))
             Assert.False(OptimizationUtils.CheckIfOptimizationMarkedToStop(l_Context))
+            EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.EvRunStatus_Aborted)
+            Assert.False(OptimizationUtils.WaitForWatcherToUnpause(l_Context, l_Pop))
             EvLib.EvPopSetRunStatus(l_Context, l_Pop, EvLib.EvRunStatus.Stopped)
             Assert.True(OptimizationUtils.CheckIfOptimizationMarkedToStop(l_Context))
             Assert.Equal(OptimizerStopReason.ButtonPressed, l_Context.OptRunInfo.CurrentOptModel.Results.StopReason)

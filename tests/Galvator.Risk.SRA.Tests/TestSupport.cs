@@ -28,7 +28,7 @@ static class TestSupport
         wb.Names.Add("Dtools5ExcelStrings", "=Sheet1!$B$1:$B$9");
         wb.Names.Add("DateAndTimeExcelStrings", "=Sheet1!$C$1:$C$3");
         wb.Names.Add("Formula2TestCell", "=Sheet1!$A$1");
-        return new RiskContext(wb, null, new DebugLog(Path.Combine(Path.GetTempPath(), "sra-tests.log"), LogEnabledState.Disabled), new ProductVersion("8.9.0"));
+        return new RiskContext(wb, null, new DebugLog("sra-tests.log", LogEnabledState.Disabled), new ProductVersion("8.9.0"));
     }
 
     /// <summary>The SRA layer on a fresh context, with the add-in's calculator macros registered in Excel as the add-in workbook holds them.</summary>
@@ -36,22 +36,33 @@ static class TestSupport
     {
         p_Context = NewRiskContext();
         var app = (Excel.ApplicationClass)p_Context.ExcelApplication;
+        // Excel's main window, which owns the add-in's windows.
+        var mainWindow = new Form { Text = "Excel", ShowInTaskbar = false, Tag = "NoAutoClose" };
+        mainWindow.Show();
+        app.HostWindowHandle = mainWindow.Handle;
+        // As the Risk add-in's start does: the utility macro sheet that formula translation runs on.
+        p_Context.ConfigureExcel4UtilityMacroSheet(p_Context.AddinWorkbook);
         foreach (string macro in new[] { "Risk.xlam!SetupSRACalculatorMacroName", "Risk.xlam!RemoveSRACalculatorMacroName" })
             app.RegisterMacro(macro, a => null);
+        // As the Risk manager's NewWorkbook handler: a new workbook becomes a known workbook; the user works in one.
+        RiskContext context = p_Context;
+        app.NewWorkbook += w => { List<RiskWorkbook> dead = null; context.KnownWorkbooks.Update(false, ref dead); };
+        app.Workbooks.Add();
         return SRAMain.Instance(p_Context, new AddinWindowManager());
     }
 
-    /// <summary>Runs p_Action while confirming every modal dialog that comes up with OK (as a user accepting its settings); their types go to p_Shown.</summary>
-    public static Exception AcceptingDialogs(Action p_Action, List<string> p_Shown)
+    /// <summary>Runs p_Action while answering each modal dialog as a user would: its OK (accept) button when p_Accept says so
+    /// for the dialog's type, else its Cancel button. The types of the dialogs shown go to p_Shown.</summary>
+    public static Exception AnsweringDialogs(Action p_Action, List<string> p_Shown, Func<string, bool> p_Accept)
     {
         using (var timer = new Timer { Interval = 200 })
         {
             timer.Tick += (s, e) =>
             {
-                foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.Visible && x.Modal).ToList())
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.Visible && x.Modal && !"NoAutoClose".Equals(x.Tag)).ToList())
                 {
                     p_Shown.Add(f.GetType().Name);
-                    f.DialogResult = DialogResult.OK;
+                    (p_Accept(f.GetType().Name) ? f.AcceptButton : f.CancelButton)?.PerformClick();
                 }
             };
             timer.Start();

@@ -120,7 +120,7 @@ namespace Galvator.Risk.SRA
 
             // Insert the data into the worksheet
             var columnslist = p_sraSchedule.Settings.ScheduleColumnList.g_Items.Where(x => x.CalculationType != CalculationType.ScheduleResults).ToArray();
-            Excel.Range outputRange = this.ws.Range[this.ws.Cells[2,1], this.ws.Cells[rowCount, columnslist.Length]];
+            Excel.Range outputRange = this.ws.Range[(object)this.ws.Cells[2,1], (object)this.ws.Cells[rowCount, columnslist.Length]];
             InsertDataIntoWorksheet(p_sraSchedule, outputRange, "InsertingInternalModelData", p_MaxCountDelegate, p_CurrentCountDelegate,
                                     p_TextDelegate, p_CancelDelegate, columnslist);
 

@@ -55,8 +55,8 @@ namespace Galvator.Risk.SRA
                 // Header row 1 holds one column per template field, from column 1 to
                 // TaskTemplateFields.Count(). It uses the same width as TemplateRange, so headers
                 // and data line up.
-                return Settings.TaskTemplateWS.ws.Range[Settings.TaskTemplateWS.ws.Cells[1, 1],
-                    Settings.TaskTemplateWS.ws.Cells[1, TaskTemplateFields.Count()]];
+                return Settings.TaskTemplateWS.ws.Range[(object)Settings.TaskTemplateWS.ws.Cells[1, 1],
+                    (object)Settings.TaskTemplateWS.ws.Cells[1, TaskTemplateFields.Count()]];
             }
         }
         internal Range TemplateRange
@@ -67,8 +67,8 @@ namespace Galvator.Risk.SRA
                 // one row, so the last row is 2 + Tasks.Count. For example, 5 tasks and 8 template
                 // fields give A3:H7. With no tasks the corners are rows 3 and 2, so the range
                 // covers rows 2 to 3.
-                return Settings.TaskTemplateWS.ws.Range[Settings.TaskTemplateWS.ws.Cells[3, 1],
-                    Settings.TaskTemplateWS.ws.Cells[2 + Schedule.Tasks.Count, TaskTemplateFields.Count()]];
+                return Settings.TaskTemplateWS.ws.Range[(object)Settings.TaskTemplateWS.ws.Cells[3, 1],
+                    (object)Settings.TaskTemplateWS.ws.Cells[2 + Schedule.Tasks.Count, TaskTemplateFields.Count()]];
             }
         }
 

@@ -508,8 +508,8 @@ namespace Galvator.Risk.SRA
 				var templateCols = p_Settings.TaskTableSettings.Columns.Where(x => x.Visible);
 
 				// Rows 1-2 hold the band and name headers, and row 3 is the single template row.
-				var xlHeaderRange = ws.Range["A1", ws.Cells[2, templateCols.Count()]];
-				var xlTemplateRange = ws.Range["A3", ws.Cells[3, templateCols.Count()]];
+				var xlHeaderRange = ws.Range["A1", (object)ws.Cells[2, templateCols.Count()]];
+				var xlTemplateRange = ws.Range["A3", (object)ws.Cells[3, templateCols.Count()]];
 
 				CreateXLNames(p_Settings.TaskInternalWS.ws, xlTemplateRange, templateCols);
 				CreateTemplateHeaders(p_Context, xlHeaderRange, templateCols);
@@ -802,7 +802,7 @@ namespace Galvator.Risk.SRA
 						nameRange.Value2 = Utility.LocalizeEnumType(p_Context, task.ColumnName);
 						break;
 
-					case Risk.Schedule.ColumnNames.CustomNumeric1:
+					case Risk.Schedule.ColumnNames.Custom:
 						CustomTaskColumn ctc = (CustomTaskColumn)task;
 						switch (ctc.CustomTaskColumnName)
 						{
@@ -836,7 +836,7 @@ namespace Galvator.Risk.SRA
 				{
 					case Risk.Schedule.ColumnNames.Statistic:
 					case Risk.Schedule.ColumnNames.TargetDate:
-					case Risk.Schedule.ColumnNames.CustomNumeric1:
+					case Risk.Schedule.ColumnNames.Custom:
 						// These columns belong to multi-column bands and are merged as groups
 						// below, not as single cells.
 						continue;
@@ -858,8 +858,9 @@ namespace Galvator.Risk.SRA
 				   colTruncationMin = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(ws, CustomTaskColumnNames.TruncationMin).Column),
 				   colTruncationMax = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(ws, CustomTaskColumnNames.TruncationMax).Column),
 
-				   colStatistic = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(ws, Risk.Schedule.ColumnNames.Statistic, CalculationType.OriginalFile).Column),
-				   colTargetDate = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(ws, Risk.Schedule.ColumnNames.TargetDate, CalculationType.OriginalFile).Column);
+				   // The Risks band (Statistic/Target Date) is there only when the column set holds those columns.
+				   colStatistic = Utility.GetRangeByColumnName(ws, Risk.Schedule.ColumnNames.Statistic, CalculationType.OriginalFile) is Excel.Range rStatistic ? Utility.GetExcelColumnName(rStatistic.Column) : null,
+				   colTargetDate = Utility.GetRangeByColumnName(ws, Risk.Schedule.ColumnNames.TargetDate, CalculationType.OriginalFile) is Excel.Range rTargetDate ? Utility.GetExcelColumnName(rTargetDate.Column) : null;
 
 			p_Header.Range[colDistribution + 1, colDistribution + 2].Merge();
 
@@ -870,7 +871,7 @@ namespace Galvator.Risk.SRA
 			p_Header.Range[colTruncationMin + 1, colTruncationMax + 1].Merge();
 
 			// Merge against the header version of the Statistic/Target Date columns
-			p_Header.Range[colStatistic + 1, colTargetDate + 1].Merge();
+			if (colStatistic != null && colTargetDate != null) p_Header.Range[colStatistic + 1, colTargetDate + 1].Merge();
 
 			ExcelReportThemes.ApplyThemeToTableTopHeader(p_Header);
 			p_Header.Font.Bold = true;

@@ -191,14 +191,20 @@ namespace Galvator.Risk.SRA
 			switch (p_CalculationType)
 			{
 				case Schedule.CalculationType.ImportExceptOutput:
+				// Imported columns (the template's input columns, the original file's columns) carry the general name;
+				// the internal model sheet's formula columns the input one, beside its input and output columns.
+				case Schedule.CalculationType.Input:
+				case Schedule.CalculationType.OriginalFile:
 					{
 						return "__SRA_Col_" + v_ColName;
 					}
-				case Schedule.CalculationType.Input:
+				case Schedule.CalculationType.XLFormula:
 					{
 						return "__SRA_InputCol_" + v_ColName;
 					}
 				case Schedule.CalculationType.Output:
+				// Statistics are taken over the simulated output columns.
+				case Schedule.CalculationType.Statistics:
 					{
 						return "__SRA_OutputCol_" + v_ColName;
 					}
@@ -253,6 +259,7 @@ namespace Galvator.Risk.SRA
 				case Schedule.ColumnNames.Cost:
 					return "Cost";
 				case Schedule.ColumnNames.CriticalPath:
+				case Schedule.ColumnNames.IsCritical:
 					return "CriticalPath";
 				case Schedule.ColumnNames.Delay:
 					return "Delay";
@@ -646,6 +653,8 @@ namespace Galvator.Risk.SRA
 				case Schedule.ColumnNames.TaskBaselineDuration:
 				case Schedule.ColumnNames.TaskCriticality:
 				case Schedule.ColumnNames.TaskCriticalityWeighted:
+				case Schedule.ColumnNames.Statistic:
+				case Schedule.ColumnNames.TargetDate:
 					return p_ColName.ToString();
 				// Any member without a case, such as one newly added to the enum, throws here
 				// until it is mapped.

@@ -107,6 +107,8 @@ namespace Galvator.Risk.SRA
                 case ColumnNames.TaskDelay:
                 case ColumnNames.TaskAdditionalCost:
                 case ColumnNames.AlternateDelays:
+                // The template's distribution columns (CustomTaskColumn), whose headers the template always builds.
+                case ColumnNames.Custom:
                     return true;
                 default:
                     return false;

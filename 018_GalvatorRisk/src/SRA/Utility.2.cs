@@ -354,6 +354,7 @@ namespace Galvator.Risk.SRA
                 case ColumnNames.DurationOriginal:
                     return p_Task.DurationOriginal;
 
+                case ColumnNames.ActualDuration:
                 case ColumnNames.DurationActual:
                     return p_Task.DurationActual;
 
@@ -469,11 +470,13 @@ namespace Galvator.Risk.SRA
                     // 100.
                     return p_Task.PercentWorkComplete / 100d;
 
+                case ColumnNames.CriticalIndex:
                 case ColumnNames.CriticalityIndex:
                     // Returned as double so this column has a numeric type like the other
                     // fractional values.
                     return (double)p_Task.CriticalIndex;
 
+                case ColumnNames.CriticalPath:
                 case ColumnNames.IsCritical:
                     // Boolean fields are returned as integers through Convert.ToInt32, with true
                     // as 1 and false as 0. The same holds for every flag case below.
@@ -573,6 +576,13 @@ namespace Galvator.Risk.SRA
 
                 case ColumnNames.ConstraintType:
                     return p_Task.ConstraintType;
+
+                // The model's delay and additional cost (the sampled inputs' base values).
+                case ColumnNames.TaskDelay:
+                    return p_Task.Delay;
+
+                case ColumnNames.TaskAdditionalCost:
+                    return p_Task.AdditionalCost;
 
                 case ColumnNames.EVMethod:
                     return p_Task.EarnedValueMethod;

@@ -224,6 +224,18 @@ namespace Galvator.DT.ParseExcelFormula
                 LambdaDefinition            = 0x100000,
                 LambdaParameter             = 0x200000,
                 RiskMakeInputFunction       = 0x400000,
+                // Formula-editing tokens (spaces, unrecognised text, the name of a local function,
+                // the parts of a sheet name in a reference); the parser reports them only as
+                // reference subtokens or not at all, so masks that name them match nothing else.
+                WhiteSpace                  = 0x800000,
+                Unknown                     = 0x1000000,
+                LocalFunctionName           = 0x2000000,
+                Sheet_Name                  = 0x4000000,
+                Sheet_DelimitStart          = 0x8000000,
+                Sheet_DelimitEnd            = 0x10000000,
+                RiskOptimizer               = 0x20000000,
+                Percentile                  = 0x40000000,
+                ArrayFunc                   = unchecked((int)0x80000000),
 
                 Constant = String | Number | ExcelConstant | Array | Date,
                 /// <summary>

@@ -670,7 +670,7 @@ namespace Galvator.Risk.Schedule
         Column51, Column52, Column53, Complete, Constraint, Constraint_Type, Contact, Contour,
         Cost11, Cost12, Cost13, Cost14, Cost15, Cost16, CostQuality, CostVariance,
         CreatedBy, CreatedDate, CritOnCurrentPath, Critical, CriticalPathII, CriticalPathIndicator, CriticalProbability, Criticality,
-        CriticalityIndex, CruciticalityIndex, CurrencySymbol, CustomNumeric1, CustomTaskColumn, Custom_End_Date1, Custom_End_Date10, Custom_End_Date2,
+        CriticalityIndex, CruciticalityIndex, CurrencySymbol, CustomTaskColumn, Custom_End_Date1, Custom_End_Date10, Custom_End_Date2,
         Custom_End_Date3, Custom_End_Date4, Custom_End_Date5, Custom_End_Date6, Custom_End_Date7, Custom_End_Date8, Custom_End_Date9, Custom_Number1,
         Custom_Number10, Custom_Number2, Custom_Number3, Custom_Number4, Custom_Number5, Custom_Number6, Custom_Number7, Custom_Number8,
         Custom_Number9, Custom_Start_Date1, Custom_Start_Date10, Custom_Start_Date2, Custom_Start_Date3, Custom_Start_Date4, Custom_Start_Date5, Custom_Start_Date6,

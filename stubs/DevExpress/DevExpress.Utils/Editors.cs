@@ -248,7 +248,8 @@ namespace DevExpress.XtraEditors
         public override string Text
         {
             get => showingPrompt ? "" : box.Text;
-            set { SetEditValueByUser(value); }
+            // Text set by code raises TextChanged too, as typing does.
+            set { string old = Text; SetEditValueByUser(value); if (Text != old) OnTextChanged(EventArgs.Empty); }
         }
         protected override void UpdateDisplay()
         {

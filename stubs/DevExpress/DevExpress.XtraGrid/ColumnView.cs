@@ -415,7 +415,8 @@ namespace DevExpress.XtraGrid.Views.Base
             if (!OptionsSelection.MultiSelect) { selectedRows.Clear(); if (IsValidRowHandle(value)) selectedRows.Add(value); }
             if (moveGrid) GridControl?.SyncCurrentCell();
             FocusedRowChanged?.Invoke(this, new FocusedRowChangedEventArgs(prev, value));
-            FocusedRowObjectChanged?.Invoke(this, new FocusedRowObjectChangedEventArgs(value, GetRow(value)));
+            // A focused group row stands for its first data row's object.
+            FocusedRowObjectChanged?.Invoke(this, new FocusedRowObjectChangedEventArgs(value, GetRow(IsGroupRow(value) && Group(value).DataRows.Count > 0 ? Group(value).DataRows[0] : value)));
         }
         public GridColumn FocusedColumn
         {

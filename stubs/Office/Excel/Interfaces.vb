@@ -223,7 +223,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     <ComImport, Guid("00020846-0000-0000-C000-000000000046"), DefaultMember("_Default")>
     Public Interface Range
         Inherits IEnumerable
-        <Dynamic> Property _Default(Optional RowIndex As Object = Nothing, Optional ColumnIndex As Object = Nothing) As Object
+        <Dynamic> Property _Default(Optional RowIndex As Object = Nothing, Optional ColumnIndex As Object = Nothing) As <Dynamic> Object
         ReadOnly Property Application As Application
         <Dynamic> ReadOnly Property Parent As Object
         ReadOnly Property Worksheet As Worksheet
@@ -266,9 +266,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ReadOnly Property Validation As Validation
         <Dynamic> Property Value(Optional RangeValueDataType As Object = Nothing) As Object
         <Dynamic> Property Value2 As Object
-        <Dynamic> Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Object
+        <Dynamic> Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As <Dynamic> Object
         <Dynamic> Property Hidden As Object
         <Dynamic> Property OutlineLevel As Object
+        Function Group(Optional Start As Object = Nothing, Optional [End] As Object = Nothing, Optional By As Object = Nothing, Optional Periods As Object = Nothing) As Object
         <Dynamic> Property Formula As Object
         <Dynamic> Property FormulaLocal As Object
         <Dynamic> Property FormulaR1C1 As Object

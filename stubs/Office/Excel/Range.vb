@@ -616,7 +616,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
             ' A format on the whole sheet goes to the sheet and the cells that exist, not to every one of its cells.
             Dim l_WholeSheet = AreaList.Any(Function(a) a.R1 = 1 AndAlso a.C1 = 1 AndAlso a.R2 = WorksheetClass.MaxRows AndAlso a.C2 = WorksheetClass.MaxColumns)
             If l_WholeSheet Then Sheet.SheetFormats(name) = value
-            For Each p In If(l_WholeSheet, StoredPositions(), CellPositions())
+            ' Whole columns or rows format only the cells that exist there (a million empty cells are not made).
+            Dim l_WholeLines = AreaList.Any(Function(a) a.Rows = WorksheetClass.MaxRows OrElse a.Cols = WorksheetClass.MaxColumns)
+            For Each p In If(l_WholeSheet OrElse l_WholeLines, StoredPositions(), CellPositions())
                 Dim c = Sheet.EnsureCell(p.Item1, p.Item2)
                 If c.Formats Is Nothing Then c.Formats = New Dictionary(Of String, Object)
                 c.Formats(name) = value
@@ -762,6 +764,16 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Next
             End Set
         End Property
+        ''' <summary>Whole rows (or columns) go one outline level down, as Excel's Data > Group does.</summary>
+        Public Function Group(Optional Start As Object = Nothing, Optional [End] As Object = Nothing, Optional By As Object = Nothing, Optional Periods As Object = Nothing) As Object Implements Range.Group
+            Dim cols = Mode = RangeMode.Columns
+            Dim levels = If(cols, Sheet.ColumnLevels, Sheet.RowLevels)
+            For i = If(cols, First.C1, First.R1) To If(cols, First.C2, First.R2)
+                Dim n As Integer
+                levels(i) = If(levels.TryGetValue(i, n), n, 1) + 1
+            Next
+            Return True
+        End Function
         ''' <summary>Columns take the width of their longest shown text; rows the height of their most lines.</summary>
         Public Function AutoFit() As Object Implements Range.AutoFit
             If Mode = RangeMode.Columns Then

@@ -6,6 +6,7 @@
 #include <string.h>
 #include <sys/mman.h>
 #include <unistd.h>
+#include <time.h>
 
 #define NUM_SLOTS 1024
 #define SLOT_BYTES 8
@@ -68,7 +69,7 @@ short EvWriteTempData(short cnum, const void *data, short numBytes)
 
 /* Populations: the run server creates one per optimization; the watcher and the run loop share its run status. */
 #define MAX_POPS 64
-static struct { int used; short runStatus; } pops[MAX_POPS];
+static struct { int used; short runStatus; int seed; short timerOn; } pops[MAX_POPS];
 
 short EvPopCreate(int numOrganisms, int numAdjustableGroups, short minMaxClosest, double targetVal, int seed, int *thePopHandle)
 {
@@ -77,6 +78,9 @@ short EvPopCreate(int numOrganisms, int numAdjustableGroups, short minMaxClosest
         if (!pops[i].used) {
             pops[i].used = 1;
             pops[i].runStatus = 0;
+            pops[i].timerOn = 0;
+            /* A seed of 0 asks the library to choose one; the run reads back the seed it used. */
+            pops[i].seed = seed != 0 ? seed : (int)(time(NULL) % 2147483 + 1) * (i + 1) % 2147483647;
             *thePopHandle = i;
             return 0;
         }
@@ -137,4 +141,19 @@ int EvPopGetTimerValue(int popHandle)
     if (start.tv_sec == 0 && start.tv_nsec == 0)
         start = now;
     return (int)((now.tv_sec - start.tv_sec) * 1000 + (now.tv_nsec - start.tv_nsec) / 1000000);
+}
+
+/* The seed the population's random numbers start from (chosen at creation when 0 was passed). */
+int EvPopGetSeed(int popHandle)
+{
+    return valid_pop(popHandle) ? pops[popHandle].seed : 0;
+}
+
+/* The run timer is switched on when the engine starts and off while the run is paused. */
+short EvPopSetTimerState(int popHandle, short timerOn)
+{
+    if (!valid_pop(popHandle))
+        return 1;
+    pops[popHandle].timerOn = timerOn;
+    return 0;
 }

@@ -875,6 +875,41 @@ Namespace My.Resources
             End Get
         End Property
         
+        Public ReadOnly Property AcceptCursor() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("AcceptCursor", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        Public ReadOnly Property OpenCursor() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("OpenCursor", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        Public ReadOnly Property CopyCursor() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("CopyCursor", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        Public ReadOnly Property GraphDropRemoveDataPointCursor() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("GraphDropRemoveDataPointCursor", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        Public ReadOnly Property PieCircleCursor() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("PieCircleCursor", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Icon similar to (Icon).
         '''</summary>

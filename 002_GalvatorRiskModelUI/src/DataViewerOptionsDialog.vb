@@ -1,47 +1,48 @@
 Imports ExcelApp = Microsoft.Office.Interop.Excel.Application
-Imports Galvator.DecisionTools.Core
+Imports Galvator.DT.Core
+Imports Galvator.DT.XLUtil
+Imports Galvator.Risk.Main
 
 ''' <summary>
 ''' Options dialog for the data viewer.
 ''' </summary>
-Friend Class DataViewerOptionsDialog
+Public Class DataViewerOptionsDialog
     Inherits Form
+    Implements MainUI.IDataViewerOptionsDialog
+
+    Private m_Context As RiskContext
 
     ' variables which mirror the state of the dialog
     Private m_DataViewOptions As DataViewerOptions
     Private m_PreventEvents As Boolean
+
+    Public Sub New(ByVal p_Context As RiskContext)
+        m_Context = p_Context
+        InitializeComponent()
+    End Sub
+
+    Public Event DisplayExcelRangeSelector(p_Args As ExcelRangeSelectorEventArgs) Implements MainUI.IDataViewerOptionsDialog.DisplayExcelRangeSelector
 
     ''' <summary>
     ''' Shows the dialog modally over the Excel window and returns True only when it closes with OK.
     ''' The options object is written back only in that case, so Cancel leaves it untouched. The
     ''' form is disposed on every exit path, so each instance can be shown only once.
     ''' </summary>
-    Public Function ShowWindow(ByVal p_DataViewOptions As DataViewerOptions) As Boolean
+    Public Sub SetDialogState(ByVal p_DataViewOptions As DataViewerOptions) Implements MainUI.IDataViewerOptionsDialog.SetDialogState
         m_DataViewOptions = p_DataViewOptions
 
-        Try
             ' Values go in first so that UpdateDialog, at the end, picks captions and enabled
             ' states from the loaded layout.
             PutValuesIntoDialog(p_DataViewOptions)
             LocalizeForm()
-            WinFormUtil.ScaleControlsForHighDPI(Me)
+            DT.CoreUI.WinFormUtil.ScaleControlsForHighDPI(Me)
             UpdateDialog()
+    End Sub
 
-            Root.AppContext.PrepareToDisplayModalForm(Me, Container)
-            Me.ShowDialog(ExcelUtil.ApplicationWin32Window(Root.ExcelApplication))
-            Root.AppContext.ModalFormClosed(Me)
-
-            If Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
-                Return False
-            End If
-
+    ' The controller shows the dialog between SetDialogState and GetDialogState, and calls this only on OK.
+    Public Sub GetDialogState(ByVal p_DataViewOptions As DataViewerOptions) Implements MainUI.IDataViewerOptionsDialog.GetDialogState
             GetValuesFromDialog(p_DataViewOptions)
-
-            Return True
-        Finally
-            Me.Dispose()
-        End Try
-    End Function
+    End Sub
 
     Private Sub PutValuesIntoDialog(ByVal p_DataViewOptions As DataViewerOptions)
         With p_DataViewOptions
@@ -49,10 +50,10 @@ Friend Class DataViewerOptionsDialog
             ' UpdateDialog is not run on a half-loaded dialog.
             m_PreventEvents = True
 
-            Me.RangeSelector.Text = ExcelUtil.RangeToDialogDisplayString(.ExcelRange)
+            Me.RangeSelector.Text = XLRange.ToDialogDisplayString(.ExcelRange)
             Me.OptionGroup_VariableLayout = .VariableLayout
             Me.CheckBoxNamesInFirstCells.Checked = .NamesInFirstCells
-            Me.CheckBoxListwiseExclusion.Checked = (.DataExclusionMode = Core.DataExclusionMode.ListwiseExclusion)
+            Me.CheckBoxListwiseExclusion.Checked = (.DataExclusionMode = DataExclusionMode.ListwiseExclusion)
             Me.OptionGroup_CorrelationCalculationMethod = .CorrelationCalculationMethod
             m_PreventEvents = False
         End With
@@ -60,20 +61,20 @@ Friend Class DataViewerOptionsDialog
 
     Private Sub GetValuesFromDialog(ByVal p_DataViewOptions As DataViewerOptions)
         With p_DataViewOptions
-            .ExcelRange = ExcelUtil.RangeFromDialogDisplayString(Me.RangeSelector.Text, Root.ExcelApplication)
+            .ExcelRange = XLRange.FromDialogDisplayString(Me.RangeSelector.Text, m_Context.ExcelApplication)
             .VariableLayout = OptionGroup_VariableLayout
             ' For a single variable over the whole range, names and exclusion are always stored as
             ' off. This applies even if the disabled checkboxes are still ticked from another
             ' layout.
-            If .VariableLayout <> Core.ExcelVariableLayout.SingleVariableForEntireRange Then .NamesInFirstCells = Me.CheckBoxNamesInFirstCells.Checked Else .NamesInFirstCells = False
-            If .VariableLayout <> Core.ExcelVariableLayout.SingleVariableForEntireRange Then
+            If .VariableLayout <> ExcelVariableLayout.SingleBlock Then .NamesInFirstCells = Me.CheckBoxNamesInFirstCells.Checked Else .NamesInFirstCells = False
+            If .VariableLayout <> ExcelVariableLayout.SingleBlock Then
                 If Me.CheckBoxListwiseExclusion.Checked Then
                     .DataExclusionMode = DataExclusionMode.ListwiseExclusion
                 Else
-                    .DataExclusionMode = DataExclusionMode.None
+                    .DataExclusionMode = DataExclusionMode.SimpleExclusion
                 End If
             Else
-                .DataExclusionMode = DataExclusionMode.None
+                .DataExclusionMode = DataExclusionMode.SimpleExclusion
             End If
             ' The correlation method is written back even when its panel is disabled. The getter
             ' throws if neither radio button is checked.
@@ -83,11 +84,11 @@ Friend Class DataViewerOptionsDialog
 
     Private Sub UpdateDialog()
         ' select the input excel range if possible
-        Dim inputRange As Microsoft.Office.Interop.Excel.Range = ExcelUtil.RangeFromDialogDisplayString(Me.RangeSelector.Text, Root.ExcelApplication)
+        Dim inputRange As Microsoft.Office.Interop.Excel.Range = XLRange.FromDialogDisplayString(Me.RangeSelector.Text, m_Context.ExcelApplication)
         ' Text that does not resolve to a range selects nothing in Excel. Every text edit re-runs
         ' this selection.
         If inputRange IsNot Nothing Then
-            ExcelUtil.RangeSelect(inputRange)
+            XLRange.SetAsSelection(inputRange)
         End If
 
         With Me.OptionGroup_VariableLayout
@@ -96,7 +97,7 @@ Friend Class DataViewerOptionsDialog
             ' With one variable per row, names and incomplete data run along columns, so the
             ' checkbox captions switch. A caption key then looks like
             ' "ControlCaption_CheckBoxNamesInFirstCells_Column".
-            If (.Equals(ExcelVariableLayout.OneVariablePerRow)) Then
+            If (.Equals(ExcelVariableLayout.Rows)) Then
                 variableOrientationString = "Column"
             Else
                 variableOrientationString = "Row"
@@ -105,7 +106,7 @@ Friend Class DataViewerOptionsDialog
             AssignControlText(Me.CheckBoxListwiseExclusion, variableOrientationString)
 
             ' enable/disable controls based on other options
-            Dim anyModesAvailable As Boolean = Not (.Equals(ExcelVariableLayout.SingleVariableForEntireRange))
+            Dim anyModesAvailable As Boolean = Not (.Equals(ExcelVariableLayout.SingleBlock))
             Me.CheckBoxNamesInFirstCells.Enabled = anyModesAvailable
             Me.CheckBoxListwiseExclusion.Enabled = anyModesAvailable
             Me.PanelCorrelationCalculations.Enabled = anyModesAvailable
@@ -115,7 +116,7 @@ Friend Class DataViewerOptionsDialog
 #Region "Window Caption"
 
     Private Function GetWindowString(ByVal p_RelativeIDString As String, Optional ByVal p_Arg0 As Object = Nothing, Optional ByVal p_Arg1 As Object = Nothing, Optional ByVal p_Arg2 As Object = Nothing) As String
-        Return GetResourceString("DataViewerOptionsDialog_" & p_RelativeIDString, p_Arg0, p_Arg1, p_Arg2)
+        Return m_Context.ResourceString(LocalizedStringCategory.UIText, "Risk.ModelUI.DataViewerOptionsDialog_" & p_RelativeIDString, p_Arg0, p_Arg1, p_Arg2)
     End Function
 
     Private Sub AssignControlText(ByVal p_Control As Control, Optional p_DisplayMode As String = Nothing)
@@ -139,17 +140,17 @@ Friend Class DataViewerOptionsDialog
         AssignControlText(OptionSpearmanRanks)
         AssignControlText(OptionPearsonCoefficients)
 
-        ToolTips.SetToolTip(ButtonHelp, GetCommonString(CommonString.ControlCaption_ButtonHelp, Nothing, Nothing, Nothing))
-        ButtonOK.Text = GetCommonString(CommonString.ControlCaption_ButtonOK, Nothing, Nothing, Nothing)
-        ButtonCancel.Text = GetCommonString(CommonString.ControlCaption_ButtonCancel, Nothing, Nothing, Nothing)
+        ToolTips.SetToolTip(ButtonHelp, m_Context.CommonString(CommonString.Help, Nothing, Nothing, Nothing))
+        ButtonOK.Text = m_Context.CommonString(CommonString.OK, Nothing, Nothing, Nothing)
+        ButtonCancel.Text = m_Context.CommonString(CommonString.Cancel, Nothing, Nothing, Nothing)
 
         ' Apply selected fonts and scale factor to controls.
-        Root.AppContext.ApplyRecommendedFontToFormControls(Me)
+        Me.Font = SystemFonts.MessageBoxFont
 
         ' Resize the CheckBoxListwiseExclusion that has been
         ' observed to have a translation large enough to exceed
         ' the size of the display.
-        If (Root.Language = Core.PalLanguageID.GER) Then
+        If (m_Context.Language = Language.German) Then
             ' Widened and made taller so the longer caption wraps onto a second line instead of
             ' running past the dialog edge.
             Me.CheckBoxListwiseExclusion.Size = New Size(420, 34)
@@ -169,18 +170,18 @@ Friend Class DataViewerOptionsDialog
         Dim errorMessage As String = ""
         ' validate the input range
         Select Case OptionGroup_VariableLayout
-            Case ExcelVariableLayout.OneVariablePerColumn
-                errorMessage = RangeSelector.ValidateRange(Root.ExcelApplication, Root.Language, _
+            Case ExcelVariableLayout.Columns
+                errorMessage = XLRange.ValidateSelection(m_Context, RangeSelector.Text, _
                                                         5, 1048576, _
                                                         1, 4096, _
                                                         0, 0, False, False, False)
-            Case ExcelVariableLayout.OneVariablePerRow
-                errorMessage = RangeSelector.ValidateRange(Root.ExcelApplication, Root.Language, _
+            Case ExcelVariableLayout.Rows
+                errorMessage = XLRange.ValidateSelection(m_Context, RangeSelector.Text, _
                                                         1, 4096, _
                                                         5, 1048576, _
                                                         0, 0, False, False, False)
-            Case ExcelVariableLayout.SingleVariableForEntireRange
-                errorMessage = RangeSelector.ValidateRange(Root.ExcelApplication, Root.Language, _
+            Case ExcelVariableLayout.SingleBlock
+                errorMessage = XLRange.ValidateSelection(m_Context, RangeSelector.Text, _
                                                         0, 0, _
                                                         0, 0, _
                                                         5, 1048576, False, False, False)
@@ -191,7 +192,7 @@ Friend Class DataViewerOptionsDialog
 			' Focus moves to the range box before the error is shown, so the user lands on the
 			' field to correct.
 			RangeSelector.Focus()
-            DisplayDialogError(Me, errorMessage, RangeSelector)
+            m_Context.DisplayFormError(Me, errorMessage, RangeSelector)
             Return False
         End If
 
@@ -213,20 +214,20 @@ Friend Class DataViewerOptionsDialog
     ''' </summary>
     Private Property OptionGroup_VariableLayout() As ExcelVariableLayout
         Get
-            If OptionOneVariablePerColumn.Checked Then Return ExcelVariableLayout.OneVariablePerColumn
-            If OptionOneVariablePerRow.Checked Then Return ExcelVariableLayout.OneVariablePerRow
-            If OptionSingleVariableForEntireRange.Checked Then Return ExcelVariableLayout.SingleVariableForEntireRange
+            If OptionOneVariablePerColumn.Checked Then Return ExcelVariableLayout.Columns
+            If OptionOneVariablePerRow.Checked Then Return ExcelVariableLayout.Rows
+            If OptionSingleVariableForEntireRange.Checked Then Return ExcelVariableLayout.SingleBlock
             Throw New ArgumentOutOfRangeException("VariableLayout")
         End Get
         Set(ByVal value As ExcelVariableLayout)
             Select Case value
-                Case ExcelVariableLayout.OneVariablePerColumn
+                Case ExcelVariableLayout.Columns
                     OptionOneVariablePerColumn.Checked = True
 
-                Case ExcelVariableLayout.OneVariablePerRow
+                Case ExcelVariableLayout.Rows
                     OptionOneVariablePerRow.Checked = True
 
-                Case ExcelVariableLayout.SingleVariableForEntireRange
+                Case ExcelVariableLayout.SingleBlock
                     OptionSingleVariableForEntireRange.Checked = True
 
                 Case Else
@@ -237,16 +238,16 @@ Friend Class DataViewerOptionsDialog
 
     Private Property OptionGroup_CorrelationCalculationMethod() As CorrelationCalculationMethod
         Get
-            If OptionPearsonCoefficients.Checked Then Return CorrelationCalculationMethod.PearsonCoefficients
-            If OptionSpearmanRanks.Checked Then Return CorrelationCalculationMethod.SpearmanRankCorrelationCoefficients
+            If OptionPearsonCoefficients.Checked Then Return CorrelationCalculationMethod.Pearson
+            If OptionSpearmanRanks.Checked Then Return CorrelationCalculationMethod.SpearmanRankOrder
             Throw New ArgumentOutOfRangeException("CorrelationCalculationMethod")
         End Get
         Set(ByVal value As CorrelationCalculationMethod)
             Select Case value
-                Case CorrelationCalculationMethod.PearsonCoefficients
+                Case CorrelationCalculationMethod.Pearson
                     OptionPearsonCoefficients.Checked = True
 
-                Case CorrelationCalculationMethod.SpearmanRankCorrelationCoefficients
+                Case CorrelationCalculationMethod.SpearmanRankOrder
                     OptionSpearmanRanks.Checked = True
 
                 Case Else
@@ -271,7 +272,7 @@ Friend Class DataViewerOptionsDialog
 
     Private Sub ButtonHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonHelp.Click
         If m_PreventEvents Then Exit Sub
-        Root.DisplayHelp(HelpContext.DataViewerOptionsDialog, Me)
+        m_Context.DisplayHelp(HelpContext.DataViewerOptionsDialog)
     End Sub
 
 #End Region
@@ -279,11 +280,13 @@ Friend Class DataViewerOptionsDialog
     Private Sub RangeSelector_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RangeSelector.Click
         If m_PreventEvents Then Exit Sub
 
-        Dim selectedRange As Microsoft.Office.Interop.Excel.Range = Nothing
-        selectedRange = ExcelUtil.RangeQueryUser(Root.ExcelApplication, Me, GetWindowString("QueryPrompt_SelectExcelRange"), "@RISK", Me.RangeSelector.Text, True)
+        RaiseEvent DisplayExcelRangeSelector(New ExcelRangeSelectorEventArgs(m_Context, AddressOf RangeSelector_Callback, Me.RangeSelector.Text, GetWindowString("QueryPrompt_SelectExcelRange")))
+    End Sub
+
+    Private Sub RangeSelector_Callback(ByVal selectedRange As Microsoft.Office.Interop.Excel.Range)
         ' A cancelled range query returns Nothing, and the existing text is kept.
         If selectedRange IsNot Nothing Then
-            Me.RangeSelector.Text = ExcelUtil.RangeToDialogDisplayString(selectedRange)
+            Me.RangeSelector.Text = XLRange.ToDialogDisplayString(selectedRange)
         End If
     End Sub
 
@@ -297,7 +300,7 @@ Friend Class DataViewerOptionsDialog
             ' KeyPreview is on, so F1 reaches the form even when a child control has focus.
             ' Handled stops the key from going further.
             e.Handled = True
-            Root.DisplayHelp(HelpContext.DataViewerOptionsDialog, Me)
+            m_Context.DisplayHelp(HelpContext.DataViewerOptionsDialog)
         End If
     End Sub
 

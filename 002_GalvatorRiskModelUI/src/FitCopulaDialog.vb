@@ -1,31 +1,40 @@
 Imports Microsoft.Office.Interop.Excel
-Imports Galvator.DecisionTools.Core
+Imports Galvator.DT.Core
+Imports Galvator.DT.XLUtil
+Imports Galvator.Risk.Main
 
 ''' <summary>
 ''' Modal dialog that produces one of two results: a CopulaFitInput built from a worksheet range, or
 ''' a SavedCopulaFitInformation loaded from a .cft file. ShowWindow disposes the form, so each call
 ''' needs a new instance.
 ''' </summary>
-Friend Class FitCopulaDialog
+Public Class FitCopulaDialog
+    Implements MainUI.IFitCopulaDialog
 
     'members
+    Private m_Context As RiskContext
     Private m_CopulaFitInput As CopulaFitInput
     Private m_SavedFitInformation As SavedCopulaFitInformation
     Private m_PreventEvents As Boolean
     'end members
 
+    Public Sub New(ByVal p_Context As RiskContext)
+        m_Context = p_Context
+        InitializeComponent()
+    End Sub
+
+    Public Event DisplayExcelRangeSelector(ByVal p_Args As ExcelRangeSelectorEventArgs) Implements MainUI.IFitCopulaDialog.DisplayExcelRangeSelector
+    Private m_FitDefinition As CopulaFitDefinition
+
     '============================================================================
     '== Initialization and Termination
     '============================================================================
 
-    Public Function ShowWindow(ByVal p_FitDefinition As CopulaFitDefinition, ByRef p_SavedFitInformation As SavedCopulaFitInformation) As CopulaFitInput
-
-        Try
-            ' Cleared first so the caller sees Nothing unless a fit file was actually loaded.
-            p_SavedFitInformation = Nothing
+    Public Sub SetDialogState(ByVal p_FitDefinition As CopulaFitDefinition) Implements MainUI.IFitCopulaDialog.SetDialogState
+            m_FitDefinition = p_FitDefinition
 
             LocalizeForm()
-            WinFormUtil.ScaleControlsForHighDPI(Me)
+            DT.CoreUI.WinFormUtil.ScaleControlsForHighDPI(Me)
             ' The combo items must exist before PutValuesIntoDialog sets SelectedIndex, or the
             ' index assignment fails.
             ComboFittingMethod_InitializeControl()
@@ -33,13 +42,12 @@ Friend Class FitCopulaDialog
             ' Runs after m_PreventEvents is cleared so list visibility matches the initial range
             ' exactly once.
             UpdateDialog()
+    End Sub
 
-            Root.AppContext.PrepareToDisplayModalForm(Me, Container)
-            ShowDialog(ExcelUtil.ApplicationWin32Window(Root.ExcelApplication))
-            Root.AppContext.ModalFormClosed(Me)
-            If DialogResult <> DialogResult.OK Then
-                Return Nothing
-            Else
+    ' The controller shows the dialog between SetDialogState and GetDialogState, and calls this only on OK.
+    Public Function GetDialogState() As MainUI.FitCopulaDialogResults Implements MainUI.IFitCopulaDialog.GetDialogState
+            Dim p_FitDefinition As CopulaFitDefinition = m_FitDefinition
+            Dim l_Results As New MainUI.FitCopulaDialogResults
                 ' Load Fit and OK both close with DialogResult.OK, so m_SavedFitInformation is
                 ' what tells them apart. It is set only by a successful file load.
                 If m_SavedFitInformation Is Nothing Then
@@ -48,17 +56,12 @@ Friend Class FitCopulaDialog
                     GetValuesFromDialog(p_FitDefinition)
                     ' m_CopulaFitInput was built by ValidateDialog in ButtonOK_Click. The dialog
                     ' only closes with OK after that validation succeeds.
-                    Return m_CopulaFitInput
+                    l_Results.FitInput = m_CopulaFitInput
                 Else
-                    p_SavedFitInformation = m_SavedFitInformation
-                    Return Nothing
+                    l_Results.FitInformation = m_SavedFitInformation
+                    l_Results.FitInput = m_SavedFitInformation.FitInput
                 End If
-            End If
-        Finally
-            ' The form is disposed on every path, including exceptions, so no member may be used
-            ' after ShowWindow returns.
-            Dispose()
-        End Try
+            Return l_Results
     End Function
 
     '============================================================================
@@ -72,7 +75,7 @@ Friend Class FitCopulaDialog
             ' filled from the same definition, so no syncing is needed here.
             m_PreventEvents = True
 
-            ExcelSelector.Text = ExcelUtil.RangeToDialogDisplayString(.ExcelRange)
+            ExcelSelector.Text = XLRange.ToDialogDisplayString(.ExcelRange)
             CheckBoxNamesInFirstRow.Checked = .VariableNamesInFirstRow
             CheckBoxDataAlreadyDemarginalized.Checked = .DataAlreadyDemarginalized
             ComboFittingMethod_SelectedItem = .FittingMethod
@@ -86,8 +89,8 @@ Friend Class FitCopulaDialog
 
         'Copy values from dialog
         With p_FitDefinition
-            .ExcelRange = ExcelUtil.RangeFromDialogDisplayString(ExcelSelector.Text, _
-                                                                  Root.ExcelApplication)
+            .ExcelRange = XLRange.FromDialogDisplayString(ExcelSelector.Text, _
+                                                                  m_Context.ExcelApplication)
             .VariableNamesInFirstRow = CheckBoxNamesInFirstRow.Checked
             .DataAlreadyDemarginalized = CheckBoxDataAlreadyDemarginalized.Checked
             .FittingMethod = ComboFittingMethod_SelectedItem
@@ -106,9 +109,9 @@ Friend Class FitCopulaDialog
         Dim l_Range As Microsoft.Office.Interop.Excel.Range
         Dim l_NumCols As Integer
 
-        l_Range = ExcelUtil.RangeFromDialogDisplayString(ExcelSelector.Text, Root.ExcelApplication)
+        l_Range = XLRange.FromDialogDisplayString(ExcelSelector.Text, m_Context.ExcelApplication)
         ' Selecting the range in Excel is a visible side effect on every range text change.
-        If l_Range IsNot Nothing Then ExcelUtil.RangeSelect(l_Range)
+        If l_Range IsNot Nothing Then XLRange.SetAsSelection(l_Range)
         If l_Range Is Nothing Then
             l_NumCols = 0
         Else
@@ -136,21 +139,21 @@ Friend Class FitCopulaDialog
         l_NumRows = 5      'fewer than five non-blank rows -> error
         If CheckBoxNamesInFirstRow.Checked Then l_NumRows = l_NumRows + 1
         ' Allows 2 to 1000 columns and up to 1048576 rows, the worksheet row limit.
-        l_ExcelRangeErrTxt = ExcelSelector.ValidateRange(Root.ExcelApplication, Root.Language, _
+        l_ExcelRangeErrTxt = XLRange.ValidateSelection(m_Context, ExcelSelector.Text, _
                                                           l_NumRows, 1048576, 2, 1000, 0, 0, _
                                                           False, False, False)
         If l_ExcelRangeErrTxt <> "" Then
-            General.DisplayDialogError(Me, l_ExcelRangeErrTxt, ExcelSelector)
+            m_Context.DisplayFormError(Me, l_ExcelRangeErrTxt, ExcelSelector)
             Return False
         End If
-        l_ExcelRange = ExcelUtil.RangeFromDialogDisplayString(ExcelSelector.Text, Root.ExcelApplication)
+        l_ExcelRange = XLRange.FromDialogDisplayString(ExcelSelector.Text, m_Context.ExcelApplication)
         l_DataExcelRange = Nothing
         l_VarNameExcelRange = Nothing
         If CheckBoxNamesInFirstRow.Checked Then
             ' Drops the header row. For example, A1:C10 is resized to A1:C9 and then offset to
             ' A2:C10.
-            l_DataExcelRange = ExcelUtil.RangeResize(l_ExcelRange, l_ExcelRange.Rows.Count - 1)
-            l_DataExcelRange = ExcelUtil.RangeOffset(l_DataExcelRange, 1, 0)
+            l_DataExcelRange = XLRange.Resize(l_ExcelRange, l_ExcelRange.Rows.Count - 1)
+            l_DataExcelRange = XLRange.Offset(l_DataExcelRange, 1, 0)
             l_VarNameExcelRange = l_ExcelRange.Rows(1)
         Else
             l_DataExcelRange = l_ExcelRange
@@ -162,15 +165,15 @@ Friend Class FitCopulaDialog
         ' about when Frank or Gumbel family copulas are checked.
         If l_VariableCount > 50 Then
             Select Case ComboFittingMethod_SelectedItem
-                Case EstimationMethod.MaximumLikelihood, EstimationMethod.IFMLE
-                    General.DisplayDialogError(Me, GetWindowString("ValidationMessage_MLELimitedToXVariable", 50), ComboFittingMethod)
+                Case EstimationMethod.MLE, EstimationMethod.ApproximateMLE
+                    m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_MLELimitedToXVariable", 50), ComboFittingMethod)
                     Return False
-                Case EstimationMethod.Rank
+                Case EstimationMethod.KendallTauInversion
                     ' With more than 50 columns these lookups always read the 3D list.
                     If CheckedListCopulas_ItemIsSelected(CopulaType.Frank, l_VariableCount) Or _
                            CheckedListCopulas_ItemIsSelected(CopulaType.Gumbel, l_VariableCount) Or _
-                           CheckedListCopulas_ItemIsSelected(CopulaType.GumbelMixture, l_VariableCount) Then
-                        If Not General.DisplayDialogOKCancelQuery(Me, GetWindowString("ValidationMessage_GumbelAndFrankLargeNumberVariablesWarning", 50)) Then
+                           CheckedListCopulas_ItemIsSelected(CopulaType.GumbelR, l_VariableCount) Then
+                        If Not m_Context.DisplayFormOKCancelQuery(Me, GetWindowString("ValidationMessage_GumbelAndFrankLargeNumberVariablesWarning", 50)) Then
                             Return False
                         End If
                     End If
@@ -185,20 +188,20 @@ Friend Class FitCopulaDialog
         'Verify a minimum # of valid samples
         Dim l_Data(,) As Double
         Dim l_HadBlanks As Boolean, l_HadNonNumericValues As Boolean
-        l_Data = ExcelUtil.RangeGet2DDoubleArray(l_DataExcelRange, True, _
+        l_Data = XLRange.Get2DDoubleArray(l_DataExcelRange, True, False, _
                                                  l_HadBlanks, l_HadNonNumericValues)
         Dim l_NumValidSamples As Integer
         ' Counts the rows actually returned as numeric data, so a range that passed the row check
         ' above can still fail here.
         If l_Data Is Nothing Then l_NumValidSamples = 0 Else l_NumValidSamples = l_Data.GetUpperBound(0) + 1
         If l_NumValidSamples < 5 Then
-            General.DisplayDialogError(Me, GetWindowString("ValidationMessage_NotEnoughValidSamples"), ExcelSelector)
+            m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_NotEnoughValidSamples"), ExcelSelector)
             Return False
         End If
 
         'Is it ok that there were invalid values in the data?
         If l_HadBlanks Or l_HadNonNumericValues Then
-            If Not General.DisplayDialogOKCancelQuery(Me, GetWindowString("ValidationMessage_BlankOrNonNumericValuesInData")) Then Return False
+            If Not m_Context.DisplayFormOKCancelQuery(Me, GetWindowString("ValidationMessage_BlankOrNonNumericValuesInData")) Then Return False
         End If
 
         'Create a CopulaFitInput object
@@ -206,7 +209,7 @@ Friend Class FitCopulaDialog
         ' Header names replace the placeholder array. Any that come back Nothing fall back to
         ' column addresses below.
         If l_VarNameExcelRange IsNot Nothing Then
-            m_VariableNames = ExcelUtil.RangeGet1DStringArrayFromRow(l_VarNameExcelRange)
+            m_VariableNames = XLRange.Get1DStringArrayFromRow(l_VarNameExcelRange)
         End If
         For i As Integer = 0 To l_VariableCount - 1
             If m_VariableNames(i) Is Nothing Then
@@ -225,7 +228,7 @@ Friend Class FitCopulaDialog
 
             ' Constructor errors are shown and the dialog stays open, with m_CopulaFitInput
             ' possibly left from an earlier attempt.
-            General.DisplayDialogError(Me, ex.Message, ExcelSelector)
+            m_Context.DisplayFormError(Me, ex.Message, ExcelSelector)
             Return False
 
         End Try
@@ -233,7 +236,7 @@ Friend Class FitCopulaDialog
         'Does the data contain ties?
         If m_CopulaFitInput.ContainsTies Then
             ' The user may cancel rather than accept averaged ranks for tied values.
-            If Not General.DisplayDialogOKCancelQuery(Me, General.UTStr("Your data contains one or more ties.  These will be broken using their average ranks.")) Then Return False
+            If Not m_Context.DisplayFormOKCancelQuery(Me, Localization.UTStr("Your data contains one or more ties.  These will be broken using their average ranks.")) Then Return False
         End If
 
         Return True
@@ -249,7 +252,7 @@ Friend Class FitCopulaDialog
                                        Optional ByVal p_Arg2 As Object = Nothing) As String
 
         ' Every key for this dialog is prefixed "FitCopulaDialog_".
-        Return General.GetResourceString("FitCopulaDialog_" & p_RelativeIDString, p_Arg0, p_Arg1, p_Arg2)
+        Return m_Context.ResourceString(LocalizedStringCategory.UIText, "Risk.ModelUI.FitCopulaDialog_" & p_RelativeIDString, p_Arg0, p_Arg1, p_Arg2)
 
     End Function
     Private Sub AssignControlText(ByVal p_Control As Control)
@@ -270,12 +273,12 @@ Friend Class FitCopulaDialog
         AssignControlText(LabelFitting)
         AssignControlText(LabelFittingMethod)
         AssignControlText(ButtonLoadFit)
-        ToolTips.SetToolTip(ButtonHelp, General.GetCommonString(CommonString.Help))
-        ButtonOK.Text = General.GetCommonString(CommonString.OK)
-        ButtonCancel.Text = General.GetCommonString(CommonString.Cancel)
+        ToolTips.SetToolTip(ButtonHelp, m_Context.CommonString(CommonString.Help))
+        ButtonOK.Text = m_Context.CommonString(CommonString.OK)
+        ButtonCancel.Text = m_Context.CommonString(CommonString.Cancel)
 
         'Set control fonts to the recommended app window default
-        Root.AppContext.ApplyRecommendedFontToFormControls(Me)
+        Me.Font = SystemFonts.MessageBoxFont
 
     End Sub
 
@@ -283,12 +286,13 @@ Friend Class FitCopulaDialog
     '== ExcelSelector
     '============================================================================
     Private Sub ExcelSelector_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExcelSelector.Click
-        Dim l_Range As Microsoft.Office.Interop.Excel.Range
-        l_Range = ExcelUtil.RangeQueryUser(Root.ExcelApplication, Me, _
-                                           GetWindowString("QueryPrompt_SelectExcelRangeForCopulaData"), _
-                                           "@RISK", ExcelSelector.Text, True)
+        RaiseEvent DisplayExcelRangeSelector(New ExcelRangeSelectorEventArgs(m_Context, AddressOf ExcelSelector_Callback, ExcelSelector.Text, _
+                                           GetWindowString("QueryPrompt_SelectExcelRangeForCopulaData")))
+    End Sub
+
+    Private Sub ExcelSelector_Callback(ByVal l_Range As Microsoft.Office.Interop.Excel.Range)
         ' Setting Text raises TextChanged, which refreshes list visibility.
-        ExcelSelector.Text = ExcelUtil.RangeToDialogDisplayString(l_Range)
+        ExcelSelector.Text = XLRange.ToDialogDisplayString(l_Range)
     End Sub
 
     Private Sub ExcelSelector_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ExcelSelector.TextChanged
@@ -314,19 +318,19 @@ Friend Class FitCopulaDialog
 
         With CheckedListCopulas2D.Items
             .Clear()
-            l_List = CopulaUtil.GetCopulaList(False, False)
+            l_List = CopulaCoreUtil.GetCopulaList(False, False)
             For Each l_CopulaType In l_List
                 ' Each item's initial check state comes from the definition's flag for that copula
                 ' type.
-                .Add(New CopulaTypeDisplayItem(l_CopulaType, True), p_FitDefinition(l_CopulaType))
+                .Add(New CopulaTypeDisplayItem(l_CopulaType, True, m_Context.CreateStringServer(LocalizedStringCategory.Correlation, "Correlation")), p_FitDefinition(l_CopulaType))
             Next
         End With
 
         With CheckedListCopulas3D.Items
             .Clear()
-            l_List = CopulaUtil.GetCopulaList(True, False)
+            l_List = CopulaCoreUtil.GetCopulaList(True, False)
             For Each l_CopulaType In l_List
-                .Add(New CopulaTypeDisplayItem(l_CopulaType, True), p_FitDefinition(l_CopulaType))
+                .Add(New CopulaTypeDisplayItem(l_CopulaType, True, m_Context.CreateStringServer(LocalizedStringCategory.Correlation, "Correlation")), p_FitDefinition(l_CopulaType))
             Next
         End With
 
@@ -351,6 +355,23 @@ Friend Class FitCopulaDialog
         Return False
 
     End Function
+    Private Sub CheckedListCopulas_GetSelectedItems(ByVal p_FitDefinition As CopulaFitDefinition, _
+                                                    ByVal p_NumDimensions As Integer)
+
+        ' Only the list that matches the dimension counts; types it does not show are left out of the fit.
+        Dim l_ControlToActOn As CheckedListBox
+        If p_NumDimensions = 2 Then
+            l_ControlToActOn = CheckedListCopulas2D
+        Else
+            l_ControlToActOn = CheckedListCopulas3D
+        End If
+
+        p_FitDefinition.SetAllCopulaSelections(True)
+        For i As Integer = 0 To l_ControlToActOn.Items.Count - 1
+            p_FitDefinition(CType(l_ControlToActOn.Items(i), CopulaTypeDisplayItem).CopulaType) = l_ControlToActOn.GetItemChecked(i)
+        Next
+
+    End Sub
     Private Sub CheckedListCopulas_Update(ByVal p_NumDimensions As Integer)
         If p_NumDimensions >= 2 Then
             CheckedListCopulas2D.Visible = (p_NumDimensions = 2)
@@ -405,7 +426,7 @@ Friend Class FitCopulaDialog
             l_ControlToActOn = CheckedListCopulas3D
         End If
         If l_ControlToActOn.CheckedItems.Count = 0 Then
-            General.DisplayDialogError(Me, GetWindowString("ValidationMessage_SelectAtLeastOneCopulaType"), l_ControlToActOn)
+            m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_SelectAtLeastOneCopulaType"), l_ControlToActOn)
             Return False
         End If
         Return True
@@ -426,11 +447,11 @@ Friend Class FitCopulaDialog
             ' Case order must match the Add order in ComboFittingMethod_InitializeControl.
             Select Case ComboFittingMethod.SelectedIndex
                 Case 0
-                    Return EstimationMethod.MaximumLikelihood
+                    Return EstimationMethod.MLE
                 Case 1
-                    Return EstimationMethod.IFMLE
+                    Return EstimationMethod.ApproximateMLE
                 Case 2
-                    Return EstimationMethod.Rank
+                    Return EstimationMethod.KendallTauInversion
             End Select
             ' Returned when nothing is selected (SelectedIndex -1).
             Return EstimationMethod.Unknown
@@ -438,11 +459,11 @@ Friend Class FitCopulaDialog
         Set(ByVal p_Value As EstimationMethod)
             Dim l_Index As Integer
             Select Case p_Value
-                Case EstimationMethod.MaximumLikelihood
+                Case EstimationMethod.MLE
                     l_Index = 0
-                Case EstimationMethod.IFMLE
+                Case EstimationMethod.ApproximateMLE
                     l_Index = 1
-                Case EstimationMethod.Rank
+                Case EstimationMethod.KendallTauInversion
                     l_Index = 2
                 Case Else
                     ' Unknown or unlisted methods fall back to the first item.
@@ -456,7 +477,7 @@ Friend Class FitCopulaDialog
     '== Dialog Help Button / Key / OK / Cancel
     '============================================================================
     Private Sub ButtonHelp_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonHelp.Click
-        Root.DisplayHelp(HelpContext.CopulaFitDialog, Me)
+        m_Context.DisplayHelp(HelpContext.FitCopulaSetupDialog)
     End Sub
 
     Private Sub ButtonLoadFit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonLoadFit.Click
@@ -464,9 +485,9 @@ Friend Class FitCopulaDialog
 
         Dim l_Dialog As New OpenFileDialog
         With l_Dialog
-            .Title = Root.AppContext.DefaultWindowCaption
+            .Title = m_Context.ProductName
             .AddExtension = True
-            .Filter = General.GetResourceString("LoadOrSaveDialog_FileTypeDescription_CopulaFitFile") & "(*.cft)|*.cft"
+            .Filter = GetWindowString("LoadOrSaveDialog_FileTypeDescription_CopulaFitFile") & "(*.cft)|*.cft"
             .FileName = "CopulaFit.cft"
             Dim l_DialogResult As DialogResult = .ShowDialog(Me)
             If l_DialogResult = DialogResult.OK Then
@@ -488,9 +509,9 @@ Friend Class FitCopulaDialog
         Try
             ' If the constructor throws, the assignment does not happen, so ShowWindow still
             ' treats an OK as a fresh fit.
-            m_SavedFitInformation = New SavedCopulaFitInformation(l_FileName)
+            m_SavedFitInformation = New SavedCopulaFitInformation(l_FileName, m_Context)
         Catch ex As Exception
-            Root.AppContext.DisplayDialogError(Me, ex.Message, Nothing, Nothing)
+            m_Context.DisplayFormError(Me, ex.Message, Nothing, Nothing)
             DialogResult = DialogResult.None
         End Try
 
@@ -509,7 +530,7 @@ Friend Class FitCopulaDialog
             ' KeyPreview lets the form see F1 before the focused control does. Handled stops
             ' further processing.
             e.Handled = True
-            Root.DisplayHelp(HelpContext.CopulaFitDialog, Me)
+            m_Context.DisplayHelp(HelpContext.FitCopulaSetupDialog)
         End If
     End Sub
 

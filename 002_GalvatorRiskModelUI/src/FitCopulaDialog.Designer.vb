@@ -26,7 +26,7 @@ Partial Class FitCopulaDialog
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FitCopulaDialog))
         Me.Panel2 = New System.Windows.Forms.Panel()
         Me.CheckBoxNamesInFirstRow = New System.Windows.Forms.CheckBox()
-        Me.ExcelSelector = New Galvator.DecisionTools.Core.ExcelRangeSelector()
+        Me.ExcelSelector = New Galvator.DT.XLUtil.ExcelTextEdit()
         Me.CheckBoxDataAlreadyDemarginalized = New System.Windows.Forms.CheckBox()
         Me.LabelRange = New System.Windows.Forms.Label()
         Me.GroupBox2 = New System.Windows.Forms.GroupBox()
@@ -298,7 +298,7 @@ Partial Class FitCopulaDialog
     Friend WithEvents ButtonHelp As System.Windows.Forms.Button
     Friend WithEvents ButtonCancel As System.Windows.Forms.Button
     Friend WithEvents ButtonOK As System.Windows.Forms.Button
-    Friend WithEvents ExcelSelector As Galvator.DecisionTools.Core.ExcelRangeSelector
+    Friend WithEvents ExcelSelector As Galvator.DT.XLUtil.ExcelTextEdit
     Friend WithEvents CheckBoxNamesInFirstRow As System.Windows.Forms.CheckBox
     Friend WithEvents CheckedListCopulas3D As System.Windows.Forms.CheckedListBox
     Friend WithEvents ButtonLoadFit As System.Windows.Forms.Button

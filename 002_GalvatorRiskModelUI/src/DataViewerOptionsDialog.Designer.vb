@@ -44,7 +44,7 @@ Partial Class DataViewerOptionsDialog
         Me.OptionSpearmanRanks = New System.Windows.Forms.RadioButton()
         Me.OptionPearsonCoefficients = New System.Windows.Forms.RadioButton()
         Me.ToolTips = New System.Windows.Forms.ToolTip(Me.components)
-        Me.RangeSelector = New Galvator.DecisionTools.Core.ExcelRangeSelector()
+        Me.RangeSelector = New Galvator.DT.XLUtil.ExcelTextEdit()
         Me.PanelBottom.SuspendLayout()
         Me.Panel1.SuspendLayout()
         Me.PanelCorrelationCalculations.SuspendLayout()
@@ -294,6 +294,6 @@ Partial Class DataViewerOptionsDialog
     Friend WithEvents OptionSpearmanRanks As System.Windows.Forms.RadioButton
     Friend WithEvents OptionPearsonCoefficients As System.Windows.Forms.RadioButton
     Friend WithEvents CheckBoxNamesInFirstCells As System.Windows.Forms.CheckBox
-    Friend WithEvents RangeSelector As Galvator.DecisionTools.Core.ExcelRangeSelector
+    Friend WithEvents RangeSelector As Galvator.DT.XLUtil.ExcelTextEdit
     Friend WithEvents ToolTips As System.Windows.Forms.ToolTip
 End Class

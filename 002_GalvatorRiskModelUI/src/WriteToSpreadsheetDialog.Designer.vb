@@ -29,13 +29,13 @@ Partial Class WriteToSpreadsheetDialog
         Me.ButtonCancel = New System.Windows.Forms.Button()
         Me.ButtonOK = New System.Windows.Forms.Button()
         Me.LabelRange = New System.Windows.Forms.Label()
-        Me.SelectorDestinationCell = New Galvator.DecisionTools.Core.ExcelRangeSelector()
+        Me.SelectorDestinationCell = New Galvator.DT.XLUtil.ExcelTextEdit()
         Me.TextName = New System.Windows.Forms.TextBox()
         Me.LabelName = New System.Windows.Forms.Label()
         Me.Panel1 = New System.Windows.Forms.Panel()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
         Me.RadioButtonUnattachedCopula = New System.Windows.Forms.RadioButton()
-        Me.SelectorAttachmentCells = New Galvator.DecisionTools.Core.ExcelRangeSelector()
+        Me.SelectorAttachmentCells = New Galvator.DT.XLUtil.ExcelTextEdit()
         Me.RadioButtonAttachedCopula = New System.Windows.Forms.RadioButton()
         Me.ToolTips = New System.Windows.Forms.ToolTip()
         Me.PanelBottom.SuspendLayout()
@@ -201,14 +201,14 @@ Partial Class WriteToSpreadsheetDialog
     Friend WithEvents ButtonHelp As System.Windows.Forms.Button
     Friend WithEvents ButtonCancel As System.Windows.Forms.Button
     Friend WithEvents ButtonOK As System.Windows.Forms.Button
-    Friend WithEvents SelectorDestinationCell As Galvator.DecisionTools.Core.ExcelRangeSelector
+    Friend WithEvents SelectorDestinationCell As Galvator.DT.XLUtil.ExcelTextEdit
     Friend WithEvents LabelRange As System.Windows.Forms.Label
     Friend WithEvents TextName As System.Windows.Forms.TextBox
     Friend WithEvents LabelName As System.Windows.Forms.Label
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
     Friend WithEvents RadioButtonUnattachedCopula As System.Windows.Forms.RadioButton
-    Friend WithEvents SelectorAttachmentCells As Galvator.DecisionTools.Core.ExcelRangeSelector
+    Friend WithEvents SelectorAttachmentCells As Galvator.DT.XLUtil.ExcelTextEdit
     Friend WithEvents RadioButtonAttachedCopula As System.Windows.Forms.RadioButton
     Friend WithEvents ToolTips As System.Windows.Forms.ToolTip
 End Class

@@ -2,55 +2,64 @@ Option Explicit On
 Option Strict On
 
 Imports Excel = Microsoft.Office.Interop.Excel
+Imports Galvator.DT.Core
+Imports Galvator.DT.XLUtil
+Imports Galvator.DT.ParseExcelFormula
+Imports Galvator.Risk.Main
 
-Friend Class WriteToSpreadsheetDialog
+Public Class WriteToSpreadsheetDialog
     Inherits System.Windows.Forms.Form
+    Implements MainUI.IWriteToSpreadsheetDialog
 
 #Region " Member variables "
-    Private m_FittedCopula As Core.Copula
+    Private m_Context As RiskContext
+    Private m_FittedCopula As Copula
     Private m_ValidatedAttachments As CorrelationAttachmentInstance
 #End Region
 
 #Region " Initialization "
-    Public Sub New()
+    Public Sub New(ByVal p_Context As RiskContext)
+        m_Context = p_Context
         InitializeComponent()
     End Sub
+
+    Public Event DisplayExcelRangeSelector As MainUI.IWriteToSpreadsheetDialog.DisplayExcelRangeSelectorEventHandler Implements MainUI.IWriteToSpreadsheetDialog.DisplayExcelRangeSelector
 #End Region
 
 #Region " Show Window "
 
-    Public Function ShowWindow(p_FittedCopula As Core.Copula) As Boolean
-        Try
+    Public Sub SetDialogState(p_FittedCopula As Copula) Implements MainUI.IWriteToSpreadsheetDialog.SetDialogState
             m_FittedCopula = p_FittedCopula
             ' The default name is chosen to be unused in the active workbook.
-            TextName.Text = CorrelationScan.UnusedDefaultName(CorrelationMethod.Copula, Root.ExcelApplication.ActiveWorkbook)
+            TextName.Text = UnusedDefaultName(m_Context.ExcelApplication.ActiveWorkbook)
 
             SelectorDestinationCell.Text = ""
             RadioButtonUnattachedCopula.Checked = True
 
             LocalizeWindow()
 
-            Core.WinFormUtil.ScaleControlsForHighDPI(Me)
+            DT.CoreUI.WinFormUtil.ScaleControlsForHighDPI(Me)
 
             UpdateDialog()
+    End Sub
 
-            Root.AppContext.PrepareToDisplayModalForm(Me, Me.Container)
-            ShowDialog(Core.ExcelUtil.ApplicationWin32Window(Root.ExcelApplication))
-            Root.AppContext.ModalFormClosed(Me)
-
+    ' The controller shows the dialog and reads only its result: the copula is written on OK, after ValidateDialog.
+    Protected Overrides Sub OnFormClosed(e As System.Windows.Forms.FormClosedEventArgs)
+        MyBase.OnFormClosed(e)
             If DialogResult = System.Windows.Forms.DialogResult.OK Then
                 ' Only reached after ValidateDialog succeeded, so m_ValidatedAttachments is set
                 ' for either radio choice.
                 ApplyToSpreadsheet()
             End If
+    End Sub
 
-            ' True means the user confirmed. A write error is shown inside ApplyToSpreadsheet and
-            ' does not change this result.
-            Return (Me.DialogResult = System.Windows.Forms.DialogResult.OK)
-        Finally
-            ' The form is disposed on every path, so an instance can be shown only once.
-            Dispose()
-        End Try
+    ' The one member of the older CorrelationScan (not built) that this dialog calls: the first free default name.
+    Private Function UnusedDefaultName(p_Workbook As Excel.Workbook) As String
+        For i As Integer = 1 To 1000
+            Dim NameToUse As String = GetWindowString("MiscText_DefaultName", i)
+            If Not XLWorkbook.DefinedNameExists(p_Workbook, NameToUse, True) Then Return NameToUse
+        Next
+        Return ""
     End Function
 
     Private Sub ApplyToSpreadsheet()
@@ -59,12 +68,12 @@ Friend Class WriteToSpreadsheetDialog
             ' In the unattached case this is the empty instance from ValidateDialog, so the
             ' collection always holds exactly one entry.
             copulas.Add(m_ValidatedAttachments)
-            Dim newCorrelation As CorrelationDefinition = CorrelationDefinition.CreateNewCopulaFromObject(
-                m_FittedCopula, Trim(TextName.Text), Core.ExcelUtil.RangeFromDialogDisplayString(SelectorDestinationCell.Text, Root.ExcelApplication), copulas)
+            Dim newCorrelation As CorrelationDefinition = CorrelationDefinition.CreateNewCopulaFromObject(m_Context,
+                m_FittedCopula, Trim(TextName.Text), XLRange.FromDialogDisplayString(SelectorDestinationCell.Text, m_Context.ExcelApplication), copulas)
             newCorrelation.WriteToModel(Nothing)
         Catch ex As System.Exception
             ' Failures are reported to the user instead of being rethrown to the caller.
-            General.DisplayDialogMessage(Me, ex.Message)
+            m_Context.DisplayFormMessage(Me, ex.Message)
         End Try
     End Sub
 
@@ -78,7 +87,7 @@ Friend Class WriteToSpreadsheetDialog
 #Region " LocalizeWindow "
 
     Private Function GetWindowString(p_RelativeIDString As String, Optional p_Arg0 As Object = Nothing, Optional p_Arg1 As Object = Nothing, Optional p_Arg2 As Object = Nothing) As String
-        Return General.GetResourceString("WriteToSpreadsheetDialog_" + p_RelativeIDString, p_Arg0, p_Arg1, p_Arg2)
+        Return m_Context.ResourceString(LocalizedStringCategory.UIText, "Risk.ModelUI.WriteToSpreadsheetDialog_" + p_RelativeIDString, CStr(p_Arg0), CStr(p_Arg1), CStr(p_Arg2))
     End Function
 
     Private Sub AssignControlText(p_Control As System.Windows.Forms.Control)
@@ -95,10 +104,10 @@ Friend Class WriteToSpreadsheetDialog
         AssignControlText(RadioButtonUnattachedCopula)
         AssignControlText(RadioButtonAttachedCopula)
 
-        ToolTips.SetToolTip(ButtonHelp, General.GetCommonString(Core.CommonString.Help, Nothing, Nothing, Nothing))
+        ToolTips.SetToolTip(ButtonHelp, m_Context.CommonString(CommonString.Help, Nothing, Nothing, Nothing))
 
-        ButtonOK.Text = General.GetCommonString(Core.CommonString.OK, Nothing, Nothing, Nothing)
-        ButtonCancel.Text = General.GetCommonString(Core.CommonString.Cancel, Nothing, Nothing, Nothing)
+        ButtonOK.Text = m_Context.CommonString(CommonString.OK, Nothing, Nothing, Nothing)
+        ButtonCancel.Text = m_Context.CommonString(CommonString.Cancel, Nothing, Nothing, Nothing)
     End Sub
 
 #End Region
@@ -108,37 +117,37 @@ Friend Class WriteToSpreadsheetDialog
     Private Function ValidateDialog() As Boolean
         ' An empty destination triggers the cell picker before the range is validated.
         If Trim(SelectorDestinationCell.Text) = "" Then
-            Dim highlightedRange As Excel.Range = Core.ExcelUtil.RangeQueryUser(Root.ExcelApplication, Me, GetWindowString("QueryPrompt_SelectFirstCellForCopula"), "@RISK", SelectorDestinationCell.Text, True)
-            SelectorDestinationCell.Text = Core.ExcelUtil.RangeToDialogDisplayString(highlightedRange)
-        End If
-
-        Dim validationMessage As String = SelectorDestinationCell.ValidateRange(Root.ExcelApplication, Root.Language, 0, 0, 0, 0, 0, 0, False, False, False)
-        If validationMessage <> "" Then
-            General.DisplayDialogError(Me, validationMessage, SelectorDestinationCell)
+            RaiseEvent DisplayExcelRangeSelector(New ExcelRangeSelectorEventArgs(m_Context, AddressOf SelectorDestinationCell_Callback, SelectorDestinationCell.Text, GetWindowString("QueryPrompt_SelectFirstCellForCopula")))
             Return False
         End If
 
-        Dim destinationRange As Excel.Range = Core.ExcelUtil.RangeFromDialogDisplayString(SelectorDestinationCell.Text, Root.ExcelApplication)
+        Dim validationMessage As String = XLRange.ValidateSelection(m_Context, SelectorDestinationCell.Text, 0, 0, 0, 0, 0, 0, False, False, False)
+        If validationMessage <> "" Then
+            m_Context.DisplayFormError(Me, validationMessage, SelectorDestinationCell)
+            Return False
+        End If
+
+        Dim destinationRange As Excel.Range = XLRange.FromDialogDisplayString(SelectorDestinationCell.Text, m_Context.ExcelApplication)
         ' Name legality and uniqueness are checked in the destination's workbook. This may differ
         ' from the active workbook used for the default name.
         Dim workbook As Excel.Workbook = CType(destinationRange.Worksheet.Parent, Excel.Workbook)
         ' The name is trimmed here and again in ApplyToSpreadsheet, so both places must see the
         ' same value.
-        If Not Core.ExcelUtil.DefinedNameIsLegal(workbook, Trim(TextName.Text)) Then
-            General.DisplayDialogError(Me, GetWindowString("ValidationMessage_InvalidExcelDefinedName"), TextName)
+        If Not XLWorkbook.DefinedNameIsLegal(workbook, Trim(TextName.Text)) Then
+            m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_InvalidExcelDefinedName"), TextName)
             Return False
         End If
 
-        If Core.ExcelUtil.DefinedNameExists(workbook, Trim(TextName.Text), True) Then
-            General.DisplayDialogError(Me, GetWindowString("ValidationMessage_NameAlreadyInUse"), TextName)
+        If XLWorkbook.DefinedNameExists(workbook, Trim(TextName.Text), True) Then
+            m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_NameAlreadyInUse"), TextName)
             Return False
         End If
 
         If RadioButtonAttachedCopula.Checked Then
             Dim attachmentValidationMessage As String = ""
-            m_ValidatedAttachments = DetermineAndValidateAttachmentsFromRange(Core.ExcelUtil.RangeFromDialogDisplayString(SelectorAttachmentCells.Text, Root.ExcelApplication), attachmentValidationMessage)
+            m_ValidatedAttachments = DetermineAndValidateAttachmentsFromRange(XLRange.FromDialogDisplayString(SelectorAttachmentCells.Text, m_Context.ExcelApplication), attachmentValidationMessage)
             If attachmentValidationMessage <> "" Then
-                General.DisplayDialogError(Me, attachmentValidationMessage, SelectorAttachmentCells)
+                m_Context.DisplayFormError(Me, attachmentValidationMessage, SelectorAttachmentCells)
                 Return False
             End If
             ' A Nothing result with no message comes from a declined confirmation, which has
@@ -150,29 +159,29 @@ Friend Class WriteToSpreadsheetDialog
             ' Between 2 and NumDimensions inputs are accepted. For example, a 3-dimension copula
             ' takes 2 or 3 inputs.
             If m_ValidatedAttachments.AttachedInputs.Count > m_FittedCopula.NumDimensions Then
-                General.DisplayDialogError(Me, GetWindowString("ValidationMessage_SelectNoMoreThanXInputs", m_FittedCopula.NumDimensions), SelectorAttachmentCells)
+                m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_SelectNoMoreThanXInputs", m_FittedCopula.NumDimensions), SelectorAttachmentCells)
                 Return False
             End If
         Else
-            m_ValidatedAttachments = New CorrelationAttachmentInstance("")
+            m_ValidatedAttachments = New CorrelationAttachmentInstance(m_Context, "")
         End If
 
         ' The block size depends on both copula type and dimension count, and the emptiness check
         ' below relies on it.
-        Dim requiredSpreadsheetSize As Core.ExcelUtil.RangeSize = Core.CopulaUtil.RequiredSpreadsheetSize(m_FittedCopula.CopulaType, m_FittedCopula.NumDimensions)
+        Dim requiredSpreadsheetSize As RangeSize = CopulaUtil.RequiredSpreadsheetSize(CorrelationMethod.Copula, False, m_FittedCopula.CopulaType, m_FittedCopula.NumDimensions)
 
         'Does the new range fit on the spreadsheet? If not, just display an error message.
-        If Not Core.ExcelUtil.RangeResizeFitsOnSpreadsheet(destinationRange, requiredSpreadsheetSize) Then
-            General.DisplayDialogError(Me, GetWindowString("ValidationMessage_CopulaWillNotFitOnSpreadsheet"), SelectorDestinationCell)
+        If Not XLRange.ResizeFitsOnSpreadsheet(destinationRange, requiredSpreadsheetSize) Then
+            m_Context.DisplayFormError(Me, GetWindowString("ValidationMessage_CopulaWillNotFitOnSpreadsheet"), SelectorDestinationCell)
             Return False
         End If
 
         'If range is not empty, make sure it's okay to delete the existing contents.
-        destinationRange = Core.ExcelUtil.RangeResize(destinationRange, requiredSpreadsheetSize.NumRows, requiredSpreadsheetSize.NumColumns)
+        destinationRange = XLRange.Resize(destinationRange, requiredSpreadsheetSize.NumRows, requiredSpreadsheetSize.NumColumns)
         ' The range was resized to the full copula block first, so this checks every cell that
         ' will be overwritten, not just the chosen top-left cell.
-        If Not Core.ExcelUtil.RangeIsEmpty(destinationRange) Then
-            If Not General.DisplayDialogYesNoQuery(Me, GetWindowString("ConfirmationMessage_OverwriteRange")) Then
+        If Not XLRange.IsEmpty(destinationRange) Then
+            If Not m_Context.DisplayFormYesNoQuery(Me, GetWindowString("ConfirmationMessage_OverwriteRange")) Then
                 Return False
             End If
         End If
@@ -180,12 +189,12 @@ Friend Class WriteToSpreadsheetDialog
     End Function
 
     Private Function DetermineAndValidateAttachmentsFromRange(p_Range As Excel.Range, ByRef p_ErrorText As String) As CorrelationAttachmentInstance
-        Dim validatedAttachments As New CorrelationAttachmentInstance("")
+        Dim validatedAttachments As New CorrelationAttachmentInstance(m_Context, "")
 
         Dim overwriteExistingCorrelations As Boolean = False
 
         If p_Range Is Nothing Then
-            p_ErrorText = General.GetCommonString(Core.CommonString.ValidationMessage_SelectRange_ThisString, Nothing, Nothing, Nothing)
+            p_ErrorText = m_Context.CommonString(CommonString.InvalidSpecificReference, Nothing, Nothing, Nothing)
 
             Return Nothing
         End If
@@ -201,13 +210,13 @@ Friend Class WriteToSpreadsheetDialog
         For i As Integer = 1 To selectionCount
             Dim cell As Excel.Range = CType(p_Range.Cells(i), Excel.Range)
             Dim formula As String = CStr(cell.Formula)
-            Dim parsedFormula As New Core.ParsedExcelFormula(formula, False, Root.DtoolsHVars)
-            For Each parsedRiskInput As Core.ParsedRiskInput In parsedFormula.RiskInputFunctions
+            Dim parsedFormula As New ParsedExcelFormula(m_Context.NativeContext, False, formula)
+            For Each parsedRiskInput As ParsedExcelFormula.RiskDistributionFunction In parsedFormula.RiskDistributionFunctions
                 ' Only correlatable inputs count toward the limits below.
-                If parsedRiskInput.Correlatable Then
+                If ParsedExcelFormulaHelper.InputCorrelatable(parsedRiskInput) Then
                     ' Positions are numbered from 1 in discovery order: by cell, then by function
                     ' within a cell. The external address keeps the workbook and sheet.
-                    Dim attachmentInput As New CorrelationAttachmentInput(cell.Address(External:=True), parsedRiskInput.InputIndex, validatedAttachments.AttachedInputs.Count + 1, "", validatedAttachments)
+                    Dim attachmentInput As New CorrelationAttachmentInput(cell.Address(External:=True), Array.IndexOf(parsedFormula.RiskDistributionFunctions, parsedRiskInput), validatedAttachments.AttachedInputs.Count + 1, "", validatedAttachments, TypeOfCorrelatedFunctions.RegularDistribution)
                     validatedAttachments.AttachedInputs.Add(attachmentInput)
                 End If
             Next parsedRiskInput
@@ -235,7 +244,7 @@ Friend Class WriteToSpreadsheetDialog
         End If
 
         If overwriteExistingCorrelations Then
-            If Not General.DisplayDialogOKCancelQuery(Me, GetWindowString("ConfirmationMessage_OverwriteExistingCorrelations")) Then
+            If Not m_Context.DisplayFormOKCancelQuery(Me, GetWindowString("ConfirmationMessage_OverwriteExistingCorrelations")) Then
                 Return Nothing
             End If
         End If
@@ -247,17 +256,23 @@ Friend Class WriteToSpreadsheetDialog
 #Region " Control event handlers "
 
     Private Sub ButtonHelp_Click(p_sender As Object, p_e As System.EventArgs) Handles ButtonHelp.Click
-        Root.DisplayHelp(HelpContext.CopulaFitResults, Nothing)
+        m_Context.DisplayHelp(HelpContext.FitCopulaResultsWriteToSpreadsheetDialog)
     End Sub
 
     Private Sub SelectorDestinationCell_Click(p_Sender As System.Object, p_e As System.EventArgs) Handles SelectorDestinationCell.Click
-        Dim highlightedRange As Excel.Range = Core.ExcelUtil.RangeQueryUser(Root.ExcelApplication, Me, GetWindowString("QueryPrompt_SelectFirstCellForCopula"), "@RISK", SelectorDestinationCell.Text, True)
-        SelectorDestinationCell.Text = Core.ExcelUtil.RangeToDialogDisplayString(highlightedRange)
+        RaiseEvent DisplayExcelRangeSelector(New ExcelRangeSelectorEventArgs(m_Context, AddressOf SelectorDestinationCell_Callback, SelectorDestinationCell.Text, GetWindowString("QueryPrompt_SelectFirstCellForCopula")))
+    End Sub
+
+    Private Sub SelectorDestinationCell_Callback(highlightedRange As Excel.Range)
+        SelectorDestinationCell.Text = XLRange.ToDialogDisplayString(highlightedRange)
     End Sub
 
     Private Sub SelectorAttachmentCells_Click(sender As Object, e As EventArgs) Handles SelectorAttachmentCells.Click
-        Dim highlightedRange As Excel.Range = Core.ExcelUtil.RangeQueryUser(Root.ExcelApplication, Me, GetWindowString("QueryPrompt_SelectRangeContainingRiskInputs"), "@RISK", SelectorAttachmentCells.Text, True)
-        SelectorAttachmentCells.Text = Core.ExcelUtil.RangeToDialogDisplayString(highlightedRange)
+        RaiseEvent DisplayExcelRangeSelector(New ExcelRangeSelectorEventArgs(m_Context, AddressOf SelectorAttachmentCells_Callback, SelectorAttachmentCells.Text, GetWindowString("QueryPrompt_SelectRangeContainingRiskInputs")))
+    End Sub
+
+    Private Sub SelectorAttachmentCells_Callback(highlightedRange As Excel.Range)
+        SelectorAttachmentCells.Text = XLRange.ToDialogDisplayString(highlightedRange)
         ' Picking attachment cells switches the mode to attached.
         RadioButtonAttachedCopula.Checked = True
     End Sub
@@ -267,7 +282,8 @@ Friend Class WriteToSpreadsheetDialog
             ' ButtonOK carries DialogResult.OK, so resetting it to None is what keeps the modal
             ' dialog open after a failed check. Without it the form closes and ApplyToSpreadsheet
             ' runs on unvalidated input.
-            Me.DialogResult = Windows.Forms.DialogResult.None
+            ' A Retry result is the range selector closing the dialog for a moment: it stays.
+            If Me.DialogResult <> Windows.Forms.DialogResult.Retry Then Me.DialogResult = Windows.Forms.DialogResult.None
             Exit Sub
         End If
     End Sub
@@ -275,7 +291,7 @@ Friend Class WriteToSpreadsheetDialog
     Private Sub Form_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Windows.Forms.Keys.F1 Then
             e.Handled = True
-            Root.DisplayHelp(HelpContext.CopulaFitResults, Nothing)
+            m_Context.DisplayHelp(HelpContext.FitCopulaResultsWriteToSpreadsheetDialog)
         End If
     End Sub
 
