@@ -42,7 +42,6 @@ Public Class AddOutputAdvancedDialog
         ExcelTextConfidence.Manager.ConfigureDoubleField(p_Context, PalTLPLabelConfidence, TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, True, True)
         For Each l_Field In ValueFields.Skip(3)
             l_Field.Manager.ConfigureDoubleField(p_Context, LabelOf(l_Field))
-            l_Field.Manager.PermitBlankFieldsDuringValidation = True
         Next
     End Sub
 
@@ -107,10 +106,13 @@ Public Class AddOutputAdvancedDialog
         End With
     End Sub
 
-    ''' <summary>Every enabled field must hold a usable value; capability metrics need at least one specification limit.</summary>
+    ''' <summary>
+    ''' Every enabled field that is filled in must hold a usable value (a blank one means no value); capability
+    ''' metrics need at least one specification limit.
+    ''' </summary>
     Friend Function ValidateDialog() As Boolean
         For Each l_Field In {ExcelTextName}.Concat(ValueFields)
-            If l_Field.Enabled AndAlso Not l_Field.Manager.ValidateInteractive() Then Return False
+            If l_Field.Enabled AndAlso l_Field.Text.Trim() <> "" AndAlso Not l_Field.Manager.ValidateInteractive() Then Return False
         Next
         If PalTLPCheckSixSigma.Checked AndAlso ExcelTextLSL.Text.Trim() = "" AndAlso ExcelTextUSL.Text.Trim() = "" Then
             m_Context.DisplayFormError(Me, Localizer.Message("SpecificationLimitRequired"), ExcelTextLSL)

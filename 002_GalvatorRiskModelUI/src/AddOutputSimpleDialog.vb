@@ -46,8 +46,13 @@ Public Class AddOutputSimpleDialog
 
     Protected Overrides Sub OnOKClick(sender As Object, e As EventArgs)
         MyBase.OnOKClick(sender, e)
-        DialogResult = If(ExcelTextName.Manager.ValidateInteractive(), DialogResult.OK, DialogResult.None)
+        DialogResult = If(NameIsUsable(), DialogResult.OK, DialogResult.None)
     End Sub
+
+    ''' <summary>A blank name leaves the output unnamed; any other must be usable text, a reference or a formula.</summary>
+    Private Function NameIsUsable() As Boolean
+        Return ExcelTextName.Text.Trim() = "" OrElse ExcelTextName.Manager.ValidateInteractive()
+    End Function
 
     Private Sub ExcelTextName_TextChanged(sender As Object, e As EventArgs) Handles ExcelTextName.TextChanged
         If Not m_Loading AndAlso OutputNameText.AutomaticNameErased(ExcelTextName, m_AutomaticName) Then
@@ -66,7 +71,7 @@ Public Class AddOutputSimpleDialog
 
     ''' <summary>The name must be usable before the advanced dialog takes it over.</summary>
     Private Sub DXButtonAdvanced_Click(sender As Object, e As EventArgs) Handles DXButtonAdvanced.Click
-        If ExcelTextName.Manager.ValidateInteractive() Then RaiseEvent DisplayAdvancedDialog()
+        If NameIsUsable() Then RaiseEvent DisplayAdvancedDialog()
     End Sub
 
 End Class

@@ -34,13 +34,13 @@ Partial Public Class DefineCopulaDialog
         m_DialogCorrelationMethod = p_CorrelationMethod
         m_TypeOfCorrelatedFunctions = p_TypeOfCorrelatedFunctions
 
-        m_CorrelationStringServer = m_RiskContext.CreateStringServer(LocalizedStringCategory.CorrelationStringCategory, "Correlation")
+        m_CorrelationStringServer = m_RiskContext.CreateStringServer(LocalizedStringCategory.Correlation, "Correlation")
 
         ' This takes the current simulation setting once, when the dialog is built.
         m_CorrelationEnabledState = m_RiskContext.SimulationSettings.CorrelationEnabledState
 
         'If this is an IMAN model, always treat this as a multivariate Copula.
-        If (m_DialogCorrelationMethod = CorrelationMethod.Correlation) Then
+        If (m_DialogCorrelationMethod = CorrelationMethod.Matrix) Then
             ' For copulas, m_CopulaType keeps its existing value here. The real type is loaded
             ' later from the definition.
             m_CopulaType = CopulaType.Multivariate
@@ -61,7 +61,7 @@ Partial Public Class DefineCopulaDialog
         ' A time-series caption takes precedence over the correlation/copula distinction.
         If (m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.TimeSeries) Then
             Me.Text = Localizer.WindowCaption("DefineTSCorrelations", Nothing, Nothing, Nothing)
-        ElseIf (m_DialogCorrelationMethod = CorrelationMethod.Correlation) Then
+        ElseIf (m_DialogCorrelationMethod = CorrelationMethod.Matrix) Then
             Me.Text = Localizer.WindowCaption("DefineCorrelations", Nothing, Nothing, Nothing)
         Else
             Me.Text = Localizer.WindowCaption("DefineCopula", Nothing, Nothing, Nothing)
@@ -70,7 +70,7 @@ Partial Public Class DefineCopulaDialog
         'Setup toolbar buttons
         'Tools
         m_ToolsMenu = New DXPopupMenu
-        InitializeStandardDropDownButton(DXDropDownButtonTools, StandardDropDownButton.Tools_DropDownMenu, m_ToolsMenu)
+        InitializeStandardDropDownButton(DXDropDownButtonTools, StandardDropDownButton.Settings, m_ToolsMenu)
         'Edit
         m_EditMenu = New DXPopupMenu
         InitializeDropDownButton(DXDropDownButtonEdit, SVGButtonImage.Edit_DropDownMenu, Localizer.ControlToolTip(DXDropDownButtonEdit), m_EditMenu)
@@ -93,7 +93,7 @@ Partial Public Class DefineCopulaDialog
         'Initialize the grid for entering edit and import and export sample data.
         DXNumericGrid_Initialize(WhichNumericGrid.Coefficients)
         ' Only correlations get a weights grid. The copula layout hides the weights rows.
-        If (m_DialogCorrelationMethod = CorrelationMethod.Correlation) Then
+        If (m_DialogCorrelationMethod = CorrelationMethod.Matrix) Then
             DXNumericGrid_Initialize(WhichNumericGrid.Weights)
         End If
 
@@ -130,7 +130,7 @@ Partial Public Class DefineCopulaDialog
         ' and remove the number of standard deviations since this only applies to Copulas
         TLPanelTop.ColumnStyles(4).Width = 0.0
 
-        If m_DialogCorrelationMethod = CorrelationMethod.Correlation Then
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix Then
 
             TLPanelTop.RowStyles(6).Height = 0.0
 
@@ -189,7 +189,7 @@ Partial Public Class DefineCopulaDialog
         ' shows its validation text to the user instead of opening.
         If p_SourceDefinition Is Nothing Then Throw New ArgumentOutOfRangeException("SourceDefinition")
 
-        If p_SourceDefinition.ValidationStatus <> CorrelationDefinitionStatus.OK Then
+        If p_SourceDefinition.ValidationStatus <> CorrelationDefinitionStatus.ValidDefinition Then
             Throw New PalDisplayableException(Localizer.Message("InvalidCopulaDefinition", p_SourceDefinition.ValidationText))
         End If
 
@@ -217,7 +217,7 @@ Partial Public Class DefineCopulaDialog
         'Put data into the controls
         m_MatrixValues = m_SourceDefinition.MatrixValues
         m_AdjustmentWeightValues = m_SourceDefinition.AdjustmentWeightValues
-        If (m_DialogCorrelationMethod = CorrelationMethod.Correlation) Then
+        If (m_DialogCorrelationMethod = CorrelationMethod.Matrix) Then
             ' Weights are in use exactly when the definition carries a weights range. This only
             ' applies in correlation mode.
             m_UseWeights = (Not m_SourceDefinition.ExcelRangeWithWeights Is Nothing)
@@ -237,7 +237,7 @@ Partial Public Class DefineCopulaDialog
 
         ' A non-legacy correlation shows the stored ExcelRange. Legacy-format correlations and all
         ' copulas show the expanded range instead.
-        If (m_DialogCorrelationMethod = CorrelationMethod.Correlation) AndAlso (Not m_SourceDefinition.FormatLegacyCorrelationMatrix) Then
+        If (m_DialogCorrelationMethod = CorrelationMethod.Matrix) AndAlso (Not m_SourceDefinition.FormatLegacyCorrelationMatrix) Then
 
             'Next, write the saved range address as the location of the Correlation Matrix
             ExcelTextEditLocation.Manager.WriteRangeToControl(m_SourceDefinition.ExcelRange)
@@ -246,14 +246,14 @@ Partial Public Class DefineCopulaDialog
             End If
         Else
             ExcelTextEditLocation.Manager.WriteRangeToControl(m_SourceDefinition.ExpandedRange)
-            If (m_DialogCorrelationMethod = CorrelationMethod.Correlation) AndAlso
+            If (m_DialogCorrelationMethod = CorrelationMethod.Matrix) AndAlso
                 (Not m_SourceDefinition.ExcelRangeWithWeights Is Nothing) Then
                 ExcelTextEditLocationOfWeights.Manager.WriteRangeToControl(m_SourceDefinition.ExpandedRangeWithWeights)
             End If
         End If
 
 
-        If m_DialogCorrelationMethod = CorrelationMethod.Correlation Then
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix Then
             ' The legacy-format flag and the description exist only in the correlation layout.
             PalTLPCheckFormatCorrelationMatrix.Checked = m_SourceDefinition.FormatLegacyCorrelationMatrix
 
@@ -284,7 +284,7 @@ Partial Public Class DefineCopulaDialog
         CheckAndFixMatrix_FromMainLocation(m_MatrixValues, True)
 
         'PAD-3383 Save Adjustment Weights check box should only be available for Correlation Definitions
-        If m_DialogCorrelationMethod = CorrelationMethod.Correlation AndAlso
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix AndAlso
            Not m_SourceDefinition.ExcelRangeWithWeights Is Nothing Then
             ' Weights are checked only for correlations that have a weights range. Copulas never
             ' load or check them.
@@ -298,7 +298,7 @@ Partial Public Class DefineCopulaDialog
         If m_AttachmentInstances.RemoveDuplicateAttachments Then
             'Queue a message about the removed duplicates.
             If (m_DeferredTextMessage <> "") Then m_DeferredTextMessage &= vbCrLf & vbCrLf
-            If (m_DialogCorrelationMethod) = CorrelationMethod.Correlation Then
+            If (m_DialogCorrelationMethod) = CorrelationMethod.Matrix Then
                 m_DeferredTextMessage &= Localizer.Message("MultipleInputsAssignToSameCorrMatrixPosition")
             Else
                 m_DeferredTextMessage &= Localizer.Message("MultipleInputsAssignToSameCopulaPosition")

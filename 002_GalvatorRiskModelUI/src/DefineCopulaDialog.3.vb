@@ -16,6 +16,7 @@ Partial Public Class DefineCopulaDialog
         WeightView
         GraphView
         InstanceView
+        None
     End Enum
 
 #Region "Local Enums & Class Variables"
@@ -362,7 +363,7 @@ Partial Public Class DefineCopulaDialog
         End If
 
         'Validate Empirical Settings
-        If m_CopulaType = CopulaType.EmpiricalCopula Then
+        If m_CopulaType = CopulaType.Empirical Then
             'Find which range is selected
             Dim l_EmpiricalSourceRange = XLRange.FromDialogDisplayString(ExcelTextEditEmpiricalSource.Text, m_RiskContext.ExcelApplication)
             ' Checks run in this order, and the first failure is returned. The sample data is
@@ -384,7 +385,7 @@ Partial Public Class DefineCopulaDialog
             ' Regenerates the 1000 display samples on every copula change. The dimension count
             ' then follows the source columns; for example, a 3-column range gives 3
             ' dimensions.
-            m_EmpiricalRawCopulaSamples = l_EmpiricalCopula.GenerateSamples(NUM_DISPLAY_SAMPLES)
+            m_EmpiricalRawCopulaSamples = l_EmpiricalCopula.GenerateSamples(NUM_DISPLAY_SAMPLES, RandomNumberGenerator.MersenneTwister, 0, True)
             ChangeDimensionality(l_EmpiricalSourceRange.Columns.Count)
         Else
             ' A default matrix is created only when none exists, so an edited matrix survives
@@ -403,7 +404,7 @@ Partial Public Class DefineCopulaDialog
                         m_CopulaStdParameter < l_MinValue Or m_CopulaStdParameter > l_MaxValue Then Return CopulaValidationState.StandardParameterOutOfRange
                 ' Rounding happens after the range check and uses Math.Round's default to-even
                 ' rule. For example, 4.5 becomes 4 and 5.5 becomes 6.
-                If m_CopulaType = CopulaType.StudentsTCopula Then
+                If m_CopulaType = CopulaType.t Then
                     m_CopulaStdParameter = Math.Round(m_CopulaStdParameter)
                 End If
             End If
@@ -444,7 +445,7 @@ Partial Public Class DefineCopulaDialog
             If CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Archimedean Then
                 Localizer.SetControlText(PalTLPLabelStdParameter, "WithLeadingChar", ChrW(952))
             Else
-                If m_CopulaType = CopulaType.StudentsTCopula Then
+                If m_CopulaType = CopulaType.t Then
                     Localizer.SetControlText(PalTLPLabelStdParameter, "WithLeadingChar", ChrW(957))
                 Else
                     Localizer.SetControlText(PalTLPLabelStdParameter)
@@ -455,7 +456,7 @@ Partial Public Class DefineCopulaDialog
             Else
                 DXSpinEditStdParameter.ForeColor = Drawing.SystemColors.WindowText
             End If
-            If m_CopulaType = CopulaType.StudentsTCopula Then
+            If m_CopulaType = CopulaType.t Then
                 DXSpinEditStdParameter.Properties.Increment = 1
                 DXSpinEditStdParameter.Properties.Mask.EditMask = "d"
                 ' Writes the rounded parameter back so the spin edit shows the integer
@@ -470,7 +471,7 @@ Partial Public Class DefineCopulaDialog
         End If
 
         'Work out if special section for empirical copula is to be displayed
-        Dim l_ShowEmpirical As Boolean = (m_CopulaType = CopulaType.EmpiricalCopula)
+        Dim l_ShowEmpirical As Boolean = (m_CopulaType = CopulaType.Empirical)
         PalTLPCheckEditAllowInterpolation.Visible = l_ShowEmpirical
         PalTLPLabelEmpiricalSource.Visible = l_ShowEmpirical
         ExcelTextEditEmpiricalSource.Visible = l_ShowEmpirical
@@ -563,6 +564,33 @@ Partial Public Class DefineCopulaDialog
         PalTLPLabelError.Text = ValidationMessageFromValidationState(m_ValidationState)
 
     End Sub
+
+    ''' <summary>
+    ''' The text that explains why the copula read from the top panel cannot be used; empty when it is valid.
+    ''' </summary>
+    Private Function ValidationMessageFromValidationState(ByVal p_ValidationState As CopulaValidationState) As String
+
+        Select Case p_ValidationState
+            Case CopulaValidationState.StandardParameterOutOfRange
+                ' The message names the current type's limits.
+                Return Localizer.Message("StandardParameterOutOfRange", CopulaCoreUtil.CopulaMinimumStdArgument(m_CopulaType).ToString, CopulaCoreUtil.CopulaMaximumStdArgument(m_CopulaType).ToString)
+            Case CopulaValidationState.StandardParameterMustBeInteger
+                Return Localizer.Message("StandardParameterMustBeInteger")
+            Case CopulaValidationState.InvalidEmpiricalSourceRange
+                Return Localizer.Message("SelectEmpiricalSourceRange")
+            Case CopulaValidationState.EmpiricalSourceRangeTooFewColumns
+                Return Localizer.Message("SelectAtLeastTwoColumnsOfData")
+            Case CopulaValidationState.EmpiricalSourceRangeTooManyColumns
+                Return Localizer.Message("SelectAtMostXColumnsOfData", NUM_DISPLAY_SAMPLES.ToString("N0"))
+            Case CopulaValidationState.EmpiricalSourceRangeHasBlanks
+                Return Localizer.Message("EmpiricalSourceRangeHasBlanks")
+            Case CopulaValidationState.EmpiricalSourceRangeHasNonNumericValues
+                Return Localizer.Message("EmpiricalSourceRangeHasNonNumericValues")
+            Case Else
+                Return ""
+        End Select
+
+    End Function
 
 #End Region
 

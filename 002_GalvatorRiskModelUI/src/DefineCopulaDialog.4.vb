@@ -44,7 +44,7 @@ Partial Public Class DefineCopulaDialog
         ' Both append items are disabled once the dimension count reaches the interface limit for
         ' the method.
         DXPopupMenuUtil.AddMenuItem(mAppendSubMenu,
-            If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
             Localizer.MenuItemText(Me.DXDropDownButtonEdit, "AppendInputs", Nothing, Nothing, Nothing),
             Localizer.MenuItemText(Me.DXDropDownButtonEdit, "AppendTimeSeries", Nothing, Nothing, Nothing)),
             AddressOf DXMenuItemAppendInputs_Click, (m_NumDimensions < CorrelationDefinition.MaxNumAttachmentsInInterface(m_DialogCorrelationMethod)), False, Nothing, Nothing)
@@ -57,18 +57,18 @@ Partial Public Class DefineCopulaDialog
         mRemoveSubMenu = DXPopupMenuUtil.AddSubMenu(m_EditMenu, Localizer.SubmenuHeadingText(Me.DXDropDownButtonEdit, "Remove", Nothing, Nothing, Nothing), True, False, Nothing)
 
         Dim removeInputsString As String
-        removeInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+        removeInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "RemoveInputs", Nothing, Nothing, Nothing),
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "RemoveTimeSeries", Nothing, Nothing, Nothing))
         selectedInputs = GetSelectedInputs()
 
         If selectedInputs.Count = 1 Then
             Dim nameOfSelectedInput As String = selectedInputs(0).DisplayText((CType(m_RiskContext, RiskContext)).ExcelApplication, True, False)
-            removeInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            removeInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.MenuItemText(Me.DXDropDownButtonEdit, "RemoveInputX", nameOfSelectedInput, Nothing, Nothing),
                 Localizer.MenuItemText(Me.DXDropDownButtonEdit, "RemoveTimeSeriesX", nameOfSelectedInput, Nothing, Nothing))
         ElseIf selectedInputs.Count > 1 Then
-            removeInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            removeInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.MenuItemText(Me.DXDropDownButtonEdit, "RemoveSelectedInputs", Nothing, Nothing, Nothing),
                 Localizer.MenuItemText(Me.DXDropDownButtonEdit, "RemoveSelectedTimeSeries", Nothing, Nothing, Nothing))
         End If
@@ -87,17 +87,17 @@ Partial Public Class DefineCopulaDialog
             AddressOf DXMenuItemRemoveRows_Click, (m_NumDimensions > 2 And DimensionalityChangeIsOK()), False, Nothing, Nothing)
 
         Dim replaceInputsString As String
-        replaceInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+        replaceInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "ReplaceInputs", Nothing, Nothing, Nothing),
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "ReplaceTimeSeries", Nothing, Nothing, Nothing))
         If selectedInputs.Count > 0 Then
             If selectedInputs.Count = 1 Then
                 Dim nameOfSelectedInput As String = selectedInputs(0).DisplayText((CType(m_RiskContext, RiskContext)).ExcelApplication, True, False)
-                replaceInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+                replaceInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "ReplaceInputX", nameOfSelectedInput, Nothing, Nothing),
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "ReplaceTimeSeriesX", nameOfSelectedInput, Nothing, Nothing))
             ElseIf selectedInputs.Count > 1 Then
-                replaceInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+                replaceInputsString = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "ReplaceSelectedInputs", Nothing, Nothing, Nothing),
                     Localizer.MenuItemText(Me.DXDropDownButtonEdit, "ReplaceSelectedTimeSeries", Nothing, Nothing, Nothing))
             End If
@@ -119,7 +119,7 @@ Partial Public Class DefineCopulaDialog
 
         DXPopupMenuUtil.AddMenuItem(mInstancesSubMenu, Localizer.MenuItemText(Me.DXDropDownButtonEdit, "AddSingleInstance", Nothing, Nothing, Nothing),
             AddressOf DXMenuItemAddInstance_Click, True, False, Nothing, Nothing)
-        If m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input Then
+        If m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution Then
             DXPopupMenuUtil.AddMenuItem(mInstancesSubMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "AddRepeatedCorrelation", Nothing, Nothing, Nothing),
                 AddressOf DXMenuItemAddMultipleInstances_Click, True, False, Nothing, Nothing)
         End If
@@ -172,16 +172,16 @@ Partial Public Class DefineCopulaDialog
             ' Potentially changing non-default instance
             Dim confirmationQuery As String
             If currInstance.Name = "" Then
-                confirmationQuery = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+                confirmationQuery = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmAppendInputsToDefaultInstance", Nothing, Nothing, Nothing),
                 Localizer.Message("ConfirmAppendTimeSeriesToDefaultInstance", Nothing, Nothing, Nothing))
             Else
-                confirmationQuery = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+                confirmationQuery = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmAppendInputsToXInstance", currInstance.DisplayName, Nothing, Nothing),
                 Localizer.Message("ConfirmAppendTimeSeriesToXInstance", currInstance.DisplayName, Nothing, Nothing))
             End If
             ' When alerts are off, the query assumes OK and the append goes ahead without asking.
-            If Not m_RiskContext.DisplayAppOKCancelQuery(confirmationQuery, DisplayAlertsOffQueryAction.AssumeOK, Nothing) Then Exit Sub
+            If Not m_RiskContext.DisplayAppOKCancelQuery(confirmationQuery, DisplayAlertsOffQueryAction.ReturnTrue, Nothing) Then Exit Sub
         End If
 
         Dim maxNewUncorrelatedAttachments As Integer
@@ -207,7 +207,7 @@ Partial Public Class DefineCopulaDialog
             highestExistingCorrelationPosition = maxExistingCorrelatedAttachments + 1
         End If
         Dim uncorrelatedInputs As List(Of CorrelationAttachmentInput)
-        uncorrelatedInputs = PromptUserForSomeUncorrelatedInputs(m_TypeOfCorrelatedFunctions, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+        uncorrelatedInputs = PromptUserForSomeUncorrelatedInputs(m_TypeOfCorrelatedFunctions, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
             Localizer.Message("SelectRangeWithInputs", Nothing, Nothing, Nothing), Localizer.Message("SelectRangeWithTimeSeries", Nothing, Nothing, Nothing)), 1, maxNewUncorrelatedAttachments, highestExistingCorrelationPosition)
 
         ' Nothing means the user cancelled the selection, so the instance is left unchanged.
@@ -224,20 +224,20 @@ Partial Public Class DefineCopulaDialog
         selectedInputs = GetSelectedInputs()
         Dim optionalMessageBoxMessage As String = ""
         If selectedInputs.Count = 0 Then
-            CType(m_RiskContext, WinFormsProductContext).DisplayFormMessage(Me, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            CType(m_RiskContext, WinFormsProductContext).DisplayFormMessage(Me, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("SelectInputsToRemove", Nothing, Nothing, Nothing),
                 Localizer.Message("SelectTimeSeriesToRemove", Nothing, Nothing, Nothing)), Nothing)
             Exit Sub
         End If
         If selectedInputs.Count = 1 Then
             Dim nameOfSelectedInput As String = selectedInputs(0).DisplayText((CType(m_RiskContext, RiskContext)).ExcelApplication, True, False)
-            optionalMessageBoxMessage = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            optionalMessageBoxMessage = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmRemoveInputX", nameOfSelectedInput, Nothing, Nothing),
                 Localizer.Message("ConfirmRemoveTimeSeriesX", nameOfSelectedInput, Nothing, Nothing))
         Else
             ' N0 formats the count with group separators and no decimals.
             Dim numInputs As String = selectedInputs.Count.ToString("N0")
-            optionalMessageBoxMessage = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            optionalMessageBoxMessage = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmRemoveXInputs", numInputs, Nothing, Nothing),
                 Localizer.Message("ConfirmRemoveXTimeSeries", numInputs, Nothing, Nothing))
         End If
@@ -360,22 +360,22 @@ GetNumRowsToAdd:
         If selectedInputs.Count > 0 Then
             If selectedInputs.Count = 1 Then
                 Dim inputName As String = selectedInputs(0).DisplayText((CType(m_RiskContext, RiskContext)).ExcelApplication, True, False)
-                strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+                strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmReplaceInput", inputName, Nothing, Nothing),
                 Localizer.Message("ConfirmReplaceTimeSeries", inputName, Nothing, Nothing))
             ElseIf selectedInputs.Count > 1 Then
                 Dim numInputs As String = selectedInputs.Count.ToString("N0")
-                strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+                strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmReplaceXSelectedInputs", numInputs, Nothing, Nothing),
                 Localizer.Message("ConfirmReplaceXSelectedTimeSeries", numInputs, Nothing, Nothing))
             End If
         ElseIf selectedRows.Count = 1 Then
-            strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmFillSlotWithInput", Nothing, Nothing, Nothing),
                 Localizer.Message("ConfirmFillSlotWithTimeSeries", Nothing, Nothing, Nothing))
         ElseIf selectedRows.Count > 1 Then
             Dim numRows As String = selectedRows.Count.ToString("N0")
-            strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            strOptionalCautionMsg = If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.Message("ConfirmFillXSlotsWithInputs", numRows, Nothing, Nothing),
                 Localizer.Message("ConfirmFillXSlotsWithTimeSeries", numRows, Nothing, Nothing))
         End If
@@ -388,7 +388,7 @@ GetNumRowsToAdd:
             Dim highestExistingCorrelationPosition As Integer = If(selectedInputs.Count <= 0, selectedRows.Min(), selectedInputs.Min(Function(x) x.CorrelationPosition))
 
             Dim uncorrelatedInputs As List(Of CorrelationAttachmentInput)
-            uncorrelatedInputs = PromptUserForSomeUncorrelatedInputs(m_TypeOfCorrelatedFunctions, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            uncorrelatedInputs = PromptUserForSomeUncorrelatedInputs(m_TypeOfCorrelatedFunctions, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 If(numNewUncorrelatedAttachments = 1, Localizer.Message("SelectRangeWithOneInput", Nothing, Nothing, Nothing), Localizer.Message("SelectRangeWithXInputs", numNewUncorrelatedAttachments.ToString("N0"), Nothing, Nothing)),
                 Localizer.Message("SelectRangeWithXTimeSeries", numNewUncorrelatedAttachments.ToString("N0"), Nothing, Nothing)),
                 numNewUncorrelatedAttachments, numNewUncorrelatedAttachments, highestExistingCorrelationPosition)
@@ -414,7 +414,7 @@ GetNumRowsToAdd:
     Private Sub DXMenuItemReorderInputs_Click(sender As Object, e As EventArgs)
         Dim iGetOrderOfInputsDialog As IReorderItemsDialog = (CType(m_RiskContext, WinFormsProductContext)).CreateDialogForReorderingItems(
             m_GridHeaders_SingleLine.ToList(),
-            If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Input,
+            If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution,
                 Localizer.MiscText("CaptionOfReorderDialog_Inputs", Nothing, Nothing, Nothing),
                 Localizer.MiscText("CaptionOfReorderDialog_TimeSeries", Nothing, Nothing, Nothing)),
             Me, Nothing)

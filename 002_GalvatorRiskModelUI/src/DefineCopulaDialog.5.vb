@@ -25,6 +25,10 @@ Partial Public Class DefineCopulaDialog
 #End Region 'variables concerning the instance being displayed and that instance's settings
 
 #Region "Member variables concerning all the instances (i.e. input data) on this dialog"
+	''' <summary>
+	''' the dialog's own copy of the source definition's instances; every edit works on it
+	''' </summary>
+	Private m_AttachmentInstances As CorrelationAttachmentInstanceCollection
 
 #End Region
 
@@ -35,19 +39,19 @@ Partial Public Class DefineCopulaDialog
 	Public Sub CopulaOptionsDialogClosed(ByVal p_DialogResult As CopulaOptionsDialogResult, ByVal p_NewAttachmentList As List(Of CorrelationAttachmentInput)) Implements IDefineCopulaDialog.CopulaOptionsDialogClosed
 		Dim newInstance As CorrelationAttachmentInstance
 		Select Case p_DialogResult
-			Case CopulaOptionsDialogResult.Cancel
+			Case CopulaOptionsDialogResult.Cancelled
 				Return
-			Case CopulaOptionsDialogResult.CreateNewInstanceUsingDefaults
+			Case CopulaOptionsDialogResult.NewDefitionWithoutInputsRequested
 				' give the new instance a blank correlation but a name and display name referring to whatever was chosen in the copula form
 				newInstance = New CorrelationAttachmentInstance(m_RiskContext, m_NameOfNewInstance)
-			Case CopulaOptionsDialogResult.SetForCurrentInstance
+			Case CopulaOptionsDialogResult.NewInputsSelected
 				' create a new instance because we need an unused name
 				newInstance = New CorrelationAttachmentInstance(m_RiskContext, p_NewAttachmentList, m_NameOfNewInstance)
 				' allow resizing if needed
 				If p_NewAttachmentList.Count > m_NumDimensions Then
 					ChangeDimensionality(p_NewAttachmentList.Count)
 				End If
-			Case CopulaOptionsDialogResult.DefineCorrelationMatrix
+			Case CopulaOptionsDialogResult.CorrelationDefinitionChosen
 				' This result belongs to another path, so it is rejected here.
 				Throw New InvalidOperationException("Correlation definition chosen for new instance")
 			Case Else
@@ -109,7 +113,7 @@ Partial Public Class DefineCopulaDialog
 		Dim instanceID As String = Nothing
 		For i As Integer = 0 To p_NewAttachmentLists.Count - 1
 			' generate a new instance name
-			If p_InstanceNameOption = RepeatedCorrelationInstanceNames.Generate Then
+			If p_InstanceNameOption = RepeatedCorrelationInstanceNames.Integers Then
 				largestNumericID += 1
 				instanceID = largestNumericID.ToString
 				' use the names which the dialog specifies
@@ -557,12 +561,12 @@ Partial Public Class DefineCopulaDialog
 						m_CoefficientMatrixManagers(NewIndex) = New DisplayTextManager(cellEditor)
 						' Coefficients are limited to -1 through 1, the same range enforced again
 						' when a value is stored.
-						m_CoefficientMatrixManagers(NewIndex).ConfigureDoubleField(m_RiskContext, Localizer.ValidationName(DXGridCoefficients, "Coefficient"), TextManagerPercentSupport.IfAtPercentScale, -1, 1)
+						m_CoefficientMatrixManagers(NewIndex).ConfigureDoubleField(m_RiskContext, Localizer.ValidationName(DXGridCoefficients, "Coefficient"), TextManagerPercentSupport.AllowPercentDefaultNonPercent, -1, 1)
 					Case WhichNumericGrid.Weights
 						m_WeightMatrixManagers(NewIndex) = New DisplayTextManager(cellEditor)
 						' Weights are limited to 0 through 100, again matching the check when a
 						' value is stored.
-						m_WeightMatrixManagers(NewIndex).ConfigureDoubleField(m_RiskContext, Localizer.ValidationName(DXGridWeights, "Weights"), TextManagerPercentSupport.IfAtPercentScale, 0, 100)
+						m_WeightMatrixManagers(NewIndex).ConfigureDoubleField(m_RiskContext, Localizer.ValidationName(DXGridWeights, "Weights"), TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 100)
 				End Select
 			Next
 		Catch ex As Exception

@@ -221,7 +221,7 @@ Partial Public Class DefineCopulaDialog
 
         If e.Button = MouseButtons.Right Then
             'right-click is not like the other mouse clicks
-            If m_DialogCorrelationMethod = CorrelationMethod.Precision OrElse CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Coefficients Then
+            If m_DialogCorrelationMethod = CorrelationMethod.Matrix OrElse CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Coefficients Then
                 ' The copy/paste menu appears only when the matrix holds coefficients, under
                 ' Precision or a coefficient copula.
                 MakeExportImportMenu.ShowPopup(PalImageGrid, PalImageGrid.PointToClient(MousePosition))
@@ -243,13 +243,13 @@ Partial Public Class DefineCopulaDialog
             End If
 
             ' Editing follows the same rule as the menu, and Uneditable stops here.
-            If m_DialogCorrelationMethod = CorrelationMethod.Precision OrElse CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Coefficients Then
+            If m_DialogCorrelationMethod = CorrelationMethod.Matrix OrElse CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Coefficients Then
 
                 If m_CoefficientEditorFocusState = ActiveEditorState.UserEditing Then
                     'fine
-                ElseIf m_CoefficientEditorFocusState = ActiveEditorState.Uneditable Then
+                ElseIf m_CoefficientEditorFocusState = ActiveEditorState.RequestToExitEditMode Then
                     Exit Sub
-                ElseIf m_CoefficientEditorFocusState = ActiveEditorState.Cell Then
+                ElseIf m_CoefficientEditorFocusState = ActiveEditorState.Inactive Then
                     Dim ht As DataGridView.HitTestInfo = PalImageGrid.HitTest(e.X, e.Y)
                     If ht.Type = DataGridViewHitTestType.Cell Then
                         ' Diagonal cells are never opened for editing. The editor gets (row,
@@ -291,7 +291,7 @@ Partial Public Class DefineCopulaDialog
 
     Private Function CreateHistogramGraph(ByVal p_ForPalImageGrid As Boolean, ByVal p_DiagonalIndex As Integer) As Galvator.DT.Graphing.DistributionGraph
 
-        Dim nGraph As New Galvator.DT.Graphing.DistributionGraph(DT.Graphing.GraphUsage.Full, Context.Language, "")
+        Dim nGraph As New Galvator.DT.Graphing.DistributionGraph(DT.Graphing.GraphUsage.Normal, Context.Language, "")
         If p_ForPalImageGrid Then 'these are distribution defaults - redundant for marginal distributions
             CType(nGraph.Legend, StandardLegend).DisplayStatisticsTable = False
             nGraph.Delimiters.Visible = False
@@ -309,18 +309,18 @@ Partial Public Class DefineCopulaDialog
         If mDistribution Is Nothing Then Return nGraph
 
         Dim mDistributionDataSource As New DistributionDataSource(mDistribution)
-        nGraph.Curves.AddEx(CurveType.Histogram, CurveClassification.Data, mDistributionDataSource, Localizer.MiscText("GraphCurveDescription_Marginal", Nothing, Nothing, Nothing), -1)
-        nGraph.Curves(0).AutomaticColor = m_RiskContext.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.GraphCurveHistogram, False)
+        nGraph.Curves.AddEx(CurveType.DistributionCurve, CurveClassification.Standard, mDistributionDataSource, Localizer.MiscText("GraphCurveDescription_Marginal", Nothing, Nothing, Nothing), -1)
+        nGraph.Curves(0).AutomaticColor = m_RiskContext.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.DistSimulatedInput, False)
 
         Return nGraph
     End Function
 
     Private Function CreateScatterGraph(ByVal p_ForPalImageGrid As Boolean, ByVal p_RowIndex As Integer, ByVal p_ColumnIndex As Integer) As Galvator.DT.Graphing.ScatterGraph
 
-        Dim nGraph As New Galvator.DT.Graphing.ScatterGraph(DT.Graphing.GraphUsage.Full, Context.Language, "")
-        nGraph.Curves.AddEx(CurveType.Scatter, CurveClassification.Data, Nothing, Localizer.MiscText("GraphCurveDescription_Data", Nothing, Nothing, Nothing), -1)
-        nGraph.Curves(0).Color = m_RiskContext.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.GraphCurveHistogram, False)
-        nGraph.Curves(0).PointStyle = DT.Graphing.PointStyle.Pixel
+        Dim nGraph As New Galvator.DT.Graphing.ScatterGraph(DT.Graphing.GraphUsage.Normal, Context.Language, "")
+        nGraph.Curves.AddEx(CurveType.ScatterCurve, CurveClassification.Standard, Nothing, Localizer.MiscText("GraphCurveDescription_Data", Nothing, Nothing, Nothing), -1)
+        nGraph.Curves(0).Color = m_RiskContext.Preferences.Graphing.AutomaticColor(AutomaticGraphColor.DistSimulatedInput, False)
+        nGraph.Curves(0).PointStyle = DT.Graphing.PointStyle.SquareFilled
         nGraph.StandardizationAllowed = False
         nGraph.ConfidenceEllipsesAllowed = False
         If p_ForPalImageGrid Then 'these turn off various parts of the distribution graph
@@ -331,7 +331,7 @@ Partial Public Class DefineCopulaDialog
             nGraph.XAxis.DisplayGridLines = False
             nGraph.YAxis.DisplayGridLines = False
         End If
-        If m_DialogCorrelationMethod = CorrelationMethod.Precision OrElse CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Coefficients Then
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix OrElse CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = CopulaClassification.Coefficients Then
             ' Coefficients show with three decimals, so 0.5 reads "0.500".
             nGraph.ThumbnailText = Format(m_MatrixValues(p_RowIndex, p_ColumnIndex), "N3")
         End If
@@ -393,7 +393,7 @@ Partial Public Class DefineCopulaDialog
             Dim nCopula As New Copula(m_CopulaType, 2, nCopulaParameters)
             'each pair's random numbers need to use a unique index 
             Dim nDimOffset As Integer = System.Math.Max(p_RowIndex, p_ColumnIndex) * m_NumDimensions + System.Math.Min(p_RowIndex, p_ColumnIndex)
-            Dim nSamples(,) As Double = nCopula.GenerateSamples(NUM_DISPLAY_SAMPLES, RandomNumberGenerator.Primary, nDimOffset, True)
+            Dim nSamples(,) As Double = nCopula.GenerateSamples(NUM_DISPLAY_SAMPLES, RandomNumberGenerator.MersenneTwister, nDimOffset, True)
             For i As Integer = 0 To NUM_DISPLAY_SAMPLES - 1
                 'handle case where we need to flip rows and columns here. the copula is assumed in this logic to be an upper-right matrix within the correlation matrix
                 If p_RowIndex > p_ColumnIndex Then

@@ -21,7 +21,7 @@ Partial Public Class DefineCopulaDialog
         ' Re-prompts until the user cancels (Nothing) or picks a range of exactly N rows by N
         ' columns.
         Do
-            rangeToCopyFrom = XLRange.QueryUser(m_RiskContext.ExcelApplication, Localizer.Message("SelectXByXRange", m_NumDimensions.ToString("N0")), Context.ProductName)
+            rangeToCopyFrom = XLRange.QueryUser(m_RiskContext.ExcelApplication, Localizer.Message("SelectXByXRange", m_NumDimensions.ToString("N0")), Context.ProductName, "", True)
         Loop While ((rangeToCopyFrom IsNot Nothing) AndAlso ((rangeToCopyFrom.Rows.Count <> m_NumDimensions) OrElse (rangeToCopyFrom.Columns.Count <> m_NumDimensions)))
 
         If rangeToCopyFrom IsNot Nothing Then
@@ -42,7 +42,7 @@ Partial Public Class DefineCopulaDialog
         ' If that block has any non-empty cell (COUNTA non-zero) and the user declines to
         ' overwrite, the prompt repeats.
         Do
-            rangeToPasteTo = XLRange.QueryUser(m_RiskContext.ExcelApplication, Localizer.Message("SelectTopLeftCellToPaste"), Context.ProductName)
+            rangeToPasteTo = XLRange.QueryUser(m_RiskContext.ExcelApplication, Localizer.Message("SelectTopLeftCellToPaste"), Context.ProductName, "", True)
             If rangeToPasteTo Is Nothing Then
                 Exit Sub
             ElseIf (rangeToPasteTo.Rows.Count <> m_NumDimensions) OrElse (rangeToPasteTo.Columns.Count <> m_NumDimensions) Then
@@ -233,7 +233,7 @@ Partial Public Class DefineCopulaDialog
 
     Private Sub ExcelTextEditLocation_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExcelTextEditLocation.Click
         Dim queryResult As Microsoft.Office.Interop.Excel.Range
-        queryResult = XLRange.QueryUser(m_RiskContext.ExcelApplication, If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, Localizer.Message("SelectFirstCellToPlaceCorrelationMatrix"), Localizer.Message("SpecifyCopulaLocation")), Context.ProductName, ExcelTextEditLocation.Text)
+        queryResult = XLRange.QueryUser(m_RiskContext.ExcelApplication, If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, Localizer.Message("SelectFirstCellToPlaceCorrelationMatrix"), Localizer.Message("SpecifyCopulaLocation")), Context.ProductName, ExcelTextEditLocation.Text, True)
         If queryResult IsNot Nothing Then
             ExcelTextEditLocation.Manager().WriteRangeToControl(queryResult)
 
@@ -249,7 +249,7 @@ Partial Public Class DefineCopulaDialog
     Private Sub ExcelTextEditLocationOfWeights_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExcelTextEditLocationOfWeights.Click
         Dim queryResult As Microsoft.Office.Interop.Excel.Range
 
-        queryResult = XLRange.QueryUser(m_RiskContext.ExcelApplication, If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, Localizer.Message("SelectFirstCellToPlaceWeightsMatrix"), Localizer.Message("SpecifyCopulaLocation")), Context.ProductName, ExcelTextEditLocation.Text)
+        queryResult = XLRange.QueryUser(m_RiskContext.ExcelApplication, If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, Localizer.Message("SelectFirstCellToPlaceWeightsMatrix"), Localizer.Message("SpecifyCopulaLocation")), Context.ProductName, ExcelTextEditLocation.Text, True)
         If queryResult IsNot Nothing Then
             ExcelTextEditLocationOfWeights.Manager().WriteRangeToControl(queryResult)
         End If
@@ -292,7 +292,7 @@ Partial Public Class DefineCopulaDialog
         Dim numCols As Integer = 0
 
         Do
-            candidateSource = XLRange.QueryUser(m_RiskContext.ExcelApplication, Localizer.Message("SelectEmpiricalSourceRange"), Context.ProductName, ExcelTextEditEmpiricalSource.Text)
+            candidateSource = XLRange.QueryUser(m_RiskContext.ExcelApplication, Localizer.Message("SelectEmpiricalSourceRange"), Context.ProductName, ExcelTextEditEmpiricalSource.Text, True)
             If candidateSource Is Nothing Then
                 Return Nothing
             End If
@@ -392,6 +392,108 @@ Partial Public Class DefineCopulaDialog
             ' it.
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Checks, in order, what WriteNewCorrelationDefinitionToModel relies on. The first failure is shown
+    ''' and leaves the dialog open; the matrix check may replace the matrix with its corrected form.
+    ''' </summary>
+    Private Function ValidateDialog() As Boolean
+
+        If m_ValidationState <> CopulaValidationState.Valid Then
+            DisplayDialogError(ValidationMessageFromValidationState(m_ValidationState), Nothing, DialogView.None, -1, -1)
+            Return False
+        End If
+
+        ' Coefficients hold a correlation matrix or an elliptical copula; only the upper triangle is
+        ' checked because the matrix is kept symmetric.
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix OrElse DT.Core.CopulaCoreUtil.CopulaTypeClassification(m_CopulaType) = DT.Core.CopulaClassification.Elliptical Then
+            For l_Row As Integer = 0 To m_NumDimensions - 1
+                For l_Col As Integer = l_Row + 1 To m_NumDimensions - 1
+                    If Double.IsNaN(m_MatrixValues(l_Row, l_Col)) OrElse Math.Abs(m_MatrixValues(l_Row, l_Col)) > 1.0 Then
+                        DisplayDialogError(Localizer.Message("MatrixWithInvalidCoefficients"), DXGridCoefficients, DialogView.CoefficientView, l_Row, l_Col)
+                        Return False
+                    End If
+                Next
+            Next
+            If Not CheckMatrixConsistency(False) Then Return False
+        End If
+
+        Dim l_EmpiricalSourceRange As Microsoft.Office.Interop.Excel.Range = Nothing
+        If m_DialogCorrelationMethod = CorrelationMethod.Copula AndAlso m_CopulaType = DT.Core.CopulaType.Empirical Then
+            l_EmpiricalSourceRange = XLRange.FromDialogDisplayString(ExcelTextEditEmpiricalSource.Text, m_RiskContext.ExcelApplication)
+            ' The empirical data may not include a cell that is attached as an input.
+            If m_AttachmentInstances.HasAttachmentInRange(l_EmpiricalSourceRange) Then
+                DisplayDialogError(Localizer.Message("EmpiricalSourceRangeContainsInputs"), ExcelTextEditEmpiricalSource, DialogView.None, -1, -1)
+                Return False
+            End If
+        End If
+
+        Dim l_Location As Microsoft.Office.Interop.Excel.Range = ExcelTextEditLocation.Manager.ReadRangeFromControl()
+        If l_Location Is Nothing Then
+            DisplayDialogError(If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, Localizer.Message("SelectFirstCellToPlaceCorrelationMatrix"), Localizer.Message("SpecifyCopulaLocation")), ExcelTextEditLocation, DialogView.None, -1, -1)
+            Return False
+        End If
+        If m_AttachmentInstances.HasAttachmentInRange(l_Location) OrElse (l_EmpiricalSourceRange IsNot Nothing AndAlso XLRange.Overlap(l_EmpiricalSourceRange, l_Location)) Then
+            DisplayDialogError(Localizer.Message("SelectedRangeOverlapsExistingOne"), ExcelTextEditLocation, DialogView.None, -1, -1)
+            Return False
+        End If
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix AndAlso m_UseWeights AndAlso PalTLPCheckSaveAdjustmentWeights.Checked AndAlso
+                ExcelTextEditLocationOfWeights.Manager.ReadRangeFromControl() Is Nothing Then
+            DisplayDialogError(Localizer.Message("SelectFirstCellToPlaceWeightsMatrix"), ExcelTextEditLocationOfWeights, DialogView.None, -1, -1)
+            Return False
+        End If
+
+        ' The definition's own name is in use by itself; any other name must be legal and free.
+        Dim l_Name As String = XLRange.DequalifiedRangeReference(Trim(PalTextEditName.Text))
+        Dim l_Workbook As Microsoft.Office.Interop.Excel.Workbook = CType(l_Location.Worksheet.Parent, Microsoft.Office.Interop.Excel.Workbook)
+        If Not (m_SourceDefinition IsNot Nothing AndAlso l_Name = m_SourceDefinition.Name AndAlso m_SourceDefinition.ExcelRange IsNot Nothing) Then
+            If l_Name = "" OrElse Not XLWorkbook.DefinedNameIsLegal(l_Workbook, l_Name) OrElse XLWorkbook.DefinedNameExists(l_Workbook, l_Name, True) Then
+                DisplayDialogError(Localizer.Message("NameAlreadyInUse"), PalTextEditName, DialogView.None, -1, -1)
+                Return False
+            End If
+        End If
+
+        ' CorrelationPosition is 1-based; the instance grid has a row per position and a column per instance.
+        Dim l_Duplicate As CorrelationAttachmentInput = m_AttachmentInstances.HasSameInputAttachedTwice
+        If l_Duplicate IsNot Nothing Then
+            DisplayDialogError(Localizer.Message(If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, "MultipleInputsAssignToSameCorrMatrixPosition", "MultipleInputsAssignToSameCopulaPosition")),
+                               GridInstances, DialogView.InstanceView, l_Duplicate.CorrelationPosition - 1, m_AttachmentInstances.IndexOf(l_Duplicate.Instance))
+            Return False
+        End If
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' Shows an error for the dialog. A view other than None is brought up first; with a row and a
+    ''' column the cell there is selected in that view's grid.
+    ''' </summary>
+    Private Sub DisplayDialogError(ByVal p_Message As String, ByVal p_ContextControl As Control, ByVal p_DialogView As DialogView,
+                                   ByVal p_ContextRow As Integer, ByVal p_ContextColumn As Integer)
+
+        If p_DialogView <> DialogView.None AndAlso p_DialogView <> m_ActiveView Then
+            m_ActiveView = p_DialogView
+            UpdateWindow(DirtyState.ActiveViewChanged)
+        End If
+
+        If p_ContextRow >= 0 AndAlso p_ContextColumn >= 0 Then
+            Select Case p_DialogView
+                Case DialogView.CoefficientView, DialogView.WeightView
+                    Dim l_View As DevExpress.XtraGrid.Views.Grid.GridView = If(p_DialogView = DialogView.CoefficientView, DXGridViewCoefficients, DXGridViewWeights)
+                    If p_ContextColumn < l_View.Columns.Count Then
+                        m_RiskContext.DisplayFormError(Me, p_Message, l_View.GridControl, Nothing, l_View.Columns(p_ContextColumn).FieldName, l_View.GetRowHandle(p_ContextRow))
+                        Exit Sub
+                    End If
+                Case DialogView.InstanceView
+                    GridInstances.ClearSelection()
+                    GridInstances.Rows(p_ContextRow).Cells(p_ContextColumn).Selected = True
+            End Select
+        End If
+
+        m_RiskContext.DisplayFormError(Me, p_Message, p_ContextControl)
+
     End Sub
 
     Private Sub PalTLPCheckSaveAdjustmentWeights_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles PalTLPCheckSaveAdjustmentWeights.CheckedChanged

@@ -140,7 +140,7 @@ Partial Public Class DefineCopulaDialog
 
 		Dim l_CorrectedMatrix As Double(,) = Nothing
 		' Adjustment weights only take part in the check for Spearman correlation.
-		Dim l_MatrixCheckResult As Boolean = DTools.RiskCheckCorrelationMatrix(m_MatrixValues, If(m_DialogCorrelationMethod = CorrelationMethod.Spearman, m_AdjustmentWeightValues, Nothing), l_CorrectedMatrix)
+		Dim l_MatrixCheckResult As Boolean = DTools.RiskCheckCorrelationMatrix(m_MatrixValues, If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, m_AdjustmentWeightValues, Nothing), l_CorrectedMatrix)
 
 		'how is the matrix check result interpreted?
 		Dim l_MatrixIsOK As Boolean
@@ -286,7 +286,7 @@ Partial Public Class DefineCopulaDialog
 		' rejection shows its message and asks again.
 		Do
 
-            Dim l_PreliminaryRange As Microsoft.Office.Interop.Excel.Range = XLRange.QueryUser(m_RiskContext.ExcelApplication, p_Prompt, Context.ProductName, "")
+            Dim l_PreliminaryRange As Microsoft.Office.Interop.Excel.Range = XLRange.QueryUser(m_RiskContext.ExcelApplication, p_Prompt, Context.ProductName, "", True)
             If l_PreliminaryRange Is Nothing Then
                 Return Nothing
             End If
@@ -298,7 +298,7 @@ Partial Public Class DefineCopulaDialog
 
                 'do we already have an instance covering this range
                 If m_AttachmentInstances.HasAttachmentInRange(l_PreliminaryRange) Then
-                    Dim l_ExistingInstanceWarning As String = If(m_DialogCorrelationMethod = CorrelationMethod.Spearman, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.Inputs, Localizer.Message("SomeSelectedInputsAlreadyAddedToCorrelation"), Localizer.Message("SomeSelectedTimeSeriesAlreadyAddedToCorrelation")), Localizer.Message("SomeSelectedInputsAlreadyAddedToCopula"))
+                    Dim l_ExistingInstanceWarning As String = If(m_DialogCorrelationMethod = CorrelationMethod.Matrix, If(m_TypeOfCorrelatedFunctions = TypeOfCorrelatedFunctions.RegularDistribution, Localizer.Message("SomeSelectedInputsAlreadyAddedToCorrelation"), Localizer.Message("SomeSelectedTimeSeriesAlreadyAddedToCorrelation")), Localizer.Message("SomeSelectedInputsAlreadyAddedToCopula"))
                     m_RiskContext.DisplayFormMessage(Me, l_ExistingInstanceWarning)
                 Else
 					Dim l_CorrelationDefinition As CorrelationDefinition = m_RiskContext.ModelScan.GetModelCorrelationDefinition(l_PreliminaryRange)
@@ -313,12 +313,12 @@ Partial Public Class DefineCopulaDialog
                         ' whatever type was requested. Comparing the inputs count with the
                         ' time-series count lets the messages say which kind the range actually
                         ' holds.
-                        Dim l_SpearmanAttachmentsWithSpecifiedPosition As List(Of CorrelationAttachmentInput) = m_RiskContext.ModelScan.ConstructNewCorrelationAttachments(m_DialogCorrelationMethod, TypeOfCorrelatedFunctions.Inputs, l_PreliminaryRange, 1, CorrelationDefinition.MaxNumAttachmentsInInterface(m_DialogCorrelationMethod), False, l_ExistingInputsDefinition, l_ErrorMessageForSpearman)
+                        Dim l_SpearmanAttachmentsWithSpecifiedPosition As List(Of CorrelationAttachmentInput) = m_RiskContext.ModelScan.ConstructNewCorrelationAttachments(m_DialogCorrelationMethod, TypeOfCorrelatedFunctions.RegularDistribution, l_PreliminaryRange, 1, CorrelationDefinition.MaxNumAttachmentsInInterface(m_DialogCorrelationMethod), False, l_ExistingInputsDefinition, l_ErrorMessageForSpearman)
                         Dim l_SpearmanAttachmentsWithSpecifiedTypesOfInputs As List(Of CorrelationAttachmentInput) = m_RiskContext.ModelScan.ConstructNewCorrelationAttachments(m_DialogCorrelationMethod, TypeOfCorrelatedFunctions.TimeSeries, l_PreliminaryRange, 1, CorrelationDefinition.MaxNumAttachmentsInInterface(m_DialogCorrelationMethod), False, l_ExistingTimeSeriesDefinition, l_ErrorMessageForTimeSeries)
 
                         Select Case p_TypeOfCorrelatedFunctions
 
-                            Case TypeOfCorrelatedFunctions.Inputs
+                            Case TypeOfCorrelatedFunctions.RegularDistribution
 
                                 If Not String.IsNullOrEmpty(l_ErrorMessageForSpearman) Then
                                     'there was a report. Tell the user

@@ -92,6 +92,11 @@ Partial Public Class DefineCopulaDialog : Inherits DT.CoreUI.GalvatorDialog
     Private m_RiskContext As Main.RiskContext
 
     ''' <summary>
+    ''' the definition the dialog was opened on; written over by WriteNewCorrelationDefinitionToModel
+    ''' </summary>
+    Private m_SourceDefinition As Main.CorrelationDefinition
+
+    ''' <summary>
     ''' MESSAGE AS IT SHOULD BE DISPLAYED UPON SHOWING OF DIALOG FORMS
     ''' </summary>
     Private m_DeferredTextMessage As String

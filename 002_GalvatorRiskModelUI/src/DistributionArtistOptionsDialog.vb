@@ -32,7 +32,7 @@ Public Class DistributionArtistOptionsDialog
         Me.SizeGripStyle = Windows.Forms.SizeGripStyle.Hide
 
         ' Distribution format
-        PalEnumDistributionFormat.ConfigureEnumItems(Function(p_Value As Integer) EnumText.ArtistCurveFormat(Context, CType(p_Value, ArtistCurveFormat), False), New Integer() {CType(ArtistCurveFormat.ProbabilityDensityFunction, Integer), CType(ArtistCurveFormat.LogProbabilityDensityFunction, Integer), CType(ArtistCurveFormat.CumulativeDistributionFunction, Integer), CType(ArtistCurveFormat.LogCumulativeDistributionFunction, Integer), CType(ArtistCurveFormat.ExceedanceProbability, Integer)})
+        PalEnumDistributionFormat.ConfigureEnumItems(Function(p_Value As Integer) EnumText.ArtistCurveFormat(Context, CType(p_Value, ArtistCurveFormat), False), New Integer() {CType(ArtistCurveFormat.General, Integer), CType(ArtistCurveFormat.Histogram, Integer), CType(ArtistCurveFormat.Cumul, Integer), CType(ArtistCurveFormat.Discrete, Integer), CType(ArtistCurveFormat.CumulD, Integer)})
 
         ' Localized control text
         Localizer.SetControlText(PalTLPCheckDateFormatting)
@@ -59,7 +59,7 @@ Public Class DistributionArtistOptionsDialog
             PalTextMaximum.Manager().ConfigureDateField(Context, PalTLPLabelMaximum, PalTextMinimum.Manager, True)
         Else
             PalTextMinimum.Manager().ConfigureDoubleField(Context, PalTLPLabelMinimum)
-            PalTextMaximum.Manager().ConfigureDoubleField(Context, PalTLPLabelMaximum, TextManagerPercentSupport.None, PalTextMinimum.Manager, Nothing, True)
+            PalTextMaximum.Manager().ConfigureDoubleField(Context, PalTLPLabelMaximum, TextManagerPercentSupport.DisallowPercent, PalTextMinimum.Manager, Nothing, True)
         End If
         ' Number of points is limited to 1 to 100.
         PalTextNumberOfPoints.Manager().ConfigureIntegerField(Context, PalTLPLabelNumberOfPoints, 1, 100)
@@ -224,7 +224,7 @@ Public Class DistributionArtistOptionsDialog
             ' as equal. Example: min 45000 and max 45000 give a step of 0, so the text matches and
             ' the dialog stays open. Max 45000.5 gives 44999.9995, so the check passes.
             If CStr(minDate).CompareTo(CStr(minDate - ((maxDate - minDate) / NMP))) = 0 Then '=0 means equal, -1 means smaller - cannot be bigger because it was validated in the Manager
-                Dim s As LocalizedStringServer = Context.CreateStringServer(LocalizedStringCategory.ValidateDate, "ValidateDate")
+                Dim s As StringServer = Context.CreateStringServer(LocalizedStringCategory.ValidateDate, "ValidateDate")
                 ' "&" is removed from the labels so mnemonic markers do not appear in the message.
                 Context.DisplayFormMessage(Me, s.ResourceString("ShouldBeGreaterThanField_WithValidationNames", PalTLPLabelMaximum.Text.Replace("&", ""), PalTLPLabelMinimum.Text.Replace("&", "")))
                 Return False

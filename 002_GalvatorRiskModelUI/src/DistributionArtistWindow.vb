@@ -51,12 +51,12 @@ Public Class DistributionArtistWindow
         m_DialogConfiguration = New MainUI.DistributionArtistDialogConfiguration
         ' Must be set before the window is first shown. The Shown handler raises the options
         ' dialog only while the state is FirstTime.
-        Me.InteractionState = Galvator.Risk.MainUI.DistributionArtistDialogConfiguration.InteractionState.FirstTime
+        Me.InteractionState = Galvator.Risk.MainUI.DistributionArtistDialogConfiguration.InteractionState.BlankDrawing
         Me.Text = Me.Localizer.WindowCaption(Nothing, Nothing, Nothing, Nothing)
         Me.MinimizeBox = True
         Me.MaximizeBox = True
         Me.InitializeDropDownButton(Me.DXDropDownButtonGraphType, SVGButtonImage.Distributions, "", Nothing)
-        Me.InitializeStandardDropDownButton(Me.DXDropDownButtonExportOptions, StandardDropDownButton.AnalysisChart, Nothing)
+        Me.InitializeStandardDropDownButton(Me.DXDropDownButtonExportOptions, StandardDropDownButton.Export, Nothing)
         Me.InitializeSimpleButton(Me.DXButtonNewCurve, SVGButtonImage.Distributions, "")
         Me.Localizer.SetControlTooltip(Me.DXDropDownButtonGraphType, Nothing, Nothing, Nothing, Nothing)
         Me.Localizer.SetControlTooltip(Me.DXButtonNewCurve, Nothing, Nothing, Nothing, Nothing)
@@ -70,7 +70,7 @@ Public Class DistributionArtistWindow
 #Region " Control Event Handlers "
 
     Private Sub DistributionArtistDialog_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        If Me.InteractionState = MainUI.DistributionArtistDialogConfiguration.InteractionState.FirstTime Then
+        If Me.InteractionState = MainUI.DistributionArtistDialogConfiguration.InteractionState.BlankDrawing Then
             RaiseEvent DisplayArtistOptionsDialog(Me.DialogConfiguration)
         End If
     End Sub
@@ -78,7 +78,7 @@ Public Class DistributionArtistWindow
     Public Sub UpdateDialogState() Implements MainUI.IDistributionArtistWindow.UpdateDialogState
         ' The export and graph-type buttons are enabled only while a new curve is displayed. The
         ' Write to Cell and New Curve buttons are left as they are.
-        Dim p_Enabled = (Me.InteractionState = MainUI.DistributionArtistDialogConfiguration.InteractionState.DisplayingNewCurve)
+        Dim p_Enabled = (Me.InteractionState = MainUI.DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing)
         Me.DXDropDownButtonExportOptions.Enabled = p_Enabled
         Me.DXDropDownButtonGraphType.Enabled = p_Enabled
         ' GraphTypeSVGImage throws for any format other than the five listed. A new
@@ -184,11 +184,11 @@ Public Class DistributionArtistWindow
                                       ' ChangeArtistCurveFormat reads it back from there.
                                       DXPopupMenuUtil.AddMenuItem(p_PopupMenu, EnumText.ArtistCurveFormat(m_Context, p_Format, True), AddressOf ChangeArtistCurveFormat, True, False, p_Format, Nothing)
                                   End Sub
-        p_AddFormatMenuItem(ArtistCurveFormat.Distributions)
-        p_AddFormatMenuItem(ArtistCurveFormat.ProbTrueCumDist)
-        p_AddFormatMenuItem(ArtistCurveFormat.ProbTrueProDist)
-        p_AddFormatMenuItem(ArtistCurveFormat.XrevProb)
-        p_AddFormatMenuItem(ArtistCurveFormat.YrevProb)
+        p_AddFormatMenuItem(ArtistCurveFormat.Histogram)
+        p_AddFormatMenuItem(ArtistCurveFormat.Cumul)
+        p_AddFormatMenuItem(ArtistCurveFormat.General)
+        p_AddFormatMenuItem(ArtistCurveFormat.Discrete)
+        p_AddFormatMenuItem(ArtistCurveFormat.CumulD)
     End Sub
 
     Private Sub ChangeArtistCurveFormat(sender As Object, e As System.EventArgs)
@@ -199,16 +199,16 @@ Public Class DistributionArtistWindow
 
     Private Function GraphTypeSVGImage(p_CurveFormat As ArtistCurveFormat) As SVGButtonImage
         Select Case p_CurveFormat
-            Case ArtistCurveFormat.Distributions
-                Return SVGButtonImage.CumDistProDist
-            Case ArtistCurveFormat.ProbTrueCumDist
-                Return SVGButtonImage.CumDist
-            Case ArtistCurveFormat.ProbTrueProDist
-                Return SVGButtonImage.ProDist
-            Case ArtistCurveFormat.XrevProb
-                Return SVGButtonImage.XRev
-            Case ArtistCurveFormat.YrevProb
-                Return SVGButtonImage.YRev
+            Case ArtistCurveFormat.Histogram
+                Return SVGButtonImage.ArtistHistogram
+            Case ArtistCurveFormat.Cumul
+                Return SVGButtonImage.ArtistCumul
+            Case ArtistCurveFormat.General
+                Return SVGButtonImage.ArtistGeneral
+            Case ArtistCurveFormat.Discrete
+                Return SVGButtonImage.ArtistDiscrete
+            Case ArtistCurveFormat.CumulD
+                Return SVGButtonImage.ArtistCumulD
             Case Else
                 Throw New ArgumentOutOfRangeException("CurveFormat")
         End Select

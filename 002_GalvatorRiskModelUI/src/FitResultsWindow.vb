@@ -67,22 +67,22 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
     Public Sub UpdateWindowState() Implements IFitResultWindow.UpdateWindowState
 
         With m_Configuration
-            Me.PalConfidenceTable.Visible = (.ActiveView = FitResultWindowView.ParameterConfidenceIntervals)
-            Me.PalGOFTable.Visible = (.ActiveView = FitResultWindowView.GoodnessOfFitStatistics)
+            Me.PalConfidenceTable.Visible = (.ActiveView = FitResultWindowView.BootstrapConfidenceIntervals)
+            Me.PalGOFTable.Visible = (.ActiveView = FitResultWindowView.BootstrapGoodnessOfFit)
             ' Panel1 holds the confidence and goodness-of-fit tables, so both panels show only in
             ' the two bootstrap views; every other view collapses to Panel2 and the graph alone.
-            Me.DXSplitBootstrap.PanelVisibility = If((.ActiveView = FitResultWindowView.ParameterConfidenceIntervals _
-                                      OrElse .ActiveView = FitResultWindowView.GoodnessOfFitStatistics), DevExpress.XtraEditors.SplitPanelVisibility.Both, DevExpress.XtraEditors.SplitPanelVisibility.Panel2)
+            Me.DXSplitBootstrap.PanelVisibility = If((.ActiveView = FitResultWindowView.BootstrapConfidenceIntervals _
+                                      OrElse .ActiveView = FitResultWindowView.BootstrapGoodnessOfFit), DevExpress.XtraEditors.SplitPanelVisibility.Both, DevExpress.XtraEditors.SplitPanelVisibility.Panel2)
             Me.PalSummaryTable.Visible = (.ActiveView = FitResultWindowView.SummaryTable)
             ' With no bootstrap results the bootstrap button is disabled, so its two views cannot
             ' be chosen from it.
             Me.PalCheckMenuBootstrapAnalysis.Enabled = .BootstrapResultsAvailable
-            Me.PalCheckMenuFitComparison.Checked = (.ActiveView = FitResultWindowView.Distribution)
+            Me.PalCheckMenuFitComparison.Checked = (.ActiveView = FitResultWindowView.FitComparison)
             Me.PalCheckMenuPPGraph.Checked = (.ActiveView = FitResultWindowView.PPGraph)
             Me.PalCheckMenuQQGraph.Checked = (.ActiveView = FitResultWindowView.QQGraph)
             ' The bootstrap button stands for two views, so it stays checked while either of them
             ' is active.
-            Me.PalCheckMenuBootstrapAnalysis.Checked = (.ActiveView = FitResultWindowView.ParameterConfidenceIntervals Or .ActiveView = FitResultWindowView.GoodnessOfFitStatistics)
+            Me.PalCheckMenuBootstrapAnalysis.Checked = (.ActiveView = FitResultWindowView.BootstrapConfidenceIntervals Or .ActiveView = FitResultWindowView.BootstrapGoodnessOfFit)
             Me.PalCheckMenuSummaryTable.Checked = (.ActiveView = FitResultWindowView.SummaryTable)
             Me.DXButtonBack.Enabled = .RefitOptionAvailable
             Me.DXButtonWriteToExcel.Enabled = .WriteToExcelEnabled
@@ -151,7 +151,7 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
             Sub(statistic, beginGroup)
                 ' The value -1 is not a real statistic. It stands for ranking by name and takes
                 ' its caption from the "Name" menu text.
-                Dim itemText As String = If(statistic = CType(-1, FitStatistic), Me.Localizer.MenuItemText(Me.DXDropDownButtonSettings, "Name", Nothing, Nothing, Nothing), EnumText.FitStatistic(Me.m_Context, statistic, FitStatisticDescriptionFormat.Full, True))
+                Dim itemText As String = If(statistic = CType(-1, FitStatistic), Me.Localizer.MenuItemText(Me.DXDropDownButtonSettings, "Name", Nothing, Nothing, Nothing), EnumText.FitStatistic(Me.m_Context, statistic, FitStatisticDescriptionFormat.FullDescription, True))
                 Dim selected As Boolean = (statistic = Me.m_Configuration.FitRankingMethod)
                 ' Ranking by name is always enabled. A statistic is enabled only when the fit
                 ' results say it is relevant. FitResults must be set before this menu opens.
@@ -161,11 +161,11 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
         addFitStatisticMenuItem.Invoke(CType(-1, FitStatistic), False)
         ' Only one of Anderson-Darling or chi-squared is listed. Anderson-Darling wins whenever it
         ' is relevant, and the chosen item starts a new group.
-        If Me.m_Configuration.FitResults.FitStatisticIsRelevant(FitStatistic.AndersonDarling) Then addFitStatisticMenuItem.Invoke(FitStatistic.AndersonDarling, True) Else addFitStatisticMenuItem.Invoke(FitStatistic.ChiSquared, True)
-        addFitStatisticMenuItem.Invoke(FitStatistic.ShapiroFrancia, False)
+        If Me.m_Configuration.FitResults.FitStatisticIsRelevant(FitStatistic.AndersonDarling) Then addFitStatisticMenuItem.Invoke(FitStatistic.AndersonDarling, True) Else addFitStatisticMenuItem.Invoke(FitStatistic.ChiSq, True)
+        addFitStatisticMenuItem.Invoke(FitStatistic.Shapiro, False)
         addFitStatisticMenuItem.Invoke(FitStatistic.KolmogorovSmirnov, False)
-        addFitStatisticMenuItem.Invoke(FitStatistic.Akaike, True)
-        addFitStatisticMenuItem.Invoke(FitStatistic.BayesianInfCrit, False)
+        addFitStatisticMenuItem.Invoke(FitStatistic.AIC, True)
+        addFitStatisticMenuItem.Invoke(FitStatistic.BIC, False)
         addFitStatisticMenuItem.Invoke(FitStatistic.HannanQuinn, False)
 
         ' Add Graph Dropdown menu items
@@ -207,18 +207,18 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
                 ' An item shows as checked only when its format is current and the distribution
                 ' view is active. The format alone is not enough, because it stays set while other
                 ' views are shown.
-                DXPopupMenuUtil.AddCheckMenuItem(dropDownMenu, EnumText.DistDisplayFormat(m_Context, format, True), AddressOf PalCheckMenuFitComparison_MenuItemChosen, m_Configuration.DistributionDisplayFormat = format AndAlso m_Configuration.ActiveView = FitResultWindowView.Distribution, isEnabled, beginGroup, format, Nothing)
+                DXPopupMenuUtil.AddCheckMenuItem(dropDownMenu, EnumText.DistDisplayFormat(m_Context, format, True), AddressOf PalCheckMenuFitComparison_MenuItemChosen, m_Configuration.DistributionDisplayFormat = format AndAlso m_Configuration.ActiveView = FitResultWindowView.FitComparison, isEnabled, beginGroup, format, Nothing)
             End Sub
 
         ' Empirical-only and fitted-only apply to continuous input and the bar chart to discrete
         ' input. Simultaneous, overlay and stacked are always enabled.
         Dim continuous As Boolean = Not Me.m_Configuration.FitResults.FitInput.IsDiscrete
-        addFormatItem(DistDisplayFormat.Simultaneous, True, False)
-        addFormatItem(DistDisplayFormat.EmpiricalOnly, continuous, True)
-        addFormatItem(DistDisplayFormat.FittedOnly, continuous, False)
-        addFormatItem(DistDisplayFormat.DiscreteBarChart, Not continuous, False)
-        addFormatItem(DistDisplayFormat.Overlay, True, True)
-        addFormatItem(DistDisplayFormat.Stacked, True, False)
+        addFormatItem(DistDisplayFormat.Density, True, False)
+        addFormatItem(DistDisplayFormat.RelativeFrequency, continuous, True)
+        addFormatItem(DistDisplayFormat.ContinuousFitted, continuous, False)
+        addFormatItem(DistDisplayFormat.DiscreteProbability, Not continuous, False)
+        addFormatItem(DistDisplayFormat.CumulativeAscending, True, True)
+        addFormatItem(DistDisplayFormat.CumulativeDescending, True, False)
     End Sub
 
     Private Sub PalCheckMenuFitComparison_MenuItemChosen(ByVal sender As Object, ByVal e As EventArgs)
@@ -247,8 +247,8 @@ Partial Public Class FitResultsWindow : Inherits GalvatorWindow : Implements Gal
         Dim dropDownMenu As DevExpress.Utils.Menu.DXSubMenuItem = DirectCast(DirectCast(sender, PalCheckMenu).DropDownMenu, DevExpress.Utils.Menu.DXSubMenuItem)
         dropDownMenu.Items.Clear()
         ' The Tag holds the view value, which the chosen-item handler casts back.
-        DXPopupMenuUtil.AddCheckMenuItem(dropDownMenu, Localizer.MenuItemText(PalCheckMenuBootstrapAnalysis, "ParameterConfidenceIntervals", Nothing, Nothing, Nothing), AddressOf PalCheckMenuBootstrapAnalysis_MenuItemChosen, Me.m_Configuration.ActiveView = FitResultWindowView.ParameterConfidenceIntervals, True, False, FitResultWindowView.ParameterConfidenceIntervals, Nothing)
-        DXPopupMenuUtil.AddCheckMenuItem(dropDownMenu, Localizer.MenuItemText(PalCheckMenuBootstrapAnalysis, "GoodnessOfFitStatistics", Nothing, Nothing, Nothing), AddressOf PalCheckMenuBootstrapAnalysis_MenuItemChosen, Me.m_Configuration.ActiveView = FitResultWindowView.GoodnessOfFitStatistics, True, False, FitResultWindowView.GoodnessOfFitStatistics, Nothing)
+        DXPopupMenuUtil.AddCheckMenuItem(dropDownMenu, Localizer.MenuItemText(PalCheckMenuBootstrapAnalysis, "ParameterConfidenceIntervals", Nothing, Nothing, Nothing), AddressOf PalCheckMenuBootstrapAnalysis_MenuItemChosen, Me.m_Configuration.ActiveView = FitResultWindowView.BootstrapConfidenceIntervals, True, False, FitResultWindowView.BootstrapConfidenceIntervals, Nothing)
+        DXPopupMenuUtil.AddCheckMenuItem(dropDownMenu, Localizer.MenuItemText(PalCheckMenuBootstrapAnalysis, "GoodnessOfFitStatistics", Nothing, Nothing, Nothing), AddressOf PalCheckMenuBootstrapAnalysis_MenuItemChosen, Me.m_Configuration.ActiveView = FitResultWindowView.BootstrapGoodnessOfFit, True, False, FitResultWindowView.BootstrapGoodnessOfFit, Nothing)
     End Sub
 
     Private Sub PalCheckMenuBootstrapAnalysis_MenuItemChosen(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -63,12 +63,12 @@ Partial Public Class GraphingPreferencesDialog
         'DX double-click on text to get to the identifier: ProbViewDist
         Localizer.SetControlText(DXLabelDistributionPreferredFormat, Nothing, Nothing, Nothing, Nothing, Nothing)
         'DX Add-in Combos
-        PalEnumComboDistributionPreferredFormat.ConfigureLocalizedEnumItems(m_Context, New Object() {DistDisplayFormat.PDF, DistDisplayFormat.CDF, DistDisplayFormat.TwoTail, DistDisplayFormat.OneTailPlus, DistDisplayFormat.OneTailMinus, DistDisplayFormat.TwoTailInverted})
+        PalEnumComboDistributionPreferredFormat.ConfigureLocalizedEnumItems(m_Context, New Object() {DistDisplayFormat.Automatic, DistDisplayFormat.Density, DistDisplayFormat.RelativeFrequency, DistDisplayFormat.DiscreteProbability, DistDisplayFormat.CumulativeAscending, DistDisplayFormat.CumulativeDescending})
         'DX Display Fitted as (DX-Name = Label-Distribution-Cumulative-Overlay)
         'DX double-click on text to get to the identifier: CumOverlay
         Localizer.SetControlText(DXLabelDistributionCumulativeOverlay, Nothing, Nothing, Nothing, Nothing, Nothing)
         'DX Add-in Combos
-        PalEnumComboDistributionCumulativeOverlay.ConfigureLocalizedEnumItems(m_Context, New Object() {DistSecondaryAxisOverlay.CDF, DistSecondaryAxisOverlay.Percentiles, DistSecondaryAxisOverlay.NoOverlay})
+        PalEnumComboDistributionCumulativeOverlay.ConfigureLocalizedEnumItems(m_Context, New Object() {DistSecondaryAxisOverlay.CumulativeAscending, DistSecondaryAxisOverlay.CumulativeDescending, DistSecondaryAxisOverlay.None})
 
         'DX Number of histogram bins (DX-Name = Label-Distribution-Num-Histogram-Bins)
         'DX double-click on text to get to the identifier: DistBins
@@ -87,7 +87,7 @@ Partial Public Class GraphingPreferencesDialog
         'DX double-click on text to get to the identifier: ColoursDist, DistSensBar
         Localizer.SetControlText(DXCheckDistributionDisplayLegend, Nothing, Nothing, Nothing, Nothing, Nothing)
         'DX Add-in Combos
-        PalEnumComboDistributionLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Normal, GraphLegendView.Moderate, GraphLegendView.Small, GraphLegendView.Tiny})
+        PalEnumComboDistributionLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Simple, GraphLegendView.StatisticsTable, GraphLegendView.StatisticsGrid, GraphLegendView.DataGrid})
         'DX Display legend statistics (DX-Name = Label-Distribution-Legend-Statistics)
         'DX double-click on text to get to the identifier: ColoursDist, DistSensBar
         Localizer.SetControlText(DXLabelDistributionLegendStatistics, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -137,7 +137,7 @@ Partial Public Class GraphingPreferencesDialog
         'DX double-click on text to get to the identifier: TornSensStatsView
         Localizer.SetControlText(DXLabelTornadoSensitivityCalculationMethod, Nothing, Nothing, Nothing, Nothing, Nothing)
         'DX Add-in combos
-        PalEnumComboTornadoSensitivityCalculationMethod.ConfigureLocalizedEnumItems(m_Context, New Object() {SensitivityTornadoFormat.Rank, SensitivityTornadoFormat.Sample, SensitivityTornadoFormat.SampleWithRank, SensitivityTornadoFormat.SampleWithPercentiles, SensitivityTornadoFormat.RankWithPercentiles})
+        PalEnumComboTornadoSensitivityCalculationMethod.ConfigureLocalizedEnumItems(m_Context, New Object() {SensitivityTornadoFormat.RegressionCoefficients, SensitivityTornadoFormat.RegressionMappedValues, SensitivityTornadoFormat.CorrelationCoefficients, SensitivityTornadoFormat.ChangeInOutputStatistic, SensitivityTornadoFormat.ContributionToVariance})
         'DX Sensitivity Details (DX-Name = Button-Tornado-Sensitivity-Details)
         'DX double-click on text to get to the identifier: TornSensRankDist
         Localizer.SetControlText(DXButtonTornadoSensitivityDetails, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -197,12 +197,12 @@ Partial Public Class GraphingPreferencesDialog
         'DX double-click on text to get to the identifier: TrendInner
         Localizer.SetControlText(DXLabelTrendInnerBandStatistic, Nothing, Nothing, Nothing, Nothing, Nothing)
         'DX Add-in Combos
-        PalEnumComboTrendInnerBandStatistic.ConfigureEnumItems(summaryGraphRangeDisplayTextDelegate, New Integer() {SummaryGraphRange.MeanMinusStandardDeviation, SummaryGraphRange.MeanMinusHalfStandardDeviation, SummaryGraphRange.Minimum, SummaryGraphRange.FifthPercentile, SummaryGraphRange.TwentyFifthPercentile, SummaryGraphRange.FiftiethPercentile, SummaryGraphRange.SeventyFifthPercentile, SummaryGraphRange.NinetyFifthPercentile})
+        PalEnumComboTrendInnerBandStatistic.ConfigureEnumItems(summaryGraphRangeDisplayTextDelegate, New Integer() {SummaryGraphRange.P25P75, SummaryGraphRange.P10P90, SummaryGraphRange.P5P95, SummaryGraphRange.P1P99, SummaryGraphRange.MinMax, SummaryGraphRange.SD1, SummaryGraphRange.SD2, SummaryGraphRange.SD3})
         'DX Outer Band (DX-Name = Label-Trend-Outer-Band-Statistic)
         'DX double-click on text to get to the identifier: TrendOuter
         Localizer.SetControlText(DXLabelTrendOuterBandStatistic, Nothing, Nothing, Nothing, Nothing, Nothing)
         'DX Add-in Combos
-        PalEnumComboTrendOuterBandStatistic.ConfigureEnumItems(summaryGraphRangeDisplayTextDelegate, New Integer() {SummaryGraphRange.MeanMinusStandardDeviation, SummaryGraphRange.MeanMinusHalfStandardDeviation, SummaryGraphRange.Minimum, SummaryGraphRange.FifthPercentile, SummaryGraphRange.TwentyFifthPercentile, SummaryGraphRange.FiftiethPercentile, SummaryGraphRange.SeventyFifthPercentile, SummaryGraphRange.NinetyFifthPercentile})
+        PalEnumComboTrendOuterBandStatistic.ConfigureEnumItems(summaryGraphRangeDisplayTextDelegate, New Integer() {SummaryGraphRange.P25P75, SummaryGraphRange.P10P90, SummaryGraphRange.P5P95, SummaryGraphRange.P1P99, SummaryGraphRange.MinMax, SummaryGraphRange.SD1, SummaryGraphRange.SD2, SummaryGraphRange.SD3})
 
         'DX Trend Display (DX-Name = Group-Trend-Display)
         Localizer.SetControlText(DXGroupTrendDisplay, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -229,7 +229,7 @@ Partial Public Class GraphingPreferencesDialog
 
         'DX Scatter tab page (Scatter tab, DXTabIndex = 4)
         'DX Note that the Scatter tab page is licensed under PalPack feature 34 (Pack_ScatterPlot). Accordingly:
-        DXTabPageScatter.PageEnabled = m_Context.PackFeatureIsLicensed(PackFeature.Pack_ScatterPlot)
+        DXTabPageScatter.PageEnabled = m_Context.PackFeatureIsLicensed(PackFeature.PackScatterPlots)
         ' On an unlicensed page none of the captions, legend combos or default-colour captions
         ' below are set. The only change is the licensing note. Code that later reads these
         ' controls cannot assume they were configured.
@@ -254,7 +254,7 @@ Partial Public Class GraphingPreferencesDialog
             'DX double-click on text to get to the identifier: ScatterLegend
             Localizer.SetControlText(DXCheckScatterDisplayLegend, Nothing, Nothing, Nothing, Nothing, Nothing)
             'DX Add-in combos
-            PalEnumComboScatterLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Normal, GraphLegendView.Moderate, GraphLegendView.Small, GraphLegendView.Tiny})
+            PalEnumComboScatterLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Simple, GraphLegendView.StatisticsTable, GraphLegendView.StatisticsGrid, GraphLegendView.DataGrid})
 
             'DX Add-in Colors
             PalColorScatterNormal.SetDefaultColorButtonCaption(DefaultButtonCaption)
@@ -315,7 +315,7 @@ Partial Public Class GraphingPreferencesDialog
             Localizer.SetControlText(DXCheckBoxplotDisplayOutliers, Nothing, Nothing, Nothing, Nothing, Nothing)
             'DX Add-in comnbos
             'DX for the Legend View combo, the first enum value when combined with a legend title is squeezing out all the detailed information.
-            PalEnumComboBoxplotLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Normal, GraphLegendView.Small, GraphLegendView.Tiny})
+            PalEnumComboBoxplotLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Simple, GraphLegendView.StatisticsTable, GraphLegendView.StatisticsGrid})
 
             'DX Add-in Colors
             PalColorBoxplotBoxFill.SetDefaultColorButtonCaption(DefaultButtonCaption)
@@ -351,7 +351,7 @@ Partial Public Class GraphingPreferencesDialog
             Localizer.SetControlText(DXCheckLetterValueDisplayCenterlineLabels, Nothing, Nothing, Nothing, Nothing, Nothing)
             'DX Add-in comnbos
             'DX for the Legend View combo, the first enum value when combined with a legend title is squeezing out all the detailed information.
-            PalEnumComboLetterValueLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Normal, GraphLegendView.Small, GraphLegendView.Tiny})
+            PalEnumComboLetterValueLegendView.ConfigureLocalizedEnumItems(m_Context, New Object() {GraphLegendView.Simple, GraphLegendView.StatisticsTable, GraphLegendView.StatisticsGrid})
 
             'DX Add-in Colors
             PalColorLetterValueBoxFill.SetDefaultColorButtonCaption(DefaultButtonCaption)
@@ -433,12 +433,12 @@ Partial Public Class GraphingPreferencesDialog
                 PalComboGanttStartPTail.Properties.Items.AddRange(New Object() {"1%", "5%", "10%", "25%", "50%"})
                 ' The text is read as a fraction bounded to 0–1 and shown as a percentage, so
                 ' "5%" stands for 0.05. Percent entry is always accepted for this field.
-                PalComboGanttStartPTail.Manager.ConfigureDoubleField(m_Context, Localizer.ValidationName(PalComboGanttStartPTail), TextManagerPercentSupport.Always, 0, 1, False)
+                PalComboGanttStartPTail.Manager.ConfigureDoubleField(m_Context, Localizer.ValidationName(PalComboGanttStartPTail), TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False)
                 ' The finish presets begin at 50%, the value where the start presets end.
                 PalComboGanttFinishPTail.Properties.Items.AddRange(New Object() {"50%", "75%", "90%", "95%", "99%"})
                 ' The finish tail has the same 0–1 fractional range and percent handling as
                 ' the start tail. The bounds are configured separately on each field.
-                PalComboGanttFinishPTail.Manager.ConfigureDoubleField(m_Context, Localizer.ValidationName(PalComboGanttFinishPTail), TextManagerPercentSupport.Always, 0, 1, False)
+                PalComboGanttFinishPTail.Manager.ConfigureDoubleField(m_Context, Localizer.ValidationName(PalComboGanttFinishPTail), TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False)
 
                 'DX Gantt Display (DX-Name = Group-Gantt-Display)
                 Localizer.SetControlText(DXGroupGanttDisplay, Nothing, Nothing, Nothing, Nothing, Nothing)

@@ -36,14 +36,14 @@ Partial Public Class GraphingPreferencesDialog
                 ' this dialog.
                 PalColorDistributionSimulatedInput.DefaultColor = .AutomaticColor(Main.AutomaticGraphColor.DistSimulatedInput)
                 PalColorDistributionInputOverlay.DefaultColor = .AutomaticColor(Main.AutomaticGraphColor.DistInputOverlay)
-                PalColorDistributionTheoretical.DefaultColor = .AutomaticColor(Main.AutomaticGraphColor.DistTheoretical)
+                PalColorDistributionTheoretical.DefaultColor = .AutomaticColor(Main.AutomaticGraphColor.DistTheoreticalDistribution)
                 PalColorDistributionRISKOptimizerOriginal.DefaultColor = .AutomaticColor(Main.AutomaticGraphColor.DistRISKOptimizerOriginal)
 
                 '// Explicit color
                 PalColorDistributionSimulatedOutput.Color = .AutomaticColor(Main.AutomaticGraphColor.DistSimulatedOutput, False)
                 PalColorDistributionSimulatedInput.Color = .AutomaticColor(Main.AutomaticGraphColor.DistSimulatedInput, False)
                 PalColorDistributionInputOverlay.Color = .AutomaticColor(Main.AutomaticGraphColor.DistInputOverlay, False)
-                PalColorDistributionTheoretical.Color = .AutomaticColor(Main.AutomaticGraphColor.DistTheoretical, False)
+                PalColorDistributionTheoretical.Color = .AutomaticColor(Main.AutomaticGraphColor.DistTheoreticalDistribution, False)
                 PalColorDistributionRISKOptimizerOriginal.Color = .AutomaticColor(Main.AutomaticGraphColor.DistRISKOptimizerOriginal, False)
 
                 PalEnumComboDistributionPreferredFormat.SelectedEnum = .DistPreferredFormat
@@ -75,7 +75,7 @@ Partial Public Class GraphingPreferencesDialog
                 ' of None shows an unchecked box with Top selected, and saving without changes
                 ' writes None back.
                 PalEnumComboDistributionLegendView.SelectedEnum = If(.DistLegendView = Main.GraphLegendView.None,
-                                                                     CInt(Main.GraphLegendView.Top), CInt(.DistLegendView))
+                                                                     CInt(Main.GraphLegendView.StatisticsGrid), CInt(.DistLegendView))
 
                 PalDistLegendStatisticsEditor.PopupInfo.LegendStatisticsDefinition = .DistLegendTableDefinition
                 DXCheckDistributionDisplayMarkers.Checked = .DistMarkersEnabled
@@ -148,7 +148,7 @@ Partial Public Class GraphingPreferencesDialog
                     ' Same mapping as the distribution legend: None clears the check box and
                     ' shows Top.
                     PalEnumComboScatterLegendView.SelectedEnum = If(.ScatterLegendView = Main.GraphLegendView.None,
-                                                                    CInt(Main.GraphLegendView.Top),
+                                                                    CInt(Main.GraphLegendView.StatisticsGrid),
                                                                     CInt(.ScatterLegendView))
                 End If
 
@@ -172,7 +172,7 @@ Partial Public Class GraphingPreferencesDialog
                     ' the legend view.
                     PalEnumComboBoxplotLegendView.SelectedEnum =
                         If(.BoxPlotLegendView = Main.GraphLegendView.None,
-                           CInt(Main.GraphLegendView.Bottom),
+                           CInt(Main.GraphLegendView.Simple),
                            CInt(.BoxPlotLegendView))
                 End If
 
@@ -188,7 +188,7 @@ Partial Public Class GraphingPreferencesDialog
                     ' LetterValueDisplayLegend.
                     PalEnumComboLetterValueLegendView.SelectedEnum =
                         If(.LetterValueLegendView = Main.GraphLegendView.None,
-                           CInt(Main.GraphLegendView.Bottom),
+                           CInt(Main.GraphLegendView.Simple),
                            CInt(.LetterValueLegendView))
                 End If
 
@@ -203,6 +203,7 @@ Partial Public Class GraphingPreferencesDialog
                     ' It is applied to its check box only after every Gantt color is in place.
                     Dim verifiedOriginalSemiTransparentColorsDisplay As Boolean
                     verifiedOriginalSemiTransparentColorsDisplay = .GanttSemiTransparentColors
+                    m_GanttPreferences = p_Preferences
 
                     '// Because of the need to verify original SemiTransparentColorsDisplay,
                     '// this procedure cannot be called before verification of semitransparency
@@ -279,7 +280,7 @@ Partial Public Class GraphingPreferencesDialog
             .AutomaticColor(Main.AutomaticGraphColor.DistSimulatedOutput, False) = PalColorDistributionSimulatedOutput.Color
             .AutomaticColor(Main.AutomaticGraphColor.DistSimulatedInput, False) = PalColorDistributionSimulatedInput.Color
             .AutomaticColor(Main.AutomaticGraphColor.DistInputOverlay, False) = PalColorDistributionInputOverlay.Color
-            .AutomaticColor(Main.AutomaticGraphColor.DistTheoretical, False) = PalColorDistributionTheoretical.Color
+            .AutomaticColor(Main.AutomaticGraphColor.DistTheoreticalDistribution, False) = PalColorDistributionTheoretical.Color
             .AutomaticColor(Main.AutomaticGraphColor.DistRISKOptimizerOriginal, False) = PalColorDistributionRISKOptimizerOriginal.Color
 
             ' CType from the combo's integer to an enum does not check that the value is a

@@ -34,13 +34,13 @@ Partial Public Class GraphingPreferencesDialog
             ' overlay choice is not kept.
             If isAggregateDisplayMode Then
                 ' If we are displaying in aggregate mode, the cumulative percentiles overlay is disabled, and turned off.
-                PalEnumComboDistributionCumulativeOverlay.SelectedEnum = CType(Distribution3DOverlay.NONE, Int32)
+                PalEnumComboDistributionCumulativeOverlay.SelectedEnum = CType(DistSecondaryAxisOverlay.None, Int32)
             End If
             PalDistDelimiterEditor.Enabled = DXCheckDistributionDisplayDelimiters.Checked
             PalEnumComboDistributionLegendView.Enabled = DXCheckDistributionDisplayLegend.Checked
             ' The legend statistics editor is usable only when the legend is shown and its view is
             ' STATS.
-            PalDistLegendStatisticsEditor.Enabled = (DXCheckDistributionDisplayLegend.Checked AndAlso CType(PalEnumComboDistributionLegendView.SelectedEnum, SummaryGraphLegendView) = SummaryGraphLegendView.STATS)
+            PalDistLegendStatisticsEditor.Enabled = (DXCheckDistributionDisplayLegend.Checked AndAlso CType(PalEnumComboDistributionLegendView.SelectedEnum, GraphLegendView) = GraphLegendView.StatisticsTable)
             PalDistMarkedValuesEditor.Enabled = DXCheckDistributionDisplayMarkers.Checked
 
             ' The calculation-method combo is rewritten from m_DefaultSensitivitySettings on every
@@ -57,8 +57,8 @@ Partial Public Class GraphingPreferencesDialog
             ' the error raised on OK stay consistent only while both are changed together.
             Dim isWarningVisible As Boolean
             Select Case m_DefaultSensitivitySettings.CalculationMethod
-                Case SensitivityTornadoFormat.REGRESSION : isWarningVisible = Not RegressionMappedValuesSupported
-                Case SensitivityTornadoFormat.VARIANCE : isWarningVisible = Not ContributionToVarianceSupported
+                Case SensitivityTornadoFormat.RegressionMappedValues : isWarningVisible = Not RegressionMappedValuesSupported
+                Case SensitivityTornadoFormat.ContributionToVariance : isWarningVisible = Not ContributionToVarianceSupported
                 Case Else : isWarningVisible = False
             End Select
             ' The complementary tornado colour and its label are enabled only when the
@@ -144,10 +144,10 @@ Partial Public Class GraphingPreferencesDialog
         Dim p_OuterBandSetting As SummaryGraphRange = CType(PalEnumComboTrendOuterBandStatistic.SelectedEnum, SummaryGraphRange)
         ' Inner and outer trend bands are compared only when both lie on the same side of TEN.
         ' When one is below TEN and the other is at or above it, no ordering is enforced.
-        If (p_InnerBandSetting >= SummaryGraphRange.TEN _
-            And p_OuterBandSetting >= SummaryGraphRange.TEN) _
-            Or (p_InnerBandSetting < SummaryGraphRange.TEN _
-            And p_OuterBandSetting < SummaryGraphRange.TEN) Then
+        If (p_InnerBandSetting >= SummaryGraphRange.SD1 _
+            And p_OuterBandSetting >= SummaryGraphRange.SD1) _
+            Or (p_InnerBandSetting < SummaryGraphRange.SD1 _
+            And p_OuterBandSetting < SummaryGraphRange.SD1) Then
             ' Equal inner and outer bands are rejected as well as reversed ones.
             If (p_InnerBandSetting >= p_OuterBandSetting) Then
                 m_Context.DisplayFormError(Me, Localizer.Message("OuterBandMustBeLargerThanInnerBand"), PalEnumComboTrendOuterBandStatistic)
@@ -156,8 +156,8 @@ Partial Public Class GraphingPreferencesDialog
         End If
         Dim historicallyIsNotSupported As Boolean
         Select Case CType(PalEnumComboTornadoSensitivityCalculationMethod.SelectedEnum, SensitivityTornadoFormat)
-            Case SensitivityTornadoFormat.REGRESSION : historicallyIsNotSupported = Not RegressionMappedValuesSupported
-            Case SensitivityTornadoFormat.VARIANCE : historicallyIsNotSupported = Not ContributionToVarianceSupported
+            Case SensitivityTornadoFormat.RegressionMappedValues : historicallyIsNotSupported = Not RegressionMappedValuesSupported
+            Case SensitivityTornadoFormat.ContributionToVariance : historicallyIsNotSupported = Not ContributionToVarianceSupported
             Case Else : historicallyIsNotSupported = False
         End Select
         If historicallyIsNotSupported Then
@@ -300,7 +300,7 @@ Partial Public Class GraphingPreferencesDialog
     Public Sub PalComboDistNumHistogramBins_Initialize()
         With PalEnumComboDistributionNumHistogramBins.Properties.Items
             .Clear()
-            .Add(m_Context.CommonString(CommonString.Auto))
+            .Add(m_Context.CommonString(CommonString.Automatic))
             .AddRange(New Object() {"5", "10", "20", "40", "80", "100", "200"})
         End With
         ' DropDownRows equals the item count so the whole list shows without scrolling.

@@ -38,12 +38,12 @@ Partial Public Class ModelListDialog
         If p_Workbook Is Nothing Then
             For Each l_ReportType In p_ReportTypes
                 Select Case l_ReportType
-                    Case FunctionSwapReportType.Input
+                    Case FunctionSwapReportType.SwappedInputs
                         RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.Inputs)
-                    Case FunctionSwapReportType.Output
+                    Case FunctionSwapReportType.SwappedOutputs
                         RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.Outputs)
-                    Case FunctionSwapReportType.StatFunction
-                        RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.Statistics)
+                    Case FunctionSwapReportType.SwappedStatisticFunctions
+                        RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.StatisticFunctions)
                 End Select
                 ' The grid is read after DisplayModeChanged is raised, so which view is
                 ' exported depends on the display mode the handler leaves active.
@@ -67,12 +67,12 @@ Partial Public Class ModelListDialog
 
                 For Each l_ReportType In p_ReportTypes
                     Select Case l_ReportType
-                        Case FunctionSwapReportType.Input
+                        Case FunctionSwapReportType.SwappedInputs
                             RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.Inputs)
-                        Case FunctionSwapReportType.Output
+                        Case FunctionSwapReportType.SwappedOutputs
                             RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.Outputs)
-                        Case FunctionSwapReportType.StatFunction
-                            RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.Statistics)
+                        Case FunctionSwapReportType.SwappedStatisticFunctions
+                            RaiseEvent DisplayModeChanged(ModelListDialogDisplayMode.StatisticFunctions)
                     End Select
                     Dim l_GV = GetActiveGridView()
                     With l_GV
@@ -137,7 +137,7 @@ Partial Public Class ModelListDialog
                 ' the caption. When the caption does not parse, NaN comes back and the header
                 ' stays as plain text.
                 Dim l_Cap = s.Columns.ColumnByFieldName(e.ColumnFieldName).Caption
-                Dim l_Value As Double = UnformatPercentileLabel(l_Cap)
+                Dim l_Value As Double = UnformatPercentileLabel(l_Cap, Context.Preferences.CumulativeDescendingPercentiles)
 
                 If Not Double.IsNaN(l_Value) Then
 
@@ -192,15 +192,15 @@ Partial Public Class ModelListDialog
             ' The heading submenu is enabled only while the Category field is grouped and
             ' visible.
             Dim l_HeadingMenu = AddSubMenu(l_Menu, l_HeadingType, l_Category.GroupEnabled And l_Category.Visible, False, Nothing)
-            AddCheckMenuItem(l_HeadingMenu, Me.Localizer.MenuItemText(l_DropDown, "RowHeading"), Sub() DefaultHeadingTypeChanged(l_OutputHeading, HeadingType.Row), If(l_OutputHeading, DialogConfiguration.DefaultOutputRangeType = HeadingType.Row, DialogConfiguration.DefaultInputCategoryType = HeadingType.Row), True)
-            AddCheckMenuItem(l_HeadingMenu, Me.Localizer.MenuItemText(l_DropDown, "ColumnHeading"), Sub() DefaultHeadingTypeChanged(l_OutputHeading, HeadingType.Col), If(l_OutputHeading, DialogConfiguration.DefaultOutputRangeType = HeadingType.Col, DialogConfiguration.DefaultInputCategoryType = HeadingType.Col), True)
+            AddCheckMenuItem(l_HeadingMenu, Me.Localizer.MenuItemText(l_DropDown, "RowHeading"), Sub() DefaultHeadingTypeChanged(l_OutputHeading, HeadingType.RowHeading), If(l_OutputHeading, DialogConfiguration.DefaultOutputRangeType = HeadingType.RowHeading, DialogConfiguration.DefaultInputCategoryType = HeadingType.RowHeading), True)
+            AddCheckMenuItem(l_HeadingMenu, Me.Localizer.MenuItemText(l_DropDown, "ColumnHeading"), Sub() DefaultHeadingTypeChanged(l_OutputHeading, HeadingType.ColumnHeading), If(l_OutputHeading, DialogConfiguration.DefaultOutputRangeType = HeadingType.ColumnHeading, DialogConfiguration.DefaultInputCategoryType = HeadingType.ColumnHeading), True)
             AddCheckMenuItem(l_HeadingMenu, Me.Localizer.MenuItemText(l_DropDown, "UserDefined"), Sub() DefaultHeadingTypeChanged(l_OutputHeading, HeadingType.UserDefined), If(l_OutputHeading, DialogConfiguration.DefaultOutputRangeType = HeadingType.UserDefined, DialogConfiguration.DefaultInputCategoryType = HeadingType.UserDefined), True)
 
         End If
 
         ' The grouping submenu is hidden in Correlations mode and disabled when the fields do
         ' not allow grouping.
-        Dim l_Menu2 = AddSubMenu(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Grouping, Nothing, Nothing, Nothing), l_Fields.AllowGroup, l_DisplayMode <> ModelListDialogDisplayMode.Correlations)
+        Dim l_Menu2 = AddSubMenu(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.GroupRowsBy, Nothing, Nothing, Nothing), l_Fields.AllowGroup, l_DisplayMode <> ModelListDialogDisplayMode.Correlations)
 
         For Each l_Info In l_Fields.GroupFields
 
@@ -210,7 +210,7 @@ Partial Public Class ModelListDialog
 
         Next
 
-        AddMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.ToggleFind, Nothing, Nothing, Nothing), Sub() ToggleFind(), l_Fields.AllowGroup)
+        AddMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Find, Nothing, Nothing, Nothing), Sub() ToggleFind(), l_Fields.AllowGroup)
         AddMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.LayoutEditor, Nothing, Nothing, Nothing), Sub() DisplayLayoutEditor(), l_Fields.AllowGroup)
         AddCheckMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.PercentValues, Nothing, Nothing, Nothing), Sub() TogglePercentileValues(), GetActiveGridView.IsFindPanelVisible, GetActiveGridView.OptionsFind.AllowFindPanel, True)
 
@@ -257,33 +257,33 @@ Partial Public Class ModelListDialog
                     Dim l_IsRiskMake = l_Input.IsRiskMakeInput
                     ' Each correlation item applies only to the method the input already uses.
                     ' When neither method is set, only the create items are offered.
-                    Dim l_CMEnabled = l_IsCorrelatable AndAlso l_Input.CorrelationMethod = CorrelationMethod.CorrelationMatrix
+                    Dim l_CMEnabled = l_IsCorrelatable AndAlso l_Input.CorrelationMethod = CorrelationMethod.Matrix
                     Dim l_CCEnabled = l_IsCorrelatable AndAlso l_Input.CorrelationMethod = CorrelationMethod.Copula
 
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EditInUI(BuildExcelP), l_IsEditable)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EnterEditMode(), l_IsEditable)
                     ' Editing the function in Excel is blocked for cells in the SRA model.
                     AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditFunctionInExcel"), Sub() EditFunction(), (l_IsSampleable OrElse l_IsWIAAllowed) And Not l_IsSRACell)
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() RemoveInput(), True)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() DeleteSelection(), True)
                     ' Lock sampling is disabled for RiskMake inputs even when they can be
                     ' sampled.
                     AddCheckMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "LockInputSampling"), Sub() ToggleLock(), l_HasLock, l_IsSampleable And Not l_IsRiskMake, True)
                     AddCheckMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "CollectDistributionSamples"), Sub() ToggleCollect(), l_HasCollect, l_IsSampleable)
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "AssignToCategory"), Sub() AssignToCategory(), l_IsSampleable And Not l_IsSRACell)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "AssignToCategory"), Sub() CategorizeInputs(), l_IsSampleable And Not l_IsSRACell)
                     AddCheckMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "MultiWay"), Sub() ToggleMultiway(), l_IsMultiway, l_IsWIAAllowed)
                     Dim l_CorrelateMenu = AddSubMenu(p_Menu, Localizer.SubmenuHeadingText(DXDropDownButtonEdit, "Correlate"), l_IsCorrelatable, True)
                     If l_CMEnabled Then
                         AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditCorrelationMatrix"), Sub() EditCorrelationMatrix(), True)
                     End If
                     If l_CCEnabled Then
-                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditCopula"), Sub() EditCopula(), True)
+                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditCopula"), Sub() EditCorrelations(), True)
                     End If
                     If l_CMEnabled Or l_CCEnabled Then
-                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "RemoveInput"), Sub() RemoveFromCorrelation(), True)
+                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "RemoveInput"), Sub() UncorrelateInputs(), True)
                     End If
 
                     If Not l_CMEnabled And Not l_CCEnabled Then
-                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "CreateNewCorrelationMatrix"), Sub() CreateCorrelationMatrix(), True)
-                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "CreateNewCopula"), Sub() CreateCopula(), True)
+                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "CreateNewCorrelationMatrix"), Sub() CorrelateInputsWithMatrix(), True)
+                        AddMenuItem(l_CorrelateMenu, Localizer.MenuItemText(DXDropDownButtonEdit, "CreateNewCopula"), Sub() CorrelateInputsWithCopula(), True)
                     End If
 
                 End If
@@ -296,13 +296,13 @@ Partial Public Class ModelListDialog
 
                     Dim l_IsSRACell = False
                     RaiseEvent CheckIfRangeIsInSRAModel(l_Output.Cell, l_IsSRACell)
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EditInUI(BuildExcelP), True)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EnterEditMode(), True)
                     AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditFunctionInExcel"), Sub() EditFunction(), Not l_IsSRACell)
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() RemoveOutput, True)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() DeleteSelection(), True)
 
                 End If
 
-            Case ModelListDialogDisplayMode.Statistics
+            Case ModelListDialogDisplayMode.StatisticFunctions
 
                 Dim l_StatFunction = Context.ModelScan.GetModelStatFunction(SelectedStatFunctionIndices.FirstOrDefault)
 
@@ -310,16 +310,16 @@ Partial Public Class ModelListDialog
 
                     Dim l_IsSRACell = False
                     RaiseEvent CheckIfRangeIsInSRAModel(l_StatFunction.Cell, l_IsSRACell)
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EditInUI(BuildExcelP), True)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EnterEditMode(), True)
                     AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditFunctionInExcel"), Sub() EditFunction(), Not l_IsSRACell)
-                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() RemoveStatFunction, True)
+                    AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() DeleteSelection(), True)
 
                 End If
 
             Case ModelListDialogDisplayMode.Correlations
 
-                AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EditSelectedIssues(), True)
-                AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() RemoveIssue, True)
+                AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "EditInAtRISK"), Sub() EnterEditMode(), True)
+                AddMenuItem(p_Menu, Localizer.MenuItemText(DXDropDownButtonEdit, "Remove"), Sub() DeleteSelection(), True)
 
         End Select
 

@@ -42,13 +42,13 @@ Partial Public Class ModelListDialog
                     If Context.ModelScan.ErrorScanningEnabled AndAlso .HasErrors Then
                         l_InputErrorMessage = GetInputErrorMessage(p_Input, False)
                         l_Collection = New RiskTableStatusItemCollection
-                        l_Collection.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.ErrorD, l_InputErrorMessage))
+                        l_Collection.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.[Error], l_InputErrorMessage))
                     End If
                     If .HasLock Then
                         If l_Collection Is Nothing Then
                             l_Collection = New RiskTableStatusItemCollection
                         End If
-                        l_Collection.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.LockD))
+                        l_Collection.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.Lock))
                     End If
                     ' Returns Nothing rather than an empty collection, so inputs with no errors or
                     ' locks get an empty status cell.
@@ -56,7 +56,7 @@ Partial Public Class ModelListDialog
                               Nothing, l_Collection)
 
                 Case "Workbook"
-                    Return .ExcelCellAddressDisplayText(ExcelCellAddressQualification.Qualify_WorkbookName)
+                    Return .ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.OnlyWorkbook)
 
                 Case "Category"
                     Dim category As String = .Category(DialogConfiguration.DefaultInputCategoryType)
@@ -68,10 +68,10 @@ Partial Public Class ModelListDialog
                     Return .Name
 
                 Case "Worksheet"
-                    Return .ExcelCellAddressDisplayText(ExcelCellAddressQualification.Qualify_WorksheetName)
+                    Return .ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.OnlyWorksheet)
 
                 Case "Cell"
-                    Return .ExcelCellAddressDisplayText(ExcelCellAddressQualification.Qualify_None)
+                    Return .ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell)
 
                 Case "Graph"
                     ' set the image size
@@ -98,7 +98,7 @@ Partial Public Class ModelListDialog
                     l_Value = .Statistic(DistributionStatistic.Median)
 
                 Case "StdDeviation"
-                    l_Value = .Statistic(DistributionStatistic.StandardDeviation)
+                    l_Value = .Statistic(DistributionStatistic.StdDeviation)
 
                 Case "Variance"
                     l_Value = .Statistic(DistributionStatistic.Variance)
@@ -128,7 +128,7 @@ Partial Public Class ModelListDialog
         ' "not applicable" text. Infinities are returned as text and finite values stay as boxed
         ' Doubles, so a numeric cell holds either a number or a string.
         If Double.IsNaN(l_Value) Then
-            Return Context.CommonString(CommonString.NotApplicable)
+            Return Context.CommonString(CommonString.NA)
         ElseIf Double.IsNegativeInfinity(l_Value) Or _
                Double.IsPositiveInfinity(l_Value) Then
             Return l_Value.ToString
@@ -161,7 +161,7 @@ Partial Public Class ModelListDialog
                 Case "Median"
                     l_StringFormat = l_NumberFormatter.FormatStatistic(p_Value, DistributionStatistic.Median)
                 Case "StdDeviation"
-                    l_StringFormat = l_NumberFormatter.FormatStatistic(p_Value, DistributionStatistic.StandardDeviation)
+                    l_StringFormat = l_NumberFormatter.FormatStatistic(p_Value, DistributionStatistic.StdDeviation)
                 Case "Variance"
                     l_StringFormat = l_NumberFormatter.FormatStatistic(p_Value, DistributionStatistic.Variance)
                 Case "Skewness"
@@ -204,7 +204,7 @@ Partial Public Class ModelListDialog
                 Case "Median"
                     l_StringFormat = l_NumberFormatter.ExcelNumberFormatEquivalent(p_Value, DistributionStatistic.Median)
                 Case "StdDeviation"
-                    l_StringFormat = l_NumberFormatter.ExcelNumberFormatEquivalent(p_Value, DistributionStatistic.StandardDeviation)
+                    l_StringFormat = l_NumberFormatter.ExcelNumberFormatEquivalent(p_Value, DistributionStatistic.StdDeviation)
                 Case "Variance"
                     l_StringFormat = l_NumberFormatter.ExcelNumberFormatEquivalent(p_Value, DistributionStatistic.Variance)
                 Case "Skewness"
@@ -234,13 +234,13 @@ Partial Public Class ModelListDialog
         Dim l_Row As Integer
 
         Select Case p_DisplayMode
-            Case ModelListDialogDisplayMode.InputDist
+            Case ModelListDialogDisplayMode.Inputs
                 l_Row = m_FocusedInputIndex
-            Case ModelListDialogDisplayMode.OutputDist
+            Case ModelListDialogDisplayMode.Outputs
                 l_Row = m_FocusedOutputIndex
-            Case ModelListDialogDisplayMode.StatFunction
+            Case ModelListDialogDisplayMode.StatisticFunctions
                 l_Row = m_FocusedStatFunctionIndex
-            Case ModelListDialogDisplayMode.Corr
+            Case ModelListDialogDisplayMode.Correlations
 
                 ' In correlation mode the detail view lists inputs, so it shares the focused input
                 ' index with the InputDist view. The master view keeps its own
@@ -277,16 +277,16 @@ Partial Public Class ModelListDialog
             Dim l_Index As Integer = p_GridView.GetDataSourceRowIndex(l_RowHandle)
 
             Select Case p_DisplayMode
-                Case ModelListDialogDisplayMode.InputDist
+                Case ModelListDialogDisplayMode.Inputs
                     m_FocusedInputIndex = l_Index
                     RaiseEvent FocusInputChanged(l_Index)
-                Case ModelListDialogDisplayMode.OutputDist
+                Case ModelListDialogDisplayMode.Outputs
                     m_FocusedOutputIndex = l_Index
                     RaiseEvent FocusOutputChanged(l_Index)
-                Case ModelListDialogDisplayMode.StatFunction
+                Case ModelListDialogDisplayMode.StatisticFunctions
                     m_FocusedStatFunctionIndex = l_Index
                     RaiseEvent FocusStatFunctionChanged(l_Index)
-                Case ModelListDialogDisplayMode.Corr
+                Case ModelListDialogDisplayMode.Correlations
                     If p_GridView.IsDetailView Then
                         m_FocusedInputIndex = l_Index
                         RaiseEvent FocusInputChanged(l_Index)
@@ -321,11 +321,11 @@ Partial Public Class ModelListDialog
     End Sub
 
     Private Sub ReportActiveWorkbook_Click(sender As Object, e As EventArgs)
-        RaiseEvent GenerateReportRequested(ReportDestinationType.ExcelActiveWorkbook)
+        RaiseEvent GenerateReportRequested(ReportDestinationType.Worksheet)
     End Sub
 
     Private Sub ReportNewWorkbook_Click(sender As Object, e As EventArgs)
-        RaiseEvent GenerateReportRequested(ReportDestinationType.ExcelNewWorkbook)
+        RaiseEvent GenerateReportRequested(ReportDestinationType.Worksheet)
     End Sub
 
     Private Sub ShowTableSettings()
@@ -353,11 +353,11 @@ Partial Public Class ModelListDialog
     ''' Always enters correlation edit mode, whatever the current display mode is.
     ''' </summary>
     Private Sub EditCorrelationMatrix()
-        RaiseEvent EditModeEntered(ModelListDialogDisplayMode.Corr)
+        RaiseEvent EditModeEntered(ModelListDialogDisplayMode.Correlations)
     End Sub
 
     Private Sub EditCorrelations()
-        RaiseEvent EditModeEntered(ModelListDialogDisplayMode.Corr)
+        RaiseEvent EditModeEntered(ModelListDialogDisplayMode.Correlations)
     End Sub
 
     Private Sub UncorrelateInputs()

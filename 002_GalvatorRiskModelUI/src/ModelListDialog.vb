@@ -55,7 +55,7 @@ Partial Public Class ModelListDialog
 
 	Public ReadOnly Property SelectedCorrInstanceIndices As IEnumerable(Of Integer) Implements IModelListDialog.SelectedCorrInstanceIndices
 		Get
-			Return GetSelectedIndicesFromGridView(ModelListDialogDisplayMode.CorrelationMatrix)
+			Return GetSelectedIndicesFromGridView(ModelListDialogDisplayMode.Correlations)
 		End Get
 	End Property
 
@@ -81,7 +81,7 @@ Partial Public Class ModelListDialog
 			' exists but has no rows in it. If that is the case, update the table first, then activate the extension and
 			' reset the focused row. (Activating the extension changes the focused row index, which will then close the 
 			' just-opened extension when the datasource updates.)
-			If DialogConfiguration.DisplayMode = ModelListDialogDisplayMode.CorrelationMatrix Then
+			If DialogConfiguration.DisplayMode = ModelListDialogDisplayMode.Correlations Then
 				' Captured before the detail table is updated, because that update and the
 				' expansion below can move the master view's focus.
 				Dim l_FocusedRowIndex As Integer = l_ActiveGridView.FocusedRowHandle
@@ -181,12 +181,12 @@ Partial Public Class ModelListDialog
 
 		Dim l_Message As String = Nothing
 
-		If l_StdExcelFuncTranslator.ErrType = DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.ErrorType.BadArguments Then
+		If l_StdExcelFuncTranslator.ErrType = DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.ErrorType.BadArgs Then
 
 			For Each l_BadArgInfo As DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo In l_StdExcelFuncTranslator.BadArgsInfo
 				Dim l_SingleMessage As String
 				Select Case l_BadArgInfo.ErrType
-					Case DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.ArgNotPresent
+					Case DT.Simulation.Excel.RunningExcelSimLibContext.DistributionErrInfo.BadArgInfo.ArgErrorType.Missing
 						' ArgNum is zero-based and shown one-based, so ArgNum 0 is reported as
 						' argument "1".
 						l_SingleMessage = Localizer.MiscText("InputArgumentXisMissing", (l_BadArgInfo.ArgNum + 1).ToString, l_BadArgInfo.Name, l_BadArgInfo.Description)
@@ -256,7 +256,7 @@ Partial Public Class ModelListDialog
 		InitializeDropDownButton(Me.DXDropDownButtonEdit, SVGButtonImage.RiskDistributionSettings,
 				Localizer.ControlToolTip(Me.DXDropDownButtonEdit, Nothing, Nothing, Nothing, Nothing), Nothing)
 
-		InitializeStandardDropDownButton(Me.DXDropDownButtonSettings, StandardDropDownButton.ViewSettings, Nothing)
+		InitializeStandardDropDownButton(Me.DXDropDownButtonSettings, StandardDropDownButton.Settings, Nothing)
 		InitializeStandardDropDownButton(Me.DXDropDownButtonExport, StandardDropDownButton.Export, Nothing)
 
 		InitializeCheckButton(Me.DXCheckButtonIssuesView, SVGButtonImage.IssuesView,
@@ -294,7 +294,7 @@ Partial Public Class ModelListDialog
 		Dim l_ExportAction4 As EventHandler = AddressOf OnExportAction4
 		Dim l_ExportAction5 As EventHandler = AddressOf OnExportAction5
 
-		Utilities.ApplyDefaultsToExportMenu(Context, l_Menu, l_ExportAction1, l_ExportAction2, l_ExportAction3, l_ExportAction4, l_ExportAction5, 2)
+		MainUI.Utilities.ApplyDefaultsToExportMenu(Context, l_Menu, l_ExportAction1, l_ExportAction2, l_ExportAction3, l_ExportAction4, l_ExportAction5, 2)
 	End Sub
 
 	Public Sub GenerateReport(p_Report As DT.Reporting.Report, p_ExportActiveTableOnly As Boolean) Implements IModelListDialog.GenerateReport

@@ -26,7 +26,7 @@ Partial Public Class OptimizationModelDialog
     'used in Excel Text Handling to remember which Range needs to be updated
 
     'context sensitive help
-    Private m_HelpContext As HelpContext = HelpContext.Opt_OptimizationModel
+    Private m_HelpContext As HelpContext = HelpContext.OptimizationModelDialog
 
 #Region " Initialization "
     Public Sub New(ByVal p_Context As RiskContext)
@@ -95,27 +95,27 @@ Partial Public Class OptimizationModelDialog
         l_Items = Me.PalComboGoalType.Properties.Items
         l_Items.Add(OptUtilsGeneral.GoalTypeToDisplayString(Me.m_RiskContext, OptimizerGoalType.Maximize))
         l_Items.Add(OptUtilsGeneral.GoalTypeToDisplayString(Me.m_RiskContext, OptimizerGoalType.Minimize))
-        l_Items.Add(OptUtilsGeneral.GoalTypeToDisplayString(Me.m_RiskContext, OptimizerGoalType.Target))
+        l_Items.Add(OptUtilsGeneral.GoalTypeToDisplayString(Me.m_RiskContext, OptimizerGoalType.TargetValue))
         ' The target value field is not bounded; it spans negative to positive infinity.
-        Me.PalTextTargetValue.Manager().ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.GoalTypeToDisplayString(Me.m_RiskContext, OptimizerGoalType.Target), 0, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+        Me.PalTextTargetValue.Manager().ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.GoalTypeToDisplayString(Me.m_RiskContext, OptimizerGoalType.TargetValue), 0, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
 
         Me.ExcelTextCellToOptimize.Manager().ConfigureForExcelRangeSupport(Me.m_RiskContext, Me.DXLabelCellToOptimize, True, False, False, True, 1, 1, False, True)
 
         'PalComboStatisticToOptimize
         l_Items = Me.PalComboStatisticToOptimize.Properties.Items
-        l_Items.Add(OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.CENow))
+        l_Items.Add(OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.Value))
         ' Adds every OptimizerStatistic value from Mean through Probability in numeric order, so
         ' any value placed between them joins the list. CENow is added first, apart from that run.
-        For lp_Stat As Integer = OptimizerStatistic.Mean To OptimizerStatistic.Probability
+        For lp_Stat As Integer = OptimizerStatistic.Mean To OptimizerStatistic.Target
             l_Items.Add(OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, lp_Stat))
         Next
 
         ' The X value field is placed in row 2. UpdateDialog shows it only when Probability is the
         ' chosen statistic.
         Me.TLPanelOptimization.SetRow(Me.PalTextXValue, 2)
-        Me.PalTextXValue.Manager.ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.Probability), 0, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+        Me.PalTextXValue.Manager.ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.Target), 0, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
 
-        Me.PalTextPValue.Manager.ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.Fractile), 1, 0, 1, True, True, Double.NaN, Double.NaN) 'min value of P Value is zero
+        Me.PalTextPValue.Manager.ConfigureDoubleField(Me.m_RiskContext, OptUtilsGeneral.StatisticToDisplayString(Me.m_RiskContext, OptimizerStatistic.Percentile), 1, 0, 1, True, True, Double.NaN, Double.NaN) 'min value of P Value is zero
     End Sub
 
     Public Sub SetDialogState(ByVal p_OptimizationModel As OptModel) Implements MainUI.IOptimizationModelDialog.SetDialogState
@@ -166,13 +166,13 @@ Partial Public Class OptimizationModelDialog
             ' StatisticParameter is shared by Fractile (P value) and Probability (X value). Only
             ' the field matching the stored statistic gets it. The other gets its default, 0.5 for
             ' P or 0 for X.
-            If p_OptimizationModel.Goal.StatisticToOptimize = OptimizerStatistic.Fractile Then
+            If p_OptimizationModel.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
                 PalTextPValue.Manager.WriteDoubleToControl(p_OptimizationModel.Goal.StatisticParameter)
             Else
                 PalTextPValue.Manager.WriteDoubleToControl(0.5)
             End If
             ' For X|Op 
-            If p_OptimizationModel.Goal.StatisticToOptimize = OptimizerStatistic.Probability Then
+            If p_OptimizationModel.Goal.StatisticToOptimize = OptimizerStatistic.Target Then
                 PalTextXValue.Manager.WriteDoubleToControl(p_OptimizationModel.Goal.StatisticParameter)
             Else
                 PalTextXValue.Manager.WriteDoubleToControl(0)
@@ -192,17 +192,17 @@ Partial Public Class OptimizationModelDialog
         p_OptimizationModel.Goal.GoalType = Me.PalComboGoalType_Value
         ' Target value is written only for the Target goal. For other goals the model keeps its
         ' earlier target value.
-        If Me.PalComboGoalType_Value = OptimizerGoalType.Target Then
+        If Me.PalComboGoalType_Value = OptimizerGoalType.TargetValue Then
             p_OptimizationModel.Goal.TargetValue = Me.PalTextTargetValue.Manager.ReadDoubleFromControl()
         End If
         p_OptimizationModel.Goal.CellToOptimize = Me.ExcelTextCellToOptimize.Manager.ReadRangeFromControl
         p_OptimizationModel.Goal.StatisticToOptimize = Me.PalComboStatisticToOptimize_Value
         ' Only the parameter of the chosen statistic is stored. For any other statistic
         ' StatisticParameter is left as it was.
-        If Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Fractile Then
+        If Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Percentile Then
             p_OptimizationModel.Goal.StatisticParameter = Me.PalTextPValue.Manager.ReadDoubleFromControl()
         End If
-        If Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Probability Then
+        If Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Target Then
             p_OptimizationModel.Goal.StatisticParameter = Me.PalTextXValue.Manager.ReadDoubleFromControl()
         End If
 
@@ -242,9 +242,9 @@ Partial Public Class OptimizationModelDialog
             ' stops that from re-entering UpdateDialog.
             m_PreventEvents = True
 
-            Me.PalTextTargetValue.Visible = (Me.PalComboGoalType_Value = OptimizerGoalType.Target)
-            Me.PalTextXValue.Visible = (Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Probability)
-            Me.PalTextPValue.Visible = (Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Fractile)
+            Me.PalTextTargetValue.Visible = (Me.PalComboGoalType_Value = OptimizerGoalType.TargetValue)
+            Me.PalTextXValue.Visible = (Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Target)
+            Me.PalTextPValue.Visible = (Me.PalComboStatisticToOptimize_Value = OptimizerStatistic.Percentile)
             'Disable delete if there is no item to delete
             Me.DXButtonRangeDelete.Enabled = (CType(Me.m_AdjustableCellGroups, OptAdjustableCellGroups).Count > 0)
 

@@ -79,7 +79,7 @@ Partial Public Class OptimizationModelDialog : Inherits GalvatorDialog
                         ' bounds accept the same input, including percent entry and range
                         ' references.
                         m_ACGMinManager = New ExcelDisplayTextManager(colRepo)
-                        m_ACGMinManager.ConfigureDoubleField(m_RiskContext, Localizer.GridColumnHeader(DXGridAdjustableCells, ACGColumnKeyMinimum, Nothing, Nothing, Nothing), TextManagerPercentSupport.AllowPercentEntry, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+                        m_ACGMinManager.ConfigureDoubleField(m_RiskContext, Localizer.GridColumnHeader(DXGridAdjustableCells, ACGColumnKeyMinimum, Nothing, Nothing, Nothing), TextManagerPercentSupport.AllowPercentDefaultNonPercent, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
                         m_ACGMinManager.ConfigureForExcelRangeSupport(m_RiskContext, Localizer.GridColumnHeader(DXGridAdjustableCells, ACGColumnKeyMinimum, Nothing, Nothing, Nothing), False, False, False, False, 1, 10000000, True, False)
 
                     Case ACGColumnKeyAdjustableCells
@@ -93,7 +93,7 @@ Partial Public Class OptimizationModelDialog : Inherits GalvatorDialog
                         'Maximum column value 
                         colRepo = ACGSharedFormattingOfMinRangeMaxColumns(column, column.FieldName)
                         m_ACGMaxManager = New ExcelDisplayTextManager(colRepo)
-                        m_ACGMaxManager.ConfigureDoubleField(m_RiskContext, Localizer.GridColumnHeader(DXGridAdjustableCells, ACGColumnKeyMaximum, Nothing, Nothing, Nothing), TextManagerPercentSupport.AllowPercentEntry, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
+                        m_ACGMaxManager.ConfigureDoubleField(m_RiskContext, Localizer.GridColumnHeader(DXGridAdjustableCells, ACGColumnKeyMaximum, Nothing, Nothing, Nothing), TextManagerPercentSupport.AllowPercentDefaultNonPercent, DoubleUtil.VB6NegativeInfinity, DoubleUtil.VB6PositiveInfinity, True, True, Double.NaN, Double.NaN)
                         m_ACGMaxManager.ConfigureForExcelRangeSupport(m_RiskContext, Localizer.GridColumnHeader(DXGridAdjustableCells, ACGColumnKeyMaximum, Nothing, Nothing, Nothing), False, False, False, False, 1, 10000000, True, False)
 
                     Case ACGColumnKeyExcludeMinimum, ACGColumnKeyExcludeMaximum

@@ -38,7 +38,7 @@ Private Sub DXGridViewAdjustableCells_CustomUnboundColumnData(sender As Object, 
     Dim l_Range As OptAdjustableCellRangeInMemory = CType(m_AdjustableCellGroups.Item(l_GroupIndex).AdjustableCellRanges.Item(l_RangeIndex), OptAdjustableCellRangeInMemory)                       ' Get the range
     ' Bounds and permitted values apply only to Recipe and Budget groups. For any other
     ' solving method those columns read as empty text and edits to them are ignored.
-    Dim l_IsRecipeOrBudget As Boolean = l_Group.SolvingMethod = OptimizerSolvingMethod.OM_Recipe Or l_Group.SolvingMethod = OptimizerSolvingMethod.OM_Budget
+    Dim l_IsRecipeOrBudget As Boolean = l_Group.SolvingMethod = OptimizerSolvingMethod.Recipe Or l_Group.SolvingMethod = OptimizerSolvingMethod.Budget
     If e.IsGetData Then
         Select Case l_ColumnName
             Case ACGColumnKeyGroupIndex
@@ -48,6 +48,8 @@ Private Sub DXGridViewAdjustableCells_CustomUnboundColumnData(sender As Object, 
             Case ACGColumnKeyMinimum
                 If l_IsRecipeOrBudget Then
                     e.Value = l_Range.DisplayTextMin
+                    ' The column's texts by row, for the bound checks of ValidateAdjustableRange.
+                    If m_ACGMinManager IsNot Nothing Then m_ACGMinManager.TypeDictionary(e.ListSourceRowIndex) = l_Range.DisplayTextMin
                 Else
                     e.Value = ""
                 End If
@@ -78,6 +80,8 @@ Private Sub DXGridViewAdjustableCells_CustomUnboundColumnData(sender As Object, 
             Case ACGColumnKeyMaximum
                 If l_IsRecipeOrBudget Then
                     e.Value = l_Range.DisplayTextMax
+                    ' The column's texts by row, for the bound checks of ValidateAdjustableRange.
+                    If m_ACGMaxManager IsNot Nothing Then m_ACGMaxManager.TypeDictionary(e.ListSourceRowIndex) = l_Range.DisplayTextMax
                 Else
                     e.Value = ""
                 End If
@@ -229,7 +233,7 @@ Private Sub DXGridViewAdjustableCells_ShowingEditor(sender As Object, e As Cance
         Dim l_RangeIndex As Integer = Nothing
         m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(l_GlobalRangeIndex, l_GroupIndex, l_RangeIndex)                       ' get the indices into m_AdjustableCellGroups
         Dim l_Group As OptAdjustableCellGroup = m_AdjustableCellGroups.Item(l_GroupIndex)                       ' Get the group
-        If l_Group.SolvingMethod <> OptimizerSolvingMethod.OM_Recipe AndAlso l_Group.SolvingMethod <> OptimizerSolvingMethod.OM_Budget Then
+        If l_Group.SolvingMethod <> OptimizerSolvingMethod.Recipe AndAlso l_Group.SolvingMethod <> OptimizerSolvingMethod.Budget Then
             Dim l_ColumnName As String = DXGridViewAdjustableCells.FocusedColumn.FieldName
             If l_ColumnName = ACGColumnKeyMinimum OrElse l_ColumnName = ACGColumnKeyMaximum OrElse l_ColumnName = ACGColumnKeyExcludeMinimum OrElse l_ColumnName = ACGColumnKeyExcludeMaximum OrElse l_ColumnName = ACGColumnKeyValues Then
                 e.Cancel = True
@@ -245,7 +249,7 @@ Private Sub DXGridViewAdjustableCells_RowCellStyle(sender As Object, e As RowCel
         Dim l_RangeIndex As Integer = Nothing
         m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(l_GlobalRangeIndex, l_GroupIndex, l_RangeIndex)                       ' get the indices into m_AdjustableCellGroups
         Dim l_Group As OptAdjustableCellGroup = m_AdjustableCellGroups.Item(l_GroupIndex)                       ' Get the group
-        If l_Group.SolvingMethod <> OptimizerSolvingMethod.OM_Recipe AndAlso l_Group.SolvingMethod <> OptimizerSolvingMethod.OM_Budget Then
+        If l_Group.SolvingMethod <> OptimizerSolvingMethod.Recipe AndAlso l_Group.SolvingMethod <> OptimizerSolvingMethod.Budget Then
             Dim l_ColumnName As String = e.Column.FieldName
             If l_ColumnName = ACGColumnKeyMinimum OrElse l_ColumnName = ACGColumnKeyMaximum OrElse l_ColumnName = ACGColumnKeyExcludeMinimum OrElse l_ColumnName = ACGColumnKeyExcludeMaximum OrElse l_ColumnName = ACGColumnKeyValues Then
                 e.Appearance.BackColor = Color.LightGray                                    ' grey out the Min and Max values when dealing with special group types
@@ -289,7 +293,7 @@ Private Sub DXButtonRangeAdd_Callback(p_SelectedRange As Microsoft.Office.Intero
         ' add the new range to the indicated group
         Dim l_Group As OptAdjustableCellGroup = Nothing
         If m_GroupToWhichRangeIsBeingAdded Is Nothing Then          ' create a new group
-            l_Group = m_AdjustableCellGroups.Add(OptimizerSolvingMethod.OM_Recipe, "", 2, Nothing, Nothing, False)
+            l_Group = m_AdjustableCellGroups.Add(OptimizerSolvingMethod.Recipe, "", 2, Nothing, Nothing, False)
         Else
             l_Group = m_GroupToWhichRangeIsBeingAdded               ' add to this group
         End If

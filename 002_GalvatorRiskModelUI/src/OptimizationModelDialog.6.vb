@@ -37,7 +37,7 @@ Partial Public Class OptimizationModelDialog
 
         'when the solving method = Multi-PSS, min and max are not used
         'Verify that the minRange and maxRange are not empty and do not have formulas
-        If ((p_Group.SolvingMethod <> OptimizerSolvingMethod.BudgetAllocation) AndAlso (p_Group.SolvingMethod <> OptimizerSolvingMethod.RecipeMethod)) Then
+        If ((p_Group.SolvingMethod <> OptimizerSolvingMethod.Budget) AndAlso (p_Group.SolvingMethod <> OptimizerSolvingMethod.Recipe)) Then
             'no warning messages
         Else
             ' When the min text yields no range, these checks are skipped. The same holds for max
@@ -243,7 +243,7 @@ Partial Public Class OptimizationModelDialog
     ''' and leaving the grid switches it to the report topic.
     ''' </summary>
     Sub DXGridAdjustableCells_Enter(s As Object, e As EventArgs) Handles DXGridAdjustableCells.Enter
-        m_HelpContext = HelpContext.Optimizer_Adding_cells_to_simulate
+        m_HelpContext = HelpContext.IDH_adjustablecellranges
     End Sub
 
     Sub DXGridAdjustableCells_Leave(s As Object, e As EventArgs) Handles DXGridAdjustableCells.Leave
@@ -275,7 +275,7 @@ Partial Public Class OptimizationModelDialog
             Select Case Me.PalComboGoalType.SelectedIndex
                 Case 0 : Return OptimizerGoalType.Minimize
                 Case 1 : Return OptimizerGoalType.Maximize
-                Case 2 : Return OptimizerGoalType.GotoValue
+                Case 2 : Return OptimizerGoalType.TargetValue
                 Case Else : Return OptimizerGoalType.Maximize
             End Select
         End Get
@@ -283,7 +283,7 @@ Partial Public Class OptimizationModelDialog
             Select Case value
                 Case OptimizerGoalType.Minimize : Me.PalComboGoalType.SelectedIndex = 0
                 Case OptimizerGoalType.Maximize : Me.PalComboGoalType.SelectedIndex = 1
-                Case OptimizerGoalType.GotoValue : Me.PalComboGoalType.SelectedIndex = 2
+                Case OptimizerGoalType.TargetValue : Me.PalComboGoalType.SelectedIndex = 2
             End Select
         End Set
     End Property
@@ -317,13 +317,13 @@ Partial Public Class OptimizationModelDialog
     Private Property DisplayedAnalysisType As OptimizerAnalysisType
         Get
             If Me.DXCheckStandard.Checked Then
-                Return OptimizerAnalysisType.StandardOptimization
+                Return OptimizerAnalysisType.Standard
             Else
                 Return OptimizerAnalysisType.EfficientFrontier
             End If
         End Get
         Set(value As OptimizerAnalysisType)
-            Me.DXCheckStandard.Checked = (value = OptimizerAnalysisType.StandardOptimization)
+            Me.DXCheckStandard.Checked = (value = OptimizerAnalysisType.Standard)
             Me.DXCheckEfficientFrontier.Checked = (value = OptimizerAnalysisType.EfficientFrontier)
         End Set
     End Property
@@ -380,7 +380,7 @@ Partial Public Class OptimizationModelDialog
         Dim countWizard_Schedule As Integer = 0
 
         For Each currentGroup In m_AdjustableCellGroups
-            If ((currentGroup.SolvingMethod = OptimizerSolvingMethod.RecipeMethod) Or (currentGroup.SolvingMethod = OptimizerSolvingMethod.BudgetAllocation)) Then
+            If ((currentGroup.SolvingMethod = OptimizerSolvingMethod.Recipe) Or (currentGroup.SolvingMethod = OptimizerSolvingMethod.Budget)) Then
                 ' Variables are counted per range, not per cell, and only for budget allocation
                 ' and recipe groups. IsInteger takes precedence over the step: a range with step
                 ' 0.5 counts as discrete, step 0 as continuous, and an integer range as integer
@@ -391,7 +391,7 @@ Partial Public Class OptimizationModelDialog
             End If
 
             Select Case currentGroup.SolvingMethod
-                Case OptimizerSolvingMethod.BudgetAllocation
+                Case OptimizerSolvingMethod.Budget
                     countWizard_Budget += 1
                 Case OptimizerSolvingMethod.Grouping
                     countWizard_Grouping += 1
@@ -399,7 +399,7 @@ Partial Public Class OptimizationModelDialog
                     countWizard_Order += 1
                 Case OptimizerSolvingMethod.Project
                     countWizard_Project += 1
-                Case OptimizerSolvingMethod.RecipeMethod
+                Case OptimizerSolvingMethod.Recipe
                     countWizard_RecipeMethod += 1
                 Case OptimizerSolvingMethod.Schedule
                     countWizard_Schedule += 1

@@ -29,8 +29,8 @@ Public Class PalDistDelimiterPopupControl
 
         ' Both percentiles get the same 0 to 1 bounds. These bounds do not enforce left below
         ' right; ValidatePopup checks that.
-        PalTextLeftPercentile.Manager.ConfigureDoubleField(p_Context, PalTLPLabelLeftPercentile, TextManagerPercentSupport.PercentConvert, 0, 1, False, False, Double.NaN, Double.NaN)
-        PalTextRightPercentile.Manager.ConfigureDoubleField(p_Context, PalTLPLabelRightPercentile, TextManagerPercentSupport.PercentConvert, 0, 1, False, False, Double.NaN, Double.NaN)
+        PalTextLeftPercentile.Manager.ConfigureDoubleField(p_Context, PalTLPLabelLeftPercentile, TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False, False, Double.NaN, Double.NaN)
+        PalTextRightPercentile.Manager.ConfigureDoubleField(p_Context, PalTLPLabelRightPercentile, TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False, False, Double.NaN, Double.NaN)
         ' Max curves is bounded to 1 through 10.
         PalTextMaxCurves.Manager.ConfigureIntegerField(p_Context, PalTLPLabelNumDelimitedCurves, 1, 10)
 

@@ -51,7 +51,7 @@ Public Class PalDistLegendStatisticsPopupControl
         Dim l_ConfigureTextBox As New Action(Of PalTextEdit)(Sub(p_Control)
                                                                  p_Control.Manager.ConfigureDoubleField(m_Context,
                                                                                                         PalTLPCheckPercentile1,
-                                                                                                        TextManagerPercentSupport.Percent,
+                                                                                                        TextManagerPercentSupport.AllowPercentDefaultPercent,
                                                                                                         1 / 10000,
                                                                                                         1 - (1 / 10000), True, True,
                                                                                                         Double.NaN,

@@ -41,11 +41,11 @@ Public Class PalDistMarkedValuePopupControl
         m_Localizer.SetControlText(PalCheckSplicePoint, Nothing, Nothing, Nothing, Nothing, Nothing)
 
         Me.PalTextNumMarkedCurves.Manager.ConfigureIntegerField(m_Context, PalLabelNumMarkedCurves, 1, 10)
-        Me.PalTextMeanDelta.Manager.ConfigureDoubleField(m_Context, PalCheckMeanDelta, TextManagerPercentSupport.TrailingSymbol, 0, 10, True, False, Double.NaN, Double.NaN)
+        Me.PalTextMeanDelta.Manager.ConfigureDoubleField(m_Context, PalCheckMeanDelta, TextManagerPercentSupport.DisallowPercent, 0, 10, True, False, Double.NaN, Double.NaN)
         ' Percentile fields accept fractions from 0 to 1, matching the division by 100 in
         ' SetState.
-        Me.PalTextPercentile1.Manager.ConfigureDoubleField(m_Context, PalCheckPercentile1, TextManagerPercentSupport.Always, 0, 1, False, False, Double.NaN, Double.NaN)
-        Me.PalTextPercentile2.Manager.ConfigureDoubleField(m_Context, PalCheckPercentile2, TextManagerPercentSupport.Always, 0, 1, False, False, Double.NaN, Double.NaN)
+        Me.PalTextPercentile1.Manager.ConfigureDoubleField(m_Context, PalCheckPercentile1, TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False, False, Double.NaN, Double.NaN)
+        Me.PalTextPercentile2.Manager.ConfigureDoubleField(m_Context, PalCheckPercentile2, TextManagerPercentSupport.AllowPercentDefaultPercent, 0, 1, False, False, Double.NaN, Double.NaN)
     End Sub
 #End Region
 

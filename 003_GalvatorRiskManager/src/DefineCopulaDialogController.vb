@@ -204,6 +204,8 @@ Friend Class DefineCopulaDialogController : Inherits DialogController
 #Region " Member variables "
 
 	Private WithEvents m_View As IDefineCopulaDialog
+	' The copula definition the dialog was opened on (Nothing for a new copula).
+	Private m_SourceDefinition As CorrelationDefinition
 	Dim m_TypeOfCorrelatedFunctions As TypeOfCorrelatedFunctions
 
 #End Region

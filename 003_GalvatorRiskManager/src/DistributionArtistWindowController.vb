@@ -548,7 +548,7 @@ Friend Class DistributionArtistWindowController
         On Error Resume Next
         Select Case m_View.InteractionState
             Case DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess
-                If e.Button = Windows.Forms.MouseButtons.Left Then
+                If e.Button = System.Windows.Forms.MouseButtons.Left Then
                     DrawingOperation_Move(e.X, e.Y)
                 End If
             Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand
@@ -562,22 +562,22 @@ Friend Class DistributionArtistWindowController
                     Selection_Query(CSng(e.X), CSng(e.Y), False, l_SMode, l_SIndex, m_PotentialSelectionIndex)
                     Select Case l_SMode
                         Case DistributionArtistDialogConfiguration.SelectionMode.Function_Point_Calibrate
-                            m_View.GraphBox_Cursor = Windows.Forms.Cursors.SizeAll
+                            m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeAll
                         Case DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min
-                            m_View.GraphBox_Cursor = Windows.Forms.Cursors.SizeWE
+                            m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeWE
                         Case DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Point
-                            m_View.GraphBox_Cursor = Windows.Forms.Cursors.SizeAll
+                            m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeAll
                         Case DistributionArtistDialogConfiguration.SelectionMode.Function_Point
-                            m_View.GraphBox_Cursor = Windows.Forms.Cursors.SizeNS
+                            m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeNS
                         Case Else
-                            m_View.GraphBox_Cursor = Windows.Forms.Cursors.Default
+                            m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.Default
                     End Select
                     m_CursorY = e.Y
                     m_CursorX = e.X
                     Me.DrawingPane_Paint()
                 End If
             Case DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess
-                If e.Button = Windows.Forms.MouseButtons.Left Then
+                If e.Button = System.Windows.Forms.MouseButtons.Left Then
                     DragOperation_Move(e.X, e.Y)
                 End If
             Case DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp
@@ -590,7 +590,7 @@ Friend Class DistributionArtistWindowController
     Private Sub DrawPane_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles m_View.DrawPane_MouseDown
         ' Left press begins a freehand drawing in setup, or tries to start a drag while waiting
         ' for a command.
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If e.Button = System.Windows.Forms.MouseButtons.Left Then
             Select Case m_View.InteractionState
                 Case DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess ' Nothing to do.
                 Case DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess ' Nothing to do.
@@ -606,7 +606,7 @@ Friend Class DistributionArtistWindowController
 
     Private Sub DrawPane_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles m_View.DrawPane_MouseUp
 
-        If e.Button = Windows.Forms.MouseButtons.Left Then
+        If e.Button = System.Windows.Forms.MouseButtons.Left Then
             Select Case m_View.InteractionState
                 Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand ' Nothing to do
                 Case DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp ' Nothing to do
@@ -617,7 +617,7 @@ Friend Class DistributionArtistWindowController
                 Case Else
                     Throw New PalException("Distribution Artist unexpected InteractionState Enum at DrawPane_MouseUp")
             End Select
-        ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
+        ElseIf e.Button = System.Windows.Forms.MouseButtons.Right Then
             ' No context menu while the curve is being set up or drawn.
             If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess Then
                 'Nothing to do

@@ -85,7 +85,7 @@ Friend Class GraphingPreferencesDialogController
 
         ' p_Canceled is True whenever the sub-dialog does not return True, including when it
         ' is closed without OK.
-        p_Canceled = Not SensitivitySettingsDialogController.Display(m_Settings, ISensitivitySettingsDialog.DisplayMode.GraphDisplayDefaults, Me.Form)
+        p_Canceled = Not SensitivitySettingsDialogController.Display(m_Settings, ISensitivitySettingsDialog.DisplayMode.PreferencesDialog, Me.Form)
 
     End Sub
 
@@ -93,7 +93,7 @@ Friend Class GraphingPreferencesDialogController
                                                   ByRef p_Canceled As Boolean) _
     Handles m_View.ShowScenarioSettingsDialog
 
-        p_Canceled = Not ScenarioSettingsDialogController.Display(m_Settings, Me.Form, IScenarioSettingsDialog.DisplayMode.PreferencesDefault)
+        p_Canceled = Not ScenarioSettingsDialogController.Display(m_Settings, Me.Form, IScenarioSettingsDialog.DisplayMode.PreferencesDialog)
 
     End Sub
 

@@ -398,18 +398,18 @@ Friend Class ModelListDialogController
 
                     'Notes for Table
                     If l_NumAvailableItems > l_MaxNumItemsPerPal Then
-                        Dim message = palTable.Message(g_Context, palTableMessage.DisplayingPartialList, l_MaxNumItemsPerPal.ToString("N0"))
+                        Dim message = palTable.Message(g_Context, palTableMessage.cMaxNumItemsExceeded, l_MaxNumItemsPerPal.ToString("N0"))
                         l_Notes.Add(message)
                     End If
                     ' The comparison uses the capped visible count. For example, 12,000 rows
                     ' against the default limit of 10,000 adds the sort-disabled note.
                     If l_NumVisibleItems > m_MaxNumItemsToGroupOrSort Then
-                        l_Notes.Add(palTable.Message(g_Context, palTableMessage.GridDisabledForSort))
+                        l_Notes.Add(palTable.Message(g_Context, palTableMessage.cGroupingNotAvailable))
                     End If
 
                     'Notes for Correlations
                     If (ModeType = ModelListDialogDisplayMode.Inputs Or ModeType = ModelListDialogDisplayMode.Correlations) AndAlso
-                            l_CorrelationsEnabledState = CorrelationEnabledState.AllCorrelationsDisabled AndAlso
+                            l_CorrelationsEnabledState = Main.CorrelationEnabledState.AllCorrelationsDisabled AndAlso
                             l_ModelScan.HasCorrelations() Then
                         l_Notes.Add(Me.Localizer.MiscText("CorrelationsDisabledNote"))
                     End If
@@ -659,7 +659,7 @@ Friend Class ModelListDialogController
             ' Modify the formula bar so it redraws.
             Dim l_Action = New Action(Sub()
                                           If _ExcelApplication.DisplayFormulaBar AndAlso
-                                              XLApplication.VersionBetter(l_ActiveWorkbook) >= XLApplication.ExcelVersion.Excel2019 Then
+                                              XLApplication.VersionBetter(l_ActiveWorkbook) >= XLMajorVersion.Excel2019OrO365 Then
                                               _ExcelApplication.DisplayFormulaBar = False
                                               _ExcelApplication.DisplayFormulaBar = True
                                           End If
@@ -667,7 +667,7 @@ Friend Class ModelListDialogController
             ' From Excel 2013 each workbook has its own window. Selecting a range in another
             ' workbook activates that window, so the dialog is closed temporarily while that
             ' happens. Within the active workbook the range is selected directly.
-            If XLApplication.VersionNaive(_ExcelApplication) >= XLApplication.ExcelVersion.Excel2013 AndAlso
+            If XLApplication.VersionNaive(_ExcelApplication) >= XLMajorVersion.Excel2013 AndAlso
                     l_ActiveWorkbook IsNot l_ExcelRangeWorkbook Then
                 CloseTemporarily(
                 Sub()
@@ -703,7 +703,7 @@ Friend Class ModelListDialogController
                 ' For telemetry, invalid arguments count once per bad argument, any other
                 ' error counts as one, and an input without errors counts as zero.
                 If l_ModelInput.HasErrors Then
-                    If l_ModelInput.GetErrors.ErrType = DistributionErrInfo.ErrorType.InvalidArguments Then
+                    If l_ModelInput.GetErrors.ErrType = DistributionErrInfo.ErrorType.BadArgs Then
                         l_TotalBadArgs = l_ModelInput.GetErrors().BadArgsInfo.Length
                     Else
                         l_TotalBadArgs = 1
@@ -1342,7 +1342,7 @@ Friend Class ModelListDialogController
 
                 Dim l_TotalBadArgs As Integer
                 If l_ModelInput.HasErrors Then
-                    If l_ModelInput.GetErrors.ErrType = DistributionErrInfo.ErrorType.InvalidArguments Then
+                    If l_ModelInput.GetErrors.ErrType = DistributionErrInfo.ErrorType.BadArgs Then
                         l_TotalBadArgs = l_ModelInput.GetErrors().BadArgsInfo.Length
                     Else
                         l_TotalBadArgs = 1

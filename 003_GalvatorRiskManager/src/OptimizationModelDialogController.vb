@@ -35,7 +35,7 @@ Friend Class OptimizationModelDialogController
     Private Function DisplayDialog() As Boolean
 
         Dim theOptimizationModel As OptModel = Nothing
-        Dim workbook As OptModelInWorkbook = g_Context().KnownWorkbooks(g_Context().ExcelApplication.ActiveWorkbook).OptimizerModel
+        Dim workbook As OptModelInWorkbook = g_Context().KnownWorkbooks.Item(g_Context().ExcelApplication.ActiveWorkbook).OptimizerModel
         ' Uses the stored model when the workbook has its hidden sheet; otherwise the dialog
         ' opens on an in-memory model built from user defaults.
         If workbook.HiddenSheetExists Then

@@ -32,7 +32,7 @@ Friend Class OptimizationSettingsController
 
     Public Overloads Function DisplayDialog() As Boolean
 
-        Dim workbook As OptModelInWorkbook = g_Context().KnownWorkbooks(g_Context().ExcelApplication.ActiveWorkbook).OptimizerModel
+        Dim workbook As OptModelInWorkbook = g_Context().KnownWorkbooks.Item(g_Context().ExcelApplication.ActiveWorkbook).OptimizerModel
         ' Same choice as the model dialog: the stored model if the hidden sheet exists, else
         ' in-memory user defaults.
         If workbook.HiddenSheetExists Then

@@ -22,6 +22,9 @@ Public Interface IOptimizationConstraintAdvancedOptions
 
     Sub GetDialogState(ByVal p_Constraint As OptConstraint)
 
+    ''' <summary>Shows the rows that fit the constraint's kind and mode.</summary>
+    Sub UpdateDialog()
+
 #End Region
 
 End Interface

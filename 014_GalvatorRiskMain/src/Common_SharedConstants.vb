@@ -241,6 +241,7 @@ Public Enum HelpContext
   IDH_riskoptimizerwatcherstoppingoptionstab = 11130
   IDH_riskoptimizerwatchersummarytab = 11080
   IDH_adjustablecellranges = 11201
+  Optimizer_Generate_report = 11202
   IDH_geneticoperators = 11070
   ' ----------------------------------------------------------------------------------------------
   RISKHelpHome = 20000
@@ -779,6 +780,9 @@ Public Enum OptimizerSolvingMethod
   OptimizerSolvingMethod_GA_Path
   StandardEvolutionaryMethod
   EvolutionaryMethodWithWarmStart
+  ' The two methods for discrete adjustable cells the model dialog checks bounds for.
+  DiscretePopulationBased
+  DiscreteTabuSearch
 
 End Enum
 
@@ -1341,6 +1345,9 @@ Public Enum RiskTablePopUpMenu
   SelectAll
   SelectColumn
   SelectRow
+  ShowFindPanel
+  ResetTable
+  ShowLayoutEditor
 End Enum
 
 
@@ -1352,6 +1359,9 @@ Public Enum RiskTableSettingsMenu
   GroupRowsBy = 3
   TableSettings = 4
   SortBy = 5
+  ResetToDefault
+  LayoutEditor
+  PercentValues
 End Enum
 
 Public Enum RiskTableStatusItemType

@@ -208,6 +208,9 @@ Public Enum DistDisplayFormat
     ''' from 6 without meeting it.
     ''' </summary>
     None = 255
+    ' Aggregate (histogram image) formats, for the graphing preferences dialog.
+    SmoothedHistImage
+    SteppedHistImage
 End Enum
 
 Public Enum DistSecondaryAxisOverlay
@@ -320,6 +323,7 @@ Public Enum FitStatistic
     PKolmogorov
     PValue
     Shapiro
+    HannanQuinn
 End Enum
 
 Public Enum FitStatisticDescriptionFormat

@@ -516,6 +516,9 @@ Public Class FitTestStatistic
             Case FitStatistic.AvLogL : Return (p_DataType = FitDataType.ContinuousSamples) Or (p_DataType = FitDataType.DiscreteSamples) Or (p_DataType = FitDataType.CountedDiscreteSamples)
             ' None is never relevant. An unknown statistic throws instead of returning False.
             Case FitStatistic.None : Return False
+            ' The fit library computes no Shapiro or Hannan-Quinn value (FitResult stores none), so
+            ' no data type can rank by them.
+            Case FitStatistic.Shapiro, FitStatistic.HannanQuinn : Return False
             Case Else : Throw New ArgumentOutOfRangeException("Statistic")
         End Select
     End Function

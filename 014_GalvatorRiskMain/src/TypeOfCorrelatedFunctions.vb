@@ -8,4 +8,8 @@ Public Enum TypeOfCorrelatedFunctions
 	Unspecified
 	RegularDistribution
 	TimeSeries
+	''' <summary>
+	''' Functions that sample a copula; the copula dialog offers no graph view for them.
+	''' </summary>
+	SamplingCopula
 End Enum

@@ -6,9 +6,4 @@ Namespace Global.Galvator.Evolver.MainUI
         Sub DisplayExcelFunctionDefinitionError(ByVal p_Exception As Exception)
     End Interface
 
-    Partial Public Interface IOptimizationConstraintAdvancedOptions
-        ''' <summary>Shows the rows that fit the constraint's kind and mode.</summary>
-        Sub UpdateDialog()
-    End Interface
-
 End Namespace

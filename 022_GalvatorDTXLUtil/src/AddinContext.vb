@@ -184,17 +184,17 @@ Public MustInherit Class AddinContext
     ' AddinCallbacks properties return Nothing.
     If m_DisposedValue = False Then
       If m_ExcelApplication IsNot Nothing Then
-        If Runtime.InteropServices.Marshal.IsComObject(m_ExcelApplication) Then Runtime.InteropServices.Marshal.ReleaseComObject(m_ExcelApplication)
+        Runtime.InteropServices.Marshal.ReleaseComObject(m_ExcelApplication)
         m_ExcelApplication = Nothing
       End If
 
       If m_AddinWorkbook IsNot Nothing Then
-        If Runtime.InteropServices.Marshal.IsComObject(m_AddinWorkbook) Then Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinWorkbook)
+        Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinWorkbook)
         m_AddinWorkbook = Nothing
       End If
 
       If m_AddinCallbacks IsNot Nothing Then
-        If Runtime.InteropServices.Marshal.IsComObject(m_AddinCallbacks) Then Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinCallbacks)
+        Runtime.InteropServices.Marshal.ReleaseComObject(m_AddinCallbacks)
         m_AddinCallbacks = Nothing
       End If
 

@@ -45,6 +45,8 @@ Public Class ExcelDisplayTextManager
 	Public Property ArrayDateMode As Boolean
 
 	Public Property MustBeInActiveWorkbook As Boolean
+	''' <summary>The texts of this manager's grid column, by data source row, as the owning dialog shows them.</summary>
+	Public ReadOnly Property TypeDictionary As New Dictionary(Of Integer, String)
 
 	Public Sub New()
 

@@ -116,11 +116,11 @@ Public MustInherit Class RibbonController
         End If
 
         If Not m_VBAController Is Nothing Then
-            If Marshal.IsComObject(m_VBAController) Then Marshal.ReleaseComObject(m_VBAController)
+            Marshal.ReleaseComObject(m_VBAController)
             m_VBAController = Nothing
         End If
         If Not m_RibbonWorkbook Is Nothing Then
-            If Marshal.IsComObject(m_RibbonWorkbook) Then Marshal.ReleaseComObject(m_RibbonWorkbook)
+            Marshal.ReleaseComObject(m_RibbonWorkbook)
             m_RibbonWorkbook = Nothing
         End If
     End Sub

@@ -2996,4 +2996,32 @@ L0:     'Restore Error-handling
             Return False
         End If
     End Function
+    ''' <summary>What a bound cell of an adjustable range holds, as GetCellValueEvaluation finds it.</summary>
+    Public Enum CellValueEvaluation
+        EvaluatedOK
+        ErrorValue
+        NotNumeric
+        InAdjustableCells
+    End Enum
+
+    ''' <summary>
+    ''' Checks one cell a bound refers to: it must hold a number, and it must lie in none of the given ranges
+    ''' (the bound texts, by grid row, that overlap the adjustable cells being bounded).
+    ''' </summary>
+    Public Shared Function GetCellValueEvaluation(p_Cell As Range, p_OverlappingRanges As List(Of KeyValuePair(Of Integer, String))) As CellValueEvaluation
+        Dim v As Object = p_Cell.Value()
+        If XLApplication.IsExcelErrorValue(v) Then Return CellValueEvaluation.ErrorValue
+        If v Is Nothing OrElse TypeOf v Is String OrElse TypeOf v Is Boolean OrElse Not IsNumeric(v) Then Return CellValueEvaluation.NotNumeric
+        For Each l_Entry As KeyValuePair(Of Integer, String) In p_OverlappingRanges
+            Dim l_Range As Range = FromDialogDisplayString(l_Entry.Value, p_Cell.Application)
+            If l_Range IsNot Nothing AndAlso Overlap(p_Cell, l_Range) Then Return CellValueEvaluation.InAdjustableCells
+        Next
+        Return CellValueEvaluation.EvaluatedOK
+    End Function
+
+    ''' <summary>The message for a failed evaluation, from the calling form's messages ("CellValue" and the member's name).</summary>
+    Public Shared Function CellValueEvaluationDescription(p_Evaluation As CellValueEvaluation, p_Localizer As FormLocalizer) As String
+        Return p_Localizer.Message("CellValue" & p_Evaluation.ToString())
+    End Function
+
 End Class

@@ -1,0 +1,228 @@
+Imports DevExpress.XtraGrid.Columns
+Imports DevExpress.XtraGrid.Views.Base
+Imports DevExpress.XtraGrid.Views.Grid
+Imports Galvator.DT.CoreUI
+Imports Galvator.DT.CoreUI.DXGridUtil
+Imports Galvator.DT.Reporting
+Imports Galvator.Risk.Main
+
+''' <summary>
+''' Grid, tab and menu helpers the other ModelListDialog files call.
+''' </summary>
+Partial Public Class ModelListDialog
+
+#Region "Grid views"
+
+    ''' <summary>
+    ''' The master view of each display mode, in tab page order.
+    ''' </summary>
+    Private Function GetGridViewByDisplayMode(p_DisplayMode As ModelListDialogDisplayMode) As GridView
+        Select Case p_DisplayMode
+            Case ModelListDialogDisplayMode.Inputs : Return DXGridViewInputs
+            Case ModelListDialogDisplayMode.Outputs : Return DXGridViewOutputs
+            Case ModelListDialogDisplayMode.Correlations : Return DXGridViewCorrelations
+            Case ModelListDialogDisplayMode.StatisticFunctions : Return DXGridViewStatisticFunctions
+            Case Else
+                Throw New ArgumentOutOfRangeException("DisplayMode")
+        End Select
+    End Function
+
+    Private Function GetActiveGridView() As GridView
+        Return GetGridViewByDisplayMode(DialogConfiguration.DisplayMode)
+    End Function
+
+    ''' <summary>
+    ''' Data source indices of the selected data rows, in on-screen order. Under Correlations a
+    ''' focused detail view lists inputs, so its rows are the selected inputs.
+    ''' </summary>
+    Private Function GetSelectedIndicesFromGridView(p_DisplayMode As ModelListDialogDisplayMode) As IEnumerable(Of Integer)
+        Dim l_View As GridView = GetGridViewByDisplayMode(p_DisplayMode)
+        Dim l_Helper As CellMergeSelectionHelper = {m_InputsSelectionHelper, m_OutputsSelectionHelper, m_CorrelationsSelectionHelper, m_StatFuncsSelectionHelper}(p_DisplayMode)
+        If p_DisplayMode = ModelListDialogDisplayMode.Inputs AndAlso DialogConfiguration.DisplayMode = ModelListDialogDisplayMode.Correlations AndAlso
+           TypeOf DXGridCorrelations.FocusedView Is GridView AndAlso DXGridCorrelations.FocusedView.IsDetailView Then
+            l_View = CType(DXGridCorrelations.FocusedView, GridView)
+            l_Helper = Nothing
+        End If
+        ' Group rows have negative handles and stand for no single item.
+        Return DXGridUtil.GetSelectedRows(l_View, l_Helper).Where(Function(h) h >= 0).Select(Function(h) l_View.GetDataSourceRowIndex(h)).ToList()
+    End Function
+
+    ''' <summary>
+    ''' Rebuilds the columns when the field set changed (so a plain refresh keeps the user's
+    ''' sorting and widths), applies each field's grouping, and gives a master view p_NumRows rows.
+    ''' </summary>
+    Private Sub UpdateGridView(ByRef p_GridView As GridView, p_Fields As RiskFieldInfoCollection, p_NumRows As Integer)
+        Dim l_Names As List(Of String) = p_Fields.Cast(Of PalFieldInfo)().Select(Function(f) f.Name).ToList()
+        With p_GridView
+            .BeginUpdate()
+            Try
+                If Not l_Names.SequenceEqual(.Columns.Cast(Of GridColumn)().Select(Function(c) c.FieldName)) Then
+                    .Columns.Clear()
+                    For Each l_Field As RiskFieldInfo In p_Fields
+                        DXGridUtil.AddUnboundGridColumn(p_GridView, l_Field, True)
+                    Next
+                End If
+                For Each l_Field As RiskFieldInfo In p_Fields
+                    .Columns.ColumnByFieldName(l_Field.Name).GroupIndex = If(l_Field.AllowGroup AndAlso l_Field.GroupEnabled AndAlso l_Field.Visible, l_Field.GroupIndex, -1)
+                Next
+                .ViewCaption = p_Fields.Caption
+            Finally
+                .EndUpdate()
+            End Try
+            ' A detail view shares its grid control with the master, whose data source stays.
+            If .GridControl IsNot Nothing AndAlso .GridControl.MainView Is p_GridView Then
+                DXGridUtil.AttachUnboundSource(p_GridView, p_NumRows)
+            End If
+        End With
+    End Sub
+
+    Private Sub OnGridView_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles DXGridViewInputs.CustomUnboundColumnData
+        If Not e.IsGetData Then Return
+        Dim l_Input As ModelInput = Context.ModelScan.GetModelInput(e.ListSourceRowIndex)
+        If l_Input IsNot Nothing Then e.Value = GetInputPropertyValue(e.Column, l_Input)
+    End Sub
+
+    Private Sub OnGridView_FocusedRowChanged(sender As Object, e As FocusedRowChangedEventArgs) Handles DXGridViewInputs.FocusedRowChanged, DXGridViewOutputs.FocusedRowChanged, DXGridViewStatisticFunctions.FocusedRowChanged, DXGridViewCorrelations.FocusedRowChanged, DXGridViewCorrelationDetails.FocusedRowChanged
+        ' Focus moved by the refresh itself is no user choice.
+        If m_PreventEvents Then Return
+        SetFocusedRowByDisplayMode(DialogConfiguration.DisplayMode, CType(sender, GridView))
+    End Sub
+
+#End Region
+
+#Region "Tabs and counts"
+
+    Private Function GetTotalCountByDisplayMode(p_DisplayMode As ModelListDialogDisplayMode) As Integer
+        With Context.ModelScan
+            Select Case p_DisplayMode
+                Case ModelListDialogDisplayMode.Inputs : Return .NumInputs
+                Case ModelListDialogDisplayMode.Outputs : Return .NumOutputs
+                Case ModelListDialogDisplayMode.StatisticFunctions : Return .NumStatFunctions
+                Case ModelListDialogDisplayMode.Correlations : Return .NumCorrelationInstances
+                Case Else
+                    Throw New ArgumentOutOfRangeException("DisplayMode")
+            End Select
+        End With
+    End Function
+
+    ''' <summary>
+    ''' Correlations have no issues view, so none of them counts as an issue.
+    ''' </summary>
+    Private Function GetIssueCountByDisplayMode(p_DisplayMode As ModelListDialogDisplayMode) As Integer
+        With Context.ModelScan
+            Select Case p_DisplayMode
+                Case ModelListDialogDisplayMode.Inputs : Return .NumInputsWithErrors
+                Case ModelListDialogDisplayMode.Outputs : Return .NumOutputsWithErrors
+                Case ModelListDialogDisplayMode.StatisticFunctions : Return .NumStatFunctionsWithErrors
+                Case Else : Return 0
+            End Select
+        End With
+    End Function
+
+    Private Function SupportsIssuesView(p_DisplayMode As ModelListDialogDisplayMode) As Boolean
+        Return p_DisplayMode <> ModelListDialogDisplayMode.Correlations
+    End Function
+
+    ''' <summary>
+    ''' Shows both counts while the issues view hides some items, otherwise the total alone.
+    ''' </summary>
+    Private Sub UpdateTabCaption(p_DisplayMode As ModelListDialogDisplayMode, p_TotalCount As Integer, p_IssueCount As Integer)
+        Dim l_Page As DevExpress.XtraTab.XtraTabPage = DXTabMain.TabPages(CInt(p_DisplayMode))
+        If p_IssueCount < p_TotalCount Then
+            Localizer.SetControlText(l_Page, "PartialCount", p_TotalCount.ToString("N0"), p_IssueCount.ToString("N0"))
+        Else
+            Localizer.SetControlText(l_Page, "TotalCount", p_TotalCount.ToString("N0"))
+        End If
+    End Sub
+
+#End Region
+
+#Region "Menu actions"
+
+    ' The export menu items in the order ApplyDefaultsToExportMenu lists them: copy data, copy with
+    ' headers, print, save as PDF, export to Excel.
+    Private Sub OnExportAction1(sender As Object, e As EventArgs)
+        CopySelection_Click(sender, e)
+    End Sub
+
+    Private Sub OnExportAction2(sender As Object, e As EventArgs)
+        CopyAll_Click(sender, e)
+    End Sub
+
+    Private Sub OnExportAction3(sender As Object, e As EventArgs)
+        ReportPrintPreview_Click(sender, e)
+    End Sub
+
+    Private Sub OnExportAction4(sender As Object, e As EventArgs)
+        RaiseEvent GenerateReportRequested(ReportDestinationType.PDF)
+    End Sub
+
+    Private Sub OnExportAction5(sender As Object, e As EventArgs)
+        ReportActiveWorkbook_Click(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' Drops the user's columns, sorting and grouping; the refresh rebuilds them from the fields.
+    ''' </summary>
+    Private Sub ResetTableLayout(Optional p_View As BaseView = Nothing)
+        CType(If(p_View, GetActiveGridView()), GridView).Columns.Clear()
+        UpdateDialogState()
+    End Sub
+
+    Private Sub ToggleFind(Optional p_View As BaseView = Nothing)
+        With CType(If(p_View, GetActiveGridView()), GridView)
+            If .IsFindPanelVisible Then
+                .HideFindPanel()
+            Else
+                .ShowFindPanel()
+            End If
+        End With
+    End Sub
+
+    Private Sub DisplayLayoutEditor(Optional p_View As BaseView = Nothing)
+        CType(If(p_View, GetActiveGridView()), GridView).ShowCustomization()
+    End Sub
+
+    ''' <summary>
+    ''' Shows or hides the percentile columns of the active table.
+    ''' </summary>
+    Private Sub TogglePercentileValues()
+        For Each l_Field As PalFieldInfo In DialogConfiguration.ActiveFields
+            If l_Field.Name.EndsWith("Percentile") Then l_Field.Visible = Not l_Field.Visible
+        Next
+        GetActiveGridView().Columns.Clear()
+        UpdateDialogState()
+    End Sub
+
+    Private Sub FieldGroupChanged(p_Field As PalFieldInfo)
+        p_Field.GroupEnabled = Not p_Field.GroupEnabled
+        UpdateDialogState()
+    End Sub
+
+    Private Sub DefaultHeadingTypeChanged(p_IsOutputHeading As Boolean, p_HeadingType As HeadingType)
+        If p_IsOutputHeading Then
+            RaiseEvent DefaultOutputRangeTypeChanged(p_HeadingType)
+        Else
+            RaiseEvent DefaultInputCategoryTypeChanged(p_HeadingType)
+        End If
+    End Sub
+
+    ' The first selected input decides the new state for all selected inputs, as in the menu.
+    Private Sub ToggleLock()
+        Dim l_Input As ModelInput = Context.ModelScan.GetModelInput(SelectedInputIndices.FirstOrDefault)
+        If l_Input IsNot Nothing Then RaiseEvent LockInputsRequested(Not l_Input.HasLock)
+    End Sub
+
+    Private Sub ToggleCollect()
+        Dim l_Input As ModelInput = Context.ModelScan.GetModelInput(SelectedInputIndices.FirstOrDefault)
+        If l_Input IsNot Nothing Then RaiseEvent CollectInputsRequested(Not l_Input.HasCollect)
+    End Sub
+
+    Private Sub ToggleMultiway()
+        Dim l_Input As ModelInput = Context.ModelScan.GetModelInput(SelectedInputIndices.FirstOrDefault)
+        If l_Input IsNot Nothing Then RaiseEvent MultiWayInputsRequested(Not l_Input.IsMultiWay)
+    End Sub
+
+#End Region
+
+End Class
