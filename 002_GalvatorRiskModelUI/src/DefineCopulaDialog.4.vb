@@ -163,6 +163,15 @@ Partial Public Class DefineCopulaDialog
             ExtractMenuStrings(Me.DXDropDownButtonEdit, True)
         End If
     End Sub
+    Private Sub m_ToolsMenu_BeforePopup(sender As Object, e As EventArgs) Handles m_ToolsMenu.BeforePopup
+        ' Rebuilt on every popup, as the Edit menu is, so the weights check follows m_UseWeights.
+        m_ToolsMenu.Items.Clear()
+        DXPopupMenuUtil.AddMenuItem(m_ToolsMenu, Localizer.MenuItemText(Me.DXDropDownButtonTools, "CheckMatrixConsistency", Nothing, Nothing, Nothing), AddressOf CheckMatrixConsistency_MenuItemClicked)
+        ' Adjustment weights belong to correlation matrices only; the item's CheckedChanged runs UseWeights_MenuItemClicked.
+        If m_DialogCorrelationMethod = CorrelationMethod.Matrix Then
+            m_MenuItemUseWeights = DXPopupMenuUtil.AddCheckMenuItem(m_ToolsMenu, Localizer.MenuItemText(Me.DXDropDownButtonTools, "UseWeights", Nothing, Nothing, Nothing), AddressOf UseWeights_MenuItemClicked, m_UseWeights)
+        End If
+    End Sub
     Private Sub DXMenuItemAppendInputs_Click(sender As Object, e As EventArgs)
         Dim currInstanceAtIndex As Integer
         Dim currInstance As CorrelationAttachmentInstance = GetSelectedInstance(False, currInstanceAtIndex)

@@ -436,7 +436,8 @@ Partial Public Class DefineCopulaDialog
 
     Private Sub PalImageGrid_SelectionChanged(ByVal p_Sender As Object, ByVal p_EventArgs As EventArgs) Handles PalImageGrid.SelectionChanged
         ' Skipped while the dialog is being filled, so setup does not trigger a window update.
-        If m_PreventEvents Then Exit Sub
+        ' Mono's grid clears its selection when it is disposed, after the other grids are gone.
+        If m_PreventEvents OrElse Disposing Then Exit Sub
 
 
         UpdateWindow(DirtyState.None)

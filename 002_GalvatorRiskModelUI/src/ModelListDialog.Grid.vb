@@ -76,10 +76,80 @@ Partial Public Class ModelListDialog
         End With
     End Sub
 
-    Private Sub OnGridView_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles DXGridViewInputs.CustomUnboundColumnData
+    ' A correlation's detail view lists inputs by their model index, as the focus and selection code reads them.
+    Private Sub OnGridView_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles DXGridViewInputs.CustomUnboundColumnData, DXGridViewCorrelationDetails.CustomUnboundColumnData
         If Not e.IsGetData Then Return
         Dim l_Input As ModelInput = Context.ModelScan.GetModelInput(e.ListSourceRowIndex)
         If l_Input IsNot Nothing Then e.Value = GetInputPropertyValue(e.Column, l_Input)
+    End Sub
+
+    Private Sub DXGridViewCorrelations_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles DXGridViewCorrelations.CustomUnboundColumnData
+        If Not e.IsGetData Then Return
+        Dim l_Instance As CorrelationAttachmentInstance = Context.ModelScan.GetModelCorrelationInstance(e.ListSourceRowIndex)
+        If l_Instance Is Nothing OrElse l_Instance.Parent Is Nothing Then Return
+        Dim l_Definition As CorrelationDefinition = l_Instance.Parent.Parent
+        Select Case e.Column.FieldName
+            Case "Workbook"
+                Dim l_Workbook = l_Definition.ExcelWorkbook(Context)
+                If l_Workbook IsNot Nothing Then e.Value = l_Workbook.Name
+            Case "Worksheet"
+                If l_Definition.ExcelRange IsNot Nothing Then e.Value = l_Definition.ExcelRange.Worksheet.Name
+            Case "Name"
+                e.Value = l_Definition.Name
+            Case "CorrelationInstance"
+                e.Value = l_Instance.DisplayName
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Statistics of an input are shown in its own number format; a statistic function shows its formatted value.
+    ''' </summary>
+    Private Sub OnGridView_CustomColumnDisplayText(sender As Object, e As CustomColumnDisplayTextEventArgs) Handles DXGridViewInputs.CustomColumnDisplayText, DXGridViewCorrelationDetails.CustomColumnDisplayText, DXGridViewStatisticFunctions.CustomColumnDisplayText
+        If e.IsForGroupRow OrElse Not TypeOf e.Value Is Double Then Return
+        If sender Is DXGridViewStatisticFunctions Then
+            Dim l_StatFunction As ModelStatFunction = Context.ModelScan.GetModelStatFunction(e.ListSourceRowIndex)
+            If l_StatFunction IsNot Nothing Then e.DisplayText = l_StatFunction.FormattedValue
+        Else
+            Dim l_Input As ModelInput = Context.ModelScan.GetModelInput(e.ListSourceRowIndex)
+            If l_Input IsNot Nothing Then e.DisplayText = GetInputFormattedValue(e.Column.FieldName, l_Input, CDbl(e.Value))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A row whose status holds an error shows its text in red. Tables without a status column keep the grid's colours.
+    ''' </summary>
+    Private Sub OnGridView_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles DXGridViewInputs.RowCellStyle, DXGridViewOutputs.RowCellStyle, DXGridViewStatisticFunctions.RowCellStyle, DXGridViewCorrelationDetails.RowCellStyle
+        Dim l_View = CType(sender, GridView)
+        If e.RowHandle < 0 OrElse l_View.Columns.ColumnByFieldName("Status") Is Nothing Then Return
+        Dim l_Status = TryCast(l_View.GetRowCellValue(e.RowHandle, "Status"), RiskTableStatusItemCollection)
+        If l_Status IsNot Nothing AndAlso l_Status.Any(Function(s) s.Type = RiskTableStatusItemType.Error) Then e.Appearance.ForeColor = Color.Red
+    End Sub
+
+    ''' <summary>
+    ''' Carries what the user changed in a table (hidden columns, grouping by drag) back to its fields, so the menus, the
+    ''' next refresh and the stored table settings keep it.
+    ''' </summary>
+    Private Sub OnGridView_Layout(sender As Object, e As EventArgs) Handles DXGridViewInputs.Layout, DXGridViewOutputs.Layout, DXGridViewCorrelations.Layout, DXGridViewStatisticFunctions.Layout
+        ' Layout set by the refresh itself comes from the fields; a table has columns only once they are set.
+        If m_PreventEvents OrElse CType(sender, GridView).Columns.Count = 0 Then Return
+        For Each l_Mode As ModelListDialogDisplayMode In [Enum].GetValues(GetType(ModelListDialogDisplayMode))
+            If GetGridViewByDisplayMode(l_Mode) IsNot sender Then Continue For
+            Dim l_Fields As RiskFieldInfoCollection = DialogConfiguration.GetFieldsByDisplayMode(l_Mode)
+            If l_Fields Is Nothing Then Return
+            For Each l_Column As GridColumn In CType(sender, GridView).Columns
+                Dim l_Field As PalFieldInfo = l_Fields(l_Column.FieldName)
+                If l_Field Is Nothing Then Continue For
+                If l_Column.GroupIndex >= 0 Then
+                    ' A grouped column leaves the rows, which hides no field.
+                    l_Field.GroupEnabled = True
+                    l_Field.GroupIndex = l_Column.GroupIndex
+                Else
+                    ' A shown column the refresh would group was ungrouped by the user; hidden ones keep their choice.
+                    If l_Column.Visible AndAlso l_Field.GroupIndex >= 0 Then l_Field.GroupEnabled = False
+                    l_Field.Visible = l_Column.Visible
+                End If
+            Next
+        Next
     End Sub
 
     Private Sub OnGridView_FocusedRowChanged(sender As Object, e As FocusedRowChangedEventArgs) Handles DXGridViewInputs.FocusedRowChanged, DXGridViewOutputs.FocusedRowChanged, DXGridViewStatisticFunctions.FocusedRowChanged, DXGridViewCorrelations.FocusedRowChanged, DXGridViewCorrelationDetails.FocusedRowChanged

@@ -13,8 +13,8 @@ Imports Galvator.DT.Core.FitLib
 ''' <summary>
 ''' Controller for the distribution artist window. Points are kept in data units in m_DataValues and
 ''' converted to and from plot-area pixels on demand. The view's InteractionState moves from
-''' DrawingSetUp to InDrawingProcess and on release to WaitingForCommand; while waiting, a hit
-''' starts InDraggingProcess, which returns to WaitingForCommand on release.
+''' BlankDrawing to DrawingInProgress and on release to CompletedDrawing; while waiting, a hit
+''' starts DragInProgress, which returns to CompletedDrawing on release.
 ''' </summary>
 Friend Class DistributionArtistWindowController
     Inherits WindowController
@@ -174,7 +174,7 @@ Friend Class DistributionArtistWindowController
             ' Discrete points are sorted by X after every drag, so the first and last points give
             ' the range. The range is only re-derived while waiting for a command, so it is not
             ' touched in the middle of a drag or a drawing.
-            If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Discrete And m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then
+            If m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Discrete And m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Then
                 With .DialogConfiguration
                     .Minimum = m_DataValues(0, 0)
                     .Maximum = m_DataValues(0, .NumberOfPoints - 1)
@@ -480,7 +480,7 @@ Friend Class DistributionArtistWindowController
 
         ' OK, so they're allowed to edit it.
         '-----------------------------------
-        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand
+        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing
 
         ' Copy the configuration into the window
         '--------------------------------------------------------
@@ -528,7 +528,7 @@ Friend Class DistributionArtistWindowController
         If DistributionArtistOptionsDialogController.Display(setting, Me.Form) Then
             m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.None
             m_View.SelectionIndex = 0
-            m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp
+            m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.BlankDrawing
             m_DataValues = Nothing
             m_View.GraphDescriptionText = Nothing
             ' A clone, so later edits to the view's configuration do not change the internal copy.
@@ -547,11 +547,11 @@ Friend Class DistributionArtistWindowController
         ' move never raises.
         On Error Resume Next
         Select Case m_View.InteractionState
-            Case DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess
+            Case DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress
                 If e.Button = System.Windows.Forms.MouseButtons.Left Then
                     DrawingOperation_Move(e.X, e.Y)
                 End If
-            Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand
+            Case DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing
                 ' Hover only, with no button held: updates the cursor shape and the
                 ' potential-selection highlight.
                 If CInt(e.Button) = 0 Then
@@ -561,13 +561,13 @@ Friend Class DistributionArtistWindowController
                     ' m_PotentialSelectionIndex is updated.
                     Selection_Query(CSng(e.X), CSng(e.Y), False, l_SMode, l_SIndex, m_PotentialSelectionIndex)
                     Select Case l_SMode
-                        Case DistributionArtistDialogConfiguration.SelectionMode.Function_Point_Calibrate
+                        Case DistributionArtistDialogConfiguration.SelectionMode.CurvePoint
                             m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeAll
-                        Case DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min
+                        Case DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine
                             m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeWE
-                        Case DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Point
+                        Case DistributionArtistDialogConfiguration.SelectionMode.DiscreteBarPoint
                             m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeAll
-                        Case DistributionArtistDialogConfiguration.SelectionMode.Function_Point
+                        Case DistributionArtistDialogConfiguration.SelectionMode.HistogramBar
                             m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.SizeNS
                         Case Else
                             m_View.GraphBox_Cursor = System.Windows.Forms.Cursors.Default
@@ -576,11 +576,11 @@ Friend Class DistributionArtistWindowController
                     m_CursorX = e.X
                     Me.DrawingPane_Paint()
                 End If
-            Case DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess
+            Case DistributionArtistDialogConfiguration.InteractionState.DragInProgress
                 If e.Button = System.Windows.Forms.MouseButtons.Left Then
                     DragOperation_Move(e.X, e.Y)
                 End If
-            Case DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp
+            Case DistributionArtistDialogConfiguration.InteractionState.BlankDrawing
                 ' Nothing to do.
             Case Else
                 Throw New PalException("Distribution Artist unexpected InteractionState Enum at DrawPane_MouseMove")
@@ -592,11 +592,11 @@ Friend Class DistributionArtistWindowController
         ' for a command.
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
             Select Case m_View.InteractionState
-                Case DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess ' Nothing to do.
-                Case DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess ' Nothing to do.
-                Case DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp
+                Case DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress ' Nothing to do.
+                Case DistributionArtistDialogConfiguration.InteractionState.DragInProgress ' Nothing to do.
+                Case DistributionArtistDialogConfiguration.InteractionState.BlankDrawing
                     DrawingOperation_Start(e.X, e.Y)
-                Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand
+                Case DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing
                     DragOperation_Start(e.X, e.Y)
                 Case Else
                     Throw New PalException("Distribution Artist unexpected InteractionState Enum at DrawPane_MouseDown")
@@ -608,18 +608,18 @@ Friend Class DistributionArtistWindowController
 
         If e.Button = System.Windows.Forms.MouseButtons.Left Then
             Select Case m_View.InteractionState
-                Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand ' Nothing to do
-                Case DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp ' Nothing to do
-                Case DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess
+                Case DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing ' Nothing to do
+                Case DistributionArtistDialogConfiguration.InteractionState.BlankDrawing ' Nothing to do
+                Case DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress
                     DrawingOperation_End(e.X, e.Y)
-                Case DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess
+                Case DistributionArtistDialogConfiguration.InteractionState.DragInProgress
                     DragOperation_End(e.X, e.Y)
                 Case Else
                     Throw New PalException("Distribution Artist unexpected InteractionState Enum at DrawPane_MouseUp")
             End Select
         ElseIf e.Button = System.Windows.Forms.MouseButtons.Right Then
             ' No context menu while the curve is being set up or drawn.
-            If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess Then
+            If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.BlankDrawing Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress Then
                 'Nothing to do
             Else ' display pop-up menu
                 ContextMenu_ShowDrawingPaneRightClickMenu(e.X, e.Y, sender)
@@ -671,7 +671,7 @@ Friend Class DistributionArtistWindowController
             ' Writing needs an active worksheet and a finished curve, meaning the window is
             ' waiting for a command.
             If Not XLApplication.HasActiveWorksheet(g_ExcelApplication) Then Exit Sub
-            If m_View.InteractionState <> DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then Exit Sub
+            If m_View.InteractionState <> DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Then Exit Sub
 
             Dim l_RiskFunction As String = Me.ConstructRiskFunction()
             ' Result browsing is stopped before Excel shows the range prompt.
@@ -720,7 +720,7 @@ Friend Class DistributionArtistWindowController
     Private Sub DrawNewCurve() Handles m_View.DrawNewCurve
 
         ' Ignored while drawing or dragging is in progress.
-        If Not (m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp) Then Exit Sub
+        If Not (m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.BlankDrawing) Then Exit Sub
 
         Me.ShowArtistOptionsDialog(m_View.DialogConfiguration)
     End Sub
@@ -742,7 +742,7 @@ Friend Class DistributionArtistWindowController
         With m_View.DialogConfiguration()
             Using l_RiskDistributionGraph As New DistributionGraph(GraphUsage.Normal, String.Empty, g_Context)
                 l_RiskDistributionGraph.Title.MainText = .DistributionName
-                If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess Then
+                If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.BlankDrawing Or m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress Then
                     l_RiskDistributionGraph.Title.DescriptionText = Localizer.MiscText("EmptyGraphDescription", Nothing, Nothing, Nothing)
                 Else
                     l_RiskDistributionGraph.Title.DescriptionText = m_View.GraphDescriptionText
@@ -752,7 +752,7 @@ Friend Class DistributionArtistWindowController
                 Dim l_DoCalc As Boolean = True
                 ' While dragging, the axis range is kept as long as both bounds stay inside it by
                 ' more than a fiftieth of a tick, so the axes do not jump under the cursor.
-                If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess Then
+                If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DragInProgress Then
                     ' This margin is the epsilon that decides when the axes are re-fitted during a
                     ' drag.
                     Dim epsilon As Double = m_GraphTickInterval / 50.0
@@ -896,14 +896,14 @@ Friend Class DistributionArtistWindowController
 
         Select Case m_View.DialogConfiguration.DistributionFormat
             Case ArtistCurveFormat.Histogram
-                ' Both histogram boundary lines use Boundary_Min, with index 1 for the minimum and
+                ' Both histogram boundary lines use BoundaryLine, with index 1 for the minimum and
                 ' 2 for the maximum. The hit margin is 2 px.
                 If Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Minimum)) <= 2 Then
-                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min
+                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine
                     p_SelectionIndex = 1
                     Return (CInt(p_SelectionMode) <> 0)
                 ElseIf Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Maximum)) <= 2 Then
-                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min
+                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine
                     p_SelectionIndex = 2
                     Return (CInt(p_SelectionMode) <> 0)
                 Else
@@ -918,12 +918,12 @@ Friend Class DistributionArtistWindowController
                             ' within 2 px of the bar top to drag it.
                             If Y > Me.DataYtoDrawingY(m_DataValues(0, p_SelectionIndex - 1)) - closestSelectionMargin And
                                 Y < Me.DataYtoDrawingY(0.0) + closestSelectionMargin Then
-                                p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point
+                                p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.HistogramBar
                                 Return (CInt(p_SelectionMode) <> 0)
                             End If
                         Else
                             If Math.Abs(Me.DataYtoDrawingY(m_DataValues(0, p_SelectionIndex - 1)) - Y) <= 2 Then
-                                p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point
+                                p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.HistogramBar
                                 Return (CInt(p_SelectionMode) <> 0)
                             End If
                         End If
@@ -939,23 +939,23 @@ Friend Class DistributionArtistWindowController
                 ' the radius that actually selects a point.
                 p_ClosePointSelectionIndex = GetNerbyItem(X, Y, CInt(m_MarkerDefaultSize * 1.3))
                 If p_SelectionIndex <> 0 Then
-                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point_Calibrate
+                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.CurvePoint
                     Return (CInt(p_SelectionMode) <> 0)
                 End If
                 ' Is the cursor at the ends of the curve? (boundary line or boundary point)
                 '------------------------------------------------------------------------------------
                 If Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Minimum)) <= closestSelectionMargin Then
                     ' Near a boundary line: if also near the end dot (Y = 1 for CDF, 0 otherwise),
-                    ' Boundary_Max, which moves only the bound. Otherwise Boundary_Min, which
+                    ' BoundaryPoint, which moves only the bound. Otherwise BoundaryLine, which
                     ' stretches all points with the bound.
                     p_SelectionIndex = 1
                     p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)))) <= closestSelectionMargin,
-                                        DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max, DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min))
+                                        DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint, DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine))
                     Return (CInt(p_SelectionMode) <> 0)
                 ElseIf Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Maximum)) <= closestSelectionMargin Then
                     p_SelectionIndex = 2
                     p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)))) <= closestSelectionMargin,
-                                        DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max, DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min))
+                                        DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint, DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine))
                     Return (CInt(p_SelectionMode) <> 0)
                 End If
 
@@ -965,11 +965,11 @@ Friend Class DistributionArtistWindowController
                 p_SelectionIndex = GetNerbyItem(X, Y)
                 p_ClosePointSelectionIndex = GetNearbyDiscreteBar(X, Y)
                 If p_SelectionIndex <> 0 Then
-                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Point
+                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteBarPoint
                 End If
                 ' A bar hit overrides a point hit, and the bar index replaces the point index.
                 If p_ClosePointSelectionIndex <> 0 Then
-                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Bar
+                    p_SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteBar
                     p_SelectionIndex = p_ClosePointSelectionIndex
                 End If
                 Return (CInt(p_SelectionMode) <> 0)
@@ -1233,7 +1233,7 @@ Friend Class DistributionArtistWindowController
         Dim l_ClipText As String = Nothing
         Dim l_MinX, l_MaxX As Double
 
-        If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then
+        If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Then
             ' Tab-separated rows joined by newlines. Heights and probabilities are rounded to 3
             ' decimals; X values are written unrounded in the current culture.
             System.Windows.Forms.Clipboard.Clear()
@@ -1285,7 +1285,7 @@ Friend Class DistributionArtistWindowController
         If m_DrawingMaxIndex = m_DrawingArraySize Then m_DrawingMaxIndex = m_DrawingArraySize
 
         m_CurrentDrawingPosition = m_DrawingMinIndex
-        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess
+        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress
         Me.CDFCache_Clear()
 
         Select Case m_View.DialogConfiguration.DistributionFormat
@@ -1320,7 +1320,7 @@ Friend Class DistributionArtistWindowController
             Me.GetBackgroundImage(m_View.GraphBox_Width, m_View.GraphBox_Height)
 
             Select Case m_View.InteractionState
-                Case DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand, DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess
+                Case DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing, DistributionArtistDialogConfiguration.InteractionState.DragInProgress
                     Select Case m_View.DialogConfiguration.DistributionFormat
                         Case ArtistCurveFormat.General, ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD
                             Me.DrawingPane_PaintXYCurve()
@@ -1331,7 +1331,7 @@ Friend Class DistributionArtistWindowController
                         Case Else
                             Throw New PalException("Distribution artist unexpected InteractionState enum at DrawingPane_Paint")
                     End Select
-                Case DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess, DistributionArtistDialogConfiguration.InteractionState.DrawingSetUp
+                Case DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress, DistributionArtistDialogConfiguration.InteractionState.BlankDrawing
                     Me.DrawingPane_PaintDrawingInProgress()
                 Case Else
                     Throw New PalException("Distribution artist unexpected InteractionState enum at DrawingPane_Paint")
@@ -1341,7 +1341,7 @@ Friend Class DistributionArtistWindowController
                 Me.DrawingPane_PaintBoundaryLines()
 
             'Paint tooltips directly on the window
-            If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess Then
+            If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DragInProgress Then
                 ' The tooltip is drawn last so it sits above the curve and the boundary lines.
                 If Not String.IsNullOrEmpty(m_DragTooltipText) Then _
                     Me.DrawingPane_PaintTooltipText(m_DragTooltipText, m_DragTooltipX, m_DragTooltipY)
@@ -1402,7 +1402,7 @@ Friend Class DistributionArtistWindowController
                     ' as boundary dots elsewhere.
                     For index As Integer = 1 To p_NumPoints - 2
                         Using l_GPth As New Drawing.Drawing2D.GraphicsPath
-                            If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point_Calibrate And m_SelectionIndex = index Then
+                            If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.CurvePoint And m_SelectionIndex = index Then
                                 l_Color = m_SelectionColor
                             Else
                                 l_Color = Color.Blue
@@ -1449,7 +1449,7 @@ Friend Class DistributionArtistWindowController
                 For l_Index = 1 To m_View.DialogConfiguration.NumberOfPoints
                     Dim x As Double = pData(0, l_Index)
                     Dim y As Double = pData(1, l_Index)
-                    If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Point And l_Index = m_SelectionIndex Then
+                    If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteBarPoint And l_Index = m_SelectionIndex Then
                         l_Color = m_SelectionColor
                     Else
                         l_Color = Color.Blue
@@ -1511,7 +1511,7 @@ Friend Class DistributionArtistWindowController
                             ' Bar heights are stored in row 0 as fractions of the 0..1 axis.
                             barY1 = CInt(Me.DataYtoDrawingY(CDbl(m_DataValues(0, l_BarIndex - 1))))
 
-                            If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point And m_SelectionIndex = l_BarIndex Then
+                            If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.HistogramBar And m_SelectionIndex = l_BarIndex Then
                                 l_Color = m_SelectionColor
                             Else
                                 l_Color = Color.Blue
@@ -1552,7 +1552,7 @@ Friend Class DistributionArtistWindowController
                                 End If
                                 l_Graphic.DrawString(l_Text, l_FontHeight, New SolidBrush(l_ForeColor),
                                                         l_StringUpperLeft)
-                                If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point Then
+                                If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.HistogramBar Then
                                     m_DragTooltipText = Nothing
                                 End If
                             End If
@@ -1624,7 +1624,7 @@ Friend Class DistributionArtistWindowController
 
                 ' While drawing, draw the drawing data with the array we have drawn so far.
                 '-------------------------------------------------
-                If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDrawingProcess Then
+                If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DrawingInProgress Then
                     Dim l_DrawingOffset As Double = m_PlotAreaRectangle.Left
                     ' A segment is drawn only where both neighbouring columns are filled. Unfilled
                     ' columns break the line.
@@ -1735,7 +1735,7 @@ Friend Class DistributionArtistWindowController
                     Next
                 End If
         End Select
-        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand
+        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing
         m_SelectionIndex = 0
         Me.UpdateWindow()
     End Sub
@@ -1761,8 +1761,8 @@ Friend Class DistributionArtistWindowController
                     Using l_GPth As New Drawing.Drawing2D.GraphicsPath
                         l_GPth.AddLine(Convert.ToSingle(Me.DataXToDrawingX(l_Min)), Convert.ToSingle(Me.DataYtoDrawingY(0.0)), Convert.ToSingle(Me.DataXToDrawingX(l_Min)), Convert.ToSingle(Me.DataYtoDrawingY(1.0)))
                         ' A boundary line takes the selection colour when it is selected as
-                        ' Boundary_Min with index 1 (minimum) or 2 (maximum).
-                        Using l_Pen As New Pen(New SolidBrush(IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min And
+                        ' BoundaryLine with index 1 (minimum) or 2 (maximum).
+                        Using l_Pen As New Pen(New SolidBrush(IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine And
                                                                     m_SelectionIndex = 1, m_SelectionColor, Drawing.Color.Black)))
                             l_Pen.Width = 1
                             l_Pen.DashStyle = Drawing.Drawing2D.DashStyle.Dash
@@ -1771,7 +1771,7 @@ Friend Class DistributionArtistWindowController
                     End Using
                     Using l_GPth As New Drawing.Drawing2D.GraphicsPath
                         l_GPth.AddLine(Convert.ToSingle(Me.DataXToDrawingX(l_Max)), Convert.ToSingle(Me.DataYtoDrawingY(0.0)), Convert.ToSingle(Me.DataXToDrawingX(l_Max)), Convert.ToSingle(Me.DataYtoDrawingY(1.0)))
-                        Using l_Pen As New Pen(New SolidBrush(IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min And
+                        Using l_Pen As New Pen(New SolidBrush(IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine And
                                                                     m_SelectionIndex = 2, m_SelectionColor, Drawing.Color.Black)))
                             l_Pen.Width = 1
                             l_Pen.DashStyle = Drawing.Drawing2D.DashStyle.Dash
@@ -1785,13 +1785,13 @@ Friend Class DistributionArtistWindowController
                         Using l_GPth As New Drawing.Drawing2D.GraphicsPath
                             l_GPth.AddEllipse(Convert.ToSingle(Me.DataXToDrawingX(l_Min) - 3.5), Convert.ToSingle(Me.DataYtoDrawingY(l_MinY) - 3.5), 7, 7)
                             ' A boundary dot takes the selection colour when it is selected as
-                            ' Boundary_Max.
-                            l_Brush.Color = IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max And
+                            ' BoundaryPoint.
+                            l_Brush.Color = IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint And
                                                     m_SelectionIndex = 1, m_SelectionColor, Color.Black)
                             l_Graphic.FillPath(l_Brush, l_GPth)
                         End Using
                         Using l_GPth As New Drawing.Drawing2D.GraphicsPath
-                            l_Brush.Color = IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max And
+                            l_Brush.Color = IIf(m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint And
                                                     m_SelectionIndex = 2, m_SelectionColor, Color.Black)
                             l_GPth.AddEllipse(Convert.ToSingle(Me.DataXToDrawingX(l_Max) - 3.5), Convert.ToSingle(Me.DataYtoDrawingY(l_MaxY) - 3.5), 7, 7)
                             l_Graphic.FillPath(l_Brush, l_GPth)
@@ -1894,7 +1894,7 @@ Friend Class DistributionArtistWindowController
         ' A drag starts only if something was hit. The snapshot is taken before DoDrag changes any
         ' value.
         If Me.Selection_Set(x, y, False, True) Then
-            m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.InDraggingProcess
+            m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.DragInProgress
             m_DragStickyX = x
 
             ' Drag difference can be undone at any time
@@ -1944,13 +1944,13 @@ Friend Class DistributionArtistWindowController
 
         Select Case m_View.SelectionMode
             ' For histograms this sets the bar height, which is stored in row 0.
-            Case DistributionArtistDialogConfiguration.SelectionMode.Function_Point
+            Case DistributionArtistDialogConfiguration.SelectionMode.HistogramBar
                 '-------------------------------------------------------------------------------
                 m_DataValues(0, m_SelectionIndex - 1) = l_DragY
                 m_DragTooltipText = Localizer.MiscText("GraphDragYCoordinate", (l_DragY * 100).ToString("#0.00"), Nothing, Nothing)
                 m_DragTooltipX = Me.DataXToDrawingX(l_DragX)
                 m_DragTooltipY = Me.DataYtoDrawingY(l_DragY)
-            Case DistributionArtistDialogConfiguration.SelectionMode.Boundary_Max
+            Case DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint
                 '----------------------------------------------------------------------------------------------------------------------------------
                 Select Case m_SelectionIndex
                     Case 1
@@ -1973,7 +1973,7 @@ Friend Class DistributionArtistWindowController
                 m_DragTooltipText = Localizer.MiscText("GraphDragXCoordinate", Me.XDisplayText(l_DragX), Nothing, Nothing)
                 m_DragTooltipX = Me.DataXToDrawingX(l_DragX)
                 m_DragTooltipY = Me.DataYtoDrawingY(0.0)
-            Case DistributionArtistDialogConfiguration.SelectionMode.Boundary_Min
+            Case DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine
                 '-------------------------------------------------------------------------------
                 Select Case m_SelectionIndex
                     Case 1
@@ -2005,7 +2005,7 @@ Friend Class DistributionArtistWindowController
                 m_DragTooltipText = Localizer.MiscText("GraphDragXCoordinate", Me.XDisplayText(Me.RoundValueToScaler(l_DragX, -1)), Nothing, Nothing)
                 m_DragTooltipX = Me.DataXToDrawingX(l_DragX)
                 m_DragTooltipY = Me.DataYtoDrawingY(0.0)
-            Case DistributionArtistDialogConfiguration.SelectionMode.Function_Point_Calibrate
+            Case DistributionArtistDialogConfiguration.SelectionMode.CurvePoint
                 'Keeps the x values increasing so that points don't pass each other.
                 '---------------------------------------------------------------
                 If m_SelectionIndex > 1 Then
@@ -2036,7 +2036,7 @@ Friend Class DistributionArtistWindowController
                 End If
                 m_DragTooltipX = Me.DataXToDrawingX(l_DragX)
                 m_DragTooltipY = Me.DataYtoDrawingY(l_DragY)
-            Case DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Point
+            Case DistributionArtistDialogConfiguration.SelectionMode.DiscreteBarPoint
                 ' A discrete point may be dragged past the bounds; the range then grows to include
                 ' it.
                 If Not p_KeyShiftDown Then
@@ -2064,7 +2064,7 @@ Friend Class DistributionArtistWindowController
         ' The final position comes from the release event, then the selection is cleared.
         Me.DoDrag(x, y)
         Me.Selection_Clear(False)
-        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand
+        m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing
         m_DragStickyX = DBL_NO_VALUE
         ' Keep the discrete points sorted by value.
         '----------------------------------------------------------------------
@@ -2376,7 +2376,7 @@ Friend Class DistributionArtistWindowController
         ' True when no finished curve exists, or when all heights are zero. CDF and CCDF never
         ' count as degenerate. Fitting is disabled when this is true.
         Dim l_Degenerate As Boolean = False
-        If m_View.InteractionState <> DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then
+        If m_View.InteractionState <> DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Then
             l_Degenerate = True
         Else
             Select Case m_View.DialogConfiguration.DistributionFormat
@@ -2530,7 +2530,7 @@ Friend Class DistributionArtistWindowController
 
         ' Right-Click option menu sets
         '-----------------------------------------------------
-        If vbX <> 0 And vbY <> 0 And m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then
+        If vbX <> 0 And vbY <> 0 And m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Then
             ' Select what is under the cursor
             Me.Selection_Set(vbX, vbY, True, False)
             m_ClickSelectionMode = m_View.SelectionMode
@@ -2552,7 +2552,7 @@ Friend Class DistributionArtistWindowController
                 l_Dirty = True
             End If
             If Not (m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Histogram) And
-               m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point_Calibrate And
+               m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.CurvePoint And
                m_View.DialogConfiguration.NumberOfPoints > 1 Then
                 DXPopupMenuUtil.AddMenuItem(l_ContextMenu,
                     Localizer.MenuItemText("PopupMenu", "RemovePoint", Nothing, Nothing, Nothing),
@@ -2561,7 +2561,7 @@ Friend Class DistributionArtistWindowController
                 l_Dirty = True
             End If
             If (m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Histogram And
-                 m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point And
+                 m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.HistogramBar And
                  m_View.DialogConfiguration.NumberOfPoints < MAX_NUM_ARTIST_POINTS) Or
                (m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Discrete And
                  m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.None And
@@ -2576,11 +2576,11 @@ Friend Class DistributionArtistWindowController
                 l_Dirty = True
             End If
             If (m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Histogram And
-                  m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.Function_Point And
+                  m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.HistogramBar And
                   m_View.DialogConfiguration.NumberOfPoints > 1) Or
                  (m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Discrete And
-                  (m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Point Or
-                   m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteDistribution_Bar) And
+                  (m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteBarPoint Or
+                   m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.DiscreteBar) And
                   m_View.DialogConfiguration.NumberOfPoints > 1) Then
                 DXPopupMenuUtil.AddMenuItem(l_ContextMenu,
                     Localizer.MenuItemText("PopupMenu", "RemoveBar", Nothing, Nothing, Nothing),
@@ -2651,7 +2651,7 @@ Friend Class DistributionArtistWindowController
     End Sub
 
     Private Sub FitCurve()
-        If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.WaitingForCommand Then
+        If m_View.InteractionState = DistributionArtistDialogConfiguration.InteractionState.CompletedDrawing Then
             ' Only the zero-valued format and CDF can be fitted. Any other format shows a warning.
             If CInt(m_View.DialogConfiguration.DistributionFormat) <> 0 And Not m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul Then
                 DirectCast(g_Context, WinFormsProductContext).DisplayFormMessage(CType(m_View, System.Windows.Forms.Form), Me.Localizer.Message("FitDataPointsWarning", Nothing, Nothing, Nothing), Nothing)

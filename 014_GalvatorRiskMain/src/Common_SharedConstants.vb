@@ -233,6 +233,8 @@ Public Enum HelpContext
   OptimizationModelDialog = 11000
   IDH_optimizationsettingscommandmacrostab = 11060
   IDH_optimizationsettingscommandruntimetab = 11040
+  IDH_optimizationsettingsefficientfrontiertab = 11045
+  IDH_optimizationsettingsstarttab = 11030
   IDH_optimizationsettingscommandenginetab = 11050
   IDH_riskoptimizerwatcherdiversitytab = 11120
   IDH_riskoptimizerwatcherlogtab = 11110
@@ -627,6 +629,10 @@ Public Enum OptimizerEngine
   GeneticAlgorithm
   OptQuest
   ConstraintsOnly
+  GRG
+  Classic
+  Nomad
+  Ensemble
 
 End Enum
 
@@ -1116,6 +1122,11 @@ Public Enum ResultsSummaryWindowDisplayMode
   Outputs
   StatisticFunctions
   Normal
+  ' Table modes of the summary window's later layout (statistic, percentile, user-defined tables and chart preview).
+  Statistic
+  Percentile
+  UserDefined
+  VisualizationPreview
 
 End Enum
 
@@ -1348,6 +1359,9 @@ Public Enum RiskTablePopUpMenu
   ShowFindPanel
   ResetTable
   ShowLayoutEditor
+  BestFitAllColumns
+  ResetAllColumns
+  ClearAllSortingGrouping
 End Enum
 
 
@@ -1362,6 +1376,8 @@ Public Enum RiskTableSettingsMenu
   ResetToDefault
   LayoutEditor
   PercentValues
+  UngroupTable
+  AutomaticallyGroup
 End Enum
 
 Public Enum RiskTableStatusItemType
@@ -1373,6 +1389,9 @@ Public Enum RiskTableStatusItemType
   Lock = 1
   [Error] = 2
   Warning = 3
+  ErrorExclude
+  ErrorsPresent
+  Input
 End Enum
 
 Public Enum RiskTableStatusLocation
@@ -1380,6 +1399,8 @@ Public Enum RiskTableStatusLocation
   Left = 0
   Center = 1
   Right = 2
+  ''' <summary>The row's status in the table itself (the issues view filters on it).</summary>
+  RiskTable
 End Enum
 
 Public Enum RiskVaryDistributionType
@@ -1455,6 +1476,11 @@ Public Enum SensitivityTornadoFormat
   ''' Pearson product-moment correlation coefficients (CorrelationCoefficients are rank correlations).
   ''' </summary>
   Pearson = 5
+  ' Tornado styles offered by the results summary window's explore menu.
+  BarGraph_Aligned
+  BarGraph_Separate
+  Rank_Plot
+  Regression_Value
 End Enum
 
 Public Enum SimResultDescriptionStyle

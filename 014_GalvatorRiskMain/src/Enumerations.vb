@@ -211,6 +211,11 @@ Public Enum DistDisplayFormat
     ' Aggregate (histogram image) formats, for the graphing preferences dialog.
     SmoothedHistImage
     SteppedHistImage
+    ' Distribution plots offered by the results summary window's explore menu.
+    Histogram
+    Violinplot
+    Trend
+    Letter_Value
 End Enum
 
 Public Enum DistSecondaryAxisOverlay
@@ -374,6 +379,10 @@ Public Enum FunctionSwapReportType
     SwappedOutputs
     SwappedStatisticFunctions
     SwapInPreview
+    ' Tables of the results summary window a swap report can hold.
+    Statistic
+    Percentile
+    UserDefined
 End Enum
 
 Public Enum FunctionSwapState

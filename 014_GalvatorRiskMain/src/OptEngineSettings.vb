@@ -9,6 +9,8 @@ Public MustInherit Class OptEngineSettings
 
     'Pick an engine to use
     Public MustOverride Property OptimizationEngine() As OptimizerEngine
+    Public MustOverride Property RandomNumberSeedIsAuto() As Boolean
+    Public MustOverride Property RandomNumberSeed() As Integer
 
     'Genetic algorithm options
     Public MustOverride Property GACrossoverRate() As Double

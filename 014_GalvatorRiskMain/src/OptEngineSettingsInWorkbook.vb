@@ -101,6 +101,24 @@ Partial Public Class OptEngineSettingsInWorkbook
         Return m_ModelInWorkbook.HiddenSheet().Engine_GAOperatorIsSelected(p_Operator)
     End Function
 
+    Overrides Property RandomNumberSeedIsAuto() As Boolean
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().Settings_RandomNumberSeedIsAuto
+        End Get
+        Set(value As Boolean)
+            m_ModelInWorkbook.HiddenSheet().Settings_RandomNumberSeedIsAuto = value
+        End Set
+    End Property
+
+    Overrides Property RandomNumberSeed() As Integer
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().Settings_RandomNumberSeed
+        End Get
+        Set(value As Integer)
+            m_ModelInWorkbook.HiddenSheet().Settings_RandomNumberSeed = value
+        End Set
+    End Property
+
 End Class
 Partial Public Class OptEngineSettingsInMemory
     Inherits OptEngineSettings
@@ -198,5 +216,31 @@ Partial Public Class OptEngineSettingsInMemory
     Overrides Function GAOperatorIsSelected(p_Operator As OptimizerOperator) As Boolean
         Return m_Operators.Contains(p_Operator)
     End Function
+
+    ''' <summary>
+    ''' Turning automatic mode on resets the seed to -1; a seed is -1 (automatic) or 1 upward.
+    ''' </summary>
+    Overrides Property RandomNumberSeedIsAuto() As Boolean
+        Get
+            Return m_RandomNumberSeedIsAuto
+        End Get
+        Set(value As Boolean)
+            m_RandomNumberSeedIsAuto = value
+            If m_RandomNumberSeedIsAuto Then m_RandomNumberSeed = -1
+        End Set
+    End Property
+
+    Overrides Property RandomNumberSeed() As Integer
+        Get
+            Return m_RandomNumberSeed
+        End Get
+        Set(value As Integer)
+            If value < 1 AndAlso value <> -1 Then Throw New ArgumentOutOfRangeException("value")
+            m_RandomNumberSeed = value
+        End Set
+    End Property
+
+    Private m_RandomNumberSeedIsAuto As Boolean = True
+    Private m_RandomNumberSeed As Integer = -1
 
 End Class

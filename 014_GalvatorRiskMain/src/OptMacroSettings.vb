@@ -27,6 +27,10 @@ Public MustInherit Class OptMacroSettings
 			Me.AfterStorageMacro = .AfterStorageMacro
 			Me.FinishMacroEnabled = .FinishMacroEnabled
 			Me.FinishMacro = .FinishMacro
+			Me.BeforeRecalculationMacroEnabled = .BeforeRecalculationMacroEnabled
+			Me.BeforeRecalculationMacro = .BeforeRecalculationMacro
+			Me.AfterRecalculationMacroEnabled = .AfterRecalculationMacroEnabled
+			Me.AfterRecalculationMacro = .AfterRecalculationMacro
 		End With
 	End Sub
 
@@ -51,5 +55,10 @@ Public MustInherit Class OptMacroSettings
 
 	Public MustOverride Property FinishMacroEnabled As Boolean
 	Public MustOverride Property FinishMacro As String
+
+	Public MustOverride Property BeforeRecalculationMacroEnabled() As Boolean
+	Public MustOverride Property BeforeRecalculationMacro() As String
+	Public MustOverride Property AfterRecalculationMacroEnabled() As Boolean
+	Public MustOverride Property AfterRecalculationMacro() As String
 
 End Class

@@ -79,6 +79,42 @@ Partial Public Class OptMacroSettingsInWorkbook
         End Set
     End Property
 
+    Overrides Property BeforeRecalculationMacroEnabled As Boolean
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().MacroSettings_BeforeRecalculationMacroEnabled
+        End Get
+        Set(value As Boolean)
+            m_ModelInWorkbook.HiddenSheet().MacroSettings_BeforeRecalculationMacroEnabled = value
+        End Set
+    End Property
+
+    Overrides Property BeforeRecalculationMacro As String
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().MacroSettings_BeforeRecalculationMacro
+        End Get
+        Set(value As String)
+            m_ModelInWorkbook.HiddenSheet().MacroSettings_BeforeRecalculationMacro = value
+        End Set
+    End Property
+
+    Overrides Property AfterRecalculationMacroEnabled As Boolean
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().MacroSettings_AfterRecalculationMacroEnabled
+        End Get
+        Set(value As Boolean)
+            m_ModelInWorkbook.HiddenSheet().MacroSettings_AfterRecalculationMacroEnabled = value
+        End Set
+    End Property
+
+    Overrides Property AfterRecalculationMacro As String
+        Get
+            Return m_ModelInWorkbook.HiddenSheet().MacroSettings_AfterRecalculationMacro
+        End Get
+        Set(value As String)
+            m_ModelInWorkbook.HiddenSheet().MacroSettings_AfterRecalculationMacro = value
+        End Set
+    End Property
+
 End Class
 Partial Public Class OptMacroSettingsInMemory
     Inherits OptMacroSettings
@@ -143,5 +179,46 @@ Partial Public Class OptMacroSettingsInMemory
             m_FinishMacro = value
         End Set
     End Property
+
+    Overrides Property BeforeRecalculationMacroEnabled As Boolean
+        Get
+            Return m_BeforeRecalculationMacroEnabled
+        End Get
+        Set(value As Boolean)
+            m_BeforeRecalculationMacroEnabled = value
+        End Set
+    End Property
+
+    Overrides Property BeforeRecalculationMacro As String
+        Get
+            Return m_BeforeRecalculationMacro
+        End Get
+        Set(value As String)
+            m_BeforeRecalculationMacro = value
+        End Set
+    End Property
+
+    Overrides Property AfterRecalculationMacroEnabled As Boolean
+        Get
+            Return m_AfterRecalculationMacroEnabled
+        End Get
+        Set(value As Boolean)
+            m_AfterRecalculationMacroEnabled = value
+        End Set
+    End Property
+
+    Overrides Property AfterRecalculationMacro As String
+        Get
+            Return m_AfterRecalculationMacro
+        End Get
+        Set(value As String)
+            m_AfterRecalculationMacro = value
+        End Set
+    End Property
+
+    Private m_BeforeRecalculationMacroEnabled As Boolean
+    Private m_BeforeRecalculationMacro As String
+    Private m_AfterRecalculationMacroEnabled As Boolean
+    Private m_AfterRecalculationMacro As String
 
 End Class

@@ -47,6 +47,10 @@ Public MustInherit Class OptOptimizationSettings
     Private Const SETTINGID_ENGINE_SETTINGS_GA_POPULATION_SIZE As String = "EngineSettings_GAPopulationSize"
     Private Const SETTINGID_ENGINE_SETTINGS_GA_CROSSOVER_RATE As String = "EngineSettings_GACrossoverRate"
     Private Const SETTINGID_ENGINE_SETTINGS_GA_MUTATION_RATE As String = "EngineSettings_GAMutationRate"
+    ' A stored seed of -1 means an automatic seed.
+    Private Const SETTINGID_ENGINE_SETTINGS_RANDOM_NUMBER_SEED As String = "EngineSettings_RandomNumberSeed"
+    Private Const SETTINGID_VIEW_SETTINGS_MINIMIZE_EXCEL_AT_START As String = "ViewSettings_MinimizeExcelAtStart"
+    Private Const SETTINGID_VIEW_SETTINGS_SHOW_EXCEL_RECALCULATIONS As String = "ViewSettings_ShowExcelRecalculations"
 
     ''' <summary>
     ''' Subkey added under the context's setting-defaults path. Every value in this class is
@@ -70,6 +74,7 @@ Public MustInherit Class OptOptimizationSettings
     Protected m_MacroSettings As OptMacroSettings
     Protected m_RuntimeSettings As OptRuntimeSettings
     Protected m_EfficientFrontierRuntimeSettings As OptEFRuntimeSettings
+    Protected m_ViewSettings As OptViewSettings
 
     Protected Sub New(p_Model As OptModel)
         m_Model = p_Model
@@ -105,6 +110,12 @@ Public MustInherit Class OptOptimizationSettings
         End Get
     End Property
 
+    Public ReadOnly Property ViewSettings As OptViewSettings
+        Get
+            Return m_ViewSettings
+        End Get
+    End Property
+
     ''' <summary>
     ''' Macro settings are not touched here, nor by user defaults or saving. Each value here
     ''' should match the fallback passed for the same setting in SetToDefaults_User, so an empty
@@ -115,6 +126,10 @@ Public MustInherit Class OptOptimizationSettings
         m_EngineSettings.GAMutationRate = 0.1
         m_EngineSettings.GAPopulationSize = 50
         m_EngineSettings.OptimizationEngine = OptimizerEngine.Automatic
+        m_EngineSettings.RandomNumberSeedIsAuto = True
+        m_EngineSettings.RandomNumberSeed = 1
+        m_ViewSettings.MinimizeExcelAtStart = False
+        m_ViewSettings.ShowExcelRecalculations = OptimizerShowRecalculations.ShowRecalcBest
 
         m_RuntimeSettings.TrialCount = 1000
         m_RuntimeSettings.TrialCountStoppingCondition = True
@@ -186,6 +201,12 @@ Public MustInherit Class OptOptimizationSettings
         m_EngineSettings.GAMutationRate = l_Store.ReadValue(SETTINGID_ENGINE_SETTINGS_GA_MUTATION_RATE, Nothing, 0.1)
         m_EngineSettings.GAPopulationSize = l_Store.ReadValue(SETTINGID_ENGINE_SETTINGS_GA_POPULATION_SIZE, Nothing, 50)
         m_EngineSettings.OptimizationEngine = l_Store.ReadEnum(Of OptimizerEngine)(SETTINGID_ENGINE_SETTINGS_OPTIMIZATION_ENGINE, Nothing, OptimizerEngine.Automatic)
+        ' An automatic seed (stored as -1, or nothing stored) still gets 1, as the factory defaults do.
+        Dim l_Seed As Integer = l_Store.ReadValue(SETTINGID_ENGINE_SETTINGS_RANDOM_NUMBER_SEED, Nothing, -1)
+        m_EngineSettings.RandomNumberSeedIsAuto = (l_Seed = -1)
+        m_EngineSettings.RandomNumberSeed = If(l_Seed = -1, 1, l_Seed)
+        m_ViewSettings.MinimizeExcelAtStart = l_Store.ReadValue(SETTINGID_VIEW_SETTINGS_MINIMIZE_EXCEL_AT_START, Nothing, False)
+        m_ViewSettings.ShowExcelRecalculations = l_Store.ReadEnum(Of OptimizerShowRecalculations)(SETTINGID_VIEW_SETTINGS_SHOW_EXCEL_RECALCULATIONS, Nothing, OptimizerShowRecalculations.ShowRecalcBest)
     End Sub
 
     ''' <summary>
@@ -224,6 +245,9 @@ Public MustInherit Class OptOptimizationSettings
         l_Store.WriteValue(SETTINGID_ENGINE_SETTINGS_GA_MUTATION_RATE, Nothing, m_EngineSettings.GAMutationRate)
         l_Store.WriteValue(SETTINGID_ENGINE_SETTINGS_GA_POPULATION_SIZE, Nothing, m_EngineSettings.GAPopulationSize)
         l_Store.WriteValue(SETTINGID_ENGINE_SETTINGS_OPTIMIZATION_ENGINE, Nothing, m_EngineSettings.OptimizationEngine)
+        l_Store.WriteValue(SETTINGID_ENGINE_SETTINGS_RANDOM_NUMBER_SEED, Nothing, If(m_EngineSettings.RandomNumberSeedIsAuto, -1, m_EngineSettings.RandomNumberSeed))
+        l_Store.WriteValue(SETTINGID_VIEW_SETTINGS_MINIMIZE_EXCEL_AT_START, Nothing, m_ViewSettings.MinimizeExcelAtStart)
+        l_Store.WriteValue(SETTINGID_VIEW_SETTINGS_SHOW_EXCEL_RECALCULATIONS, Nothing, m_ViewSettings.ShowExcelRecalculations)
     End Sub
 
     ''' <summary>
@@ -247,6 +271,7 @@ Public MustInherit Class OptOptimizationSettings
         m_EfficientFrontierRuntimeSettings.CopyFrom(p_Settings.EfficientFrontierRuntime)
         m_EngineSettings.CopyFrom(p_Settings.Engine)
         m_MacroSettings.CopyFrom(p_Settings.Macro)
+        m_ViewSettings.CopyFrom(p_Settings.ViewSettings)
     End Sub
 
 

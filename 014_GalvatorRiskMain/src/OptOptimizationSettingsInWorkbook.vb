@@ -13,6 +13,7 @@ Partial Public Class OptOptimizationSettingsInWorkbook
         m_MacroSettings = New OptMacroSettingsInWorkbook(p_Model)
         m_RuntimeSettings = New OptRuntimeSettingsInWorkbook(p_Model)
         m_EfficientFrontierRuntimeSettings = New OptEFRuntimeSettingsInWorkbook(p_Model)
+        m_ViewSettings = New OptViewSettingsInWorkbook(p_Model)
 
     End Sub
 
@@ -29,6 +30,7 @@ Public Class OptOptimizationSettingsInMemory
         m_MacroSettings = New OptMacroSettingsInMemory(p_Model)
         m_RuntimeSettings = New OptRuntimeSettingsInMemory(p_Model)
         m_EfficientFrontierRuntimeSettings = New OptEFRuntimeSettingsInMemory(p_Model)
+        m_ViewSettings = New OptViewSettingsInMemory(p_Model)
     End Sub
 
 End Class

@@ -511,8 +511,27 @@ Public Class OptUtilsGeneral
                 Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_OptQuest")
             Case OptimizerEngine.GeneticAlgorithm
                 Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_GeneticAlgorithm")
+            Case OptimizerEngine.GRG
+                Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_GRG")
+            Case OptimizerEngine.Classic
+                Return GetOptimizerLocalizedString(p_Context, "OptimizerEngine_Classic")
             Case Else
                 Throw New PalException("Optimization Engine not recognized")
+        End Select
+    End Function
+
+    Public Shared Function ExcelRecalculationsToDisplayString(
+        p_Context As RiskContext,
+        ByVal p_OptimizerShowRecalculations As OptimizerShowRecalculations) As String
+        Select Case p_OptimizerShowRecalculations
+            Case OptimizerShowRecalculations.ShowRecalcBest
+                Return GetOptimizerLocalizedString(p_Context, "ShowExcelRecalculationsOption_EveryNewBestTrial")
+            Case OptimizerShowRecalculations.ShowRecalcOn
+                Return GetOptimizerLocalizedString(p_Context, "ShowExcelRecalculationsOption_EveryTrial")
+            Case OptimizerShowRecalculations.ShowRecalcOff
+                Return GetOptimizerLocalizedString(p_Context, "ShowExcelRecalculationsOption_DoNotShow")
+            Case Else
+                Throw New ArgumentOutOfRangeException("p_OptimizerShowRecalculation")
         End Select
     End Function
 

@@ -18,4 +18,6 @@ Public Enum ReportDestinationType
     Media
     Export
     Copy
+    ActiveWorkbook
+    NewWorkbook
 End Enum

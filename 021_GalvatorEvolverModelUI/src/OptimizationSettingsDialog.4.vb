@@ -1,5 +1,7 @@
 ' The settings dialog's combo set-up, which its constructor calls but its files leave out. The engine list is set
 ' per model in SetDialogState.
+Imports Galvator.Evolver.Main
+
 Partial Public Class OptimizationSettingsDialog
 
     Private Sub InitializeControls()

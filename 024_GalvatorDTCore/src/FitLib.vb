@@ -112,6 +112,7 @@ Public Class FitLib
         GenLogistic = 61
         TrapBimodal = 62
         PTHistogramZeroShift = 63
+        RiskImproper = 64
 
         Last = 59
     End Enum

@@ -214,7 +214,7 @@ Partial Public Class ResultsSummaryWindow
         MyBase.OnExportMenuShowing(p_Menu)
 
         'Adds standard items and submenus
-        Utilities.ApplyDefaultsToExportMenu(Context, p_Menu,
+        MainUI.Utilities.ApplyDefaultsToExportMenu(Context, p_Menu,
                                   AddressOf ExportGridDisplayToExcel_Click, AddressOf ExportGridDisplayToExcelWorksheet_Click,
                                   AddressOf ExportGridDisplayToHTML_Click, AddressOf ExportGridDisplayToPDF_Click,
                                   AddressOf ExportGridDisplayToText_Click, Utilities.MenuOptions.RibbonMenu)

@@ -187,7 +187,7 @@ Partial Public Class ResultsSummaryWindow
 
         ' Reset Table Layout
         DXPopupMenuUtil.AddMenuItem(
-            p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Reset),
+            p_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.ResetToDefault),
             AddressOf Reset_Table, True)
         ' Set Default Category or Range options
         Dim fields As RiskFieldInfoCollection = WindowConfiguration.ActiveFields

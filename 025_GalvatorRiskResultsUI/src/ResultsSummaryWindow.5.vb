@@ -48,13 +48,13 @@ Partial Public Class ResultsSummaryWindow
         DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.Histogram, True), AddressOf OnDistributionPlot_Histogram, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.Boxplot, True), AddressOf OnDistributionPlot_Boxplot, True, True, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.Violinplot, True), AddressOf OnDistributionPlot_Violinplot, True, False, Nothing, Nothing)
-        DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.ECDF, True), AddressOf OnDistributionPlot_ECDF, True, False, Nothing, Nothing)
+        DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.CumulativeAscending, True), AddressOf OnDistributionPlot_ECDF, True, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.Trend, True), AddressOf OnDistributionPlot_Trend, True, True, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_DistributionMenu, EnumText.DistDisplayFormat(Context, DistDisplayFormat.Letter_Value, True), AddressOf OnDistributionPlot_Letter_Value, True, False, Nothing, Nothing)
 
         Dim l_OverlayMenu As BarSubItem = DXPopupMenuUtil.AddBarSubMenu(l_DistributionMenu, l_Localizer.SubmenuHeadingText("DXDropDownButtonExplore", "CumulativeOverlay", Nothing, Nothing, Nothing), True, True, Nothing)
-        DXPopupMenuUtil.AddBarButtonItem(l_OverlayMenu, EnumText.DistSecondaryAxisOverlay(Context, DistSecondaryAxisOverlay.ECDF, True), AddressOf OnDistributionPlot_CumulativeOverlay_ECDF, True, False, Nothing, Nothing)
-        DXPopupMenuUtil.AddBarButtonItem(l_OverlayMenu, EnumText.DistSecondaryAxisOverlay(Context, DistSecondaryAxisOverlay._1ECDF, True), AddressOf OnDistributionPlot_CumulativeOverlay_1ECDF, True, False, Nothing, Nothing)
+        DXPopupMenuUtil.AddBarButtonItem(l_OverlayMenu, EnumText.DistSecondaryAxisOverlay(Context, DistSecondaryAxisOverlay.CumulativeAscending, True), AddressOf OnDistributionPlot_CumulativeOverlay_ECDF, True, False, Nothing, Nothing)
+        DXPopupMenuUtil.AddBarButtonItem(l_OverlayMenu, EnumText.DistSecondaryAxisOverlay(Context, DistSecondaryAxisOverlay.CumulativeDescending, True), AddressOf OnDistributionPlot_CumulativeOverlay_1ECDF, True, False, Nothing, Nothing)
 
         Dim l_SensitivityMenu As BarSubItem = DXPopupMenuUtil.AddBarSubMenu(p_Menu, l_Localizer.SubmenuHeadingText("DXDropDownButtonExplore", "Sensitivity", Nothing, Nothing, Nothing), l_OutputMode, False, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_SensitivityMenu, l_Localizer.MenuItemText("DXDropDownButtonExplore", "Tornado", EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.BarGraph_Aligned, True), Nothing, Nothing), AddressOf OnSensitivityTornadoPlotBarGraphAligned, True, False, Nothing, Nothing)
@@ -62,7 +62,7 @@ Partial Public Class ResultsSummaryWindow
         ' Each graph type is enabled only when the configuration supports it.
         DXPopupMenuUtil.AddBarButtonItem(l_SensitivityMenu, l_Localizer.MenuItemText("DXDropDownButtonExplore", "Tornado", EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.Rank_Plot, True), Nothing, Nothing), AddressOf OnSensitivityTornadoRankPlot, DirectCast(WindowConfiguration, ResultWindowConfiguration).SupportsRegressionMappedValues, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_SensitivityMenu, l_Localizer.MenuItemText("DXDropDownButtonExplore", "Tornado", EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.Regression_Value, True), Nothing, Nothing), AddressOf OnSensitivityTornadoRegressionValue, True, False, Nothing, Nothing)
-        DXPopupMenuUtil.AddBarButtonItem(l_SensitivityMenu, l_Localizer.MenuItemText("DXDropDownButtonExplore", "Tornado", EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.Contribution_to_Variance, True), Nothing, Nothing), AddressOf OnSensitivityTornadoContributiontoVariance, DirectCast(WindowConfiguration, ResultWindowConfiguration).SupportsContributionToVariance, False, Nothing, Nothing)
+        DXPopupMenuUtil.AddBarButtonItem(l_SensitivityMenu, l_Localizer.MenuItemText("DXDropDownButtonExplore", "Tornado", EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.ContributionToVariance, True), Nothing, Nothing), AddressOf OnSensitivityTornadoContributiontoVariance, DirectCast(WindowConfiguration, ResultWindowConfiguration).SupportsContributionToVariance, False, Nothing, Nothing)
         DXPopupMenuUtil.AddBarButtonItem(l_SensitivityMenu, l_Localizer.MenuItemText("DXDropDownButtonExplore", "Spider", EnumText.SensitivityTornadoFormat(Context, SensitivityTornadoFormat.BarGraph_Aligned, False), Nothing, Nothing), AddressOf OnSensitivitySpiderPlot, DirectCast(WindowConfiguration, ResultWindowConfiguration).SupportsSpiderGraphs, True, Nothing, Nothing)
 
         Dim l_ScenarioMenu As BarSubItem = DXPopupMenuUtil.AddBarSubMenu(p_Menu, l_Localizer.SubmenuHeadingText("DXDropDownButtonExplore", "Scenario", Nothing, Nothing, Nothing), l_OutputMode AndAlso DirectCast(WindowConfiguration, ResultWindowConfiguration).SupportsScenarioGraphs, False, Nothing)
@@ -228,7 +228,7 @@ Partial Public Class ResultsSummaryWindow
                 Case ResultsSummaryWindowDisplayMode.Outputs
                     rowIndex = gv.GetDataSourceRowIndex(e.FocusedRowHandle)
                     simResult = Utilities.GetSimulationResultReferenceByFullIndex(Context.SimulationResults, rowIndex, -1)
-                Case ResultsSummaryWindowDisplayMode.Statistics
+                Case ResultsSummaryWindowDisplayMode.StatisticFunctions
                     rowIndex = gv.GetDataSourceRowIndex(e.FocusedRowHandle)
                     ' Statistic function rows are looked up through their own index without the
                     ' input offset.

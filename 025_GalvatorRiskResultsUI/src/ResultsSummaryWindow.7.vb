@@ -62,7 +62,7 @@ Partial Public Class ResultsSummaryWindow
 
                     ' The Nothing check must come before the cast, and the cast expects the
                     ' native input to be an Input.
-                    If ((.NativeInput IsNot Nothing) AndAlso (CType(.NativeInput, Input).HasRiskLock)) Then
+                    If ((.NativeInput IsNot Nothing) AndAlso (CType(.NativeInput, Galvator.DT.Simulation.Excel.Input).HasRiskLock)) Then
                         statusItemsResult.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.Input, Nothing))
                     End If
 

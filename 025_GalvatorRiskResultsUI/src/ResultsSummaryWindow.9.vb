@@ -37,27 +37,27 @@ Partial Class ResultsSummaryWindow
     End Sub
 
     Private Sub ShowChangeInOutputMeanGraph()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.ChangeInOutputMean, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoChangeInOutputStatistic, False)
     End Sub
 
     Private Sub ShowRegressionCoefficientsGraph()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.RegressionCoefficients, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoRegressionCoefficients, False)
     End Sub
 
     Private Sub ShowRegressionMappedValuesGraph()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.RegressionMappedValues, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoRegressionMappedValues, False)
     End Sub
 
     Private Sub ShowCorrelationCoefficientsGraph()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.CorrelationCoefficients, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoCorrelationCoefficients, False)
     End Sub
 
     Private Sub ShowContributionToVarianceGraph()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.ContributionToVariance, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.TornadoContributionToVariance, False)
     End Sub
 
     Private Sub ShowSpiderGraph()
-        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.Spider, False)
+        RaiseEvent DisplaySensitivityGraph(SensitivityGraphType.SpiderChangeInOutputStatistic, False)
     End Sub
 
     Private Sub ShowScatterPlot()
@@ -86,7 +86,7 @@ Partial Class ResultsSummaryWindow
                 m_InputsSelectionHelper.SelectAll()
             Case ResultsSummaryWindowDisplayMode.Outputs
                 m_OutputsSelectionHelper.SelectAll()
-            Case ResultsSummaryWindowDisplayMode.StatFunctions
+            Case ResultsSummaryWindowDisplayMode.StatisticFunctions
                 m_StatFuncsSelectionHelper.SelectAll()
         End Select
     End Sub

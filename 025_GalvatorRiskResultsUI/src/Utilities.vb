@@ -27,6 +27,14 @@ Imports Galvator.Risk.MainUI
 
 Friend Module Utilities
 	''' <summary>
+	''' Where the export menu's report items start a new group (the BeginGroupIndex of
+	''' MainUI.Utilities.ApplyDefaultsToExportMenu); the ribbon menus group from the print item on.
+	''' </summary>
+	Friend Enum MenuOptions
+		RibbonMenu = 2
+	End Enum
+
+	''' <summary>
 	''' Returns the Galvator.Risk.Main.SimulatedResult object that corresponds to the index of the simulation.
 	''' </summary>
 	''' <param name="p_Results">The SimulationResults object for which the simulation result will be returned</param>

@@ -19,18 +19,19 @@ Public Class StartTests
         Dim l_Shown As New List(Of String)
         Dim l_App As RiskApplication = Nothing
         Dim l_Error = ClosingWindows(Sub() l_App = New RiskApplication(l_Workbook, Nothing), l_Shown)
-        ' The refusal opens the licence manager; closing it cancels the start (under Mono the manager may stop
-        ' before its window, inside the licence dialog controller).
+        ' The refusal opens the licence manager; closing it cancels the start. Under Mono the manager stops before its
+        ' window (020's licence Declare), and the failed start's Shutdown then stops in 022's Marshal.ReleaseComObject,
+        ' which takes only real COM objects, not the Excel stand-in's.
         Assert.NotNull(l_Error)
         If TypeOf l_Error Is OperationCanceledException Then
             Assert.Contains("LicenseDisplayDialog", l_Shown)
+            Assert.Contains("CheckOutLicense", l_Error.StackTrace)
+            Assert.Null(g_Application)
         Else
-            Assert.Contains("LicenseDisplayDialogController.Display", l_Error.StackTrace)
+            Assert.Contains("RiskApplication.Shutdown", l_Error.StackTrace)
         End If
-        Assert.Contains("CheckOutLicense", l_Error.StackTrace)
-        ' The failed start shuts down: no licence, no application object, and Excel's settings are given back.
+        ' The failed start holds no licence, and Excel's settings are given back before the shutdown.
         Assert.Null(g_Context?.License)
-        Assert.Null(g_Application)
         Assert.True(l_Excel.EnableEvents)
         Assert.True(l_Excel.DisplayAlerts)
     End Sub

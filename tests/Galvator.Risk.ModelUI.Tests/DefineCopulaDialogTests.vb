@@ -26,4 +26,36 @@ Public Class DefineCopulaDialogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ToolsMenuOffersAdjustmentWeightsOnlyForACorrelationMatrixAndTickingThemShowsTheWeightsView()
+        Dim l_Context = NewRiskContext()
+        l_Context.SimulationSettings = New SimulationSettings(l_Context)
+        Dim l_Instances As New CorrelationAttachmentInstanceCollection
+        l_Instances.Add(New CorrelationAttachmentInstance(l_Context, "Instance 1"))
+        Dim l_Counts As New List(Of Integer)
+        For Each l_Method In {CorrelationMethod.Copula, CorrelationMethod.Matrix}
+            Dim l_Definition = If(l_Method = CorrelationMethod.Matrix,
+                CorrelationDefinition.CreateNewCorrelationMatrix(l_Context, TypeOfCorrelatedFunctions.RegularDistribution, "NewMatrix1", False, 3, l_Instances),
+                CorrelationDefinition.CreateNewArchimedeanCopula(l_Context, "NewCopula1", False, Nothing, CopulaType.Clayton, 3, 2.0, l_Instances))
+            Using l_Dialog As New DefineCopulaDialog(l_Context, l_Method, TypeOfCorrelatedFunctions.RegularDistribution)
+                l_Dialog.SetUpDialogBeforeDisplaying(l_Definition)
+                l_Dialog.Show()
+                Dim l_Menu = CType(l_Dialog.DXDropDownButtonTools.DropDownControl, DevExpress.Utils.Menu.DXPopupMenu)
+                l_Menu.ShowPopup(l_Dialog, Drawing.Point.Empty)
+                l_Menu.HidePopup()
+                l_Counts.Add(l_Menu.Items.Count)
+                If l_Method = CorrelationMethod.Matrix Then
+                    Dim l_UseWeights = CType(l_Menu.Items(1), DevExpress.Utils.Menu.DXMenuCheckItem)
+                    Assert.False(l_UseWeights.Checked)
+                    l_UseWeights.Checked = True
+                    Assert.True(l_Dialog.DXCheckButtonWeightsView.Visible)
+                    ' All-zero weights go without a question, back to the coefficients view.
+                    l_UseWeights.Checked = False
+                    Assert.False(l_Dialog.DXCheckButtonWeightsView.Visible)
+                End If
+            End Using
+        Next
+        Assert.Equal(New Integer() {1, 2}, l_Counts.ToArray())
+    End Sub
+
 End Class

@@ -19,6 +19,7 @@ Public Class ViewTests
     <InlineData(NameOf(AllFiltersDialog))>
     <InlineData(NameOf(SensitivityAnalysisWindow))>
     <InlineData(NameOf(ScenarioAnalysisWindow))>
+    <InlineData(NameOf(ResultsSummaryWindow))>
     <InlineData(NameOf(ReportPlacementOptionsDialog))>
     Public Sub ResultViewOpensWithItsControls(p_Name As String)
         Dim l_Shown As New List(Of String)
