@@ -14,6 +14,8 @@ Public Class StartTests
         l_Workbook.SaveAs(IO.Path.Combine(l_Folder, "Risk.xlam"))
         l_Excel.Workbooks.Add().SaveAs(IO.Path.Combine(l_Folder, "RiskRibbon_EN.xlam"))
         CType(l_Excel, Microsoft.Office.Interop.Excel.ApplicationClass).RegisterMacro("RiskInitializeRibbonController", Function(a) New Object())
+        ' Its shutdown routine, which the failed start schedules (OnTime) and which may run before the test ends.
+        CType(l_Excel, Microsoft.Office.Interop.Excel.ApplicationClass).RegisterMacro("RiskShutdownRibbon", Function(a) Nothing)
         l_Excel.EnableEvents = True
         l_Excel.DisplayAlerts = True
         Dim l_Shown As New List(Of String)
