@@ -63,7 +63,7 @@ Partial Public Class OptConstraint
     Public ReadOnly Property ConstraintType() As OptConstraintType
         Get
             CheckObject()
-            Return m_InnerObject.ConstraintType
+            Return CType(m_InnerObject.ConstraintType, OptConstraintType)
         End Get
     End Property
     Public Property Description() As String
@@ -89,7 +89,7 @@ Partial Public Class OptConstraint
     Public ReadOnly Property EntryMode() As OptConstraintEntryMode
         Get
             CheckObject()
-            Return Me.m_InnerObject.EntryMode
+            Return CType(Me.m_InnerObject.EntryMode, OptConstraintEntryMode)
         End Get
     End Property
     ''' <summary>
@@ -162,13 +162,13 @@ Partial Public Class OptConstraint
    Public ReadOnly Property SimpleEntry_LeftOperator() As OptConstraintOperator
       Get
             CheckObject()
-            Return Me.m_InnerObject.SimpleEntry_LeftOperator
+            Return CType(Me.m_InnerObject.SimpleEntry_LeftOperator, OptConstraintOperator)
         End Get
     End Property
    Public ReadOnly Property SimpleEntry_RightOperator() As OptConstraintOperator
       Get
             CheckObject()
-            Return Me.m_InnerObject.SimpleEntry_RightOperator
+            Return CType(Me.m_InnerObject.SimpleEntry_RightOperator, OptConstraintOperator)
         End Get
     End Property
    Public ReadOnly Property SimpleEntry_ConstrainedRange() As Excel.Range

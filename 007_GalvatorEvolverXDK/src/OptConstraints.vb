@@ -143,7 +143,7 @@ Partial Public Class OptConstraints
                     Optional ByVal Description As String = "", _
                     Optional ByVal PrecisionIsAutomatic As Boolean = True, _
                     Optional ByVal Precision As Double = 0)
-        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesBetweenMinAndMax(ConstrainedCell, p_Operator, EF_MinimumConstrainingValue, EF_MaximumConstrainingValue, EF_NumberOfConstrainingValuesBetweenMinAndMax, Description, PrecisionIsAutomatic, Precision)
+        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesBetweenMinAndMax(ConstrainedCell, CType(p_Operator, Main.OptimizerConstraintOperator), EF_MinimumConstrainingValue, EF_MaximumConstrainingValue, EF_NumberOfConstrainingValuesBetweenMinAndMax, Description, PrecisionIsAutomatic, Precision)
         Me.UpdateCollection()
     End Sub
 
@@ -155,7 +155,7 @@ Partial Public Class OptConstraints
     <ComVisible(False)> _
     Public Sub AddForEfficientFrontier_ConstrainingValuesListed(ByVal ConstrainedCell As Excel.Range, ByVal p_Operator As OptConstraintOperator, ByVal EF_ListOfConstrainingValues() As Double, Optional ByVal Description As String = "", Optional ByVal PrecisionIsAutomatic As Boolean = True, Optional ByVal Precision As Double = 0)
         Dim ConstrainingValues As New List(Of Double)(EF_ListOfConstrainingValues)
-        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesListed(ConstrainedCell, p_Operator, ConstrainingValues, Description, PrecisionIsAutomatic, Precision)
+        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesListed(ConstrainedCell, CType(p_Operator, Main.OptimizerConstraintOperator), ConstrainingValues, Description, PrecisionIsAutomatic, Precision)
         Me.UpdateCollection()
     End Sub
 
@@ -168,12 +168,12 @@ Partial Public Class OptConstraints
     Public Sub AddForEfficientFrontier_ConstrainingValuesListed(ByVal ConstrainedCell As Excel.Range, ByVal p_Operator As OptConstraintOperator, <MarshalAs(UnmanagedType.SafeArray, SafeArraySubType:=VarEnum.VT_R8)> ByRef EF_ListOfConstrainingValues As System.Array, Optional ByVal Description As String = "", Optional ByVal PrecisionIsAutomatic As Boolean = True, Optional ByVal Precision As Double = 0)
         Dim ConstrainingValuesIn As Double() = CType(Galvator.DT.Core.ArrayUtil.ArrayChangeBaseIndex(EF_ListOfConstrainingValues, GetType(Double), 0), Double())
         Dim ConstrainingValues As New List(Of Double)(ConstrainingValuesIn)
-        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesListed(ConstrainedCell, p_Operator, ConstrainingValues, Description, PrecisionIsAutomatic, Precision)
+        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesListed(ConstrainedCell, CType(p_Operator, Main.OptimizerConstraintOperator), ConstrainingValues, Description, PrecisionIsAutomatic, Precision)
         Me.UpdateCollection()
     End Sub
 
     Public Sub AddForEfficientFrontier_ConstrainingValuesInExcelRange(ByVal ConstrainedCell As Excel.Range, ByVal p_Operator As OptConstraintOperator, ByVal EF_ExcelRangeWithConstrainingValues As Excel.Range, Optional ByVal Description As String = "", Optional ByVal PrecisionIsAutomatic As Boolean = True, Optional ByVal Precision As Double = 0)
-        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesInExcelRange(ConstrainedCell, p_Operator, EF_ExcelRangeWithConstrainingValues, Description, PrecisionIsAutomatic, Precision)
+        Me.m_InnerObject.AddForEfficientFrontier_ConstrainingValuesInExcelRange(ConstrainedCell, CType(p_Operator, Main.OptimizerConstraintOperator), EF_ExcelRangeWithConstrainingValues, Description, PrecisionIsAutomatic, Precision)
         Me.UpdateCollection()
    End Sub
 
@@ -183,12 +183,12 @@ Partial Public Class OptConstraints
    End Sub
 
    Public Sub AddHardInSimpleMode(ByVal LeftValueOrCells As Object, ByVal LeftOperator As OptConstraintOperator, ByVal ConstrainedRange As Excel.Range, ByVal RightOperator As OptConstraintOperator, ByVal RightValueOrCells As Object, Optional ByVal Description As String = "", Optional ByVal PrecisionIsAutomatic As Boolean = True, Optional ByVal Precision As Double = 0)
-      Me.m_InnerObject.AddHardInSimpleMode(LeftValueOrCells, LeftOperator, ConstrainedRange, RightOperator, RightValueOrCells, Description, PrecisionIsAutomatic, Precision)
+      Me.m_InnerObject.AddHardInSimpleMode(LeftValueOrCells, CType(LeftOperator, Main.OptimizerConstraintOperator), ConstrainedRange, CType(RightOperator, Main.OptimizerConstraintOperator), RightValueOrCells, Description, PrecisionIsAutomatic, Precision)
       Me.UpdateCollection()
    End Sub
 
    Public Sub AddHardInSimpleMode_OneSided(ByVal ConstrainedRange As Excel.Range, ByVal p_Operator As OptConstraintOperator, ByVal ConstrainingValueOrCells As Object, Optional ByVal Description As String = "", Optional ByVal PrecisionIsAutomatic As Boolean = True, Optional ByVal Precision As Double = 0)
-      Me.m_InnerObject.AddHardInSimpleMode_OneSided(ConstrainedRange, p_Operator, ConstrainingValueOrCells, Description, PrecisionIsAutomatic, Precision)
+      Me.m_InnerObject.AddHardInSimpleMode_OneSided(ConstrainedRange, CType(p_Operator, Main.OptimizerConstraintOperator), ConstrainingValueOrCells, Description, PrecisionIsAutomatic, Precision)
       Me.UpdateCollection()
    End Sub
 
@@ -202,12 +202,12 @@ Partial Public Class OptConstraints
    End Sub
 
    Public Sub AddSoftInSimpleMode(ByVal LeftValueOrCells As Object, ByVal LeftOperator As OptConstraintOperator, ByVal ConstrainedRange As Excel.Range, ByVal RightOperator As OptConstraintOperator, ByVal RightValueOrCells As Object, ByVal PenaltyFunctionFormula As String, Optional ByVal PenaltyFunctionFormulaIsLocal As Boolean = False, Optional ByVal Description As String = "")
-      Me.m_InnerObject.AddSoftInSimpleMode(LeftValueOrCells, LeftOperator, ConstrainedRange, RightOperator, RightValueOrCells, PenaltyFunctionFormula, PenaltyFunctionFormulaIsLocal, Description)
+      Me.m_InnerObject.AddSoftInSimpleMode(LeftValueOrCells, CType(LeftOperator, Main.OptimizerConstraintOperator), ConstrainedRange, CType(RightOperator, Main.OptimizerConstraintOperator), RightValueOrCells, PenaltyFunctionFormula, PenaltyFunctionFormulaIsLocal, Description)
       Me.UpdateCollection()
    End Sub
 
    Public Sub AddSoftInSimpleMode_OneSided(ByVal ConstrainedRange As Excel.Range, ByVal p_Operator As OptConstraintOperator, ByVal ConstrainingValueOrCells As Object, ByVal PenaltyFunctionFormula As String, Optional ByVal PenaltyFunctionFormulaIsLocal As Boolean = False, Optional ByVal Description As String = "")
-      Me.m_InnerObject.AddSoftInSimpleMode_OneSided(ConstrainedRange, p_Operator, ConstrainingValueOrCells, PenaltyFunctionFormula, PenaltyFunctionFormulaIsLocal, Description)
+      Me.m_InnerObject.AddSoftInSimpleMode_OneSided(ConstrainedRange, CType(p_Operator, Main.OptimizerConstraintOperator), ConstrainingValueOrCells, PenaltyFunctionFormula, PenaltyFunctionFormulaIsLocal, Description)
       Me.UpdateCollection()
    End Sub
 

@@ -77,10 +77,10 @@ Public Class OptEFRuntimeSettings
    End Property
    Public Property EFTimeSpanUnit() As OptTimeSpanUnit
       Get
-         Return CType(Me.m_ModelWorkbook.InnerObject, Main.OptModel).OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanUnit
+         Return CType(CType(Me.m_ModelWorkbook.InnerObject, Main.OptModel).OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanUnit, OptTimeSpanUnit)
       End Get
       Set(ByVal Value As OptTimeSpanUnit)
-         CType(Me.m_ModelWorkbook.InnerObject, Main.OptModel).OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanUnit = Value
+         CType(Me.m_ModelWorkbook.InnerObject, Main.OptModel).OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanUnit = CType(Value, Main.OptimizerTimeSpanUnit)
       End Set
    End Property
    Public Property EFProgressStoppingConditionEnabled() As Boolean

@@ -68,15 +68,15 @@ Public Class OptResults
                 Select Case m_ModelWorkbook.InnerObject.CurrentOptModel.Results.StopReason
                     Case OptimizerStopReason.None
                         Return OptStopReason.None
-                    Case OptimizerStopReason.MaxTrials
+                    Case OptimizerStopReason.Trials
                         Return OptStopReason.MaxTrials
-                    Case OptimizerStopReason.MaxTime
+                    Case OptimizerStopReason.Time
                         Return OptStopReason.MaxTime
-                    Case OptimizerStopReason.NoProgress
+                    Case OptimizerStopReason.Progress
                         Return OptStopReason.NoProgress
-                    Case OptimizerStopReason.UserCancelled
+                    Case OptimizerStopReason.UserCanceled
                         Return OptStopReason.UserCancelled
-                    Case OptimizerStopReason.SucceedFormula
+                    Case OptimizerStopReason.Formula
                         Return OptStopReason.SucceedFormula
                     Case OptimizerStopReason.SucceedDialog
                         Return OptStopReason.SucceedDialog
@@ -92,7 +92,7 @@ Public Class OptResults
                         Return OptStopReason.ErrorInternalAfterMaxRetries
                     Case OptimizerStopReason.NotFiniteTarget
                         Return OptStopReason.NotFiniteTarget
-                    Case OptimizerStopReason.TargetCellStopping
+                    Case OptimizerStopReason.TargetReached
                         Return OptStopReason.TargetCellStopping
                     Case Else
                         Return OptStopReason.Other
@@ -240,9 +240,9 @@ Public Class OptResults
         ' matches the other report methods.
         Dim l_OptimizationReport As OptimizationReport
         If logNewBestOnly = True Then
-            l_OptimizationReport = OptimizationReport.LogNewBestOnly
+            l_OptimizationReport = OptimizationReport.LogProgressSteps
         Else
-            l_OptimizationReport = OptimizationReport.LogAll
+            l_OptimizationReport = OptimizationReport.LogAllTrials
         End If
         ' Must run before GenerateReport, because besides choosing the destination it activates
         ' SpecificExcelWorkbook when one is given.
@@ -254,7 +254,7 @@ Public Class OptResults
         ' supplied.
         Dim l_ReportedInNewWorkbook As Microsoft.Office.Interop.Excel.Workbook = SpecificExcelWorkbook
         Dim l_ModelWorkbook As OptModelInWorkbook = m_ModelWorkbook.InnerObject
-        EvolverApplication.GenerateReport(l_ModelWorkbook, l_OptimizationReport, l_ReportDestination, SpecificExcelWorkbook)
+        g_Application.GenerateReport(l_ModelWorkbook, l_OptimizationReport, l_ReportDestination, SpecificExcelWorkbook)
 
         ' A new workbook is found only as the application's active workbook right after the
         ' report. Nothing may activate another workbook between GenerateReport and this read.
@@ -392,7 +392,7 @@ Public Class OptResults
             MethodBase.GetCurrentMethod.Name))
         End If
         ' Reports every progress step at once, with no index filtering.
-        EvolverApplication.GenerateReport(l_ModelWorkbook, OptimizationReport.LogProgressEfficientFrontier, l_ReportDestination, _
+        g_Application.GenerateReport(l_ModelWorkbook, OptimizationReport.LogProgressEfficientFrontier, l_ReportDestination, _
         SpecificExcelWorkbook)
 
         If l_ReportDestination = ReportExcelWorkbookType.NewWorkbook Then
@@ -427,7 +427,7 @@ Public Class OptResults
             m_ModelWorkbook.ExcelWorkbook)
         Dim l_ReportedInNewWorkbook As Microsoft.Office.Interop.Excel.Workbook = SpecificExcelWorkbook
         Dim l_ModelWorkbook As OptModelInWorkbook = m_ModelWorkbook.InnerObject
-        EvolverApplication.GenerateReport(l_ModelWorkbook, OptimizationReport.Summary, l_ReportDestination, SpecificExcelWorkbook)
+        g_Application.GenerateReport(l_ModelWorkbook, OptimizationReport.Summary, l_ReportDestination, SpecificExcelWorkbook)
 
         If l_ReportDestination = ReportExcelWorkbookType.NewWorkbook Then
             l_ReportedInNewWorkbook = l_ModelWorkbook.Context.ExcelApplication.ActiveWorkbook
@@ -564,7 +564,7 @@ Public Class OptResults
         ' getters. The check must stay ahead of the writer so that a call with no results throws
         ' before the writer is reached.
         CheckOptimizationResultsExists(System.Reflection.MethodBase.GetCurrentMethod().Name, False) ' MUST CHECK!
-        m_ModelWorkbook.InnerObject.Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(whichSolution)
+        m_ModelWorkbook.InnerObject.Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(whichSolution, False)
     End Sub
     <ComVisible(False)> _
     Public Function GetBestValue_EfficientFrontier(ByVal p_ConstrainingValueIndexInSortedList As Integer, _

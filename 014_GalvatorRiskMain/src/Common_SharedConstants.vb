@@ -1509,6 +1509,7 @@ Public Enum SimulatedResultReferenceType
   INVALID
   InputCorrelation
   StaticModelReference
+  DatabaseResult
 End Enum
 
 

@@ -12,4 +12,5 @@ Public Enum TypeOfCorrelatedFunctions
 	''' Functions that sample a copula; the copula dialog offers no graph view for them.
 	''' </summary>
 	SamplingCopula
+	BivariateAndMultivariate
 End Enum

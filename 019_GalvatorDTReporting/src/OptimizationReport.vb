@@ -6,4 +6,5 @@ Public Enum OptimizationReport
     Summary = 2 ^ 0
     LogAllTrials = 2 ^ 1
     LogProgressSteps = 2 ^ 2
+    LogProgressEfficientFrontier = 2 ^ 3
 End Enum

@@ -5,4 +5,5 @@ Public Enum ReportExcelWorkbookType
     None
     ActiveWorkbook
     NewWorkbook
+    SpecifiedExcelWorkbook
 End Enum

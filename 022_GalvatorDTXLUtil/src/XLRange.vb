@@ -1052,6 +1052,8 @@ Public Class XLRange
         ' Numeric-looking text such as "12" counts as numeric.
         If IsNumeric(v) Then Return CellContentType.NumericValue
         If IsDate(v) Then Return CellContentType.DateValue
+        If v Is Nothing Then Return CellContentType.EmptyCell
+        If TypeOf v Is String Then Return CellContentType.TextCell
         Return CellContentType.OtherValue
 
     End Function

@@ -1,18 +1,19 @@
-''' <summary>Standard strings of common dialogs and functions (values 0 to 27 as in the older core library; later members follow).</summary>
+''' <summary>Standard strings of common dialogs and functions (values as in the older core library, except those the
+''' dialogs name by number: Cancel 2, OK 8, Help 37; later members follow).</summary>
 Public Enum CommonString
     Apply = 0
-    Cancel = 1
-    Close = 2
+    Close = 1
+    Cancel = 2
     ConfirmOverwriteOfNonEmptyRange = 3
     Export = 4
     Graph = 5
     GraphOptions = 6
-    Help = 7
-    InvalidRange = 8
+    [Error] = 7
+    OK = 8
     InvalidValue = 9
     NA = 10
     No = 11
-    OK = 12
+    InvalidRange = 12
     RangeTooLarge = 13
     SetAsApplicationDefaults = 14
     StatisticCount = 15
@@ -37,7 +38,7 @@ Public Enum CommonString
     LicenseReqdString
     None
     Automatic
-    [Error]
+    Help = 37
     ErrorResettingDefaults
     MLS_GraphWindowTitle
     ErrorSettingDefaults

@@ -181,6 +181,14 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.Tooltip, LocalizedStringCategory.XLGeneral,
                  LocalizedStringCategory.kLocalizedStringCategoryUserDialogMessage, LocalizedStringCategory.wdGeneratedMessages
                 Return p_Category.ToString()
+            ' The Evolver add-in's own string groups, prefixed the same way.
+            Case LocalizedStringCategory.System, LocalizedStringCategory.UserString, LocalizedStringCategory.UserMessage,
+                 LocalizedStringCategory.RibbonControlText, LocalizedStringCategory.ErrMessage, LocalizedStringCategory.Manager,
+                 LocalizedStringCategory.EvolverApplication, LocalizedStringCategory.EvolverApplicationError, LocalizedStringCategory.EvolverStrings,
+                 LocalizedStringCategory.StringCategoryEvolver, LocalizedStringCategory.Manual2, LocalizedStringCategory.UserErrorMessage,
+                 LocalizedStringCategory.UIMessagesExceptionString, LocalizedStringCategory.MessageBoxDialog, LocalizedStringCategory.EvLibError,
+                 LocalizedStringCategory.TextStrings
+                Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")
         End Select

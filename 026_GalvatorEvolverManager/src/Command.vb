@@ -245,11 +245,11 @@ Friend Class Command
             Case "EvolverCommand_Start"
                 g_Application.OptimizationRunner.ExecuteOptimizationCommandAndGenerateReports(False)
             Case "EvolverCommand_OptimizationSummary"
-                EvolverCommands.CreateReport(OptimizationReport.Solutions)
+                EvolverCommands.CreateReport(OptimizationReport.Summary)
             Case "EvolverCommand_LogAll"
-                EvolverCommands.CreateReport(OptimizationReport.LogAll)
+                EvolverCommands.CreateReport(OptimizationReport.LogAllTrials)
             Case "EvolverCommand_LogBest"
-                EvolverCommands.CreateReport(OptimizationReport.LogBest)
+                EvolverCommands.CreateReport(OptimizationReport.LogProgressSteps)
             Case "EvolverCommand_EfficientFrontierSolutions"
                 EvolverCommands.DisplayEFSolutions()
             Case "EvolverCommand_ConstraintSolver"
@@ -294,7 +294,7 @@ Friend Class Command
                 g_Context.OpenWebLocation(GalvatorHTTP.CaseStudies, False)
                 RepairRibbon()
             Case "ResourcesCommand_TrainingAndEvents"
-                g_Context.OpenWebLocation(GalvatorHTTP.Webinar, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.Webinars, False)
                 RepairRibbon()
             Case "ResourcesCommand_OnDemandWebinars"
                 g_Context.OpenWebLocation(GalvatorHTTP.WebinarsVideoLibrary, False)

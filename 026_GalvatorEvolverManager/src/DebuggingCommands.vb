@@ -53,6 +53,12 @@ Public Class DebuggingCommands
     End Sub
 
 
+    Public Shared Sub GenericTest()
+        Dim l_Message As String = WebUtil.GetHTTP(GalvatorHTTP.Base, Language.German)
+        l_Message &= vbNewLine & WebUtil.GetHTTP(GalvatorHTTP.Base, Language.Polish)
+        g_Context.DisplayAppMessage(l_Message)
+    End Sub
+
     Public Shared Sub ToggleLicenseManagerDisplay()
         ' Chooses which licence manager EvolverMenuCommands.DisplayLicenseManager opens. It
         ' takes effect on the next call and shows no message.

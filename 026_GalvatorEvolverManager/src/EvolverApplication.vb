@@ -34,7 +34,7 @@ Public Class EvolverApplication
         g_Application = Me
 
         ' The log is created before the Try so the Catch can write to it.
-        g_DebugLog = New DebugLog("Galvator.Evolver8.log", LogEnabledState.LogEnabled)
+        g_DebugLog = New DebugLog("Galvator.Evolver8.log", LogEnabledState.Enabled)
 
         Dim l_EnableEvents As Boolean
         Dim l_multiThreadedCalculationEnabled As Boolean
@@ -74,7 +74,7 @@ Public Class EvolverApplication
             Dim productVersion As String = FileUtil.FileVersion(Reflection.Assembly.GetExecutingAssembly.Location, 0)
             Dim majorVersion As Integer = CInt(productVersion.Substring(0, productVersion.IndexOf(".")))
             ' A missing "Product Build" registry value yields 0.
-            Dim productBuild As Integer = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(Product.Evolver, majorVersion), "Product Build", 0)
+            Dim productBuild As Integer = RegistryUtil.ReadValue(ProductInfo.RootRegistryKey(Product.Evolver, majorVersion, RegistryBranch.LocalMachine), "Product Build", 0)
             Dim l_Version As New ProductVersion(productVersion, productBuild)
 
             g_Context = New Galvator.Evolver.Main.EvolverContext(CType(p_AddinWorkbook, Excel.Workbook), p_AddinCallbacks, g_DebugLog, l_Version)
@@ -178,7 +178,7 @@ Public Class EvolverApplication
         ' When a licence change needs a reboot, the product stays not enabled and no telemetry or
         ' timer is started.
         If Not g_Context.NeedRebootAfterLicenseSystemChange Then
-            g_Context.AppEnabledState = AppEnabledState.Enabled
+            g_Context.AppEnabledState = AppEnabledState.FullyEnabled
 
             g_ExcelInterface.SetUIMode(InterfaceMode.Disabled, True)
 
@@ -239,11 +239,11 @@ Public Class EvolverApplication
                     ' A failed language change is ignored so that preferences are still persisted
                     ' and shutdown continues.
                     Try
-                        ProductInfo.ChangeProductLanguage(g_Context.Product, g_Context.Preferences.LanguageOnNextBootup, g_Context.Version.Major)
+                        ProductInfo.ChangeProductLanguage(g_Context.Product, g_Context.Preferences.LanguageOnNextBootup, g_Context.Version.Major, False)
                     Catch
                     End Try
                 End If
-                g_Context.Preferences.PersistChanges()
+                g_Context.Preferences.PersistChanges(False)
             End If
 
             If g_Context.Telemetry IsNot Nothing Then
@@ -467,7 +467,7 @@ Public Class EvolverApplication
 
                 If l_DoPrompt Then
                     If g_Context.DebugLog.Enabled Then g_Context.DebugLog.WriteText("ResetWorkbook: about to PutValuesIntoModel, Err: " & Err.Description)
-                    g_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(OptimizerWhichSolution.CurrentShowModelUI)
+                    g_Context.OptRunInfo.AdjustableCellWriterReader.PutValuesIntoModel(OptimizerWhichSolution.CurrentShowModelUI, False)
                     If g_Context.DebugLog.Enabled Then g_Context.DebugLog.WriteText("ExcelUI.ResetWorkbook: PutValuesIntoModel returned, Err: " & Err.Description)
 
                     g_ExcelInterface.Update(True, True, False)

@@ -45,7 +45,7 @@ Public Class EvolverCommands
     Public Shared Sub ResetPreferences()
         Dim l_StringServer As StringServer = g_Context.CreateStringServer(LocalizedStringCategory.UserString, "PreferencesCommands")
         Dim l_strMessage As String = l_StringServer.ResourceString("Message_ConfirmResetAllPreferencesAndSettings")
-        If g_Context.DisplayAppYesNoQuery(l_strMessage, DisplayAlertsOffQueryAction.QuitNo) Then
+        If g_Context.DisplayAppYesNoQuery(l_strMessage, DisplayAlertsOffQueryAction.ReturnFalse) Then
             g_Context.Preferences.Reset(True)
             g_Context.AddinSettings.Clear()
         End If

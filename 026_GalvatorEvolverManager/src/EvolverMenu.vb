@@ -44,7 +44,7 @@ Friend Class EvolverMenu
     Public Overrides Sub ConstructNotificationSection()
         ' Notifications are refreshed before HasActiveNotifications is read, so the menu
         ' reflects current state. With none active, the whole section is left out.
-        g_ExcelInterface.Notifications.Update(DT.XLUtil.NotificationCollection.UpdateSource.manager)
+        g_ExcelInterface.Notifications.Update(DT.XLUtil.NotificationCollection.UpdateSource.MenuDisplayEvent)
         If g_ExcelInterface.Notifications.HasActiveNotifications Then
             MyBase.ConstructNotificationSection()
             g_ExcelInterface.Notifications.ConstructMenuItems(Me)

@@ -53,17 +53,17 @@ Public Class EvolverMenuCommands
         Select Case returnStatus
             ' A full recalculation re-evaluates every formula in all open workbooks, so the
             ' results reflect the changed licence state.
-            Case LicenseDialogReturnStatus.LicenseSystemChanged
+            Case LicenseDialogReturnStatus.LicenseChanged
                 g_ExcelInterface.Update(True, True, True)
                 g_Context.ExcelApplication.CalculateFull()
-            Case LicenseDialogReturnStatus.Quit
+            Case LicenseDialogReturnStatus.UserQuit
                 UnloadAddin(False)
             ' The flag is set before unloading so it is already in place when the shutdown
             ' runs.
-            Case LicenseDialogReturnStatus.RestartAddinNeeded
+            Case LicenseDialogReturnStatus.ChangeLicenseSystem
                 g_Context.NeedRebootAfterLicenseSystemChange = True
                 UnloadAddin(False)
-            Case LicenseDialogReturnStatus.NoChange
+            Case LicenseDialogReturnStatus.LicenseUnchanged
             ' Do nothing.
             Case Else
                 ' A status without a case here throws rather than being silently ignored.
@@ -82,15 +82,15 @@ Public Class EvolverMenuCommands
                 LicenseDisplayDialogController.Display(g_Context, g_Context.ExcelHwnd, Nothing)
 
         Select Case returnStatus
-            Case LicenseDialogReturnStatus.LicenseSystemChanged
+            Case LicenseDialogReturnStatus.LicenseChanged
                 g_ExcelInterface.Update(True, True, True)
                 g_Context.ExcelApplication.CalculateFull()
-            Case LicenseDialogReturnStatus.Quit
+            Case LicenseDialogReturnStatus.UserQuit
                 UnloadAddin(False)
-            Case LicenseDialogReturnStatus.RestartAddinNeeded
+            Case LicenseDialogReturnStatus.ChangeLicenseSystem
                 g_Context.NeedRebootAfterLicenseSystemChange = True
                 UnloadAddin(False)
-            Case LicenseDialogReturnStatus.NoChange
+            Case LicenseDialogReturnStatus.LicenseUnchanged
             ' Do nothing.
             Case Else
                 Throw New ArgumentOutOfRangeException("LicenseDialogReturnStatus")
@@ -126,7 +126,7 @@ Public Class EvolverMenuCommands
     Public Shared Sub UnloadAddin(p_PresentConfirmationToUser As Boolean)
         ' Exits only when confirmation was requested and the user declined. With
         ' p_PresentConfirmationToUser False, the unload always proceeds.
-        If p_PresentConfirmationToUser AndAlso g_Context.DisplayAppYesNoQuery(GetMessageString("ConfirmUnloadAddin", PRODUCTNAME), DisplayAlertsOffQueryAction.QuitNo) = False Then Exit Sub
+        If p_PresentConfirmationToUser AndAlso g_Context.DisplayAppYesNoQuery(GetMessageString("ConfirmUnloadAddin", PRODUCTNAME), DisplayAlertsOffQueryAction.ReturnFalse) = False Then Exit Sub
 
         g_Context.Telemetry.RecordEvent_Utilities_UnloadAddIn()
 

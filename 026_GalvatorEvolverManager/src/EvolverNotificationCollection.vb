@@ -3,6 +3,10 @@ Imports Galvator.DT.XLUtil
 
 Public Class EvolverNotificationCollection
     Inherits NotificationCollection
+
+    Public Sub New(ByVal p_Context As Galvator.DT.XLUtil.AddinContext)
+        MyBase.New(p_Context)
+    End Sub
 #Region "Public Methods"
     ''' <summary>
     ''' Updates this collection.

@@ -79,6 +79,7 @@ Partial Public Class ExcelInterface
 #End Region
 #Region "Member Variables"
     Private m_UIMode As Main.InterfaceMode
+    Private m_Ribbon As EvolverRibbon
     Private m_Notifications As EvolverNotificationCollection
     Private m_EventHandler As ExcelEventHandler
     Private m_DisableEvents As Boolean
@@ -171,7 +172,7 @@ Partial Public Class ExcelInterface
                 If WindowAPI.GetForegroundWindow <> XLApplication.Hwnd(g_ExcelApplication) Then
                     Return
                 End If
-                Dim notificationsChanged As Boolean = m_Notifications.Update(NotificationCollection.UpdateSource.Asynchronous)
+                Dim notificationsChanged As Boolean = m_Notifications.Update(NotificationCollection.UpdateSource.AsynchronousTimer)
                 m_Ribbon.Update(notificationsChanged)
         End Select
     End Sub
@@ -194,7 +195,7 @@ Partial Public Class ExcelInterface
             ' the current mode.
             UpdateEventHandling()
 
-            Call m_Notifications.Update(NotificationCollection.UpdateSource.Synchronous)
+            Call m_Notifications.Update(NotificationCollection.UpdateSource.ProductUIUpdate)
 
             ' The ribbon is left untouched while an optimization runs.
             If Not m_UIMode = Main.InterfaceMode.OptimizationRunning Then

@@ -183,9 +183,9 @@ Public Class OptimizationRunner
                 Exit Sub
             Else
                 If String.Compare(ReturnStringOfFirstPass, "LinearConstraintsDetectedInEvolverPro", True) = 0 Then
-                    TypeOfDetectedLinearityOfOptProblem = Optimization.OptimizationWarningDialog.WhichWarning.LinearConstraintsDetectedInEvolverPro
+                    TypeOfDetectedLinearityOfOptProblem = Optimization.OptimizationWarningDialog.WhichWarning.LinearConstraints
                 ElseIf String.Compare(ReturnStringOfFirstPass, "LinearOptimizationProblemDetectedInEvolverPro", True) = 0 Then
-                    TypeOfDetectedLinearityOfOptProblem = Optimization.OptimizationWarningDialog.WhichWarning.LinearOptimizationProblemDetectedInEvolverPro
+                    TypeOfDetectedLinearityOfOptProblem = Optimization.OptimizationWarningDialog.WhichWarning.LinearProblem
                 End If
 
                 ' ReturnCode can only be one of the two messages above, so one of the branches
@@ -341,13 +341,13 @@ Public Class OptimizationRunner
             ' steps gives OptimizationSummary Or ResultsAllSteps.
             Dim lReportType As DT.Reporting.OptimizationReport
             If g_Context.OptStoppingOptions.AtEndGenerateOptimizationSummary Then
-                lReportType = lReportType Or DT.Reporting.OptimizationReport.OptimizationSummary
+                lReportType = lReportType Or DT.Reporting.OptimizationReport.Summary
             End If
             If g_Context.OptStoppingOptions.AtEndWriteLogOfAllTrials Then
-                lReportType = lReportType Or DT.Reporting.OptimizationReport.ResultsAllTrials
+                lReportType = lReportType Or DT.Reporting.OptimizationReport.LogAllTrials
             End If
             If g_Context.OptStoppingOptions.AtEndWriteLogOfProgressSteps Then
-                lReportType = lReportType Or DT.Reporting.OptimizationReport.ResultsAllSteps
+                lReportType = lReportType Or DT.Reporting.OptimizationReport.LogProgressSteps
             End If
             ' Reports go to the model of the run that just finished, with that model's own
             ' workbook passed as the specific workbook.

@@ -415,6 +415,48 @@ Public Class OptConstraintsInWorkbook
     End Sub
 #End Region
 
+#Region "Public interface - Constraint entry mode: Formula"
+
+    ''' <summary>
+    ''' A hard formula is only checked for validity; only soft constraint formulas must be separable.
+    ''' </summary>
+    Public Sub AddHardInFormulaMode(ByVal ConstraintFormula As String, _
+                       Optional ByVal ConstraintFormulaIsLocal As Boolean = False, _
+                       Optional ByVal Description As String = "", _
+                       Optional ByVal PrecisionIsAutomatic As Boolean = True, _
+                       Optional ByVal Precision As Double = 0)
+        ValidateFormula(ConstraintFormula, ConstraintFormulaIsLocal, False)
+        m_ModelInWorkbook(True).Constraints_Count += 1
+        With AddObjectRepresentingNewConstraint()
+            .ConstraintType = OptimizerConstraintType.Hard
+            .EntryMode = OptimizerConstraintEntryMode.Formula
+            .Formula_FormulaEntryMode(ConstraintFormulaIsLocal) = ConstraintFormula
+            .Description = Description
+            .Precision = If(PrecisionIsAutomatic, -1.0, Precision)
+            .UseForEfficientFrontier = False
+        End With
+    End Sub
+
+    Public Sub AddSoftInFormulaMode(ByVal ConstraintFormula As String, _
+                       ByVal PenaltyFunctionFormula As String, _
+                       Optional ByVal ConstraintFormulaIsLocal As Boolean = False, _
+                       Optional ByVal PenaltyFunctionFormulaIsLocal As Boolean = False, _
+                       Optional ByVal Description As String = "")
+        ValidateFormula(ConstraintFormula, ConstraintFormulaIsLocal, True)
+        ValidateFormula(PenaltyFunctionFormula, PenaltyFunctionFormulaIsLocal, False)
+        m_ModelInWorkbook(True).Constraints_Count += 1
+        With AddObjectRepresentingNewConstraint()
+            .ConstraintType = OptimizerConstraintType.Soft
+            .EntryMode = OptimizerConstraintEntryMode.Formula
+            .Formula_FormulaEntryMode(ConstraintFormulaIsLocal) = ConstraintFormula
+            .PenaltyFunctionFormula(PenaltyFunctionFormulaIsLocal) = PenaltyFunctionFormula
+            .Description = Description
+            .Precision = -1
+            .UseForEfficientFrontier = False
+        End With
+    End Sub
+#End Region
+
 #Region "Internal  interface"
 
     ''' <summary>

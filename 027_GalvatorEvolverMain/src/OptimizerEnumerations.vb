@@ -72,6 +72,8 @@ Public Enum OptimizerEngine
 	Classic
 	Nomad
 	Ensemble
+	' The engine the automation kit (007) also selects.
+	SimulatedAnnealing
 End Enum
 
 Public Enum OptimizerGAConstraintTempColumn
@@ -188,6 +190,14 @@ Public Enum OptimizerStopReason
 	OptimizationStop_LimitReached
 	OptimizationStop_MaxFailsReached
 	OptimizationStop_InCallback
+	' The reasons the automation kit (007) reports besides the ones above.
+	SucceedDialog
+	ErrorTooMany
+	ErrorFormulaStopCondition
+	ErrorInitialModel
+	ErrorBadModelBounds
+	ErrorInternalAfterMaxRetries
+	NotFiniteTarget
 End Enum
 
 Public Enum OptimizerTimeSpanUnit
@@ -202,6 +212,8 @@ Public Enum OptimizerWhichSolution
 	Last = -5
 	NoValuesEntered = -6
 	UserChooses = -7
+	' The solution the model window shows (reset workbook).
+	CurrentShowModelUI = -8
 End Enum
 
 ' How a run goes: a standard optimization, the efficient frontier, or the constraint solver.

@@ -60,7 +60,12 @@ namespace Galvator.DT.Simulation
         /// <summary>
         /// Cell ref function target samples.
         /// </summary>
-        CellRefFuncTarget = 2
+        CellRefFuncTarget = 2,
+
+        /// <summary>
+        /// Database result samples.
+        /// </summary>
+        DatabaseResults = 3
     }
 
     /// <summary>

@@ -35,7 +35,7 @@ Friend Class CheckEnumeration
                                                   Optional ByVal p_ArgName As String = "ChiSqBinArrangement") _
                                                   As RiskChiSqBinArrangement
         Select Case p_ArgValue
-            Case RiskChiSqBinArrangement.EqualArea, RiskChiSqBinArrangement.EqualInterval, RiskChiSqBinArrangement.EqualProbability
+            Case RiskChiSqBinArrangement.EqualIntervals, RiskChiSqBinArrangement.EqualProbabilities, RiskChiSqBinArrangement.CustomBins
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -49,7 +49,7 @@ Friend Class CheckEnumeration
                                                 Optional ByVal p_ArgName As String = "FilterType") _
                                                 As RiskFilterType
         Select Case p_ArgValue
-            Case RiskFilterType.xFilterNone, RiskFilterType.xFilterIncludeOutsideBounds, RiskFilterType.xFilterExcludeOutsideBounds
+            Case RiskFilterType.Off, RiskFilterType.Standard, RiskFilterType.Iteration
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -63,7 +63,7 @@ Friend Class CheckEnumeration
                                            As RiskFitFilterType
 
         Select Case p_ArgValue
-            Case RiskFitFilterType.xFitFilterAll, RiskFitFilterType.xFitFilterPositiveOnly, RiskFitFilterType.xFitFilterNegativeOnly
+            Case RiskFitFilterType.Off, RiskFitFilterType.Absolute, RiskFitFilterType.Relative
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -76,9 +76,9 @@ Friend Class CheckEnumeration
                                          Optional ByVal p_ArgName As String = "FitDataType") _
                                          As RiskFitDataType
         Select Case p_ArgValue
-            Case RiskFitDataType.xFitDataTypeContinuous, RiskFitDataType.xFitDataTypeDiscrete, _
-                 RiskFitDataType.xFitDataTypeDiscreteInteger, RiskFitDataType.xFitDataTypeOther, _
-                 RiskFitDataType.xFitDataTypePercentage, RiskFitDataType.xFitDataTypeBoolean
+            Case RiskFitDataType.ContinuousSamples, RiskFitDataType.DiscreteSamples, _
+                 RiskFitDataType.CountedDiscreteSamples, RiskFitDataType.UnnormalizedDensityPoints, _
+                 RiskFitDataType.NormalizedDensityPoints, RiskFitDataType.CumulativePoints
 
                 Return p_ArgValue
             Case Else
@@ -92,7 +92,7 @@ Friend Class CheckEnumeration
                                            Optional ByVal p_ArgName As String = "AdvSensInputType") _
                                            As RiskAdvSensInputType
         Select Case p_ArgValue
-            Case RiskAdvSensInputType.xInputCell, RiskAdvSensInputType.xInputRangeName
+            Case RiskAdvSensInputType.CellBasedInput, RiskAdvSensInputType.DistributionBasedInput
 
                 Return p_ArgValue
             Case Else
@@ -106,9 +106,9 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "AdvSensVariationMethod") _
                                           As RiskAdvSensVariationMethod
         Select Case p_ArgValue
-            Case RiskAdvSensVariationMethod.xVariationMethodAuto, RiskAdvSensVariationMethod.xVariationMethodPercentages, _
-                 RiskAdvSensVariationMethod.xVariationMethodFromToValues, RiskAdvSensVariationMethod.xVariationMethodListOfValues, _
-                 RiskAdvSensVariationMethod.xVariationMethodDistribution, RiskAdvSensVariationMethod.xVariationMethodPercentiles
+            Case RiskAdvSensVariationMethod.PercentChangeFromBaseValue, RiskAdvSensVariationMethod.ActualChangeFromBaseValue, _
+                 RiskAdvSensVariationMethod.MinMaxRange, RiskAdvSensVariationMethod.DistributionPercentiles, _
+                 RiskAdvSensVariationMethod.ValuesFromTable, RiskAdvSensVariationMethod.ValuesFromExcelRange
 
                 Return p_ArgValue
             Case Else
@@ -122,7 +122,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "BatchFitReportStyle") _
                                           As RiskBatchFitReportStyle
         Select Case p_ArgValue
-            Case RiskBatchFitReportStyle.xStandardReport, RiskBatchFitReportStyle.xCompactReport
+            Case RiskBatchFitReportStyle.Standard, RiskBatchFitReportStyle.Live
 
                 Return p_ArgValue
             Case Else
@@ -136,7 +136,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ChartInExcelPlacement") _
                                           As RiskChartInExcelPlacement
         Select Case p_ArgValue
-            Case RiskChartInExcelPlacement.xChartEmbedded, RiskChartInExcelPlacement.xChartFree, RiskChartInExcelPlacement.xChartBelow
+            Case RiskChartInExcelPlacement.NewWorkbook, RiskChartInExcelPlacement.ActiveWorkbook, RiskChartInExcelPlacement.SpecificCell
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -149,8 +149,8 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "FitLimitType") _
                                           As RiskFitLimitType
         Select Case p_ArgValue
-            Case RiskFitLimitType.Fixed, RiskFitLimitType.AX, RiskFitLimitType.XB, _
-                 RiskFitLimitType.AXB
+            Case RiskFitLimitType.Fixed, RiskFitLimitType.Unsure, RiskFitLimitType.Open, _
+                 RiskFitLimitType.BoundedButUnknown
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -163,7 +163,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "FitMethod") _
                                           As RiskFitMethod
         Select Case p_ArgValue
-            Case RiskFitMethod.Bayes, RiskFitMethod.Classic
+            Case RiskFitMethod.EstimatedParameters, RiskFitMethod.PredefinedDistributions
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -177,9 +177,9 @@ Friend Class CheckEnumeration
                                           As RiskFitStatistic
         Select Case p_ArgValue
             Case RiskFitStatistic.None, RiskFitStatistic.AndersonDarling, _
-                 RiskFitStatistic.ChiSquare, RiskFitStatistic.Kolmogorov, _
-                 RiskFitStatistic.SqErrorMean, RiskFitStatistic.SqErrorProb, _
-                 RiskFitStatistic.SqErrorSample, RiskFitStatistic.Likelihood
+                 RiskFitStatistic.ChiSq, RiskFitStatistic.KolmogorovSmirnov, _
+                 RiskFitStatistic.RMSError, RiskFitStatistic.AIC, _
+                 RiskFitStatistic.BIC, RiskFitStatistic.AvLogL
                 Return p_ArgValue
             Case Else
                 Throw New ArgumentOutOfRangeException(p_ArgName)
@@ -192,7 +192,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "GoalSeekComparisonMethod") _
                                           As RiskGoalSeekComparisonMethod
         Select Case p_ArgValue
-            Case RiskGoalSeekComparisonMethod.xSmallerThanOrEqual, RiskGoalSeekComparisonMethod.xLargerThanOrEqual
+            Case RiskGoalSeekComparisonMethod.PercentOfTargetValue, RiskGoalSeekComparisonMethod.DistanceFromTargetValue
 
                 Return p_ArgValue
             Case Else
@@ -206,7 +206,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "MacroMode") _
                                           As RiskMacroMode
         Select Case p_ArgValue
-            Case RiskMacroMode.None, RiskMacroMode.SimulationStart, RiskMacroMode.SimulationIteration, RiskMacroMode.SimulationEnd
+            Case RiskMacroMode.VBAMacro, RiskMacroMode.GoalSeekTool, RiskMacroMode.SolverTool, RiskMacroMode.EvolverTool
 
                 Return p_ArgValue
             Case Else
@@ -221,7 +221,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ResultsStorage") _
                                           As RiskResultsStorage
         Select Case p_ArgValue
-            Case RiskResultsStorage.PromptOnSave, RiskResultsStorage.RemoteFile, RiskResultsStorage.RiskInWorkbook, RiskResultsStorage.TemporaryFile
+            Case RiskResultsStorage.PromptOnSave, RiskResultsStorage.SaveInWorkbook, RiskResultsStorage.NeverSave, RiskResultsStorage.SaveToExternalFile
 
                 Return p_ArgValue
             Case Else
@@ -235,7 +235,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "RegressionCoefficientFormat") _
                                           As RiskRegressionCoefficientFormat
         Select Case p_ArgValue
-            Case RiskRegressionCoefficientFormat.Code, RiskRegressionCoefficientFormat.Text, RiskRegressionCoefficientFormat.Value
+            Case RiskRegressionCoefficientFormat.EquationCoefficients, RiskRegressionCoefficientFormat.StdBCoefficients, RiskRegressionCoefficientFormat.MappedValues
 
                 Return p_ArgValue
             Case Else
@@ -249,7 +249,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ExcelReportPlacement") _
                                           As RiskExcelReportPlacement
         Select Case p_ArgValue
-            Case RiskExcelReportPlacement.NewSpreadSheet, RiskExcelReportPlacement.ReportAfterModelLastUsedCell
+            Case RiskExcelReportPlacement.ActiveWorkbook, RiskExcelReportPlacement.NewWorkbook
 
                 Return p_ArgValue
             Case Else
@@ -263,8 +263,8 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportOutputsSubType") _
                                           As RiskReportOutputsSubType
         Select Case p_ArgValue
-            Case RiskReportOutputsSubType.None, RiskReportOutputsSubType.SummaryStatistics, RiskReportOutputsSubType.DetailedStatistics, _
-                 RiskReportOutputsSubType.Distributions
+            Case RiskReportOutputsSubType.Graphs, RiskReportOutputsSubType.CompactOutput, RiskReportOutputsSubType.OverlayOutputs, _
+                 RiskReportOutputsSubType.OverlaySimulations
 
                 Return p_ArgValue
             Case Else
@@ -279,8 +279,8 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportInputsSubType") _
                                           As RiskReportInputsSubType
         Select Case p_ArgValue
-            Case RiskReportInputsSubType.Correlations, RiskReportInputsSubType.Distribution, RiskReportInputsSubType.SummaryStatistics, _
-                 RiskReportInputsSubType.DetailedStatistics
+            Case RiskReportInputsSubType.OverlayResults, RiskReportInputsSubType.Distribution, RiskReportInputsSubType.OverlaySimulations, _
+                 RiskReportInputsSubType.TimeSeries
 
                 Return p_ArgValue
             Case Else
@@ -295,7 +295,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportSummaryStatisticsSubType") _
                                           As RiskReportSummaryStatisticsSubType
         Select Case p_ArgValue
-            Case RiskReportSummaryStatisticsSubType.Static, RiskReportSummaryStatisticsSubType.Dynamic, RiskReportSummaryStatisticsSubType.Both
+            Case RiskReportSummaryStatisticsSubType.InputsOutputs, RiskReportSummaryStatisticsSubType.Outputs, RiskReportSummaryStatisticsSubType.Inputs
 
                 Return p_ArgValue
             Case Else
@@ -310,7 +310,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportDetailedStatisticsSubType") _
                                           As RiskReportDetailedStatisticsSubType
         Select Case p_ArgValue
-            Case RiskReportDetailedStatisticsSubType.RawData, RiskReportDetailedStatisticsSubType.Statistics, RiskReportDetailedStatisticsSubType.All
+            Case RiskReportDetailedStatisticsSubType.InputsOutputs, RiskReportDetailedStatisticsSubType.Outputs, RiskReportDetailedStatisticsSubType.Inputs
 
                 Return p_ArgValue
             Case Else
@@ -325,7 +325,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportSensitivitiesSubType") _
                                           As RiskReportSensitivitiesSubType
         Select Case p_ArgValue
-            Case RiskReportSensitivitiesSubType.xReportNone, RiskReportSensitivitiesSubType.xReportStatic, RiskReportSensitivitiesSubType.xReportScatter
+            Case RiskReportSensitivitiesSubType.Sensitivity, RiskReportSensitivitiesSubType.SensitivityAndGraph, RiskReportSensitivitiesSubType.SensitivityScatters
 
                 Return p_ArgValue
             Case Else
@@ -340,7 +340,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportScenariosSubType") _
                                           As RiskReportScenariosSubType
         Select Case p_ArgValue
-            Case RiskReportScenariosSubType.xScenariosNone, RiskReportScenariosSubType.xScenariosSummary, RiskReportScenariosSubType.xScenariosDetail
+            Case RiskReportScenariosSubType.Scenarios, RiskReportScenariosSubType.ScenariosAndGraph, RiskReportScenariosSubType.ScenariosScatters
 
                 Return p_ArgValue
             Case Else
@@ -354,7 +354,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "ReportSimulationDataSubtype") _
                                           As RiskReportSimulationDataSubType
         Select Case p_ArgValue
-            Case RiskReportSimulationDataSubType.Inputs, RiskReportSimulationDataSubType.Outputs, RiskReportSimulationDataSubType.Both
+            Case RiskReportSimulationDataSubType.Inputs, RiskReportSimulationDataSubType.Outputs, RiskReportSimulationDataSubType.InputsOutputs
 
                 Return p_ArgValue
             Case Else
@@ -368,7 +368,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "StressMethod") _
                                           As RiskStressMethod
         Select Case p_ArgValue
-            Case RiskStressMethod.ByPercentiles, RiskStressMethod.BySigma
+            Case RiskStressMethod.PercentileRange, RiskStressMethod.SubstituteFunction
 
                 Return p_ArgValue
             Case Else
@@ -382,7 +382,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "CellFormattingStyle") _
                                           As RiskCellFormattingStyle
         Select Case p_ArgValue
-            Case RiskCellFormattingStyle.DefaultStyle, RiskCellFormattingStyle.GrayBackgroundStyle, RiskCellFormattingStyle.GrayForegroundStyle, RiskCellFormattingStyle.NoStyle
+            Case RiskCellFormattingStyle.BackgroundColor, RiskCellFormattingStyle.FontColor, RiskCellFormattingStyle.BorderColor, RiskCellFormattingStyle.FontAndBorderColor
 
                 Return p_ArgValue
             Case Else
@@ -397,7 +397,7 @@ Friend Class CheckEnumeration
                                           Optional ByVal p_ArgName As String = "RiskWindowSize") _
                                           As RiskWindowSize
         Select Case p_ArgValue
-            Case RiskWindowSize.Maximized, RiskWindowSize.Minimized, RiskWindowSize.Normal
+            Case RiskWindowSize.Small, RiskWindowSize.Medium, RiskWindowSize.Large
 
                 Return p_ArgValue
             Case Else

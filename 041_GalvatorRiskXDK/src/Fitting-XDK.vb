@@ -364,13 +364,13 @@ Public Class RiskOptimizerAdjustableCellGroup
     Public Property SolvingMethod() As RiskOptimizerSolvingMethod
         Get
             CheckObject()
-            Return m_InnerObject.SolvingMethod
+            Return CType(m_InnerObject.SolvingMethod, RiskOptimizerSolvingMethod)
         End Get
         Set(ByVal value As RiskOptimizerSolvingMethod)
             CheckObject()
             ' Setters write straight through to the inner object. Any checking of the value is
             ' left to it.
-            m_InnerObject.SolvingMethod = value
+            m_InnerObject.SolvingMethod = CType(value, OptimizerSolvingMethod)
 
         End Set
     End Property

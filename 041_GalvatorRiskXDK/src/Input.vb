@@ -23,7 +23,7 @@ Public Class RiskStressInput
     ''' Returns a list because a substitution group with differing individual functions splits
     ''' into several inputs.
     ''' </summary>
-    Friend Shared Function FromInternalObject(p_InternalInputGroup As Risk.Main.StressAnalysisSetup.InputGroup) As List(Of RiskStressInput)
+    Friend Shared Function FromInternalObject(p_InternalInputGroup As Galvator.Risk.Main.StressAnalysisSetup.InputGroup) As List(Of RiskStressInput)
 
         With p_InternalInputGroup
             ' With no single inputs the group counts as enabled; otherwise it is enabled when
@@ -33,11 +33,11 @@ Public Class RiskStressInput
             ' kept so the disabled input still holds its cells. Example: 3 singles with 1
             ' enabled gives an enabled input with 1 reference; 0 enabled gives a disabled
             ' input with 3 references.
-            Dim validSingles As IEnumerable(Of Risk.Main.StressAnalysisSetup.AnalysisInput) = .SingleInputs.Where(Function(singleInput) singleInput.Enabled OrElse Not singleInputsEnabled)
+            Dim validSingles As IEnumerable(Of Galvator.Risk.Main.StressAnalysisSetup.AnalysisInput) = .SingleInputs.Where(Function(singleInput) singleInput.Enabled OrElse Not singleInputsEnabled)
 
             Dim variationMethod = .VariationMethod
             Select Case variationMethod
-                Case Risk.Main.StressAnalysisSetup.VariationMethodEnum.Percentile
+                Case Galvator.Risk.Main.StressAnalysisSetup.VariationMethodEnum.PercentileRange
                     Dim perCell As New RiskStressInput
                     perCell.m_Enabled = singleInputsEnabled
                     perCell.m_StressMethod = RiskStressMethod.PercentileRange
@@ -49,7 +49,7 @@ Public Class RiskStressInput
                         perCell.AddInputReference(singleInput.Cell, singleInput.DistributionPosition)
                     Next singleInput
                     Return New List(Of RiskStressInput) From {perCell}
-                Case Risk.Main.StressAnalysisSetup.VariationMethodEnum.Substitution
+                Case Galvator.Risk.Main.StressAnalysisSetup.VariationMethodEnum.SubstituteFunction
                     Dim commonSubsFunction As String
                     Dim useIndividual As Boolean = .UseIndividualSubstitutionFunctions
                     If useIndividual Then
@@ -122,7 +122,7 @@ Public Class RiskStressInput
         Dim cellsByWS = cells.GroupBy(Function(cell) XLRange.ParentWorksheet(cell), Function(RangeWorksheet, g) New With {RangeWorksheet, .Group = g})
         For Each sheetCells In cellsByWS
             Dim inputRange As Excel.Range = Nothing
-            For Each cell In sheetCells.Group
+            For Each cell As Excel.Range In sheetCells.Group
                 inputRange = XLRange.Union(inputRange, cell)
             Next cell
             ' A sheet group is skipped only if no cell was unioned into it.
@@ -130,22 +130,22 @@ Public Class RiskStressInput
         Next sheetCells
 
         ' New AnalysisInputGroup performs actual association of function positions with addresses
-        Dim sig As New Risk.Main.StressAnalysisSetup.InputGroup(g_Context)
+        Dim sig As New Galvator.Risk.Main.StressAnalysisSetup.InputGroup(g_Context)
         With sig
             .Ranges = ranges.ToArray()
             .SingleInputs = m_InputReferenceInfo.Select(Function(r) _
-            New Risk.Main.StressAnalysisSetup.AnalysisInput(g_Context) With {
+            New Galvator.Risk.Main.StressAnalysisSetup.AnalysisInput(g_Context) With {
             .Enabled = m_Enabled,
             .Cell = r.Cell,
             .DistributionPosition = r.FunctionPosition
         }).ToList()
             Select Case m_StressMethod
                 Case RiskStressMethod.PercentileRange
-                    .VariationMethod = Risk.Main.StressAnalysisSetup.VariationMethodEnum.Percentile
+                    .VariationMethod = Galvator.Risk.Main.StressAnalysisSetup.VariationMethodEnum.PercentileRange
                     .LowerPercentile = m_PercentileMin
                     .UpperPercentile = m_PercentileMax
                 Case RiskStressMethod.SubstituteFunction
-                    .VariationMethod = Risk.Main.StressAnalysisSetup.VariationMethodEnum.Substitution
+                    .VariationMethod = Galvator.Risk.Main.StressAnalysisSetup.VariationMethodEnum.SubstituteFunction
                     .UseIndividualSubstitutionFunctions = False
                     .SubstitutionFunction = m_SubstitutionFunction
             End Select
@@ -272,8 +272,8 @@ Public Class RiskStressInputs
     ''' <summary>
     ''' One internal group can yield several inputs, so Count may exceed the number of groups.
     ''' </summary>
-    Friend Sub New(p_InternalInputGroups As IEnumerable(Of Risk.Main.StressAnalysisSetup.InputGroup))
-        For Each inputGroup As Risk.Main.StressAnalysisSetup.InputGroup In p_InternalInputGroups
+    Friend Sub New(p_InternalInputGroups As IEnumerable(Of Galvator.Risk.Main.StressAnalysisSetup.InputGroup))
+        For Each inputGroup As Galvator.Risk.Main.StressAnalysisSetup.InputGroup In p_InternalInputGroups
             m_Items.AddRange(RiskStressInput.FromInternalObject(inputGroup))
         Next
     End Sub
@@ -338,7 +338,7 @@ Public Class RiskStressInputs
         Return cell
     End Function
 
-    Friend Function ToInternalObjects() As List(Of Risk.Main.StressAnalysisSetup.InputGroup)
+    Friend Function ToInternalObjects() As List(Of Galvator.Risk.Main.StressAnalysisSetup.InputGroup)
         ' Produces one internal group per item, in collection order.
         Return m_Items.Select(Function(item) item.ToInternalObject()).ToList()
     End Function

@@ -667,7 +667,7 @@ Partial Public Class RiskOptimizerConstraint
   Public ReadOnly Property ConstraintType() As RiskOptimizerConstraintType
     Get
       Me.CheckObject()
-      Return Me.m_InnerObject.ConstraintType
+      Return CType(Me.m_InnerObject.ConstraintType, RiskOptimizerConstraintType)
     End Get
   End Property
 
@@ -696,14 +696,14 @@ Partial Public Class RiskOptimizerConstraint
   Public ReadOnly Property EntryMode() As RiskOptimizerConstraintEntryMode
     Get
       Me.CheckObject()
-      Return Me.m_InnerObject.EntryMode
+      Return CType(Me.m_InnerObject.EntryMode, RiskOptimizerConstraintEntryMode)
     End Get
   End Property
 
   Public ReadOnly Property EvaluationTime() As RiskOptimizerConstraintEvaluationTime
     Get
       Me.CheckObject()
-      Return Me.m_InnerObject.EvaluationTime
+      Return CType(Me.m_InnerObject.EvaluationTime, RiskOptimizerConstraintEvaluationTime)
     End Get
   End Property
 
@@ -712,7 +712,7 @@ Partial Public Class RiskOptimizerConstraint
   ''' </summary>
   Public Sub EvaluationTime_Set(ByVal p_EvalTime As RiskOptimizerConstraintEvaluationTime)
     Me.CheckObject()
-    Me.m_InnerObject.EvaluationTime = p_EvalTime
+    Me.m_InnerObject.EvaluationTime = CType(p_EvalTime, OptimizerConstraintEvaluationTime)
   End Sub
 
   Public ReadOnly Property Formula(ByVal OmitActiveSheetName As Boolean) As String
@@ -795,21 +795,21 @@ Partial Public Class RiskOptimizerConstraint
   Public ReadOnly Property SimpleEntry_LeftOperator() As RiskOptimizerConstraintOperator
     Get
       Me.CheckObject()
-      Return Me.m_InnerObject.SimpleEntry_LeftOperator
+      Return CType(Me.m_InnerObject.SimpleEntry_LeftOperator, RiskOptimizerConstraintOperator)
     End Get
   End Property
 
   Public ReadOnly Property SimpleEntry_RightOperator() As RiskOptimizerConstraintOperator
     Get
       Me.CheckObject()
-      Return Me.m_InnerObject.SimpleEntry_RightOperator
+      Return CType(Me.m_InnerObject.SimpleEntry_RightOperator, RiskOptimizerConstraintOperator)
     End Get
   End Property
 
   Public ReadOnly Property SimpleEntry_StatisticToConstrain() As RiskOptimizerStatistic
     Get
       Me.CheckObject()
-      Return Me.m_InnerObject.SimpleEntry_StatisticToConstrain
+      Return CType(Me.m_InnerObject.SimpleEntry_StatisticToConstrain, RiskOptimizerStatistic)
     End Get
   End Property
 

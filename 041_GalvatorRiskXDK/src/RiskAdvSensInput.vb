@@ -141,7 +141,7 @@ Public Class RiskAdvSensInput
                     ' Cell-based inputs are stored with position 1 because AddInputReference
                     ' rejects positions below 1; ToInternalObject writes 0 back for them. More
                     ' than MAX_NUM_INPUT_REFERENCES imported inputs makes AddInputReference throw.
-                    AddInputReference(obj.Cell, (If(obj.AlternateName, "")), If((.InputType = Risk.Main.AdvSensitivityAnalysisSetup.InputTypeEnum.CellBasedInput), 1, obj.DistributionPosition))
+                    AddInputReference(obj.Cell, (If(obj.AlternateName, "")), If((.InputType = Galvator.Risk.Main.AdvSensitivityAnalysisSetup.InputTypeEnum.CellBasedInput), 1, obj.DistributionPosition))
                 End If
             Next
 

@@ -308,27 +308,27 @@ Public Class RiskStressAnalysis
             .IncludedReports = CType(0, StressAnalysisSetup.ReportType)
 
             If Me.IncludeSummaryReport Then
-                .IncludedReports = StressAnalysisSetup.ReportType.SummaryStatisticsReport
+                .IncludedReports = StressAnalysisSetup.ReportType.SummaryReport
             End If
 
             If Me.IncludeBoxWhiskerPlot Then
-                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.BoxPlotReport
+                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.BoxWhiskerPlot
             End If
 
             If Me.IncludeQuickReport Then
-                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.QuickReports
+                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.QuickReport
             End If
 
             If Me.IncludeComparisonGraphs Then
-                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.ComparisonOverlays
+                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.ComparisonGraphs
             End If
 
             If Me.IncludeHistogramsAndCDFs Then
-                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.HistogramCDFReports
+                .IncludedReports = .IncludedReports Or StressAnalysisSetup.ReportType.HistogramsAndCDFs
             End If
 
             ' Every placement other than NewWorkbook maps to RunningWorkbook.
-            .ReportDestination = If(Me.ReportPlacement = RiskExcelReportPlacement.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.RunningWorkbook)
+            .ReportDestination = If(Me.ReportPlacement = RiskExcelReportPlacement.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook)
         End With
     End Sub
 
@@ -342,15 +342,15 @@ Public Class RiskStressAnalysis
 
             ' Each flag is read from its own bit, so a flag set written by ExportSettings reads
             ' back unchanged.
-            m_IncludeSummaryReport = (.IncludedReports And StressAnalysisSetup.ReportType.SummaryStatisticsReport) <> 0
-            m_IncludeBoxWhiskerPlot = (.IncludedReports And StressAnalysisSetup.ReportType.BoxPlotReport) <> 0
-            m_IncludeQuickReport = (.IncludedReports And StressAnalysisSetup.ReportType.QuickReports) <> 0
-            m_IncludeComparisonGraphs = (.IncludedReports And StressAnalysisSetup.ReportType.ComparisonOverlays) <> 0
-            m_IncludeHistogramsAndCDFs = (.IncludedReports And StressAnalysisSetup.ReportType.HistogramCDFReports) <> 0
+            m_IncludeSummaryReport = (.IncludedReports And StressAnalysisSetup.ReportType.SummaryReport) <> 0
+            m_IncludeBoxWhiskerPlot = (.IncludedReports And StressAnalysisSetup.ReportType.BoxWhiskerPlot) <> 0
+            m_IncludeQuickReport = (.IncludedReports And StressAnalysisSetup.ReportType.QuickReport) <> 0
+            m_IncludeComparisonGraphs = (.IncludedReports And StressAnalysisSetup.ReportType.ComparisonGraphs) <> 0
+            m_IncludeHistogramsAndCDFs = (.IncludedReports And StressAnalysisSetup.ReportType.HistogramsAndCDFs) <> 0
 
 			' The reverse of the mapping in ExportSettings: any destination other than NewWorkbook
 			' becomes RunningWorkbook.
-			m_ReportPlacement = CType(If(.ReportDestination = Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, RiskExcelReportPlacement.NewWorkbook, RiskExcelReportPlacement.RunningWorkbook), RiskExcelReportPlacement)
+			m_ReportPlacement = CType(If(.ReportDestination = Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, RiskExcelReportPlacement.NewWorkbook, RiskExcelReportPlacement.InWorkbookWithModel), RiskExcelReportPlacement)
 		End With
 	End Sub
 

@@ -18,6 +18,7 @@ Public Enum RiskAdvSensVariationMethod As Integer
     DistributionPercentiles = 3
     ValuesFromTable = 4
     ValuesFromExcelRange = 5
+    StepAroundBaseValue = 6
 End Enum
 
 <ComVisible(True)>
@@ -26,6 +27,9 @@ Public Enum RiskAutomaticResultsDisplay As Integer
     ShowResultsSummaryWindow = 1
     NoAutomaticResults = 2
     DemoMode = 3
+    Complete = 4
+    OpenDuringSimulation = 5
+    OpenOnlyAfterSimulation = 6
 End Enum
 
 <ComVisible(True)>
@@ -64,6 +68,8 @@ Public Enum RiskChiSqBinArrangement As Integer
     EqualIntervals = 0
     EqualProbabilities = 1
     CustomBins = 2
+    Optimal = 3
+    right = 4
 End Enum
 
 ''' <summary>
@@ -113,6 +119,9 @@ Public Enum RiskDistributionDisplayFormat As Integer
     DiscreteProbability = 3
     CumulativeAscending = 4
     CumulativeDescending = 5
+    Histogram = 6
+    Both = 7
+    GraphOnly = 8
 End Enum
 
 ''' <summary>
@@ -157,6 +166,9 @@ End Enum
 Public Enum RiskExcelReportPlacement As Integer
     ActiveWorkbook = 0
     NewWorkbook = 1
+    InWorkbookWithModel = 2
+    CurrentSheet = 3
+    RiskExcelReportDestinationSameIndividualSheet = 4
 End Enum
 
 <ComVisible(True)>
@@ -172,6 +184,8 @@ Public Enum RiskFilterType As Integer
     Off = -1
     Standard = 0
     Iteration = 1
+    minmax = 2
+    absminmax = 3
 End Enum
 
 <ComVisible(True)>
@@ -182,6 +196,8 @@ Public Enum RiskFitDataType As Integer
     UnnormalizedDensityPoints = 3
     NormalizedDensityPoints = 4
     CumulativePoints = 5
+    HistogramBin = 6
+    CONT_DISTRIBUTION = 7
 End Enum
 
 <ComVisible(True)>
@@ -189,6 +205,7 @@ Public Enum RiskFitFilterType As Integer
     Off = 0
     Absolute = 1
     Relative = 2
+    Basic = 3
 End Enum
 
 <ComVisible(True)>
@@ -242,6 +259,7 @@ Public Enum RiskGraphLegendView As Integer
     GridStatistics = 2
     GridData = 3
     NotDisplayed = 4
+    Horizontal = 5
 End Enum
 
 ''' <summary>
@@ -380,6 +398,7 @@ Public Enum RiskMultipleCPUMode As Integer
     Automatic = 0
     Enabled = 1
     Disabled = 2
+    [Partial] = 3
 End Enum
 
 <ComVisible(True)>
@@ -463,6 +482,9 @@ Public Enum RiskOptimizerOperator As Integer
     OptOperatorNonUniformMutation = 9
     OptOperatorLinear = 10
     OptOperatorLocalSearch = 11
+    Reproduction = 12
+    DirectionMutation = 13
+    FeasibleDirectionLocal = 14
 End Enum
 
 <ComVisible(True)>
@@ -489,6 +511,7 @@ Public Enum RiskOptimizerStatistic As Integer
     Percentile = 10
     Target = 11
     Value = 12
+    Median = 14
 End Enum
 
 ''' <summary>
@@ -514,6 +537,7 @@ Public Enum RiskOptimizerTimeSpanUnit As Integer
     Hours = 1
     Minutes = 2
     Seconds = 3
+    Days = 4
 End Enum
 
 ''' <summary>
@@ -556,6 +580,7 @@ Public Enum RiskProductType As Integer
     Book = 4
     Student = 5
     Subscription = 6
+    RISK = 7
 End Enum
 
 <ComVisible(True)>
@@ -568,6 +593,13 @@ Public Enum RiskRandomNumberGenerator As Integer
     SWB = 5
     KISS_SWB = 6
     RAN3I = 7
+    Rng = 8
+    WELLIV = 9
+    WELLI512a = 10
+    WELL1024a = 11
+    WELLI19937a = 12
+    MicrosoftExcel97 = 13
+    WELL44497a = 14
 End Enum
 
 <ComVisible(True)>
@@ -575,6 +607,7 @@ Public Enum RiskRegressionCoefficientFormat As Integer
     EquationCoefficients = 0
     StdBCoefficients = 1
     MappedValues = 2
+    StandardizedCoefficient = 3
 End Enum
 
 ''' <summary>
@@ -591,6 +624,9 @@ Public Enum RiskReportDetailedStatisticsSubType As Integer
     InputsOutputs = 0
     Outputs = 1
     Inputs = 2
+    SideBySide = 3
+    PoormanMessyCount = 4
+    Compare = 5
 End Enum
 
 ''' <summary>
@@ -603,6 +639,8 @@ Public Enum RiskReportInputsSubType As Integer
     OverlayResults = 3
     OverlaySimulations = 4
     TimeSeries = 5
+    Correlations = 6
+    Summary = 7
 End Enum
 
 <ComVisible(True)>
@@ -611,6 +649,10 @@ Public Enum RiskReportOutputsSubType As Integer
     CompactOutput = 2
     OverlayOutputs = 3
     OverlaySimulations = 4
+    Results = 5
+    Findings = 6
+    StatsAndPercentiles = 7
+    Percentiles = 8
 End Enum
 
 ''' <summary>
@@ -628,12 +670,16 @@ Public Enum RiskReportScenariosSubType As Integer
     Scenarios = 0
     ScenariosAndGraph = 1
     ScenariosScatters = 2
+    Compare = 3
+    Difference = 4
+    Variables = 5
 End Enum
 
 <ComVisible(True)>
 Public Enum RiskReportSelectionMode As Integer
     All = 1
     Selection = 2
+    Arguments = 3
 End Enum
 
 <ComVisible(True)>
@@ -641,4 +687,7 @@ Public Enum RiskReportSensitivitiesSubType As Integer
     Sensitivity = 0
     SensitivityAndGraph = 1
     SensitivityScatters = 2
+    StabilitySensitivity = 3
+    TargetSensitivity = 4
+    TornadoChart = 5
 End Enum

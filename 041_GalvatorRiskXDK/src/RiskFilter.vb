@@ -53,10 +53,10 @@ Public Class RiskFilter
         Dim l_RefType As SimulatedResultReferenceType
 
         Select Case p_NativeFilter.DataType
-            Case SampleDataType.OutputData
-                l_RefType = SimulatedResultReferenceType.Output
-            Case SampleDataType.InputData
-                l_RefType = SimulatedResultReferenceType.Input
+            Case SampleDataType.Output
+                l_RefType = SimulatedResultReferenceType.SimulatedOutput
+            Case SampleDataType.Input
+                l_RefType = SimulatedResultReferenceType.SimulatedInput
             Case Else
                 Throw New ArgumentOutOfRangeException("DataType")
         End Select
@@ -73,7 +73,7 @@ Public Class RiskFilter
         Select Case p_NativeFilter.FilterType
             Case Galvator.DT.Simulation.FilterType.Standard
                 m_FilterType = RiskFilterType.Standard
-            Case Galvator.DT.Simulation.FilterType.HoldinIteration
+            Case Galvator.DT.Simulation.FilterType.Iteration
                 m_FilterType = RiskFilterType.Iteration
             Case Galvator.DT.Simulation.FilterType.None
                 m_FilterType = RiskFilterType.Off
@@ -83,7 +83,7 @@ Public Class RiskFilter
 
         m_Minimum = p_NativeFilter.MinX
         m_Maximum = p_NativeFilter.MaxX
-        m_LimitsArePercentiles = (p_NativeFilter.ValueType = FilterValueType.Percent)
+        m_LimitsArePercentiles = (p_NativeFilter.ValueType = FilterValueType.Percentile)
     End Sub
 
     ''' <summary>
@@ -255,10 +255,10 @@ Public Class RiskFilter
         Dim l_DataType As SampleDataType
 
         Select Case m_ResultRef.Type
-            Case SimulatedResultReferenceType.Output
-                l_DataType = SampleDataType.OutputData
-            Case SimulatedResultReferenceType.Input
-                l_DataType = SampleDataType.InputData
+            Case SimulatedResultReferenceType.SimulatedOutput
+                l_DataType = SampleDataType.Output
+            Case SimulatedResultReferenceType.SimulatedInput
+                l_DataType = SampleDataType.Input
             Case Else
                 Throw New ArgumentOutOfRangeException("ResultRef.Type")
         End Select
@@ -269,7 +269,7 @@ Public Class RiskFilter
             Case RiskFilterType.Off
                 l_FilterType = Galvator.DT.Simulation.FilterType.None
             Case RiskFilterType.Iteration
-                l_FilterType = Galvator.DT.Simulation.FilterType.HoldinIteration
+                l_FilterType = Galvator.DT.Simulation.FilterType.Iteration
             Case RiskFilterType.Standard
                 l_FilterType = Galvator.DT.Simulation.FilterType.Standard
             Case Else
@@ -278,7 +278,7 @@ Public Class RiskFilter
 
         ' Percentile limits were clamped to 0..1 above; value limits are passed on unclamped.
         Return New Filter(m_ResultRef.SimIndex, l_DataType, m_ResultRef.ItemIndex, l_FilterType,
-            If(m_LimitsArePercentiles, FilterValueType.Percent, FilterValueType.Value), m_Minimum, m_Maximum)
+            If(m_LimitsArePercentiles, FilterValueType.Percentile, FilterValueType.ActualValue), m_Minimum, m_Maximum)
 
     End Function
 

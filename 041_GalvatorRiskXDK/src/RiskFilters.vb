@@ -167,7 +167,7 @@ Public Class RiskFilters
 
 	Friend Sub Reset()
 		If Not m_Filters Is Nothing Then
-			For Each item In m_Filters
+			For Each item As RiskFilter In m_Filters
 				item.Dispose()
 			Next
 			m_Filters.Clear()
@@ -225,8 +225,8 @@ Public Class RiskFilters
 		Dim resultReferenceType As SimulatedResultReferenceType = Nothing
 		' Only output and database result filters can be matched. Any other data type throws.
 		Select Case p_NativeFilter.DataType
-			Case SampleDataType.Outputs
-				resultReferenceType = SimulatedResultReferenceType.RiskInCell
+			Case SampleDataType.Output
+				resultReferenceType = SimulatedResultReferenceType.SimulatedOutput
 			Case SampleDataType.DatabaseResults
 				resultReferenceType = SimulatedResultReferenceType.DatabaseResult
 			Case Else

@@ -74,7 +74,7 @@ Public Class RiskGraph
         ' The clipboard takes only BMP or Metafile; any other RiskImageFormat, such as PNG, throws
         ' here.
         Select Case p_ImageFormat
-            Case RiskImageFormat.BMP : l_Format = ImageClipboardFormat.BMP
+            Case RiskImageFormat.BMP : l_Format = ImageClipboardFormat.Bitmap
             Case RiskImageFormat.Metafile : l_Format = ImageClipboardFormat.Metafile
             Case Else : Throw New ArgumentException("ImageFormat")
         End Select
@@ -157,10 +157,10 @@ Public Class RiskGraph
     Public Sub DefineNumberFormatting(Optional ByVal p_DimensionlessStatisticFormat As String = "", Optional ByVal p_DimensionedXStatisticFormat As String = "", Optional ByVal p_DimensionedYStatisticFormat As String = "", Optional ByVal p_DateStatisticFormat As String = "")
         ' Omitted arguments are written as empty strings, so each call replaces all four formats,
         ' not only the ones supplied.
-        m_UGraph.NumberFormat(NumberFormatUsage.Normal) = p_DimensionlessStatisticFormat
-        m_UGraph.NumberFormat(NumberFormatUsage.DimensionedX) = p_DimensionedXStatisticFormat
-        m_UGraph.NumberFormat(NumberFormatUsage.DimensionedY) = p_DimensionedYStatisticFormat
-        m_UGraph.NumberFormat(NumberFormatUsage.Date) = p_DateStatisticFormat
+        m_UGraph.NumberFormat(NumberFormatUsage.StatisticDimensionless) = p_DimensionlessStatisticFormat
+        m_UGraph.NumberFormat(NumberFormatUsage.StatisticXDimensioned) = p_DimensionedXStatisticFormat
+        m_UGraph.NumberFormat(NumberFormatUsage.StatisticYDimensioned) = p_DimensionedYStatisticFormat
+        m_UGraph.NumberFormat(NumberFormatUsage.StatisticDate) = p_DateStatisticFormat
     End Sub
 
     Public Property DistributionDisplayFormat() As RiskDistributionDisplayFormat
@@ -379,9 +379,9 @@ Public Class RiskGraph
         Get
             ' Only distribution and scatter graphs track delimited curves.
             Select Case m_UGraph.GraphType
-                Case GraphType.Distribution
+                Case GraphType.DistributionGraph
                     Return DistributionDelimiters.NumDelimitedCurves
-                Case GraphType.Scatter
+                Case GraphType.ScatterGraph
                     Return ScatterDelimiters.NumDelimitedCurves
                 Case Else
                     Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
@@ -389,9 +389,9 @@ Public Class RiskGraph
         End Get
         Set(ByVal value As Integer)
             Select Case m_UGraph.GraphType
-                Case GraphType.Distribution
+                Case GraphType.DistributionGraph
                     DistributionDelimiters.NumDelimitedCurves = value
-                Case GraphType.Scatter
+                Case GraphType.ScatterGraph
                     ScatterDelimiters.NumDelimitedCurves = value
                 Case Else
                     Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
@@ -543,15 +543,15 @@ Public Class RiskGraph
                 ' The same public settings map to different underlying ones. On trend graphs the
                 ' inner and outer ranges are bands; on box-whisker graphs they are the box and the
                 ' whiskers.
-                Case GraphType.SummaryTrend : Return SummaryTrendGraph.CenterlineStatistic
-                Case GraphType.SummaryBoxWhisker : Return SummaryBoxWhiskerGraph.CenterlineStatistic
+                Case GraphType.SummaryTrendGraph : Return SummaryTrendGraph.CenterlineStatistic
+                Case GraphType.SummaryBoxWhiskerGraph : Return SummaryBoxWhiskerGraph.CenterlineStatistic
                 Case Else : Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
             End Select
         End Get
         Set(ByVal Value As RiskSummaryGraphCenterlineStatistic)
             Select Case m_UGraph.GraphType
-                Case GraphType.SummaryTrend : SummaryTrendGraph.CenterlineStatistic = Value
-                Case GraphType.SummaryBoxWhisker : SummaryBoxWhiskerGraph.CenterlineStatistic = Value
+                Case GraphType.SummaryTrendGraph : SummaryTrendGraph.CenterlineStatistic = Value
+                Case GraphType.SummaryBoxWhiskerGraph : SummaryBoxWhiskerGraph.CenterlineStatistic = Value
                 Case Else : Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
             End Select
         End Set
@@ -561,15 +561,15 @@ Public Class RiskGraph
         Get
             Select Case m_UGraph.GraphType
                 ' Inner range is the inner band on trend graphs and the box on box-whisker graphs.
-                Case GraphType.SummaryTrend : Return SummaryTrendGraph.InnerBandRange
-                Case GraphType.SummaryBoxWhisker : Return SummaryBoxWhiskerGraph.BoxRange
+                Case GraphType.SummaryTrendGraph : Return SummaryTrendGraph.InnerBandRange
+                Case GraphType.SummaryBoxWhiskerGraph : Return SummaryBoxWhiskerGraph.BoxRange
                 Case Else : Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
             End Select
         End Get
         Set(ByVal Value As RiskSummaryGraphRange)
             Select Case m_UGraph.GraphType
-                Case GraphType.SummaryTrend : SummaryTrendGraph.InnerBandRange = Value
-                Case GraphType.SummaryBoxWhisker : SummaryBoxWhiskerGraph.BoxRange = Value
+                Case GraphType.SummaryTrendGraph : SummaryTrendGraph.InnerBandRange = Value
+                Case GraphType.SummaryBoxWhiskerGraph : SummaryBoxWhiskerGraph.BoxRange = Value
                 Case Else : Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
             End Select
         End Set
@@ -580,15 +580,15 @@ Public Class RiskGraph
             Select Case m_UGraph.GraphType
                 ' Outer range is the outer band on trend graphs and the whiskers on box-whisker
                 ' graphs.
-                Case GraphType.SummaryTrend : Return SummaryTrendGraph.OuterBandRange
-                Case GraphType.SummaryBoxWhisker : Return SummaryBoxWhiskerGraph.WhiskerRange
+                Case GraphType.SummaryTrendGraph : Return SummaryTrendGraph.OuterBandRange
+                Case GraphType.SummaryBoxWhiskerGraph : Return SummaryBoxWhiskerGraph.WhiskerRange
                 Case Else : Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
             End Select
         End Get
         Set(ByVal Value As RiskSummaryGraphRange)
             Select Case m_UGraph.GraphType
-                Case GraphType.SummaryTrend : SummaryTrendGraph.OuterBandRange = Value
-                Case GraphType.SummaryBoxWhisker : SummaryBoxWhiskerGraph.WhiskerRange = Value
+                Case GraphType.SummaryTrendGraph : SummaryTrendGraph.OuterBandRange = Value
+                Case GraphType.SummaryBoxWhiskerGraph : SummaryBoxWhiskerGraph.WhiskerRange = Value
                 Case Else : Throw New InvalidOperationException("Property or method does not apply to this type of graph.")
             End Select
         End Set
@@ -641,28 +641,28 @@ Public Class RiskGraph
     ''' </summary>
     Private ReadOnly Property DistributionGraph() As DistributionGraph
         Get
-            If m_UGraph.GraphType <> GraphType.Distribution Then ThrowBadGraphTypeException()
+            If m_UGraph.GraphType <> GraphType.DistributionGraph Then ThrowBadGraphTypeException()
             Return m_UGraph
         End Get
     End Property
 
     Private ReadOnly Property SummaryBoxWhiskerGraph() As SummaryBoxWhiskerGraph
         Get
-            If m_UGraph.GraphType <> GraphType.SummaryBoxWhisker Then ThrowBadGraphTypeException()
+            If m_UGraph.GraphType <> GraphType.SummaryBoxWhiskerGraph Then ThrowBadGraphTypeException()
             Return m_UGraph
         End Get
     End Property
 
     Private ReadOnly Property SummaryTrendGraph() As SummaryTrendGraph
         Get
-            If m_UGraph.GraphType <> GraphType.SummaryTrend Then ThrowBadGraphTypeException()
+            If m_UGraph.GraphType <> GraphType.SummaryTrendGraph Then ThrowBadGraphTypeException()
             Return m_UGraph
         End Get
     End Property
 
     Private ReadOnly Property SummaryLetterValueGraph() As SummaryLetterValueGraph
         Get
-            If m_UGraph.GraphType <> GraphType.SummaryLetterValue Then ThrowBadGraphTypeException()
+            If m_UGraph.GraphType <> GraphType.SummaryLetterValueGraph Then ThrowBadGraphTypeException()
             Return m_UGraph
         End Get
     End Property
@@ -689,14 +689,14 @@ Public Class RiskGraph
 
     Private ReadOnly Property DistributionDelimiters() As DistributionDelimiterCollection
         Get
-            If m_UGraph.GraphType <> GraphType.Distribution Then ThrowBadGraphTypeException()
+            If m_UGraph.GraphType <> GraphType.DistributionGraph Then ThrowBadGraphTypeException()
             Return m_UGraph.Delimiters
         End Get
     End Property
 
     Private ReadOnly Property ScatterDelimiters() As ScatterDelimiters
         Get
-            If m_UGraph.GraphType <> GraphType.Scatter Then ThrowBadGraphTypeException()
+            If m_UGraph.GraphType <> GraphType.ScatterGraph Then ThrowBadGraphTypeException()
             Return m_UGraph.Delimiters
         End Get
     End Property

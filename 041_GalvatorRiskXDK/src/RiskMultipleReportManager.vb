@@ -58,7 +58,7 @@ Public Class RiskMultipleReportManager
         m_SharedReportSetup.SubTypeOutputs = CheckEnumeration.ReportOutputsSubType(p_SubType, "ReportOutputsSubType")
 
         ' set shared reports setup
-        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.Output, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_OutputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, p_CumulativeOverlayFormat, p_SensitivitySettings)
+        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.OutputsV8, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_OutputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, p_CumulativeOverlayFormat, p_SensitivitySettings)
 
         ' The flag is set only after the shared setup call returns, so if a check throws, the
         ' report type is not marked as included. Every Add method keeps this order.
@@ -93,7 +93,7 @@ Public Class RiskMultipleReportManager
         m_SharedReportSetup.SubTypeInputs = CheckEnumeration.ReportInputsSubType(p_SubType, "ReportInputsSubType")
 
         ' set shared reports setup
-        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.Input, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_InputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, p_CumulativeOverlayFormat, Nothing)
+        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.InputsV8, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_InputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, p_CumulativeOverlayFormat, Nothing)
         m_SharedReportSetup.MultiInputReports = True
     End Sub
 
@@ -126,7 +126,7 @@ Public Class RiskMultipleReportManager
         m_SharedReportSetup.IncludeGraphsSummary = p_IncludeGraphs
 
         ' set shared reports setup
-        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.SummaryStatistics, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_InputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, Nothing)
+        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.SummaryStatisticsV8, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_InputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, Nothing)
         m_SharedReportSetup.MultiSummaryOutputResults = True
     End Sub
 
@@ -159,7 +159,7 @@ Public Class RiskMultipleReportManager
         m_SharedReportSetup.IncludeGraphsDetails = p_IncludeGraphs
 
         ' set shared reports setup
-        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.DetailedStatistics, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_InputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, Nothing)
+        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.DetailedStatisticsV8, p_DistributionDisplayFormat, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_InputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, Nothing)
         m_SharedReportSetup.MultiDetailedStatistics = True
     End Sub
 
@@ -188,7 +188,7 @@ Public Class RiskMultipleReportManager
         m_SharedReportSetup.SubTypeSensitivities = CheckEnumeration.ReportSensitivitiesSubType(p_SubType, "ReportSensitivitiesSubType")
 
         ' set shared reports setup
-        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.Sensitivities, RiskDistributionDisplayFormat.ProbabilityDensity, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_OutputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, p_SensitivitySettings)
+        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.SensitivitiesV8, RiskDistributionDisplayFormat.ProbabilityDensity, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_OutputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, p_SensitivitySettings)
         m_SharedReportSetup.MultiSensitivities = True
     End Sub
 
@@ -238,7 +238,7 @@ Public Class RiskMultipleReportManager
         ' enumeration types, which relies on RiskScenarioDisplayMode and ScenarioDisplayMode
         ' sharing numeric values.
         If p_ScenarioDisplayMode = RiskScenarioDisplayMode.Automatic Then
-            m_SharedReportSetup.ScenariosAnalysisSetting.DisplayMode = ScenarioDisplayMode.DisplayRanges
+            m_SharedReportSetup.ScenariosAnalysisSetting.DisplayMode = ScenarioDisplayMode.ActualValues
         Else
             m_SharedReportSetup.ScenariosAnalysisSetting.DisplayMode = p_ScenarioDisplayMode
         End If
@@ -253,7 +253,7 @@ Public Class RiskMultipleReportManager
         m_SharedReportSetup.ScenariosAnalysisSetting.Scenarios = l_ScenarioList
 
         ' set shared reports setup
-        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.ScenarioAnalysis, RiskDistributionDisplayFormat.ProbabilityDensity, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_OutputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, Nothing)
+        Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.ScenariosV8, RiskDistributionDisplayFormat.ProbabilityDensity, RiskReportDestinationType.Excel, "", False, RiskExcelReportPlacement.NewWorkbook, p_OutputSelectionMode, p_ArrayOfSelectedRanges, p_IncludeAllSimulations, p_SelectedSimIndicesArray, RiskDistributionSecondaryAxisOverlay.None, Nothing)
         m_SharedReportSetup.MultiScenarios = True
     End Sub
 
@@ -366,10 +366,10 @@ Public Class RiskMultipleReportManager
         ' The per-report settings were stored by the Add calls. This final call supplies the
         ' caller's destination, file path, open flag and placement, and its return value is the
         ' path handed back to the caller.
-        l_ReportFilePath = Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.Multiple, RiskDistributionDisplayFormat.Automatic, p_Destination, p_ReportFilePath, p_OpenGeneratedReport, p_ExcelPlacement, RiskReportSelectionMode.All, Nothing, True, Nothing, RiskDistributionSecondaryAxisOverlay.None, Nothing)
+        l_ReportFilePath = Utilities.SharedReportSetup(m_SharedReportSetup, ReportType.MultipleV8, RiskDistributionDisplayFormat.Automatic, p_Destination, p_ReportFilePath, p_OpenGeneratedReport, p_ExcelPlacement, RiskReportSelectionMode.All, Nothing, True, Nothing, RiskDistributionSecondaryAxisOverlay.None, Nothing)
         ' Set after the shared setup call, so the report server always receives Multiple, whatever
         ' type the setup held from the last Add call.
-        m_SharedReportSetup.ReportType = ReportType.Multiple
+        m_SharedReportSetup.ReportType = ReportType.MultipleV8
         ReportServer.OutputReport(g_Context.SimulationResults, m_SharedReportSetup, False)
         Return l_ReportFilePath
     End Function
@@ -437,12 +437,12 @@ Public Class RiskMultipleReportManager
         ' Simulation results are checked on every Add call, even when the setup already exists.
         Utilities.CheckSimulationResults()
         ' The setup is created once and reused, so every Add call writes into the same object and
-        ' report types accumulate until CreateMultipleReport. ReportType.Output is only a starting
+        ' report types accumulate until CreateMultipleReport. ReportType.OutputsV8 is only a starting
         ' value; CreateMultipleReport sets Multiple before output.
         If m_SharedReportSetup Is Nothing Then
 
             ' Create a ReportSetup and use it for customization of reports
-            m_SharedReportSetup = New ReportSetup(g_Context, "Multiple report from XDK", ReportType.Output, m_SourceWorkbook, True)
+            m_SharedReportSetup = New ReportSetup(g_Context, "Multiple report from XDK", ReportType.OutputsV8, m_SourceWorkbook, True)
         End If
 
     End Sub

@@ -163,12 +163,12 @@ Public Class RiskOptimizerRuntimeSettings
         Get
             ' InnerObject must be an OptModel, or DirectCast throws InvalidCastException. A
             ' workbook passed as Nothing fails on first property access, not at construction.
-            Return DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.MultiCPUMode
+            Return CType(DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.MultiCPUMode, RiskOptimizerMultiCPUMode)
         End Get
         Set(ByVal Value As RiskOptimizerMultiCPUMode)
             ' No check happens in this class, so an enum value outside the defined members is
             ' passed on unchanged.
-            DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.MultiCPUMode = Value
+            DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.MultiCPUMode = CType(Value, OptimizerMultiCPUMode)
         End Set
     End Property
 
@@ -257,10 +257,10 @@ Public Class RiskOptimizerRuntimeSettings
     ''' </summary>
     Public Property TimeSpanUnit() As RiskOptimizerTimeSpanUnit
         Get
-            Return DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.TimeSpanUnit
+            Return CType(DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.TimeSpanUnit, RiskOptimizerTimeSpanUnit)
         End Get
         Set(ByVal Value As RiskOptimizerTimeSpanUnit)
-            DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.TimeSpanUnit = Value
+            DirectCast(m_ModelWorkbook.InnerObject, OptModel).OptimizationSettings.Runtime.TimeSpanUnit = CType(Value, OptimizerTimeSpanUnit)
         End Set
     End Property
 

@@ -47,7 +47,7 @@ Public Class RiskSensitivitySettings
         ' The inner settings receive the inverse of ApplyUserPreferencesToXDK.
         ' ToSensitivitySettings builds its copy with the same flag, and the two must stay in
         ' step.
-        m_InnerObject = New Risk.Main.SensitivitySettings(g_Context, Not g_XDKRoot.ApplyUserPreferencesToXDK)
+        m_InnerObject = New Galvator.Risk.Main.SensitivitySettings(g_Context, Not g_XDKRoot.ApplyUserPreferencesToXDK)
     End Sub
 
 #Region "Utility Methods & Properties"
@@ -68,12 +68,12 @@ Public Class RiskSensitivitySettings
         Return MyBase.Equals(obj)
     End Function
 
-    Friend ReadOnly Property InnerObject() As Risk.Main.SensitivitySettings
+    Friend ReadOnly Property InnerObject() As Galvator.Risk.Main.SensitivitySettings
         Get
             Return m_InnerObject
         End Get
     End Property
-    Private m_InnerObject As Risk.Main.SensitivitySettings
+    Private m_InnerObject As Galvator.Risk.Main.SensitivitySettings
 
 #End Region
 
@@ -196,8 +196,8 @@ Public Class RiskSensitivitySettings
     ''' changes to this wrapper do not reach it. Any property added to this class must also be
     ''' copied here.
     ''' </summary>
-    Friend Function ToSensitivitySettings() As Risk.Main.SensitivitySettings
-        Dim xResult As New Risk.Main.SensitivitySettings(g_Context, Not g_XDKRoot.ApplyUserPreferencesToXDK)
+    Friend Function ToSensitivitySettings() As Galvator.Risk.Main.SensitivitySettings
+        Dim xResult As New Galvator.Risk.Main.SensitivitySettings(g_Context, Not g_XDKRoot.ApplyUserPreferencesToXDK)
 
         xResult.CalculationMethod = CalculationMethod
         xResult.GraphContToVarianceUseDirection = GraphContToVarianceUseDirection
@@ -241,7 +241,7 @@ Partial Public Class RiskSimulatedResult
 
 
     ' Initializes a new instance of the RiskSimulatedResult class, specifying the internal object.
-    Friend Sub New(ByVal p_SimulationGuid As String, ByVal p_InternalObject As Risk.Main.SimulatedResult)
+    Friend Sub New(ByVal p_SimulationGuid As String, ByVal p_InternalObject As Galvator.Risk.Main.SimulatedResult)
         ' The GUID of the simulation that produced p_InternalObject is kept so CheckObject can
         ' tell when this wrapper has gone stale.
         m_SimulationGUID = p_SimulationGuid
@@ -264,9 +264,9 @@ Partial Public Class RiskSimulatedResult
     End Sub
 
     Private m_SimulationGUID As String
-    Friend ReadOnly Property SimResultReference() As Risk.Main.SimulatedResultReference
+    Friend ReadOnly Property SimResultReference() As Galvator.Risk.Main.SimulatedResultReference
         Get
-            Return New Risk.Main.SimulatedResultReference(m_InternalObject)
+            Return New Galvator.Risk.Main.SimulatedResultReference(m_InternalObject)
         End Get
     End Property
 
@@ -284,8 +284,8 @@ Partial Public Class RiskSimulatedResult
         ' Two wrappers are equal when their inner results make equal SimulatedResultReference
         ' values, not when they are the same wrapper instance. The cast throws
         ' InvalidCastException for any other type.
-        Dim xRef1 As New Risk.Main.SimulatedResultReference(m_InternalObject)
-        Dim xRef2 As New Risk.Main.SimulatedResultReference(DirectCast(obj, RiskSimulatedResult).m_InternalObject)
+        Dim xRef1 As New Galvator.Risk.Main.SimulatedResultReference(m_InternalObject)
+        Dim xRef2 As New Galvator.Risk.Main.SimulatedResultReference(DirectCast(obj, RiskSimulatedResult).m_InternalObject)
         Return xRef1.Equals(xRef2)
     End Function
 
@@ -343,12 +343,12 @@ Partial Public Class RiskSimulatedResult
 
     Public ReadOnly Property Minimum() As Double
         Get
-            Return GetStatistic(DT.Core.DistributionStatistic.Min)
+            Return GetStatistic(DT.Core.DistributionStatistic.Minimum)
         End Get
     End Property
     Public ReadOnly Property Maximum() As Double
         Get
-            Return GetStatistic(DT.Core.DistributionStatistic.Max)
+            Return GetStatistic(DT.Core.DistributionStatistic.Maximum)
         End Get
     End Property
     Public ReadOnly Property Mean() As Double
@@ -368,12 +368,12 @@ Partial Public Class RiskSimulatedResult
     End Property
     Public ReadOnly Property Skewness() As Double
         Get
-            Return GetStatistic(DT.Core.DistributionStatistic.Skew)
+            Return GetStatistic(DT.Core.DistributionStatistic.Skewness)
         End Get
     End Property
     Public ReadOnly Property Kurtosis() As Double
         Get
-            Return GetStatistic(DT.Core.DistributionStatistic.Kurt)
+            Return GetStatistic(DT.Core.DistributionStatistic.Kurtosis)
         End Get
     End Property
 
@@ -481,7 +481,7 @@ Partial Public Class RiskSimulatedResult
 
         ' Coefficients come in Equation order here. Contribution to variance asks for SSSR
         ' order instead.
-        Dim xReg As DT.Simulation.OutputSimResults.StepwiseRegressionResults = m_InternalObject.GetStepwiseRegressionResults(DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.Equation)
+        Dim xReg As DT.Simulation.OutputSimResults.StepwiseRegressionResults = m_InternalObject.GetStepwiseRegressionResults(DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.stdBCoeff)
         Dim xCount As Integer = xReg.Coeffs.Count
 
         ' With no coefficients this creates an empty array instead of returning Nothing,
@@ -563,7 +563,7 @@ Partial Public Class RiskSimulatedResult
 
         ' SSSR ordering is requested, and each coefficient returned is that input's
         ' SssrFraction.
-        Dim xReg As DT.Simulation.OutputSimResults.StepwiseRegressionResults = m_InternalObject.GetStepwiseRegressionResults(DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.SSSR)
+        Dim xReg As DT.Simulation.OutputSimResults.StepwiseRegressionResults = m_InternalObject.GetStepwiseRegressionResults(DT.Simulation.OutputSimResults.StepwiseRegressionResults.OrderMethod.sssrFraction)
         Dim xCount As Integer = xReg.Coeffs.Count
 
         If xCount = 0 Then

@@ -74,8 +74,8 @@ Public Class Utilities
         ' create report based on the provided report setup
         With p_ReportSetup
             p_ReportSetup.ReportType = p_ReportType
-            .SetDistributionFormatForReportType(p_ReportType, p_DistributionDisplayFormat)
-            .ReportDestination = p_Destination
+            .SetDistributionFormatForReportType(p_ReportType, CType(p_DistributionDisplayFormat, MainNS.DistDisplayFormat))
+            .ReportDestination = CType(p_Destination, ReportDestinationType)
 
             ' Only these two placements are accepted; any other value throws.
             Select Case p_ExcelPlacement
@@ -160,20 +160,20 @@ Public Class Utilities
 
             ' Report types not listed here keep their previous selection mode.
             Select Case p_ReportType
-                Case MainNS.ReportType.MainOutReport
-                    .SelectedOutputMode = p_CellSelectionMode
-                Case MainNS.ReportType.Inputs
-                    .SelectedInputMode = p_CellSelectionMode
-                Case MainNS.ReportType.Summary
-                    .SelectedSummaryMode = p_CellSelectionMode
-                Case MainNS.ReportType.Details
-                    .SelectedDetailsMode = p_CellSelectionMode
-                Case MainNS.ReportType.SensReport
-                    .SelectedSensitivityMode = p_CellSelectionMode
-                Case MainNS.ReportType.ScenarioReport
-                    .SelectedScenariosMode = p_CellSelectionMode
-                Case MainNS.ReportType.SimulationDataExplorer
-                    .SelectedSimulationDataMode = p_CellSelectionMode
+                Case MainNS.ReportType.OutputsV8
+                    .SelectedOutputMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
+                Case MainNS.ReportType.InputsV8
+                    .SelectedInputMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
+                Case MainNS.ReportType.SummaryStatisticsV8
+                    .SelectedSummaryMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
+                Case MainNS.ReportType.DetailedStatisticsV8
+                    .SelectedDetailsMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
+                Case MainNS.ReportType.SensitivitiesV8
+                    .SelectedSensitivityMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
+                Case MainNS.ReportType.ScenariosV8
+                    .SelectedScenariosMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
+                Case MainNS.ReportType.SimulationData
+                    .SelectedSimulationDataMode = CType(p_CellSelectionMode, MainNS.ReportSelectionMode)
             End Select
 
             Dim sWbk As String = Nothing
@@ -233,28 +233,28 @@ Public Class Utilities
             Dim iColumnCount As Integer
             Dim iRowCount As Integer
             ' uReturn is still Nothing here unless the mode is Selection.
-            Galvator.Risk.Reporting.Utilities.StoreInfoAboutSelectedRangeInReportSetupObject(p_ReportSetup, uReturn, g_Context.SimulationResults, iColumnCount, iRowCount, p_ReportType, p_CellSelectionMode)
+            Galvator.Risk.Reporting.Utilities.StoreInfoAboutSelectedRangeInReportSetupObject(p_ReportSetup, uReturn, g_Context.SimulationResults, iColumnCount, iRowCount, p_ReportType, CType(p_CellSelectionMode, MainNS.ReportSelectionMode))
 
             ' Only these four report types carry a cumulative overlay; for others
             ' p_CumulativeOverlayFormat is ignored.
             Select Case p_ReportType
-                Case MainNS.ReportType.MainOutReport
-                    .CumulativeOverlayFormat = p_CumulativeOverlayFormat
-                Case MainNS.ReportType.Inputs
-                    .CumulativeOverlayInputsFormat = p_CumulativeOverlayFormat
-                Case MainNS.ReportType.Summary
-                    .CumulativeOverlaySummaryFormat = p_CumulativeOverlayFormat
-                Case MainNS.ReportType.Details
-                    .CumulativeOverlayDetailsFormat = p_CumulativeOverlayFormat
+                Case MainNS.ReportType.OutputsV8
+                    .CumulativeOverlayFormat = CType(p_CumulativeOverlayFormat, MainNS.DistSecondaryAxisOverlay)
+                Case MainNS.ReportType.InputsV8
+                    .CumulativeOverlayInputsFormat = CType(p_CumulativeOverlayFormat, MainNS.DistSecondaryAxisOverlay)
+                Case MainNS.ReportType.SummaryStatisticsV8
+                    .CumulativeOverlaySummaryFormat = CType(p_CumulativeOverlayFormat, MainNS.DistSecondaryAxisOverlay)
+                Case MainNS.ReportType.DetailedStatisticsV8
+                    .CumulativeOverlayDetailsFormat = CType(p_CumulativeOverlayFormat, MainNS.DistSecondaryAxisOverlay)
             End Select
 
             ' With no sensitivity settings passed, the existing settings on the setup are left
             ' as they are.
             If Not p_SensitivitySettings Is Nothing Then
                 Select Case p_ReportType
-                    Case MainNS.ReportType.MainOutReport
+                    Case MainNS.ReportType.OutputsV8
                         .SensitivitySettingsOutputs = p_SensitivitySettings.ToSensitivitySettings()
-                    Case MainNS.ReportType.SensReport
+                    Case MainNS.ReportType.SensitivitiesV8
                         .SensitivitySettings = p_SensitivitySettings.ToSensitivitySettings
                 End Select
             End If

@@ -268,7 +268,7 @@ Public Class RiskAdvSensAnalysis
     Private Sub ExportSettings(ByVal p_Settings As AdvSensitivityAnalysisSetup)
         With p_Settings
             .CellToMonitor = m_OutputCell
-            .TrackingStatistic = m_OutputStatistic
+            .TrackingStatistic = CType(m_OutputStatistic, DistributionStatistic)
             .TrackingStatisticPercentile = m_OutputPercentile
             .IncludeSimtables = m_AnalyzeSimtableFunctions
             .Inputs = m_Inputs.ToInternalObjects
@@ -278,17 +278,17 @@ Public Class RiskAdvSensAnalysis
             ' This flag is assigned rather than Or-ed in, which only works while it is the
             ' first report after the reset above. Moved further down, it would wipe the flags
             ' set before it.
-            If m_IncludeSummaryReport Then .IncludedReports = AdvSensitivityAnalysisSetup.ReportType.SummaryTable
-            If m_IncludeBoxWhiskerPlot Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.BoxPlot
+            If m_IncludeSummaryReport Then .IncludedReports = AdvSensitivityAnalysisSetup.ReportType.SummaryReport
+            If m_IncludeBoxWhiskerPlot Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.BoxWhiskerPlot
             If m_IncludeInputGraphs Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.InputGraphs
             If m_IncludeQuickReport Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.QuickReport
-            If m_IncludePercentilesGraph Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.ResultsGraph
-            If m_IncludePercentChangeGraph Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.DeltasGraph
-            If m_IncludeTornadoDiagram Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.TornadoGraph
+            If m_IncludePercentilesGraph Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.PercentilesGraph
+            If m_IncludePercentChangeGraph Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.PercentChangeGraph
+            If m_IncludeTornadoDiagram Then .IncludedReports = .IncludedReports Or AdvSensitivityAnalysisSetup.ReportType.Tornado
             ' Only NewWorkbook is passed through and every other placement becomes
             ' NewWorksheet. ImportSettings maps back the same way, so a round trip keeps only
             ' these two choices.
-            .ReportDestination = If(m_ReportPlacement = RiskExcelReportPlacement.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorksheet)
+            .ReportDestination = If(m_ReportPlacement = RiskExcelReportPlacement.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, Galvator.DT.Reporting.ReportExcelWorkbookType.ActiveWorkbook)
         End With
     End Sub
 
@@ -299,21 +299,21 @@ Public Class RiskAdvSensAnalysis
     Private Sub ImportSettings(ByVal p_Settings As AdvSensitivityAnalysisSetup)
         With p_Settings
             m_OutputCell = .CellToMonitor
-            m_OutputStatistic = .TrackingStatistic
+            m_OutputStatistic = CType(.TrackingStatistic, RiskStatisticType)
             m_OutputPercentile = .TrackingStatisticPercentile
             m_AnalyzeSimtableFunctions = .IncludeSimtables
             m_Inputs = New RiskAdvSensInputs(.Inputs)
             ' The masked value is nonzero exactly when that report's bit is set, and CBool
             ' turns any nonzero value into True. Bits for report types not listed here are
             ' dropped on import.
-            m_IncludeSummaryReport = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.SummaryTable)
-            m_IncludeBoxWhiskerPlot = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.BoxPlot)
+            m_IncludeSummaryReport = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.SummaryReport)
+            m_IncludeBoxWhiskerPlot = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.BoxWhiskerPlot)
             m_IncludeInputGraphs = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.InputGraphs)
             m_IncludeQuickReport = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.QuickReport)
-            m_IncludePercentilesGraph = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.ResultsGraph)
-            m_IncludePercentChangeGraph = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.DeltasGraph)
-            m_IncludeTornadoDiagram = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.TornadoGraph)
-            m_ReportPlacement = If(.ReportDestination = Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, RiskExcelReportPlacement.NewWorkbook, RiskExcelReportPlacement.NewWorksheet)
+            m_IncludePercentilesGraph = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.PercentilesGraph)
+            m_IncludePercentChangeGraph = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.PercentChangeGraph)
+            m_IncludeTornadoDiagram = CBool(.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.Tornado)
+            m_ReportPlacement = If(.ReportDestination = Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook, RiskExcelReportPlacement.NewWorkbook, RiskExcelReportPlacement.ActiveWorkbook)
         End With
     End Sub
 End Class
@@ -993,7 +993,7 @@ Public Class RiskFitDefinitions
         Dim InnerObject As New FitDefinition(g_Context, p_BatchFit, ParentWorkbook, p_DataRange, False)
         ' The data type is checked before FitDefinitionAdd, so an invalid type throws without
         ' the definition being registered in the workbook.
-        InnerObject.DataType = CheckEnumeration.FitDataType(p_DataType, "DataType")
+        InnerObject.DataType = CType(CheckEnumeration.FitDataType(p_DataType, "DataType"), FitDataType)
         If p_Name IsNot Nothing Then InnerObject.Name = p_Name
         g_Context.KnownWorkbook(ParentWorkbook).FitDefinitionAdd(InnerObject)
 

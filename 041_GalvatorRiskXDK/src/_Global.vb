@@ -39,6 +39,9 @@ Public Enum RiskReportSummaryStatisticsSubType
     InputsOutputs = 0
     Outputs = 1
     Inputs = 2
+    SideBySide = 3
+    PoorMansMessy = 4
+    Compare = 5
 End Enum
 
 <System.Runtime.InteropServices.ComVisible(True)>
@@ -113,6 +116,7 @@ Public Enum RiskSamplingType
     ''' </summary>
     MonteCarlo = 2
     LatinHypercube = 3
+    Optimized = 4
 End Enum
 
 <System.Runtime.InteropServices.ComVisible(True)>
@@ -133,6 +137,7 @@ Public Enum RiskScenarioDisplayMode
     ActualValues = 0
     PercentileValues = 1
     InputSignificance = 2
+    [Default] = 3
 End Enum
 
 <System.Runtime.InteropServices.ComVisible(True)>
@@ -147,6 +152,7 @@ Public Enum RiskSensitivityTornadoFormat
     CorrelationCoefficients = 2
     ChangeInOutputStatistic = 3
     ContributionToVariance = 4
+    Difference = 5
 End Enum
 
 <System.Runtime.InteropServices.ComVisible(True)>
@@ -180,6 +186,8 @@ Public Enum RiskStaticValueType
     ExactExpectedValue = 1
     Mode = 2
     Percentile = 3
+    ActualValue = 4
+    Random = 5
 End Enum
 
 ''' <summary>

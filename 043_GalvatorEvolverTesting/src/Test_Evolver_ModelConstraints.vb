@@ -112,12 +112,12 @@ Public Class Test_Evolver_ModelConstraints
 
             ' HARD INSERT LEFT-HAND MODE
             ' InFormulaMode 
-            .AddHardInFormulaMode(SimpleLeftFormula:=softFormulaString, CouldBeNegative:=False, Description:="d2")
+            .AddHardInFormulaMode(ConstraintFormula:=softFormulaString, Description:="d2")
 
             ' with(X) As OptConstraint
             With .Item(.Count - 1)
                 assert.EqualStrings("d2", .Description, "Hard formula constraint: check description", True)
-                assert.EqualStrings(softFormulaString, .Formula(), "Hard formula constraint: check formula", False)
+                assert.EqualStrings(softFormulaString, .Formula(False), "Hard formula constraint: check formula", False)
                 assert.EqualEnums(OptConstraintType.soHardConstraint, .ConstraintType, GetType(XDK.OptConstraintType), "Hard formula constraint: check constraint type")
                 assert.EqualEnums(OptConstraintEntryMode.soFormulaEntry, .EntryMode, GetType(XDK.OptConstraintEntryMode), "Hard formula constraint: check entry mode")
                 assert.EqualStrings("", .PenaltyFunctionFormula, "Hard formula constraint: check penalty function formula", False)
@@ -125,20 +125,20 @@ Public Class Test_Evolver_ModelConstraints
 
             ' SOFT
             ' InFormulaMode 
-            .AddSoftInFormulaMode(SimpleLeftFormula:=hardFormulaString, PenaltyFunction:=penaltyFunction, CouldBeNegative:=False, IsMinMaxConstraint:=False, Description:="d1")
+            .AddSoftInFormulaMode(ConstraintFormula:=hardFormulaString, PenaltyFunctionFormula:=penaltyFunction, Description:="d1")
 
             ' with(X) As OptConstraint
             With .Item(.Count - 1)
                 assert.EqualEnums(OptConstraintEntryMode.soFormulaEntry, .EntryMode, GetType(XDK.OptConstraintEntryMode), "Soft formula constraint: check entry mode")
                 assert.EqualEnums(OptConstraintType.soSoftConstraint, .ConstraintType, GetType(XDK.OptConstraintType), "Soft formula constraint: check constraint type")
                 assert.EqualStrings("d1", .Description, "Soft formula constraint: check description", True)
-                assert.EqualStrings(hardFormulaString, .Formula(), "Soft formula constraint: check formula", True)
+                assert.EqualStrings(hardFormulaString, .Formula(False), "Soft formula constraint: check formula", True)
                 assert.EqualStrings(penaltyFunction, .PenaltyFunctionFormula(), "Soft formula constraint: check penalty function formula", False)
             End With
 
             ' HARD INSERT BOTH SIDES
             ' InSimpleMode 
-            .AddHardInSimpleMode(minimumValue:=2.5, SimpleLowerOperator:=OptConstraintOperator.soLessOperator, SimpleConstrainedRange:=r1, SimpleUpperOperator:=OptConstraintOperator.soLessOrEqualOperator, maximumValue:=3.5, Description:="d3")
+            .AddHardInSimpleMode(LeftValueOrCells:=2.5, LeftOperator:=OptConstraintOperator.soLessOperator, ConstrainedRange:=r1, RightOperator:=OptConstraintOperator.soLessOrEqualOperator, RightValueOrCells:=3.5, Description:="d3")
 
             ' with(X) As OptConstraint
             With .Item(.Count - 1)
@@ -150,7 +150,7 @@ Public Class Test_Evolver_ModelConstraints
 
             ' SOFT INSERT RIGHT-HAND MODE
             ' InSimpleMode 
-            .AddSoftInSimpleMode(minimumValue:=r2, SimpleLowerOperator:=OptConstraintOperator.soGreaterOperator, SimpleConstrainedRange:=r1, SimpleUpperOperator:=OptConstraintOperator.soGreaterOrEqualOperator, maximumValue:=r3, PenaltyFunction:=penaltyFunction2, IsMinMaxConstraint:=False, Description:="d4")
+            .AddSoftInSimpleMode(LeftValueOrCells:=r2, LeftOperator:=OptConstraintOperator.soGreaterOperator, ConstrainedRange:=r1, RightOperator:=OptConstraintOperator.soGreaterOrEqualOperator, RightValueOrCells:=r3, PenaltyFunctionFormula:=penaltyFunction2, Description:="d4")
 
             ' with(X) As OptConstraint
             With .Item(.Count - 1)
@@ -165,7 +165,7 @@ Public Class Test_Evolver_ModelConstraints
             assert.EqualIntegers(old_constraint_count + 3, .Count(), "Count after deleting 3rd of the new ones.")
             With .Item(old_constraint_count)
                 assert.EqualStrings("d2", .Description, "Hard formula constraint: check description", True)
-                assert.EqualStrings(softFormulaString, .Formula(), "Hard formula constraint: check formula", False)
+                assert.EqualStrings(softFormulaString, .Formula(False), "Hard formula constraint: check formula", False)
                 assert.EqualEnums(OptConstraintType.soHardConstraint, .ConstraintType, GetType(XDK.OptConstraintType), "Hard formula constraint: check constraint type")
                 assert.EqualEnums(OptConstraintEntryMode.soFormulaEntry, .EntryMode, GetType(XDK.OptConstraintEntryMode), "Hard formula constraint: check entry mode")
                 assert.EqualStrings("", .PenaltyFunctionFormula, "Hard formula constraint: check penalty function formula", False)
@@ -211,17 +211,17 @@ Public Class Test_Evolver_ModelConstraints
             End If
 
             ' first constraint is regular one 
-            .AddHardInSimpleMode(minimumValue:=2.5, SimpleLowerOperator:=OptConstraintOperator.soLessOperator, _
-                                 SimpleConstrainedRange:=r1, SimpleUpperOperator:=OptConstraintOperator.soLessOrEqualOperator, _
-                                 maximumValue:=3.5, Description:="d3")
+            .AddHardInSimpleMode(LeftValueOrCells:=2.5, LeftOperator:=OptConstraintOperator.soLessOperator, _
+                                 ConstrainedRange:=r1, RightOperator:=OptConstraintOperator.soLessOrEqualOperator, _
+                                 RightValueOrCells:=3.5, Description:="d3")
 
             ' The first constraint is an ordinary hard constraint, so it must not be flagged for
             ' the efficient frontier.
             assert.IsFalse(.Item(0).UseForEfficientFrontier, "Assert.IsFalse .Item(1).UseForEfficientFrontier")
             ' second constraint is efficient frontier constraint, with min-max constrain values
-            .AddForEfficientFrontier_ConstrainingValuesBetweenMinAndMax(SimpleConstrainedRange:=r2, _
-                                                                        SimpleOperator:=OptConstraintOperator.soGreaterOrEqualOperator, _
-                                                                        minValue:=10.0#, maxValue:=20.5, numberOfValues:=13, _
+            .AddForEfficientFrontier_ConstrainingValuesBetweenMinAndMax(ConstrainedCell:=r2, _
+                                                                        p_Operator:=OptConstraintOperator.soGreaterOrEqualOperator, _
+                                                                        EF_MinimumConstrainingValue:=10.0#, EF_MaximumConstrainingValue:=20.5, EF_NumberOfConstrainingValuesBetweenMinAndMax:=13, _
                                                                         Description:="ef min max constraint")
 
             ' with(X) As OptConstraint
@@ -251,9 +251,9 @@ Public Class Test_Evolver_ModelConstraints
                 listValues(i) = ((i + 1) / 2)
             Next
 
-            .AddForEfficientFrontier_ConstrainingValuesListed(SimpleConstrainedRange:=r3, _
-                                                                        SimpleOperator:=OptConstraintOperator.soLessOrEqualOperator, _
-                                                                        constrainingValues:=listValues, _
+            .AddForEfficientFrontier_ConstrainingValuesListed(ConstrainedCell:=r3, _
+                                                                        p_Operator:=OptConstraintOperator.soLessOrEqualOperator, _
+                                                                        EF_ListOfConstrainingValues:=listValues, _
                                                                         Description:="")
 
             With .Item(2)
@@ -276,9 +276,9 @@ Public Class Test_Evolver_ModelConstraints
 
             ' fourth constraint is third efficient frontier constraint,
             ' this time with constraining values in an Excel range
-            .AddForEfficientFrontier_ConstrainingValuesInExcelRange(SimpleConstrainedRange:=r3, _
-                                                                    SimpleOperator:=OptConstraintOperator.soLessOrEqualOperator, _
-                                                                    rangeWithConstrainingValues:=r4, _
+            .AddForEfficientFrontier_ConstrainingValuesInExcelRange(ConstrainedCell:=r3, _
+                                                                    p_Operator:=OptConstraintOperator.soLessOrEqualOperator, _
+                                                                    EF_ExcelRangeWithConstrainingValues:=r4, _
                                                                     Description:="")
 
             ' This constraint reuses C1 (r3) as its constrained cell. Its constraining values come

@@ -55,12 +55,12 @@ Public Class Test_Evolver_ModelOptimizationResults
         End Try
     End Sub
 
-    Private Shared Sub PerformTestsBeforeRunningOptimization(ByVal assert As Testing.IAssert,
+    Private Shared Sub PerformTestsBeforeRunningOptimization(ByVal assert As IAssert,
                                                               ByVal mwb As XDK.OptModelWorkbook)
 
         ' Before any run, StopReason must be Nothing and the best value exactly 0.0. No cached
         ' result may leak into a freshly opened workbook.
-        assert.EqualEnums(XDK.OptStopReason.[Nothing],
+        assert.EqualEnums(XDK.OptStopReason.None,
             mwb.Results.StopReason,
             GetType(XDK.OptStopReason),
              "StopReason before running optimization.")

@@ -4,7 +4,7 @@ Option Infer Off
 
 Imports System.Math
 Imports Microsoft.Office.Interop
-Imports Galvator.Risk.Manager8
+Imports Galvator.Risk.Manager
 Imports Galvator.Risk.XDK._Types
 Imports Galvator.Risk.XDK._Collections
 

@@ -10,6 +10,14 @@ Public Class TestSet
 
     Private m_AllTests As New Dictionary(Of String, ITestSet.SingleTest)
 
+    ''' <summary>
+    ''' The XDK root as the test sets name it unqualified (inside this namespace a bare Risk
+    ''' would name the Galvator.Risk namespace).
+    ''' </summary>
+    Protected Class Risk
+        Inherits Galvator.Risk.XDK.Risk
+    End Class
+
     Sub New()
         ' Me.GetType is the runtime type, so only classes deriving from the class being
         ' constructed are scanned, not that class itself.

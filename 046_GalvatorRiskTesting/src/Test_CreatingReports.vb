@@ -46,10 +46,10 @@ Public Class Test_CreatingReports
         CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Findings, RiskReportDestinationType.PDF, p_SimIndexes, p_ExcelRanges)
         CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.StatsAndPercentiles, RiskReportDestinationType.PDF, p_SimIndexes, p_ExcelRanges)
         CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Percentiles, RiskReportDestinationType.PDF, p_SimIndexes, p_ExcelRanges)
-        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Results, RiskReportDestinationType.XLS, p_SimIndexes, p_ExcelRanges)
-        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Findings, RiskReportDestinationType.XLS, p_SimIndexes, p_ExcelRanges)
-        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.StatsAndPercentiles, RiskReportDestinationType.XLS, p_SimIndexes, p_ExcelRanges)
-        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Percentiles, RiskReportDestinationType.XLS, p_SimIndexes, p_ExcelRanges)
+        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Results, RiskReportDestinationType.Excel, p_SimIndexes, p_ExcelRanges)
+        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Findings, RiskReportDestinationType.Excel, p_SimIndexes, p_ExcelRanges)
+        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.StatsAndPercentiles, RiskReportDestinationType.Excel, p_SimIndexes, p_ExcelRanges)
+        CreateOutputsReport_AssertOutputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportOutputsSubType.Percentiles, RiskReportDestinationType.Excel, p_SimIndexes, p_ExcelRanges)
     End Sub
 
     ''' <summary>
@@ -76,7 +76,7 @@ Public Class Test_CreatingReports
                                                                            p_RiskReportDestinationType, _
                                                                            GetTempReportFilePath, _
                                                                            c_OpenGeneratedReport, _
-                                                                           RiskExcelReportPlacement.InNewWorkbook, _
+                                                                           RiskExcelReportPlacement.NewWorkbook, _
                                                                            p_WorkbookWithResults, _
                                                                            selectionMode, _
                                                                            p_ExcelRanges, _
@@ -152,9 +152,9 @@ Public Class Test_CreatingReports
     ''' </summary>
     Private Shared Sub CreateInputsReport_AssertInputsReport(p_Assert As IAssert, p_WorkbookWithResults As Excel.Workbook, Optional p_SimulationIndexes As Integer() = Nothing, Optional p_ExcelRanges As Excel.Range() = Nothing)
         'assert creation of inputs report for all types and destinations
-        CreateInputsReport_AssertInputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportInputsSubType.Distributions, RiskReportDestinationType.PDF, p_SimulationIndexes, p_ExcelRanges)
+        CreateInputsReport_AssertInputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportInputsSubType.Distribution, RiskReportDestinationType.PDF, p_SimulationIndexes, p_ExcelRanges)
         CreateInputsReport_AssertInputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportInputsSubType.Correlations, RiskReportDestinationType.PDF, p_SimulationIndexes, p_ExcelRanges)
-        CreateInputsReport_AssertInputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportInputsSubType.Summary, RiskReportDestinationType.XLS, p_SimulationIndexes, p_ExcelRanges)
+        CreateInputsReport_AssertInputsReportExistence(p_Assert, p_WorkbookWithResults, RiskReportInputsSubType.Summary, RiskReportDestinationType.Excel, p_SimulationIndexes, p_ExcelRanges)
     End Sub
 
     Private Shared Sub CreateInputsReport_AssertInputsReportExistence(p_Assert As IAssert, _
@@ -176,7 +176,7 @@ Public Class Test_CreatingReports
                                                                            p_RiskReportDestinationType,
                                                                            GetTempReportFilePath(),
                                                                            c_OpenGeneratedReport,
-                                                                           RiskExcelReportPlacement.InNewWorkbook,
+                                                                           RiskExcelReportPlacement.NewWorkbook,
                                                                            p_WorkbookWithResults,
                                                                            reportSelectionMode,
                                                                            p_ExcelRanges,
@@ -200,7 +200,7 @@ Public Class Test_CreatingReports
             xllWorkbook = p_TestHelper.OpenTestFile("GoldMinePriceTimeSeries.xlsx", True)
             ' The same opened workbook serves both destinations, PDF first.
             CreateInputsReport_TimeSeriesReport(assert, xllWorkbook, RiskReportDestinationType.PDF)
-            CreateInputsReport_TimeSeriesReport(assert, xllWorkbook, RiskReportDestinationType.XLS)
+            CreateInputsReport_TimeSeriesReport(assert, xllWorkbook, RiskReportDestinationType.Excel)
         Finally
             If xllWorkbook IsNot Nothing Then
                 xllWorkbook.Close(False)
@@ -283,7 +283,7 @@ Public Class Test_CreatingReports
         CreateDetailedStatisticsReport_AssertAllDetailsReportExistence(p_Assert, _
                      p_WorkbookWithResults, _
                      RiskReportDetailedStatisticsSubType.SideBySide, _
-                     RiskReportDestinationType.XLS)
+                     RiskReportDestinationType.Excel)
         CreateDetailedStatisticsReport_AssertAllDetailsReportExistence(p_Assert, _
                      p_WorkbookWithResults, _
                      RiskReportDetailedStatisticsSubType.PoormanMessyCount, _
@@ -305,7 +305,7 @@ Public Class Test_CreatingReports
                                                                                    p_RiskReportDestinationType, _
                                                                                    GetTempReportFilePath(), _
                                                                                    c_OpenGeneratedReport, _
-                                                                                   RiskExcelReportPlacement.InNewWorkbook, _
+                                                                                   RiskExcelReportPlacement.NewWorkbook, _
                                                                                    p_WorkbookWithResults, _
                                                                                    RiskReportSelectionMode.All, _
                                                                                    Nothing, _
@@ -348,11 +348,11 @@ Public Class Test_CreatingReports
         CreateSummaryReport_AssertAllSummaryReportExistence(p_Assert, _
                      p_WorkbookWithResults, _
                      RiskReportSummaryStatisticsSubType.PoorMansMessy, _
-                     RiskReportDestinationType.XLS)
+                     RiskReportDestinationType.Excel)
         CreateSummaryReport_AssertAllSummaryReportExistence(p_Assert, _
                      p_WorkbookWithResults, _
                      RiskReportSummaryStatisticsSubType.Compare, _
-                     RiskReportDestinationType.XLS)
+                     RiskReportDestinationType.Excel)
     End Sub
 
     Private Shared Sub CreateSummaryReport_AssertAllSummaryReportExistence(p_Assert As IAssert, _
@@ -366,7 +366,7 @@ Public Class Test_CreatingReports
                                                                                    p_RiskReportDestinationType, _
                                                                                    GetTempReportFilePath(), _
                                                                                    c_OpenGeneratedReport, _
-                                                                                   RiskExcelReportPlacement.InNewWorkbook, _
+                                                                                   RiskExcelReportPlacement.NewWorkbook, _
                                                                                    p_WorkbookWithResults, _
                                                                                    RiskReportSelectionMode.All, _
                                                                                    Nothing, _
@@ -405,7 +405,7 @@ Public Class Test_CreatingReports
         CreateSensitivityReport_AssertAllSensitivityReportExistence(p_Assert, _
                        p_WorkbookWithResults, _
                        RiskReportSensitivitiesSubType.StabilitySensitivity, _
-                       RiskReportDestinationType.XLS)
+                       RiskReportDestinationType.Excel)
         CreateSensitivityReport_AssertAllSensitivityReportExistence(p_Assert, _
                        p_WorkbookWithResults, _
                        RiskReportSensitivitiesSubType.TargetSensitivity, _
@@ -413,7 +413,7 @@ Public Class Test_CreatingReports
         CreateSensitivityReport_AssertAllSensitivityReportExistence(p_Assert, _
                        p_WorkbookWithResults, _
                        RiskReportSensitivitiesSubType.TornadoChart, _
-                       RiskReportDestinationType.XLS)
+                       RiskReportDestinationType.Excel)
     End Sub
 
     Private Shared Sub CreateSensitivityReport_AssertAllSensitivityReportExistence(p_Assert As IAssert, _
@@ -426,7 +426,7 @@ Public Class Test_CreatingReports
                                                                                    p_RiskReportDestinationType, _
                                                                                    GetTempReportFilePath(), _
                                                                                    c_OpenGeneratedReport, _
-                                                                                   RiskExcelReportPlacement.InNewWorkbook, _
+                                                                                   RiskExcelReportPlacement.NewWorkbook, _
                                                                                    p_WorkbookWithResults, _
                                                                                    RiskReportSelectionMode.All, _
                                                                                    Nothing, _
@@ -465,11 +465,11 @@ Public Class Test_CreatingReports
         CreateScenariosReport_AssertAllScenariosReportExistence(p_Assert, _
                        p_WorkbookWithResults, _
                        RiskReportScenariosSubType.Compare, _
-                       RiskReportDestinationType.XLS)
+                       RiskReportDestinationType.Excel)
         CreateScenariosReport_AssertAllScenariosReportExistence(p_Assert, _
                        p_WorkbookWithResults, _
                        RiskReportScenariosSubType.Difference, _
-                       RiskReportDestinationType.XLS)
+                       RiskReportDestinationType.Excel)
         CreateScenariosReport_AssertAllScenariosReportExistence(p_Assert, _
                        p_WorkbookWithResults, _
                        RiskReportScenariosSubType.Variables, _
@@ -486,7 +486,7 @@ Public Class Test_CreatingReports
                                                                                    p_RiskReportDestinationType, _
                                                                                    GetTempReportFilePath(), _
                                                                                    c_OpenGeneratedReport, _
-                                                                                   RiskExcelReportPlacement.InNewWorkbook, _
+                                                                                   RiskExcelReportPlacement.NewWorkbook, _
                                                                                    p_WorkbookWithResults, _
                                                                                    RiskReportSelectionMode.All, _
                                                                                    Nothing, _
@@ -534,7 +534,7 @@ Public Class Test_CreatingReports
 
         CreateSimulationDataReport_AssertReportWithGraphsAndSummary(p_Assert, p_WorkbookWithResults, RiskReportSimulationDataSubType.Inputs, RiskExcelReportPlacement.InWorkbookWithModel)
         CreateSimulationDataReport_AssertReportWithGraphsAndSummary(p_Assert, p_WorkbookWithResults, RiskReportSimulationDataSubType.Outputs, RiskExcelReportPlacement.InWorkbookWithModel)
-        CreateSimulationDataReport_AssertReportWithGraphsAndSummary(p_Assert, p_WorkbookWithResults, RiskReportSimulationDataSubType.All, RiskExcelReportPlacement.InWorkbookWithModel)
+        CreateSimulationDataReport_AssertReportWithGraphsAndSummary(p_Assert, p_WorkbookWithResults, RiskReportSimulationDataSubType.InputsOutputs, RiskExcelReportPlacement.InWorkbookWithModel)
     End Sub
 
     ''' <summary>
@@ -558,16 +558,16 @@ Public Class Test_CreatingReports
                                                                                     True, _
                                                                                     Nothing)
             'check for existence only for the report in new workbook
-            If p_ExcelReportFormat = RiskExcelReportPlacement.InNewWorkbook Then
+            If p_ExcelReportFormat = RiskExcelReportPlacement.NewWorkbook Then
                 'check worksheets existence
-                CreateReport_AssertReportFileExistence(p_Assert, destinationFile, RiskReportDestinationType.XLS)
+                CreateReport_AssertReportFileExistence(p_Assert, destinationFile, RiskReportDestinationType.Excel)
             End If
             ' Sheet names are localized for the product language, so they are looked up the
             ' same way rather than written out here.
             Dim ss As StringServer = New StringServer(LocalizedStringCategory.Reports, "Reports_ReportSheetName", XDK.Risk.ProductInformation.Language)
             Dim workSheetName As String = Nothing
             ' For All, both the inputs sheet and the outputs sheet must exist.
-            If p_SimulationDataReportSubtype <> RiskReportSimulationDataSubType.All Then
+            If p_SimulationDataReportSubtype <> RiskReportSimulationDataSubType.InputsOutputs Then
                 Select Case p_SimulationDataReportSubtype
                     Case RiskReportSimulationDataSubType.Inputs
                         workSheetName = ss.ResourceString("SimulationDataInputs", Nothing, Nothing, Nothing)
@@ -586,8 +586,8 @@ Public Class Test_CreatingReports
         Finally
             ' A file to remove exists only for new-workbook placement. Otherwise the report
             ' sheet sits in the model workbook and must be deleted from it instead.
-            If p_ExcelReportFormat = RiskExcelReportPlacement.InNewWorkbook Then
-                RemoveFileIfExist(RiskReportDestinationType.XLS, destinationFile, p_Assert)
+            If p_ExcelReportFormat = RiskExcelReportPlacement.NewWorkbook Then
+                RemoveFileIfExist(RiskReportDestinationType.Excel, destinationFile, p_Assert)
             Else
                 'in case of report created in the same workbook with data, close will delete active workbook
                 RemoveLastWorksheetSilently(XDK.Risk.ExcelApplication.ActiveWorkbook, p_Assert)
@@ -666,7 +666,7 @@ Public Class Test_CreatingReports
             xllWorkbook = OpenSimulateModel(p_TestHelper)
             'Reports good for PDF and XLS
             CreateMultipleReport_AssertReportCreation(p_TestHelper.Assert, RiskReportDestinationType.PDF)
-            CreateMultipleReport_AssertReportCreation(p_TestHelper.Assert, RiskReportDestinationType.XLS)
+            CreateMultipleReport_AssertReportCreation(p_TestHelper.Assert, RiskReportDestinationType.Excel)
             'Some reports works only for XLS, error if you want to  create them inside PDF single file
             CreateMultipleReport_AssertReportCreationErrorNotAllowedFormat(p_TestHelper.Assert, RiskReportDestinationType.PDF)
             'No XLS report but XLS only reports
@@ -689,7 +689,7 @@ Public Class Test_CreatingReports
             multipleReportManager.AddOutputReport(RiskReportOutputsSubType.Findings, RiskDistributionDisplayFormat.Both, RiskReportSelectionMode.All, Nothing, True, Nothing, Nothing, Nothing)
             multipleReportManager.AddDetailedStatisticsReport(RiskReportDetailedStatisticsSubType.SideBySide, RiskDistributionDisplayFormat.GraphOnly, RiskReportSelectionMode.All, Nothing, True, Nothing, True)
             multipleReportManager.AddSummaryStatisticsReport(RiskReportSummaryStatisticsSubType.PoorMansMessy, RiskDistributionDisplayFormat.Both, RiskReportSelectionMode.All, Nothing, True, Nothing, True)
-            destinationFile = multipleReportManager.CreateMultipleReport(p_RiskReportDestinationType, GetTempReportFilePath, c_OpenGeneratedReport, RiskExcelReportPlacement.InNewWorkbook)
+            destinationFile = multipleReportManager.CreateMultipleReport(p_RiskReportDestinationType, GetTempReportFilePath, c_OpenGeneratedReport, RiskExcelReportPlacement.NewWorkbook)
             multipleReportManager.Dispose()
             CreateReport_AssertReportFileExistence(p_Assert, destinationFile, p_RiskReportDestinationType)
         Finally
@@ -703,10 +703,10 @@ Public Class Test_CreatingReports
         Try
             'this method creates multiple worksheets in a single workbook, so only Excel allowed, expect ArgumentException thrown
             multipleReportManager.AddTemplateSheetReports()
-            multipleReportManager.AddSimulationDataReport(RiskReportSimulationDataSubType.All, True, True, RiskReportSelectionMode.All, Nothing, True, Nothing)
+            multipleReportManager.AddSimulationDataReport(RiskReportSimulationDataSubType.InputsOutputs, True, True, RiskReportSelectionMode.All, Nothing, True, Nothing)
             ' With PDF this call is expected to throw ArgumentException, which leaves
             ' destinationFile as Nothing so Finally removes no file.
-            destinationFile = multipleReportManager.CreateMultipleReport(p_RiskReportDestinationType, "", c_OpenGeneratedReport, RiskExcelReportPlacement.InNewWorkbook)
+            destinationFile = multipleReportManager.CreateMultipleReport(p_RiskReportDestinationType, "", c_OpenGeneratedReport, RiskExcelReportPlacement.NewWorkbook)
             CreateReport_AssertReportFileExistence(p_Assert, destinationFile, p_RiskReportDestinationType)
         Catch ex As Exception
             'report creation is not allowed for PDF destination, for Excel must work
@@ -728,12 +728,12 @@ Public Class Test_CreatingReports
     Private Shared Sub CreateMultipleReport_AssertReportCreationExcelOnlyReports(p_Assert As IAssert)
         Dim destinationFile As String = Nothing
         Dim multipleReportManager As RiskMultipleReportManager = XDK.Risk.Simulation.Results.Reports.NewMultipleReport(Nothing)
-        Dim DestinationType As RiskReportDestinationType = RiskReportDestinationType.XLS
+        Dim DestinationType As RiskReportDestinationType = RiskReportDestinationType.Excel
         Try
             'this method creates multiple worksheets in a single workbook, so only Excel allowed
             multipleReportManager.AddTemplateSheetReports()
-            multipleReportManager.AddSimulationDataReport(RiskReportSimulationDataSubType.All, True, True, RiskReportSelectionMode.All, Nothing, True, Nothing)
-            destinationFile = multipleReportManager.CreateMultipleReport(DestinationType, GetTempReportFilePath(), c_OpenGeneratedReport, RiskExcelReportPlacement.InNewWorkbook)
+            multipleReportManager.AddSimulationDataReport(RiskReportSimulationDataSubType.InputsOutputs, True, True, RiskReportSelectionMode.All, Nothing, True, Nothing)
+            destinationFile = multipleReportManager.CreateMultipleReport(DestinationType, GetTempReportFilePath(), c_OpenGeneratedReport, RiskExcelReportPlacement.NewWorkbook)
             CreateReport_AssertReportFileExistence(p_Assert, destinationFile, DestinationType)
         Finally
             multipleReportManager.Dispose()
@@ -761,7 +761,7 @@ Public Class Test_CreatingReports
         Dim expectedExtension As String = Nothing
         Dim destinationFileInfo As System.IO.FileInfo = Nothing
         Select Case p_Destination
-            Case RiskReportDestinationType.XLS
+            Case RiskReportDestinationType.Excel
                 expectedExtension = ".xlsx"
             Case RiskReportDestinationType.PDF
                 expectedExtension = ".pdf"
@@ -844,7 +844,7 @@ Public Class Test_CreatingReports
 
     ''' <summary>Removes file produced in test cases.</summary>
     ''' <param name="p_RiskReportDestinationType">
-    ''' If p_RiskReportDestinationType is <c>RiskReportDestinationType.XLS</c>, the associated <c>Excel.Workbook</c> is closed beforehand.
+    ''' If p_RiskReportDestinationType is <c>RiskReportDestinationType.Excel</c>, the associated <c>Excel.Workbook</c> is closed beforehand.
     ''' </param>
     ''' <param name="destinationFile">The full path of the file to be removed.</param>
     ''' <param name="p_Assert">To verify that the file no longer exists.</param>
@@ -856,7 +856,7 @@ Public Class Test_CreatingReports
         ' Empty when the report call threw before returning a path, so there is nothing to
         ' delete.
         If Not String.IsNullOrEmpty(destinationFile) Then
-            If p_RiskReportDestinationType = RiskReportDestinationType.XLS Then
+            If p_RiskReportDestinationType = RiskReportDestinationType.Excel Then
                 ' Excel keeps an open workbook's file locked, so the report workbook is closed
                 ' first or the delete would not succeed.
                 CloseWorkbook(destinationFile)

@@ -31,7 +31,7 @@ Public Class Test_GoalSeekAnalysis
         l_Assert.EqualDoubles(Double.NegativeInfinity, l_GSAnalysis.VariationMinimum, "VariationMinimum", 0.0)
         l_Assert.EqualDoubles(Double.PositiveInfinity, l_GSAnalysis.VariationMaximum, "VariationMaximum", 0.0)
 
-        l_Assert.EqualEnums(RiskGoalSeekComparisonMethod.PercentDifference, l_GSAnalysis.ComparisonMethod, GetType(RiskGoalSeekComparisonMethod), "ComparisonMethod")
+        l_Assert.EqualEnums(RiskGoalSeekComparisonMethod.PercentOfTargetValue, l_GSAnalysis.ComparisonMethod, GetType(RiskGoalSeekComparisonMethod), "ComparisonMethod")
         l_Assert.EqualDoubles(0.01, l_GSAnalysis.ComparisonTolerance, "ComparisonTolerance", 0.0)
         l_Assert.EqualBooleans(True, l_GSAnalysis.GenerateCompletedSimulationResults, "GenerateCompletedSimulationResults")
         l_Assert.EqualIntegers(100, l_GSAnalysis.MaximumNumSimulations, "MaximumNumSimulations")

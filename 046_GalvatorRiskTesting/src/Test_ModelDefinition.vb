@@ -211,7 +211,7 @@ Public Class Test_ModelDefinition
     ''' <param name="p_ShouldExist">Whether the model item should exist or not</param>
     ''' <param name="p_ModelItems">A list of model items</param>
     ''' <param name="p_ExcelRange">The location of the item to find in the model</param>
-    Private Shared Sub ModelDefinition_AssertModelItemExistence(Of T)(ByVal p_Assert As IAssert, ByVal p_ShouldExist As Boolean, ByVal p_ModelItems As List(Of T), ByVal p_ExcelRange As Range)
+    Private Shared Sub ModelDefinition_AssertModelItemExistence(Of T As RiskModelDefinitionItem)(ByVal p_Assert As IAssert, ByVal p_ShouldExist As Boolean, ByVal p_ModelItems As List(Of T), ByVal p_ExcelRange As Range)
 
         ' Try to find the item in the model items passed
         Dim doesItemExist As Boolean = False

@@ -61,7 +61,7 @@ Public Class Test_Risk
     ''' </summary>
     ''' <param name="p_TestHelper">An ITestHelper object</param>
     Public Shared Sub Test_Risk_InterfaceMode(ByVal p_TestHelper As ITestHelper)
-        p_TestHelper.Assert.EqualEnums(RiskInterfaceMode.Standard, XDK.Risk.InterfaceMode, GetType(RiskInterfaceMode), "Interface mode")
+        p_TestHelper.Assert.EqualEnums(RiskInterfaceMode.StandardOperation, XDK.Risk.InterfaceMode, GetType(RiskInterfaceMode), "Interface mode")
     End Sub
 
 #End Region

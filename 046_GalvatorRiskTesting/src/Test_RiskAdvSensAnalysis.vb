@@ -59,7 +59,7 @@ Public Class Test_RiskAdvSensAnalysis
 			advSensAnalysis.ReportPlacement = PX.RiskExcelReportPlacement.CurrentSheet
 
 			' Add an Input for a Base value
-			Dim aInput1 As PX.RiskAdvSensInput = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.BaseValue, testSheet.Range("C1"), "Foo", 1)
+			Dim aInput1 As PX.RiskAdvSensInput = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.CellBasedInput, testSheet.Range("C1"), "Foo", 1)
 			aInput1.FixDistributionsWhenNotStepping = True
 			aInput1.BaseValue = 22
 			aInput1.VariationMethod = PX.RiskAdvSensVariationMethod.StepAroundBaseValue
@@ -67,21 +67,21 @@ Public Class Test_RiskAdvSensAnalysis
 			aInput1.VariationMaximum = 33
 			aInput1.VariationNumSteps = 8
 			' Add an Input for an input graph 
-			Dim aInput2 As PX.RiskAdvSensInput = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.InputGraph, testSheet.Range("a5"), Nothing, 1)
+			Dim aInput2 As PX.RiskAdvSensInput = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.DistributionBasedInput, testSheet.Range("a5"), Nothing, 1)
 			' Excel addresses ignore case, so "a5" is the same cell as A5.
-			aInput2.VariationMethod = PX.RiskAdvSensVariationMethod.Percentiles
+			aInput2.VariationMethod = PX.RiskAdvSensVariationMethod.DistributionPercentiles
 			aInput2.VariationPercentiles = New Double() {0.1, 0.3, 0.55, 0.77, 0.9}
 			aInput2.AnalysisNames = New String() {"AA", "BB", "CC", "DD", "EE"}
 			' Clearing the local does not remove the input. It stays in Inputs and is read
 			' back as index 1.
 			aInput2 = Nothing
 			' Add an input for specific values
-			Dim aInput3 As PX.RiskAdvSensInput = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.BaseValue, testSheet.Range("C2"), Nothing, 1)
-			aInput3.VariationMethod = PX.RiskAdvSensVariationMethod.SetOfValues
+			Dim aInput3 As PX.RiskAdvSensInput = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.CellBasedInput, testSheet.Range("C2"), Nothing, 1)
+			aInput3.VariationMethod = PX.RiskAdvSensVariationMethod.ValuesFromTable
 			aInput3.VariationValues = New Double() {11, 13.4, 15, 33.0, 101.2, 199}
 			' Add an input for a table
-			Dim aInput4 = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.BaseValue, testSheet.Range("C3"), Nothing, 1)
-			aInput4.VariationMethod = PX.RiskAdvSensVariationMethod.RangeTable
+			Dim aInput4 = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.CellBasedInput, testSheet.Range("C3"), Nothing, 1)
+			aInput4.VariationMethod = PX.RiskAdvSensVariationMethod.ValuesFromExcelRange
 			aInput4.VariationTableRange = testSheet.Range("E1:E5")
 			' NOW write these proeprties to the workbook. 
 			advSensAnalysis.WriteSettingsToWorkbook(testBook)
@@ -116,7 +116,7 @@ Public Class Test_RiskAdvSensAnalysis
 			asrt.EqualBooleans(True, inputX.FixDistributionsWhenNotStepping, "Input #0, FixDistributionsWhenNotStepping")
 			asrt.EqualDoubles(22, inputX.BaseValue, "Input #0, BaseValue", 0)
 			asrt.EqualIntegers(1, inputX.InputReferenceCount, "Input #0, InputReferenceCount")
-			asrt.EqualEnums(PX.RiskAdvSensInputType.BaseValue, inputX.InputType, GetType(PX.RiskAdvSensInputType), "Input #0, InputType")
+			asrt.EqualEnums(PX.RiskAdvSensInputType.CellBasedInput, inputX.InputType, GetType(PX.RiskAdvSensInputType), "Input #0, InputType")
 			asrt.EqualDoubles(2, inputX.VariationMinimum, "Input #0, VariationMinimum", 0)
 			asrt.EqualDoubles(33, inputX.VariationMaximum, "Input #0, VariationMaximum", 0)
 			asrt.EqualIntegers(8, inputX.VariationNumSteps, "Input #0, VariationNumSteps")
@@ -140,8 +140,8 @@ Public Class Test_RiskAdvSensAnalysis
 			inputX = advSensAnalysis.Inputs(1)
 			Dim percentileList As Double() = inputX.VariationPercentiles
 			Dim ExpectedPercentileList As Double() = New Double() {0.1, 0.3, 0.55, 0.77, 0.9}
-			asrt.EqualEnums(PX.RiskAdvSensInputType.InputGraph, inputX.InputType, GetType(PX.RiskAdvSensInputType), "Input #1, InputType")
-			asrt.EqualEnums(PX.RiskAdvSensVariationMethod.Percentiles, inputX.VariationMethod, GetType(PX.RiskAdvSensVariationMethod), "Input #1, VariationMethod")
+			asrt.EqualEnums(PX.RiskAdvSensInputType.DistributionBasedInput, inputX.InputType, GetType(PX.RiskAdvSensInputType), "Input #1, InputType")
+			asrt.EqualEnums(PX.RiskAdvSensVariationMethod.DistributionPercentiles, inputX.VariationMethod, GetType(PX.RiskAdvSensVariationMethod), "Input #1, VariationMethod")
 			asrt.EqualIntegers(5, percentileList.Length, "Input #1, VariationPercentiles length")
 			' Math.Min keeps the index inside both the expected and the returned array. A
 			' wrong length then shows up as the failed length assertion above instead of an
@@ -160,7 +160,7 @@ Public Class Test_RiskAdvSensAnalysis
 			inputX = advSensAnalysis.Inputs(2)
 			Dim valueList As Double() = inputX.VariationValues
 			Dim ExpectedValueList As Double() = New Double() {11, 13.4, 15, 33.0, 101.2, 199}
-			asrt.EqualEnums(PX.RiskAdvSensVariationMethod.SetOfValues, inputX.VariationMethod, GetType(PX.RiskAdvSensVariationMethod), "Input #2, VariationMethod")
+			asrt.EqualEnums(PX.RiskAdvSensVariationMethod.ValuesFromTable, inputX.VariationMethod, GetType(PX.RiskAdvSensVariationMethod), "Input #2, VariationMethod")
 			asrt.EqualIntegers(6, valueList.Length, "Input #2, VariationValues length")
 			' Capped the same way as the percentile loop, so a short VariationValues array
 			' cannot throw here.
@@ -169,7 +169,7 @@ Public Class Test_RiskAdvSensAnalysis
 			Next
 			inputX = Nothing
 			inputX = advSensAnalysis.Inputs(3)
-			asrt.EqualEnums(PX.RiskAdvSensVariationMethod.RangeTable, inputX.VariationMethod, GetType(PX.RiskAdvSensVariationMethod), "Input #3, VariationMethod")
+			asrt.EqualEnums(PX.RiskAdvSensVariationMethod.ValuesFromExcelRange, inputX.VariationMethod, GetType(PX.RiskAdvSensVariationMethod), "Input #3, VariationMethod")
 			asrt.EquivalentExcelRanges(testSheet.Range("E1:E5"), inputX.VariationTableRange, "Input #3, VariationTableRange")
 
 			inputX = Nothing
@@ -231,7 +231,7 @@ Public Class Test_RiskAdvSensAnalysis
 				' This placement is why the workbooks opened by the run are tracked and closed
 				' below.
 				advSensAnalysis.ReportPlacement = PX.RiskExcelReportPlacement.NewWorkbook
-				Dim aInput1 = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.BaseValue, testSheet.Range("C1"), "Foo", 1)
+				Dim aInput1 = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.CellBasedInput, testSheet.Range("C1"), "Foo", 1)
 				aInput1.BaseValue = 22
 				aInput1.VariationMethod = PX.RiskAdvSensVariationMethod.StepAroundBaseValue
 				aInput1.VariationMinimum = 2
@@ -367,7 +367,7 @@ Public Class Test_RiskAdvSensAnalysis
 			advSensAnalysis.ReportPlacement = PX.RiskExcelReportPlacement.NewWorkbook
 			' The input is added with valid arguments first, so only the VariationMethod
 			' setter, not Inputs.Add, can raise the expected exception.
-			Dim aInput1 = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.BaseValue, testSheet.Range("C1"), "Foo", 1)
+			Dim aInput1 = advSensAnalysis.Inputs.Add(PX.RiskAdvSensInputType.CellBasedInput, testSheet.Range("C1"), "Foo", 1)
 			TestSet.TestException(p_TestHelper,
 								"Invalid VariationMethod",
 								Sub()

@@ -23,7 +23,7 @@ Public Class Test_RiskChartInExcel
 
             Dim graph As RiskGraph = Risk.Simulation.Results.GraphDistribution(xsin)
             Dim chartplacement As RiskChartInExcelPlacement =
-                RiskChartInExcelPlacement.atNewSheet
+                RiskChartInExcelPlacement.ActiveWorkbook
             ' The chart comes back as Object. It is converted to Chart only when passed to the
             ' helper, so anything that is not a Chart throws there.
             Dim placedchart As Object = graph.ChartInExcelFormat(chartplacement)
@@ -56,11 +56,10 @@ Public Class Test_RiskChartInExcel
 
             Dim graph As RiskGraph = Risk.Simulation.Results.GraphSensitivityTornado(
                                          xsout, New RiskSensitivitySettings() With
-                                         {.CalculationMethod = RiskSensitivityTornadoFormat.
-                                                               stppSpearmanRankOrderCorrelation}
+                                         {.CalculationMethod = RiskSensitivityTornadoFormat.CorrelationCoefficients}
                                      )
             Dim chartplacement As RiskChartInExcelPlacement =
-               RiskChartInExcelPlacement.atNewBook
+               RiskChartInExcelPlacement.NewWorkbook
             Dim placedchart As Object = graph.ChartInExcelFormat(chartplacement)
 
             ' This walks from the chart up through its ChartObject and worksheet to the workbook
@@ -99,7 +98,7 @@ Public Class Test_RiskChartInExcel
             ' The graph covers the three cells C35:E35 rather than one result.
             Dim graph As RiskGraph = Risk.Model.GraphDistribution(xlSheet.Range("C35:E35"))
             Dim chartplacement As RiskChartInExcelPlacement =
-                RiskChartInExcelPlacement.atCustomLocation
+                RiskChartInExcelPlacement.SpecificCell
             ' The same cell B40 is passed to the assertion, which checks that the chart sits at
             ' this cell.
             Dim placedchart As Object = graph.ChartInExcelFormat(chartplacement,
@@ -134,7 +133,7 @@ Public Class Test_RiskChartInExcel
         Dim numChartsFound As System.Int32 = 0
 
         Select Case p_ChartPlacement
-            Case RiskChartInExcelPlacement.atNewSheet
+            Case RiskChartInExcelPlacement.ActiveWorkbook
                 ' The new sheet is taken to be the last worksheet of the active workbook.
                 Dim xlFoundSheet As Microsoft.Office.Interop.Excel.Worksheet =
                     p_ExcelApplication.ActiveWorkbook.Worksheets(p_ExcelApplication.ActiveWorkbook.Worksheets.Count)
@@ -145,7 +144,7 @@ Public Class Test_RiskChartInExcel
                         xlFoundSheet.ChartObjects().Item(numChartsFound).Chart
                 End If
 
-            Case RiskChartInExcelPlacement.atNewBook
+            Case RiskChartInExcelPlacement.NewWorkbook
                 Dim xlFoundBook As Microsoft.Office.Interop.Excel.Workbook =
                     p_ExcelApplication.Workbooks(p_ExcelApplication.Workbooks.Count)
 
@@ -159,7 +158,7 @@ Public Class Test_RiskChartInExcel
                     xlChartFoundinExcel =
                         xlFoundSheet.ChartObjects().Item(numChartsFound).Chart
                 End If
-            Case RiskChartInExcelPlacement.atCustomLocation
+            Case RiskChartInExcelPlacement.SpecificCell
                 Dim xlFoundSheet As Microsoft.Office.Interop.Excel.Worksheet =
                     p_ExcelApplication.ActiveSheet
                 numChartsFound = xlFoundSheet.ChartObjects().Count
@@ -174,7 +173,7 @@ Public Class Test_RiskChartInExcel
         ' Is compares references, so a chart found elsewhere, or none found, fails this check.
         p_Assert.IsTrue(p_XLChart Is xlChartFoundinExcel, "Compare the created chart")
 
-        If (p_ChartPlacement = RiskChartInExcelPlacement.atCustomLocation) Then
+        If (p_ChartPlacement = RiskChartInExcelPlacement.SpecificCell) Then
             ' The chart area's left and top are compared exactly, as Doubles, with the target
             ' cell's left and top.
             p_Assert.IsTrue((xlChartFoundinExcel.ChartArea.Left = CDbl(p_ChartLocation.Left) _

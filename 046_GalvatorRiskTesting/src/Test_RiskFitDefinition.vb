@@ -205,7 +205,7 @@ Public Class Test_RiskFitDefinition
 
 
             ' In the sample file ContSampleFit starts as Raw.
-            l_Assert.EqualEnums(RiskFitDataType.Raw, l_Fit.DataType, _
+            l_Assert.EqualEnums(RiskFitDataType.ContinuousSamples, l_Fit.DataType, _
                     GetType(RiskFitDataType), "Initial DataType")
 
             l_Fit.DataType = RiskFitDataType.HistogramBin
@@ -252,7 +252,7 @@ Public Class Test_RiskFitDefinition
 
 
             ' In the sample file ContSampleFit starts with no filter.
-            l_Assert.EqualEnums(RiskFitFilterType.None, l_Fit.FilterType, _
+            l_Assert.EqualEnums(RiskFitFilterType.Off, l_Fit.FilterType, _
                     GetType(RiskFitFilterType), "Initial FilterType")
 
             l_Fit.FilterType = RiskFitFilterType.Basic
@@ -369,15 +369,15 @@ Public Class Test_RiskFitDefinition
 
             Dim l_Fit As RiskFitDefinition = XDK.Risk.Fits("ContSampleFit")
 
-            l_Fit.FitMethod = RiskFitMethod.Predefined
-            l_Assert.EqualEnums(RiskFitMethod.Predefined, l_Fit.FitMethod, GetType(RiskFitMethod), _
+            l_Fit.FitMethod = RiskFitMethod.PredefinedDistributions
+            l_Assert.EqualEnums(RiskFitMethod.PredefinedDistributions, l_Fit.FitMethod, GetType(RiskFitMethod), _
                     "Initial State of FitMethod")
 
             ' Assigning an estimated list switches FitMethod to MonteCarlo. FitMethod is forced to
             ' Predefined first so the switch can be seen.
             l_Fit.EstimatedFitsList() = New String() {"Normal", "Erf", "RiskWeibull"}
 
-            l_Assert.EqualEnums(RiskFitMethod.MonteCarlo, l_Fit.FitMethod, GetType(RiskFitMethod), _
+            l_Assert.EqualEnums(RiskFitMethod.EstimatedParameters, l_Fit.FitMethod, GetType(RiskFitMethod), _
                 "Final State of FitMethod")
 
             Dim l_List() As String
@@ -406,8 +406,8 @@ Public Class Test_RiskFitDefinition
 
             Dim l_Fit As RiskFitDefinition = XDK.Risk.Fits("ContSampleFit")
 
-            l_Fit.FitMethod = RiskFitMethod.MonteCarlo
-            l_Assert.EqualEnums(RiskFitMethod.MonteCarlo, l_Fit.FitMethod, GetType(RiskFitMethod), _
+            l_Fit.FitMethod = RiskFitMethod.EstimatedParameters
+            l_Assert.EqualEnums(RiskFitMethod.EstimatedParameters, l_Fit.FitMethod, GetType(RiskFitMethod), _
                     "Initial State of FitMethod")
 
 
@@ -430,7 +430,7 @@ Public Class Test_RiskFitDefinition
             ' first so the switch can be seen.
             l_Fit.PredefinedFitsList = l_PredefinedFits
 
-            l_Assert.EqualEnums(RiskFitMethod.Predefined, l_Fit.FitMethod, GetType(RiskFitMethod), _
+            l_Assert.EqualEnums(RiskFitMethod.PredefinedDistributions, l_Fit.FitMethod, GetType(RiskFitMethod), _
                 "Final State of FitMethod")
             Dim l_List() As RiskPredefinedFit
 
@@ -500,8 +500,8 @@ Public Class Test_RiskFitDefinition
             l_Assert.EqualEnums(RiskChiSqBinArrangement.Optimal, l_Fit.ChiSqBinArrangement, _
                     GetType(RiskChiSqBinArrangement), "A")
 
-            l_Fit.ChiSqBinArrangement = RiskChiSqBinArrangement.equal
-            l_Assert.EqualEnums(RiskChiSqBinArrangement.equal, l_Fit.ChiSqBinArrangement, _
+            l_Fit.ChiSqBinArrangement = RiskChiSqBinArrangement.EqualIntervals
+            l_Assert.EqualEnums(RiskChiSqBinArrangement.EqualIntervals, l_Fit.ChiSqBinArrangement, _
                     GetType(RiskChiSqBinArrangement), "B")
 
             l_Fit.ChiSqBinArrangement = RiskChiSqBinArrangement.right

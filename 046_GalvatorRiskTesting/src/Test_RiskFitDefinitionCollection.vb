@@ -153,7 +153,7 @@ Public Class Test_RiskFitDefinitionCollection
             ' ContSampleFit already exists in the sample workbook, so a second Add under that
             ' name must raise ArgumentException. The call is wrapped in an Action so
             ' TestException can invoke it and catch the exception.
-            Dim tester As Action = Sub() XDK.Risk.Fits.Add(ws("S1:S10"), RiskFitDataType.CONT_SAMPLE, "ContSampleFit")
+            Dim tester As Action = Sub() XDK.Risk.Fits.Add(ws("S1:S10"), RiskFitDataType.ContinuousSamples, "ContSampleFit")
 
             TestException(p_TestHelper, "Name Already Exists", tester, GetType(ArgumentException))
         Finally
@@ -173,12 +173,12 @@ Public Class Test_RiskFitDefinitionCollection
             Dim ws = CType(wb.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
 
             ' Exercise
-            Dim rfd = XDK.Risk.Fits.Add(ws("A1:A10"), RiskFitDataType.CONT_SAMPLE, "XXX")
+            Dim rfd = XDK.Risk.Fits.Add(ws("A1:A10"), RiskFitDataType.ContinuousSamples, "XXX")
 
             ' Verify
             x.EquivalentExcelRanges(ws("A1:A10"), rfd.DataRange, "Range")
             x.ReferenceEquality(wb, rfd.ExcelWorkbook, "ExcelWorkbook")
-            x.EqualEnums(RiskFitDataType.CONT_SAMPLE, rfd.DataType, GetType(RiskFitDataType), "DataType")
+            x.EqualEnums(RiskFitDataType.ContinuousSamples, rfd.DataType, GetType(RiskFitDataType), "DataType")
             x.EqualStrings("XXX", rfd.Name, "Name", True)
         Finally
             If wb IsNot Nothing Then wb.Close(SaveChanges:=False)

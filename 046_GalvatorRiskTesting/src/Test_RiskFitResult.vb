@@ -52,20 +52,20 @@ Public Class Test_RiskFitResult
             x.EqualDoubles(0.95, fitResult.PToX(0.95), "PtoX", 0.0005)
 
             ' Test X2 details
-            Dim statValue = fitResult.TestStatistic(RiskFitStatistic.CHI_SQR)
+            Dim statValue = fitResult.TestStatistic(RiskFitStatistic.ChiSq)
             x.EqualDoubles(7.9565, statValue.TestValue, "X2 Value", 0.00005)
             ' Without bootstrap, only the test statistics are computed. Their p-values and
             ' critical values are expected to be NaN.
             x.EqualDoubles(Double.NaN, statValue.PValue, "X2 pValue", 0.00005)
             x.EqualDoubles(Double.NaN, statValue.CriticalValue(0.5), "x2 Critical Value(.5)", 0.00005)
 
-            statValue = fitResult.TestStatistic(RiskFitStatistic.AD)
+            statValue = fitResult.TestStatistic(RiskFitStatistic.AndersonDarling)
             x.EqualDoubles(0.4513, statValue.TestValue, "AD Value", 0.00005)
             x.EqualDoubles(Double.NaN, statValue.PValue, "AD pValue", 0.00005)
             x.EqualDoubles(Double.NaN, statValue.CriticalValue(0.5), "AD Critical Value(.5)", 0.00005)
 
 
-            statValue = fitResult.TestStatistic(RiskFitStatistic.KS)
+            statValue = fitResult.TestStatistic(RiskFitStatistic.KolmogorovSmirnov)
             x.EqualDoubles(0.0665, statValue.TestValue, "KS Value", 0.00005)
             x.EqualDoubles(Double.NaN, statValue.PValue, "KS pValue", 0.00005)
             x.EqualDoubles(Double.NaN, statValue.CriticalValue(0.5), "KS Critical Value(.5)", 0.00005)
@@ -122,19 +122,19 @@ Public Class Test_RiskFitResult
             x.EqualDoubles(0.95, fitResult.PToX(0.95), "PtoX", 0.0005)
 
             ' Test X2 details
-            Dim statValue = fitResult.TestStatistic(RiskFitStatistic.CHI_SQR)
+            Dim statValue = fitResult.TestStatistic(RiskFitStatistic.ChiSq)
             x.EqualDoubles(7.9565, statValue.TestValue, "X2 Value", 0.00005)
             ' These values assume bootstrap results that are reproducible within the given
             ' tolerances.
             x.EqualDoubles(.54, statValue.PValue, "X2 pValue", 0.00005)
             x.EqualDoubles(8.2464, statValue.CriticalValue(0.5), "x2 Critical Value(.5)", 0.00005)
 
-            statValue = fitResult.TestStatistic(RiskFitStatistic.AD)
+            statValue = fitResult.TestStatistic(RiskFitStatistic.AndersonDarling)
             x.EqualDoubles(0.4513, statValue.TestValue, "AD Value", 0.00005)
             x.EqualDoubles(0.74, statValue.PValue, "AD pValue", 0.00005)
             x.EqualDoubles(0.6986, statValue.CriticalValue(0.5), "AD Critical Value(.5)", 0.00005)
 
-            statValue = fitResult.TestStatistic(RiskFitStatistic.KS)
+            statValue = fitResult.TestStatistic(RiskFitStatistic.KolmogorovSmirnov)
             x.EqualDoubles(0.0665, statValue.TestValue, "KS Value", 0.00005)
             x.EqualDoubles(0.892, statValue.PValue, "KS pValue", 0.00005)
             x.EqualDoubles(0.0985, statValue.CriticalValue(0.5), "KS Critical Value(.5)", 0.00005)

@@ -88,7 +88,7 @@ Public Class Test_RiskOptimizerModelWorkbook
                 'Check current settings based on last model edited in @Risk 6.0 from excel.
                 .EqualIntegers(2, mwb.Goal.GoalType, "Original GoalType.")
 
-                .EqualEnums(RiskOptimizerEngine.GA, mwb.OptimizationSettings.Engine.OptimizationEngine, GetType(RiskOptimizerEngine), "Original OptimizationEngine")
+                .EqualEnums(RiskOptimizerEngine.GeneticAlgorithm, mwb.OptimizationSettings.Engine.OptimizationEngine, GetType(RiskOptimizerEngine), "Original OptimizationEngine")
                 ' Each original 6.0 value is checked and then set back to the default. The shared
                 ' helper asserts defaults before it modifies anything, so it would fail on the 6.0
                 ' values. The defaults are Automatic, population 50, 1000 trials, max change 0.01
@@ -174,8 +174,8 @@ Public Class Test_RiskOptimizerModelWorkbook
 
         'Engine
         assert.EqualEnums(RiskOptimizerEngine.Automatic, mwb.OptimizationSettings.Engine.OptimizationEngine, GetType(RiskOptimizerEngine), "Default OptimizationEngine")
-        mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GA
-        assert.EqualEnums(RiskOptimizerEngine.GA, mwb.OptimizationSettings.Engine.OptimizationEngine, GetType(RiskOptimizerEngine), "Modified OptimizationEngine")
+        mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithm
+        assert.EqualEnums(RiskOptimizerEngine.GeneticAlgorithm, mwb.OptimizationSettings.Engine.OptimizationEngine, GetType(RiskOptimizerEngine), "Modified OptimizationEngine")
 
         assert.EqualDoubles(0.5, mwb.OptimizationSettings.Engine.GACrossoverRate, "Default crossover rate")
         mwb.OptimizationSettings.Engine.GACrossoverRate = 0.4
@@ -228,13 +228,13 @@ Public Class Test_RiskOptimizerModelWorkbook
         assert.EqualStrings("xyz", mwb.OptimizationSettings.Macro.AfterStorageMacro, "AfterStorage macro set.")
 
         'MultiCPU
-        assert.EqualEnums(RiskOptimizerMultiCPUMode.UseMultipleCPUs, mwb.OptimizationSettings.Runtime.MultiCPUMode, GetType(RiskOptimizerMultiCPUMode), "Default MultiCPUMode enabled.")
+        assert.EqualEnums(RiskOptimizerMultiCPUMode.Enabled, mwb.OptimizationSettings.Runtime.MultiCPUMode, GetType(RiskOptimizerMultiCPUMode), "Default MultiCPUMode enabled.")
         ' -1 means the CPU count is chosen automatically.
         assert.EqualIntegers(-1, mwb.OptimizationSettings.Runtime.MultiCPUCount, "Default MultiCPUCount automatic.")
         mwb.OptimizationSettings.Runtime.MultiCPUCount = 3
         assert.EqualIntegers(3, mwb.OptimizationSettings.Runtime.MultiCPUCount, "Modified MultiCPUCount.")
-        mwb.OptimizationSettings.Runtime.MultiCPUMode = RiskOptimizerMultiCPUMode.UseSingleCPU
-        assert.EqualEnums(RiskOptimizerMultiCPUMode.UseSingleCPU, mwb.OptimizationSettings.Runtime.MultiCPUMode, GetType(RiskOptimizerMultiCPUMode), "Modified MultiCPUMode disabled.")
+        mwb.OptimizationSettings.Runtime.MultiCPUMode = RiskOptimizerMultiCPUMode.Disabled
+        assert.EqualEnums(RiskOptimizerMultiCPUMode.Disabled, mwb.OptimizationSettings.Runtime.MultiCPUMode, GetType(RiskOptimizerMultiCPUMode), "Modified MultiCPUMode disabled.")
 
         'Runtime
         assert.EqualBooleans(True, mwb.OptimizationSettings.Runtime.SimulationsStopOnProjectedConvergence, _
@@ -347,7 +347,7 @@ Public Class Test_RiskOptimizerModelWorkbook
                 "Stop on Error Stopping Condition Disabled")
 
             ' Multiple CPUs Count
-            assert.EqualEnums(RiskOptimizerMultiCPUMode.UseMultipleCPUs, .MultiCPUMode, GetType(RiskOptimizerMultiCPUMode), _
+            assert.EqualEnums(RiskOptimizerMultiCPUMode.Enabled, .MultiCPUMode, GetType(RiskOptimizerMultiCPUMode), _
                 "Optimization with Multiple CPUs is Enabled")
             assert.EqualDoubles(-1, .MultiCPUCount, _
                 "Multiple CPUs Count is set to Automatic (-1)")
@@ -460,8 +460,8 @@ Public Class Test_RiskOptimizerModelWorkbook
                         "Testing if all operators  selected, GAOperatorIsSelected for operator " & CType(i, RiskOptimizerOperator).ToString())
                 Next
 
-                engineSettings.GAOperatorDeselect(RiskOptimizerOperator.BoundaryMutation)
-                .IsFalse(engineSettings.GAOperatorIsSelected(RiskOptimizerOperator.BoundaryMutation), _
+                engineSettings.GAOperatorDeselect(RiskOptimizerOperator.OptOperatorBoundaryMutation)
+                .IsFalse(engineSettings.GAOperatorIsSelected(RiskOptimizerOperator.OptOperatorBoundaryMutation), _
                     "Assert.IsFalse .GAOperatorIsSelected(RiskOptimizerOperator.OptOperatorBoundaryMutation)")
                 engineSettings.GAOperatorsSelectDefault()
                 ' After GAOperatorsSelectDefault, values 1 to 4 must be selected and values 5 to
@@ -953,25 +953,25 @@ Public Class Test_RiskOptimizerModelWorkbook
         'Adding in formula mode
 
         c.AddHardInFormulaMode( _
-            RiskOptimizerConstraintEvaluationTime.AfterSimulation, _
+            RiskOptimizerConstraintEvaluationTime.EachSimulation, _
             f2, False, "d2", True)
         ' New constraints are appended, so the one just added is always at Count - 1, whatever the
         ' sample workbook already held.
         Dim co As RiskOptimizerConstraint = c.Item(c.Count - 1)
-        assert.EqualEnums(RiskOptimizerConstraintEvaluationTime.AfterSimulation, co.EvaluationTime, GetType(RiskOptimizerConstraintEvaluationTime), "Hard formula constraint: check evaluation time")
+        assert.EqualEnums(RiskOptimizerConstraintEvaluationTime.EachSimulation, co.EvaluationTime, GetType(RiskOptimizerConstraintEvaluationTime), "Hard formula constraint: check evaluation time")
         assert.EqualStrings("d2", co.Description, "Hard formula constraint: check description")
         assert.EqualStrings(f2, co.Formula(True), _
             "Hard formula constraint: check formula", False)
         assert.EqualEnums(RiskOptimizerConstraintType.Hard, co.ConstraintType, GetType(RiskOptimizerConstraintType),  _
             "Hard formula constraint: check constraint type")
-        assert.EqualEnums(RiskOptimizerConstraintEntryMode.FormulaMode, co.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
+        assert.EqualEnums(RiskOptimizerConstraintEntryMode.Formula, co.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
             "Hard formula constraint: check entry mode")
         assert.EqualStrings("", co.PenaltyFunctionFormula, _
             "Hard formula constraint: check penalty function formula", False)
 
         c.AddSoftInFormulaMode(f1, f4, False, False, "d1")
         Dim co2 As RiskOptimizerConstraint = c.Item(c.Count - 1)
-        assert.EqualEnums(RiskOptimizerConstraintEntryMode.FormulaMode, co2.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
+        assert.EqualEnums(RiskOptimizerConstraintEntryMode.Formula, co2.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
             "Soft formula constraint: check entry mode")
         assert.EqualEnums(RiskOptimizerConstraintType.Soft, co2.ConstraintType, GetType(RiskOptimizerConstraintType), _
             "Soft formula constraint: check constraint type")
@@ -983,12 +983,12 @@ Public Class Test_RiskOptimizerModelWorkbook
             "Soft formula constraint: check penalty function formula", False)
 
         'Adding in simple mode
-        c.AddHardInSimpleMode(RiskOptimizerConstraintEvaluationTime.DuringSimulation, 2.5, RiskOptimizerConstraintOperator.Less, r1, _
+        c.AddHardInSimpleMode(RiskOptimizerConstraintEvaluationTime.EachIteration, 2.5, RiskOptimizerConstraintOperator.Less, r1, _
             RiskOptimizerStatistic.Percentile, 0.3, RiskOptimizerConstraintOperator.LessOrEqual, 3.5, _
             "d3")
         Dim co3 As RiskOptimizerConstraint = c.Item(c.Count - 1)
-        assert.EqualEnums(RiskOptimizerConstraintEvaluationTime.DuringSimulation, co3.EvaluationTime, GetType(RiskOptimizerConstraintEvaluationTime), "Hard simple constraint: check evaluation time")
-        assert.EqualEnums(RiskOptimizerConstraintEntryMode.SimpleMode, co3.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
+        assert.EqualEnums(RiskOptimizerConstraintEvaluationTime.EachIteration, co3.EvaluationTime, GetType(RiskOptimizerConstraintEvaluationTime), "Hard simple constraint: check evaluation time")
+        assert.EqualEnums(RiskOptimizerConstraintEntryMode.Simple, co3.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
             "Hard simple constraint: check entry mode")
         assert.EqualEnums(RiskOptimizerConstraintType.Hard, co3.ConstraintType, GetType(RiskOptimizerConstraintType), _
             "Hard simple constraint: check type")
@@ -1012,7 +1012,7 @@ Public Class Test_RiskOptimizerModelWorkbook
         c.AddSoftInSimpleMode(r2, RiskOptimizerConstraintOperator.Greater, r1, RiskOptimizerStatistic.Mean, 0, _
             RiskOptimizerConstraintOperator.GreaterOrEqual, r3, f5, False, "d4")
         Dim co4 As RiskOptimizerConstraint = c.Item(c.Count - 1)
-        assert.EqualEnums(RiskOptimizerConstraintEntryMode.SimpleMode, co4.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
+        assert.EqualEnums(RiskOptimizerConstraintEntryMode.Simple, co4.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
             "Soft simple constraint: check entry mode.")
         assert.EqualEnums(RiskOptimizerConstraintType.Soft, co4.ConstraintType, GetType(RiskOptimizerConstraintType), _
             "Soft simple constraint: check type.")
@@ -1034,14 +1034,14 @@ Public Class Test_RiskOptimizerModelWorkbook
         'Removing constraint
         c.Remove(oldCount + 2)
         assert.EqualIntegers(oldCount + 3, c.Count, "Count after deleting 3rd of the new ones.")
-        assert.EqualEnums(RiskOptimizerConstraintEvaluationTime.AfterSimulation, c.Item(oldCount).EvaluationTime, GetType(RiskOptimizerConstraintEvaluationTime), "Hard formula constraint: check evaluation time")
+        assert.EqualEnums(RiskOptimizerConstraintEvaluationTime.EachSimulation, c.Item(oldCount).EvaluationTime, GetType(RiskOptimizerConstraintEvaluationTime), "Hard formula constraint: check evaluation time")
         assert.EqualStrings("d2", c.Item(oldCount).Description, _
             "Hard formula constraint: check description")
         assert.EqualStrings(f2, c.Item(oldCount).Formula(True), _
             "Hard formula constraint: check formula", False)
         assert.EqualEnums(RiskOptimizerConstraintType.Hard, c.Item(oldCount).ConstraintType, GetType(RiskOptimizerConstraintType), _
             "Hard formula constraint: check constraint type")
-        assert.EqualEnums(RiskOptimizerConstraintEntryMode.FormulaMode, c.Item(oldCount).EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
+        assert.EqualEnums(RiskOptimizerConstraintEntryMode.Formula, c.Item(oldCount).EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
             "Hard formula constraint: check entry mode")
         assert.EqualStrings("", c.Item(oldCount).PenaltyFunctionFormula, _
             "Hard formula constraint: check penalty function formula", False)
@@ -1051,7 +1051,7 @@ Public Class Test_RiskOptimizerModelWorkbook
         c.Remove(oldCount)
         assert.EqualIntegers(oldCount + 2, c.Count, "Count after deleting 1st of the new ones.")
         Dim co5 As RiskOptimizerConstraint = c.Item(c.Count - 1)
-        assert.EqualEnums(RiskOptimizerConstraintEntryMode.SimpleMode, co5.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
+        assert.EqualEnums(RiskOptimizerConstraintEntryMode.Simple, co5.EntryMode, GetType(RiskOptimizerConstraintEntryMode), _
             "Soft simple constraint: check entry mode.")
         assert.EqualEnums(RiskOptimizerConstraintType.Soft, co5.ConstraintType, GetType(RiskOptimizerConstraintType), _
             "Soft simple constraint: check type.")
@@ -1081,7 +1081,7 @@ Public Class Test_RiskOptimizerModelWorkbook
                 assert.IsTrue(.Count > 0, "Assert.IsTrue .Count>0")
             End If
 
-            .AddHardInSimpleMode(RiskOptimizerConstraintEvaluationTime.DuringSimulation, 2.5, _
+            .AddHardInSimpleMode(RiskOptimizerConstraintEvaluationTime.EachIteration, 2.5, _
                 RiskOptimizerConstraintOperator.Less, r0, _
                 RiskOptimizerStatistic.Percentile, 0.3, _
                 RiskOptimizerConstraintOperator.LessOrEqual, 3.5, _
@@ -1123,7 +1123,7 @@ Public Class Test_RiskOptimizerModelWorkbook
             Next
 
             .AddForEfficientFrontier_ConstrainingValuesListed(r2, _
-                RiskOptimizerStatistic.StdDev, 0, RiskOptimizerConstraintOperator.LessOrEqual, _
+                RiskOptimizerStatistic.StdDeviation, 0, RiskOptimizerConstraintOperator.LessOrEqual, _
                 listValues, "", True)
             assert.IsTrue(.Item(2).UseForEfficientFrontier, _
                 "Assert.IsFalse .Item(2).UseForEfficientFrontier")
@@ -1147,7 +1147,7 @@ Public Class Test_RiskOptimizerModelWorkbook
             ' The same constrained cell r2 is reused. The constraining values come from the two
             ' cells D3:D4 on the same sheet.
             .AddForEfficientFrontier_ConstrainingValuesInExcelRange(r2, _
-                RiskOptimizerStatistic.StdDev, 0, RiskOptimizerConstraintOperator.LessOrEqual, _
+                RiskOptimizerStatistic.StdDeviation, 0, RiskOptimizerConstraintOperator.LessOrEqual, _
                 r3, "", True)
             assert.IsTrue(.Item(3).UseForEfficientFrontier, _
                 "Assert.IsFalse .Item(3).UseForEfficientFrontier")

@@ -26,7 +26,7 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(BlankWBWithoutAtRiskSettings, False)
             Dim assert As IAssert = p_TestHelper.Assert
 
-            mwb = ModelWorkbook(WBToTest, False)
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
             PerformTestsBeforeRunningOptimization(assert, mwb)
         Finally
             ' Close the workbook to cleanup
@@ -46,7 +46,7 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(filename, False)
             Dim assert As IAssert = p_TestHelper.Assert
 
-            mwb = ModelWorkbook(WBToTest, False)
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
             PerformTestsBeforeRunningOptimization(assert, mwb)
         Finally
             ' Close the workbook to cleanup
@@ -64,7 +64,7 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(filename, False)
             Dim assert As IAssert = p_TestHelper.Assert
 
-            mwb = ModelWorkbook(WBToTest, False)
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
             PerformTestsBeforeRunningOptimization(assert, mwb)
         Finally
             ' Close the workbook to cleanup
@@ -98,13 +98,13 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
-            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithms
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
+            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithm
             mwb.OptimizationSettings.Runtime.TrialCount = 3
 
             ' OriginalSolution leaves the starting values in the model after the run, which the
             ' cell check below relies on.
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.OriginalSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Original)
 
             ' Both counts must equal the trial count set above, so no trial may be rejected as
             ' invalid.
@@ -121,7 +121,7 @@ Public Class Test_RiskOptimizerResults
             assert.EqualDoubles(10.0, CellToDouble(adjCell, Double.NaN), "Test if original adjustable cell value kept.", 0.0)
 
             ' Optimize the model with BestSolution
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.BestSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Best)
 
             ' Make sure that the Adjustable cell value is better than the original value (original solution was 10)
             assert.IsTrue(CellToDouble(adjCell, Double.NaN) > 10.0, "Test if best adjustable cell value kept.")
@@ -145,11 +145,11 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
-            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithms
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
+            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithm
             mwb.OptimizationSettings.Runtime.TrialCount = 2
 
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.OriginalSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Original)
             ' The sheet count is taken after the optimization and just before the report, so only
             ' sheets added by the report are counted.
             numOfWorksheets = WBToTest.Worksheets.Count
@@ -160,7 +160,7 @@ Public Class Test_RiskOptimizerResults
             ' The check requires exactly one more sheet, not more.
             assert.EqualIntegers(numOfWorksheets + 1, WBToTest.Worksheets.Count, "Check that at least one additional sheet was created")
             ' The defined name on the sheet is what marks it as a generated report.
-            assert.IsTrue(DefinedNameExists(lastSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
+            assert.IsTrue(Galvator.DT.XLUtil.XLWorksheet.DefinedNameExists(lastSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
 
         Finally
             ' Close the workbooks to cleanup
@@ -182,16 +182,16 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
-            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithms
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
+            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithm
             mwb.OptimizationSettings.Runtime.TrialCount = 2
 
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.OriginalSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Original)
             numOfWorksheets = WBToTest.Worksheets.Count
             mwb.Results.GenerateLog(False, True, WBToTest)
             lastSheet = WBToTest.Worksheets.Item(WBToTest.Worksheets.Count)
             assert.EqualIntegers(numOfWorksheets + 1, WBToTest.Worksheets.Count, "Check that at least one additional sheet was created")
-            assert.IsTrue(DefinedNameExists(lastSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
+            assert.IsTrue(Galvator.DT.XLUtil.XLWorksheet.DefinedNameExists(lastSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
 
         Finally
             ' Close the workbooks to cleanup
@@ -213,16 +213,16 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
-            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithms
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
+            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithm
             mwb.OptimizationSettings.Runtime.TrialCount = 2
 
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.BestSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Best)
             numOfWorksheets = WBToTest.Worksheets.Count
             mwb.Results.GenerateLog(True, True, WBToTest)
             lastSheet = WBToTest.Worksheets.Item(WBToTest.Worksheets.Count)
             assert.EqualIntegers(numOfWorksheets + 1, WBToTest.Worksheets.Count, "Check that at least one additional sheet was created")
-            assert.IsTrue(DefinedNameExists(lastSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
+            assert.IsTrue(Galvator.DT.XLUtil.XLWorksheet.DefinedNameExists(lastSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
 
         Finally
             ' Close the workbooks to cleanup
@@ -247,11 +247,11 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
-            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithms
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
+            mwb.OptimizationSettings.Engine.OptimizationEngine = RiskOptimizerEngine.GeneticAlgorithm
             mwb.OptimizationSettings.Runtime.TrialCount = 2
 
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.OriginalSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Original)
 
             numOfWorkbooks = excelApp.Workbooks.Count
             ' Passing Nothing as the destination makes the summary go to a new workbook, which is
@@ -267,7 +267,7 @@ Public Class Test_RiskOptimizerResults
             activeSheet = WBResults.Worksheets.Item(1)
 
             assert.EqualIntegers(numOfWorkbooks + 1, excelApp.Workbooks.Count, "Check that a new workbook was created")
-            assert.IsTrue(DefinedNameExists(activeSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
+            assert.IsTrue(Galvator.DT.XLUtil.XLWorksheet.DefinedNameExists(activeSheet, "_AtRisk_RiskReport", True), "Check if the last sheet is a report generated after calling the GenerateReport method")
             ' The count of 3 requires the new workbook to hold only the summary and the two logs,
             ' with one sheet each.
             assert.EqualIntegers(3, WBResults.Worksheets.Count, "Check the number of sheets that the new workbook contains, it should be 3")
@@ -303,7 +303,7 @@ Public Class Test_RiskOptimizerResults
         Try
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
-            mwb = ModelWorkbook(WBToTest, False)
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
             ' The value is captured before any run, so every later check compares against the
             ' value stored in the file.
             originalValue = adjCell.Value2
@@ -311,19 +311,19 @@ Public Class Test_RiskOptimizerResults
             mwb.OptimizationSettings.Engine.OptimizationEngine = CType(0, RiskOptimizerEngine)
             mwb.OptimizationSettings.Runtime.TrialCount = 2
 
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.OriginalSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Original)
             ' A tolerance of 0.0 demands an exact match, so restoring the original solution must
             ' not change the value at all.
             p_TestHelper.Assert.EqualDoubles(originalValue, adjCell.Value2(), $"Adjustable value is equal to Original value {originalValue}", 0.0)
 
-            mwb.Results.GetAdjustableCellValues(RiskOptimizerWhichSolution.OriginalSolution, names, values)
+            mwb.Results.GetAdjustableCellValues(RiskOptimizerWhichSolution.Original, names, values)
             p_TestHelper.Assert.EqualDoubles(originalValue, values(0), $"Adjustable cells value, obtained from GetAdjustableCellValues method, is equal to Original value {originalValue}", 0.0)
 
             ' The best values are written into the model first, so that the cell and the best
             ' values from GetAdjustableCellValues can be compared. Only the first adjustable cell
             ' is compared.
-            mwb.Results.PutValuesIntoModelAfterOptimization(RiskOptimizerWhichSolution.BestSolution)
-            mwb.Results.GetAdjustableCellValues(RiskOptimizerWhichSolution.BestSolution, names, values)
+            mwb.Results.PutValuesIntoModelAfterOptimization(RiskOptimizerWhichSolution.Best)
+            mwb.Results.GetAdjustableCellValues(RiskOptimizerWhichSolution.Best, names, values)
             p_TestHelper.Assert.EqualDoubles(adjCell.Value2(), values(0), $"Adjustable cells values, obtained from GetAdjustableCellValues method, is equal to Best value {values(0)}", 0.0)
 
 
@@ -356,7 +356,7 @@ Public Class Test_RiskOptimizerResults
             adjCell = Resize(adjCell, 3, 1)
 
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
 
             ' Use a Seed that results in 1 interations and some infeasible trials
             XDK.Risk.Simulation.Settings.RandomSeed = 440779263
@@ -368,7 +368,7 @@ Public Class Test_RiskOptimizerResults
             ' The progress window is suppressed only around the solve and switched back right
             ' after, so later tests see the default again.
             XDK.Risk.Optimization.SuppressProgressWindowDuringAutomatedOptimizations = True
-            SolveConstraints(False, "", False, False, False, RiskOptimizerWhichSolution.BestSolution)
+            Risk.Optimization.SolveConstraints(False, "", False, False, False, RiskOptimizerWhichSolution.Best)
             XDK.Risk.Optimization.SuppressProgressWindowDuringAutomatedOptimizations = False
 
             ' Make sure that the Adjustable cell values have been selected properly
@@ -400,7 +400,7 @@ Public Class Test_RiskOptimizerResults
             WBToTest = p_TestHelper.OpenTestFile(RiskOptModelSimpleOptimization, False)
             adjCell = Cell(Worksheet(WBToTest, "Model"), 1, 2)
             Dim assert As IAssert = p_TestHelper.Assert
-            mwb = ModelWorkbook(WBToTest, False)
+            mwb = Risk.Optimization.ModelWorkbook(WBToTest, False)
             originalValue = adjCell.Value2
 
             mwb.OptimizationSettings.Engine.OptimizationEngine = CType(0, RiskOptimizerEngine)
@@ -408,10 +408,10 @@ Public Class Test_RiskOptimizerResults
 
             ' Running with BestSolution leaves changed values in the cells, which gives
             ' ResetWorkbook something to undo.
-            Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.BestSolution)
+            Risk.Optimization.Optimize(False, "", False, False, False, RiskOptimizerWhichSolution.Best)
             ' After the reset, the adjustable cell must match the value read before the run
             ' exactly.
-            ResetWorkbook()
+            Risk.Optimization.ResetWorkbook()
             assert.EqualDoubles(originalValue, adjCell.Value2(), $"Adjustable value is equal to Original value {originalValue}", 0.0)
 
 

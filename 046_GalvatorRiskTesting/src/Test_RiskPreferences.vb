@@ -68,23 +68,23 @@ Public Class Test_RiskPreferences
         ' ArgumentOutOfRangeException even when p_ShouldBeEnabled is False.
         If l_CellColorExists Then
             Select Case p_ExpectedCellFormattingStyle
-                Case RiskCellFormattingStyle.Fill
+                Case RiskCellFormattingStyle.BackgroundColor
                     ' Excel returns colors as integers with red in the low byte; GetRGBFromInteger
                     ' reorders them so they compare with Color.FromArgb(r, g, b).
                     l_PrimaryColor = GetRGBFromInteger(CInt(l_ConditionalFormat.Interior.Color))
 
-                Case RiskCellFormattingStyle.Border
+                Case RiskCellFormattingStyle.BorderColor
                     l_PrimaryColor = GetRGBFromInteger(CInt(l_ConditionalFormat.Borders.Color))
 
                 ' TextAndBorder sets both font and border, so both must equal the one expected
                 ' color.
-                Case RiskCellFormattingStyle.TextAndBorder
+                Case RiskCellFormattingStyle.FontAndBorderColor
                     l_PrimaryColor = GetRGBFromInteger(CInt(l_ConditionalFormat.Font.Color))
                     l_SecondaryColor = GetRGBFromInteger(CInt(l_ConditionalFormat.Borders.Color))
 
                     l_SecondaryColorOccurring = True
 
-                Case RiskCellFormattingStyle.Text
+                Case RiskCellFormattingStyle.FontColor
                     l_PrimaryColor = GetRGBFromInteger(CInt(l_ConditionalFormat.Font.Color))
 
                 Case Else
@@ -122,12 +122,12 @@ Public Class Test_RiskPreferences
 			Dim l_Old_MaxCells As Integer = XDK.Risk.Preferences.ColorCellsPreferences.MaxCells
 	
 			' Test how these changes are reflected in *workbook* level formatting conditions.
-			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.Fill)
+			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.BackgroundColor)
 			' Each call overwrites the colors, style and Enabled flag and applies them, so the
 			' backup above must be taken before the first call.
-			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.Border)
-			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.TextAndBorder)
-			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.Text)
+			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.BorderColor)
+			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.FontAndBorderColor)
+			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.FontColor)
                 
 			' We know that our changes are properly reflected to worksheet-level formatting conditions
 			' because, when the styles are displayed in the Preferences Dialog, these conditions are deleted.

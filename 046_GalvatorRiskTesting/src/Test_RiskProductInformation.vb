@@ -20,7 +20,7 @@ Public Class Test_RiskProductInformation
         Dim l_Assert As IAssert = p_TestHelper.Assert
 
         ' Assumes a Pro edition license without model-size or watermark limits.
-        l_Assert.EqualEnums(RiskEdition.ProEdition, XDK.Risk.ProductInformation.Edition, GetType(RiskEdition), "Edition")
+        l_Assert.EqualEnums(RiskEdition.Professional, XDK.Risk.ProductInformation.Edition, GetType(RiskEdition), "Edition")
         l_Assert.EqualEnums(RiskProductType.RISK, XDK.Risk.ProductInformation.ProductType, GetType(RiskProductType), "ProductType")
 
         l_Assert.EqualBooleans(False, XDK.Risk.ProductInformation.LimitedModelSize, "Limited Model Size")

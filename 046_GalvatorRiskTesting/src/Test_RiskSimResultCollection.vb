@@ -27,7 +27,7 @@ Public Class Test_RiskSimResultCollection
 
             l_Model = p_TestHelper.OpenTestFile("Finance.xls", False)
 
-            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.None
+            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
             XDK.Risk.Simulation.Start()
 
             l_Assert.EqualBooleans(True, XDK.Risk.Simulation.Results.Exist, "B: Results Exist")
@@ -56,7 +56,7 @@ Public Class Test_RiskSimResultCollection
 
             l_Model = p_TestHelper.OpenTestFile("Finance.xls", False)
 
-            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.None
+            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
             ' Generator and seed are set before Start; the results must report the same values
             ' back.
             XDK.Risk.Simulation.Settings.RandomNumberGenerator = RiskRandomNumberGenerator.Rng
@@ -87,7 +87,7 @@ Public Class Test_RiskSimResultCollection
             Dim l_SimulationNames() As String = {"XXX", "YYY", "ZZZ"}
 
             XDK.Risk.Simulation.Settings.SimulationNames = l_SimulationNames
-            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.None
+            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
             XDK.Risk.Simulation.Start()
 
             ' SimIndex is zero-based, following the order of SimulationNames.
@@ -113,7 +113,7 @@ Public Class Test_RiskSimResultCollection
             Dim l_SimulationNames() As String = {"XXX", "YYY", "ZZZ"}
 
             XDK.Risk.Simulation.Settings.SimulationNames = l_SimulationNames
-            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.None
+            XDK.Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
             XDK.Risk.Simulation.Start()
 
             Dim l_CaughtException As Exception = Nothing

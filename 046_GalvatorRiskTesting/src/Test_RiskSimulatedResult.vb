@@ -59,9 +59,9 @@ Public Class Test_RiskSimulatedResult
             ' All three formats must give the same 22 inputs, the same R value of 0.908 and the
             ' same first input F25. Only the coefficient's scale differs between formats.
             RiskSensitivityData_Assert(assert, "NPV (10%)", RiskRegressionCoefficientFormat.StandardizedCoefficient, 22, 0.908, 0.001, "A", 0.001, New Tuple(Of Double, Excel.Range)(-199179.791267821, wksInput.Range("F25")))
-            RiskSensitivityData_Assert(assert, "NPV (10%)", RiskRegressionCoefficientFormat.Beta, 22, 0.908, 0.001, "B", 0.001, New Tuple(Of Double, Excel.Range)(-0.552, wksInput.Range("F25")))
+            RiskSensitivityData_Assert(assert, "NPV (10%)", RiskRegressionCoefficientFormat.StdBCoefficients, 22, 0.908, 0.001, "B", 0.001, New Tuple(Of Double, Excel.Range)(-0.552, wksInput.Range("F25")))
 
-            RiskSensitivityData_Assert(assert, "NPV (10%)", RiskRegressionCoefficientFormat.RawCoefficient, 22, 0.908, 0.001, "C", 0.001, New Tuple(Of Double, Excel.Range)(-163844.801, wksInput.Range("F25")))
+            RiskSensitivityData_Assert(assert, "NPV (10%)", RiskRegressionCoefficientFormat.EquationCoefficients, 22, 0.908, 0.001, "C", 0.001, New Tuple(Of Double, Excel.Range)(-163844.801, wksInput.Range("F25")))
 
         Finally
             If wb IsNot Nothing Then wb.Close(False)

@@ -159,7 +159,7 @@ Public Class Test_RiskSimulationSettings
                                  GetType(RiskMultipleCPUMode),
                                  "A")
 
-            Risk.Simulation.Settings.MultipleCPUMode = RiskMultipleCPUMode.Full
+            Risk.Simulation.Settings.MultipleCPUMode = RiskMultipleCPUMode.Enabled
 
             assert.EqualEnums(
                                  2,
@@ -215,7 +215,7 @@ Public Class Test_RiskSimulationSettings
             cell.Formula = "=RiskUniform(0,1)"
 
             assert.EqualEnums(
-                                RiskStandardRecalcBehavior.AlwaysCalculateInTraditionalExcel,
+                                RiskStandardRecalcBehavior.StaticValues,
                                  Risk.Simulation.Settings.StdRecalcBehavior,
                                  GetType(RiskStandardRecalcBehavior),
                                  "A")
@@ -224,14 +224,14 @@ Public Class Test_RiskSimulationSettings
                                 "A:TestValue", _
                                 0)
 
-            Risk.Simulation.Settings.StdRecalcBehavior = RiskStandardRecalcBehavior.CalculateWithDefaultDistributions
+            Risk.Simulation.Settings.StdRecalcBehavior = RiskStandardRecalcBehavior.RandomValues
 
             ' Refreshed before reading the cell so the value checked next reflects the new
             ' setting.
             Risk.RefreshUI()
 
             assert.EqualEnums(
-                                RiskStandardRecalcBehavior.CalculateWithDefaultDistributions,
+                                RiskStandardRecalcBehavior.RandomValues,
                                  Risk.Simulation.Settings.StdRecalcBehavior,
                                  GetType(RiskStandardRecalcBehavior),
                                  "B")
@@ -240,12 +240,12 @@ Public Class Test_RiskSimulationSettings
             assert.IsTrue(CDbl(cell.Value) <> 0.5,
                           "B:TestValue")
 
-            Risk.Simulation.Settings.StdRecalcBehavior = RiskStandardRecalcBehavior.AlwaysCalculateInTraditionalExcel
+            Risk.Simulation.Settings.StdRecalcBehavior = RiskStandardRecalcBehavior.StaticValues
 
             Risk.RefreshUI()
 
             assert.EqualEnums(
-                                RiskStandardRecalcBehavior.AlwaysCalculateInTraditionalExcel,
+                                RiskStandardRecalcBehavior.StaticValues,
                                  Risk.Simulation.Settings.StdRecalcBehavior,
                                  GetType(RiskStandardRecalcBehavior),
                                  "C")
@@ -317,7 +317,7 @@ Public Class Test_RiskSimulationSettings
             cell2.Formula = "=RiskPoisson(0.8, RiskStatic(.5))"
 
             assert.EqualEnums(
-                                RiskStaticValueType.PercentileValue,
+                                RiskStaticValueType.Percentile,
                                  Risk.Simulation.Settings.StdRecalcWithoutRiskStatic,
                                  GetType(RiskStaticValueType),
                                  "A")
@@ -353,12 +353,12 @@ Public Class Test_RiskSimulationSettings
                                 "B:TestValue2", _
                                 0)
 
-            Risk.Simulation.Settings.StdRecalcWithoutRiskStatic = RiskStaticValueType.Mean
+            Risk.Simulation.Settings.StdRecalcWithoutRiskStatic = RiskStaticValueType.ExactExpectedValue
 
             Risk.RefreshUI()
 
             assert.EqualEnums(
-                                RiskStaticValueType.Mean,
+                                RiskStaticValueType.ExactExpectedValue,
                                  Risk.Simulation.Settings.StdRecalcWithoutRiskStatic,
                                  GetType(RiskStaticValueType),
                                  "C")
@@ -518,16 +518,16 @@ Public Class Test_RiskSimulationSettings
             Dim assert As IAssert = p_TestHelper.Assert
 
             assert.EqualEnums(
-                                RiskAutomaticResultsDisplay.NeverOpen,
+                                RiskAutomaticResultsDisplay.NoAutomaticResults,
                                  Risk.Simulation.Settings.AutomaticResultsDisplay,
                                  GetType(RiskAutomaticResultsDisplay),
                                  "A")
 
             ' Assigning the value it already holds must be accepted without error.
-            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NeverOpen
+            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
 
             assert.EqualEnums(
-                                RiskAutomaticResultsDisplay.NeverOpen,
+                                RiskAutomaticResultsDisplay.NoAutomaticResults,
                                  Risk.Simulation.Settings.AutomaticResultsDisplay,
                                  GetType(RiskAutomaticResultsDisplay),
                                  "B")
@@ -547,10 +547,10 @@ Public Class Test_RiskSimulationSettings
                                  Risk.Simulation.Settings.AutomaticResultsDisplay,
                                  GetType(RiskAutomaticResultsDisplay),
                                  "D")
-            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NeverOpen
+            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
 
             assert.EqualEnums(
-                                RiskAutomaticResultsDisplay.NeverOpen,
+                                RiskAutomaticResultsDisplay.NoAutomaticResults,
                                  Risk.Simulation.Settings.AutomaticResultsDisplay,
                                  GetType(RiskAutomaticResultsDisplay),
                                  "E")
@@ -613,7 +613,7 @@ Public Class Test_RiskSimulationSettings
                                  Risk.Simulation.Settings.MinimizeExcel,
                                 "C")
 
-            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NeverOpen
+            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
 
             assert.EqualBooleans(
                                  True,
@@ -667,7 +667,7 @@ Public Class Test_RiskSimulationSettings
                                  Risk.Simulation.Settings.LiveUpdate,
                                  "C")
 
-            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NeverOpen
+            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
 
             assert.EqualBooleans(
                                  False,
@@ -723,7 +723,7 @@ Public Class Test_RiskSimulationSettings
                                  Risk.Simulation.Settings.ShowExcelRecalculations,
                                  "C")
 
-            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NeverOpen
+            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
 
             assert.EqualBooleans(
                                  False,
@@ -777,7 +777,7 @@ Public Class Test_RiskSimulationSettings
                                  Risk.Simulation.Settings.PauseOnOutputErrors,
                                  "C")
 
-            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NeverOpen
+            Risk.Simulation.Settings.AutomaticResultsDisplay = RiskAutomaticResultsDisplay.NoAutomaticResults
 
 
             assert.EqualBooleans(
@@ -901,7 +901,7 @@ Public Class Test_RiskSimulationSettings
                                  GetType(RiskRandomNumberGenerator),
                                  "D")
 
-            Risk.Simulation.Settings.RandomNumberGenerator = RiskRandomNumberGenerator.WELL1024a
+            Risk.Simulation.Settings.RandomNumberGenerator = RiskRandomNumberGenerator.KISS
 
             assert.EqualEnums(
                                  RiskRandomNumberGenerator.WELL1024a,
@@ -1084,32 +1084,32 @@ Public Class Test_RiskSimulationSettings
             Dim assert As IAssert = p_TestHelper.Assert
 
             assert.EqualEnums(
-                                 RiskCollectDistributionSamples.ForAllResultCells,
+                                 RiskCollectDistributionSamples.All,
                                  Risk.Simulation.Settings.CollectDistributionSamples,
                                  GetType(RiskCollectDistributionSamples),
                                  "A")
 
-            Risk.Simulation.Settings.CollectDistributionSamples = RiskCollectDistributionSamples.ForSpecificCells
+            Risk.Simulation.Settings.CollectDistributionSamples = RiskCollectDistributionSamples.Marked
 
             assert.EqualEnums(
-                                 RiskCollectDistributionSamples.ForSpecificCells,
+                                 RiskCollectDistributionSamples.Marked,
                                  Risk.Simulation.Settings.CollectDistributionSamples,
                                  GetType(RiskCollectDistributionSamples),
                                  "B")
 
-            Risk.Simulation.Settings.CollectDistributionSamples = RiskCollectDistributionSamples.ForNoCells
+            Risk.Simulation.Settings.CollectDistributionSamples = RiskCollectDistributionSamples.None
 
             assert.EqualEnums(
-                                 RiskCollectDistributionSamples.ForNoCells,
+                                 RiskCollectDistributionSamples.None,
                                  Risk.Simulation.Settings.CollectDistributionSamples,
                                  GetType(RiskCollectDistributionSamples),
                                  "C")
 
 
-            Risk.Simulation.Settings.CollectDistributionSamples = RiskCollectDistributionSamples.ForAllResultCells
+            Risk.Simulation.Settings.CollectDistributionSamples = RiskCollectDistributionSamples.All
 
             assert.EqualEnums(
-                                 RiskCollectDistributionSamples.ForAllResultCells,
+                                 RiskCollectDistributionSamples.All,
                                  Risk.Simulation.Settings.CollectDistributionSamples,
                                  GetType(RiskCollectDistributionSamples),
                                  "D")

@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
 
-Imports Galvator.DT.CoreXL
+Imports Galvator.DT.Core
 Imports Galvator.DT.XLUtil
 
 Imports Galvator.Risk
@@ -52,7 +52,7 @@ Public Shared Sub Test_RiskStressAnalysis_ReadWriteRoundTrip(p_TestHelper As ITe
             '       Input2:     No single target, input references A3 and A4
             Dim l_Input0 = l_StressAnalysis.Inputs.Add(l_Sheet1.Range("A1"), 2)
             l_Input0.Enabled = True
-            l_Input0.StressMethod = RiskStressMethod.RiskStressMethodPercentileRange
+            l_Input0.StressMethod = RiskStressMethod.PercentileRange
             l_Input0.PercentileMin = 0.05
             l_Input0.PercentileMax = 0.1
 
@@ -60,7 +60,7 @@ Public Shared Sub Test_RiskStressAnalysis_ReadWriteRoundTrip(p_TestHelper As ITe
             ' Input1 is disabled so that a False Enabled flag is checked after the round trip, not
             ' just the default.
             l_Input1.Enabled = False
-            l_Input1.StressMethod = RiskStressMethod.RiskStressMethodSubstitutionValue
+            l_Input1.StressMethod = RiskStressMethod.SubstituteFunction
             l_Input1.SubstitutionFunction = "=5"
 
             ' With no single target, this input starts with no reference. The two added references
@@ -95,13 +95,13 @@ Public Shared Sub Test_RiskStressAnalysis_ReadWriteRoundTrip(p_TestHelper As ITe
 
             '   Assert input 0
             .EqualBooleans(True, l_StressAnalysis2.Inputs(0).Enabled, "Input0 : Enabled")
-            .EqualEnums(RiskStressMethod.RiskStressMethodPercentileRange, l_StressAnalysis2.Inputs(0).StressMethod, GetType(RiskStressMethod), "Input0 : StressMethod")
+            .EqualEnums(RiskStressMethod.PercentileRange, l_StressAnalysis2.Inputs(0).StressMethod, GetType(RiskStressMethod), "Input0 : StressMethod")
             ' A target given to Inputs.Add becomes that input's only reference, at index 0.
             .EqualIntegers(1, l_StressAnalysis2.Inputs(0).InputReferenceCount, "Input0: InputReferenceCount")
             AssertReferenceInfo(l_Assert, l_StressAnalysis2.Inputs(0), 0, l_Sheet1.Range("A1"), 2, "Input0")
             'Assert input 1
             .EqualBooleans(False, l_StressAnalysis2.Inputs(1).Enabled, "Input1 : Enabled")
-            .EqualEnums(RiskStressMethod.RiskStressMethodSubstitutionValue, l_StressAnalysis2.Inputs(1).StressMethod, GetType(RiskStressMethod), "Input1 : StressMethod")
+            .EqualEnums(RiskStressMethod.SubstituteFunction, l_StressAnalysis2.Inputs(1).StressMethod, GetType(RiskStressMethod), "Input1 : StressMethod")
             .EqualIntegers(1, l_StressAnalysis2.Inputs(1).InputReferenceCount, "Input1: InputReferenceCount")
             AssertReferenceInfo(l_Assert, l_StressAnalysis2.Inputs(1), 0, l_Sheet1.Range("A2"), 1, "Input1")
             'Assert input 2
@@ -174,7 +174,7 @@ Public Shared Sub Test_RiskStressAnalysis_RunAnalysis(p_TestHelper As ITestHelpe
             l_StressAnalysis.StressMultipleInputsSimulataneously = True
             ' The report goes to a new workbook, so the run leaves extra workbooks open. That is
             ' why the snapshot is needed.
-            l_StressAnalysis.ReportPlacement = RiskExcelReportPlacement.RiskExcelReportDestinationNewWorkbook
+            l_StressAnalysis.ReportPlacement = RiskExcelReportPlacement.NewWorkbook
 
             '   Set up three inputs
             '       Input0:     Target A1 at function position 2
@@ -182,13 +182,13 @@ Public Shared Sub Test_RiskStressAnalysis_RunAnalysis(p_TestHelper As ITestHelpe
             '       Input2:     No single target, input references A3 and A4
             Dim l_Input0 = l_StressAnalysis.Inputs.Add(l_Sheet1.Range("A1"), 2)
             l_Input0.Enabled = True
-            l_Input0.StressMethod = RiskStressMethod.RiskStressMethodPercentileRange
+            l_Input0.StressMethod = RiskStressMethod.PercentileRange
             l_Input0.PercentileMin = 0.05
             l_Input0.PercentileMax = 0.1
 
             Dim l_Input1 = l_StressAnalysis.Inputs.Add(l_Sheet1.Range("A2"), 1)
             l_Input1.Enabled = False
-            l_Input1.StressMethod = RiskStressMethod.RiskStressMethodSubstitutionValue
+            l_Input1.StressMethod = RiskStressMethod.SubstituteFunction
             l_Input1.SubstitutionFunction = "=5"
 
             Dim l_Input2 = l_StressAnalysis.Inputs.Add(Nothing, 1)

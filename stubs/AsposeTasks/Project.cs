@@ -76,6 +76,20 @@ namespace Aspose.Tasks
                 default:
                     throw new TasksReadingException("'" + Path.GetFileName(p_FileName) + "' is not a schedule file that can be read (Microsoft Project XML, Primavera P6 XER or P6 XML).");
             }
+            if (RootTask.Get(Tsk.OutlineNumber) == null) RootTask.SetRaw(Tsk.OutlineNumber, "0");
+            NumberOutline(RootTask, "");
+        }
+
+        // Outline numbers the file leaves out are worked out from the task tree (1, 1.1, 1.2, 2 ...).
+        private static void NumberOutline(Task p_Parent, string p_Prefix)
+        {
+            int i = 0;
+            foreach (var t in p_Parent.ChildList)
+            {
+                string number = p_Prefix + ++i;
+                if (t.Get(Tsk.OutlineNumber) == null) t.SetRaw(Tsk.OutlineNumber, number);
+                NumberOutline(t, number + ".");
+            }
         }
 
         public Task RootTask { get; internal set; }

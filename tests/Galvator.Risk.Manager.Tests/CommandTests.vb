@@ -1,3 +1,6 @@
+Imports Microsoft.Office.Interop.Excel
+Imports Form = System.Windows.Forms.Form
+
 ''' <summary>Commands run through the dispatcher with the globals the start sets, over a context made behind the licence check.</summary>
 Public Class CommandTests
     Implements IDisposable
@@ -6,21 +9,48 @@ Public Class CommandTests
         UseTestFolderAsSystemDirectory()
     End Sub
 
-    ' What the start leaves set up, without its licence check. The application object (the dispatcher reads only its
-    ' known-workbook refresh) and the Excel interface (ribbon, menus: the commands here only ask it to update) are taken
-    ' as they are before their start runs. A model workbook is active, as ribbon commands require.
+    ' What the start sets up, without its licence check: the context, the Excel interface over the ribbon workbook (its
+    ' VBA hands back the ribbon controller), the utility macro sheet, the simulation, the cell colouring, the optimizer
+    ' and the schedule layer (the native engine context, which needs the engine, is left out). The application object
+    ' is taken as it is before its start runs (the dispatcher reads only its known-workbook refresh); the interface
+    ' stays Disabled, as the start leaves it until the licence is held. The add-in's VBA passes the asynchronous
+    ' command callback on; Excel's function arguments dialog is confirmed by the user. A model workbook is active.
     Private Shared Sub Started()
         Dim l_Workbook = NewAddinWorkbook()
-        g_DebugLog = New DebugLog(IO.Path.Combine(IO.Path.GetTempPath(), "risk-manager-tests.log"), LogEnabledState.Disabled)
-        g_ExcelApplication = l_Workbook.Application
+        Dim l_Excel = CType(l_Workbook.Application, ApplicationClass)
+        Dim l_Folder = IO.Path.Combine(IO.Path.GetTempPath(), "RiskCommandTests")
+        IO.Directory.CreateDirectory(l_Folder)
+        l_Workbook.SaveAs(IO.Path.Combine(l_Folder, "Risk.xlam"))
+        Dim l_Ribbon = l_Excel.Workbooks.Add()
+        l_Ribbon.SaveAs(IO.Path.Combine(l_Folder, "RiskRibbon_EN.xlam"))
+        l_Workbook.IsAddin = True
+        l_Ribbon.IsAddin = True
+        l_Excel.RegisterMacro("RiskInitializeRibbonController", Function(a) New RibbonVBA())
+        l_Excel.RegisterMacro("RiskShutdownRibbon", Function(a) Nothing)
+        l_Excel.RegisterMacro("Dialog:" & CInt(XlBuiltInDialog.xlDialogFunctionWizard), Function(a) True)
+        l_Excel.RegisterMacro("Risk.xlam!RiskEvent_AsyncCommandCallback", Function(a) Record(Sub() Command.Execute("RiskEvent_AsyncCommandCallback", CommandSource.Other)))
+        g_DebugLog = New DebugLog("risk-manager-tests.log", LogEnabledState.Disabled)
+        g_ExcelApplication = l_Excel
         g_Context = New RiskContext(l_Workbook, Nothing, g_DebugLog, New ProductVersion("8.9.0"))
         g_Application = Unstarted(Of RiskApplication)()
-        g_ExcelInterface = Unstarted(Of ExcelInterface)()
-        ' Disabled, as the interface is until the start sets its mode after loading the ribbon.
-        GetType(ExcelInterface).GetField("m_UIMode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(g_ExcelInterface, InterfaceMode.Disabled)
+        ' The start test's failed start scheduled its ribbon's shutdown on another Excel.
+        GetType(Galvator.DT.XLUtil.RibbonController).GetField("s_CloseAsyncAttempts", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        g_ExcelInterface = New ExcelInterface
+        g_Context.ConfigureExcel4UtilityMacroSheet(g_ExcelInterface.Ribbon.RibbonWorkbook)
         g_Simulation = New Simulation
+        g_ExcelInterface.InitializeColorCellsManager()
+        g_RISKOptimizer = New RISKOptimizerNET
+        g_SRAMain = Galvator.Risk.SRA.SRAMain.Instance(g_Context, g_ExcelInterface.WindowControllers)
         g_ExcelApplication.Workbooks.Add()
     End Sub
+
+    ' The ribbon workbook's VBA controller: counts the ribbon refreshes it is asked for.
+    Public Class RibbonVBA
+        Public Refreshes As Integer
+        Public Sub RefreshAsync()
+            Refreshes += 1
+        End Sub
+    End Class
 
     ' The start test needs the globals as a fresh Excel session has them.
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -35,32 +65,174 @@ Public Class CommandTests
         Return CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(T)), T)
     End Function
 
-    ' Runs the command; the first window it shows is answered by p_Answer (the user's edits), then its OK button.
-    Private Shared Function Answering(p_Command As String, p_Answer As Action(Of Form)) As Exception
+    Private Shared Function Record(p_Action As Action) As Exception
+        Return Xunit.Record.Exception(p_Action)
+    End Function
+
+    ' Runs the command; the first window it shows is answered by p_Answer (the user's edits), then its p_Button (OK);
+    ' windows shown after it (messages, confirmations) get their default button. Gives the names of those.
+    Private Shared Function Answering(p_Command As String, p_Answer As Action(Of Form), Optional p_Button As String = "OK") As List(Of String)
+        Dim l_Shown As New List(Of String), l_Done As New HashSet(Of Form)
         Using l_Timer As New Timer With {.Interval = 200}
             AddHandler l_Timer.Tick, Sub()
-                                         Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible)
-                                         If f Is Nothing Then Return
-                                         l_Timer.Stop()
-                                         p_Answer(f)
-                                         CType(If(f.AcceptButton, f.Controls.Find("OKButton", True).First()), IButtonControl).PerformClick()
+                                         Dim f = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible)
+                                         If f Is Nothing OrElse Not l_Done.Add(f) Then Return
+                                         Dim l_First = l_Done.Count = 1
+                                         If Not l_First Then l_Shown.Add(f.GetType().Name)
+                                         Dim l_Button = CType(If(If(l_First, f.Controls.Find(p_Button & "Button", True).Concat(f.Controls.Find("DXButton" & p_Button, True)).FirstOrDefault(), Nothing), f.AcceptButton), IButtonControl)
+                                         ' Answered once the tick has returned, from the window's own message loop, as a user would.
+                                         f.BeginInvoke(New Action(Sub()
+                                                                      If l_First Then p_Answer(f)
+                                                                      If l_Button Is Nothing Then f.Close() Else l_Button.PerformClick()
+                                                                  End Sub))
                                      End Sub
             l_Timer.Start()
-            Return Xunit.Record.Exception(Sub() Command.Execute(p_Command, CommandSource.Ribbon))
+            Command.Execute(p_Command, CommandSource.Ribbon)
         End Using
+        Return l_Shown
+    End Function
+
+    ' Runs the command as the ribbon (or p_Source) sends it, closing every window; gives the windows shown.
+    Private Shared Function Shown(p_Command As String, Optional p_Source As CommandSource = CommandSource.Ribbon) As List(Of String)
+        Dim l_Shown As New List(Of String)
+        Assert.Null(ClosingWindows(Sub() Command.Execute(p_Command, p_Source), l_Shown))
+        Return l_Shown
+    End Function
+
+    Private Shared Function Control(p_Form As Form, p_Name As String) As Object
+        Return p_Form.Controls.Find(p_Name, True).First()
     End Function
 
     <Fact>
     Public Sub SimulationSettingsKeepWhatTheUserLeavesInTheDialog()
         Started()
-        Dim l_Error = Answering("RiskCommand_SimulationSettingsDialog", Sub(f) f.Controls.Find("DXComboNoIterations", True).First().Text = "250")
-        Assert.Null(l_Error)
+        Assert.Empty(Answering("RiskCommand_SimulationSettingsDialog", Sub(f) Control(f, "DXComboNoIterations").Text = "250"))
         Assert.Equal(250, g_Simulation.Settings.NumIterations)
         ' Closing the dialog (Cancel) leaves the settings as they were.
-        Dim l_Shown As New List(Of String)
-        Assert.Null(ClosingWindows(Sub() Command.Execute("RiskCommand_SimulationSettingsDialog", CommandSource.Ribbon), l_Shown))
-        Assert.Contains("SimulationSettingsDialog", l_Shown)
+        Assert.Contains("SimulationSettingsDialog", Shown("RiskCommand_SimulationSettingsDialog"))
         Assert.Equal(250, g_Simulation.Settings.NumIterations)
+    End Sub
+
+    <Fact>
+    Public Sub InsertFunctionWritesTheConfirmedRiskFunctionIntoTheSelectedCell()
+        Started()
+        Dim l_Sheet As Worksheet = g_ExcelApplication.ActiveSheet
+        l_Sheet.Range("C3").Value = 200
+        g_Context.Preferences.InsertRiskStaticValues = True
+        l_Sheet.Range("C3").Select()
+        Assert.Empty(Shown("RiskCommand_InsertFunction_RiskNormal"))
+        ' The cell's value becomes the distribution's mean; an empty cell keeps its (empty) formula in front.
+        Assert.Equal("=RiskNormal(200,20,RiskStatic(200))", l_Sheet.Range("C3").Formula)
+        l_Sheet.Range("D3").Select()
+        Assert.Empty(Shown("RiskCommand_InsertFunction_RiskTriang"))
+        Assert.StartsWith("=+RiskTriang(", CStr(l_Sheet.Range("D3").Formula))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralPreferencesKeepWhatTheUserChanges()
+        Started()
+        Dim l_Before = g_Context.Preferences.InsertRiskStaticValues
+        ' The dialog offers no Medium window size, the preference's default: the user picks one.
+        Assert.Empty(Answering("RiskCommand_GeneralPreferences", Sub(f)
+                                                                     Control(f, "PalTLPCheckInsertRiskStatic").Checked = Not l_Before
+                                                                     Control(f, "PalEnumComboDefaultWindowSize").SelectedEnum = WindowSize.Large
+                                                                 End Sub))
+        Assert.Equal(Not l_Before, g_Context.Preferences.InsertRiskStaticValues)
+        Assert.Equal(WindowSize.Large, g_Context.Preferences.WindowDefaultSize)
+    End Sub
+
+    <Fact>
+    Public Sub StressAnalysisSaveAndExitStoresTheSetupInTheWorkbook()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("B2").Select()
+        Assert.Empty(Answering("RiskCommand_StressAnalysis", Sub(f) Control(f, "ExcelTextCellToMonitor").Text = "=$E$5", "SaveExit"))
+        Dim l_Loaded As Boolean
+        Dim l_Setup As New StressAnalysisSetup(g_Context, g_ExcelApplication.ActiveWorkbook, l_Loaded)
+        Assert.True(l_Loaded)
+        Assert.Equal("$E$5", l_Setup.CellToMonitor.Address)
+        ' Clear @RISK Data with its settings item (confirmed) removes it again.
+        Assert.Equal({"MessageBoxForm"}, Answering("RiskCommand_ClearAtRiskData", Sub(f) Control(f, "PalTLPCheckSettings").Checked = True))
+        l_Setup = New StressAnalysisSetup(g_Context, g_ExcelApplication.ActiveWorkbook, l_Loaded)
+        Assert.False(l_Loaded)
+    End Sub
+
+    ' Each family's dialog command reaches its controller, which opens its view (closed here: Cancel).
+    <Fact>
+    Public Sub DialogCommandsOpenTheirFamilysDialog()
+        Started()
+        For Each c In {"RiskCommand_WhatIfAnalysis_DisplaySettingsDialog:WhatIfAnalysisSettingsDialog", "RiskCommand_FitManager:FitManagerDialog",
+                       "RiskCommand_TimeSeries_Fit:TSFittingSetupDialog", "RiskCommand_AdvancedSensitivityAnalysis:AdvancedSensitivityAnalysisDialog",
+                       "RiskCommand_SRA_Settings:SRASettingsDialog", "RiskCommand_RiskOpt.ModelDefinition:OptimizationModelDialog"}
+            Assert.Equal({c.Split(":"c)(1)}, Shown(c.Split(":"c)(0)))
+        Next
+    End Sub
+
+    ' Commands of the add-in's own menu refresh the ribbon once their window is closed.
+    <Fact>
+    Public Sub WelcomeScreenOpensAndTheRibbonIsRefreshedAfter()
+        Started()
+        Assert.Equal({"WelcomeScreen"}, Shown("ApplicationCommand_ShowWelcomeScreen"))
+        Assert.Equal(1, Ribbon().Refreshes)
+    End Sub
+
+    ' Ribbon buttons and boxes that change one setting each, with the value passed after the command's dot.
+    <Fact>
+    Public Sub RibbonSettingCommandsChangeTheSettingTheyName()
+        Started()
+        Dim l_Correlations = g_Context.SimulationSettings.CorrelationEnabledState
+        Dim l_ColorCells = g_Context.Preferences.CellFormatting.Enabled
+        For Each c In {"RiskComboBox_Iterations.750", "RiskCommand_MultipleCPU_Disabled", "RiskCommand_AutomaticallyShowNone",
+                       "RiskCommand_DisableAllCorrelations", "RiskCommand_ColorCellsToggle"}
+            Assert.Empty(Shown(c))
+        Next
+        Assert.Equal(750, g_Simulation.Settings.NumIterations)
+        Assert.Equal(MultipleCPUMode.Disabled, g_Simulation.Settings.MultipleCPUMode)
+        Assert.Equal(AutomaticResultsDisplay.None, g_Simulation.Settings.AutomaticResultsDisplay)
+        Assert.NotEqual(l_Correlations, g_Context.SimulationSettings.CorrelationEnabledState)
+        Assert.NotEqual(l_ColorCells, g_Context.Preferences.CellFormatting.Enabled)
+        ' Text that is no count of iterations leaves the count automatic (-1).
+        Assert.Empty(Shown("RiskComboBox_Iterations.many.SB"))
+        Assert.Equal(-1, g_Simulation.Settings.NumIterations)
+        ' The interface is Disabled until the licence is held: its updates leave the ribbon alone.
+        Assert.Equal(InterfaceMode.Disabled, g_ExcelInterface.UIMode)
+        Assert.Equal(0, Ribbon().Refreshes)
+    End Sub
+
+    Private Shared Function Ribbon() As RibbonVBA
+        Return CType(GetType(Galvator.DT.XLUtil.RibbonController).GetField("m_VBAController", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(g_ExcelInterface.Ribbon), RibbonVBA)
+    End Function
+
+    ' Every failure is shown to the user, and Excel's alerts setting is given back.
+    <Fact>
+    Public Sub CommandsAreRefusedInR1C1NotationAndUnknownCommandsAreReported()
+        Started()
+        g_ExcelApplication.DisplayAlerts = True
+        g_ExcelApplication.ReferenceStyle = XlReferenceStyle.xlR1C1
+        Assert.Equal({"MessageBoxForm"}, Shown("RiskComboBox_Iterations.500"))
+        Assert.NotEqual(500, g_Simulation.Settings.NumIterations)
+        g_ExcelApplication.ReferenceStyle = XlReferenceStyle.xlA1
+        Assert.Equal({"MessageBoxForm"}, Shown("RiskCommand_NoSuchCommand"))
+        Assert.True(g_ExcelApplication.DisplayAlerts)
+    End Sub
+
+    ' A ribbon command needs an active worksheet; a command from elsewhere (the asynchronous callback) does not.
+    <Fact>
+    Public Sub RibbonCommandsNeedAWorksheetAndAScheduledCommandRunsOnceOnItsCallback()
+        Started()
+        Dim l_State = g_Context.SimulationSettings.CorrelationEnabledState
+        g_ExcelApplication.ActiveWorkbook.Close(False)
+        Assert.Equal({"MessageBoxForm"}, Shown("RiskCommand_DisableAllCorrelations"))
+        Assert.Equal(l_State, g_Context.SimulationSettings.CorrelationEnabledState)
+        ' The few that act on no sheet (the colour toggle) still run.
+        Dim l_ColorCells = g_Context.Preferences.CellFormatting.Enabled
+        Assert.Empty(Shown("RiskCommand_ColorCellsToggle"))
+        Assert.NotEqual(l_ColorCells, g_Context.Preferences.CellFormatting.Enabled)
+        Command.ScheduleAsynCommand("RiskCommand_DisableAllCorrelations")
+        Dim l_Until = Now.AddSeconds(5)
+        While g_Context.SimulationSettings.CorrelationEnabledState = l_State AndAlso Now < l_Until
+            System.Windows.Forms.Application.DoEvents()
+        End While
+        Assert.NotEqual(l_State, g_Context.SimulationSettings.CorrelationEnabledState)
     End Sub
 
 End Class

@@ -51,6 +51,18 @@ static class TestSupport
         return SRAMain.Instance(p_Context, new AddinWindowManager());
     }
 
+    /// <summary>Imports p_File through the SRA menu's Import command, accepting each dialog (after p_Answer's choices); gives the dialogs shown.</summary>
+    public static List<string> Import(SRAMain p_SRA, RiskContext p_Context, string p_File, Action<Form> p_Answer = null)
+    {
+        RegistryUtil.WriteValue(p_Context.get_RootRegistryKey(RegistryBranch.CurrentUser) + "\\Recently Imported Projects", "SRA0", p_File);
+        var shown = new List<string>();
+        Xunit.Assert.Null(AnsweringDialogs(() => Xunit.Assert.True(p_SRA.ImportSchedule()), shown,
+            d => { p_Answer?.Invoke(Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name == d)); return true; }));
+        return shown;
+    }
+
+    public static Excel.Worksheet Sheet(RiskContext p_Context, string p_Name) => (Excel.Worksheet)p_Context.ExcelApplication.ActiveWorkbook.Worksheets[p_Name];
+
     /// <summary>Runs p_Action while answering each modal dialog as a user would: its OK (accept) button when p_Accept says so
     /// for the dialog's type, else its Cancel button. The types of the dialogs shown go to p_Shown.</summary>
     public static Exception AnsweringDialogs(Action p_Action, List<string> p_Shown, Func<string, bool> p_Accept)

@@ -146,6 +146,8 @@ namespace Galvator.Risk.SRA
             DXComboTimescaleUnit.Properties.Items.Add(new ImageComboBoxItem(Localizer.ComboBoxItem(DXComboTimescaleUnit, "Week"), GanttTimescaleUnit.Week));
             DXComboTimescaleUnit.Properties.Items.Add(new ImageComboBoxItem(Localizer.ComboBoxItem(DXComboTimescaleUnit, "Month"), GanttTimescaleUnit.Month));
             DXComboTimescaleUnit.Properties.Items.Add(new ImageComboBoxItem(Localizer.ComboBoxItem(DXComboTimescaleUnit, "Quarter"), GanttTimescaleUnit.Quarter));
+            // The combo starts on the chart's own timescale.
+            DXComboTimescaleUnit.EditValue = SRAGanttChartMain.GanttTimeRulerUnit;
 
             m_PreventEvents = false;
         }

@@ -8,6 +8,24 @@ namespace Galvator.Risk.SRA
     /// </summary>
     public class SRAImportChangesDialogConfiguration
     {
+        /// <summary>
+        /// The grids' columns: the updated tasks one row per changed column (the task, the column, its value before and
+        /// after), the created and deleted tasks their ID and name.
+        /// </summary>
+        public SRAImportChangesDialogConfiguration()
+        {
+            UpdatedTasksFields = new Main.RiskFieldInfoCollection("UpdatedTasks", "Updated Tasks");
+            foreach (var f in new[] { "TaskUniqueID|ID", "TaskName|Task", "ColumnName|Column", "ValueBefore|Before", "ValueAfter|After" })
+                UpdatedTasksFields.Add(new Main.RiskFieldInfo(f.Split('|')[0], f.Split('|')[1]));
+            CreatedTasksFields = new Main.RiskFieldInfoCollection("CreatedTasks", "Created Tasks");
+            DeletedTasksFields = new Main.RiskFieldInfoCollection("DeletedTasks", "Deleted Tasks");
+            foreach (var f in new[] { "UniqueID|ID", "Name|Task" })
+            {
+                CreatedTasksFields.Add(new Main.RiskFieldInfo(f.Split('|')[0], f.Split('|')[1]));
+                DeletedTasksFields.Add(new Main.RiskFieldInfo(f.Split('|')[0], f.Split('|')[1]));
+            }
+        }
+
         #region Public Properties
 
         /// <summary>

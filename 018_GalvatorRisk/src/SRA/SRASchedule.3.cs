@@ -123,7 +123,7 @@ namespace Galvator.Risk.SRA {
 
 					if (!newTask.Name.Equals(oldTask.Name))
 					{
-						l_ChangeLog.UpdatedColumns.Add(ColumnNames.TaskName);
+						l_ChangeLog.UpdatedColumns.Add(ColumnNames.Name);
 					}
 
 					// Duration counts as changed when the value, its unit or the estimated flag

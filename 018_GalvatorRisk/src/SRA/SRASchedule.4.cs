@@ -58,7 +58,7 @@ namespace Galvator.Risk.SRA
             // here, otherwise the default branch throws.
             switch (p_ColumnName)
             {
-                case ColumnNames.IsCritical:
+                case ColumnNames.CriticalPath:
                     // Change detection for this column uses the original critical flag rather than
                     // any recalculated value.
                     AnalyzeForDifferences(nameof(ITask.IsCriticalOriginal));
@@ -779,7 +779,7 @@ namespace Galvator.Risk.SRA
                 // UpdatedColumns from this method. Listing them here keeps them out of the default
                 // branch, which would otherwise throw.
                 case ColumnNames.Unused:
-                case ColumnNames.UID:
+                case ColumnNames.UniqueID:
                 case ColumnNames.CalendarUID:
                 case ColumnNames.WBS:
                     break;

@@ -35,8 +35,9 @@ namespace Galvator.Risk.SRA
                 // the sheet row number, not the count of rows processed.
                 p_CurrentCountDelegate?.Invoke(1); // Start at 1 because of header
 
-                var taskDurationColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.Duration).Column);
-                var taskDurationTypeColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.DurationType).Column);
+                // The task's name cell, which names each output and distribution (as UpdateTemplateCells does).
+                var taskDurationColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.Name).Column);
+                var taskDurationTypeColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.Duration).Column);
                 var taskDistributionTypeColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, CustomTaskColumnNames.Distribution).Column);
                 var taskOptimisticColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, CustomTaskColumnNames.Optimistic).Column);
                 var taskMostLikelyColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, CustomTaskColumnNames.MostLikely).Column);
@@ -48,17 +49,17 @@ namespace Galvator.Risk.SRA
                 var taskParam5ColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, CustomTaskColumnNames.Param5).Column);
                 var taskTruncationMinColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, CustomTaskColumnNames.TruncationMin).Column);
                 var taskTruncationMaxColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, CustomTaskColumnNames.TruncationMax).Column);
-                var taskResourceCostColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.ResourceCost).Column);
-                var taskMaterialCostColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.MaterialCost).Column);
+                var taskResourceCostColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.TaskDelay).Column);
+                var taskMaterialCostColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.TaskAdditionalCost).Column);
 
-                var durationTypeRefName = Utility.GetReferenceName(ColumnNames.DurationType, false);
-                var distTypeOptionsDataRefName = Utility.GetReferenceName(ColumnNames.DistTypeOptionsData, false);
-                var calendarDataRefName = Utility.GetReferenceName(ColumnNames.CalendarData, false);
+                var durationTypeRefName = Utility.GetReferenceName(ColumnNames.Duration, false);
+                var distTypeOptionsDataRefName = Utility.GetReferenceName(ColumnNames.ActualDuration, false);
+                var calendarDataRefName = Utility.GetReferenceName(ColumnNames.PercentComplete, false);
                 var freeSlackRefName = Utility.GetReferenceName(ColumnNames.FreeSlack, false);
 
-                var durationRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.DurationType, CalculationType.RowsInternal);
-                var resourceCostRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.ResourceCost, CalculationType.RowsInternal);
-                var materialCostRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.MaterialCost, CalculationType.RowsInternal);
+                var durationRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.Duration, CalculationType.Input);
+                var resourceCostRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.TaskDelay, CalculationType.Input);
+                var materialCostRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.TaskAdditionalCost, CalculationType.Input);
 
                 bool showAllRows = this.Schedule.ShowProjectSummaryTask;
                 int maxRowOutline = taskTableSettings.MaxRowGroupLevel;
@@ -179,7 +180,7 @@ namespace Galvator.Risk.SRA
                                         locked = true;
                                     }
                                     break;
-                                case ColumnNames.DurationType:
+                                case ColumnNames.Duration:
                                     // Only active summary tasks with this output column enabled
                                     // get a simulated output formula. Other summary rows and
                                     // inactive rows fall back to the Simulated reference, which is
@@ -296,7 +297,7 @@ namespace Galvator.Risk.SRA
                                         }
                                     }
                                     break;
-                                case ColumnNames.ResourceCost:
+                                case ColumnNames.TaskDelay:
                                     // Cost cells on active non-summary rows start at 0 and are
                                     // linked to the same task row on the internal sheet. Summary
                                     // and inactive rows are locked and keep their existing value.
@@ -310,7 +311,7 @@ namespace Galvator.Risk.SRA
                                         Utility.AddInputLink(this.Context, cell, resourceCostRNG[taskArrayIndex]);
                                     }
                                     break;
-                                case ColumnNames.MaterialCost:
+                                case ColumnNames.TaskAdditionalCost:
                                     if (isSummaryTask || !isActive)
                                     {
                                         locked = true;

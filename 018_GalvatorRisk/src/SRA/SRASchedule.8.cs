@@ -126,7 +126,7 @@ namespace Galvator.Risk.SRA
                 // The link target is the simulated Duration range on the internal sheet. Duration
                 // cells on the template are linked to, or unlinked from, the cell with the same
                 // task index in this range.
-                Excel.Range xlFormatProbabilityRange = Utility.GetRangeByColumnName(xlTaskInternalWS, ColumnNames.Duration, CalculationType.Simulated);
+                Excel.Range xlFormatProbabilityRange = Utility.GetRangeByColumnName(xlTaskInternalWS, ColumnNames.Duration, CalculationType.Input);
                 Excel.Range xlProbabilityRange = allTemplateFields[ColumnNames.Duration.ToString()].ColRange;
                 Excel.Range xlDistributionRange = allTemplateFields[CustomTaskColumnNames.Distribution.ToString()].ColRange;
                 Excel.Range xlTruncationMinRange = allTemplateFields[CustomTaskColumnNames.TruncationMin.ToString()].ColRange;
@@ -135,7 +135,7 @@ namespace Galvator.Risk.SRA
                 // This is the TaskName column letter, not a probability. It is written as "$" +
                 // letter + row, which fixes the column and leaves the row relative in the
                 // distribution formula.
-                string probabilityColumnName = Utility.GetExcelColumnName(allTemplateFields[ColumnNames.TaskName.ToString()].ColRange.Column);
+                string probabilityColumnName = Utility.GetExcelColumnName(allTemplateFields[ColumnNames.Name.ToString()].ColRange.Column);
                 // The Duration column letter is used with "$1" to point at row 1 of that column in
                 // every built distribution formula.
                 string probabilitiesColumnName = Utility.GetExcelColumnName(xlProbabilityRange.Column);
@@ -155,8 +155,8 @@ namespace Galvator.Risk.SRA
                 // These are reference names, not cell addresses. "=Simulated" + name and "=" +
                 // name are written as formulas, so the workbook must define names that match them.
                 string modelColumnName = Utility.GetReferenceName(ColumnNames.Duration, false);
-                string probabilityColumnName2 = Utility.GetReferenceName(ColumnNames.RiskProbability, false);
-                string impactColumnName = Utility.GetReferenceName(ColumnNames.RiskImpact, false);
+                string probabilityColumnName2 = Utility.GetReferenceName(ColumnNames.ActualDuration, false);
+                string impactColumnName = Utility.GetReferenceName(ColumnNames.PercentComplete, false);
                 string criticalityColumnName = Utility.GetReferenceName(ColumnNames.TaskCriticality, false);
 
                 // This replaces the interface state (status text and related settings) for the
@@ -482,7 +482,7 @@ namespace Galvator.Risk.SRA
                                 }
                                 break;
 
-                            case ColumnNames.TaskCriticalIndex:
+                            case ColumnNames.CriticalIndex:
                             case ColumnNames.RiskCriticalIndex:
                                 {
                                     if (!isRowActive || isRowSummary)

@@ -224,8 +224,8 @@ namespace Galvator.Risk.SRA
                 {CustomTaskColumnNames.Param5, true},
                 {CustomTaskColumnNames.TruncationMin, true},
                 {CustomTaskColumnNames.TruncationMax, true},
-                {ColumnNames.BaselineStart, true},
-                {ColumnNames.BaselineFinish, true},
+                {ColumnNames.TaskBaselineStart, true},
+                {ColumnNames.TaskBaselineFinish, true},
             };
             return result;
         }

@@ -611,9 +611,9 @@ namespace Galvator.Risk.SRA
 				return false;
 			}
 
-			// The UniqueID column range is used to locate the first data row. Its row number
+			// The Name column range (always on the template) locates the first data row. Its row number
 			// converts change-log indices into worksheet rows.
-			Excel.Range start = Utility.GetRangeByColumnName(p_Worksheet, Risk.Schedule.ColumnNames.UniqueID, CalculationType.OriginalFile);
+			Excel.Range start = Utility.GetRangeByColumnName(p_Worksheet, Risk.Schedule.ColumnNames.Name, CalculationType.OriginalFile);
 			List<int> insertRows = new List<int>();
 			List<int> updateRows = new List<int>();
 			List<int> deleteRows = new List<int>();

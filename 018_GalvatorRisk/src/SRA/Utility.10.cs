@@ -195,6 +195,9 @@ namespace Galvator.Risk.SRA
 				// the internal model sheet's formula columns the input one, beside its input and output columns.
 				case Schedule.CalculationType.Input:
 				case Schedule.CalculationType.OriginalFile:
+				// The template's own values (its ID column, the deterministic values) carry the general name too.
+				case Schedule.CalculationType.Values:
+				case Schedule.CalculationType.Deterministic:
 					{
 						return "__SRA_Col_" + v_ColName;
 					}
@@ -259,7 +262,6 @@ namespace Galvator.Risk.SRA
 				case Schedule.ColumnNames.Cost:
 					return "Cost";
 				case Schedule.ColumnNames.CriticalPath:
-				case Schedule.ColumnNames.IsCritical:
 					return "CriticalPath";
 				case Schedule.ColumnNames.Delay:
 					return "Delay";
@@ -625,9 +627,6 @@ namespace Galvator.Risk.SRA
 				case Schedule.ColumnNames.Column53:
 					throw new NotImplementedException("p_ColName " + p_ColName.ToString());
 				// Columns of the model sheet that keep their member name.
-				case Schedule.ColumnNames.Label:
-				case Schedule.ColumnNames.Pred:
-				case Schedule.ColumnNames.Succ:
 				case Schedule.ColumnNames.TaskDelay:
 				case Schedule.ColumnNames.TaskAdditionalCost:
 				case Schedule.ColumnNames.TaskBaselineStart:
@@ -647,7 +646,6 @@ namespace Galvator.Risk.SRA
 				case Schedule.ColumnNames.TaskUniqueID:
 				case Schedule.ColumnNames.TaskID:
 				case Schedule.ColumnNames.TaskMode:
-				case Schedule.ColumnNames.TaskCriticalIndex:
 				case Schedule.ColumnNames.TaskCalendar:
 				case Schedule.ColumnNames.TaskAddedCost:
 				case Schedule.ColumnNames.TaskBaselineDuration:

@@ -72,7 +72,7 @@ namespace Galvator.Risk.SRA
             {
                 case ColumnNames.Active:
                 case ColumnNames.Sensitivity:
-                case ColumnNames.Succ:
+                case ColumnNames.Successors:
                 case ColumnNames.CostQuality:
                 case ColumnNames.TaskBaselineDuration:
                 case ColumnNames.TaskBaselineStart:
@@ -98,10 +98,10 @@ namespace Galvator.Risk.SRA
                 // TaskAdditionalCost and AlternateDelays are main columns even though
                 // IsTaskColumnEditableInUI reports them as not editable, so being a main column
                 // does not mean a column can be edited.
-                case ColumnNames.Label:
+                case ColumnNames.Name:
                 case ColumnNames.Duration:
                 case ColumnNames.StartDate:
-                case ColumnNames.Pred:
+                case ColumnNames.Predecessors:
                 case ColumnNames.FinishDate:
                 case ColumnNames.Cost:
                 case ColumnNames.TaskDelay:
@@ -119,7 +119,7 @@ namespace Galvator.Risk.SRA
         {
             // Label and Pred are the only columns reported as always fixed. GetDefaultTaskColumns
             // lists both of them first, ahead of every other default column.
-            if (p_ColName == ColumnNames.Label || p_ColName == ColumnNames.Pred)
+            if (p_ColName == ColumnNames.Name || p_ColName == ColumnNames.Predecessors)
                 return true;
             else
                 return false;
@@ -136,8 +136,8 @@ namespace Galvator.Risk.SRA
         static internal IEnumerable<TaskColumn> GetDefaultTaskColumns(RiskContext p_Context)
         {
             return new TaskColumn[] {
-                new TaskColumn(p_Context, ColumnNames.Label, CalculationType.Input),
-                new TaskColumn(p_Context, ColumnNames.Pred, CalculationType.Input),
+                new TaskColumn(p_Context, ColumnNames.Name, CalculationType.Input),
+                new TaskColumn(p_Context, ColumnNames.Predecessors, CalculationType.Input),
                 new TaskColumn(p_Context, ColumnNames.StartDate, CalculationType.Input),
                 new TaskColumn(p_Context, ColumnNames.FinishDate, CalculationType.Input),
                 new TaskColumn(p_Context, ColumnNames.Duration, CalculationType.Input),
@@ -243,7 +243,7 @@ namespace Galvator.Risk.SRA
                 // handled as strings rather than numbers. Text1 through Text30 are listed one by
                 // one here, yet the same members also pass the range test in IsCustomTaskColumn,
                 // so a column can be both custom and text.
-                case ColumnNames.Pred:
+                case ColumnNames.Predecessors:
                 case ColumnNames.TaskName:
                 case ColumnNames.TaskType:
                 case ColumnNames.WBSElement:
@@ -251,7 +251,7 @@ namespace Galvator.Risk.SRA
                 case ColumnNames.Resource2:
                 case ColumnNames.Resource3:
                 case ColumnNames.OBSElement:
-                case ColumnNames.Succ:
+                case ColumnNames.Successors:
                 case ColumnNames.Title:
                 case ColumnNames.CreatedBy:
                 case ColumnNames.Description:

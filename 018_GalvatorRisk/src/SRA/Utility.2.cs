@@ -41,7 +41,7 @@ namespace Galvator.Risk.SRA
                 case ColumnNames.OutlineNumber:
                     return p_Task.OutlineNumber;
 
-                case ColumnNames.PredecessorDisplay:
+                case ColumnNames.Predecessors:
                     return p_Task.PredecessorDisplay;
 
                 case ColumnNames.PredecessorUIDs:
@@ -52,7 +52,7 @@ namespace Galvator.Risk.SRA
                     // needs p_Task to be a TaskNode.
                     return ((TaskNode)p_Task).ResourceNames;
 
-                case ColumnNames.SuccessorDisplay:
+                case ColumnNames.Successors:
                     return p_Task.SuccessorDisplay;
 
                 case ColumnNames.SuccessorUIDs:
@@ -477,7 +477,6 @@ namespace Galvator.Risk.SRA
                     return (double)p_Task.CriticalIndex;
 
                 case ColumnNames.CriticalPath:
-                case ColumnNames.IsCritical:
                     // Boolean fields are returned as integers through Convert.ToInt32, with true
                     // as 1 and false as 0. The same holds for every flag case below.
                     return Convert.ToInt32(p_Task.IsCriticalOriginal);

@@ -31,8 +31,8 @@ namespace Galvator.Risk.SRA {
       // listed in the wrong group throws InvalidCastException at the direct casts. Any column not
       // listed at all reaches the default branch and throws.
       switch (p_ColumnName) {
-        case ColumnNames.Id:
-        case ColumnNames.UID:
+        case ColumnNames.ID:
+        case ColumnNames.UniqueID:
         case ColumnNames.OutlineNumber:
         case ColumnNames.OriginalUID:
           // F0 prints numeric identifiers with no decimal places. For example, 42.0 is shown as

@@ -227,7 +227,7 @@ namespace Galvator.Risk.SRA
             {
                 switch (p_TaskCol.ColumnName)
                 {
-                    case ColumnNames.Id:
+                    case ColumnNames.ID:
                     case ColumnNames.Name:
                     case ColumnNames.FinishDate:
                     case ColumnNames.TruncationMin:

@@ -43,9 +43,9 @@ namespace Galvator.Risk.SRA
 
                 //DateTime
                 case Galvator.Risk.Schedule.ColumnNames.EarlyStart:
-                case Galvator.Risk.Schedule.ColumnNames.BaselineStart:
+                case Galvator.Risk.Schedule.ColumnNames.TaskBaselineStart:
                 case Galvator.Risk.Schedule.ColumnNames.EarlyFinish:
-                case Galvator.Risk.Schedule.ColumnNames.BaselineFinish:
+                case Galvator.Risk.Schedule.ColumnNames.TaskBaselineFinish:
                 case Galvator.Risk.Schedule.ColumnNames.Milestone:
                 case Galvator.Risk.Schedule.ColumnNames.Start:
                 case Galvator.Risk.Schedule.ColumnNames.Finish:

@@ -152,7 +152,7 @@ namespace Galvator.Risk.SRA {
                         case ColumnNames.EarlyStart:
                         case ColumnNames.LateFinish:
                         case ColumnNames.LateStart:
-                        case ColumnNames.IsCritical:
+                        case ColumnNames.CriticalPath:
                         case ColumnNames.FreeFloatDays:                        
                         case ColumnNames.TotalFloatDays:                
                         case ColumnNames.HammockWbsStartDateFrom:
@@ -210,6 +210,8 @@ namespace Galvator.Risk.SRA {
 
             Range idRange = GetRangeByColumnName(
                 p_sraSchedule.Settings.TaskTemplateWS.ws, ColumnNames.ID, CalculationType.Values);
+            // A template without an ID column has no numbers to renew.
+            if (idRange == null) return;
             Array values = idRange.Value2;
 
             int i = 1;
@@ -374,7 +376,7 @@ namespace Galvator.Risk.SRA {
             Worksheet modelWS = p_sraSchedule.Settings.TaskInternalWS.ws;
             string startDateColumn = GetExcelColumnName(GetRangeByColumnName(modelWS, ColumnNames.EarlyStart, CalculationType.Statistics).Column);
             string finishDateColumn = GetExcelColumnName(GetRangeByColumnName(modelWS, ColumnNames.EarlyFinish, CalculationType.Statistics).Column);
-            string criticalPathColumn = GetExcelColumnName(GetRangeByColumnName(modelWS, ColumnNames.IsCritical, CalculationType.Statistics).Column);
+            string criticalPathColumn = GetExcelColumnName(GetRangeByColumnName(modelWS, ColumnNames.CriticalPath, CalculationType.Statistics).Column);
             string durationColumn = GetExcelColumnName(GetRangeByColumnName(modelWS, ColumnNames.Duration, CalculationType.Statistics).Column);
 
             Range statisticsHeader = p_sraSchedule.Settings.TaskStatisticsWS.Range["A1", "D1"];

@@ -428,7 +428,7 @@ namespace Galvator.Risk.Schedule
 
         // The kinds of column the SRA layer (018) names: which sheet range of a column is meant.
         ImportExceptOutput, Simulated, Planned, Deterministic, Formula, XLFormula,
-        OriginalFile, RowsInternal, ScheduleResults, Statistics, Values, XlCalculationNone
+        OriginalFile, ScheduleResults, Statistics, Values, XlCalculationNone
     }
 
     /// <summary>
@@ -483,7 +483,7 @@ namespace Galvator.Risk.Schedule
         IsOverallocated,
         PercentWorkComplete,
         PhysicalPercentComplete,
-        TaskCriticalIndex,
+        CriticalIndex,
         Priority,
         IsRecurring,
         RemainingCost,
@@ -663,9 +663,9 @@ namespace Galvator.Risk.Schedule
         ActualDurationEstimateFormula, ActualEarlyFinish, ActualEarlyStart, ActualScheduledCost, ActualScheduledDuration, ActualSpentWork, ActualStartDate, ActualWorkEstimate,
         ActualWorkEstimateFormula, AcutalOvertimeCost, AddedCost, AdditionDependency, AdditionDependencyError, AdditionDependencyFormula, AdditionDependencyUsedVariable, AlternateDelays,
         AnchorDate, BacklogRegularWork, BackloggedCost, BackloggedDuration, BackloggedWork, BaselineCalendarCost, BaselineCalendarDuration, BaselineCost,
-        BaselineDuration, BaselineEarlyFinish, BaselineEarlyStart, BaselineFinish, BaselineStart, BidOutOfBoundsDependency, BidOutOfBoundsDependencyFormula, BidOutOfBoundsErrorMessage,
+        BaselineDuration, BaselineEarlyFinish, BaselineEarlyStart, BidOutOfBoundsDependency, BidOutOfBoundsDependencyFormula, BidOutOfBoundsErrorMessage,
         BidOutOfBoundsErrorMessageUsedVariable, BidOutOfBoundsStatus, BidOutOfBoundsStatusUsedVariable, BidOutOfBoundsTranslatedLink, BidOutOfBoundsUsedVariable, BilateralDueDate, BilateralLate, BudgetedCostOfWorkPerformed,
-        BudgetedCostOfWorkScheduled, CALC_DURATION_DAYS, CA_Enabled, CalculationIndex, CalendarData, CalendarUID, Column41, Column42,
+        BudgetedCostOfWorkScheduled, CALC_DURATION_DAYS, CA_Enabled, CalculationIndex, CalendarUID, Column41, Column42,
         Column43, Column44, Column45, Column46, Column47, Column48, Column49, Column50,
         Column51, Column52, Column53, Complete, Constraint, Constraint_Type, Contact, Contour,
         Cost11, Cost12, Cost13, Cost14, Cost15, Cost16, CostQuality, CostVariance,
@@ -676,10 +676,10 @@ namespace Galvator.Risk.Schedule
         Custom_Number9, Custom_Start_Date1, Custom_Start_Date10, Custom_Start_Date2, Custom_Start_Date3, Custom_Start_Date4, Custom_Start_Date5, Custom_Start_Date6,
         Custom_Start_Date7, Custom_Start_Date8, Custom_Start_Date9, Custom_Start_Finish1, Custom_Start_Finish10, Custom_Start_Finish2, Custom_Start_Finish3, Custom_Start_Finish4,
         Custom_Start_Finish5, Custom_Start_Finish6, Custom_Start_Finish7, Custom_Start_Finish8, Custom_Start_Finish9, Deadline, DeadlineDate, DeadlineType,
-        Default, DelayedStart, Description, DistTypeOptionsData, DivisionDependency, DivisionDependencyError, DivisionDependencyFormula, DivisionDependencyUsedVariable,
+        Default, DelayedStart, Description, DivisionDependency, DivisionDependencyError, DivisionDependencyFormula, DivisionDependencyUsedVariable,
         DurationActual, DurationActualUnits, DurationEstimate, DurationEstimate1, DurationEstimate10, DurationEstimate2, DurationEstimate3, DurationEstimate4,
         DurationEstimate5, DurationEstimate6, DurationEstimate7, DurationEstimate8, DurationEstimate9, DurationEstimateFormula, DurationFormat, DurationRemainingUnits,
-        DurationTotalUnits, DurationType, DurationVariance, EF, END_DATE, ES, EVMethod, EarliestDatesErrorMessageUsedVariable,
+        DurationTotalUnits, DurationVariance, EF, END_DATE, ES, EVMethod, EarliestDatesErrorMessageUsedVariable,
         EarliestDatesStatusUsedVariable, EarliestStatusDependency, EarliestStatusDependencyFormula, EarliestStatusFormula, Earned_Value_Method, Estimated, Estimated_Duration, ExecutionDependency,
         ExecutionDependencyError, ExecutionDependencyFormula, ExecutionDependencyUsedVariable, ExpectedActualBackloggedCost, ExpectedActualCost, ExpectedCost, ExpectedImpactAreaExplanation, ExpectedImpactAreaIds,
         ExpectedImpactLevel, ExpectedImpactLevelExplanation, ExpectedRemainingBackloggedCost, ExpectedRemainingCost, ExpectedScheduledBackloggedCost, Ext_Alt_Font_Name, Ext_Auto_Value, Ext_Delete,
@@ -690,11 +690,11 @@ namespace Galvator.Risk.Schedule
         FinishLikely, FinishPercentile, FinishSensitivities1, FinishSensitivities10, FinishSensitivities2, FinishSensitivities3, FinishSensitivities4, FinishSensitivities5,
         FinishSensitivities6, FinishSensitivities7, FinishSensitivities8, FinishSensitivities9, FinishSkewness, FinishSlack, FinishVariance, Fixed,
         Fixed_Cost_Accrual, FlattenOutput, FreeFloatDays, FreeSlackDuration, FreeSlackDurationEstimate, FreeSlackDurationEstimateFormula, GUID, HammockWbsFinishDateFrom,
-        HammockWbsFinishDateTo, HammockWbsStartDateFrom, HammockWbsStartDateTo, HideBar, Hyperlink, Id, Ignore_Resource_Calendar, Impact,
-        IndexInternalTask, Information, IsCritical, IsCriticalOriginal, IsOverAllocated, IsReprioritizable, IsUserGeneratedUID, LF,
-        LS, Label, Lag, LagReferenceProjectName, Late, LatestDatesErrorMessageUsedVariable, LatestDatesStatusUsedVariable, LatestStatusDependency,
+        HammockWbsFinishDateTo, HammockWbsStartDateFrom, HammockWbsStartDateTo, HideBar, Hyperlink, Ignore_Resource_Calendar, Impact,
+        IndexInternalTask, Information, IsCriticalOriginal, IsOverAllocated, IsReprioritizable, IsUserGeneratedUID, LF,
+        LS, Lag, LagReferenceProjectName, Late, LatestDatesErrorMessageUsedVariable, LatestDatesStatusUsedVariable, LatestStatusDependency,
         LatestStatusDependencyFormula, LatestStatusFormula, LevelingEnabled, Leveling_Can_split, Leveling_Delay_Calculation, Leveling_Predecessors, Leveling_Who_Adjusts, LftStart,
-        LifeControlled, Lock, Manual, Marked, MaterialCost, Milestone, MultiplicationDependency, MultiplicationDependencyError,
+        LifeControlled, Lock, Manual, Marked, Milestone, MultiplicationDependency, MultiplicationDependencyError,
         MultiplicationDependencyFormula, MultiplicationDependencyUsedVariable, NamedCriterion, Number21, Number22, Number23, Number24, Number25,
         Number26, Number27, Number28, Number29, Number30, Numbering, NumericalConstraintDateDependency, NumericalConstraintDateDependencyFormula,
         NumericalConstraintDateFormula, NumericalConstraintErrorMessageUsedVariable, NumericalConstraintStatusUsedVariable, NumericalStatusDependency, NumericalStatusDependencyFormula, NumericalStatusFormula, OBSElement, Optimistic,
@@ -702,25 +702,25 @@ namespace Galvator.Risk.Schedule
         OvertimeCost, OvertimeCost1, OvertimeCost10, OvertimeCost2, OvertimeCost3, OvertimeCost4, OvertimeCost5, OvertimeCost6,
         OvertimeCost7, OvertimeCost8, OvertimeCost9, Overtime_Work, PeakImpactDateSensitivities1, PeakImpactDateSensitivities10, PeakImpactDateSensitivities2, PeakImpactDateSensitivities3,
         PeakImpactDateSensitivities4, PeakImpactDateSensitivities5, PeakImpactDateSensitivities6, PeakImpactDateSensitivities7, PeakImpactDateSensitivities8, PeakImpactDateSensitivities9, PercentCompleteDuration, PercentCompleteDurationEarnedValueReporting,
-        PercentCompletePhysical, PercentCompleteWork, PercentCritical, PercentWork, PercentageComplete, PercentageWorkComplete, PersistFinish, Pred,
-        PredecessorDisplay, PredecessorList, PredecessorUIDs, Probability, ProbabilityImpact, Project, ProjectID, ProjectName,
+        PercentCompletePhysical, PercentCompleteWork, PercentCritical, PercentWork, PercentageComplete, PercentageWorkComplete, PersistFinish,
+        PredecessorList, PredecessorUIDs, Probability, ProbabilityImpact, Project, ProjectID, ProjectName,
         RecalcOutlineCodes, Recurring, RegularCost, RegularWorkEstimate, RegularWorkEstimateFormula, RelationshipType, RemainingDurationEstimate, RemainingDurationEstimateFormula,
         RemainingEarlyFinish, RemainingEarlyStart, RemainingScheduledCost, RemainingScheduledDuration, RemainingStandardDeviationDuration, RemainingStandardDeviationWork, RemainingWorkEstimate, RemainingWorkEstimateFormula,
-        ReporcalDependency, ReporcalDependencyError, ReporcalDependencyFormula, ReporcalDependencyUsedVariable, Resource, Resource2, Resource3, ResourceCost,
+        ReporcalDependency, ReporcalDependencyError, ReporcalDependencyFormula, ReporcalDependencyUsedVariable, Resource, Resource2, Resource3,
         Resources, ResponsiblePersons, ResumeDate, RiskCriticalIndex, RiskCriticality, RiskCriticalityWeighted, RiskDistType, RiskDuration,
-        RiskImpact, RiskIndex, RiskProbability, Rollup, SENSITIVITYCriticality, SENSITIVITYCriticality_Output, SENSITIVITYCruciality, SENSITIVITYIndex,
+        RiskIndex, Rollup, SENSITIVITYCriticality, SENSITIVITYCriticality_Output, SENSITIVITYCruciality, SENSITIVITYIndex,
         SENSITIVITYRankCorrelation, SENSITIVITYSpearmans, SRATemplatePercentDone, START_DATE, Schedule, ScheduledCost, ScheduledDuration, ScheduledRemainingBackloggedCost,
         ScheduledRemainingBackloggedDuration, ScheduledRemainingBackloggedWork, ScheduledStandardDeviationCost, ScheduledStandardDeviationDuration, ScheduledStandardDeviationWork, ScheduledWork, Sensitivity, SensitivityIndex,
         ShowProjectSummaryTask, SimulationSensitivityIndex, Start, StartColumns, StartConfidence, StartCov, StartDate1, StartDate10,
         StartDate2, StartDate3, StartDate4, StartDate5, StartDate6, StartDate7, StartDate8, StartDate9,
         StartDelay, StartKurtosis, StartLikely, StartPercentile, StartSensitivities1, StartSensitivities10, StartSensitivities2, StartSensitivities3,
         StartSensitivities4, StartSensitivities5, StartSensitivities6, StartSensitivities7, StartSensitivities8, StartSensitivities9, StartSkewness, StartSlack,
-        StartVariance, Statistic, SubstractionDependency, SubstractionDependencyError, SubstractionDependencyFormula, SubstractionDependencyUsedVariable, Succ, SuccessorDisplay,
+        StartVariance, Statistic, SubstractionDependency, SubstractionDependencyError, SubstractionDependencyFormula, SubstractionDependencyUsedVariable,
         SuccessorUIDs, Summary, Suspended, TargetDate, TaskAddedCost, TaskBaselineDuration, TaskBaselineFinish, TaskBaselineStart,
         TaskCriticality, TaskCriticalityWeighted, Title, TotalCost, TotalFloatDays, TotalSlackDuration, TotalSlackDurationEstimate, TotalSlackDurationEstimateFormula,
-        TruncationMax, TruncationMin, UID, Unique_ID, Unused, UsedInSimulation, VarianceAtCompletion, WBS,
+        TruncationMax, TruncationMin, Unique_ID, Unused, UsedInSimulation, VarianceAtCompletion, WBS,
         WBSCode, WBSElement, WBSLevel, WorkComplete, WorkEstimate, WorkEstimateFormula, iSep,
-        AdditionalCost, Calendar, CriticalIndex, Delay, ID, Mode, Name, Type, UniqueID
+        AdditionalCost, Calendar, Delay, ID, Mode, Name, Type, UniqueID
     }
 
     /// <summary>

@@ -691,7 +691,7 @@ namespace Galvator.Risk.Schedule
                                 case ColumnNames.Cost:
                                     p_OutputTaskData.SetValue(Convert.ToDouble(t.SimulatedCost), i, col.OutputSourceIndex);
                                     break;
-                                case ColumnNames.TaskCriticalIndex:
+                                case ColumnNames.CriticalIndex:
                                     p_OutputTaskData.SetValue(Convert.ToDouble(t.CriticalIndex), i, col.OutputSourceIndex);
                                     break;
                                 case ColumnNames.CriticalPath:

@@ -300,7 +300,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Function Intersect(Arg1 As Range, Arg2 As Range, ParamArray Args As Object()) As Range Implements _Application.Intersect
             Dim result = DirectCast(Arg1, RangeClass)
             For Each r In New Object() {Arg2}.Concat(Args)
-                If r Is Nothing OrElse result Is Nothing Then Continue For
+                ' Arguments left out come as Nothing or Type.Missing.
+                If Not TypeOf r Is RangeClass OrElse result Is Nothing Then Continue For
                 result = result.IntersectWith(DirectCast(r, RangeClass))
             Next
             Return result
@@ -310,7 +311,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim a = DirectCast(Arg1, RangeClass)
             Dim areas As New List(Of Rect)(a.AreaList)
             For Each r In New Object() {Arg2}.Concat(Args)
-                If r IsNot Nothing Then areas.AddRange(DirectCast(r, RangeClass).AreaList)
+                If TypeOf r Is RangeClass Then areas.AddRange(DirectCast(r, RangeClass).AreaList)
             Next
             Return New RangeClass(a.Sheet, areas)
         End Function

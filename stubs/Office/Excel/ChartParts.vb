@@ -14,7 +14,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Function Delete() As <Dynamic> Object
     End Interface
     Public Interface AxisTitle
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property Border As Border
         ReadOnly Property Interior As Interior
         ReadOnly Property Font As Font
@@ -28,10 +28,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property Text As String
         Property Caption As String
         ReadOnly Property Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As Characters
-        <Dynamic> Property AutoScaleFont As Object
-        <Dynamic> Property Orientation As Object
-        <Dynamic> Property HorizontalAlignment As Object
-        <Dynamic> Property VerticalAlignment As Object
+        <Dynamic> Property AutoScaleFont As <Dynamic> Object
+        <Dynamic> Property Orientation As <Dynamic> Object
+        <Dynamic> Property HorizontalAlignment As <Dynamic> Object
+        <Dynamic> Property VerticalAlignment As <Dynamic> Object
     End Interface
     Public Interface ChartTitle
         ReadOnly Property Border As Border
@@ -47,17 +47,17 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property Text As String
         Property Caption As String
         ReadOnly Property Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As Characters
-        <Dynamic> Property AutoScaleFont As Object
-        <Dynamic> Property Orientation As Object
-        <Dynamic> Property HorizontalAlignment As Object
-        <Dynamic> Property VerticalAlignment As Object
+        <Dynamic> Property AutoScaleFont As <Dynamic> Object
+        <Dynamic> Property Orientation As <Dynamic> Object
+        <Dynamic> Property HorizontalAlignment As <Dynamic> Object
+        <Dynamic> Property VerticalAlignment As <Dynamic> Object
     End Interface
     Public Interface TickLabels
         ReadOnly Property Font As Font
-        <Dynamic> Property Orientation As Object
+        <Dynamic> Property Orientation As <Dynamic> Object
         Property NumberFormat As String
         Property NumberFormatLocal As String
-        <Dynamic> Property AutoScaleFont As Object
+        <Dynamic> Property AutoScaleFont As <Dynamic> Object
         Property ReadingOrder As Integer
         Function Delete() As <Dynamic> Object
         Function [Select](Optional Replace As Object = Nothing) As <Dynamic> Object
@@ -77,7 +77,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ReadOnly Property TickLabels As TickLabels
         ReadOnly Property MajorGridlines As Gridlines
         Property AxisBetweenCategories As Boolean
-        <Dynamic> Property CategoryNames As Object
+        <Dynamic> Property CategoryNames As <Dynamic> Object
         Property Crosses As XlAxisCrosses
         Property CrossesAt As Double
         Property DisplayUnit As XlDisplayUnit
@@ -99,7 +99,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property TickLabelPosition As XlTickLabelPosition
         Property TickLabelSpacing As Integer
         Property TickMarkSpacing As Integer
-        <Dynamic> Property Type As Object
+        <Dynamic> Property Type As <Dynamic> Object
         Property AxisGroup As XlAxisGroup
     End Interface
     Public Interface ChartGroup
@@ -121,11 +121,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property Caption As String
         ReadOnly Property Characters(Optional Start As Object = Nothing, Optional Length As Object = Nothing) As Characters
         Property AutoText As Boolean
-        <Dynamic> Property AutoScaleFont As Object
-        <Dynamic> Property Position As Object
-        <Dynamic> Property Orientation As Object
-        <Dynamic> Property HorizontalAlignment As Object
-        <Dynamic> Property VerticalAlignment As Object
+        <Dynamic> Property AutoScaleFont As <Dynamic> Object
+        <Dynamic> Property Position As <Dynamic> Object
+        <Dynamic> Property Orientation As <Dynamic> Object
+        <Dynamic> Property HorizontalAlignment As <Dynamic> Object
+        <Dynamic> Property VerticalAlignment As <Dynamic> Object
         Property ReadingOrder As Integer
         Property NumberFormat As String
         Property ShowRange As Boolean
@@ -148,11 +148,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Function Delete() As <Dynamic> Object
         Function [Select](Optional Replace As Object = Nothing) As <Dynamic> Object
         Property AutoText As Boolean
-        <Dynamic> Property AutoScaleFont As Object
-        <Dynamic> Property Position As Object
-        <Dynamic> Property Orientation As Object
-        <Dynamic> Property HorizontalAlignment As Object
-        <Dynamic> Property VerticalAlignment As Object
+        <Dynamic> Property AutoScaleFont As <Dynamic> Object
+        <Dynamic> Property Position As <Dynamic> Object
+        <Dynamic> Property Orientation As <Dynamic> Object
+        <Dynamic> Property HorizontalAlignment As <Dynamic> Object
+        <Dynamic> Property VerticalAlignment As <Dynamic> Object
         Property ReadingOrder As Integer
         Property NumberFormat As String
         Property ShowRange As Boolean
@@ -175,7 +175,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Function [Select](Optional Replace As Object = Nothing) As <Dynamic> Object
     End Interface
     Public Interface Legend
-        <Dynamic> Property AutoScaleFont As Object
+        <Dynamic> Property AutoScaleFont As <Dynamic> Object
         ReadOnly Property Border As Border
         ReadOnly Property Interior As Interior
         ReadOnly Property Font As Font
@@ -186,7 +186,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property Height As Double
         Function Delete() As <Dynamic> Object
         Function [Select](Optional Replace As Object = Nothing) As <Dynamic> Object
-        <Dynamic> Property Position As Object
+        <Dynamic> Property Position As <Dynamic> Object
         Property IncludeInLayout As Boolean
         Property Shadow As Boolean
         Function LegendEntries(Optional Index As Object = Nothing) As <Dynamic> Object
@@ -268,11 +268,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Function [Select](Optional Replace As Object = Nothing) As <Dynamic> Object
         ReadOnly Property Fill As FillFormat
         Property Name As String
-        <Dynamic> Property Values As Object
-        <Dynamic> Property XValues As Object
+        <Dynamic> Property Values As <Dynamic> Object
+        <Dynamic> Property XValues As <Dynamic> Object
         Property AxisGroup As XlAxisGroup
-        <Dynamic> Property ChartType As Object
-        <Dynamic> Property Type As Object
+        <Dynamic> Property ChartType As <Dynamic> Object
+        <Dynamic> Property Type As <Dynamic> Object
         Property Smooth As Boolean
         Function Points(Optional Index As Object = Nothing) As <Dynamic> Object
         Function DataLabels(Optional Index As Object = Nothing) As <Dynamic> Object

@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Namespace Global.Microsoft.Office.Interop.Excel
 
     Public Interface Chart
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property ChartArea As ChartArea
         ReadOnly Property PlotArea As PlotArea
         ReadOnly Property ChartTitle As ChartTitle
@@ -15,7 +15,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property ChartType As XlChartType
         Property HasLegend As Boolean
         Property HasTitle As Boolean
-        <Dynamic> Property HasAxis(Optional Index1 As Object = Nothing, Optional Index2 As Object = Nothing) As Object
+        <Dynamic> Property HasAxis(Optional Index1 As Object = Nothing, Optional Index2 As Object = Nothing) As <Dynamic> Object
         Function Axes(Optional Type As Object = Nothing, Optional AxisGroup As XlAxisGroup = XlAxisGroup.xlPrimary) As <Dynamic> Object
         Function ChartGroups(Optional Index As Object = Nothing) As <Dynamic> Object
         Function SeriesCollection(Optional Index As Object = Nothing) As <Dynamic> Object
@@ -41,9 +41,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Interface
 
     Public Interface ChartObject
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property Chart As Chart
-        <Dynamic> Property Placement As Object
+        <Dynamic> Property Placement As <Dynamic> Object
         Property Name As String
         Function Activate() As <Dynamic> Object
         Function Cut() As <Dynamic> Object

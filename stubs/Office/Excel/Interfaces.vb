@@ -8,12 +8,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
     <ComImport, Guid("000208D5-0000-0000-C000-000000000046")>
     Public Interface _Application
         ReadOnly Property Application As Application
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property ActiveCell As Range
-        <Dynamic> ReadOnly Property ActiveSheet As Object
+        <Dynamic> ReadOnly Property ActiveSheet As <Dynamic> Object
         ReadOnly Property ActiveWindow As Window
         ReadOnly Property ActiveWorkbook As Workbook
-        <Dynamic> ReadOnly Property Selection As Object
+        <Dynamic> ReadOnly Property Selection As <Dynamic> Object
         ReadOnly Property Workbooks As Workbooks
         ReadOnly Property Worksheets As Sheets
         ReadOnly Property Sheets As Sheets
@@ -23,8 +23,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ReadOnly Property Build As Integer
         ReadOnly Property Version As String
         ReadOnly Property Hwnd As Integer
-        <Dynamic> ReadOnly Property HinstancePtr As Object
-        <Dynamic> ReadOnly Property International(Optional Index As Object = Nothing) As Object
+        <Dynamic> ReadOnly Property HinstancePtr As <Dynamic> Object
+        <Dynamic> ReadOnly Property International(Optional Index As Object = Nothing) As <Dynamic> Object
         ReadOnly Property CommandBars As Core.CommandBars
         ReadOnly Property Dialogs As Dialogs
         ReadOnly Property WorksheetFunction As WorksheetFunction
@@ -42,7 +42,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property ReferenceStyle As XlReferenceStyle
         Property ScreenUpdating As Boolean
         Property SheetsInNewWorkbook As Integer
-        <Dynamic> Property StatusBar As Object
+        <Dynamic> Property StatusBar As <Dynamic> Object
         Property UseSystemSeparators As Boolean
         Property Visible As Boolean
         Property WindowState As XlWindowState
@@ -110,11 +110,11 @@ Namespace Global.Microsoft.Office.Interop.Excel
     <ComImport, Guid("000208DA-0000-0000-C000-000000000046")>
     Public Interface _Workbook
         ReadOnly Property Application As Application
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property Name As String
         ReadOnly Property FullName As String
         ReadOnly Property Path As String
-        <Dynamic> ReadOnly Property ActiveSheet As Object
+        <Dynamic> ReadOnly Property ActiveSheet As <Dynamic> Object
         ReadOnly Property Sheets As Sheets
         ReadOnly Property Worksheets As Sheets
         ReadOnly Property Excel4IntlMacroSheets As Sheets
@@ -125,7 +125,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ReadOnly Property ProtectStructure As Boolean
         ReadOnly Property ProtectWindows As Boolean
         ReadOnly Property MultiUserEditing As Boolean
-        <Dynamic> ReadOnly Property BuiltinDocumentProperties As Object
+        <Dynamic> ReadOnly Property BuiltinDocumentProperties As <Dynamic> Object
         Property IsAddin As Boolean
         Property Saved As Boolean
         Property OnSave As String
@@ -166,7 +166,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Interface _Worksheet
         Default ReadOnly Property _Evaluate(Name As Object) As <Dynamic> Object
         ReadOnly Property Application As Application
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property Index As Integer
         ReadOnly Property Cells As Range
         ReadOnly Property Rows As Range
@@ -225,7 +225,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Inherits IEnumerable
         <Dynamic> Property _Default(Optional RowIndex As Object = Nothing, Optional ColumnIndex As Object = Nothing) As <Dynamic> Object
         ReadOnly Property Application As Application
-        <Dynamic> ReadOnly Property Parent As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
         ReadOnly Property Worksheet As Worksheet
         ReadOnly Property Address(Optional RowAbsolute As Object = Nothing, Optional ColumnAbsolute As Object = Nothing, Optional ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1, Optional External As Object = Nothing, Optional RelativeTo As Object = Nothing) As String
         ReadOnly Property AddressLocal(Optional RowAbsolute As Object = Nothing, Optional ColumnAbsolute As Object = Nothing, Optional ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1, Optional External As Object = Nothing, Optional RelativeTo As Object = Nothing) As String
@@ -249,43 +249,43 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ReadOnly Property Row As Integer
         ReadOnly Property Column As Integer
         ReadOnly Property Count As Integer
-        <Dynamic> ReadOnly Property CountLarge As Object
-        <Dynamic> ReadOnly Property HasFormula As Object
-        <Dynamic> ReadOnly Property HasArray As Object
-        <Dynamic> ReadOnly Property MergeCells As Object
-        <Dynamic> ReadOnly Property Text As Object
-        <Dynamic> ReadOnly Property Left As Object
-        <Dynamic> ReadOnly Property Top As Object
-        <Dynamic> ReadOnly Property Width As Object
-        <Dynamic> ReadOnly Property Height As Object
+        <Dynamic> ReadOnly Property CountLarge As <Dynamic> Object
+        <Dynamic> ReadOnly Property HasFormula As <Dynamic> Object
+        <Dynamic> ReadOnly Property HasArray As <Dynamic> Object
+        <Dynamic> ReadOnly Property MergeCells As <Dynamic> Object
+        <Dynamic> ReadOnly Property Text As <Dynamic> Object
+        <Dynamic> ReadOnly Property Left As <Dynamic> Object
+        <Dynamic> ReadOnly Property Top As <Dynamic> Object
+        <Dynamic> ReadOnly Property Width As <Dynamic> Object
+        <Dynamic> ReadOnly Property Height As <Dynamic> Object
         ReadOnly Property Font As Font
         ReadOnly Property Interior As Interior
         ReadOnly Property Borders As Borders
         ReadOnly Property Comment As Comment
         ReadOnly Property FormatConditions As FormatConditions
         ReadOnly Property Validation As Validation
-        <Dynamic> Property Value(Optional RangeValueDataType As Object = Nothing) As Object
-        <Dynamic> Property Value2 As Object
+        <Dynamic> Property Value(Optional RangeValueDataType As Object = Nothing) As <Dynamic> Object
+        <Dynamic> Property Value2 As <Dynamic> Object
         <Dynamic> Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As <Dynamic> Object
-        <Dynamic> Property Hidden As Object
-        <Dynamic> Property OutlineLevel As Object
+        <Dynamic> Property Hidden As <Dynamic> Object
+        <Dynamic> Property OutlineLevel As <Dynamic> Object
         Function Group(Optional Start As Object = Nothing, Optional [End] As Object = Nothing, Optional By As Object = Nothing, Optional Periods As Object = Nothing) As Object
-        <Dynamic> Property Formula As Object
-        <Dynamic> Property FormulaLocal As Object
-        <Dynamic> Property FormulaR1C1 As Object
-        <Dynamic> Property FormulaR1C1Local As Object
-        <Dynamic> Property FormulaArray As Object
-        <Dynamic> Property NumberFormat As Object
-        <Dynamic> Property NumberFormatLocal As Object
-        <Dynamic> Property Name As Object
+        <Dynamic> Property Formula As <Dynamic> Object
+        <Dynamic> Property FormulaLocal As <Dynamic> Object
+        <Dynamic> Property FormulaR1C1 As <Dynamic> Object
+        <Dynamic> Property FormulaR1C1Local As <Dynamic> Object
+        <Dynamic> Property FormulaArray As <Dynamic> Object
+        <Dynamic> Property NumberFormat As <Dynamic> Object
+        <Dynamic> Property NumberFormatLocal As <Dynamic> Object
+        <Dynamic> Property Name As <Dynamic> Object
         Property ID As String
-        <Dynamic> Property Locked As Object
-        <Dynamic> Property HorizontalAlignment As Object
-        <Dynamic> Property VerticalAlignment As Object
-        <Dynamic> Property WrapText As Object
-        <Dynamic> Property IndentLevel As Object
-        <Dynamic> Property ColumnWidth As Object
-        <Dynamic> Property RowHeight As Object
+        <Dynamic> Property Locked As <Dynamic> Object
+        <Dynamic> Property HorizontalAlignment As <Dynamic> Object
+        <Dynamic> Property VerticalAlignment As <Dynamic> Object
+        <Dynamic> Property WrapText As <Dynamic> Object
+        <Dynamic> Property IndentLevel As <Dynamic> Object
+        <Dynamic> Property ColumnWidth As <Dynamic> Object
+        <Dynamic> Property RowHeight As <Dynamic> Object
         Function Activate() As <Dynamic> Object
         Function [Select]() As <Dynamic> Object
         Function Clear() As <Dynamic> Object
@@ -323,7 +323,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Interface Sheets
         Inherits IEnumerable
         ReadOnly Property Count As Integer
-        <Dynamic> Default ReadOnly Property _Default(Index As Object) As Object
+        <Dynamic> Default ReadOnly Property _Default(Index As Object) As <Dynamic> Object
         Function Item(Index As Object) As <Dynamic> Object
         Function Add(Optional Before As Object = Nothing, Optional After As Object = Nothing, Optional Count As Object = Nothing, Optional Type As Object = Nothing) As <Dynamic> Object
     End Interface
@@ -349,12 +349,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Interface
 
     Public Interface Name
-        <Dynamic> ReadOnly Property Parent As Object
-        <Dynamic> Property RefersToLocal As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic> Property RefersToLocal As <Dynamic> Object
         ReadOnly Property RefersToRange As Range
         Property Name As String
-        <Dynamic> Property RefersTo As Object
-        <Dynamic> Property RefersToR1C1 As Object
+        <Dynamic> Property RefersTo As <Dynamic> Object
+        <Dynamic> Property RefersToR1C1 As <Dynamic> Object
         Property Value As String
         Property Visible As Boolean
         Sub Delete()
@@ -370,8 +370,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     Public Interface Window
         ReadOnly Property Application As Application
-        <Dynamic> ReadOnly Property Parent As Object
-        <Dynamic> ReadOnly Property ActiveSheet As Object
+        <Dynamic> ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic> ReadOnly Property ActiveSheet As <Dynamic> Object
         ReadOnly Property ActivePane As Pane
         ReadOnly Property Panes As Panes
         ReadOnly Property Hwnd As Integer
@@ -382,10 +382,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Property FreezePanes As Boolean
         Property SplitColumn As Integer
         Property SplitRow As Integer
-        <Dynamic> Property Caption As Object
+        <Dynamic> Property Caption As <Dynamic> Object
         Property Visible As Boolean
         Property WindowState As XlWindowState
-        <Dynamic> Property Zoom As Object
+        <Dynamic> Property Zoom As <Dynamic> Object
         Function Activate() As <Dynamic> Object
     End Interface
 
@@ -404,36 +404,36 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Interface
 
     Public Interface Font
-        <Dynamic> Property Bold As Object
-        <Dynamic> Property Italic As Object
-        <Dynamic> Property Color As Object
-        <Dynamic> Property ColorIndex As Object
-        <Dynamic> Property Name As Object
-        <Dynamic> Property Size As Object
-        <Dynamic> Property Underline As Object
-        <Dynamic> Property Strikethrough As Object
-        <Dynamic> Property Subscript As Object
-        <Dynamic> Property Superscript As Object
-        <Dynamic> Property OutlineFont As Object
-        <Dynamic> Property Shadow As Object
-        <Dynamic> Property Background As Object
-        <Dynamic> Property FontStyle As Object
-        <Dynamic> Property ThemeFont As Object
+        <Dynamic> Property Bold As <Dynamic> Object
+        <Dynamic> Property Italic As <Dynamic> Object
+        <Dynamic> Property Color As <Dynamic> Object
+        <Dynamic> Property ColorIndex As <Dynamic> Object
+        <Dynamic> Property Name As <Dynamic> Object
+        <Dynamic> Property Size As <Dynamic> Object
+        <Dynamic> Property Underline As <Dynamic> Object
+        <Dynamic> Property Strikethrough As <Dynamic> Object
+        <Dynamic> Property Subscript As <Dynamic> Object
+        <Dynamic> Property Superscript As <Dynamic> Object
+        <Dynamic> Property OutlineFont As <Dynamic> Object
+        <Dynamic> Property Shadow As <Dynamic> Object
+        <Dynamic> Property Background As <Dynamic> Object
+        <Dynamic> Property FontStyle As <Dynamic> Object
+        <Dynamic> Property ThemeFont As <Dynamic> Object
     End Interface
 
     Public Interface Interior
-        <Dynamic> Property Color As Object
-        <Dynamic> Property ColorIndex As Object
-        <Dynamic> Property Pattern As Object
-        <Dynamic> Property ThemeColor As Object
-        <Dynamic> Property TintAndShade As Object
+        <Dynamic> Property Color As <Dynamic> Object
+        <Dynamic> Property ColorIndex As <Dynamic> Object
+        <Dynamic> Property Pattern As <Dynamic> Object
+        <Dynamic> Property ThemeColor As <Dynamic> Object
+        <Dynamic> Property TintAndShade As <Dynamic> Object
     End Interface
 
     Public Interface Border
-        <Dynamic> Property Color As Object
-        <Dynamic> Property ColorIndex As Object
-        <Dynamic> Property LineStyle As Object
-        <Dynamic> Property Weight As Object
+        <Dynamic> Property Color As <Dynamic> Object
+        <Dynamic> Property ColorIndex As <Dynamic> Object
+        <Dynamic> Property LineStyle As <Dynamic> Object
+        <Dynamic> Property Weight As <Dynamic> Object
     End Interface
 
     <DefaultMember("_Default")>
@@ -442,10 +442,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ReadOnly Property Count As Integer
         Default ReadOnly Property _Default(Index As XlBordersIndex) As Border
         Function Item(Index As XlBordersIndex) As Border
-        <Dynamic> Property Color As Object
-        <Dynamic> Property ColorIndex As Object
-        <Dynamic> Property LineStyle As Object
-        <Dynamic> Property Weight As Object
+        <Dynamic> Property Color As <Dynamic> Object
+        <Dynamic> Property ColorIndex As <Dynamic> Object
+        <Dynamic> Property LineStyle As <Dynamic> Object
+        <Dynamic> Property Weight As <Dynamic> Object
     End Interface
 
     <ComImport, Guid("00020878-0000-0000-C000-000000000046")>
@@ -474,7 +474,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
     Public Interface FormatConditions
         Inherits IEnumerable
         ReadOnly Property Count As Integer
-        <Dynamic> Default ReadOnly Property _Default(Index As Object) As Object
+        <Dynamic> Default ReadOnly Property _Default(Index As Object) As <Dynamic> Object
         Function Item(Index As Object) As <Dynamic> Object
         Function Add(Type As XlFormatConditionType, Optional [Operator] As Object = Nothing, Optional Formula1 As Object = Nothing, Optional Formula2 As Object = Nothing, Optional [String] As Object = Nothing, Optional TextOperator As Object = Nothing, Optional DateOperator As Object = Nothing, Optional ScopeType As Object = Nothing) As <Dynamic> Object
         Sub Delete()
@@ -507,10 +507,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Interface
 
     Public Interface PageSetup
-        <Dynamic> Property Orientation As Object
-        <Dynamic> Property Zoom As Object
-        <Dynamic> Property FitToPagesWide As Object
-        <Dynamic> Property FitToPagesTall As Object
+        <Dynamic> Property Orientation As <Dynamic> Object
+        <Dynamic> Property Zoom As <Dynamic> Object
+        <Dynamic> Property FitToPagesWide As <Dynamic> Object
+        <Dynamic> Property FitToPagesTall As <Dynamic> Object
         Property PrintArea As String
         Property PrintGridlines As Boolean
         Property CenterHeader As String
@@ -525,7 +525,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     Public Interface MultiThreadedCalculation
         Property Enabled As Boolean
-        <Dynamic> Property ThreadMode As Object
+        <Dynamic> Property ThreadMode As <Dynamic> Object
         ReadOnly Property ThreadCount As Integer
     End Interface
 

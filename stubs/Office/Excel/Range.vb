@@ -923,7 +923,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 If across < lo OrElse across > hi OrElse along < start Then Continue For
                 Sheet.CellMap.Remove(p.Key)
                 Dim n = along + delta
-                If n < start AndAlso delta < 0 Then Continue For
+                ' Cells shifted up or left land from start + delta on (the deleted block); none goes above it.
+                If n < start + delta AndAlso delta < 0 Then Continue For
                 If n > If(rows, WorksheetClass.MaxRows, WorksheetClass.MaxColumns) Then Continue For
                 moved(If(rows, WorksheetClass.Key(n, c), WorksheetClass.Key(r, n))) = p.Value
             Next

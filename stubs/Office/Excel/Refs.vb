@@ -248,7 +248,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Public Iterator Function Flatten(items As IEnumerable(Of Object)) As IEnumerable(Of Object)
             For Each it In items
-                If TypeOf it Is RangeClass Then it = DirectCast(it, RangeClass).Value2
+                Dim rg = TryCast(it, RangeClass)
+                ' A whole sheet or column gives the values of the cells the sheet holds; the others are blank.
+                If rg IsNot Nothing AndAlso rg.AreaList.Sum(Function(a) CLng(a.Rows) * a.Cols) > 100000 Then
+                    it = rg.StoredPositions().Select(Function(p) New RangeClass(rg.Sheet, New Rect(p.Item1, p.Item2, p.Item1, p.Item2)).Value2).ToArray()
+                ElseIf rg IsNot Nothing Then
+                    it = rg.Value2
+                End If
                 If TypeOf it Is Array Then
                     For Each x In DirectCast(it, Array)
                         Yield x
@@ -286,6 +292,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Dim book = app.Books.FirstOrDefault(Function(b) String.Equals(b.Name, bn.Groups(1).Value.Replace("''", "'"), StringComparison.OrdinalIgnoreCase))
                 Dim n = If(book Is Nothing, Nothing, NamesCollection.FindName(book, Nothing, bn.Groups(2).Value))
                 If n IsNot Nothing Then Return Evaluate(app, book.ActiveWs, CStr(n.RefersTo))
+            End If
+            ' '[Book]Sheet'!Name of a sheet-level name holding a constant, as a sheet's settings are kept
+            Dim sn = Regex.Match(text.Trim().TrimStart("="c), "^'?\[([^\]]+)\](.+?)'?!([A-Za-z_\\][A-Za-z0-9_.]*)$")
+            If sn.Success Then
+                Dim book = app.Books.FirstOrDefault(Function(b) String.Equals(b.Name, sn.Groups(1).Value.Replace("''", "'"), StringComparison.OrdinalIgnoreCase))
+                Dim sheet = book?.SheetList.FirstOrDefault(Function(s) String.Equals(s.Name, sn.Groups(2).Value.Replace("''", "'"), StringComparison.OrdinalIgnoreCase))
+                Dim n = If(sheet Is Nothing, Nothing, NamesCollection.FindName(book, sheet, sn.Groups(3).Value))
+                If n IsNot Nothing Then Return Evaluate(app, sheet, CStr(n.RefersTo))
             End If
             Return Evaluate(app, ws, text)
         End Function

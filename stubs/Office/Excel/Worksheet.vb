@@ -101,7 +101,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If Not ProtectContents OrElse ProtectionMode Then Return
             For Each p In target.CellPositions()
                 Dim c = GetCell(p.Item1, p.Item2)
-                Dim locked = c Is Nothing OrElse c.Formats Is Nothing OrElse Not c.Formats.ContainsKey("Locked") OrElse CBool(c.Formats("Locked"))
+                ' A cell without its own lock state takes the sheet's (Cells.Locked), else Excel's default: locked.
+                Dim v As Object = Nothing
+                Dim locked = If(c IsNot Nothing AndAlso c.Formats IsNot Nothing AndAlso c.Formats.TryGetValue("Locked", v), CBool(v), Not SheetFormats.TryGetValue("Locked", v) OrElse CBool(v))
                 If locked Then Throw New COMException("The cell or chart you're trying to change is on a protected sheet.", &H800A03EC)
             Next
         End Sub

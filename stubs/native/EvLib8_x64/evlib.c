@@ -157,3 +157,31 @@ short EvPopSetTimerState(int popHandle, short timerOn)
     pops[popHandle].timerOn = timerOn;
     return 0;
 }
+
+/* Trial logs. A run writes its log with EvLogCreateWVB/EvLogWriteRecordWVB, whose descriptions and records come as
+   SafeArrays, which Mono does not marshal; no log is written here. Asking a log's counts therefore finds no log this
+   library wrote: a missing file gives error 1, any other file error 2, and nothing is counted. */
+static int log_state(uint16_t **logFileName)
+{
+    char path[4096];
+    size_t n = 0;
+    const uint16_t *s = logFileName ? *logFileName : NULL;
+    while (s && s[n] && n < sizeof path - 1) {
+        path[n] = s[n] == '\\' ? '/' : (char)s[n];
+        n++;
+    }
+    path[n] = 0;
+    return n > 0 && access(path, F_OK) == 0 ? 2 : 1;
+}
+
+int EvLogGetCountsWVB(uint16_t **logFileName, int *numChromosomes, int *numGenesPerOrganism, int *numConstraints, int *extraDataSize)
+{
+    *numChromosomes = *numGenesPerOrganism = *numConstraints = *extraDataSize = 0;
+    return log_state(logFileName);
+}
+
+int EvLogGetRecordCountsWVB(uint16_t **logFileName, int *trialCount, int *progressStepCount)
+{
+    *trialCount = *progressStepCount = 0;
+    return log_state(logFileName);
+}

@@ -272,3 +272,27 @@ short ResultGetTestValue(const Result *r, short statistic, double *value)
     *value = r->test[statistic];
     return ERR_NONE;
 }
+
+/* Distribution IDs by function name ("Risk" optional); a name ending in Alt or AltD asks for percentile parameters. */
+static const struct { int id; const char *name; } s_Names[] = {
+    { 25, "Normal" }, { 36, "Uniform" }, { 34, "Triang" }, { 33, "Student" }, { 11, "Expon" }, { 4, "Binomial" } };
+
+short PDFGetIDAndParameterization(const char *name, short *altMode)
+{
+    size_t i, n;
+    if (!name) return 0;
+    if (strncasecmp(name, "Risk", 4) == 0) name += 4;
+    n = strlen(name);
+    *altMode = 0;
+    if (n > 4 && strcasecmp(name + n - 4, "AltD") == 0) { *altMode = 2; n -= 4; }
+    else if (n > 3 && strcasecmp(name + n - 3, "Alt") == 0) { *altMode = 1; n -= 3; }
+    for (i = 0; i < sizeof(s_Names) / sizeof(s_Names[0]); i++)
+        if (strlen(s_Names[i].name) == n && strncasecmp(name, s_Names[i].name, n) == 0) return (short)s_Names[i].id;
+    return 0;
+}
+
+/* Percentile parameters describe continuous distributions only. */
+short PDFAltParamsAllowed(short id) { const Info *f = info(id); return f && !f->discrete; }
+
+/* A fit tries by default the distributions this library can fit. */
+short PDFFitIsRecommended(short id) { return info(id) ? -1 : 0; }

@@ -98,6 +98,10 @@ namespace Galvator.Risk.SRA.Forms
       this.DXGridUpdated.DataSource = updateDetailList;
       this.DXGridCreated.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Add);
       this.DXGridDeleted.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Delete);
+      // The tabs' counts: tasks updated, created and deleted.
+      this.DialogConfiguration.NumUpdatedTasks = sourceChanges.Count();
+      this.DialogConfiguration.NumCreatedTasks = p_ChangeLog.Count(x => x.Action == ReimportAction.Add);
+      this.DialogConfiguration.NumDeletedTasks = p_ChangeLog.Count(x => x.Action == ReimportAction.Delete);
 
       this.DXGridUpdated.RefreshDataSource();
       this.DXGridCreated.RefreshDataSource();
@@ -373,12 +377,12 @@ namespace Galvator.Risk.SRA.Forms
         switch (e.Column.FieldName)
         {
           case "TaskUniqueID":
-            getTaskFieldValueEventArgs = new GetTaskFieldValueEventArgs(updateDetail.Source, updateDetail.TaskUniqueIDNew, ColumnNames.TaskUniqueID, true);
+            getTaskFieldValueEventArgs = new GetTaskFieldValueEventArgs(updateDetail.Source, updateDetail.TaskUniqueIDNew, ColumnNames.UniqueID, true);
             GetNewTaskFieldValue(getTaskFieldValueEventArgs);
             e.Value = getTaskFieldValueEventArgs.Value;
             break;
           case "TaskName":
-            getTaskFieldValueEventArgs = new GetTaskFieldValueEventArgs(updateDetail.Source, updateDetail.TaskUniqueIDNew, ColumnNames.TaskName, false);
+            getTaskFieldValueEventArgs = new GetTaskFieldValueEventArgs(updateDetail.Source, updateDetail.TaskUniqueIDNew, ColumnNames.Name, false);
             GetNewTaskFieldValue(getTaskFieldValueEventArgs);
             e.Value = getTaskFieldValueEventArgs.Value;
             break;
