@@ -44,7 +44,7 @@ Public Class GeneralPreferencesDialog
         Localizer.SetGroupWarningToolTip(PalGroupOtherOptions)
 
         Localizer.SetControlText(PalTLPLabelDefaultWindowSize)
-        PalEnumComboDefaultWindowSize.ConfigureLocalizedEnumItems(Me.Context, WindowSize.Small, WindowSize.Large, WindowSize.Minimized)
+        PalEnumComboDefaultWindowSize.ConfigureLocalizedEnumItems(Me.Context, WindowSize.Small, WindowSize.Large, WindowSize.Medium)
 
         Localizer.SetControlText(PalTLPCheckShowWelcomeScreen)
         Localizer.SetControlText(PalTLPCheckInsertRiskStatic)

@@ -14,8 +14,4 @@ Public Enum WindowSize
 	'''   The command window size option in the settings has been set to large.
 	''' </summary>
 	Large
-	''' <summary>
-	'''   The command window size option in the settings has been set to minimized.
-	''' </summary>
-	Minimized
 End Enum

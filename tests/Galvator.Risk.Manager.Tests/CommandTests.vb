@@ -32,6 +32,8 @@ Public Class CommandTests
         g_DebugLog = New DebugLog("risk-manager-tests.log", LogEnabledState.Disabled)
         g_ExcelApplication = l_Excel
         g_Context = New RiskContext(l_Workbook, Nothing, g_DebugLog, New ProductVersion("8.9.0"))
+        ' Behind the licence check: the stand-ins refuse the checkout, so a test licence is attached.
+        AddinTestLicense.Attach(g_Context, ProductEdition.ModelStudio)
         g_Application = Unstarted(Of RiskApplication)()
         ' The start test's failed start scheduled its ribbon's shutdown on another Excel.
         GetType(Galvator.DT.XLUtil.RibbonController).GetField("s_CloseAsyncAttempts", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
@@ -46,7 +48,12 @@ Public Class CommandTests
 
     ' The ribbon workbook's VBA controller: counts the ribbon refreshes it is asked for.
     Public Class RibbonVBA
-        Public Refreshes As Integer
+        Public Refreshes As Integer, Enabled As New Dictionary(Of String, Boolean)
+        Public Sub SetControlStateInformationArray(p_States As Object(,))
+            For i = 0 To p_States.GetUpperBound(1)
+                Enabled(CStr(p_States(0, i))) = CBool(p_States(2, i))
+            Next
+        End Sub
         Public Sub RefreshAsync()
             Refreshes += 1
         End Sub
@@ -132,13 +139,11 @@ Public Class CommandTests
     Public Sub GeneralPreferencesKeepWhatTheUserChanges()
         Started()
         Dim l_Before = g_Context.Preferences.InsertRiskStaticValues
-        ' The dialog offers no Medium window size, the preference's default: the user picks one.
-        Assert.Empty(Answering("RiskCommand_GeneralPreferences", Sub(f)
-                                                                     Control(f, "PalTLPCheckInsertRiskStatic").Checked = Not l_Before
-                                                                     Control(f, "PalEnumComboDefaultWindowSize").SelectedEnum = WindowSize.Large
-                                                                 End Sub))
+        ' The default window size (Medium) is one the dialog offers, so it is kept.
+        g_Context.Preferences.WindowDefaultSize = WindowSize.Medium
+        Assert.Empty(Answering("RiskCommand_GeneralPreferences", Sub(f) Control(f, "PalTLPCheckInsertRiskStatic").Checked = Not l_Before))
         Assert.Equal(Not l_Before, g_Context.Preferences.InsertRiskStaticValues)
-        Assert.Equal(WindowSize.Large, g_Context.Preferences.WindowDefaultSize)
+        Assert.Equal(WindowSize.Medium, g_Context.Preferences.WindowDefaultSize)
     End Sub
 
     <Fact>
@@ -162,7 +167,8 @@ Public Class CommandTests
         Started()
         For Each c In {"RiskCommand_WhatIfAnalysis_DisplaySettingsDialog:WhatIfAnalysisSettingsDialog", "RiskCommand_FitManager:FitManagerDialog",
                        "RiskCommand_TimeSeries_Fit:TSFittingSetupDialog", "RiskCommand_AdvancedSensitivityAnalysis:AdvancedSensitivityAnalysisDialog",
-                       "RiskCommand_SRA_Settings:SRASettingsDialog", "RiskCommand_RiskOpt.ModelDefinition:OptimizationModelDialog"}
+                       "RiskCommand_SRA_Settings:SRASettingsDialog", "RiskCommand_RiskOpt.ModelDefinition:OptimizationModelDialog",
+                       "RiskCommand_RiskOpt.Settings:OptimizationSettingsDialog"}
             Assert.Equal({c.Split(":"c)(1)}, Shown(c.Split(":"c)(0)))
         Next
     End Sub
@@ -233,6 +239,49 @@ Public Class CommandTests
             System.Windows.Forms.Application.DoEvents()
         End While
         Assert.NotEqual(l_State, g_Context.SimulationSettings.CorrelationEnabledState)
+    End Sub
+
+    ' The ribbon's enabled states follow the interface mode: editing the model only when idle or paused, starting also
+    ' from a collapsed simulation, results only with results, swapping functions only while simulating. (The mode is
+    ' set as SetUIMode sets it; its full Update first reads Excel's recalculation settings from the native engine.)
+    <Fact>
+    Public Sub RibbonEnablesCommandsByInterfaceMode()
+        Started()
+        Dim l_Names = {"RiskCommand_SimulationSettingsDialog", "RiskCommand_StartSimulation", "RiskMenu_Explore", "RiskCommand_SwapInFunctions", "RiskCommand_Reports_Multiple"}
+        For Each m In {"StandardOperation:11001", "Simulating:00011", "CollapsedSimulation:01001", "Paused:11001"}
+            GetType(ExcelInterface).GetField("m_UIMode", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(g_ExcelInterface, [Enum].Parse(GetType(InterfaceMode), m.Split(":"c)(0)))
+            g_ExcelInterface.Ribbon.Update()
+            Assert.Equal(m, m.Split(":"c)(0) & ":" & String.Concat(l_Names.Select(Function(n) If(Ribbon().Enabled(n), "1", "0"))))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GraphPreferencesOpenWithTheStoredPreferencesAndKeepAChange()
+        Started()
+        Dim l_Before = g_Context.Preferences.Graphing.BoxPlotDisplayOutliers
+        Assert.Empty(Answering("RiskCommand_GraphPreferences", Sub(f)
+                                                                  Assert.Equal(l_Before, Control(f, "DXCheckBoxplotDisplayOutliers").Checked)
+                                                                  Control(f, "DXCheckBoxplotDisplayOutliers").Checked = Not l_Before
+                                                              End Sub))
+        Assert.Equal(Not l_Before, g_Context.Preferences.Graphing.BoxPlotDisplayOutliers)
+    End Sub
+
+    <Fact>
+    Public Sub AboutDialogOpens()
+        Started()
+        Assert.Equal({"AboutDialog"}, Shown("ApplicationCommand_ShowAboutDialog"))
+        Assert.Equal(1, Ribbon().Refreshes)
+    End Sub
+
+    ' The start goes as far as its first interface update, which reads Excel's recalculation settings from the native
+    ' engine (RSKLIB8) by the engine's variables handle; only the loaded DTOOLS8 XLL gives that (Get_hVarsNet), and
+    ' its stand-in has no engine. Through the ribbon the failure is shown to the user.
+    <Fact>
+    Public Sub SimulationStartStopsAtTheNativeEngine()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("A1").Formula = "=RiskNormal(10,1)"
+        Assert.Contains("RiskContext.get_HVars", Record(Sub() g_Simulation.StartInternal()).StackTrace)
+        Assert.Equal({"MessageBoxForm"}, Shown("RiskCommand_StartSimulation"))
     End Sub
 
 End Class
