@@ -1,25 +1,53 @@
 Imports Microsoft.Office.Interop
 
-''' <summary>Commands run through the dispatcher with the globals the start sets, over a context made behind the licence check.</summary>
+''' <summary>Commands as the ribbon sends them, through the dispatcher, over a context with a licence checked out.</summary>
 Public Class CommandTests
     Inherits StartedAddin
 
+    ' B1 = A1 * 2, C1 = A1 + 1; a model stored before: A1 adjusted in 0..10, B1 maximized.
+    Private Shared Function StoredModel() As Excel.Worksheet
+        Dim l_Sheet As Excel.Worksheet = g_ExcelApplication.ActiveSheet
+        l_Sheet.Range("A1").Value = 1
+        l_Sheet.Range("B1").Formula = "=A1*2"
+        l_Sheet.Range("C1").Formula = "=A1+1"
+        Dim l_Model = g_Context.KnownWorkbooks(g_ExcelApplication.ActiveWorkbook).OptimizerModel
+        l_Model.AdjustableCellGroups.Add(OptimizerSolvingMethod.Recipe).AdjustableCellRanges.Add(l_Sheet.Range("A1"), 0, Nothing, 10, Nothing)
+        l_Model.Goal.CellToOptimize = l_Sheet.Range("B1")
+        Return l_Sheet
+    End Function
+
     <Fact>
-    Public Sub ModelAndSettingsCommandsReachTheirDialogs()
-        Dim l_Context = Started()
-        ' The automation's entry (the VBA's ExecuteCommand): each controller makes its dialog and hands it the active
-        ' workbook's model; the dialog reads the licence's edition there, and no licence is checked out here.
-        Dim l_Model = Record.Exception(Sub() g_Application.ExecuteCommand("ModelDefinition"))
-        Assert.Contains("OptimizationModelDialogController.DisplayDialog", Trace(l_Model))
-        Assert.Contains("OptimizationModelDialog.SetDialogState", Trace(l_Model))
-        Dim l_Settings = Record.Exception(Sub() g_Application.ExecuteCommand("Settings"))
-        Assert.Contains("OptimizationSettingsController.DisplayDialog", Trace(l_Settings))
-        Assert.Contains("OptimizationSettingsDialog", Trace(l_Settings))
-        ' The ribbon's entry counts each command on the licence before dispatching it: the user is told, nothing opens.
-        Dim l_Shown As New List(Of String)
-        Assert.Null(ClosingWindows(Sub() Command.Execute("EvolverCommand_Model", CommandSource.Ribbon), l_Shown))
-        Assert.Empty(l_Shown)
-        Assert.Contains("LegacyTelemetry_IncrementUsageCount", Trace(l_Context.Shown.Single()))
+    Public Sub ModelDialogShowsTheWorkbooksModelAndStoresWhatTheUserChanges()
+        Started()
+        StoredModel()
+        Dim l_GoalShown As String = Nothing
+        Assert.Empty(Answering("EvolverCommand_Model", Sub(f)
+                                                           l_GoalShown = Control(f, "ExcelTextCellToOptimize").Text
+                                                           Control(f, "ExcelTextCellToOptimize").Text = "C1"
+                                                           Control(f, "PalComboGoalType").SelectedIndex = 1
+                                                       End Sub))
+        Assert.Equal("=Sheet1!B1", l_GoalShown)
+        ' Read back from the workbook's hidden sheet: the user's goal, and the adjustable cells kept.
+        Dim l_Read As New OptModelInWorkbook(g_Context, g_ExcelApplication.ActiveWorkbook)
+        Assert.Equal("$C$1", l_Read.Goal.CellToOptimize.Address)
+        Assert.Equal(OptimizerGoalType.Minimize, l_Read.Goal.GoalType)
+        Assert.Equal(1, l_Read.AdjustableCellGroups.CountAdjustableCells(False))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsDialogStoresAChangedSettingInTheWorkbook()
+        Started()
+        StoredModel()
+        Assert.Empty(Answering("EvolverCommand_Settings", Sub(f)
+                                                              Control(f, "PalTLPCheckTrials").Checked = True
+                                                              Control(f, "PalTextEditTrialsCount").Text = "1234"
+                                                              ' The automatic seed shows as 0 with no item chosen, which OK refuses: the user types one.
+                                                              Control(f, "PalComboEditRandomInitialSeed").EditValue = "17"
+                                                          End Sub))
+        Dim l_Settings = New OptModelInWorkbook(g_Context, g_ExcelApplication.ActiveWorkbook).OptimizationSettings
+        Assert.True(l_Settings.Runtime.TrialCountStoppingCondition)
+        Assert.Equal(1234.0, l_Settings.Runtime.TrialCount)
+        Assert.Equal(17, l_Settings.Engine.RandomNumberSeed)
     End Sub
 
     <Fact>
@@ -29,12 +57,14 @@ Public Class CommandTests
         Command.Execute("EvolverCommand_Model", CommandSource.Ribbon)
         Assert.IsType(Of InvalidOperationException)(l_Context.Shown.Last())
         g_ExcelApplication.ReferenceStyle = Excel.XlReferenceStyle.xlA1
-        ' With no workbook of the user's open, the model needs a worksheet; the preferences do not, and go on to the count.
+        ' With no workbook of the user's open, the model needs a worksheet; the preferences do not, and open.
         g_ExcelApplication.ActiveWorkbook.Close(False)
         Command.Execute("EvolverCommand_Model.QL", CommandSource.Ribbon)
         Assert.Equal("This action requires an active worksheet.", l_Context.Shown.Last().Message)
-        Command.Execute("EvolverCommand_GeneralPreferences", CommandSource.Ribbon)
-        Assert.Contains("LegacyTelemetry_IncrementUsageCount", Trace(l_Context.Shown.Last()))
+        Dim l_Shown As New List(Of String)
+        Assert.Null(ClosingWindows(Sub() Command.Execute("EvolverCommand_GeneralPreferences", CommandSource.Ribbon), l_Shown))
+        Assert.Equal({"GeneralPreferencesDialog"}, l_Shown)
+        Assert.Equal(2, l_Context.Shown.Count)
         ' Excel's alerts are given back as they were, also after a failure.
         Assert.True(g_ExcelApplication.DisplayAlerts)
     End Sub

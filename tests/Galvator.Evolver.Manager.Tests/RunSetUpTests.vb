@@ -25,12 +25,26 @@ Public Class RunSetUpTests
         Assert.Equal("Cell to optimize not specified.", Record.Exception(Sub() g_OptimizationRunner.Optimize()).Message)
         Assert.False(g_Context.OptRunInfo.OptimizationInProgress)
         Assert.True(g_ExcelApplication.ScreenUpdating)
-        ' With the goal the model passes; the edition's limits come next, and they read the licence, which is not checked out.
+        ' With the goal the model passes validation and the edition's limits; the run is set up as far as the adjustable
+        ' cells, whose date format the distribution tools' native add-in reads from the cell's COM interface (its stand-in has no such call).
         l_Model.Goal.CellToOptimize = CType(g_ExcelApplication.ActiveSheet, Excel.Worksheet).Range("B1")
         Dim l_Error = Record.Exception(Sub() g_OptimizationRunner.Optimize())
-        Assert.IsType(Of NullReferenceException)(l_Error)
-        Assert.Contains("PreOptimizationValidationWithOptModelInWorkbook", l_Error.StackTrace)
+        Assert.IsType(Of EntryPointNotFoundException)(l_Error)
+        Assert.Contains("InitializeRun", l_Error.StackTrace)
         Assert.Same(l_Model, g_Context.OptRunInfo.ModelInWorkbook)
+        Assert.Equal(OptimizerEngine.GeneticAlgorithm, g_Context.OptRunInfo.RuntimeEngine)
+        Assert.False(g_Context.OptRunInfo.OptimizationInProgress)
+        Assert.True(g_ExcelApplication.ScreenUpdating)
+    End Sub
+
+    <Fact>
+    Public Sub TheStandardAcademicEditionRefusesTheOptQuestEngine()
+        Started(ProductEdition.StandardAcademic)
+        Dim l_Model = ModelWithoutGoal()
+        l_Model.Goal.CellToOptimize = CType(g_ExcelApplication.ActiveSheet, Excel.Worksheet).Range("B1")
+        l_Model.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest
+        Dim l_Error = Record.Exception(Sub() g_OptimizationRunner.Optimize())
+        Assert.StartsWith("This Evolver license does not include the OptQuest optimization algorithm.", l_Error.Message)
         Assert.False(g_Context.OptRunInfo.OptimizationInProgress)
     End Sub
 
