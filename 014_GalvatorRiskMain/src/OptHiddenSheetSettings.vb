@@ -5,7 +5,8 @@ Imports Galvator.DT.XLUtil
 Partial Public Class OptHiddenSheet
 	Public Property Settings_RandomNumberSeedIsAuto() As Boolean
 		Get
-			Return XLRange.CellToBoolean(m_ExcelWorksheet.Range(MODEL_SETTINGS_RANDOM_AUTO_CELL), True)
+			' A new sheet leaves G8 empty (WriteDefaults writes no seed): empty means the automatic seed.
+			Return m_ExcelWorksheet.Range(MODEL_SETTINGS_RANDOM_AUTO_CELL).Value Is Nothing OrElse XLRange.CellToBoolean(m_ExcelWorksheet.Range(MODEL_SETTINGS_RANDOM_AUTO_CELL), True)
 		End Get
 		Set(ByVal value As Boolean)
 			m_ExcelWorksheet.Range(MODEL_SETTINGS_RANDOM_AUTO_CELL).Value = value

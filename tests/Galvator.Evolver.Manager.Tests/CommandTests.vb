@@ -41,13 +41,13 @@ Public Class CommandTests
         Assert.Empty(Answering("EvolverCommand_Settings", Sub(f)
                                                               Control(f, "PalTLPCheckTrials").Checked = True
                                                               Control(f, "PalTextEditTrialsCount").Text = "1234"
-                                                              ' The automatic seed shows as 0 with no item chosen, which OK refuses: the user types one.
-                                                              Control(f, "PalComboEditRandomInitialSeed").EditValue = "17"
+                                                              ' A new model's seed is the automatic one (item 0), which OK keeps.
+                                                              Assert.Equal(0, Control(f, "PalComboEditRandomInitialSeed").SelectedIndex)
                                                           End Sub))
         Dim l_Settings = New OptModelInWorkbook(g_Context, g_ExcelApplication.ActiveWorkbook).OptimizationSettings
         Assert.True(l_Settings.Runtime.TrialCountStoppingCondition)
         Assert.Equal(1234.0, l_Settings.Runtime.TrialCount)
-        Assert.Equal(17, l_Settings.Engine.RandomNumberSeed)
+        Assert.True(l_Settings.Engine.RandomNumberSeedIsAuto)
     End Sub
 
     <Fact>
