@@ -1,83 +1,36 @@
-Imports DevExpress.XtraEditors
-Imports DevExpress.XtraBars
-Imports DevExpress.XtraEditors.Controls
 Imports Galvator.Risk.Main
 Imports Galvator.DT.Core
-Imports Galvator.DT.CoreUI
 Imports System.ComponentModel
 
 ''' <summary>
 ''' Drop-down editor whose popup (PalDistMarkedValuePopupControl) picks the values marked on distribution
-''' graphs; it works as PalDistLegendStatisticsPopupEditor does.
+''' graphs.
 ''' </summary>
 <ToolboxItem(True)>
 Public Class PalDistMarkedValuesPopupEditor
-    Inherits PopupContainerEdit
+    Inherits PalDistPopupEditor(Of PalDistMarkedValuesPopupInfo, PalDistMarkedValuePopupControl)
 
-    Private m_Context As RiskContext
-    Private m_BarManager As BarManager
-    Private m_Info As PalDistMarkedValuesPopupInfo
-    Private m_PopupContainer As PopupContainerControl
-    Private m_PopupControl As PalDistMarkedValuePopupControl
+    Protected Overrides Function NewInfo(p_Context As RiskContext) As PalDistMarkedValuesPopupInfo
+        Return New PalDistMarkedValuesPopupInfo(p_Context)
+    End Function
 
-    Public Sub Initialize(p_Context As RiskContext, p_BarManager As BarManager)
-        m_Context = p_Context
-        m_BarManager = p_BarManager
-        m_Info = New PalDistMarkedValuesPopupInfo(p_Context)
+    Protected Overrides Function NewPopupControl(p_Context As RiskContext) As PalDistMarkedValuePopupControl
+        Return New PalDistMarkedValuePopupControl(p_Context)
+    End Function
+
+    Protected Overrides Sub SetState(p_Control As PalDistMarkedValuePopupControl, p_Info As PalDistMarkedValuesPopupInfo)
+        p_Control.SetState(p_Info)
     End Sub
 
-    Public ReadOnly Property PopupInfo As PalDistMarkedValuesPopupInfo
-        Get
-            Return m_Info
-        End Get
-    End Property
+    Protected Overrides Function GetState(p_Control As PalDistMarkedValuePopupControl, p_Info As PalDistMarkedValuesPopupInfo) As Boolean
+        If Not p_Control.ValidatePopup() Then Return False
+        p_Control.GetState(p_Info)
+        Return True
+    End Function
 
-    Private Sub PalDistMarkedValuesPopupEditor_QueryDisplayText(sender As Object, e As QueryDisplayTextEventArgs) Handles Me.QueryDisplayText
-        e.DisplayText = If(m_Info Is Nothing, "Uninitialized", m_Info.DisplayText)
-    End Sub
-
-    Public Overrides Sub ShowPopup()
-        If m_Info Is Nothing Then Return
-        m_PopupControl = New PalDistMarkedValuePopupControl(m_Context)
-        WinFormUtil.RemoveIconsFromTextEditContextMenu(m_PopupControl, m_BarManager)
-        m_PopupContainer = New PopupContainerControl()
-        m_PopupContainer.Controls.Add(m_PopupControl)
-        Me.Parent.Controls.Add(m_PopupContainer)
-        Me.Properties.PopupControl = m_PopupContainer
-        Me.Properties.PopupSizeable = False
-        Me.Properties.ShowPopupCloseButton = False
-        Me.Properties.ShowPopupShadow = True
-        Me.Properties.PopupFormSize = New System.Drawing.Size(m_PopupControl.Width, m_PopupControl.Height)
-        Me.Properties.PopupFormMinSize = Me.Properties.PopupFormSize
-        m_PopupControl.SetState(m_Info)
-        Dim parentForm = TryCast(Me.FindForm(), GalvatorForm)
-        If parentForm IsNot Nothing Then parentForm.DisplayPopupMask(Sub()
-                                                                      End Sub)
-        DoShowPopup()
-    End Sub
-
-    Protected Overrides Sub ClosePopup(closeMode As PopupCloseMode)
-        Static m_DoingClosePopup As Boolean = False
-        If m_DoingClosePopup Then Return
-        m_DoingClosePopup = True
-        Try
-            If Not Me.IsPopupOpen Then Return
-            If closeMode <> PopupCloseMode.Cancel Then
-                If Not m_PopupControl.ValidatePopup() Then Return
-                m_PopupControl.GetState(m_Info)
-            End If
-            Dim parentForm = TryCast(Me.FindForm(), GalvatorForm)
-            If parentForm IsNot Nothing Then parentForm.HidePopupMask()
-            DoClosePopup(closeMode)
-            Me.Parent.Controls.Remove(m_PopupContainer)
-            m_PopupControl.Dispose()
-            m_PopupControl = Nothing
-            m_PopupContainer.Dispose()
-            m_PopupContainer = Nothing
-        Finally
-            m_DoingClosePopup = False
-        End Try
-    End Sub
+    Protected Overrides Function DisplayText(p_Info As PalDistMarkedValuesPopupInfo) As String
+        Return p_Info.DisplayText
+    End Function
 End Class
 
 ''' <summary>
