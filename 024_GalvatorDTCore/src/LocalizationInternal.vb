@@ -128,7 +128,8 @@ Friend Module LocalizationInternal
                 Return "Risk"
             Case LocalizedStringCategory.Launcher
                 Return "Launcher"
-            Case LocalizedStringCategory.Evolver
+            Case LocalizedStringCategory.Evolver, LocalizedStringCategory.EvolverApplication
+                ' The EvolverApplication keys carry "EvolverApplication_" already; their texts stand under "Evolver_".
                 Return "Evolver"
             Case LocalizedStringCategory.Forms
                 Return "Forms"
@@ -184,7 +185,7 @@ Friend Module LocalizationInternal
             ' The Evolver add-in's own string groups, prefixed the same way.
             Case LocalizedStringCategory.System, LocalizedStringCategory.UserString, LocalizedStringCategory.UserMessage,
                  LocalizedStringCategory.RibbonControlText, LocalizedStringCategory.ErrMessage, LocalizedStringCategory.Manager,
-                 LocalizedStringCategory.EvolverApplication, LocalizedStringCategory.EvolverApplicationError, LocalizedStringCategory.EvolverStrings,
+                 LocalizedStringCategory.EvolverApplicationError, LocalizedStringCategory.EvolverStrings,
                  LocalizedStringCategory.StringCategoryEvolver, LocalizedStringCategory.Manual2, LocalizedStringCategory.UserErrorMessage,
                  LocalizedStringCategory.UIMessagesExceptionString, LocalizedStringCategory.MessageBoxDialog, LocalizedStringCategory.EvLibError,
                  LocalizedStringCategory.TextStrings

@@ -11,11 +11,11 @@ Public Class ExamplesMenu
         Dim toReturn As New GeneralizedMenu(g_Context.CreateStringServer(LocalizedStringCategory.RibbonControlText, "RibbonMenu_Examples"))
 
         'Add the regular examples
-        g_Context.Examples.AppendToExistingMenu(g_Context, PRODUCTNAME & "_" & "EvolverCommand_OpenExampleFile", toReturn, Nothing)
+        g_Context.Examples.AppendToExistingMenu(g_Context, "EvolverCommand_OpenExampleFile", toReturn, Nothing)
 
         'Add the additional examples
         toReturn.AddLocalizedHeading(Nothing, "AdditionalExamples")
-        toReturn.AddLocalizedCommand(Nothing, PRODUCTNAME & "_" & "EvolverCommand_OnlineModelLibrary", "OnlineModelLibrary_Caption", "OnlineModelLibrary_ToolTip", False, True, True, False)
+        toReturn.AddLocalizedCommand(Nothing, "EvolverCommand_OnlineModelLibrary", "OnlineModelLibrary_Caption", "OnlineModelLibrary_ToolTip", False, True, True, False)
 
         Return toReturn
     End Function

@@ -17,7 +17,6 @@ Public Enum OptimizerAnalysisType
 	optTolerance
 	Simulation
 	ExponentialGrowth
-	TargetRecalcAndMonteCarlo
 End Enum
 
 Public Enum OptimizerConstraintEntryMode
@@ -51,7 +50,6 @@ End Enum
 Public Enum OptimizerConstraintType
 	Hard = 2
 	Soft
-	[Default]
 	Effort
 	optEquality
 End Enum
@@ -159,7 +157,6 @@ Public Enum OptimizerSolvingMethod
 	Project
 	Recipe
 	Schedule
-	Permutation
 	GA
 	IAO
 	OptQuestNonlinear

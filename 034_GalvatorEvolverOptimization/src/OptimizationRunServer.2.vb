@@ -223,9 +223,9 @@ Partial Public Class OptimizationRunServer
             End If
             ' Only one case runs, so each branch can count ColNum up from 0 independently.
             Select Case .SolvingMethod
-                ' Permutation and Sum groups both set per-cell bounds. With OptQuest, Sum groups
+                ' Recipe and Budget (Sum) groups both set per-cell bounds. With OptQuest, Sum groups
                 ' also tie each cell to its budget group.
-                Case OptimizerSolvingMethod.Permutation, OptimizerSolvingMethod.Budget
+                Case OptimizerSolvingMethod.Recipe, OptimizerSolvingMethod.Budget
                     For AdjustableCellRangeNum = 0 To .AdjustableCellRanges.Count - 1
                         If Not .AdjustableCellRanges(AdjustableCellRangeNum).Enabled Then
                             Continue For

@@ -39,8 +39,8 @@ Partial Public Class OptimizationRunServer
         ' displayable even when the run did not start from the GUI.
         If m_Context.OptRunInfo.ConstraintSolverMode Then
             Dim constraints As OptConstraints = DirectCast(modelInWorkbook, OptModel).Constraints
-            ' Constraint solver mode needs at least one enabled constraint of the Default type.
-            If constraints.Where(Function(x) x.Enabled AndAlso x.ConstraintType = OptimizerConstraintType.Default).Count = 0 Then
+            ' Constraint solver mode needs at least one enabled hard constraint (the default type).
+            If constraints.Where(Function(x) x.Enabled AndAlso x.ConstraintType = OptimizerConstraintType.Hard).Count = 0 Then
                 Throw New PalDisplayableException(m_Context.ResourceString(LocalizedStringCategory.EvolverApplication,
                 "EvolverApplication_S4502_Message_NoConstraints", Nothing, Nothing, Nothing, Nothing))
             End If

@@ -313,9 +313,9 @@ Partial Public Class OptimizationRunServer
 
         SetUpToWriteToAdjustableCells()
 
-        ' Created for every analysis type except TargetRecalcAndMonteCarlo. It is set after the
-        ' adjustable-cell writer exists.
-        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.TargetRecalcAndMonteCarlo _
+        ' Created for every analysis type but Standard (the efficient frontier, whose run info exists). It is set
+        ' after the adjustable-cell writer exists.
+        If m_Context.OptRunInfo.CurrentOptModel.AnalysisType <> OptimizerAnalysisType.Standard _
         Then m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedItem = New OptEFConstrainedItem(m_Context, m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint)
 
         If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
