@@ -1,9 +1,10 @@
 Imports Microsoft.Office.Interop
 
 ''' <summary>
-''' Optimizations run from the ribbon's commands on the workbook's model, behind the test licence. A run that goes on to
-''' its trials creates its log first (EvLogCreateWVB), whose chromosome list is a SafeArray of structures holding a
-''' SafeArray: Mono aborts the process there, so the runs here are the ones that end before it.
+''' Optimizations run from the ribbon's commands on the workbook's model, behind the test licence. Each run is set up
+''' in full and stops where it creates its log (EvLogCreateWVB): its chromosome list is a SafeArray of structures
+''' holding a SafeArray, which Mono cannot marshal (it aborts the process), so the EvLib8 stand-in has no such entry and
+''' the run ends there with EntryPointNotFoundException, before its first trial.
 ''' </summary>
 Public Class OptimizationRunTests
     Inherits StartedAddin
@@ -27,14 +28,58 @@ Public Class OptimizationRunTests
         Return g_ExcelApplication.ActiveSheet
     End Function
 
+    ''' <summary>The run's end: the log creation's missing entry, shown to the user; no trial ran.</summary>
+    Private Shared Sub StoppedAtTheLog(p_Context As ShowingContext, p_Sheet As Excel.Worksheet)
+        Dim l_Error = Assert.IsType(Of EntryPointNotFoundException)(p_Context.Shown.Single())
+        Assert.Contains("EvLogCreateWVB", l_Error.Message)
+        Assert.Contains("InitializeLog", l_Error.StackTrace)
+        Assert.Equal(0.0, CDbl(p_Sheet.Range("A1").Value))
+        Assert.Equal(0.0, CDbl(p_Sheet.Range("A2").Value))
+        Assert.False(g_Context.OptRunInfo.OptimizationInProgress)
+        Assert.True(g_ExcelApplication.ScreenUpdating)
+    End Sub
+
+    <Fact>
+    Public Sub TheGeneticAlgorithmRunIsSetUpOverThePopulation()
+        Dim l_Context = Started()
+        Dim l_Sheet = Sheet(), l_Model = Model(0, 0)
+        CType(l_Model.Constraints, OptConstraintsInWorkbook).AddHardInSimpleMode_OneSided(l_Sheet.Range("B2"), OptimizerConstraintOperator.LessOrEqual, 12)
+        l_Model.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.GeneticAlgorithm
+        Command.Execute("EvolverCommand_Start", CommandSource.Ribbon)
+        StoppedAtTheLog(l_Context, l_Sheet)
+        ' The population holds one chromosome over A1:A2, the constraint went to the library and the hidden sheet.
+        Assert.Equal(OptimizerEngine.GeneticAlgorithm, g_Context.OptRunInfo.RuntimeEngine)
+        Assert.Equal(2, g_Context.OptRunInfo.NumGenes)
+        Assert.Equal({0.0, 0.0}, g_Context.OptRunInfo.AllAdjustableCells_OriginalValues)
+        Assert.NotEqual(0, g_Context.OptRunInfo.OptimizationSeed)
+        Assert.Equal(1, g_Context.OptRunInfo.AtomicConstraintHardCount)
+    End Sub
+
+    <Fact>
+    Public Sub TheOptQuestRunIsSetUpWithItsRecipeVariables()
+        Dim l_Context = Started()
+        Dim l_Sheet = Sheet(), l_Model = Model(0, 0)
+        CType(l_Model.Constraints, OptConstraintsInWorkbook).AddHardInSimpleMode_OneSided(l_Sheet.Range("B2"), OptimizerConstraintOperator.LessOrEqual, 12)
+        l_Model.OptimizationSettings.Engine.OptimizationEngine = OptimizerEngine.OptQuest
+        Command.Execute("EvolverCommand_Start", CommandSource.Ribbon)
+        StoppedAtTheLog(l_Context, l_Sheet)
+        ' A standard (not efficient frontier) run makes no constrained item and goes on; the recipe cells are
+        ' OptQuest's variables with their bounds.
+        Assert.Equal(OptimizerEngine.OptQuest, g_Context.OptRunInfo.RuntimeEngine)
+        Assert.Equal(2, g_Context.OptRunInfo.OQRecipeBudgetCellCount)
+        Assert.Equal({0.0, 0.0}, g_Context.OptRunInfo.OQRecipeBudgetEffectiveLowerLimits)
+        Assert.Equal({10.0, 10.0}, g_Context.OptRunInfo.OQRecipeBudgetEffectiveUpperLimits)
+    End Sub
+
     <Fact>
     Public Sub TheConstraintSolverSetsUpItsPopulationAndStopsWhenEveryHardConstraintIsAlreadyMet()
         Dim l_Context = Started()
         Dim l_Sheet = Sheet(), l_Model = Model(0, 0)
         CType(l_Model.Constraints, OptConstraintsInWorkbook).AddHardInSimpleMode_OneSided(l_Sheet.Range("B2"), OptimizerConstraintOperator.LessOrEqual, 12)
         Command.Execute("EvolverCommand_ConstraintSolver", CommandSource.Ribbon)
-        ' The set-up reads each adjustable cell's date format from the distribution tools' add-in, defines the
-        ' population's chromosome over A1:A2 and writes the constraint to the hidden sheet; B2 = 0 meets it already.
+        ' The set-up defines the population's chromosome over A1:A2 and writes the constraint to the hidden sheet, then
+        ' finds it met (B2 = 0). The hidden sheet's constraint cells call the Evolver workbook's own worksheet
+        ' functions, which the host does not register, so they read as met whatever B2 is.
         Dim l_Error = Assert.IsType(Of PalDisplayableException)(l_Context.Shown.Single())
         Assert.Contains("AllHardConstraintsMet", l_Error.Message)
         Assert.Contains("InitializeRun", l_Error.StackTrace)
