@@ -580,9 +580,11 @@ short EvPopSetTimerState(int popHandle, short timerOn)
     return 0;
 }
 
-/* Trial logs. A run writes its log with EvLogCreateWVB/EvLogWriteRecordWVB, whose descriptions and records come as
-   SafeArrays, which Mono does not marshal; no log is written here. Asking a log's counts therefore finds no log this
-   library wrote: a missing file gives error 1, any other file error 2, and nothing is counted. */
+/* Trial logs. A run creates its log with EvLogCreateWVB, whose chromosome list is a SafeArray of structures each
+   holding a SafeArray: Mono aborts the process marshalling a filled one, before any call. This library therefore has
+   no EvLogCreateWVB entry (a missing entry fails first, with EntryPointNotFoundException, which the run reports), and
+   no log is written here. Asking a log's counts finds no log this library wrote: a missing file gives error 1, any
+   other file error 2, and nothing is counted. */
 static int log_state(uint16_t **logFileName)
 {
     char path[4096];
