@@ -27,9 +27,11 @@ Public MustInherit Class StartedAddin
 
     ' What the start leaves set up, without its licence check: the application object (the dispatcher reads its
     ' known-workbook refresh) and the Excel interface as they are before their start runs; a user workbook is active.
-    Protected Shared Function Started(Optional p_Edition As ProductEdition = ProductEdition.Professional) As ShowingContext
+    ' Given a folder, the add-in workbook is saved there first: the add-in's program folder (its examples) is that one.
+    Protected Shared Function Started(Optional p_Edition As ProductEdition = ProductEdition.Professional, Optional p_AddinFolder As String = Nothing) As ShowingContext
         UseTestFolderAsSystemDirectory()
         Dim l_Workbook = NewAddinWorkbook()
+        If p_AddinFolder IsNot Nothing Then l_Workbook.SaveAs(IO.Path.Combine(p_AddinFolder, "Evolver.xlsx"))
         l_Workbook.IsAddin = True
         g_DebugLog = New DebugLog(IO.Path.Combine(IO.Path.GetTempPath(), "evolver-manager-tests.log"), LogEnabledState.Disabled)
         g_ExcelApplication = l_Workbook.Application
