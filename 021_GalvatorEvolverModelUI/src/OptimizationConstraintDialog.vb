@@ -782,7 +782,7 @@ Public Class OptimizationConstraintDialog
         ElseIf PalTextEditEFNumValues.Enabled AndAlso (Not PalTextEditEFNumValues.Manager().ValidateInteractive("")) Then
             Return False
         ElseIf DXButtonEditEFTableValues.Enabled AndAlso m_TempEFListedValues.Count = 0 Then
-            Context.DisplayFormError(Me, Context.ResourceString(LocalizedStringCategory.Error, "EvolverApplication_Message_EFInvalidTableValues"), DXButtonEditEFTableValues)
+            Context.DisplayFormError(Me, Context.ResourceString(LocalizedStringCategory.EvolverApplicationError, "EvolverApplication_Message_EFInvalidTableValues"), DXButtonEditEFTableValues)
             Return False
         ElseIf ExcelTextEditEFRange.Enabled AndAlso (Not ExcelTextEditEFRange.Manager().ValidateInteractive("")) Then
             Return False

@@ -1,10 +1,11 @@
-' The settings dialog's combo set-up, which its constructor calls but its files leave out. The engine list is set
+' The settings dialog's control set-up (texts, then combos), which its constructor calls but its files leave out. The engine list is set
 ' per model in SetDialogState.
 Imports Galvator.Evolver.Main
 
 Partial Public Class OptimizationSettingsDialog
 
     Private Sub InitializeControls()
+        LocalizeControls()
         For Each l_Combo In {PalEnumComboTimeUnit, PalEnumComboEFTimeSpanUnit}
             l_Combo.ConfigureEnumItems(AddressOf FormatTimeSpanUnit, OptimizerTimeSpanUnit.Hours, OptimizerTimeSpanUnit.Minutes, OptimizerTimeSpanUnit.Seconds)
         Next
