@@ -5,7 +5,7 @@ Public Class CommandTests
     Inherits StartedAddin
 
     ' B1 = A1 * 2, C1 = A1 + 1; a model stored before: A1 adjusted in 0..10, B1 maximized.
-    Private Shared Function StoredModel() As Excel.Worksheet
+    Friend Shared Function StoredModel() As Excel.Worksheet
         Dim l_Sheet As Excel.Worksheet = g_ExcelApplication.ActiveSheet
         l_Sheet.Range("A1").Value = 1
         l_Sheet.Range("B1").Formula = "=A1*2"
