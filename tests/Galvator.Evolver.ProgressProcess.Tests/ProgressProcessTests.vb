@@ -41,7 +41,7 @@ Public Class ProgressProcessTests
     End Function
 
     <Fact>
-    Public Sub ProgressProcessOpensAndClosesTheWatcherOnTheChannels()
+    Public Sub ProgressProcessOpensTheWatcherWithItsTextsAndClosesItOnTheChannels()
         ' Evolver holds this mutex while it is loaded; here the test's thread holds it.
         Using l_AddinLoaded As New Mutex(True, MutexUtil.EVOLVER_MUTEX_ADDIN_LOADED)
             Dim l_Main = Started()
@@ -54,6 +54,18 @@ Public Class ProgressProcessTests
             Assert.True(WaitFor(Function() Flag(CrossProcessChannels.WatcherInstantiatedInProgressProcessResponseReceived)), s_Failure?.ToString())
             Assert.False(Flag(CrossProcessChannels.StartWatcherWindow))
             Assert.True(WaitFor(AddressOf WatcherShown))
+            ' Its caption and controls show English text, read on the window's thread (a missing string reads as "<key>").
+            Dim l_Window As Form = Application.OpenForms.Cast(Of Form)().First(Function(f) f.GetType().Name = "OptProgressWindowSmall")
+            Dim l_Texts As New List(Of String)
+            Dim l_Add As Action(Of Control) = Sub(c)
+                                                  l_Texts.Add(c.Text)
+                                                  For Each l_Child As Control In c.Controls
+                                                      l_Add(l_Child)
+                                                  Next
+                                              End Sub
+            l_Window.Invoke(Sub() l_Add(l_Window))
+            Assert.Contains("Evolver - Optimization Progress", l_Texts)
+            Assert.Empty(l_Texts.Where(Function(t) Text.RegularExpressions.Regex.IsMatch(t, "<[\w\.]+>")))
 
             ' As the run ends: the window closes and its stopping information is left for Evolver.
             Raise(CrossProcessChannels.CloseProgressWindow)
