@@ -81,7 +81,7 @@ Public Class OptimizationRunTests
         ' finds it met (B2 = 0). The hidden sheet's constraint cells call the Evolver workbook's own worksheet
         ' functions, which the host does not register, so they read as met whatever B2 is.
         Dim l_Error = Assert.IsType(Of PalDisplayableException)(l_Context.Shown.Single())
-        Assert.Contains("AllHardConstraintsMet", l_Error.Message)
+        Assert.Equal("All the hard constraints are met.", l_Error.Message)
         Assert.Contains("InitializeRun", l_Error.StackTrace)
         Assert.Equal(2, g_Context.OptRunInfo.NumGenes)
         Assert.Equal(1, g_Context.OptRunInfo.AtomicConstraintHardCount)
