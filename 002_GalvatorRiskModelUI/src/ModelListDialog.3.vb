@@ -321,11 +321,11 @@ Partial Public Class ModelListDialog
     End Sub
 
     Private Sub ReportActiveWorkbook_Click(sender As Object, e As EventArgs)
-        RaiseEvent GenerateReportRequested(ReportDestinationType.Worksheet)
+        RaiseEvent GenerateReportRequested(ReportDestinationType.Excel)
     End Sub
 
     Private Sub ReportNewWorkbook_Click(sender As Object, e As EventArgs)
-        RaiseEvent GenerateReportRequested(ReportDestinationType.Worksheet)
+        RaiseEvent GenerateReportRequested(ReportDestinationType.Excel)
     End Sub
 
     Private Sub ShowTableSettings()

@@ -101,6 +101,46 @@ Partial Public Class ModelListDialog
         End Select
     End Sub
 
+    ' An output's Category column (captioned Range) names its output range under the dialog's heading type.
+    Private Sub DXGridViewOutputs_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles DXGridViewOutputs.CustomUnboundColumnData
+        If Not e.IsGetData Then Return
+        Dim l_Output As ModelOutput = Context.ModelScan.GetModelOutput(e.ListSourceRowIndex)
+        If l_Output Is Nothing Then Return
+        Select Case e.Column.FieldName
+            Case "Workbook"
+                e.Value = l_Output.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.OnlyWorkbook)
+            Case "Worksheet"
+                e.Value = l_Output.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.OnlyWorksheet)
+            Case "Category"
+                e.Value = l_Output.RangeName(DialogConfiguration.DefaultOutputRangeType)
+            Case "RangeName"
+                e.Value = l_Output.RangeName(HeadingType.RangeNameAsString)
+            Case "Name"
+                e.Value = l_Output.Name
+            Case "Function"
+                e.Value = l_Output.LocalFunction
+        End Select
+    End Sub
+
+    ' A statistic function's Category column holds the kind of statistic (simulation result, six sigma, theoretical ...).
+    Private Sub DXGridViewStatisticFunctions_CustomUnboundColumnData(sender As Object, e As CustomColumnDataEventArgs) Handles DXGridViewStatisticFunctions.CustomUnboundColumnData
+        If Not e.IsGetData Then Return
+        Dim l_StatFunction As ModelStatFunction = Context.ModelScan.GetModelStatFunction(e.ListSourceRowIndex)
+        If l_StatFunction Is Nothing Then Return
+        Select Case e.Column.FieldName
+            Case "Workbook"
+                e.Value = l_StatFunction.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.OnlyWorkbook)
+            Case "Worksheet"
+                e.Value = l_StatFunction.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.OnlyWorksheet)
+            Case "Category"
+                e.Value = EnumText.StatFunctionCategory(Context, l_StatFunction.Category, True)
+            Case "Name"
+                e.Value = l_StatFunction.Name
+            Case "Function"
+                e.Value = l_StatFunction.LocalFunction
+        End Select
+    End Sub
+
     ''' <summary>
     ''' Statistics of an input are shown in its own number format; a statistic function shows its formatted value.
     ''' </summary>

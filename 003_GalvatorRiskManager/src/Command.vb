@@ -269,7 +269,7 @@ Friend Class Command
                 RiskMenuCommands.DisplayWelcomeScreen()
                 RepairRibbon()
             Case "ApplicationCommand_FeatureRequest"
-                g_Context.OpenWebLocation(GalvatorHTTP.ProductFeatureRequest, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.FeatureRequest, False)
                 RepairRibbon()
             Case "ApplicationCommand_LicenseManager"
                 RiskMenuCommands.DisplayLicenseManager()
@@ -617,13 +617,13 @@ Friend Class Command
                 ResourcesMenuCommands.DisplayReadme()
                 RepairRibbon()
             Case "ResourcesCommand_HomePage"
-                g_Context.OpenWebLocation(GalvatorHTTP.ProductHome, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.AtRISK, False)
                 RepairRibbon()
             Case "ResourcesCommand_CustomerCaseStudies"
-                g_Context.OpenWebLocation(GalvatorHTTP.CaseStudyList, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.CustomerCaseStudies, False)
                 RepairRibbon()
             Case "ResourcesCommand_TrainingAndEvents"
-                g_Context.OpenWebLocation(GalvatorHTTP.Training, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.TrainingAndEvents, False)
                 RepairRibbon()
             Case "ResourcesCommand_OnDemandWebinars"
                 g_Context.OpenWebLocation(GalvatorHTTP.Webinars, False)
@@ -632,7 +632,7 @@ Friend Class Command
                 g_Context.OpenWebLocation(GalvatorHTTP.Videos, False)
                 RepairRibbon()
             Case "ResourcesCommand_KnowledgeBase"
-                g_Context.OpenWebLocation(GalvatorHTTP.Knowledgebase, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.SupportKnowledgebase, False)
                 RepairRibbon()
             Case "ResourcesCommand_ContactSupport"
                 g_Context.ContactSupport()

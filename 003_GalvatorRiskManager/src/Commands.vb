@@ -210,7 +210,7 @@ Friend Class WelcomeScreenContentNotification
         ' on this one.
         WebUtil.TryGetWebContentAsync(
             String.Format(
-                WebUtil.GetHTTP(GalvatorHTTP.WelcomeScreenContentVersion,
+                WebUtil.GetHTTP(GalvatorHTTP.WelcomeNewsVersion,
                                 g_Context.Language, False),
                 g_Context.Product.ToString.ToLower(),
                 g_Context.Version.Major()), AddressOf EvaluateContentVersion)

@@ -51,7 +51,7 @@ Public Class ExamplesMenu
 
     Public Shared Sub OpenOnlineModelLibrary()
 
-        Globals.g_Context.OpenWebLocation(DT.Core.GalvatorHTTP.ModelsLibrary, False)
+        Globals.g_Context.OpenWebLocation(DT.Core.GalvatorHTTP.Models, False)
 
         Globals.g_Context.Telemetry.RecordEvent_Examples_OpenWeb()
     End Sub

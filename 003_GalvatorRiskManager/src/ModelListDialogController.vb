@@ -1488,7 +1488,7 @@ Friend Class ModelListDialogController
                 .DevExReport.ReportOutput = p_ReportType
                 .DevExReport.ReportName = MyBase.Form.Text
 
-                If .DevExReport.ReportOutput = ReportDestinationType.Worksheet Then
+                If .DevExReport.ReportOutput = ReportDestinationType.Excel Then
                     ' For a worksheet destination, the query dialog supplies the colour
                     ' scheme, the target workbook and the active-table-only choice. Cancelling
                     ' it abandons the report.

@@ -14,19 +14,19 @@ Public Class ResourcesMenuCommands
     End Sub
 
     Public Shared Sub DisplayGettingStartedGuide()
-        WebUtil.OpenWebLocation(GalvatorHTTP.GUIDE_GETTING_STARTED, g_Context.Language, g_Context.UseTestHelp)
+        WebUtil.OpenWebLocation(GalvatorHTTP.HelpAtRiskGettingStartedGuide, g_Context.Language, g_Context.UseTestHelp)
     End Sub
 
     Public Shared Sub DisplayTransitionGuide()
-        WebUtil.OpenWebLocation(GalvatorHTTP.GUIDE_TRANSITION, g_Context.Language, g_Context.UseTestHelp)
+        WebUtil.OpenWebLocation(GalvatorHTTP.HelpAtRiskTransitionGuide, g_Context.Language, g_Context.UseTestHelp)
     End Sub
 
     Public Shared Sub DisplayInstallationGuide()
-        WebUtil.OpenWebLocation(GalvatorHTTP.GUIDE_INSTALL, g_Context.Language, g_Context.UseTestHelp)
+        WebUtil.OpenWebLocation(GalvatorHTTP.HelpLicenseInstallationGuide, g_Context.Language, g_Context.UseTestHelp)
     End Sub
 
     Public Shared Sub DisplayXDKAutomationGuide()
-        WebUtil.OpenWebLocation(GalvatorHTTP.GUIDE_XDK, g_Context.Language, g_Context.UseTestHelp)
+        WebUtil.OpenWebLocation(GalvatorHTTP.HelpAtRiskAutomationGuide, g_Context.Language, g_Context.UseTestHelp)
     End Sub
 
     Public Shared Sub DisplayXDKHelpFile(p_ForRISKOptimizer As Boolean)

@@ -20,7 +20,7 @@ Public Class UtilityCommands
             DT.XLUtil.ExcelVariableLayout.Rows,
             l_NamesInFirstCell,
             DT.XLUtil.DataExclusionMode.Error,
-            DT.XLUtil.CorrelationCalculationMethod.SimulatedPostCorrelation)
+            DT.XLUtil.CorrelationCalculationMethod.SpearmanRankOrder)
 
         ' The dialog returns False when cancelled, and then no data set or window is built.
         If (Not DataViewerOptionsDialogController.Display(l_Options)) Then Return

@@ -94,7 +94,7 @@ Friend Class WelcomeScreenController
                     Case m_HelpResources(1)
                         ResourcesMenuCommands.DisplayGettingStartedGuide()
                     Case m_HelpResources(2)
-                        Process.Start(WebUtil.GetHTTP(GalvatorHTTP.TechnicalSupport,
+                        Process.Start(WebUtil.GetHTTP(GalvatorHTTP.Support,
                                                       g_Context.Language, False))
                     Case Else
                         ' Any other link text is handed straight to the shell.

@@ -352,7 +352,7 @@ Partial Public Class RiskContext
     Public ReadOnly Property HelpOnlinePath As String
         Get
             ' The address depends on Language and UseTestHelp.
-            Return DT.Core.WebUtil.GetHTTP(DT.Core.GalvatorHTTP.Help, Language, UseTestHelp)
+            Return DT.Core.WebUtil.GetHTTP(DT.Core.GalvatorHTTP.HelpLaunchPage, Language, UseTestHelp)
         End Get
     End Property
 

@@ -52,7 +52,7 @@ Partial Public Class TemplateSheetSettings
     Private Sub ReadProperties(ByVal p_Store As PersistenceStore)
         ' The built-in defaults are a new worksheet as destination and the active workbook.
         ' Key names must match WriteProperties.
-        m_ApplicationType = p_Store.ReadEnum(Of ReportDestinationType)("ApplicationType", Nothing, ReportDestinationType.Worksheet)
+        m_ApplicationType = p_Store.ReadEnum(Of ReportDestinationType)("ApplicationType", Nothing, ReportDestinationType.Excel)
         m_ExcelWorkbookType = p_Store.ReadEnum(Of ReportExcelWorkbookType)("ExcelWorkbookType", Nothing, ReportExcelWorkbookType.ActiveWorkbook)
     End Sub
 

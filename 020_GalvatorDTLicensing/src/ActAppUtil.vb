@@ -49,7 +49,7 @@ Friend Class ActAppUtil
         Dim paramString As String = _
             "-served" & _
             " -comm soap" & _
-            " -commServer " & Core.WebUtil.GetHTTP(Core.GalvatorHTTP.ActivationServer, Core.Language.Current, False) & " "
+            " -commServer " & Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LicensingOperationsServer, Core.Language.Current, False) & " "
         ' The default of -1, and any other count below 1, means no concurrent user count.
         If p_NetworkNumUsers > 0 Then
             paramString &= "-hybrid " & p_NetworkNumUsers & " "
@@ -67,7 +67,7 @@ Friend Class ActAppUtil
             "-return " & _
             p_FulfillmentID & _
             " -comm soap -commServer " & _
-            Core.WebUtil.GetHTTP(Core.GalvatorHTTP.ActivationServer, Core.Language.Current, False)
+            Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LicensingOperationsServer, Core.Language.Current, False)
 
         CallActAppUtil(paramString)
     End Sub
@@ -104,7 +104,7 @@ Friend Class ActAppUtil
         Dim paramString As String = _
             "-served" & _
             " -comm soap" & _
-            " -commServer " & Core.WebUtil.GetHTTP(Core.GalvatorHTTP.ActivationServer, Core.Language.Current, False) & " "
+            " -commServer " & Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LicensingOperationsServer, Core.Language.Current, False) & " "
         If p_NetworkNumUsers > 0 Then
             paramString &= "-hybrid " & p_NetworkNumUsers & " "
         End If
@@ -135,7 +135,7 @@ Friend Class ActAppUtil
             "-return " & _
             p_FulfillmentID & _
             " -comm soap -commServer " & _
-            Core.WebUtil.GetHTTP(Core.GalvatorHTTP.ActivationServer, Core.Language.Current, False) & _
+            Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LicensingOperationsServer, Core.Language.Current, False) & _
             " -gen " & Core.StringUtil.SurroundInQuotes(p_FilePath)
         CallActAppUtil(paramString)
 
@@ -165,7 +165,7 @@ Friend Class ActAppUtil
     ''' </summary>
     ''' <remarks></remarks>
     Public Shared Sub PingGalvatorFlexServer()
-        Dim url As String = Core.WebUtil.GetHTTP(Core.GalvatorHTTP.FlexServer, Core.Language.Current, False)
+        Dim url As String = Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LicensingServiceRoot, Core.Language.Current, False)
 
         Try
             Dim response As String = Nothing
@@ -216,7 +216,7 @@ Friend Class ActAppUtil
 
     Public Shared Sub Repair(ByVal p_FulfillmentID As String)
         Dim paramString As String = _
-            "-repair " & p_FulfillmentID & " -comm soap -commServer " & Core.WebUtil.GetHTTP(Core.GalvatorHTTP.ActivationServer, Core.Language.Current, False)
+            "-repair " & p_FulfillmentID & " -comm soap -commServer " & Core.WebUtil.GetHTTP(Core.GalvatorHTTP.LicensingOperationsServer, Core.Language.Current, False)
         CallActAppUtil(paramString)
     End Sub
 

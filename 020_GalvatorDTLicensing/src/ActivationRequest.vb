@@ -326,7 +326,7 @@ Friend Class ActivationRequest
 
             'ENG-3517 GDPR : 
             ' Do not alter this URL as it's also being used by PDS viewer
-            Dim l_URI As String = WebUtil.GetHTTP(GalvatorHTTP.Portal, Language.English, False).Split("?")(0)
+            Dim l_URI As String = WebUtil.GetHTTP(GalvatorHTTP.LicensingRenewalPortal, Language.English, False).Split("?")(0)
             If Not p_IncludeQueryString Then Return l_URI
 
             ' ENG-4260

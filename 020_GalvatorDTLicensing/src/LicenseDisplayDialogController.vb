@@ -80,7 +80,7 @@ Public Class LicenseDisplayDialogController
             If Not _RetryProductLocking Then
                 ' Only a changed license is refreshed. LicenseSystemNone matches no case, so
                 ' nothing is refreshed for it. If the refresh throws, the error is shown and
-                ' the result falls back to ReselectLicense instead of propagating.
+                ' the result falls back to RestartRequired instead of propagating.
                 If _ProductLockingCancelled Then
                     Try
                         Select Case _LicenseSystem
@@ -98,21 +98,21 @@ Public Class LicenseDisplayDialogController
 
             ' The close mode maps to the caller's status as follows. CloseLicenseSystemChanged
             ' gives ChangeLicenseSystem and takes precedence. CloseLicenseReturned, or a
-            ' failed refresh, gives ReselectLicense. CloseLicenseChanged gives
-            ' SelectLicenseSucceeded. Every other mode, including NormalClose, gives
-            ' LockDongleCancelled.
+            ' failed refresh, gives RestartRequired. CloseLicenseChanged gives
+            ' LicenseChanged. Every other mode, including NormalClose, gives
+            ' LicenseUnchanged.
             If _ChangeLicenseSystem Then
                 Return LicenseDialogReturnStatus.ChangeLicenseSystem
             ElseIf _RetryProductLocking Then
                 g_Context.DisplayAppMessage(g_Context.CommonString(CommonString.LicenseNotAvailable), False)
-                Return LicenseDialogReturnStatus.ReselectLicense
+                Return LicenseDialogReturnStatus.RestartRequired
             Else
                 If _ProductLockingCancelled Then
                     'An unlicensed therefore crippled product is returned
                     p_Context.License?.ReadLicenseInformation()
-                    Return LicenseDialogReturnStatus.SelectLicenseSucceeded
+                    Return LicenseDialogReturnStatus.LicenseChanged
                 Else
-                    Return LicenseDialogReturnStatus.LockDongleCancelled
+                    Return LicenseDialogReturnStatus.LicenseUnchanged
                 End If
             End If
 
@@ -165,7 +165,7 @@ Public Class LicenseDisplayDialogController
         UpdateDialog()
         g_Context.DisplayModalDialog(m_Dialog)
         ' If the dialog ended without any handler setting a code, it is reported as a normal
-        ' close. The caller maps that to LockDongleCancelled.
+        ' close. The caller maps that to LicenseUnchanged.
         If m_DialogReturnCode = ActivationDialogCloseMode.NotClosed Then m_DialogReturnCode = ActivationDialogCloseMode.NormalClose
 
         Return m_DialogReturnCode
@@ -1186,7 +1186,7 @@ Public Class LicenseDisplayDialogController
 
     Private Sub Dialog_DialogClosedByUser() Handles m_Dialog.DialogClosedByUser
         ' A user close always reports NormalClose. The caller maps this to
-        ' LockDongleCancelled.
+        ' LicenseUnchanged.
         m_DialogReturnCode = ActivationDialogCloseMode.NormalClose
 
         m_Dialog.Visible = False

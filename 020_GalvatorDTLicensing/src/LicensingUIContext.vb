@@ -77,7 +77,7 @@ Friend Class LicensingUIContext
             ' Process.Start opens the .htm file through its shell file association.
             Process.Start(l_path)
         Else
-            WebUtil.OpenWebLocation(GalvatorHTTP.ManageLicensesHelp, g_Context.Language, False)
+            WebUtil.OpenWebLocation(GalvatorHTTP.HelpLicenseInstallationGuide, g_Context.Language, False)
         End If
     End Sub
 

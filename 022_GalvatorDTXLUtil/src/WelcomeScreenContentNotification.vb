@@ -72,7 +72,7 @@ Public Class WelcomeScreenContentNotification
                 ' The fetch is asynchronous with a 60000 ms (60 second) timeout. The URL is filled
                 ' with the lower-case product name and the major version.
                 WebUtil.TryGetWebContentAsync(
-                String.Format(WebUtil.GetHTTP(Galvator.DT.Core.GalvatorHTTP.WelcomeScreen, Context.Language, Context.UseTestNews), Context.Product.ToString.ToLower, Context.Version.Major),
+                String.Format(WebUtil.GetHTTP(Galvator.DT.Core.GalvatorHTTP.WelcomeNewsVersion, Context.Language, Context.UseTestNews), Context.Product.ToString.ToLower, Context.Version.Major),
                              AddressOf EvaluateContentVersion, SecurityProtocolType.Tls12, 60000)
                 ' This returns the value from before the fetch, because the callback has not run
                 ' yet. New content is reported by a later UpdateState call.

@@ -168,7 +168,6 @@ End Enum
 Public Enum CorrelationCalculationMethod
   Pearson
   SpearmanRankOrder
-  SimulatedPostCorrelation
 End Enum
 
 Namespace ExcelRangeSelector

@@ -41,13 +41,11 @@ Public Enum GalvatorHTTP
     WelcomeNewsURL
     WelcomeNewsVersion
     WhatsNew
-    ActivationServer
     LearnMoreAtRisk
     LearnMoreEvolver
     WelcomeLeftBanner
     WelcomeRightBanner
     Base
-    Knowledgebase
     WelcomeBannerImage
     WelcomeCarousel2
     WelcomeCarousel3
@@ -56,36 +54,9 @@ Public Enum GalvatorHTTP
     WelcomeCarouselEvolver3
     WelcomeCarouselEvolver4
     WelcomeScreenHTML_OnLine
-    CaseStudies
-    CaseStudyList
-    DTSEndUserLicenseAgreement
-    Evolver_Help
-    FlexServer
-    GUIDE_GETTING_STARTED
-    GUIDE_INSTALL
-    GUIDE_TRANSITION
-    GUIDE_XDK
-    Help
-    Home
-    InstallationGuide
-    ManageLicensesHelp
-    ModelsLibrary
     News
     NewsFeed
     OL8GettingStartedGuide
-    OnlineModelLibrary
-    Portal
-    ProductFeatureRequest
-    ProductHome
-    RISKProfessionalHelp
-    ReleaseNotes
-    SDKGettingStartedGuide
     Store
-    TechnicalSupport
-    Training
-    VideosETraining
-    WebinarsVideoLibrary
-    WelcomeScreen
-    WelcomeScreenContentVersion
     WelcomeScreenHTML
 End Enum

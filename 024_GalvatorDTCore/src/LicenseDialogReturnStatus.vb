@@ -8,7 +8,4 @@ Public Enum LicenseDialogReturnStatus
     LicenseUnchanged
     UserQuit
     RestartRequired
-    LockDongleCancelled
-    ReselectLicense
-    SelectLicenseSucceeded
 End Enum

@@ -114,7 +114,6 @@ Public Enum PackFeature
     SensitivityContributionToVariance
     SensitivityScenarioAnalysis
     SensitivitySpiderGraph
-    SerriadoXDK
     ShowPackSuffixInTitleBarForCoreFloatingPLEorPackFloatingLicense
     ShowSuitePrefixInTitleBar
     SimBrinkScenarioSummary

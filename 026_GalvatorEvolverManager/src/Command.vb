@@ -288,22 +288,22 @@ Friend Class Command
                 ResourcesMenuCommands.DisplayReadme()
                 RepairRibbon()
             Case "ResourcesCommand_HomePage"
-                g_Context.OpenWebLocation(GalvatorHTTP.Home, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.Evolver, False)
                 RepairRibbon()
             Case "ResourcesCommand_CustomerCaseStudies"
-                g_Context.OpenWebLocation(GalvatorHTTP.CaseStudies, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.CustomerCaseStudies, False)
                 RepairRibbon()
             Case "ResourcesCommand_TrainingAndEvents"
                 g_Context.OpenWebLocation(GalvatorHTTP.Webinars, False)
                 RepairRibbon()
             Case "ResourcesCommand_OnDemandWebinars"
-                g_Context.OpenWebLocation(GalvatorHTTP.WebinarsVideoLibrary, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.Webinars, False)
                 RepairRibbon()
             Case "ResourcesCommand_VideoLibrary"
-                g_Context.OpenWebLocation(GalvatorHTTP.VideosETraining, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.Videos, False)
                 RepairRibbon()
             Case "ResourcesCommand_KnowledgeBase"
-                g_Context.OpenWebLocation(GalvatorHTTP.Knowledgebase, False)
+                g_Context.OpenWebLocation(GalvatorHTTP.SupportKnowledgebase, False)
                 RepairRibbon()
             Case "ResourcesCommand_ContactSupport"
                 g_Context.ContactSupport()

@@ -41,7 +41,7 @@ Public Class ExamplesMenu
 
     Public Shared Sub OpenOnlineModelLibrary()
         'open up the Online Model Library
-        g_Context.OpenWebLocation(GalvatorHTTP.OnlineModelLibrary, False)
+        g_Context.OpenWebLocation(GalvatorHTTP.Models, False)
 
         'record the usage
         g_Context.Telemetry.RecordEvent_Examples_OpenWeb()

@@ -20,7 +20,7 @@ Public Class ResourcesMenuCommands
     ''' </summary>
     Public Shared Sub DisplayInstallationGuide()
         'open up the link
-        WebUtil.OpenWebLocation(GalvatorHTTP.InstallationGuide, g_Context.Language, g_Context.UseTestHelp)
+        WebUtil.OpenWebLocation(GalvatorHTTP.HelpLicenseInstallationGuide, g_Context.Language, g_Context.UseTestHelp)
     End Sub
 
     ''' <summary>
@@ -28,7 +28,7 @@ Public Class ResourcesMenuCommands
     ''' </summary>
     Public Shared Sub DisplayXDKAutomationGuide()
         'open up the link
-        WebUtil.OpenWebLocation(GalvatorHTTP.SDKGettingStartedGuide, g_Context.Language, g_Context.UseTestHelp)
+        WebUtil.OpenWebLocation(GalvatorHTTP.HelpEvolverAutomationGuide, g_Context.Language, g_Context.UseTestHelp)
     End Sub
 
 
@@ -50,7 +50,7 @@ Public Class ResourcesMenuCommands
 
 
     Public Shared Sub DisplayEULA()
-        g_Context.OpenWebLocation(GalvatorHTTP.DTSEndUserLicenseAgreement, False)
+        g_Context.OpenWebLocation(GalvatorHTTP.EULA, False)
     End Sub
 
     Public Shared Sub DisplayReadme()

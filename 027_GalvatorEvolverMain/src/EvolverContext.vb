@@ -163,7 +163,7 @@ Public Class EvolverContext
     Public ReadOnly Property HelpOnlinePath As String
         Get
             ' The address depends on the current Language and on UseTestHelp.
-            Return WebUtil.GetHTTP(GalvatorHTTP.Evolver_Help, Language, UseTestHelp)
+            Return WebUtil.GetHTTP(GalvatorHTTP.HelpLaunchPage, Language, UseTestHelp)
         End Get
     End Property
 

@@ -82,7 +82,7 @@ Partial Friend Module Globals
             If g_Context.DebugLog.Enabled Then g_Context.DebugLog.WriteText("About to check an available XDK license")
 
             ' Throws when the automation feature is not licensed, stopping the calling member.
-            If Not g_Context.PackFeatureIsLicensed(PackFeature.SerriadoXDK) Then
+            If Not g_Context.PackFeatureIsLicensed(PackFeature.AtRiskXDK) Then
                 Throw New Exception("License not available to automate @RISK.")
             End If
 

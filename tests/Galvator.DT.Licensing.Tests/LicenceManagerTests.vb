@@ -27,7 +27,7 @@ Public Class LicenceManagerTests
             l_Status = LicenseDisplayDialogController.Display(l_Context, IntPtr.Zero)
         End Using
         Assert.Equal({ClientLicenseAction.Purchase, ClientLicenseAction.ActivateExistingLicense, ClientLicenseAction.SelectLicense}, l_Offered)
-        Assert.Equal(LicenseDialogReturnStatus.LockDongleCancelled, l_Status)
+        Assert.Equal(LicenseDialogReturnStatus.LicenseUnchanged, l_Status)
     End Sub
 
     <Fact>
@@ -46,7 +46,7 @@ Public Class LicenceManagerTests
             Assert.True(l_WizardOpened)
             Assert.Single(l_Script.Messages)
         End Using
-        Assert.Equal(LicenseDialogReturnStatus.LockDongleCancelled, l_Status)
+        Assert.Equal(LicenseDialogReturnStatus.LicenseUnchanged, l_Status)
     End Sub
 
     <Fact>
@@ -56,7 +56,7 @@ Public Class LicenceManagerTests
                                        UiScript.On(Of LicenseDisplayDialog)(Sub(f) f.Close()))
             l_Status = LicenseDisplayDialogController.Display(New TestContext(), IntPtr.Zero)
         End Using
-        Assert.Equal(LicenseDialogReturnStatus.LockDongleCancelled, l_Status)
+        Assert.Equal(LicenseDialogReturnStatus.LicenseUnchanged, l_Status)
     End Sub
 
     <Fact>

@@ -85,7 +85,7 @@ namespace Galvator.PrecisionTree.Tests
             List<string> shown = Closing(() => status = library.DisplayLicenseManager(), out Exception ex);
             Assert.Null(ex);
             Assert.Contains("LicenseDisplayDialog", shown);
-            Assert.Equal(LicenseDialogReturnStatus.LockDongleCancelled, status);
+            Assert.Equal(LicenseDialogReturnStatus.LicenseUnchanged, status);
         }
 
         [Fact]

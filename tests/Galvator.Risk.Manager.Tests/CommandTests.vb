@@ -86,7 +86,7 @@ Public Class CommandTests
                                          If f Is Nothing OrElse Not l_Done.Add(f) Then Return
                                          Dim l_First = l_Done.Count = 1
                                          If Not l_First Then l_Shown.Add(f.GetType().Name)
-                                         Dim l_Button = CType(If(If(l_First, f.Controls.Find(p_Button & "Button", True).Concat(f.Controls.Find("DXButton" & p_Button, True)).FirstOrDefault(), Nothing), f.AcceptButton), IButtonControl)
+                                         Dim l_Button = CType(If(If(l_First, f.Controls.Find(p_Button & "Button", True).Concat(f.Controls.Find("DXButton" & p_Button, True)).Concat(f.Controls.Find("Button" & p_Button, True)).FirstOrDefault(), Nothing), f.AcceptButton), IButtonControl)
                                          ' Answered once the tick has returned, from the window's own message loop, as a user would.
                                          f.BeginInvoke(New Action(Sub()
                                                                       If l_First Then p_Answer(f)
@@ -104,6 +104,20 @@ Public Class CommandTests
         Dim l_Shown As New List(Of String)
         Assert.Null(ClosingWindows(Sub() Command.Execute(p_Command, p_Source), l_Shown))
         Return l_Shown
+    End Function
+
+    ' Runs p_Action, pressing p_Button on each window it shows that has one; gives what p_Action throws.
+    Private Shared Function Pressing(p_Button As String, p_Action As Action) As Exception
+        Using l_Timer As New Timer With {.Interval = 200}
+            AddHandler l_Timer.Tick, Sub()
+                                         For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
+                                             Dim l_Button = CType(f.Controls.Find(p_Button, True).FirstOrDefault(), IButtonControl)
+                                             If l_Button IsNot Nothing Then f.BeginInvoke(New Action(Sub() l_Button.PerformClick()))
+                                         Next
+                                     End Sub
+            l_Timer.Start()
+            Return Record(p_Action)
+        End Using
     End Function
 
     Private Shared Function Control(p_Form As Form, p_Name As String) As Object
@@ -202,6 +216,44 @@ Public Class CommandTests
         ' The interface is Disabled until the licence is held: its updates leave the ribbon alone.
         Assert.Equal(InterfaceMode.Disabled, g_ExcelInterface.UIMode)
         Assert.Equal(0, Ribbon().Refreshes)
+    End Sub
+
+    ' Each template sheet (RiskTemplate_ and a name) is copied under its name, with values in place of its formulas, into
+    ' the workbook the user chooses; Cancel makes no report.
+    <Fact>
+    Public Sub TemplateSheetsOKCopiesEachTemplateSheetWithItsValues()
+        Started()
+        Dim l_Book As Workbook = g_ExcelApplication.ActiveWorkbook
+        Dim l_Template As Worksheet = l_Book.Worksheets.Add()
+        l_Template.Name = "RiskTemplate_Summary"
+        l_Template.Range("B2").Formula = "=1+2"
+        Assert.Contains("TemplateSheetDialog", Shown("RiskCommand_Reports_TemplateSheets"))
+        Assert.Equal(2, l_Book.Worksheets.Count)
+        Assert.Empty(Answering("RiskCommand_Reports_TemplateSheets", Sub(f) Control(f, "DXComboExcelWorkbookType").SelectedIndex = 0))
+        Dim l_Report As Worksheet = l_Book.Worksheets("Summary")
+        Assert.Equal(3.0, l_Report.Range("B2").Value)
+        Assert.False(CBool(l_Report.Range("B2").HasFormula))
+    End Sub
+
+    ' The data viewer's options dialog opens on the selection with the rank-order correlation the command asks for; its
+    ' OK hands the range to the DTOOLS8 XLL's data proxy, which reads it from Excel through the XLL's own C interface
+    ' (no stand-in can), so the failure is shown there.
+    <Fact>
+    Public Sub DataViewerOptionsOpenOnTheSelectionAndOKReachesTheDataProxy()
+        Started()
+        Dim l_Sheet As Worksheet = g_ExcelApplication.ActiveSheet
+        ' Two variables, one a row, as the command lays them out.
+        For i = 1 To 6
+            l_Sheet.Cells(1, 2 + i).Value = i
+            l_Sheet.Cells(2, 2 + i).Value = i * i
+        Next
+        l_Sheet.Range("C1:H2").Select()
+        Dim l_Spearman As Boolean
+        Assert.Equal({"MessageBoxForm"}, Answering("RiskCommand_DataViewer", Sub(f) l_Spearman = Control(f, "OptionSpearmanRanks").Checked))
+        Assert.True(l_Spearman)
+        Dim l_Failure = Pressing("ButtonOK", Sub() UtilityCommands.ShowDataViewer())
+        Assert.IsType(Of EntryPointNotFoundException)(l_Failure)
+        Assert.Contains("MakeDataProxy", l_Failure.Message)
     End Sub
 
     Private Shared Function Ribbon() As RibbonVBA

@@ -32,7 +32,7 @@ Public Class StartTests
         Dim l_Status As LicenseDialogReturnStatus
         Assert.Null(ClosingWindows(Sub() l_Status = l_Library.DisplayLicenseManager(), l_Shown))
         Assert.Contains("LicenseDisplayDialog", l_Shown)
-        Assert.Equal(LicenseDialogReturnStatus.LockDongleCancelled, l_Status)
+        Assert.Equal(LicenseDialogReturnStatus.LicenseUnchanged, l_Status)
     End Sub
 
     <Fact>

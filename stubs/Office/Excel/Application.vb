@@ -131,8 +131,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return "16.0"
             End Get
         End Property
+        ''' <summary>Excel's main window when no host sets one: a hidden form, made when its handle is first asked for.</summary>
+        Private m_MainWindow As System.Windows.Forms.Form
+
         Public ReadOnly Property Hwnd As Integer Implements _Application.Hwnd
             Get
+                If HostWindowHandle = IntPtr.Zero Then
+                    m_MainWindow = New System.Windows.Forms.Form With {.Text = Caption, .ShowInTaskbar = False}
+                    HostWindowHandle = m_MainWindow.Handle
+                End If
                 Return HostWindowHandle.ToInt32()
             End Get
         End Property
