@@ -69,4 +69,22 @@ Public Class CommandTests
         Assert.True(g_ExcelApplication.DisplayAlerts)
     End Sub
 
+    ' The help menu as Risk's: each guide and web link reaches the browser with its address, and this machine's failure to
+    ' open one is what is shown. The code holds no address for the Evolver getting started guide: that one is refused.
+    <Fact>
+    Public Sub HelpMenuCommandsHandTheirAddressesToTheBrowser()
+        Dim l_Context = Started()
+        Dim l_NoBrowser = Record.Exception(Sub() Process.Start(WebUtil.GetHTTP(GalvatorHTTP.GalvatorHomePage))).GetType()
+        For Each c In {"ResourcesCommand_ShowHelp", "ResourcesCommand_InstallationGuide", "ResourcesCommand_ShowAutomationGuide", "ResourcesCommand_HomePage",
+                       "ResourcesCommand_CustomerCaseStudies", "ResourcesCommand_OnDemandWebinars", "ResourcesCommand_VideoLibrary",
+                       "ResourcesCommand_KnowledgeBase", "EvolverCommand_OnlineModelLibrary"}
+            Dim l_Before = l_Context.Shown.Count
+            Command.Execute(c, CommandSource.Ribbon)
+            Assert.Equal(c & ": " & l_NoBrowser.Name, c & ": " & l_Context.Shown(l_Before).GetType().Name)
+        Next
+        Dim l_Count = l_Context.Shown.Count
+        Command.Execute("ResourcesCommand_ShowGettingStartedGuide", CommandSource.Ribbon)
+        Assert.IsType(Of ArgumentOutOfRangeException)(l_Context.Shown(l_Count))
+    End Sub
+
 End Class

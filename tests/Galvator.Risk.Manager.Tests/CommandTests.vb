@@ -256,6 +256,63 @@ Public Class CommandTests
         Assert.Contains("MakeDataProxy", l_Failure.Message)
     End Sub
 
+    ' The licence manager, from the menu and from the licence notification, opens on the refused licence; closed, the
+    ' licence is unchanged: nothing else is shown and the ribbon is refreshed once.
+    <Fact>
+    Public Sub LicenceManagerClosedLeavesTheLicenceUnchanged()
+        Started()
+        Assert.Equal({"LicenseDisplayDialog"}, Shown("ApplicationCommand_LicenseManager"))
+        Assert.Equal(1, Ribbon().Refreshes)
+        Assert.Equal({"LicenseDisplayDialog"}, Shown("NotificationCommand.0"))
+    End Sub
+
+    ' The help menu's guides and web links (and the examples' online model library) each reach the browser with their
+    ' address; this machine has no program to open an address, and that failure of the platform is what the user sees.
+    <Fact>
+    Public Sub HelpMenuCommandsHandTheirAddressesToTheBrowser()
+        Started()
+        Dim l_NoBrowser = Record(Sub() Process.Start(WebUtil.GetHTTP(GalvatorHTTP.GalvatorHomePage))).Message
+        For Each c In {"ResourcesCommand_ShowHelp", "ResourcesCommand_ShowGettingStartedGuide", "ResourcesCommand_InstallationGuide",
+                       "ResourcesCommand_ShowAutomationGuide", "ResourcesCommand_HomePage", "ResourcesCommand_CustomerCaseStudies",
+                       "ResourcesCommand_TrainingAndEvents", "ResourcesCommand_KnowledgeBase", "RiskCommand_OnlineModelLibrary"}
+            Assert.Equal(c & ": " & l_NoBrowser, c & ": " & Messages(c).Single().Split({vbLf}, StringSplitOptions.None).Last())
+        Next
+        ' The test help switch answers with the address of the help system it switched to (and is switched back after).
+        Dim l_Test = g_Context.UseTestHelp
+        Assert.StartsWith("The root path of the help system has been switched to " & If(l_Test, WebUtil.HELP_SYSTEM_ROOT_PRODUCTION, WebUtil.HELP_SYSTEM_ROOT_TEST),
+                          Messages("ApplicationCommand_ToggleUseTestHelp").Single())
+        Assert.StartsWith("The root path of the help system has been switched to " & If(l_Test, WebUtil.HELP_SYSTEM_ROOT_TEST, WebUtil.HELP_SYSTEM_ROOT_PRODUCTION),
+                          Messages("ApplicationCommand_ToggleUseTestHelp").Single())
+    End Sub
+
+    ' Runs the command as the ribbon sends it, closing every window; gives the text of the messages shown (Mono's message
+    ' box keeps it in its msgbox_text field).
+    Private Shared Function Messages(p_Command As String) As List(Of String)
+        Dim l_Texts As New List(Of String)
+        Using l_Timer As New Timer With {.Interval = 200}
+            AddHandler l_Timer.Tick, Sub()
+                                         For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
+                                             Dim l_Field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                             l_Texts.Add(If(l_Field Is Nothing, f.GetType().Name, CStr(l_Field.GetValue(f))))
+                                             f.Close()
+                                         Next
+                                     End Sub
+            l_Timer.Start()
+            Command.Execute(p_Command, CommandSource.Ribbon)
+        End Using
+        Return l_Texts
+    End Function
+
+    ' A window the add-in shows modeless is owned by Excel's main window (the stand-in's hidden one).
+    <Fact>
+    Public Sub ChatbotWindowOpensOwnedByExcelsMainWindow()
+        Started()
+        Assert.Empty(Shown("CydavioCommand_AIChatbot"))
+        Dim l_Window = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Visible AndAlso f.Text.EndsWith("AI Chatbot"))
+        Assert.Equal(New IntPtr(g_ExcelApplication.Hwnd), l_Window.Owner.Handle)
+        l_Window.Hide()
+    End Sub
+
     Private Shared Function Ribbon() As RibbonVBA
         Return CType(GetType(Galvator.DT.XLUtil.RibbonController).GetField("m_VBAController", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(g_ExcelInterface.Ribbon), RibbonVBA)
     End Function

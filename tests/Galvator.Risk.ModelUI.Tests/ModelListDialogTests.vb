@@ -21,4 +21,105 @@ Public Class ModelListDialogTests
         End Using
     End Sub
 
+    ' An output and a statistic function as a model scan hands them to the window (the scan itself needs the XLL).
+    Private Class ScannedOutput
+        Inherits ModelOutput
+        Public Sub New(p_Context As RiskContext, p_Cell As Microsoft.Office.Interop.Excel.Range)
+            MyBase.New(p_Context)
+            Cell = p_Cell
+        End Sub
+        Public Overrides ReadOnly Property Cell As Microsoft.Office.Interop.Excel.Range
+        Public Overrides ReadOnly Property Name(Optional p_ReplaceBlankNamesWithCellAddress As Boolean = True) As String
+            Get
+                Return "Profit"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property LocalFunction As String
+            Get
+                Return "RiskOutput(""Profit"",""Results"",1)"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property RangeName(p_HeadingType As HeadingType) As String
+            Get
+                Return p_HeadingType.ToString()
+            End Get
+        End Property
+        Public Overrides ReadOnly Property ExcelCellAddressDisplayText(p_Qualification As DT.XLUtil.ExcelCellAddressQualification) As String
+            Get
+                Return If(p_Qualification = DT.XLUtil.ExcelCellAddressQualification.OnlyWorksheet, Cell.Worksheet.Name, Cell.Address)
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FormulaSegment As DT.XLUtil.TextSegment
+        Public Overrides ReadOnly Property RangeIndex As Integer
+        Public Overrides ReadOnly Property Units As String
+        Public Overrides ReadOnly Property UseDateFormatting As Boolean
+        Public Overrides ReadOnly Property DefaultNameInUse As Boolean
+    End Class
+
+    Private Class ScannedStatFunction
+        Inherits ModelStatFunction
+        Public Sub New(p_Context As RiskContext, p_Cell As Microsoft.Office.Interop.Excel.Range)
+            MyBase.New(p_Context, StatFunctionCategory.Theoretical, p_Cell)
+        End Sub
+        Public Overrides ReadOnly Property LocalFunction As String
+            Get
+                Return "RiskTheoMean(A1)"
+            End Get
+        End Property
+        Default Public Overrides ReadOnly Property ExcelCellAddressDisplayText(p_Qualification As DT.XLUtil.ExcelCellAddressQualification) As String
+            Get
+                Return If(p_Qualification = DT.XLUtil.ExcelCellAddressQualification.OnlyWorksheet, Cell.Worksheet.Name, Cell.Address)
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FormulaSegment As DT.XLUtil.TextSegment
+        Public Overrides ReadOnly Property TargetName(Optional p_ReplaceBlankNamesWithCellAddress As Boolean = True) As String
+            Get
+                Return "A1"
+            End Get
+        End Property
+        Public Overrides ReadOnly Property TargetCell As Microsoft.Office.Interop.Excel.Range
+        Protected Overrides ReadOnly Property RiskFunction As DT.ParseExcelFormula.ParsedExcelFormula.RiskFunction
+        Public Overrides ReadOnly Property TargetIsMultiple As Boolean
+    End Class
+
+    ' The outputs and statistic functions tables show each item's place, range or kind, and formula, as the inputs
+    ' table shows its inputs.
+    <Fact>
+    Public Sub OutputAndStatisticFunctionTablesShowTheScannedItems()
+        Dim l_Context = NewRiskContext()
+        Dim l_Sheet As Microsoft.Office.Interop.Excel.Worksheet = l_Context.ExcelApplication.Workbooks.Add().Worksheets(1)
+        Dim l_Scan = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ModelScan)), ModelScan)
+        Dim l_Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        GetType(ModelScan).GetField("m_Outputs", l_Flags).SetValue(l_Scan, New List(Of ModelOutput) From {New ScannedOutput(l_Context, l_Sheet.Range("B2"))})
+        GetType(ModelScan).GetField("m_StatFunctions", l_Flags).SetValue(l_Scan, New List(Of ModelStatFunction) From {New ScannedStatFunction(l_Context, l_Sheet.Range("C3"))})
+        GetType(RiskContext).GetField("m_ModelScan", l_Flags).SetValue(l_Context, l_Scan)
+        Using l_Dialog As New ModelListDialog(l_Context)
+            ' The tables' fields as the controller gives them.
+            Dim l_Fields = Function(p_Name As String, p_Types As RiskFieldCommonType())
+                               Dim l_Collection As New RiskFieldInfoCollection(p_Name, p_Name)
+                               For Each t In p_Types
+                                   l_Collection.Add(New RiskFieldInfo(l_Context, t))
+                               Next
+                               Return l_Collection
+                           End Function
+            Dim l_Common = {RiskFieldCommonType.Workbook, RiskFieldCommonType.Worksheet, RiskFieldCommonType.Category, RiskFieldCommonType.Name, RiskFieldCommonType.RangeName, RiskFieldCommonType.Function}
+            With l_Dialog.DialogConfiguration
+                .DefaultOutputRangeType = HeadingType.ColumnHeading
+                .InputFields = l_Fields("Inputs", l_Common)
+                .OutputFields = l_Fields("Outputs", l_Common)
+                .StatisticFunctionFields = l_Fields("StatisticFunctions", l_Common)
+                .CorrelationFields = l_Fields("Correlations", l_Common)
+            End With
+            Dim l_Value = Function(p_View As DevExpress.XtraGrid.Views.Grid.GridView, p_Field As String)
+                              p_View.Columns.AddField(p_Field).Visible = True
+                              DT.CoreUI.DXGridUtil.AttachUnboundSource(p_View, 1)
+                              Return p_View.GetListSourceRowCellValue(0, p_Field)
+                          End Function
+            Assert.Equal({"Sheet1", "ColumnHeading", "RangeNameAsString", "Profit", "RiskOutput(""Profit"",""Results"",1)"},
+                         {"Worksheet", "Category", "RangeName", "Name", "Function"}.Select(Function(f) l_Value(l_Dialog.DXGridViewOutputs, f)))
+            Assert.Equal({"Sheet1", EnumText.StatFunctionCategory(l_Context, StatFunctionCategory.Theoretical, True), "RiskTheoMean(A1)"},
+                         {"Worksheet", "Category", "Function"}.Select(Function(f) l_Value(l_Dialog.DXGridViewStatisticFunctions, f)))
+        End Using
+    End Sub
+
 End Class

@@ -63,6 +63,15 @@ Public Class XDKTests
         Assert.IsType(Of InvalidOperationException)(Record.Exception(Function() m_Library.Initialize(Addin.g_Application)))
     End Sub
 
+    ' Behind the refused checkout (a test licence): a Professional licence automates Risk only with the developer pack.
+    <Fact>
+    Public Sub AProfessionalLicenceAutomatesRiskWithTheDeveloperPack()
+        AddinTestLicense.Attach(Addin.g_Context, ProductEdition.Professional, ProductPermissions.OptimizationPack)
+        Assert.Contains("License not available to automate", Record.Exception(Function() m_Root.Simulation).Message)
+        AddinTestLicense.Attach(Addin.g_Context, ProductEdition.Professional, ProductPermissions.DeveloperPack)
+        Assert.IsType(Of XDK.RiskSimulation)(m_Root.Simulation)
+    End Sub
+
     <Fact>
     Public Sub SimulationSettingsAreTheAddinsOwn()
         Dim l_Settings = New XDK.RiskSimulation().Settings

@@ -9,9 +9,12 @@ Friend Class AddinTestLicense
         MyBase.New(Nothing)
     End Sub
 
-    Public Shared Sub Attach(p_Context As Galvator.DT.XLUtil.AddinContext, p_Edition As Galvator.DT.Core.ProductEdition)
+    ''' <summary>p_Permissions are the product permissions a checkout reads from the licence (its packs and limits).</summary>
+    Public Shared Sub Attach(p_Context As Galvator.DT.XLUtil.AddinContext, p_Edition As Galvator.DT.Core.ProductEdition,
+                             Optional p_Permissions As Galvator.DT.Core.ProductPermissions = Nothing)
         Dim l_License = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(AddinTestLicense)), AddinTestLicense)
         l_License.m_TestEdition = p_Edition
+        GetType(Galvator.DT.XLUtil.AddinLicense).GetField("m_ProductPermissions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(l_License, p_Permissions)
         p_Context.AttachLicense(l_License)
     End Sub
 
