@@ -43,30 +43,6 @@ Public Enum AutomaticGraphColor
     GanttTaskProbabilisticMarkers
     GanttDependencyLineOriginal
     GanttDependencyLineIteration
-    OriginalTask
-    OriginalSummaryTask
-    IterationTask
-    IterationSummaryTask
-    SimulationTask
-    SimulationSummaryTask
-    DefaultTask
-    DefaultSummaryTask
-    OriginalBaselineOverIteration
-    OriginalBaselineOverSimulation
-    GanttOriginalTasksProcessingColor
-    GanttOriginalTasksProcessedColor
-    GanttOriginalTasksDelayedColor
-    GanttOriginalTasksNotStartedColor
-    GanttOriginalTasksDeletedColor
-    GanttAddedDuringCurrentIterationTasksProcessingColor
-    GanttAddedDuringCurrentIterationTasksProcessedColor
-    GanttAddedDuringCurrentIterationTasksDelayedColor
-    GanttAddedDuringCurrentIterationTasksNotStartedColor
-    GanttAddedDuringCurrentIterationTasksDeletedColor
-    GanttAddedDuringEarlierIterationTasksProcessingColor
-    GanttAddedDuringEarlierIterationTasksProcessedColor
-    GanttAddedDuringEarlierIterationTasksDelayedColor
-    GanttAddedDuringEarlierIterationTasksNotStartedColor
 End Enum
 
 ''' <summary>

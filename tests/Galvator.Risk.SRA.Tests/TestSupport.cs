@@ -42,6 +42,8 @@ static class TestSupport
         app.HostWindowHandle = mainWindow.Handle;
         // As the Risk add-in's start does: the utility macro sheet that formula translation runs on.
         p_Context.ConfigureExcel4UtilityMacroSheet(p_Context.AddinWorkbook);
+        // ... and its simulation manager: the simulation settings the Gantt window reads.
+        p_Context.SimulationSettings = new SimulationSettings(p_Context, (Excel.Workbook)null);
         foreach (string macro in new[] { "Risk.xlam!SetupSRACalculatorMacroName", "Risk.xlam!RemoveSRACalculatorMacroName" })
             app.RegisterMacro(macro, a => null);
         // As the Risk manager's NewWorkbook handler: a new workbook becomes a known workbook; the user works in one.
@@ -58,6 +60,9 @@ static class TestSupport
         var shown = new List<string>();
         Xunit.Assert.Null(AnsweringDialogs(() => Xunit.Assert.True(p_SRA.ImportSchedule()), shown,
             d => { p_Answer?.Invoke(Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name == d)); return true; }));
+        // As the Risk manager does after each command: the workbook the import made becomes a known workbook.
+        List<RiskWorkbook> dead = null;
+        p_Context.KnownWorkbooks.Update(false, ref dead);
         return shown;
     }
 

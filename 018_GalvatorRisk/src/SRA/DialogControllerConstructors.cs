@@ -114,6 +114,8 @@ namespace Galvator.Risk.SRA
             m_View.GetTaskStatistics += Form_GetTaskStatistics;
             m_View.DisplayGanttChartOptions += Form_DisplayGanttChartOptions;
             m_View.DisplayExportGanttChart += Form_DisplayExportGanttChart;
+            // The window opens on the schedule's tasks; a probabilistic chart without simulation results ends here with the message.
+            UpdateDataSource();
         }
     }
 }

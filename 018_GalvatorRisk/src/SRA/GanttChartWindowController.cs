@@ -91,7 +91,7 @@ namespace Galvator.Risk.SRA
                 {
                     if (GanttChartMode != GanttChartMode.Probabilistic)
                     {
-                        return GanttChartState.Standard;
+                        return GanttChartState.StandardIteration;
                     }
                     else
                     {
@@ -240,7 +240,7 @@ namespace Galvator.Risk.SRA
 
             // A reload is forced in probabilistic or Standard state; the manual deterministic
             // states keep their cached data.
-            bool bForceData = (GanttChartMode == GanttChartMode.Probabilistic || GanttChartState == GanttChartState.Standard);
+            bool bForceData = (GanttChartMode == GanttChartMode.Probabilistic || GanttChartState == GanttChartState.StandardIteration);
             if (p_UseLastCompletedSimulation == true)
             {
                 // Only the first switch to the last simulation remembers the earlier index, so

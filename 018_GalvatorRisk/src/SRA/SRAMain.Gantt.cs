@@ -18,11 +18,11 @@ namespace Galvator.Risk.SRA
         internal const int OPAQUE_ALPHA = 255;
 
         static readonly AutomaticGraphColor[] s_AllColors = {
-            AutomaticGraphColor.GanttOriginalTasksProcessingColor, AutomaticGraphColor.GanttOriginalTasksProcessedColor, AutomaticGraphColor.GanttOriginalTasksDelayedColor,
-            AutomaticGraphColor.GanttOriginalTasksNotStartedColor, AutomaticGraphColor.GanttOriginalTasksDeletedColor, AutomaticGraphColor.GanttAddedDuringCurrentIterationTasksProcessingColor,
-            AutomaticGraphColor.GanttAddedDuringCurrentIterationTasksProcessedColor, AutomaticGraphColor.GanttAddedDuringCurrentIterationTasksDelayedColor, AutomaticGraphColor.GanttAddedDuringCurrentIterationTasksNotStartedColor,
-            AutomaticGraphColor.GanttAddedDuringCurrentIterationTasksDeletedColor, AutomaticGraphColor.GanttAddedDuringEarlierIterationTasksProcessingColor, AutomaticGraphColor.GanttAddedDuringEarlierIterationTasksProcessedColor,
-            AutomaticGraphColor.GanttAddedDuringEarlierIterationTasksDelayedColor, AutomaticGraphColor.GanttAddedDuringEarlierIterationTasksNotStartedColor
+            AutomaticGraphColor.GanttSummaryTaskStandardOriginal, AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal, AutomaticGraphColor.GanttSummaryTaskStandardIteration,
+            AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration, AutomaticGraphColor.GanttTaskStandardOriginal, AutomaticGraphColor.GanttTaskProbabilisticOriginal,
+            AutomaticGraphColor.GanttTaskStandardIteration, AutomaticGraphColor.GanttTaskProbabilisticIteration, AutomaticGraphColor.GanttTaskBaselineOriginal,
+            AutomaticGraphColor.GanttTaskProbabilisticBar, AutomaticGraphColor.GanttTaskProbabilisticTails, AutomaticGraphColor.GanttTaskProbabilisticMarkers,
+            AutomaticGraphColor.GanttDependencyLineOriginal, AutomaticGraphColor.GanttDependencyLineIteration
         };
 
         SRAMain m_SRAMain;

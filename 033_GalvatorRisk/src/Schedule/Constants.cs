@@ -217,9 +217,12 @@ namespace Galvator.Risk.Schedule
         /// </summary>
         ProbabilisticIteration,
 
-        // The chart states the SRA layer's (018) Gantt control and windows switch between.
-        Original, Iteration, Defaults, Simulation, Standard, Normal, Probabilistic, ProbabilisticWithBaseline,
-        IterationSelected, StandardManual, ProbabilisticManual
+        // The same four states under the names the SRA layer's (018) Gantt control, window and export dialog use.
+        Original = StandardOriginal, Standard = StandardOriginal, Normal = StandardOriginal, StandardManual = StandardOriginal,
+        Iteration = StandardIteration,
+        Simulation = ProbabilisticOriginal, Probabilistic = ProbabilisticOriginal, ProbabilisticWithBaseline = ProbabilisticOriginal,
+        ProbabilisticManual = ProbabilisticOriginal,
+        Defaults = ProbabilisticIteration, IterationSelected = ProbabilisticIteration
     };
 
     /// <summary>

@@ -127,6 +127,25 @@ namespace DevExpress.XtraGantt
         protected override void OnLayout(LayoutEventArgs e) { base.OnLayout(e); PlaceScrollBar(); }
         /// <summary>A Gantt chart prints as a picture (task list and timeline), not as a table.</summary>
         public override DevExpress.XtraPrinting.PrintableTable GetPrintTable() => null;
+        /// <summary>The printed picture: the task list and the timeline over the print dates (OptionsPrint's, else the tasks'
+        /// days), at least 40 pixels a day.</summary>
+        public override Image GetPrintImage()
+        {
+            int ci = ChartColumnIndex;
+            if (ci < 0) return base.GetPrintImage();
+            var old = (Width, Dock, rangeSet, visibleStart, visibleFinish);
+            var a = OptionsPrint.ChartStartDate ?? TasksMinDate.Date;
+            var b = OptionsPrint.ChartFinishDate ?? TasksMaxDate.Date.AddDays(1);
+            try
+            {
+                // undocked for the picture, so that the parent's layout leaves the printed size alone
+                Dock = DockStyle.None;
+                SetChartVisibleRange(a, b);
+                Width += Math.Max(0, (int)Math.Ceiling((b - a).TotalDays * 40) - Dgv.Columns[ci].Width);
+                return base.GetPrintImage();
+            }
+            finally { Width = old.Width; Dock = old.Dock; rangeSet = old.rangeSet; visibleStart = old.visibleStart; visibleFinish = old.visibleFinish; }
+        }
         internal override IEnumerable<DataGridViewColumn> ExtraColumns() { yield return new DataGridViewTextBoxColumn { Tag = ChartTag, HeaderText = "", ReadOnly = true, SortMode = DataGridViewColumnSortMode.NotSortable, Resizable = DataGridViewTriState.False, MinimumWidth = 50 }; }
         internal override void AfterColumnsBuilt() => FitChartColumn();
         int ChartColumnIndex { get { for (int i = 0; i < Dgv.Columns.Count; i++) if (Equals(Dgv.Columns[i].Tag, ChartTag)) return i; return -1; } }

@@ -410,7 +410,9 @@ namespace DevExpress.XtraReports.UI
                 case XRFieldEmbeddableControl l: DrawText(l, r); break;
                 case XRPictureBox p: DrawPicture(p.Image, p.Sizing, r); break;
                 case WinControlContainer wc when wc.WinControl is IPrintable pr:
-                    using (var pic = pr.GetPrintImage()) if (pic != null) DrawPicture(pic, ImageSizeMode.ZoomImage, r);
+                    // a control's picture wider than the page is zoomed to the page's printable width
+                    var fit = new RectangleF(r.X, r.Y, Math.Max(1f, Math.Min(r.Width, report.UsableWidth / originK - r.X)), r.Height);
+                    using (var pic = pr.GetPrintImage()) if (pic != null) DrawPicture(pic, ImageSizeMode.ZoomImage, fit);
                     break;
                 case WinControlContainer wc when wc.WinControl != null:
                     var ctl = wc.WinControl;

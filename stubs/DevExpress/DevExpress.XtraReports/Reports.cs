@@ -189,7 +189,13 @@ namespace DevExpress.XtraReports.UI
     /// <summary>Hosts a WinForms control; its picture is taken when the report is laid out.</summary>
     public class WinControlContainer : XRControl
     {
-        public Control WinControl { get; set; }
+        Control winControl;
+        /// <summary>The hosted control; the container takes its size (screen pixels in report units).</summary>
+        public Control WinControl
+        {
+            get => winControl;
+            set { winControl = value; if (value != null) { float k = (RootReport?.Dpi ?? 100f) / 96f; SizeF = new SizeF(value.Width * k, value.Height * k); } }
+        }
         public WinControlDrawMethod DrawMethod { get; set; }
         public WinControlPrintMode PrintMode { get; set; }
     }

@@ -920,9 +920,9 @@ namespace Galvator.Risk.SRA.Controls
         case GanttChartState.Original:
 
           // Set colors
-          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalSummaryTask);
-          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalTask);
-          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalTask);
+          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardOriginal);
+          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardOriginal);
+          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardOriginal);
           DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineOriginal);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
@@ -935,14 +935,14 @@ namespace Galvator.Risk.SRA.Controls
         case GanttChartState.Iteration:
 
           // Set colors
-          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.IterationSummaryTask);
-          DXGantt.Appearance.SummaryTask.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverIteration);
+          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardIteration);
+          DXGantt.Appearance.SummaryTask.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskBaselineOriginal);
 
-          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.IterationTask);
-          DXGantt.Appearance.Task.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverIteration);
+          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardIteration);
+          DXGantt.Appearance.Task.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskBaselineOriginal);
 
-          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.IterationTask);
-          DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverIteration);
+          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardIteration);
+          DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskBaselineOriginal);
           DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineIteration);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
@@ -958,14 +958,14 @@ namespace Galvator.Risk.SRA.Controls
         case GanttChartState.Defaults:
 
           // Set colors
-          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.DefaultSummaryTask);
-          DXGantt.Appearance.SummaryTask.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
+          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration);
+          DXGantt.Appearance.SummaryTask.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar);
 
-          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.DefaultTask);
-          DXGantt.Appearance.Task.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
+          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticIteration);
+          DXGantt.Appearance.Task.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar);
 
-          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.DefaultTask);
-          DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
+          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticIteration);
+          DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar);
           DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineIteration);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
@@ -981,14 +981,14 @@ namespace Galvator.Risk.SRA.Controls
         case GanttChartState.Simulation:
 
           // Set colors
-          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.SimulationSummaryTask);
-          DXGantt.Appearance.SummaryTask.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
+          DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal);
+          DXGantt.Appearance.SummaryTask.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar);
 
-          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.SimulationTask);
-          DXGantt.Appearance.Task.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
+          DXGantt.Appearance.Task.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticOriginal);
+          DXGantt.Appearance.Task.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar);
 
-          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.SimulationTask);
-          DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation);
+          DXGantt.Appearance.Milestone.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticOriginal);
+          DXGantt.Appearance.Milestone.BaselineColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar);
           DXGantt.Appearance.Dependency.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttDependencyLineOriginal);
 
           DXGantt.AppearancePrint.SummaryTask.BackColor = DXGantt.Appearance.SummaryTask.BackColor;
@@ -1620,7 +1620,7 @@ namespace Galvator.Risk.SRA.Controls
             int iMidPoint = ((p_Bounds.Width + 1)/2);
             DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X, p_Bounds.Y, iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticTails));
 
-            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X + iMidPoint, p_Bounds.Y, p_Bounds.Width - iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation));
+            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X + iMidPoint, p_Bounds.Y, p_Bounds.Width - iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar));
           }
           break;
 
@@ -1628,7 +1628,7 @@ namespace Galvator.Risk.SRA.Controls
           // Right tail
           {
             int iMidPoint = ((p_Bounds.Width)/2);
-            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X, p_Bounds.Y, iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.OriginalBaselineOverSimulation));
+            DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X, p_Bounds.Y, iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticBar));
 
             DrawSkinElement(p_Cache, GanttControlSkins.SkinTaskBaseline, new RectangleF(p_Bounds.X + iMidPoint, p_Bounds.Y, p_Bounds.Width - iMidPoint, p_Bounds.Height), m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticTails));
           }
@@ -1957,19 +1957,19 @@ namespace Galvator.Risk.SRA.Controls
       switch (m_ChartState)
       {
         case GanttChartState.Original:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalSummaryTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardOriginal);
           break;
 
         case GanttChartState.Simulation:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.SimulationSummaryTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal);
           break;
 
         case GanttChartState.Iteration:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.IterationSummaryTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardIteration);
           break;
 
         case GanttChartState.Defaults:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.DefaultSummaryTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration);
           break;
       }
 
@@ -1983,19 +1983,19 @@ namespace Galvator.Risk.SRA.Controls
       switch (m_ChartState)
       {
         case GanttChartState.Original:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.OriginalTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardOriginal);
           break;
 
         case GanttChartState.Simulation:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.SimulationTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticOriginal);
           break;
 
         case GanttChartState.Iteration:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.IterationTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardIteration);
           break;
 
         case GanttChartState.Defaults:
-          color = m_GanttOptions.GetColor(AutomaticGraphColor.DefaultTask);
+          color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticIteration);
           break;
       }
 

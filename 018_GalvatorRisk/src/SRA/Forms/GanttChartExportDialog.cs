@@ -1162,7 +1162,7 @@ namespace Galvator.Risk.SRA.Forms
 				gantLegendTypes.Add(GanttLegendItemType.OriginalTask);
 			}
 
-			if (l_State == GanttChartState.ProbabilisticWithBaseline || l_State == GanttChartState.Probabilistic)
+			if (l_State == GanttChartState.ProbabilisticWithBaseline || l_State == GanttChartState.ProbabilisticIteration)
 			{
 				gantLegendTypes.Add(GanttLegendItemType.ProbabilisticTask);
 				gantLegendTypes.Add(GanttLegendItemType.ProbabilisticTails);
@@ -1342,7 +1342,7 @@ namespace Galvator.Risk.SRA.Forms
 								// The critical pattern depends on whether the chart is in
 								// Iteration or Probabilistic mode. Without a pattern, the bar is
 								// filled solid in the pattern color.
-								m_SRAGanttControl.GetCriticalPathPatternAndColor(out l_Pattern, out patternColor, l_ProbMode == GanttChartState.Iteration || l_ProbMode == GanttChartState.Probabilistic);
+								m_SRAGanttControl.GetCriticalPathPatternAndColor(out l_Pattern, out patternColor, l_ProbMode == GanttChartState.Iteration || l_ProbMode == GanttChartState.ProbabilisticIteration);
 								if (l_Pattern != FillPattern.Transparent)
 								{
 									HatchStyle l_Hatching;

@@ -1,0 +1,70 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using DevExpress.Utils.Menu;
+using DevExpress.XtraEditors;
+using DevExpress.XtraGantt;
+using Galvator.Risk.Main;
+using Galvator.Risk.SRA;
+using Xunit;
+
+/// <summary>The Gantt window of an imported project: six tasks from Mon 2024-03-04, Mon-Fri 8-12 and 13-17, finish-to-start links.</summary>
+public class GanttTests
+{
+    static readonly string ReleaseProject = Path.Combine(AppContext.BaseDirectory, "ReleaseProject.xml");
+
+    static readonly string[] ReleaseBars =
+    {
+        "1 - Plan 03-04 08:00 03-05 17:00", "2 - Design 03-06 08:00 03-08 17:00", "3 - Docs 03-06 08:00 03-06 17:00",
+        "4 - Build 03-11 08:00 03-12 17:00", "5 - Review 03-07 08:00 03-07 17:00", "6 - Test 03-13 08:00 03-14 17:00"
+    };
+
+    static string Bar(CustomDrawTaskEventArgs e) => e.Node.GetValue("IdName") + " " + e.StartDate?.ToString("MM-dd HH:mm") + " " + e.FinishDate?.ToString("MM-dd HH:mm");
+
+    /// <summary>Imports the project and opens the standard Gantt window from the SRA menu; the bars drawn or printed go to p_Bars.</summary>
+    static (Form Window, GanttControl Gantt) OpenStandardGantt(SortedSet<string> p_Bars)
+    {
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        TestSupport.Import(sra, context, ReleaseProject);
+        sra.StandardGantt();
+        Form window = Application.OpenForms.Cast<Form>().Single(f => f.Visible && f.GetType().Name == "GanttChartWindow");
+        var gantt = (GanttControl)window.Controls.Find("DXGantt", true).Single();
+        gantt.CustomDrawTask += (s, e) => p_Bars.Add(Bar(e));
+        gantt.CustomPrintTask += (s, e) => p_Bars.Add("printed " + Bar(e));
+        return (window, gantt);
+    }
+
+    [Fact]
+    public void StandardGanttShowsOneRowAndBarPerTask()
+    {
+        var bars = new SortedSet<string>();
+        var (window, gantt) = OpenStandardGantt(bars);
+        window.Refresh();
+        Application.DoEvents();
+        int rows = gantt.RowCount;
+        window.Close();
+        Assert.Equal(6, rows);
+        // Each task's bar runs from its start to its finish as the engine schedules them.
+        Assert.Equal(ReleaseBars, bars);
+    }
+
+    [Fact]
+    public void PdfExportDrawsTheChart()
+    {
+        var bars = new SortedSet<string>();
+        var (window, gantt) = OpenStandardGantt(bars);
+        var export = (DropDownButton)window.Controls.Find("DXDropDownButtonExport", true).Single();
+        string pdf = Path.GetFullPath("Gantt Chart.pdf");
+        File.Delete(pdf);
+        var shown = new List<string>();
+        // Export menu, PDF: the page settings, then where to save the file.
+        Assert.Null(TestSupport.AnsweringDialogs(() => { export.ShowDropDown(); ((DXPopupMenu)export.DropDownControl).Items[0].GenerateClickEvent(); }, shown, d => true));
+        window.Close();
+        Assert.Equal(new[] { "GanttChartExportDialog", "DialogForm" }, shown);
+        // The chart is printed with a bar for each task.
+        Assert.Equal(ReleaseBars.Select(b => "printed " + b), bars.Where(b => b.StartsWith("printed")));
+        Assert.StartsWith("%PDF", File.ReadAllText(pdf));
+    }
+}
