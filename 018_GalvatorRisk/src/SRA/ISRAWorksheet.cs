@@ -102,8 +102,8 @@ namespace Galvator.Risk.SRA
 
                 if (column.CalculationType == CalculationType.Formula)
                 {
-                    Excel.Range originalColumn = Utility.GetRangeByColumnName(this.ws, column.ColumnName, CalculationType.ImportExceptOutput);
-                    // Formula columns give the row-1 cell of their Normal counterpart a reference
+                    Excel.Range originalColumn = Utility.GetRangeByColumnName(this.ws, column.ColumnName, CalculationType.XLFormula);
+                    // Formula columns give the row-1 cell of their plain counterpart (the imported values) a reference
                     // name, when that counterpart exists on the sheet.
                     if (originalColumn != null) Utility.SetReferenceName(this.ws, originalColumn.EntireColumn.Rows[1], column.ColumnName, false);
                 }

@@ -430,8 +430,10 @@ namespace Galvator.Risk.Schedule
         Output,
 
         // The kinds of column the SRA layer (018) names: which sheet range of a column is meant.
-        ImportExceptOutput, Simulated, Planned, Deterministic, Formula, XLFormula,
-        OriginalFile, ScheduleResults, Statistics, Values, XlCalculationNone
+        ImportExceptOutput, Simulated, Planned, Deterministic, XLFormula,
+        OriginalFile, ScheduleResults, Statistics, Values, XlCalculationNone,
+        // The input columns of 018's internal model sheet are the ones whose cells hold formulas.
+        Formula = Input
     }
 
     /// <summary>

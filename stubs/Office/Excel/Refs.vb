@@ -65,7 +65,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Private ReadOnly AreaPattern As New Regex("^(?:(\$?)([A-Za-z]{1,3})(\$?)(\d+)(?::(\$?)([A-Za-z]{1,3})(\$?)(\d+))?|(\$?)([A-Za-z]{1,3}):(\$?)([A-Za-z]{1,3})|(\$?)(\d+):(\$?)(\d+))$")
 
-        Private Function ParseArea(text As String) As Rect?
+        Friend Function ParseArea(text As String) As Rect?
             Dim m = AreaPattern.Match(text.Trim())
             If Not m.Success Then Return Nothing
             If m.Groups(2).Success Then
@@ -98,7 +98,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
 
         ''' <summary>A range from a reference text: A1, $A$1:$B$2, A:C, 1:3, Sheet!A1, '[Book]Sheet'!A1, names, and unions of these.</summary>
-        Public Function TryRange(app As ApplicationClass, ws As WorksheetClass, text As String, Optional book As WorkbookClass = Nothing) As RangeClass
+        ''' <summary>The range a reference or name stands for; row and col give the formula's cell, from which a name's relative
+        ''' references count (0: as written).</summary>
+        Public Function TryRange(app As ApplicationClass, ws As WorksheetClass, text As String, Optional book As WorkbookClass = Nothing, Optional row As Integer = 0, Optional col As Integer = 0) As RangeClass
             If text Is Nothing Then Return Nothing
             text = text.Trim().TrimStart("="c)
             If text = "" Then Return Nothing
@@ -139,7 +141,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If book Is Nothing Then Return Nothing
             Dim n = NamesCollection.FindName(book, sheet, text)
             If n Is Nothing Then Return Nothing
-            Return TryRange(app, If(n.Sheet, sheet), CStr(n.RefersTo), book)
+            Return TryRange(app, If(n.Sheet, sheet), RelativeTo(CStr(n.RefersTo), row, col), book, row, col)
         End Function
 
         Private ReadOnly A1Ref As New Regex("(?<![A-Za-z0-9_.""!\]])(\$?)([A-Za-z]{1,3})(\$?)(\d{1,7})(?![A-Za-z0-9_(])|(?<=!)(\$?)([A-Za-z]{1,3})(\$?)(\d{1,7})(?![A-Za-z0-9_(])")
@@ -214,6 +216,25 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Next
         End Sub
 
+        ''' <summary>A name's reference seen from a cell: its relative rows and columns count from A1 (as when the name is
+        ''' defined with A1 active) and move with the cell, wrapping round the sheet's edges as Excel's do.</summary>
+        Public Function RelativeTo(refersTo As String, row As Integer, col As Integer) As String
+            If refersTo Is Nothing OrElse row < 1 OrElse col < 1 Then Return refersTo
+            Dim pieces = Regex.Split(refersTo, "(""[^""]*"")")
+            For i = 0 To pieces.Length - 1 Step 2
+                pieces(i) = A1Ref.Replace(pieces(i), Function(m)
+                                                         Dim g = If(m.Groups(2).Success, 0, 4)
+                                                         Dim colAbs = m.Groups(1 + g).Value = "$", rowAbs = m.Groups(3 + g).Value = "$"
+                                                         Dim c = ColumnNumber(m.Groups(2 + g).Value), r = CInt(m.Groups(4 + g).Value)
+                                                         If c > WorksheetClass.MaxColumns OrElse (rowAbs AndAlso colAbs) Then Return m.Value
+                                                         If Not rowAbs Then r = (r - 1 + row - 1) Mod WorksheetClass.MaxRows + 1
+                                                         If Not colAbs Then c = (c - 1 + col - 1) Mod WorksheetClass.MaxColumns + 1
+                                                         Return m.Groups(1 + g).Value & ColumnLetters(c) & m.Groups(3 + g).Value & r
+                                                     End Function)
+            Next
+            Return String.Concat(pieces)
+        End Function
+
         Private Sub Kinds(toAbsolute As Integer, ByRef rowAbs As Boolean, ByRef colAbs As Boolean)
             If toAbsolute < 1 Then Return
             rowAbs = toAbsolute = 1 OrElse toAbsolute = 2
@@ -272,7 +293,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If t_Busy Is Nothing Then t_Busy = New HashSet(Of CellData)
             If Not t_Busy.Add(c) Then Return 0.0
             Try
-                Dim v = Evaluate(ws.Book.App, ws, c.Formula)
+                Dim v = Evaluate(ws.Book.App, ws, c.Formula, cell:=c)
                 If TypeOf v Is RangeClass Then v = DirectCast(v, RangeClass).Value2
                 If TypeOf v Is Array Then v = DirectCast(v, Array).Cast(Of Object).FirstOrDefault()
                 If v Is Nothing Then v = 0.0
@@ -304,8 +325,9 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return Evaluate(app, ws, text)
         End Function
 
-        Public Function Evaluate(app As ApplicationClass, ws As WorksheetClass, text As String) As Object
-            Dim p As New Parser With {.App = app, .Ws = ws, .Src = text.Trim().TrimStart("="c)}
+        ''' <summary>A formula's value; cell (or row and col) is the cell it stands in, from which names' relative references count.</summary>
+        Public Function Evaluate(app As ApplicationClass, ws As WorksheetClass, text As String, Optional row As Integer = 0, Optional col As Integer = 0, Optional cell As CellData = Nothing) As Object
+            Dim p As New Parser With {.App = app, .Ws = ws, .Src = text.Trim().TrimStart("="c), .Row = row, .Col = col, .Cell = cell}
             Try
                 Dim v = p.Compare()
                 p.SkipSpace()
@@ -369,7 +391,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
 
         Private Class Parser
-            Public App As ApplicationClass, Ws As WorksheetClass, Src As String, Pos As Integer
+            Public App As ApplicationClass, Ws As WorksheetClass, Src As String, Pos As Integer, Row As Integer, Col As Integer, Cell As CellData
+
+            ''' <summary>Finds the formula's cell on its sheet, the first time a name asks where it stands.</summary>
+            Private Sub Locate()
+                If Row > 0 OrElse Cell Is Nothing OrElse Ws Is Nothing Then Return
+                Dim key = Ws.CellMap.FirstOrDefault(Function(p) p.Value Is Cell).Key
+                Row = CInt(key \ WorksheetClass.MaxColumns) + 1 : Col = CInt(key Mod WorksheetClass.MaxColumns) + 1
+            End Sub
 
             Public Sub SkipSpace()
                 While Pos < Src.Length AndAlso Src(Pos) = " "c
@@ -506,10 +535,14 @@ Namespace Global.Microsoft.Office.Interop.Excel
                     Case "TRUE" : Return True
                     Case "FALSE" : Return False
                 End Select
-                Dim r = RefParser.TryRange(App, Ws, word.Value, Ws?.Book)
+                If Not RefParser.ParseArea(word.Value.Substring(word.Value.LastIndexOf("!"c) + 1)).HasValue Then Locate()
+                Dim r = RefParser.TryRange(App, Ws, word.Value, Ws?.Book, Row, Col)
                 If r IsNot Nothing Then Return r
                 Dim n = If(Ws Is Nothing, Nothing, NamesCollection.FindName(Ws.Book, Ws, word.Value))
-                If n IsNot Nothing Then Return Evaluate(App, If(n.Sheet, Ws), CStr(n.RefersTo))
+                If n IsNot Nothing Then
+                    Locate()
+                    Return Evaluate(App, If(n.Sheet, Ws), RefParser.RelativeTo(CStr(n.RefersTo), Row, Col), Row, Col)
+                End If
                 Return ErrName
             End Function
 
