@@ -67,4 +67,34 @@ public class GanttTests
         Assert.Equal(ReleaseBars.Select(b => "printed " + b), bars.Where(b => b.StartsWith("printed")));
         Assert.StartsWith("%PDF", File.ReadAllText(pdf));
     }
+
+    [Fact]
+    public void ProbabilisticGanttWithoutSimulationResultsSaysSoAndOpensNoWindow()
+    {
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        TestSupport.Import(sra, context, ReleaseProject);
+        var shown = new List<string>();
+        Assert.Null(TestSupport.AnsweringDialogs(() => sra.ProbabilisticGantt(), shown, d => true));
+        Assert.Equal(new[] { "MessageBoxForm" }, shown);
+        Assert.DoesNotContain(Application.OpenForms.Cast<Form>(), f => f.GetType().Name == "GanttChartWindow");
+    }
+
+    [Fact]
+    public void RandomRecalculationShowsTheIterationOverTheOriginalDates()
+    {
+        // With static values the chart shows the original dates alone; with random values, the dates of the
+        // recalculated schedule with the original ones as baselines.
+        foreach (var (recalc, bars, baselines) in new[] { (StandardRecalcBehavior.StaticValues, "OriginalStartDate", ""), (StandardRecalcBehavior.RandomValues, "IterationStartDate", "OriginalStartDate") })
+        {
+            SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+            TestSupport.Import(sra, context, ReleaseProject);
+            context.SimulationSettings.StdRecalcBehavior = recalc;
+            sra.StandardGantt();
+            Form window = Application.OpenForms.Cast<Form>().Single(f => f.Visible && f.GetType().Name == "GanttChartWindow");
+            var gantt = (GanttControl)window.Controls.Find("DXGantt", true).Single();
+            window.Close();
+            Assert.Equal((bars, baselines), (gantt.ChartMappings.StartDateFieldName, gantt.ChartMappings.BaselineStartDateFieldName));
+            Assert.Equal(6, ((System.Collections.IList)gantt.DataSource).Count);
+        }
+    }
 }

@@ -1,7 +1,11 @@
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System;
+using System.Windows.Forms;
 using DevExpress.XtraEditors;
+using DevExpress.XtraGrid;
+using DevExpress.XtraGrid.Views.Grid;
 using Galvator.DT.Core;
 using Galvator.Risk.Main;
 using Galvator.Risk.SRA;
@@ -50,6 +54,13 @@ public class ImportTests
         Excel.Worksheet model = TestSupport.Sheet(context, "Model");
         Assert.Equal(new object[] { "Design", "Build", "Docs", "Test" }, ((object[,])model.Range["A3:A6"].Value2).Cast<object>());
         Assert.Equal("=SimulatedDuration", model.Range["E4"].Formula);
+        // ... which shows each task's duration in days, as the engine holds it.
+        Assert.Equal(new object[] { 2.0, 3.0, 1.0, 2.0 }, ((object[,])model.Range["E3:E6"].Value2).Cast<object>());
+        // The schedule calculation's inputs on the internal sheet read the imported values through their reference names.
+        Excel.Worksheet internalModel = TestSupport.Sheet(context, "ro_SRA_Model");
+        Assert.Equal("=Duration", internalModel.Range["L3"].Formula);
+        Assert.Equal(new object[] { 2.0, 3.0, 1.0, 2.0 }, ((object[,])internalModel.Range["L2:L5"].Value2).Cast<object>());
+        Assert.Equal(internalModel.Range["B2:B5"].Value2, internalModel.Range["M2:M5"].Value2);
     }
 
     [Fact]
@@ -76,10 +87,26 @@ public class ImportTests
         // The duration of Docs (third task) on the internal model sheet.
         Excel.Range docs = TestSupport.Sheet(context, "ro_SRA_Model").Range["A4"];
         Assert.Equal(1.0, docs.Value2);
-        File.WriteAllText(file, File.ReadAllText(file).Replace("PT8H0M0S", "PT16H0M0S"));
+        // Docs takes two days instead of one.
+        File.WriteAllText(file, File.ReadAllText(file).Replace("PT8H0M0S", "PT16H0M0S").Replace("<Finish>2024-01-03T17:00:00", "<Finish>2024-01-04T17:00:00"));
         var shown = new List<string>();
-        Assert.Null(TestSupport.AnsweringDialogs(() => Assert.True(sra.ReimportSchedule(false, false)), shown, d => true));
+        var changes = new List<string>();
+        Assert.Null(TestSupport.AnsweringDialogs(() => Assert.True(sra.ReimportSchedule(false, false)), shown, d =>
+        {
+            // The preview lists each changed field of a task with its value before and after.
+            if (d == "SRAImportChangesPreviewDialog")
+            {
+                var updated = (GridView)((GridControl)Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name == d).Controls.Find("DXGridUpdated", true).Single()).MainView;
+                for (int row = 0; row < updated.RowCount; row++)
+                    changes.Add(string.Join(" | ", new[] { "TaskName", "ColumnName", "ValueBefore", "ValueAfter" }.Select(c => updated.GetRowCellDisplayText(row, c))));
+            }
+            return true;
+        }));
         Assert.Equal(new[] { "SRAReimportSettingsDialog", "SRAScheduleAuditDialog", "SRAImportChangesPreviewDialog" }, shown);
+        // Docs' duration (in days) and finish date, before and after.
+        Assert.Equal(2, changes.Count);
+        Assert.Matches(@"^Docs \| .* \| 1\.00 .* \| 2\.00 ", changes[0]);
+        Assert.Matches(@"^Docs \| .* \| 01/03/2024 17:00:00 \| 01/04/2024 17:00:00$", changes[1]);
         Assert.Equal(2.0, docs.Value2);
     }
 

@@ -113,10 +113,10 @@ namespace Galvator.Risk.SRA {
           // non-string value here throws rather than being converted.
           return (string)value;
 
-        case ColumnNames.StartLikely:
-        case ColumnNames.FinishLikely:
+        case ColumnNames.StartDate:
+        case ColumnNames.FinishDate:
         case ColumnNames.Deadline:
-        case ColumnNames.Constraint:
+        case ColumnNames.ConstraintDate:
         case ColumnNames.Resume:
         case ColumnNames.BilateralDueDate:
         case ColumnNames.BilateralLate:
@@ -179,9 +179,9 @@ namespace Galvator.Risk.SRA {
           return FormatUtil.FormatDistributedValue(doubleValue, doubleValue, NumberFormatCategory.Normal, p_sraSchedule.Context.Language, true, "$", false);
         }
 
-        case ColumnNames.ScheduledDuration:
-        case ColumnNames.ActualScheduledDuration:
-        case ColumnNames.RemainingScheduledDuration:
+        case ColumnNames.Duration:
+        case ColumnNames.DurationActual:
+        case ColumnNames.RemainingDuration:
         case ColumnNames.BackloggedDuration:
         case ColumnNames.ScheduledRemainingBackloggedDuration:
         case ColumnNames.ScheduledStandardDeviationDuration:

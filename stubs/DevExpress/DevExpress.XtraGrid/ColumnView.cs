@@ -165,7 +165,7 @@ namespace DevExpress.XtraGrid.Views.Base
             if (column == null || list == null || listSourceRowIndex < 0 || listSourceRowIndex >= list.Count) return null;
             if (IsUnbound(column))
             {
-                var e = new CustomColumnDataEventArgs(column, listSourceRowIndex, null, true);
+                var e = new CustomColumnDataEventArgs(column, listSourceRowIndex, null, true) { Row = list[listSourceRowIndex] };
                 CustomUnboundColumnData?.Invoke(this, e);
                 return e.Value;
             }
@@ -193,7 +193,7 @@ namespace DevExpress.XtraGrid.Views.Base
             int li = GetDataSourceRowIndex(rowHandle);
             if (column == null || li < 0) return;
             CellValueChanging?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
-            if (IsUnbound(column)) CustomUnboundColumnData?.Invoke(this, new CustomColumnDataEventArgs(column, li, value, false));
+            if (IsUnbound(column)) CustomUnboundColumnData?.Invoke(this, new CustomColumnDataEventArgs(column, li, value, false) { Row = list[li] });
             else
             {
                 var p = props.Find(column.FieldName, false);
