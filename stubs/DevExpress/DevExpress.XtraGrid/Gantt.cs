@@ -94,7 +94,8 @@ namespace DevExpress.XtraGantt
         public object DependencySource { get; set; }
         public GanttTimeRulerOptions OptionsMainTimeRuler { get; } = new GanttTimeRulerOptions();
         public GanttSplitterOptions OptionsSplitter { get; } = new GanttSplitterOptions();
-        public new GanttOptionsView OptionsView { get; } = new GanttOptionsView();
+        public new GanttOptionsView OptionsView => (GanttOptionsView)base.OptionsView;
+        protected override TreeListOptionsView CreateOptionsView() => new GanttOptionsView();
         public GanttZoomMode ZoomMode { get; set; }
         /// <summary>Width of the task list; the timeline takes the rest.</summary>
         public int SplitterPosition { get => splitter; set { splitter = Math.Max(20, value); FitChartColumn(); SplitterPositionChanged?.Invoke(this, EventArgs.Empty); } }

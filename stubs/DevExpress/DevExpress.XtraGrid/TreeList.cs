@@ -103,6 +103,7 @@ namespace DevExpress.XtraTreeList
 
         public TreeList()
         {
+            OptionsView = CreateOptionsView();
             VirtualMode = true; AllowUserToAddRows = false; AllowUserToDeleteRows = false; AllowUserToResizeRows = false;
             BackgroundColor = SystemColors.Window; DoubleBuffered = true; SelectionMode = DataGridViewSelectionMode.FullRowSelect; RowHeadersWidth = 24;
             Nodes = new TreeListNodes(this, null);
@@ -120,7 +121,9 @@ namespace DevExpress.XtraTreeList
         public TreeListOptionsCustomization OptionsCustomization { get; } = new TreeListOptionsCustomization();
         public TreeListOptionsSelection OptionsSelection { get; } = new TreeListOptionsSelection();
         public TreeListOptionsClipboard OptionsClipboard { get; } = new TreeListOptionsClipboard();
-        public TreeListOptionsView OptionsView { get; } = new TreeListOptionsView();
+        public TreeListOptionsView OptionsView { get; }
+        /// <summary>The view options a derived control (the Gantt control) keeps under its own type.</summary>
+        protected virtual TreeListOptionsView CreateOptionsView() => new TreeListOptionsView();
         public TreeListOptionsPrint OptionsPrint { get; } = new TreeListOptionsPrint();
         public TreeListOptionsMenu OptionsMenu { get; } = new TreeListOptionsMenu();
         public TreeListOptionsFind OptionsFind { get; } = new TreeListOptionsFind();
