@@ -78,8 +78,8 @@ namespace Galvator.Risk.SRA
 
         /// <summary>
         /// The state depends on both the recalc behavior and whether an iteration step is selected,
-        /// not on the mode alone: automatic recalc or a selected iteration gives Standard or
-        /// IterationSelected, otherwise the manual variants.
+        /// not on the mode alone: random-value recalc or a selected iteration gives the iteration
+        /// states, otherwise the original ones.
         /// </summary>
         private GanttChartState GanttChartState
         {
@@ -238,8 +238,8 @@ namespace Galvator.Risk.SRA
         {
             base.UpdateWindow();
 
-            // A reload is forced in probabilistic or Standard state; the manual deterministic
-            // states keep their cached data.
+            // A reload is forced in probabilistic or standard iteration state; the original
+            // deterministic state keeps its cached data.
             bool bForceData = (GanttChartMode == GanttChartMode.Probabilistic || GanttChartState == GanttChartState.StandardIteration);
             if (p_UseLastCompletedSimulation == true)
             {
