@@ -97,9 +97,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return parts
         End Function
 
-        ''' <summary>A range from a reference text: A1, $A$1:$B$2, A:C, 1:3, Sheet!A1, '[Book]Sheet'!A1, names, and unions of these.</summary>
-        ''' <summary>The range a reference or name stands for; row and col give the formula's cell, from which a name's relative
-        ''' references count (0: as written).</summary>
+        ''' <summary>A range from a reference text: A1, $A$1:$B$2, A:C, 1:3, Sheet!A1, '[Book]Sheet'!A1, names, and unions of these;
+        ''' row and col give the formula's cell, from which a name's relative references count (0: as written).</summary>
         Public Function TryRange(app As ApplicationClass, ws As WorksheetClass, text As String, Optional book As WorkbookClass = Nothing, Optional row As Integer = 0, Optional col As Integer = 0) As RangeClass
             If text Is Nothing Then Return Nothing
             text = text.Trim().TrimStart("="c)
