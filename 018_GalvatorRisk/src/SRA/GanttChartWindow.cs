@@ -192,7 +192,7 @@ namespace Galvator.Risk.SRA
                 }
                 switch (m_ChartState)
                 {
-                    case GanttChartState.Standard:
+                    case GanttChartState.StandardOriginal:
                     case GanttChartState.StandardIteration:
                         // Setting Checked raises CheckedChanged. m_PreventEvents is true here, so
                         // ChartModeButtonClicked ignores it and the change does not loop back to
@@ -201,7 +201,7 @@ namespace Galvator.Risk.SRA
                         DXCheckButtonProbabilisticGantt.Checked = false;
                         DXDropDownButtonSimulation.Enabled = false;
                         break;
-                    case GanttChartState.Probabilistic:
+                    case GanttChartState.ProbabilisticOriginal:
                     case GanttChartState.ProbabilisticIteration:
                         DXCheckButtonStandardGantt.Checked = false;
                         DXCheckButtonProbabilisticGantt.Checked = true;
@@ -248,7 +248,7 @@ namespace Galvator.Risk.SRA
                 GanttChartMode chartMode;
                 switch (p_ChartState)
                 {
-                    case GanttChartState.Probabilistic:
+                    case GanttChartState.ProbabilisticOriginal:
                     case GanttChartState.ProbabilisticIteration:
                         chartMode = GanttChartMode.Probabilistic;
                         break;
@@ -275,13 +275,13 @@ namespace Galvator.Risk.SRA
                 m_ChartState = p_ChartState;
                 switch (p_ChartState)
                 {
-                    case GanttChartState.Standard:
+                    case GanttChartState.StandardOriginal:
                     case GanttChartState.StandardIteration:
                         // Standard views have no simulation, and -1 makes UpdateWindow use a
                         // caption without a simulation name.
                         m_DisplayedSimulationIndex = -1;
                         break;
-                    case GanttChartState.Probabilistic:
+                    case GanttChartState.ProbabilisticOriginal:
                     case GanttChartState.ProbabilisticIteration:
                         m_DisplayedSimulationIndex = p_SimIndex;
                         break;
@@ -480,11 +480,11 @@ namespace Galvator.Risk.SRA
         {
             switch (m_ChartState)
             {
-                case GanttChartState.Standard:
+                case GanttChartState.StandardOriginal:
                 case GanttChartState.StandardIteration:
                     Context.DisplayHelp(HelpContext.SRA_StandardGanttWindow);
                     break;
-                case GanttChartState.Probabilistic:
+                case GanttChartState.ProbabilisticOriginal:
                 case GanttChartState.ProbabilisticIteration:
                     Context.DisplayHelp(HelpContext.SRA_ProbabilisticGanttWindow);
                     break;
@@ -653,7 +653,7 @@ namespace Galvator.Risk.SRA
                         insertRow(p_Key, (p_Error || double.IsNaN(p_Value) ? Context.CommonString(CommonString.Error) : p_Value >= 0 ? FormatUtil.FormatDistributedValue(p_Value, 1.0, NumberFormatCategory.Percentage, Context.Language, true) : null));
                     }
 
-                    if (ga.GanttChartState == GanttChartState.Standard || ga.GanttChartState == GanttChartState.StandardIteration)
+                    if (ga.GanttChartState == GanttChartState.StandardOriginal || ga.GanttChartState == GanttChartState.StandardIteration)
                     {
                         // The absolute original duration is the range handed to the formatter for
                         // every value in this view. It is the same for dates and durations. For

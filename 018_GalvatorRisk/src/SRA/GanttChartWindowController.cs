@@ -95,18 +95,18 @@ namespace Galvator.Risk.SRA
                     }
                     else
                     {
-                        return GanttChartState.IterationSelected;
+                        return GanttChartState.ProbabilisticIteration;
                     }
                 }
                 else
                 {
                     if (GanttChartMode != GanttChartMode.Probabilistic)
                     {
-                        return GanttChartState.StandardManual;
+                        return GanttChartState.StandardOriginal;
                     }
                     else
                     {
-                        return GanttChartState.ProbabilisticManual;
+                        return GanttChartState.ProbabilisticOriginal;
                     }
                 }
             }

@@ -100,11 +100,11 @@ namespace Galvator.Risk.SRA
                 refNameRange.Value2 = column.NamedRange;
                 XLWorksheet.DefinedNameSetRange(this.ws, column.NamedRange, valueRange);
 
-                if (column.CalculationType == CalculationType.Formula)
+                if (column.CalculationType == CalculationType.Input)
                 {
                     Excel.Range originalColumn = Utility.GetRangeByColumnName(this.ws, column.ColumnName, CalculationType.XLFormula);
-                    // Formula columns give the row-1 cell of their plain counterpart (the imported values) a reference
-                    // name, when that counterpart exists on the sheet.
+                    // The input columns, whose cells hold formulas, give the row-1 cell of their plain counterpart (the
+                    // imported values) a reference name, when that counterpart exists on the sheet.
                     if (originalColumn != null) Utility.SetReferenceName(this.ws, originalColumn.EntireColumn.Rows[1], column.ColumnName, false);
                 }
                 else if (column.CalculationType == CalculationType.ScheduleResults)

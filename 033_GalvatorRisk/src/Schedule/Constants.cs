@@ -215,14 +215,7 @@ namespace Galvator.Risk.Schedule
         /// <summary>
         /// The calculated dates after a simulation iteration of a simulation risk schedule
         /// </summary>
-        ProbabilisticIteration,
-
-        // The same four states under the names the SRA layer's (018) Gantt control, window and export dialog use.
-        Original = StandardOriginal, Standard = StandardOriginal, Normal = StandardOriginal, StandardManual = StandardOriginal,
-        Iteration = StandardIteration,
-        Simulation = ProbabilisticOriginal, Probabilistic = ProbabilisticOriginal, ProbabilisticWithBaseline = ProbabilisticOriginal,
-        ProbabilisticManual = ProbabilisticOriginal,
-        Defaults = ProbabilisticIteration, IterationSelected = ProbabilisticIteration
+        ProbabilisticIteration
     };
 
     /// <summary>
@@ -431,9 +424,7 @@ namespace Galvator.Risk.Schedule
 
         // The kinds of column the SRA layer (018) names: which sheet range of a column is meant.
         ImportExceptOutput, Simulated, Planned, Deterministic, XLFormula,
-        OriginalFile, ScheduleResults, Statistics, Values, XlCalculationNone,
-        // The input columns of 018's internal model sheet are the ones whose cells hold formulas.
-        Formula = Input
+        OriginalFile, ScheduleResults, Statistics, Values, XlCalculationNone
     }
 
     /// <summary>

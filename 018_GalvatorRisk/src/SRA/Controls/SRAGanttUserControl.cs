@@ -183,7 +183,7 @@ namespace Galvator.Risk.SRA.Controls
 
       switch (p_ChartState)
       {
-        case GanttChartState.Original:
+        case GanttChartState.StandardOriginal:
           DXGantt.ChartMappings.StartDateFieldName = "OriginalStartDate";
           DXGantt.ChartMappings.FinishDateFieldName = "OriginalFinishDate";
 
@@ -200,7 +200,7 @@ namespace Galvator.Risk.SRA.Controls
           m_MaxFinishDate = p_tasks.Where(x => x.OriginalStartDate != DateTime.MinValue).Max(x => x.OriginalFinishDate);
           break;
 
-        case GanttChartState.Iteration:
+        case GanttChartState.StandardIteration:
           DXGantt.ChartMappings.StartDateFieldName = p_InvalidIteration ? "" : "IterationStartDate";
           DXGantt.ChartMappings.FinishDateFieldName = p_InvalidIteration ? "" : "IterationFinishDate";
 
@@ -226,7 +226,7 @@ namespace Galvator.Risk.SRA.Controls
 
           break;
 
-        case GanttChartState.Defaults:
+        case GanttChartState.ProbabilisticIteration:
           DXGantt.ChartMappings.StartDateFieldName = p_InvalidIteration ? "" : "IterationStartDate";
           DXGantt.ChartMappings.FinishDateFieldName = p_InvalidIteration ? "" : "IterationFinishDate";
 
@@ -247,7 +247,7 @@ namespace Galvator.Risk.SRA.Controls
 
           break;
 
-        case GanttChartState.Simulation:
+        case GanttChartState.ProbabilisticOriginal:
 
           DXGantt.ChartMappings.StartDateFieldName = "OriginalStartDate";
           DXGantt.ChartMappings.FinishDateFieldName = "OriginalFinishDate";
@@ -341,7 +341,7 @@ namespace Galvator.Risk.SRA.Controls
           case "OriginalCriticalYN":
           case "IterationCriticalYN":
             {
-              if ((m_ChartState == GanttChartState.Iteration) || (m_ChartState == GanttChartState.Defaults))
+              if ((m_ChartState == GanttChartState.StandardIteration) || (m_ChartState == GanttChartState.ProbabilisticIteration))
               {
                 col.Visible = p_CalculateCriticalPath;
               }
@@ -355,7 +355,7 @@ namespace Galvator.Risk.SRA.Controls
 
           case "CriticalIndex":
             {
-              if ((m_ChartState == GanttChartState.Simulation) || (m_ChartState == GanttChartState.Defaults))
+              if ((m_ChartState == GanttChartState.ProbabilisticOriginal) || (m_ChartState == GanttChartState.ProbabilisticIteration))
               {
                 col.Visible = p_CalculateCriticalPath;
               }
@@ -386,7 +386,7 @@ namespace Galvator.Risk.SRA.Controls
       // show the columns of the current chart state in place of the columns of the other state
       string MeasureToDFP;  //the prefix of the columns to hide
       string MeasureToInsert; //the prefix of the columns to show in their place
-      if (m_ChartState == GanttChartState.Original || m_ChartState == GanttChartState.Simulation)
+      if (m_ChartState == GanttChartState.StandardOriginal || m_ChartState == GanttChartState.ProbabilisticOriginal)
       {
         MeasureToDFP = "Iteration";
         MeasureToInsert = "Original";
@@ -472,9 +472,9 @@ namespace Galvator.Risk.SRA.Controls
         // The result is true when critical path calculations are enabled, or when the state is
         // Original or Simulation. For Iteration and Defaults it follows the enabled flag alone.
         return m_CriticalPathCalculationsEnabled
-               || (m_ChartState == GanttChartState.Original)
-               || (m_ChartState == GanttChartState.Simulation)
-               || ((m_CriticalPathCalculationsEnabled == true) && (m_ChartState != GanttChartState.Defaults) && (m_ChartState != GanttChartState.Iteration));
+               || (m_ChartState == GanttChartState.StandardOriginal)
+               || (m_ChartState == GanttChartState.ProbabilisticOriginal)
+               || ((m_CriticalPathCalculationsEnabled == true) && (m_ChartState != GanttChartState.ProbabilisticIteration) && (m_ChartState != GanttChartState.StandardIteration));
       }
     }
 
@@ -558,7 +558,7 @@ namespace Galvator.Risk.SRA.Controls
       }
 
       // Whether the task is critical depends on the chart's current state
-      bool isCritical = (((m_ChartState == GanttChartState.Original) || (m_ChartState == GanttChartState.Simulation))
+      bool isCritical = (((m_ChartState == GanttChartState.StandardOriginal) || (m_ChartState == GanttChartState.ProbabilisticOriginal))
                           ? ((List<IGanttTask>)((TreeListNode)e.Node).TreeList.DataSource)[((TreeListNode)e.Node).Id].OriginalCriticalYN
                           : ((List<IGanttTask>)((TreeListNode)e.Node).TreeList.DataSource)[((TreeListNode)e.Node).Id].IterationCriticalYN);
       bool isActive = ((List<IGanttTask>)((TreeListNode)e.Node).TreeList.DataSource)[((TreeListNode)e.Node).Id].IsActive;
@@ -572,7 +572,7 @@ namespace Galvator.Risk.SRA.Controls
           {
             if (isCritical && m_GanttOptions.DisplayCriticalPath && CriticalPathCustomizationsAllowed)
             {
-              DrawCriticalShape(e, (m_ChartState == GanttChartState.Iteration || m_ChartState == GanttChartState.Defaults), false, true);
+              DrawCriticalShape(e, (m_ChartState == GanttChartState.StandardIteration || m_ChartState == GanttChartState.ProbabilisticIteration), false, true);
             }
             else
             {
@@ -584,13 +584,13 @@ namespace Galvator.Risk.SRA.Controls
             if (isCritical && m_GanttOptions.DisplayCriticalPath && CriticalPathCustomizationsAllowed)
             {
               // Draw critical tasks
-              DrawCriticalShape(e, (m_ChartState == GanttChartState.Iteration || m_ChartState == GanttChartState.Defaults), false, false);
+              DrawCriticalShape(e, (m_ChartState == GanttChartState.StandardIteration || m_ChartState == GanttChartState.ProbabilisticIteration), false, false);
             }
             else
             {
               // Summary tasks never reach this branch, so here it always holds and the default
               // shape is drawn.
-              if (e.Info.Type == GanttChartItemType.Task || m_ChartState == GanttChartState.Original)
+              if (e.Info.Type == GanttChartItemType.Task || m_ChartState == GanttChartState.StandardOriginal)
               {
                 e.DrawShape();
               }
@@ -674,7 +674,7 @@ namespace Galvator.Risk.SRA.Controls
 
           if (isActive && isCritical && m_GanttOptions.DisplayCriticalPath && CriticalPathCustomizationsAllowed)
           {
-            DrawCriticalShape(e, (m_ChartState == GanttChartState.Iteration || m_ChartState == GanttChartState.Defaults), true, false);
+            DrawCriticalShape(e, (m_ChartState == GanttChartState.StandardIteration || m_ChartState == GanttChartState.ProbabilisticIteration), true, false);
           }
           else if (isActive)
           {
@@ -747,7 +747,7 @@ namespace Galvator.Risk.SRA.Controls
       {
         // Both ends of a link are checked with the same state rule used for the bars: the original
         // flag for Original and Simulation, and the iteration flag otherwise.
-        Func<object, int, bool> checkIfCriticalPath = (object ds, int nodeID) => m_ChartState == GanttChartState.Original || m_ChartState == GanttChartState.Simulation ? ((List<IGanttTask>)ds)[nodeID].OriginalCriticalYN : ((List<IGanttTask>)ds)[nodeID].IterationCriticalYN;
+        Func<object, int, bool> checkIfCriticalPath = (object ds, int nodeID) => m_ChartState == GanttChartState.StandardOriginal || m_ChartState == GanttChartState.ProbabilisticOriginal ? ((List<IGanttTask>)ds)[nodeID].OriginalCriticalYN : ((List<IGanttTask>)ds)[nodeID].IterationCriticalYN;
 
         bool predecessorIsCritical = checkIfCriticalPath.Invoke(e.PredecessorNode.TreeList.DataSource, e.PredecessorNode.Id);
         bool successorIsCritical = checkIfCriticalPath.Invoke(e.SuccessorNode.TreeList.DataSource, e.SuccessorNode.Id);
@@ -756,7 +756,7 @@ namespace Galvator.Risk.SRA.Controls
         // Other links keep the dependency color.
         if (predecessorIsCritical && successorIsCritical)
         {
-          e.Appearance.BackColor = (m_ChartState == GanttChartState.Original || m_ChartState == GanttChartState.Simulation)
+          e.Appearance.BackColor = (m_ChartState == GanttChartState.StandardOriginal || m_ChartState == GanttChartState.ProbabilisticOriginal)
                                    ? m_GanttOptions.CriticalPathOriginalTasksColor
                                    : m_GanttOptions.CriticalPathIterationTasksColor;
         }
@@ -917,7 +917,7 @@ namespace Galvator.Risk.SRA.Controls
       // matches what is shown. Original sets no baseline colors because it shows no baselines.
       switch (m_ChartState)
       {
-        case GanttChartState.Original:
+        case GanttChartState.StandardOriginal:
 
           // Set colors
           DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardOriginal);
@@ -932,7 +932,7 @@ namespace Galvator.Risk.SRA.Controls
 
           break;
 
-        case GanttChartState.Iteration:
+        case GanttChartState.StandardIteration:
 
           // Set colors
           DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardIteration);
@@ -955,7 +955,7 @@ namespace Galvator.Risk.SRA.Controls
 
           break;
 
-        case GanttChartState.Defaults:
+        case GanttChartState.ProbabilisticIteration:
 
           // Set colors
           DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration);
@@ -978,7 +978,7 @@ namespace Galvator.Risk.SRA.Controls
 
           break;
 
-        case GanttChartState.Simulation:
+        case GanttChartState.ProbabilisticOriginal:
 
           // Set colors
           DXGantt.Appearance.SummaryTask.BackColor = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal);
@@ -1641,7 +1641,7 @@ namespace Galvator.Risk.SRA.Controls
         case GanttChartWindow.StatsGridRecord.LegendIcon.SummaryTask:
 
           // Only the original chart uses the summary task skin
-          if (m_ChartState == GanttChartState.Original)
+          if (m_ChartState == GanttChartState.StandardOriginal)
           {
             DrawSkinElement(p_Cache, GanttControlSkins.SkinSummaryTask, p_Bounds, DXGantt.Appearance.SummaryTask.BackColor);
           }
@@ -1956,19 +1956,19 @@ namespace Galvator.Risk.SRA.Controls
 
       switch (m_ChartState)
       {
-        case GanttChartState.Original:
+        case GanttChartState.StandardOriginal:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardOriginal);
           break;
 
-        case GanttChartState.Simulation:
+        case GanttChartState.ProbabilisticOriginal:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticOriginal);
           break;
 
-        case GanttChartState.Iteration:
+        case GanttChartState.StandardIteration:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskStandardIteration);
           break;
 
-        case GanttChartState.Defaults:
+        case GanttChartState.ProbabilisticIteration:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttSummaryTaskProbabilisticIteration);
           break;
       }
@@ -1982,19 +1982,19 @@ namespace Galvator.Risk.SRA.Controls
 
       switch (m_ChartState)
       {
-        case GanttChartState.Original:
+        case GanttChartState.StandardOriginal:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardOriginal);
           break;
 
-        case GanttChartState.Simulation:
+        case GanttChartState.ProbabilisticOriginal:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticOriginal);
           break;
 
-        case GanttChartState.Iteration:
+        case GanttChartState.StandardIteration:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskStandardIteration);
           break;
 
-        case GanttChartState.Defaults:
+        case GanttChartState.ProbabilisticIteration:
           color = m_GanttOptions.GetColor(AutomaticGraphColor.GanttTaskProbabilisticIteration);
           break;
       }

@@ -1148,7 +1148,7 @@ namespace Galvator.Risk.SRA.Forms
 			// Plain task bars are shown in Normal and ProbabilisticWithBaseline states. Every
 			// other state shows iteration bars, and Iteration also shows the original bars.
 			// Milestone and summary entries are always last.
-			if (l_State == GanttChartState.Normal || l_State == GanttChartState.ProbabilisticWithBaseline)
+			if (l_State == GanttChartState.StandardOriginal || l_State == GanttChartState.ProbabilisticOriginal)
 			{
 				gantLegendTypes.Add(GanttLegendItemType.Task);
 			}
@@ -1157,12 +1157,12 @@ namespace Galvator.Risk.SRA.Forms
 				gantLegendTypes.Add(GanttLegendItemType.IterationTask);
 			}
 
-			if (l_State == GanttChartState.Iteration)
+			if (l_State == GanttChartState.StandardIteration)
 			{
 				gantLegendTypes.Add(GanttLegendItemType.OriginalTask);
 			}
 
-			if (l_State == GanttChartState.ProbabilisticWithBaseline || l_State == GanttChartState.ProbabilisticIteration)
+			if (l_State == GanttChartState.ProbabilisticOriginal || l_State == GanttChartState.ProbabilisticIteration)
 			{
 				gantLegendTypes.Add(GanttLegendItemType.ProbabilisticTask);
 				gantLegendTypes.Add(GanttLegendItemType.ProbabilisticTails);
@@ -1342,7 +1342,7 @@ namespace Galvator.Risk.SRA.Forms
 								// The critical pattern depends on whether the chart is in
 								// Iteration or Probabilistic mode. Without a pattern, the bar is
 								// filled solid in the pattern color.
-								m_SRAGanttControl.GetCriticalPathPatternAndColor(out l_Pattern, out patternColor, l_ProbMode == GanttChartState.Iteration || l_ProbMode == GanttChartState.ProbabilisticIteration);
+								m_SRAGanttControl.GetCriticalPathPatternAndColor(out l_Pattern, out patternColor, l_ProbMode == GanttChartState.StandardIteration || l_ProbMode == GanttChartState.ProbabilisticIteration);
 								if (l_Pattern != FillPattern.Transparent)
 								{
 									HatchStyle l_Hatching;
