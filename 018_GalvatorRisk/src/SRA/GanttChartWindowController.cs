@@ -78,8 +78,8 @@ namespace Galvator.Risk.SRA
 
         /// <summary>
         /// The state depends on both the recalc behavior and whether an iteration step is selected,
-        /// not on the mode alone: automatic recalc or a selected iteration gives Standard or
-        /// IterationSelected, otherwise the manual variants.
+        /// not on the mode alone: random-value recalc or a selected iteration gives the iteration
+        /// states, otherwise the original ones.
         /// </summary>
         private GanttChartState GanttChartState
         {
@@ -91,22 +91,22 @@ namespace Galvator.Risk.SRA
                 {
                     if (GanttChartMode != GanttChartMode.Probabilistic)
                     {
-                        return GanttChartState.Standard;
+                        return GanttChartState.StandardIteration;
                     }
                     else
                     {
-                        return GanttChartState.IterationSelected;
+                        return GanttChartState.ProbabilisticIteration;
                     }
                 }
                 else
                 {
                     if (GanttChartMode != GanttChartMode.Probabilistic)
                     {
-                        return GanttChartState.StandardManual;
+                        return GanttChartState.StandardOriginal;
                     }
                     else
                     {
-                        return GanttChartState.ProbabilisticManual;
+                        return GanttChartState.ProbabilisticOriginal;
                     }
                 }
             }
@@ -238,9 +238,9 @@ namespace Galvator.Risk.SRA
         {
             base.UpdateWindow();
 
-            // A reload is forced in probabilistic or Standard state; the manual deterministic
-            // states keep their cached data.
-            bool bForceData = (GanttChartMode == GanttChartMode.Probabilistic || GanttChartState == GanttChartState.Standard);
+            // A reload is forced in probabilistic or standard iteration state; the original
+            // deterministic state keeps its cached data.
+            bool bForceData = (GanttChartMode == GanttChartMode.Probabilistic || GanttChartState == GanttChartState.StandardIteration);
             if (p_UseLastCompletedSimulation == true)
             {
                 // Only the first switch to the last simulation remembers the earlier index, so

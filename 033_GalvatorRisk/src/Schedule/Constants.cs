@@ -215,11 +215,7 @@ namespace Galvator.Risk.Schedule
         /// <summary>
         /// The calculated dates after a simulation iteration of a simulation risk schedule
         /// </summary>
-        ProbabilisticIteration,
-
-        // The chart states the SRA layer's (018) Gantt control and windows switch between.
-        Original, Iteration, Defaults, Simulation, Standard, Normal, Probabilistic, ProbabilisticWithBaseline,
-        IterationSelected, StandardManual, ProbabilisticManual
+        ProbabilisticIteration
     };
 
     /// <summary>
@@ -427,7 +423,7 @@ namespace Galvator.Risk.Schedule
         Output,
 
         // The kinds of column the SRA layer (018) names: which sheet range of a column is meant.
-        ImportExceptOutput, Simulated, Planned, Deterministic, Formula, XLFormula,
+        ImportExceptOutput, Simulated, Planned, Deterministic, XLFormula,
         OriginalFile, ScheduleResults, Statistics, Values, XlCalculationNone
     }
 
