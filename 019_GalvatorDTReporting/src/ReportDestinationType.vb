@@ -10,7 +10,6 @@ Public Enum ReportDestinationType
     PrintOrPDF
     PrintPreview
     ExcelTemplate
-    Worksheet
     ExcelNative
     ExcelHTML
     Word

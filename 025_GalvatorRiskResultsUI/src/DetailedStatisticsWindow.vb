@@ -168,7 +168,7 @@ Public Class DetailedStatisticsWindow
         Dim copyWithHeaders = Sub(sender As Object, e As EventArgs) CopyData(True)
         Dim copyReport = Sub(sender As Object, e As EventArgs) GenerateReportRequest(ReportDestinationType.Copy)
         Dim wordReport = Sub(sender As Object, e As EventArgs) GenerateReportRequest(ReportDestinationType.Word)
-        Dim worksheetReport = Sub(sender As Object, e As EventArgs) GenerateReportRequest(ReportDestinationType.WorkSheet)
+        Dim worksheetReport = Sub(sender As Object, e As EventArgs) GenerateReportRequest(ReportDestinationType.Excel)
         MainUI.Utilities.ApplyDefaultsToExportMenu(Context, p_Menu, _
                                   copyWithoutHeaders, _
                                   copyWithHeaders, _
@@ -197,13 +197,13 @@ Public Class DetailedStatisticsWindow
         ' compared with the visible column count against maxRows + 1, so a worksheet report still
         ' goes ahead with 16,001 visible columns. An oversized request only shows a message and no
         ' report is requested.
-        Dim maxRows As Integer = If(p_ReportType = ReportDestinationType.WorkSheet, 16000, 1000)
+        Dim maxRows As Integer = If(p_ReportType = ReportDestinationType.Excel, 16000, 1000)
         'Check the size of the report. If it seems too big...
         If DXGridViewStats.VisibleColumns.Count > maxRows + 1 Then
 
             Dim message As String
             Select Case p_ReportType
-                Case ReportDestinationType.WorkSheet
+                Case ReportDestinationType.Excel
                     message = RiskTable.Message(Context, RiskTableMessage.UnableToExportToExcel, maxRows.ToString("N0"), Nothing, Nothing)
                 Case ReportDestinationType.Word
                     message = RiskTable.Message(Context, RiskTableMessage.UnableToPrintTable, maxRows.ToString("N0"), Nothing, Nothing)

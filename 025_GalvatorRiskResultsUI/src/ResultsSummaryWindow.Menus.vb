@@ -204,7 +204,7 @@ Partial Public Class ResultsSummaryWindow
     End Sub
 
     Private Sub ExportGridDisplayToExcelWorksheet_Click(sender As Object, e As EventArgs)
-        RaiseEvent GenerateReportRequested(ReportDestinationType.Worksheet)
+        RaiseEvent GenerateReportRequested(ReportDestinationType.Excel)
     End Sub
 
     Private Sub ExportGridDisplayToHTML_Click(sender As Object, e As EventArgs)

@@ -51,6 +51,33 @@ Public Class ViewTests
         End Using
     End Sub
 
+    ' The detailed statistics window's Export to Excel entry asks for an Excel report, which the report writes as a sheet
+    ' of a new workbook in Excel (the table is empty here: its statistics come from a simulation of the RSKLIB engine).
+    <Fact>
+    Public Sub DetailedStatisticsExportToExcelWritesTheTableToAnExcelWorkbook()
+        Dim l_Excel = Context().ExcelApplication
+        Dim l_Books = l_Excel.Workbooks.Count
+        Using l_Window As New DetailedStatisticsWindow(Context())
+            Dim l_View As IDetailedStatisticsWindow = l_Window
+            Dim l_Asked As New List(Of Galvator.DT.Reporting.ReportDestinationType)
+            ' As its controller answers an Excel request once the user has chosen a new workbook.
+            AddHandler l_View.GenerateReportRequested, Sub(p_Type)
+                                                           l_Asked.Add(p_Type)
+                                                           l_View.GenerateReport(New Galvator.DT.Reporting.Report(New Galvator.DT.Reporting.DXReportObject With {
+                                                               .ReportOutput = p_Type, .ReportWhichExcelWorkbook = Galvator.DT.Reporting.ReportExcelWorkbookType.NewWorkbook}))
+                                                       End Sub
+            l_Window.Show()
+            Dim l_Export = CType(l_Window.Controls.Find("DXDropDownButtonExport", True).Single(), DevExpress.XtraEditors.DropDownButton)
+            l_Export.ShowDropDown()
+            l_Export.HideDropDown()
+            Dim l_Caption = RiskTable.ExportMenu(Context(), RiskTableExportMenu.ExportToExcel, Nothing, Nothing, Nothing)
+            CType(l_Export.DropDownControl, DevExpress.XtraBars.PopupMenu).ItemLinks.Single(Function(l) l.Item.Caption = l_Caption).Item.PerformClick()
+            Assert.Equal(Galvator.DT.Reporting.ReportDestinationType.Excel, l_Asked.Single())
+            l_Window.Close()
+        End Using
+        Assert.Equal(l_Books + 1, l_Excel.Workbooks.Count)
+    End Sub
+
     Friend Shared Function GalleryItems(p_Selector As PalDistributionSelector) As List(Of KeyValuePair(Of String, String))
         Dim l_View = p_Selector.DXWEViewDistributionGallery
         ' The item text is marked up: the function's name is the bold part.
