@@ -9,13 +9,14 @@ Public Class CommandTests
         UseTestFolderAsSystemDirectory()
     End Sub
 
-    ' What the start sets up, without its licence check: the context, the Excel interface over the ribbon workbook (its
+    ' What the start sets up, without its licence check: the graphing library, the context, the Excel interface over the ribbon workbook (its
     ' VBA hands back the ribbon controller), the utility macro sheet, the simulation, the cell colouring, the optimizer
     ' and the schedule layer (the native engine context, which needs the engine, is left out). The application object
     ' is taken as it is before its start runs (the dispatcher reads only its known-workbook refresh); the interface
     ' stays Disabled, as the start leaves it until the licence is held. The add-in's VBA passes the asynchronous
     ' command callback on; Excel's function arguments dialog is confirmed by the user. A model workbook is active.
     Private Shared Sub Started()
+        Galvator.DT.Graphing.GraphLibrary.InitializeLibrary()
         Dim l_Workbook = NewAddinWorkbook()
         Dim l_Excel = CType(l_Workbook.Application, ApplicationClass)
         Dim l_Folder = IO.Path.Combine(IO.Path.GetTempPath(), "RiskCommandTests")
@@ -311,6 +312,36 @@ Public Class CommandTests
         Dim l_Window = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Visible AndAlso f.Text.EndsWith("AI Chatbot"))
         Assert.Equal(New IntPtr(g_ExcelApplication.Hwnd), l_Window.Owner.Handle)
         l_Window.Hide()
+    End Sub
+
+    ' The time-series batch fit fits every model to each selected series and writes its report in a new workbook: each
+    ' series' name, range and best statistic, and the rank correlations of the series. A best fit's function needs its
+    ' parameters' descriptions from the distribution library (pdflib8), which has no stand-in: that row tells so.
+    <Fact>
+    Public Sub TimeSeriesBatchFitWritesTheReportOfEachSeriesAndTheirCorrelations()
+        Started()
+        Dim l_Sheet As Worksheet = g_ExcelApplication.ActiveSheet
+        l_Sheet.Range("A1").Value = "Sales" : l_Sheet.Range("B1").Value = "Costs"
+        For i = 2 To 61
+            l_Sheet.Cells(i, 1).Value = 100 + 10 * Math.Sin(i) + i
+            l_Sheet.Cells(i, 2).Value = 50 + 5 * Math.Cos(3 * i) - i / 2
+        Next
+        l_Sheet.Range("A1:B61").Select()
+        Dim l_Books = g_ExcelApplication.Workbooks.Count
+        Assert.Equal({"SimpleProgressWindow"}, Answering("RiskCommand_TimeSeries_BatchFit", Sub(f) Return))
+        Assert.Equal(l_Books + 1, g_ExcelApplication.Workbooks.Count)
+        ' The report's table (below its title rows), one column a series.
+        Dim l_Table As Range = g_ExcelApplication.Workbooks(l_Books + 1).Worksheets.Cast(Of Worksheet)().Select(Function(w) w.UsedRange).Single(Function(r) CStr(r.Cells(1, 2).Value) = "Sales")
+        Assert.Equal("Costs", l_Table.Cells(1, 3).Value)
+        Assert.EndsWith("Sheet1!A2:A61", CStr(l_Table.Cells(2, 2).Value))
+        Assert.Contains("pdflib8_x64.dll", CStr(l_Table.Cells(3, 2).Value))
+        Assert.IsType(Of Double)(l_Table.Cells(4, 3).Value)
+        ' The correlation matrix: the series against each other, 1 on the diagonal.
+        Dim l_Matrix As Range = l_Table.Find("Costs", l_Table.Cells(1, 3)).Offset(0, -2)
+        Assert.Equal({"Sales", "Costs"}, {CStr(l_Matrix.Offset(0, 1).Value), CStr(l_Matrix.Offset(0, 2).Value)})
+        Assert.Equal(1.0, l_Matrix.Offset(1, 1).Value)
+        Assert.Equal(1.0, l_Matrix.Offset(2, 2).Value)
+        Assert.InRange(CDbl(l_Matrix.Offset(2, 1).Value), -1.0, 1.0)
     End Sub
 
     Private Shared Function Ribbon() As RibbonVBA

@@ -53,7 +53,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
             Set(v As Object)
                 SetValue("Color", CDbl(v))
-                If m_Prefix = "Interior" AndAlso CInt(GetValue("Pattern")) = CInt(Constants.xlNone) Then SetValue("Pattern", 1)
+                ' A range of mixed patterns (read as DBNull, as Excel reads it) is made solid throughout.
+                If m_Prefix = "Interior" AndAlso {CInt(Constants.xlNone), DBNull.Value}.Contains(GetValue("Pattern")) Then SetValue("Pattern", 1)
             End Set
         End Property
         Public Property ColorIndex As Object Implements Font.ColorIndex, Interior.ColorIndex, Border.ColorIndex
