@@ -50,6 +50,20 @@ public class GanttTests
         Assert.Equal(ReleaseBars, bars);
     }
 
+    // A column width the user sets is saved when the window closes and given to the next Gantt window.
+    [Fact]
+    public void ColumnWidthIsKeptForTheNextGanttWindow()
+    {
+        var (window, gantt) = OpenStandardGantt(new SortedSet<string>());
+        gantt.Columns["IdName"].Width = 321;
+        window.Close();
+        (window, gantt) = OpenStandardGantt(new SortedSet<string>());
+        int width = gantt.Columns["IdName"].Width;
+        window.Close();
+        // (It is stored without the display's scaling and scaled back, each step truncated; the default is 250.)
+        Assert.InRange(width, 320, 321);
+    }
+
     [Fact]
     public void PdfExportDrawsTheChart()
     {

@@ -108,6 +108,8 @@ namespace Galvator.Risk.SRA
             SRASchedule = p_SRASchedule;
             GanttChartMode = p_GanttChartMode;
             m_TimescaleUnit = p_View.TimescaleUnit;
+            // The column and panel sizes the last Gantt window saved on closing.
+            m_View.SavedDimensions = s_SavedDimensions;
             m_View.FocusedTaskChanged += Form_FocusedTaskChanged;
             m_View.ChangeChartMode += Form_ChangeChartMode;
             m_View.ChangeSimulationIndex += Form_ChangeSimulationIndex;
