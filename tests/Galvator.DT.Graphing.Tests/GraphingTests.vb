@@ -67,6 +67,29 @@ Public Class GraphingJobTests
     End Sub
 
     <Fact>
+    Public Sub CallerDrawsScatterGraphWithItsCorrelations()
+        ' y = x^3 over 1..20: every rank agrees (rank correlation 1), the values do not lie on a line (Pearson below 1).
+        ' The last point has no y and is left out of the statistics.
+        Dim data(1, 20) As Double
+        For i As Integer = 0 To 19
+            data(0, i) = i + 1
+            data(1, i) = (i + 1) ^ 3
+        Next
+        data(0, 20) = 5 : data(1, 20) = Double.NaN
+        Dim source As ScatterDataSource = Factory.CreateScatterDataSource(data)
+        Dim file As String = Path.Combine(Path.GetTempPath(), "graphing-tests", "scatter.png")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        Using g As Graph = Factory.CreateGraph(GraphType.ScatterGraph, GraphUsage.Normal, LanguageID.English, "")
+            g.Curves.Add(CurveType.ScatterCurve, source, "Sales vs Price")
+            g.SaveImageFile(file, ImageFileFormat.PNG, 640, 480, False)
+            Assert.Equal("", g.ErrorText)
+        End Using
+        Assert.True(ColouredPixels(file) > 20, "the scatter graph draws no points")
+        Assert.Equal(0.92205, source.PearsonCorrelationCoefficient, 5)
+        Assert.Equal(1.0, source.RankCorrelationCoefficient, 9)
+    End Sub
+
+    <Fact>
     Public Sub HostControlRightClickMenuOpensOptionsDialog()
         Using g As Graph = NormalGraph(), form As New Form With {.Size = New Size(700, 500)}, control As New GraphControl With {.Dock = DockStyle.Fill}
             form.Controls.Add(control)
