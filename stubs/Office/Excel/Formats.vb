@@ -52,6 +52,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return GetValue("Color")
             End Get
             Set(v As Object)
+                ' COM interop hands Excel a System.Drawing.Color as its OLE colour (BGR number).
+                If TypeOf v Is System.Drawing.Color Then v = System.Drawing.ColorTranslator.ToOle(DirectCast(v, System.Drawing.Color))
                 SetValue("Color", CDbl(v))
                 If m_Prefix = "Interior" AndAlso CInt(GetValue("Pattern")) = CInt(Constants.xlNone) Then SetValue("Pattern", 1)
             End Set

@@ -266,7 +266,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Function
         ''' <summary>Adds a picture; -1 for width or height keeps the picture's own size (in points at 96 dpi).</summary>
         Public Function AddPicture(Filename As String, LinkToFile As Core.MsoTriState, SaveWithDocument As Core.MsoTriState, Left As Single, Top As Single, Width As Single, Height As Single) As Shape Implements Shapes.AddPicture
-            If Not IO.File.Exists(Filename) Then Throw New COMException("The specified file wasn't found.", &H800A03EC)
+            If Not IO.File.Exists(Filename) AndAlso Not GdiPlusOpens(Filename) Then Throw New COMException("The specified file wasn't found.", &H800A03EC)
             If Width < 0 OrElse Height < 0 Then
                 Using img = System.Drawing.Image.FromFile(Filename)
                     If Width < 0 Then Width = img.Width * 0.75F
@@ -276,6 +276,19 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim s = Add(ShapeKind.Picture, "Picture", Left, Top, Width, Height)
             DirectCast(s.Fill, ShapeFormat).PictureFile = Filename
             Return s
+        End Function
+        ''' <summary>
+        ''' Whether GDI+ opens the picture file: under Mono, GDI+ writes and reads a file under the very name it is given
+        ''' (backslashes and all), where the file calls mapped by MONO_IOMAP look for another.
+        ''' </summary>
+        Private Shared Function GdiPlusOpens(Filename As String) As Boolean
+            Try
+                Using New System.Drawing.Bitmap(Filename)
+                End Using
+                Return True
+            Catch ex As ArgumentException
+                Return False
+            End Try
         End Function
         Public Function AddChart(Optional XlChartType As Object = Nothing, Optional Left As Object = Nothing, Optional Top As Object = Nothing, Optional Width As Object = Nothing, Optional Height As Object = Nothing) As Shape Implements Shapes.AddChart
             Dim s = Add(ShapeKind.Chart, "Chart", If(RefParser.Given(Left), CSng(Left), 0), If(RefParser.Given(Top), CSng(Top), 0), If(RefParser.Given(Width), CSng(Width), 360), If(RefParser.Given(Height), CSng(Height), 216))

@@ -1,0 +1,42 @@
+Imports Galvator.DT.Core
+Imports Galvator.DT.XLUtil
+Imports Excel = Microsoft.Office.Interop.Excel
+
+' An add-in context over an add-in workbook in the Excel stand-in, as the products build one.
+Friend Class TestAddinContext
+    Inherits AddinContext
+    Public Sub New()
+        MyBase.New(NewAddinWorkbook(), Nothing, Product.Risk, New ProductVersion("8.0.0"),
+                   New DebugLog(Path.Combine(Path.GetTempPath(), "graphing-tests.log"), LogEnabledState.Disabled))
+    End Sub
+End Class
+
+Public Class ChartInExcelTests
+
+    Private Shared Function ChartOf(p_Format As ChartInExcelDisplayFormat, ByRef p_Context As TestAddinContext) As Object
+        Dim l_Init = Factory
+        p_Context = New TestAddinContext()
+        Using g As New DistributionGraph(GraphUsage.Normal, "", p_Context)
+            g.Curves.Add(CurveType.DistributionCurve, Factory.CreateDistributionDataSource_FromString("RiskNormal(100,15)"), "Sales")
+            Dim l_Options As New ChartInExcelOptions(p_Context, True) With {.DisplayFormat = p_Format, .Placement = ChartInExcelPlacement.NewWorkbook}
+            Return g.ChartInExcel(l_Options)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub GraphIsChartedInExcelAsNativeChart()
+        Dim l_Context As TestAddinContext = Nothing
+        Dim l_Chart = TryCast(ChartOf(ChartInExcelDisplayFormat.ExcelNativeChart, l_Context), Excel.Chart)
+        Assert.NotNull(l_Chart)
+        Assert.Equal(CDbl(ColorTranslator.ToOle(Color.White)), CDbl(l_Chart.ChartArea.Interior.Color))
+        Assert.True(CType(l_Chart.SeriesCollection(), Excel.SeriesCollection).Count > 0)
+    End Sub
+
+    <Fact>
+    Public Sub GraphIsChartedInExcelAsBitmap()
+        Dim l_Context As TestAddinContext = Nothing
+        Dim l_Picture = TryCast(ChartOf(ChartInExcelDisplayFormat.BitmapPicture, l_Context), Excel.Shape)
+        Assert.NotNull(l_Picture)
+        Assert.True(l_Picture.Width > 0 AndAlso l_Picture.Height > 0)
+    End Sub
+End Class
