@@ -123,6 +123,44 @@ Public Class GraphingJobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TornadoOptionsDialogClosedWithOkAndTheProgramEndsCleanly()
+        ' A program of its own (this assembly's Main) shows the dialog; at its end the runtime finalizes what it left,
+        ' the dialog's fill style drop-downs among them, which clear their items there.
+        Dim l_Exe As String = GetType(GraphingJobTests).Assembly.Location
+        Using l_Process As Process = Process.Start(New ProcessStartInfo("mono", """" & l_Exe & """ TornadoOptionsDialog") With {
+                                                       .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim l_Output As String = l_Process.StandardOutput.ReadToEnd()
+            Dim l_Errors As String = l_Process.StandardError.ReadToEnd()
+            Assert.True(l_Process.WaitForExit(60000))
+            Assert.Equal("OK", l_Output.Trim())
+            Assert.True(l_Process.ExitCode = 0, l_Errors)
+        End Using
+    End Sub
+
+    ''' <summary>A user's visit to the tornado graph's options dialog, closed with OK.</summary>
+    Friend Shared Function TornadoOptionsDialogClosedWithOk() As DialogResult
+        Using g As Graph = TornadoGraph(), form As New Form With {.Size = New Size(700, 500)}, control As New GraphControl With {.Dock = DockStyle.Fill}
+            form.Controls.Add(control)
+            control.Graph = g
+            form.Show()
+            Application.DoEvents()
+            Using closer As New Timer With {.Interval = 300}
+                AddHandler closer.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                            If f.GetType().Name = "OptionsDialog" Then
+                                closer.Stop()
+                                f.DialogResult = DialogResult.OK
+                            End If
+                        Next
+                    End Sub
+                closer.Start()
+                Return g.ShowOptionsDialog()
+            End Using
+        End Using
+    End Function
+
     Private Shared Iterator Function Descendants(p_Control As Control) As IEnumerable(Of Control)
         For Each c As Control In p_Control.Controls
             Yield c
@@ -196,3 +234,14 @@ Public Class SerializationTests
         Assert.ThrowsAny(Of Exception)(Function() Factory.CreateGraph(GraphType.DistributionGraph, GraphUsage.Normal, LanguageID.English, tornadoText))
     End Sub
 End Class
+
+''' <summary>Run as a program (mono Galvator.DT.Graphing.Tests.exe TornadoOptionsDialog) by the test that needs a program's end.</summary>
+Friend Module TestProgram
+    Function Main(ByVal args() As String) As Integer
+        If args.Length = 1 AndAlso args(0) = "TornadoOptionsDialog" Then
+            Console.WriteLine(GraphingJobTests.TornadoOptionsDialogClosedWithOk().ToString())
+            Return 0
+        End If
+        Return 1
+    End Function
+End Module

@@ -233,7 +233,12 @@ namespace DevExpress.XtraEditors.Repository
         {
             if (lockCount > 0) return;
             PropertiesChanged?.Invoke(this, EventArgs.Empty);
-            OwnerEdit?.OnPropertiesChanged();
+            // The editor shows the change on its own UI thread; a disposed editor (whose finalizer may still change its
+            // items) shows nothing.
+            var owner = OwnerEdit;
+            if (owner == null || owner.IsDisposed || owner.Disposing) return;
+            if (owner.InvokeRequired) owner.BeginInvoke((Action)owner.OnPropertiesChanged);
+            else owner.OnPropertiesChanged();
         }
         public virtual RepositoryItem Clone() { var r = (RepositoryItem)Activator.CreateInstance(GetType()); r.Assign(this); return r; }
     }
