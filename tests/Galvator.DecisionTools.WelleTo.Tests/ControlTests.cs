@@ -33,6 +33,41 @@ public class ControlTests
     }
 
     [Fact]
+    public void PanelMarksTheEnteredDistributionsFivePercentTails() { LibraryTests.Started(MarksJob); }
+
+    private static void MarksJob()
+    {
+        using (var panel = new PalDistPanelControl())
+        {
+            panel.Text = "=RiskTriang(10,20,40)";
+            var marks = (DistributionDelimiterCollection)panel.GraphControl.Graph.Delimiters;
+            double left = 0, right = 0;
+            marks.GetXValues(ref left, ref right);
+            // Triang(10,20,40): F(x) = (x-10)^2/300 below the mode, 1-(40-x)^2/600 above it.
+            Assert.Equal(10 + Math.Sqrt(15), left, 6);
+            Assert.Equal(40 - Math.Sqrt(30), right, 6);
+        }
+    }
+
+    [Fact]
+    public void MarksKeepTheirPercentilesWhenTheDistributionChanges() { LibraryTests.Started(MovedMarksJob); }
+
+    private static void MovedMarksJob()
+    {
+        using (var panel = new PalDistPanelControl())
+        {
+            panel.Text = "=RiskUniform(0,10)";
+            var marks = (DistributionDelimiterCollection)panel.GraphControl.Graph.Delimiters;
+            marks.SetPValues(0.2, 0.7);
+            panel.Text = "=RiskUniform(100,200)";
+            double left = 0, right = 0;
+            marks.GetXValues(ref left, ref right);
+            Assert.Equal(120, left, 6);
+            Assert.Equal(170, right, 6);
+        }
+    }
+
+    [Fact]
     public void FitRanksTheFittedDistributions() { LibraryTests.Started(FitJob); }
 
     private static void FitJob()

@@ -357,8 +357,13 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                 // Only the first curve of the parsed distribution's graph is copied into the
                 // displayed graph, together with its date scaling.
                 GraphCurve source = distGraph.Curves[0];
+                // A removed curve leaves the graph's marks at its last x values: they keep their percentiles on the new one.
+                var delimiters = (DistributionDelimiterCollection)this.pgcGraphControl.Graph.Delimiters;
+                double leftP = double.NaN, rightP = double.NaN;
+                if (this.pgcGraphControl.Graph.Curves.Count > 0) delimiters.GetPValues(ref leftP, ref rightP);
                 this.pgcGraphControl.Graph.Curves.Clear();
                 GraphCurve curve = this.pgcGraphControl.Graph.Curves.AddEx(source.CurveType, CurveClassification.Standard, source.DataSource, source.Description);
+                if (!double.IsNaN(leftP) && !double.IsNaN(rightP)) delimiters.SetPValues(leftP, rightP);
                 curve.AutomaticColor = source.AutomaticColor;
                 Graph distGraph2 = distGraph;
                 this.pgcGraphControl.Graph.XAxis.DateScaling = distGraph2.XAxis.DateScaling;
