@@ -38,6 +38,67 @@ namespace Galvator.Launcher.Tests
         }
 
         [Fact]
+        public void AfterUpgrade_AnsweredYes_EndsWithItsMessageWhenNoProgramOpensExcelFiles()
+        {
+            string log = System.IO.Path.Combine(System.IO.Path.GetTempPath(), MainModule.LOG_FILE_NAME);
+            System.IO.File.Delete(log);
+            // A launcher run of its own (its end exits the application's message loops, and its registry is read there):
+            // in a domain of its own.
+            var run = AppDomain.CreateDomain("launcher", null, AppDomain.CurrentDomain.SetupInformation);
+            try
+            {
+                run.DoCallBack(LauncherAnsweredYes);
+                Assert.True((bool)run.GetData("asked"));
+                Assert.Equal(MainModule.PROGRAM_NAME, (string)run.GetData("shownBy"));
+                // Excel was to be started: the VBA dialog is suppressed first; then no program opens Excel's files
+                // here, so there is no Excel path and the launcher ends with "Microsoft Excel could not be started."
+                Assert.Equal(4, (int)run.GetData("LoadControlsInForms"));
+            }
+            finally
+            {
+                AppDomain.Unload(run);
+            }
+            string text = System.IO.File.ReadAllText(log);
+            Assert.Contains("LaunchExcel", text);
+            Assert.DoesNotContain("Excel Path", text);
+            Assert.Contains("KillLauncher", text);
+        }
+
+        private static void LauncherAnsweredYes()
+        {
+            string vbaKey = RegistryUtil.RootKey(RegistryBranch.LocalMachine) + @"Software\Microsoft\VBA\Security";
+            Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"Software\Microsoft\VBA\Security", true)?.DeleteValue("LoadControlsInForms", false);
+            bool asked = false;
+            // The launcher's last word is a system-modal message box (an X window captioned with the product); the user
+            // clicks it once it comes, after the question (a window of the same caption) has been answered.
+            string shownBy = null;
+            var user = new System.Threading.Thread(() => { using (var x = new XWindows()) shownBy = x.ClickNewWindowNamed(MainModule.PROGRAM_NAME, 60000); });
+            var answer = new Timer { Interval = 200 };
+            answer.Tick += (s, e) =>
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    var yes = f.Controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "Yes");
+                    if (yes == null) continue;
+                    asked = true;
+                    answer.Stop();
+                    user.Start();
+                    yes.PerformClick();
+                    return;
+                }
+            };
+            answer.Start();
+
+            MainModule.LuncherMain(new[] { "/AFTERUPGRADE" });
+
+            if (asked) user.Join();
+            answer.Dispose();
+            AppDomain.CurrentDomain.SetData("asked", asked);
+            AppDomain.CurrentDomain.SetData("shownBy", shownBy);
+            AppDomain.CurrentDomain.SetData("LoadControlsInForms", RegistryUtil.ReadValue(vbaKey, "LoadControlsInForms", -12345));
+        }
+
+        [Fact]
         public void ExcelWindows_AreThoseOfClassXLMAINWithACaption_AndTheAddinIsFoundUnderXLDESK()
         {
             using (var x = new XWindows())
@@ -80,6 +141,40 @@ namespace Galvator.Launcher.Tests
                 if (caption != null) XStoreName(d, w, caption);
                 XMapWindow(d, w);
                 return w;
+            }
+            [DllImport("libX11.so.6")] static extern int XQueryTree(IntPtr d, ulong w, out ulong root, out ulong parent, out IntPtr children, out uint n);
+            [DllImport("libX11.so.6")] static extern int XFetchName(IntPtr d, ulong w, out IntPtr name);
+            [DllImport("libX11.so.6")] static extern int XFree(IntPtr p);
+            [DllImport("libX11.so.6")] static extern int XSendEvent(IntPtr d, ulong w, bool propagate, long mask, byte[] e);
+            ulong[] TopLevel()
+            {
+                XQueryTree(d, Root, out _, out _, out IntPtr children, out uint n);
+                var windows = new ulong[n];
+                for (int i = 0; i < n; i++) windows[i] = (ulong)Marshal.ReadInt64(children, i * 8);
+                if (children != IntPtr.Zero) XFree(children);
+                return windows;
+            }
+            /// <summary>Waits for a new top-level window with the name and clicks it (as a user does); the name, or null when none came.</summary>
+            public string ClickNewWindowNamed(string name, int timeoutMs)
+            {
+                var before = TopLevel();
+                for (var end = DateTime.Now.AddMilliseconds(timeoutMs); DateTime.Now < end; System.Threading.Thread.Sleep(200))
+                {
+                    foreach (ulong w in TopLevel().Except(before))
+                    {
+                        if (XFetchName(d, w, out IntPtr p) == 0 || p == IntPtr.Zero) continue;
+                        string title = Marshal.PtrToStringAnsi(p);
+                        XFree(p);
+                        if (title != name) continue;
+                        var press = new byte[192];
+                        BitConverter.GetBytes(4).CopyTo(press, 0);    // ButtonPress
+                        BitConverter.GetBytes(w).CopyTo(press, 32);   // its window
+                        XSendEvent(d, w, false, 1 << 2, press);       // ButtonPressMask
+                        Flush();
+                        return title;
+                    }
+                }
+                return null;
             }
             public void Flush() => XSync(d, false);
             public void Dispose() => XCloseDisplay(d);
