@@ -364,9 +364,8 @@ Friend Class LocalStorage
 
     Public ReadOnly Property HasAlreadyPromptedForTelemetryConsent As Boolean
         Get
-            ' This reads the application setting, not the registry value behind
-            ' TelemetryConsent. Setting TelemetryConsent does not change this result.
-            Return My.MySettings.Default.TelemetryConsent >= 0
+            ' The user has been asked once a consent is stored (the registry value behind TelemetryConsent).
+            Return TelemetryConsent <> Consent.NotYetAsked
         End Get
     End Property
 

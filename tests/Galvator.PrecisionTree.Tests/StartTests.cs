@@ -88,6 +88,41 @@ namespace Galvator.PrecisionTree.Tests
             Assert.Equal(LicenseDialogReturnStatus.LockDongleCancelled, status);
         }
 
+        /// <summary>
+        /// A started PrecisionTree whose user has not yet answered the usage-data question. Its licence checkout is
+        /// refused here; behind it the test attaches a licence as a checkout leaves it (test-only, as
+        /// tests/Shared/AddinTestLicense.vb does for the VB parts), as the workbook calls these members only after it.
+        /// </summary>
+        private static Library NotYetAsked()
+        {
+            Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"Software\Galvator\UsageData\8.0", true)?.DeleteValue("UserConsent", false);
+            var library = new Library();
+            Initialize(library, AddinWorkbook());
+            var context = (Galvator.DT.XLUtil.AddinContext)typeof(Library).Assembly.GetType("Galvator.PrecisionTree.Main.Globals").GetField("g_Context").GetValue(null);
+            context.AttachLicense((Galvator.DT.XLUtil.AddinLicense)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(Galvator.DT.XLUtil.AddinLicense)));
+            return library;
+        }
+
+        [Fact]
+        public void UsageDataSettingIsReadBackAsSet()
+        {
+            Library library = NotYetAsked();
+            library.SetSendUsageInfoState(1);
+            Assert.Equal(1, library.GetSendUsageInfoState());
+        }
+
+        [Fact]
+        public void UsageDataIsUnansweredUntilSetAndEveryOtherStateIsARefusal()
+        {
+            Library library = NotYetAsked();
+            Assert.Equal(-1, library.GetSendUsageInfoState());
+            library.SetSendUsageInfoState(0);
+            Assert.Equal(0, library.LegacyTelemetry_GetSendUsageInfoState());
+            library.SetSendUsageInfoState(1);
+            library.SetSendUsageInfoState(-1);
+            Assert.Equal(0, library.GetSendUsageInfoState());
+        }
+
         [Fact]
         public void ExcelSwitchesComeBackAfterAStartButStayOffAfterAFailedOne()
         {

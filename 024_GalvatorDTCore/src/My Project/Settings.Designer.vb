@@ -3,7 +3,7 @@ Option Explicit On
 
 Namespace My
 
-    ''' <summary>User settings of Settings.settings: telemetry consent and the telemetry user and licence key.</summary>
+    ''' <summary>User settings of Settings.settings: the telemetry user and licence key.</summary>
     <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>
     Partial Friend NotInheritable Class MySettings
         Inherits Global.System.Configuration.ApplicationSettingsBase
@@ -14,17 +14,6 @@ Namespace My
             Get
                 Return defaultInstance
             End Get
-        End Property
-
-        <Global.System.Configuration.UserScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("-1")>
-        Public Property TelemetryConsent() As Integer
-            Get
-                Return CType(Me("TelemetryConsent"), Integer)
-            End Get
-            Set(value As Integer)
-                Me("TelemetryConsent") = value
-            End Set
         End Property
 
         <Global.System.Configuration.UserScopedSettingAttribute(),
