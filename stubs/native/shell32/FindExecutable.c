@@ -19,7 +19,7 @@ static int app_dirs(char dirs[][512], int max)
 {
     const char *home = getenv("HOME"), *config = getenv("XDG_CONFIG_HOME"), *data = getenv("XDG_DATA_HOME");
     const char *sys = getenv("XDG_DATA_DIRS");
-    char list[1024];
+    char list[1024], *save;
     int n = 0;
 
     if (config && *config) snprintf(dirs[n++], 512, "%s", config);
@@ -27,7 +27,7 @@ static int app_dirs(char dirs[][512], int max)
     if (data && *data) snprintf(dirs[n++], 512, "%s/applications", data);
     else if (home) snprintf(dirs[n++], 512, "%s/.local/share/applications", home);
     snprintf(list, sizeof list, "%s", sys && *sys ? sys : "/usr/local/share:/usr/share");
-    for (char *d = strtok(list, ":"); d && n < max; d = strtok(NULL, ":"))
+    for (char *d = strtok_r(list, ":", &save); d && n < max; d = strtok_r(NULL, ":", &save))
         snprintf(dirs[n++], 512, "%s/applications", d);
     return n;
 }
@@ -65,7 +65,7 @@ static int listed_default(const char *path, const char *type, char *desktop, siz
             continue;
         }
         if (in_group && strncmp(line, type, tl) == 0 && line[tl] == '=') {
-            char *id = strtok(line + tl + 1, ";\r\n");
+            char *save, *id = strtok_r(line + tl + 1, ";\r\n", &save);
             if (id && *id) { snprintf(desktop, size, "%s", id); found = 1; }
         }
     }
@@ -85,9 +85,11 @@ static int desktop_exec(const char *path, const char *type, int need_type, char 
     while (fgets(line, sizeof line, f)) {
         if (line[0] == '[') { in_entry = strncmp(line, "[Desktop Entry]", 15) == 0; continue; }
         if (!in_entry) continue;
-        if (strncmp(line, "MimeType=", 9) == 0)
-            for (char *t = strtok(line + 9, ";\r\n"); t; t = strtok(NULL, ";\r\n"))
+        if (strncmp(line, "MimeType=", 9) == 0) {
+            char *save;
+            for (char *t = strtok_r(line + 9, ";\r\n", &save); t; t = strtok_r(NULL, ";\r\n", &save))
                 if (strcmp(t, type) == 0) has_type = 1;
+        }
         if (strncmp(line, "Exec=", 5) == 0 && !exec[0]) {
             char *p = line + 5;
             size_t n = 0;
@@ -106,7 +108,7 @@ static int desktop_exec(const char *path, const char *type, int need_type, char 
 static int program_path(const char *program, char *result)
 {
     const char *env = getenv("PATH");
-    char path[1024], candidate[1024];
+    char path[1024], candidate[1024], *save;
 
     if (strchr(program, '/')) {
         if (access(program, X_OK) != 0 || strlen(program) >= MAX_PATH) return 0;
@@ -114,7 +116,7 @@ static int program_path(const char *program, char *result)
         return 1;
     }
     snprintf(path, sizeof path, "%s", env ? env : "/usr/bin:/bin");
-    for (char *d = strtok(path, ":"); d; d = strtok(NULL, ":")) {
+    for (char *d = strtok_r(path, ":", &save); d; d = strtok_r(NULL, ":", &save)) {
         snprintf(candidate, sizeof candidate, "%s/%s", d, program);
         if (access(candidate, X_OK) == 0 && strlen(candidate) < MAX_PATH) { strcpy(result, candidate); return 1; }
     }
