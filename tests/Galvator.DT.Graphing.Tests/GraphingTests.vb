@@ -67,6 +67,29 @@ Public Class GraphingJobTests
     End Sub
 
     <Fact>
+    Public Sub CallerDrawsScatterGraphWithItsCorrelations()
+        ' y = x^3 over 1..20: every rank agrees (rank correlation 1), the values do not lie on a line (Pearson below 1).
+        ' The last point has no y and is left out of the statistics.
+        Dim data(1, 20) As Double
+        For i As Integer = 0 To 19
+            data(0, i) = i + 1
+            data(1, i) = (i + 1) ^ 3
+        Next
+        data(0, 20) = 5 : data(1, 20) = Double.NaN
+        Dim source As ScatterDataSource = Factory.CreateScatterDataSource(data)
+        Dim file As String = Path.Combine(Path.GetTempPath(), "graphing-tests", "scatter.png")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        Using g As Graph = Factory.CreateGraph(GraphType.ScatterGraph, GraphUsage.Normal, LanguageID.English, "")
+            g.Curves.Add(CurveType.ScatterCurve, source, "Sales vs Price")
+            g.SaveImageFile(file, ImageFileFormat.PNG, 640, 480, False)
+            Assert.Equal("", g.ErrorText)
+        End Using
+        Assert.True(ColouredPixels(file) > 20, "the scatter graph draws no points")
+        Assert.Equal(0.92205, source.PearsonCorrelationCoefficient, 5)
+        Assert.Equal(1.0, source.RankCorrelationCoefficient, 9)
+    End Sub
+
+    <Fact>
     Public Sub HostControlRightClickMenuOpensOptionsDialog()
         Using g As Graph = NormalGraph(), form As New Form With {.Size = New Size(700, 500)}, control As New GraphControl With {.Dock = DockStyle.Fill}
             form.Controls.Add(control)
@@ -99,6 +122,44 @@ Public Class GraphingJobTests
             Assert.True(tabs.Count >= 4, String.Join(",", tabs))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub TornadoOptionsDialogClosedWithOkAndTheProgramEndsCleanly()
+        ' A program of its own (this assembly's Main) shows the dialog; at its end the runtime finalizes what it left,
+        ' the dialog's fill style drop-downs among them, which clear their items there.
+        Dim l_Exe As String = GetType(GraphingJobTests).Assembly.Location
+        Using l_Process As Process = Process.Start(New ProcessStartInfo("mono", """" & l_Exe & """ TornadoOptionsDialog") With {
+                                                       .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim l_Output As String = l_Process.StandardOutput.ReadToEnd()
+            Dim l_Errors As String = l_Process.StandardError.ReadToEnd()
+            Assert.True(l_Process.WaitForExit(60000))
+            Assert.Equal("OK", l_Output.Trim())
+            Assert.True(l_Process.ExitCode = 0, l_Errors)
+        End Using
+    End Sub
+
+    ''' <summary>A user's visit to the tornado graph's options dialog, closed with OK.</summary>
+    Friend Shared Function TornadoOptionsDialogClosedWithOk() As DialogResult
+        Using g As Graph = TornadoGraph(), form As New Form With {.Size = New Size(700, 500)}, control As New GraphControl With {.Dock = DockStyle.Fill}
+            form.Controls.Add(control)
+            control.Graph = g
+            form.Show()
+            Application.DoEvents()
+            Using closer As New Timer With {.Interval = 300}
+                AddHandler closer.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                            If f.GetType().Name = "OptionsDialog" Then
+                                closer.Stop()
+                                f.DialogResult = DialogResult.OK
+                            End If
+                        Next
+                    End Sub
+                closer.Start()
+                Return g.ShowOptionsDialog()
+            End Using
+        End Using
+    End Function
 
     Private Shared Iterator Function Descendants(p_Control As Control) As IEnumerable(Of Control)
         For Each c As Control In p_Control.Controls
@@ -173,3 +234,14 @@ Public Class SerializationTests
         Assert.ThrowsAny(Of Exception)(Function() Factory.CreateGraph(GraphType.DistributionGraph, GraphUsage.Normal, LanguageID.English, tornadoText))
     End Sub
 End Class
+
+''' <summary>Run as a program (mono Galvator.DT.Graphing.Tests.exe TornadoOptionsDialog) by the test that needs a program's end.</summary>
+Friend Module TestProgram
+    Function Main(ByVal args() As String) As Integer
+        If args.Length = 1 AndAlso args(0) = "TornadoOptionsDialog" Then
+            Console.WriteLine(GraphingJobTests.TornadoOptionsDialogClosedWithOk().ToString())
+            Return 0
+        End If
+        Return 1
+    End Function
+End Module
