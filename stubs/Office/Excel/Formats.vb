@@ -52,6 +52,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return GetValue("Color")
             End Get
             Set(v As Object)
+                ' COM interop hands Excel a System.Drawing.Color as its OLE colour (BGR number).
+                If TypeOf v Is System.Drawing.Color Then v = System.Drawing.ColorTranslator.ToOle(DirectCast(v, System.Drawing.Color))
                 SetValue("Color", CDbl(v))
                 ' A range of mixed patterns (read as DBNull, as Excel reads it) is made solid throughout.
                 If m_Prefix = "Interior" AndAlso {CInt(Constants.xlNone), DBNull.Value}.Contains(GetValue("Pattern")) Then SetValue("Pattern", 1)
