@@ -332,7 +332,7 @@ Public Class CommandTests
         Assert.Equal(l_Books + 1, g_ExcelApplication.Workbooks.Count)
         ' The report's table (below its title rows), one column a series.
         Dim l_Table As Range = g_ExcelApplication.Workbooks(l_Books + 1).Worksheets.Cast(Of Worksheet)().Select(Function(w) w.UsedRange).Single(Function(r) CStr(r.Cells(1, 2).Value) = "Sales")
-        Assert.Equal("Costs", l_Table.Cells(1, 3).Value)
+        Assert.Equal({"Name", "Costs"}, {CStr(l_Table.Cells(1, 1).Value), CStr(l_Table.Cells(1, 3).Value)})
         Assert.EndsWith("Sheet1!A2:A61", CStr(l_Table.Cells(2, 2).Value))
         Assert.Contains("pdflib8_x64.dll", CStr(l_Table.Cells(3, 2).Value))
         Assert.IsType(Of Double)(l_Table.Cells(4, 3).Value)
