@@ -421,8 +421,9 @@ namespace DevExpress.Utils.Svg
         public static SvgImage FromStream(System.IO.Stream s) { return new SvgImage(s); }
         public static SvgImage FromResources(string name, System.Reflection.Assembly asm)
         {
+            // No image under that name (an unnamed or unlisted image): nothing to show, as the manifest lookup itself answers.
             var s = asm.GetManifestResourceStream(name);
-            if (s == null) throw new ArgumentException("Resource not found: " + name);
+            if (s == null) return null;
             using (s) return new SvgImage(s);
         }
         public static implicit operator SvgImage(byte[] data) { using (var m = new System.IO.MemoryStream(data)) return new SvgImage(m); }
