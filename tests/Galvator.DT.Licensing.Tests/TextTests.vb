@@ -1,0 +1,37 @@
+Imports System.Text.RegularExpressions
+
+' The licence manager and borrow dialog show English text: a key the string table lacks would show as "<key>".
+Public Class TextTests
+
+    Private Shared Function RawKeys(p_Control As Control) As IEnumerable(Of String)
+        Dim l_Own = If(Regex.IsMatch(If(p_Control.Text, ""), "<[\w.]+_[\w.]+>"), {p_Control.Name & ": " & p_Control.Text}, {})
+        Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
+    End Function
+
+    <Fact>
+    Public Sub LicenceManagerAndBorrowDialogShowNoRawKey()
+        Dim l_Context As New TestContext()
+        Dim l_Raw As New List(Of String)
+        Using New UiScript(UiScript.On(Of LicenseDisplayDialog)(Sub(f)
+                                                                     l_Raw.AddRange(RawKeys(f))
+                                                                     f.Close()
+                                                                 End Sub))
+            LicenseDisplayDialogController.Display(l_Context, IntPtr.Zero)
+        End Using
+        Library.Initialize(LibraryMode.ClientSoftware, l_Context.Language, IntPtr.Zero)
+        Try
+            Using l_Script As New UiScript(UiScript.On(Of BorrowDialog)(Sub(f)
+                                                                            l_Raw.AddRange(RawKeys(f))
+                                                                            Click(f, "DXButtonCancel")
+                                                                        End Sub))
+                BorrowDialog.DisplayDialog(Nothing, New License(LicenseInfo(LicenseSource.ConcurrentNetwork)))
+                ' A message the dialogs show is text too.
+                l_Raw.AddRange(l_Script.Messages.Where(Function(m) Regex.IsMatch(m, "<[\w.]+_[\w.]+>")))
+            End Using
+        Finally
+            Library.Free()
+        End Try
+        Assert.Empty(l_Raw)
+    End Sub
+
+End Class
