@@ -99,7 +99,7 @@ Public Class GeneralizedMenu
 
         Dim caption As String = m_StringServer.ResourceString(p_CaptionResourceKey)
         Dim tooltip As String = Nothing
-        If p_CaptionResourceKey IsNot Nothing Then
+        If p_TooltipResourceKey IsNot Nothing Then
             tooltip = m_StringServer.ResourceString(p_TooltipResourceKey) + p_TooltipFootNote
         End If
 

@@ -284,4 +284,32 @@ Public Class CommandTests
         Assert.Equal({"MessageBoxForm"}, Shown("RiskCommand_StartSimulation"))
     End Sub
 
+    ' The cell context menu and the dialogs the add-in's commands open show English text: a key the string table lacks would show as
+    ' "<key>" (a command without a tooltip key gets no tooltip).
+    <Fact>
+    Public Sub MenusAndCommandDialogsShowNoRawKey()
+        Started()
+        Dim l_IsRaw As Func(Of String, Boolean) = Function(t) System.Text.RegularExpressions.Regex.IsMatch(If(t, ""), "<[\w.@]+_[\w.@]*>")
+        Dim l_Items As Func(Of IEnumerable(Of GeneralizedMenuItem), IEnumerable(Of GeneralizedMenuItem)) = Nothing
+        l_Items = Function(items) items.Concat(items.SelectMany(Function(i) l_Items(i.ChildItems)))
+        Dim l_Raw As List(Of String) = l_Items(New RiskContextMenu().Menu.RootItems).SelectMany(Function(i) {i.Caption, i.Tooltip}).Where(l_IsRaw).ToList()
+        Dim l_Texts As Func(Of System.Windows.Forms.Control, IEnumerable(Of String)) = Nothing
+        l_Texts = Function(c) {c.Text}.Concat(c.Controls.Cast(Of System.Windows.Forms.Control)().SelectMany(l_Texts))
+        Using l_Timer As New Timer With {.Interval = 200}
+            AddHandler l_Timer.Tick, Sub()
+                                         For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
+                                             l_Raw.AddRange(l_Texts(f).Where(l_IsRaw))
+                                             f.Close()
+                                         Next
+                                     End Sub
+            l_Timer.Start()
+            For Each c In {"RiskCommand_WhatIfAnalysis_DisplaySettingsDialog", "RiskCommand_FitManager", "RiskCommand_TimeSeries_Fit",
+                           "RiskCommand_AdvancedSensitivityAnalysis", "RiskCommand_SRA_Settings", "RiskCommand_RiskOpt.ModelDefinition",
+                           "RiskCommand_RiskOpt.Settings", "ApplicationCommand_ShowWelcomeScreen"}
+                Command.Execute(c, CommandSource.Ribbon)
+            Next
+        End Using
+        Assert.Empty(l_Raw)
+    End Sub
+
 End Class
