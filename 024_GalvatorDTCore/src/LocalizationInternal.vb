@@ -179,7 +179,10 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.RiskManager, LocalizedStringCategory.RiskManagerCustomString,
                  LocalizedStringCategory.RiskNotification, LocalizedStringCategory.RiskRibbonMenus, LocalizedStringCategory.SimRunner,
                  LocalizedStringCategory.Tooltip, LocalizedStringCategory.XLGeneral,
-                 LocalizedStringCategory.kLocalizedStringCategoryUserDialogMessage, LocalizedStringCategory.wdGeneratedMessages
+                 LocalizedStringCategory.kLocalizedStringCategoryUserDialogMessage, LocalizedStringCategory.wdGeneratedMessages,
+                 LocalizedStringCategory.CommonDialog, LocalizedStringCategory.FittingBatchReport, LocalizedStringCategory.OptWatcher,
+                 LocalizedStringCategory.Optimizer, LocalizedStringCategory.ResultsUI, LocalizedStringCategory.ValidateDate,
+                 LocalizedStringCategory.Error, LocalizedStringCategory.String
                 Return p_Category.ToString()
             ' The Evolver add-in's own string groups, prefixed the same way.
             Case LocalizedStringCategory.System, LocalizedStringCategory.UserString, LocalizedStringCategory.UserMessage,

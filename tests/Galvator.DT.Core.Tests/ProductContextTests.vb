@@ -28,7 +28,7 @@ Public Class ProductContextTests
     Public Sub MissingKeyShowsTheKeyAndUnmappedCategoryThrows()
         Dim ctx As New TestContext(Language.English)
         Assert.Equal("<NumberFormatting_NoSuchKey>", ctx.ResourceString(LocalizedStringCategory.NumberFormatting, "NoSuchKey"))
-        Assert.Throws(Of ArgumentOutOfRangeException)(Function() ctx.ResourceString(LocalizedStringCategory.Optimizer, "Any"))
+        Assert.Throws(Of ArgumentOutOfRangeException)(Function() ctx.ResourceString(LocalizedStringCategory.kReportsRuntimeException, "Any"))
     End Sub
 
     <Fact>
