@@ -1,4 +1,5 @@
 Imports Galvator.Risk.Progress
+Imports System.Windows.Forms
 
 ''' <summary>The progress process as Risk starts it: its main loop answers the add-in over the cross-process channels.</summary>
 Public Class ProgressProcessTests
@@ -42,6 +43,25 @@ Public Class ProgressProcessTests
             ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.CloseProgressWindowInProgressProcessRequested) = True
             Assert.True(WaitFor(Function() Flag(CrossProcessChannels.CloseProgressWindowInProgressProcessResponseReceived)))
             Assert.False(Flag(CrossProcessChannels.CloseProgressWindowInProgressProcessRequested))
+
+            ' An optimization's request opens RISKOptimizer's small progress window (its button shows the watcher); both
+            ' show English text, where a key the string table lacks would show as "<key>". The watcher is closed on request.
+            SerializationUtil.SerializeObjectToTempFile(New OptWatcherConfiguration With {
+                .ExcelProcessID = Process.GetCurrentProcess().Id, .Language = Language.English, .OptimizationEngine = Galvator.Risk.Main.OptimizerEngine.GeneticAlgorithm,
+                .Runtime_TrialCount = 100, .ProgressGraphPath = IO.Path.Combine(IO.Path.GetTempPath(), "RiskProgressGraph.png")})
+            ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.CreateWatcherViewInProgressProcessRequested) = True
+            Assert.True(WaitFor(Function() Flag(CrossProcessChannels.WatcherInstantiatedInProgressProcessResponseReceived)), l_Failure?.ToString())
+            Dim l_Small As Form = Application.OpenForms.OfType(Of OptProgressWindowSmall)().Single()
+            Dim l_Texts As Func(Of Control, IEnumerable(Of String)) = Nothing
+            l_Texts = Function(c) {c.Text}.Concat(c.Controls.Cast(Of Control)().SelectMany(l_Texts))
+            Dim l_Raw = CType(l_Small.Invoke(Function()
+                                                 CType(l_Small.Controls.Find("DXButtonShowWatcher", True).Single(), IButtonControl).PerformClick()
+                                                 Return {l_Small}.Concat(Application.OpenForms.OfType(Of OptWatcherWindow)()).SelectMany(l_Texts).
+                                                     Where(Function(t) Text.RegularExpressions.Regex.IsMatch(If(t, ""), "<[\w.]+_[\w.]+>")).ToList()
+                                             End Function), List(Of String))
+            Assert.Empty(l_Raw)
+            ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.ShutDownWatcherInProgressProcessRequested) = True
+            Assert.True(WaitFor(Function() Flag(CrossProcessChannels.ShutDownWatcherInProgressProcessResponseReceived)))
 
             ' While it runs, the progress window's place is kept between runs; an unsaved place (also 0,0) reads back empty.
             Call New SerializedInformation(New Drawing.Point(120, 40), True).WriteToRegistry()
