@@ -58,4 +58,26 @@ Public Class ViewTests
             Text.RegularExpressions.Regex.Match(CStr(l_View.GetRowCellValue(i, "FunctionName")), "<b>(.*?)</b>").Groups(1).Value, CStr(l_View.GetRowCellValue(i, "Description")))).ToList()
     End Function
 
+    ' The result views and the function dialog show English text: a key the string table lacks would show as "<key>".
+    <Fact>
+    Public Sub ResultViewsAndFunctionDialogShowNoRawKey()
+        Dim l_Texts As Func(Of Control, IEnumerable(Of String)) = Nothing
+        l_Texts = Function(c) {c.Text}.Concat(c.Controls.Cast(Of Control)().SelectMany(l_Texts))
+        Dim l_Raw As New List(Of String)
+        Dim l_Views = {NameOf(BrowseResultWindow), NameOf(BrowseResultOverlaysDialog), NameOf(DataWindow), NameOf(AllFiltersDialog), NameOf(SensitivityAnalysisWindow),
+                       NameOf(ScenarioAnalysisWindow), NameOf(ResultsSummaryWindow), NameOf(ReportPlacementOptionsDialog)}.Select(AddressOf NewView).ToList()
+        l_Views.Add(New SelectFunctionDialog(Context(), False, PalDistributionSelector.DisplayMode.UnivariateDistributions))
+        Assert.Null(ClosingWindows(Sub()
+                                       For Each l_View As Form In l_Views
+                                           Using l_View
+                                               l_View.Show()
+                                               Application.DoEvents()
+                                               l_Raw.AddRange(l_Texts(l_View).Where(Function(t) Text.RegularExpressions.Regex.IsMatch(If(t, ""), "<[\w.]+_[\w.]+>")).Select(Function(t) l_View.Name & ": " & t))
+                                               l_View.Close()
+                                           End Using
+                                       Next
+                                   End Sub, New List(Of String)))
+        Assert.Empty(l_Raw)
+    End Sub
+
 End Class
