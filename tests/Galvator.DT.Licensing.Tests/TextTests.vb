@@ -12,8 +12,11 @@ Public Class TextTests
     Public Sub LicenceManagerAndBorrowDialogShowNoRawKey()
         Dim l_Context As New TestContext()
         Dim l_Raw As New List(Of String)
+        Dim l_HelpTip As String = Nothing
         Using New UiScript(UiScript.On(Of LicenseDisplayDialog)(Sub(f)
                                                                      l_Raw.AddRange(RawKeys(f))
+                                                                     ' The bottom-left button is the image-only Help button: its tooltip names it.
+                                                                     l_HelpTip = Find(Of DevExpress.XtraEditors.SimpleButton)(f, "DXButtonHelp").ToolTip
                                                                      f.Close()
                                                                  End Sub))
             LicenseDisplayDialogController.Display(l_Context, IntPtr.Zero)
@@ -31,6 +34,7 @@ Public Class TextTests
         Finally
             Library.Free()
         End Try
+        Assert.Equal("Help", l_HelpTip)
         Assert.Empty(l_Raw)
     End Sub
 
