@@ -403,10 +403,10 @@ Private Shared Sub RemoveUncheckedAddin(p_FileName As String, P_ExcelVersion As 
         Select Case p_Product
             Case Product.Risk
                 Return Core.LocalizedStringCategory.RiskReference
-            Case Product.OptQuest
+            Case Product.Evolver
                 Return Core.LocalizedStringCategory.OptQuestReference
             Case Else
-                ' Only At_Risk and OptQuest have a reference category; any other product
+                ' Only Risk and Evolver have a reference category; any other product
                 ' throws.
                 Throw New ArgumentOutOfRangeException("p_Product")
         End Select

@@ -148,7 +148,8 @@ Friend Module LocalizationInternal
                 Return "Product"
             Case LocalizedStringCategory.Licensing, LocalizedStringCategory.Licensing_Uninstaller, LocalizedStringCategory.Interface,
                  LocalizedStringCategory.Library, LocalizedStringCategory.General,
-                 LocalizedStringCategory.SourceCode, LocalizedStringCategory.CoreUI, LocalizedStringCategory.Utilities
+                 LocalizedStringCategory.SourceCode, LocalizedStringCategory.CoreUI, LocalizedStringCategory.Utilities,
+                 LocalizedStringCategory.AddinMenu
                 Return p_Category.ToString()
             ' The Risk add-in's own string groups: the keys are prefixed with the category name.
             Case LocalizedStringCategory.AdvSensitivityAnalysis, LocalizedStringCategory.AdvancedTools, LocalizedStringCategory.Analysis,
@@ -180,7 +181,8 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.RiskManager, LocalizedStringCategory.RiskManagerCustomString,
                  LocalizedStringCategory.RiskNotification, LocalizedStringCategory.RiskRibbonMenus, LocalizedStringCategory.SimRunner,
                  LocalizedStringCategory.Tooltip, LocalizedStringCategory.XLGeneral,
-                 LocalizedStringCategory.kLocalizedStringCategoryUserDialogMessage, LocalizedStringCategory.wdGeneratedMessages
+                 LocalizedStringCategory.kLocalizedStringCategoryUserDialogMessage, LocalizedStringCategory.wdGeneratedMessages,
+                 LocalizedStringCategory.RiskReference
                 Return p_Category.ToString()
             ' The Evolver add-in's own string groups, prefixed the same way.
             Case LocalizedStringCategory.System, LocalizedStringCategory.UserString, LocalizedStringCategory.UserMessage,
@@ -188,7 +190,7 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.EvolverApplicationError, LocalizedStringCategory.EvolverStrings,
                  LocalizedStringCategory.StringCategoryEvolver, LocalizedStringCategory.Manual2, LocalizedStringCategory.UserErrorMessage,
                  LocalizedStringCategory.UIMessagesExceptionString, LocalizedStringCategory.MessageBoxDialog, LocalizedStringCategory.EvLibError,
-                 LocalizedStringCategory.TextStrings
+                 LocalizedStringCategory.TextStrings, LocalizedStringCategory.OptQuestReference
                 Return p_Category.ToString()
             Case Else
                 Throw New System.ArgumentOutOfRangeException("Category")

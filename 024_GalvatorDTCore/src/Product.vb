@@ -24,7 +24,6 @@ Public Enum Product
     Industrial
     Libraries
     Match_Deep
-    OptQuest
     PROTECTDS
     Package
     ProjectModelBuilder

@@ -28,4 +28,35 @@ Public Class TextTests
         Assert.Empty(l_Texts.Where(Function(t) s_RawKey.IsMatch(t)))
     End Sub
 
+    Private Shared Sub AddTexts(p_Items As IEnumerable(Of GeneralizedMenuItem), p_Texts As List(Of String))
+        For Each l_Item In p_Items
+            p_Texts.Add(l_Item.Caption) : p_Texts.Add(l_Item.Tooltip)
+            AddTexts(l_Item.ChildItems, p_Texts)
+        Next
+    End Sub
+
+    ' The ribbon's Evolver and Resources menus: their captions and tooltips, and a command of theirs as the ribbon sends it
+    ' (the licence agreement reaches the browser, which this machine lacks). The developer kit's examples list is in the
+    ' add-in's program folder.
+    <Fact>
+    Public Sub ApplicationAndResourcesMenusShowTextAndRunTheirCommands()
+        Dim l_Folder = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "evolver-menus-" & Guid.NewGuid().ToString("N"), "XDK", "Examples")).FullName
+        IO.File.WriteAllText(IO.Path.Combine(l_Folder, "ExampleList.xml"), "<examples xmlns='http://www.example.org/galvator/examplecollection'/>")
+        Dim l_Context = Started(p_AddinFolder:=IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(l_Folder)))
+        Dim l_Resources = EvolverResourcesMenu.ConstructMenu(l_Context)
+        ' The Evolver menu's sibling add-ins (Simulation, Enterprise, ...) have no launcher path: its last section stops there.
+        Dim l_Menu As New EvolverMenu(l_Context)
+        l_Menu.ConstructInfoSection()
+        Assert.IsType(Of ArgumentOutOfRangeException)(Record.Exception(AddressOf l_Menu.ConstructManagementSection))
+        Dim l_Texts As New List(Of String)
+        AddTexts(l_Menu.RootItems, l_Texts)
+        AddTexts(l_Resources.RootItems, l_Texts)
+        Assert.Contains("License Manager...", l_Texts)
+        Assert.Empty(l_Texts.Where(Function(t) t IsNot Nothing AndAlso s_RawKey.IsMatch(t)))
+        Dim l_NoBrowser = Record.Exception(Sub() Process.Start(WebUtil.GetHTTP(GalvatorHTTP.EULA))).GetType()
+        Command.Execute(l_Resources.RootItems.Single(Function(x) x.InternalName = "ResourcesCommand_ShowEULA").InternalName, CommandSource.Ribbon)
+        Assert.IsType(l_NoBrowser, l_Context.Shown.Single())
+        IO.Directory.Delete(IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(l_Folder)), True)
+    End Sub
+
 End Class
