@@ -141,7 +141,6 @@ Public Enum LocalizedStringCategory
     [String]
     StringCategoryEvolver
     StringCategoryReporting
-    Summary
     [Text]
     TextStrings
     Tooltip

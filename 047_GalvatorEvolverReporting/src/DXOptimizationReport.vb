@@ -2604,7 +2604,7 @@ Public Class DXOptimizationReport
         ' When there are no records for this point, the build ends with a displayable error
         ' instead of an empty report.
         If m_LogTrialsSource.Count = 0 Then
-            Throw New PalDisplayableException(Context.ResourceString(LocalizedStringCategory.Summary, "", Nothing, Nothing, Nothing, Nothing))
+            Throw New PalDisplayableException(Context.ResourceString(LocalizedStringCategory.StringDefinitionReports, "OptimizationReports_ErrorMessage_NoLogInformationExist", Nothing, Nothing, Nothing, Nothing))
         End If
 
         ' Here the sample records also become the report DataSource, unlike in the trials log.
