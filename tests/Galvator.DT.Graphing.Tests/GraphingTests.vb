@@ -161,6 +161,56 @@ Public Class GraphingJobTests
         End Using
     End Function
 
+    ''' <summary>The texts of each info panel view as the host control asks them: name, description, headers and cells.</summary>
+    Private Shared Function InfoPanelTexts(p_Graph As Graph) As List(Of String)
+        Dim l_Texts As New List(Of String)
+        For i As Integer = 0 To p_Graph.Legend.InfoPanelViewCount - 1
+            Dim v As InfoPanelView = p_Graph.Legend(i)
+            p_Graph.Legend.InfoPanelActiveView = v.InternalName
+            v.BeginUpdate()
+            Dim l_Rows, l_Columns As Integer, l_RowHeaders() As String = Nothing, l_Headers() As String = Nothing, l_Colors() As Integer = Nothing, l_Curves() As Integer = Nothing
+            v.GetGridStructure(l_Rows, l_Columns)
+            v.GetGridRowHeaders(l_RowHeaders)
+            v.GetGridColumnHeaders(l_Headers, l_Colors, l_Curves)
+            Dim l_Cells(l_Rows - 1, l_Columns - 1) As String
+            If v.SupportsCacheFilling Then v.FillDataCache(l_Cells, 0, l_Rows) Else v.GetGridInteriorData(l_Cells)
+            l_Texts.AddRange({v.DisplayName, v.DialogDescription})
+            If l_RowHeaders IsNot Nothing Then l_Texts.AddRange(l_RowHeaders)
+            If l_Headers IsNot Nothing Then l_Texts.AddRange(l_Headers)
+            l_Texts.AddRange(l_Cells.Cast(Of String)())
+        Next
+        Return l_Texts
+    End Function
+
+    ''' <summary>The captions of the context menu as shown: every item below the root but the dividers.</summary>
+    Private Shared Sub AddMenuCaptions(p_Menu As ContextMenuItem, p_Texts As List(Of String))
+        For Each l_Item As ContextMenuItem In p_Menu
+            If l_Item.IsDivider Then Continue For
+            p_Texts.Add(l_Item.Caption)
+            If l_Item.IsParentMenu Then AddMenuCaptions(l_Item, p_Texts)
+        Next
+    End Sub
+
+    ' The distribution and scatter graphs' info panel views (statistics, data) and their context menus, which list the views.
+    <Fact>
+    Public Sub InfoPanelAndContextMenuShowNoRawKeys()
+        Dim data(1, 9) As Double
+        For i As Integer = 0 To 9
+            data(0, i) = i + 1 : data(1, i) = 2 * i
+        Next
+        Dim l_Texts As New List(Of String)
+        Using d As Graph = NormalGraph(), s As Graph = Factory.CreateGraph(GraphType.ScatterGraph, GraphUsage.Normal, LanguageID.English, "")
+            s.Curves.Add(CurveType.ScatterCurve, Factory.CreateScatterDataSource(data), "Sales vs Price")
+            For Each g As Graph In {d, s}
+                g.ConstructBitmap(New Size(640, 480), False).Dispose()
+                l_Texts.AddRange(InfoPanelTexts(g))
+                AddMenuCaptions(g.CreateContextMenu(Nothing, False), l_Texts)
+            Next
+        End Using
+        Assert.Contains("Data", l_Texts)
+        Assert.Empty(l_Texts.Where(Function(t) t IsNot Nothing AndAlso Text.RegularExpressions.Regex.IsMatch(t, "<[\w\.]+>")).Distinct())
+    End Sub
+
     Private Shared Iterator Function Descendants(p_Control As Control) As IEnumerable(Of Control)
         For Each c As Control In p_Control.Controls
             Yield c
