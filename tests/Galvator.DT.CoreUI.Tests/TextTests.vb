@@ -1,12 +1,6 @@
-Imports System.Text.RegularExpressions
 
 ' The standard windows show English text: a key the string table lacks would show as "<key>".
 Public Class TextTests
-
-    Private Shared Function RawKeys(p_Control As Control) As IEnumerable(Of String)
-        Dim l_Own = If(Regex.IsMatch(If(p_Control.Text, ""), "<[\w.]+_[\w.]+>"), {p_Control.Name & ": " & p_Control.Text}, {})
-        Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
-    End Function
 
     <Fact>
     Public Sub AboutWelcomeAndSvgPreviewShowNoRawKey()

@@ -3,11 +3,6 @@ Imports System.Text.RegularExpressions
 ' The licence manager and borrow dialog show English text: a key the string table lacks would show as "<key>".
 Public Class TextTests
 
-    Private Shared Function RawKeys(p_Control As Control) As IEnumerable(Of String)
-        Dim l_Own = If(Regex.IsMatch(If(p_Control.Text, ""), "<[\w.]+_[\w.]+>"), {p_Control.Name & ": " & p_Control.Text}, {})
-        Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
-    End Function
-
     <Fact>
     Public Sub LicenceManagerAndBorrowDialogShowNoRawKey()
         Dim l_Context As New TestContext()

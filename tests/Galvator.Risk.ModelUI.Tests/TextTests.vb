@@ -1,13 +1,7 @@
-Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
 ''' <summary>The model dialogs show English text: a key the string table lacks would show as "&lt;key&gt;".</summary>
 Public Class TextTests
-
-    Private Shared Function RawKeys(p_Control As Control) As IEnumerable(Of String)
-        Dim l_Own = If(Regex.IsMatch(If(p_Control.Text, ""), "<[\w.]+_[\w.]+>"), {p_Control.Name & ": " & p_Control.Text}, {})
-        Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
-    End Function
 
     <Fact>
     Public Sub ModelDialogsShowNoRawKey()

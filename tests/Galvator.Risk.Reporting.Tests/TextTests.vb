@@ -1,17 +1,7 @@
-Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
 ''' <summary>The report setup window and a report's pages show English text: a key the string table lacks would show as "&lt;key&gt;".</summary>
 Public Class TextTests
-
-    Private Shared Function IsRawKey(p_Text As String) As Boolean
-        Return Regex.IsMatch(If(p_Text, ""), "<[\w.]+_[\w.]+>")
-    End Function
-
-    Private Shared Function RawKeys(p_Control As Control) As IEnumerable(Of String)
-        Dim l_Own = If(IsRawKey(p_Control.Text), {p_Control.Name & ": " & p_Control.Text}, {})
-        Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
-    End Function
 
     <Fact>
     Public Sub SetupDialogAndAutomaticReportPagesShowNoRawKey()
