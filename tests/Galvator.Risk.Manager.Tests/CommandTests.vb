@@ -315,8 +315,9 @@ Public Class CommandTests
     End Sub
 
     ' The time-series batch fit fits every model to each selected series and writes its report in a new workbook: each
-    ' series' name, range and best statistic, and the rank correlations of the series. A best fit's function needs its
-    ' parameters' descriptions from the distribution library (pdflib8), which has no stand-in: that row tells so.
+    ' series' name, range and best statistic, a detail sheet per series with each model's function (its parameters
+    ' described by the distribution library, pdflib8), and the rank correlations of the series. The summary's function
+    ' row is written into Excel by the DTOOLS8 XLL, which gets an Excel range its stand-in cannot serve: that row tells so.
     <Fact>
     Public Sub TimeSeriesBatchFitWritesTheReportOfEachSeriesAndTheirCorrelations()
         Started()
@@ -334,7 +335,12 @@ Public Class CommandTests
         Dim l_Table As Range = g_ExcelApplication.Workbooks(l_Books + 1).Worksheets.Cast(Of Worksheet)().Select(Function(w) w.UsedRange).Single(Function(r) CStr(r.Cells(1, 2).Value) = "Sales")
         Assert.Equal({"Name", "Costs"}, {CStr(l_Table.Cells(1, 1).Value), CStr(l_Table.Cells(1, 3).Value)})
         Assert.EndsWith("Sheet1!A2:A61", CStr(l_Table.Cells(2, 2).Value))
-        Assert.Contains("pdflib8_x64.dll", CStr(l_Table.Cells(3, 2).Value))
+        Assert.Contains("SetArrayFormulaEnglishWVB", CStr(l_Table.Cells(3, 2).Value))
+        ' Each series' detail sheet: every model's fitted function, its parameters described by the distribution library.
+        Dim l_Detail As Range = CType(g_ExcelApplication.Workbooks(l_Books + 1).Worksheets("Sales"), Worksheet).UsedRange
+        Assert.Equal("Function", CStr(l_Detail.Cells(2, 1).Value))
+        Assert.StartsWith("RiskAR1(", CStr(l_Detail.Cells(2, 2).Value))
+        Assert.StartsWith("RiskGARCH11(", CStr(l_Detail.Cells(2, 12).Value))
         Assert.IsType(Of Double)(l_Table.Cells(4, 3).Value)
         ' The correlation matrix: the series against each other, 1 on the diagonal.
         Dim l_Matrix As Range = l_Table.Find("Costs", l_Table.Cells(1, 3)).Offset(0, -2)
