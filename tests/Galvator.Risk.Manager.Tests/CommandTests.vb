@@ -430,6 +430,25 @@ Public Class CommandTests
         Assert.Equal({"MessageBoxForm"}, Shown("RiskCommand_StartSimulation"))
     End Sub
 
+    ' The ribbon's insert-function menus give each function's description as its item's tooltip: a distribution's domain
+    ' and description from the string table, a time series' from the string table, a statistic's or an output's from the
+    ' distribution library.
+    <Fact>
+    Public Sub InsertFunctionMenusDescribeEachFunctionInEnglish()
+        Started()
+        Dim l_Items = {RiskFunctions.Category.DistributionsFavorites, RiskFunctions.Category.StatisticsSimResult,
+                       RiskFunctions.Category.OutputFunctions, RiskFunctions.Category.TimeSeriesAll}.ToDictionary(Function(c) c, Function(c) InsertFunctionMenu.ConstructMenu(c).RootItems.ToList())
+        Dim l_Tip As Func(Of String, String) = Function(n) l_Items.Values.SelectMany(Function(i) i).First(Function(i) i.Caption = n).Tooltip
+        Assert.Empty(l_Items.Values.SelectMany(Function(i) i).Where(Function(i) IsRawKey(i.Tooltip)).Select(Function(i) i.Caption))
+        ' Statistics, outputs and time series all have one; distributions those the distribution library knows.
+        Assert.Empty(l_Items.Where(Function(c) c.Key <> RiskFunctions.Category.DistributionsFavorites).SelectMany(Function(c) c.Value).Where(Function(i) String.IsNullOrWhiteSpace(i.Tooltip)).Select(Function(i) i.Caption))
+        Assert.StartsWith("Continuous distribution, unbounded below and above" & vbCrLf & vbCrLf & "Normal (Gaussian) distribution", l_Tip("RiskNormal"))
+        Assert.StartsWith("Discrete distribution, bounded below and above" & vbCrLf & vbCrLf & "Binomial distribution", l_Tip("RiskBinomial"))
+        Assert.StartsWith("Returns the mean of a cell's simulated values", l_Tip("RiskMean"))
+        Assert.StartsWith("Marks a cell as an output", l_Tip("RiskOutput"))
+        Assert.StartsWith("Geometric Brownian motion", l_Tip("RiskGBM"))
+    End Sub
+
     ' The cell context menu and the dialogs the add-in's commands open show English text: a key the string table lacks would show as
     ' "<key>" (a command without a tooltip key gets no tooltip).
     <Fact>

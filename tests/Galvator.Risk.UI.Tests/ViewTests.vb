@@ -43,10 +43,14 @@ Public Class ViewTests
             Dim l_Selector As PalDistributionSelector = l_Dialog.SelectorControl
             l_Selector.SelectedCategory = RiskFunctions.Category.DistributionsContinuous
             l_Selector.SelectedDistribution = "Normal"
-            Dim l_Names = GalleryItems(l_Selector).Select(Function(i) i.Key).ToList()
+            Dim l_Items = GalleryItems(l_Selector)
+            Dim l_Names = l_Items.Select(Function(i) i.Key).ToList()
             Assert.Contains("Normal", l_Names)
             Assert.Contains("Weibull", l_Names)
             Assert.DoesNotContain("Binomial", l_Names)
+            ' Each item's description is the function's English one (a distribution the distribution library knows has one).
+            Assert.StartsWith("Normal (Gaussian) distribution", l_Items.Single(Function(i) i.Key = "Normal").Value)
+            Assert.Empty(l_Items.Where(Function(i) IsRawKey(i.Value)))
             l_Dialog.Close()
         End Using
     End Sub

@@ -1,5 +1,6 @@
-/* Stands in for the distribution library FitLib8_x64.dll: argument names, sample inputs and distribution fitting
-   (Normal, Uniform, Triang and Expon to continuous samples, Binomial to discrete ones) with goodness-of-fit values. */
+/* Stands in for the distribution library FitLib8_x64.dll: argument names, IDs by name, domains, sample inputs and
+   distribution fitting (Normal, Uniform, Triang and Expon to continuous samples, Binomial to discrete ones) with
+   goodness-of-fit values. */
 #include <math.h>
 #include <stdint.h>
 #include <stdlib.h>
@@ -296,3 +297,19 @@ short PDFAltParamsAllowed(short id) { const Info *f = info(id); return f && !f->
 
 /* A fit tries by default the distributions this library can fit. */
 short PDFFitIsRecommended(short id) { return info(id) ? -1 : 0; }
+
+/* A distribution's ID by its name ("Risk" optional), 0 for a name this library does not know. */
+short PDFGetID(const char *name)
+{
+    short altMode;
+    return PDFGetIDAndParameterization(name, &altMode);
+}
+
+/* Whether the distribution's values are bounded below and above: Uniform, Triang and Binomial on both sides, Expon
+   below, Normal and Student on neither. An ID this library does not know fails. */
+short PDFGetDomainBoundTypes(short id, short *minimumIsBounded, short *maximumIsBounded)
+{
+    *minimumIsBounded = (short)(id == 36 || id == 34 || id == 4 || id == 11);
+    *maximumIsBounded = (short)(id == 36 || id == 34 || id == 4);
+    return info(id) ? ERR_NONE : ERR_BAD_INPUT;
+}
