@@ -1,17 +1,47 @@
+Imports System.Collections
+Imports System.Resources
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
-''' <summary>Finds texts that show a raw resource key ("&lt;key&gt;"), which the string table answers for a key it lacks.</summary>
+''' <summary>Finds texts that show a raw resource key ("&lt;key&gt;"), which the string table answers for a key it lacks,
+''' and texts that only repeat the last part of their own key ("Window caption" for ..._WindowCaption).</summary>
 Public Module RawKeyCheck
 
     Public Function IsRawKey(p_Text As String) As Boolean
         Return Regex.IsMatch(If(p_Text, ""), "<[\w.]+_[\w.]+>")
     End Function
 
-    ''' <summary>The control's and its children's texts that are raw keys, each as "Name: text".</summary>
+    ''' <summary>Whether the text is an English string table entry that only spells out the end of its key.</summary>
+    Public Function IsKeyEcho(p_Text As String) As Boolean
+        Return Not String.IsNullOrEmpty(p_Text) AndAlso s_EchoTexts.Value.Contains(p_Text)
+    End Function
+
+    ''' <summary>The control's and its children's texts that are raw keys or key echoes, each as "Name: text".</summary>
     Public Function RawKeys(p_Control As Control) As IEnumerable(Of String)
-        Dim l_Own = If(IsRawKey(p_Control.Text), {p_Control.Name & ": " & p_Control.Text}, {})
+        Dim l_Own = If(IsRawKey(p_Control.Text) OrElse IsKeyEcho(p_Control.Text), {p_Control.Name & ": " & p_Control.Text}, {})
         Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
     End Function
+
+    ' Entries of the loaded English string tables whose letters are the key's last part, where that part names
+    ' a kind of text (caption, title, label ...) or a validation template (WithValidationName).
+    Private ReadOnly s_EchoTexts As New Lazy(Of HashSet(Of String))(
+        Function()
+            Dim l_Echoes As New HashSet(Of String)
+            For Each l_Assembly In AppDomain.CurrentDomain.GetAssemblies().Where(Function(a) Not a.IsDynamic)
+                For Each l_Name In l_Assembly.GetManifestResourceNames().Where(Function(n) n.EndsWith("StringResources_EN.resources"))
+                    Using l_Reader As New ResourceReader(l_Assembly.GetManifestResourceStream(l_Name))
+                        For Each l_Entry As DictionaryEntry In l_Reader
+                            Dim l_Text = TryCast(l_Entry.Value, String)
+                            Dim l_Tail = CStr(l_Entry.Key).Split("_"c).Last()
+                            If l_Text IsNot Nothing AndAlso Regex.IsMatch(l_Tail, "(Caption|Title|Label|Text|Suffix|Prefix|Tooltip|Message|^WithValidationNames?)$") AndAlso
+                               String.Equals(Regex.Replace(l_Text, "[^A-Za-z]", ""), l_Tail, StringComparison.OrdinalIgnoreCase) Then
+                                l_Echoes.Add(l_Text)
+                            End If
+                        Next
+                    End Using
+                Next
+            Next
+            Return l_Echoes
+        End Function)
 
 End Module
