@@ -54,7 +54,7 @@ namespace Galvator.Launcher
             // Products without an icon get a null image, leaving the icon cell blank.
             switch (this.m_LauncherContext.Product)
             {
-                case Product.RiskMNM:
+                case Product.Risk:
                     this.m_Form.PictureBox1.Image = Resources._RISK_v8_48x48;
                     break;
                 case Product.TopRank:

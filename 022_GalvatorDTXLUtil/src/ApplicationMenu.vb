@@ -118,23 +118,23 @@ Public MustInherit Class ApplicationMenu(Of T As {AddinContext})
 
         ' Sibling add-ins are listed in this fixed order, one item per product.
         Dim l_DTSMenuItem As GeneralizedMenuItem = AddSubMenu(Nothing, "ApplicationMenu_DecisionTools", GetResourceString("DecisionTools_Caption"), GetResourceString("DecisionTools_ToolTip"), True)
-        AddOneDTSItem(Me, l_DTSMenuItem, Product.Simulation)
-        AddOneDTSItem(Me, l_DTSMenuItem, Product.Enterprise)
-        AddOneDTSItem(Me, l_DTSMenuItem, Product.Industrial)
+        AddOneDTSItem(Me, l_DTSMenuItem, Product.Risk)
+        AddOneDTSItem(Me, l_DTSMenuItem, Product.Evolver)
+        AddOneDTSItem(Me, l_DTSMenuItem, Product.NeuralTools)
         AddOneDTSItem(Me, l_DTSMenuItem, Product.PrecisionTree)
-        AddOneDTSItem(Me, l_DTSMenuItem, Product.ProjectModelBuilder)
+        AddOneDTSItem(Me, l_DTSMenuItem, Product.StatTools)
         AddCommand(Nothing, "ApplicationCommand_UnloadAddIn", GetResourceStringX("UnloadAddIn_Caption"), GetResourceStringX("UnloadAddIn_ToolTip"))
     End Sub
 
     ''' <summary>
     ''' Adds one "load add-in" command keyed by product. The item is enabled only when that
     ''' product's launcher file exists on disk, and checked according to Context(p_Product). The
-    ''' developer-kit suffix is added to the description for every product except Simulation.
+    ''' developer-kit suffix is added to the description for every product except Risk.
     ''' </summary>
     Private Sub AddOneDTSItem(p_Menu As GeneralizedMenu, p_SubMenu As GeneralizedMenuItem, p_Product As Product)
         Dim l_Enabled As Boolean = System.IO.File.Exists(Context.ProductAddinLauncherPath(p_Product))
         Dim l_IsChecked As Boolean = Context(p_Product)
-        Dim l_DeveloperKitButtonSuffix = If(p_Product <> Product.Simulation, Context.CommonString(CommonString.DeveloperKitButtonSuffix), "")
+        Dim l_DeveloperKitButtonSuffix = If(p_Product <> Product.Risk, Context.CommonString(CommonString.DeveloperKitButtonSuffix), "")
         AddCommand(p_SubMenu, "ApplicationCommand_LoadAddin",
                     ProductInfo.ProductName(p_Product),
                     p_Description:=String.Concat(

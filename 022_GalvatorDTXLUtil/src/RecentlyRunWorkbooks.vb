@@ -85,12 +85,12 @@ Public Class RecentlyRunWorkbooks
     End Sub
 
     ''' <summary>
-    ''' Simulation uses its own subkey, so each product keeps a separate list under
+    ''' Risk uses its own subkey, so each product keeps a separate list under
     ''' HKEY_CURRENT_USER.
     ''' </summary>
     Private ReadOnly Property RegistryKey As String
         Get
-            Dim l_KeyBranch As String = If(m_Context.Product = Core.Product.Simulation, "\Recently Simulated Workbooks", "\Recently Run Workbooks")
+            Dim l_KeyBranch As String = If(m_Context.Product = Core.Product.Risk, "\Recently Simulated Workbooks", "\Recently Run Workbooks")
             Return m_Context.RootRegistryKey(Core.RegistryBranch.CurrentUser) & l_KeyBranch
         End Get
     End Property

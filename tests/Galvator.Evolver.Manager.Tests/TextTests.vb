@@ -37,26 +37,32 @@ Public Class TextTests
 
     ' The ribbon's Evolver and Resources menus: their captions and tooltips, and a command of theirs as the ribbon sends it
     ' (the licence agreement reaches the browser, which this machine lacks). The developer kit's examples list is in the
-    ' add-in's program folder.
+    ' add-in's program folder. The Evolver menu's DecisionTools submenu lists the suite's add-ins, each enabled where its
+    ' launcher is in the installer's Main Directory (System folder); loading one that is not installed is refused.
     <Fact>
     Public Sub ApplicationAndResourcesMenusShowTextAndRunTheirCommands()
         Dim l_Folder = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "evolver-menus-" & Guid.NewGuid().ToString("N"), "XDK", "Examples")).FullName
         IO.File.WriteAllText(IO.Path.Combine(l_Folder, "ExampleList.xml"), "<examples xmlns='http://www.example.org/galvator/examplecollection'/>")
-        Dim l_Context = Started(p_AddinFolder:=IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(l_Folder)))
+        Dim l_Main = IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(l_Folder))
+        IO.File.WriteAllText(IO.Directory.CreateDirectory(IO.Path.Combine(l_Main, "System")).FullName & "/Galvator.PrecisionTree.Launcher.exe", "")
+        Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Galvator", "Main Directory", l_Main)
+        Dim l_Context = Started(p_AddinFolder:=l_Main)
+        GetType(ExcelInterface).GetField("m_Notifications", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(g_ExcelInterface, New EvolverNotificationCollection(l_Context))
         Dim l_Resources = EvolverResourcesMenu.ConstructMenu(l_Context)
-        ' The Evolver menu's sibling add-ins (Simulation, Enterprise, ...) have no launcher path: its last section stops there.
-        Dim l_Menu As New EvolverMenu(l_Context)
-        l_Menu.ConstructInfoSection()
-        Assert.IsType(Of ArgumentOutOfRangeException)(Record.Exception(AddressOf l_Menu.ConstructManagementSection))
+        Dim l_Menu = EvolverMenu.ConstructMenu(l_Context)
         Dim l_Texts As New List(Of String)
         AddTexts(l_Menu.RootItems, l_Texts)
         AddTexts(l_Resources.RootItems, l_Texts)
         Assert.Contains("License Manager...", l_Texts)
-        Assert.Empty(l_Texts.Where(Function(t) t IsNot Nothing AndAlso s_RawKey.IsMatch(t)))
+        Assert.Empty(l_Texts.Where(Function(t) t IsNot Nothing AndAlso s_RawKey.IsMatch(t) OrElse IsKeyEcho(t)))
         Dim l_NoBrowser = Record.Exception(Sub() Process.Start(WebUtil.GetHTTP(GalvatorHTTP.EULA))).GetType()
         Command.Execute(l_Resources.RootItems.Single(Function(x) x.InternalName = "ResourcesCommand_ShowEULA").InternalName, CommandSource.Ribbon)
         Assert.IsType(l_NoBrowser, l_Context.Shown.Single())
-        IO.Directory.Delete(IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(l_Folder)), True)
+        Dim l_DecisionTools = l_Menu.RootItems.Single(Function(x) x.InternalName = "ApplicationMenu_DecisionTools").ChildItems
+        Assert.Equal({"@RISK False", "Evolver False", "NeuralTools False", "PrecisionTree True", "StatTools False"}, l_DecisionTools.Select(Function(x) $"{x.Caption} {x.Enabled}"))
+        Command.Execute("ApplicationCommand_LoadAddin." & l_DecisionTools(2).Parameter, CommandSource.Ribbon)
+        Assert.Equal("This add-in is not installed.", l_Context.Shown.Last().Message)
+        IO.Directory.Delete(l_Main, True)
     End Sub
 
 End Class

@@ -477,4 +477,30 @@ Public Class CommandTests
         Assert.Empty(l_Raw)
     End Sub
 
+    ' The @RISK menu as the ribbon asks for it: its product management section, and in its DecisionTools submenu one item per
+    ' add-in of the suite, enabled where its launcher is in the installer's Main Directory (System folder) and checked where
+    ' its workbook is loaded (Risk.xlam, this add-in). Loading one that is not installed, or this one, is refused with the
+    ' code's message.
+    <Fact>
+    Public Sub AtRiskMenuListsTheSuitesAddinsByTheirLaunchers()
+        Dim l_Main = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "risk-main-" & Guid.NewGuid().ToString("N"))).FullName
+        IO.Directory.CreateDirectory(IO.Path.Combine(l_Main, "System"))
+        For Each l_Launcher In {"Galvator.Risk.Launcher.exe", "Galvator.StatTools.Launcher.exe"}
+            IO.File.WriteAllText(IO.Path.Combine(l_Main, "System", l_Launcher), "")
+        Next
+        Microsoft.Win32.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Wow6432Node\Galvator", "Main Directory", l_Main)
+        Started()
+        Dim l_Menu = System.Xml.Linq.XElement.Parse(g_Application.GetRibbonDynamicMenu("RiskMenu_AtRisk"))
+        Dim l_Items = l_Menu.Descendants().Where(Function(e) e.Attribute("label") IsNot Nothing).ToList()
+        Assert.Superset({"ApplicationCommand_LicenseManager", "ApplicationCommand_CheckForSoftwareUpdates", "ApplicationCommand_UsageReporting",
+                         "ApplicationCommand_UnloadAddIn"}.ToHashSet(), l_Items.Select(Function(e) CStr(e.Attribute("id"))).ToHashSet())
+        Assert.Empty(l_Items.SelectMany(Function(e) {CStr(e.Attribute("label")), CStr(e.Attribute("supertip"))}).Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
+        Dim l_DecisionTools = l_Menu.Descendants().Single(Function(e) CStr(e.Attribute("id")) = "ApplicationMenu_DecisionTools").Elements().ToList()
+        Assert.Equal({"@RISK toggleButton true", "Evolver button false", "NeuralTools button false", "PrecisionTree button false", "StatTools button true"},
+                     l_DecisionTools.Select(Function(e) $"{CStr(e.Attribute("label"))} {e.Name.LocalName} {CStr(e.Attribute("enabled"))}"))
+        Assert.Equal({"Addin not available."}, Messages(CStr(l_DecisionTools(3).Attribute("id"))))
+        Assert.Equal({"Addin already loaded."}, Messages(CStr(l_DecisionTools(0).Attribute("id"))))
+        IO.Directory.Delete(l_Main, True)
+    End Sub
+
 End Class
