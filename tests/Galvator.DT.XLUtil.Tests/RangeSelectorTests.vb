@@ -16,4 +16,14 @@ Public Class RangeSelectorTests
         End Using
     End Sub
 
+    ' The size limits a dialog checks a typed range against, as the data viewer options do for one variable per row
+    ' (1 to 4,096 rows, at least 5 columns): the first limit broken is named in English with its count.
+    <Fact>
+    Public Sub RangeSizeValidationNamesTheBrokenLimitWithItsCount()
+        Dim ctx As New TestAddinContext(NewAddinWorkbook())
+        Assert.Equal("Select at least 5 columns.", XLRange.ValidateSelection(ctx, "E1:E10", 1, 4096, 5, 1048576))
+        Assert.Equal("Select at most 1,000 cells.", XLRange.ValidateSelection(ctx, "A1:B600", p_MaximumNumCells:=1000))
+        Assert.Null(XLRange.ValidateSelection(ctx, "A1:E10", 1, 4096, 5, 1048576))
+    End Sub
+
 End Class
