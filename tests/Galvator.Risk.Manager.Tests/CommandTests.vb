@@ -449,12 +449,13 @@ Public Class CommandTests
         Assert.StartsWith("Geometric Brownian motion", l_Tip("RiskGBM"))
     End Sub
 
-    ' The cell context menu and the dialogs the add-in's commands open show English text: a key the string table lacks would show as
-    ' "<key>" (a command without a tooltip key gets no tooltip).
+    ' The cell context menu and the dialogs the add-in's commands open (the simulation file's open dialog too) show English
+    ' text: a key the string table lacks would show as "<key>" (a command without a tooltip key gets no tooltip), and no
+    ' text only repeats its key.
     <Fact>
     Public Sub MenusAndCommandDialogsShowNoRawKey()
         Started()
-        Dim l_IsRaw As Func(Of String, Boolean) = Function(t) System.Text.RegularExpressions.Regex.IsMatch(If(t, ""), "<[\w.@]+_[\w.@]*>")
+        Dim l_IsRaw As Func(Of String, Boolean) = Function(t) System.Text.RegularExpressions.Regex.IsMatch(If(t, ""), "<[\w.@]+_[\w.@]*>") OrElse IsKeyEcho(t)
         Dim l_Items As Func(Of IEnumerable(Of GeneralizedMenuItem), IEnumerable(Of GeneralizedMenuItem)) = Nothing
         l_Items = Function(items) items.Concat(items.SelectMany(Function(i) l_Items(i.ChildItems)))
         Dim l_Raw As List(Of String) = l_Items(New RiskContextMenu().Menu.RootItems).SelectMany(Function(i) {i.Caption, i.Tooltip}).Where(l_IsRaw).ToList()
@@ -470,7 +471,7 @@ Public Class CommandTests
             l_Timer.Start()
             For Each c In {"RiskCommand_WhatIfAnalysis_DisplaySettingsDialog", "RiskCommand_FitManager", "RiskCommand_TimeSeries_Fit",
                            "RiskCommand_AdvancedSensitivityAnalysis", "RiskCommand_SRA_Settings", "RiskCommand_RiskOpt.ModelDefinition",
-                           "RiskCommand_RiskOpt.Settings", "ApplicationCommand_ShowWelcomeScreen"}
+                           "RiskCommand_RiskOpt.Settings", "ApplicationCommand_ShowWelcomeScreen", "RiskCommand_FileOpen"}
                 Command.Execute(c, CommandSource.Ribbon)
             Next
         End Using

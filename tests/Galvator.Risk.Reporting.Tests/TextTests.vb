@@ -1,6 +1,7 @@
 Imports System.Windows.Forms
 
-''' <summary>The report setup window and a report's pages show English text: a key the string table lacks would show as "&lt;key&gt;".</summary>
+''' <summary>The report setup window and a report's pages show English text: a key the string table lacks would show as "&lt;key&gt;",
+''' and none only repeats its key (a table's caption reading "Table caption").</summary>
 Public Class TextTests
 
     <Fact>
@@ -21,7 +22,7 @@ Public Class TextTests
             .MultiOutputReports = True, .MultiInputReports = False, .MultiSummaryOutputResults = False, .MultiDetailedStatistics = False,
             .MultiSensitivities = False, .MultiScenarios = False, .MultiSimulationData = False, .ReportDestination = ReportDestinationType.PDF}
         Dim l_Report = Utilities.MakeMultipleReport(New DXOutputReport(l_Setup, l_Context), l_Setup, Nothing, l_Context, Nothing)
-        l_Raw.AddRange(l_Report.DevExReport.Pages.SelectMany(Function(p) p.Cells).Select(Function(c) c.Text).Where(AddressOf IsRawKey))
+        l_Raw.AddRange(l_Report.DevExReport.Pages.SelectMany(Function(p) p.Cells).Select(Function(c) c.Text).Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
         Assert.Empty(l_Raw)
     End Sub
 

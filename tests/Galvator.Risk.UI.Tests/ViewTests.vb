@@ -82,6 +82,18 @@ Public Class ViewTests
         Assert.Equal(l_Books + 1, l_Excel.Workbooks.Count)
     End Sub
 
+    ' The fit results' parameter confidence table, before a bootstrap has given its confidence level: every column
+    ' header is English, neither a raw key nor a text that only repeats its key.
+    <Fact>
+    Public Sub ParameterConfidenceTableHeadsItsColumnsInEnglish()
+        Using l_Table As New PalFitParameterConfidenceTable()
+            l_Table.InitializeControl(Context())
+            Dim l_Headers = l_Table.DXGridViewMain.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Select(Function(c) c.Caption).ToList()
+            Assert.Contains("Lower Limit", l_Headers)
+            Assert.Empty(l_Headers.Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
+        End Using
+    End Sub
+
     Friend Shared Function GalleryItems(p_Selector As PalDistributionSelector) As List(Of KeyValuePair(Of String, String))
         Dim l_View = p_Selector.DXWEViewDistributionGallery
         ' The item text is marked up: the function's name is the bold part.

@@ -23,7 +23,8 @@ Public Module RawKeyCheck
     End Function
 
     ' Entries of the loaded English string tables whose letters are the key's last part, where that part names
-    ' a kind of text (caption, title, label ...) or a validation template (WithValidationName).
+    ' a kind of text (caption, title, label ...) or a validation template (WithValidationName). An enum member's
+    ' text (EnumText_...) rightly spells out the member, such as a schedule column named Title.
     Private ReadOnly s_EchoTexts As New Lazy(Of HashSet(Of String))(
         Function()
             Dim l_Echoes As New HashSet(Of String)
@@ -33,7 +34,7 @@ Public Module RawKeyCheck
                         For Each l_Entry As DictionaryEntry In l_Reader
                             Dim l_Text = TryCast(l_Entry.Value, String)
                             Dim l_Tail = CStr(l_Entry.Key).Split("_"c).Last()
-                            If l_Text IsNot Nothing AndAlso Regex.IsMatch(l_Tail, "(Caption|Title|Label|Text|Suffix|Prefix|Tooltip|Message|^WithValidationNames?)$") AndAlso
+                            If l_Text IsNot Nothing AndAlso Not CStr(l_Entry.Key).StartsWith("EnumText_") AndAlso Regex.IsMatch(l_Tail, "(Caption|Title|Label|Text|Suffix|Prefix|Tooltip|Message|^WithValidationNames?)$") AndAlso
                                String.Equals(Regex.Replace(l_Text, "[^A-Za-z]", ""), l_Tail, StringComparison.OrdinalIgnoreCase) Then
                                 l_Echoes.Add(l_Text)
                             End If
