@@ -11,9 +11,10 @@ Public Module RawKeyCheck
         Return Regex.IsMatch(If(p_Text, ""), "<[\w.]+_[\w.]+>")
     End Function
 
-    ''' <summary>Whether the text is an English string table entry that only spells out the end of its key.</summary>
+    ''' <summary>Whether the text is an English string table entry that only spells out the end of its key, also as a
+    ''' window caption after the product name ("Product - Window caption", as GalvatorForm shows it).</summary>
     Public Function IsKeyEcho(p_Text As String) As Boolean
-        Return Not String.IsNullOrEmpty(p_Text) AndAlso s_EchoTexts.Value.Contains(p_Text)
+        Return Not String.IsNullOrEmpty(p_Text) AndAlso (s_EchoTexts.Value.Contains(p_Text) OrElse s_EchoTexts.Value.Contains(Regex.Replace(p_Text, "^.+? - ", "")))
     End Function
 
     ''' <summary>The control's and its children's texts that are raw keys or key echoes, each as "Name: text".</summary>
