@@ -211,6 +211,52 @@ Public Class GraphingJobTests
         Assert.Empty(l_Texts.Where(Function(t) t IsNot Nothing AndAlso Text.RegularExpressions.Regex.IsMatch(t, "<[\w\.]+>")).Distinct())
     End Sub
 
+    ' The context menu and the options dialog it opens (caption, tabs, labels), with the value marker dialog that
+    ' checking a value marker in the dialog's marker list asks for.
+    <Fact>
+    Public Sub ContextMenuOptionsAndMarkerDialogsShowNoKeyEchoes()
+        Dim l_Texts As New List(Of String), l_Dialogs As New List(Of String)
+        Using g As Graph = NormalGraph(), form As New Form With {.Size = New Size(700, 500)}, control As New GraphControl With {.Dock = DockStyle.Fill}
+            form.Controls.Add(control)
+            control.Graph = g
+            form.Show()
+            Application.DoEvents()
+            Dim l_Menu As ContextMenuItem = g.CreateContextMenu(Nothing, False)
+            AddMenuCaptions(l_Menu, l_Texts)
+            l_Texts = l_Texts.Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)).ToList()
+            ' Each dialog is closed by a timer of its own (a timer's tick does not fire again while it runs).
+            Using closer As New Timer With {.Interval = 300}, markerCloser As New Timer With {.Interval = 300}
+                AddHandler markerCloser.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "DistributionValueMarkerDefinitionDialog").ToList()
+                            markerCloser.Stop()
+                            l_Dialogs.Add(f.GetType().Name)
+                            l_Texts.AddRange(RawKeys(f))
+                            f.DialogResult = DialogResult.Cancel
+                        Next
+                    End Sub
+                AddHandler closer.Tick,
+                    Sub()
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "OptionsDialog").ToList()
+                            closer.Stop()
+                            l_Dialogs.Add(f.GetType().Name)
+                            l_Texts.AddRange(RawKeys(f))
+                            ' The value marker X1 has no value yet: checking it in the marker list opens its dialog.
+                            Dim l_List = Descendants(f).OfType(Of DevExpress.XtraEditors.CheckedListBoxControl).Single(Function(c) c.Name = "MarkerList")
+                            l_List.SelectedIndex = l_List.Items.Cast(Of DevExpress.XtraEditors.Controls.CheckedListBoxItem).ToList().FindIndex(Function(i) CType(i.Value, MarkerDefinition).InternalName = "X1")
+                            markerCloser.Start()
+                            l_List.SetItemChecked(l_List.SelectedIndex, True)
+                            f.DialogResult = DialogResult.Cancel
+                        Next
+                    End Sub
+                closer.Start()
+                g.InvokeContextMenuCommand(l_Menu.FindItem("GraphOptions"))
+            End Using
+        End Using
+        Assert.Equal({"OptionsDialog", "DistributionValueMarkerDefinitionDialog"}, l_Dialogs)
+        Assert.Empty(l_Texts)
+    End Sub
+
     Private Shared Iterator Function Descendants(p_Control As Control) As IEnumerable(Of Control)
         For Each c As Control In p_Control.Controls
             Yield c
