@@ -774,7 +774,7 @@ Friend Class DistributionArtistWindowController
                 If Not .DateMode Then
                     ' Put in some dummy curves so GetOptimalScale can work.
                     Dim l_ParentCurveShadow As New DistributionDataSource(String.Format("RiskUniform({0}, {1})", .Minimum, .Maximum))
-                    l_RiskDistributionGraph.Curves.Add(CurveType.LineCurve, l_ParentCurveShadow, "", -1)
+                    l_RiskDistributionGraph.Curves.Add(CurveType.DistributionCurve, l_ParentCurveShadow, "", -1)
                     l_RiskDistributionGraph.CalculateManually()
                     l_ScaleX = l_RiskDistributionGraph.XAxis.ScaleFactor
                     l_RiskDistributionGraph.Curves.RemoveAt(0)

@@ -1,0 +1,76 @@
+Imports Microsoft.Office.Interop.Excel
+Imports Form = System.Windows.Forms.Form
+
+Partial Public Class CommandTests
+
+    ' Runs Distribution Artist on the selected cell. The window first asks for the new curve's options: p_Answer reads
+    ' the options dialog, then OK keeps them. Gives the options dialog and the window, left open.
+    Private Shared Function OpenedArtist(p_Answer As Action(Of Form)) As Form()
+        Dim l_Options As Form = Nothing
+        Using l_Timer As New Timer With {.Interval = 200}
+            AddHandler l_Timer.Tick, Sub()
+                                         Dim f = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.Modal)
+                                         If f Is Nothing OrElse l_Options IsNot Nothing Then Return
+                                         l_Options = f
+                                         f.BeginInvoke(New Action(Sub()
+                                                                      If f.GetType().Name <> "DistributionArtistOptionsDialog" Then f.Close() : Return
+                                                                      p_Answer(f)
+                                                                      f.AcceptButton.PerformClick()
+                                                                  End Sub))
+                                     End Sub
+            l_Timer.Start()
+            Command.Execute("RiskCommand_DistributionArtist", CommandSource.Ribbon)
+            Dim l_Until = Now.AddSeconds(10)
+            While (l_Options Is Nothing OrElse l_Options.Visible) AndAlso Now < l_Until
+                System.Windows.Forms.Application.DoEvents()
+            End While
+        End Using
+        Assert.Equal("DistributionArtistOptionsDialog", l_Options?.GetType().Name)
+        Return {l_Options, System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Visible AndAlso f.GetType().Name = "DistributionArtistWindow")}
+    End Function
+
+    ' The graph's pixels in the blue of the curve's points.
+    Private Shared Function BluePixels(p_Graph As Drawing.Bitmap) As Integer
+        Dim l_Count = 0
+        For x = 0 To p_Graph.Width - 1
+            For y = 0 To p_Graph.Height - 1
+                If p_Graph.GetPixel(x, y).ToArgb() = Drawing.Color.Blue.ToArgb() Then l_Count += 1
+            Next
+        Next
+        Return l_Count
+    End Function
+
+    ' On an empty cell the window opens on its empty graph over the options' range (its axes drawn in Excel's stand-in
+    ' session); a stroke drawn across the graph becomes the curve, drawn with its points.
+    <Fact>
+    Public Sub DistributionArtistOpensOnAnEmptyCellAndDrawsTheCurveDrawnOnIt()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("C3").Select()
+        Dim l_Forms = OpenedArtist(Sub(f) Return)
+        Dim l_Graph = CType(Control(l_Forms(1), "BackgroundPictureBox"), PictureBox)
+        Assert.Empty(RawKeys(l_Forms(0)).Concat(RawKeys(l_Forms(1))))
+        Assert.Equal(0, BluePixels(l_Graph.Image))
+        Dim l_Mouse = Sub(p_Event As String, p_X As Integer, p_Y As Integer) GetType(System.Windows.Forms.Control).GetMethod(p_Event, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Graph, {New MouseEventArgs(MouseButtons.Left, 1, p_X, p_Y, 0)})
+        l_Mouse("OnMouseDown", l_Graph.Width \ 3, l_Graph.Height \ 2)
+        l_Mouse("OnMouseMove", l_Graph.Width \ 2, l_Graph.Height \ 3)
+        l_Mouse("OnMouseUp", l_Graph.Width * 2 \ 3, l_Graph.Height \ 2)
+        Assert.True(BluePixels(l_Graph.Image) > 0)
+        l_Forms(1).Close()
+    End Sub
+
+    ' Over a cell with a Risk function the window reads the function through the DTOOLS8 XLL's formula parser, which
+    ' its stand-in does not serve; that is taken as no distribution, and the window opens as on an empty cell.
+    <Fact>
+    Public Sub DistributionArtistOverARiskFunctionOpensAsOnAnEmptyCellWithoutTheFormulaParser()
+        Started()
+        Dim l_Cell As Range = g_ExcelApplication.ActiveSheet.Range("D4")
+        l_Cell.Formula = "=RiskNormal(10,1)"
+        l_Cell.Select()
+        Assert.IsType(Of EntryPointNotFoundException)(Record(Sub() Galvator.DT.XLUtil.Dtools.ResolveFormulaNet(l_Cell, l_Cell.Formula, True, True, False, False, True)))
+        Dim l_Range As String = Nothing
+        Dim l_Forms = OpenedArtist(Sub(f) l_Range = Control(f, "PalTextMinimum").Text & ".." & Control(f, "PalTextMaximum").Text)
+        Assert.Equal("0..1", l_Range)
+        l_Forms(1).Close()
+    End Sub
+
+End Class
