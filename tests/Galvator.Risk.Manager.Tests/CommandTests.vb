@@ -289,17 +289,22 @@ Public Class CommandTests
     ' Runs the command as the ribbon sends it, closing every window; gives the text of the messages shown (Mono's message
     ' box keeps it in its msgbox_text field).
     Private Shared Function Messages(p_Command As String) As List(Of String)
+        Return Messages(Sub() Command.Execute(p_Command, CommandSource.Ribbon))
+    End Function
+
+    ' Runs p_Action (the user's click), closing every window but p_Open; gives the text of the messages shown.
+    Private Shared Function Messages(p_Action As Action, Optional p_Open As Form = Nothing) As List(Of String)
         Dim l_Texts As New List(Of String)
         Using l_Timer As New Timer With {.Interval = 200}
             AddHandler l_Timer.Tick, Sub()
-                                         For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
+                                         For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x IsNot p_Open).ToList()
                                              Dim l_Field = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                              l_Texts.Add(If(l_Field Is Nothing, f.GetType().Name, CStr(l_Field.GetValue(f))))
                                              f.Close()
                                          Next
                                      End Sub
             l_Timer.Start()
-            Command.Execute(p_Command, CommandSource.Ribbon)
+            p_Action()
         End Using
         Return l_Texts
     End Function

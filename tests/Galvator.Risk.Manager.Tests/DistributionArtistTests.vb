@@ -40,6 +40,14 @@ Partial Public Class CommandTests
         Return l_Count
     End Function
 
+    ' Draws a stroke across the graph with the mouse, as the user draws a curve.
+    Private Shared Sub DrawStroke(p_Graph As PictureBox)
+        Dim l_Mouse = Sub(p_Event As String, p_X As Integer, p_Y As Integer) GetType(System.Windows.Forms.Control).GetMethod(p_Event, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(p_Graph, {New MouseEventArgs(MouseButtons.Left, 1, p_X, p_Y, 0)})
+        l_Mouse("OnMouseDown", p_Graph.Width \ 3, p_Graph.Height \ 2)
+        l_Mouse("OnMouseMove", p_Graph.Width \ 2, p_Graph.Height \ 3)
+        l_Mouse("OnMouseUp", p_Graph.Width * 2 \ 3, p_Graph.Height \ 2)
+    End Sub
+
     ' On an empty cell the window opens on its empty graph over the options' range (its axes drawn in Excel's stand-in
     ' session); a stroke drawn across the graph becomes the curve, drawn with its points.
     <Fact>
@@ -50,10 +58,7 @@ Partial Public Class CommandTests
         Dim l_Graph = CType(Control(l_Forms(1), "BackgroundPictureBox"), PictureBox)
         Assert.Empty(RawKeys(l_Forms(0)).Concat(RawKeys(l_Forms(1))))
         Assert.Equal(0, BluePixels(l_Graph.Image))
-        Dim l_Mouse = Sub(p_Event As String, p_X As Integer, p_Y As Integer) GetType(System.Windows.Forms.Control).GetMethod(p_Event, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Graph, {New MouseEventArgs(MouseButtons.Left, 1, p_X, p_Y, 0)})
-        l_Mouse("OnMouseDown", l_Graph.Width \ 3, l_Graph.Height \ 2)
-        l_Mouse("OnMouseMove", l_Graph.Width \ 2, l_Graph.Height \ 3)
-        l_Mouse("OnMouseUp", l_Graph.Width * 2 \ 3, l_Graph.Height \ 2)
+        DrawStroke(l_Graph)
         Assert.True(BluePixels(l_Graph.Image) > 0)
         l_Forms(1).Close()
     End Sub
@@ -70,6 +75,20 @@ Partial Public Class CommandTests
         Dim l_Range As String = Nothing
         Dim l_Forms = OpenedArtist(Sub(f) l_Range = Control(f, "PalTextMinimum").Text & ".." & Control(f, "PalTextMaximum").Text)
         Assert.Equal("0..1", l_Range)
+        l_Forms(1).Close()
+    End Sub
+
+    ' Write to Cell builds the drawn curve's RiskGeneral in FitLib, then asks FitLib for its text through a VB Declare
+    ' ByRef String (AnsiBStr), which Mono cannot marshal: the failure is shown and the cell stays empty.
+    <Fact>
+    Public Sub DistributionArtistWriteToCellStopsAtTheFunctionTextMonoCannotMarshal()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("E5").Select()
+        Dim l_Forms = OpenedArtist(Sub(f) Return)
+        DrawStroke(CType(Control(l_Forms(1), "BackgroundPictureBox"), PictureBox))
+        Dim l_Shown = Messages(Sub() CType(Control(l_Forms(1), "DXButtonWriteToCell"), IButtonControl).PerformClick(), l_Forms(1))
+        Assert.Contains("marshalling conversion 35", l_Shown.Single())
+        Assert.Equal("", g_ExcelApplication.ActiveSheet.Range("E5").Formula)
         l_Forms(1).Close()
     End Sub
 

@@ -32,7 +32,7 @@ short DistNew(Dist **out)
     return *out ? ERR_NONE : ERR_NO_DIST;
 }
 
-short DistFree(Dist *d) { free(d); return ERR_NONE; }
+short DistFree(Dist *d) { if (d) { free(d->table[0]); free(d->table[1]); } free(d); return ERR_NONE; }
 
 static int args_valid(const Dist *d)
 {
