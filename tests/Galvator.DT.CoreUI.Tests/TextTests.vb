@@ -28,8 +28,8 @@ Public Class TextTests
     End Sub
 
     ' The table settings dialog (a results table's Customize command): its caption, controls and grid column headers;
-    ' and the messages a field's validation gives for an empty entry, one above its maximum and a date not after the
-    ' field it must follow. None is a raw key or a text that only repeats its key.
+    ' and the messages a field's validation gives for an empty entry, one below its minimum, one above its maximum and a
+    ' date not after the field it must follow. None is a raw key or a text that only repeats its key.
     <Fact>
     Public Sub TableSettingsHeadersAndValidationMessagesAreEnglish()
         Dim ctx As New TestContext()
@@ -51,6 +51,8 @@ Public Class TextTests
         l_Iterations.ConfigureDoubleField(ctx, "Iterations", TextManagerPercentSupport.DisallowPercent, 1.0, 100.0)
         Assert.False(l_Iterations.Validate("", l_Error, ""))
         Assert.Equal("Iterations must not be empty.", l_Error)
+        Assert.False(l_Iterations.Validate("", l_Error, "0"))
+        Assert.Equal("Iterations must not be less than 1.", l_Error)
         Assert.False(l_Iterations.Validate("", l_Error, "200"))
         Assert.Equal("Iterations must not be greater than 100.", l_Error)
         Dim l_Start As New DisplayTextManager()

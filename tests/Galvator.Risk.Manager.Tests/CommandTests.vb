@@ -449,9 +449,9 @@ Public Class CommandTests
         Assert.StartsWith("Geometric Brownian motion", l_Tip("RiskGBM"))
     End Sub
 
-    ' The cell context menu and the dialogs the add-in's commands open (the simulation file's open dialog too) show English
-    ' text: a key the string table lacks would show as "<key>" (a command without a tooltip key gets no tooltip), and no
-    ' text only repeats its key.
+    ' The cell context menu, the ribbon's fit menu and the dialogs the add-in's commands open (the simulation file's open
+    ' dialog too) show English text: a key the string table lacks would show as "<key>" (a command without a
+    ' tooltip key gets no tooltip), and no text only repeats its key.
     <Fact>
     Public Sub MenusAndCommandDialogsShowNoRawKey()
         Started()
@@ -459,6 +459,7 @@ Public Class CommandTests
         Dim l_Items As Func(Of IEnumerable(Of GeneralizedMenuItem), IEnumerable(Of GeneralizedMenuItem)) = Nothing
         l_Items = Function(items) items.Concat(items.SelectMany(Function(i) l_Items(i.ChildItems)))
         Dim l_Raw As List(Of String) = l_Items(New RiskContextMenu().Menu.RootItems).SelectMany(Function(i) {i.Caption, i.Tooltip}).Where(l_IsRaw).ToList()
+        l_Raw.AddRange(System.Xml.Linq.XElement.Parse(g_Application.GetRibbonDynamicMenu("RiskMenu_FitDistributions")).Descendants().SelectMany(Function(e) {CStr(e.Attribute("label")), CStr(e.Attribute("supertip"))}).Where(l_IsRaw))
         Dim l_Texts As Func(Of System.Windows.Forms.Control, IEnumerable(Of String)) = Nothing
         l_Texts = Function(c) {c.Text}.Concat(c.Controls.Cast(Of System.Windows.Forms.Control)().SelectMany(l_Texts))
         Using l_Timer As New Timer With {.Interval = 200}

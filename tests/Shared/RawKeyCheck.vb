@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
 ''' <summary>Finds texts that show a raw resource key ("&lt;key&gt;"), which the string table answers for a key it lacks,
-''' and texts that only repeat the last part of their own key ("Window caption" for ..._WindowCaption).</summary>
+''' and texts that only repeat their own key ("Window caption" for ..._WindowCaption, "File filter" for ..._FileFilter).</summary>
 Public Module RawKeyCheck
 
     Public Function IsRawKey(p_Text As String) As Boolean
@@ -23,9 +23,25 @@ Public Module RawKeyCheck
         Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
     End Function
 
-    ' Entries of the loaded English string tables whose letters are the key's last part, where that part names
-    ' a kind of text (caption, title, label ...) or a validation template (WithValidationName). An enum member's
-    ' text (EnumText_...) rightly spells out the member, such as a schedule column named Title.
+    ' Entries of the loaded English string tables whose letters are those of a run of whole key parts ending in one that
+    ' names a kind of text (caption, title, label, tooltip, prompt, filter, button, exception, tab, dialog ...), a
+    ' validation template (WithValidationName) or, after ControlCaption_, a control (LabelX, CheckBoxX, OptionX):
+    ' "Title tab" for OptionsDialog_TitleTab_ControlCaption_Text. A newer kind standing alone as a part ("Prompt", a
+    ' combo item) and a message that begins with "Option" are no echoes. An enum member's text (EnumText_...) rightly
+    ' spells out the member, such as a schedule column named Title.
+    Private ReadOnly s_Kind As New Regex("(?i:(Caption|Title|Label|Text|Suffix|Prefix|Tooltip|Message|[a-z](Filter|Button|Prompt|String|Exception|Tab|Dialog|Subject|Keywords))|_WithValidationNames?)$|_ControlCaption_(Label|CheckBox|Option)[A-Z][A-Za-z]*$")
+
+    Private Function Letters(p_Text As String) As String
+        Return Regex.Replace(p_Text, "[^A-Za-z]", "").ToLowerInvariant()
+    End Function
+
+    Private Function EchoesKey(p_Key As String, p_Text As String) As Boolean
+        Dim l_Parts = p_Key.Split("_"c)
+        Return Not p_Key.StartsWith("EnumText_") AndAlso Letters(p_Text) <> "" AndAlso Enumerable.Range(1, l_Parts.Length).Any(
+            Function(j) s_Kind.IsMatch(String.Join("_", l_Parts, 0, j)) AndAlso
+                        Enumerable.Range(0, j).Any(Function(i) Letters(String.Concat(l_Parts.Skip(i).Take(j - i))) = Letters(p_Text)))
+    End Function
+
     Private ReadOnly s_EchoTexts As New Lazy(Of HashSet(Of String))(
         Function()
             Dim l_Echoes As New HashSet(Of String)
@@ -34,11 +50,7 @@ Public Module RawKeyCheck
                     Using l_Reader As New ResourceReader(l_Assembly.GetManifestResourceStream(l_Name))
                         For Each l_Entry As DictionaryEntry In l_Reader
                             Dim l_Text = TryCast(l_Entry.Value, String)
-                            Dim l_Tail = CStr(l_Entry.Key).Split("_"c).Last()
-                            If l_Text IsNot Nothing AndAlso Not CStr(l_Entry.Key).StartsWith("EnumText_") AndAlso Regex.IsMatch(l_Tail, "(Caption|Title|Label|Text|Suffix|Prefix|Tooltip|Message|^WithValidationNames?)$") AndAlso
-                               String.Equals(Regex.Replace(l_Text, "[^A-Za-z]", ""), l_Tail, StringComparison.OrdinalIgnoreCase) Then
-                                l_Echoes.Add(l_Text)
-                            End If
+                            If l_Text IsNot Nothing AndAlso EchoesKey(CStr(l_Entry.Key), l_Text) Then l_Echoes.Add(l_Text)
                         Next
                     End Using
                 Next
