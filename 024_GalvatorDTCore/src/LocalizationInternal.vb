@@ -185,7 +185,10 @@ Friend Module LocalizationInternal
                  LocalizedStringCategory.CommonDialog, LocalizedStringCategory.FittingBatchReport, LocalizedStringCategory.OptWatcher,
                  LocalizedStringCategory.Optimizer, LocalizedStringCategory.ResultsUI, LocalizedStringCategory.ValidateDate,
                  LocalizedStringCategory.Error, LocalizedStringCategory.String,
-                 LocalizedStringCategory.RiskReference
+                 LocalizedStringCategory.RiskReference,
+                 LocalizedStringCategory.AllOther, LocalizedStringCategory.ExceptionStringTable, LocalizedStringCategory.Macro,
+                 LocalizedStringCategory.OptimizationExceptions, LocalizedStringCategory.RiskOptimizerText,
+                 LocalizedStringCategory.Ver9Msg, LocalizedStringCategory.xlRiskOptimize, LocalizedStringCategory.eCore_User
                 Return p_Category.ToString()
             ' The Evolver add-in's own string groups, prefixed the same way.
             Case LocalizedStringCategory.System, LocalizedStringCategory.UserString, LocalizedStringCategory.UserMessage,
