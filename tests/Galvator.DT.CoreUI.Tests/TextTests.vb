@@ -42,7 +42,7 @@ Public Class TextTests
             Application.DoEvents()
             Dim l_View = CType(Named(Of DevExpress.XtraGrid.GridControl)(l_Dialog, "DXTableSettings").MainView, DevExpress.XtraGrid.Views.Grid.GridView)
             l_Raw.AddRange(RawKeys(l_Dialog))
-            l_Raw.AddRange(l_View.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Select(Function(c) c.Caption).Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
+            l_Raw.AddRange(l_View.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Select(Function(c) c.Caption).Where(AddressOf ShowsKey))
             l_Dialog.Close()
         End Using
         Assert.Empty(l_Raw)

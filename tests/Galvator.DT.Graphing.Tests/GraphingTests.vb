@@ -223,7 +223,7 @@ Public Class GraphingJobTests
             Application.DoEvents()
             Dim l_Menu As ContextMenuItem = g.CreateContextMenu(Nothing, False)
             AddMenuCaptions(l_Menu, l_Texts)
-            l_Texts = l_Texts.Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)).ToList()
+            l_Texts = l_Texts.Where(AddressOf ShowsKey).ToList()
             ' Each dialog is closed by a timer of its own (a timer's tick does not fire again while it runs).
             Using closer As New Timer With {.Interval = 300}, markerCloser As New Timer With {.Interval = 300}
                 AddHandler markerCloser.Tick,

@@ -501,7 +501,7 @@ Public Class CommandTests
         Dim l_Items = l_Menu.Descendants().Where(Function(e) e.Attribute("label") IsNot Nothing).ToList()
         Assert.Superset({"ApplicationCommand_LicenseManager", "ApplicationCommand_CheckForSoftwareUpdates", "ApplicationCommand_UsageReporting",
                          "ApplicationCommand_UnloadAddIn"}.ToHashSet(), l_Items.Select(Function(e) CStr(e.Attribute("id"))).ToHashSet())
-        Assert.Empty(l_Items.SelectMany(Function(e) {CStr(e.Attribute("label")), CStr(e.Attribute("supertip"))}).Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
+        Assert.Empty(l_Items.SelectMany(Function(e) {CStr(e.Attribute("label")), CStr(e.Attribute("supertip"))}).Where(AddressOf ShowsKey))
         Dim l_DecisionTools = l_Menu.Descendants().Single(Function(e) CStr(e.Attribute("id")) = "ApplicationMenu_DecisionTools").Elements().ToList()
         Assert.Equal({"@RISK toggleButton true", "Evolver button false", "NeuralTools button false", "PrecisionTree button false", "StatTools button true"},
                      l_DecisionTools.Select(Function(e) $"{CStr(e.Attribute("label"))} {e.Name.LocalName} {CStr(e.Attribute("enabled"))}"))

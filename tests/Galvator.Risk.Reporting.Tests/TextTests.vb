@@ -22,7 +22,7 @@ Public Class TextTests
             .MultiOutputReports = True, .MultiInputReports = False, .MultiSummaryOutputResults = False, .MultiDetailedStatistics = False,
             .MultiSensitivities = False, .MultiScenarios = False, .MultiSimulationData = False, .ReportDestination = ReportDestinationType.PDF}
         Dim l_Report = Utilities.MakeMultipleReport(New DXOutputReport(l_Setup, l_Context), l_Setup, Nothing, l_Context, Nothing)
-        l_Raw.AddRange(l_Report.DevExReport.Pages.SelectMany(Function(p) p.Cells).Select(Function(c) c.Text).Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
+        l_Raw.AddRange(l_Report.DevExReport.Pages.SelectMany(Function(p) p.Cells).Select(Function(c) c.Text).Where(AddressOf ShowsKey))
         Assert.Empty(l_Raw)
     End Sub
 

@@ -90,7 +90,7 @@ Public Class ViewTests
             l_Table.InitializeControl(Context())
             Dim l_Headers = l_Table.DXGridViewMain.Columns.Cast(Of DevExpress.XtraGrid.Columns.GridColumn)().Select(Function(c) c.Caption).ToList()
             Assert.Contains("Lower Limit", l_Headers)
-            Assert.Empty(l_Headers.Where(Function(t) IsRawKey(t) OrElse IsKeyEcho(t)))
+            Assert.Empty(l_Headers.Where(AddressOf ShowsKey))
         End Using
     End Sub
 

@@ -17,9 +17,14 @@ Public Module RawKeyCheck
         Return Not String.IsNullOrEmpty(p_Text) AndAlso (s_EchoTexts.Value.Contains(p_Text) OrElse s_EchoTexts.Value.Contains(Regex.Replace(p_Text, "^.+? - ", "")))
     End Function
 
+    ''' <summary>Whether the text is a raw key or a key echo.</summary>
+    Public Function ShowsKey(p_Text As String) As Boolean
+        Return IsRawKey(p_Text) OrElse IsKeyEcho(p_Text)
+    End Function
+
     ''' <summary>The control's and its children's texts that are raw keys or key echoes, each as "Name: text".</summary>
     Public Function RawKeys(p_Control As Control) As IEnumerable(Of String)
-        Dim l_Own = If(IsRawKey(p_Control.Text) OrElse IsKeyEcho(p_Control.Text), {p_Control.Name & ": " & p_Control.Text}, {})
+        Dim l_Own = If(ShowsKey(p_Control.Text), {p_Control.Name & ": " & p_Control.Text}, {})
         Return l_Own.Concat(p_Control.Controls.Cast(Of Control)().SelectMany(AddressOf RawKeys))
     End Function
 
