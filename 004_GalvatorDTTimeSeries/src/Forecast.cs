@@ -300,7 +300,7 @@ namespace Galvator.DT.TimeSeries
 
             static void Initialize()
             {
-                s_XValues = new double[N];
+                var xValues = new double[N];
                 Distribution normal;
                 try
                 {
@@ -312,7 +312,9 @@ namespace Galvator.DT.TimeSeries
                 }
 
                 for (int i = 0; i < N; ++i)
-                    s_XValues[i] = normal.PToX((2 * i + 1) / (2.0 * N));
+                    xValues[i] = normal.PToX((2 * i + 1) / (2.0 * N));
+
+                s_XValues = xValues;
             }
         }
 
