@@ -514,18 +514,18 @@ namespace Galvator.DT.TimeSeries
 
         #region Forecast
         /// <summary>
-        /// The first step carries the last state through both a1 and b1, and later steps only decay
-        /// toward μ by a1. For example, μ = 10, a1 = 0.5, b1 = 0.3 and alpha 2 give 11.6, 10.8,
-        /// 10.4.
+        /// The first step carries the last observation through a1 and the last innovation through b1,
+        /// and later steps only decay toward μ by a1. For example, μ = 10, a1 = 0.5, b1 = 0.3, last
+        /// value 12 and last innovation 2 give 11.6, 10.8, 10.4.
         /// </summary>
         protected override double[] MakePointForecast(int length, StartParameters.ModelSpecificStartUpValues startValues)
         {
-            double alphaN1 = ((StartUpValuesAR1MA1)startValues).VarAlpha_N1;
+            StartUpValuesAR1MA1 values = (StartUpValuesAR1MA1)startValues;
 
             double[] result = new double[length];
             if (length >= 1)
             {
-                result[0] = m_Mu + (m_A1 + m_B1) * alphaN1;
+                result[0] = m_Mu + m_A1 * (values.Y_N1 - m_Mu) + m_B1 * values.Z_N1;
             }
             for (int i = 1; i < length; i++)
             {
@@ -657,7 +657,7 @@ namespace Galvator.DT.TimeSeries
 
                     Alpha_N2 = A[1];
                     Alpha_N1 = A[0];
-                    // The forecast's first step reads this filter variance term.
+                    // Filter variance of the current state.
                     VarAlpha_N1 = P[0, 0];
                     Y_N1 = synchronizationData.Last();
                     Z_N1 = Alpha_N1 - model.m_A1 * Alpha_N2; // this only works because min_sync_len is 1
