@@ -127,8 +127,8 @@ namespace Galvator.DT.TimeSeries
             }
             else
             {
-                // Negative transformed values are mirrored so that odd roots keep their sign.
-                return (- Math.Pow(-x1, (1 / lambda)) - shift);
+                // Negative transformed values lie outside the range of the transformation.
+                return double.NaN;
             }
         }
 
