@@ -171,8 +171,11 @@ namespace Galvator.DT.TimeSeries
             if (setStartValues)
             {
                 // Seasonal start values come first, then the differencing values, matching the
-                // order in which SetStartValues consumes them.
-                SetStartValues(trNative.SeasonalityAdjustments.Concat(trNative.YValues), 0);
+                // order in which SetStartValues consumes them. Additive adjustments are seasonal
+                // effects, not start values, so only the differencing values are passed.
+                SetStartValues(trNative.SeasonalityType == SeasonalityType.additive
+                    ? trNative.YValues.AsEnumerable()
+                    : trNative.SeasonalityAdjustments.Concat(trNative.YValues), 0);
             }
         }
 
