@@ -143,7 +143,7 @@ namespace Galvator.Launcher
                         // If the helper function is absent or fails, the version is taken as zero
                         // and the add-in still loads; only a readable version other than
                         // DTS_MAJOR_VERSION is reported as a mismatch.
-                        dtsMajorVersion = oXL.Evaluate("=DtoolsVersion()");
+                        dtsMajorVersion = Convert.ToInt16((object)oXL.Evaluate("=DtoolsVersion()"));
                     }
                     catch (Exception)
                     {
