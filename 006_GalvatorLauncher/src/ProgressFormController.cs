@@ -155,15 +155,15 @@ namespace Galvator.Launcher
         /// </summary>
         public void KillLauncher( string p_ErrMessage = "", int p_XlHwnd = 0 )
         {
-            this.m_LauncherContext.DebugLog.WriteText($"KillLauncher", false);
+            this.m_LauncherContext?.DebugLog.WriteText($"KillLauncher", false);
 
             this.KillProgressWindow();
 
             if ( !string.IsNullOrWhiteSpace( p_ErrMessage ) )
             {
-                WindowAPI.ShowSystemModalMessageBox(new IntPtr(p_XlHwnd), p_ErrMessage, this.m_LauncherContext.ProductName);
+                WindowAPI.ShowSystemModalMessageBox(new IntPtr(p_XlHwnd), p_ErrMessage, this.m_LauncherContext?.ProductName);
             }
-            // After this the controller has no context, so further calls that log will fail.
+            // After this the controller has no context, so other calls that log will fail.
             m_LauncherContext = null;
         }
 
