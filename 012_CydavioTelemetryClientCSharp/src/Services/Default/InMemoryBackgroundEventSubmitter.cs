@@ -20,7 +20,7 @@ namespace Cydavio.Telemetry.Client.CSharp.Services.Default
       Sender = eventSender;
       _options = options;
       _queue = new ConcurrentQueue<Event>();
-      _backgroundThread = new Thread(RunBackgroundLoop);
+      _backgroundThread = new Thread(RunBackgroundLoop) { IsBackground = true };
       _stopLoopEvent = new AutoResetEvent(false);
       _forceFlushEvent = new AutoResetEvent(false);
       _stopFlushRetries = new CancellationTokenSource();
