@@ -31,7 +31,7 @@ public abstract partial class NamedObjectList : ISerializable
       return;
     }
     //deserialization: missing _arrayList case (previous .net versions) handled
-    //by creating new arrayList; same for a missing _hashtable.
+    //by rebuilding arrayList from the hashtable; a missing _hashtable is created new.
     if (Utilities.NameExists(info, "_arrayList"))
       _arrayList = (ArrayList)info.GetValue("_arrayList", typeof(ArrayList));
     else
@@ -40,6 +40,11 @@ public abstract partial class NamedObjectList : ISerializable
       _hashtable = (Hashtable)info.GetValue("_hashtable", typeof(Hashtable));
     else
       _hashtable = new Hashtable(StringComparer.Create(GlobalItems.StringComparisonCulture, true));
+    if (!Utilities.NameExists(info, "_arrayList"))
+    {
+      _hashtable.OnDeserialization(null); //ensure entries are restored before reading them
+      _arrayList.AddRange(_hashtable.Values);
+    }
   }
 } //NamedObjectList class
 } // end of namespace
