@@ -458,7 +458,7 @@ namespace Galvator.DecisionTools.NeuralNets
 					throw new Exception("The neural net is beeing trained, and the number of nodes " +
 						"cannot be changed.");
 				}
-				if(value < 2)
+				if(value < 0)
 				{
 					throw new ArgumentException("Value of MlfnNumberOfNodesLayer1 property of NeuralNet");
 				}
@@ -488,7 +488,7 @@ namespace Galvator.DecisionTools.NeuralNets
 					throw new Exception("The neural net is beeing trained, and the number of nodes " +
 						"cannot be changed.");
 				}
-				if(value < 2)
+				if(value < 0)
 				{
 					throw new ArgumentException("Value of MlfnNumberOfNodesLayer2 property of NeuralNet");
 				}
