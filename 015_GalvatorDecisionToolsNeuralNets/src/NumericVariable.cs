@@ -105,6 +105,7 @@ namespace Galvator.DecisionTools.NeuralNets
 			info.AddValue("_overrideFalseStandardizationSetting", _overrideFalseStandardizationSetting);
 			info.AddValue("_standardizationMean", _standardizationMean);
 			info.AddValue("_standardizationStdDeviation", _standardizationStdDeviation);
+			info.AddValue("_linearRegressionCoefficient", _linearRegressionCoefficient);
 
 			info.AddValue("_trainingStatistics", _trainingStatistics, typeof(NumericVariableStatistics));
 		}
@@ -200,6 +201,15 @@ namespace Galvator.DecisionTools.NeuralNets
 				else
 				{
 					_standardizationStdDeviation = Double.NaN;
+				}
+
+				if (Utilities.NameExists(info, "_linearRegressionCoefficient"))
+				{
+					_linearRegressionCoefficient = (double)info.GetDouble("_linearRegressionCoefficient");
+				}
+				else
+				{
+					_linearRegressionCoefficient = Double.NaN;
 				}
 
 				if(Utilities.NameExists(info, "_trainingStatistics"))
@@ -475,8 +485,14 @@ namespace Galvator.DecisionTools.NeuralNets
 					}
 				}
 
-				_standardizationMean = mean;
-				_standardizationStdDeviation = sumOfSquaredDevs;
+				if (Double.IsNaN(_standardizationMean))
+				{
+					_standardizationMean = mean;
+				}
+				if (Double.IsNaN(_standardizationStdDeviation))
+				{
+					_standardizationStdDeviation = sumOfSquaredDevs;
+				}
 			}
 		}
 
