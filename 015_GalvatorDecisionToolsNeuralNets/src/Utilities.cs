@@ -983,7 +983,14 @@ namespace Galvator.DecisionTools.NeuralNets
             try
             {
                 RegistryKey regkey;
-                regkey = Registry.LocalMachine.OpenSubKey("Software\\Galvator");
+                if (Environment.Is64BitProcess)
+                {
+                    regkey = Registry.LocalMachine.OpenSubKey("Software\\Wow6432Node\\Galvator");
+                }
+                else
+                {
+                    regkey = Registry.LocalMachine.OpenSubKey("Software\\Galvator");
+                }
                 mainDirectory = Convert.ToString(regkey.GetValue("Main Directory"));
                 regkey.Close();
                 if (mainDirectory.EndsWith("\\"))
