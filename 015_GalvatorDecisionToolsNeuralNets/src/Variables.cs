@@ -641,8 +641,8 @@ namespace Galvator.DecisionTools.NeuralNets
             Utilities.SerializeVersionInfo_PassMinimumDeserializingLibraryVersion_ErrorIfNTDK(info, Utilities.GetMinimumDeserializingLibraryVersion());
 
             info.AddValue("_name", _name);
-            // The regression coefficient is not serialized and is not set by the deserializing
-            // path, so after deserialization it is 0.0 rather than NaN.
+            // The regression coefficient is serialized too; a stream without it reads back as NaN.
+            info.AddValue("_linearRegressionCoefficient", _linearRegressionCoefficient);
             info.AddValue("_priorProbabilityParam", _priorProbabilityParam);            
         }
 
@@ -719,6 +719,11 @@ namespace Galvator.DecisionTools.NeuralNets
                     _priorProbabilityParam = info.GetDouble("_priorProbabilityParam");
                 else
                     _priorProbabilityParam = -1;
+
+                if (Utilities.NameExists(info, "_linearRegressionCoefficient"))
+                    _linearRegressionCoefficient = info.GetDouble("_linearRegressionCoefficient");
+                else
+                    _linearRegressionCoefficient = double.NaN;
             }
             else // called in MStructure creation
             {
