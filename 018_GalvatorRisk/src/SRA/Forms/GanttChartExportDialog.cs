@@ -50,6 +50,7 @@ namespace Galvator.Risk.SRA.Forms
 		private ISimpleProgressWindow m_SimpleProgress;
 		private DateTime m_LastCustomStartDate = DateTime.MinValue;
 		private DateTime m_LastCustomFinishDate = DateTime.MinValue;
+		private System.ComponentModel.ProgressChangedEventHandler m_PrintExportProgressHandler;
 
 		#endregion
 
@@ -221,9 +222,9 @@ namespace Galvator.Risk.SRA.Forms
 			{
 				int tmp_CustomStartPage = p_PageSettings.CustomStartPage;
 				int tmp_CustomEndPage = p_PageSettings.CustomEndPage;
-				// Saved page numbers are clamped to the current page count. The count is 1 when no
-				// report has been built yet.
-				int tmp_MaxPages = m_MainReport != null ? m_MainReport.Pages.Count : 1;
+				// Saved page numbers are clamped to the current page count. The count falls back to
+				// the page spin edit's limit when no report has been built yet.
+				int tmp_MaxPages = m_MainReport != null ? m_MainReport.Pages.Count : Convert.ToInt32(SpinEdit_PagesTo.Properties.MaxValue);
 				if (tmp_CustomStartPage > tmp_MaxPages)
 				{
 					tmp_CustomStartPage = tmp_MaxPages;
@@ -968,7 +969,10 @@ namespace Galvator.Risk.SRA.Forms
 			// This handler scales the Gantt's own progress into 0–77% of the progress window, so
 			// 50% reports as 38. Throwing OperationCanceledException here is how a click on Cancel
 			// stops document creation.
-			m_GanttControl.PrintExportProgress += (s, e) =>
+			// It replaces the one an earlier build attached, and is removed when the dialog is
+			// disposed.
+			m_GanttControl.PrintExportProgress -= m_PrintExportProgressHandler;
+			m_PrintExportProgressHandler = (s, e) =>
 			{
 				if (m_SimpleProgress != null)
 				{
@@ -982,6 +986,7 @@ namespace Galvator.Risk.SRA.Forms
 				if (m_SimpleProgress != null && m_SimpleProgress.Canceled)
 					throw new OperationCanceledException();
 			};
+			m_GanttControl.PrintExportProgress += m_PrintExportProgressHandler;
 
 			var tmp_ProgressBar = new ProgressBarControl();
 			var tmp_ReflectorBar = new ReflectorBar(tmp_ProgressBar);
@@ -1395,8 +1400,8 @@ namespace Galvator.Risk.SRA.Forms
 						}
 					}
 
-					// The swatch is saved as PNG into the stream, and the picture box image is
-					// loaded from that stream.
+					// The swatch is saved as PNG into the stream, and the picture box gets its own
+					// copy of the swatch bitmap.
 					labelImage.Save(imageStream, System.Drawing.Imaging.ImageFormat.Png);
 					currentTableCell.Controls.Add(
 
@@ -1409,7 +1414,7 @@ namespace Galvator.Risk.SRA.Forms
 					currentTableCell.Controls.Add(
 						new XRPictureBox()
 						{
-							Image = Image.FromStream(imageStream),
+							Image = new Bitmap(labelImage),
 							Sizing = ImageSizeMode.AutoSize
 						});
 					imageStream.Flush();
@@ -1542,6 +1547,10 @@ namespace Galvator.Risk.SRA.Forms
 			if (disposing && components != null)
 			{
 				components.Dispose();
+			}
+			if (disposing && m_PrintExportProgressHandler != null)
+			{
+				m_GanttControl.PrintExportProgress -= m_PrintExportProgressHandler;
 			}
 			base.Dispose(disposing);
 		}
