@@ -91,6 +91,8 @@ namespace Galvator.Risk.SRA
         {
             m_View = p_View;
             m_Settings = p_Settings;
+            m_View.SetAsDefaults += m_View_SetAsDefaults;
+            m_View.ResetToDefaults += m_View_ResetToDefaults;
         }
         #endregion
     }
