@@ -860,6 +860,7 @@ namespace Galvator.Risk.SRA
 				XLApplication.SetStatusBar(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "OpeningScheduleFile"));
 
 				SRASchedule newSchedule = NewScheduleObject(importSettings, settings);
+				m_SraSchedule.Remove(newSchedule);
 				newSchedule.Settings = settings;
 
 				XLApplication.ClearStatusBar(((AddinContext) Context).ExcelApplication);
@@ -1225,9 +1226,10 @@ namespace Galvator.Risk.SRA
 				UpdateStepProgress(2, 2, Utility.LocalizeMessage(Context, "Finished"));
 			}
 
-			// A cancel during finalize drops the schedule from memory and deletes its
-			// serialization sheet and stored file here, so callers only need to stop.
-			if (m_ProgressWindow != null && m_ProgressWindow.Canceled)
+			// A cancel during finalize of a schedule held in memory (a new import) drops it from
+			// memory and deletes its serialization sheet and stored file here, so callers only
+			// need to stop. A reimport's new schedule is kept out of the list, so the model's stay.
+			if (m_ProgressWindow != null && m_ProgressWindow.Canceled && m_SraSchedule.Contains(p_SRASchedule))
 			{
 				CleanupSchedule(p_Workbook, p_SRASchedule.UniqueKey);
 			}
@@ -1349,10 +1351,14 @@ namespace Galvator.Risk.SRA
 			{
 				return true;
 			}
-			// Reading the key from the sheet and removing it throws if the schedule was never
-			// loaded into memory, for example when the workbook is closed before any SRA action.
-			string uniqueKey = statisticsWS.DefinedNameGetRange("__SRA_UniqueKey").Value2;
-			RemoveSchedule(uniqueKey);
+			// The schedule is only removed when its key exists and it was loaded into memory,
+			// for example a workbook closed before any SRA action has nothing to remove.
+			Range uniqueKeyRange = statisticsWS.DefinedNameGetRange("__SRA_UniqueKey");
+			string uniqueKey = uniqueKeyRange?.Value2;
+			if (uniqueKey != null && m_SraSchedule.Any(s => s.UniqueKey == uniqueKey))
+			{
+				RemoveSchedule(uniqueKey);
+			}
 			return true;
 		}
 
