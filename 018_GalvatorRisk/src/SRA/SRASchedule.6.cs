@@ -171,7 +171,7 @@ namespace Galvator.Risk.SRA
                                 case ColumnNames.SRATemplatePercentDone:
                                     if (isActive)
                                     {
-                                        value = Utility.GetFormulaMean(this.Context, freeSlackRefName);
+                                        value = Utility.GetFormulaMean(this.Context, taskColumn.ReferenceName);
                                         locked = true;
                                     }
                                     else
