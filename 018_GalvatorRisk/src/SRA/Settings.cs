@@ -262,7 +262,7 @@ namespace Galvator.Risk.SRA
             // values follow.
             RestoreStoredSettings(serializedOptions, this);
             this.m_DatesScale = GetParameterFromString(serializedOptions, "DTS:", p_DefaultTimeScale);
-            this.m_DateRangeType = GetParameterFromString(serializedOptions, "DRT", ReportDateRangeType.EntireProject);
+            this.m_DateRangeType = GetParameterFromString(serializedOptions, "DRT:", ReportDateRangeType.EntireProject);
             // Dates are kept as OLE Automation doubles. A missing value falls back to today.
             this.m_CustomStartDate = DateTime.FromOADate(GetParameterFromString(serializedOptions, "CSD:", DateTime.Today.ToOADate()));
             this.m_CustomFinishDate = DateTime.FromOADate(GetParameterFromString(serializedOptions, "CFD:", DateTime.Today.ToOADate()));
