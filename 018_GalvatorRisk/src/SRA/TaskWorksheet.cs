@@ -333,10 +333,8 @@ namespace Galvator.Risk.SRA
 
 							// Only the intersection of a new column with new rows needs data
 							// beyond the template cells. With no new rows nothing is left to fill.
-							if (updatedDataRange == null)
-								continue;
-							var modifiedRange = ws.Application.Intersect(xlTask, updatedDataRange);
-							if (Utility.IsTaskColumnNeededByTemplateSettings(templateSettings, task))
+							var modifiedRange = updatedDataRange == null ? null : ws.Application.Intersect(xlTask, updatedDataRange);
+							if (updatedDataRange != null && Utility.IsTaskColumnNeededByTemplateSettings(templateSettings, task))
 							{
 								p_NewSchedule.UpdateTemplateCells(false, modifiedRange);
 							}
@@ -692,9 +690,7 @@ namespace Galvator.Risk.SRA
 			bool isHeaderModified = false;
 
 			// xlCol is the target 1-based sheet column for each visible column, in the order of
-			// p_TaskCols. Hidden columns do not advance the placement because they are deleted,
-			// but the counter still increments for them. Callers rely on hidden columns following
-			// the visible ones.
+			// p_TaskCols. Hidden columns do not advance the counter because they are deleted.
 			int xlCol = 0; // index counter for columns in Excel
 			// Headers are merged over two rows and across bands. Any column that is moved or
 			// inserted must be unmerged first, or the Cut/Insert fails on the merged area. The
@@ -706,12 +702,12 @@ namespace Galvator.Risk.SRA
 			};
 			foreach (TaskColumn task in p_TaskCols)
 			{
-				xlCol++;
 				Excel.Range xlColumn = task.GetXLRange(p_Worksheet);
 				bool isCurrentlyOnWorksheet = xlColumn != null;
 
 				if (task.Visible)
 				{
+					xlCol++;
 					// Column: Move
 					if (isCurrentlyOnWorksheet)
 					{
