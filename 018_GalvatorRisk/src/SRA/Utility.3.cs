@@ -566,9 +566,9 @@ namespace Galvator.Risk.SRA {
             return string.Format("={0}*{1}", p_MostLikely, p_TemplateSettings.StandardDeviation);
 
           case TaskTemplateType.PlusMinusExplicitTimeEstimation:
-            // Operator precedence means only the most likely value is multiplied by the standard
-            // deviation before it is added to the duration.
-            return string.Format("={0}+{1}*{2}", p_Duration, p_MostLikely, p_TemplateSettings.StandardDeviation);
+            // The most likely value is added to the duration first, and the sum is then multiplied
+            // by the standard deviation.
+            return string.Format("=({0}+{1})*{2}", p_Duration, p_MostLikely, p_TemplateSettings.StandardDeviation);
 
           default:
             throw new IndexOutOfRangeException("TemplateType");
