@@ -658,7 +658,7 @@ namespace Galvator.Risk.SRA
 
             // Matching is case-insensitive. Enum.TryParse also accepts numeric text, so "0" maps
             // to the enum value 0.
-            if (Enum.TryParse(p_Name, true, out val))
+            if (Enum.TryParse(p_Name, true, out val) && Enum.IsDefined(typeof(TaskTemplateDistributionType), val))
             {
                 return val;
             }
