@@ -146,10 +146,9 @@ namespace Galvator.Risk.SRA
         {
             bool cellLocked = p_Range.Locked;
 
-            // Here && binds tighter than ||. The sheet is unprotected when the range is already
-            // locked, or when it is about to be locked on a protected sheet. Excel raises an error
-            // if Locked is changed while the sheet is protected.
-            if (cellLocked || p_IsLocked && p_Range.Worksheet.ProtectContents)
+            // The sheet is unprotected only when Locked is about to change on a protected sheet.
+            // Excel raises an error if Locked is changed while the sheet is protected.
+            if (cellLocked != p_IsLocked && p_Range.Worksheet.ProtectContents)
                 p_Range.Worksheet.Unprotect(p_Password);
 
             // Returns true only when Locked actually changed, so the caller can tell whether a
