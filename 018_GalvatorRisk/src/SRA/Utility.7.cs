@@ -416,6 +416,7 @@ namespace Galvator.Risk.SRA
             // The name object is fetched before the try block so the finally block can delete it
             // even if the search fails.
             var nameToReplace = taskTemplateWS.Names.Item(p_ReferenceName);
+            bool deleteName = true;
             try
             {
                 // Only formula cells are searched. SpecialCells throws when the sheet has no
@@ -430,6 +431,7 @@ namespace Galvator.Risk.SRA
                     return;
 
                 // Leaves the first matching cell selected on the sheet before the rewrite starts.
+                deleteName = false;
                 XLRange.SetAsSelection(firstFindMatch, false);
 
                 // Evaluated once, before any formula is rewritten, and the same value is put in
@@ -447,6 +449,7 @@ namespace Galvator.Risk.SRA
                     // moving forward through the remaining matches.
                     firstFindMatch = usedRange.FindNext(firstFindMatch); ;
                 } while (firstFindMatch != null && firstFindMatch.get_Address(ReferenceStyle: XlReferenceStyle.xlA1) != firstFindMatchAddress);
+                deleteName = true;
             }
             catch (Exception ex)
             {
@@ -458,9 +461,10 @@ namespace Galvator.Risk.SRA
             finally
             {
                 // Runs on every exit after the name is found: no formula cells, no match, an
-                // error, or a full replacement. So the name is always removed once it has been
-                // found to exist.
-                nameToReplace.Delete();
+                // error, or a full replacement. The name is kept only when evaluating it or
+                // rewriting the matching formulas failed.
+                if (deleteName)
+                    nameToReplace.Delete();
             }
         }
     }
