@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 
 using System.Reflection;
@@ -48,20 +49,22 @@ namespace Galvator.Risk.SRA
                 Excel.Range rngData = GetRangeByColumnName(wsData, p_ColName, p_IsSimulated ? Schedule.CalculationType.Simulated : Schedule.CalculationType.Planned);
 
                 String firstAddress = foundCell.Address[Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing];
+                HashSet<String> visitedAddresses = new HashSet<String> { firstAddress };
                 // FindNext wraps around to the first match, so the loop stops when the address of
-                // the first hit comes back. Comparing by address is needed because the Range
+                // a hit already seen comes back. Comparing by address is needed because the Range
                 // objects differ on each call.
                 do
                 {
-                    // Template formulas are matched to data rows by sheet row: template row 2 maps
-                    // to data row 1, so a formula on row 7 takes rngData[5]. This assumes both
-                    // ranges start right after a single header row.
+                    // Template formulas are matched to data rows by sheet row, as the relative
+                    // reference names do: the template's first task row (3, under its two header
+                    // rows) takes rngData[1] (data sheet row 2, under its one header row), so a
+                    // formula on row 7 takes rngData[5].
                     int pos = foundCell.Row - 2;
 
                     ReplaceReferenceNameForValue(p_sraSchedule.Context, foundCell, referenceName, rngData[pos, Type.Missing].Value2);
 
                     foundCell = foundCells.FindNext(foundCell);
-                } while (foundCell != null && foundCell.Address[Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing] != firstAddress);
+                } while (foundCell != null && visitedAddresses.Add(foundCell.Address[Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing]));
             }
             catch (Exception ex)
             {
