@@ -212,7 +212,13 @@ namespace Galvator.Risk.SRA {
                 p_sraSchedule.Settings.TaskTemplateWS.ws, ColumnNames.ID, CalculationType.Values);
             // A template without an ID column has no numbers to renew.
             if (idRange == null) return;
-            Array values = idRange.Value2;
+            object rawValues = idRange.Value2;
+            Array values = rawValues as Array;
+            if (values == null) {
+                // A single-cell range returns a scalar, so it is wrapped in a one-based 1x1 array.
+                values = Array.CreateInstance(typeof(object), new[] { 1, 1 }, new[] { 1, 1 });
+                values.SetValue(rawValues, 1, 1);
+            }
 
             int i = 1;
             foreach (ITask task in p_sraSchedule.Schedule.Tasks) {
