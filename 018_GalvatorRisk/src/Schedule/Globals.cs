@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using Microsoft.Office.Interop.Excel;
 using System.Windows.Forms;
 
@@ -140,9 +141,9 @@ namespace Galvator.Risk.Schedule
 							{
 								// PERT inputs span plus or minus 10 percent of the duration; for
 								// duration 10 this gives RiskPert(9,10,11,...). RiskStatic takes
-								// the matching original value cell. ToString uses the current
-								// culture, so its decimal separator reaches the formula text.
-								return @"=RiskPert(" + (p_task.Duration * .9).ToString() + "," + p_task.Duration.ToString() + "," + (p_task.Duration * 1.1).ToString() + ",RiskStatic(" + p_sraTaskField.ReferenceName + (p_row + 1).ToString() + "))";
+								// the matching original value cell. ToString uses the invariant
+								// culture, so a period is always the decimal separator.
+								return @"=RiskPert(" + (p_task.Duration * .9).ToString(CultureInfo.InvariantCulture) + "," + p_task.Duration.ToString(CultureInfo.InvariantCulture) + "," + (p_task.Duration * 1.1).ToString(CultureInfo.InvariantCulture) + ",RiskStatic(" + p_sraTaskField.ReferenceName + (p_row + 1).ToString() + "))";
 							}
 							else
 							{
