@@ -101,6 +101,7 @@ namespace Galvator.Risk.Schedule
         {
 
             Stopwatch stopWatch = new Stopwatch();
+            XlCalculation? originalMSProjectCalculationMode = null;
             try
             {
                 Workbook workbookToPlaceSchedule = null;
@@ -129,7 +130,7 @@ namespace Galvator.Risk.Schedule
                     stopWatch.Start();
                     // Get the timings
                     Context.DebugLog.WriteText("SRAMain.ImportSchedule - Start");
-                    XlCalculation originalMSProjectCalculationMode = Context.ExcelApplication.Calculation;
+                    originalMSProjectCalculationMode = Context.ExcelApplication.Calculation;
                     // speed up by not: recalculating the sheet formula calcuations
                     Context.ExcelApplication.Calculation = XlCalculation.xlCalculationManual;
                     // and don't update the screen while we are processing the xml msproject file. 
@@ -171,8 +172,9 @@ namespace Galvator.Risk.Schedule
                         if (!m_ProgressWindow.Canceled)
                         {
                             // restore calculation states
-                            Context.ExcelApplication.Calculation = originalMSProjectCalculationMode;
+                            Context.ExcelApplication.Calculation = originalMSProjectCalculationMode.Value;
                             Context.ExcelApplication.ScreenUpdating = true;
+                            originalMSProjectCalculationMode = null;
                             m_CurrentSRASettings.BypassScheduleRecalc = false;
                             UpdateProgress(4, "Finished");
                         }
@@ -201,6 +203,11 @@ namespace Galvator.Risk.Schedule
                 Context.DebugLog.WriteText($"SRAMain.ImportSchedule - Complete {FormatElapsedTime(stopWatch.Elapsed)}");
 
                 stopWatch.Stop();
+                if (originalMSProjectCalculationMode.HasValue)
+                {
+                    Context.ExcelApplication.Calculation = originalMSProjectCalculationMode.Value;
+                    Context.ExcelApplication.ScreenUpdating = true;
+                }
                 if (m_ProgressWindow != null)
                 {
                     m_ProgressWindow.Close();
@@ -450,11 +457,11 @@ namespace Galvator.Risk.Schedule
                 throw new ArgumentException("UniqueKey");
             }
 
-            var schedule = m_SraSchedule.First(scheduleOut => scheduleOut.UniqueKey == p_UniqueKey);
+            var schedule = m_SraSchedule?.FirstOrDefault(scheduleOut => scheduleOut.UniqueKey == p_UniqueKey);
 
             if (schedule == null)
             {
-                throw new ArgumentException("Schedule");
+                return false;
             }
 
             // Called before removal, while the count still includes this schedule.
@@ -534,11 +541,10 @@ namespace Galvator.Risk.Schedule
 
             // Arrays of different total length are always treated as unequal.
             if (a1.Length == a2.Length) {
-                // Both loops start at 1, so with Excel's 1-based arrays the last task row and the
-                // last column are never compared. For example, with columnCount 3 only columns 1
-                // and 2 are checked.
-                for (int i = 1; i < taskCount; i++) {
-                    for (int j = 1; j < columnCount; j++) {
+                // Both loops run from 1 to the count inclusive, matching Excel's 1-based arrays.
+                // For example, with columnCount 3 columns 1 to 3 are checked.
+                for (int i = 1; i <= taskCount; i++) {
+                    for (int j = 1; j <= columnCount; j++) {
                         if (!a1.GetValue(i, j).Equals(a2.GetValue(i, j))) {
                             return false;
                         }
@@ -557,7 +563,7 @@ namespace Galvator.Risk.Schedule
             {                
                 if (IsSRAWorkbook((Workbook)wb))
                 {
-                    var sraSchedule = m_SraSchedule.First(schedule => schedule.UniqueKey == RetrieveUniqueKey((Workbook)wb));
+                    var sraSchedule = m_SraSchedule?.FirstOrDefault(schedule => schedule.UniqueKey == RetrieveUniqueKey((Workbook)wb));
                     if(sraSchedule != null)
                     sraSchedule.CleanupCriticalIndexData((Workbook)wb);
                 }
