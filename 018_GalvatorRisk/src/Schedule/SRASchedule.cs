@@ -219,9 +219,9 @@ namespace Galvator.Risk.Schedule
             {
                 XLWorksheet.DeleteSilently(sh);
             }
-            // Resets the buffer to (task count + simulation count) rows by 7 columns, after any
+            // Resets the buffer to (task count * simulation count) rows by 7 columns, after any
             // old hidden sheet is deleted.
-            CriticalIndexData = new double[Schedule.Tasks.Count + Context.SimulationSettings.NumSimulations, 7];
+            CriticalIndexData = new double[Schedule.Tasks.Count * Context.SimulationSettings.NumSimulations, 7];
         }
 
         internal void PersistCriticalIndexData(Workbook p_Workbook)
@@ -240,8 +240,8 @@ namespace Galvator.Risk.Schedule
                 sh = p_Workbook.Worksheets.Add(Type.Missing, Type.Missing, Type.Missing, Type.Missing);
                 sh.Name = PERSISTED_CRITICAL_DATA_NAME;
                 sh.Visible = XlSheetVisibility.xlSheetHidden;
-                // The target row count is task count multiplied by simulations, and it can differ
-                // from CriticalIndexData's row count. Excel fills any extra cells with #N/A and
+                // The target row count is task count multiplied by simulations, matching
+                // CriticalIndexData's row count. Excel fills any extra cells with #N/A and
                 // drops any surplus array rows.
                 sh.Range["A1", "G" + (Schedule.Tasks.Count * Context.SimulationSettings.NumSimulations).ToString()].Value2 =
                     this.CriticalIndexData;
