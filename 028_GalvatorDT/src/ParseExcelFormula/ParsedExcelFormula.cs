@@ -606,6 +606,17 @@ namespace Galvator.DT.ParseExcelFormula
                 : base(pef, functionToken)
             {
             }
+
+            public override int Index
+            {
+                get
+                {
+                    int md = -1;
+                    RiskMakeInputFunction[] all = pef.RiskMakeInputFunctions;
+                    for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
+                    return md;
+                }
+            }
         }; // class RiskMakeInputFunction
 
         public class RiskTimeSeriesFunction : RiskFunction
