@@ -256,6 +256,7 @@ namespace EvvoVik
                     if (currentMutex.WaitOne(1))
                     {
                         // If successful, nobody else owns it.
+                        currentMutex.ReleaseMutex();
                         Result = false;
                     }
                 }
