@@ -127,9 +127,9 @@ namespace Galvator.Risk.Schedule
         internal static DateTime GetPreviousFinishDate(Project p_Project, DateTime p_InDate, int p_CalendarUid)
         {
             WorkingTimeCollection workingTimes = p_Project.Calendars.GetByUid(p_CalendarUid).GetWorkingTimes(p_InDate);
-            // Before the first working period of the day, the answer is the end of the previous
-            // working day.
-            if (p_InDate.TimeOfDay < workingTimes[0].From.TimeOfDay)
+            // Before the first working period of the day, or on a day with no working periods,
+            // the answer is the end of the previous working day.
+            if (workingTimes.Count == 0 || p_InDate.TimeOfDay < workingTimes[0].From.TimeOfDay)
             {
                 return p_Project.Calendars.GetByUid(p_CalendarUid).GetPreviousWorkingDayEnd(p_InDate);
             }
@@ -1301,27 +1301,27 @@ namespace Galvator.Risk.Schedule
             foreach (int iSuccUID in p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorUidList)
             {
                 DateTime Calc_Finish = DateTime.MinValue;
-                // This reads SuccessorInfoList, while the loop walks ActiveSuccessorUidList. The
-                // two are matched by position only.
-                switch (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LinkType)
+                // ActiveSuccessorInfoList is built in the same order as ActiveSuccessorUidList, so
+                // iCounter indexes both.
+                switch (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LinkType)
                 {
                     case TaskLinkType.FinishToStart:
-                        if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes > 0)
+                        if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes > 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).StartDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
                         }
-                        else if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes < 0)
+                        else if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes < 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).StartDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes * -1, TimeUnitType.Minute, CalendarDateCalcType.Finish);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes * -1, TimeUnitType.Minute, CalendarDateCalcType.Finish);
                         }
                         else { Calc_Finish = p_TaskNodeList.GetByKey(iSuccUID).StartDate; }
 
                         dt_Finish = CalculateCalendarDate(p_Project, Calc_Finish,
                             p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid, p_TaskNodeList.GetByKey(p_TaskUid).SimulatedDuration,
                             p_TaskNodeList.GetByKey(p_TaskUid).DurationTimeUnitType, CalendarDateCalcType.Start);
-                        if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes == 0
+                        if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes == 0
                             && p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid != p_TaskNodeList.GetByKey(iSuccUID).CalendarUid)
 
                             Calc_Finish = CheckDateIsInWorkingTimeAndRecalculate(p_Project, Calc_Finish, dt_Finish,
@@ -1339,15 +1339,15 @@ namespace Galvator.Risk.Schedule
                         break;
 
                     case TaskLinkType.StartToStart:
-                        if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes > 0)
+                        if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes > 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).StartDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
                         }
-                        else if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes < 0)
+                        else if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes < 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).StartDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes * -1, TimeUnitType.Minute, CalendarDateCalcType.Finish);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes * -1, TimeUnitType.Minute, CalendarDateCalcType.Finish);
 
                             if (!p_TaskNodeList.GetByKey(p_TaskUid).IsMilestone)
                             {
@@ -1368,15 +1368,15 @@ namespace Galvator.Risk.Schedule
                         break;
 
                     case TaskLinkType.StartToFinish:
-                        if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes > 0)
+                        if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes > 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).FinishDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
                         }
-                        else if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes < 0)
+                        else if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes < 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).FinishDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes * -1, TimeUnitType.Minute, CalendarDateCalcType.Finish);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes * -1, TimeUnitType.Minute, CalendarDateCalcType.Finish);
                         }
                         else { Calc_Finish = p_TaskNodeList.GetByKey(iSuccUID).FinishDate; }
 
@@ -1391,12 +1391,12 @@ namespace Galvator.Risk.Schedule
                         break;
 
                     case TaskLinkType.FinishToFinish:
-                        if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes > 0)
+                        if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes > 0)
                         {
                             Calc_Finish = CalculateCalendarDate(p_Project, p_TaskNodeList.GetByKey(iSuccUID).FinishDate, p_TaskNodeList.GetByKey(p_TaskUid).CalendarUid,
-                                p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
+                                p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes, TimeUnitType.Minute, CalendarDateCalcType.Start);
                         }
-                        else if (p_TaskNodeList.GetByKey(p_TaskUid).SuccessorInfoList[iCounter].LagMinutes < 0)
+                        else if (p_TaskNodeList.GetByKey(p_TaskUid).ActiveSuccessorInfoList[iCounter].LagMinutes < 0)
                         {
                             // A negative finish-to-finish lag is not applied; the successor's
                             // finish is used as it stands, the same as zero lag.
@@ -1611,14 +1611,16 @@ namespace Galvator.Risk.Schedule
             while (i < p_UniqueIDList.Count)
             {
                 booUpdate = false; iSelectedUID = p_UniqueIDList[i]; iTaskUID = iSelectedUID;
-                // Unlike BackwardPass, this inner loop has no hop cap, so it only ends once every
-                // reachable successor has its ALAP flag set.
-                while (iTaskUID != -1)
+                // As in BackwardPass, the counter caps how many successor hops one starting task
+                // may take; when it reaches the cap the outer loop moves on to the next task.
+                int iCounter = 0;
+                while (iTaskUID != -1 && iCounter < MAX_RECURSION_COUNT)
                 {
                     iTaskUID = ResetTaskSuccessor_Each(p_Project, iTaskUID, p_ProjectFinishDate, p_TaskNodeList, p_UsePercentComplete);
                     if (iTaskUID != -1) { booUpdate = true; }
+                    iCounter++;
                 }
-                if (!booUpdate) { i++; }
+                if (!booUpdate || iCounter >= MAX_RECURSION_COUNT) { i++; }
             }
         }
 
