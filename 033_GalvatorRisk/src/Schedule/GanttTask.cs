@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using Aspose.Tasks;
 
@@ -56,7 +57,7 @@ namespace Galvator.Risk.Schedule
             m_IterationFinishDate = p_TaskNode.FinishDate;
             // Copies the predecessor IDs into a list this task owns, so later changes to the
             // node's list are not seen here.
-            m_PredecessorsIds = new BindingList<int>(p_TaskNode.PredecessorIDList);
+            m_PredecessorsIds = new BindingList<int>(new List<int>(p_TaskNode.PredecessorIDList));
             m_PredecessorDisplay = p_TaskNode.PredecessorDisplay;
             m_OriginalCriticalYN = p_TaskNode.IsCriticalOriginal;
             m_IterationCriticalYN = p_TaskNode.IsCriticalCalculated;
@@ -117,7 +118,7 @@ namespace Galvator.Risk.Schedule
         /// Each call returns a new BindingList, so edits by a caller never reach this task's stored
         /// predecessor list.
         /// </summary>
-        public BindingList<int> PredecessorsIds => new BindingList<int>(m_PredecessorsIds);
+        public BindingList<int> PredecessorsIds => new BindingList<int>(new List<int>(m_PredecessorsIds));
 
         public string PredecessorDisplay => m_PredecessorDisplay;
 
