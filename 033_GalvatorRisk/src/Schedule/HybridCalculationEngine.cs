@@ -333,7 +333,7 @@ namespace Galvator.Risk.Schedule
             // to tasks by Uid across the whole list.
             SetupUtility.MoveSummaryPredecessors(m_OriginalProject, m_UniqueIDList, m_TaskNodeList, 0, null);
 
-            p_TextDelegate.Invoke("Preparing_Cost_Calculation");
+            p_TextDelegate?.Invoke("Preparing_Cost_Calculation");
 
             p_MaxCountDelegate?.Invoke(5);
 
@@ -627,10 +627,11 @@ namespace Galvator.Risk.Schedule
 
                     if (m_SettingsDelegate(SettingsAttribute.CalculateCriticalPath))
                     {
-                        // The critical path uses this iteration's project finish and the start of
-                        // node 0. Every index, progress and cancel delegate is null, so the pass
+                        // The critical path uses this iteration's project finish and the project
+                        // start: node 0 when it is the project summary task, otherwise the earliest
+                        // task start. Every index, progress and cancel delegate is null, so the pass
                         // always runs to the end.
-                        CalculateTaskCriticalPath(m_CalcProject, finalProjectEF, m_TaskNodeList.GetByIndex(0).StartDate,
+                        CalculateTaskCriticalPath(m_CalcProject, finalProjectEF, m_ShowProjectSummaryTask ? m_TaskNodeList.GetByIndex(0).StartDate : CalculationUtility.GetEarliestTaskStartDate(m_TaskNodeList),
                                                        m_UniqueIDList, m_TaskNodeList, false, m_SettingsDelegate(SettingsAttribute.UsePercentComplete), m_ScheduleFromStart,
                                                        null, null, null, null);
                     }
