@@ -28,10 +28,10 @@ namespace Galvator.Risk.Schedule
 
 				// PredecessorMoved stops a task being processed twice when it is reached both
 				// directly and through recursion.
-				if (taskNode.PredecessorMoved)
+				if (taskNode.PredecessorMoved && p_TaskLink == null)
 					continue;
 
-				if (taskNode.IsSummary)
+				if (taskNode.IsSummary && !taskNode.PredecessorMoved)
 				{
 					for (var k = 0; k < taskNode.PredecessorUidList.Count; k++)
 					{
@@ -58,7 +58,11 @@ namespace Galvator.Risk.Schedule
 				if (p_TaskLink != null && p_PredUid != 0)
 				{
 					foreach (var uid in taskNode.ChildrenUidList)
+					{
 						MovePredecessorRelationship(p_TaskNodeList, uid, p_PredUid, p_TaskLink.LinkLag, p_TaskLink.LagFormat, p_TaskLink.LinkType);
+						if (p_TaskNodeList.GetByKey(uid).IsSummary)
+							MoveSummaryPredecessors(p_OriginalProject, new List<int> { uid }, p_TaskNodeList, p_PredUid, p_TaskLink);
+					}
 				}
 
 				taskNode.PredecessorMoved = true;
