@@ -79,9 +79,11 @@ namespace Galvator.PrecisionTree.Main
             //  initialization(s).  Squelch the alerts and restore when done...
             //
             var SaveExcelDisplayAlertsState = Globals.g_ExcelApplication.DisplayAlerts;
-            // Restored only on the normal path; if a step below throws, alerts, events and
-            // multi-threaded calculation stay off.
+            // Alerts, events and multi-threaded calculation are restored in the finally block
+            // below, even if a step throws.
             Globals.g_ExcelApplication.DisplayAlerts = false;
+            try
+            {
 
             DebugLog DebugLog = new DebugLog(p_DebugLogFileName, p_DebugLogFileEnabled ? LogEnabledState.Enabled : LogEnabledState.Disabled);
             // The registry read falls back to build number 0 when the "Product Build" value is
@@ -95,7 +97,9 @@ namespace Galvator.PrecisionTree.Main
             Globals.g_Context = new PrecisionTreeContext(p_AddinWorkbook, p_AddinCallbacks, DebugLog, new ProductVersion(p_VersionMajor, p_VersionMinor, p_VersionRevision, temp_ProductBuildNumber, ""), p_RegistryPersistencePath);
             Globals.g_Context.PerformStandardProductChecksAndStartupTasks();
             DebugLog.WriteText("Restoring Excel state", false);
-
+            }
+            finally
+            {
             Globals.g_ExcelApplication.EnableEvents = SaveExcelEnableEventsState;
             // The value is written back only when it differs, which avoids a needless change to
             // Excel's calculation settings.
@@ -104,6 +108,7 @@ namespace Galvator.PrecisionTree.Main
                 Globals.g_ExcelApplication.MultiThreadedCalculation.Enabled = SaveExcelMultiThreadedCalculationState;
             }
             Globals.g_ExcelApplication.DisplayAlerts = SaveExcelDisplayAlertsState;
+            }
             // Clears any status bar text left behind by the startup tasks.
             XLApplication.ClearStatusBar(Globals.g_ExcelApplication);
         }

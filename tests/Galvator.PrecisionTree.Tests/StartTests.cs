@@ -124,7 +124,7 @@ namespace Galvator.PrecisionTree.Tests
         }
 
         [Fact]
-        public void ExcelSwitchesComeBackAfterAStartButStayOffAfterAFailedOne()
+        public void ExcelSwitchesComeBackAfterAStartAndAfterAFailedOne()
         {
             Workbook book = AddinWorkbook();
             book.Application.DisplayAlerts = false;
@@ -138,9 +138,9 @@ namespace Galvator.PrecisionTree.Tests
             Workbook bad = AddinWorkbook(false);
             var failed = new Library();
             Assert.Contains("Formula2TestCell", Assert.ThrowsAny<Exception>(() => Initialize(failed, bad)).Message);
-            Assert.False(bad.Application.EnableEvents);
-            Assert.False(bad.Application.MultiThreadedCalculation.Enabled);
-            Assert.False(bad.Application.DisplayAlerts);
+            Assert.True(bad.Application.EnableEvents);
+            Assert.True(bad.Application.MultiThreadedCalculation.Enabled);
+            Assert.True(bad.Application.DisplayAlerts);
         }
     }
 }
