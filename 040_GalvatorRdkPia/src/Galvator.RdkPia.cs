@@ -124,6 +124,7 @@ namespace Galvator.RdkPia
             {
                 // The count is read once; because the loop breaks right after RemoveAt, the
                 // shifted list is never indexed past its new end.
+                if (this.m_aEventSinkHelpers == null) return;
                 int num1 = this.m_aEventSinkHelpers.Count;
                 for (int num2 = 0; num2 < num1; num2++)
                 {
@@ -181,6 +182,7 @@ namespace Galvator.RdkPia
             try
             {
                 // A remove before any add finds this list null, since it is created only in Init.
+                if (this.m_aEventSinkHelpers == null) return;
                 int num1 = this.m_aEventSinkHelpers.Count;
                 for (int num2 = 0; num2 < num1; num2++)
                 {
@@ -231,6 +233,7 @@ namespace Galvator.RdkPia
             System.Threading.Monitor.Enter(this);
             try
             {
+                if (this.m_aEventSinkHelpers == null) return;
                 int num1 = this.m_aEventSinkHelpers.Count;
                 for (int num2 = 0; num2 < num1; num2++)
                 {
@@ -281,6 +284,7 @@ namespace Galvator.RdkPia
             System.Threading.Monitor.Enter(this);
             try
             {
+                if (this.m_aEventSinkHelpers == null) return;
                 int num1 = this.m_aEventSinkHelpers.Count;
                 for (int num2 = 0; num2 < num1; num2++)
                 {
