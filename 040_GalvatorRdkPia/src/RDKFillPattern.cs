@@ -15,8 +15,8 @@ namespace Galvator.RdkPia
 		RDKFillPatternFilled,
 		///<summary>(1) hollow</summary>
 		RDKFillPatternHollow,
-		///<summary>(3) horizontal line</summary>
-		RDKFillPatternHorizontalLine = 3,
+		///<summary>(2) horizontal line</summary>
+		RDKFillPatternHorizontalLine = 2,
 		///<summary>(3) vertical line</summary>
 		RDKFillPatternVerticalLine = 3,
 		///<summary>(4) diagonal right</summary>
