@@ -78,7 +78,8 @@ namespace Galvator.DecisionTools.NeuralNets
 			theMStructure.AddMField(_mlfnNumberOfNodesLayer1_id, Utilities.BytesFromInt32(_mlfnNumberOfNodesLayer1));
 			theMStructure.AddMField(_mlfnNumberOfNodesLayer2_id, Utilities.BytesFromInt32(_mlfnNumberOfNodesLayer2));
 			TrainingInput theTrainingInput = (TrainingInput)_originalTrainingInput;
-			theMStructure.ChildStructures.AddExisting(theTrainingInput.GetMStructure(_originalTrainingInput_id));
+			if (theTrainingInput != null)
+				theMStructure.ChildStructures.AddExisting(theTrainingInput.GetMStructure(_originalTrainingInput_id));
 			return theMStructure;
 		}
 
