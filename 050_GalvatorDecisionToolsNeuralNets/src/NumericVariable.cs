@@ -52,6 +52,7 @@ namespace Galvator.DecisionTools.NeuralNets
 			info.AddValue("_overrideFalseStandardizationSetting", _overrideFalseStandardizationSetting);
 			info.AddValue("_standardizationMean", _standardizationMean);
 			info.AddValue("_standardizationStdDeviation", _standardizationStdDeviation);
+			info.AddValue("_linearRegressionCoefficient", _linearRegressionCoefficient);
 			info.AddValue("_trainingStatistics", _trainingStatistics, typeof(NumericVariableStatistics));
 		}
 
@@ -127,6 +128,14 @@ namespace Galvator.DecisionTools.NeuralNets
 					else
 					{
 						_standardizationStdDeviation = double.NaN;
+					}
+					if (Utilities.NameExists(info, "_linearRegressionCoefficient"))
+					{
+						_linearRegressionCoefficient = info.GetDouble("_linearRegressionCoefficient");
+					}
+					else
+					{
+						_linearRegressionCoefficient = double.NaN;
 					}
 					if (Utilities.NameExists(info, "_trainingStatistics"))
 					{
