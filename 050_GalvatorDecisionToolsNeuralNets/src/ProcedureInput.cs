@@ -352,9 +352,9 @@ namespace Galvator.DecisionTools.NeuralNets
 			TagVariable tv = this.IndependentVariables.TagVariable;
 			if( tv._data == null )
 			{
-				// This shares the missing-data array rather than copying it. After the loop,
-				// _missingDataFlags holds the complement too.
-				_toProcessFlags = _missingDataFlags;
+				// This copies the missing-data array, so _missingDataFlags keeps its values
+				// after the loop.
+				_toProcessFlags = (bool[])_missingDataFlags.Clone();
 
 				// Exactly the complement of the missing value flags.
 				for( int i=0; i<_toProcessFlags.Length; i++ )
