@@ -76,12 +76,13 @@ namespace Galvator.DecisionTools.NeuralNets
         // needed for .NET remoting and file save // ISerializable implementation
         public void GetObjectData(SerializationInfo info, StreamingContext sc)
         {
-            // The regression coefficient is not written here, so after a serialization round trip
-            // it reads back as 0 and not NaN.
+            // The regression coefficient is written here too; streams written without it read
+            // back as NaN.
             Utilities.SerializeVersionInfo_PassMinimumDeserializingLibraryVersion_ErrorIfNTDK
                 (info, Utilities.GetMinimumDeserializingLibraryVersion());
             info.AddValue("_name", this._name);
             info.AddValue("_priorProbabilityParam", this._priorProbabilityParam);
+            info.AddValue("_linearRegressionCoefficient", this._linearRegressionCoefficient);
 
         } // GetObjectData(..)
         
@@ -158,6 +159,14 @@ namespace Galvator.DecisionTools.NeuralNets
                 else
                 {
                     this._priorProbabilityParam = -1;  // undefined
+                }
+                if (Utilities.NameExists(info, "_linearRegressionCoefficient") == true)
+                {
+                    this._linearRegressionCoefficient = info.GetDouble("_linearRegressionCoefficient");
+                }
+                else
+                {
+                    this._linearRegressionCoefficient = Math.Sqrt(-1);
                 }
             }
             else
