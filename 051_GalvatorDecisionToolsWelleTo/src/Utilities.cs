@@ -648,9 +648,9 @@ namespace Galvator.DecisionTools.WelleTo
             //PAL- This function has use the "s" format so the HTML control working when the date has the AM/PM suffix.
             string format = "s";
 
-            // Input goes through a single-line text box. The min, max and step attributes are
+            // Input goes through a local date-time box. The min, max and step attributes are
             // emitted as HTML attributes.
-            p_TxtControl.TextMode = TextBoxMode.SingleLine;
+            p_TxtControl.TextMode = TextBoxMode.DateTimeLocal;
             // NaN means "no value" and leaves the box empty. Other values are OLE Automation
             // dates, written in the sortable "s" pattern, yyyy-MM-ddTHH:mm:ss, with no AM/PM part.
             p_TxtControl.Text = double.IsNaN(p_Value) ? "" : DateTime.FromOADate(p_Value).ToString(format);
@@ -667,9 +667,10 @@ namespace Galvator.DecisionTools.WelleTo
         /// <param name="p_Value"> Double containing the Value we want to fill data </param> 
         internal static void SetNumberFormatToTextBox(System.Web.UI.WebControls.TextBox p_TxtControl, double p_Value, double p_Min = double.MinValue, double p_Max = double.MaxValue, double p_Step = 0.1)
         {
+            // A single-line box, not a number box: values and limits are written with the current
+            // culture's number format, and a number box takes only "." as the decimal point.
             p_TxtControl.TextMode = TextBoxMode.SingleLine;
-            // NaN gives an empty box. Values and limits are written with the current culture's
-            // number format.
+            // NaN gives an empty box.
             p_TxtControl.Text = double.IsNaN(p_Value) ? "" : p_Value.ToString();
             p_TxtControl.Attributes["min"] = p_Min.ToString();
             p_TxtControl.Attributes["max"] = p_Max.ToString();
