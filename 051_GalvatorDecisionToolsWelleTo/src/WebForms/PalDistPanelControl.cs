@@ -606,9 +606,10 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                 // Set formula text box and function drop down.
                 txtFormula.Text = p_DistributionFunction;
                 this.ddlFunction.ClearSelection();
-                // The type must be one of the drop-down items. FindByValue returns null for a
-                // value that is not listed.
-                this.ddlFunction.Items.FindByValue(distributionType.ToString()).Selected = true;
+                // The type may be missing from the drop-down items. FindByValue returns null for a
+                // value that is not listed, and then nothing is selected.
+                var functionItem = this.ddlFunction.Items.FindByValue(distributionType.ToString());
+                if (null != functionItem) functionItem.Selected = true;
 
                 // Show graph.
                 DistributionGraph distGraph = distribution.Graph() as DistributionGraph;
@@ -921,10 +922,11 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                                 var txtBox = (ctrl as TextBox);
                                 var value = txtBox.Text;
                                 DateTime valueDate;
-                                // Any single-line text that parses as a date is converted to the
-                                // runtime's date form. A plain number that DateTime also accepts
-                                // would be converted too.
-                                if (TextBoxMode.SingleLine == txtBox.TextMode && DateTime.TryParse(value, out valueDate))
+                                double valueNumber;
+                                // Any single-line or date-time text that parses as a date is
+                                // converted to the runtime's date form. A plain number is left as
+                                // it is.
+                                if ((TextBoxMode.SingleLine == txtBox.TextMode || TextBoxMode.DateTimeLocal == txtBox.TextMode) && !double.TryParse(value, out valueNumber) && DateTime.TryParse(value, out valueDate))
                                 {
                                     value = RiskCustomRuntime.Utilities.ConvertToDateFormat(valueDate, "G");
                                 }
