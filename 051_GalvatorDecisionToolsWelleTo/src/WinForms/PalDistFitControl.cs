@@ -251,8 +251,11 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                 // statistic.
                 col.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable;
             }
+            cboFitStatisticType.SelectedIndexChanged -= OnSelectedFitStatisticTypeChanged;
             cboFitStatisticType.SelectedIndexChanged += OnSelectedFitStatisticTypeChanged;
+            dgvFitResults.CellValueChanged -= dgvFitResults_OnCellValueChanged;
             dgvFitResults.CellValueChanged += dgvFitResults_OnCellValueChanged;
+            dgvFitResults.CellMouseUp -= dgvFitResults_OnCellMouseUp;
             dgvFitResults.CellMouseUp += dgvFitResults_OnCellMouseUp;
         }
 
