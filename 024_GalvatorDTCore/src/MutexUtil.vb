@@ -40,6 +40,7 @@ Public Class MutexUtil
             If Mutex.TryOpenExisting(p_MutexName, mutex) Then
                 If mutex.WaitOne(1) Then
                     '   the mutex hasn't been locked by previous call so we own it
+                    mutex.ReleaseMutex()
                     MutexCheckIfOwned = False
                 End If
             Else
