@@ -128,6 +128,14 @@ namespace Galvator.DT.TimeSeries.Tests
         }
 
         [Fact]
+        public void SquareRootInverseRefusesAValueBelowItsRange()
+        {
+            var sqrt = new TransformBoxCox(0.5, 1.0);
+            Assert.Equal(new[] { 8.0 }, sqrt.InverseTransform(new[] { 3.0 }, null).ToArray());
+            Assert.Throws<ErrorTransform>(() => sqrt.InverseTransform(new[] { 3.0, -2.0 }, null).ToArray());
+        }
+
+        [Fact]
         public void StationarityTestFlagsShiftsInMeanAndVariance()
         {
             double[] noise = Shocks(100, 4);
