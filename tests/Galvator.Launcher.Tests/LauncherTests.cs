@@ -99,6 +99,17 @@ namespace Galvator.Launcher.Tests
         }
 
         [Fact]
+        public void ProgressWindowClosedByTheUser_TheLaunchStillEnds()
+        {
+            var context = new LauncherContext(MainModule.PRODUCT_IDENTIFIER, "8.0.0.0", new DebugLog(MainModule.LOG_FILE_NAME, LogEnabledState.Enabled));
+            var controller = ProgressFormController.Initialize(context);
+            controller.ShowProgressWindow(0);
+            Application.OpenForms.OfType<ProgressForm>().Single().Close();
+
+            controller.KillLauncher();
+        }
+
+        [Fact]
         public void ExcelWindows_AreThoseOfClassXLMAINWithACaption_AndTheAddinIsFoundUnderXLDESK()
         {
             using (var x = new XWindows())
