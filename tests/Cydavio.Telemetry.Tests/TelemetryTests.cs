@@ -110,6 +110,31 @@ public class TelemetryTests
   }
 
   [Fact]
+  public void AProgramThatSubmitsAndEndsWithoutDisposingExits()
+  {
+    // A program of its own (compiled here by Mono's mcs), since only a process shows whether its end waits on the worker.
+    var dir = Path.Combine(Path.GetTempPath(), "telemetry-exit-" + Guid.NewGuid().ToString("N"));
+    Directory.CreateDirectory(dir);
+    var bin = AppDomain.CurrentDomain.BaseDirectory;
+    var client = Path.Combine(bin, "Cydavio.Telemetry.Client.CSharp.dll");
+    File.WriteAllText(Path.Combine(dir, "P.cs"), "class P { static void Main() { new Cydavio.Telemetry.Client.CSharp.Services.Default.InMemoryBackgroundEventSubmitter(null, " +
+      "new Cydavio.Telemetry.Client.CSharp.TelemetryOptions { SendInterval = 120 }).Submit(new Cydavio.Telemetry.Client.CSharp.Models.Event { Data = 1 }); } }");
+    using (var mcs = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("mcs", $"-out:\"{dir}/P.exe\" -r:\"{client}\" \"{dir}/P.cs\"") { UseShellExecute = false }))
+      Assert.True(mcs.WaitForExit(60000) && mcs.ExitCode == 0);
+    var run = new System.Diagnostics.ProcessStartInfo("mono", $"\"{dir}/P.exe\"") { UseShellExecute = false };
+    run.EnvironmentVariables["MONO_PATH"] = bin;
+
+    using (var program = System.Diagnostics.Process.Start(run))
+    {
+      bool exited = program.WaitForExit(20000);
+      if (!exited) program.Kill();
+      Assert.True(exited);
+      Assert.Equal(0, program.ExitCode);
+    }
+    Directory.Delete(dir, true);
+  }
+
+  [Fact]
   public void DiscriminatorNamesTheEventTypeAndPayloadReadsBack()
   {
     var now = new DateTimeOffset(2024, 5, 6, 7, 8, 9, TimeSpan.FromHours(2));
