@@ -134,6 +134,21 @@ namespace EvvoVik.Tests
             Assert.DoesNotContain("AppActUtil", lReport);
         }
 
+        [Fact]
+        public void CheckingAMutexNobodyHoldsLeavesItFree()
+        {
+            string lName = "EvvoVikTests" + System.Guid.NewGuid().ToString("N");
+            using (var lMutex = new System.Threading.Mutex(false, lName))
+            {
+                Assert.False(Utilities.MutexCheckIfOwned(lName));
+                bool lTaken = false;
+                var lOther = new System.Threading.Thread(() => { lTaken = lMutex.WaitOne(0); if (lTaken) lMutex.ReleaseMutex(); });
+                lOther.Start();
+                lOther.Join();
+                Assert.True(lTaken);
+            }
+        }
+
         [Theory]
         [InlineData("1033", 1033, 0, 0, 0)]
         [InlineData(" 16.0 ", 16, 0, 0, 0)]
