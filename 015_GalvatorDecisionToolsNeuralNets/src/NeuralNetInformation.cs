@@ -134,8 +134,9 @@ namespace Galvator.DecisionTools.NeuralNets
 			theStructure.AddMField(_mlfnNumberOfNodesLayer2_id, Utilities.BytesFromInt32(_mlfnNumberOfNodesLayer2));
 
 			TrainingInput originalTrainingInput = (TrainingInput)_originalTrainingInput;
-			theStructure.ChildStructures.AddExisting(
-				originalTrainingInput.GetMStructure(_originalTrainingInput_id) );
+			if (originalTrainingInput != null)
+				theStructure.ChildStructures.AddExisting(
+					originalTrainingInput.GetMStructure(_originalTrainingInput_id) );
 			
 			return theStructure;
 		}
