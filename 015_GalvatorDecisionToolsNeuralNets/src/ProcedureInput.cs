@@ -215,9 +215,7 @@ namespace Galvator.DecisionTools.NeuralNets {
 
 			//See if any variable has missing data, and update counts down below if there are any interesting ones
 			GenerateMissingDataFlags();
-			// Must run after GenerateMissingDataFlags and before GenerateToProcessFlags, because
-			// without a tag variable the next step inverts _missingDataFlags in place and the
-			// counts here would then read the inverted values.
+			// Must run after GenerateMissingDataFlags, because the counts read _missingDataFlags.
 			UpdateCaseCounts(); //Call after you have missing data flags, and set missing data flags before call, and again after call
 
 			GenerateToProcessFlags(); 
@@ -313,10 +311,9 @@ namespace Galvator.DecisionTools.NeuralNets {
 		internal bool [] GenerateToProcessFlags() {
 			TagVariable tv = IndependentVariables.TagVariable;
 			if(tv._data == null) {
-				// With no tag variable the missing-data array itself is reused and inverted in
-				// place, so after this _missingDataFlags no longer marks missing cases; it marks
-				// cases to process. UpdateCaseCounts must therefore run before this call.
-				_toProcessFlags = _missingDataFlags;
+				// With no tag variable a copy of the missing-data array is inverted, so
+				// _missingDataFlags keeps marking missing cases.
+				_toProcessFlags = (bool[])_missingDataFlags.Clone();
 				for(int fi = 0; fi < _toProcessFlags.Length; fi++)
 					_toProcessFlags[fi] = !_toProcessFlags[fi];
 			} else {
