@@ -82,6 +82,12 @@ public abstract class NamedObjectList : ISerializable
             this._hashtable=new Hashtable(
                StringComparer.Create(GlobalItems.StringComparisonCulture,true));
             }
+         if(!Utilities.NameExists(info,"_arrayList"))
+            {
+            // the ordered list is rebuilt from the hashtable of an older stream
+            this._hashtable.OnDeserialization(null);
+            this._arrayList.AddRange(this._hashtable.Values);
+            }
          }
       return;
       }
