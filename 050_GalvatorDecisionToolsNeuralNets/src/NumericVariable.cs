@@ -331,8 +331,10 @@ namespace Galvator.DecisionTools.NeuralNets
 						standardDev = 1;
 					}
 				}
-				_standardizationMean = mean;
-				_standardizationStdDeviation = standardDev;
+				if (double.IsNaN(_standardizationMean))
+					_standardizationMean = mean;
+				if (double.IsNaN(_standardizationStdDeviation))
+					_standardizationStdDeviation = standardDev;
 			}
 		}
 
