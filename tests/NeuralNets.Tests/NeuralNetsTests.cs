@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Runtime.Serialization;
+using System.Runtime.Serialization.Formatters.Binary;
 using Galvator.DecisionTools.NeuralNets;
 using Xunit;
 
@@ -158,6 +160,29 @@ namespace NeuralNets.Tests
                     Assert.Equal(before, loaded.PredictInternal(rows).DependentNumericVariable.Data[0], 10);
             }
             finally { File.Delete(file); }
+        }
+
+        static T RoundTrip<T>(T value, SurrogateSelector selector = null)
+        {
+            using (var stream = new MemoryStream())
+            {
+                new BinaryFormatter { SurrogateSelector = selector }.Serialize(stream, value);
+                stream.Position = 0;
+                return (T)new BinaryFormatter().Deserialize(stream);
+            }
+        }
+
+        [Fact]
+        public void SerializedNetInformationKeepsRegressionCoefficients()
+        {
+            using (var net = TrainedMlfn(MakeInput(false)))
+            {
+                var trained = net.Information.GetCopyOfOriginalTrainingInput().IndependentVariables;
+                var restored = RoundTrip(net.Information).GetCopyOfOriginalTrainingInput().IndependentVariables;
+                Assert.Equal(trained.NumericVariables["x1"].LinearRegressionCoefficient, restored.NumericVariables["x1"].LinearRegressionCoefficient);
+                Assert.True(double.IsNaN(restored.CategoryVariables["c"].ValidCategories["B"].LinearRegressionCoefficient)); // the last category gets none
+                Assert.True(restored.IsEqual(trained));
+            }
         }
 
         // ---- the rules the jobs rest on ----
