@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.IO;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
@@ -183,6 +184,28 @@ namespace NeuralNets.Tests
                 Assert.True(double.IsNaN(restored.CategoryVariables["c"].ValidCategories["B"].LinearRegressionCoefficient)); // the last category gets none
                 Assert.True(restored.IsEqual(trained));
             }
+        }
+
+        // A list written by an older version holds only its hashtable of items.
+        sealed class HashtableOnlySurrogate : ISerializationSurrogate
+        {
+            public void GetObjectData(object obj, SerializationInfo info, StreamingContext context)
+            {
+                Utilities.SerializeVersionInfo_PassMinimumDeserializingLibraryVersion_ErrorIfNTDK(info, Utilities.GetMinimumDeserializingLibraryVersion());
+                info.AddValue("_hashtable", ((NamedObjectList)obj)._hashtable);
+            }
+            public object SetObjectData(object obj, SerializationInfo info, StreamingContext context, ISurrogateSelector selector) { throw new NotSupportedException(); }
+        }
+
+        [Fact]
+        public void ListWithoutOrderedItemsLoadsItsItems()
+        {
+            var list = MakeInput(false).IndependentVariables.NumericVariables;
+            var selector = new SurrogateSelector();
+            selector.AddSurrogate(typeof(NumericVariables), new StreamingContext(StreamingContextStates.All), new HashtableOnlySurrogate());
+            var restored = RoundTrip(list, selector);
+            Assert.Equal(new[] { "x1", "x2" }, restored.GetNames().OrderBy(n => n));
+            Assert.Equal(list["x2"].Data, restored[Array.IndexOf(restored.GetNames(), "x2")].Data);
         }
 
         // ---- the rules the jobs rest on ----
