@@ -208,6 +208,24 @@ namespace NeuralNets.Tests
             Assert.Equal(list["x2"].Data, restored[Array.IndexOf(restored.GetNames(), "x2")].Data);
         }
 
+        [Fact]
+        public void UserStandardizationSurvivesTraining()
+        {
+            var input = MakeInput(false);
+            input.IndependentVariables.NumericVariables["x1"].StandardizationMean = 0.25;
+            input.IndependentVariables.NumericVariables["x2"].StandardizationStdDeviation = 2;
+            input.StoppingConditions.StopAfterTrialsNumber = 5;
+            using (var net = new NeuralNet(NetType.NumericPredictorMlfn))
+            {
+                net.Information.MlfnNumberOfNodesLayer1 = 3;
+                net.TrainInternal(input);
+                var trained = net.Information.GetCopyOfOriginalTrainingInput().IndependentVariables.NumericVariables;
+                Assert.Equal(0.25, trained["x1"].StandardizationMean);
+                Assert.Equal(2.0, trained["x2"].StandardizationStdDeviation);
+                Assert.False(double.IsNaN(trained["x1"].StandardizationStdDeviation));
+            }
+        }
+
         // ---- the rules the jobs rest on ----
 
         [Fact]
