@@ -226,6 +226,21 @@ namespace NeuralNets.Tests
             }
         }
 
+        [Fact]
+        public void UntrainedNetInformationSavesAndLoads()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "nn-" + Guid.NewGuid().ToString("N") + ".nni");
+            try
+            {
+                var info = new NeuralNetInformation(NetType.NumericPredictorMlfn) { Name = "untrained" };
+                info.Save(file);
+                var loaded = NeuralNetInformation.Load(file);
+                Assert.Equal("untrained", loaded.Name);
+                Assert.True(info.IsEqual(loaded));
+            }
+            finally { File.Delete(file); }
+        }
+
         // ---- the rules the jobs rest on ----
 
         [Fact]
