@@ -241,6 +241,18 @@ namespace NeuralNets.Tests
             finally { File.Delete(file); }
         }
 
+        [Fact]
+        public void TrainsMlfnWithOneNode()
+        {
+            var input = MakeInput(false);
+            input.StoppingConditions.StopAfterTrialsNumber = 5;
+            using (var net = new NeuralNet(NetType.NumericPredictorMlfn))
+            {
+                net.Information.MlfnNumberOfNodesLayer1 = 1;
+                Assert.Equal(5, net.TrainInternal(input).TrialCount);
+            }
+        }
+
         // ---- the rules the jobs rest on ----
 
         [Fact]
