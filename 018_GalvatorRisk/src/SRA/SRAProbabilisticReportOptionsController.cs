@@ -83,6 +83,8 @@ namespace Galvator.Risk.SRA
         {
             m_View = p_View;
             m_Settings = p_ReportSettings;
+            m_View.SetAsDefaults += Dialog_SetAsDefaults;
+            m_View.ResetToDefaults += Dialog_ResetToDefaults;
         }
 
         #endregion
