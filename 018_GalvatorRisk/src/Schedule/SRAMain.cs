@@ -84,7 +84,7 @@ namespace Galvator.Risk.Schedule
 
         public void UpdateWorkbookName(Workbook p_Workbook)
         {
-            var SRAScheduleToUpdate = m_SraSchedule.First(schedule => schedule.UniqueKey == RetrieveUniqueKey(p_Workbook));
+            var SRAScheduleToUpdate = m_SraSchedule?.FirstOrDefault(schedule => schedule.UniqueKey == RetrieveUniqueKey(p_Workbook));
             if (SRAScheduleToUpdate != null)
             {
                 SRAScheduleToUpdate.Settings.WorkbookName = p_Workbook.Name;
@@ -582,7 +582,7 @@ namespace Galvator.Risk.Schedule
             {
                 if (IsSRAWorkbook((Workbook)wb))
                 {
-                    var sraSchedule = m_SraSchedule.First(schedule => schedule.UniqueKey == RetrieveUniqueKey((Workbook)wb));
+                    var sraSchedule = m_SraSchedule?.FirstOrDefault(schedule => schedule.UniqueKey == RetrieveUniqueKey((Workbook)wb));
                     // The gathered critical-path stats are written into each workbook that has a
                     // schedule once the run ends.
                     if (sraSchedule != null)
