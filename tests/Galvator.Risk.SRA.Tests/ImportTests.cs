@@ -84,6 +84,7 @@ public class ImportTests
         File.Copy(TestSupport.SmallProject, file, true);
         SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
         TestSupport.Import(sra, context, file);
+        int loaded = sra.Count();
         // The duration of Docs (third task) on the internal model sheet.
         Excel.Range docs = TestSupport.Sheet(context, "ro_SRA_Model").Range["A4"];
         Assert.Equal(1.0, docs.Value2);
@@ -108,6 +109,8 @@ public class ImportTests
         Assert.Matches(@"^Docs \| .* \| 1\.00 .* \| 2\.00 ", changes[0]);
         Assert.Matches(@"^Docs \| .* \| 01/03/2024 17:00:00 \| 01/04/2024 17:00:00$", changes[1]);
         Assert.Equal(2.0, docs.Value2);
+        // The reimport takes the changes into the loaded schedule, which stays the only one in memory.
+        Assert.Equal(loaded, sra.Count());
     }
 
     [Fact]
