@@ -83,6 +83,18 @@ public class GanttTests
     }
 
     [Fact]
+    public void ExportPageSettingsKeepTheCustomDateRange()
+    {
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        // The export dialog's page settings, with a custom date range, stored in the workbook and read back.
+        new SRAReportPreviewPageSettings { CustomStartDate = new DateTime(2024, 3, 5), CustomFinishDate = new DateTime(2024, 3, 12) }.StoreSettings(context);
+        var restored = new SRAReportPreviewPageSettings();
+        restored.RestoreStoredSettings(context, GanttTimescaleUnit.Day);
+        Assert.Equal(ReportDateRangeType.CustomRange, restored.DateRangeType);
+        Assert.Equal((new DateTime(2024, 3, 5), new DateTime(2024, 3, 12)), (restored.CustomStartDate, restored.CustomFinishDate));
+    }
+
+    [Fact]
     public void ProbabilisticGanttWithoutSimulationResultsSaysSoAndOpensNoWindow()
     {
         SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
