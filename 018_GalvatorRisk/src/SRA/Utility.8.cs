@@ -36,6 +36,7 @@ namespace Galvator.Risk.SRA
                 return;
 
             Excel.Name name = wsTemplate.Names.Item(referenceName);
+            Boolean deleteName = true;
             try
             {
                 Excel.Range foundCells = wsTemplate.Cells.SpecialCells(Microsoft.Office.Interop.Excel.XlCellType.xlCellTypeFormulas);
@@ -46,6 +47,7 @@ namespace Galvator.Risk.SRA
                 if (foundCell == null)
                     return;
 
+                deleteName = false;
                 Excel.Range rngData = GetRangeByColumnName(wsData, p_ColName, p_IsSimulated ? Schedule.CalculationType.Simulated : Schedule.CalculationType.Planned);
 
                 String firstAddress = foundCell.Address[Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing];
@@ -65,21 +67,23 @@ namespace Galvator.Risk.SRA
 
                     foundCell = foundCells.FindNext(foundCell);
                 } while (foundCell != null && visitedAddresses.Add(foundCell.Address[Type.Missing, Type.Missing, Excel.XlReferenceStyle.xlA1, Type.Missing, Type.Missing]));
+                deleteName = true;
             }
             catch (Exception ex)
             {
                 // Errors are logged and swallowed, so the caller goes on with the next column;
-                // some cells may already hold literal values.
+                // some cells may already hold literal values, and the others keep the name.
                 string msg = String.Format("SRA - {0} failed due to error: {1}", MethodBase.GetCurrentMethod().Name, ex.Message);
 
                 p_sraSchedule.Context.DebugLog.WriteText(msg, false);
             }
             finally
             {
-                // The defined name is deleted even when no formula used it or the replacement
-                // failed part way. This runs only after the name was confirmed to exist, and any
-                // later formula that still refers to it shows a name error.
-                name.Delete();
+                // The defined name is deleted when no formula used it or every use was replaced.
+                // It is kept when the replacement failed part way, so the formulas not yet
+                // rewritten do not show a name error.
+                if (deleteName)
+                    name.Delete();
             }
         }
 
