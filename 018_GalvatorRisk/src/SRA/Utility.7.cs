@@ -439,16 +439,18 @@ namespace Galvator.Risk.SRA
                 var oldEvaluatedValue = taskTemplateWS.Evaluate("=" + p_ReferenceName);
 
                 var firstFindMatchAddress = firstFindMatch.get_Address(ReferenceStyle: XlReferenceStyle.xlA1);
+                var visitedAddresses = new System.Collections.Generic.HashSet<string> { firstFindMatchAddress };
 
                 // Find wraps around the searched range, so the loop stops when the search comes
-                // back to the address of the first match or when nothing more is found.
+                // back to the address of a match already seen or when nothing more is found. A
+                // rewritten cell no longer matches, so the first address alone may never come back.
                 do
                 {
                     ReplaceReferenceNameForValue(p_sraSchedule.Context, firstFindMatch, p_ReferenceName, oldEvaluatedValue);
                     // FindNext continues from the cell just rewritten, which keeps the search
                     // moving forward through the remaining matches.
                     firstFindMatch = usedRange.FindNext(firstFindMatch); ;
-                } while (firstFindMatch != null && firstFindMatch.get_Address(ReferenceStyle: XlReferenceStyle.xlA1) != firstFindMatchAddress);
+                } while (firstFindMatch != null && visitedAddresses.Add(firstFindMatch.get_Address(ReferenceStyle: XlReferenceStyle.xlA1)));
                 deleteName = true;
             }
             catch (Exception ex)
