@@ -82,6 +82,31 @@ public class GanttTests
         Assert.StartsWith("%PDF", File.ReadAllText(pdf));
     }
 
+    // The page range saved by an earlier export is offered again when the dialog opens (page 2 of the two-page preview).
+    [Fact]
+    public void ExportDialogOffersTheSavedPageRange()
+    {
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        TestSupport.Import(sra, context, ReleaseProject);
+        var saved = new SRAReportPreviewPageSettings();
+        saved.RestoreStoredSettings(context, GanttTimescaleUnit.Day);
+        saved.PagesToExportType = ReportPagesToExportType.CustomRange;
+        saved.CustomStartPage = saved.CustomEndPage = 2;
+        saved.StoreSettings(context);
+        sra.StandardGantt();
+        Form window = Application.OpenForms.Cast<Form>().Single(f => f.Visible && f.GetType().Name == "GanttChartWindow");
+        var export = (DropDownButton)window.Controls.Find("DXDropDownButtonExport", true).Single();
+        var pages = new List<int>();
+        TestSupport.AnsweringDialogs(() => { export.ShowDropDown(); ((DXPopupMenu)export.DropDownControl).Items[0].GenerateClickEvent(); }, new List<string>(), d =>
+        {
+            Form dialog = Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name == d);
+            pages.AddRange(new[] { "SpinEdit_PagesFrom", "SpinEdit_PagesTo" }.Select(n => Convert.ToInt32(((SpinEdit)dialog.Controls.Find(n, true).Single()).EditValue)));
+            return false;
+        });
+        window.Close();
+        Assert.Equal(new[] { 2, 2 }, pages);
+    }
+
     [Fact]
     public void ExportPageSettingsKeepTheCustomDateRange()
     {
