@@ -78,6 +78,21 @@ public class ImportTests
     }
 
     [Fact]
+    public void LognormalPlusMinusTemplateScalesTheMostLikelyDuration()
+    {
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        // The user picks the plus/minus template and Lognorm.
+        TestSupport.Import(sra, context, TestSupport.SmallProject, f =>
+        {
+            if (f.Name != "SRAModelDefinitionDialog") return;
+            ((ComboBoxEdit)f.Controls.Find("PalComboTemplateType", true).Single()).SelectedIndex = (int)TaskTemplateType.PlusMinusExplicitTimeEstimation;
+            ((ComboBoxEdit)f.Controls.Find("PalComboDistributionType", true).Single()).SelectedIndex = (int)TaskTemplateDistributionType.Lognorm;
+        });
+        // Param 2 is the most likely duration (duration plus the most likely offset) times the standard deviation, 0.1.
+        Assert.Equal("=(Duration+H3)*0.1", TestSupport.Sheet(context, "Model").Range["K3"].Formula);
+    }
+
+    [Fact]
     public void ReimportPreviewsTheChangesAndUpdatesTheModel()
     {
         string file = Path.Combine(Path.GetTempPath(), "sra-reimport.xml");
