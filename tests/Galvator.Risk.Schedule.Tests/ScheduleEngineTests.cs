@@ -14,14 +14,18 @@ public class ScheduleEngineTests
     static readonly ColumnAttribute Finish = new ColumnAttribute { ColumnName = ColumnNames.FinishDate, OutputSourceIndex = 0 };
     static readonly ColumnAttribute Critical = new ColumnAttribute { ColumnName = ColumnNames.CriticalPath, OutputSourceIndex = 1 };
 
-    static ISchedule Open(string p_File = null)
+    static ISchedule Open(string p_File = null, bool p_WithProgress = true)
     {
         p_File = p_File ?? File1;
         var schedule = new AsposeSchedule(null, p_File, (i, a, b, c, d) => new double[0], (c, w) => w.ToString(), (c, t) => { }, s => true);
         ISchedule result = schedule;
         Workbook wb = new ApplicationClass().Workbooks.Add();
-        result.AsposeSchedule_Finalize(in wb, "key", TaskTimeUnitType.Day, p_File, false, (w, k) => p_File, s => true,
-            (c, t) => t.ToString(), (c, l) => l, n => { }, n => { }, s => { }, () => false, true, p_File);
+        if (p_WithProgress)
+            result.AsposeSchedule_Finalize(in wb, "key", TaskTimeUnitType.Day, p_File, false, (w, k) => p_File, s => true,
+                (c, t) => t.ToString(), (c, l) => l, n => { }, n => { }, s => { }, () => false, true, p_File);
+        else
+            result.AsposeSchedule_Finalize(in wb, "key", TaskTimeUnitType.Day, p_File, false, (w, k) => p_File, s => true,
+                (c, t) => t.ToString(), (c, l) => l, null, null, null, null, true, p_File);
         return result;
     }
 
@@ -33,11 +37,13 @@ public class ScheduleEngineTests
         return outputs;
     }
 
-    /// <summary>A copy of the test schedule with one edit, in a temporary file.</summary>
-    static string Variant(string p_Find, string p_Replace)
+    /// <summary>A copy of the test schedule with edits (text to find, its replacement, ...), in a temporary file.</summary>
+    static string Variant(params string[] p_FindReplace)
     {
         string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");
-        System.IO.File.WriteAllText(file, System.IO.File.ReadAllText(File1).Replace(p_Find, p_Replace));
+        string text = System.IO.File.ReadAllText(File1);
+        for (int i = 0; i < p_FindReplace.Length; i += 2) text = text.Replace(p_FindReplace[i], p_FindReplace[i + 1]);
+        System.IO.File.WriteAllText(file, text);
         return file;
     }
 
@@ -53,6 +59,13 @@ public class ScheduleEngineTests
         Assert.Equal("Early", tasks[0].Text1);
         Assert.Equal(new[] { "Design", "Build", "Test" }, tasks.Where(t => t.IsCriticalCalculated).Select(t => t.Name));
         Assert.Equal(new DateTime(2024, 1, 9, 17, 0, 0), tasks.Max(t => t.FinishDate));
+    }
+
+    [Fact]
+    public void OpensWithoutProgressDelegates()
+    {
+        // The add-in's import passes no progress window's delegates.
+        Assert.Equal(4, Tasks(Open(p_WithProgress: false)).Count);
     }
 
     [Fact]
@@ -88,6 +101,47 @@ public class ScheduleEngineTests
         var docs = Tasks(Open(Variant("<ConstraintType>4</ConstraintType>", "<ConstraintType>1</ConstraintType>")))[2];
         Assert.Equal(new DateTime(2024, 1, 9, 8, 0, 0), docs.StartDate);
         Assert.Equal(new DateTime(2024, 1, 9, 17, 0, 0), docs.FinishDate);
+    }
+
+    [Fact]
+    public void AsLateAsPossibleTaskOnACalendarIdleOnTheProjectFinishDay()
+    {
+        // Docs runs on a calendar without Tuesdays; the project finishes on Tuesday 9 January.
+        var docs = Tasks(Open(Variant("<ConstraintType>4</ConstraintType>", "<ConstraintType>1</ConstraintType><CalendarUID>2</CalendarUID>",
+            "</Calendar></Calendars>", "</Calendar><Calendar><UID>2</UID><Name>No Tuesdays</Name><IsBaseCalendar>0</IsBaseCalendar><BaseCalendarUID>1</BaseCalendarUID>"
+            + "<WeekDays><WeekDay><DayType>3</DayType><DayWorking>0</DayWorking></WeekDay></WeekDays></Calendar></Calendars>")))[2];
+        Assert.Equal(new DateTime(2024, 1, 8, 8, 0, 0), docs.StartDate);
+        Assert.Equal(new DateTime(2024, 1, 8, 17, 0, 0), docs.FinishDate);
+    }
+
+    [Fact]
+    public void AsLateAsPossibleTaskFollowedOnlyByAnInactiveTask()
+    {
+        // Docs is followed only by Test, made inactive; Test is followed by a new task Ship, Docs's active successor.
+        var tasks = Tasks(Open(Variant("<ConstraintType>4</ConstraintType>", "<ConstraintType>1</ConstraintType>",
+            "<Name>Test</Name>", "<Name>Test</Name><Active>0</Active>",
+            "<PredecessorUID>2</PredecessorUID><Type>1</Type><LinkLag>0</LinkLag><LagFormat>7</LagFormat></PredecessorLink>",
+            "<PredecessorUID>2</PredecessorUID><Type>1</Type><LinkLag>0</LinkLag><LagFormat>7</LagFormat></PredecessorLink>"
+            + "<PredecessorLink><PredecessorUID>3</PredecessorUID><Type>1</Type><LinkLag>0</LinkLag><LagFormat>7</LagFormat></PredecessorLink>",
+            " </Tasks>", "  <Task><UID>5</UID><ID>5</ID><Name>Ship</Name><OutlineLevel>1</OutlineLevel><Start>2024-01-10T08:00:00</Start><Finish>2024-01-10T17:00:00</Finish>"
+            + "<Duration>PT8H0M0S</Duration><DurationFormat>7</DurationFormat>"
+            + "<PredecessorLink><PredecessorUID>4</PredecessorUID><Type>1</Type><LinkLag>0</LinkLag><LagFormat>7</LagFormat></PredecessorLink></Task>\n </Tasks>")));
+        TaskNode docs = tasks.Single(t => t.Name == "Docs");
+        Assert.Equal(new DateTime(2024, 1, 8, 8, 0, 0), docs.StartDate);
+        Assert.Equal(new DateTime(2024, 1, 8, 17, 0, 0), docs.FinishDate);
+    }
+
+    [Fact]
+    public void CriticalPathOfAnIterationStartsAtTheEarliestTask()
+    {
+        // Two new tasks without predecessors: Permit from 1 January, and Tidy as late as possible. Design starts two days late.
+        var schedule = Open(Variant(" </Tasks>",
+            "  <Task><UID>5</UID><ID>5</ID><Name>Permit</Name><OutlineLevel>1</OutlineLevel><Start>2024-01-01T08:00:00</Start><Finish>2024-01-01T17:00:00</Finish>"
+            + "<Duration>PT8H0M0S</Duration><DurationFormat>7</DurationFormat></Task>\n"
+            + "  <Task><UID>6</UID><ID>6</ID><Name>Tidy</Name><OutlineLevel>1</OutlineLevel><Start>2024-01-01T08:00:00</Start><Finish>2024-01-01T17:00:00</Finish>"
+            + "<Duration>PT8H0M0S</Duration><DurationFormat>7</DurationFormat><ConstraintType>1</ConstraintType></Task>\n </Tasks>"));
+        Calculate(schedule, new double[,] { { 2, 2 }, { 3, 0 }, { 1, 0 }, { 2, 0 }, { 1, 0 }, { 1, 0 } });
+        Assert.Equal(new DateTime(2024, 1, 1, 8, 0, 0), Tasks(schedule).Single(t => t.Name == "Tidy").EarlyStart);
     }
 
     [Theory]
