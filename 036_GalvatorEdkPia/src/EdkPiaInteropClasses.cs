@@ -124,6 +124,7 @@ namespace Galvator.EdkPia
           {
                  lock (this)
                  { 
+                        if (m_aEventSinkHelpers == null) return;
                         int cEventSinkHelpers = m_aEventSinkHelpers.Count;
                         for (int i = 0; i < cEventSinkHelpers; i++)
                         {
@@ -174,6 +175,7 @@ namespace Galvator.EdkPia
           {
                  lock (this)
                  { 
+                        if (m_aEventSinkHelpers == null) return;
                         int cEventSinkHelpers = m_aEventSinkHelpers.Count;
                         for (int i = 0; i < cEventSinkHelpers; i++)
                         { 
