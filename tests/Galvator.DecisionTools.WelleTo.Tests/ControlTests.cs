@@ -91,4 +91,25 @@ public class ControlTests
             Assert.IsType<DistributionGraph>(control.GraphControl.Graph);
         }
     }
+
+    [Fact]
+    public void RefitGraphFollowsTheTickedFits() { LibraryTests.Started(RefitJob); }
+
+    private static void RefitJob()
+    {
+        double[] data = { 4.1, 5.3, 4.8, 6.2, 5.0, 5.7, 4.4, 5.1, 5.9, 4.6, 5.4, 4.9, 5.2, 6.0, 4.3, 5.5 };
+        using (var control = new PalDistFitControl())
+        {
+            control.FitDefinition = new PalDistFitControlFitDefinition("Data", RiskFitDataType.ContinuousSamples, data, false);
+            control.PerformFit();
+            control.PerformFit();
+            int curves = control.GraphControl.Graph.Curves.Cast<GraphCurve>().Count();
+            // Ticking a second fit adds it to the graph; unticking it takes it off again.
+            var tick = Find<DataGridView>(control, "dgvFitResults").Rows[1].Cells["Selection"];
+            tick.Value = true;
+            Assert.Equal(curves + 1, control.GraphControl.Graph.Curves.Cast<GraphCurve>().Count());
+            tick.Value = false;
+            Assert.Equal(curves, control.GraphControl.Graph.Curves.Cast<GraphCurve>().Count());
+        }
+    }
 }
