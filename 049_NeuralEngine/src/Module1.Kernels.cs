@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 /// <summary>
 /// The rest of the engine kernels: complex neuron, gradients and Levenberg-Marquardt sums of the
 /// MLFN, the kernel-net (PNN/GRNN) cross-validation error, SVD solve, DFT, data checks, the object
-/// destroy helpers and the C++/CLI start-up state that Module1.2 refers to.
+/// destroy helpers and the C++/CLI start-up state that Module1.ModuleLifetime.cs refers to.
 /// </summary>
 internal unsafe partial class Module1
 {
