@@ -126,19 +126,19 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		{
 			// With no models the whole 90 is used as the per-model share, which avoids dividing by
 			// zero.
-			double num = (double)((this.m_Models.Count<DBModel>() > 0) ? (90f / (float)this.m_Models.Count<DBModel>()) : 90f);
+			double modelShare = (double)((this.m_Models.Count<DBModel>() > 0) ? (90f / (float)this.m_Models.Count<DBModel>()) : 90f);
 			foreach (DBModel dbmodel in this.m_Models)
 			{
 				string name = dbmodel.Workbook.Name;
-				double num2 = num / (double)p_SimInfo.Count;
+				double simulationShare = modelShare / (double)p_SimInfo.Count;
 				// A model with no inputs, outputs or statistic functions gets a step of 0 rather
 				// than a division by zero.
-				double num3 = (double)((dbmodel.Inputs.Count > 0) ? (num2 / (2.0 * (double)dbmodel.Inputs.Count)) : 0.0);
-				double num4 = (double)((dbmodel.Outputs.Count > 0) ? (num2 / (2.0 * (double)dbmodel.Outputs.Count)) : 0.0);
-				double num5 = (double)((dbmodel.StatFunctions.Count > 0) ? (num2 / (2.0 * (double)dbmodel.StatFunctions.Count)) : 0.0);
+				double inputStep = (double)((dbmodel.Inputs.Count > 0) ? (simulationShare / (2.0 * (double)dbmodel.Inputs.Count)) : 0.0);
+				double outputStep = (double)((dbmodel.Outputs.Count > 0) ? (simulationShare / (2.0 * (double)dbmodel.Outputs.Count)) : 0.0);
+				double statFunctionStep = (double)((dbmodel.StatFunctions.Count > 0) ? (simulationShare / (2.0 * (double)dbmodel.StatFunctions.Count)) : 0.0);
 				// The progress accumulator restarts at 0 for every model and is truncated to int
 				// when reported.
-				double num6 = 0.0;
+				double progress = 0.0;
 				foreach (DBInput dbinput in dbmodel.Inputs)
 				{
 					// The input definition row is written before its data and statistics rows, so
@@ -146,8 +146,8 @@ namespace Galvator.Risk.ResultsDB.Exporter
 					SqliteExporter.DefineModelInputQueryParameters(p_Command, dbinput);
 					SqliteExporter.FillupItemSimData(p_Command, dbinput);
 					this.FillupItemSimStats(p_Command, dbinput);
-					num6 += num3;
-					this.ProgressReporter?.Invoke(Utilities.GetMessage(this.m_Context, "FillingUpInputsData", null, null, null, null), (int)num6);
+					progress += inputStep;
+					this.ProgressReporter?.Invoke(Utilities.GetMessage(this.m_Context, "FillingUpInputsData", null, null, null, null), (int)progress);
 				}
 				foreach (DBOutput dboutput in dbmodel.Outputs)
 				{
@@ -157,8 +157,8 @@ namespace Galvator.Risk.ResultsDB.Exporter
 					// Only outputs get sensitivity rows. Inputs must already be present for the
 					// foreign key, and CheckInputItemInDB adds any that are missing.
 					this.FillupItemSimSensitivities(p_Command, dboutput);
-					num6 += num4;
-					this.ProgressReporter?.Invoke(Utilities.GetMessage(this.m_Context, "FillingUpOutputsData", null, null, null, null), (int)num6);
+					progress += outputStep;
+					this.ProgressReporter?.Invoke(Utilities.GetMessage(this.m_Context, "FillingUpOutputsData", null, null, null, null), (int)progress);
 				}
 			}
 		}
@@ -201,9 +201,9 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		/// </summary>
 		private void FillupStatisticsMainTable(SQLiteCommand p_Command)
 		{
-			foreach (object obj in Enum.GetValues(typeof(RiskStatisticType)))
+			foreach (object statisticValue in Enum.GetValues(typeof(RiskStatisticType)))
 			{
-				RiskStatisticType riskStatisticType = (RiskStatisticType)obj;
+				RiskStatisticType riskStatisticType = (RiskStatisticType)statisticValue;
 				// Excluded here are NA, Percentile (percentiles get one row each below),
 				// DeltaAdjustedSensitivity, every type from SkewnessVsNormal to WorkbookRecalcs
 				// inclusive, and every name starting with "Theo".
@@ -220,19 +220,19 @@ namespace Galvator.Risk.ResultsDB.Exporter
 					p_Command.ExecuteNonQuery();
 				}
 			}
-			int num = 1;
-			foreach (double num2 in base.ExportSettings.SelectedPercentiles)
+			int percentilePosition = 1;
+			foreach (double percentile in base.ExportSettings.SelectedPercentiles)
 			{
 				p_Command.CommandText = "INSERT OR IGNORE INTO Statistics (StatID, StatName, StatGroup) VALUES (@ID, @StatName, @StatGroup);";
 				p_Command.Parameters.Clear();
-				p_Command.Parameters.AddWithValue("@ID", this.GetPercentileID(num));
+				p_Command.Parameters.AddWithValue("@ID", this.GetPercentileID(percentilePosition));
 				// A fraction is shown as a percent. Example: 0.05 is stored as "5%".
-				p_Command.Parameters.AddWithValue("@StatName", string.Format("{0}%", num2 * 100.0));
+				p_Command.Parameters.AddWithValue("@StatName", string.Format("{0}%", percentile * 100.0));
 				p_Command.Parameters.AddWithValue("@StatGroup", Utilities.GetStaGroupName(this.m_Context, RiskStatisticType.Percentiles));
 				p_Command.ExecuteNonQuery();
-				num++;
+				percentilePosition++;
 				// At most 25 percentile rows are created, with IDs 111 to 135.
-				if (num > 25)
+				if (percentilePosition > 25)
 				{
 					break;
 				}
@@ -254,15 +254,15 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		/// </summary>
 		private static void FillupItemSimData(SQLiteCommand p_Command, DBVariable p_ModelItem)
 		{
-			double[] array = null;
-			string text = string.Empty;
+			double[] samples = null;
+			string variableKind = string.Empty;
 			int simulationIndex = ((SimulatedResult)p_ModelItem.m_NativeResults).SimulationIndex;
 			// Exact type comparison is used, so a type derived from DBInput or DBOutput reaches
 			// the ArgumentException.
 			if (p_ModelItem.GetType() == typeof(DBInput))
 			{
-				array = (p_ModelItem as DBInput).GetSamples();
-				text = "Input";
+				samples = (p_ModelItem as DBInput).GetSamples();
+				variableKind = "Input";
 			}
 			else
 			{
@@ -270,19 +270,19 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				{
 					throw new ArgumentException("This method supports only inputs and outputs");
 				}
-				array = (p_ModelItem as DBOutput).GetSamples();
-				text = "Output";
+				samples = (p_ModelItem as DBOutput).GetSamples();
+				variableKind = "Output";
 			}
 			p_Command.CommandText = string.Concat(new string[]
 			{
 				"INSERT INTO ",
-				text,
+				variableKind,
 				"Data (SimID, ",
-				text,
+				variableKind,
 				"ID, ",
-				text,
+				variableKind,
 				"DataIteration, ",
-				text,
+				variableKind,
 				"DataValue)\r\n\t\t\t\t\t\t\t\t\t\t\tVALUES (\r\n\t\t\t\t\t\t\t\t\t\t\t\t@SimID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@IdVariable,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Iteration,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Value\r\n\t\t\t\t\t\t\t\t\t\t\t);"
 			});
 			p_Command.Parameters.Clear();
@@ -296,13 +296,13 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			p_Command.Parameters.Add(new SQLiteParameter("@Value"));
 			// Iteration numbers are 1-based and follow sample order. Example: samples [a, b, c]
 			// are stored as iterations 1, 2 and 3.
-			int num = 1;
-			foreach (double value in array)
+			int iteration = 1;
+			foreach (double value in samples)
 			{
-				p_Command.Parameters["@Iteration"].Value = num;
+				p_Command.Parameters["@Iteration"].Value = iteration;
 				p_Command.Parameters["@Value"].Value = value;
 				p_Command.ExecuteNonQuery();
-				num++;
+				iteration++;
 			}
 		}
 
@@ -328,11 +328,11 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			{
 				// The percentile position here must follow the same order as in
 				// FillupStatisticsMainTable, so each value lands on the StatID created for it.
-				int num = 1;
+				int percentilePosition = 1;
 				foreach (double p_Percentile in base.ExportSettings.SelectedPercentiles)
 				{
-					this.InsertStatistic(p_Command, p_Item, DistributionStatistic.Percentile, RiskStatisticType.Percentiles, p_Percentile, num);
-					num++;
+					this.InsertStatistic(p_Command, p_Item, DistributionStatistic.Percentile, RiskStatisticType.Percentiles, p_Percentile, percentilePosition);
+					percentilePosition++;
 				}
 			}
 		}
@@ -387,7 +387,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				statName = Utilities.GetStatName(this.m_Context, p_DBStat);
 				statId = SqliteExporter.GetStatId(p_Command, statName);
 			}
-			double num = (p_Item.m_NativeResults as SimulatedResult).get_Statistic(p_CalculationStat, p_Percentile);
+			double statValue = (p_Item.m_NativeResults as SimulatedResult).get_Statistic(p_CalculationStat, p_Percentile);
 			string p_Variable = (p_Item.GetType() == typeof(DBInput)) ? "Input" : "Output";
 			// INSERT OR REPLACE lets a repeated (simulation, variable, statistic) overwrite the
 			// earlier value instead of failing.
@@ -405,7 +405,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			p_Command.Parameters.AddWithValue("@SimID", p_Item.SimIndex);
 			p_Command.Parameters.AddWithValue("@IdVariable", p_Item.Index);
 			p_Command.Parameters.AddWithValue("@StatID", statId);
-			p_Command.Parameters.AddWithValue("@Value", num);
+			p_Command.Parameters.AddWithValue("@Value", statValue);
 			p_Command.ExecuteNonQuery();
 		}
 
@@ -414,10 +414,10 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			p_Command.CommandText = "SELECT StatID FROM Statistics WHERE StatName = @StatName;";
 			p_Command.Parameters.Clear();
 			p_Command.Parameters.AddWithValue("@StatName", statName);
-			object obj = p_Command.ExecuteScalar();
-			if (obj != null && obj != DBNull.Value)
+			object statId = p_Command.ExecuteScalar();
+			if (statId != null && statId != DBNull.Value)
 			{
-				return Convert.ToInt32(obj);
+				return Convert.ToInt32(statId);
 			}
 			throw new InvalidOperationException("Statistic '" + statName + "' not found in the Statistics table.");
 		}
@@ -447,15 +447,15 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			// This is the set of sensitivity kinds the export writes. Selected statistics are
 			// filtered with HasFlag against this combined value.
 			RiskStatisticType allowedSensitivityData = RiskStatisticType.RegressionCoefficients | RiskStatisticType.RegressionMappedValues | RiskStatisticType.ContributionToVariance | RiskStatisticType.CorrelationsCoefficients | RiskStatisticType.ChangeInOutStat;
-			IEnumerable<CustomStatisticModel> enumerable = from stat in base.ExportSettings.SelectedCustomStats
+			IEnumerable<CustomStatisticModel> selectedSensitivityStats = from stat in base.ExportSettings.SelectedCustomStats
 			where allowedSensitivityData.HasFlag(stat.Id)
 			select stat;
 			// One settings object is shared across kinds. Only CalculationMethod changes before
 			// each call.
 			SensitivitySettings p_SensitivitySettings = new SensitivitySettings(this.m_Context, false);
-			foreach (CustomStatisticModel stat2 in enumerable)
+			foreach (CustomStatisticModel selectedStat in selectedSensitivityStats)
 			{
-				switch (stat2.Id)
+				switch (selectedStat.Id)
 				{
 				case RiskStatisticType.ChangeInOutStat:
 					p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ChangeInOutputStatistic;
@@ -465,9 +465,9 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				case RiskStatisticType.RegressionMappedValues:
 				case RiskStatisticType.ContributionToVariance:
 				case RiskStatisticType.CorrelationsCoefficients:
-					SensitivityTornadoFormat parsedSensitivity = this.GetParsedSensitivity(stat2.Id);
+					SensitivityTornadoFormat parsedSensitivity = this.GetParsedSensitivity(selectedStat.Id);
 					p_SensitivitySettings.CalculationMethod = parsedSensitivity;
-					this.FillupdSimSensitivity_StandardCoefficients(p_Command, p_ModelOutput, p_SensitivitySettings, stat2.Id);
+					this.FillupdSimSensitivity_StandardCoefficients(p_Command, p_ModelOutput, p_SensitivitySettings, selectedStat.Id);
 					break;
 				}
 			}
@@ -481,26 +481,26 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		{
 			int[] array = new int[16];
 			OutputSimResults.ConditionalSensitivityResults[] conditionalSensitivityResults = ((SimulatedResult)p_ModelOutput.NativeResults).GetConditionalSensitivityResults(p_SensitivitySettings.NumDivisions, p_SensitivitySettings.Statistic, p_SensitivitySettings.Percentile, p_SensitivitySettings.GraphMaxTornadoBars);
-			double num = (p_ModelOutput.m_NativeResults as SimulatedResult).get_Statistic(p_SensitivitySettings.Statistic, p_SensitivitySettings.Percentile);
+			double baseline = (p_ModelOutput.m_NativeResults as SimulatedResult).get_Statistic(p_SensitivitySettings.Statistic, p_SensitivitySettings.Percentile);
 			// Rank increases only when a row is written, so skipped inputs leave no gaps in the
 			// ranks.
-			int num2 = 1;
-			foreach (OutputSimResults.ConditionalSensitivityResults conditionalSensitivityResults2 in conditionalSensitivityResults)
+			int rank = 1;
+			foreach (OutputSimResults.ConditionalSensitivityResults inputResult in conditionalSensitivityResults)
 			{
-				if (this.CheckInputItemInDB(p_Command, p_ModelOutput, conditionalSensitivityResults2.InputIndex))
+				if (this.CheckInputItemInDB(p_Command, p_ModelOutput, inputResult.InputIndex))
 				{
 					p_Command.CommandText = "INSERT OR REPLACE INTO OutputSensitivities (SimID, OutputID, InputID, StatID, OutputSensitivityBaseline, OutputSensitivityMin, OutputSensitivityMax, OutputSensitivityRank)\r\n\t\t\t\t\t\t\t\t\t\t\tVALUES (\r\n\t\t\t\t\t\t\t\t\t\t\t\t@SimID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@OutputID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@InputID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@StatID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Baseline,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Min,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Max,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Rank\r\n\t\t\t\t\t\t\t\t\t\t\t);";
 					p_Command.Parameters.Clear();
 					p_Command.Parameters.AddWithValue("@SimID", p_ModelOutput.SimIndex);
 					p_Command.Parameters.AddWithValue("@OutputID", p_ModelOutput.Index);
-					p_Command.Parameters.AddWithValue("@InputID", conditionalSensitivityResults2.InputIndex);
+					p_Command.Parameters.AddWithValue("@InputID", inputResult.InputIndex);
 					p_Command.Parameters.AddWithValue("@StatID", RiskStatisticType.ChangeInOutStat);
-					p_Command.Parameters.AddWithValue("@Baseline", num);
-					p_Command.Parameters.AddWithValue("@Min", conditionalSensitivityResults2.MinStat);
-					p_Command.Parameters.AddWithValue("@Max", conditionalSensitivityResults2.MaxStat);
-					p_Command.Parameters.AddWithValue("@Rank", num2);
+					p_Command.Parameters.AddWithValue("@Baseline", baseline);
+					p_Command.Parameters.AddWithValue("@Min", inputResult.MinStat);
+					p_Command.Parameters.AddWithValue("@Max", inputResult.MaxStat);
+					p_Command.Parameters.AddWithValue("@Rank", rank);
 					p_Command.ExecuteNonQuery();
-					num2++;
+					rank++;
 				}
 			}
 		}
@@ -515,8 +515,8 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			p_Command.CommandText = "SELECT COUNT(1) FROM Inputs WHERE InputID = @InputID;";
 			p_Command.Parameters.Clear();
 			p_Command.Parameters.AddWithValue("@InputID", p_InputIndex);
-			object obj = p_Command.ExecuteScalar();
-			if (obj == null || obj == DBNull.Value || Convert.ToInt32(obj) == 0)
+			object inputCount = p_Command.ExecuteScalar();
+			if (inputCount == null || inputCount == DBNull.Value || Convert.ToInt32(inputCount) == 0)
 			{
 				SimulatedInput simulatedInput = this.m_Context.SimulationResults?.get_SimulatedInputResult(p_InputIndex, 0);
 				if (simulatedInput == null)
@@ -551,18 +551,18 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		/// </summary>
 		private void FillupdSimSensitivity_StandardCoefficients(SQLiteCommand p_Command, DBOutput p_ModelOutput, SensitivitySettings p_SensitivitySettings, RiskStatisticType p_StatisticTypeID)
 		{
-			int[] array = new int[16];
-			double[] sensitivityValues = ((SimulatedResult)p_ModelOutput.NativeResults).GetSensitivityValues(p_SensitivitySettings, ref array);
-			for (int i = 0; i < array.Length; i++)
+			int[] inputIndexes = new int[16];
+			double[] sensitivityValues = ((SimulatedResult)p_ModelOutput.NativeResults).GetSensitivityValues(p_SensitivitySettings, ref inputIndexes);
+			for (int i = 0; i < inputIndexes.Length; i++)
 			{
 				// NaN values and positions from 5000 onward are never written.
-				if (!double.IsNaN(sensitivityValues[i]) && i < 5000 && this.CheckInputItemInDB(p_Command, p_ModelOutput, array[i]))
+				if (!double.IsNaN(sensitivityValues[i]) && i < 5000 && this.CheckInputItemInDB(p_Command, p_ModelOutput, inputIndexes[i]))
 				{
 					p_Command.CommandText = "INSERT OR REPLACE INTO OutputSensitivities (SimID, OutputID, InputID, StatID, OutputSensitivityBaseline, OutputSensitivityMin, OutputSensitivityMax, OutputSensitivityRank)\r\n\t\t\t\t\t\t\t\t\t\t\tVALUES (\r\n\t\t\t\t\t\t\t\t\t\t\t\t@SimID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@OutputID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@InputID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@StatID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Baseline,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Min,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Max,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Rank\r\n\t\t\t\t\t\t\t\t\t\t\t);";
 					p_Command.Parameters.Clear();
 					p_Command.Parameters.AddWithValue("@SimID", p_ModelOutput.SimIndex);
 					p_Command.Parameters.AddWithValue("@OutputID", p_ModelOutput.Index);
-					p_Command.Parameters.AddWithValue("@InputID", array[i]);
+					p_Command.Parameters.AddWithValue("@InputID", inputIndexes[i]);
 					p_Command.Parameters.AddWithValue("@StatID", p_StatisticTypeID);
 					// Coefficients have no baseline. The sign decides the column: a negative value
 					// goes to Min with Max set to 0, otherwise it goes to Max with Min set to 0.
