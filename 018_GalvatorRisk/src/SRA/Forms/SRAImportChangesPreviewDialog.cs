@@ -247,14 +247,14 @@ namespace Galvator.Risk.SRA.Forms
       if (((GridView) sender).DataRowCount > 0)
         return;
       e.DefaultDraw();
-      string str = this.Localizer.MiscText("NoTasksFound");
-      Size size = e.Appearance.CalcTextSize(e.Cache, str, e.Bounds.Width).ToSize();
+      string noTasksText = this.Localizer.MiscText("NoTasksFound");
+      Size size = e.Appearance.CalcTextSize(e.Cache, noTasksText, e.Bounds.Width).ToSize();
       // This centres the message within the bounds. For example, a 400-pixel-wide area and
       // 100-pixel-wide text give x = 150.
       int x = (e.Bounds.Width - size.Width) / 2;
       int y = (e.Bounds.Height - size.Height) / 2;
       Rectangle bounds = new Rectangle(new Point(x, y), size);
-      e.Appearance.DrawString(e.Cache, str, bounds);
+      e.Appearance.DrawString(e.Cache, noTasksText, bounds);
       // Handled stops the grid from drawing over the message.
       e.Handled = true;
     }
@@ -274,16 +274,16 @@ namespace Galvator.Risk.SRA.Forms
       IEnumerable<PalFieldInfo> groupFields = this.DialogConfiguration.GetFieldsByDisplayMode(displayMode).GroupFields;
       // Sort By, Collapse All and Expand All are enabled only when the current field set has at
       // least one group field.
-      int num1 = groupFields.Count<PalFieldInfo>() > 0 ? 1 : 0;
+      int hasGroupFields = groupFields.Count<PalFieldInfo>() > 0 ? 1 : 0;
       // Sort By
-      DXSubMenuItem p_Root = DXPopupMenuUtil.AddSubMenu((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.SortBy), num1 != 0);
+      DXSubMenuItem sortByMenu = DXPopupMenuUtil.AddSubMenu((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.SortBy), hasGroupFields != 0);
       // Sorted By some Column
       foreach (var pField in groupFields)
       {
         var groupField = pField;
         // Checking a field first switches off every group field, so at most one is enabled at a
         // time. Unchecking the checked field leaves none enabled.
-        DXPopupMenuUtil.AddCheckMenuItem(p_Root, (pField).Caption, (s, ea) =>
+        DXPopupMenuUtil.AddCheckMenuItem(sortByMenu, (pField).Caption, (s, ea) =>
         {
           foreach (var gField in groupFields)
           {
@@ -298,8 +298,8 @@ namespace Galvator.Risk.SRA.Forms
         }, pField.GroupEnabled, pField.Visible);
       }
 
-      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Collapse), (s, ea) => activeGridView.CollapseAllGroups(), num1 != 0, true);
-      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Expand), (s, ea) => activeGridView.ExpandAllGroups(), num1 != 0, false);
+      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Collapse), (s, ea) => activeGridView.CollapseAllGroups(), hasGroupFields != 0, true);
+      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Expand), (s, ea) => activeGridView.ExpandAllGroups(), hasGroupFields != 0, false);
 
       //Search
       DXPopupMenuUtil.AddCheckMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Find), (s, ea) =>
