@@ -39,9 +39,9 @@ Friend Sub New(p_Graph As Graph, isParentMenu As Boolean, internalName As String
     ' example, "Zoom\Zoom in" gives InternalName "Zoom" and Caption "Zoom in"; later backslashes
     ' stay in the caption.
     If (internalName.Contains("\")) Then
-        Dim num3 As Integer = internalName.IndexOf("\")
-        Me.m_InternalName = internalName.Substring(0, num3)
-        Me.m_Caption = internalName.Substring((num3 + 1))
+        Dim backslashIndex As Integer = internalName.IndexOf("\")
+        Me.m_InternalName = internalName.Substring(0, backslashIndex)
+        Me.m_Caption = internalName.Substring((backslashIndex + 1))
     Else
         ' Without a backslash, the caption is looked up as "MenuText_" plus the name, for example
         ' "MenuText_Copy".

@@ -193,23 +193,23 @@ Public Class NETHostInterface
   '''<exclude/>
   Friend Overrides Sub OnCopyGraphAndInfoPanel()
         Dim bounds_myrect As Rectangle = Me.m_GraphControl.ClientRectangle
-        Dim num2 As Integer
-        Dim num3 As Integer
+        Dim savedFirstRowIndex As Integer
+        Dim savedFirstColumnIndex As Integer
         Dim savedScrollBars As ScrollBars
         ' The bitmap matches the control's client area, so the chart and the info panel are
         ' captured together.
         Dim image As New System.Drawing.Bitmap(bounds_myrect.Width, Me.m_GraphControl.ClientRectangle.Height)
         savedScrollBars = Me.m_GraphControl.InfoPanelGrid.ScrollBars
         ' The scroll position is saved before the scroll bars are hidden, so it can be put back.
-        num2 = Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex
-        num3 = Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingColumnIndex
+        savedFirstRowIndex = Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex
+        savedFirstColumnIndex = Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingColumnIndex
         Try
             ' The scroll bars are hidden so they do not appear in the copied image.
             Me.m_GraphControl.InfoPanelGrid.ScrollBars = ScrollBars.None
             ' The position is set again after hiding the scroll bars, so the captured rows and
             ' columns are the ones that were visible.
-            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex = num2
-            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingColumnIndex = num3
+            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex = savedFirstRowIndex
+            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingColumnIndex = savedFirstColumnIndex
             Me.m_GraphControl.DrawToBitmap(image, Me.m_GraphControl.ClientRectangle)
             Clipboard.SetImage(image)
         Finally
@@ -219,8 +219,8 @@ Public Class NETHostInterface
             ' This runs in Finally, so the grid's scroll bars and position come back even if
             ' drawing or the clipboard call throws.
             Me.m_GraphControl.InfoPanelGrid.ScrollBars = savedScrollBars
-            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex = num2
-            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingColumnIndex = num3
+            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex = savedFirstRowIndex
+            Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingColumnIndex = savedFirstColumnIndex
         End Try
 
     End Sub
