@@ -126,16 +126,16 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		{
 			// With no models the whole 90 is used as the per-model share, which avoids dividing by
 			// zero.
-			double modelShare = (double)((this.m_Models.Count<DBModel>() > 0) ? (90f / (float)this.m_Models.Count<DBModel>()) : 90f);
+			double modelShare = (this.m_Models.Count<DBModel>() > 0) ? (90f / this.m_Models.Count<DBModel>()) : 90f;
 			foreach (DBModel dbmodel in this.m_Models)
 			{
 				string name = dbmodel.Workbook.Name;
-				double simulationShare = modelShare / (double)p_SimInfo.Count;
+				double simulationShare = modelShare / p_SimInfo.Count;
 				// A model with no inputs, outputs or statistic functions gets a step of 0 rather
 				// than a division by zero.
-				double inputStep = (double)((dbmodel.Inputs.Count > 0) ? (simulationShare / (2.0 * (double)dbmodel.Inputs.Count)) : 0.0);
-				double outputStep = (double)((dbmodel.Outputs.Count > 0) ? (simulationShare / (2.0 * (double)dbmodel.Outputs.Count)) : 0.0);
-				double statFunctionStep = (double)((dbmodel.StatFunctions.Count > 0) ? (simulationShare / (2.0 * (double)dbmodel.StatFunctions.Count)) : 0.0);
+				double inputStep = (dbmodel.Inputs.Count > 0) ? (simulationShare / (2.0 * dbmodel.Inputs.Count)) : 0.0;
+				double outputStep = (dbmodel.Outputs.Count > 0) ? (simulationShare / (2.0 * dbmodel.Outputs.Count)) : 0.0;
+				double statFunctionStep = (dbmodel.StatFunctions.Count > 0) ? (simulationShare / (2.0 * dbmodel.StatFunctions.Count)) : 0.0;
 				// The progress accumulator restarts at 0 for every model and is truncated to int
 				// when reported.
 				double progress = 0.0;
@@ -201,9 +201,8 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		/// </summary>
 		private void FillupStatisticsMainTable(SQLiteCommand p_Command)
 		{
-			foreach (object statisticValue in Enum.GetValues(typeof(RiskStatisticType)))
+			foreach (RiskStatisticType riskStatisticType in Enum.GetValues(typeof(RiskStatisticType)))
 			{
-				RiskStatisticType riskStatisticType = (RiskStatisticType)statisticValue;
 				// Excluded here are NA, Percentile (percentiles get one row each below),
 				// DeltaAdjustedSensitivity, every type from SkewnessVsNormal to WorkbookRecalcs
 				// inclusive, and every name starting with "Theo".
@@ -465,8 +464,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				case RiskStatisticType.RegressionMappedValues:
 				case RiskStatisticType.ContributionToVariance:
 				case RiskStatisticType.CorrelationsCoefficients:
-					SensitivityTornadoFormat parsedSensitivity = this.GetParsedSensitivity(selectedStat.Id);
-					p_SensitivitySettings.CalculationMethod = parsedSensitivity;
+					p_SensitivitySettings.CalculationMethod = this.GetParsedSensitivity(selectedStat.Id);
 					this.FillupdSimSensitivity_StandardCoefficients(p_Command, p_ModelOutput, p_SensitivitySettings, selectedStat.Id);
 					break;
 				}
@@ -479,7 +477,6 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		/// </summary>
 		private void FillupdSimSensitivity_ChangeInOutputStat(SQLiteCommand p_Command, DBOutput p_ModelOutput, SensitivitySettings p_SensitivitySettings)
 		{
-			int[] array = new int[16];
 			OutputSimResults.ConditionalSensitivityResults[] conditionalSensitivityResults = ((SimulatedResult)p_ModelOutput.NativeResults).GetConditionalSensitivityResults(p_SensitivitySettings.NumDivisions, p_SensitivitySettings.Statistic, p_SensitivitySettings.Percentile, p_SensitivitySettings.GraphMaxTornadoBars);
 			double baseline = (p_ModelOutput.m_NativeResults as SimulatedResult).get_Statistic(p_SensitivitySettings.Statistic, p_SensitivitySettings.Percentile);
 			// Rank increases only when a row is written, so skipped inputs leave no gaps in the
