@@ -231,7 +231,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				p_Command.ExecuteNonQuery();
 				percentilePosition++;
 				// At most 25 percentile rows are created, with IDs 111 to 135.
-				if (percentilePosition > 25)
+				if (percentilePosition > Preferences.MAX_NUM_PERCENTILES)
 				{
 					break;
 				}
@@ -553,7 +553,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			for (int i = 0; i < inputIndexes.Length; i++)
 			{
 				// NaN values and positions from 5000 onward are never written.
-				if (!double.IsNaN(sensitivityValues[i]) && i < 5000 && this.CheckInputItemInDB(p_Command, p_ModelOutput, inputIndexes[i]))
+				if (!double.IsNaN(sensitivityValues[i]) && i < Library.INT_MAX_INPUTS && this.CheckInputItemInDB(p_Command, p_ModelOutput, inputIndexes[i]))
 				{
 					p_Command.CommandText = "INSERT OR REPLACE INTO OutputSensitivities (SimID, OutputID, InputID, StatID, OutputSensitivityBaseline, OutputSensitivityMin, OutputSensitivityMax, OutputSensitivityRank)\r\n\t\t\t\t\t\t\t\t\t\t\tVALUES (\r\n\t\t\t\t\t\t\t\t\t\t\t\t@SimID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@OutputID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@InputID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@StatID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Baseline,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Min,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Max,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Rank\r\n\t\t\t\t\t\t\t\t\t\t\t);";
 					p_Command.Parameters.Clear();
