@@ -69,7 +69,7 @@ namespace Galvator.Risk.SRA.Forms
       // or field sets from it.
       this.DialogConfiguration = new SRAImportChangesDialogConfiguration();
       this.Localizer.SetWindowCaption();
-      this.Localizer.SetControlText((Control) this.DXLabelHeader);
+      this.Localizer.SetControlText(this.DXLabelHeader);
       this.FormBorderStyle = FormBorderStyle.Sizable;
       this.SizeGripStyle = SizeGripStyle.Hide;
       this.InitializeStandardDropDownButton(this.DXDropDownButtonExport, StandardDropDownButton.Export);
@@ -276,11 +276,10 @@ namespace Galvator.Risk.SRA.Forms
       // least one group field.
       int hasGroupFields = groupFields.Count<PalFieldInfo>() > 0 ? 1 : 0;
       // Sort By
-      DXSubMenuItem sortByMenu = DXPopupMenuUtil.AddSubMenu((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.SortBy), hasGroupFields != 0);
+      DXSubMenuItem sortByMenu = DXPopupMenuUtil.AddSubMenu(dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.SortBy), hasGroupFields != 0);
       // Sorted By some Column
       foreach (var pField in groupFields)
       {
-        var groupField = pField;
         // Checking a field first switches off every group field, so at most one is enabled at a
         // time. Unchecking the checked field leaves none enabled.
         DXPopupMenuUtil.AddCheckMenuItem(sortByMenu, (pField).Caption, (s, ea) =>
@@ -292,17 +291,17 @@ namespace Galvator.Risk.SRA.Forms
           }
 
           var checkbox = (DXMenuCheckItem) s;
-          groupField.GroupEnabled = checkbox.Checked;
+          pField.GroupEnabled = checkbox.Checked;
           // The view is refreshed so that the new grouping takes effect at once.
           this.UpdateDialogState();
         }, pField.GroupEnabled, pField.Visible);
       }
 
-      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Collapse), (s, ea) => activeGridView.CollapseAllGroups(), hasGroupFields != 0, true);
-      DXPopupMenuUtil.AddMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Expand), (s, ea) => activeGridView.ExpandAllGroups(), hasGroupFields != 0, false);
+      DXPopupMenuUtil.AddMenuItem(dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Collapse), (s, ea) => activeGridView.CollapseAllGroups(), hasGroupFields != 0, true);
+      DXPopupMenuUtil.AddMenuItem(dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Expand), (s, ea) => activeGridView.ExpandAllGroups(), hasGroupFields != 0, false);
 
       //Search
-      DXPopupMenuUtil.AddCheckMenuItem((DXSubMenuItem) dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Find), (s, ea) =>
+      DXPopupMenuUtil.AddCheckMenuItem(dropDownControl, RiskTable.SettingsMenu(this.Context, RiskTableSettingsMenu.Find), (s, ea) =>
       {
         if (activeGridView.IsFindPanelVisible)
         {
