@@ -102,12 +102,12 @@ Public Class NETHostInterface
         ' rectangles by value.
         If (Me.m_Graph.HasDirt(DirtyState.All) OrElse (Not System.[Object].Equals(Me.m_Graph.LayoutRect, p_Picture.ClientRectangle))) Then
             ' This is read before drawing, so it reflects the dirt that caused this redraw.
-            Dim flag As Boolean = (Me.m_Graph.HasDirt(DirtyState.Calculation) Or Me.m_Graph.HasDirt(DirtyState.Layout))
+            Dim calcOrLayoutDirty As Boolean = (Me.m_Graph.HasDirt(DirtyState.Calculation) Or Me.m_Graph.HasDirt(DirtyState.Layout))
             Dim g As Graphics = p_Picture.CreateGraphics()
             ' RaiseExternalChangeEvent is set only when drawing returns True after calculation or
             ' layout dirt. ImageChanged is set either way.
             If Me.m_Graph.DrawToHostControl(g, p_Picture.ClientRectangle) Then
-                If flag Then
+                If calcOrLayoutDirty Then
                     myFlags = (myFlags Or UpdateFlags.RaiseExternalChangeEvent)
                 End If
             End If
