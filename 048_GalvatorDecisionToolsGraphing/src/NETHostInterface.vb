@@ -192,13 +192,12 @@ Public Class NETHostInterface
 
   '''<exclude/>
   Friend Overrides Sub OnCopyGraphAndInfoPanel()
-        Dim bounds_myrect As Rectangle = Me.m_GraphControl.ClientRectangle
         Dim savedFirstRowIndex As Integer
         Dim savedFirstColumnIndex As Integer
         Dim savedScrollBars As ScrollBars
         ' The bitmap matches the control's client area, so the chart and the info panel are
         ' captured together.
-        Dim image As New System.Drawing.Bitmap(bounds_myrect.Width, Me.m_GraphControl.ClientRectangle.Height)
+        Dim image As New System.Drawing.Bitmap(Me.m_GraphControl.ClientRectangle.Width, Me.m_GraphControl.ClientRectangle.Height)
         savedScrollBars = Me.m_GraphControl.InfoPanelGrid.ScrollBars
         ' The scroll position is saved before the scroll bars are hidden, so it can be put back.
         savedFirstRowIndex = Me.m_GraphControl.InfoPanelGrid.FirstDisplayedScrollingRowIndex
