@@ -101,15 +101,15 @@ namespace Galvator.RdkPia
                 {
                     this.Init();
                 }
-                __RDKApplication_SinkHelper helper1 = new __RDKApplication_SinkHelper();
-                int num1 = 0;
+                __RDKApplication_SinkHelper sinkHelper = new __RDKApplication_SinkHelper();
+                int cookie = 0;
                 // Each subscription gets its own sink helper and its own Advise call, so the
                 // engine holds one connection per handler rather than one shared sink; the cookie
                 // returned here is the only key Unadvise accepts later.
-                this.m_ConnectionPoint.Advise(helper1, out num1);
-                helper1.m_dwCookie = num1;
-                helper1.m_SimShouldStartDelegate = NewDelegate;
-                this.m_aEventSinkHelpers.Add(helper1);
+                this.m_ConnectionPoint.Advise(sinkHelper, out cookie);
+                sinkHelper.m_dwCookie = cookie;
+                sinkHelper.m_SimShouldStartDelegate = NewDelegate;
+                this.m_aEventSinkHelpers.Add(sinkHelper);
             }
             finally
             {
@@ -125,21 +125,21 @@ namespace Galvator.RdkPia
                 // The count is read once; because the loop breaks right after RemoveAt, the
                 // shifted list is never indexed past its new end.
                 if (this.m_aEventSinkHelpers == null) return;
-                int num1 = this.m_aEventSinkHelpers.Count;
-                for (int num2 = 0; num2 < num1; num2++)
+                int sinkCount = this.m_aEventSinkHelpers.Count;
+                for (int sinkIndex = 0; sinkIndex < sinkCount; sinkIndex++)
                 {
-                    __RDKApplication_SinkHelper helper1 = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[num2];
+                    __RDKApplication_SinkHelper sinkHelper = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[sinkIndex];
                     // Only the first helper whose delegate equals OldDelegate is removed; if the
                     // same delegate was added twice, one remove call detaches only one of those
                     // sinks.
-                    if (helper1.m_SimShouldStartDelegate != null && helper1.m_SimShouldStartDelegate.Equals(OldDelegate))
+                    if (sinkHelper.m_SimShouldStartDelegate != null && sinkHelper.m_SimShouldStartDelegate.Equals(OldDelegate))
                     {
-                        this.m_aEventSinkHelpers.RemoveAt(num2);
-                        this.m_ConnectionPoint.Unadvise(helper1.m_dwCookie);
-                        // num1 is the count before removal, so this runs only when the last sink
+                        this.m_aEventSinkHelpers.RemoveAt(sinkIndex);
+                        this.m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+                        // sinkCount is the count before removal, so this runs only when the last sink
                         // helper was just removed; the next add then calls Init again to re-find
                         // the connection point and make a new list.
-                        if (num1 <= 1)
+                        if (sinkCount <= 1)
                         {
                             this.m_ConnectionPoint = null;
                             this.m_aEventSinkHelpers = null;
@@ -163,12 +163,12 @@ namespace Galvator.RdkPia
                 {
                     this.Init();
                 }
-                __RDKApplication_SinkHelper helper1 = new __RDKApplication_SinkHelper();
-                int num1 = 0;
-                this.m_ConnectionPoint.Advise(helper1, out num1);
-                helper1.m_dwCookie = num1;
-                helper1.m_IterationDelegate = NewDelegate;
-                this.m_aEventSinkHelpers.Add(helper1);
+                __RDKApplication_SinkHelper sinkHelper = new __RDKApplication_SinkHelper();
+                int cookie = 0;
+                this.m_ConnectionPoint.Advise(sinkHelper, out cookie);
+                sinkHelper.m_dwCookie = cookie;
+                sinkHelper.m_IterationDelegate = NewDelegate;
+                this.m_aEventSinkHelpers.Add(sinkHelper);
             }
             finally
             {
@@ -183,15 +183,15 @@ namespace Galvator.RdkPia
             {
                 // A remove before any add finds this list null, since it is created only in Init.
                 if (this.m_aEventSinkHelpers == null) return;
-                int num1 = this.m_aEventSinkHelpers.Count;
-                for (int num2 = 0; num2 < num1; num2++)
+                int sinkCount = this.m_aEventSinkHelpers.Count;
+                for (int sinkIndex = 0; sinkIndex < sinkCount; sinkIndex++)
                 {
-                    __RDKApplication_SinkHelper helper1 = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[num2];
-                    if (helper1.m_IterationDelegate != null && helper1.m_IterationDelegate.Equals(OldDelegate))
+                    __RDKApplication_SinkHelper sinkHelper = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[sinkIndex];
+                    if (sinkHelper.m_IterationDelegate != null && sinkHelper.m_IterationDelegate.Equals(OldDelegate))
                     {
-                        this.m_aEventSinkHelpers.RemoveAt(num2);
-                        this.m_ConnectionPoint.Unadvise(helper1.m_dwCookie);
-                        if (num1 <= 1)
+                        this.m_aEventSinkHelpers.RemoveAt(sinkIndex);
+                        this.m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+                        if (sinkCount <= 1)
                         {
                             this.m_ConnectionPoint = null;
                             this.m_aEventSinkHelpers = null;
@@ -215,12 +215,12 @@ namespace Galvator.RdkPia
                 {
                     this.Init();
                 }
-                __RDKApplication_SinkHelper helper1 = new __RDKApplication_SinkHelper();
-                int num1 = 0;
-                this.m_ConnectionPoint.Advise(helper1, out num1);
-                helper1.m_dwCookie = num1;
-                helper1.m_SimulationEndDelegate = NewDelegate;
-                this.m_aEventSinkHelpers.Add(helper1);
+                __RDKApplication_SinkHelper sinkHelper = new __RDKApplication_SinkHelper();
+                int cookie = 0;
+                this.m_ConnectionPoint.Advise(sinkHelper, out cookie);
+                sinkHelper.m_dwCookie = cookie;
+                sinkHelper.m_SimulationEndDelegate = NewDelegate;
+                this.m_aEventSinkHelpers.Add(sinkHelper);
             }
             finally
             {
@@ -234,15 +234,15 @@ namespace Galvator.RdkPia
             try
             {
                 if (this.m_aEventSinkHelpers == null) return;
-                int num1 = this.m_aEventSinkHelpers.Count;
-                for (int num2 = 0; num2 < num1; num2++)
+                int sinkCount = this.m_aEventSinkHelpers.Count;
+                for (int sinkIndex = 0; sinkIndex < sinkCount; sinkIndex++)
                 {
-                    __RDKApplication_SinkHelper helper1 = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[num2];
-                    if (helper1.m_SimulationEndDelegate != null && helper1.m_SimulationEndDelegate.Equals(OldDelegate))
+                    __RDKApplication_SinkHelper sinkHelper = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[sinkIndex];
+                    if (sinkHelper.m_SimulationEndDelegate != null && sinkHelper.m_SimulationEndDelegate.Equals(OldDelegate))
                     {
-                        this.m_aEventSinkHelpers.RemoveAt(num2);
-                        this.m_ConnectionPoint.Unadvise(helper1.m_dwCookie);
-                        if (num1 <= 1)
+                        this.m_aEventSinkHelpers.RemoveAt(sinkIndex);
+                        this.m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+                        if (sinkCount <= 1)
                         {
                             this.m_ConnectionPoint = null;
                             this.m_aEventSinkHelpers = null;
@@ -266,12 +266,12 @@ namespace Galvator.RdkPia
                 {
                     this.Init();
                 }
-                __RDKApplication_SinkHelper helper1 = new __RDKApplication_SinkHelper();
-                int num1 = 0;
-                this.m_ConnectionPoint.Advise(helper1, out num1);
-                helper1.m_dwCookie = num1;
-                helper1.m_SimulationStartDelegate = NewDelegate;
-                this.m_aEventSinkHelpers.Add(helper1);
+                __RDKApplication_SinkHelper sinkHelper = new __RDKApplication_SinkHelper();
+                int cookie = 0;
+                this.m_ConnectionPoint.Advise(sinkHelper, out cookie);
+                sinkHelper.m_dwCookie = cookie;
+                sinkHelper.m_SimulationStartDelegate = NewDelegate;
+                this.m_aEventSinkHelpers.Add(sinkHelper);
             }
             finally
             {
@@ -285,15 +285,15 @@ namespace Galvator.RdkPia
             try
             {
                 if (this.m_aEventSinkHelpers == null) return;
-                int num1 = this.m_aEventSinkHelpers.Count;
-                for (int num2 = 0; num2 < num1; num2++)
+                int sinkCount = this.m_aEventSinkHelpers.Count;
+                for (int sinkIndex = 0; sinkIndex < sinkCount; sinkIndex++)
                 {
-                    __RDKApplication_SinkHelper helper1 = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[num2];
-                    if (helper1.m_SimulationStartDelegate != null && helper1.m_SimulationStartDelegate.Equals(OldDelegate))
+                    __RDKApplication_SinkHelper sinkHelper = (__RDKApplication_SinkHelper)this.m_aEventSinkHelpers[sinkIndex];
+                    if (sinkHelper.m_SimulationStartDelegate != null && sinkHelper.m_SimulationStartDelegate.Equals(OldDelegate))
                     {
-                        this.m_aEventSinkHelpers.RemoveAt(num2);
-                        this.m_ConnectionPoint.Unadvise(helper1.m_dwCookie);
-                        if (num1 <= 1)
+                        this.m_aEventSinkHelpers.RemoveAt(sinkIndex);
+                        this.m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+                        if (sinkCount <= 1)
                         {
                             this.m_ConnectionPoint = null;
                             this.m_aEventSinkHelpers = null;
