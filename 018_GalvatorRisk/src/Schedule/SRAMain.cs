@@ -483,16 +483,16 @@ namespace Galvator.Risk.Schedule
 
             // The unique key lives in cell B5 of the hidden sheet. This is the value column of the
             // first schedule-records row, below the three-row header and a blank row.
-            string uniqueKey2 = dataWorksheet.Range[SERIALIZATION_UNIQUEID_LOC].Value;
-            return RemoveSchedule(uniqueKey2);
+            string uniqueKey = dataWorksheet.Range[SERIALIZATION_UNIQUEID_LOC].Value;
+            return RemoveSchedule(uniqueKey);
         }
 
         public object SRACalculate(object p_InputData, object p_CallingLocation)
         {
             Context.DebugLog.WriteText("SRAMain.SRACalculate - Start");
             int index = 0;
-            bool flag1 = false;
-            bool flag2 = false;
+            bool bypassRecalc = false;
+            bool scheduleFound = false;
             if (m_SraSchedule != null)
             {
                 foreach (SRASchedule sraSchedule in m_SraSchedule)
@@ -501,9 +501,9 @@ namespace Galvator.Risk.Schedule
                     // location. Only the first match is used, and index stays on it.
                     if (Utility.CleanseWorkbookName(sraSchedule.Settings.WorkbookName) == Utility.CleanseWorkbookName(p_CallingLocation.ToString()))
                     {
-                        flag2 = true;
-                        flag1 = sraSchedule.Settings.BypassScheduleRecalc;
-                        if (flag1)
+                        scheduleFound = true;
+                        bypassRecalc = sraSchedule.Settings.BypassScheduleRecalc;
+                        if (bypassRecalc)
                         {
                             break;
                         }
@@ -512,7 +512,7 @@ namespace Galvator.Risk.Schedule
                         // recalculating.
                         if (checkEquality((Array)p_InputData, (Array)sraSchedule.ProjectFieldValRange_Compare.Value2, 3, sraSchedule.Schedule.Tasks.Count))
                         {
-                            flag1 = true;
+                            bypassRecalc = true;
                         }
                         break;
                     }
@@ -520,9 +520,9 @@ namespace Galvator.Risk.Schedule
                 }
             }
             // Null is returned when the calling workbook has no imported schedule.
-            if (!flag2)
+            if (!scheduleFound)
                 return null;
-            if (flag1)
+            if (bypassRecalc)
             {
                 Context.DebugLog.WriteText("SRAMain.SRACalculate - Bypass");
                 return p_InputData;
