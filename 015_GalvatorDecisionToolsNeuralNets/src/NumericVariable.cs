@@ -178,7 +178,7 @@ namespace Galvator.DecisionTools.NeuralNets
 				//V7 added this
 				if (Utilities.NameExists(info, "_overrideFalseStandardizationSetting"))
 				{
-					_overrideFalseStandardizationSetting = (bool)info.GetBoolean("_overrideFalseStandardizationSetting");
+					_overrideFalseStandardizationSetting = info.GetBoolean("_overrideFalseStandardizationSetting");
 				}
 				else
 				{
@@ -187,7 +187,7 @@ namespace Galvator.DecisionTools.NeuralNets
 				//V7 added this
 				if (Utilities.NameExists(info, "_standardizationMean"))
 				{
-					_standardizationMean = (double)info.GetDouble("_standardizationMean");
+					_standardizationMean = info.GetDouble("_standardizationMean");
 				}
 				else
 				{
@@ -196,7 +196,7 @@ namespace Galvator.DecisionTools.NeuralNets
 				//V7 added this
 				if (Utilities.NameExists(info, "_standardizationStdDeviation"))
 				{
-					_standardizationStdDeviation = (double)info.GetDouble("_standardizationStdDeviation");
+					_standardizationStdDeviation = info.GetDouble("_standardizationStdDeviation");
 				}
 				else
 				{
@@ -205,7 +205,7 @@ namespace Galvator.DecisionTools.NeuralNets
 
 				if (Utilities.NameExists(info, "_linearRegressionCoefficient"))
 				{
-					_linearRegressionCoefficient = (double)info.GetDouble("_linearRegressionCoefficient");
+					_linearRegressionCoefficient = info.GetDouble("_linearRegressionCoefficient");
 				}
 				else
 				{
