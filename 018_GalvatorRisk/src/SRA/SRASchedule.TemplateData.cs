@@ -55,7 +55,6 @@ namespace Galvator.Risk.SRA
                 var durationTypeRefName = Utility.GetReferenceName(ColumnNames.Duration, false);
                 var distTypeOptionsDataRefName = Utility.GetReferenceName(ColumnNames.ActualDuration, false);
                 var calendarDataRefName = Utility.GetReferenceName(ColumnNames.PercentComplete, false);
-                var freeSlackRefName = Utility.GetReferenceName(ColumnNames.FreeSlack, false);
 
                 var durationRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.Duration, CalculationType.Input);
                 var resourceCostRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.TaskDelay, CalculationType.Input);
