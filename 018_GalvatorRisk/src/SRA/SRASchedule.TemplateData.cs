@@ -53,8 +53,8 @@ namespace Galvator.Risk.SRA
                 var taskMaterialCostColumnName = Utility.GetExcelColumnName(Utility.GetRangeByColumnName(templateWS, ColumnNames.TaskAdditionalCost).Column);
 
                 var durationTypeRefName = Utility.GetReferenceName(ColumnNames.Duration, false);
-                var distTypeOptionsDataRefName = Utility.GetReferenceName(ColumnNames.ActualDuration, false);
-                var calendarDataRefName = Utility.GetReferenceName(ColumnNames.PercentComplete, false);
+                var actualDurationRefName = Utility.GetReferenceName(ColumnNames.ActualDuration, false);
+                var percentCompleteRefName = Utility.GetReferenceName(ColumnNames.PercentComplete, false);
 
                 var durationRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.Duration, CalculationType.Input);
                 var resourceCostRNG = Utility.GetRangeByColumnName(scheduleWS, ColumnNames.TaskDelay, CalculationType.Input);
@@ -218,8 +218,8 @@ namespace Galvator.Risk.SRA
                                             $"{taskParam5ColumnName}{rowIndex}",
                                             truncationMin,
                                             truncationMax,
-                                            distTypeOptionsDataRefName,
-                                            calendarDataRefName);
+                                            actualDurationRefName,
+                                            percentCompleteRefName);
                                         // Only the Manual distribution leaves the duration cell
                                         // editable.
                                         locked = distributionType != TaskTemplateDistributionType.Manual;
