@@ -1,5 +1,0 @@
-Partial Public Class ModelListDialog
-    Inherits Galvator.DT.CoreUI.GalvatorWindow
-    Implements Galvator.Risk.MainUI.IModelListDialog
-
-End Class
