@@ -607,16 +607,7 @@ namespace Galvator.DT.ParseExcelFormula
             {
             }
 
-            public override int Index
-            {
-                get
-                {
-                    int md = -1;
-                    RiskMakeInputFunction[] all = pef.RiskMakeInputFunctions;
-                    for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
-                    return md;
-                }
-            }
+            public override int Index => Array.IndexOf(pef.RiskMakeInputFunctions, this);
         }; // class RiskMakeInputFunction
 
         public class RiskTimeSeriesFunction : RiskFunction
