@@ -333,10 +333,9 @@ namespace Galvator.Risk.SRA
 
 							// Only the intersection of a new column with new rows needs data
 							// beyond the template cells. With no new rows nothing is left to fill.
-							var modifiedRange = updatedDataRange == null ? null : ws.Application.Intersect(xlTask, updatedDataRange);
 							if (updatedDataRange != null && Utility.IsTaskColumnNeededByTemplateSettings(templateSettings, task))
 							{
-								p_NewSchedule.UpdateTemplateCells(false, modifiedRange);
+								p_NewSchedule.UpdateTemplateCells(false, ws.Application.Intersect(xlTask, updatedDataRange));
 							}
 						}
 						else if(languageUpdated)
