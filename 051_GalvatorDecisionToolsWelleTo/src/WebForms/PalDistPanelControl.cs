@@ -922,11 +922,10 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                                 var txtBox = (ctrl as TextBox);
                                 var value = txtBox.Text;
                                 DateTime valueDate;
-                                double valueNumber;
                                 // Any single-line or date-time text that parses as a date is
                                 // converted to the runtime's date form. A plain number is left as
                                 // it is.
-                                if ((TextBoxMode.SingleLine == txtBox.TextMode || TextBoxMode.DateTimeLocal == txtBox.TextMode) && !double.TryParse(value, out valueNumber) && DateTime.TryParse(value, out valueDate))
+                                if ((TextBoxMode.SingleLine == txtBox.TextMode || TextBoxMode.DateTimeLocal == txtBox.TextMode) && !double.TryParse(value, out _) && DateTime.TryParse(value, out valueDate))
                                 {
                                     value = RiskCustomRuntime.Utilities.ConvertToDateFormat(valueDate, "G");
                                 }
