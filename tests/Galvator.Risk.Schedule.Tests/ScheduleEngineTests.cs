@@ -20,12 +20,10 @@ public class ScheduleEngineTests
         var schedule = new AsposeSchedule(null, p_File, (i, a, b, c, d) => new double[0], (c, w) => w.ToString(), (c, t) => { }, s => true);
         ISchedule result = schedule;
         Workbook wb = new ApplicationClass().Workbooks.Add();
-        if (p_WithProgress)
-            result.AsposeSchedule_Finalize(in wb, "key", TaskTimeUnitType.Day, p_File, false, (w, k) => p_File, s => true,
-                (c, t) => t.ToString(), (c, l) => l, n => { }, n => { }, s => { }, () => false, true, p_File);
-        else
-            result.AsposeSchedule_Finalize(in wb, "key", TaskTimeUnitType.Day, p_File, false, (w, k) => p_File, s => true,
-                (c, t) => t.ToString(), (c, l) => l, null, null, null, null, true, p_File);
+        UpdateProgressCountDelegate count = p_WithProgress ? n => { } : (UpdateProgressCountDelegate)null;
+        result.AsposeSchedule_Finalize(in wb, "key", TaskTimeUnitType.Day, p_File, false, (w, k) => p_File, s => true,
+            (c, t) => t.ToString(), (c, l) => l, count, count, p_WithProgress ? s => { } : (UpdateProgressTextDelegate)null,
+            p_WithProgress ? () => false : (GetProgressCancelledDelegate)null, true, p_File);
         return result;
     }
 
