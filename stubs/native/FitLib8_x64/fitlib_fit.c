@@ -274,9 +274,8 @@ short ResultGetTestValue(const Result *r, short statistic, double *value)
     return ERR_NONE;
 }
 
-/* Distribution IDs by function name ("Risk" optional); a name ending in Alt or AltD asks for percentile parameters. */
-static const struct { int id; const char *name; } s_Names[] = {
-    { 25, "Normal" }, { 36, "Uniform" }, { 34, "Triang" }, { 33, "Student" }, { 11, "Expon" }, { 4, "Binomial" } };
+/* Distribution IDs of the parametric kinds by function name ("Risk" optional); a name ending in Alt or AltD asks for
+   percentile parameters. */
 
 short PDFGetIDAndParameterization(const char *name, short *altMode)
 {
@@ -287,8 +286,8 @@ short PDFGetIDAndParameterization(const char *name, short *altMode)
     *altMode = 0;
     if (n > 4 && strcasecmp(name + n - 4, "AltD") == 0) { *altMode = 2; n -= 4; }
     else if (n > 3 && strcasecmp(name + n - 3, "Alt") == 0) { *altMode = 1; n -= 3; }
-    for (i = 0; i < sizeof(s_Names) / sizeof(s_Names[0]); i++)
-        if (strlen(s_Names[i].name) == n && strncasecmp(name, s_Names[i].name, n) == 0) return (short)s_Names[i].id;
+    for (i = TABLE_KINDS; i < ALL_KINDS; i++)
+        if (strlen(FitLibKinds[i].name) == n && strncasecmp(name, FitLibKinds[i].name, n) == 0) return (short)FitLibKinds[i].id;
     return 0;
 }
 

@@ -9,19 +9,16 @@
 
 enum { ERR_NONE = 0, ERR_BAD_FUNCTION = 1, ERR_BAD_ARGS = 2, ERR_NO_DIST = 3 };
 
-/* Per distribution: function name, argument count and the tables it writes (first to last, 2 for none). */
-typedef struct { int id; const char *name; int args, first, last; } Kind;
-static const Kind s_Kinds[] = {
+const Kind FitLibKinds[ALL_KINDS] = {
     { 14, "General", 2, 0, 1 }, { 6, "Cumul", 2, 0, 1 }, { 39, "CumulD", 2, 0, 1 }, { 16, "Histogrm", 2, 1, 1 },
     { 7, "Discrete", 0, 0, 1 }, { 25, "Normal", 2, 2, 1 }, { 36, "Uniform", 2, 2, 1 }, { 34, "Triang", 3, 2, 1 },
     { 33, "Student", 1, 2, 1 }, { 11, "Expon", 1, 2, 1 }, { 4, "Binomial", 2, 2, 1 },
 };
-#define TABLE_KINDS 5
 
 static const Kind *kind(int id, size_t count)
 {
     size_t i;
-    for (i = 0; i < count; i++) if (s_Kinds[i].id == id) return &s_Kinds[i];
+    for (i = 0; i < count; i++) if (FitLibKinds[i].id == id) return &FitLibKinds[i];
     return NULL;
 }
 
@@ -38,7 +35,7 @@ short DistDefault(Dist *d, int id)
 
 short DistSetArg(Dist *d, short index, double value)
 {
-    const Kind *k = d ? kind(d->id, sizeof(s_Kinds) / sizeof(s_Kinds[0])) : NULL;
+    const Kind *k = d ? kind(d->id, ALL_KINDS) : NULL;
     if (!k || index < 0 || index >= k->args) return ERR_BAD_ARGS;
     if (index == 0) d->a = value; else if (index == 1) d->b = value; else d->c = value;
     return ERR_NONE;
@@ -62,7 +59,7 @@ short DistSetTable(Dist *d, short which, short size, const double *values)
 /* "Risk<name>(arg,...,{x,...},{p,...})" as an ANSI BSTR (a byte length before the text), for a VB ByRef String. */
 short DistGetRiskFunctionVB(const Dist *d, char **text)
 {
-    const Kind *k = d ? kind(d->id, sizeof(s_Kinds) / sizeof(s_Kinds[0])) : NULL;
+    const Kind *k = d ? kind(d->id, ALL_KINDS) : NULL;
     double args[3];
     size_t size, used;
     char *out;
