@@ -15,7 +15,7 @@ Friend Class OptProgressWindowSmall
     Private m_LastSeenTop As Integer
     Private m_LastSeenLeft As Integer
     Private m_TickCountAtInitialization As Integer
-    Private m_LastRemainingFraction As Double
+    Private m_LastRemainingFraction As Double = 0.1
     Private m_NoProgressBar As Boolean
     Private m_HiddenProgressBar As Boolean
     Const EXPECTED_INIT_TIME As Long = 10000
@@ -200,7 +200,7 @@ Friend Class OptProgressWindowSmall
                 End If
             End If
         Catch ex As Exception
-
+            Globals.g_ProductContext.DebugLog.WriteText("OptProgressWindowSmall.UpdateWindow: " & ex.ToString())
         Finally
             If p_IncludeInterfaceStateChanges Then
                 Refresh()
