@@ -181,6 +181,7 @@ Public Class OptWatcherController
 
         Dim l_LastError As Integer
         Dim l_XLQuery As Integer
+        Dim l_TimersStopped As Boolean
 
         Try
             l_XLQuery = OptSharedXLWatcherUtils.WatcherXLChannel_ConstraintSolverQuery
@@ -194,6 +195,7 @@ Public Class OptWatcherController
 
 
                 ProgressWindows_Stoptimers()
+                l_TimersStopped = True
 
                 ' -2 means cancel and stays unless the user answers yes. Any negative value marks
                 ' the query as answered.
@@ -209,12 +211,14 @@ Public Class OptWatcherController
                 If g_ProductContext.DisplayAppYesNoQuery(l_Message) Then l_LastError = -1 '"yes"
 
                 ProgressWindows_Resumetimers()
+                l_TimersStopped = False
 
             End If
         Catch ex As Exception
             ' A failure counts as yes. If reading the channel itself throws, the yes is still
             ' written back below.
             l_LastError = -1 ' yes
+            If l_TimersStopped Then ProgressWindows_Resumetimers()
         Finally
             ' The compact window is made topmost again in Finally, so an exception during the
             ' query cannot leave it lowered.
@@ -235,6 +239,7 @@ Public Class OptWatcherController
 
     Private Sub CheckForXLRequestToAskUserWhetherToRunWithPotentiallyInconsistentConstraintsAndProcessTheRequest() Handles m_Watcher.CheckForXLRequestToAskUserWhetherToRunWithPotentiallyInconsistentConstraintsAndProcessTheRequest
         Dim l_LastError As Integer
+        Dim l_TimersStopped As Boolean
         Try
             'check for request to ask the user whether to run anyway with potentially inconsistent constraints
             If OptSharedXLWatcherUtils.WatcherXLChannel_InconsistentConstraintsQuery > 0 Then
@@ -246,15 +251,18 @@ Public Class OptWatcherController
                 ' The watcher timer is stopped while the modal query is shown and resumed after
                 ' the answer.
                 ProgressWindows_Stoptimers()
+                l_TimersStopped = True
 
                 If g_ProductContext.DisplayAppYesNoQuery(Main.OptUtilsGeneral.GetOptimizerLocalizedString(g_ProductContext, "S5201_Message_ConstraintsProbablyCannotBeMet")) Then l_LastError = -1 Else l_LastError = -2
 
                 ProgressWindows_Resumetimers()
+                l_TimersStopped = False
 
             End If
 
         Catch ex As Exception
             l_LastError = -1 '"yes"
+            If l_TimersStopped Then ProgressWindows_Resumetimers()
         End Try
 
         'Only set if it is a yes or cancel.
@@ -334,6 +342,7 @@ Public Class OptWatcherController
         ' The lock is held for the whole confirmation dialog and is released at the end of this
         ' method on both branches.
         EvLib.EvPopLock(g_ProductContext, m_Configuration.PopHandle)
+        Try
 
         If l_ProgressMode = OptimizationProgressMode.StopPending Then
             'nothing
@@ -401,7 +410,9 @@ Public Class OptWatcherController
             End If
         End If
 
-        EvLib.EvPopUnlock(g_ProductContext, m_Configuration.PopHandle)
+        Finally
+            EvLib.EvPopUnlock(g_ProductContext, m_Configuration.PopHandle)
+        End Try
 
     End Sub
 
