@@ -458,6 +458,7 @@ Partial Public Class DefineCopulaDialog
             End If
             If m_CopulaType = CopulaType.t Then
                 DXSpinEditStdParameter.Properties.Increment = 1
+                DXSpinEditStdParameter.Properties.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.Numeric
                 DXSpinEditStdParameter.Properties.Mask.EditMask = "d"
                 ' Writes the rounded parameter back so the spin edit shows the integer
                 ' actually used.
