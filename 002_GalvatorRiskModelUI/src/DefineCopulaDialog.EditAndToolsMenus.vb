@@ -404,15 +404,16 @@ GetNumRowsToAdd:
 
             If uncorrelatedInputs IsNot Nothing Then
                 Dim selectIdx As Integer
-                ' Removal and merge both act on the currently selected instance.
-                Dim selected As CorrelationAttachmentInstance = GetSelectedInstance(False, selectIdx)
+                ' Each input is removed from its own instance. The merge goes to the instance of the
+                ' replaced inputs, or to the currently selected instance when slots are filled.
+                Dim selected As CorrelationAttachmentInstance = If(selectedInputs.Count > 0, selectedInputs(0).Instance, GetSelectedInstance(False, selectIdx))
 
                 ' The old inputs are removed only after replacements were picked, so a cancel
                 ' leaves them in place.
                 If selectedInputs.Count > 0 Then
                     Dim currInput As CorrelationAttachmentInput
                     For Each currInput In selectedInputs
-                        selected.AttachedInputs.Remove(currInput)
+                        currInput.Instance.AttachedInputs.Remove(currInput)
                     Next
                 End If
                 selected.MergeNewAttachments(uncorrelatedInputs)
