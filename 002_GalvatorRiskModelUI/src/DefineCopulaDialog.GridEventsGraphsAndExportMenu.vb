@@ -200,7 +200,7 @@ Partial Public Class DefineCopulaDialog
         Dim nDragOverGridEventArgs As DevExpress.XtraGrid.Views.Grid.DragOverGridEventArgs = DevExpress.XtraGrid.Views.Grid.DragOverGridEventArgs.GetDragOverGridEventArgs(e)
         'logic that makes sense with gridcolumns also makes sense with droppable variable
 
-        e.InsertType = CType(e.InsertType, DevExpress.Utils.DragDrop.InsertType)
+        e.InsertType = nDragOverGridEventArgs.InsertType
         ' The grid's computed indicator, action and cursor are copied so the drag looks like a
         ' normal row drag.
         e.InsertIndicatorLocation = nDragOverGridEventArgs.InsertIndicatorLocation
