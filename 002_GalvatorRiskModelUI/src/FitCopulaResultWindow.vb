@@ -163,11 +163,15 @@ Public Class FitCopulaResultWindow
             End Select
         End If
 
-        ' The master graph is disposed only once the close is going ahead, because a cancelled
+        ' The graphs are disposed only once the close is going ahead, because a cancelled
         ' close returns above.
         If m_MasterGraph IsNot Nothing Then
             m_MasterGraph.Dispose()
             m_MasterGraph = Nothing
+        End If
+        If m_DummyDiagonalGraph IsNot Nothing Then
+            m_DummyDiagonalGraph.Dispose()
+            m_DummyDiagonalGraph = Nothing
         End If
     End Sub
     Private Sub UpdateWindowAsync()
@@ -444,7 +448,7 @@ Public Class FitCopulaResultWindow
         If m_PreventEvents Then Return
         If e.ColumnIndex = 0 Then
             'RadioButton Selection
-            If Not CType(GridFits.Rows(e.RowIndex).Cells(0).Value, Boolean) Then
+            If CType(GridFits.Rows(e.RowIndex).Cells(0).Value, Boolean) Then
                 m_SelectedFit = DirectCast(GridFits.Rows(e.RowIndex).Tag, CopulaFitResult)
             Else
                 m_SelectedFit = Nothing
