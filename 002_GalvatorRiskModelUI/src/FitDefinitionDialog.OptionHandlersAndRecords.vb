@@ -259,10 +259,10 @@ Partial Public Class FitDefinitionDialog
                             End If
                         End If
 
-                        ' The first bin excludes its lower edge and later bins include it. With
-                        ' previous "0" and boundary "10", Index 1 gives "0 < X <= 10" and Index 2
-                        ' gives "0 <= X <= 10".
-                        Dim l_LessThan As String = If(Index = 1, " < ", " <= ")
+                        ' The first bin includes its lower edge and later bins exclude it. With
+                        ' previous "0" and boundary "10", Index 1 gives "0 <= X <= 10" and Index 2
+                        ' gives "0 < X <= 10".
+                        Dim l_LessThan As String = If(Index = 1, " <= ", " < ")
                         l_Description = l_PreviousText & l_LessThan & "X" & " <= " & l_BoundaryValueText
                     End If
                 End If
