@@ -207,9 +207,9 @@ Public Class FunctionSwapOutDialog
     Private Function Validate() As Boolean
         Dim Result As Boolean
 
-        ' Returns False when the percentile text fails the Manager's interactive check. OK and Set
-        ' as Defaults both depend on this.
-        If DXComboSwapWithoutRiskStaticPercentile.Visible AndAlso Not DXComboSwapWithoutRiskStaticPercentile.Manager.ValidateInteractive("") Then
+        ' Returns False when Percentile is chosen and the percentile text fails the Manager's
+        ' interactive check. OK and Set as Defaults both depend on this.
+        If DXComboSwapWithoutRiskStaticPercentile.Visible AndAlso DXComboSwapWithoutRiskStatic.SelectedIndex = StaticValueType.Percentile AndAlso Not DXComboSwapWithoutRiskStaticPercentile.Manager.ValidateInteractive("") Then
             Result = False
         Else
             Result = True
