@@ -606,8 +606,8 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
         If Not Me.PalComboVariationMaximum.Manager().ValidateInteractive() Then
             Return False
         End If
-        Dim l_MinValue As Double = Me.PalComboVariationMinimum.Manager().ReadDoubleFromControl()
-        Dim l_MaxValue As Double = Me.PalComboVariationMaximum.Manager().ReadDoubleFromControl()
+        Dim l_MinValue As Double = Me.PalComboVariationMinimum.Manager().ReadDoubleOrOADateFromControl()
+        Dim l_MaxValue As Double = Me.PalComboVariationMaximum.Manager().ReadDoubleOrOADateFromControl()
         ' The limit check uses the setup's own rule, so the dialog and the analysis setup apply
         ' the same threshold.
         If GoalSeekAnalysisSetup.LimitsTooClose(l_MinValue, l_MaxValue) Then
