@@ -86,7 +86,7 @@ Partial Public Class GraphingPreferencesDialog
         Me.DXLabelTrendOuterBandStatistic.Name = "DXLabelTrendOuterBandStatistic"
         Me.DXLabelTrendOuterBandStatistic.Size = New System.Drawing.Size(55, 13)
         Me.DXLabelTrendOuterBandStatistic.TabIndex = 120
-        Me.DXLabelTrendOuterBandStatistic.Text = "Outer Ba&nd"
+        Me.DXLabelTrendOuterBandStatistic.Text = "O&uter Band"
 
         'DXLabelTrendInnerBandStatistic
         Me.DXLabelTrendInnerBandStatistic.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.Horizontal
