@@ -495,7 +495,7 @@ Partial Public Class GraphingPreferencesDialog
             ' localized, so DefaultTabName must be the caption in the current UI language. The
             ' comparison is exact and case-sensitive. If no page matches, the tab the designer
             ' left selected stays selected.
-            If d_tab IsNot Nothing Then DXTabMain.SelectedTabPageIndex = d_tab.TabIndex
+            If d_tab IsNot Nothing Then DXTabMain.SelectedTabPage = d_tab
         End If
 
     End Sub
