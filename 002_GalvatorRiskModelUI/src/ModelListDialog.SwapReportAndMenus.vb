@@ -33,6 +33,7 @@ Partial Public Class ModelListDialog
 
         'Build list of grids to export.
         Dim reportGrids As New List(Of GridView)
+        Dim l_SavedFilters As New Dictionary(Of GridView, String)
         ' With no workbook named, the report covers every workbook. Otherwise each grid is
         ' restricted to the named workbook.
         If p_Workbook Is Nothing Then
@@ -80,7 +81,8 @@ Partial Public Class ModelListDialog
                         ' The Workbook filter is applied only when several workbooks are
                         ' scanned. With a single workbook, every row already belongs to it.
                         If Context.ModelScan.IsMultiWorkbookEnabled Then
-                            .ActiveFilterString = String.Format("[Workbook]='{0}'", l_Wb.Name)
+                            If Not l_SavedFilters.ContainsKey(l_GV) Then l_SavedFilters(l_GV) = .ActiveFilterString
+                            .ActiveFilterString = String.Format("[Workbook]='{0}'", l_Wb.Name.Replace("'", "''"))
                         End If
                         If .RowCount > 0 Then reportGrids.Add(l_GV)
                     End With
@@ -96,6 +98,9 @@ Partial Public Class ModelListDialog
 
         'Do report
         l_Report.GenerateGridReport(Me.Context, Me, reportGrids.ToArray)
+        For Each l_Pair In l_SavedFilters
+            l_Pair.Key.ActiveFilterString = l_Pair.Value
+        Next
 
     End Sub
 
@@ -393,10 +398,10 @@ Partial Public Class ModelListDialog
             Dim l_NoLines = If(SupportsIssuesView(DialogConfiguration.DisplayMode), Localizer.MiscText("NoIssuesFound"), Localizer.MiscText("IssuesViewNotSupported"))
 
             Dim l_BoxSize = e.Appearance.CalcTextSize(e.Cache, l_NoLines, e.Bounds.Width).ToSize
-            ' Integer centering: with bounds 400×200 and text 120×20, the box is drawn at
-            ' (140, 90).
-            Dim l_X = (e.Bounds.Width - l_BoxSize.Width) \ 2
-            Dim l_Y = (e.Bounds.Height - l_BoxSize.Height) \ 2
+            ' Integer centering: with bounds 400×200 at the origin and text 120×20, the box is
+            ' drawn at (140, 90).
+            Dim l_X = e.Bounds.X + (e.Bounds.Width - l_BoxSize.Width) \ 2
+            Dim l_Y = e.Bounds.Y + (e.Bounds.Height - l_BoxSize.Height) \ 2
 
             Dim l_Rect As New Rectangle(New Point(l_X, l_Y), l_BoxSize)
             e.Appearance.DrawString(e.Cache, l_NoLines, l_Rect)
