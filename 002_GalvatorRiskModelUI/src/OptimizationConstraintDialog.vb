@@ -666,8 +666,8 @@ Public Class OptimizationConstraintDialog
             End If
 
             If Not Double.IsNaN(lRightValue) Then
-                PalTextEditEFMinimumValue.Manager.WriteDoubleToControl(lRightValue * 0.90)
-                PalTextEditEFMaximumValue.Manager.WriteDoubleToControl(lRightValue * 1.10)
+                PalTextEditEFMinimumValue.Manager.WriteDoubleToControl(Math.Min(lRightValue * 0.90, lRightValue * 1.10))
+                PalTextEditEFMaximumValue.Manager.WriteDoubleToControl(Math.Max(lRightValue * 0.90, lRightValue * 1.10))
             End If
             m_EFValuesRequireUpdate = False
         End If
@@ -764,12 +764,23 @@ Public Class OptimizationConstraintDialog
 
     Private Sub DXButtonEditAdvancedOptions_ButtonClick(s As Object, e As EventArgs) Handles DXButtonEditAdvancedOptions.ButtonClick
         ' AdvancedOptionsClosed calls UpdateDialog, which rewrites the right value box from this
-        ' snapshot, so the current text is saved first.
-        m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
+        ' snapshot, so the current text is saved first when it is not the EF display text.
+        If PalEnumComboConstraintFormat.SelectedEnum <> OptimizerConstraintFormat.EfficientFrontier Then
+            m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
+        End If
 
         ' The advanced options dialog receives m_Constraint itself. GetDialogState later copies
         ' ConstraintType, Precision, EvaluationTime and the penalty formula from it.
         RaiseEvent DisplayAdvancedOptionsDialog(m_Constraint, PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier)
+    End Sub
+
+    Private Sub ExcelTextEditRightValue_TextChanged(s As Object, e As EventArgs) Handles ExcelTextEditRightValue.TextChanged
+        If m_PreventEvents Then Return
+
+        ' Keeps the saved right value in step with the box outside EF mode.
+        If PalEnumComboConstraintFormat.SelectedEnum <> OptimizerConstraintFormat.EfficientFrontier Then
+            m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
+        End If
     End Sub
 
     Private Sub PalEnumComboEFConstrainingValues_SelectedIndexChanged(s As Object, e As EventArgs) Handles PalEnumComboEFConstrainingValues.SelectedIndexChanged
@@ -962,7 +973,7 @@ Public Class OptimizationConstraintDialog
         'Table values
         If DXButtonEditEFTableValues.Enabled Then
             ' List mode needs at least one value.
-            If m_TempEFListedValues.Count = 0 Then
+            If m_TempEFListedValues Is Nothing OrElse m_TempEFListedValues.Count = 0 Then
                 CType(Context, WinFormsProductContext).DisplayFormError(Me, Context.ResourceString(LocalizedStringCategory.ErrorMessage, "RiskOptimizer_Message_EFInvalidTableValues"), DXButtonEditEFTableValues)
                 Return False
             End If
