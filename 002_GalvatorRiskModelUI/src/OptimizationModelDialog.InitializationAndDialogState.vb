@@ -155,8 +155,8 @@ Partial Public Class OptimizationModelDialog
             If p_OptimizationModel.Goal.CellToOptimize Is Nothing Then
                 'try picking up selected cell on workbook
                 Dim l_XLRange As Microsoft.Office.Interop.Excel.Range
-                l_XLRange = m_RiskContext.ExcelApplication.Selection
-                If (l_XLRange.Areas.Count = 1) AndAlso (l_XLRange.Cells.Count = 1) Then
+                l_XLRange = TryCast(m_RiskContext.ExcelApplication.Selection, Microsoft.Office.Interop.Excel.Range)
+                If (l_XLRange IsNot Nothing) AndAlso (l_XLRange.Areas.Count = 1) AndAlso (l_XLRange.Cells.Count = 1) Then
                     ExcelTextCellToOptimize.Manager.WriteRangeToControl(l_XLRange)
                 End If
             Else
