@@ -258,7 +258,7 @@ Partial Public Class OptimizationModelDialog : Inherits GalvatorDialog
         'Loop through the row indices. convert to group, order finding to find lowest characteristic 
         p_GroupIndices = New List(Of Integer)
         For cndx As Integer = 0 To selGroupRows.Count - 1
-            grlGlobalIndex = DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(selGroupRows(cndx))
+            grlGlobalIndex = DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(DXGridViewAdjustableCells.GetDataRowHandleByGroupRowHandle(selGroupRows(cndx)))
             m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(grlGlobalIndex, groupIndex, rangeIndex)
             p_GroupIndices.Add(groupIndex)
         Next
@@ -286,7 +286,8 @@ Partial Public Class OptimizationModelDialog : Inherits GalvatorDialog
         Dim minimumRowIndex As Integer = selNonGroupRows.Min
 
         'Obtain group and range index. 
-        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(minimumRowIndex, p_GroupIndex, p_RangeIndex)
+        grlGlobalIndex = DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(minimumRowIndex)
+        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(grlGlobalIndex, p_GroupIndex, p_RangeIndex)
     End Sub
 
     'This set of functions computes the last adjsutable cell index. See the above function for 
@@ -304,7 +305,8 @@ Partial Public Class OptimizationModelDialog : Inherits GalvatorDialog
         Dim maximumRowIndex As Integer = selNonGroupRows.Max
 
         'Obtain group and range index. 
-        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(maximumRowIndex, p_GroupIndex, p_RangeIndex)
+        grlGlobalIndex = DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(maximumRowIndex)
+        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(grlGlobalIndex, p_GroupIndex, p_RangeIndex)
     End Sub
 
 
