@@ -435,8 +435,8 @@ End Sub
 ''' is selected when no groups remain.
 ''' </summary>
 Private Sub DeleteGroups(ByVal p_GroupIndices As List(Of Integer), p_UpdateDialog As Boolean)
-    For l_Index As Integer = 0 To p_GroupIndices.Count - 1
-        m_AdjustableCellGroups.Remove(p_GroupIndices(l_Index))
+    For Each l_GroupIndex As Integer In p_GroupIndices.OrderByDescending(Function(x) x)
+        m_AdjustableCellGroups.Remove(l_GroupIndex)
     Next
     If p_UpdateDialog Then
         UpdateDialog()
