@@ -219,12 +219,11 @@ Partial Public Class OptimizationModelDialog
 
     If m_RiskContext.DisplayFormYesNoQuery(Me, secondaryText) Then
 
-      ' Handles are walked from last to first so that, with an ascending selection, removing one
-      ' item does not shift the data source index of an item still to be removed. The grid is only
-      ' refreshed afterwards by UpdateDialog, so handle-to-index mapping stays stable during the
-      ' loop.
-      For Each rowHandle In selectedRows.Reverse
-        Dim itemIndex As Integer = DXGridViewConstraints.ViewRowHandleToDataSourceIndex(rowHandle)
+      ' Handles are mapped to data source indices first, and indices are removed from highest to
+      ' lowest so that removing one item does not shift the index of an item still to be removed.
+      ' The grid is only refreshed afterwards by UpdateDialog.
+      Dim itemIndices As Integer() = selectedRows.Select(Function(x) DXGridViewConstraints.ViewRowHandleToDataSourceIndex(x)).OrderByDescending(Function(x) x).ToArray
+      For Each itemIndex As Integer In itemIndices
         m_Constraints.Remove(itemIndex)
       Next
 
