@@ -276,7 +276,7 @@ Public Class PercentileDefaultsDialog
                 m_TmpPercentiles.RemoveAt(m_TmpPercentiles.Count - 1)
             Else
                 ' We need to work backwards through the selection to preserve indices.
-                For Each l_rowHandle In .GetSelectedRows.Reverse
+                For Each l_rowHandle In .GetSelectedRows.OrderByDescending(Function(h) DXGridViewPercentiles.GetDataSourceRowIndex(h))
                     ' We don't want to allow the number of percentiles to go below 3
                     ' even if we are selecting and deleting multiple rows.
                     If m_TmpPercentiles.Count <= 3 Then
