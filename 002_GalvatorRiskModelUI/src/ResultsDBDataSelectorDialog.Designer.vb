@@ -224,7 +224,7 @@ Partial Class ResultsDBDataSelectorDialog
         Me.DXDropDownButtonSettings.Name = "DXDropDownButtonSettings"
         Me.DXDropDownButtonSettings.Size = New System.Drawing.Size(67, 30)
         Me.DXDropDownButtonSettings.TabIndex = 31
-        Me.DXDropDownButtonSettings.Text = "Simulation"
+        Me.DXDropDownButtonSettings.Text = "Settings"
         '
         'ResultsDBDataSelectorDialog
         '
