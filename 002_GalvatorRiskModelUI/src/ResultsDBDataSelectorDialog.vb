@@ -273,6 +273,7 @@ Public Class ResultsDBDataSelectorDialog
             End If
 
             ' Always add this event handler
+            RemoveHandler gridView.PopupMenuShowing, AddressOf Me.GridView_PopupMenuShowing
             AddHandler gridView.PopupMenuShowing, AddressOf Me.GridView_PopupMenuShowing
 
             ' Configure the underlying data source
@@ -795,10 +796,10 @@ Public Class ResultsDBDataSelectorDialog
                         ' In ascending order, a "Statistical" category compares before any other
                         ' category; the result is flipped for descending. Other categories compare
                         ' ordinally, ignoring case.
-                        If category1 = "Statistical" Then
+                        If category1 = "Statistical" AndAlso category2 <> "Statistical" Then
                             e.Result = If(e.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, 1, -1)
                             e.Handled = True ' do not perform default sorting
-                        ElseIf category2 = "Statistical" Then
+                        ElseIf category2 = "Statistical" AndAlso category1 <> "Statistical" Then
                             e.Result = If(e.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, -1, 1)
                             e.Handled = True ' do not perform default sorting
                         Else
