@@ -78,7 +78,7 @@ Public Class ResultsDBExportDialog : Inherits GalvatorDialog : Implements IResul
     Public Sub GetDialogState(ByRef p_ExportResultsSettings As ResultsDBModel.ExportResultsSettings) Implements IResultsDBExportDialog.GetDialogState
 
         With p_ExportResultsSettings
-            .FileLocation = PalFileSelectorSaveTo.Text
+            .FileLocation = PalFileSelectorSaveTo.Text.Trim
             .FileType = (DirectCast(PalComboEditFileType.SelectedItem, ResultsDBModel.FileTypeItem)).Value
         End With
 
@@ -121,6 +121,11 @@ Public Class ResultsDBExportDialog : Inherits GalvatorDialog : Implements IResul
 
             ' 2) Check if the file NAME is valid.
             Dim fileName As String = Path.GetFileName(fileLocation)
+
+            If String.IsNullOrEmpty(fileName) Then
+                Context.DisplayFormMessage(Me, Localizer.Message("InvalidFolder"))
+                Return False
+            End If
 
             If Not String.IsNullOrEmpty(fileName) Then
                 Dim extension As String = Path.GetExtension(fileName)
