@@ -297,7 +297,7 @@ Public Class SimulationNamesDialog
         With Me.DXGridViewSimNames
 
             If .IsNewItemRow(.FocusedRowHandle) Then
-                Me.m_SimulationNames.RemoveAt(Me.m_SimulationNames.Count - 1)
+                Call .CancelUpdateCurrentRow()
             Else
                 ' Want to delete in reverse order, starting with the last selected row
                 For Each l_GridRowIndex In .GetSelectedRows().Reverse()
