@@ -458,7 +458,6 @@ Partial Public Class TSFittingSetupDialog
 #Region "UI Events"
     Protected Overrides Sub OnOKClick(sender As Object, e As EventArgs)
         MyBase.OnOKClick(sender, e)
-        MyBase.OnOKClick(sender, e)
 
         Dim lErrorMessage As String = Nothing
         Dim lStationarityMessage As String = Nothing
