@@ -214,6 +214,8 @@ Partial Public Class WhatIfAnalysisSearchRangesDialog
 
             RaiseEvent DisplayExcelRangeSelector(l_SelectorParams, l_Range)
         Catch ex As Exception
+            Context.DebugLog.WriteText("Range search selector: " & ex.Message)
+            Context.DisplayFormError(Me, ex.Message)
 
         End Try
     End Sub
