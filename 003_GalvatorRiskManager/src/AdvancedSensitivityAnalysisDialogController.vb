@@ -25,6 +25,11 @@ Friend Class AdvancedSensitivityAnalysisDialogController
     Private m_BaseValuesCache As Dictionary(Of Tuple(Of String, Integer), Double)
 
     ''' <summary>
+    ''' Holds the number formatter resolved with each entry of m_BaseValuesCache, under the same key.
+    ''' </summary>
+    Private m_NumberFormattersCache As Dictionary(Of Tuple(Of String, Integer), DistributionNumberFormatter)
+
+    ''' <summary>
     ''' Private constructor - clients must call the static Display() method to create
     ''' and display a new instance.
     ''' </summary>
@@ -32,6 +37,7 @@ Friend Class AdvancedSensitivityAnalysisDialogController
         MyBase.New(p_Dialog)
         m_View = p_Dialog
         m_BaseValuesCache = New Dictionary(Of Tuple(Of String, Integer), Double)()
+        m_NumberFormattersCache = New Dictionary(Of Tuple(Of String, Integer), DistributionNumberFormatter)()
     End Sub
 
     ''' <summary>
@@ -107,14 +113,15 @@ Friend Class AdvancedSensitivityAnalysisDialogController
                         Dim value As Double
                         If m_BaseValuesCache.TryGetValue(cacheKey, value) Then
                             input.ResolvedBaseValue = value
+                            input.NumberFormatter = m_NumberFormattersCache(cacheKey)
                         Else
                             ' This row/distribution's base value has not been calculated before. Calculate and store it.
                             If group.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.CellBasedInput Then
                                 ' If it is a template cell, its base value is read from the cell.
                                 input.ResolvedBaseValue = BaseValueForCell(input.Cell)
 
-                                ' On a cache hit only the value is copied. The number
-                                ' formatter is set only on the path that computes the value.
+                                ' The number formatter is cached with the value, so a cache
+                                ' hit gets it as well.
                                 input.NumberFormatter = NumberFormatterForCell(input.Cell)
                             Else
                                 ' For a distributon, its base value is calculated from the distribution function.
@@ -123,6 +130,7 @@ Friend Class AdvancedSensitivityAnalysisDialogController
                             ' NaN results are cached too, so a cell or formula that failed is
                             ' not retried while this dialog is open.
                             m_BaseValuesCache(cacheKey) = input.ResolvedBaseValue
+                            m_NumberFormattersCache(cacheKey) = input.NumberFormatter
                         End If
                     End If
                 Next
