@@ -1828,7 +1828,9 @@ AddPhase:
 
 			UpdateWindowInternal(UpdateWindowMode.Full, False)
 
-		Catch
+		Catch ex As Exception
+
+			g_Context.DisplayAppException(ex, "Unable to reset settings to defaults.", False)
 
 		End Try
 
