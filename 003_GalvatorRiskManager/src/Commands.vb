@@ -202,7 +202,7 @@ Friend Class WelcomeScreenContentNotification
         ' The first call always checks, because m_LastCheckTime starts at 0. After that, the
         ' web check runs at most once per 86,400,000 ms (24 × 60 × 60 × 1000), measured by the
         ' milliseconds-since-boot tick count.
-        If now < m_LastCheckTime + MINIMUM_RECHECK_TIME And m_LastCheckTime <> 0 Then Return False
+        If (CLng(now) - m_LastCheckTime + 4294967296L) Mod 4294967296L < MINIMUM_RECHECK_TIME And m_LastCheckTime <> 0 Then Return False
         m_LastCheckTime = now
 
         ' The fetch is asynchronous, so its result arrives later through
