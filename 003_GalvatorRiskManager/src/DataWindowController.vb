@@ -137,10 +137,11 @@ Friend Class DataWindowController
 
         End With
 
-        ' NumGridRows also counts the general rows (name and function), so this caps the
-        ' focused iteration at the last grid row rather than the last iteration. For example,
-        ' 500 iterations plus 2 general rows give 502 rows and a highest allowed value of 501.
-        m_View.FocusedIteration = Math.Min(m_View.FocusedIteration, m_View.WindowConfiguration.NumGridRows - 1)
+        ' NumGridRows also counts the general rows (name and function), so those are taken
+        ' off to cap the focused iteration at the last iteration. For example, 500 iterations
+        ' plus 2 general rows give 502 rows and a highest allowed value of 499.
+        m_View.FocusedIteration = Math.Max(0, Math.Min(m_View.FocusedIteration,
+                                                       m_View.WindowConfiguration.NumGridRows - m_View.WindowConfiguration.GeneralGroupFields.Count - 1))
 
         m_View.UpdateWindowState()
 
