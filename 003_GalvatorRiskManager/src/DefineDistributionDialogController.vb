@@ -941,7 +941,8 @@ Partial Friend Class DefineDistributionDialogController
         Try
             ' Takes the first input of the picked cell. The validation callback has already
             ' confirmed that the cell has one and that it can be edited.
-            Dim newLocalFunction As String = (New Main.ModelFormula(g_Context, m_Cell, XLRange.GetFormulaXLocal(g_Context, p_Range))).Inputs(0).LocalFunction
+            Dim thisCallFormula = FormulaUtil.GetExternallyQualifiedFormula(m_Cell, p_Range, XLRange.GetFormulaXLocal(g_Context, p_Range), True)
+            Dim newLocalFunction As String = (New Main.ModelFormula(g_Context, m_Cell, thisCallFormula)).Inputs(0).LocalFunction
             ModifyFormulaSegment(newLocalFunction, m_FormulaSelection.FormulaSegment)
             UpdateDialog(UpdateDialogMode.Full)
         Catch ex As Exception
@@ -1092,6 +1093,10 @@ Partial Friend Class DefineDistributionDialogController
             ' Clearing the stored graph and the manager makes the next update build a default
             ' graph and store it again.
             inputRecord.SetGraphSerializationString(Nothing, False)
+            If m_GraphManager IsNot Nothing Then
+                m_GraphControl.Graph = Nothing
+                m_GraphManager.Dispose()
+            End If
             m_GraphManager = Nothing
             UpdateDialog(UpdateDialogMode.Full)
         Catch ex As Exception
