@@ -132,6 +132,7 @@ Friend Class DefineTSDialogController
         ' fails to parse or has none leaves the dialog in create mode.
         Dim l_RS = l_OriginalFormula.RiskFunctions.FirstOrDefault(Function(func As ParsedExcelFormula.RiskFunction) func.Token.Types.HasFlag(ParsedExcelFormula.Token.TokenTypes.RiskTimeSeriesFunction))
         If l_RS Is Nothing Then
+            l_OriginalFormula.Dispose()
             Return
         End If
         m_CurrentDefinition = TSDefinition.DefinitionFromFormula(g_Context, p_SourceCell, l_RS)
