@@ -671,6 +671,7 @@ Public Class ExcelInterface
 		End If
 
 		m_PreventRecursion = True
+		Try
 
 		'--- Determine and set the status bar message (if any)  
 		Dim statusBarText As String = ModelCommands.CheckFunctionErrorsInCell(p_Cell)
@@ -685,7 +686,9 @@ Public Class ExcelInterface
 			m_ExcelStatusChanged = False
 		End If
 
-		m_PreventRecursion = False
+		Finally
+			m_PreventRecursion = False
+		End Try
 	End Sub
 #End Region
 
