@@ -32,11 +32,13 @@ Friend Class FileIO
             Try
                 p_RiskWB.ScanForFitDefinitions()
             Catch ex As Exception
+                g_DebugLog.WriteText("Error: " & p_RiskWB.Workbook.Name & " - " & ex.Message, False)
             End Try
 
             Try
                 p_RiskWB.ReadSerializationRecordsFromWorkbook()
             Catch ex As Exception
+                g_DebugLog.WriteText("Error: " & p_RiskWB.Workbook.Name & " - " & ex.Message, False)
             End Try
 
             Try
