@@ -96,9 +96,10 @@ Partial Class FitManagerDialogController
                 DistributionFitting.PerformFitInteractively(m_ActionFitDefinition, False, Nothing)
 
             Case DialogResult.CreateNewFit
-                ' The active sheet must be a worksheet, because the CType cast fails for any
-                ' other sheet type.
-                XLRange.SetAsSelection(CType(g_ExcelApplication.ActiveWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet).Range("A1"), False)
+                ' A1 is selected only when the active sheet is a worksheet; other sheet types
+                ' keep their current selection.
+                Dim _ActiveWS = TryCast(g_ExcelApplication.ActiveWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
+                If _ActiveWS IsNot Nothing Then XLRange.SetAsSelection(_ActiveWS.Range("A1"), False)
 
                 ' Set up a callback to perform the fit on the selected range.
                 Dim _PerformFitFromRange =
