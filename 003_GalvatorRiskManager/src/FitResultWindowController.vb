@@ -535,7 +535,9 @@ Friend Class FitResultWindowController
         '-----------------------------------------------------------------------
         ' Re-fit the data
         '-----------------------------------------------------------------------
-        Galvator.Risk.Manager.DistributionFitting.PerformFitInteractively(definition, False, Nothing)
+        If Not definition Is Nothing Then
+            Galvator.Risk.Manager.DistributionFitting.PerformFitInteractively(definition, False, Nothing)
+        End If
     End Sub
 
     Private Sub View_ActiveViewChanged(ByVal p_NewMode As FitResultWindowView) _
