@@ -152,16 +152,16 @@ Public Class Interop
        End Sub
 
        Public Function UnprotectSheet(p_WorkbookName As String, p_WorksheetName As String) As Boolean
-           ' Any exception is caught here and the result is True.
+           ' Any exception is caught here and the result is False.
            Try
                Return g_Context.ProtectedSheetManager.UnprotectSheetByName(p_WorkbookName, p_WorksheetName)
            Catch ex As Exception
-               Return True
+               Return False
            End Try
        End Function
 
        Public Function UnprotectWorkbook(p_WorkbookName As String) As Boolean
-           ' Any exception is caught here and the result is True.
+           ' Any exception is caught here and the result is True: an unprotected workbook throws.
            Try
                Return g_Context.ProtectedWorkbookManager.UnprotectWorkbookByName(p_WorkbookName)
            Catch ex As Exception
