@@ -79,7 +79,7 @@ Public Class InsertFunctionCommands
 
             ' Telemetry is recorded only for a confirmed insert.
             If success Then
-                g_Context.Telemetry.RecordEvent_InsertFunction_Add(DT.Core.StringUtil.RemoveTrailingString(p_FunctionName, "Risk"))
+                g_Context.Telemetry.RecordEvent_InsertFunction_Add(DT.Core.StringUtil.RemoveLeadingString(p_FunctionName, "Risk"))
             End If
             Insert = success
         Finally
