@@ -412,6 +412,11 @@ Public Class ModelCommands
 
       End If ' Performing scan of outputs.
 
+    Catch
+      If restorePrevSheetProtectionOption Then
+        g_Context.ProtectedSheetManager.RestoreSheetProtection(False)
+      End If
+      Throw
     Finally
       ' Restores the busy interface even when the scan or the checks throw, before any dialog is
       ' shown.
