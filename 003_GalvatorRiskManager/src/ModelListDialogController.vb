@@ -81,14 +81,20 @@ Friend Class ModelListDialogController
                 ' SelectExcelRange from moving the Excel selection while the hidden dialog
                 ' builds its tables.
                 Dim l_Controller As New ModelListDialogController(l_Form) With {.m_ReportInProgress = True}
-                ' With False for the scan flag, a model scan runs only if none exists yet.
-                l_Controller.UpdateDialog(False, False, False)
-                ' DisplayDialog is never called on this path. So no interface state is saved,
-                ' no SRA sheets are unprotected and no Shown handler is attached.
-                l_Controller.m_View.GenerateSwapReport(p_Report, p_ReportTypes, p_Workbook)
-                ' The form is never shown. Close with Ignore only ends the controller before
-                ' the Using block disposes the form.
-                l_Controller.Close(DialogResult.Ignore)
+                Try
+                    ' With False for the scan flag, a model scan runs only if none exists yet.
+                    l_Controller.UpdateDialog(False, False, False)
+                    ' DisplayDialog is never called on this path. So no interface state is saved,
+                    ' no SRA sheets are unprotected and no Shown handler is attached.
+                    l_Controller.m_View.GenerateSwapReport(p_Report, p_ReportTypes, p_Workbook)
+                    ' The form is never shown. Close with Ignore only ends the controller before
+                    ' the Using block disposes the form.
+                    l_Controller.Close(DialogResult.Ignore)
+                Finally
+                    If (l_Controller.m_AllowCheckingFuntionErrorsInCell) Then
+                        g_ExcelInterface.StartCheckingFunctionErrorsInCell()
+                    End If
+                End Try
             End Using
         Catch ex As Exception
             g_Context.DisplayAppException(ex, g_Context.CommonString(CommonString.UnableToGenerateReport))
@@ -912,6 +918,7 @@ Friend Class ModelListDialogController
 
                 CloseTemporarily(
                 Sub()
+                    Dim l_LocalFormula As String = Nothing
                     Try
                         l_Cell.Activate()
                         Dim l_SimpleFunction As String = l_ModelStatFunction.LocalFunction
@@ -919,7 +926,7 @@ Friend Class ModelListDialogController
                         ' formula's leading character, so the Function Wizard opens on that
                         ' call alone. For example, =1+F(A1) with function F(A1) becomes
                         ' =F(A1). The full formula is rebuilt afterwards.
-                        Dim l_LocalFormula As String = XLRange.GetFormulaXLocal(g_Context, l_Cell)
+                        l_LocalFormula = XLRange.GetFormulaXLocal(g_Context, l_Cell)
 
                         Dim l_LeadingChar As Char = l_LocalFormula.FirstOrDefault()
                         XLRange.SetFormulaXLocal(g_Context, l_Cell, StringUtil.AddLeadingString(l_SimpleFunction,
@@ -945,6 +952,7 @@ Friend Class ModelListDialogController
                                 l_LocalFormula, l_FxResult)
 
                             XLRange.SetFormulaXLocal(g_Context, l_Cell, l_NewLocalFormula)
+                            l_LocalFormula = Nothing
                             If (Not g_Context.ModelScan.IsReadOnly) Then
                                 g_Context.ModelScan.UpdateModelByCell(l_Cell, False, False, True, 0, 0, l_Index)
                             End If
@@ -956,6 +964,9 @@ Friend Class ModelListDialogController
                         End If
 
                     Catch ex As Exception
+                        If l_LocalFormula IsNot Nothing Then
+                            XLRange.SetFormulaXLocal(g_Context, l_Cell, l_LocalFormula)
+                        End If
                         g_Context.DisplayAppException(ex, "Unable to edit statistic function.")
 
                     Finally
