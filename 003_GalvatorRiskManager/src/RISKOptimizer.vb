@@ -326,10 +326,14 @@ Public Class RISKOptimizer
     Private Sub DeleteOutputBox(ByVal wb As Microsoft.Office.Interop.Excel.Workbook)
         Dim ws As Microsoft.Office.Interop.Excel.Worksheet = Nothing
         On Error Resume Next
-        Dim tb As Object = ws.TextBoxes("roOutput")
-        If tb IsNot Nothing Then tb.Delete()
-        Dim linee As Object = ws.Lines("roArrow")
-        If linee IsNot Nothing Then linee.Delete()
+        For Each ws In wb.Worksheets
+            Dim tb As Object = Nothing
+            tb = ws.TextBoxes("roOutput")
+            If tb IsNot Nothing Then tb.Delete()
+            Dim linee As Object = Nothing
+            linee = ws.Lines("roArrow")
+            If linee IsNot Nothing Then linee.Delete()
+        Next
         On Error GoTo 0
     End Sub
 
