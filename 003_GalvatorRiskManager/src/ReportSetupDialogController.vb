@@ -30,7 +30,7 @@ Friend Class ReportSetupDialogController
     Public Shared Function DisplayForOptions(ByVal p_ReportSetup As ReportSetup,
                                              ByVal p_Parent As Form,
                                              ByVal p_SimulationResults As SimulationResults,
-                                             ByVal p_ExcelSelectedRange As String) As Boolean
+                                             ByRef p_ExcelSelectedRange As String) As Boolean
         ' No settings are loaded or saved here, so the caller owns persistence of
         ' p_ReportSetup.
         Using dialog As New ReportsSetupDialog(p_SimulationResults, Globals.g_Context, True)
@@ -62,7 +62,7 @@ Friend Class ReportSetupDialogController
     End Function
 
     ' ***************************************************************************************************************
-    Private Function DisplayDialog(ByVal p_settings As ReportSetup, ByVal p_Parent As Form, ByVal p_ExcelSelectedRange As String) As Boolean
+    Private Function DisplayDialog(ByVal p_settings As ReportSetup, ByVal p_Parent As Form, ByRef p_ExcelSelectedRange As String) As Boolean
 
         ' JIRA Bug 1027 - to ensure settings not to display scatter plots are used
         If Not m_View.DialogConfiguration.SupportsScatterPlots() Then
