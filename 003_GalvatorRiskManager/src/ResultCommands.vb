@@ -647,7 +647,8 @@ Public Class ResultCommands
 
             ' Allocate space for the string builder. Allow an average of 10 chars per 
             ' column, times number of rows and columns.
-            Dim sb As New System.Text.StringBuilder(10 * (numRows + numGeneralGroupRows) * numColumns)
+            Dim sbCapacity As Long = 10L * (numRows + numGeneralGroupRows) * numColumns
+            Dim sb As New System.Text.StringBuilder(If(sbCapacity <= Integer.MaxValue, CInt(sbCapacity), 0))
 
             ' Headers - name and description within rows
             If p_IncludeHeaders Then
