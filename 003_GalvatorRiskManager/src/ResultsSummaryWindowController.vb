@@ -59,6 +59,7 @@ Friend Class ResultsSummaryWindowController
 
       ' This window exists only to produce the report, so it is created without position memory.
       Dim controller As New ResultsSummaryWindowController(p_UsePositionMemory:=False)
+      Try
       ' Set before UpdateWindow so focus changes raised while the grid fills do not select
       ' worksheet cells.
       controller.m_ReportInProgress = True
@@ -66,7 +67,9 @@ Friend Class ResultsSummaryWindowController
 
       controller.m_View.GenerateSwapReport(p_Report, p_ReportTypes, p_Workbook)
 
-      controller.CloseWindow()
+      Finally
+        controller.CloseWindow()
+      End Try
 
     Catch ex As Exception
       ' Failures are shown to the user here rather than passed back to the caller.
