@@ -14,6 +14,7 @@ Public Class RiskAdvTools
     Private m_FeatureAvailable As Boolean
     Private m_RootCOMObject As Object
     Private m_RememberedExcelCalculation As Excel.XlCalculation
+    Private m_CalculationCaptured As Boolean
 
     Friend Sub New()
         UpdateStatus()
@@ -141,16 +142,20 @@ Public Class RiskAdvTools
     End Sub
 
     ''' <summary>
-    ''' Only the authorization check can throw from here. Errors in the remaining steps are ignored.
+    ''' Errors from the authorization check, from stopping result browsing and from loading the module
+    ''' are passed to the caller.
     ''' The calculation mode is captured after loading, just before the analysis may change it.
     ''' </summary>
     Public Sub PrepareForAdvToolsAnalysis()
+        m_CalculationCaptured = False
         CheckAdvancedAnalysesAuthorization()
         Try
             g_ExcelInterface.StopBrowsingResults(False)
             LoadAdvTools()
             m_RememberedExcelCalculation = g_ExcelApplication.Calculation
+            m_CalculationCaptured = True
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -158,7 +163,7 @@ Public Class RiskAdvTools
         Try
             ' Writes the calculation mode back only when it differs from the one captured before
             ' the analysis.
-            If g_ExcelApplication.Calculation <> m_RememberedExcelCalculation Then
+            If m_CalculationCaptured AndAlso g_ExcelApplication.Calculation <> m_RememberedExcelCalculation Then
                 g_ExcelApplication.Calculation = m_RememberedExcelCalculation
             End If
             ' Runs after every analysis, including failed ones, because the caller's Finally block
