@@ -87,6 +87,8 @@ Public Class RiskApplication
 
             g_ExcelApplication = CType(p_AddinWorkbook, Excel.Workbook).Application
             l_ExcelEnableEvents = g_ExcelApplication.EnableEvents
+            l_ExcelMultiThreadedState = g_ExcelApplication.MultiThreadedCalculation.Enabled
+            l_ExcelDisplayAlerts = g_ExcelApplication.DisplayAlerts
             ' With events off, opening the temporary workbook and the later setup steps do not
             ' raise Excel application events. The captured value is put back both at the end
             ' of the Try and in the Catch.
@@ -95,7 +97,6 @@ Public Class RiskApplication
             'This is a guess: multi-threading causes the interop method calls that query hidden workbooks to return dummy values 
             '(Hidden and VBProjectLocked both return True when they should be False).  Dunno how to better fix it.
             '14500
-            l_ExcelMultiThreadedState = g_ExcelApplication.MultiThreadedCalculation.Enabled
             g_ExcelApplication.MultiThreadedCalculation.Enabled = False
 
             'This must be done before any workbook manipulations take place.
@@ -107,7 +108,6 @@ Public Class RiskApplication
                 m_TemporaryWorkbookCreatedAtStartup = CreateTemporaryStartupWorkbook(g_ExcelApplication, CType(p_AddinWorkbook, Microsoft.Office.Interop.Excel.Workbook).Path)
             End If
 
-            l_ExcelDisplayAlerts = g_ExcelApplication.DisplayAlerts
             g_ExcelApplication.DisplayAlerts = False
 
             g_DebugLog.WriteText("Creating RiskContext", True)
@@ -261,7 +261,7 @@ Public Class RiskApplication
 
         Dim l_ExcelDisplayAlerts = g_ExcelApplication.DisplayAlerts
         ' Alerts stay off through the full recalculation and workbook processing. The saved
-        ' value is put back only inside the inner branch below.
+        ' value is put back at the end of this callback.
         g_ExcelApplication.DisplayAlerts = False    '#13202
 
         g_ExcelApplication.CalculateFull()
@@ -338,6 +338,8 @@ Public Class RiskApplication
 
 
         End If
+        g_ExcelApplication.DisplayAlerts = l_ExcelDisplayAlerts
+        XLApplication.ClearStatusBar(g_ExcelApplication)
     End Sub
 
     ''' <summary>
