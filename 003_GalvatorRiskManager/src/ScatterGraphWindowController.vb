@@ -322,7 +322,7 @@ Friend Class ScatterGraphWindowController
 
         ' add allows if the data is of our custom type and not
         ' the source of the drag
-        If GetScatterWindowDragSource(e.Data) IsNot Me Then
+        If GetScatterWindowDragSource(e.Data) IsNot Nothing AndAlso GetScatterWindowDragSource(e.Data) IsNot Me Then
             ' Copy is offered only when the data comes from another scatter window and this
             ' window shows a single simulation; otherwise the effect is left unchanged and the
             ' drop is refused.
@@ -363,7 +363,7 @@ Friend Class ScatterGraphWindowController
             End If
 
             ' If we've added our limit then we stop (no need to record them all if we couldn't add it anyway)
-            If uniqueRefsToAdd.Count > numAdditionalAllowed Then Exit For
+            If uniqueRefsToAdd.Count >= numAdditionalAllowed Then Exit For
 
             ' Look for any duplicates
             If Not existingCurves.Any(Function(p) (p.X.ReferenceToSameInputOrOutput(potReference.X)) AndAlso (p.Y.ReferenceToSameInputOrOutput(potReference.Y))) Then
@@ -451,7 +451,7 @@ Friend Class ScatterGraphWindowController
         For Each potentialCurve As SimulatedResultReference In newModelRefs
 
             ' If we've added our limit then we stop (no need to record them all if we couldn't add it anyway)
-            If uniqueRefsToAdd.Count > numAdditionalAllowed Then Exit For
+            If uniqueRefsToAdd.Count >= numAdditionalAllowed Then Exit For
 
             ' Look for any duplicates
             Dim result As TwoDSimulatedResultReference = Nothing
