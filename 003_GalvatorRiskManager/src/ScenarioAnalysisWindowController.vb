@@ -68,9 +68,9 @@ Inherits SimResultWindowController
         MyBase.OnFormClosed()
 
         ' Settings are stored only when they differ from the defaults. If the user leaves the
-        ' defaults, s_ScenarioSettings stays Nothing and the next window builds new defaults.
-        If Not (m_View.ScenarioSettings.Equals(New ScenarioSettings(Globals.g_Context, False))) Then _
-            s_ScenarioSettings = m_View.ScenarioSettings
+        ' defaults, s_ScenarioSettings is set to Nothing and the next window builds new defaults.
+        s_ScenarioSettings = If(m_View.ScenarioSettings.Equals(New ScenarioSettings(Globals.g_Context, False)),
+                                Nothing, m_View.ScenarioSettings)
         s_ShowScatterPlotMatrix = m_View.ShowScatterPlotMatrix
         s_SelectedScenario = m_View.SelectedScenario
 
@@ -301,7 +301,7 @@ Inherits SimResultWindowController
     End Sub
 
     Private Sub FocusedOutputChanged(ByVal p_SimResultRef As SimulatedResultReference) Handles m_View.FocusedOutputChanged
-        If m_View.FocusedInput.Equals(p_SimResultRef) Then Exit Sub
+        If m_View.FocusedOutput.Equals(p_SimResultRef) Then Exit Sub
 
         m_View.FocusedOutput = p_SimResultRef
         ' This keeps the focused input on the same simulation as the focused output.
