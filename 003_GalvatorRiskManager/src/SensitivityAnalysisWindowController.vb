@@ -82,6 +82,8 @@ Class SensitivityAnalysisWindowController
 		' kept.
 		If Not m_View.SensitivitySettings.Equals(defaultSensitivitySettings) Then
 			s_SensitivitySettings = m_View.SensitivitySettings
+		Else
+			s_SensitivitySettings = Nothing
 		End If
 
 		s_ShowScatterPlotMatrix = m_View.ShowScatterPlotMatrix
@@ -323,7 +325,7 @@ Class SensitivityAnalysisWindowController
 	End Sub
 
 	Private Sub FocusedOutputChanged(p_SimResultRef As SimulatedResultReference) Handles m_View.FocusedOutputChanged
-		If Not m_View.FocusedInput.Equals(p_SimResultRef) Then
+		If Not m_View.FocusedOutput.Equals(p_SimResultRef) Then
 			m_View.FocusedOutput = p_SimResultRef
 
 			' Scatter graphs need to be of the same sim
