@@ -53,6 +53,7 @@ Friend MustInherit Class SimRunner
 
         'Set up telemetry custom properties (derived classes may add to this)
         Me.m_TelemetryCustomData = New Dictionary(Of String, String)
+        m_OriginalEnableEvents = g_ExcelApplication.EnableEvents
 
         Try
             'Conditionally display about dialog
