@@ -189,8 +189,11 @@ Imports Galvator.Risk.Optimization
         CheckLicensingRestrictionsBeforeCallingSetupSim()
 
         m_Runner = New SimulationRunner(g_Context.SimulationSettings)
-        m_Runner.Start()
-        m_Runner = Nothing
+        Try
+            m_Runner.Start()
+        Finally
+            m_Runner = Nothing
+        End Try
 
     End Sub
 
