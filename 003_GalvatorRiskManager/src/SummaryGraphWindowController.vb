@@ -203,7 +203,7 @@ Friend Class SummaryGraphWindowController
             For Each simResultReference As SimulatedResultReference In m_SimResultReferences
                 ' The filter indicator turns on when any output has at least one filtered
                 ' value; the loop stops at the first one.
-                If g_Simulation.Results.SimulatedResult(simResultReference, If(m_SimIndex = -1, 0, -1)).Statistics.NumFilteredValues > 0 Then
+                If g_Simulation.Results.SimulatedResult(simResultReference, If(m_SimIndex = -1, 0, m_SimIndex)).Statistics.NumFilteredValues > 0 Then
                     filterActive = True
                     Exit For
                 End If
@@ -322,6 +322,7 @@ Friend Class SummaryGraphWindowController
         Try
             ActiveGraphManager.Graph.ShowOptionsDialog()
         Catch ex As Exception
+            g_Context.DisplayAppException(ex, "Graph options failed.", False)
         End Try
     End Sub
 
