@@ -204,13 +204,10 @@ Friend Class WhatIfAnalysisRunner
             'Failed to setup the simulation
             g_DebugLog.WriteText("Exception " & ex.Message & " Preparing to Run Simulation.")
             'in case there was a window shown during setup, we need to close it down
-            If ex.GetType Is GetType(OperationCanceledException) AndAlso Dtools.CleanupSim8 = 0 Then
-                ' This is reached only for an exact OperationCanceledException, because
-                ' derived types fail the GetType test, and only when CleanupSim8 returns 0.
-                ' CleanupSim8 is called only for that cancellation. Any other exception is
-                ' logged only, and execution falls through to RunSim5.
-                Throw
-            End If
+            Dtools.CleanupSim8()
+            ' CleanupSim8 is called for any failure here, and the exception is always
+            ' rethrown, so execution never reaches RunSim5 after a failed setup.
+            Throw
         End Try
 
         'This is used for the failed iteration
