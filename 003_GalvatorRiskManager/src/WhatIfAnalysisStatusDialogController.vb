@@ -42,6 +42,7 @@ Friend Class WhatIfAnalysisStatusDialogController
 
         If Globals.g_Context.DisplayModalDialog(Me, p_Parent, Nothing) = DialogResult.OK Then
 
+            p_ModelData = Me.m_ModelData
 
             Return True
         Else
