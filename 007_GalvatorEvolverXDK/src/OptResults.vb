@@ -319,7 +319,7 @@ Public Class OptResults
         ' NullReferenceException on the next line.
         Debug.Assert(l_OptEFRunInfo IsNot Nothing)
 
-        If constrainingValueIndexInSortedList > l_OptEFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count Then
+        If constrainingValueIndexInSortedList > l_OptEFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count Then
             Throw New PalException(String.Format("{0}, {1} cannot be greater than the specified number of constraining values.", _
             MethodBase.GetCurrentMethod.Name, _
             MethodBase.GetCurrentMethod.GetParameters()(0).Name))
@@ -636,6 +636,7 @@ Public Class OptResults
 
         If l_LogProgressStepIndex < 0 Then
             result = Double.NaN
+            GoTo CleanUp
         Else
             l_LogProgressStepIndex = l_LogProgressStepIndex - 1
             With p_Context.DebugLog
