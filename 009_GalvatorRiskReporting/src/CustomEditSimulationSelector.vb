@@ -111,6 +111,8 @@ Public Class RepositoryItemCustomEditSimulationSelector
         BeginUpdate()
         Try
             MyBase.Assign(item)
+            Dim source As RepositoryItemCustomEditSimulationSelector = TryCast(item, RepositoryItemCustomEditSimulationSelector)
+            If source IsNot Nothing Then m_ShowCustomButton = source.ShowCustomButton
         Finally
             EndUpdate()
         End Try
