@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports DevExpress.XtraReports.UI
 Imports Galvator.DT.Core
 Imports Galvator.DT.Reporting
@@ -40,6 +41,7 @@ Partial Public Class DXOptimizationReport
 
             Dim EqualityConstraintsRows As New List(Of XRTableRow)
             Dim InequalityConstraintsRows As New List(Of XRTableRow)
+            Dim HasEqualityConstraints As Boolean = ModelResults.ReportInformation.AtomicConstraintTypes.Contains(OptimizerConstraintType.Hard)
 
             ' The loop count comes from AtomicConstraintTypes. The description, definition,
             ' precision, evaluation time, satisfied-percentage and penalty-function lists are read
@@ -50,7 +52,8 @@ Partial Public Class DXOptimizationReport
                 ' inequality group only after they are complete.
                 Dim ConstraintRows As New List(Of XRTableRow)
 
-                Dim ShowBorder As Boolean = (ConstraintIndex > 0)      ' For all constraints except the first, show line above
+                Dim ShowBorder As Boolean = If(ModelResults.ReportInformation.AtomicConstraintTypes(ConstraintIndex) = OptimizerConstraintType.Hard,
+                    EqualityConstraintsRows.Count > 0, InequalityConstraintsRows.Count > 0 OrElse HasEqualityConstraints)      ' For all constraints except the first printed, show line above
 
                 ConstraintRows.Add(GenerateGenericRowVerticalTable(
                    New String() {GetReportLocalizedString("TableItem_ConstraintsDescription"), ModelResults.ReportInformation.AtomicConstraintDescriptions(ConstraintIndex)},
