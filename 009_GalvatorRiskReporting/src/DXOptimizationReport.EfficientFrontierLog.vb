@@ -300,6 +300,8 @@ Partial Public Class DXOptimizationReport
             .EndInit()
         End With
 
+        Bands.Item(BandKind.GroupHeader).HeightF = thisTable_ConstraintsValues.HeightF
+
         'Results table
         Dim thisTable_StageResults As New XRTable
 
