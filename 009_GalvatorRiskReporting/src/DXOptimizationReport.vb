@@ -338,7 +338,7 @@ Partial Public Class DXOptimizationReport
             ' Only the first repeated row of the Detail band shows the section label. Later rows
             ' get an empty string, so the label appears once above the list of addresses.
             cellValueLabel.ExpressionBindings.Add(
-                New DevExpress.XtraReports.UI.ExpressionBinding("Text", $"Iif([DataSource.CurrentRowIndex] = 0, '{GetReportLocalizedString("TableItem_AdjustableCellValues", Nothing, Nothing, Nothing, Nothing)}','')"))
+                New DevExpress.XtraReports.UI.ExpressionBinding("Text", $"Iif([DataSource.CurrentRowIndex] = 0, '{GetReportLocalizedString("TableItem_AdjustableCellValues", Nothing, Nothing, Nothing, Nothing).Replace("'", "''")}','')"))
 
             Dim addressRowHeader As DXCell = New DXCell(CellType.Value)
             addressRowHeader.XlsxFormatString = "General"
