@@ -75,8 +75,8 @@ Partial Public Class DXOutputReport
         If l_NumberOfInputs <> 0 Then
 
             SensitivityDataMultiple(tsensmu, l_OutputResult, p_SimulationResults, p_SensitivitySettings, False, Nothing)
-            EndInit()
         End If
+        EndInit()
 
     End Sub
 
