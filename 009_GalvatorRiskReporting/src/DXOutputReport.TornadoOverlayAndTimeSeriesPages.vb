@@ -587,9 +587,9 @@ Partial Public Class DXOutputReport
 
 			'Gets U/L range for inner and outer bands
 			Call GetSummaryTrendRangeValues(l_SimResult, l_outerLowValue, l_outerHighValue, p_ReportSetup.TimeSeries_OuterBandStatistic)
-			' Note the argument order here: the inner call passes the high variable before the low
-			' one, while the outer call above passes low before high.
-			Call GetSummaryTrendRangeValues(l_SimResult, l_innerHighValue, l_innerLowValue, p_ReportSetup.TimeSeries_InnerBandStatistic)
+			' Note the argument order here: the inner call passes the low variable before the high
+			' one, as the outer call above does.
+			Call GetSummaryTrendRangeValues(l_SimResult, l_innerLowValue, l_innerHighValue, p_ReportSetup.TimeSeries_InnerBandStatistic)
 			'Get summary trend centerline value 
 			l_centerlineValue = GetSummaryTrendCenterlineValue(l_SimResult, p_ReportSetup.TimeSeries_CenterlineStatistic)
 
