@@ -399,7 +399,7 @@ Partial Public Class DXOutputReport
         Dim runStartTime As Date =
             Date.FromFileTimeUtc(m_SimulationResults.NativeResults.RunStartTime)
         Dim runStopTime As Date =
-            Date.FromFileTimeUtc(m_SimulationResults.NativeResults.RunStartTime)
+            Date.FromFileTimeUtc(m_SimulationResults.NativeResults.RunEndTime)
         Dim runParameters As DT.Simulation.RunParameters
         runParameters = m_SimulationResults.NativeResults.RunParameters
 
@@ -412,8 +412,8 @@ Partial Public Class DXOutputReport
             CType(CType(.Rows(4), XRTableRow).Cells(1), XRLabel).Text = m_SimulationResults.NumInputs.ToString
             CType(CType(.Rows(5), XRTableRow).Cells(1), XRLabel).Text = m_SimulationResults.NumOutputs.ToString
             CType(CType(.Rows(6), XRTableRow).Cells(1), XRLabel).Text = EnumText.SamplingType(Context, runParameters.SamplingType)
-            CType(CType(.Rows(7), XRTableRow).Cells(1), XRLabel).Text = runStopTime.ToString
-            CType(CType(.Rows(8), XRTableRow).Cells(1), XRLabel).Text = runStartTime.ToString
+            CType(CType(.Rows(7), XRTableRow).Cells(1), XRLabel).Text = runStartTime.ToString
+            CType(CType(.Rows(8), XRTableRow).Cells(1), XRLabel).Text = runStopTime.ToString
             CType(CType(.Rows(9), XRTableRow).Cells(1), XRLabel).Text = EnumText.RandomNumberGenerator(Context, runParameters.RngType)
             CType(CType(.Rows(10), XRTableRow).Cells(1), XRLabel).Text = runParameters.Seed.ToString
             CType(CType(.Rows(11), XRTableRow).Cells(1), XRLabel).Text = "0 "
