@@ -174,7 +174,7 @@ Partial Public Class DXOutputReport
             PutValuesInTableCell(.Rows(10).Cells(1), ss.Mode, pal_core.DistributionStatistic.Mode, nf, "", "")
 
             PutValuesInTableCell(.Rows(11).Cells(1), dMin, pal_core.DistributionStatistic.Percentile, nf, "", "")
-            PutValuesInTableCell(.Rows(13).Cells(1), dMaxPercentile, pal_core.DistributionStatistic.Median, nf, "", "")
+            PutValuesInTableCell(.Rows(13).Cells(1), dMaxPercentile, pal_core.DistributionStatistic.Percentile, nf, "", "")
 
             ' These values are specified on the report and are displayed
             ' accordingly.. the values in the table have the % within the name
