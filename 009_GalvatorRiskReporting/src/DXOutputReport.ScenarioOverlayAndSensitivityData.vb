@@ -147,16 +147,15 @@ Partial Public Class DXOutputReport
                 ' j is unique on each pass, so Add never meets a duplicate key.
                 links.Add(j, scenarioInputNumber)
 
+                p_TableScenariosMultiple.Rows(scenarioInputNumber - 1 + offset).Cells(4).Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {currentGraphCtrl})
+
             End If
-
-
-            p_TableScenariosMultiple.Rows(scenarioInputNumber - 1 + offset).Cells(4).Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {currentGraphCtrl})
 
             ' The heading is rewritten on every pass, but with the same text each time,
             ' because neither the mode nor the scenario changes inside the loop.
             If p_TableScenariosMultiple.HasHeader Then
                 TryCast(p_TableScenariosMultiple.Rows(1).Cells(4), XRFieldEmbeddableControl).Text = _
-                    displayMode.ToString & Environment.NewLine & _
+                    ScenarioInputUsingToString(displayMode) & Environment.NewLine & _
                     currentScenario.Description(Context, 0, False)
             End If
         Next
