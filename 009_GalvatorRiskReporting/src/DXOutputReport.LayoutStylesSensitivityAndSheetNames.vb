@@ -331,12 +331,12 @@ Partial Public Class DXOutputReport
         End While
         ' Truncation runs after the uniqueness loop and rebuilds the name from the suggested
         ' name, the cell address and the number already chosen. For example, a 40-character
-        ' name gives iDiff = 7, so a 25-character suggested name is cut to its first 18
+        ' name gives iDiff = 13, so a 25-character suggested name is cut to its first 12
         ' characters before "... ", the address and " (n)" are appended.
         If sUniqueName.Length > 30 Then
-            Dim iDiff As Integer = sUniqueName.Length - 33 '30 plus 3 for the trailing "..."
+            Dim iDiff As Integer = sUniqueName.Length - 27 '30 less 3 for the trailing "..."
             sUniqueName = Mid(sSuggestedName, 1, sSuggestedName.Length - iDiff)
-            If bHasSimulatedResult Then
+            If bHasSimulatedResult And p_SuggestedName Is Nothing Then
                 sUniqueName &= "... " & p_SimulatedResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
             End If
             If iNumber > 1 Then
