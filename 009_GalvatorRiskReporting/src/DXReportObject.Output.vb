@@ -474,8 +474,8 @@ p_ThumbnailText As String, graphOptions As ScatterGraphHighlightOptions) As XRPi
                         End If
                         dictionaryInputRankedOrder.Add(inputResultIndex, printedRank)
                 End Select
-            Else
-                CType(p_TableScenariosMultiple.Rows(printedRank - 1 + 2).Cells(3 + scenarioIndex), XRFieldEmbeddableControl).Text = "N/A"
+            ElseIf printedRank + 2 < p_TableScenariosMultiple.Rows.Count Then
+                CType(p_TableScenariosMultiple.Rows(printedRank + 2).Cells(3 + scenarioIndex), XRFieldEmbeddableControl).Text = "N/A"
             End If
         Next
 
