@@ -21,8 +21,8 @@ Public Class DXSRAReport
     '                  of the table, so set this to a reasonable value
     Private Const DATES_COLUMN_WIDTH As Integer = 75  ' width for the dates columns
     ''' <summary>
-    ''' The header and data tables are sized from these constants: 355 + 30 + 4 * 75 = 685, or
-    ''' 755 when the critical index column is shown.
+    ''' The header and data tables are sized from these constants: 355 + 30 + 8 * 75 = 985, or
+    ''' 1055 when the critical index column is shown.
     ''' </summary>
     Private Const ID_COLUMN_WIDTH As Integer = 30  ' width for the ID columns
     Private Const TASKNAME_COLUMN_WIDTH As Integer = 355  ' width for the Name columns
@@ -124,7 +124,7 @@ Public Class DXSRAReport
         rowHeader = New XRTableRow
         tblHeader.Rows.Add(rowHeader)
         ' The data table repeats this formula at tblData, so both tables must change together.
-        tblHeader.WidthF = TASKNAME_COLUMN_WIDTH + ID_COLUMN_WIDTH + (4 * DATES_COLUMN_WIDTH)
+        tblHeader.WidthF = TASKNAME_COLUMN_WIDTH + ID_COLUMN_WIDTH + (8 * DATES_COLUMN_WIDTH)
         If p_DisplayCriticalIndex Then
             tblHeader.WidthF += CRITICALINDEX_COLUMN_WIDTH
         End If
@@ -228,7 +228,7 @@ Public Class DXSRAReport
         tblData = New DXTable
         ' These columns are detached from their table since they will be part of the Bands
         ' header.  - I need to set the width of the table explicitly
-        tblData.WidthF = TASKNAME_COLUMN_WIDTH + ID_COLUMN_WIDTH + (4 * DATES_COLUMN_WIDTH)
+        tblData.WidthF = TASKNAME_COLUMN_WIDTH + ID_COLUMN_WIDTH + (8 * DATES_COLUMN_WIDTH)
         If p_DisplayCriticalIndex Then
             tblData.WidthF += CRITICALINDEX_COLUMN_WIDTH
         End If
@@ -336,7 +336,7 @@ Public Class DXSRAReport
         With cell
             ' When the name is too long for the cell, allow the label to shrink
             .CanShrink = True
-            .TextFitMode = TextFitMode.GrowOnly
+            .TextFitMode = TextFitMode.ShrinkOnly
             .TextAlignment = p_CellTextAlign
             ' Single-line cells with no wrapping keep each task at one row height.
             .Multiline = False
