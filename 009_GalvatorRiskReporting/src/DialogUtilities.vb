@@ -117,7 +117,7 @@ Friend Class DialogUtilities
 
         ' Static local, so the string server keeps the context from the first call.
         Static sm_StringServer As Galvator.DT.Core.StringServer = p_RiskContext.CreateStringServer(Galvator.DT.Core.LocalizedStringCategory.UI, "Reports")
-        Dim sm_SaveFileDialog As New SaveFileDialog
+        Using sm_SaveFileDialog As New SaveFileDialog
 
         Dim aFileName As String
         Dim aDefaultFileNameExtension As String = "xlsx"
@@ -161,6 +161,7 @@ Friend Class DialogUtilities
                 End If
             End While
         End If
+        End Using
 
         Return Nothing
 
