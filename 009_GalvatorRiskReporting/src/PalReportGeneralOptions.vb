@@ -220,7 +220,7 @@ Public Class PalReportGeneralOptions
                 'Therefore included option for RM simulation itself. This should be redesigned with direct access to license information
                 loc_IncludeGraphEnabled = p_NumberOfSimulations < 2
                 PalTLPCheckEditIncludeGraphs.Enabled = loc_IncludeGraphEnabled
-                If loc_IncludeGraphEnabled Then
+                If Not loc_IncludeGraphEnabled Then
                     PalTLPCheckEditIncludeGraphs.Checked = False
                 End If
                 Select Case p_ReportType
