@@ -434,9 +434,9 @@ Partial Public Class ReportsSetupDialog
 
     Private Sub UpdateDialog(ByVal p_ReportType As ReportType)
 
-        SuspendLayout()
-
         If m_DisableUpdates Then Exit Sub
+
+        SuspendLayout()
 
         Dim tempRange As Excel.Range
 
@@ -540,7 +540,7 @@ Partial Public Class ReportsSetupDialog
                 DXCheckOpenInApplication.CheckState = m_SavedDestination
                 DXCheckOpenInApplication.Enabled = True
             Case ReportDestinationType.PDF
-                m_SavedDestination = DXCheckOpenInApplication.CheckState
+                If DXCheckOpenInApplication.Enabled Then m_SavedDestination = DXCheckOpenInApplication.CheckState
                 DXCheckOpenInApplication.CheckState = CheckState.Checked
                 DXCheckOpenInApplication.Enabled = False
             Case ReportDestinationType.PrintPreview
