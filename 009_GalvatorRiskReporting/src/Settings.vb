@@ -471,7 +471,7 @@ Public Class Settings
 
         l_idx = InStr(1, l_objStr, "SCE:")
         If l_idx <> 0 Then
-            p_ReportSetup.ScenariosAnalysisSetting.DisplayMode = CInt(Mid(l_objStr, l_idx + 4, 1))
+            p_ReportSetup.ScenariosAnalysisSetting.DisplayMode = CInt(Mid(l_objStr, l_idx + 5, 1))
         Else
             p_ReportSetup.ScenariosAnalysisSetting.DisplayMode = l_startingValueReport.ScenariosAnalysisSetting.DisplayMode
         End If
@@ -505,7 +505,7 @@ Public Class Settings
                 End If
             End If
         Else
-            p_ReportSetup.SensitivitySettingsOutputs = l_startingValueReport.SensitivitySettings
+            p_ReportSetup.SensitivitySettingsOutputs = l_startingValueReport.SensitivitySettingsOutputs
         End If
 
         ' A missing SC1 tag leaves ScenariosAnalysisSetting as it is; there is no fallback to
@@ -793,7 +793,7 @@ Public Class Settings
         Dim l_Result As String = Nothing
 
         If (p_Workbook IsNot Nothing) Then
-            l_Result = XLWorkbook.DefinedNameGetStringValue(p_Context.ExcelApplication.ActiveWorkbook, NEW_STANDARD_PREFIX & REPORT_OPTIONS, Nothing)
+            l_Result = XLWorkbook.DefinedNameGetStringValue(p_Workbook, NEW_STANDARD_PREFIX & REPORT_OPTIONS, Nothing)
             ' An empty or missing workbook name falls back to the registry defaults.
             If l_Result = Nothing Then
                 l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), REPORT_OPTIONS, DirectCast(Nothing, String))
@@ -811,7 +811,7 @@ Public Class Settings
         Dim l_Result As String
 
         If (p_Workbook IsNot Nothing) Then
-            l_Result = XLWorkbook.DefinedNameGetStringValue(p_Context.ExcelApplication.ActiveWorkbook, NEW_STANDARD_PREFIX & c_ReportMuliSelections, Nothing)
+            l_Result = XLWorkbook.DefinedNameGetStringValue(p_Workbook, NEW_STANDARD_PREFIX & c_ReportMuliSelections, Nothing)
             If l_Result = Nothing Then
                 l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportMuliSelections, DirectCast(Nothing, String))
             End If
@@ -827,7 +827,7 @@ Public Class Settings
         Dim l_Result As String
 
         If (p_Workbook IsNot Nothing) Then
-            l_Result = XLWorkbook.DefinedNameGetStringValue(p_Context.ExcelApplication.ActiveWorkbook, NEW_STANDARD_PREFIX & c_ReportGraphOptions, Nothing)
+            l_Result = XLWorkbook.DefinedNameGetStringValue(p_Workbook, NEW_STANDARD_PREFIX & c_ReportGraphOptions, Nothing)
             If l_Result = Nothing Then
                 l_Result = RegistryUtil.ReadValue(GetReportsRegistryPath(p_Context), c_ReportGraphOptions, DirectCast(Nothing, String))
             End If
