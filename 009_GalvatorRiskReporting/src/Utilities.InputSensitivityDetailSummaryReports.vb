@@ -316,12 +316,16 @@ Partial Public Class Utilities
                 IncreaseProgressWindowCountIfExist(p_SimpleProgressWindow, 1)
                 ' If in preview, only add a page for the first output
                 If p_ReportSetup.PreviewMode Then
-                    ' Exit For leaves only the output loop, so in preview every selected
-                    ' simulation still adds the page for its first output, and each of those
-                    ' pages adds one tick.
+                    ' Exit For leaves only the output loop; the check after that loop leaves
+                    ' the simulation loop, so only the first page is built.
                     Exit For
                 End If
             Next
+
+            ' If in preview, only create the first simulation report
+            If p_ReportSetup.PreviewMode Then
+                Exit For
+            End If
         Next
 
         Return p_DXOutputReport
