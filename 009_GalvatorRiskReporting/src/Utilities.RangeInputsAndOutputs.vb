@@ -124,7 +124,7 @@ Partial Public Class Utilities
         If p_InputResultsRef IsNot Nothing Then
             p_InputResultsRef.Clear()
         Else
-            p_InputResultsRef = New List(Of SimulatedResultReference)(m_ReportSetup.OutputResultsRef)
+            p_InputResultsRef = New List(Of SimulatedResultReference)(m_ReportSetup.InputResultsRef)
         End If
         p_NumberOfOutputs = 0
         p_NumberOfInputs = 0
