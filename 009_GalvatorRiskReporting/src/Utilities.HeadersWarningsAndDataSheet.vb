@@ -207,12 +207,12 @@ Partial Public Class Utilities
                         Return stringServer.ResourceString("No" & lstrIOTypes & "FoundInModel", Nothing, Nothing, Nothing)
                     Else
                         lstrWarningMessage = FormulaUtil.ParseRangeOfArrayToString(p_Reportsetup.Context, larngForReportType, True, False)
+                        lstrWarningMessage = StringUtil.RemoveLeadingString(lstrWarningMessage, "=")
                         Return stringServer.ResourceString("No" & lstrIOTypes & "FoundInSelectedRange", lstrWarningMessage, Nothing, Nothing)
                     End If
                 Else
                     lstrWarningMessage = FormulaUtil.ParseRangeOfArrayToString(p_Reportsetup.Context, p_ExcelRange, True, False)
-                    ' The leading "=" is stripped only for an explicitly passed range. The
-                    ' report-selection branch above keeps the text as returned.
+                    ' The leading "=" is stripped, as in the report-selection branch above.
                     lstrWarningMessage = StringUtil.RemoveLeadingString(lstrWarningMessage, "=")
                     Return stringServer.ResourceString("No" & lstrIOTypes & "FoundInSelectedRange", lstrWarningMessage, Nothing, Nothing)
                 End If
@@ -267,7 +267,7 @@ Partial Public Class Utilities
         Dim lrngCellRefPlaceholder As Excel.Range
         Dim lrngDataPlaceholder As Excel.Range
 
-        ' Any exception ends the fill quietly. Cells written before the failure remain, and
+        ' Any exception ends the fill and is passed to the caller. Cells written before the failure remain, and
         ' p_NumIterationsIncluded is not updated.
         Try
             lrngCellRefPlaceholder = lrngUsedRange.Find(What:=p_CellRefPlaceholder, After:=Type.Missing, LookIn:=XlFindLookIn.xlValues, LookAt:=XlLookAt.xlWhole, _
@@ -455,6 +455,7 @@ Partial Public Class Utilities
             ' completed iterations when rows run out.
             p_NumIterationsIncluded = lintTotalIterationsToSave
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
