@@ -305,9 +305,10 @@ Partial Public Class Utilities
             Loop Until sliceStart >= AllTrialsInfoCol.Count()
             Galvator.DT.Reporting.Utilities.IncreaseProgressWindowCountIfExist(p_SimpleProgressWindow, 1)
         Catch ex As Exception
-            ' Only cancellation reaches the caller. Any other exception ends the method
-            ' quietly and leaves the data written so far.
+            ' Cancellation and any other exception reach the caller. The data written so
+            ' far stays in the sheet.
             If ex.GetType Is GetType(OperationCanceledException) Then Throw ex
+            Throw
         Finally
             ' This runs even after cancellation or an exception, so rows written so far are
             ' resized. The row above the placeholder is autofitted too.
