@@ -241,7 +241,7 @@ Partial Friend Class OptWatcherWindow
                     Dim isInvalid As Short
                     ' Rows run in reverse organism order. With a population of 50, row 0 reads
                     ' organism 49 and row 49 reads organism 0.
-                    Dim rc As Short = EvOrgGetResult(Context, m_Configuration.PopHandle, populationSizeInEvolve - e.ListSourceRowIndex - 1, objFuncValue, penalty, isInvalid)
+                    Dim rc As Short = EvOrgGetResult(Context, m_Configuration.PopHandle, numOrgsAvailable - e.ListSourceRowIndex - 1, objFuncValue, penalty, isInvalid)
                     If rc <> 0 Then
                         Context.DebugLog.WriteText($"Error calling EvOrgGetResult in {System.Reflection.MethodBase.GetCurrentMethod().Name} rc={rc}", False)
                     End If
@@ -398,9 +398,8 @@ Veryerr:
                                 ' Maps the value onto 16 bins by its place in the gene's range.
                                 ' With min 0 and max 10, a value of 5 gives bin 8 and a value of
                                 ' 10 gives 16, which the clamp below turns into 15. When max
-                                ' equals min the quotient is not finite, CInt throws, and the
-                                ' whole update ends in the Catch.
-                                m_ColorArray(whichOrg, whichGene) = CInt((tempvalue - min) * 16 / (max - min))
+                                ' equals min every value gets bin 0.
+                                m_ColorArray(whichOrg, whichGene) = If(max = min, 0, CInt((tempvalue - min) * 16 / (max - min)))
                             Next
                         Else
                             'Must be a real-valued parameter
@@ -479,6 +478,7 @@ GenesCollected:
             Exit Sub
 
         Catch ex As Exception
+            DebugLog.WriteText($"Error in ColorGraph_Update: {ex.Message}", False)
         End Try
 
     End Sub
@@ -499,14 +499,14 @@ GenesCollected:
         On Error Resume Next
         arraysize = UBound(theArray)
         If Err.Number <> 0 Then
-            arraysize = 0
+            arraysize = -1
         End If
         On Error GoTo 0
 
         'Check if the number is already in the array and find the point
         'at which the number can be inserted while keeping the array sorted.
         'If the number is already in array then return the size of the array (ourloop ends at arraysize)
-        For iNext = 0 To arraysize - 1
+        For iNext = 0 To arraysize
             If theArray(iNext) = TheValue Then
                 ColorGraph_AddToSortedDoubleArray = CInt(arraysize)
                 Exit Function
@@ -546,7 +546,7 @@ GenesCollected:
         If last = 0 Then Exit Function
         On Error GoTo 0
 
-        For I = 0 To last - 1
+        For I = 0 To last
             If theArray(I) = TheValue Then
                 Return I
             End If
