@@ -27,7 +27,7 @@ Friend Class ProgressWindow
         Dim l_Location As Point = l_SerializedInformation.Location
         ' A saved location is dropped when the screen check fails, so that the window does not
         ' open off-screen.
-        If Not l_Location.IsEmpty AndAlso Not Screen.FromPoint(Globals.g_RememberedWindowPosition).Bounds.Contains(Globals.g_RememberedWindowPosition) Then
+        If Not l_Location.IsEmpty AndAlso Not Screen.FromPoint(l_Location).Bounds.Contains(l_Location) Then
             ' There are saved screen coordinates - but the location is NOT contained on *any* screen
             ' This could happen if the current configuration is a "Remote Desktop" and the screen resolution is less than it was when the location was saved
             l_Location = Point.Empty
@@ -41,7 +41,7 @@ Friend Class ProgressWindow
         m_ProgressInfo = New ProgressInformation(Localizer)
         ' The NumberOfCPUs is determined in the constructor of ProgresInformation
         m_DisplayCPUMonitor = (m_ProgressInfo.NumberOfCPUs > 1) And Not l_SerializedInformation.SuppressCPUMonitor
-        If m_ProgressInfo.NumberOfCPUs > 1 Then
+        If m_ProgressInfo.NumberOfCPUs <= 1 Then
             Localizer.SetWindowCaption("SingleCPU", Nothing, Nothing, Nothing)
         Else
             Localizer.SetWindowCaption("MultipleCPU", CStr(m_ProgressInfo.NumberOfCPUs), Nothing, Nothing)
