@@ -211,7 +211,7 @@ Friend Class AltParameterizationDialog
             For Each l_Param In m_SourceParameterization.BasicParameterDefinitions
                 Dim l_ParamDef As Main.RiskDistributionAlternateParameterDefinition = CType(l_Param, Main.RiskDistributionAlternateParameterDefinition)
                 If l_ParamDef.AltParameterType = FitLib.AlternateParameterType.Percentile Then
-                    While l_UsageExists(l_CurPercentileIdx)
+                    While l_CurPercentileIdx < m_NumAltParameters AndAlso l_UsageExists(l_CurPercentileIdx)
                         l_CurPercentileIdx += 1
                     End While
                     If l_CurPercentileIdx >= m_NumAltParameters Then
