@@ -59,15 +59,17 @@ Partial Friend Class DistPanelComboValueItem
 			' Plain values are always kept. A formula is kept only when its syntax is valid;
 			' otherwise the current text stays.
 			If Not s_Text.StartsWith("=") Then
-				If s_Text <> m_DisplayText Then
+				If s_Text <> m_DisplayText OrElse m_DisplayTextIsDirty Then
 					m_DisplayText = s_Text
+					m_DisplayTextIsDirty = False
 					m_FlexValue = Nothing
 					' Parsing waits until the next FlexValue read.
 					m_FlexValueIsDirty = True
 				End If
 			ElseIf TextIsValidFormulaSyntax(s_Text) Then
-				If s_Text <> m_DisplayText Then
+				If s_Text <> m_DisplayText OrElse m_DisplayTextIsDirty Then
 					m_DisplayText = s_Text
+					m_DisplayTextIsDirty = False
 					m_FlexValue = Nothing
 					m_FlexValueIsDirty = True
 				End If
