@@ -272,14 +272,14 @@ Friend Class DistPanelValueItem
 
 	Private Function DetermineSpinnerIncrement() As Double
 		Try
-			' This Case Else covers only DateValue. A 0 to 1 range steps by 0.01. Otherwise
+			' This Case Else covers only DoubleValue. A 0 to 1 range steps by 0.01. Otherwise
 			' the step is one power of ten below the value's order of magnitude, e.g. an order
 			' of 2 gives 10.
 			Select Case Type
 				Case ValueType.IntegerValue
 					Return 1
 
-				Case ValueType.DoubleValue
+				Case ValueType.DateValue
 					Return 1
 
 				Case Else
