@@ -42,6 +42,7 @@ Friend Class DistPanelRangeItem
 			' Text that fails validation or equals the current text leaves the item unchanged.
 			If m_TextManager.Validate(Caption, "", s_Text) AndAlso s_Text <> m_DisplayText Then
 				m_DisplayText = s_Text
+				m_DisplayTextIsDirty = False
 				m_FlexValue = Nothing
 				m_FlexValueIsDirty = True
 			End If
