@@ -1453,6 +1453,7 @@ Public Partial Class PalDistributionPanel
                 Dim l_WarningImage As System.Drawing.Image = SvgImageExtension.Render(SVGImages.GetButtonImage(SVGButtonImage.Warning), l_ScaledSize, Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)
                 e.DefaultDraw()
                 e.Graphics.DrawImage(l_WarningImage, CreateRowIconRect(e.Bounds, l_ScaledSize))
+                l_WarningImage.Dispose()
                 e.Handled = True
 
             End If
@@ -1622,9 +1623,9 @@ Public Partial Class PalDistributionPanel
 
         'Lose the locks and seeds, if any
         If l_OverrideDistribution.Parameterization.DistributionType = DistributionType.Pert Then
-            l_OverrideDistribution.Lock = False
-            l_OverrideDistribution.Seed = Nothing
-            l_OverrideDistribution.IsMultiWay = False
+            l_NewDist.Lock = False
+            l_NewDist.Seed = Nothing
+            l_NewDist.IsMultiWay = False
         End If
 
         ' Punt in the atual swap
