@@ -124,8 +124,11 @@ Public Class PalFitParameterConfidenceTable
 
       DXGridMain.RefreshDataSource()
 
-      If (m_SelectedParameter IsNot Nothing) Then
-        DXGridViewMain.FocusedRowHandle = DXGridViewMain.GetRowHandle(m_SelectedParameter.Index)
+      If (m_SelectedParameter IsNot Nothing) AndAlso (m_DisplayItems IsNot Nothing) Then
+        Dim displayIndex = m_DisplayItems.FindIndex(Function(item) item.Parameter Is m_SelectedParameter)
+        If displayIndex >= 0 Then
+          DXGridViewMain.FocusedRowHandle = DXGridViewMain.GetRowHandle(displayIndex)
+        End If
       End If
 
       m_PreventEvents = False
