@@ -11,6 +11,7 @@ Imports DevExpress.XtraVerticalGrid.Rows
 Imports DevExpress.XtraVerticalGrid.Events
 Imports DevExpress.Utils.Menu
 Imports DevExpress.XtraEditors.Repository
+Imports System.Diagnostics
 
 ''' <summary>
 ''' The standard Galvator Fit Summary Table control
@@ -112,6 +113,7 @@ Public Class PalFitSummaryTable
     ''' <remarks></remarks>
     Private Sub UpdateControl()
         If (m_PreventEvents) Then Exit Sub
+        Dim l_UpdateBegun As Boolean = False
         Try
             ' CustomUnboundData looks up records by position in FitResults. The sort must
             ' therefore happen before the row count is set and the data refreshed. Record i then
@@ -119,10 +121,11 @@ Public Class PalFitSummaryTable
             m_FitResults.Sort(Me.FitRankingMethod, True)
             With Me.DXVGridControl
                 .BeginDataUpdate()
+                l_UpdateBegun = True
                 ' The rows are built only while DataSource is Nothing, which is the first update.
                 ' Later updates only re-sort and reset the record count. The next line
-                ' dereferences DataSource as an UnboundSource; if it is not one, the empty Catch
-                ' swallows the exception.
+                ' dereferences DataSource as an UnboundSource; if it is not one, the Catch
+                ' logs the exception.
                 If (.DataSource Is Nothing) Then
                     ApplyCustomizationsToGridView(Me.DXVGridControl, m_FitResults)
                 End If
@@ -131,12 +134,15 @@ Public Class PalFitSummaryTable
                 ' in CustomUnboundData is then never past the end, it never returns Nothing.
                 TryCast(.DataSource, UnboundSource).SetRowCount(m_FitResults.Where(Function(x) x.ValidFit).Count)
                 .EndDataUpdate()
+                l_UpdateBegun = False
                 ' Column widths are fitted after EndDataUpdate, so they reflect the new record
                 ' count.
                 .BestFit()
                 .RefreshDataSource()
             End With
         Catch ex As Exception
+            If (l_UpdateBegun) Then Me.DXVGridControl.EndDataUpdate()
+            Trace.TraceError(ex.ToString())
         Finally
             ' The flag is cleared whether or not the update failed.
             m_PreventEvents = False
