@@ -549,6 +549,13 @@ Public Class PalTimeSeriesPanel
     ' Create a set of repository items so that we can set different edit behavior for certain
     '  rows, like DropDown Combo boxes etc.  The repository item for a row is chosen in
     '  CustomRecordCellEdit according to the row's editor style.
+    If Me.m_RepositoryItems IsNot Nothing Then
+      For Each l_OldItem As RepositoryItem In Me.m_RepositoryItems.Values
+        Dim l_OldButtonEdit As RepositoryItemButtonEdit = TryCast(l_OldItem, RepositoryItemButtonEdit)
+        If l_OldButtonEdit IsNot Nothing Then RemoveHandler l_OldButtonEdit.ButtonPressed, AddressOf Me.RepositoryItemButtonEdit_ButtonPressed
+        Me.DXGridMain.RepositoryItems.Remove(l_OldItem)
+      Next l_OldItem
+    End If
     Me.m_RepositoryItems = New Dictionary(Of PalDistributionPanel.RowEditorStyle, RepositoryItem)
 
     ' A single EditorButton instance of each kind is shared by several repository items. Its
@@ -858,11 +865,12 @@ Public Class PalTimeSeriesPanel
         ' The 16-pixel icon is scaled with the grid, so a 1.5 scale factor renders it at 24 by
         ' 24.
         Dim l_ImageSize As New Size(CInt(16 * l_ScaleFactor.Width), CInt(16 * l_ScaleFactor.Height))
-        Dim l_Image As Image = SVGImages.GetButtonImage(SVGButtonImage.ErrorPoint).Render(l_ImageSize)
+        Using l_Image As Image = SVGImages.GetButtonImage(SVGButtonImage.ErrorPoint).Render(l_ImageSize)
         ' Default drawing runs first and the icon is painted over it. Handled stops the grid
         ' from drawing the header a second time.
         e.DefaultDraw()
         e.Graphics.DrawImage(l_Image, Me.CreateRowIconRect(e.Bounds, l_ImageSize))
+        End Using
         e.Handled = True
 
       End If
