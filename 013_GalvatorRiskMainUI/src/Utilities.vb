@@ -262,7 +262,7 @@ Public Class Utilities
                                     Sub()
                                         With vGrid
                                             Dim rowProperties As RowProperties = .FocusedRow.Properties
-                                            For i As Integer = 0 To .ViewInfo.VisibleRowCount - 1
+                                            For i As Integer = 0 To .RecordCount - 1
                                                 Dim recordIndex As Integer = .GetDataSourceRecordIndex(i)
                                                 .SelectCell(recordIndex, rowProperties)
                                             Next
@@ -339,8 +339,8 @@ Public Class Utilities
             Dim fontTextSize As Size = e.Appearance.CalcTextSize(e.Cache, noDataText, e.Bounds.Width).ToSize
             ' Centres the text by integer division; for example, bounds 400 × 200 with text 120 ×
             ' 20 give X 140, Y 90.
-            Dim X As Integer = (e.Bounds.Width - fontTextSize.Width) \ 2
-            Dim Y As Integer = (e.Bounds.Height - fontTextSize.Height) \ 2
+            Dim X As Integer = e.Bounds.X + (e.Bounds.Width - fontTextSize.Width) \ 2
+            Dim Y As Integer = e.Bounds.Y + (e.Bounds.Height - fontTextSize.Height) \ 2
             Dim rect As New Rectangle(New Point(X, Y), fontTextSize)
             e.Appearance.DrawString(e.Cache, noDataText, rect)
         End If
