@@ -63,13 +63,13 @@ Public Class WhatIfAnalysisSearchRange
         Dim result As List(Of WhatIfAnalysisSearchRange) = New List(Of WhatIfAnalysisSearchRange)()
         For Each knownWorkbook As RiskWorkbook In workbooks
             Dim currworkbook As Excel.Workbook = knownWorkbook.Workbook
-            ' A workbook node holds its first sheet's cells; Name reads the workbook back from
+            ' A workbook node holds its first worksheet's cells; Name reads the workbook back from
             ' that range.
             Dim rangeInfoworkbook As New WhatIfAnalysisSearchRange With {
                 .ParentId = -1,
                 .Id = currId,
                 .SearchLevel = WhatIfAnalysisSearchType.Workbook,
-                .ExcelRange = CType(currworkbook.Sheets(1), Excel.Worksheet).Cells,
+                .ExcelRange = CType(currworkbook.Worksheets(1), Excel.Worksheet).Cells,
                 .Checked = True
                 }
             result.Add(rangeInfoworkbook)
