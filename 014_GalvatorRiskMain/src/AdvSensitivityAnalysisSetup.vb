@@ -1551,7 +1551,7 @@ Partial Public Class AdvSensitivityAnalysisSetup
             XLRange.Cell(singleParameterRange, 5).Value2 = "cellAddress"              '' retain blanks for legacy columns
             XLRange.Cell(singleParameterRange, 19).Value2 = "ioIndex"               '' retain blanks for legacy columns
             singleParameterRange = XLRange.Offset(singleParameterRange, 1)
-            XLRange.SetFormulaX(m_Context, XLRange.Cell(singleParameterRange, 5), "=" & CellToMonitor.Address(ReferenceStyle:=Excel.XlReferenceStyle.xlA1, [External]:=True))
+            If CellToMonitor IsNot Nothing Then XLRange.SetFormulaX(m_Context, XLRange.Cell(singleParameterRange, 5), "=" & CellToMonitor.Address(ReferenceStyle:=Excel.XlReferenceStyle.xlA1, [External]:=True))
             XLRange.Cell(singleParameterRange, 19).Value2 = 0
             singleParameterRange = XLRange.Offset(singleParameterRange, 1)
             ' Row 3 holds a label, the input count in B3 and the decimal separator in C3, which
@@ -1708,8 +1708,8 @@ Partial Public Class AdvSensitivityAnalysisSetup
                         End If
                     End If
                     If theAnalysisGroup.VariationMethod = VariationMethodEnum.ActualChangeFromBaseValue AndAlso Not Double.IsNaN(base) Then
-                        Dim mincs As Double = theAnalysisGroup.VariationMinimum / base - 1
-                        Dim maxcs As Double = theAnalysisGroup.VariationMaximum / base - 1
+                        Dim mincs As Double = theAnalysisGroup.VariationMinimum / base
+                        Dim maxcs As Double = theAnalysisGroup.VariationMaximum / base
                         For index As Integer = 0 To varNumSteps - 1
                             Dim percIndex As Double = index / (varNumSteps - 1)
                             XLRange.Cell(singleParameterRange, 29 + index).Value2 = "'" & (1 - percIndex) * mincs + percIndex * maxcs
