@@ -678,7 +678,7 @@ Public Class AdvancedToolsGraphs
             .AutoScaleFont = False
             ' Legend text is 8 pt up to 15 items and 7 pt at 16. From 17 items it starts at 6 pt
             ' and loses half a point per extra item: 18 items give 5.5 pt, 19 give 5 pt.
-            .Font.Size = If(numItems > 16, 6.0 - 0.5 * (numItems - 17), If(numItems > 15, 7, 8))
+            .Font.Size = If(numItems > 16, Math.Max(1.0, 6.0 - 0.5 * (numItems - 17)), If(numItems > 15, 7, 8))
             .Position = XlLegendPosition.xlLegendPositionRight
             .Border.LineStyle = XlLineStyle.xlLineStyleNone
         End With
@@ -1323,7 +1323,8 @@ Public Class AdvancedToolsGraphs
         End If
 
         'Replace comma with dot for this country setting
-        If CInt(p_Context.ExcelApplication.International(XlApplicationInternational.xlCountrySetting)) = 34 Then
+        Dim dotSeparators As Boolean = CInt(p_Context.ExcelApplication.International(XlApplicationInternational.xlCountrySetting)) = 34
+        If dotSeparators Then
             ' For country setting 34 the scaling separators are dots, e.g. "0..;-0..".
             numberFormatLocal = Replace(numberFormatLocal, ",", ".")
         End If
@@ -1331,8 +1332,14 @@ Public Class AdvancedToolsGraphs
         ' Only rewrites the axis when a scale was chosen and the values are not percentages.
         If Not (String.IsNullOrEmpty(simplifiedNotation) Or symbol = "%") Then
             With CType(tornadoChart.Axes(XlAxisType.xlValue, XlAxisGroup.xlPrimary), Axis)
-                .TickLabels.NumberFormat = numberFormatLocal
-                .TickLabels.NumberFormat = numberFormatLocal
+                ' Only the dotted form is local; the comma form is the English one.
+                If dotSeparators Then
+                    .TickLabels.NumberFormatLocal = numberFormatLocal
+                    .TickLabels.NumberFormatLocal = numberFormatLocal
+                Else
+                    .TickLabels.NumberFormat = numberFormatLocal
+                    .TickLabels.NumberFormat = numberFormatLocal
+                End If
 
                 .AxisTitle.Text = strings.ResourceString("ValuesIn", Nothing, Nothing, Nothing) & " " & simplifiedNotation & " (" & symbol & ")"
             End With
@@ -1745,7 +1752,7 @@ Public Class AdvancedToolsGraphs
             'length of the text after the first line break
             Dim restLength As Integer = Len(textShape.TextFrame.Characters().Text) - second
             'set the second line's font to 10
-            If restLength > 0 Then
+            If second > 0 AndAlso restLength > 0 Then
                 textShape.TextFrame.Characters(second + 1, restLength).Font.Size = 10
             End If
 
