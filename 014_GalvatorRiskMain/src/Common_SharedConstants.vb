@@ -74,7 +74,7 @@ Public Enum HelpContext
   RiskDUniform = 3020
   RiskEGARCH11 = 3473
   RiskErf = 3021
-  RiskErlang = 302
+  RiskErlang = 3022
   RiskExpon = 3023
   RiskExponAlt_RiskExponAltD = 3024
   RiskExtValue = 3025
