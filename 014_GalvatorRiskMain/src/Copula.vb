@@ -189,17 +189,19 @@ Public Class Copula
     End Property
 
     ''' <summary>
-    ''' The return code is never checked. If the native call fails, l_NumDimensions keeps its
-    ''' initial 0 and that is returned with no exception.
+    ''' A nonzero return code from the native call is raised by FitLib.HandleException, as in
+    ''' the other accessors.
     ''' </summary>
     Public ReadOnly Property NumDimensions As Integer
         Get
             Dim l_NumDimensions As Integer
+            Dim l_Ex As Integer
             If Environment.Is64BitProcess Then
-                Dim l_Ex = CopulaGetNumDimensions64(m_Handle, l_NumDimensions)
+                l_Ex = CopulaGetNumDimensions64(m_Handle, l_NumDimensions)
             Else
-                Dim l_Ex = CopulaGetNumDimensions86(m_Handle, l_NumDimensions)
+                l_Ex = CopulaGetNumDimensions86(m_Handle, l_NumDimensions)
             End If
+            FitLib.HandleException(l_Ex, Nothing)
             Return l_NumDimensions
         End Get
     End Property
