@@ -220,12 +220,12 @@ Partial Public Class CopulaFitDefinition
 
     'check for cancellation requests and update status
     SyncLock (Me)
-      ' A request is only seen here between fits, and it skips the fit about to start.
+      ' A request is only seen here between fits, and it ends the run before the fit about to start.
       ' PerformFitInteractively_CanceledByUser also passes the request to the progress monitor for
       ' a fit already running.
       If m_FittingStatus = FittingStatus.CancelRequested Then
         m_FittingStatus = FittingStatus.Canceled
-        Exit Sub
+        Throw New System.OperationCanceledException()
       End If
       m_FittingStatus = FittingStatus.InProgress
       ' The copula name is passed as the first argument of the localized message.
@@ -246,10 +246,12 @@ Partial Public Class CopulaFitDefinition
   Public Sub PerformFitInteractively_CanceledByUser()
     ' Called from the monitoring thread. Requires PerformFitInteractively_Init to have run, since
     ' m_ProgressMonitor is created there.
-    m_FittingStatus = FittingStatus.CancelRequested
-    ' Set here so the monitor shows the canceled message right away, before the worker reaches its
-    ' next check.
-    m_FittingStatusText = m_CorrelationStringServer.ResourceString("FitProgressStatusMessage_FittingCanceled", Nothing, Nothing, Nothing)
+    SyncLock (Me)
+      m_FittingStatus = FittingStatus.CancelRequested
+      ' Set here so the monitor shows the canceled message right away, before the worker reaches its
+      ' next check.
+      m_FittingStatusText = m_CorrelationStringServer.ResourceString("FitProgressStatusMessage_FittingCanceled", Nothing, Nothing, Nothing)
+    End SyncLock
 
     'attempt to cancel task at a finer level, if possible
     m_ProgressMonitor.RequestCancel()
