@@ -122,6 +122,7 @@ Public Class CopulaFitInput
             ' Any failure code throws here. The Finally block still removes the temp file.
             FitLib.HandleException(l_Ex, Nothing)
         Finally
+            bsCopyStream.Close()
             System.IO.File.Delete(l_TempFileName)
         End Try
     End Sub
