@@ -94,17 +94,16 @@ Public Class CopulaFitResult
             m_Copula = Nothing
         Else
             ' Write the binary stream to a temporary file.  Use it with the fit library to create a CopulaFit object.
-            Dim l_TempPath As String = IO.Path.GetTempPath & "PalCopulaFitResult.tmp"
-            ' Removes a leftover file from an earlier call. File.Delete does not throw if the file
+            Dim l_TempPath As String = IO.Path.GetTempFileName()
+            ' Removes the empty file that GetTempFileName creates. File.Delete does not throw if the file
             ' is absent.
             System.IO.File.Delete(l_TempPath)
             Dim l_File As System.IO.Stream = System.IO.File.Open(l_TempPath, IO.FileMode.Create, IO.FileAccess.Write)
 
             Try
                 ' Read the CopulaFit object, write into the temp file.
-                Dim l_Data() As Byte = New Byte(p_NumBytesInStream - 1) {}
-                br.BaseStream.Read(l_Data, 0, p_NumBytesInStream)
-                l_File.Write(l_Data, 0, p_NumBytesInStream)
+                Dim l_Data() As Byte = br.ReadBytes(p_NumBytesInStream)
+                l_File.Write(l_Data, 0, l_Data.Length)
                 ' The file is closed before the native library opens it by name, so every byte is
                 ' flushed and the file is not held open.
                 l_File.Close()
@@ -132,6 +131,7 @@ Public Class CopulaFitResult
                 m_ErrorText = ""
             Finally
                 ' The temp file is removed whether the read succeeded or failed.
+                l_File.Close()
                 System.IO.File.Delete(l_TempPath)
             End Try
         End If
@@ -225,8 +225,8 @@ Public Class CopulaFitResult
             bw.Write(True)
 
             ' Write the current CopulaFitResult to a temporary file.
-            Dim l_TempPath As String = IO.Path.GetTempPath & "PalCopulaFitResult.tmp"
-            ' Clears any leftover file so the copy below sees only this write.
+            Dim l_TempPath As String = IO.Path.GetTempFileName()
+            ' Clears the empty file that GetTempFileName creates so the copy below sees only this write.
             System.IO.File.Delete(l_TempPath)
             Dim l_Ret As Integer
             If Environment.Is64BitProcess Then
