@@ -179,7 +179,7 @@ Public Class CorrelationAttachmentInput
 
 			Dim l_ExcelApplication As Xl.Application = Nothing
 			If (p_ExcelApplication Is Nothing) Then
-				l_ExcelApplication = CType(m_Instance.Parent.Parent.ExcelRange.Parent, Xl.Application)
+				l_ExcelApplication = m_Instance.Parent.Parent.ExcelRange.Application
 			Else
 				l_ExcelApplication = p_ExcelApplication
 			End If
