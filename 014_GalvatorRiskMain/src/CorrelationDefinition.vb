@@ -61,6 +61,7 @@ Partial Public Class CorrelationDefinition
                 ' A scan item of type None maps to CorrelationMethod.None, which is rejected here.
                 Throw New ArgumentOutOfRangeException(GetCorrelationMethod(p_NativeItem.Type).ToString)
         End Select
+        If ThisCorrelation.m_Attachments Is Nothing Then ThisCorrelation.SetAttachments(New CorrelationAttachmentInstanceCollection)
 
         'now add CorrelationAttachmentInstances
         For i As Integer = 0 To p_NativeItem.Instances.Length - 1
@@ -492,7 +493,7 @@ Partial Public Class CorrelationDefinition
                 Try
                     ' Without a definition range, the workbook is taken from the first attached
                     ' input. If that fails, the result is Nothing.
-                    rval = CType(m_Attachments(1).AttachedInputs(1).ExcelRangeFromRangeLocation(p_RiskContext.ExcelApplication).Worksheet.Parent, Excel.Workbook)
+                    rval = CType(m_Attachments(0).AttachedInputs(0).ExcelRangeFromRangeLocation(p_RiskContext.ExcelApplication).Worksheet.Parent, Excel.Workbook)
                 Catch ex As Exception
 
                 End Try
@@ -614,8 +615,8 @@ Partial Public Class CorrelationDefinition
         Dim ThisFunction As ParsedExcelFormula.Function = ParsedFormula.Functions(0)
         If StrComp(ThisFunction.Name, "RiskEmpiricalCopulaData") <> 0 Then Return Nothing
 
-        ' A reference without a sheet resolves against whichever sheet is active when this runs.
-        Dim ThisRange As Excel.Range = XLRange.FromUSEnglishString(ThisFunction.Arguments(0).Text, m_Context.ExcelApplication.ActiveSheet)
+        ' A reference without a sheet resolves against the sheet that holds the definition cell.
+        Dim ThisRange As Excel.Range = XLRange.FromUSEnglishString(ThisFunction.Arguments(0).Text, p_DefinitionCell.Worksheet)
 
         Return ThisRange
 
