@@ -55,7 +55,7 @@ Public Class CorrelationScanConstructorInfo
     Public Function GetInteger() As Integer
         Dim int_value_string As String = Me.GetString()
         If (Not Galvator.DT.Core.StringUtil.IsInteger(int_value_string, 0, Integer.MaxValue)) Then
-            Return m_CurrentIndex
+            Throw New InvalidOperationException("Unable to read integer value.")
         Else
             Return CInt(int_value_string)
         End If
