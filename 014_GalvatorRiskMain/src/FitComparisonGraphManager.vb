@@ -27,6 +27,7 @@ Public Class FitComparisonGraphManager
                 CompleteGraphSetup(distGraph, True)
             Catch ex As Exception
                 ' Eat exception; we'll just re-create graph from scratch
+                distGraph = Nothing
             End Try
         End If
 
