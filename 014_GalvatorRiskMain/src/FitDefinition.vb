@@ -2170,6 +2170,8 @@ Public Class FitDefinition
                     Try
                         Dim l_FitInput As FitInput = New FitInput(m_Context, l_FitName, l_SubRange, m_DataType, m_ValuesAreDates, m_FilterType, m_FilterMinimum, m_FilterMaximum, m_FilterNumStdDeviations, m_FitMethod, m_LowerLimitType, m_LowerLimitValue, m_UpperLimitType, m_UpperLimitValue, m_ChiSqBinArrangement, m_ChiSqBinCount, m_ChiSqBinAutomaticLimits, m_ChiSqBinMinimum, m_ChiSqBinMaximum, m_ChiSqBinExtendToMinusInfinity, m_ChiSqBinExtendToPlusInfinity, m_ChiSqBinCustomBoundaries)
                         l_Results = If(l_FitInput Is Nothing, Nothing, DoFits(l_FitInput, False, l_SimpleFitProgress))
+                    Catch ex As OperationCanceledException
+                        Throw
                     Catch ex As Exception
                         ' Nothing to do
                     End Try
@@ -2440,7 +2442,7 @@ Public Class FitDefinition
                 l_FitResults.AddResult(l_FitResult)
             End If
 
-            If (m_BootstrapEnabled And Not p_UpdatingLinkedFit And (m_DataType = FitDataType.ContinuousSamples Or m_DataType = FitDataType.DiscreteSamples Or m_DataType = FitDataType.CountedDiscreteSamples)) Then
+            If (m_BootstrapEnabled And Not p_UpdatingLinkedFit And (m_DataType = FitDataType.ContinuousSamples Or m_DataType = FitDataType.DiscreteSamples Or m_DataType = FitDataType.CountedDiscreteSamples)) AndAlso (l_FitResult IsNot Nothing) Then
 
                 l_FitResult.RunBootstrap(m_BootstrapNumResamples, m_BootstrapConfidenceLevel, p_ProgressWindow)
 
@@ -2997,7 +2999,7 @@ Public Class FitDefinition
         ElseIf (p_ArgString = """-INF""") And (p_LowerOrUpperLimit = 0) Then
             p_LimitType = FitLimitType.Open
             p_LimitValue = 0.0
-        ElseIf (p_ArgString = """INF""") Or (p_ArgString = """+INF""") And (p_LowerOrUpperLimit = 1) Then
+        ElseIf ((p_ArgString = """INF""") Or (p_ArgString = """+INF""")) And (p_LowerOrUpperLimit = 1) Then
             p_LimitType = FitLimitType.Open
             p_LimitValue = 0.0
         ElseIf (IsNumeric(p_ArgString)) Then
