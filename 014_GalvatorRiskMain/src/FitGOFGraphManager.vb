@@ -22,6 +22,7 @@ Public Class FitGOFGraphManager
                 CompleteGraphSetup(distGraph, True)
             Catch ex As Exception
                 ' Eat exception; we'll just re-create graph from scratch
+                distGraph = Nothing
             End Try
         End If
 
