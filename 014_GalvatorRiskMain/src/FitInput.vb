@@ -493,7 +493,7 @@ Partial Public Class FitInput
             Dim y As Object = theArray(r + 1, 2)
             ' AndAlso binds tighter than OrElse. A row is skipped if both cells are empty, or
             ' if either cell is non-numeric.
-            If x Is Nothing AndAlso y Is Nothing OrElse Not IsNumeric(x) OrElse Not IsNumeric(y) Then
+            If x Is Nothing AndAlso y Is Nothing OrElse Not IsNumeric(x) OrElse Not IsNumeric(y) OrElse XLApplication.IsExcelErrorValue(x) OrElse XLApplication.IsExcelErrorValue(y) Then
                 m_ValuesWereIgnored = True
             Else
                 Dim x2 As Double = CDbl(x)
@@ -562,7 +562,7 @@ Partial Public Class FitInput
                         xval = CDate(x).ToOADate
                     End If
                 Else
-                    If Not IsNumeric(x) Then
+                    If Not IsNumeric(x) OrElse XLApplication.IsExcelErrorValue(x) Then
                         m_ValuesWereIgnored = True
                         Continue For
                     Else
@@ -571,7 +571,7 @@ Partial Public Class FitInput
                 End If
 
                 Dim yval As Double
-                If Not IsNumeric(y) Then
+                If Not IsNumeric(y) OrElse XLApplication.IsExcelErrorValue(y) Then
                     m_ValuesWereIgnored = True
                     Continue For
                 Else
