@@ -278,10 +278,10 @@ Partial Public Class GoalSeekAnalysisSetup
                 End Select
             Catch ex As Exception
                 '' corrupted content
+                Exit Sub
             End Try
 
-            ' This is reached whenever the sheet exists, including when scanning threw and the
-            ' catch kept some or all defaults.
+            ' This is reached whenever the sheet exists and reading it did not throw.
             p_LoadedFromWorkbook = True
         End If
     End Sub
