@@ -283,7 +283,7 @@ Public MustInherit Class GraphManager
 			Return False
 		ElseIf Not String.Equals(m_SerializationBaseline.GraphSerializationString, p_SerializedGraph.GraphSerializationString) Then
 			Return False
-		ElseIf Object.Equals(m_SerializationBaseline.CurveReferences, p_SerializedGraph.CurveReferences) Then
+		ElseIf Not m_SerializationBaseline.CurveReferences.SequenceEqual(p_SerializedGraph.CurveReferences) Then
 			Return False
 		Else
 			Return True
