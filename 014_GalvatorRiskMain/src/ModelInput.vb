@@ -561,7 +561,10 @@ Public MustInherit Class ModelInput
      ' This is set by reference. NaN means the frequency stays a distribution rather than a fixed
      ' number.
      Dim modified_formula As String = CreateModifiedRiskCompoundFunction(frequency_value)
-     If modified_formula Is Nothing Then Return Nothing
+     If modified_formula Is Nothing Then
+       Context.DebugLog.IndentSubtract()
+       Return Nothing
+     End If
 
      ' The cell is rewritten only for the length of the snapshot, and Finally puts this formula
      ' back even on failure. When no modified formula can be built, the cell is never touched.
