@@ -255,10 +255,13 @@ Public MustInherit Class ModelStatFunction
 					Dim m_TargetInput As ModelInput = Nothing
 					If TargetCell IsNot Nothing Then
 						Dim m_TargetIndexEnumerable As IEnumerable(Of Integer) = Context.ModelScan.GetModelIndicesByCell(TargetCell, RiskFunctionType.Input, 0)
-						' Unlike Value, this takes the last index without removing embedded
-						' items. The statistic itself still comes from Value, so only the
-						' formatter can come from a different input.
-						If m_TargetIndexEnumerable.Count > 0 Then
+						' As in Value, embedded items are removed before the last index is
+						' taken, so the formatter comes from the same input as the
+						' statistic.
+						If m_TargetIndexEnumerable.Count = 1 Then
+							m_TargetInput = Context.ModelScan.GetModelInput(m_TargetIndexEnumerable.First())
+						ElseIf m_TargetIndexEnumerable.Count > 1 Then
+							m_TargetIndexEnumerable = Context.ModelScan.RemoveEmbeddedItems(m_TargetIndexEnumerable, RiskFunctionType.Input)
 							m_TargetInput = Context.ModelScan.GetModelInput(m_TargetIndexEnumerable.Last())
 						End If
 					ElseIf TargetName(False) IsNot Nothing Then
