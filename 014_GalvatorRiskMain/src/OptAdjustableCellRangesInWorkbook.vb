@@ -226,7 +226,7 @@ Public Class OptAdjustableCellRangesInWorkbook
   End Function
 
   Private Sub ValidateMinOrMax(p_ValueOrRange As Object)
-    If TypeOf p_ValueOrRange Is Range Then
+    If p_ValueOrRange Is Nothing OrElse TypeOf p_ValueOrRange Is Range Then
       If p_ValueOrRange Is Nothing Then Throw New ArgumentNullException("p_ValueOrRange null")
     Else
       ' A Range is accepted without further checks. Anything else must be numeric as judged by
