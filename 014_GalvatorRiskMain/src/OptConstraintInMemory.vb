@@ -361,7 +361,7 @@ Partial Public Class OptConstraintInMemory
                         p_LocalFormat
                         )
                 Else
-                    Return m_FormulaEntryMode_Formula_Local
+                    Return Formula_FormulaEntryMode(p_LocalFormat)
                 End If
             End If
         End Get
