@@ -536,6 +536,7 @@ Public Class OptConstraintsInWorkbook
                 ' Only hard constraints with no right operator are converted. Soft constraints
                 ' and formula-mode constraints with that shape are left alone.
                 If l_Constraint.ConstraintType = OptimizerConstraintType.Hard AndAlso
+                    l_Constraint.EntryMode = OptimizerConstraintEntryMode.Simple AndAlso
                     l_Constraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.None Then ' Probably 5<=A5<=5 as just described above.
                     ' The left operator is inverted so the relation still holds once the bound
                     ' moves to the right side of the constrained range.
