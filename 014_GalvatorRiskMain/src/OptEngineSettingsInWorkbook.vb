@@ -190,12 +190,12 @@ Partial Public Class OptEngineSettingsInMemory
     End Property
 
     ''' <summary>
-    ''' Duplicates are kept. An operator selected twice needs two deselects before
-    ''' GAOperatorIsSelected returns False.
+    ''' Duplicates are not kept. Selecting an operator that is already selected changes nothing,
+    ''' so one deselect makes GAOperatorIsSelected return False.
     ''' </summary>
     Overrides Sub GAOperatorSelect(p_Operator As OptimizerOperator)
         Try
-            m_Operators.Add(p_Operator)
+            If Not m_Operators.Contains(p_Operator) Then m_Operators.Add(p_Operator)
         Catch ex As Exception
 
         End Try
