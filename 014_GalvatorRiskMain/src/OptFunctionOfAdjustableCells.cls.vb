@@ -212,6 +212,9 @@ Err_Section:
 
         If Double.IsNaN(p_CellValue) Then
             OQ_DecidedToNotTreatAsLinear = True
+            If p_TestingDuringOptimization AndAlso (m_ParentConstraint IsNot Nothing) Then
+                m_ParentConstraint.OQ_RemoveLinearConstraintsFromOptQuest(p_Optimization)
+            End If
             Exit Sub
         End If
 
