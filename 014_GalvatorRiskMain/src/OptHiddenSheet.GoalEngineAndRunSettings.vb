@@ -179,7 +179,8 @@ Partial Public Class OptHiddenSheet
             ' Excel treats a string beginning with "=" as a formula when it is assigned to Value.
             m_ExcelWorksheet(OptHiddenSheet.MODEL_RUNTIME_FORMULA_CELL).Value = value
          Catch ex As System.Exception
-            ' silently ignore errors
+            ' pass the error on to the caller
+            Throw
          Finally
             ' This runs on success and failure alike, so DisplayAlerts never stays False after
             ' this setter.
