@@ -174,9 +174,9 @@ Partial Public Class OptHiddenSheet
 
     Public Property ModelOldAppVersionsCompatibility() As Integer
         Get
-            ' CInt of a blank or non-numeric cell throws, and this getter is read by
+            ' The cell is read as a number, so a blank cell reads as 0. This getter is read by
             ' Chromosomes_Description and Chromosomes_ConstraintRange.
-            Return CInt(XLRange.CellToString(m_ExcelWorksheet(UTILITY_OLD_APP_VERSIONS_COMPATIBILITY_CELL)))
+            Return CInt(XLRange.CellToDouble(m_ExcelWorksheet(UTILITY_OLD_APP_VERSIONS_COMPATIBILITY_CELL)))
         End Get
         Set(ByVal Value As Integer)
             m_ExcelWorksheet(UTILITY_OLD_APP_VERSIONS_COMPATIBILITY_CELL).Value = Value
