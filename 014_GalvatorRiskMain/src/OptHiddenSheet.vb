@@ -614,7 +614,7 @@ Partial Public Class OptHiddenSheet
                     ' Values from 0.01 to 1.0 are kept, so 0.8 stays 0.8. Anything outside that
                     ' range, such as 0.005 or 1.5, falls back to 0.5. With no chromosomes, the
                     ' value is 0.5.
-                    If (cr < 0.01) OrElse (cr > 1.0) Then
+                    If Double.IsNaN(cr) OrElse (cr < 0.01) OrElse (cr > 1.0) Then
                         cr = 0.5
                     End If
 
@@ -638,7 +638,7 @@ Partial Public Class OptHiddenSheet
                     mr = XLRange.CellToDouble(Me.m_ExcelWorksheet, CHROMROWOFFSET + 1, CHR_MUTATION_RATE_LEGACY_COLUMN, Double.NaN)
                     ' Values greater than 0 and up to 1 are kept. -1 (the auto code) is also kept.
                     ' Anything else becomes 0.1, so 0 becomes 0.1 and 1.5 becomes 0.1.
-                    If (mr <= 0) Or (mr > 1) Then
+                    If Double.IsNaN(mr) Or (mr <= 0) Or (mr > 1) Then
                         'annoying code. To make the auto-mutation work, I return the value "-1" when the mutation rate is auto (both mutation and crossover)
                         'HOWEVER some of these models already have the value "0" in the excel sheet. 
                         ' We cannot always convert "0" to auto
