@@ -246,7 +246,7 @@ Public Const DEFAULT_CONSTRAINT_TARGET As Double = 0.0
     ''' are kept even for statistics that do not use them.
     ''' </summary>
     Public Const FactorySetting_StatisticToOptimize As OptimizerStatistic = OptimizerStatistic.Mean
-    Public Const FactorySetting_StatisticToConstrain As OptimizerStatistic = OptimizerStatistic.Kurtosis
+    Public Const FactorySetting_StatisticToConstrain As OptimizerStatistic = OptimizerStatistic.Mean
     Public Const FactorySetting_StatisticPValue As Double = 0.5
     Public Const FactorySetting_StatisticXValue As Double = 0
 
