@@ -209,16 +209,17 @@ Public Class OptUtilsConstraints
 
         ' Branches are tried in order, so a pair with one Less and one Greater is judged by
         ' the Less test. A pair with a None side skips both strict tests.
-        If p_LeftOperator = OptimizerConstraintOperator.Equal And _
-                    p_RightOperator = OptimizerConstraintOperator.Equal Then
+        If p_LeftOperator = OptimizerConstraintOperator.LessOrEqual And _
+                    p_RightOperator = OptimizerConstraintOperator.LessOrEqual Then
 
-            ' Two Equal bounds: the left value may not exceed the right, e.g. 5 and 3 set the
+            ' Two LessOrEqual bounds: the left value may not exceed the right, e.g. 5 and 3 set the
             ' LessOrEqual message.
             If p_LeftValue > p_RightValue Then
                 ' p_ErrorMessage is written only on a violation; otherwise it keeps whatever
                 ' the caller passed in.
                 p_ErrorMessage = p_Context.ResourceString(LocalizedStringCategory.General, _
                         "RISKOptimizer_S2000_ValidationError_LessOrEqual")
+                Return False
             End If
 
         ElseIf p_LeftOperator = OptimizerConstraintOperator.GreaterOrEqual And _
@@ -227,6 +228,7 @@ Public Class OptUtilsConstraints
             If p_LeftValue < p_RightValue Then
                 p_ErrorMessage = p_Context.ResourceString(LocalizedStringCategory.General, _
                         "RISKOptimizer_S2001_ValidationError_GreaterOrEqual")
+                Return False
             End If
 
         ElseIf (p_LeftOperator = OptimizerConstraintOperator.Less Or _
@@ -238,6 +240,7 @@ Public Class OptUtilsConstraints
             If p_LeftValue >= p_RightValue Then
                 p_ErrorMessage = p_Context.ResourceString(LocalizedStringCategory.General, _
                     "RISKOptimizer_S2002_ValidationError_Less")
+                Return False
             End If
 
         ElseIf (p_LeftOperator = OptimizerConstraintOperator.Greater Or _
@@ -248,10 +251,12 @@ Public Class OptUtilsConstraints
             If p_LeftValue <= p_RightValue Then
                 p_ErrorMessage = p_Context.ResourceString(LocalizedStringCategory.General, _
                     "RISKOptimizer_S2003_ValidationError_Greater")
+                Return False
             End If
         Else
             Return True
         End If
+        Return True
     End Function
 
 
@@ -290,9 +295,9 @@ Public Class OptUtilsConstraints
             ' parentheses. Example: "=(A1<=10)" gives leftPart "A1", operator LessOrEqual and
             ' rightPart "10".
             inputFormula = StringUtil.RemoveLeadingString(inputFormula, "=")
-            ' Repeats while the text both starts with "(" and ends with ")", so "((A1>5))"
-            ' becomes "A1>5".
-            Do While inputFormula.Length >= 2 AndAlso (Microsoft.VisualBasic.Left(inputFormula, 1) = "(" And Microsoft.VisualBasic.Right(inputFormula, 1) = ")")
+            ' Repeats while the text starts with "(" and ends with the ")" that closes it, so
+            ' "((A1>5))" becomes "A1>5".
+            Do While inputFormula.Length >= 2 AndAlso (Microsoft.VisualBasic.Left(inputFormula, 1) = "(" And Microsoft.VisualBasic.Right(inputFormula, 1) = ")") AndAlso OuterParenthesesMatch(inputFormula)
                 inputFormula = Microsoft.VisualBasic.Mid(inputFormula, 2, inputFormula.Length - 2)
             Loop
             theOperator = OptimizerConstraintOperator.None
@@ -408,6 +413,25 @@ LeftGotten:
 
         End Try
     End Sub
+
+    Private Shared Function OuterParenthesesMatch(ByVal p_Text As String) As Boolean
+        Dim depth As Integer = 0
+        Dim inQuotes As Boolean = False
+        For j As Integer = 1 To p_Text.Length
+            Dim ch As String = Mid(p_Text, j, 1)
+            If ch = """" Then
+                inQuotes = Not inQuotes
+            ElseIf Not inQuotes Then
+                If ch = "(" Then
+                    depth += 1
+                ElseIf ch = ")" Then
+                    depth -= 1
+                    If depth = 0 AndAlso j < p_Text.Length Then Return False
+                End If
+            End If
+        Next
+        Return depth = 0
+    End Function
 
     ''' <summary>
     ''' Disallowed pairs throw ArgumentException rather than PalException, so a caller catching
