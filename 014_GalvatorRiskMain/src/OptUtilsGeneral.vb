@@ -1093,12 +1093,12 @@ ErrorHandler:
 
         Dim value As Double = (p_ValueToTest - p_Min) / p_DiscreteStep
         ' The tolerance scales with the largest magnitude involved. For value 1.5, min 0 and step
-        ' 0.5 it is 2.22E-13 × 1.5 = 3.33E-13. The test is value - Int(value), so only a fraction
-        ' just above a whole number is accepted.
+        ' 0.5 it is 2.22E-13 × 1.5 = 3.33E-13. The test is value - Math.Round(value), so a fraction
+        ' just above or just below a whole number is accepted.
         Dim tolerance As Double = 2.22E-13 * Math.Max(Math.Abs(p_ValueToTest), Math.Max(Math.Abs(p_Min), Math.Abs(p_DiscreteStep)))
         Dim retval As Boolean
-        If Math.Abs(value - Int(value)) <= tolerance Then
-            p_WhichStep = CInt(Int(value))
+        If Math.Abs(value - Math.Round(value)) <= tolerance Then
+            p_WhichStep = CInt(Math.Round(value))
             retval = True
         Else
             retval = False
