@@ -216,6 +216,10 @@ Partial Public Class DistributionTypeList
         ' load falls back to the default list.
         If Not m_DefaultList Is Nothing AndAlso listValue = String.Join(",", m_DefaultList) Then
             listValue = ""
+        ElseIf Not m_DefaultList Is Nothing AndAlso m_InnerList.Count = 0 Then
+            ' An emptied list is written as a lone separator, so the next load keeps it empty
+            ' instead of falling back to the default list.
+            listValue = ","
         End If
         PersistenceStore.WriteValue(m_RegistryValueName, "", listValue)
     End Sub
