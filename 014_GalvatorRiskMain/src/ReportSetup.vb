@@ -1431,7 +1431,7 @@ Partial Public Class ReportSetup
         m_SensitivitySettingsOutputs = New SensitivitySettings(m_Context, False)
 
 
-        m_ReportSetupName = "RiskReportSetup"
+        If m_ReportSetupName Is Nothing Then m_ReportSetupName = "RiskReportSetup"
         m_ReportDestination = DT.Reporting.ReportDestinationType.Excel
         m_ReportExcelWorkbookType = DT.Reporting.ReportExcelWorkbookType.NewWorkbook
         m_ReportSimulationsType = ReportSimulationsType.None
