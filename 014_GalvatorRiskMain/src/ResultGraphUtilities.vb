@@ -626,7 +626,7 @@ Friend Class ResultGraphUtilities
         Dim minXLow As Double
         ' The maximum value of the left edge of an inside letter value box
         Dim maxXLow As Double
-        Dim numValues As Integer = p_Samples.Count
+        Dim numValues As Integer = If(p_Samples Is Nothing, 0, p_Samples.Count)
         ' With no samples, both ByRef outputs keep whatever they held on entry.
         If numValues = 0 Then
             Return
