@@ -556,7 +556,7 @@ Public Class RiskDistributionDefaults
        ' replacements below then fill those in. Moved lower, those tokens would stay unreplaced
        ' inside the array.
        dateFunc = Replace(dateFunc, "XARRAY", "_DVM3RD_,_DVRD_,_DVP3RU_")
-       dateFunc = Replace(dateFunc, "_DV_", CStr(datePlaceHolderP))
+       dateFunc = Replace(dateFunc, "_DV_", StringUtil.DoubleToInvariantText(datePlaceHolderP))
        dateFunc = Replace(dateFunc, "_DVRD_", CStr(datePlaceholderDay0))
        dateFunc = Replace(dateFunc, "_DVM1RD_", CStr(datePlaceholderDayM1RD))
        dateFunc = Replace(dateFunc, "_DVP1RU_", CStr(datePlaceholderDayP1RU))
