@@ -346,7 +346,7 @@ Public Class RiskDistributionDefinition
                 Case BasicValueType.Number, BasicValueType.Date
                     ' Any non zero value equates to TRUE, so return true for a numeric value
                     ' <> 0, or a date serial <> 0 (12/30/1899)
-                    l_Lock = True
+                    l_Lock = If(l_PropertyValue.Type = BasicValueType.Number, l_PropertyValue.ValueAsDouble <> 0, l_PropertyValue.ValueAsDate.ToOADate <> 0)
                 ' Blank, text and any other resolved type unlock.
                 Case Else
                     ' Handles case of blank property
@@ -1228,7 +1228,7 @@ Public Class RiskDistributionDefinition
         ' Zero-based types and date mode scale by the full range. Other types scale by the
         ' midpoint, or by 1 when the midpoint is not positive, so scale-like defaults stay
         ' positive. With min 0 and max 10, the scaler is 10 or 5 respectively.
-        If PDFZeroBasedScaler(Parameterization.DistributionType) Or l_DateMode Then
+        If PDFZeroBasedScaler(l_DistType) Or l_DateMode Then
             l_Scaler = l_Range
         Else
             If l_Mid > 0 Then
