@@ -173,7 +173,7 @@ Partial Public Class RiskDistributionParameterization
                     s = RiskFunctions.InternalDefaultAltParameterization(p_Context, m_DistributionType, p_AltParamMode = FitLib.AlternateParameterMode.CumDesPercentiles, True)
                 End If
                 ' construct everything from the source parameterization
-                Me.InitializeFromDefinitionString(s)
+                Me.InitializeFromDefinitionString(s, p_RiskIsDateMode)
             Case Else
                 Throw New ArgumentOutOfRangeException("AlternateParameterMode")
         End Select
