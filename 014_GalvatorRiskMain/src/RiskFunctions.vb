@@ -448,10 +448,9 @@ Public Class RiskFunctions
     ' No Try block here, so a null name throws.
     Dim helpFileTopic As String = p_FunctionName.ToLower
     ' A predefined entry uses the FunctionName of its underlying distribution as the topic. That
-    ' name is neither lowercased nor given a "risk" prefix; TryParse with ignoreCase copes with
-    ' its case.
+    ' name is given a "risk" prefix and lowercased like any other name.
     If p_AllowPredefined AndAlso p_RiskContext.PredefinedDistributions.ContainsItem(p_FunctionName) Then
-      helpFileTopic = p_RiskContext.PredefinedDistributions(p_FunctionName).FunctionName
+      helpFileTopic = StringUtil.AddLeadingString(p_RiskContext.PredefinedDistributions(p_FunctionName).FunctionName, "Risk").ToLower
     Else
       helpFileTopic = $"risk{helpFileTopic}"
     End If
