@@ -132,6 +132,9 @@ Partial Public Class ScenarioSettings
     End Function
 
     Private Sub New(p_Context As RiskContext, p_PersistenceString As String)
+        m_Context = p_Context
+        m_DefaultsRegistryPath = p_Context.SettingDefaults(False) & "\Scenario Analysis"
+
         Dim lParams() As String = p_PersistenceString.Split("|"c)
         ' The string must hold exactly the display mode plus NUM_SCENARIO_DEFAULTS scenarios,
         ' separated by "|". A scenario's own text therefore must not contain "|".
@@ -189,13 +192,15 @@ Partial Public Class ScenarioSettings
     End Function
 
     Private Function ICloneable_Clone() As Object Implements ICloneable.Clone
-        Return MemberwiseClone()
+        Return Clone()
     End Function
 
     Public Overloads Function Clone() As ScenarioSettings
-        ' MemberwiseClone copies fields only, so the clone shares the same Scenarios list object
-        ' with this instance.
-        Return CType(MemberwiseClone(), ScenarioSettings)
+        ' MemberwiseClone copies fields only, so the Scenarios list is copied separately to keep
+        ' the clone independent of this instance. Its items are structures, copied by value.
+        Dim lClone As ScenarioSettings = CType(MemberwiseClone(), ScenarioSettings)
+        lClone.Scenarios = New List(Of ScenarioDefinition)(Scenarios)
+        Return lClone
     End Function
 
 #End Region ' Equals, ICloneable
