@@ -63,6 +63,8 @@ Public Class SensitivityTornadoGraphManager
             End If
         Catch
             'Any problems, ignore
+            newGraph = Nothing
+            m_CurveSources.Clear()
         End Try
 
         'Revert to default settings.
