@@ -36,6 +36,8 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
         CompleteGraphSetup(l_DistGraph, True)
       End If
     Catch
+      l_DistGraph = Nothing
+      Me.m_CurveSources.Clear()
     End Try
 
     ' if no serialized graph, construct
@@ -538,15 +540,15 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
         l_Curve.CustomStatisticSetData("Sigma Level", Me.m_StringServer.ResourceString("MiscText_SigmaLevelLegendLabel"), l_SixSigmaStats.Value.SigmaLevel, NumberFormatUsage.StatisticDimensionless)
         l_Curve.CustomStatisticSetData("DPM", Me.m_StringServer.ResourceString("MiscText_DPMLegendLabel"), l_SixSigmaStats.Value.DPM, NumberFormatUsage.StatisticDimensionless)
       Else
-        l_Curve.CustomMarkerClearData("LSL")
-        l_Curve.CustomMarkerClearData("USL")
-        l_Curve.CustomMarkerClearData("Target")
+        l_Curve.CustomStatisticClearData("LSL")
+        l_Curve.CustomStatisticClearData("USL")
+        l_Curve.CustomStatisticClearData("Target")
 
 
-        l_Curve.CustomMarkerClearData("Cp")
-        l_Curve.CustomMarkerClearData("Cpk")
-        l_Curve.CustomMarkerClearData("Sigma Level")
-        l_Curve.CustomMarkerClearData("DPM")
+        l_Curve.CustomStatisticClearData("Cp")
+        l_Curve.CustomStatisticClearData("Cpk")
+        l_Curve.CustomStatisticClearData("Sigma Level")
+        l_Curve.CustomStatisticClearData("DPM")
       End If
     Next
   End Sub
