@@ -60,7 +60,7 @@ Partial Public Class SimulatedInput
                 Case SimResultDescriptionStyle.InputOutputCellAddress
                     l_Text = m_StringServer.ResourceString("MiscText_Input") & " " & Me.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
                 Case SimResultDescriptionStyle.GraphTitle
-                    l_Text = Me.Description(True)
+                    l_Text = Me.Description(SimResultDescriptionStyle.InputOutputTableHeader, False)
                 Case Else
                     ' Unlisted styles throw instead of producing a label.
                     Throw New ArgumentOutOfRangeException("Style")
