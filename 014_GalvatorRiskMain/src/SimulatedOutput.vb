@@ -61,7 +61,7 @@ Partial Public Class SimulatedOutput
                 Case SimResultDescriptionStyle.InputOutputCellAddress
                     l_Text = m_StringServer.ResourceString("MiscText_Output") & " " & Me.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Cell)
                 Case SimResultDescriptionStyle.GraphTitle
-                    l_Text = Me.Description(True)
+                    l_Text = Me.Description(SimResultDescriptionStyle.InputOutputTableHeader, False)
                 Case Else
                     ' Any style not listed above throws, rather than returning a default text.
                     Throw New ArgumentOutOfRangeException("Style")
