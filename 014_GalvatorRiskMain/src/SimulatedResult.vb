@@ -910,9 +910,9 @@ Public MustInherit Class SimulatedResult
 
         Try
             Correlation = Double.NaN
-            ' The key includes whether the other result is an input or an output, and its
-            ' index, e.g. "Correlation_I5".
-            Dim l_Key As String = System.Reflection.MethodBase.GetCurrentMethod().Name & "_" & If(p_OtherResult.IsOutput, "O", "I") & p_OtherResult.ItemIndex
+            ' The key includes the correlation type, whether the other result is an input or
+            ' an output, its index and its simulation index, e.g. "Correlation_<type>_I5_0".
+            Dim l_Key As String = System.Reflection.MethodBase.GetCurrentMethod().Name & "_" & p_CorrelationType.ToString() & "_" & If(p_OtherResult.IsOutput, "O", "I") & p_OtherResult.ItemIndex & "_" & p_OtherResult.SimulationIndex
             If Me.m_CachedData.ContainsKey(l_Key) Then
                 Correlation = CType(Me.m_CachedData.Item(l_Key), Double)
             Else
