@@ -475,15 +475,16 @@ Public Class SimulationResults
             Dim StartTime As Long = m_NativeResults.RunStartTime
             Dim EndTime As Long = m_NativeResults.RunEndTime
 
-            ' Start and end are DateTime tick counts of 100 ns each. An end not later than the
-            ' start gives a zero run time. For example, an end 600,000,000 ticks after the
+            ' Start and end are UTC file times, counts of 100 ns ticks. An end not later than the
+            ' start gives a zero run time, except the in-progress marker -1 after a start, which
+            ' measures up to the current time. For example, an end 600,000,000 ticks after the
             ' start gives 60 seconds.
-            If EndTime <= StartTime Then
+            If (EndTime <> -1 OrElse StartTime <= 0) AndAlso EndTime <= StartTime Then
                 Result = TimeSpan.Zero
             Else
                 Dim UseCurrentTime As Boolean = (EndTime = -1)
                 Dim RunStart As New DateTime(StartTime)
-                Dim RunEnd As DateTime = If(UseCurrentTime, DateTime.Now, New DateTime(EndTime))
+                Dim RunEnd As DateTime = If(UseCurrentTime, New DateTime(DateTime.UtcNow.ToFileTimeUtc()), New DateTime(EndTime))
                 Result = TimeSpan.FromTicks((RunEnd - RunStart).Ticks)
             End If
 
