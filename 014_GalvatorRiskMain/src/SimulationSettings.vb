@@ -144,6 +144,7 @@ Partial Public Class SimulationSettings
 		DeleteWorkbookValue(p_Workbook, "RiskNumIterations")
 		DeleteWorkbookValue(p_Workbook, "RiskNumSimulations")
 		DeleteWorkbookValue(p_Workbook, "RiskUseMultipleCPUs")
+		DeleteWorkbookValue(p_Workbook, "RiskMultipleCPUSupportEnabled")
 		DeleteWorkbookValue(p_Workbook, "RiskStandardRecalc")
 		DeleteWorkbookValue(p_Workbook, "RiskMinimizeOnStart")
 		DeleteWorkbookValue(p_Workbook, "RiskUpdateDisplay")
