@@ -1020,7 +1020,9 @@ Partial Public Class StressAnalysisSetup
         dataRow.Cell(18).Value2 = "ioIndex"
 
         dataRow = dataRow.Offset(1, 0)
-        XLRange.SetFormulaX(Me.m_Context, dataRow.Cell(5), "=" & Me.CellToMonitor.Address(, , XlReferenceStyle.xlA1, True))
+        If Me.CellToMonitor IsNot Nothing Then
+            XLRange.SetFormulaX(Me.m_Context, dataRow.Cell(5), "=" & Me.CellToMonitor.Address(, , XlReferenceStyle.xlA1, True))
+        End If
         dataRow.Cell(18).Value2 = 0
 
         dataRow = dataRow.Offset(1, 0)
@@ -1089,10 +1091,10 @@ Partial Public Class StressAnalysisSetup
                 ' formula therefore reloads as a percentile-range group.
                 If group.VariationMethod = VariationMethodEnum.SubstituteFunction Then
                     If group.UseIndividualSubstitutionFunctions Then
-                        dataRow.Cell(19).Value2 = singleInput.SubstitutionFunctionIndividual
+                        dataRow.Cell(19).Value2 = "'" & singleInput.SubstitutionFunctionIndividual
 
                     Else
-                        dataRow.Cell(19).Value2 = group.SubstitutionFunction
+                        dataRow.Cell(19).Value2 = "'" & group.SubstitutionFunction
                     End If
                 End If
 
@@ -1291,7 +1293,7 @@ Partial Public Class StressAnalysisSetup
             Set(value As String)
                 If value Is Nothing Then value = ""
 
-                If Not value = Me.m_SubstitutionFunctionLocal Then
+                If Not value = Me.m_SubstitutionFunctionLocal OrElse Me.m_SubstitutionFunctionLocal Is Nothing Then
                     Me.m_SubstitutionFunctionLocal = value
                     Me.m_SubstitutionFunction = Nothing
                 End If
