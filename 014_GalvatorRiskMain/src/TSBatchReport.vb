@@ -159,6 +159,7 @@ Partial Public Class TSBatchReport
             m_ReportWorkbookWindowState = m_ReportWorkbook.ExcelWorkbook.Windows(1).WindowState
             m_ReportWorkbook.ExcelWorkbook.Windows(1).WindowState = XlWindowState.xlMinimized
         ElseIf m_Settings.ReportIncludesDetailWorksheets _
+          OrElse m_Settings.ReportPlacement = TSFittingSetup.ReportPlacementEnum.ActiveWorkbook _
           OrElse m_Settings.ReportPlacement = TSFittingSetup.ReportPlacementEnum.AfterLastUsedColumn Then
             ' If placing the report after the last column we'll need the workbook set up early
             m_ReportWorkbook = New DT.Reporting.ExcelReportWorkbook(m_Context, m_Context.ExcelApplication.ActiveWorkbook, False)
@@ -496,7 +497,7 @@ Partial Public Class TSBatchReport
             Dim rangeCell As Excel.Range = Column.Cells(1 + m_MainFieldGraph)
             ' Thumbnail at scale 2 with DPI scaling; the width comes from the cell because no
             ' ratio is passed.
-            PutGraphIntoRange(p_GraphManager.Graph, rangeCell, 2.0R, True, 0, False, 0, True)
+            PutGraphIntoRange(p_GraphManager.Graph, rangeCell, 2.0R, True, 0, True, 0, False)
         End If
         If m_MainFieldFunction >= 0 Then
             PutFunctionIntoRange(Column, p_FunctionAtRisk)
@@ -615,7 +616,7 @@ Partial Public Class TSBatchReport
 
         ' Scale 1 without DPI scaling and with a 2-point margin. The width follows the height
         ' times 1.732, not the four columns, and the picture moves and sizes with its cells.
-        PutGraphIntoRange(p_GraphManager.Graph, graphRange, 1, False, GRAPH_WIDTH_TO_HEIGHT, True, 2, False)
+        PutGraphIntoRange(p_GraphManager.Graph, graphRange, 1, False, GRAPH_WIDTH_TO_HEIGHT, False, 2, True)
 
         ' Put in the data
         PutDetailedReportData(dataRange, p_Details, p_Transformation)
