@@ -730,7 +730,9 @@ Public Class TSDefinition
             Throw New Exception(StringServer.ResourceString("Message_InvalidSyncIndex"))
         Else
             Dim resultMessage As String = ""
-            TSUtil.ValidateSynchronizationLimits(value, LengthOfSynchronization, p_SyncDataLenght, resultMessage, Context)
+            If Not TSUtil.ValidateSynchronizationLimits(value, LengthOfSynchronization, p_SyncDataLenght, resultMessage, Context) Then
+                Throw New Exception(resultMessage)
+            End If
             Return value
         End If
     End Function
@@ -1265,13 +1267,18 @@ Public Class TSDefinition
             cacheID &= "_" & String.Join("|", p_XValues)
         End If
 
-        ' The key holds only the arguments, so a cached forecast is returned even after parameters
-        ' or settings change.
+        ' The key also holds the resolved parameters and transformation, so a change in parameters
+        ' or settings produces a fresh forecast.
+        Dim resolvedParameters As Double() = GetResolvedParameters()
+        Dim trNative As Native.TimesSeries.DataTransformations = Me.GetTransformationNative()
+        cacheID &= "_" & String.Join("|", resolvedParameters) &
+            "_" & CInt(trNative.FunctionalType) & "|" & trNative.FunctionalShift &
+            "_" & String.Join("|", trNative.YValues) &
+            "_" & CInt(trNative.SeasonalityType) & "|" & trNative.SeasonalityStartIndex &
+            "_" & String.Join("|", trNative.SeasonalityAdjustments)
         If m_CachedData.ContainsKey(cacheID) Then
             Return DirectCast(m_CachedData.Item(cacheID), Forecast)
         Else
-            Dim resolvedParameters As Double() = GetResolvedParameters()
-            Dim trNative As Native.TimesSeries.DataTransformations = Me.GetTransformationNative()
             ' Only the first item of the result is cached and returned.
             Dim result = TimeSeries.GenerateTimeSeriesWithAtRiskParameters(Me.Model, resolvedParameters, trNative, p_PathLength, p_PValues, p_XValues)
             m_CachedData.Add(cacheID, result.Item1)
