@@ -33,6 +33,7 @@ Public Class TheoreticalDistributionGraphManager
 
             Catch
                 ' If an error occurs during process just create a blank Theoretical Graph
+                theGraph = Nothing
             End Try
         End If
 
@@ -260,6 +261,8 @@ Public Class TheoreticalDistributionGraphManager
         Catch e As Exception
 
             Return m_StringServer.ResourceString(If(p_Position = 0, "CurveDescription_Distribution", "CurveDescription_Overlay"))
+        Finally
+            Me.Context.DebugLog.WriteCloseIndent()
         End Try
     End Function
 
