@@ -181,7 +181,7 @@ Public Class TimeSeriesDefinitionGraphManager
         ' Attempt to initialize from a serialized object.  Keep track of the hidden "data source" as well as the
         ' hidden "Graph" object for the superclass.
         Dim OriginalGraph As SummaryTrendGraph = Nothing
-        ' If the serialized graph cannot be parsed, OriginalGraph stays Nothing and a default
+        ' If the serialized graph cannot be parsed or set up, OriginalGraph is Nothing and a default
         ' graph is built below.
         If (Not String.IsNullOrEmpty(p_GraphSerializationString)) Then
             Try
@@ -189,6 +189,7 @@ Public Class TimeSeriesDefinitionGraphManager
                                                       p_Context)
                 Me.CompleteGraphSetup(OriginalGraph, True)
             Catch
+                OriginalGraph = Nothing
             End Try
         End If
 
@@ -196,10 +197,10 @@ Public Class TimeSeriesDefinitionGraphManager
         If (OriginalGraph Is Nothing) Then
             OriginalGraph = New SummaryTrendGraph(GraphUsage.Normal, Nothing, p_Context)
             Me.CompleteGraphSetup(OriginalGraph, False)
-            ' Default colours and styles are loaded only on this path. Passing Not
-            ' p_ApplyUserPreferences selects the internal defaults over the user's.
-            Me.GetDefaultColorsAndStyles(Me.Context.Preferences.Graphing, Not p_ApplyUserPreferences)
         End If
+        ' Default colours and styles are loaded on both paths. Passing Not
+        ' p_ApplyUserPreferences selects the internal defaults over the user's.
+        Me.GetDefaultColorsAndStyles(Me.Context.Preferences.Graphing, Not p_ApplyUserPreferences)
     End Sub
 
     ''' <summary>
@@ -381,8 +382,12 @@ Public Class TimeSeriesDefinitionGraphManager
             Return m_FreezeDataSources
         End Get
         Set(value As Boolean)
-            If value And Not m_FreezeDataSources Then Update()
+            Dim WasFrozen As Boolean = m_FreezeDataSources
             m_FreezeDataSources = value
+            If WasFrozen And Not value Then
+                MarkGraphDirty()
+                Update()
+            End If
         End Set
     End Property
 
@@ -846,7 +851,7 @@ Public Class TimeSeriesDefinitionGraphManager
         Dim PrevHistData As Double
 
         ' Prepopulate the first portion of the data source that contains the historical data.
-        For i As Integer = 0 To p_ForecastStartsAt - 2
+        For i As Integer = 0 To Math.Min(p_ForecastStartsAt - 2, p_ForecastEndsAt - 1)
             ' There are two possibilies when we get a value: 
             '    1) The indexed doesn't work out and the number is out of bounds
             '    2) The indexed value has no data (this is a fatal error)
