@@ -82,7 +82,7 @@ Partial Public Class UnscannedModelStatFunction
 						If targetIndices.Count > 0 Then
 							' When several outputs share the cell, the last index is used.
 							Dim targetOutput = Context.ModelScan.GetModelOutput(targetIndices.Last)
-							m_TargetName = targetOutput.Name(p_ReplaceBlankNamesWithCellAddress)
+							m_TargetName = targetOutput.Name(False)
 							foundOutput = True
 						End If
 					End If
@@ -96,7 +96,7 @@ Partial Public Class UnscannedModelStatFunction
 						' When several inputs share the cell, the last index is used.
 						If targetModelIndices.Count > 0 Then
 							Dim targetInput = Context.ModelScan.GetModelInput(targetModelIndices.Last)
-							m_TargetName = targetInput.Name(p_ReplaceBlankNamesWithCellAddress)
+							m_TargetName = targetInput.Name(False)
 						End If
 					End If
 				End If
