@@ -178,7 +178,7 @@ Partial Public Class WhatIfAnalysisReportSettings
         m_SelectOnlyTopRankingInputs = ReadValue(p_Store, NAME_SELECT_ONLY_TOP_RANKING_INPUTS, DEFAULT_SELECT_ONLY_TOP_RANKING_INPUTS)
         m_SelectOnlyInputsOverThreshold = ReadValue(p_Store, NAME_SELECT_ONLY_INPUTS_OVER_THRESHOLD, DEFAULT_SELECT_ONLY_INPUTS_OVER_THRESHOLD)
         m_MaxInputsPerGraph = ReadValue(p_Store, NAME_MAX_INPUTS_PER_GRAPH, DEFAULT_MAX_INPUTS_PER_GRAPH)
-        m_InputsChangeThreshold = ReadValue(p_Store, NAME_INPUTS_CHANGE_THRESHOLD, DEFAULT_INPUTS_CHANGE_THRESHOLD)
+        m_InputsChangeThreshold = ReadValue(p_Store, NAME_INPUTS_CHANGE_THRESHOLD, CDbl(DEFAULT_INPUTS_CHANGE_THRESHOLD))
 
         m_SelectAllOutputs = ReadValue(p_Store, NAME_SELECT_ALL_OUTPUTS, DEFAULT_SELECT_ALL_OUTPUTS)
 
