@@ -60,7 +60,8 @@ Public Class ExcelReportWorksheet
         Dim l_CreationTagName As String
 
         Try
-            l_CreationTagName = CStr(p_Worksheet.Evaluate(WORKSHEET_CREATION_TAG_NAME))
+            Dim l_TagValue As Object = p_Worksheet.Evaluate(WORKSHEET_CREATION_TAG_NAME)
+            l_CreationTagName = If(TypeOf l_TagValue Is String, CStr(l_TagValue), "")
         Catch
             l_CreationTagName = ""
         End Try
