@@ -314,6 +314,8 @@ Public Class Report
                                   ParamArray p_Grids() As GridView)
 
         Dim l_validGridsForExport As List(Of GridView) = New List(Of GridView)
+        Dim l_dxWorkbookPaths As List(Of String) = New List(Of String)
+        Dim l_allColumns As List(Of GridColumn) = New List(Of GridColumn)
 
         Dim l_xlApplication As Excel.Application = p_Context.ExcelApplication
 
@@ -429,8 +431,6 @@ Public Class Report
                     ' The paths list stays index-aligned with l_validGridsForExport, holding
                     ' Nothing for empty grids. Index i in the second loop therefore refers to
                     ' the same grid.
-                    Dim l_dxWorkbookPaths As List(Of String) = New List(Of String)
-                    Dim l_allColumns As List(Of GridColumn) = New List(Of GridColumn)
                     For Each l_gridView In l_validGridsForExport
 
                         If l_gridView.RowCount > 0 Then
@@ -663,10 +663,21 @@ Public Class Report
                     RemoveHandler l_Grid.PrintExportProgress, l_progressHandler
                 Next
             End If
+            For Each l_col In l_allColumns
+                l_col.Visible = True
+            Next
             If l_interfaceState IsNot Nothing Then
                 l_interfaceState.Restore(l_xlApplication, False)
             End If
             GCUtil.CollectAndRunFinalizers()
+            For Each l_path In l_dxWorkbookPaths
+                If l_path IsNot Nothing Then
+                    Try
+                        IO.File.Delete(l_path)
+                    Catch ex As IO.IOException
+                    End Try
+                End If
+            Next
         End Try
 
     End Sub
@@ -702,16 +713,16 @@ Public Class Report
                                      End Sub
 
         Dim l_AfterAddRowHandler = Sub(e As DevExpress.Export.AfterAddRowEventArgs)
-                                       ' Rows with a negative data-source index get no merge,
-                                       ' no picture and no AfterAddRow event.
+                                       If p_GridView.IsGroupRow(e.RowHandle) Then
+                                           ' Group rows are merged across all visible columns.
+                                           ' gridColumns is counted after the caller hid
+                                           ' non-printable columns, so it matches the exported
+                                           ' width.
+                                           e.ExportContext.MergeCells(New XlCellRange(New XlCellPosition(0, e.DocumentRow - 1), New XlCellPosition(gridColumns - 1, e.DocumentRow - 1)))
+                                       End If
+                                       ' Rows with a negative data-source index get no
+                                       ' picture and no AfterAddRow event.
                                        If e.DataSourceRowIndex >= 0 Then
-                                           If p_GridView.IsGroupRow(e.RowHandle) Then
-                                               ' Group rows are merged across all visible columns.
-                                               ' gridColumns is counted after the caller hid
-                                               ' non-printable columns, so it matches the exported
-                                               ' width.
-                                               e.ExportContext.MergeCells(New XlCellRange(New XlCellPosition(0, e.DocumentRow - 1), New XlCellPosition(gridColumns - 1, e.DocumentRow - 1)))
-                                           End If
                                            If p_GridView.IsDataRow(e.RowHandle) Then
                                                For Each picCol As GridColumn In pictureColumns
                                                    Try
