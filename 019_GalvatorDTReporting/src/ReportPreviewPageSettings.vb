@@ -26,7 +26,7 @@ Public Class ReportPreviewPageSettings
         MarginRight = 0.25F
         MarginBottom = 0.25F
         PaperKind = Printing.PaperKind.Letter
-        Dim defaultPaperSize As New PaperSize
+        Dim defaultPaperSize As New PaperSize("Letter", 850, 1100)
         defaultPaperSize.RawKind = PaperKind
         PageWidth = defaultPaperSize.Width
         PageHeight = defaultPaperSize.Height
