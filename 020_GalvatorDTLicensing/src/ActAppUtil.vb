@@ -340,7 +340,7 @@ Friend Class ActAppUtil
 
         Finally
             ' Runs on every exit path, including the throws above.
-            g_DebugLog.WriteCloseIndent()
+            If p_EnableLogging Then g_DebugLog.WriteCloseIndent()
         End Try
     End Sub
 
