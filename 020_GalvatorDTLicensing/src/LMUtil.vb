@@ -122,7 +122,7 @@ Friend Class LMUtil
             Throw New IO.FileNotFoundException(filePath)
         End If
 
-        Dim myProcess As New Process
+        Using myProcess As New Process
         With myProcess.StartInfo
             .FileName = filePath
             .Arguments = p_ParamString
@@ -145,6 +145,7 @@ Friend Class LMUtil
         End If
 
         Return result
+        End Using
     End Function
 
 End Class
