@@ -151,7 +151,11 @@ Friend Class NetworkConnectionManagerDialog
         For i As Integer = 0 To l_ConnectionCount - 1
             For j As Integer = i + 1 To l_ConnectionCount - 1
                 If StrComp(m_Connections(i).ServerName, m_Connections(j).ServerName, CompareMethod.Text) = 0 Then
-                    DXListServers.SelectedIndex = j
+                    If ViewMode = ServerViewMode.Cryptlex Then
+                        DXListServers1.SelectedIndex = j
+                    Else
+                        DXListServers.SelectedIndex = j
+                    End If
                     g_Context.DisplayFormError(Me, Localizer.Message("DuplicateServerName", m_Connections(i).ServerName & "'"))
                     Return False
                 End If
