@@ -146,7 +146,7 @@ Public Class OptimizationEfficientFrontierSolutionsDialog
         Else
             Dim l_NoOfSteps As Integer = OptUtilsGeneral.Log_EFGetProgressStepCount(m_Context, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.LogPath, p_SolutionIndex)
             Dim t_LogRecord As OptTrialInfo = OptUtilsGeneral.Log_GetRecordFromIndex(m_Context, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.LogPath, l_NoOfSteps - 1, p_SolutionIndex)
-            PutValuesIntoAdjustableCells(t_LogRecord.GeneValues)
+            If t_LogRecord IsNot Nothing Then PutValuesIntoAdjustableCells(t_LogRecord.GeneValues)
         End If
     End Sub
 
