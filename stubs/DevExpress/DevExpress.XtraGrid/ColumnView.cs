@@ -509,6 +509,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public void ShowEditorByMouse() => ShowEditor();
         public void RefreshEditor(bool updateEditorValue) => GridControl?.RefreshEditor();
         public bool UpdateCurrentRow() => PostEditor();
+        /// <summary>Drops the current row's edits; the new item row adds no list row before a value is pushed, so closing its editor drops it.</summary>
+        public void CancelUpdateCurrentRow() => HideEditor();
         internal bool RaiseShowingEditor() { var e = new CancelEventArgs(); ShowingEditor?.Invoke(this, e); return !e.Cancel; }
         internal void RaiseShownEditor() => ShownEditor?.Invoke(this, EventArgs.Empty);
         internal void RaiseHiddenEditor() => HiddenEditor?.Invoke(this, EventArgs.Empty);

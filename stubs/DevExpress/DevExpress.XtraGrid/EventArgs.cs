@@ -310,9 +310,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool Handled { get; set; }
         public object InsertIndicatorLocation { get; set; }
         public int HitRowHandle { get; set; }
+        public DevExpress.Utils.DragDrop.InsertType InsertType { get; set; }
         public static DragOverGridEventArgs GetDragOverGridEventArgs(DragEventArgs e) => new DragOverGridEventArgs { Action = e.Effect };
         /// <summary>The grid row under a behaviour drag: the row before which the dragged rows would go.</summary>
-        public static DragOverGridEventArgs GetDragOverGridEventArgs(DevExpress.Utils.DragDrop.DragOverEventArgs e) => new DragOverGridEventArgs { Action = (DragDropEffects)(int)e.Action, Cursor = e.Cursor, InsertIndicatorLocation = e.InsertIndicatorLocation, HitRowHandle = (e.Target as GridView)?.CalcHitInfo(e.Location).RowHandle ?? GridControl.InvalidRowHandle };
+        public static DragOverGridEventArgs GetDragOverGridEventArgs(DevExpress.Utils.DragDrop.DragOverEventArgs e) => new DragOverGridEventArgs { Action = (DragDropEffects)(int)e.Action, Cursor = e.Cursor, InsertIndicatorLocation = e.InsertIndicatorLocation, InsertType = e.InsertType, HitRowHandle = (e.Target as GridView)?.CalcHitInfo(e.Location).RowHandle ?? GridControl.InvalidRowHandle };
     }
 
 }

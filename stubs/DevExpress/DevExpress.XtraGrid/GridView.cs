@@ -22,6 +22,8 @@ namespace DevExpress.XtraGrid.Views.Grid
     {
         public GridView() { }
         public GridView(GridControl grid) { GridControl = grid; }
+        /// <summary>The first data row of a group at any depth; a data row's handle is returned as it is.</summary>
+        public int GetDataRowHandleByGroupRowHandle(int groupRowHandle) { var g = Group(groupRowHandle); return g == null ? groupRowHandle : g.DataRows.Count > 0 ? g.DataRows[0] : GridControl.InvalidRowHandle; }
         GridColumn autoFill;
         public GridColumn AutoFillColumn { get => autoFill; set { autoFill = value; LayoutChanged(); } }
         public DrawFocusRectStyle FocusRectStyle { get; set; } = DrawFocusRectStyle.CellFocus;
