@@ -118,7 +118,7 @@ Partial Class PalReportTimeSeriesOptions
         Me.DXLabelTrendOuterBandStatistic.Name = "DXLabelTrendOuterBandStatistic"
         Me.DXLabelTrendOuterBandStatistic.Size = New System.Drawing.Size(55, 13)
         Me.DXLabelTrendOuterBandStatistic.TabIndex = 123
-        Me.DXLabelTrendOuterBandStatistic.Text = "Outer Ba&nd"
+        Me.DXLabelTrendOuterBandStatistic.Text = "O&uter Band"
         '
         'DXLabelTrendInnerBandStatistic
         '
