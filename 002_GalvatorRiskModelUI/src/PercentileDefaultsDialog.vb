@@ -268,12 +268,9 @@ Public Class PercentileDefaultsDialog
 
     Private Sub DeleteRows(s As Object, e As EventArgs)
         With DXGridViewPercentiles
-            ' On the new-item row this removes the last stored value. The 3-value floor is kept
-            ' through AllowRemove disabling the menu item.
+            ' On the new-item row only its pending edit is dropped; it has no stored value yet.
             If .IsNewItemRow(.FocusedRowHandle) Then
-                ' If we are on the new item row, treat it the same as a one-line selection
-                '
-                m_TmpPercentiles.RemoveAt(m_TmpPercentiles.Count - 1)
+                .CancelUpdateCurrentRow()
             Else
                 ' We need to work backwards through the selection to preserve indices.
                 For Each l_rowHandle In .GetSelectedRows.OrderByDescending(Function(h) DXGridViewPercentiles.GetDataSourceRowIndex(h))
