@@ -499,7 +499,7 @@ Partial Public Class OptimizationModelDialog
 
         p_GroupIndices = New List(Of Integer)
         For idx As Integer = 0 To groupSelectedRows.Count - 1
-            Dim gridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(groupSelectedRows(idx))
+            Dim gridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(Me.DXGridViewAdjustableCells.GetDataRowHandleByGroupRowHandle(groupSelectedRows(idx)))
             Dim rangeStartGroupIndex As Integer
             Dim rangeStartRangeIndex As Integer
             m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(gridRowIndex, rangeStartGroupIndex, rangeStartRangeIndex)
@@ -524,7 +524,7 @@ Partial Public Class OptimizationModelDialog
 
         Dim minRowHandle As Integer = rangeSelectedRows.Min()
 
-        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(minRowHandle, p_GroupIndex, p_RangeIndex)
+        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(minRowHandle), p_GroupIndex, p_RangeIndex)
     End Sub
 
     ''' <summary>
@@ -542,7 +542,7 @@ Partial Public Class OptimizationModelDialog
 
         Dim maxRowHandle As Integer = rangeSelectedRows.Max()
 
-        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(maxRowHandle, p_GroupIndex, p_RangeIndex)
+        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(maxRowHandle), p_GroupIndex, p_RangeIndex)
     End Sub
 
     Private Sub ACGSharedColumnFormatting(ByVal p_GridColumn As DevExpress.XtraGrid.Columns.GridColumn)
