@@ -1234,7 +1234,7 @@ Partial Public Class OptimizationModelDialog
             Exit Sub
         End If
 
-        'Delete in reverse order so as not to screw up the row indices in the process
+        'Delete from the highest data source index down so as not to screw up the indices in the process
         Dim prompt As String
         If selection.Count > 1 Then
             prompt = Localizer.Message("QueryDeleteConstraints")
@@ -1244,9 +1244,7 @@ Partial Public Class OptimizationModelDialog
 
         ' Removal happens only after the user confirms. UpdateDialog then resets the row count.
         If m_EvolverContext.DisplayFormYesNoQuery(Me, prompt) Then
-            For Each rowHandle As Integer In selection.Reverse
-                Dim index As Integer = Me.DXGridViewConstraints.ViewRowHandleToDataSourceIndex(rowHandle)
-
+            For Each index As Integer In selection.Select(Function(x) Me.DXGridViewConstraints.ViewRowHandleToDataSourceIndex(x)).OrderByDescending(Function(x) x)
                 m_Constraints.Remove(index)
             Next
             UpdateDialog()
