@@ -172,11 +172,11 @@ Partial Public Class OptimizationModelDialog
             Me.PalTextTargetValue.Manager().WriteDoubleToControl(p_OptimizationModel.Goal.TargetValue)
 
             If p_OptimizationModel.Goal.CellToOptimize Is Nothing Then
-                Dim selection As Microsoft.Office.Interop.Excel.Range = DirectCast(m_EvolverContext.ExcelApplication.Selection, Excel.Range)
+                Dim selection As Microsoft.Office.Interop.Excel.Range = TryCast(m_EvolverContext.ExcelApplication.Selection, Excel.Range)
 
                 ' With no goal cell stored, Excel's current selection is used, but only if it is a
                 ' single cell in a single area.
-                If selection.Areas.Count = 1 AndAlso selection.Cells.Count = 1 Then
+                If selection IsNot Nothing AndAlso selection.Areas.Count = 1 AndAlso selection.Cells.Count = 1 Then
                     Me.ExcelTextCellToOptimize.Manager.WriteRangeToControl(selection)
                 End If
             Else
