@@ -547,8 +547,8 @@ Public Class OptimizationConstraintDialog
                 End Try
             End If
             If Not Double.IsNaN(p_TempDoubleVal) Then
-                PalTextEditEFMinimumValue.Manager.WriteDoubleToControl(p_TempDoubleVal * 0.9)
-                PalTextEditEFMaximumValue.Manager.WriteDoubleToControl(p_TempDoubleVal * 1.1)
+                PalTextEditEFMinimumValue.Manager.WriteDoubleToControl(Math.Min(p_TempDoubleVal * 0.9, p_TempDoubleVal * 1.1))
+                PalTextEditEFMaximumValue.Manager.WriteDoubleToControl(Math.Max(p_TempDoubleVal * 0.9, p_TempDoubleVal * 1.1))
             End If
             ' Cleared even when no number was found, so seeding is tried only once per switch into
             ' the efficient frontier format.
@@ -622,9 +622,21 @@ Public Class OptimizationConstraintDialog
 
     Private Sub DXButtonEditAdvancedOptions_ButtonClick(s As Object, e As EventArgs) Handles DXButtonEditAdvancedOptions.ButtonClick
         ' The advanced options close path calls UpdateDialog, which restores the right text from
-        ' this field. Without this snapshot, edits made since the last one would be lost.
-        m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
+        ' this field. Without this snapshot, edits made since the last one would be lost. In EF
+        ' mode the box shows the EF text, which is not saved.
+        If PalEnumComboConstraintFormat.SelectedEnum <> OptimizerConstraintFormat.EfficientFrontier Then
+            m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
+        End If
         RaiseEvent DisplayAdvancedOptionsDialog(m_Constraint, PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier)
+    End Sub
+
+    Private Sub ExcelTextEditRightValue_TextChanged(s As Object, e As EventArgs) Handles ExcelTextEditRightValue.TextChanged
+        If m_PreventEvents Then Return
+
+        ' Keeps the saved right value in step with the box outside EF mode.
+        If PalEnumComboConstraintFormat.SelectedEnum <> OptimizerConstraintFormat.EfficientFrontier Then
+            m_RightConstrainTemporalValue = ExcelTextEditRightValue.Text
+        End If
     End Sub
 
     Private Sub PalEnumComboEFConstrainingValues_SelectedIndexChanged(s As Object, e As EventArgs) Handles PalEnumComboEFConstrainingValues.SelectedIndexChanged
@@ -781,7 +793,7 @@ Public Class OptimizationConstraintDialog
             Return False
         ElseIf PalTextEditEFNumValues.Enabled AndAlso (Not PalTextEditEFNumValues.Manager().ValidateInteractive("")) Then
             Return False
-        ElseIf DXButtonEditEFTableValues.Enabled AndAlso m_TempEFListedValues.Count = 0 Then
+        ElseIf DXButtonEditEFTableValues.Enabled AndAlso (m_TempEFListedValues Is Nothing OrElse m_TempEFListedValues.Count = 0) Then
             Context.DisplayFormError(Me, Context.ResourceString(LocalizedStringCategory.EvolverApplicationError, "EvolverApplication_Message_EFInvalidTableValues"), DXButtonEditEFTableValues)
             Return False
         ElseIf ExcelTextEditEFRange.Enabled AndAlso (Not ExcelTextEditEFRange.Manager().ValidateInteractive("")) Then
