@@ -170,6 +170,10 @@ Friend Class FitCopulaResultWindow
             m_MasterGraph.Dispose()
             m_MasterGraph = Nothing
         End If
+        If m_DummyDiagonalGraph IsNot Nothing Then
+            m_DummyDiagonalGraph.Dispose()
+            m_DummyDiagonalGraph = Nothing
+        End If
     End Sub
 
 #End Region
@@ -551,7 +555,7 @@ DefaultSort:
         If m_PreventEvents Then Exit Sub
         If e.ColumnIndex <> 0 Then Exit Sub
 
-        Dim l_Selected As Boolean = (Not CType(GridFits.Rows(e.RowIndex).Cells(0).Value, Boolean))
+        Dim l_Selected As Boolean = CType(GridFits.Rows(e.RowIndex).Cells(0).Value, Boolean)
         If l_Selected Then
             m_SelectedFit = CType(GridFits.Rows(e.RowIndex).Tag, Core.CopulaFitResult)
         Else
