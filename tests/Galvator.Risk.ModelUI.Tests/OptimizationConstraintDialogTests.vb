@@ -31,4 +31,48 @@ Public Class OptimizationConstraintDialogTests
         End Using
     End Sub
 
+    Private Shared Function NewRightBoundConstraint(p_Context As RiskContext, p_RightValue As Double) As OptConstraintInMemory
+        p_Context.ConfigureExcel4UtilityMacroSheet(p_Context.AddinWorkbook)
+        Dim l_Workbook = p_Context.ExcelApplication.Workbooks.Add()
+        Dim l_Model As New OptModelInMemory(p_Context, l_Workbook, True)
+        Dim l_Constraint = CType(l_Model.Constraints, OptConstraintsInMemory).AddNewConstraint()
+        l_Constraint.SimpleEntry_ConstrainedRange = CType(l_Workbook.Worksheets(1), Excel.Worksheet).Range("B3")
+        l_Constraint.SimpleEntry_StatisticToConstrain = OptimizerStatistic.Mean
+        l_Constraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.LessOrEqual
+        l_Constraint.SimpleEntry_RightValueOrRange_Set(p_RightValue)
+        Return l_Constraint
+    End Function
+
+    ' A right bound typed in the box is kept when another choice refreshes the dialog.
+    <Fact>
+    Public Sub TypedRightBoundSurvivesAStatisticChange()
+        Dim l_Context = NewRiskContext()
+        Dim l_Constraint = NewRightBoundConstraint(l_Context, 100.0)
+        Using l_Dialog As New OptimizationConstraintDialog(l_Context, False)
+            Dim l_State As MainUI.IOptimizationConstraintDialog = l_Dialog
+            l_State.SetDialogState(l_Constraint)
+            l_Dialog.Show()
+            l_Dialog.ExcelTextEditRightValue.Text = "200"
+            l_Dialog.PalEnumComboSimulationStatistic.SelectedEnum = OptimizerStatistic.StdDeviation
+            Assert.Equal("200", l_Dialog.ExcelTextEditRightValue.Text)
+        End Using
+    End Sub
+
+    ' Switching to the efficient frontier seeds its range from a negative right bound with the
+    ' minimum below the maximum.
+    <Fact>
+    Public Sub EfficientFrontierDefaultsFromANegativeRightBoundAreInOrder()
+        Dim l_Context = NewRiskContext()
+        Dim l_Constraint = NewRightBoundConstraint(l_Context, -100.0)
+        l_Constraint.EF_LocationOfConstrainingValues = OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax
+        Using l_Dialog As New OptimizationConstraintDialog(l_Context, True)
+            Dim l_State As MainUI.IOptimizationConstraintDialog = l_Dialog
+            l_State.SetDialogState(l_Constraint)
+            l_Dialog.Show()
+            l_Dialog.PalEnumComboConstraintFormat.SelectedEnum = OptimizerConstraintFormat.EfficientFrontier
+            Assert.Equal(-110.0, l_Dialog.PalTextEditEFMinimumValue.Manager.ReadDoubleFromControl(), 6)
+            Assert.Equal(-90.0, l_Dialog.PalTextEditEFMaximumValue.Manager.ReadDoubleFromControl(), 6)
+        End Using
+    End Sub
+
 End Class
