@@ -37,6 +37,8 @@ Public Class ScenarioTornadoGraphManager
 				CompleteGraphSetup(l_TornadoGraph, True)
 			End If
 		Catch
+			l_TornadoGraph = Nothing
+			m_CurveSources.Clear()
 		End Try
 		If l_TornadoGraph Is Nothing Then
 			' The given result becomes curve source 0, the primary result.

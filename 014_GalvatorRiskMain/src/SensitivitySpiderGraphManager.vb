@@ -37,7 +37,7 @@ Public Class SensitivitySpiderGraphManager
         Try
             ' Any failure while restoring from the serialized copy is swallowed. Settings or curve
             ' sources already read in that attempt stay in place. A fresh graph is built below
-            ' only when no graph object was produced.
+            ' whenever the restore fails.
             If p_SerializedGraph IsNot Nothing Then
                 ' create from serialized copy
                 l_Graph = DeserializeGraph(p_SerializedGraph)
@@ -46,6 +46,7 @@ Public Class SensitivitySpiderGraphManager
             End If
         Catch
             ' failed to recreate from serialized copy!
+            l_Graph = Nothing
         End Try
 
         If l_Graph Is Nothing Then
