@@ -1148,7 +1148,7 @@ Partial Public Class StressAnalysisSetup
             Set(value As String)
                 If value Is Nothing Then value = ""
 
-                If Not value = Me.m_SubstitutionFunctionIndividual Then
+                If Not value = Me.m_SubstitutionFunctionIndividual OrElse Me.m_SubstitutionFunctionIndividual Is Nothing Then
                     Me.m_SubstitutionFunctionIndividual = value
                     Me.m_SubstitutionFunctionIndividualLocal = Nothing
                 End If
@@ -1166,7 +1166,7 @@ Partial Public Class StressAnalysisSetup
             Set(value As String)
                 If value Is Nothing Then value = ""
 
-                If Not value = Me.m_SubstitutionFunctionIndividualLocal Then
+                If Not value = Me.m_SubstitutionFunctionIndividualLocal OrElse Me.m_SubstitutionFunctionIndividualLocal Is Nothing Then
                     Me.m_SubstitutionFunctionIndividualLocal = value
                     Me.m_SubstitutionFunctionIndividual = Nothing
                 End If
@@ -1277,7 +1277,7 @@ Partial Public Class StressAnalysisSetup
             Set(value As String)
                 If value Is Nothing Then value = ""
 
-                If Not value = Me.m_SubstitutionFunction Then
+                If Not value = Me.m_SubstitutionFunction OrElse Me.m_SubstitutionFunction Is Nothing Then
                     Me.m_SubstitutionFunction = value
                     Me.m_SubstitutionFunctionLocal = Nothing
                 End If
