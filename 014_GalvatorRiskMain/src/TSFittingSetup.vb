@@ -117,7 +117,7 @@ Partial Public Class TSFittingSetup
         m_BatchTransformAutomatic = p_Store.ReadValue(FIELD_BATCHTRANSFORMAUTOMATIC, Nothing, False)
         m_FunctionEnabled = p_Store.ReadValue(FIELD_FUNCTIONENABLED, Nothing, False)
         m_FunctionType = p_Store.ReadEnum(Of FunctionTypeEnum)(FIELD_FUNCTIONTYPE, Nothing, FunctionTypeEnum.Logarithmic)
-        m_Shift = p_Store.ReadValue(FIELD_SHIFT, Nothing, 0)
+        m_Shift = p_Store.ReadValue(FIELD_SHIFT, Nothing, 0.0R)
         m_DetrendEnabled = p_Store.ReadValue(FIELD_DETRENDENABLED, Nothing, False)
         m_DetrendType = p_Store.ReadEnum(Of DetrendTypeEnum)(FIELD_DETRENDTYPE, Nothing, DetrendTypeEnum.Difference1)
         m_DeseasonalizeEnabled = p_Store.ReadValue(FIELD_DESEASONALIZEENABLED, Nothing, False)
