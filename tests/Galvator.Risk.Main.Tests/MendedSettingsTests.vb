@@ -56,6 +56,18 @@ Public Class MendedSettingsTests
     End Sub
 
     <Fact>
+    Public Sub TimeSeriesFitShiftKeepsItsFraction()
+        Dim l_Context As RiskContext = NewRiskContext()
+        Dim l_Setup As New TSFittingSetup(l_Context, TSFittingSetup.FittingModeEnum.Normal, "Sales", Nothing, True) With {.Shift = 2.5}
+        Try
+            l_Setup.SaveAsDefaults()
+            Assert.Equal(2.5, New TSFittingSetup(l_Context, TSFittingSetup.FittingModeEnum.Normal, "Sales", Nothing).Shift)
+        Finally
+            Call New TSFittingSetup(l_Context, TSFittingSetup.FittingModeEnum.Normal, "Sales", Nothing, True).SaveAsDefaults()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnEmptiedFavouritesListStaysEmpty()
         Dim l_Context As RiskContext = NewRiskContext()
         Dim l_Defaults As String() = {"RiskNormal", "RiskTriang"}
