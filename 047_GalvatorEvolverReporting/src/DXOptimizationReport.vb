@@ -353,12 +353,12 @@ Public Class DXOptimizationReport
             Dim firstColumnCell As New DXCell(CellType.Descriptive) With {
                     .XlsxFormatString = "General"
                 }
-            ' The localized caption sits between single quotes inside the expression, so it must
-            ' not contain a single quote itself.
+            ' The localized caption sits between single quotes inside the expression, so a single
+            ' quote in it is doubled.
             firstColumnCell.ExpressionBindings.Add(
                 New ExpressionBinding("Text",
                                       "Iif([DataSource.CurrentRowIndex] = 0, '" &
-                                      GetReportLocalizedString("TableItem_AdjustableCellValues") & "','')"))
+                                      GetReportLocalizedString("TableItem_AdjustableCellValues").Replace("'", "''") & "','')"))
 
             Dim secondColumnCell As New DXCell(CellType.XUs) With {
                     .XlsxFormatString = "General",
