@@ -1476,8 +1476,9 @@ Public Class DXOptimizationReport
             Dim softConstraint As New List(Of XRTableRow)
             For i As Integer = 0 To ModelResults.ReportInformation.AtomicConstraintTypes.Count - 1
                 Dim list As New List(Of XRTableRow)
-                ' The first row of every block after constraint 0 is shaded as a separator.
-                Dim isSeparatorRow = i > 0
+                ' The first row of every block after the first printed one is shaded as a separator.
+                Dim isSeparatorRow = If(ModelResults.ReportInformation.AtomicConstraintTypes(i) = OptimizerConstraintType.Hard,
+                    hardConstraint.Count > 0, softConstraint.Count > 0 OrElse ModelResults.ReportInformation.AtomicConstraintTypes.Contains(OptimizerConstraintType.Hard))
                 'Row 02 - Constraints Description
                 list.Add(
                     GenerateGenericRowVerticalTable(
