@@ -2803,6 +2803,8 @@ Public Class DXOptimizationReport
             .EndInit()
         End With
 
+        Bands(BandKind.GroupHeader).HeightF = xrtblTemplate.HeightF
+
         Dim template As New XRTable()
         With template
             .BeginInit()
