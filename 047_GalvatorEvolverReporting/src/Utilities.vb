@@ -9,8 +9,8 @@ Public Class Utilities
 
     ''' <summary>
     ''' Writes one row per logged trial, starting at the |OptDataPlaceholder cell and overwriting
-    ''' it, then formats and highlights the rows chunk by chunk. Only OperationCanceledException
-    ''' reaches the caller.
+    ''' it, then formats and highlights the rows chunk by chunk. Any exception, cancellation
+    ''' included, reaches the caller.
     ''' </summary>
     Public Shared Sub AddOptimizationLogDataToExportedSheet(ByVal p_Context As DT.Core.ProductContext, ByVal p_OptimizationResult As Evolver.Main.OptResults, _
                                                      ByVal p_DestinationSheet As Microsoft.Office.Interop.Excel.Worksheet, _
@@ -310,11 +310,12 @@ Public Class Utilities
             Loop While l_TrialsCountCopied < l_OptTrialsInfo.Count
             DT.Reporting.Utilities.IncreaseProgressWindowCountIfExist(p_SimpleProgressWindow, 1)
         Catch ex As Exception
-            ' Any other exception is swallowed. The sheet may then be partly filled, and Finally
-            ' still autofits it.
+            ' Any other exception reaches the caller too. The sheet may then be partly filled, and
+            ' Finally still autofits it.
             If ex.GetType() Is GetType(OperationCanceledException) Then
                 Throw ex
             End If
+            Throw
         Finally
             If l_ExportRange Is Nothing = False Then
                 ' Autofits the rows of the exported block and, below, the row just above the
