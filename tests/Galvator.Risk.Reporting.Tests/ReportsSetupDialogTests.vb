@@ -30,4 +30,27 @@ Public Class ReportsSetupDialogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub OpenChoiceComesBackWhenExcelIsChosenAgainAfterPdf()
+        Dim l_Context As RiskContext = NewRiskContext()
+        Dim l_Model = l_Context.ExcelApplication.Workbooks.Add()
+        l_Context.SimulationSettings = New SimulationSettings(l_Context, l_Model)
+        Dim l_Setup As New ReportSetup(l_Context, "Outputs", ReportType.OutputsV8, l_Model) With {
+            .ReportDestination = ReportDestinationType.Excel, .OpenGeneratedReport = False}
+        Using l_Dialog As New ReportsSetupDialog(Nothing, l_Context, False)
+            l_Dialog.SetDialogState(l_Setup)
+            l_Dialog.Show()
+            Application.DoEvents()
+            Assert.False(l_Dialog.DXCheckOpenInApplication.Checked)
+
+            ' PDF always opens the file; the dialog is refreshed once more while PDF is chosen.
+            l_Dialog.PalEnumComboApplicationType.SelectedEnum = DialogUtilities.ReportDestination.ReportDestinationPDF
+            Assert.True(l_Dialog.DXCheckOpenInApplication.Checked)
+            l_Dialog.UpdateSettings(l_Setup)
+            l_Dialog.PalEnumComboApplicationType.SelectedEnum = DialogUtilities.ReportDestination.ReportDestinationExcelNewWorkbook
+            Assert.False(l_Dialog.DXCheckOpenInApplication.Checked)
+            l_Dialog.Close()
+        End Using
+    End Sub
+
 End Class
