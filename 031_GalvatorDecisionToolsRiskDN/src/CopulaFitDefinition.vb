@@ -135,9 +135,9 @@ Friend Class CopulaFitDefinition
 
   Private Sub PerformFitInteractively_Worker_DoOneFit(ByVal p_CopulaType As CopulaType)
     SyncLock Me
-      ' A cancel is seen here only between fits; a fit already running is stopped through the
-      ' progress monitor.
-      If m_FittingStatus = FittingStatus.CancelRequested Then m_FittingStatus = FittingStatus.Canceled : Exit Sub
+      ' A cancel is seen here only between fits and ends the run; a fit already running is stopped
+      ' through the progress monitor.
+      If m_FittingStatus = FittingStatus.CancelRequested Then m_FittingStatus = FittingStatus.Canceled : Throw New OperationCanceledException()
       m_FittingStatus = FittingStatus.InProgress
       m_FittingStatusText = General.GetResourceString("FitProgressStatusMessage_FittingX", CopulaUtil.CopulaName(p_CopulaType), Nothing, Nothing)
     End SyncLock
@@ -150,8 +150,10 @@ Friend Class CopulaFitDefinition
   End Sub
 
   Friend Sub PerformFitInteractively_CanceledByUser()
-    m_FittingStatus = FittingStatus.CancelRequested
-    m_FittingStatusText = General.GetResourceString("FitProgressStatusMessage_FittingCanceled", Nothing, Nothing, Nothing)
+    SyncLock Me
+      m_FittingStatus = FittingStatus.CancelRequested
+      m_FittingStatusText = General.GetResourceString("FitProgressStatusMessage_FittingCanceled", Nothing, Nothing, Nothing)
+    End SyncLock
     m_ProgressMonitor.RequestCancel()
   End Sub
 
