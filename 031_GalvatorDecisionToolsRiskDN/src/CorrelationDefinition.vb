@@ -390,12 +390,11 @@ Friend Class CorrelationDefinition
         ' writes. Anything else means no source range.
         If StrComp(FunctionName, "RiskEmpiricalCopulaData") <> 0 Then Return Nothing
 
-        ' The first argument's text is the source address. It is resolved with the active
-        ' sheet passed as the base sheet, while writing dequalifies it against the
-        ' definition's own sheet.
+        ' The first argument's text is the source address. It is resolved against the
+        ' definition's own sheet, the sheet writing dequalifies it against.
         SourceRangeString = CopulaFunction.Arguments(0).Text
         ExcelRange = ExcelUtil.RangeFromString(SourceRangeString, _
-                    DirectCast(Root.ExcelApplication.ActiveSheet, MO.Worksheet))
+                    DirectCast(p_DefinitionCell.Worksheet, MO.Worksheet))
 
         Return ExcelRange
     End Function
