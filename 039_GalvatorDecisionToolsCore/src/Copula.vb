@@ -395,6 +395,7 @@ Public Class Copula
       Else
         Result = CopulaGetNumDimensions86(m_Handle, NumDims)
       End If
+      FitLib.HandleException(Result, PalLanguageID.English, "")
       Return NumDims
 
     End Get
