@@ -115,6 +115,7 @@ Public Class CopulaFitInput
         Finally
             ' Runs whether or not the native load succeeded, so the temporary file is always
             ' removed.
+            os.Close()
             System.IO.File.Delete(FILENAME)
         End Try
     End Sub
