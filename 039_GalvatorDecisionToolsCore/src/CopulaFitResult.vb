@@ -237,18 +237,14 @@ Public Class CopulaFitResult
       m_Copula = Nothing
     Else
       ' The shown native API loads a fit only from a file, so the bytes pass through a temp file
-      ' whose fixed name is shared with WriteToStream; two reads or writes of fit results must not
-      ' run at the same time.
-      Dim FilePath As String = System.IO.Path.GetTempPath & "PalCopulaFitResult.tmp"
-      ' File.Delete does nothing when the file is missing, so this only clears a leftover copy.
+      ' of this call's own.
+      Dim FilePath As String = System.IO.Path.GetTempFileName()
+      ' Removes the empty file that GetTempFileName creates.
       System.IO.File.Delete(FilePath)
       Dim Outfile As System.IO.Stream = System.IO.File.Open(FilePath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
       Try
-        ' VB array bounds are upper indexes: for 1024 bytes this declares Data(1023), indexes 0 to
-        ' 1023.
-        Dim Data(p_NumBytesInStream - 1) As Byte
-        br.BaseStream.Read(Data, 0, p_NumBytesInStream)
-        Outfile.Write(Data, 0, p_NumBytesInStream)
+        Dim Data() As Byte = br.ReadBytes(p_NumBytesInStream)
+        Outfile.Write(Data, 0, Data.Length)
         ' Closed before the native call so all bytes are on disk and the file is no longer held
         ' open for writing.
         Outfile.Close()
@@ -275,6 +271,7 @@ Public Class CopulaFitResult
       Finally
         ' Runs on success and on failure, so the temp copy is removed whether the handle was
         ' created or the load threw.
+        Outfile.Close()
         System.IO.File.Delete(FilePath)
       End Try
     End If
@@ -372,7 +369,7 @@ Public Class CopulaFitResult
       bw.Write(m_ErrorText)
     Else
       bw.Write(True)
-      Dim FilePath As String = System.IO.Path.GetTempPath & "PalCopulaFitResult.tmp"
+      Dim FilePath As String = System.IO.Path.GetTempFileName()
       ' Cleared first so the copy below reads only the file this call's native write produced.
       System.IO.File.Delete(FilePath)
       Dim Result As Integer
