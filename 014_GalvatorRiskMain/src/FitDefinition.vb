@@ -940,8 +940,8 @@ Public Class FitDefinition
         m_ChiSqBinArrangement = p_Store.ReadEnum("ChiSqBinArrangement", Nothing, ChiSqBinArrangement.EqualProbabilities)
         m_ChiSqBinCount = p_Store.ReadValue("ChiSqBinCount", Nothing, AUTO_NUM_CHISQ_BINS)
         m_ChiSqBinAutomaticLimits = p_Store.ReadValue("ChiSqBinAutomaticLimits", Nothing, True)
-        m_ChiSqBinMinimum = p_Store.ReadValue("ChiSqBinMinimum", Nothing, 0)
-        m_ChiSqBinMaximum = p_Store.ReadValue("ChiSqBinMaximum", Nothing, 1)
+        m_ChiSqBinMinimum = p_Store.ReadValue("ChiSqBinMinimum", Nothing, 0.0R)
+        m_ChiSqBinMaximum = p_Store.ReadValue("ChiSqBinMaximum", Nothing, 1.0R)
         m_ChiSqBinExtendToMinusInfinity = p_Store.ReadValue("ChiSqBinExtendToMinusInfinity", Nothing, False)
         m_ChiSqBinExtendToPlusInfinity = p_Store.ReadValue("ChiSqBinExtendToPlusInfinity", Nothing, False)
         m_ChiSqBinCustomBoundaries = Nothing

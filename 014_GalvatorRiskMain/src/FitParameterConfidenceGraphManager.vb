@@ -38,6 +38,7 @@ Public Class FitParameterConfidenceGraphManager
          Catch ex As Exception
             'Could not deserialize graph -- will create one from scratch if the previous save was 
             'by a version of Risk prior to v5, ignore the error, this is expected.
+            l_Graph = Nothing
          End Try
       End If
       If l_Graph Is Nothing Then
