@@ -288,6 +288,7 @@ Friend Class OptProgressWindowSmall
             End If
 
         Catch ex As Exception
+            g_ProductContext.DebugLog.WriteText("OptProgressWindowSmall.UpdateWindow: " & ex.ToString(), False)
         Finally
 
             If p_IncludeInterfaceStateChanges Then Me.Refresh()
