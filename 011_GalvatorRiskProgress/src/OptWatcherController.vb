@@ -166,6 +166,7 @@ Public Class OptWatcherController
 
         Dim l_Response As Integer
         Dim l_RequestNum As Integer
+        Dim l_TimersStopped As Boolean
 
         Try
             l_RequestNum = WatcherXLChannel_ConstraintSolverQuery
@@ -177,6 +178,7 @@ Public Class OptWatcherController
                 If m_ProgressSmall.Visible Then Galvator.DT.CoreUI.WindowAPI.SetTopmost(m_ProgressSmall.Handle, False)
                 'show windows stopped, as otherwise they are still showing while the problem message is shown.
                 ProgressWindows_Stoptimers()
+                l_TimersStopped = True
                 l_Response = MainConstants.WatcherChannel_NoResponseUseDefault
 
                 ' Display message about one constraint for one trial versus multiple constraints for more than one trial GA bug 4982
@@ -193,12 +195,14 @@ Public Class OptWatcherController
 
                 'show windows running again
                 ProgressWindows_Resumetimers()
+                l_TimersStopped = False
             End If 'if l_RequestNum > 0 
 
         Catch ex As Exception
             ' Any failure cancels the optimization instead of leaving the Excel thread waiting
             ' with no answer.
             l_Response = MainConstants.WatcherChannel_ResponseErrorCancelOptimization
+            If l_TimersStopped Then ProgressWindows_Resumetimers()
         Finally
             If l_RequestNum > 0 AndAlso m_ProgressSmall.Visible Then _
                 Galvator.DT.CoreUI.WindowAPI.SetTopmost(m_ProgressSmall.Handle, True)
@@ -212,6 +216,7 @@ Public Class OptWatcherController
         Handles m_Watcher.CheckForXLRequestToAskUserWhetherToRunWithPotentiallyInconsistentConstraintsAndProcessTheRequest
 
         Dim l_Response As Integer
+        Dim l_TimersStopped As Boolean
 
         Try
             If WatcherXLChannel_InconsistentConstraintsQuery > 0 Then 'an XL thread is waiting for the watcher channel response 
@@ -221,6 +226,7 @@ Public Class OptWatcherController
 
                 'show windows stopped, as otherwise they are still showing while the problem message is shown.
                 ProgressWindows_Stoptimers()
+                l_TimersStopped = True
 
                 If g_ProductContext.DisplayAppYesNoQuery(g_ProductContext.ResourceString(Galvator.DT.Core.LocalizedStringCategory.Optimizer, "RiskOptimizer_S5201_Message_ConstraintsProbablyCannotBeMet", Nothing, Nothing, Nothing, Nothing), Galvator.DT.CoreUI.DisplayAlertsOffQueryAction.ReturnFalse, Nothing) Then
                     l_Response = MainConstants.WatcherChannel_ResponseErrorCancelOptimization
@@ -237,9 +243,11 @@ Public Class OptWatcherController
                 End If
                 'show windows running again
                 ProgressWindows_Resumetimers()
+                l_TimersStopped = False
             End If
         Catch ex As Exception
             l_Response = MainConstants.WatcherChannel_ResponseErrorCancelOptimization
+            If l_TimersStopped Then ProgressWindows_Resumetimers()
         End Try
 
         'Only write if it's the error (or something else weird)
@@ -309,12 +317,10 @@ Public Class OptWatcherController
         ' The population stays locked while the stop dialog is open. Both exits from this method
         ' unlock it.
         EvPopLock(g_ProductContext, m_Configuration.PopHandle)
+        Try
 
         ' A stop already pending makes a second stop request do nothing.
-        If lastProgressStatus = OptimizationProgressMode.StopPending Then
-            EvPopUnlock(g_ProductContext, m_Configuration.PopHandle)
-            Return
-        End If
+        If lastProgressStatus = OptimizationProgressMode.StopPending Then Return
 
         ' need to set fact run should stop in population, state is checked after each trial and causes
         ' an Abort to be called instantly following a trial so if checked simultaneously with the pop lock/lock command
@@ -370,7 +376,9 @@ Public Class OptWatcherController
             If Not m_IsPaused Then ProcessProgressWindowUpdateRequest(True, True)
         End If
 
-        EvPopUnlock(g_ProductContext, m_Configuration.PopHandle)
+        Finally
+            EvPopUnlock(g_ProductContext, m_Configuration.PopHandle)
+        End Try
     End Sub
 
     Private Sub ProgressWindows_SetRunningConfig()
