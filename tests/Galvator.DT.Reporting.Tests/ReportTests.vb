@@ -71,4 +71,17 @@ Public Class ReportTests
         Assert.Equal(first.ExcelWorksheet.Name, book.ExcelWorkbook.ActiveSheet.Name)
     End Sub
 
+    ' Only a sheet a report made carries the creation tag; a plain sheet of the same workbook has none,
+    ' whether or not a product is asked for.
+    <Fact>
+    Public Sub APlainSheetHasNoCreationTag()
+        Dim ctx As New TestAddinContext()
+        Dim book As New ExcelReportWorkbook(ctx, ReportExcelWorkbookType.NewWorkbook)
+        Dim report = book.NewReportWorksheet("Summary")
+        Dim plain As Excel.Worksheet = book.ExcelWorkbook.Worksheets.Add()
+        Assert.False(ExcelReportWorksheet.WorksheetHasCreationTag(plain))
+        Assert.False(ExcelReportWorksheet.WorksheetHasCreationTag(plain, Product.Risk))
+        Assert.True(ExcelReportWorksheet.WorksheetHasCreationTag(report.ExcelWorksheet, Product.Risk))
+    End Sub
+
 End Class
