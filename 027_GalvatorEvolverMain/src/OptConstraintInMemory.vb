@@ -250,7 +250,7 @@ Partial Public Class OptConstraintInMemory
                     ' Need to remove sheet name from reference.
                     Return RunningExcelSimLibContext.FullyDequalifyFormula(XLRange.Cell(CType(m_ModelInMemory.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), 1, 1), Formula_FormulaEntryMode(p_LocalFormat), p_LocalFormat)
                 Else
-                    Return m_FormulaEntryMode_Formula_Local
+                    Return Formula_FormulaEntryMode(p_LocalFormat)
                 End If
             End If
         End Get
