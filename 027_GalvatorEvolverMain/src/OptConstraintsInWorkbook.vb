@@ -596,7 +596,7 @@ Public Class OptConstraintsInWorkbook
 
         Try
             For Each constraint As OptConstraint In Me
-                If constraint.ConstraintType = OptimizerConstraintType.Hard And constraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.None Then
+                If constraint.ConstraintType = OptimizerConstraintType.Hard And constraint.EntryMode = OptimizerConstraintEntryMode.Simple And constraint.SimpleEntry_RightOperator = OptimizerConstraintOperator.None Then
                     ' Moving the limit to the other side of the cell reverses the direction,
                     ' so the operator is inverted.
                     constraint.SimpleEntry_RightOperator = OptUtilsConstraints.OperatorInvert(constraint.SimpleEntry_LeftOperator)
