@@ -107,7 +107,7 @@ Public Class OptEngineSettingsInMemory
 #Region "Public interface - GA Family 02 operators"
     Public Overrides Sub GAOperatorSelect(ByVal p_Operator As OptimizerOperator)
         Try
-            m_Operators.Add(p_Operator)
+            If Not m_Operators.Contains(p_Operator) Then m_Operators.Add(p_Operator)
         Catch ex As Exception
             ' ignore: it was already selected
         End Try
