@@ -193,6 +193,9 @@ Error_Handler:
             ' the linear model.
             If Double.IsNaN(p_CellValue) Then
                 Me.OQ_DecidedToNotTreatAsLinear = True
+                If p_TestingDuringOptimization AndAlso m_ParentConstraint IsNot Nothing Then
+                    Me.m_ParentConstraint.OQ_RemoveLinearConstraintsFromOptQuest(p_Optimization)
+                End If
                 Exit Sub
             End If
             Dim l_CalculatedFunctionValue As Double = OQ_CalculateLinearFunction(p_AdjustableCellValues)
