@@ -139,9 +139,9 @@ Public Class OptUtilsConstraints
 	''' on success. The first matching branch decides.
 	''' </summary>
 	Public Shared Function VerifyMinAndMaxAreOK(ByVal p_Context As EvolverContext, ByVal p_LeftValue As Double, ByVal p_RightValue As Double, ByVal p_LeftOperator As OptimizerConstraintOperator, ByVal p_RightOperator As OptimizerConstraintOperator, ByRef p_ErrorMessage As String) As Boolean
-		' And and AndAlso are evaluated left to right, so this reads (both Equal) AndAlso left
-		' above right. For example, 5 and 3 fails.
-		If p_LeftOperator = OptimizerConstraintOperator.Equal And p_RightOperator = OptimizerConstraintOperator.Equal AndAlso p_LeftValue > p_RightValue Then
+		' And and AndAlso are evaluated left to right, so this reads (both LessOrEqual) AndAlso
+		' left above right. For example, 5 and 3 fails.
+		If p_LeftOperator = OptimizerConstraintOperator.LessOrEqual And p_RightOperator = OptimizerConstraintOperator.LessOrEqual AndAlso p_LeftValue > p_RightValue Then
 			p_ErrorMessage = OptUtilsGeneral.GetOptimizerLocalizedString(p_Context, "S2000_ValidationError_LessOrEqual", Nothing, Nothing, Nothing)
 			Return False
 		ElseIf p_LeftOperator = OptimizerConstraintOperator.GreaterOrEqual And p_RightOperator = OptimizerConstraintOperator.GreaterOrEqual AndAlso p_LeftValue < p_RightValue Then
@@ -207,9 +207,10 @@ Public Class OptUtilsConstraints
 			' A cell formula's leading "=" is dropped first so it is not taken as the comparison
 			' operator.
 			inputFormula = StringUtil.RemoveLeadingString(inputFormula, "=")
-			' Strips outer parentheses one pair at a time, so "((A1<=5))" becomes "A1<=5". The
-			' length check keeps Mid's length argument at zero or more.
-			Do While inputFormula.Length >= 2 AndAlso Left(inputFormula, 1) = "(" And Right(inputFormula, 1) = ")"
+			' Strips outer parentheses one pair at a time, while the last ")" closes the first "(",
+			' so "((A1<=5))" becomes "A1<=5". The length check keeps Mid's length argument at zero
+			' or more.
+			Do While inputFormula.Length >= 2 AndAlso Left(inputFormula, 1) = "(" And Right(inputFormula, 1) = ")" AndAlso OuterParenthesesMatch(inputFormula)
 				inputFormula = Mid(inputFormula, 2, inputFormula.Length - 2)
 			Loop
 
@@ -272,6 +273,25 @@ Public Class OptUtilsConstraints
 			Return False
 		End Try
 		Return True
+	End Function
+
+	Private Shared Function OuterParenthesesMatch(ByVal p_Text As String) As Boolean
+		Dim depth As Integer = 0
+		Dim inQuotes As Boolean = False
+		For j As Integer = 1 To p_Text.Length
+			Dim ch As String = Mid(p_Text, j, 1)
+			If ch = Chr(34) Then
+				inQuotes = Not inQuotes
+			ElseIf Not inQuotes Then
+				If ch = "(" Then
+					depth += 1
+				ElseIf ch = ")" Then
+					depth -= 1
+					If depth = 0 AndAlso j < p_Text.Length Then Return False
+				End If
+			End If
+		Next
+		Return depth = 0
 	End Function
 
 	''' <summary>
