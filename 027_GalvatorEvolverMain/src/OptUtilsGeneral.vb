@@ -783,12 +783,12 @@ bye:
         ' For example, with value 1000, min 0 and step 0.5, the tolerance is 2.22E-10 and the
         ' quotient is 2000.
         l_Tolerance = 2.22E-13 * Math.Max(Math.Abs(p_ValueToTest), Math.Max(Math.Abs(p_Min), Math.Abs(p_DiscreteStep)))
-        ' Only the fractional part above the integer part is tested. With min 0, step 0.5 and
-        ' value 1.5, the quotient is 3 with fraction 0, so the result is True and the step is
-        ' 3.
-        l_Result = (Math.Abs(l_Quotient - Int(l_Quotient)) <= l_Tolerance)
+        ' The distance to the nearest whole number is tested, so a quotient just below or just
+        ' above it matches. With min 0, step 0.5 and value 1.5, the quotient is 3 with fraction
+        ' 0, so the result is True and the step is 3.
+        l_Result = (Math.Abs(l_Quotient - Math.Round(l_Quotient)) <= l_Tolerance)
         ' p_WhichStep is written only on a match and keeps the caller's value otherwise.
-        If l_Result Then p_WhichStep = CInt(Int(l_Quotient))
+        If l_Result Then p_WhichStep = CInt(Math.Round(l_Quotient))
         Return l_Result
     End Function
 
