@@ -171,8 +171,8 @@ Partial Public Class ResultsSummaryWindow
 
             Dim l_Text = MyBase.Localizer.MiscText("NoIssuesFound", Nothing, Nothing, Nothing)
             Dim l_TextSize As Size = e.Appearance.CalcTextSize(e.Cache, l_Text, e.Bounds.Width).ToSize()
-            Dim l_Left As Integer = (e.Bounds.Width - l_TextSize.Width) \ 2
-            Dim l_Top As Integer = (e.Bounds.Height - l_TextSize.Height) \ 2
+            Dim l_Left As Integer = e.Bounds.X + (e.Bounds.Width - l_TextSize.Width) \ 2
+            Dim l_Top As Integer = e.Bounds.Y + (e.Bounds.Height - l_TextSize.Height) \ 2
             Dim l_Rect As Rectangle = New Rectangle(New Point(l_Left, l_Top), l_TextSize)
 
             e.Appearance.DrawString(e.Cache, l_Text, l_Rect)
