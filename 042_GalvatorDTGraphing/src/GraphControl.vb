@@ -1201,8 +1201,8 @@ Public Class GraphControl
             Dim l_TextSize As Drawing.Size = e.Appearance.CalcTextSize(e.Cache, l_Text, e.Bounds.Width).ToSize()
             ' The empty-grid message is centred by integer halves; for example, 120-pixel-wide
             ' text in a 200-pixel area starts at x = 40.
-            Dim l_CenterX As Integer = (e.Bounds.Width - l_TextSize.Width) \ 2
-            Dim l_CenterY As Integer = (e.Bounds.Height - l_TextSize.Height) \ 2
+            Dim l_CenterX As Integer = e.Bounds.X + (e.Bounds.Width - l_TextSize.Width) \ 2
+            Dim l_CenterY As Integer = e.Bounds.Y + (e.Bounds.Height - l_TextSize.Height) \ 2
             Dim l_TextRectangle As System.Drawing.Rectangle = New System.Drawing.Rectangle(New Drawing.Point(l_CenterX, l_CenterY), l_TextSize)
             e.Appearance.DrawString(e.Cache, l_Text, l_TextRectangle)
         Catch ex As Exception
