@@ -65,7 +65,7 @@ Public Class WelcomeScreenContentNotification
             Dim l_Now As Integer = Environment.TickCount
             ' The interval is skipped when m_LastCheckTime is 0, which makes the first call fetch
             ' immediately.
-            If l_Now < m_LastCheckTime + WelcomeScreenContentNotification.MINIMUM_RECHECK_TIME And m_LastCheckTime <> 0 Then
+            If (CLng(l_Now) - m_LastCheckTime + 4294967296L) Mod 4294967296L < WelcomeScreenContentNotification.MINIMUM_RECHECK_TIME And m_LastCheckTime <> 0 Then
                 Return False
             Else
                 m_LastCheckTime = l_Now
