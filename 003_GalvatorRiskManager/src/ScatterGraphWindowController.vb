@@ -418,9 +418,9 @@ Friend Class ScatterGraphWindowController
 
     Private Sub DisplayGraphFormattingOptions() Handles m_View.DisplayGraphFormattingOptions
         Try
-            ' Any exception from the options dialog is ignored and the window stays as it was.
             m_GraphManager.Graph.ShowOptionsDialog()
-        Catch
+        Catch ex As Exception
+            Globals.g_Context.DisplayAppException(ex, "Graph options failed.", False)
         End Try
     End Sub
 
