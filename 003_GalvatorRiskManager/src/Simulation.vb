@@ -207,10 +207,11 @@ Imports Galvator.Risk.Optimization
 
             m_Runner = New OptimizationRunner(g_Context.SimulationSettings)
             m_Runner.Start()
-            m_Runner = Nothing
 
         Catch ex As OperationCanceledException
 
+        Finally
+            m_Runner = Nothing
         End Try
 
     End Sub
@@ -225,10 +226,11 @@ Imports Galvator.Risk.Optimization
 
             m_Runner = New WhatIfAnalysisRunner(g_Context.SimulationSettings, g_Context.WhatIfAnalysisSettings)
             m_Runner.Start()
-            m_Runner = Nothing
 
         Catch ex As OperationCanceledException
 
+        Finally
+            m_Runner = Nothing
         End Try
 
     End Sub
@@ -261,6 +263,7 @@ Imports Galvator.Risk.Optimization
 
         Finally
 
+            m_Runner = Nothing
             g_ExcelInterface.Update(False, True, False)
 
         End Try
