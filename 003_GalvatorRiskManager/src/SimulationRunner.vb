@@ -300,16 +300,10 @@ Partial Friend Class SimulationRunner
 
         Catch ex As Exception
             g_DebugLog.WriteText($"Exception {ex.Message} Preparing to Run Simulation.", False)
-            ' Only an exception of exactly OperationCanceledException, not a derived type, is
-            ' rethrown, and only when CleanupSim8 returns 0. Every other exception here, and a
-            ' cancel whose cleanup fails, is logged only, and execution continues to RunSim5.
-            If ex.GetType = GetType(OperationCanceledException) Then
-                'User cancelled, call DT version of CleanupSim
-                Dim rc = Dtools.CleanupSim8()
-                If rc = 0 Then
-                    Throw
-                End If
-            End If
+            ' CleanupSim8 is called for any failure here, and the exception is always
+            ' rethrown, so execution never reaches RunSim5 after a failed setup.
+            Dtools.CleanupSim8()
+            Throw
         End Try
 
 		l_Succeeded = 0
