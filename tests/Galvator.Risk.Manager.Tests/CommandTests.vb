@@ -510,4 +510,16 @@ Public Class CommandTests
         IO.Directory.Delete(l_Main, True)
     End Sub
 
+    ' A run that stops at the native engine leaves no runner behind, so the live-window updates between runs reach none.
+    <Fact>
+    Public Sub AFailedRunLeavesNoRunnerBehind()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("A1").Formula = "=RiskNormal(10,1)"
+        Dim l_Runner = GetType(Simulation).GetField("m_Runner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Assert.NotNull(Record(Sub() g_Simulation.StartInternal()))
+        Assert.Null(l_Runner.GetValue(g_Simulation))
+        Assert.NotNull(Record(Sub() g_Simulation.StartAdvancedToolsSimulation({"Sim1"}, CollectDistributionSamples.All, Nothing, "Test")))
+        Assert.Null(l_Runner.GetValue(g_Simulation))
+    End Sub
+
 End Class
