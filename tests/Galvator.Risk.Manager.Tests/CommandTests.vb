@@ -522,4 +522,18 @@ Public Class CommandTests
         Assert.Null(l_Runner.GetValue(g_Simulation))
     End Sub
 
+    ' Unprotecting by name, as the schedule add-in asks: a sheet whose password is not known stays protected and is
+    ' reported so (alerts off, nobody is asked); a workbook that is not protected may be changed.
+    <Fact>
+    Public Sub UnprotectingByNameReportsWhetherTheSheetOrWorkbookMayBeChanged()
+        Started()
+        Dim l_Sheet = CType(g_ExcelApplication.ActiveSheet, Worksheet)
+        Dim l_Book = CType(l_Sheet.Parent, Workbook).Name
+        l_Sheet.Protect("secret")
+        g_Context.DisplayAlerts = False
+        Assert.False(New Interop().UnprotectSheet(l_Book, l_Sheet.Name))
+        Assert.True(l_Sheet.ProtectContents)
+        Assert.True(New Interop().UnprotectWorkbook(l_Book))
+    End Sub
+
 End Class
