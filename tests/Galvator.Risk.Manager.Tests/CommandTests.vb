@@ -78,7 +78,8 @@ Public Class CommandTests
     End Function
 
     ' Runs the command; the first window it shows is answered by p_Answer (the user's edits), then its p_Button (OK);
-    ' windows shown after it (messages, confirmations) get their default button. Gives the names of those.
+    ' windows shown after it (messages, confirmations) get their default button; a progress window is left to close itself,
+    ' as a user leaves it. Gives the names of those.
     Private Shared Function Answering(p_Command As String, p_Answer As Action(Of Form), Optional p_Button As String = "OK") As List(Of String)
         Dim l_Shown As New List(Of String), l_Done As New HashSet(Of Form)
         Using l_Timer As New Timer With {.Interval = 200}
@@ -91,7 +92,7 @@ Public Class CommandTests
                                          ' Answered once the tick has returned, from the window's own message loop, as a user would.
                                          f.BeginInvoke(New Action(Sub()
                                                                       If l_First Then p_Answer(f)
-                                                                      If l_Button Is Nothing Then f.Close() Else l_Button.PerformClick()
+                                                                      If l_Button IsNot Nothing Then l_Button.PerformClick() Else If Not TypeOf f Is Galvator.DT.CoreUI.ISimpleProgressWindow Then f.Close()
                                                                   End Sub))
                                      End Sub
             l_Timer.Start()
@@ -334,7 +335,8 @@ Public Class CommandTests
         Next
         l_Sheet.Range("A1:B61").Select()
         Dim l_Books = g_ExcelApplication.Workbooks.Count
-        Assert.Equal({"SimpleProgressWindow"}, Answering("RiskCommand_TimeSeries_BatchFit", Sub(f) Return))
+        ' The batch fit shows a progress window to prepare the data, then another to fit; how many of them a tick sees depends on the machine's speed.
+        Assert.Equal({"SimpleProgressWindow"}, Answering("RiskCommand_TimeSeries_BatchFit", Sub(f) Return).Distinct())
         Assert.Equal(l_Books + 1, g_ExcelApplication.Workbooks.Count)
         ' The report's table (below its title rows), one column a series.
         Dim l_Table As Range = g_ExcelApplication.Workbooks(l_Books + 1).Worksheets.Cast(Of Worksheet)().Select(Function(w) w.UsedRange).Single(Function(r) CStr(r.Cells(1, 2).Value) = "Sales")
