@@ -1830,7 +1830,7 @@ AddPhase:
 
 		Catch ex As Exception
 
-			g_Context.DisplayAppException(ex, "Unable to reset settings to defaults.", False)
+			g_Context.DisplayAppException(ex, g_Context.CommonString(CommonString.ErrorResettingDefaults), False)
 
 		End Try
 

@@ -420,7 +420,7 @@ Friend Class ScatterGraphWindowController
         Try
             m_GraphManager.Graph.ShowOptionsDialog()
         Catch ex As Exception
-            Globals.g_Context.DisplayAppException(ex, "Graph options failed.", False)
+            Globals.g_Context.DisplayAppException(ex, "Unable to change graph formatting options", False)
         End Try
     End Sub
 

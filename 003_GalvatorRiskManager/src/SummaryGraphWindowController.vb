@@ -322,7 +322,7 @@ Friend Class SummaryGraphWindowController
         Try
             ActiveGraphManager.Graph.ShowOptionsDialog()
         Catch ex As Exception
-            g_Context.DisplayAppException(ex, "Graph options failed.", False)
+            g_Context.DisplayAppException(ex, "Unable to change graph formatting options", False)
         End Try
     End Sub
 
