@@ -11,7 +11,6 @@ Imports DevExpress.XtraVerticalGrid.Rows
 Imports DevExpress.XtraVerticalGrid.Events
 Imports DevExpress.Utils.Menu
 Imports DevExpress.XtraEditors.Repository
-Imports System.Diagnostics
 
 ''' <summary>
 ''' The standard Galvator Fit Summary Table control
@@ -142,7 +141,7 @@ Public Class PalFitSummaryTable
             End With
         Catch ex As Exception
             If (l_UpdateBegun) Then Me.DXVGridControl.EndDataUpdate()
-            Trace.TraceError(ex.ToString())
+            m_Context.DebugLog.WriteText("PalFitSummaryTable.UpdateControl: " & ex.ToString())
         Finally
             ' The flag is cleared whether or not the update failed.
             m_PreventEvents = False
