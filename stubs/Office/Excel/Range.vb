@@ -471,6 +471,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Private Shared Sub PutValue(c As CellData, v As Object)
             v = If(TypeOf v Is RangeClass, DirectCast(v, RangeClass).Value2, v)
+            If TypeOf v Is String AndAlso CStr(v).StartsWith("'") Then
+                ' Excel's prefix character: the rest is kept as text, not read as a formula, number or truth value.
+                c.Formula = Nothing
+                c.ArrayArea = Nothing
+                c.Value = If(CStr(v).Length > 1, CStr(v).Substring(1), Nothing)
+                Return
+            End If
             If TypeOf v Is String AndAlso CStr(v).StartsWith("=") AndAlso CStr(v).Length > 1 Then
                 c.Formula = CStr(v)
                 Return
