@@ -1102,6 +1102,8 @@ Public MustInherit Class AddinContext
         ' Compare if the machine's domain is equal to the company domain
         FlagResult = GlobalProperties.DomainName.ToUpper().CompareTo("GALVATOR.EXAMPLE") = 0
       Catch ex As Exception
+      End Try
+      If Not FlagResult Then
         Try
           ' Section for fake domain logins
           ' Compare if the user's domain is equal to the company name
@@ -1109,7 +1111,7 @@ Public MustInherit Class AddinContext
         Catch
           FlagResult = False
         End Try
-      End Try
+      End If
       Return FlagResult
     End Get
   End Property
