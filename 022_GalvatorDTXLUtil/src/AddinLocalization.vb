@@ -427,7 +427,7 @@ Public Class AddinLocalization
 
         ' Parameter i fills placeholder "_P(i+1)". Placeholders without a matching parameter are
         ' left in the text.
-        For i As Integer = 0 To p_SubstitutedParameters.Length - 1
+        For i As Integer = p_SubstitutedParameters.Length - 1 To 0 Step -1
             template = template.Replace("_P" & (i + 1), p_SubstitutedParameters(i))
         Next
 
