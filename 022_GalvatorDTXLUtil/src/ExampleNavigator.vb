@@ -114,7 +114,7 @@ Public Class ExampleNavigator
     For Each shape As Excel.Shape In p_Worksheet.Shapes
       Dim info As ShapeInfo = IdentifyShape(shape.Name)
       Select Case info.Type
-        Case ShapeType.Action
+        Case ShapeType.Action, ShapeType.HeaderText, ShapeType.NextFile
           SetShapeVisibility(shape, True)
         Case ShapeType.Collapser
           SetShapeVisibility(shape, True)
@@ -465,10 +465,10 @@ Public Class ExampleNavigator
         ' The bottom moves to BottomRightCell's top when it sits in the upper half of that cell or
         ' exactly midway; otherwise it is pushed one cell-height lower. The height is then
         ' measured from the already snapped top.
-        shape.Height = CSng(bottomRightAnchor.Top) + If(topDistance <= bottomDistance, 0, CSng(topLeftAnchor.Height)) - shape.Top
+        shape.Height = CSng(bottomRightAnchor.Top) + If(topDistance <= bottomDistance, 0, CSng(bottomRightAnchor.Height)) - shape.Top
         leftDistance = originalRightMid - CSng(bottomRightAnchor.Left)
         rightDistance = CSng(bottomRightAnchor.Left) + CSng(bottomRightAnchor.Width) - originalRightMid
-        shape.Width = CSng(bottomRightAnchor.Left) + If(leftDistance <= rightDistance, 0, CSng(topLeftAnchor.Width)) - horizontalMidPoint
+        shape.Width = CSng(bottomRightAnchor.Left) + If(leftDistance <= rightDistance, 0, CSng(bottomRightAnchor.Width)) - horizontalMidPoint
       End If
     Next
   End Sub
