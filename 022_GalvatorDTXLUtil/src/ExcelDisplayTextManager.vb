@@ -113,6 +113,7 @@ Public Class ExcelDisplayTextManager
 	Public Sub ConfigureForExcelFormulaSupport(p_AddinContext As Galvator.DT.XLUtil.AddinContext,
 											   p_DefiningContextCell As Microsoft.Office.Interop.Excel.Range)
 		ExcelFormulasSupported = True
+		ProductContext = p_AddinContext
 		DefiningContextCell = p_DefiningContextCell
 	End Sub
 
