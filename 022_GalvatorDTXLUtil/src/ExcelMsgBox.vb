@@ -34,6 +34,7 @@ Friend Class ExcelMsgBox
 
         End If
 
+        Try
         Dim oldCursor As Excel.XlMousePointer = p_ExcelApplication.Cursor
         ' The box is shown with the default pointer, and the caller's pointer is restored
         ' afterwards.
@@ -43,7 +44,9 @@ Friend Class ExcelMsgBox
 
         p_ExcelApplication.Cursor = oldCursor
 
+        Finally
         m_Finished = True
+        End Try
 
     End Function
 
