@@ -2,6 +2,7 @@ Imports System.ComponentModel
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraEditors.Controls
 Imports Microsoft.Office.Interop
+Imports System.Text.RegularExpressions
 Imports Galvator.DT.Core
 Imports Galvator.DT.CoreUI
 
@@ -281,11 +282,13 @@ Public Class ExcelRangeSelectorControl
             Dim strAddress As String = e.EditValue.ToString
             ' Only the display text and tooltip drop the context sheet; EditValue keeps the
             ' qualified address. Both quoted and unquoted forms are removed, so with context sheet
-            ' My Sheet, 'My Sheet'!A1,Sheet2!B2 shows as A1,Sheet2!B2. Requires
-            ' m_ContextWorksheet, which is set in InitializeControl.
-            Dim strCurrentSheetName As String = m_ContextWorksheet.Name
-            strAddress = strAddress.Replace("'" & strCurrentSheetName & "'!", "")
-            strAddress = strAddress.Replace(strCurrentSheetName & "!", "")
+            ' My Sheet, 'My Sheet'!A1,Sheet2!B2 shows as A1,Sheet2!B2. Nothing is removed when
+            ' m_ContextWorksheet is Nothing.
+            If m_ContextWorksheet IsNot Nothing Then
+                Dim strCurrentSheetName As String = m_ContextWorksheet.Name
+                strAddress = strAddress.Replace("'" & strCurrentSheetName & "'!", "")
+                strAddress = Regex.Replace(strAddress, "(?<![\w.])" & Regex.Escape(strCurrentSheetName & "!"), "")
+            End If
 
             e.DisplayText = strAddress
 
