@@ -37,7 +37,7 @@ Public Class ExcelUserFormulaEventArgs
         If p_WorksheetContext Is Nothing Then
             ' With no sheet given, the active sheet is used. If there is none, PalException is
             ' thrown.
-            p_WorksheetContext = CType(Me.m_Context.ExcelApplication.ActiveSheet, Excel.Worksheet)
+            p_WorksheetContext = TryCast(Me.m_Context.ExcelApplication.ActiveSheet, Excel.Worksheet)
         End If
         If p_WorksheetContext Is Nothing Then
             Throw New Galvator.DT.Core.PalException("An active worksheet is required.")
