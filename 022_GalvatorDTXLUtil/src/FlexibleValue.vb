@@ -62,6 +62,7 @@ Public Class FlexibleValue
 
         ' True makes an empty referenced cell resolve to the number 0 instead of Nothing.
         Dim resolvedValue As FlexibleValue = v.Resolve(True)
+        If resolvedValue Is Nothing Then Throw New FunctionParsingException(p_Context, FunctionParsingStatus.BadParameterTypeOrSource, FunctionParsingErrorCategory.InvalidOrUnsupported)
         Dim fFound As Boolean = False
         ' Any type not listed, including Formula, leaves fFound False, and the argument is
         ' rejected.
