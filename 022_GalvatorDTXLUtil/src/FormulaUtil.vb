@@ -416,7 +416,7 @@ Public Class FormulaUtil
 
 	Public Shared Function FormulaIsValid(p_Context As AddinContext, p_Formula As String, p_FormulaIsLocal As Boolean) As Boolean
 
-		If p_Formula Is Nothing Then Throw New ArgumentNullException(p_Formula)
+		If p_Formula Is Nothing Then Throw New ArgumentNullException("p_Formula")
 
 		' An empty formula counts as valid. Otherwise any exception from the parser returns False.
 		If (Len(p_Formula) = 0) Then
@@ -434,7 +434,7 @@ Public Class FormulaUtil
 
 	Public Shared Function FormulaEvaluatesToError(p_Context As AddinContext, p_Formula As String, p_FormulaIsLocal As Boolean, qualificationWorksheet As Excel.Worksheet) As Boolean
 
-		If p_Formula Is Nothing Then Throw New ArgumentNullException(p_Formula)
+		If p_Formula Is Nothing Then Throw New ArgumentNullException("p_Formula")
 
 		If Not FormulaIsValid(p_Context, p_Formula, p_FormulaIsLocal) Then Throw New PalException("Formula is invalid.")
 
