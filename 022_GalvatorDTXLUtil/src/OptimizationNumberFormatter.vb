@@ -109,8 +109,8 @@ Public Class OptimizationNumberFormatter
     End Sub
     ''' <summary>
     ''' The distribution formatter is rebuilt, not shared, so one set through
-    ''' SetCustomNumberFormatter is not carried over. For an undistributed source none is built, and
-    ''' FormatValue then uses FormatSimpleValue.
+    ''' SetCustomNumberFormatter is not carried over. For an undistributed source it is built as the
+    ''' undistributed constructor builds it.
     ''' </summary>
     Public Sub New(ByVal p_Formatter As OptimizationNumberFormatter)
         Me.m_IsDistributed = p_Formatter.IsDistributed
@@ -125,6 +125,8 @@ Public Class OptimizationNumberFormatter
             If Not Me.m_Statistic = OptimizerStatistic.TooClose Then     ' unnecessary to get number formatter 
                 Me.m_DistributionNumberFormatter = Me.GetDistributionNumberFormatter()
             End If
+        Else
+            Me.m_DistributionNumberFormatter = New OptimizationNumberFormatter(Me.Context, Me.QuantityType, Me.IsDate, Me.IsInteger, Me.KnownCellNumberFormat).m_DistributionNumberFormatter
         End If
     End Sub
     Public ReadOnly Property IsDistributed As Boolean
@@ -170,11 +172,11 @@ Public Class OptimizationNumberFormatter
                 ' value is not integral, and either the known format contains "." or the order of
                 ' magnitude is below 2.
                 Dim p_AddDecimalPoint As Boolean = (Not Me.IsInteger) AndAlso ((Not DoubleUtil.IsIntegerDoubleValue(p_Value, True)) _
-                    And (Me.KnownCellNumberFormat.Contains(".") Or DoubleUtil.OrderOfMagnitude(p_Value) < 2))
+                    AndAlso ((Me.KnownCellNumberFormat IsNot Nothing AndAlso Me.KnownCellNumberFormat.Contains(".")) OrElse DoubleUtil.OrderOfMagnitude(p_Value) < 2))
                 Return Me.m_DistributionNumberFormatter.FormatStatistic(p_Value, Me.OptimizerStatisticToDistributionStatistic(Me.m_Statistic), p_AddDecimalPoint)
             End If
         Else
-            ' This is Nothing after a copy of an undistributed formatter or after
+            ' This is Nothing after
             ' SetCustomNumberFormatter(Nothing). The value then goes to FormatSimpleValue with the
             ' pattern 0.0000.
             If Me.m_DistributionNumberFormatter IsNot Nothing Then
