@@ -333,8 +333,11 @@ Friend Class PalExcelRangeSelectorPopupControl
                     If Me.m_ContextWorksheet IsNot Nothing Then
                         Dim worksheetName As String = Me.m_ContextWorksheet.Name
 
-                        selectedRange = selectedRange.Replace("'" & worksheetName & "'!", "")
-                        selectedRange = selectedRange.Replace(worksheetName & "!", "")
+                        If selectedRange.StartsWith("'" & worksheetName & "'!", StringComparison.Ordinal) Then
+                            selectedRange = selectedRange.Substring(worksheetName.Length + 3)
+                        ElseIf selectedRange.StartsWith(worksheetName & "!", StringComparison.Ordinal) Then
+                            selectedRange = selectedRange.Substring(worksheetName.Length + 1)
+                        End If
                     End If
 
                     e.Value = selectedRange
