@@ -308,10 +308,10 @@ Try
                             firstDigitPos = i
                         End If
 
-                        ' Digits after the decimal separator become mandatory "0". Those
-                        ' before it become "#", and lastDigitPos tracks the last integer
-                        ' digit.
-                        If hasDecimalSeparator Then
+                        ' Digits after the decimal separator or the exponent marker become
+                        ' mandatory "0". Those before them become "#", and lastDigitPos tracks
+                        ' the last integer digit.
+                        If hasDecimalSeparator OrElse adjustNegativePosition Then
                             stringbuilder.Append(mandatoryDigit)
                         Else
                             stringbuilder.Append(digit)
@@ -355,6 +355,7 @@ Try
                 ' Without a group separator, all integer digits but the last are dropped.
                 ' "1250.5" builds "###0.0" and loses three characters, giving "0.0".
                 stringbuilder.Remove(firstDigitPos, lastDigitPos - firstDigitPos)
+                If negativePosIndex > firstDigitPos Then negativePosIndex -= lastDigitPos - firstDigitPos
             End If
 
             ' Adjust negative position portion of format
