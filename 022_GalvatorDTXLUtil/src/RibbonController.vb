@@ -136,6 +136,7 @@ Public MustInherit Class RibbonController
     ' where more than one try has been needed, but we set up
     ' more than one just in case.
     Private Shared s_CloseAsyncAttempts As List(Of DateTime)
+    Private Shared s_CloseAsyncProcedure As String
     ''' <summary>
     ''' Schedules the ribbon's shutdown macro three times: now, after 5 seconds and after 10
     ''' seconds. The times are kept because Application.OnTime can only cancel a schedule given
@@ -155,6 +156,7 @@ Public MustInherit Class RibbonController
         End Select
 
         m_Context.DebugLog.WriteText("Start asynchronous calls to " & s, False)
+        s_CloseAsyncProcedure = s
 
         For i As Integer = 0 To 2
             Dim t As DateTime = Now().AddSeconds(i * 5)
@@ -180,9 +182,9 @@ Public MustInherit Class RibbonController
         m_Context.DebugLog.WriteText("Stop asynchronous calls to " & s, False)
 
         ' Only slots still in the future are cancelled, because ones that have already run are
-        ' no longer pending in Excel.
+        ' no longer pending in Excel. Slots scheduled for a different workbook are left to run.
         For Each t As DateTime In s_CloseAsyncAttempts
-            If Now() <= t Then
+            If Now() <= t AndAlso s = s_CloseAsyncProcedure Then
                 m_RibbonWorkbook.Application.OnTime(t, s, , False)
             End If
         Next
