@@ -637,7 +637,10 @@ Public Class XLApplication
             WindowAPI.SetForegroundWindow(hEXCEL, False)
 
             'Disabled Excel will cause InputBox to throw fatal error.
-            If Not WindowAPI.IsEnabled(hEXCEL) Then setEnableXLWindow = True
+            If Not WindowAPI.IsEnabled(hEXCEL) Then
+                setEnableXLWindow = True
+                WindowAPI.Enable(hEXCEL)
+            End If
 
             If p_HideExcelChildWindows Then
                 'Get rid of tiny icons or grotty small window that typically sits in bottom-left corner when a spreadsheet is open.
@@ -774,7 +777,10 @@ Public Class XLApplication
         Dim hEXCEL As IntPtr = XLApplication.Hwnd(p_ExcelApplication)
         WindowAPI.SetForegroundWindow(hEXCEL, False)
         'Disabled Excel will cause Function Wizard to crash.
-        If Not WindowAPI.IsEnabled(hEXCEL) Then enableXLWindow = True
+        If Not WindowAPI.IsEnabled(hEXCEL) Then
+            enableXLWindow = True
+            WindowAPI.Enable(hEXCEL)
+        End If
 
         Try
             ' Unlike QueryExcelFormula, child windows are always hidden here. The count decides
