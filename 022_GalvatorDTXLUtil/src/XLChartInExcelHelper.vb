@@ -36,7 +36,7 @@ Public Class XLChartInExcelHelper
 	End Sub
 
 	Public Shared Sub Legend_DeleteLegendEntry(p_ExcelChart As Excel.Chart, p_Position As Integer)
-		' An index past the last entry, or a chart without a legend, is ignored silently and
+		' An index below 1 or past the last entry, or a chart without a legend, is ignored silently and
 		' nothing is deleted.
 		If Legend_CheckValidLegendEntryIndex(p_ExcelChart, p_Position) Then
 			CType(p_ExcelChart.Legend.LegendEntries(p_Position), Excel.LegendEntry).Delete()
@@ -65,7 +65,7 @@ Public Class XLChartInExcelHelper
        End Sub
 
 	Public Shared Sub Legend_LegendEntry_SetForeColor(p_ExcelChart As Excel.Chart, p_LegendEntryIndex As Integer, p_Color As System.Drawing.Color)
-		' Does nothing for an index past the last entry or for a chart without a legend.
+		' Does nothing for an index below 1 or past the last entry or for a chart without a legend.
 		If Legend_CheckValidLegendEntryIndex(p_ExcelChart, p_LegendEntryIndex) Then
 			CType(p_ExcelChart.Legend.LegendEntries(p_LegendEntryIndex), Excel.LegendEntry).Font.Color = p_Color
            End If
@@ -75,7 +75,7 @@ Public Class XLChartInExcelHelper
            If Not p_ExcelChart.HasLegend Then Return False
            Dim tmpLegend As Excel.Legend = p_ExcelChart.Legend
            ' LegendEntries is indexed from 1, so a valid index runs up to and including Count.
-           Return CType(tmpLegend.LegendEntries(), Excel.LegendEntries).Count >= p_Position
+           Return p_Position >= 1 AndAlso CType(tmpLegend.LegendEntries(), Excel.LegendEntries).Count >= p_Position
        End Function
 
 	Public Shared Sub Legend_SetLegend_FontSize(p_ExcelChart As Excel.Chart, p_Size As Integer)
