@@ -1077,7 +1077,13 @@ Public Class XLRange
         If rowCount <> 1 Then
             Throw New ArgumentException("Range")
         End If
-        xl = CType(p_Range.Value, Object(,))
+        Dim v As Object = p_Range.Value
+        If TypeOf v Is Object(,) Then
+            xl = CType(v, Object(,))
+        Else
+            xl = New Object(1, 1) {}
+            xl(1, 1) = v
+        End If
         Dim m As Integer = xl.GetLength(0)
         Dim n As Integer = xl.GetLength(1)
 
@@ -1271,6 +1277,7 @@ Public Class XLRange
 
         'Read back the data from Excel
         Dim xlValid As Double(,) = New Double(rowCount - 1, colCount - 1) {}
+        Dim rowIsValid(rowCount - 1) As Boolean
         Dim validRowCount As Integer = 0
         Dim c As Integer
         Dim r As Integer
@@ -1293,6 +1300,7 @@ Public Class XLRange
                 End If
             Next
 
+            rowIsValid(r) = thisRowIsValid
             If thisRowIsValid Then
                 validRowCount += 1
             End If
@@ -1310,7 +1318,7 @@ Public Class XLRange
 
             Dim xlValidCount As Integer = 0
             For r = 0 To rowCount - 1
-                Dim badValResultForThisRow As Boolean = False
+                Dim badValResultForThisRow As Boolean = Not rowIsValid(r)
                 For c = 0 To colCount - 1
                     If Double.IsNaN(xlValid(r, c)) Then
                         badValResultForThisRow = True
@@ -1554,7 +1562,11 @@ Public Class XLRange
                         Try
                             ' Values that cannot convert to Double, including text, error values
                             ' and blanks, become NaN.
-                            v = CType(xlData.GetValue(row, col), Double)
+                            If XLApplication.IsExcelErrorValue(xlData.GetValue(row, col)) Then
+                                v = Double.NaN
+                            Else
+                                v = CType(xlData.GetValue(row, col), Double)
+                            End If
                         Catch ex As Exception
                             v = Double.NaN
                         End Try
@@ -1737,7 +1749,14 @@ Public Class XLRange
 
         ' Formula returns a 1-based 2-D array for a multi-cell row or column, read here along its
         ' one non-unit dimension.
-        Dim Value As Object(,) = CType(p_Range.Formula, Object(,))
+        Dim formulaValue As Object = p_Range.Formula
+        Dim Value As Object(,)
+        If TypeOf formulaValue Is Object(,) Then
+            Value = CType(formulaValue, Object(,))
+        Else
+            Value = New Object(1, 1) {}
+            Value(1, 1) = formulaValue
+        End If
         Dim m As Integer = Value.GetLength(0)   'Row count
         Dim n As Integer = Value.GetLength(1)   'Column count
 
@@ -2411,7 +2430,7 @@ Public Class XLRange
                     "Value: " & CellToString(thisCell, "Error"),
                     "Formula: " & CStr(thisCell.Formula)), False)
                 n += 1
-                If n > p_MaxToWrite Then Exit For
+                If n >= p_MaxToWrite Then Exit For
             Next thisCell
         End If
 
@@ -2536,7 +2555,7 @@ Public Class XLRange
             Throw New ArgumentNullException("r")
         End If
 
-        Dim xlApp As Application
+        Dim xlApp As Application = Nothing
         Dim xlWS As Worksheet
         Dim wasEnabled As Boolean
         Try
@@ -2557,10 +2576,10 @@ Public Class XLRange
 
             r.Select()
 
-            If p_PreventEvents Then xlApp.EnableEvents = wasEnabled
-
         Catch ex As Exception
             ' avoid exception when trying to select a range
+        Finally
+            If p_PreventEvents AndAlso wasEnabled AndAlso xlApp IsNot Nothing Then xlApp.EnableEvents = True
         End Try
     End Sub
 
@@ -2704,7 +2723,7 @@ Public Class XLRange
             Dim nextCell As Range = CType(p_Range.Cells(i), Range)
 
             Dim v As Object = nextCell.Value()
-            If v IsNot Nothing Then
+            If v IsNot Nothing AndAlso Not CType(nextCell.HasFormula, Boolean) Then
                 Dim s As String = CStr(v)
                 ' A trailing percent sign is removed before parsing, and the value is divided by
                 ' 100, so "50%" is stored as 0.5. The number format is taken from the original
