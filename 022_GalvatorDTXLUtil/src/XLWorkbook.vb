@@ -264,9 +264,9 @@ Public Class XLWorkbook
             End Select
         Next i
 
-        Dim c As String = p_SourceString.Substring(0, 1)
+        Dim c As String = Left(l_OutString, 1)
 
-        ' The tests look at the first character of the trimmed source, but the prefix goes on the
+        ' The tests look at the first character of the filtered result, and the prefix goes on the
         ' filtered result. For example, "1 abc" becomes "_1abc".
         If IsNumeric(c) Then        ' Names cannot consist entirely of numbers
             l_OutString = "_" & l_OutString
@@ -274,7 +274,7 @@ Public Class XLWorkbook
         ElseIf StringIsRangeReference(l_OutString) Then   ' Names cannot look like range references
             l_OutString = "_" & l_OutString
             Return l_OutString
-        ElseIf UCase(p_SourceString.Substring(0, 1)) = "R" Or UCase(p_SourceString.Substring(0, 1)) = "C" Then
+        ElseIf UCase(c) = "R" Or UCase(c) = "C" Then
             If Len(l_OutString) = 1 Then        ' Excel reserves "C" as a shortcut for "column selected", "R" for "row selected"
                 l_OutString = "_" & l_OutString
                 Return l_OutString
@@ -354,7 +354,7 @@ Public Class XLWorkbook
         ' Stored text ="abc" comes back as abc: first the leading = is removed, then the
         ' surrounding quotes.
         Return Galvator.DT.Core.StringUtil.RemoveSurroundingQuotes( _
-         Galvator.DT.Core.StringUtil.RemoveLeadingString(xlName.Value, "="), False)
+         Galvator.DT.Core.StringUtil.RemoveLeadingString(xlName.Value, "="), False)?.Replace("""""", """")
     End Function
 
     ''' <summary>
@@ -371,7 +371,7 @@ Public Class XLWorkbook
         DefinedNameDeleteIfExists(wb, p_Name)
         ' The value is wrapped in double quotes so Excel stores it as a text constant. It is
         ' passed as RefersToLocal, the eighth argument.
-        wb.Names.Add(p_Name, Type.Missing, p_Visible, Type.Missing, Type.Missing, Type.Missing, Type.Missing, "=""" & p_Value & """", Type.Missing, Type.Missing, Type.Missing)
+        wb.Names.Add(p_Name, Type.Missing, p_Visible, Type.Missing, Type.Missing, Type.Missing, Type.Missing, "=""" & Replace(p_Value, """", """""") & """", Type.Missing, Type.Missing, Type.Missing)
     End Sub
 
     ''' <summary>
@@ -770,6 +770,7 @@ Public Class XLWorkbook
     ''' <remarks></remarks>
     Public Shared Function CheckIfBug7587Applies(ByVal wb As Microsoft.Office.Interop.Excel.Workbook, ByVal p_Context As AddinContext) As Boolean
         Dim bBugApplies As Boolean
+        Dim bWasSaved As Boolean = wb.Saved
         ' Versions below Excel2010 match no Case and return False.
         Select Case p_Context.ExcelMajorVersion
             Case XLMajorVersion.Excel2010
@@ -779,9 +780,9 @@ Public Class XLWorkbook
                 On Error Resume Next
                 Dim VoidResult As Object
                 VoidResult = wb.FileFormat
-                ' An error from reading FileFormat counts as the bug applying. Err.Number must be
-                ' read before On Error GoTo 0, which clears Err.
-                bBugApplies = (Err.Number <> 0)
+                ' The bug applies when reading FileFormat turns a saved workbook into a modified
+                ' one.
+                bBugApplies = bWasSaved AndAlso Not wb.Saved
                 On Error GoTo 0
             Case Is >= XLMajorVersion.Excel2013
                 ' Does setting Application.StatusBar render the workbook 'modified'? In Excel 2010 
@@ -790,8 +791,8 @@ Public Class XLWorkbook
 
                 p_Context.ExcelApplication.StatusBar = p_Context.ExcelApplication.StatusBar
                 ' Writing StatusBar back to itself leaves the visible text unchanged. Only whether
-                ' the assignment raises an error matters.
-                bBugApplies = (Err.Number <> 0)
+                ' the assignment turns a saved workbook into a modified one matters.
+                bBugApplies = bWasSaved AndAlso Not wb.Saved
 
                 On Error GoTo 0
         End Select
