@@ -165,9 +165,11 @@ Public Class XLWorksheet
 
         Dim strNameWithoutRefersTo As String = p_Name.Substring(0, intLastBangOffset + 1)
 
-        'if strNameWithoutFormula contains strQualifactionPrefix then Name was defined in the Worksheet's scope
-        If System.Globalization.CultureInfo.InvariantCulture.CompareInfo.IndexOf(strNameWithoutRefersTo, strQualifactionPrefix) >= 0 Then Return True
-        If System.Globalization.CultureInfo.InvariantCulture.CompareInfo.IndexOf(strNameWithoutRefersTo, p_Worksheet.Name) >= 0 Then Return True
+        'if the sheet qualifier of strNameWithoutFormula matches this Worksheet then Name was defined in the Worksheet's scope
+        If System.Globalization.CultureInfo.InvariantCulture.CompareInfo.Compare(strNameWithoutRefersTo, strQualifactionPrefix) = 0 Then Return True
+        Dim strSheetPart As String = strNameWithoutRefersTo.TrimEnd("!"c).Trim("'"c).Replace("''", "'")
+        strSheetPart = strSheetPart.Substring(strSheetPart.LastIndexOf("]"c) + 1)
+        If System.Globalization.CultureInfo.InvariantCulture.CompareInfo.Compare(strSheetPart, p_Worksheet.Name) = 0 Then Return True
 
         'must be workbook level scope
         Return False
@@ -317,10 +319,10 @@ Public Class XLWorksheet
         With p_Worksheet
 
             If BoolCheckAndSetCurrent Then .Activate()
-            If p_SplitRow > 0 Then
+            If p_SplitRow > 0 Or .Application.ActiveWindow.SplitRow > 0 Then
                 .Application.ActiveWindow.SplitRow = p_SplitRow
             End If
-            If p_SplitColumn > 0 Then
+            If p_SplitColumn > 0 Or .Application.ActiveWindow.SplitColumn > 0 Then
                 .Application.ActiveWindow.SplitColumn = p_SplitColumn
             End If
             ' Passing zero for both unfreezes the panes.
@@ -442,7 +444,7 @@ Public Class XLWorksheet
         ' are removed to give abc. A missing name returns the default, which is Nothing unless one
         ' is given.
         Return Galvator.DT.Core.StringUtil.RemoveSurroundingQuotes(
-                        Galvator.DT.Core.StringUtil.RemoveLeadingString(nm.Value, "="), False)
+                        Galvator.DT.Core.StringUtil.RemoveLeadingString(nm.Value, "="), False)?.Replace("""""", """")
     End Function
 
     Public Shared Sub DefinedNameSetStringValue(ws As Excel.Worksheet, p_Name As String, p_Value As String, Optional p_Visible As Boolean = False)
@@ -452,7 +454,7 @@ Public Class XLWorksheet
         DefinedNameDeleteIfExists(ws, p_Name)
         ws.Names.Add(p_Name,
                      Visible:=p_Visible,
-                     RefersToLocal:="=""" + p_Value + """"  'note only two marks *** DO NOT TOUCH IT ACCIDENTALLY ***
+                     RefersToLocal:="=""" + Replace(p_Value, """", """""") + """"  'note only two marks *** DO NOT TOUCH IT ACCIDENTALLY ***
                     )
     End Sub
 
