@@ -329,12 +329,12 @@ Public Class DebugLog
         Else
 
             For Each item In p_Enumerable
-                Me.WriteText(item.ToString())
+                Me.WriteText(If(item Is Nothing, Nothing, item.ToString()))
                 count += 1
 
-                ' The limit is tested after each write, so up to p_MaxToWrite + 1 items
-                ' appear; with 3, four lines are written.
-                If (count > p_MaxToWrite) Then
+                ' The limit is tested after each write, so up to p_MaxToWrite items
+                ' appear; with 3, three lines are written.
+                If (count >= p_MaxToWrite) Then
                     Exit For
                 End If
 
@@ -440,8 +440,8 @@ Public Class DebugLog
                        SuffixInformation()
 
             If (p_AddBlankLineAfterBox = True) Then
-                logText += PrefixInformation() & _
-                           SuffixInformation() & vbCrLf
+                logText += vbCrLf & PrefixInformation() & _
+                           SuffixInformation()
             End If
 
             ' The whole frame goes out in one WriteToLog call.
@@ -479,8 +479,8 @@ Public Class DebugLog
                        SuffixInformation()
 
             If (p_AddBlankLineAfter = True) Then
-                logText += PrefixInformation() & _
-                           SuffixInformation() & vbCrLf
+                logText += vbCrLf & PrefixInformation() & _
+                           SuffixInformation()
             End If
 
             WriteToLog(logText)
