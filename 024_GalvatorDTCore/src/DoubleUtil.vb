@@ -88,9 +88,9 @@ Public Class DoubleUtil
         Dim i As Integer
         Do
             Dim dx = d * Math.Pow(10, i - firstOOM)
-            ' Double.Epsilon is the smallest positive double, so this accepts only an exact
-            ' integer; scaling continues until dx has no fractional part.
-            If (Math.Abs(Fix(dx + 0.5) - dx)) / dx < Double.Epsilon Then Exit Do
+            ' Delta is the relative spacing of doubles, so this accepts dx within about one
+            ' representable step of an integer; scaling continues until dx is that close.
+            If (Math.Abs(Fix(dx + 0.5) - dx)) / dx <= Delta Then Exit Do
             i = i + 1
         Loop
         Return firstOOM - i
