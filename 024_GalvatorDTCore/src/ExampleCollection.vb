@@ -130,7 +130,7 @@ Public Class ExampleCollection
             tooltip += p_Context.CommonString(CommonString.TooltipNotAvailableInAllLicenses, Nothing, Nothing, Nothing)
         End If
 
-        Return p_Menu.AddSubMenu(Nothing, p_UniqueID, name, tooltip, indent, enabled, True)
+        Return p_Menu.AddSubMenu(p_Parent, p_UniqueID, name, tooltip, indent, enabled, True)
     End Function
 #End Region
 
