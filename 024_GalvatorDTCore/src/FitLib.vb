@@ -838,6 +838,7 @@ Public Class FitLib
         Else
             RC = DistGetAltParamsMode86(DistPtr, AltParamsMode)
         End If
+        If RC <> 0 Then HandleException(RC)
         Return AltParamsMode
     End Function
 
