@@ -309,6 +309,8 @@ Public Class GoalSeek
                 Case Else
                     Return resultStr + "The algorithm returned an exception: " + System.Enum.GetName(GetType(GSReturnCode), ex.ReturnCode) + "."
             End Select
+        Finally
+            If gs IsNot Nothing Then gs.Dispose()
         End Try
     End Function
 
