@@ -24,9 +24,9 @@ Public Class ImageCache
         Dim r As Bitmap = Nothing
 
         If p_ByteArray IsNot Nothing Then
-            Using ms As New MemoryStream(p_ByteArray)
-                r = New Bitmap(ms)
-            End Using
+            ' The stream is left open because the bitmap keeps reading from it for its lifetime.
+            Dim ms As New MemoryStream(p_ByteArray)
+            r = New Bitmap(ms)
         End If
 
         Return r
