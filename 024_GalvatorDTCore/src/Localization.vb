@@ -48,7 +48,7 @@ Public Class Localization
     Public Shared Function LanguageFromName(ByVal p_Name As String) As Language
         ' Matching ignores case, so "english" and "ENGLISH" both work. This accepts any value
         ' returned by LanguageName. A null name throws before the Select is reached.
-        Select Case p_Name.ToUpper
+        Select Case p_Name.ToUpperInvariant
             Case "CHINESE" : Return Language.Chinese
             Case "GERMAN" : Return Language.German
             Case "ENGLISH" : Return Language.English
@@ -236,6 +236,7 @@ Public Class ProductInfo
             ' The trailing backslash is removed so callers can append "\file". For example, "
             ' C:\Apps\Main\ " becomes "C:\Apps\Main". An empty or missing value throws
             ' DirectoryNotFoundException rather than returning "".
+            If val Is Nothing Then val = ""
             val = StringUtil.RemoveTrailingString(val.Trim, "\")
             If val = "" Then Throw New System.IO.DirectoryNotFoundException("Unable to locate Galvator\Main directory")
 
@@ -259,6 +260,7 @@ Public Class ProductInfo
 
             ' Same normalisation as the main directory: trim, drop a trailing "\", and throw if
             ' the result is empty.
+            If val Is Nothing Then val = ""
             val = StringUtil.RemoveTrailingString(val.Trim, "\")
             If val = "" Then Throw New System.IO.DirectoryNotFoundException("Unable to locate Galvator\System directory")
 
