@@ -23,6 +23,8 @@ Public Class MutexUtil
 
         Catch ex As Exception
             '   no locks to release
+        Finally
+            If mutex IsNot Nothing Then mutex.Dispose()
         End Try
 
     End Sub
