@@ -354,7 +354,9 @@ Public Class PersistenceStore
   Private Function ReadINIValue(p_FilePath As String, p_INISection As String, p_ItemName As String, p_DefaultValue As Integer) As Integer
     Try
       ' Text that cannot convert to Integer throws and falls back to the default.
-      Return CType(ReadINIRawString(p_FilePath, p_INISection, p_ItemName), Integer)
+      Dim l_Text As String = ReadINIRawString(p_FilePath, p_INISection, p_ItemName)
+      If l_Text Is Nothing Then Return p_DefaultValue
+      Return CType(l_Text, Integer)
     Catch
       Return p_DefaultValue
     End Try
