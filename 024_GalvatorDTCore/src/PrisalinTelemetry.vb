@@ -162,6 +162,10 @@ Public Class PrisalinTelemetry
                 ' whichever comes first. Shutdown therefore waits at least 5 s whenever a session
                 ' is open.
                 stopThread.Join(timeoutEndMs + 500)
+                ' The client keeps the ended session as its ongoing one until told, and would hand
+                ' it back to the next StartSession; End runs once, so this only clears it.
+                m_TelemetryClient.EndSession()
+                m_TelemetrySession = Nothing
             End If
 
             Context.DebugLog.IndentSubtract()
@@ -525,11 +529,12 @@ Public Class PrisalinTelemetry
         m_TelemetrySession = Nothing
         m_TelemetrySessionConfiguration = Nothing
         m_LocalStorage = Nothing
+        m_TelemetryClient = Nothing
+
+        RemoveHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf TelemetryAssemblyResolveHandler
 
         ' Dispose of remaining objects like Windows performance counters and logging sessions.
         GCUtil.CollectAndRunFinalizers()
-
-        m_TelemetryClient = Nothing
 
         GC.SuppressFinalize(Me)
     End Sub
