@@ -49,14 +49,15 @@ Public Class ProductVersion
 
     ' Move branch into m_Branch and remove it from parts before converting it to integers.
 
-    For i As Integer = parts.Length - 1 To 0 Step -1
-      ' The scan runs from the last part backwards and stops at the first '-' it finds. For
+    For i As Integer = 0 To parts.Length - 1
+      ' The scan runs from the first part forwards and stops at the first '-' it finds; the branch
+      ' takes the rest of the string, dots included. For
       ' "4.5.2-beta2" the branch is "beta2" and part 2 becomes "2".
       Dim pos As Integer = parts(i).IndexOf("-")
       If pos > -1 Then
         ' With no '-' in the string, m_Branch is left as Nothing, whereas the numeric constructor
         ' defaults it to "".
-        m_Branch = parts(i).Substring(pos + 1)
+        m_Branch = String.Join(".", parts, i, parts.Length - i).Substring(pos + 1)
         parts(i) = parts(i).Substring(0, pos)
         Exit For
       End If
