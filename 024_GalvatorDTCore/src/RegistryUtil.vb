@@ -127,7 +127,7 @@ Public Class RegistryUtil
     Public Shared Function ReadValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As Double) As Double
         Try
 #Disable Warning BC42016
-            Dim p_TempValue As String = CStr(Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, p_DefaultValue))
+            Dim p_TempValue As String = CStr(Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, Nothing))
 #Enable Warning BC42016
 
             Dim p_Result As Double
@@ -253,7 +253,8 @@ Public Class RegistryUtil
             Throw New ArgumentNullException("itemName")
         End If
 
-        If TryCast(Microsoft.Win32.Registry.GetValue(p_KeyPath, p_ItemName, NOT_FOUND), String) = NOT_FOUND Then
+        Dim p_Value As Object = Microsoft.Win32.Registry.GetValue(p_KeyPath, p_ItemName, NOT_FOUND)
+        If p_Value Is Nothing OrElse TryCast(p_Value, String) = NOT_FOUND Then
             Return False
         Else
             Return True
