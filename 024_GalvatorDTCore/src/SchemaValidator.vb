@@ -23,6 +23,8 @@ Friend NotInheritable Class SchemaValidator
         If args.Severity = XmlSeverityType.Warning Then
             validFlag = False
             Throw New Exception("File doesn't go on with xml schema. Error message: " + args.Message)
+        ElseIf args.Severity = XmlSeverityType.Error Then
+            validFlag = False
         End If
     End Sub
 
@@ -43,13 +45,14 @@ Friend NotInheritable Class SchemaValidator
 
         AddHandler settings.ValidationEventHandler, AddressOf ValidationHandler
 
-        Dim reader As XmlReader = XmlReader.Create(xmlPath, settings)
+        Using reader As XmlReader = XmlReader.Create(xmlPath, settings)
 
         ' Validation events fire during Read, so the whole document has to be read through for
         ' every node to be checked.
         Do While (reader.Read())
             If (Not validFlag) Then Exit Do 'If xml is not valid then leaving loop
         Loop
+        End Using
     End Sub
 
 End Class
