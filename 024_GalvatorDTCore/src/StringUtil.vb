@@ -136,8 +136,10 @@ Public Class StringUtil
     Public Shared Function ContainsChineseCharacters(p_Text As String) As Boolean
 
         ' p_Text must not be Nothing; Any throws on a null source.
-        Return p_Text.Any(Function(c) (AscW(c) >= &H4E00) AndAlso
-                                      (AscW(c) <= &H2FA1F))
+        Return p_Text.Any(Function(c) ((AscW(c) >= &H4E00) AndAlso (AscW(c) <= &H9FFF)) OrElse
+                                      ((AscW(c) >= &HAC00) AndAlso (AscW(c) <= &HD7AF)) OrElse
+                                      ((AscW(c) >= &HF900) AndAlso (AscW(c) <= &HFAFF)) OrElse
+                                      ((AscW(c) >= &HD840) AndAlso (AscW(c) <= &HD87E)))
 
     End Function
     ''' <summary>
