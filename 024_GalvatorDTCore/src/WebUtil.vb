@@ -28,11 +28,26 @@ Public Class WebUtil
             ' Relative or malformed URLs return False without any network traffic.
             If Not Uri.TryCreate(p_URL, UriKind.Absolute, l_uriTest) Then Return False
             Using l_ping = New System.Net.NetworkInformation.Ping()
-                ' Only the host is pinged over ICMP; scheme, port and path play no part, so the
-                ' result reflects the echo reply alone. The call blocks for up to p_Timeout
-                ' milliseconds.
-                Return (l_ping.Send(l_uriTest.Host, p_Timeout).Status = System.Net.NetworkInformation.IPStatus.Success)
+                ' Only the host is pinged over ICMP; scheme, port and path play no part in the
+                ' echo. Each attempt blocks for up to p_Timeout milliseconds.
+                Try
+                    If l_ping.Send(l_uriTest.Host, p_Timeout).Status = System.Net.NetworkInformation.IPStatus.Success Then Return True
+                Catch ex As System.Net.NetworkInformation.PingException
+                End Try
             End Using
+            ' Without an echo reply, an HTTP HEAD request to the URL decides instead.
+            Dim l_request As WebRequest = WebRequest.Create(l_uriTest)
+            l_request.Proxy = Nothing
+            l_request.Method = "HEAD"
+            l_request.Timeout = p_Timeout
+            Try
+                Using l_response As WebResponse = l_request.GetResponse()
+                    Return True
+                End Using
+            Catch ex As WebException When ex.Response IsNot Nothing
+                ex.Response.Dispose()
+                Return True
+            End Try
         Catch
             ' Ping raises on an unresolvable host name or a network failure, and every such error
             ' counts as unreachable.
@@ -53,7 +68,7 @@ Public Class WebUtil
             Return False
         End If
 
-        ' Reaching this point means the host answered a ping within the 30-second default. The
+        ' Reaching this point means the host answered a ping or an HTTP request within the 30-second default. The
         ' download itself runs with the WebRequest default timeout.
         Try
             Dim l_Result = False
@@ -64,13 +79,15 @@ Public Class WebUtil
                 l_WebClient.Proxy = Nothing
 
                 Using l_Reader As Stream = l_WebClient.OpenRead(p_ImageURL)
-                    Dim l_bm As New Bitmap(l_Reader)
-                    If l_bm IsNot Nothing Then
-                        ' p_Image is assigned only on success; on any failure the caller's bitmap
-                        ' is left as it was.
-                        p_Image = l_bm
-                        l_Result = True
-                    End If
+                    Using l_src As New Bitmap(l_Reader)
+                        Dim l_bm As New Bitmap(l_src)
+                        If l_bm IsNot Nothing Then
+                            ' p_Image is assigned only on success; on any failure the caller's bitmap
+                            ' is left as it was.
+                            p_Image = l_bm
+                            l_Result = True
+                        End If
+                    End Using
                 End Using
             End Using
 
@@ -384,13 +401,13 @@ Public Class WebUtil
                 Throw New ArgumentOutOfRangeException("WhichEmail")
         End Select
 
-        ' Apply context
-        result = String.Format("mailto:{0}?Subject={1}&Body={2}", result, p_Subject, p_Body)
-
         ' A Nothing subject or body formats as empty text, giving
-        ' "mailto:<address>?Subject=&Body=". EscapeUriString then percent-encodes spaces and
-        ' non-ASCII text.
+        ' "mailto:<address>?Subject=&Body=". EscapeUriString percent-encodes the address, and
+        ' EscapeDataString percent-encodes the subject and body, reserved characters included.
         result = System.Uri.EscapeUriString(result)
+
+        ' Apply context
+        result = String.Format("mailto:{0}?Subject={1}&Body={2}", result, System.Uri.EscapeDataString(If(p_Subject, String.Empty)), System.Uri.EscapeDataString(If(p_Body, String.Empty)))
 
         Return result
     End Function
@@ -611,6 +628,7 @@ Public Class WebUtil
                         qualifier = Await response.Content.ReadAsStringAsync()
                     Catch ex As Exception
                     End Try
+                    response.Dispose()
                     Throw New PalHttpClientResponseException(response.StatusCode, qualifier, message)
                 End If
             Catch ex As HttpRequestException
