@@ -172,7 +172,7 @@ Partial Class BaseResultsWindow
         Me.DXDropDownButtonSettings.Name = "DXDropDownButtonSettings"
         Me.DXDropDownButtonSettings.Size = New System.Drawing.Size(24, 24)
         Me.DXDropDownButtonSettings.TabIndex = 7
-        Me.DXDropDownButtonSettings.Text = "Simulation"
+        Me.DXDropDownButtonSettings.Text = "Settings"
         '
         'DXPanelSeparator6
         '
