@@ -108,6 +108,7 @@ Partial Public Class DataSortDialog
         If s_Filters IsNot Nothing Then
             For Each s_CO As CriteriaOperator In s_Filters
                 Dim s_Filter As BinaryOperator = TryCast(s_CO, BinaryOperator)
+                If s_Filter Is Nothing Then Continue For
 
                 ' Get the column to use when checking against the error criteria
                 If s_SortedColumn Is Nothing AndAlso s_Filter.RightOperand.ToString.Contains(Me.Context.ResourceString(LocalizedStringCategory.General, "Error", Nothing, Nothing, Nothing, Nothing)) Then
@@ -161,7 +162,7 @@ Partial Public Class DataSortDialog
         ' Set ShowByResult/sort state
         If s_FocusedColumn.FieldName = "Iteration" Then
             ' Sorted by iteration with no result column involved, so the defaults stand.
-            If s_FocusedColumn Is s_SortedColumn Then
+            If s_SortedColumn Is Nothing OrElse s_FocusedColumn Is s_SortedColumn Then
                 ' do nothing
             Else
                 ' Reached when Iteration is focused but another column is sorted or holds the
