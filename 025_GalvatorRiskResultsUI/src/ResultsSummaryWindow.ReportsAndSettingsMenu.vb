@@ -118,7 +118,7 @@ Partial Public Class ResultsSummaryWindow
                         If (Context.SimulationResults.IsMultiWorkbookEnabled) Then
                             ' With multi-workbook results, rows are narrowed to this workbook. For
                             ' example, "Model.xlsx" gives the filter [Workbook]='Model.xlsx'.
-                            .ActiveFilterString = String.Format("[Workbook]='{0}'", ws.Name)
+                            .ActiveFilterString = String.Format("[Workbook]='{0}'", ws.Name.Replace("'", "''"))
                         End If
                         ' RowCount is read after the filter is set. A report type with no rows for
                         ' this workbook is therefore skipped.
