@@ -249,7 +249,7 @@ Public Class SummaryGraphManagerDialog
         DXPopupMenuUtil.AddMenuItem(e.Menu, Localizer.MenuItemText(popupAppendPrefix, "MoveDown"), AddressOf Menu_MoveDown, canMoveDown)
         ' No reorder entry on the Index column, since its values come from the display order
         ' itself.
-        If col.FieldName <> "Index" Then
+        If col IsNot Nothing AndAlso col.FieldName <> "Index" Then
             Dim popupMenu_Reorder As DXSubMenuItem = DXPopupMenuUtil.AddSubMenu(e.Menu, Localizer.MenuItemText(popupAppendPrefix, "ReorderByX", col.Caption), canReorder)
             DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderAscending"), AddressOf Menu_ReorderAscending)
             DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderDescending"), AddressOf Menu_ReorderDescending)
@@ -317,7 +317,7 @@ Public Class SummaryGraphManagerDialog
                 End If
             Next
 
-            If p_IsInsert Then
+            If p_IsInsert AndAlso focusedSourceRow >= 0 Then
                 ' New entries go before the focused row, so focus lands on the first one inserted.
                 m_CurveSources.InsertRange(focusedSourceRow, additions)
                 newFocusedRow = focusedRow
@@ -342,6 +342,7 @@ Public Class SummaryGraphManagerDialog
         Dim gridView As GridView = DXGridViewCurves
         Dim focusedRow As Integer = gridView.FocusedRowHandle
         Dim selectedRows() As Integer = gridView.GetSelectedRows()
+        Array.Sort(selectedRows)
 
         ' This is the row count after the delete. Focus keeps its row index and is clamped to the
         ' new last row. For example, with 5 rows, focus on 4 and rows 3 and 4 deleted, focus
@@ -366,6 +367,7 @@ Public Class SummaryGraphManagerDialog
         Dim gridView As GridView = DXGridViewCurves
         Dim focusedRow As Integer = gridView.FocusedRowHandle
         Dim selectedRows() As Integer = gridView.GetSelectedRows()
+        Array.Sort(selectedRows)
         ' With no selection, both values are 0 and the loop below makes no swaps.
         Dim min As Integer = selectedRows.FirstOrDefault()
         Dim max As Integer = selectedRows.LastOrDefault()
