@@ -188,7 +188,12 @@ Public Class SummaryGraphWindow
             Else
                 'They have changed it - don't let the user change it but display
                 'whatever they have set it to so the user can try again
-                Me.DXSpinEditCurrentIteration_ChangeValue(l_ProposedNewValue)
+                m_PreventEvents = True
+                Try
+                    Me.DXSpinEditCurrentIteration_ChangeValue(l_ProposedNewValue)
+                Finally
+                    m_PreventEvents = False
+                End Try
                 ' Cancelling keeps the user's typed value out of the editor, and the value set
                 ' just above stays on display.
                 e.Cancel = True
