@@ -214,6 +214,8 @@ Public Class EvolverApplication
                 g_DebugLog.WriteText("Evolver Initialization completed.")
             End If
         End If
+
+        g_ExcelApplication.DisplayAlerts = l_DisplayAlerts
     End Sub
 
     ''' <summary>
@@ -510,9 +512,7 @@ Public Class EvolverApplication
 
             If Not XLApplication.ItemStillExists(CType(g_Context.OptRunInfo.ModelInWorkbook, OptModel).ExcelWorkbook) Then
                 l_ValuesCanBeRestored = False
-            End If
-
-            If p_CheckIfWorkbookActive AndAlso Not String.Equals(CType(g_Context.OptRunInfo.ModelInWorkbook, OptModel).ExcelWorkbook.Name, g_ExcelApplication.ActiveWorkbook.Name) Then
+            ElseIf p_CheckIfWorkbookActive AndAlso (g_ExcelApplication.ActiveWorkbook Is Nothing OrElse Not String.Equals(CType(g_Context.OptRunInfo.ModelInWorkbook, OptModel).ExcelWorkbook.Name, g_ExcelApplication.ActiveWorkbook.Name)) Then
                 l_ValuesCanBeRestored = False
             End If
         End If
