@@ -75,8 +75,10 @@ Public Partial Class OptFunctionOfAdjustableCells
             If Double.IsNaN(p_CellValue) Then
                 If m_ParentEFConstrainedItem IsNot Nothing Then
                     If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OQ_DecidedToNotTreatAsLinear, error value passed for Efficient Frontier constraint.")
-                Else
+                ElseIf m_ParentConstraint IsNot Nothing Then
                     If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OQ_SetToNonlinearIfErrorValue, error value passed for constraint " & m_ParentConstraint.AtomicConstraintIndex & ", Atomic Formula: " & m_ParentConstraint.AtomicFormula)
+                Else
+                    If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OQ_SetToNonlinearIfErrorValue, error value passed for objective function.")
                 End If
                 Me.OQ_DecidedToNotTreatAsLinear = True
             End If
