@@ -207,7 +207,7 @@ Partial Public Class OptAtomicConstraint
             If Not Double.IsNaN(m_OQ_OriginalValueOfUpperRequirementLimit) Then
                 l_Limit = m_OQ_OriginalValueOfUpperRequirementLimit - m_TheFunction.OQ_LinearIntercept
                 If m_OQ_UpperRequirementIsSharp Then
-                    l_Limit = OptUtilsGeneral.GetJustBarelyGreaterValue(l_Limit)
+                    l_Limit = -OptUtilsGeneral.GetJustBarelyGreaterValue(-l_Limit)
                 End If
                 If (p_TightenSharpLinearConstraintsPassedToOptQuest And m_OQ_UpperRequirementIsSharp) Or (p_TightenNonSharpLinearConstraintsPassedToOptQuest And Not m_OQ_UpperRequirementIsSharp) Then
                     ' Tightening moves the upper limit down by its precision, inward like the
