@@ -193,7 +193,7 @@ Friend Class AttachMoreInputsDialog
                 ' count. With start 2 and 5 dimensions, at most 4 inputs are taken.
                 m_NewAttachments = ConstructNewAttachments(l_Range, m_ReplacementStartPosition, m_NumDimensions, CheckBoxOneInputPerCell.Checked)
             Case AttachmentMode.NewInstance
-                m_NewAttachments = ConstructNewAttachments(l_Range, m_ReplacementStartPosition, m_NumDimensions, CheckBoxOneInputPerCell.Checked)
+                m_NewAttachments = ConstructNewAttachments(l_Range, 1, m_NumDimensions, CheckBoxOneInputPerCell.Checked)
         End Select
 
         ' An empty result covers ranges with no inputs and ranges whose inputs are all
