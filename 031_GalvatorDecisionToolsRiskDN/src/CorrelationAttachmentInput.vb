@@ -223,7 +223,7 @@ Friend Class CorrelationAttachmentInput
             Case CorrelationMethod.Copula
                 l_NewCorrelationFunction = "RiskCopula(<CorrelationNameRef>,<CorrelationIndex>,<InstanceName>)"
             Case CorrelationMethod.Matrix
-                l_NewCorrelationFunction = "RiskCopula(<CorrelationNameRef>,<CorrelationIndex>,<InstanceName>)"
+                l_NewCorrelationFunction = "RiskCorrmat(<CorrelationNameRef>,<CorrelationIndex>,<InstanceName>)"
             Case Else
                 Throw New EnumerationException("CorrelationMethod")
         End Select
@@ -386,7 +386,7 @@ Friend Class CorrelationAttachmentInstance
         For i As Integer = m_AttachedInputs.Count - 1 To 0 Step -1
             Dim l_NextPosition As Integer = m_AttachedInputs(i).CorrelationPosition
             If l_NextPosition = l_LastPosition Then
-                m_AttachedInputs.RemoveAt(i)
+                m_AttachedInputs.RemoveAt(i + 1)
                 l_RVal = True
             Else
                 l_LastPosition = l_NextPosition
