@@ -127,8 +127,8 @@ Friend Class CorrelationScan
       ' returned for them.
       If p_OKToDeleteStaleNames Then
         Try
-          p_Workbook.Names.Item(p_Name).Delete()
           p_Workbook.Names.Item(COPULA_HIDDEN_NAME_PREFIX & p_Name).Delete()
+          p_Workbook.Names.Item(p_Name).Delete()
         Catch ex As Exception
           ' Don't throw an error if the copula name delete fails
         End Try
@@ -136,7 +136,7 @@ Friend Class CorrelationScan
       Return Nothing
     End If
 
-    Dim HiddenDefinitionRange As Microsoft.Office.Interop.Excel.Range = p_Workbook.Names.Item(p_Name).RefersToRange
+    Dim HiddenDefinitionRange As Microsoft.Office.Interop.Excel.Range = Nothing
 
     ' A name that does not refer to a range makes RefersToRange throw, and that name yields
     ' Nothing.
