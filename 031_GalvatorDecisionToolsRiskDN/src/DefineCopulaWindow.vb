@@ -127,6 +127,7 @@ Friend Class DefineCopulaWindow
 	Private m_CoefficientEditorRow As Integer
 	Private m_CoefficientEditorColumn As Integer
 	Private m_CoefficientEditorValueWasChanged As Boolean
+	Private m_CoefficientEditorStartValue As Double
 
 	Private m_DirtyState As DirtyState
 
@@ -1304,6 +1305,7 @@ Friend Class DefineCopulaWindow
 		m_CoefficientEditorFocusState = 1
 		m_CoefficientEditorRow = p_RowIndex
 		m_CoefficientEditorColumn = p_ColumnIndex
+		m_CoefficientEditorStartValue = m_MatrixValues(p_RowIndex, p_ColumnIndex)
 		m_CoefficientEditorValueWasChanged = False
 		' The editor is shown on the timer's next tick, not here.
 		TimerCoefficientEditor.Enabled = True
@@ -1311,6 +1313,7 @@ Friend Class DefineCopulaWindow
 	'--------------------------------------------------------------------
 	'--------------------------------------------------------------------
 	Private Sub UDCoefficientEditor_FinishEditing(ByVal p_CancelChanges As Boolean)
+		m_CoefficientEditorFocusState = 2
 		UDCoefficientEditor.Visible = False
 
 		' Committed values are clamped to [-1, 1] and written to both halves. Only the two
@@ -1321,6 +1324,13 @@ Friend Class DefineCopulaWindow
 			If value > 1.0 Then value = 1.0
 			m_MatrixValues(m_CoefficientEditorRow, m_CoefficientEditorColumn) = value
 			m_MatrixValues(m_CoefficientEditorColumn, m_CoefficientEditorRow) = value
+			ImageGrid.MarkGraphAsDirty(m_CoefficientEditorRow, m_CoefficientEditorColumn)
+			ImageGrid.MarkGraphAsDirty(m_CoefficientEditorColumn, m_CoefficientEditorRow)
+			ImageGrid.Refresh(False)
+		ElseIf m_CoefficientEditorValueWasChanged Then
+			' Values already written by ValueChanged, e.g. from the arrow keys, are put back.
+			m_MatrixValues(m_CoefficientEditorRow, m_CoefficientEditorColumn) = m_CoefficientEditorStartValue
+			m_MatrixValues(m_CoefficientEditorColumn, m_CoefficientEditorRow) = m_CoefficientEditorStartValue
 			ImageGrid.MarkGraphAsDirty(m_CoefficientEditorRow, m_CoefficientEditorColumn)
 			ImageGrid.MarkGraphAsDirty(m_CoefficientEditorColumn, m_CoefficientEditorRow)
 			ImageGrid.Refresh(False)
@@ -1801,11 +1811,12 @@ Friend Class DefineCopulaWindow
 
 		'Make state variables consistent
 		m_NumDimensions = p_NewSize
+		Dim preventEvents As Boolean = m_PreventEvents
 		m_PreventEvents = True
 		' The active list may have swapped, so the current type is selected again with events
 		' suppressed.
 		ComboCopulaType_SelectedItem = m_CopulaType
-		m_PreventEvents = False
+		m_PreventEvents = preventEvents
 	End Sub
 	'--------------------------------------------------------------------
 	'--------------------------------------------------------------------
