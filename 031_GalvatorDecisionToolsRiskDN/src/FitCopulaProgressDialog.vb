@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 Imports Galvator.DecisionTools.Core
 
 Friend Class FitCopulaProgressDialog
@@ -73,6 +74,17 @@ Friend Class FitCopulaProgressDialog
 
   Private Sub TimerProgressCheck_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles TimerProgressCheck.Tick
     UpdateWindow()
+  End Sub
+
+  ''' <summary>
+  ''' Closing from the title bar while the fit runs is treated like Cancel: the request is passed
+  ''' on and the dialog closes on a later tick, once the status reports Canceled.
+  ''' </summary>
+  Private Sub FitCopulaProgressDialog_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+    If e.CloseReason = CloseReason.UserClosing AndAlso Me.TimerProgressCheck.Enabled Then
+      e.Cancel = True
+      ButtonCancel_Click(sender, EventArgs.Empty)
+    End If
   End Sub
 
   ''' <summary>
