@@ -22,6 +22,7 @@ Partial Class FitCopulaResultWindow
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FitCopulaResultWindow))
         Me.PanelBottom = New System.Windows.Forms.Panel
         Me.ButtonSaveFit = New System.Windows.Forms.Button
@@ -35,8 +36,8 @@ Partial Class FitCopulaResultWindow
         Me.GraphControl = New Galvator.DecisionTools.Graphing.GraphControl
         Me.TextMultivariateTitle = New System.Windows.Forms.TextBox
         Me.ImageGridControl = New Galvator.DecisionTools.Core.ImageGrid
-        Me.ToolTips = New System.Windows.Forms.ToolTip
-        Me.TimerUpdateDelay = New System.Windows.Forms.Timer
+        Me.ToolTips = New System.Windows.Forms.ToolTip(Me.components)
+        Me.TimerUpdateDelay = New System.Windows.Forms.Timer(Me.components)
         Me.PanelBottom.SuspendLayout()
         CType(Me.SplitContainer1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SplitContainer1.Panel1.SuspendLayout()
