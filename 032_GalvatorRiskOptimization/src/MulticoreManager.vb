@@ -101,7 +101,7 @@ Public Class MulticoreManager
                ByVal p_Variables As List(Of com.opttek.optquest.COptQuestVariable),
                ByVal p_ParentServer As OptQuestServer)
 
-        Do While Me.EvaluableSolutions.Count > 0 Or Me.m_SolutionsUnderEvaluation.Count > 0
+        Do While (Me.EvaluableSolutions.Count > 0 Or Me.m_SolutionsUnderEvaluation.Count > 0) AndAlso Not OptimizationUtils.CheckIfOptimizationMarkedToStop(m_Context)
             Me.InteractWithDtools(p_Variables, p_ParentServer)
         Loop
 
