@@ -32,16 +32,15 @@ Public Class OptQuestLinearityTester
             ' macros other than the finish macro exist.
             l_TempCellsConstraintColumnA = CType(IIf(CType(m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro.ThereAreMacrosNotCountingFinishMacro(m_Context), Boolean),
                     OptimizerOQConstraintTempColumn.RequirementValueInitial, OptimizerOQConstraintTempColumn.RequirementValueFinal), OptimizerOQConstraintTempColumn)
+            ' The values are saved before any write so FinishUp can put them back however this
+            ' method exits.
+            m_Context.OptRunInfo.AdjustableCellWriterReader.ReadDoubleArray(l_SaveInputRangeAdjustableCellValues)
             ' With no budget cells there is nothing to vary. The throw lands in the Catch below,
             ' which marks every atomic constraint nonlinear, and FinishUp still writes back the
             ' saved cells.
             If m_Context.OptRunInfo.OQRecipeBudgetCellCount = 0 Then
                 Throw New PalException("TestAtomicConstraintsForLinearity: m_Context.OptRunInfo.OQRecipeBudgetCellCount = 0")
             End If
-
-            ' The values are saved before any write so FinishUp can put them back however this
-            ' method exits.
-            m_Context.OptRunInfo.AdjustableCellWriterReader.ReadDoubleArray(l_SaveInputRangeAdjustableCellValues)
             'Concern: a non-independent variable cell might be related to a non-adjustable cell J on the sheet.
             'If a macro changes J, we would potentially want to run all macros again.  So this is problematic
             'only in terms of run time, not correctness.
@@ -385,6 +384,7 @@ FinishUp:
             Dim l_WholeStopTickCount As Integer
             Dim l_NumPointsToTestFirstStage As Integer
             Dim l_ModifiedInputRangeAdjustableCellValues(m_Context.OptRunInfo.NumGenes - 1) As Double
+            m_Context.OptRunInfo.AdjustableCellWriterReader.ReadDoubleArray(l_ModifiedInputRangeAdjustableCellValues)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("COLLECTION STAGE 1", False)
             l_NumPointsToTestFirstStage = 10
             l_WholeStartTickCount = Environment.TickCount
