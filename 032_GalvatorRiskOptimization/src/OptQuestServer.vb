@@ -358,7 +358,7 @@ Public Class OptQuestServer
                         Throw New PalException(m_Context.ResourceString(LocalizedStringCategory.ExceptionStringTable, "RISKOptimizer_S5301_ErrorMessage_ConstraintsCannotBeMetForAny", .TheEFConstraint.EFDisplayFormula_LHSide(True, True)) & " " & l_Msg & ".")
                     Else  'There is at least one constraining value for which constraints are met
                         If .EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count = 2 Then
-                            l_LastConstrainingValueThatViolatesConstraint = 2
+                            l_LastConstrainingValueThatViolatesConstraint = 1
                         Else
                             ' Bisection over positions. The lower bound is a failing position and
                             ' the upper bound is the first position not found failing; the search
@@ -776,7 +776,7 @@ Public Class OptQuestServer
             ' On the forced first trial p_Solution is Nothing and the original cell values are
             ' used.
             If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
-                m_Context.OptRunInfo.CurrentGenes = m_Context.OptRunInfo.AllAdjustableCells_OriginalValues
+                m_Context.OptRunInfo.CurrentGenes = DirectCast(m_Context.OptRunInfo.AllAdjustableCells_OriginalValues.Clone, Double())
             Else
                 OptQuestUtils.OptQuestGetSolutionVariableValues(m_Context, p_Solution, m_Variables, m_Context.OptRunInfo.CurrentGenes)
             End If
@@ -1821,7 +1821,7 @@ Public Class OptQuestServer
         End If
 
         If l_EvaluatedSolution IsNot Nothing Then
-            m_MCoreManager.EvaluatedSolutionsToMonitor.Remove(l_EvaluatedSolution.SolutionID_OptQuest)
+            m_MCoreManager.EvaluatedSolutionsToMonitor.Remove(l_EvaluatedSolution.solutionID_Dtools)
         End If
 
         If m_Context.DebugLog.Enabled Then m_Context.DebugLog.IndentSubtract()
