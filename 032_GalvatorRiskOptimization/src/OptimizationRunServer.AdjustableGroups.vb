@@ -335,9 +335,9 @@ Partial Public Class OptimizationRunServer
                         groupIDs = OptUtilsGeneral.GetGroupIDsFromAdjustableCells(p_AdjustableGroup)
                     Else
                         groupConstraintValues = XLRange.Read1DimensionalDoubleArrayFromRange(.GroupNameRange)
-                        ' SkipWhile drops only leading NaN values. Example: {NaN, NaN, 3, NaN,
-                        ' 5} gives {3, NaN, 5}, so NumGroups would be 3.
-                        groupIDs = (groupConstraintValues.SkipWhile(Function(x) Double.IsNaN(x))).ToList
+                        ' Where drops every NaN value. Example: {NaN, NaN, 3, NaN,
+                        ' 5} gives {3, 5}, so NumGroups would be 2.
+                        groupIDs = (groupConstraintValues.Where(Function(x) Not Double.IsNaN(x))).ToList
                     End If
 
                     If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
