@@ -35,7 +35,7 @@ Public Class OptQuestLinearityTester
         Dim l_TickCountEnd As Integer
         Dim i As Integer
         Dim j As Integer
-        Dim l_OldAdjustableCellValues(m_Context.OptRunInfo.NumGenes - 1) As Double
+        Dim l_OldAdjustableCellValues() As Double = Nothing
         Dim l_LinearToNonlinearConversionRowIndex As OptimizerOQConstraintTempColumn
         Dim l_TestAdjustableCellValues() As Double
         Dim l_RequirementValuesA() As Double = Nothing
@@ -57,7 +57,9 @@ Public Class OptQuestLinearityTester
             End If
 
             'Save current settings for adjustable cells
-            m_Context.OptRunInfo.AdjustableCellWriterReader.ReadDoubleArray(l_OldAdjustableCellValues)
+            Dim l_SavedAdjustableCellValues(m_Context.OptRunInfo.NumGenes - 1) As Double
+            m_Context.OptRunInfo.AdjustableCellWriterReader.ReadDoubleArray(l_SavedAdjustableCellValues)
+            l_OldAdjustableCellValues = l_SavedAdjustableCellValues
 
             'STEP 1.a): Set all adjustable cells to their lower limit values.
             'Read the function values at the lower limits
@@ -365,6 +367,7 @@ EXIT_ROUTINE:
         Try
             '**** Testing Stage 1
             Dim l_TestAdjustableCellValues(m_Context.OptRunInfo.NumGenes - 1) As Double
+            m_Context.OptRunInfo.AdjustableCellWriterReader.ReadDoubleArray(l_TestAdjustableCellValues)
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("COLLECTION STAGE 1", False)
 
             Dim l_NumPoints As Integer = 10 ' Do 10 initial evaluations
@@ -376,9 +379,9 @@ EXIT_ROUTINE:
                             m_Context.OptRunInfo.OQRecipeBudgetEffectiveUpperLimits(j), m_Context.OptRunInfo.OQRecipeBudgetIsInteger(j), _
                             m_Context.OptRunInfo.OQRecipeBudgetDiscreteStepSize(j), CDbl(i) / CDbl(l_NumPoints))
                 Next
-                ' This array is new and starts as zeros, and only budget cells are filled. Any
-                ' other adjustable cell is written as 0 here, whereas the testing stages keep the
-                ' values saved at the start.
+                ' This array starts from the current cell values, and only budget cells are filled.
+                ' Any other adjustable cell keeps its current value here, as in the testing stages,
+                ' which keep the values saved at the start.
                 m_Context.OptRunInfo.AdjustableCellWriterReader.WriteDoubleArray(l_TestAdjustableCellValues)
                 m_Context.ExcelApplication.Calculate()
                 ' Constraint values are read and stored only while some constraint is still
