@@ -323,7 +323,7 @@ Public Class OptQuestServer
                         ' With exactly two values, index 0 fails and index 1 is known to pass,
                         ' so no search is needed.
                         If .EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count = 2 Then
-                            l_FirstUsableIndex = 2
+                            l_FirstUsableIndex = 1
                         Else
                             l_OldMinIndex = 1
                             l_OldMaxIndex = .EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count
