@@ -173,6 +173,7 @@ Public Class OptQuestUtils
 
                     ' A constrained cell that does not read as a number puts the constraint in the
                     ' identical range. An equality then records no objective requirement value.
+                    l_PutInIdenticalRange = False
                     If Double.IsNaN(XLRange.CellToDouble(.SimpleEntry_ConstrainedCell, Double.NaN)) Then
                         l_PutInIdenticalRange = True
                     End If
