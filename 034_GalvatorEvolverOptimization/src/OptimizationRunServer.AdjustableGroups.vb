@@ -390,15 +390,13 @@ Partial Public Class OptimizationRunServer
                         iIDtoAdd = OptUtilsGeneral.GetGroupIDsFromAdjustableCells(p_AdjustableGroup)
                     Else
                         RangeValues = Read1DimensionalDoubleArrayFromRange(.GroupNameRange)
-                        ' SkipWhile drops only leading NaN values. A NaN that appears after the
-                        ' first number stays in the list.
-                        iIDtoAdd = (From x In RangeValues Skip While Double.IsNaN(x)).ToList
+                        ' NaN values from blank cells are dropped wherever they appear.
+                        iIDtoAdd = (From x In RangeValues Where Not Double.IsNaN(x)).ToList
                     End If
 
                     If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.GeneticAlgorithm Then
                         Dim groupingSpecification As GroupingConstraintsType
-                        ' The number of groups equals the number of IDs passed, including any NaN
-                        ' kept above.
+                        ' The number of groups equals the number of IDs passed.
                         groupingSpecification.NumGroups = iIDtoAdd.Count
                         groupingSpecification.AllGroupsMustBePresentInChromosome = If(p_AdjustableGroup.AllGroupsMustBeUsed, 1, 0)
 
