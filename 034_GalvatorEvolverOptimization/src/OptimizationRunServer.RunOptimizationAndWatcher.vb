@@ -306,6 +306,7 @@ Partial Public Class OptimizationRunServer
 
         For Each l_AdjustableCellGroup As OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
             For Each l_AdjustableCellRange As OptAdjustableCellRange In l_AdjustableCellGroup.AdjustableCellRanges
+                If Not l_AdjustableCellRange.Enabled Then Continue For
                 For Each Cell As Object In l_AdjustableCellRange.AdjustableCells
                     Dim l_IsInteger As Boolean
                     Try
