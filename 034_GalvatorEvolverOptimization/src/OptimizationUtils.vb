@@ -302,8 +302,7 @@ Public Class OptimizationUtils
                 Else
                     p_Context.ExcelApplication.ScreenUpdating = False
                 End If
-                Dim l_Task As New System.Threading.Tasks.Task(Sub() System.Windows.Forms.Application.DoEvents())
-                l_Task.Start()
+                System.Windows.Forms.Application.DoEvents()
             End If
 
             Dim_PreviousTimerValue = l_TimerValue
