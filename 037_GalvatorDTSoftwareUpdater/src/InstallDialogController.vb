@@ -112,13 +112,18 @@ Friend Class InstallDialogController
 
         ' Excel must be gone before the installer starts.
         ShutDownExcelIfNecessary()
-        ExecuteInstaller()
-
-        Dialog_CloseAndDispose()
+        If m_Dialog.IsDisposed Then
+            Return
+        End If
+        ' The dialog stays open only when the installer did not start. A Failed state set while
+        ' waiting for Excel (no Excel to ask, for example) does not keep it open.
+        If ExecuteInstaller() Then
+            Dialog_CloseAndDispose()
+        End If
 
     End Sub
 
-    Private Sub ExecuteInstaller()
+    Private Function ExecuteInstaller() As Boolean
 
         Dim l_EXEParameters As String = String.Empty
 
@@ -129,9 +134,11 @@ Friend Class InstallDialogController
         If ExecuteProcess(Globals.g_TempDownloadFullPath, l_EXEParameters) = 0 Then
             m_InstallStatus = InstallStatus.Failed
             UpdateDialog()
+            Return False
         End If
 
-    End Sub
+        Return True
+    End Function
 
     Private Function ExecuteProcess(ByVal filePath As String, Optional ByVal EXEParameters As String = "") As Long
 
@@ -147,7 +154,10 @@ Friend Class InstallDialogController
                 .Arguments = EXEParameters
                 .Verb = "runas"
             End With
-            Return Process.Start(ProcessStartInfo1).Id
+            Process1.Dispose()
+            Using l_Process As Process = Process.Start(ProcessStartInfo1)
+                Return l_Process.Id
+            End Using
         Catch ex As Exception
             Return (0L)
         End Try
@@ -199,6 +209,10 @@ Friend Class InstallDialogController
                 Thread.Sleep(500)
 
                 Application.DoEvents()
+
+                If m_Dialog.IsDisposed Then
+                    Exit Do
+                End If
             Loop
 
 
