@@ -53,6 +53,7 @@ Public Class DGVUtil
     ''' </summary>
     Public Shared Function AddCheckBoxColumn(ByVal p_Grid As DataGridView, ByVal p_ColumnName As String) As DataGridViewCheckBoxColumn
         Dim retVal As New DataGridViewCheckBoxColumn
+        retVal.Name = p_ColumnName
         retVal.TrueValue = True
         retVal.FalseValue = False
         retVal.Width = 25
