@@ -19,6 +19,12 @@ Public Class DataSnapshot
 
     Public Sub New(p_ExistingHandle As Long, p_FreeHandleOnFinalize As Boolean)
         m_Handle = p_ExistingHandle
+        m_FreeHandleOnFinalize = p_FreeHandleOnFinalize
+    End Sub
+
+    Protected Overrides Sub Finalize()
+        If m_FreeHandleOnFinalize Then RskLib.RSK5_SimResultsSnapshotDeleteNet(m_Handle)
+        MyBase.Finalize()
     End Sub
 
     Public ReadOnly Property Handle() As Long
