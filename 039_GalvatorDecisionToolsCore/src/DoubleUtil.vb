@@ -48,13 +48,14 @@ Public Class DoubleUtil
         '
         If d = 0 Then Return 0
         d = Abs(d)
-        Return CInt(Floor(Log(d, 10) + Double.Epsilon))
+        Const FUZZ As Double = 1.0E-10
+        Return CInt(Floor(Log(d, 10) + FUZZ))
     End Function
 
 
     ''' <summary>
     ''' Scales d so the leading digit is in the units place, then multiplies by 10 until the value
-    ''' is an exact integer. For 1234.5, oom is 3 and i reaches 4, giving -1. For 1200 the result is
+    ''' is an integer to within a few units in the last place. For 1234.5, oom is 3 and i reaches 4, giving -1. For 1200 the result is
     ''' 2.
     ''' </summary>
     Public Shared Function FinalDigitOrder(ByVal d As Double) As Integer
@@ -69,7 +70,7 @@ Public Class DoubleUtil
 
             Dim tempD As Double = d * 10 ^ (i - oom)
             Dim tempErrorPercent As Double = Abs((Fix(tempD + 0.5) - tempD)) / tempD
-            If tempErrorPercent < Double.Epsilon Then Exit While
+            If tempErrorPercent < 4 * Delta Then Exit While
             i += 1
         End While
         Return oom - i
