@@ -28,6 +28,7 @@ Friend Class ExcelMsgBox
             m_XLHwnd = ExcelUtil.ApplicationHwnd(p_ExcelApplication)
             m_ProcessID = WindowsUtil.GetWindowProcessID(m_XLHwnd)
 
+            m_Finished = False
             Dim thisthread As Thread = New Thread(AddressOf MonitorThread_Main)
             thisthread.Start()
         End If
