@@ -106,7 +106,7 @@ Public Class ExcelRangeSelector
         Dim l_NumRows As Integer = l_TestRangeFromText.Rows.Count
         Dim l_NumColumns As Integer = l_TestRangeFromText.Columns.Count
         ' Rows times columns, e.g. 3 rows by 4 columns gives 12 cells.
-        Dim l_NumCells As Integer = l_NumRows*l_NumColumns
+        Dim l_NumCells As Long = CLng(l_NumRows) * l_NumColumns
 
         If p_MinimumNumRows > 0 And l_NumRows < p_MinimumNumRows Then
             Return LocalizationInternal.GetResourceString("ExcelRangeSelector_ValidationMessage_SelectAtLeastXRows", p_Language, p_MinimumNumRows)
