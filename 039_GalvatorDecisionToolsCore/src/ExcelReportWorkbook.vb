@@ -35,11 +35,12 @@ Public Class ExcelReportWorkbook
 
         p_OwnerIdentifier = Trim(p_OwnerIdentifier)
 
-        ' Any failure while evaluating the name or converting the result leaves s empty, so a
-        ' workbook without the name counts as untagged.
+        ' Any failure while evaluating the name, or a result that is not a string, leaves s empty,
+        ' so a workbook without the name counts as untagged.
         On Error Resume Next
-        Dim s As String = p_ExcelWorkbook.Worksheets(1).Evaluate(WORKBOOK_CREATION_TAG_NAME)
-        If Err.Number <> 0 Then s = ""
+        Dim v As Object = p_ExcelWorkbook.Worksheets(1).Evaluate(WORKBOOK_CREATION_TAG_NAME)
+        Dim s As String = ""
+        If Err.Number = 0 AndAlso TypeOf v Is String Then s = CStr(v)
         On Error GoTo 0
 
         If s = "" Then Return False
