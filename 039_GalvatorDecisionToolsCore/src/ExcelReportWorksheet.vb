@@ -27,7 +27,9 @@ Public Class ExcelReportWorksheet
         ' Any failure while evaluating the name, such as the name not existing, is treated as
         ' the sheet having no tag.
         On Error Resume Next
-        Dim l_CreationID As String = p_Worksheet.Evaluate(WORKSHEET_CREATION_TAG_NAME)
+        Dim l_Evaluated As Object = p_Worksheet.Evaluate(WORKSHEET_CREATION_TAG_NAME)
+        Dim l_CreationID As String = ""
+        If TypeOf l_Evaluated Is String Then l_CreationID = CStr(l_Evaluated)
         If Err.Number <> 0 Then l_CreationID = ""
         On Error GoTo 0
 
