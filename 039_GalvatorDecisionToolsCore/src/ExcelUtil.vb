@@ -661,7 +661,14 @@ Public Class ExcelUtil
 
         ' Value2 returns dates and currency as plain Double, so they count as numeric. Blank cells
         ' arrive as Nothing. Text, booleans and error values are marked as non-numeric.
-        Dim myArray(,) As Object = p_Range.Value2
+        Dim rangeValue2 As Object = p_Range.Value2
+        Dim myArray(,) As Object
+        If TypeOf rangeValue2 Is Object(,) Then
+            myArray = DirectCast(rangeValue2, Object(,))
+        Else
+            myArray = DirectCast(Array.CreateInstance(GetType(Object), New Integer() {1, 1}, New Integer() {1, 1}), Object(,))
+            myArray(1, 1) = rangeValue2
+        End If
         Dim NumRowsInArray As Integer = myArray.GetLength(0)
         Dim NumColumnsInArray As Integer = myArray.GetLength(1)
 
@@ -763,6 +770,7 @@ Public Class ExcelUtil
             ' If the main window is disabled on entry, it is disabled again in the Finally block,
             ' returning it to that state.
             If Not WindowsUtil.IsEnabled(ApplicationHwnd(xlApp)) Then inputBoxEnablingRequired = True
+            If inputBoxEnablingRequired Then EnableWindow(ApplicationHwnd(xlApp), 1)
 
             '*** Screen updating has to be turned on and Excel windows forced to the front or
             '*** else the input box does not display properly.  It may be better to LEAVE those
@@ -1150,7 +1158,7 @@ Public Class ExcelUtil
 
         '*** Insure that the changed string cannot be mistaken for a number or a cell reference
 
-        thisChar = p_SourceString.Substring(0, 1)
+        thisChar = Left(Result, 1)
         If IsNumeric(thisChar) Then
             Result = "_" & Result
             Return Result
@@ -1159,7 +1167,7 @@ Public Class ExcelUtil
             Result = "_" & Result
             Return Result
         End If
-        thisChar = p_SourceString.Substring(0, 1)
+        thisChar = Left(Result, 1)
         If UCase(thisChar) = "R" Or UCase(thisChar) = "C" Then
             If Len(Result) = 1 Then
                 Result = "_" & Result
@@ -1202,7 +1210,7 @@ Public Class ExcelUtil
         leadingPortion = s.Substring(0, idx)
         trailingPortion = s.Substring(idx)
 
-        If leadingPortion.Length = 3 AndAlso leadingPortion > "XFD" Then Return False  'Must be within the
+        If leadingPortion.Length = 3 AndAlso UCase(leadingPortion) > "XFD" Then Return False  'Must be within the
         '                                                                    ' 16,384 column limit
         If CLng(trailingPortion) > 1048576 Then Return False  'Must be within the 1,048,576 row limit
 
