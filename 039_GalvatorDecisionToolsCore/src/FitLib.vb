@@ -175,16 +175,16 @@ Public Class FitLib
         ' already loaded under the same file name, so loading it here by full path makes the later
         ' calls bind to this copy instead of one found by the normal search order. The returned
         ' handle is not kept.
-        LoadLibrary(l_FileName)
+        If LoadLibrary(l_FileName) = IntPtr.Zero Then Throw New System.DllNotFoundException(l_FileName)
 
         If System.Environment.Is64BitProcess Then
-            FitLibInitializeLibrary64()
+            HandleException(FitLibInitializeLibrary64())
         Else
-            FitLibInitializeLibrary86()
+            HandleException(FitLibInitializeLibrary86())
         End If
 
-        ' Reached only when the file existed and nothing above threw. The result of the native
-        ' initialize call is not checked before the flag is set.
+        ' Reached only when the file existed and nothing above threw. A non-zero result of the
+        ' native initialize call throws before the flag is set.
         s_Initialized = True
 
     End Sub
