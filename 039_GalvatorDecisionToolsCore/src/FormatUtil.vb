@@ -65,6 +65,7 @@ Public Class FormatUtil
         If p_Value <> 0 And Abs(p_Value) < 0.0001 Or Abs(p_Value) >= 1000000000 Then
             ' And binds tighter than Or, so the test is (nonzero and below 1e-4) or at least 1e9
             ' in magnitude. Zero takes the N path. For example, 1234567890 gives "1.235E+009".
+            If p_IsPercentage Then Return (p_Value * 100).ToString("E3") & "%"
             Return p_Value.ToString("E3")
         End If
 
