@@ -114,6 +114,7 @@ Public Class GalvatorCoreLibrary
                 aParsingOffset += 1
             Else
                 aParsingOffset = 0
+                If aBytesToBeHashed(aSearchOffsetStart) = aSearchString(0) Then aParsingOffset = 1
             End If
 
             If aParsingOffset = aSearchString.Length Then
