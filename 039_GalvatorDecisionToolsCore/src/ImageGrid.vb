@@ -32,6 +32,7 @@ Public Class ImageGrid
     ''' </summary>
     Private m_DragStartPosition As Point
     Private m_DragCursor As Cursor
+    Private m_DragIcon As Icon
     Private m_Configured As Boolean = False
 
 #End Region
@@ -70,6 +71,10 @@ Public Class ImageGrid
         If Me.m_DragCursor IsNot Nothing Then
             Me.m_DragCursor.Dispose()
             Me.m_DragCursor = Nothing
+        End If
+        If Me.m_DragIcon IsNot Nothing Then
+            Me.m_DragIcon.Dispose()
+            Me.m_DragIcon = Nothing
         End If
     End Sub
 
@@ -146,7 +151,7 @@ Public Class ImageGrid
         If p_ColumnHeaderHeight > -1 Then
             l_Grid.ColumnHeadersHeight = p_ColumnHeaderHeight
         Else
-            l_Grid.ColumnHeadersHeight = CInt(l_ScaleFactor * l_Grid.RowHeadersWidth)
+            l_Grid.ColumnHeadersHeight = CInt(l_ScaleFactor * l_Grid.ColumnHeadersHeight)
         End If
 
 
@@ -457,7 +462,8 @@ Public Class ImageGrid
         If Me.m_DragCursor Is Nothing Then
             ' Created once on first feedback and reused for later drags; it is disposed when the
             ' control is disposed.
-            m_DragCursor = New Cursor(My.Resources.ResourceCollection.DragIcon.Handle)
+            m_DragIcon = My.Resources.ResourceCollection.DragIcon
+            m_DragCursor = New Cursor(m_DragIcon.Handle)
         End If
         Cursor.Current = Me.m_DragCursor
     End Sub
@@ -472,11 +478,11 @@ Public Class ImageGrid
             If l_ImageData Is Nothing Then
                 Return Nothing
             Else
-                Using l_ImageStream As New MemoryStream(l_ImageData)
-                    Dim l_Bitmap As Bitmap
-                    l_Bitmap = New Bitmap(l_ImageStream)
-                    Return l_Bitmap
-                End Using
+                ' The stream stays open for the bitmap's lifetime, as the bitmap reads from it.
+                Dim l_ImageStream As New MemoryStream(l_ImageData)
+                Dim l_Bitmap As Bitmap
+                l_Bitmap = New Bitmap(l_ImageStream)
+                Return l_Bitmap
             End If
         End Get
     End Property
