@@ -31,6 +31,7 @@ Public Class RskLib
             ' alike.
             s_InternalHVars = RSK4_Init86(-1)
         End If
+        If s_InternalHVars = 0 Then Throw New InvalidOperationException("RskLib library initialization failed.")
         s_Initialized = True
     End Sub
 
