@@ -101,9 +101,9 @@ Public Class RiskAdvSensInput
             ' The shared engine slot is read as percentiles or table values depending on the
             ' method, the reverse of ToInternalObject.
             If (Me.m_VariationMethod = RiskAdvSensVariationMethod.DistributionPercentiles) Then
-                Me.m_VariationPercentiles = .VariationValues.ToArray
+                Me.m_VariationPercentiles = .VariationValues?.ToArray
             Else
-                Me.m_VariationValues = .VariationValues.ToArray
+                Me.m_VariationValues = .VariationValues?.ToArray
             End If
 
             ' Section 3: Analysis Names
