@@ -223,14 +223,16 @@ Public Class RiskFilters
 	Private Function MatchingXDKFilter(p_NativeFilter As Filter) As RiskFilter
 		If m_Filters Is Nothing Then Return Nothing
 		Dim resultReferenceType As SimulatedResultReferenceType = Nothing
-		' Only output and database result filters can be matched. Any other data type throws.
+		' Only input, output and database result filters can be matched. Any other data type has no match.
 		Select Case p_NativeFilter.DataType
 			Case SampleDataType.Output
 				resultReferenceType = SimulatedResultReferenceType.SimulatedOutput
+			Case SampleDataType.Input
+				resultReferenceType = SimulatedResultReferenceType.SimulatedInput
 			Case SampleDataType.DatabaseResults
 				resultReferenceType = SimulatedResultReferenceType.DatabaseResult
 			Case Else
-				Throw New ArgumentOutOfRangeException("DataType")
+				Return Nothing
 		End Select
 		Dim resultRef = New SimulatedResultReference(resultReferenceType, p_NativeFilter.DataIndex, p_NativeFilter.SimNum)
 		For Each filterItem As RiskFilter In m_Filters
