@@ -297,7 +297,7 @@ Public Class RiskGoalSeekAnalysis
             Return Globals.ProcessOutgoingDoubleValue(m_ComparisonTolerance)
         End Get
         Set(ByVal value As Double)
-            If (m_ComparisonTolerance < 0.0R) Then
+            If (value < 0.0R) Then
                 Throw New ArgumentOutOfRangeException("ComparisonTolerance")
             End If
             m_ComparisonTolerance = Globals.ProcessIncomingDoubleValue(value)
