@@ -486,6 +486,8 @@ Public Class RiskGraph
             ' was set to one some other way.
             If (Value = RiskGraphLegendView.GridData) Or (Value = RiskGraphLegendView.GridStatistics) Then
                 Throw New ArgumentException("Grid legend views are not allowed in automation graphs.")
+            ElseIf m_UGraph.Legend Is Nothing Then
+                If Value <> RiskGraphLegendView.NotDisplayed Then Throw New InvalidOperationException("Graph has no legend.")
             Else
                 m_UGraph.Legend.InfoPanelActiveView = GraphLegendViewEnumToString(Value)
             End If
