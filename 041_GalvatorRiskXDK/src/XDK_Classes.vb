@@ -998,7 +998,7 @@ Public Class RiskFitDefinitions
         g_Context.KnownWorkbook(ParentWorkbook).FitDefinitionAdd(InnerObject)
 
         UpdateCollection()
-        Return New RiskFitDefinition(InnerObject)
+        Return FindWrapperForItem(InnerObject)
     End Function
 End Class
 
