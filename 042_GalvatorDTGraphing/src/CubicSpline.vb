@@ -44,7 +44,7 @@ Friend Class CubicSpline
         ' Three points is the minimum that leaves an interior second derivative to solve.
         ' Strictly increasing X keeps every divisor below non-zero.
         If n < 3 Then
-            Throw New ArgumentNullException("DataValues array must contain at least three data points")
+            Throw New ArgumentException("DataValues array must contain at least three data points")
         End If
 
         Dim i As Integer
