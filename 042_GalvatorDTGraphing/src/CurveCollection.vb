@@ -329,6 +329,7 @@ Public NotInheritable Class CurveCollection
         End If
         For Each crv In m_Curves
             crv.OnBeingRemoved()
+            crv.Dispose()
         Next
         ' A bound of -1 gives an empty array, not Nothing, so Count and enumeration still
         ' work.
