@@ -182,7 +182,7 @@ Private Sub DetermineBinBoundaries_Independent(ByVal hOptions As HistogramOption
             If (adjEnd < 0) Then adjEnd = 0
             If (adjEnd > (natNumBins - 1)) Then adjEnd = natNumBins - 1
          Else
-            adjEnd = natNumBins
+            adjEnd = natNumBins - 1
          End If
 
          ' Uses the whole shared grid rather than a zero or negative bin count.
