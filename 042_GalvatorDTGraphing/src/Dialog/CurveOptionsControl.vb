@@ -190,7 +190,7 @@ Friend Class CurveOptionsControl
     Public Overrides Sub ConfigureControl()
 
         DXListBoxCurves.Enabled = m_CurveInfo.Length > 0
-        PalGroupCurves.CustomHeaderButtons.Item(0).Properties.Enabled = (DXListBoxCurves.SelectedIndex >= 0) AndAlso (m_CurveInfo(DXListBoxCurves.SelectedIndex).UserRemovable)
+        PalGroupCurves.CustomHeaderButtons.Item(0).Properties.Enabled = (DXListBoxCurves.SelectedIndex >= 0) AndAlso (ListBoxCurves_SelectedCurveInfo().UserRemovable)
 
         'determine whether any of the curves is removable
         Dim bAnyRemovable As Boolean = False
@@ -260,7 +260,7 @@ Friend Class CurveOptionsControl
         End With
         Dim CB As GraphCurve
         If DXListBoxCurves.SelectedIndex >= 0 Then
-            CB = m_CurveInfo(DXListBoxCurves.SelectedIndex).SourceCurve
+            CB = ListBoxCurves_SelectedCurveInfo().SourceCurve
             ColorComboCurve.DefaultColor = CB.AutomaticColor
             If TypeOf CB Is SimResultCurve Then
                 LabelInterpolation.Visible = True
@@ -311,7 +311,7 @@ Friend Class CurveOptionsControl
             Return False
 
             'Curve is not SimResultCurve
-        ElseIf Not TypeOf m_CurveInfo(DXListBoxCurves.SelectedIndex).SourceCurve Is SimResultCurve Then
+        ElseIf Not TypeOf ListBoxCurves_SelectedCurveInfo().SourceCurve Is SimResultCurve Then
             Return False
 
             'Display format is not good
@@ -356,7 +356,13 @@ Friend Class CurveOptionsControl
                 Dialog.TabControlMain.SelectedTabPage = TabPage
                 ' Setting SelectedIndex raises SelectedIndexChanged, which stores the old curve
                 ' and loads this one.
-                DXListBoxCurves.SelectedIndex = lGC.Index
+                For i As Integer = 0 To DXListBoxCurves.Items.Count - 1
+                    Dim lci As CurveInfo = TryCast(DXListBoxCurves.Items(i), CurveInfo)
+                    If lci IsNot Nothing AndAlso lci.SourceCurve Is lGC Then
+                        DXListBoxCurves.SelectedIndex = i
+                        Exit For
+                    End If
+                Next
                 Return True
             End If
         End If
