@@ -288,12 +288,14 @@ Namespace Dialog
                         e As ListBoxDrawItemEventArgs
                         ) Handles MyBase.DrawItem
             ' Needed for gradient brush orientation???
-            If e.State = DrawItemState.Selected Then
+            If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
                 ' Both gradient colors are equal, so the selected row gets a flat light-gray
                 ' background.
-                e.Cache.FillRectangle(New LinearGradientBrush(
+                Using l_SelBrush As New LinearGradientBrush(
                         e.Bounds, Color.LightGray, Color.LightGray,
-                        LinearGradientMode.Horizontal), e.Bounds)
+                        LinearGradientMode.Horizontal)
+                    e.Cache.FillRectangle(l_SelBrush, e.Bounds)
+                End Using
             End If
 
             ' Draw the actual legend item
