@@ -19,7 +19,10 @@ Namespace Dialog
 		End Sub
 
 		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-
+			If disposing AndAlso m_SelectedFont IsNot Nothing Then
+				m_SelectedFont.Dispose()
+				m_SelectedFont = Nothing
+			End If
 			MyBase.Dispose(disposing)
 		End Sub
 
@@ -72,7 +75,11 @@ Namespace Dialog
 			dlg.ShowColor = False
 
 			If (dlg.ShowDialog(Me.FindForm()) = System.Windows.Forms.DialogResult.OK) Then
-				m_SelectedFont = dlg.Font
+				Dim newFont As Font = dlg.Font
+				If m_SelectedFont IsNot Nothing AndAlso m_SelectedFont IsNot newFont Then
+					m_SelectedFont.Dispose()
+				End If
+				m_SelectedFont = newFont
 				UpdateText()
 			End If
 
