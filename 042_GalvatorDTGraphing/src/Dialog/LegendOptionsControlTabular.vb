@@ -172,7 +172,7 @@ Friend Class LegendOptionsControlTabular
         Dim l As StandardLegend = m_Legend
         If Me.Graph.Legend.InfoPanelEnabled Then
             If CheckBoxDisplayLegend.Checked Then
-                l.InfoPanelActiveView = ComboItem.GetComboSelection(ComboLegendView.SelectedItem)
+                If Not ComboLegendView.SelectedItem Is Nothing Then l.InfoPanelActiveView = ComboItem.GetComboSelection(ComboLegendView.SelectedItem)
             Else
                 l.InfoPanelActiveView = "None"
             End If
@@ -184,6 +184,7 @@ Friend Class LegendOptionsControlTabular
                 ' entry box.
                 Dim conf As Double = CDbl(StringUtil.RemoveTrailingString(Trim(Me.TextConfidenceLevel.Text), "%")) / 100.0#
                 DirectCast(l.Statistics.Item("MeanCI").StatisticDefinition, DistributionMeanConfIntervalStatistic).ConfidenceLevel = conf
+                If (Not Me.m_LegendStatistics Is Nothing) AndAlso Me.m_LegendStatistics.HasItem("MeanCI", False) Then DirectCast(Me.m_LegendStatistics.Item("MeanCI").StatisticDefinition, DistributionMeanConfIntervalStatistic).ConfidenceLevel = conf
             End If
         Else
             l.Visible = CheckBoxDisplayLegend.Checked
@@ -245,10 +246,21 @@ Friend Class LegendOptionsControlTabular
         e.ContextItem.Visibility = If(Me.StatisticsList.SelectedIndex = i AndAlso stat.Redefinable, ContextItemVisibility.Visible, ContextItemVisibility.Hidden)
     End Sub
 
+    Private m_BoldFont As Font
+
+    Private Sub LegendOptionsControlTabular_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        If Not m_BoldFont Is Nothing Then m_BoldFont.Dispose()
+        m_BoldFont = Nothing
+    End Sub
+
     Private Sub StatisticsList_DrawItem(sender As Object, e As ListBoxDrawItemEventArgs) Handles StatisticsList.DrawItem
         Dim stat As Statistic = Me.m_LegendStatistics.Item(e.Index).StatisticDefinition
         If (Not stat Is Nothing) AndAlso stat.Redefinable Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            If m_BoldFont Is Nothing OrElse m_BoldFont.Name <> e.Appearance.Font.Name OrElse m_BoldFont.Size <> e.Appearance.Font.Size Then
+                If Not m_BoldFont Is Nothing Then m_BoldFont.Dispose()
+                m_BoldFont = New Font(e.Appearance.Font, FontStyle.Bold)
+            End If
+            e.Appearance.Font = m_BoldFont
             ' The legend's own statistics at the same index are the unedited baseline. A
             ' redefinable statistic whose definition differs from that baseline is drawn in italic
             ' as well as bold.
@@ -488,8 +500,8 @@ Friend Class LegendOptionsControlTabular
             c.SelectedItem = Nothing
         End Sub
         Public Shared Function GetComboSelection(ByVal p_SelectedItem As Object) As String
-            ' The DirectCast needs a ComboItem, so a selected item must exist whenever this is
-            ' called.
+            ' When no item is selected, an empty name is returned.
+            If p_SelectedItem Is Nothing Then Return ""
             Return DirectCast(p_SelectedItem, ComboItem).InternalName
         End Function
     End Class
