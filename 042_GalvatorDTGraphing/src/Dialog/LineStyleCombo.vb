@@ -70,8 +70,8 @@ Namespace Dialog
                 Else
                     Dim l_LineStyle As LineStyle
                     Dim l_LineWidth As LineWidth
-                    ' Keeps the current width and replaces only the style.
-                    DecodeIndex(SelectedIndex, l_LineStyle, l_LineWidth)
+                    ' Keeps the current width (Thin when nothing is selected) and replaces only the style.
+                    DecodeIndex(Math.Max(SelectedIndex, 0), l_LineStyle, l_LineWidth)
                     l_LineStyle = value
                     SelectedIndex = EncodeIndex(l_LineStyle, l_LineWidth)
                 End If
@@ -98,8 +98,8 @@ Namespace Dialog
                 Else
                     Dim l_LineStyle As LineStyle
                     Dim l_LineWidth As LineWidth
-                    ' Keeps the current style and replaces only the width.
-                    DecodeIndex(SelectedIndex, l_LineStyle, l_LineWidth)
+                    ' Keeps the current style (Solid when nothing is selected) and replaces only the width.
+                    DecodeIndex(Math.Max(SelectedIndex, 0), l_LineStyle, l_LineWidth)
                     l_LineWidth = value
                     SelectedIndex = EncodeIndex(l_LineStyle, l_LineWidth)
                 End If
@@ -216,10 +216,12 @@ Namespace Dialog
                         e As ListBoxDrawItemEventArgs
                         ) Handles MyBase.DrawItem
             ' Needed for gradient brush orientation???
-            If e.State = DrawItemState.Selected Then
-                e.Cache.FillRectangle(New LinearGradientBrush(
+            If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
+                Using l_Brush As New LinearGradientBrush(
                         e.Bounds, Color.LightGray, Color.LightGray,
-                        LinearGradientMode.Horizontal), e.Bounds)
+                        LinearGradientMode.Horizontal)
+                    e.Cache.FillRectangle(l_Brush, e.Bounds)
+                End Using
             End If
 
             ' Draw the actual legend item
