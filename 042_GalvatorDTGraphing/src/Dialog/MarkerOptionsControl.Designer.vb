@@ -151,7 +151,7 @@ Private Sub InitializeComponent()
         Me.TableLayoutPanel3.ColumnCount = 2
         Me.TableLayoutPanel3.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         Me.TableLayoutPanel3.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
-        Me.TableLayoutPanel3.Controls.Add(Me.ColorComboBackground, 0, 1)
+        Me.TableLayoutPanel3.Controls.Add(Me.ColorComboBackground, 1, 1)
         Me.TableLayoutPanel3.Controls.Add(Me.LabelFont, 0, 2)
         Me.TableLayoutPanel3.Controls.Add(Me.ColorComboText, 1, 0)
         Me.TableLayoutPanel3.Controls.Add(Me.LabelBackgroundColor, 0, 1)
