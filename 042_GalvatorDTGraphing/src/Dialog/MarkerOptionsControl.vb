@@ -236,9 +236,22 @@ Friend Class MarkerOptionsControl
                 Return Nothing
             End If
 
-            Return m_Markers(MarkerList.SelectedIndex)
+            Return m_Markers(CollectionIndexOf(MarkerList.SelectedIndex))
         End Get
     End Property
+
+    ' The list holds only markers with VisibleInDialog, in collection order, so the n-th list
+    ' item is the n-th such marker of m_Markers.
+    Private Function CollectionIndexOf(ByVal p_ListIndex As Integer) As Integer
+        Dim j As Integer = 0
+        For i As Integer = 0 To m_Markers.Count - 1
+            If m_Markers(i).VisibleInDialog = True Then
+                If j = p_ListIndex Then Return i
+                j += 1
+            End If
+        Next
+        Return -1
+    End Function
 
 
     '---------------------------------------------------
@@ -337,20 +350,21 @@ Friend Class MarkerOptionsControl
 
     Private Sub MarkerList_DrawItem(sender As Object, e As ListBoxDrawItemEventArgs) Handles MarkerList.DrawItem
 
-        Dim marker As MarkerDefinition = m_Markers(e.Index)
+        Dim l_Index As Integer = CollectionIndexOf(e.Index)
 
-        If marker IsNot Nothing Then
+        If l_Index >= 0 Then
+            Dim marker As MarkerDefinition = m_Markers(l_Index)
             If marker.Parameterized Then
-                'and create font for it
-                e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+                'and make its font bold
+                e.Appearance.FontStyleDelta = FontStyle.Bold
 
                 'if the parameterization has been redefined in the dialog, display it
-                Dim graphMarker As MarkerDefinition = Graph.Markers(e.Index)
+                Dim graphMarker As MarkerDefinition = Graph.Markers(l_Index)
 
                 ' Italic marks a marker whose display text here differs from the same-index marker
                 ' in Graph.Markers.
                 If marker.DialogDisplayText <> graphMarker.DialogDisplayText Then
-                    e.Appearance.FontStyleDelta = FontStyle.Italic
+                    e.Appearance.FontStyleDelta = FontStyle.Bold Or FontStyle.Italic
                 End If
             End If
         End If
