@@ -184,7 +184,7 @@ Namespace Dialog
                     newMin = Double.NaN
                 End If
 
-                savedMaxText = TextBoxMaximum.Text
+                savedMaxText = Trim(TextBoxMaximum.Text)
                 If savedMaxText.EndsWith("%") Then
                     isPercentMax = True
                     savedMaxText = savedMaxText.Remove(Len(savedMaxText) - 1, 1)
@@ -328,6 +328,8 @@ Namespace Dialog
                 If m_Axis.DateScaling Then
                     TempVal = DateSuppoort.DateStringToDouble(TextBoxMinimum.Text)
                     TempMax = DateSuppoort.DateStringToDouble(TextBoxMaximum.Text)
+                    m_Axis.Minimum = TempVal
+                    m_Axis.Maximum = TempMax
                 Else
                     TempVal = StringUtilities.ParseDouble(TextBoxMinimum.Text, True)
                     TempMax = StringUtilities.ParseDouble(TextBoxMaximum.Text, True)
