@@ -149,7 +149,9 @@ Friend Class OptionsControl
             If Not String.IsNullOrEmpty(errMessage) Then
 
                 Dim form As System.Windows.Forms.Form = Me.FindForm()
-                If form IsNot Nothing Then
+                If m_Graph Is Nothing Then
+                    System.Windows.Forms.MessageBox.Show(form, errMessage)
+                ElseIf form IsNot Nothing Then
                     m_Graph.WinFormsProductContext.DisplayFormMessage(form, errMessage, Nothing)
                 Else
                     m_Graph.WinFormsProductContext.DisplayAppMessage(errMessage, False, Nothing)
