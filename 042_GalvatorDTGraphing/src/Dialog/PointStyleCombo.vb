@@ -140,15 +140,19 @@ Namespace Dialog
 			Dim myGraphicsInfo As New GraphicsInfo
 			myGraphicsInfo.AddGraphics(e.Graphics)
 
-			ApplyFillStyle(myControl, myControl.SelectedIndex, myGraphicsInfo.Cache, myViewInfo.ContentRect)
+			If myControl.SelectedIndex <> -1 Then
+				ApplyFillStyle(myControl, myControl.SelectedIndex, myGraphicsInfo.Cache, myViewInfo.ContentRect)
+			End If
 
 			myGraphicsInfo.ReleaseGraphics()
 		End Sub
 
 		Protected Sub PointStyleCombo_DrawItem(ByVal sender As Object, ByVal e As ListBoxDrawItemEventArgs) Handles MyBase.DrawItem
 			Dim myControl As PalComboEdit
-			If e.State = DrawItemState.Selected Then
-				e.Cache.FillRectangle(New LinearGradientBrush(e.Bounds, Color.LightGray, Color.LightGray, LinearGradientMode.Horizontal), e.Bounds)
+			If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
+				Using selBrush As Brush = New LinearGradientBrush(e.Bounds, Color.LightGray, Color.LightGray, LinearGradientMode.Horizontal)
+					e.Cache.FillRectangle(selBrush, e.Bounds)
+				End Using
 			End If
 
 			' With no item (-1), Handled stays False and the default drawing is kept.
