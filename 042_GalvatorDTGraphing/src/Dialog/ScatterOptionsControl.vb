@@ -123,7 +123,7 @@ Partial Friend Class ScatterOptionsControl
         With ComboConfidenceLevel.Properties.Items
             .Clear()
             .Add("99%")
-            .Add("97.5%")
+            .Add(97.5 & "%")
             .Add("95%")
             .Add("90%")
         End With
