@@ -98,9 +98,9 @@ Public MustInherit Class DistributedDataSource
       xMin = DoubleUtil.PreviousDouble(xMin)
     End If
 
-    ' The general, continuous approach  uses an exclusive max.
-    If maxInclusive Then
-      xMax = DoubleUtil.NextDouble(xMax)
+    ' The general, continuous approach  uses an inclusive max.
+    If Not maxInclusive Then
+      xMax = DoubleUtil.PreviousDouble(xMax)
     End If
 
     Return XtoP(xMax) - XtoP(xMin)
