@@ -37,6 +37,8 @@ Public Class DistributionDataSource
     ' rather than from the constructor.
     Try
       Dim theDistribution As IntPtr = FitLib.DistNew
+      m_DistPtr = theDistribution
+      m_FreePtrOnDispose = True
       FitLib.DistSetRiskFunction(theDistribution, distDefinition, False)
       ' The pointer was created here, so this instance frees it on disposal.
       InitializeFromExistingPtr(theDistribution, True)
