@@ -140,6 +140,7 @@ Public Class DistributionDelimiterCollection
 		m_NumDelimitedCurves = 2
 		m_FormattingIsAutomatic = True
 		m_Color = System.Drawing.Color.Empty
+		If m_Font IsNot Nothing Then m_Font.Dispose()
 		m_Font = New GraphFont(8.25)
 		If gr IsNot Nothing Then
 			m_Visible = gr.ReadBoolean
@@ -367,8 +368,10 @@ Public Class DistributionDelimiterCollection
 			If Not (Graph.XAxis.ScalingIsAutomatic And m_XAxisScalingWasAutomaticLastCalculation) Then
 				If Graph.XAxis.ScalingIsAutomatic And Not m_XAxisScalingWasAutomaticLastCalculation Then
 					' if we've switched from user to automatic scaling, reposition to the initial placement
-					LeftDelimiter.SetPositionP(m_RepositioningLeftP, Nothing, True)
-					RightDelimiter.SetPositionP(m_RepositioningRightP, Nothing, True)
+					Dim leftToPlace As XPDelimiter = LeftDelimiter
+					Dim rightToPlace As XPDelimiter = RightDelimiter
+					leftToPlace.SetPositionP(m_RepositioningLeftP, Nothing, True)
+					rightToPlace.SetPositionP(m_RepositioningRightP, Nothing, True)
 				ElseIf m_XAxisMinimumLastCalculation = Graph.XAxis.Minimum And m_XAxisMaximumLastCalculation = Graph.XAxis.Maximum Then
 					' do nothing
 				Else
@@ -379,8 +382,10 @@ Public Class DistributionDelimiterCollection
 					' With both delimiters off screen, each is placed one tick in from its end.
 					' For an axis of 0 to 100 with ticks of 10, that gives 10 and 90.
 					If Not leftOnScreen And Not rightOnScreen Then
-						LeftDelimiter.SetPositionX(Graph.XAxis.Minimum + Graph.XAxis.TickInterval, True)
-						RightDelimiter.SetPositionX(Graph.XAxis.Maximum - Graph.XAxis.TickInterval, True)
+						Dim leftToMove As XPDelimiter = LeftDelimiter
+						Dim rightToMove As XPDelimiter = RightDelimiter
+						leftToMove.SetPositionX(Graph.XAxis.Minimum + Graph.XAxis.TickInterval, True)
+						rightToMove.SetPositionX(Graph.XAxis.Maximum - Graph.XAxis.TickInterval, True)
 					Else
 						' With one delimiter still visible, only the one that fell off the axis is
 						' moved, and the visible one keeps its value.
