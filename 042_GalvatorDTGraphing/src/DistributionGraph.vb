@@ -280,7 +280,7 @@ Protected Friend Overridable Function ResolveAutomaticDistributionDisplayFormat(
   Dim problem As Boolean = False
   Dim i As Integer
   If Me.m_AutomaticDistributionDisplayFormat <> DistributionDisplayFormat.Automatic Then
-    For i = 1 To Me.Curves.Count - 1
+    For i = 0 To Me.Curves.Count - 1
 
       l_Curve = CType(Me.Curves.Item(i), DistributedCurve)
       If l_Curve.DataSource IsNot Nothing Then
@@ -351,9 +351,9 @@ Protected Overrides Sub CalculateGraph_DerivedClass()
       End If
     End If
   End If
-  ' On a logarithmic X axis, a manual histogram minimum of zero or less sends both histogram
-  ' bounds back to automatic.
-  If (XAxis.LogScale = True) AndAlso ((HistogramOptions.MinimumIsAutomatic = False AndAlso HistogramOptions.Minimum <= 0) = True OrElse (HistogramOptions.MinimumIsAutomatic = False AndAlso HistogramOptions.Minimum <= 0) = True) Then
+  ' On a logarithmic X axis, a manual histogram minimum or maximum of zero or less sends both
+  ' histogram bounds back to automatic.
+  If (XAxis.LogScale = True) AndAlso ((HistogramOptions.MinimumIsAutomatic = False AndAlso HistogramOptions.Minimum <= 0) = True OrElse (HistogramOptions.MaximumIsAutomatic = False AndAlso HistogramOptions.Maximum <= 0) = True) Then
       HistogramOptions.MinimumIsAutomatic = True
       HistogramOptions.MaximumIsAutomatic = True
   End If
