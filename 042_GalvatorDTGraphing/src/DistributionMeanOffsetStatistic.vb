@@ -51,7 +51,7 @@ Friend Class DistributionMeanOffsetStatistic
 
     Public Overrides ReadOnly Property DefinitionString As String
         Get
-            Return "MeanOffset(" & m_NumStdDeviations.ToString & ")"
+            Return "MeanOffset(" & m_NumStdDeviations.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
         End Get
     End Property
 
