@@ -115,7 +115,7 @@ Public Class DistributionPercentileMarkerDefinition
         If p_UsingDialogBuffer Then
             l_InputText = Me.DialogDisplayText
         Else
-            l_InputText = (m_PValue * 100.0#) & "%"
+            l_InputText = If(Me.Graph.CumulativeDescendingPercentiles, 100.0# * (1.0# - m_PValue), m_PValue * 100.0#) & "%"
         End If
         Dim l_Result As Double
         Do
