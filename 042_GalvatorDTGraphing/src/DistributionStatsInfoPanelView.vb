@@ -39,8 +39,8 @@ Public Class DistributionStatsInfoPanelView
     End Sub
 
     ''' <summary>
-    ''' Only a change to the curve collection rebuilds the grid structure. Colour and
-    ''' description changes refresh only the column headers. Delimiter and interior changes
+    ''' A change to the curve collection or to delimiter visibility rebuilds the grid structure.
+    ''' Colour and description changes refresh only the column headers. Interior changes
     ''' refresh only the cell values.
     ''' </summary>
     Friend Overrides Function DetermineRequiredUpdates(ByVal p_PanelDirt As InfoPanelDirtyState) As InfoPanelRequiredUpdates
@@ -60,7 +60,7 @@ Public Class DistributionStatsInfoPanelView
             l_RequiredUpdates = l_RequiredUpdates Or InfoPanelRequiredUpdates.ColumnHeaders
         End If
         If (p_PanelDirt And InfoPanelDirtyState.DelimiterVisibilityChange) <> 0 Then
-            l_RequiredUpdates = l_RequiredUpdates Or InfoPanelRequiredUpdates.InteriorData
+            l_RequiredUpdates = l_RequiredUpdates Or InfoPanelRequiredUpdates.GridStructure Or InfoPanelRequiredUpdates.ColumnHeaders Or InfoPanelRequiredUpdates.RowHeaders Or InfoPanelRequiredUpdates.InteriorData
         End If
         If (p_PanelDirt And InfoPanelDirtyState.InteriorDataChange) <> 0 Then
             l_RequiredUpdates = l_RequiredUpdates Or InfoPanelRequiredUpdates.InteriorData
