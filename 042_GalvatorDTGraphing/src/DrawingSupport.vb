@@ -316,9 +316,10 @@ Friend Module DrawingSupport
         ' symbolBrush must be a SolidBrush here, or CType throws. The outline colour comes from
         ' the brush, and fillOutlinePen is not used.
         Dim sb As SolidBrush = CType(symbolBrush, SolidBrush)
-        Dim invertPen As New Pen(InvertColor(sb.Color))
-        g.FillEllipse(symbolBrush, x - symbolSize, y - symbolSize, 1 + 2 * symbolSize, 1 + 2 * symbolSize)
-        g.DrawEllipse(invertPen, x - symbolSize, y - symbolSize, 1 + 2 * symbolSize, 1 + 2 * symbolSize)
+        Using invertPen As New Pen(InvertColor(sb.Color))
+          g.FillEllipse(symbolBrush, x - symbolSize, y - symbolSize, 1 + 2 * symbolSize, 1 + 2 * symbolSize)
+          g.DrawEllipse(invertPen, x - symbolSize, y - symbolSize, 1 + 2 * symbolSize, 1 + 2 * symbolSize)
+        End Using
 
     End Select
 
