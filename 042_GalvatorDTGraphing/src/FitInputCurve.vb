@@ -113,7 +113,7 @@ Public Class FitInputCurve
 
                     Case FitInputDataSource.InputDataType.DensityPoints
                         If Graph.XAxis.LogScale Then
-                            Return DistributionDisplayFormat.RelativeFrequency
+                            Return DistributionDisplayFormat.CumulativeAscending
                         Else
                             Return DistributionDisplayFormat.ProbabilityDensity
                         End If
