@@ -207,7 +207,7 @@ Public MustInherit Class GraphAxis
             ' -0.5..0.5.
             If dataMin <> 0 Then
                 dataMin -= 0.1 * Math.Abs(dataMin)
-                dataMax += 0.1 * Math.Abs(dataMin)
+                dataMax += 0.1 * Math.Abs(dataMax)
             Else
                 dataMin -= 0.5
                 dataMax += 0.5
@@ -708,6 +708,7 @@ Public MustInherit Class GraphAxis
     Friend Sub RestoreDefaults()
         ' The True argument keeps m_AutomaticTitleText while every other standard property returns
         ' to its default.
+        DisposeManagedResources()
         InitializeStandardProperties(Nothing, True)
         ResetCalculationState()
     End Sub
