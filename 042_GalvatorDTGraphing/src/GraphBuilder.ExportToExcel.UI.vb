@@ -109,7 +109,8 @@ Partial Friend Class ChartInExcelOptionsDialog
         ' workbook.
         If DXRadioGroupPlacement.SelectedIndex = 1 Then  'new worksheet
             If m_Context.ExcelApplication.ActiveWorkbook Is Nothing Then
-                Throw New InvalidOperationException("A valid active workbook is required to export the chart to Excel")
+                m_Context.DisplayFormError(Me, "A valid active workbook is required to export the chart to Excel", Me.DXRadioGroupPlacement)
+                Return True
             End If
 
             If m_Context.ExcelApplication.ActiveWorkbook.ProtectStructure = True Then
