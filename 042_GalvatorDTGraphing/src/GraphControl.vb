@@ -602,7 +602,16 @@ Public Class GraphControl
         m_EditMultiValuesEvent = p_MultiEditTextEvent
 
         'Create the text boxes and give the input focus to the first one after putting in the initial text
+        Dim l_OldTextBoxes As Generic.List(Of TextBoxWithCaption) = PictureCache.Controls.OfType(Of TextBoxWithCaption)().ToList()
+        For Each l_OldTextBox As TextBoxWithCaption In l_OldTextBoxes
+            RemoveHandler l_OldTextBox.KeyPress_TextBox, AddressOf MultiValuesEditControl_KeyPress
+            RemoveHandler l_OldTextBox.LostFocus, AddressOf MultiValuesEditControl_LostFocus
+            RemoveHandler l_OldTextBox.TextChanged_TextBox, AddressOf MultiValuesEditControl_TextChanged
+        Next
         PictureCache.Controls.Clear()
+        For Each l_OldTextBox As TextBoxWithCaption In l_OldTextBoxes
+            l_OldTextBox.Dispose()
+        Next
 
         ' One TextBoxWithCaption is made for each key in OriginalValues. The key is kept in Tag,
         ' which EndEditMultiValues later uses to build the result dictionary.
@@ -1148,7 +1157,7 @@ Public Class GraphControl
                         ' gives 4950, but 4950 + 999 passes 5200, so the window moves to
                         ' 4200..5199. With fewer rows than the cache size, the window starts at 0.
                         If l_FirstRowIndex < 0 Then l_FirstRowIndex = 0
-                        If l_FirstRowIndex + INFO_PANEL_DATA_CACHE_SIZE - 1 > l_Grid.DataRowCount Then
+                        If l_FirstRowIndex + INFO_PANEL_DATA_CACHE_SIZE - 1 >= l_Grid.DataRowCount Then
                             If INFO_PANEL_DATA_CACHE_SIZE > l_Grid.DataRowCount Then
                                 l_FirstRowIndex = 0
                             Else
