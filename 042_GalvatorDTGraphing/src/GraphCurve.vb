@@ -441,7 +441,7 @@ Public MustInherit Class GraphCurve
                 m_LineWidth = CType(gr.ReadByte, LineWidth)
                 m_LineStyle = CType(gr.ReadByte, LineStyle)
                 m_FillStyle = CType(gr.ReadByte, FillStyle)
-                m_HatchStyle = CType(gr.ReadByte, Drawing2D.HatchStyle)
+                m_HatchStyle = CType(gr.ReadInt32, Drawing2D.HatchStyle)
             End If
             ' Streams below version 1015 carry no classification, so the value given to the
             ' constructor stays. Below 1017 there is no tag, so the tag stays "".
@@ -634,7 +634,7 @@ Public MustInherit Class GraphCurve
                 'Reject if the color is too close to the plot area color
                 If ColorUtil.ColorDistance(candidateColor, Me.Graph.PlotArea.Color) < 0.1 Then
                     OK = False
-                    Exit For
+                    Continue For
                 End If
 
                 If OK Then Return candidateColor
@@ -668,7 +668,7 @@ Public MustInherit Class GraphCurve
             'Reject if the color is too close to the plot area color
             If ColorUtil.ColorDistance(candidateColor, Me.Graph.PlotArea.Color) < 0.1 Then
                 OK = False
-                Exit For
+                Continue For
             End If
 
             If OK Then Return candidateColor
