@@ -812,7 +812,7 @@ Friend NotInheritable Class StaircaseDrawing
             Case DrawingStyle.Bars
                 DrawBars(g, m_DrawingRects, theCurve, Graphing.BarBorderStyle.ForegroundColorWithOpenBottom) 'aCurve, middleofBar, the width as stair.
             Case DrawingStyle.Solid
-                FillPath(g, m_DrawingPoints, theCurve)
+                If m_DrawingPoints IsNot Nothing Then FillPath(g, m_DrawingPoints, theCurve)
         End Select
     End Sub
 
