@@ -32,6 +32,8 @@ Public Class GraphMenuCombo
     MyBase.Dispose(disposing)
     m_ContextMenu.Dispose()
     m_ContextMenu = Nothing
+    m_Tooltip_Info.Dispose()
+    m_Tooltip_Info = Nothing
     m_Graph = Nothing
   End Sub
 #End Region
@@ -130,8 +132,11 @@ Public Class GraphMenuCombo
       Return m_ControlTooltip
     End Get
     Set(ByVal value As String)
-      If value IsNot Nothing Then m_UseCustomTooltip = True
+      m_UseCustomTooltip = value IsNot Nothing
       m_ControlTooltip = value
+      If value Is Nothing AndAlso m_Graph IsNot Nothing Then
+        m_ControlTooltip = m_Graph.GetString("HostControlTooltip_SelectLegendView")
+      End If
     End Set
   End Property
 
