@@ -152,7 +152,9 @@ Public NotInheritable Class GraphTitle
         m_DescriptionText = ""
 
         m_FormattingIsAutomatic = True
+        If m_MainFont IsNot Nothing Then m_MainFont.Dispose()
         m_MainFont = New GraphFont(12.0)
+        If m_DescriptionFont IsNot Nothing Then m_DescriptionFont.Dispose()
         m_DescriptionFont = New GraphFont(8.25)
 
         ' Color.Empty means "use AutomaticColor", which is the graph's foreground colour.
@@ -300,8 +302,8 @@ Public NotInheritable Class GraphTitle
         End Get
         Set(value As Boolean)
             If value <> m_DescriptionIsAutomatic Then
-                If m_DescriptionIsAutomatic = True Then m_DescriptionText = m_AutomaticDescriptionText
                 m_DescriptionIsAutomatic = value
+                If m_DescriptionIsAutomatic = True Then m_DescriptionText = m_AutomaticDescriptionText
                 Graph.AddDirt(DirtyState.Calculation, InfoPanelDirtyState.None)
             End If
         End Set
@@ -475,7 +477,7 @@ Public NotInheritable Class GraphTitle
         End If
 
         totalHeight = mainTextHeight + descriptionTextHeight
-        If Graph.Delimiters Is Nothing OrElse Graph.Delimiters.Visible = False Then
+        If totalHeight > 0 AndAlso (Graph.Delimiters Is Nothing OrElse Graph.Delimiters.Visible = False) Then
             ' 4 pixels of padding are added when there are no visible delimiters. Example:
             ' main text 20 px plus description 13 px without delimiters reserves 37 px at the
             ' top. The main band takes the top 20 px, the description the next 13, and the 4
