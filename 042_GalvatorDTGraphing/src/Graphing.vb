@@ -433,7 +433,7 @@ Friend Enum InfoPanelDirtyState
     '' <summary>
     '' Label visibility is changed.
     '' </summary>
-    LabelsVisibilityChange = 10
+    LabelsVisibilityChange = 32
     ''' <summary>
     ''' The graph's interior data is changed.
     ''' </summary>
