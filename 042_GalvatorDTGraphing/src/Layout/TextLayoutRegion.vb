@@ -532,7 +532,7 @@ Done:
             MyBase.OnInteractionBeingReleased(theGraph)
         End Sub
         Friend Overrides Sub OnMouseAction(ByVal ea As MouseActionEventArgs)
-            Dim i As Integer
+            Static i As Integer
             Dim g As Graphics
             ' A Static local is kept per instance, so the press point survives from Down to the
             ' later Move and Up events.
