@@ -321,10 +321,10 @@ Public Class LineDataSource
        Throw New ArgumentOutOfRangeException("Index")
      End If
 
-     ' This returns the stored array itself, without copying, so changes made by a caller affect
-     ' this source.
-     If m_NumDataBlocks = 1 Then
-       'avoid making new array if only one block (which is highly likely).
+     ' When a single block covers every column of a two-row array, this returns the stored array
+     ' itself, without copying, so changes made by a caller affect this source.
+     If m_NumDataBlocks = 1 AndAlso m_DataBlockLength(0) = m_NumDataPoints AndAlso m_DataArray.GetLength(0) = 2 Then
+       'avoid making new array if only one block spanning the whole array (which is highly likely).
        Return m_DataArray
      End If
 
