@@ -95,6 +95,7 @@ Public Class MarkerCollection
         m_FormattingIsAutomatic = True
         m_BackgroundColor = Color.Empty
         m_TextColor = Color.Empty
+        If m_Font IsNot Nothing Then m_Font.Dispose()
         m_Font = New GraphFont(6.75)
 
         If gr IsNot Nothing Then
@@ -199,7 +200,7 @@ Public Class MarkerCollection
             Return If(m_BackgroundColor.IsEmpty, AutomaticBackgroundColor, m_BackgroundColor)
         End Get
         Set(ByVal value As Color)
-            If Not m_BackgroundColor.IsEmpty Then m_FormattingIsAutomatic = False
+            If Not value.IsEmpty Then m_FormattingIsAutomatic = False
             If value.Equals(m_BackgroundColor) = False Then
                 m_BackgroundColor = value
                 Me.Graph.AddDirt(DirtyState.Drawing, InfoPanelDirtyState.None)
@@ -220,7 +221,7 @@ Public Class MarkerCollection
             Return If(m_TextColor.IsEmpty, AutomaticTextColor, m_TextColor)
         End Get
         Set(ByVal value As Color)
-            If Not m_TextColor.IsEmpty Then m_FormattingIsAutomatic = False
+            If Not value.IsEmpty Then m_FormattingIsAutomatic = False
             If value.Equals(m_TextColor) = False Then
                 m_TextColor = value
                 Me.Graph.AddDirt(DirtyState.Drawing, InfoPanelDirtyState.None)
@@ -536,7 +537,7 @@ Public Class MarkerCollection
         Layout(g, p_ThumbnailMode)
 
         ' Adjust axis limits if needed and note whether we did
-        p_LayoutChanged = AdjustAxesToMarkers()
+        p_LayoutChanged = If(Not p_ThumbnailMode AndAlso m_Visible, AdjustAxesToMarkers(), False)
     End Sub
 
     ''' <summary>
