@@ -53,6 +53,7 @@ Friend Module MetafileSupport
       End If
     End If
 
+    If Not bResult AndAlso Not hEMF2.Equals(New IntPtr(0)) Then DeleteEnhMetaFile(hEMF2)
     DeleteEnhMetaFile(hEMF)
     Return bResult
 
