@@ -35,9 +35,9 @@ Public Class NETHostInterface
   Friend Overrides Sub UpdateNeeded()
     If BlockUpdateEvents Then Exit Sub
 
+    ' Drops an update request raised while the control is already being updated from here.
+    If reEntrant Then Exit Sub
     Try
-      ' Drops an update request raised while the control is already being updated from here.
-      If reEntrant Then Exit Sub
       reEntrant = True
       If Not m_GraphControl Is Nothing Then
         m_GraphControl.UpdateControl(False)
