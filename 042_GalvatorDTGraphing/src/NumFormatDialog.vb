@@ -5,6 +5,7 @@
 Friend Class NumFormatDialog
 
     Private m_Graph As Graph
+    Private m_AllowCurrencyWhenApplicable As Boolean?
 
     Sub New()
         MyBase.New()
@@ -71,9 +72,13 @@ Friend Class NumFormatDialog
 
     Public Property AllowCurrencyWhenApplicable As Boolean
         Get
+            If m_AllowCurrencyWhenApplicable.HasValue Then
+                Return m_AllowCurrencyWhenApplicable.Value
+            End If
             Return DXCheckOnlyWhenExcelCellHasCurrencyFormat.Visible
         End Get
         Set(ByVal value As Boolean)
+            m_AllowCurrencyWhenApplicable = value
             DXCheckOnlyWhenExcelCellHasCurrencyFormat.Visible = value
         End Set
     End Property
