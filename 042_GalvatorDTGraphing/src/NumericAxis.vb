@@ -84,7 +84,7 @@ Public Class NumericAxis : Inherits GraphAxis
                 p_Minimum = DoubleUtil.RoundDownToNearestPowerOfTen( _
                     p_AxisRequest.Minimum - CDbl(IIf(p_AxisRequest.MinimumGap, p_AxisRequest.Minimum / 100, 0)))
                 p_Maximum = DoubleUtil.RoundUpToNearestPowerOfTen( _
-                    p_AxisRequest.ResolvedMaximum + CDbl(IIf(p_AxisRequest.MaximumGap, p_AxisRequest.Maximum / 100, 0)))
+                    p_AxisRequest.ResolvedMaximum + CDbl(IIf(p_AxisRequest.MaximumGap, p_AxisRequest.ResolvedMaximum / 100, 0)))
                 ' When both ends round to the same power of ten (for example, a request of 100
                 ' to 100), the minimum drops one decade. That keeps the log axis from having
                 ' zero width.
@@ -458,10 +458,10 @@ Public Class NumericAxis : Inherits GraphAxis
         ' reasonable values to use on ScatterGraph hover-text (i.e. we show more decimal places when hovering
         ' over a point).
         If p_TickLabelFormatString.StartsWith("E") Then
-            ' Right(..., 1) reads only the last character of the tick format. The hover format
+            ' The digits after "E" give the tick label precision. The hover format
             ' gets two more digits than the tick label, up to 8. For example, "E1" becomes
             ' "E3".
-            Dim digits As Integer = CInt(Microsoft.VisualBasic.Right(p_TickLabelFormatString, 1)) + 2
+            Dim digits As Integer = CInt(p_TickLabelFormatString.Substring(1)) + 2
             If digits > 8 Then digits = 8
             Return "E" & digits.ToString
         Else
