@@ -82,7 +82,12 @@ Friend Class PXGCreator
 				' With no data range, the chart data is written from A1 of the sheet being drawn
 				' on.
 				If p_DataLocation Is Nothing Then p_DataLocation = l_TempWorksheet.Cells(1, 1)
-				l_ExcelChart = Risk_5_Entry.GraphInExcel(p_PGGraph, l_CurrentCellForGraph, p_DataLocation)
+				Try
+					l_ExcelChart = Risk_5_Entry.GraphInExcel(p_PGGraph, l_CurrentCellForGraph, p_DataLocation)
+				Catch l_DrawException As Exception When l_HiddenTempWorkbook
+					l_TempWorkbook.Close(False)
+					Throw
+				End Try
 				If l_HiddenTempWorkbook Then
 					' Moves the chart into the destination sheet and closes the temp workbook
 					' without saving.
@@ -116,12 +121,12 @@ Friend Class PXGCreator
 
 		Dim l_Filename As String = String.Empty
 
-		' Errors are ignored from here on. Kill on a missing file is harmless, but a failed
-		' AddPicture leaves the result as Nothing.
-		On Error Resume Next
+		' Errors are ignored only around Kill, where a missing file is harmless.
 		' Every call reuses one file name, so the previous image is deleted first.
 		l_Filename = $"{CheckForAndMakeTempSubDirectory()}\GraphImageTemp{IIf(p_MetaFile, ".emf", ".bmp")}"
+		On Error Resume Next
 		Kill(l_Filename)
+		On Error GoTo 0
 
 		Dim l_Width As Integer = p_Graph.LayoutRect.Width
 		Dim l_Height As Integer = p_Graph.LayoutRect.Height
