@@ -94,6 +94,7 @@ l_ErrorHandler:
             For l_Index = 0 To m_Curves.Length - 1
                 m_Curves(l_Index).Dispose()
             Next l_Index
+            Me.m_Disposed = True
         End If
     End Sub
 
