@@ -9,6 +9,7 @@ Friend Class PXGDelimiter
    Implements IDisposable
 
    Private m_Font As New PXGFont
+   Private m_FontIsDefault As Boolean = True
    Private m_Color As Color 'Actual (mixed) color of Delimiter string line.
    Private m_Display As Boolean
    Private m_TextStringLeft As String
@@ -111,6 +112,8 @@ Friend Class PXGDelimiter
          Return m_Font
       End Get
       Set(ByVal Value As PXGFont)
+         If m_FontIsDefault AndAlso m_Font IsNot Nothing AndAlso m_Font IsNot Value Then m_Font.Dispose()
+         m_FontIsDefault = False
          m_Font = Value
       End Set
    End Property
