@@ -15,8 +15,9 @@ Friend Class PXGFont
    ''' font measured in pixels keeps its real size. Each call replaces the stored copy.
    ''' </summary>
    Public Sub SetExcelFont(ByRef p_Font As Font, Optional ByVal p_Color As Integer = -16777216)
+      If Not (m_Font Is Nothing) Then m_Font.Dispose()
       m_Font = New PXGExcelFont(p_Font.Name, p_Font.Italic, p_Font.Bold, p_Font.Strikeout, p_Font.Underline, p_Font.SizeInPoints)
-      m_Color = p_Color
+      m_Color = If(p_Color = -16777216, Core.ColorUtil.ColorToCOMRGBInteger(System.Drawing.Color.Black, False), p_Color)
    End Sub
 
    Public ReadOnly Property Bold() As Boolean
