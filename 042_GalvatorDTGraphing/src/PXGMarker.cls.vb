@@ -22,6 +22,7 @@ Friend Class PXGMarker
     ''' </summary>
     Public ReadOnly Property Count() As Integer
         Get
+            If m_XValues Is Nothing Then Return 0
             Return m_XValues.Length
         End Get
     End Property
@@ -31,6 +32,7 @@ Friend Class PXGMarker
             Font = m_Font
         End Get
         Set(ByVal Value As PXGFont)
+            If m_Font IsNot Nothing AndAlso m_Font IsNot Value Then m_Font.Dispose()
             m_Font = Value
         End Set
     End Property
@@ -73,7 +75,7 @@ Friend Class PXGMarker
         Dim tmp_Loop As Integer
         tmp_Max = p_Values.Length
         tmp_Min = LBound(p_Values, 1)
-        ReDim m_XValues(tmp_Max)
+        ReDim m_XValues(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             m_XValues(tmp_Loop) = p_Values(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -81,13 +83,13 @@ Friend Class PXGMarker
     End Sub
 
 
-    Public Sub GetXArray(ByVal p_Values() As Double)
+    Public Sub GetXArray(ByRef p_Values() As Double)
         Dim tmp_Max As Integer
         Dim tmp_Min As Integer
         Dim tmp_Loop As Integer
         tmp_Max = m_XValues.Length
         tmp_Min = LBound(m_XValues, 1)
-        ReDim p_Values(tmp_Max)
+        ReDim p_Values(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             p_Values(tmp_Loop) = m_XValues(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -119,7 +121,7 @@ Friend Class PXGMarker
         Dim tmp_Loop As Integer
         tmp_Max = p_Values.Length
         tmp_Min = LBound(p_Values, 1)
-        ReDim m_YValues(tmp_Max)
+        ReDim m_YValues(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             m_YValues(tmp_Loop) = p_Values(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -127,13 +129,13 @@ Friend Class PXGMarker
     End Sub
 
 
-    Public Sub GetYArray(ByVal p_Values() As Double)
+    Public Sub GetYArray(ByRef p_Values() As Double)
         Dim tmp_Max As Integer
         Dim tmp_Min As Integer
         Dim tmp_Loop As Integer
         tmp_Max = m_YValues.Length
         tmp_Min = LBound(m_YValues, 1)
-        ReDim p_Values(tmp_Max)
+        ReDim p_Values(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             p_Values(tmp_Loop) = m_YValues(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -167,7 +169,7 @@ Friend Class PXGMarker
         Dim tmp_Loop As Integer
         tmp_Max = p_Values.Length
         tmp_Min = LBound(p_Values, 1)
-        ReDim m_Labels(tmp_Max)
+        ReDim m_Labels(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             m_Labels(tmp_Min) = p_Values(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -175,13 +177,13 @@ Friend Class PXGMarker
     End Sub
 
 
-    Public Sub GetLabels(ByVal p_Values() As String)
+    Public Sub GetLabels(ByRef p_Values() As String)
         Dim tmp_Max As Integer
         Dim tmp_Min As Integer
         Dim tmp_Loop As Integer
         tmp_Max = m_Labels.Length
         tmp_Min = LBound(m_Labels, 1)
-        ReDim p_Values(tmp_Max)
+        ReDim p_Values(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             p_Values(tmp_Loop) = m_Labels(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -209,7 +211,7 @@ Friend Class PXGMarker
         Dim tmp_Loop As Integer
         tmp_Max = p_Values.Length
         tmp_Min = LBound(p_Values, 1)
-        ReDim m_CurveIndex(tmp_Max)
+        ReDim m_CurveIndex(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             m_CurveIndex(tmp_Loop) = p_Values(tmp_Min)
             tmp_Min = tmp_Min + 1
@@ -217,13 +219,13 @@ Friend Class PXGMarker
     End Sub
 
 
-    Public Sub GetCurveIndexArray(ByVal p_Values() As Integer)
+    Public Sub GetCurveIndexArray(ByRef p_Values() As Integer)
         Dim tmp_Max As Integer
         Dim tmp_Min As Integer
         Dim tmp_Loop As Integer
         tmp_Max = m_CurveIndex.Length
         tmp_Min = LBound(m_CurveIndex, 1)
-        ReDim p_Values(tmp_Max)
+        ReDim p_Values(tmp_Max - 1)
         For tmp_Loop = 0 To tmp_Max - 1
             p_Values(tmp_Loop) = m_CurveIndex(tmp_Min)
             tmp_Min = tmp_Min + 1
