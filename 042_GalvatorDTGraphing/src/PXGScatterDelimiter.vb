@@ -203,7 +203,7 @@ Friend Class PXGScatterDelimiter
 			m_PValueTopRightStart(1) = curStart
 			m_PValueTopRightLength(1) = curLength
 		Else
-			curIndex = m_PValueTopRightArray.Length
+			curIndex = m_PValueTopRightArray.Length - 1
 			ReDim Preserve m_PValueTopRightArray(curIndex + 1)
 			m_PValueTopRightArray(curIndex + 1) = newValue
 			
@@ -240,7 +240,7 @@ Friend Class PXGScatterDelimiter
 			m_PValueTopLeftStart(1) = curStart
 			m_PValueTopLeftLength(1) = curLength
 		Else
-			curIndex = m_PValueTopLeftArray.Length
+			curIndex = m_PValueTopLeftArray.Length - 1
 			ReDim Preserve m_PValueTopLeftArray(curIndex + 1)
 			m_PValueTopLeftArray(curIndex + 1) = newValue
 			
@@ -272,7 +272,7 @@ Friend Class PXGScatterDelimiter
 			m_PValueBottomLeftStart(1) = curStart
 			m_PValueBottomLeftLength(1) = curLength
 		Else
-			curIndex = m_PValueBottomLeftArray.Length
+			curIndex = m_PValueBottomLeftArray.Length - 1
 			ReDim Preserve m_PValueBottomLeftArray(curIndex + 1)
 			m_PValueBottomLeftArray(curIndex + 1) = newValue
 			
@@ -304,7 +304,7 @@ Friend Class PXGScatterDelimiter
 			m_PValueBottomRightStart(1) = curStart
 			m_PValueBottomRightLength(1) = curLength
 		Else
-			curIndex = m_PValueBottomRightArray.Length
+			curIndex = m_PValueBottomRightArray.Length - 1
 			ReDim Preserve m_PValueBottomRightArray(curIndex + 1)
 			m_PValueBottomRightArray(curIndex + 1) = newValue
 			
