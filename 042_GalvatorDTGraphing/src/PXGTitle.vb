@@ -129,13 +129,17 @@ Friend Class PXGTitle
 	End Sub
 	
 	Private Sub DisposeUnmanagedResources()
-		' Errors from the font's Dispose are swallowed, so Dispose still sets the flag. On Error
+		' Errors from either font's Dispose are swallowed, so Dispose still sets the flag. On Error
 		' GoTo 0 then restores normal error handling.
 		On Error Resume Next
 		If m_MainFont IsNot Nothing Then
 			m_MainFont.Dispose()
 			' Cleared so MainFont returns Nothing and MainColor returns 0 afterwards.
 			m_MainFont = Nothing
+		End If
+		If m_DescriptionFont IsNot Nothing Then
+			m_DescriptionFont.Dispose()
+			m_DescriptionFont = Nothing
 		End If
 		On Error GoTo 0
 	End Sub
