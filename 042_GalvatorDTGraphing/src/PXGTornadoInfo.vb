@@ -476,7 +476,7 @@ Friend Class PXGTornadoInfo
 
         On Error Resume Next
 
-        For i = 1 To m_NumBars
+        For i = 0 To m_NumBars - 1
             t_MinValue = m_MinValues(i) - m_GraphMin
             t_MaxValue = m_MaxValues(i) - m_GraphMin
             t_MinValue = t_ScalingFactor * t_MinValue
