@@ -437,10 +437,9 @@ Public NotInheritable Class PlotArea
             For nIndex As Integer = 0 To cOriginal - 1
 
                 With ptsD(nIndex)
-                    ' X is accepted at both range ends, but Y must be strictly below maxY. A point
-                    ' lying exactly on the Y maximum is dropped here, while the Double(,) overload
-                    ' keeps it.
-                    If .X >= minX And .X <= maxX And .Y >= minY And .Y < maxY Then
+                    ' X and Y are both accepted at both range ends, matching the Double(,)
+                    ' overload.
+                    If .X >= minX And .X <= maxX And .Y >= minY And .Y <= maxY Then
                         pts(c).X = Graph.XAxis.Transform_DataToLayout(.X)
                         pts(c).Y = yAxis.Transform_DataToLayout(.Y)
                         ' Keeping Count
