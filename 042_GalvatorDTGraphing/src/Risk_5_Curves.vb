@@ -73,13 +73,12 @@ Module Risk_5_Curves
                         If (p_GraphType = GraphType.DistributionGraph) Or (p_GraphType = GraphType.ScatterGraph) Or (p_GraphType = GraphType.LineGraph) Then
                             x_Data = x_DrawingInfoObject.Data
                             x_Points = x_Data.GetUpperBound(1)
-                            ' GetUpperBound(1) is the last column index, so this is one less than
-                            ' the column count; 10 columns give 9.
-                            p_Curve.ActualNumberOfPoints = x_Points
-                            ' With zero columns or exactly one column, two zero points are passed
-                            ' instead. The curve then reports no points and is drawn as a discrete
-                            ' line, so a single real point is never shown.
-                            If (x_Points < 1) Then
+                            ' GetUpperBound(1) is the last column index, so the column count is one
+                            ' more; 9 gives 10 columns.
+                            p_Curve.ActualNumberOfPoints = x_Points + 1
+                            ' With zero columns, two zero points are passed instead. The curve
+                            ' then reports no points and is drawn as a discrete line.
+                            If (x_Points < 0) Then
                                 x_Points = 1
                                 ReDim x_X(x_Points)
                                 ReDim x_Y(x_Points)
@@ -449,24 +448,24 @@ Module Risk_5_Curves
                             x_TotalNumberOfSubCurves = GetNumberOfSubCurves(p_GraphObject.Curves(x_CurrentCurveNumber), x_StartIndex_04, x_StopIndex_04)
                             For x_SubCurveIndex = 0 To x_TotalNumberOfSubCurves - 1
                                 p_SummaryOverlayCurves.Add(p_GraphObject.Curves(x_CurrentCurveNumber).Description, 0, 0.0, "", 0)
-                                p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count).CurveName = p_GraphObject.Curves(x_CurrentCurveNumber).Description
-                                p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count).SummaryColor = p_GraphObject.Curves(x_CurrentCurveNumber).Color
+                                p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count - 1).CurveName = p_GraphObject.Curves(x_CurrentCurveNumber).Description
+                                p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count - 1).SummaryColor = p_GraphObject.Curves(x_CurrentCurveNumber).Color
                                 x_CurveNumber = x_CurrentCurveNumber
                                 ' If the call fails, the overlay stays added with its name and
                                 ' colour, and x_OverlaysMade keeps the value from the previous
                                 ' pass.
                                 On Error Resume Next
-                                x_OverlaysMade = GraphInExcelSummaryOverlaySubCurveProperties(GraphType.LineGraph, p_GraphObject.Curves(x_CurveNumber), p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count), x_SubCurveIndex, x_StartIndex_04, x_StopIndex_04)
+                                x_OverlaysMade = GraphInExcelSummaryOverlaySubCurveProperties(GraphType.LineGraph, p_GraphObject.Curves(x_CurveNumber), p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count - 1), x_SubCurveIndex, x_StartIndex_04, x_StopIndex_04)
                                 On Error GoTo 0
                                 x_SummaryStartIndex = x_SummaryStartIndex + x_OverlaysMade
                             Next
                         Else
                             p_SummaryOverlayCurves.Add(p_GraphObject.Curves(x_CurrentCurveNumber).Description, 0, 0.0, "", 0)
-                            p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count).CurveName = p_GraphObject.Curves(x_CurrentCurveNumber).Description
-                            p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count).SummaryColor = p_GraphObject.Curves(x_CurrentCurveNumber).Color
+                            p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count - 1).CurveName = p_GraphObject.Curves(x_CurrentCurveNumber).Description
+                            p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count - 1).SummaryColor = p_GraphObject.Curves(x_CurrentCurveNumber).Color
                             x_CurveNumber = x_CurrentCurveNumber
                             On Error Resume Next
-                            x_OverlaysMade = GraphInExcelSummaryOverlayCurveProperties(GraphType.LineGraph, p_GraphObject.Curves(x_CurveNumber), p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count))
+                            x_OverlaysMade = GraphInExcelSummaryOverlayCurveProperties(GraphType.LineGraph, p_GraphObject.Curves(x_CurveNumber), p_SummaryOverlayCurves(p_SummaryOverlayCurves.Count - 1))
                             On Error GoTo 0
                             x_SummaryStartIndex = x_SummaryStartIndex + x_OverlaysMade
                             ' This flag is set only when an overlay that is not curve 5 is added.
@@ -507,33 +506,31 @@ Module Risk_5_Curves
             x_StartIndex = Nothing
             x_StopIndex = Nothing
         Else
-            ReDim Preserve x_StartIndex(1)
-            x_StartIndex(1) = 1
+            ' Sub-curve k covers columns x_StartIndex(k) to x_StopIndex(k); a stop one below its
+            ' start means no points yet.
+            ReDim x_StartIndex(0)
+            ReDim x_StopIndex(0)
+            x_StopIndex(0) = -1
             x_SubCurves = 1
             ReDim x_X(ub_points)
             ReDim x_Y(ub_points)
             For x_Index1 = 0 To ub_points - 1
-                If x_Data(0, x_Index1) = Double.NaN Then
-                    If Not (x_Index1 = ub_points) Then
+                If Double.IsNaN(x_Data(0, x_Index1)) Then
+                    If Not (x_Index1 = ub_points - 1) Then
                         ReDim Preserve x_StartIndex(x_SubCurves)
                         x_StartIndex(x_SubCurves) = x_Index1 + 1
-                        ReDim Preserve x_StopIndex(x_SubCurves - 1)
-                        x_StopIndex(x_SubCurves - 1) = x_Index1
-                        x_SubCurves = x_SubCurves + 1
-                    Else
                         ReDim Preserve x_StopIndex(x_SubCurves)
-                        x_StopIndex(x_SubCurves - 1) = x_Index1
+                        x_StopIndex(x_SubCurves) = x_Index1
+                        x_SubCurves = x_SubCurves + 1
                     End If
                 Else
-                    ReDim Preserve x_StopIndex(x_SubCurves)
-                    x_StopIndex(x_SubCurves) = x_Index1
+                    x_StopIndex(x_SubCurves - 1) = x_Index1
                 End If
             Next
         End If
-        ' Array.Copy writes into the caller's arrays rather than replacing them. Each must already
-        ' exist and be at least as long as the computed index list.
-        Array.Copy(x_StartIndex, p_StartIndex, x_StartIndex.Length)
-        Array.Copy(x_StopIndex, p_StopIndex, x_StopIndex.Length)
+        ' The computed index lists replace the caller's arrays.
+        p_StartIndex = x_StartIndex
+        p_StopIndex = x_StopIndex
 
         Return x_SubCurves
     End Function
@@ -643,9 +640,9 @@ Module Risk_5_Curves
                 ReDim x_X(x_SubCurvePts)
                 ReDim x_Y(x_SubCurvePts)
                 For x_Index1 = 0 To x_SubCurvePts - 1
-                    ' The column offset is start minus 2, so start 3 reads columns 1 to 5.
-                    x_X(x_Index1) = x_Data(0, p_StartIndex(p_SubCurveIndex) + x_Index1 - 2)
-                    x_Y(x_Index1) = x_Data(1, p_StartIndex(p_SubCurveIndex) + x_Index1 - 2)
+                    ' The column offset is the start index, so start 3 reads columns 3 to 7.
+                    x_X(x_Index1) = x_Data(0, p_StartIndex(p_SubCurveIndex) + x_Index1)
+                    x_Y(x_Index1) = x_Data(1, p_StartIndex(p_SubCurveIndex) + x_Index1)
                 Next
             End If
 
