@@ -176,7 +176,7 @@ Friend Module Risk_5_GraphBoxWhisker
 
                 XLRange.SetFormulaXLocal(g_Context, rMeanRange.Offset(z - 1), String.Format("={0}+{1}", rCenterRange.Offset(z - 1).Address, Math.Abs(dYAxisMin)))
                 XLRange.SetFormulaXLocal(g_Context, rMeanSizeRange.Offset(z - 1), String.Format("={0}", m_Bottom))
-                XLRange.SetFormulaXLocal(g_Context, rBaseRange.Offset(z - 1), String.Format("={0}-{1}-{2}", rBottomBoxRange.Offset(z - 1).Address, rMeanSizeRange.Offset(z - 1).Address, rMeanRange.Offset(z - 1).Address))
+                XLRange.SetFormulaXLocal(g_Context, rBaseRange.Offset(z - 1), String.Format("={0}-{1}-{2}+{3}", rBottomBoxRange.Offset(z - 1).Address, rMeanSizeRange.Offset(z - 1).Address, rMeanRange.Offset(z - 1).Address, Math.Abs(dYAxisMin)))
                 XLRange.SetFormulaXLocal(g_Context, rLowerBoxRange.Offset(z - 1), "=0")
                 XLRange.SetFormulaXLocal(g_Context, rUpperBoxRange.Offset(z - 1), String.Format("={0}-{1}", rTopBoxRange.Offset(z - 1).Address, rBottomBoxRange.Offset(z - 1).Address))
             End If
