@@ -94,7 +94,7 @@ Module Risk_5_GraphDeltaFunction
         '   We need to add one series
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
-        CType(p_ExcelChart.SeriesCollection(CType(p_ExcelChart.SeriesCollection, SeriesCollection).Count), Series).XValues = String.Format("={{{0}}}", CStr(p_Curves(p_SeriesNumber).X(0)))
+        CType(p_ExcelChart.SeriesCollection(CType(p_ExcelChart.SeriesCollection, SeriesCollection).Count), Series).XValues = String.Format("={{{0}}}", Convert.ToString(p_Curves(p_SeriesNumber).X(0), System.Globalization.CultureInfo.InvariantCulture))
         ' The point sits at the curve's first X value with a Y of 0, so the error bar rises from
         ' zero. With X(0) = 3.5 the series gets X "={3.5}" and Y "={0}".
         CType(p_ExcelChart.SeriesCollection(CType(p_ExcelChart.SeriesCollection, SeriesCollection).Count), Series).Values = "={0}"
