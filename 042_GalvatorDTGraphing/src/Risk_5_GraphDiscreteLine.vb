@@ -249,8 +249,8 @@ Module Risk_5_GraphDiscreteLine
 		l_NumberOfBins = p_Curves(p_SeriesNumber).NumberOfPoints
 		Const arraysize As Integer = 250 + 1
 
-		l_XMax = p_Curves(p_SeriesNumber).X(p_Curves(p_SeriesNumber).NumberOfPoints)
-		l_XMin = p_Curves(p_SeriesNumber).X(1)
+		l_XMax = p_Curves(p_SeriesNumber).X(p_Curves(p_SeriesNumber).NumberOfPoints - 1)
+		l_XMin = p_Curves(p_SeriesNumber).X(0)
 
 		l_dX = (l_XMax - l_XMin) / (arraysize - 1)
 		' With a single point, or equal first and last X, the step would be zero and N1 below
@@ -340,7 +340,7 @@ Module Risk_5_GraphDiscreteLine
 							' The interpolation fraction is baked into the formula as a number
 							' when the cell is written. Changes to the Y cells flow through to the
 							' chart; changes to X need a redraw.
-							SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}+ ({1} - {2}) * {3}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), m_Ranges_YLine.Offset(KKK, 0).Address(, , Excel.XlReferenceStyle.xlA1), m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), (((Loop2 - 1) * l_dX) / (p_Curves(p_SeriesNumber).X(KKK + 1) - p_Curves(p_SeriesNumber).X(KKK - 1)))))
+							SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}+ ({1} - {2}) * {3}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), m_Ranges_YLine.Offset(KKK, 0).Address(, , Excel.XlReferenceStyle.xlA1), m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), (((Loop2 - 1) * l_dX) / (p_Curves(p_SeriesNumber).X(KKK) - p_Curves(p_SeriesNumber).X(KKK - 1)))))
 						End If
 					End If
 				Next Loop2
@@ -439,7 +439,7 @@ Module Risk_5_GraphDiscreteLine
 					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
 				Else
 					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
-					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 2, 0).Value = m_Ranges_XLine.Offset(KKK, 0)
+					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 2, 0).Value = m_Ranges_XLine.Offset(System.Math.Min(KKK, l_Points - 1), 0)
 				End If
 			End If
 
@@ -479,7 +479,7 @@ Module Risk_5_GraphDiscreteLine
 			End If
 			m_Ranges_YFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = 0
 		Else
-			m_Ranges_XFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = m_Ranges_XLine.Offset(l_Points, 0)
+			m_Ranges_XFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = m_Ranges_XLine.Offset(l_Points - 1, 0)
 			m_Ranges_YFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = 0
 		End If
 
