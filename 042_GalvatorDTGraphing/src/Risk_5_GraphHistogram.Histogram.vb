@@ -296,6 +296,12 @@ Partial Module Risk_5_GraphHistogram
         v_YLineRange.Value = 0
 
         v_PointsToAdd = p_Curves(p_SeriesNumber).NumberOfPoints
+        ' A non-discrete outline with more than one row per point draws one step per gap
+        ' between neighbours, like the fill, so it ends on the last real X.
+        If (p_Curves(p_SeriesNumber).DrawingType <> DrawingType.DiscreteLine) And (v_TotalNumberOfPoints > 1) Then
+            v_NumberOfPoints = v_NumberOfPoints - 1
+            v_PointsToAdd = v_NumberOfPoints
+        End If
         For v_Index = 1 To v_PointsToAdd
             If (p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Bars) Then
                 'additional empty row will have to be added when discrete line and bars graph
