@@ -231,8 +231,8 @@ Partial Friend Module Risk_5_GraphHistogram
                 v_GlobalRowOffset = v_GlobalRowOffset + v_NumberOfPointsForEachBar
             Next
             ' Set up the ranges for the rectangles used to fill from zero to top of rectangle
-            v_Range = v_FillYRange.Resize(v_GlobalRowOffset * v_NumberOfPointsXOutline - 1 + v_InnerLoopCount, 1)
-            v_GraphDataRange = v_FillXRange.Resize(v_GlobalRowOffset * v_NumberOfPointsXOutline - 1 + v_InnerLoopCount, 1)
+            v_Range = v_FillYRange.Resize(v_GlobalRowOffset * v_NumberOfPointsXOutline + 1 - v_NumberOfPointsXOutline + v_InnerLoopCount, 1)
+            v_GraphDataRange = v_FillXRange.Resize(v_GlobalRowOffset * v_NumberOfPointsXOutline + 1 - v_NumberOfPointsXOutline + v_InnerLoopCount, 1)
             ' The following sub will add a series onto the graph
             AddSeries5(0, v_Range, v_GraphDataRange, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
             ' In the next line of code we give the Excel Series a name
