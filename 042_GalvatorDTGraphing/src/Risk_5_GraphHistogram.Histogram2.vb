@@ -92,7 +92,7 @@ Partial Module Risk_5_GraphHistogram
 
         ' This is the step size rounded to whole l_Step units. For example, 26 points evenly
         ' spread over 0..50 give a step size of 2 and l_Step of 0.2, so 10 steps.
-        l_NumberOfSteps = CInt(l_StepSize / l_Step + 0.5)
+        l_NumberOfSteps = If(l_Step = 0, 0, CInt(l_StepSize / l_Step + 0.5))
 
         ' Row offset into the fill columns. It grows by l_NumberOfSteps + 2 for each category.
         l_SeriesStepM2 = 0
@@ -170,12 +170,12 @@ Partial Module Risk_5_GraphHistogram
                     ' Discrete categories all use the same step count from l_StepSize. For
                     ' example, an axis of 0..200 and an X2 span of 50 give a step size of 2 and
                     ' l_Step of 0.2, so 10 steps cover the bar width of 2.
-                    l_NumberOfSteps = CInt(l_StepSize / l_Step + 0.5)
+                    l_NumberOfSteps = If(l_Step = 0, 0, CInt(l_StepSize / l_Step + 0.5))
                 Else
                     ' The step count comes from the gap between consecutive X2 cells read back
                     ' from the sheet. For example, X2 values of 3 and 5 with l_Step 0.2 give 10
                     ' steps.
-                    l_NumberOfSteps = CInt((CDbl(l_XColumnCells.Offset(l_CategoryIndex, 0).Value) - CDbl(l_XColumnCells.Offset(l_CategoryIndex - 1, 0).Value)) / l_Step + 0.5)
+                    l_NumberOfSteps = If(l_Step = 0, 0, CInt((CDbl(l_XColumnCells.Offset(l_CategoryIndex, 0).Value) - CDbl(l_XColumnCells.Offset(l_CategoryIndex - 1, 0).Value)) / l_Step + 0.5))
                 End If
 
                 ' With zero steps this loop body never runs, and the category gets only its two
@@ -214,7 +214,7 @@ Partial Module Risk_5_GraphHistogram
                         SetFormulaXLocal(g_Context, l_YColumnCells_YFill.Offset(l_SeriesStepM2 * l_RowsPerStep + (l_NumberOfStepsAfterFirst - 1) * l_RowsPerStep + 0 + l_CategoryIndex, 0), _
                               String.Format("={0}", l_YColumnCells.Offset(l_CategoryIndex - 1, 0).Address))
                         ElseIf p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary() = DrawingType.Line Then
-                        ' The interpolation fraction uses the curve's X values, not X2, for the
+                        ' The interpolation fraction uses the X2 values for the
                         ' interval width. For example, step 6 with l_Step 0.2 over an interval of
                         ' 2 gives a fraction of 0.5.
                         SetFormulaXLocal(g_Context, l_YColumnCells_YFill.Offset(l_SeriesStepM2 * l_RowsPerStep + (l_NumberOfStepsAfterFirst - 1) * l_RowsPerStep + 0 + l_CategoryIndex, 0), _
@@ -222,7 +222,7 @@ Partial Module Risk_5_GraphHistogram
                              l_YColumnCells.Offset(l_CategoryIndex - 1, 0).Address, _
                              l_YColumnCells.Offset(l_CategoryIndex, 0).Address, _
                              l_YColumnCells.Offset(l_CategoryIndex - 1, 0).Address, _
-                             ((l_NumberOfStepsAfterFirst - 1) * l_Step / (p_Curves.Item(p_SeriesNumber).X(l_CategoryIndex) - p_Curves.Item(p_SeriesNumber).X(l_CategoryIndex - 1)))))
+                             ((l_NumberOfStepsAfterFirst - 1) * l_Step / (p_Curves.Item(p_SeriesNumber).X2(l_CategoryIndex) - p_Curves.Item(p_SeriesNumber).X2(l_CategoryIndex - 1)))))
                         End If
                     End If
                 Next l_NumberOfStepsAfterFirst
@@ -254,10 +254,10 @@ Partial Module Risk_5_GraphHistogram
 
             Next l_CategoryIndex
 
-            ' The row count is l_SeriesStepM2 - 1 + l_PointsToUse. For example, two categories of
-            ' 10 steps each give 24 - 1 + 2 = 25 rows.
-            p_YCol = l_YColumnCells_YFill.Resize(l_SeriesStepM2 * l_RowsPerStep - 1 + l_PointsToUse, 1)
-            p_XCol = l_XColumnCells_XFill.Resize(l_SeriesStepM2 * l_RowsPerStep - 1 + l_PointsToUse, 1)
+            ' The row count is l_SeriesStepM2 + l_PointsToUse. For example, two categories of
+            ' 10 steps each give 24 + 2 = 26 rows.
+            p_YCol = l_YColumnCells_YFill.Resize(l_SeriesStepM2 * l_RowsPerStep + l_PointsToUse, 1)
+            p_XCol = l_XColumnCells_XFill.Resize(l_SeriesStepM2 * l_RowsPerStep + l_PointsToUse, 1)
             AddSeries5(0, p_YCol, p_XCol, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
 
             ' Minus-only error bars at 100 percent run from each point down to zero. The dense
@@ -414,6 +414,10 @@ Partial Module Risk_5_GraphHistogram
             Else
                 l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints, 0)
             End If
+            l_YColumnCells_CurveName.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = 0
+        ElseIf p_Curves.Item(p_SeriesNumber).DrawingStyleSecondary() = DrawingStyle.Line And _
+                    p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary() = DrawingType.DiscreteLine Then
+            l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1, 0)
             l_YColumnCells_CurveName.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = 0
         Else
             l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 3, 0).Value = l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints, 0)
