@@ -307,8 +307,8 @@ Partial Module Risk_5_GraphHistogram
          Next
 
 
-         l_yLine = l_yFill.Resize(l_i2 * l_ptsPerStep - 1 + l_multFactor, 1)
-         l_xLine = l_xFill.Resize(l_i2 * l_ptsPerStep - 1 + l_multFactor, 1)
+         l_yLine = l_yFill.Resize(l_i2 * l_ptsPerStep + l_multFactor, 1)
+         l_xLine = l_xFill.Resize(l_i2 * l_ptsPerStep + l_multFactor, 1)
 
          AddSeries5(0, l_yLine, l_xLine, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
 
