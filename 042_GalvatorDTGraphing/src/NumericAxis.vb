@@ -575,7 +575,7 @@ Public Class NumericAxis : Inherits GraphAxis
         ' reasonable values to use on ScatterGraph hover-text (i.e. we show more decimal places when hovering
         ' over a point).
         If p_TickLabelFormatString.StartsWith("E") Then
-            decimalPlaces = CInt(Microsoft.VisualBasic.Right(p_TickLabelFormatString, 1)) + 2
+            decimalPlaces = CInt(p_TickLabelFormatString.Substring(1)) + 2
             If decimalPlaces > 8 Then decimalPlaces = 8
             Return "E" & decimalPlaces.ToString
 
