@@ -175,7 +175,7 @@ Public Class FitInputCurve
 				' Density points are never treated as discrete here.
 				Case FitInputDataSource.InputDataType.DensityPoints
 					If Me.Graph.XAxis.LogScale Then _
-						Return DistributionDisplayFormat.RelativeFrequency
+						Return DistributionDisplayFormat.CumulativeAscending
 
 					Return DistributionDisplayFormat.ProbabilityDensity
 
