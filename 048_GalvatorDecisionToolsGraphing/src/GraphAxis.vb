@@ -131,6 +131,7 @@ Imports Galvator.DecisionTools.Graphing.Layout
     End Sub
 
     Friend Sub RestoreDefaults()
+        DisposeManagedResources()
         InitializeStandardProperties(Nothing, True)
         ResetCalculationState()
     End Sub
@@ -250,7 +251,7 @@ Imports Galvator.DecisionTools.Graphing.Layout
         If dataMin = dataMax Then
             If dataMin <> 0 Then
                 dataMin = dataMin - 0.1 * Math.Abs(dataMin)
-                dataMax = dataMax + 0.1 * Math.Abs(dataMin)
+                dataMax = dataMax + 0.1 * Math.Abs(dataMax)
             Else
                 dataMin = dataMin - 0.5
                 dataMax = dataMax + 0.5
