@@ -797,7 +797,7 @@ Public Class GraphControl
             'Decide whether to start cache block 50 rows above the current row
             NewCacheFirstRowIndex = e.RowIndex - 50
             If NewCacheFirstRowIndex < 0 Then NewCacheFirstRowIndex = 0
-            If NewCacheFirstRowIndex + INFO_PANEL_DATA_CACHE_SIZE - 1 > CurrentGrid.RowCount Then
+            If NewCacheFirstRowIndex + INFO_PANEL_DATA_CACHE_SIZE - 1 >= CurrentGrid.RowCount Then
                 If INFO_PANEL_DATA_CACHE_SIZE > CurrentGrid.RowCount Then
                     NewCacheFirstRowIndex = 0
                 Else
