@@ -330,7 +330,7 @@ Public MustInherit Class GraphCurve
                 m_LineWidth = CType(gr.ReadByte, LineWidth)
                 m_LineStyle = CType(gr.ReadByte, LineStyle)
                 m_FillStyle = CType(gr.ReadByte, FillStyle)
-                m_HatchStyle = CType(gr.ReadByte, HatchStyle)
+                m_HatchStyle = CType(gr.ReadInt32, HatchStyle)
             End If
 
             ' Files older than version 1015 hold no classification byte here; for those, the
