@@ -280,7 +280,7 @@ Friend NotInheritable Class StaircaseDrawing
             Case DrawingStyle.Bars
                 MyBase.DrawBars(g, Me.m_DrawingRects, theCurve, BarBorderStyle.ForegroundColorWithOpenBottom)
             Case DrawingStyle.Solid
-                MyBase.FillPath(g, Me.m_DrawingPoints, theCurve)
+                If Me.m_DrawingPoints IsNot Nothing Then MyBase.FillPath(g, Me.m_DrawingPoints, theCurve)
         End Select
 
     End Sub
