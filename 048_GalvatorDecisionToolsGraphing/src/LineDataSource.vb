@@ -217,9 +217,8 @@ Public Class LineDataSource
     Friend ReadOnly Property DataBlock(ByVal p_Index As Integer) As Double(,) 'returns a data block.  returns true report-format data, even in the presence of FitLib
         Get
             If (p_Index < 0) Or (p_Index > m_NumDataBlocks - 1) Then Throw New ArgumentOutOfRangeException("Index") ' don't localize
-            ' With a single block, the shared array is returned uncopied. It still holds any
-            ' NaN points before or after that block.
-            If m_NumDataBlocks = 1 Then
+            ' With a single block covering every point, the shared array is returned uncopied.
+            If m_NumDataBlocks = 1 AndAlso m_DataBlockLength(0) = m_NumDataPoints Then
                 Return m_DataArray
             Else
                 Dim DBLength As Integer = m_DataBlockLength(p_Index)
