@@ -86,7 +86,7 @@ Public Class NumericAxis
                     ' rounding down, so a minimum of 100 becomes 99 and the axis starts below
                     ' the data.
                     p_Minimum = DoubleUtil.RoundDownToNearestPowerOfTen(p_AxisRequest.Minimum - CDbl(IIf(p_AxisRequest.MinimumGap, p_AxisRequest.Minimum / 100.0, 0)))
-                    p_Maximum = DoubleUtil.RoundUpToNearestPowerOfTen(p_AxisRequest.ResolvedMaximum + CDbl(IIf(p_AxisRequest.MaximumGap, p_AxisRequest.Maximum / 100.0, 0)))
+                    p_Maximum = DoubleUtil.RoundUpToNearestPowerOfTen(p_AxisRequest.ResolvedMaximum + CDbl(IIf(p_AxisRequest.MaximumGap, p_AxisRequest.ResolvedMaximum / 100.0, 0)))
                     ' Equal ends would leave a zero-width log range, so the minimum is moved
                     ' one decade down; for example, 100 and 100 become 10 and 100.
                     If p_Maximum = p_Minimum Then p_Minimum = p_Maximum / 10.0
@@ -565,10 +565,9 @@ Public Class NumericAxis
         '       rather than gleaning it from the tooltip data.
 
         If p_TickLabelFormatString.StartsWith("E") Then
-            ' Only the final character of the tick format is read as its digit count. That
-            ' digit plus two, capped at 8, becomes the general format; for example, "E3"
-            ' becomes "E5".
-            Dim l_Digits As Integer = CInt(Right(p_TickLabelFormatString, 1)) + 2
+            ' The digits after "E" give the tick format's digit count. That count plus two,
+            ' capped at 8, becomes the general format; for example, "E3" becomes "E5".
+            Dim l_Digits As Integer = CInt(p_TickLabelFormatString.Substring(1)) + 2
             If l_Digits > 8 Then l_Digits = 8
             Return "E" & l_Digits.ToString
 
@@ -698,7 +697,7 @@ Public Class NumericAxis
         Dim l_Digits As Integer
 
         If p_TickLabelFormatString.StartsWith("E") Then
-            l_Digits = CInt(Right(p_TickLabelFormatString, 1)) + 2
+            l_Digits = CInt(p_TickLabelFormatString.Substring(1)) + 2
             If l_Digits > 8 Then l_Digits = 8
             Return "E" & l_Digits.ToString
         End If
