@@ -116,7 +116,9 @@ Public NotInheritable Class GraphTitle
     m_DescriptionIsAutomatic = True
     m_DescriptionText = ""
     m_FormattingIsAutomatic = True
+    If m_MainFont IsNot Nothing Then m_MainFont.Dispose()
     m_MainFont = New GraphFont(12.0)
+    If m_DescriptionFont IsNot Nothing Then m_DescriptionFont.Dispose()
     m_DescriptionFont = New GraphFont(8.25)
     m_Color = Color.Empty
     ' The read order and conditions must match SerializeStandardProperties exactly. A text or
