@@ -290,6 +290,7 @@ Public Class MarkerCollection
 		m_FormattingIsAutomatic = True
 		m_BackgroundColor = Color.Empty
 		m_TextColor = Color.Empty
+		If m_Font IsNot Nothing Then m_Font.Dispose()
 		m_Font = New GraphFont(6.75)
 
 		If (Not gr Is Nothing) Then
