@@ -322,6 +322,20 @@ Public Class SerializationTests
     End Sub
 
     <Fact>
+    Public Sub CustomColouredCurveKeepsItsTagAfterRoundTrip()
+        Dim text As String
+        Using g As Graph = NormalGraph()
+            g.Curves(0).Color = Color.Navy
+            g.Curves(0).Tag = "Q1"
+            text = g.SerializeToString()
+        End Using
+        Using copy As Graph = Factory.CreateGraph(GraphType.DistributionGraph, GraphUsage.Normal, LanguageID.English, text)
+            Assert.Equal(Color.Navy.ToArgb(), copy.Curves(0).Color.ToArgb())
+            Assert.Equal("Q1", copy.Curves(0).Tag)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OtherGraphTypesStringIsRejected()
         Dim tornadoText As String
         Using t As Graph = TornadoGraph()
