@@ -231,10 +231,10 @@ Partial Module Risk_5_GraphHistogram
             Next
 
             ' v_Offset is now the sum of (steps + 2) over all bars. For example, 10 bars of 25
-            ' steps give 270, so the series spans 270 - 1 + 10 = 279 rows from the block's
+            ' steps give 270, so the series spans 270 + 10 = 280 rows from the block's
             ' first row.
-            v_YRangeToGraph = v_XWallRange.Resize(v_Offset * v_XOffset - 1 + v_BarHeight, 1)
-            v_XRangeToGraph = v_OffsetDataRange.Resize(v_Offset * v_XOffset - 1 + v_BarHeight, 1)
+            v_YRangeToGraph = v_XWallRange.Resize(v_Offset * v_XOffset + v_BarHeight, 1)
+            v_XRangeToGraph = v_OffsetDataRange.Resize(v_Offset * v_XOffset + v_BarHeight, 1)
             Risk_5_Utilities.AddSeries5(0, v_YRangeToGraph, v_XRangeToGraph, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
 
             'set the series options to be that of the original chart
@@ -372,6 +372,10 @@ Partial Module Risk_5_GraphHistogram
             End If
             v_YLineRange.Offset((v_NumberOfPoints - 1) * v_TotalNumberOfPoints + 4, 0).Value = 0
 
+        ElseIf (p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine) And _
+            (p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Line) Then
+            v_XLineRange.Offset((v_NumberOfPoints - 1) * v_TotalNumberOfPoints + 4, 0).Value = v_XDataRange.Offset(v_NumberOfPoints - 1, 0)
+            v_YLineRange.Offset((v_NumberOfPoints - 1) * v_TotalNumberOfPoints + 4, 0).Value = 0
         Else
             v_XLineRange.Offset((v_NumberOfPoints - 1) * v_TotalNumberOfPoints + 3, 0).Value = v_XDataRange.Offset(v_NumberOfPoints, 0)
             v_YLineRange.Offset((v_NumberOfPoints - 1) * v_TotalNumberOfPoints + 3, 0).Value = 0
