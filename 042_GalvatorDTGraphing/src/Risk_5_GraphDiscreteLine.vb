@@ -366,8 +366,8 @@ Module Risk_5_GraphDiscreteLine
 				l_ThisSeries = l_ThisSeries + N1
 			Next KKK
 
-			m_Ranges_YLine2 = m_Ranges_YFill.Resize(l_ThisSeries * Loop1 - 1 + dLoops, 1)
-			m_Ranges_XLine2 = m_Ranges_XFill.Resize(l_ThisSeries * Loop1 - 1 + dLoops, 1)
+			m_Ranges_YLine2 = m_Ranges_YFill.Resize(l_ThisSeries * Loop1 + dLoops, 1)
+			m_Ranges_XLine2 = m_Ranges_XFill.Resize(l_ThisSeries * Loop1 + dLoops, 1)
 
 			'Assume the default color before overwritting it.
 			AddSeries5(0, m_Ranges_YLine2, m_Ranges_XLine2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
