@@ -257,6 +257,28 @@ Public Class GraphingJobTests
         Assert.Empty(l_Texts)
     End Sub
 
+    ' Hiding the delimiters takes their six rows (left and right X and P, and the differences) out of the statistics view.
+    <Fact>
+    Public Sub StatisticsViewDropsDelimiterRowsWhenDelimitersAreHidden()
+        Using g As Graph = NormalGraph()
+            ' As a host control with an info panel has it.
+            g.Legend.InfoPanelEnabled = True
+            g.Legend.InfoPanelActiveView = "Statistics"
+            g.ConstructBitmap(New Size(640, 480), False).Dispose()
+            Dim v As InfoPanelView = g.Legend(g.Legend.InfoPanelActiveView)
+            Dim l_Shown, l_Hidden, l_Columns As Integer
+            g.Legend.HostControlUpdate(200)
+            v.BeginUpdate()
+            v.GetGridStructure(l_Shown, l_Columns)
+            g.Delimiters.Visible = False
+            g.ConstructBitmap(New Size(640, 480), False).Dispose()
+            g.Legend.HostControlUpdate(200)
+            v.BeginUpdate()
+            v.GetGridStructure(l_Hidden, l_Columns)
+            Assert.Equal(l_Shown - 6, l_Hidden)
+        End Using
+    End Sub
+
     Private Shared Iterator Function Descendants(p_Control As Control) As IEnumerable(Of Control)
         For Each c As Control In p_Control.Controls
             Yield c
@@ -286,6 +308,18 @@ Public Class AxisScalingTests
         Dim min, max As Double, n As Integer
         Assert.Throws(Of ArgumentException)(Sub() GraphAxis.NiceTickSpacing(5, 1, False, False, min, max, n))
         Assert.Throws(Of ArgumentException)(Sub() GraphAxis.NiceTickSpacing(0, Double.PositiveInfinity, False, False, min, max, n))
+    End Sub
+
+    ' A histogram maximum of zero or less cannot be shown on a log axis: the histogram goes back to automatic limits.
+    <Fact>
+    Public Sub LogScaledDistributionAxisDropsManualHistogramMaximumBelowZero()
+        Using g As Graph = NormalGraph()
+            Dim d As DistributionGraph = CType(g, DistributionGraph)
+            g.XAxis.LogScale = True
+            d.HistogramOptions.Maximum = -5
+            g.ConstructBitmap(New Size(640, 480), False).Dispose()
+            Assert.True(d.HistogramOptions.MaximumIsAutomatic)
+        End Using
     End Sub
 
     <Fact>
