@@ -194,8 +194,10 @@ Public Class PalFillStyleCombo
 
     Private Sub FillStyleCombo_DrawItem(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.ListBoxDrawItemEventArgs)
 
-        If e.State = DrawItemState.Selected Then
-            e.Cache.FillRectangle(New LinearGradientBrush(e.Bounds, Color.LightGray, Color.LightGray, LinearGradientMode.Horizontal), e.Bounds)
+        If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
+            Using l_SelBrush As New LinearGradientBrush(e.Bounds, Color.LightGray, Color.LightGray, LinearGradientMode.Horizontal)
+                e.Cache.FillRectangle(l_SelBrush, e.Bounds)
+            End Using
         End If
 
         ' Index -1 is left to default drawing. Otherwise Handled stops the enum name from being
