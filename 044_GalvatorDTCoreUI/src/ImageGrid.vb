@@ -15,6 +15,7 @@ Public Class PalImageGrid
 
     Private m_DragStartPosition As Point
     Private m_DragCursor As Cursor
+    Private m_DragIcon As Icon
 
     Private m_Configured As Boolean = False
 
@@ -56,6 +57,10 @@ Public Class PalImageGrid
             Me.m_DragCursor.Dispose()
             Me.m_DragCursor = Nothing
 
+        End If
+        If Me.m_DragIcon IsNot Nothing Then
+            Me.m_DragIcon.Dispose()
+            Me.m_DragIcon = Nothing
         End If
 
     End Sub
@@ -555,7 +560,10 @@ Public Class PalImageGrid
         ' Show cross when moving over mapping areas
         e.UseDefaultCursors = False
         ' The cursor is created once on first feedback and disposed with the control.
-        If m_DragCursor Is Nothing Then m_DragCursor = New System.Windows.Forms.Cursor(My.Resources.Drag.Handle)
+        If m_DragCursor Is Nothing Then
+            m_DragIcon = My.Resources.Drag
+            m_DragCursor = New System.Windows.Forms.Cursor(m_DragIcon.Handle)
+        End If
         Cursor.Current = m_DragCursor
 
     End Sub
