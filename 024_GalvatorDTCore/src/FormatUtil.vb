@@ -88,6 +88,7 @@ Public Class FormatUtil
             Case NumberFormatCategory.Number, NumberFormatCategory.Automatic
                 Return p_Value.ToString(p_FormattingParam)
             Case NumberFormatCategory.Percentage
+                If p_FormattingParam = "E3" Then Return (p_Value * 100).ToString("E3") & "%"
                 Return p_Value.ToString(p_FormattingParam)
             Case NumberFormatCategory.DateValue
                 ' FromOADate throws for values outside the OLE Automation date range; such values
