@@ -613,7 +613,14 @@ Public Class ExcelUtil
         ' One entry per cell of a single row or column. The Formula array is 1-based in both
         ' dimensions.
         Dim Result(ArraySize - 1) As String
-        Dim ArrayFromRangeValue(,) As Object = p_Range.Formula
+        Dim rangeFormula As Object = p_Range.Formula
+        Dim ArrayFromRangeValue(,) As Object
+        If TypeOf rangeFormula Is Object(,) Then
+            ArrayFromRangeValue = DirectCast(rangeFormula, Object(,))
+        Else
+            ArrayFromRangeValue = DirectCast(Array.CreateInstance(GetType(Object), New Integer() {1, 1}, New Integer() {1, 1}), Object(,))
+            ArrayFromRangeValue(1, 1) = rangeFormula
+        End If
 
         Dim NumRowsInArray As Integer = ArrayFromRangeValue.GetLength(0)
         Dim NumColumnsInArray As Integer = ArrayFromRangeValue.GetLength(1)
@@ -639,7 +646,14 @@ Public Class ExcelUtil
         Dim RangeWidth As Integer = p_Range.Columns.Count
         If RangeHeight <> 1 Then Throw New ArgumentException("Range")
 
-        Dim Rows2D(,) As Object = p_Range.Value
+        Dim rangeValue As Object = p_Range.Value
+        Dim Rows2D(,) As Object
+        If TypeOf rangeValue Is Object(,) Then
+            Rows2D = DirectCast(rangeValue, Object(,))
+        Else
+            Rows2D = DirectCast(Array.CreateInstance(GetType(Object), New Integer() {1, 1}, New Integer() {1, 1}), Object(,))
+            Rows2D(1, 1) = rangeValue
+        End If
         Dim NumRowsIn2DArray As Integer = Rows2D.GetLength(0)
         Dim NumColumnsIn2DArray As Integer = Rows2D.GetLength(1)
         Dim Result(RangeWidth - 1) As String
