@@ -74,6 +74,28 @@ Public Class ExcelTests
     End Sub
 
     <Fact>
+    Public Sub WholeSheetRangeIsValidated()
+        Dim ws = NewSheet()
+        Using sel As New ExcelRangeSelector()
+            sel.Text = "A:XFD"
+            Assert.Equal("Select at most 5 cells.", sel.ValidateRange(ws.Application, PalLanguageID.English, p_MaximumNumCells:=5, p_AllowLargeRanges:=True))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SingleCellIsReadAsOneValue()
+        Dim r = NewSheet().Range("B2")
+        r.Value2 = 4.5
+        Assert.Equal(New Double(,) {{4.5}}, ExcelUtil.RangeGet2DDoubleArray(r, False))
+    End Sub
+
+    <Fact>
+    Public Sub CleanedNamesThatLookLikeCellsGetAPrefix()
+        Assert.Equal("_1abc", ExcelUtil.DefinedNameMakeLegal("-1abc"))
+        Assert.Equal("_abc1", ExcelUtil.DefinedNameMakeLegal("abc1"))
+    End Sub
+
+    <Fact>
     Public Sub ResizeAndOffsetKeepTheirRules()
         Dim r = NewSheet().Range("B2:C4")
         Assert.Equal("$B$5:$C$7", ExcelUtil.RangeOffset(r, 3).Address)
