@@ -680,7 +680,7 @@ Public Class OptQuestServer
             ElseIf (m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial) Then
                 ' instead of just assuming the first suggested solution is OK, we will only treat it as OK if we
                 ' determine the solution is OK according to our rules
-                m_Context.OptRunInfo.CurrentGenes = m_Context.OptRunInfo.AllAdjustableCells_OriginalValues
+                m_Context.OptRunInfo.CurrentGenes = DirectCast(m_Context.OptRunInfo.AllAdjustableCells_OriginalValues.Clone, Double())
             Else
                 OptQuestUtils.OptQuestGetSolutionVariableValues(m_Context, p_Solution, m_Variables, m_Context.OptRunInfo.CurrentGenes)
             End If
