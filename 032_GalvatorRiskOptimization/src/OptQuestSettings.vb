@@ -129,7 +129,7 @@ Public Class OptQuestSettings
       Else
         ' The tolerance grows with the target sum. For example, a sum of 1000 with 10 genes gives
         ' 100000 * 1000 * 2.22E-16 / 10 = 2.22E-9.
-        tolerance = CType((100000 * BudgetGroups_CellSums(i) * 2.22E-16) / m_Context.OptRunInfo.NumGenes, Double)
+        tolerance = CType((100000.0R * BudgetGroups_CellSums(i) * 2.22E-16) / m_Context.OptRunInfo.NumGenes, Double)
       End If
 
       eqConst.SetTolerance(tolerance)
