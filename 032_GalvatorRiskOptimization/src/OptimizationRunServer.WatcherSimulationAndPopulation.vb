@@ -38,9 +38,10 @@ Partial Public Class OptimizationRunServer
                     End If
                 Next
             Next
-            ' This loop visits every range, enabled or not, and adds one flag per cell.
+            ' This loop visits the same enabled ranges and adds one flag per cell.
             For Each o As OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
                 For Each rng As OptAdjustableCellRange In o.AdjustableCellRanges
+                    If Not rng.Enabled Then Continue For
                     For Each c As Object In rng.AdjustableCells
                         Dim b As Boolean
                         Try
