@@ -662,7 +662,9 @@ Friend Class CorrelationDefinition
             WorkSheet = m_ExcelRange.Worksheet
             WorkBook = DirectCast(WorkSheet.Parent, MO.Workbook)
 
-            Attachments.RemoveAttachmentsFromSpreadsheetFormulas(Me)
+            If Attachments IsNot Nothing Then
+                Attachments.RemoveAttachmentsFromSpreadsheetFormulas(Me)
+            End If
 
             ' Clear the whole definition range, including any left over
             ' definition names.
