@@ -531,6 +531,7 @@ DefaultSort:
 
     Private Sub GridFits_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles GridFits.CellClick
         If m_PreventEvents Then Exit Sub
+        If e.RowIndex < 0 Then Exit Sub
         If e.ColumnIndex <> 0 Then Exit Sub
 
         Dim l_Selected As Boolean = (Not CType(GridFits.Rows(e.RowIndex).Cells(0).Value, Boolean))
