@@ -85,6 +85,15 @@ Public Class FitCopulaProgressDialog
         End SyncLock
     End Sub
 
+    Private Sub FitCopulaProgressDialog_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Closing from the title bar while the fit runs cancels the fit, as the Cancel button does.
+        If e.CloseReason = CloseReason.UserClosing AndAlso Me.TimerProgressCheck.Enabled Then
+            SyncLock m_FitDefinition
+                m_FitDefinition.PerformFitInteractively_CanceledByUser()
+            End SyncLock
+        End If
+    End Sub
+
     Public Property Canceled As Boolean Implements IFitCopulaProgressDialog.Canceled
 
 End Class
