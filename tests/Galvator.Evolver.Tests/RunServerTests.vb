@@ -111,6 +111,23 @@ Public Class RunServerTests
     End Sub
 
     <Fact>
+    Public Sub LinearityTestWithoutBudgetCellsLeavesTheAdjustableCellsAsTheyWere()
+        Dim l_Context = NewContext()
+        Dim l_Sheet As Excel.Worksheet = Nothing
+        PreparedRun(l_Context, l_Sheet)
+        l_Sheet.Range("A1").Value = 4
+        With l_Context.OptRunInfo
+            .NumGenes = 1
+            .AdjustableCellWriterReader = New OptAdjustableCellWriterReader(l_Context, "")
+            .AdjustableCellWriterReader.AddAdjustableRange(l_Sheet.Range("A1"))
+            .OptQuestObjectiveFunction = New OptObjectiveFunction(l_Context)
+        End With
+        ' With no budget cells the test gives up at once; the adjustable cell must keep its value.
+        Call New OptQuestLinearityTester(l_Context).TestAtomicConstraintsAndObjectiveFunctionForLinearity()
+        Assert.Equal(4.0, CDbl(l_Sheet.Range("A1").Value))
+    End Sub
+
+    <Fact>
     Public Sub StopsFollowTheWatcherAndTheEngineChoice()
         Dim l_Context = NewContext()
         Dim l_Sheet As Excel.Worksheet = Nothing
