@@ -58,6 +58,21 @@ Public Class RunRulesTests
     End Sub
 
     <Fact>
+    Public Sub LinearityTestWithoutBudgetCellsLeavesTheAdjustableCellsAsTheyWere()
+        Dim l_Context = NewRunContext()
+        Dim l_Cell As Excel.Range = CType(l_Context.OptRunInfo.Wb.Worksheets(1), Excel.Worksheet).Range("A1")
+        l_Cell.Value = 4
+        With l_Context.OptRunInfo
+            .NumGenes = 1
+            .AdjustableCellWriterReader = New OptAdjustableCellWriterReader(l_Context, "")
+            .AdjustableCellWriterReader.AddAdjustableRange(l_Cell)
+        End With
+        ' With no budget cells the test gives up at once; the adjustable cell must keep its value.
+        Call New OptQuestLinearityTester(l_Context).TestAtomicConstraintsForLinearity()
+        Assert.Equal(4.0, CDbl(l_Cell.Value))
+    End Sub
+
+    <Fact>
     Public Sub TrialsAreNumberedFromOneAndScoredTowardsTheGoal()
         ' OptQuest counts from 0; a forced first trial with the original values shifts the numbers by one.
         Assert.Equal(4, OptQuestUtils.OptQuestSolutionID_To_DtoolsSolutionID(4, False))
