@@ -23,7 +23,7 @@ Friend Class CubicSpline
         ' At least three points are required. Strictly increasing X keeps every interval width
         ' above zero, so no division below can be by zero.
         If l_ElemCount < 3 Then
-            Throw New ArgumentNullException("DataValues array must contain at least three data points")
+            Throw New ArgumentException("DataValues array must contain at least three data points")
         End If
         For l_Index = 1 To l_ElemCount - 1
             If p_DataValues(l_Index).X <= p_DataValues(l_Index - 1).X Then
