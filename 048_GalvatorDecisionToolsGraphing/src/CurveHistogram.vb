@@ -200,7 +200,7 @@ Friend NotInheritable Class CurveHistogram
             Then
 
             ' The maximum is not automatic
-            upper = numBins
+            upper = numBins - 1
 
         Else
 
