@@ -352,7 +352,13 @@ Friend Class CurveOptionsControl
             Dim whichCurve As GraphCurve = CType(contextObject, GraphCurve)
             If whichCurve.Curves Is Me.Graph.Curves Then
                 Me.Dialog.TabControlMain.SelectedTab = Me.TabPage
-                Me.ListBoxCurves.SelectedIndex = whichCurve.Index
+                For row As Integer = 0 To Me.ListBoxCurves.Items.Count - 1
+                    Dim ci As CurveInfo = TryCast(Me.ListBoxCurves.Items(row), CurveInfo)
+                    If ci IsNot Nothing AndAlso ci.SourceCurve Is whichCurve Then
+                        Me.ListBoxCurves.SelectedIndex = row
+                        Exit For
+                    End If
+                Next
                 Return True
             End If
         End If
