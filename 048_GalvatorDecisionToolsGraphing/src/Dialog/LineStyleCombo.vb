@@ -86,9 +86,8 @@ Friend Class LineStyleCombo
             If Me.DesignMode Then
                 Me.m_SelectedStyle = Value
             Else
-                ' Keeps the current width and swaps in the new style. This needs a selection: an
-                ' index of -1 gives -1 Mod 3, which CByte cannot hold.
-                Me.DecodeIndex(Me.SelectedIndex, theLineStyle, theLineWidth)
+                ' Keeps the current width (Thin when nothing is selected) and swaps in the new style.
+                Me.DecodeIndex(Math.Max(Me.SelectedIndex, 0), theLineStyle, theLineWidth)
                 theLineStyle = Value
                 Me.SelectedIndex = EncodeIndex(theLineStyle, theLineWidth)
             End If
@@ -123,7 +122,7 @@ Friend Class LineStyleCombo
             If Me.DesignMode Then
                 Me.m_SelectedWidth = Value
             Else
-                Me.DecodeIndex(Me.SelectedIndex, theLineStyle, theLineWidth)
+                Me.DecodeIndex(Math.Max(Me.SelectedIndex, 0), theLineStyle, theLineWidth)
                 theLineWidth = Value
                 Me.SelectedIndex = EncodeIndex(theLineStyle, theLineWidth)
             End If
