@@ -103,6 +103,9 @@ Partial Friend Class FontSelector
 
         ' Owned by the parent form so the font dialog stays modal over it.
         If (FontDialog.ShowDialog(Me.ParentForm()) = DialogResult.OK) Then
+            If m_SelectedFont IsNot Nothing AndAlso m_SelectedFont IsNot FontDialog.Font Then
+                m_SelectedFont.Dispose()
+            End If
             Me.m_SelectedFont = FontDialog.Font
             Me.UpdateText()
         End If
