@@ -166,7 +166,7 @@ Namespace Dialog
                     'The new legend code is enabled
                     If CheckBoxDisplayLegend.Checked Then
                         ' The internal name is stored, not the localised display text.
-                        .InfoPanelActiveView = ComboItem.GetComboSelection(ComboLegendView)
+                        If ComboLegendView.SelectedItem IsNot Nothing Then .InfoPanelActiveView = ComboItem.GetComboSelection(ComboLegendView)
                     Else
                         .InfoPanelActiveView = "None"
                     End If
@@ -180,6 +180,7 @@ Namespace Dialog
                         Dim confPercent As Double = CDbl(strValue)
                         Dim confProp As Double = confPercent / 100
                         DirectCast(.Statistics.Item("MeanCI").StatisticDefinition, DistributionMeanConfIntervalStatistic).ConfidenceLevel = confProp
+                        If m_LegendStatistics IsNot Nothing AndAlso m_LegendStatistics.HasItem("MeanCI", False) Then DirectCast(m_LegendStatistics.Item("MeanCI").StatisticDefinition, DistributionMeanConfIntervalStatistic).ConfidenceLevel = confProp
 
                     End If
                 Else
@@ -464,7 +465,8 @@ Namespace Dialog
             End Sub
 
             Public Shared Function GetComboSelection(ByVal c As ComboBox) As String
-                ' This requires a selected item that is a ComboItem.
+                ' With no selected item, an empty name is returned.
+                If c.SelectedItem Is Nothing Then Return ""
                 Return (CType(c.SelectedItem, ComboItem)).InternalName
             End Function
         End Class
