@@ -243,7 +243,7 @@ Namespace Dialog
         Private ReadOnly Property SelectedMarker() As MarkerDefinition
             Get
                 If Me.MarkerList.SelectedIndex < 0 Then Return Nothing
-                Return m_Markers.Item(Me.MarkerList.SelectedIndex)
+                Return CType(Me.MarkerList.SelectedItem, MarkerDefinition)
             End Get
         End Property
 
