@@ -104,7 +104,7 @@ Namespace Dialog
                 valueMin = Double.NaN
             End If
 
-            valueText = TextBoxMaximum.Text
+            valueText = Trim(TextBoxMaximum.Text)
             If valueText.EndsWith("%") Then
                 isPercentMax = True
                 valueText = valueText.Remove(Len(valueText) - 1, 1)
