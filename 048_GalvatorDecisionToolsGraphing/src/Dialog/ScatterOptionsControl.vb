@@ -153,7 +153,7 @@ Namespace Dialog
         With .Items
           .Clear()
           .Add("99%")
-          .Add("97.5%")
+          .Add(97.5 & "%")
           .Add("95%")
           .Add("90%")
         End With
