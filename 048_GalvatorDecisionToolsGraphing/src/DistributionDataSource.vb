@@ -42,6 +42,7 @@ Public Class DistributionDataSource
         ' throws.
         If distSetRiskFunctionStatus <> 0 Then
             ' Ignore this error. Returned in cases where the distDefinition is unknown or a bad definition.
+            FitLib.DistFree(distributionPtr)
         Else
             ' Only a handle created here is owned and freed on disposal. The other
             ' constructors borrow theirs.
