@@ -144,6 +144,7 @@ Public Class DistributionDelimiterCollection
         m_NumDelimitedCurves = 2
         Me.m_FormattingIsAutomatic = True
         Me.m_Color = Color.Empty
+        If m_Font IsNot Nothing Then m_Font.Dispose()
         m_Font = New GraphFont(8.25R)
         ' Defaults are set first and then overwritten. Fields must be read in exactly the
         ' order SerializeStandardProperties writes them, and color and font exist in the
@@ -420,8 +421,10 @@ Public Class DistributionDelimiterCollection
                     ' Automatic scaling has just been switched on, so the remembered P values
                     ' are restored rather than the X values, which belong to the old manual
                     ' range.
-                    Me.LeftDelimiter.SetPositionP(m_RepositioningLeftP, Nothing, True)
-                    Me.RightDelimiter.SetPositionP(m_RepositioningRightP, Nothing, True)
+                    Dim leftToPlace As XPDelimiter = Me.LeftDelimiter
+                    Dim rightToPlace As XPDelimiter = Me.RightDelimiter
+                    leftToPlace.SetPositionP(m_RepositioningLeftP, Nothing, True)
+                    rightToPlace.SetPositionP(m_RepositioningRightP, Nothing, True)
                 ElseIf (Not (m_XAxisMinimumLastCalculation = Graph.XAxis.Minimum)) Or Not (m_XAxisMaximumLastCalculation = Graph.XAxis.Maximum) Then
 
                     ' Both flags are True when that delimiter lies inside the current axis
@@ -436,8 +439,10 @@ Public Class DistributionDelimiterCollection
                         ' Both delimiters fell outside the new range, so both are put one tick
                         ' inside the edges. For example, axis 0 to 100 with tick 10 gives 10
                         ' and 90.
-                        Me.LeftDelimiter.SetPositionX(Graph.XAxis.Minimum + Graph.XAxis.TickInterval, True)
-                        Me.RightDelimiter.SetPositionX(Graph.XAxis.Maximum - Graph.XAxis.TickInterval, True)
+                        Dim leftToMove As XPDelimiter = Me.LeftDelimiter
+                        Dim rightToMove As XPDelimiter = Me.RightDelimiter
+                        leftToMove.SetPositionX(Graph.XAxis.Minimum + Graph.XAxis.TickInterval, True)
+                        rightToMove.SetPositionX(Graph.XAxis.Maximum - Graph.XAxis.TickInterval, True)
                     Else
                         If (Me.LeftDelimiter.XValue < Graph.XAxis.Minimum) Then
                             ' Only the delimiter that overflowed is moved, by passing infinity
