@@ -373,7 +373,7 @@ Public Class DistributionGraph
 
             ' we need to loop each curve, asking if that curve supports this display format; all must answer in the affirmative
             ' to succeed
-            For curveIndex = 1 To Me.Curves.Count - 1
+            For curveIndex = 0 To Me.Curves.Count - 1
                 curve = CType(Me.Curves(curveIndex), DistributedCurve)
                 ' only curves with a data source are checked
                 If (Not curve.DataSource Is Nothing) AndAlso (Not curve.SupportsDistributionDisplayFormat(Me.m_AutomaticDistributionDisplayFormat)) Then
