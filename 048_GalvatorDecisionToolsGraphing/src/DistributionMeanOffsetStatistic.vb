@@ -50,7 +50,7 @@ Friend Class DistributionMeanOffsetStatistic
 	Public Overrides ReadOnly Property DefinitionString() As String
 		Get
 			' Example: -1.5 gives "MeanOffset(-1.5)".
-			Return "MeanOffset(" & m_NumStdDeviations.ToString & ")"
+			Return "MeanOffset(" & m_NumStdDeviations.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
 		End Get
 	End Property
 
