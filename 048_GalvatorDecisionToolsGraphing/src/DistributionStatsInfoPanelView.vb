@@ -68,8 +68,8 @@ Public Class DistributionStatsInfoPanelView
         '' If any column header strings need to change, recalculate all the column headers.
         If (p_PanelDirt And InfoPanelDirtyState.CurveDescriptionChange) <> 0 Then l_Updates = l_Updates Or InfoPanelRequiredUpdates.ColumnHeaders
 
-        '' If any delimiter values are changing, recalculate the InteriorData.
-        If (p_PanelDirt And InfoPanelDirtyState.DelimiterVisibilityChange) <> 0 Then l_Updates = l_Updates Or InfoPanelRequiredUpdates.InteriorData
+        '' If delimiters are shown or hidden, their rows come or go, so the grid is rebuilt.
+        If (p_PanelDirt And InfoPanelDirtyState.DelimiterVisibilityChange) <> 0 Then l_Updates = l_Updates Or InfoPanelRequiredUpdates.GridStructure Or InfoPanelRequiredUpdates.ColumnHeaders Or InfoPanelRequiredUpdates.RowHeaders Or InfoPanelRequiredUpdates.InteriorData
 
         '' If any data values are changing without a change in grid structure, recalculate the InteriorData.
         If (p_PanelDirt And InfoPanelDirtyState.InteriorDataChange) <> 0 Then l_Updates = l_Updates Or InfoPanelRequiredUpdates.InteriorData
