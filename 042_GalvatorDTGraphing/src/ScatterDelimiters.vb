@@ -91,6 +91,7 @@
     Me.m_NumDelimitedCurves = 2
     Me.m_FormattingIsAutomatic = True
     Me.m_Color = System.Drawing.Color.Empty
+    If Me.m_Font IsNot Nothing Then Me.m_Font.Dispose()
     Me.m_Font = New GraphFont(7.5)
 
     If (Not gr Is Nothing) Then
