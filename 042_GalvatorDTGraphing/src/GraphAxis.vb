@@ -905,9 +905,13 @@ Public MustInherit Class GraphAxis
         m_ScaleFactor = ScaleFactor.None
         m_FormattingIsAutomatic = True
         m_Color = Color.Empty
+        If m_TickLabelFont IsNot Nothing Then m_TickLabelFont.Dispose()
         m_TickLabelFont = New GraphFont(8.25)
+        If m_TitleFont IsNot Nothing Then m_TitleFont.Dispose()
         m_TitleFont = New GraphFont(9.75)
+        If m_ScaleFactorFont IsNot Nothing Then m_ScaleFactorFont.Dispose()
         m_ScaleFactorFont = New GraphFont(8.25)
+        If m_ZoneLabelFont IsNot Nothing Then m_ZoneLabelFont.Dispose()
         m_ZoneLabelFont = New GraphFont(8.25)
 
         ' Reads in exactly the order SerializeStandardProperties writes. A field guarded by a flag
