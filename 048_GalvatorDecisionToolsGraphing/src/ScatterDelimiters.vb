@@ -98,6 +98,7 @@ Imports System.Windows.Forms
         m_NumDelimitedCurves = 2
         m_FormattingIsAutomatic = True
         m_Color = Color.Empty
+        If m_Font IsNot Nothing Then m_Font.Dispose()
         m_Font = New GraphFont(7.5)
 
         If gr IsNot Nothing Then
