@@ -155,7 +155,9 @@ Public MustInherit Class Legend
 		Me.m_Position = LegendPosition.Automatic
 		Me.m_FormattingIsAutomatic = True
 		Me.m_Color = System.Drawing.Color.Empty
+		If Me.m_MainFont IsNot Nothing Then Me.m_MainFont.Dispose()
 		Me.m_MainFont = New GraphFont(8.25)
+		If Me.m_DetailFont IsNot Nothing Then Me.m_DetailFont.Dispose()
 		Me.m_DetailFont = New GraphFont(6.75)
 
 		If gr IsNot Nothing Then
