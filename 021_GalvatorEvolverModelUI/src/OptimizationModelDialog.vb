@@ -1625,6 +1625,8 @@ Partial Public Class OptimizationModelDialog
             End If
 
             UpdateDialog()
+        Else
+            m_TempNewConstraint = Nothing
         End If
     End Sub
 
