@@ -965,11 +965,11 @@ bye:
                 l_Result = False
             End If
 
-            If p_CheckIfWorkbookActive Then
+            If p_CheckIfWorkbookActive AndAlso l_Result Then
                 If Not XLApplication.HasActiveWorkbook(p_Context.ExcelApplication) Then
-                    If p_Context.OptRunInfo.CurrentOptModel.ExcelWorkbook.Name.CompareTo(p_Context.ExcelApplication.ActiveWorkbook.Name) = 0 Then
-                        l_Result = False
-                    End If
+                    l_Result = False
+                ElseIf p_Context.OptRunInfo.CurrentOptModel.ExcelWorkbook.Name.CompareTo(p_Context.ExcelApplication.ActiveWorkbook.Name) <> 0 Then
+                    l_Result = False
                 End If
             End If
         End If
