@@ -201,6 +201,8 @@ Partial Public Class OptimizationModelDialog
             End If
 
             UpdateDialog()
+        Else
+            m_TempNewConstraint = Nothing
         End If
     End Sub
 
