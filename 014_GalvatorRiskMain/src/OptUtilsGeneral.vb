@@ -1258,9 +1258,9 @@ ErrorHandler:
             ' objects.
             If Not XLApplication.ItemStillExists(p_context.OptRunInfo.ModelInWorkbook.ExcelWorkbook) Then
                 l_OK = False
-            ElseIf p_CheckIfWorkbookActive AndAlso
+            ElseIf p_CheckIfWorkbookActive AndAlso (p_context.ExcelApplication.ActiveWorkbook Is Nothing OrElse
                     Not p_context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.Name.Equals(
-                        p_context.ExcelApplication.ActiveWorkbook.Name) Then
+                        p_context.ExcelApplication.ActiveWorkbook.Name)) Then
                 l_OK = False
             End If
         End If
