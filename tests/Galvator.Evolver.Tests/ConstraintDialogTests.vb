@@ -28,4 +28,22 @@ Public Class ConstraintDialogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ConstraintWhoseDialogWasCancelledIsNotAddedByALaterConfirm()
+        Dim l_Context = NewContext()
+        AddinTestLicense.Attach(l_Context, ProductEdition.Professional)
+        Dim l_Workbook = NewUserWorkbook(l_Context)
+        Dim l_Model As New OptModelInMemory(l_Context, l_Workbook, True)
+        Using l_Dialog As New OptimizationModelDialog(l_Context)
+            Dim l_State As MainUI.IOptimizationModelDialog = l_Dialog
+            l_State.SetDialogState(l_Model)
+            l_Dialog.Show()
+            l_Dialog.DXButtonAddConstraint.PerformClick()
+            l_State.ConstraintsDialogClosed(True)
+            ' The dialog of a constraint already in the model is then confirmed.
+            l_State.ConstraintsDialogClosed(False)
+            Assert.Equal(0, l_Model.Constraints.Count)
+        End Using
+    End Sub
+
 End Class
