@@ -36,4 +36,14 @@ Public Class OptimizationTests
         Assert.Equal(DoubleUtil.VB6PositiveInfinity, EfficientFrontierUtils.EF_GetBadConstrainedCellValue(l_Context))
     End Sub
 
+    <Fact>
+    Public Sub ValuesAreRestorableWhenTheOptimizedWorkbookIsTheActiveOne()
+        Dim l_Context = NewContext()
+        EfficientFrontierRun(l_Context, OptimizerConstraintOperator.LessOrEqual)
+        Assert.True(OptUtilsGeneral.CheckIfValuesCanBeRestored(l_Context, True))
+        ' Another workbook is made the active one.
+        NewUserWorkbook(l_Context)
+        Assert.False(OptUtilsGeneral.CheckIfValuesCanBeRestored(l_Context, True))
+    End Sub
+
 End Class
