@@ -87,4 +87,14 @@ Public Class CommandTests
         Assert.IsType(Of ArgumentOutOfRangeException)(l_Context.Shown(l_Count))
     End Sub
 
+    <Fact>
+    Public Sub ValuesOfAClosedOptimizedWorkbookCannotBeRestored()
+        Started()
+        Dim l_Workbook = g_ExcelApplication.ActiveWorkbook
+        g_Context.OptRunInfo.ModelInWorkbook = g_Context.KnownWorkbooks(l_Workbook).OptimizerModel
+        Assert.True(g_Application.CheckIfValuesCanBeRestored(True))
+        l_Workbook.Close(False)
+        Assert.False(g_Application.CheckIfValuesCanBeRestored(True))
+    End Sub
+
 End Class
