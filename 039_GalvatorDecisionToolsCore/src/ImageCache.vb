@@ -23,9 +23,9 @@ Public Class ImageCache
     Public Shared Function BitmapFromByteArray(ByVal p_ByteArray As Byte()) As Bitmap
         Dim retVal As Bitmap = Nothing
         If p_ByteArray IsNot Nothing Then
-            Using ms As New IO.MemoryStream(p_ByteArray)
-                retVal = New Bitmap(ms)
-            End Using
+            ' The stream is left open because the bitmap keeps reading from it for its lifetime.
+            Dim ms As New IO.MemoryStream(p_ByteArray)
+            retVal = New Bitmap(ms)
         End If
         Return retVal
     End Function
