@@ -237,6 +237,10 @@ namespace EvvoVik
                 }
             }
             catch { }
+            finally
+            {
+                if (currentMutex != null) currentMutex.Dispose();
+            }
         }
 
         /// <summary>
