@@ -53,6 +53,8 @@ Public Class MutexUtil
         Catch ex As Exception
             '   no locks to release
             MutexCheckIfOwned = False
+        Finally
+            If mutex IsNot Nothing Then mutex.Dispose()
         End Try
 
     End Function

@@ -274,6 +274,10 @@ namespace EvvoVik
                 // An error such as access denied or an abandoned mutex also counts as not owned.
                 Result = false;
             }
+            finally
+            {
+                if (currentMutex != null) currentMutex.Dispose();
+            }
 
             return Result;
         }
