@@ -6,7 +6,7 @@ Public Class WelcomeScreenContentNotification
     Inherits Notification
 
     ''' <summary>
-    ''' Sum is computed as Long, so adding this to an Integer tick count cannot overflow.
+    ''' Compared as Long against the elapsed tick count, so the arithmetic cannot overflow.
     ''' </summary>
     Private Const MINIMUM_RECHECK_TIME As Long = 60 * 60 * 24 * 1000   ' 86,400,000 milliseconds = 24 hours.   We test once a day for welcome screen content
 
@@ -69,6 +69,7 @@ Public Class WelcomeScreenContentNotification
                 Return False
             Else
                 m_LastCheckTime = l_Now
+                m_DownloadInProgress = True
                 ' The fetch is asynchronous with a 60000 ms (60 second) timeout. The URL is filled
                 ' with the lower-case product name and the major version.
                 WebUtil.TryGetWebContentAsync(
