@@ -204,6 +204,7 @@ Friend Class WelcomeScreenContentNotification
         ' milliseconds-since-boot tick count.
         If (CLng(now) - m_LastCheckTime + 4294967296L) Mod 4294967296L < MINIMUM_RECHECK_TIME And m_LastCheckTime <> 0 Then Return False
         m_LastCheckTime = now
+        m_DownloadInProgress = True
 
         ' The fetch is asynchronous, so its result arrives later through
         ' EvaluateContentVersion. A newly found version appears on a later menu display, not
