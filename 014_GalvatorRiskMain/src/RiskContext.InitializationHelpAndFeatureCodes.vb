@@ -304,16 +304,18 @@ Partial Public Class RiskContext
     Get
       Dim l_IsOurDomain As Boolean = False
       Try
-        ' Both sides are uppercased, so the match ignores case. Any failure reading the network
-        ' domain falls back to the user's domain, and a second failure yields False.
+        ' Both sides are uppercased, so the match ignores case. Another network domain, or any
+        ' failure reading it, falls back to the user's domain, and a second failure yields False.
         l_IsOurDomain = Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties.DomainName.ToUpper.CompareTo("GALVATOR.US") = 0
       Catch
+      End Try
+      If Not l_IsOurDomain Then
         Try
           l_IsOurDomain = Environment.UserDomainName.ToUpper.CompareTo("GALVATOR") = 0
         Catch
           l_IsOurDomain = False
         End Try
-      End Try
+      End If
       Return l_IsOurDomain
     End Get
   End Property
