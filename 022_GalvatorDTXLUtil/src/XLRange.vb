@@ -1968,6 +1968,7 @@ Public Class XLRange
             ' processed by Excel before the call is made to this Excel Recalc event handler.
 
             If Not WindowAPI.IsEnabled(excelHWnd) Then isExcelDisabled = True
+            If isExcelDisabled Then WindowAPI.Enable(excelHWnd)
 
             ' Hide child windows as requested
             If p_HideExcelChildWindows Then numIterationCount = Utilities.HideChildWindows(XLApplication.Hwnd(p_ExcelApplication), hWnds)
@@ -2505,7 +2506,7 @@ Public Class XLRange
 
         Dim numRows As Integer = r.Rows.Count
         Dim numColumns As Integer = r.Columns.Count
-        Dim numCells As Integer = numRows * numColumns
+        Dim numCells As Long = CLng(numRows) * numColumns
 
         ' Message builder
         Dim Message As Func(Of String, Integer, String) =
