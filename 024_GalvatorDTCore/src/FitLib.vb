@@ -728,12 +728,12 @@ Public Class FitLib
         ' declares name only the file, and Windows hands back a module that is already loaded
         ' under that name, so later calls bind to this copy and not to one found by the
         ' default DLL search. This step must stay ahead of the first call into the library.
-        Dim retPtr As IntPtr = LoadLibrary(dll_Full_Path)
+        If LoadLibrary(dll_Full_Path) = IntPtr.Zero Then Throw New System.DllNotFoundException(dll_Full_Path)
 
         If Environment.Is64BitProcess Then
-            FitLibInitializeLibrary64()
+            HandleException(FitLibInitializeLibrary64())
         Else
-            FitLibInitializeLibrary86()
+            HandleException(FitLibInitializeLibrary86())
         End If
         s_Initialized = True
     End Sub
