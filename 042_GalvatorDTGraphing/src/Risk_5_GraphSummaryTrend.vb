@@ -278,7 +278,7 @@ Module Risk_5_GraphSummaryTrend
                 ' example, a gap of 2.3 steps gives 2.8, which becomes 3 rows. If every X is
                 ' equal, DeltaTickmark is 0, the ratio is NaN, and the conversion to Integer
                 ' throws.
-                Increment = ((CDbl(summaryX.Offset(thisTickItem, 0).Value) - CDbl(summaryX.Offset(thisTickItem - 1, 0).Value)) / DeltaTickmark) + 1 / 2
+                Increment = ((CDbl(summaryX.Offset(thisTickItem + (thisSimItem - 1) * NumberOfPointsPerSimulation, 0).Value) - CDbl(summaryX.Offset(thisTickItem - 1 + (thisSimItem - 1) * NumberOfPointsPerSimulation, 0).Value)) / DeltaTickmark) + 1 / 2
                 ' A1 addresses of the two neighbouring summary rows. Simulation k's rows start (k
                 ' - 1) * NumberOfPointsPerSimulation rows below the first data row.
                 simulationX1 = summaryX.Offset(thisTickItem - 1 + (thisSimItem - 1) * NumberOfPointsPerSimulation, 0).Address(ReferenceStyle:=Excel.XlReferenceStyle.xlA1)
@@ -297,7 +297,7 @@ Module Risk_5_GraphSummaryTrend
 
                 ' The divisor for the interpolation fraction. Two equal consecutive X values make
                 ' it 0, and the fraction written into the formula is then not finite.
-                simulationDeltaX = p_Curves.Item(p_SeriesNumber).SummaryX(thisTickItem) - p_Curves.Item(p_SeriesNumber).SummaryX(thisTickItem - 1)
+                simulationDeltaX = p_Curves.Item(p_SeriesNumber).SummaryX(thisTickItem + (thisSimItem - 1) * NumberOfPointsPerSimulation) - p_Curves.Item(p_SeriesNumber).SummaryX(thisTickItem - 1 + (thisSimItem - 1) * NumberOfPointsPerSimulation)
 
                 If p_IsLogYScale = False Then 'not logarithmic units
                     For BracketIncrement = 1 To Increment
@@ -394,11 +394,11 @@ Module Risk_5_GraphSummaryTrend
             Next thisTickItem
 
             'SPECIFY CHART DATA RANGES
-            chartY = graphY.Resize(RowSize:=LastCounter - 1, ColumnSize:=1)
-            chartYPlusOne = graphYPlusOneCell.Resize(RowSize:=LastCounter - 1, ColumnSize:=1)
-            chartYPlusTwo = graphYPlusTwoCell.Resize(RowSize:=LastCounter - 1, ColumnSize:=1)
-            chartYMinusOne = graphYMinusOneCell.Resize(RowSize:=LastCounter - 1, ColumnSize:=1)
-            chartYMinusTwo = graphYMinusTwoCell.Resize(RowSize:=LastCounter - 1, ColumnSize:=1)
+            chartY = graphY.Resize(RowSize:=LastCounter, ColumnSize:=1)
+            chartYPlusOne = graphYPlusOneCell.Resize(RowSize:=LastCounter, ColumnSize:=1)
+            chartYPlusTwo = graphYPlusTwoCell.Resize(RowSize:=LastCounter, ColumnSize:=1)
+            chartYMinusOne = graphYMinusOneCell.Resize(RowSize:=LastCounter, ColumnSize:=1)
+            chartYMinusTwo = graphYMinusTwoCell.Resize(RowSize:=LastCounter, ColumnSize:=1)
 
             chartX = graphX.Resize(RowSize:=LastCounter - 1 + NumberOfPointsForGraph, ColumnSize:=1)
 
@@ -523,7 +523,7 @@ Module Risk_5_GraphSummaryTrend
             p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).AxisGroup = Excel.XlAxisGroup.xlSecondary
             p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Name = p_Curves.Item(p_SeriesNumber).SummaryName
 
-            p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Border.LineStyle = Excel.XlBorderWeight.xlThick
+            p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Border.Weight = Excel.XlBorderWeight.xlThick
 
             p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Border.LineStyle = Excel.XlLineStyle.xlContinuous
             SetSeriesToBorderColorOrTheme(p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count), GraphType.SummaryTrendGraph, 4, p_Curves.Item(p_SeriesNumber).SummaryColor)
