@@ -16,7 +16,7 @@ Module Risk_5_GraphTornado
     ''' four-series layout otherwise.
     ''' </summary>
     Public Sub Tornado(ByVal p_ExcelChart As ExcelChart, ByVal p_DataRange As ExcelRange, ByVal p_Graph As PXGGraph, _
-                       ByVal p_Curves As PXGCurves, ByVal p_SeriesNumber As Integer, ByVal p_TornadoInfo As PXGTornadoInfo)
+                       ByVal p_Curves As PXGCurves, ByVal p_SeriesNumber As Integer, ByRef p_TornadoInfo As PXGTornadoInfo)
 
         ' Tornado data sheet placement constants
         Const XGT_BAR_LABEL_COLUMN As Integer = 0
@@ -177,6 +177,17 @@ Module Risk_5_GraphTornado
                 UpperSeries = CType(p_ExcelChart.SeriesCollection(2), Excel.Series)
                 SecondSeries = CType(p_ExcelChart.SeriesCollection(3), Excel.Series)
                 LowerSeries = CType(p_ExcelChart.SeriesCollection(4), Excel.Series)
+
+                ReDim TornadoBarRangeTypes(numberOfBars - 1)
+                For i = 0 To numberOfBars - 1
+                    If theMinValueArray(i) < 0 And theMaxValueArray(i) < 0 Then
+                        TornadoBarRangeTypes(i) = TornadoBarRangeType.TornadoBarRangeNegative
+                    ElseIf theMinValueArray(i) <= 0 And theMaxValueArray(i) >= 0 Then
+                        TornadoBarRangeTypes(i) = TornadoBarRangeType.TornadoBarRangeCrossesZero
+                    Else
+                        TornadoBarRangeTypes(i) = TornadoBarRangeType.TornadoBarRangePositive
+                    End If
+                Next i
 
                 For i = 1 To LeftMostBarNumber
                     nLeft1 = p_Curves.Item(p_SeriesNumber).TornadoDataLeft(i - 1) - XGraphMin
@@ -393,8 +404,8 @@ Module Risk_5_GraphTornado
             integerBarCount = integerBarCount + TornadoBarRangeTypes(i)
         Next i
 
-        ' The bar count used from here on is the first curve's point count.
-        integerBarCount = NumberOfPoints
+        ' The bar count used from here on is the first curve's point count times the curve count.
+        integerBarCount = NumberOfPoints * NumberOfSeries
 
         theTornadoInfo = New PXGTornadoInfo
         theTornadoInfo.Initialize(integerBarCount)
@@ -506,10 +517,14 @@ Module Risk_5_GraphTornado
 
         End If
 
+        On Error Resume Next
+
         'Make leader lines invisible.
         UpperSeries.LeaderLines.Format.Line.Visible = Microsoft.Office.Core.MsoTriState.msoFalse
         SecondSeries.LeaderLines.Format.Line.Visible = Microsoft.Office.Core.MsoTriState.msoFalse
         LowerSeries.LeaderLines.Format.Line.Visible = Microsoft.Office.Core.MsoTriState.msoFalse
+
+        On Error GoTo 0
 
         ' p_TornadoInfo is ByRef, so the caller receives this new info object.
         p_TornadoInfo = theTornadoInfo
@@ -678,7 +693,7 @@ Module Risk_5_GraphTornado
         p_TornadoInfo.ForegroundlLabelColor = ForegroundColor
         p_TornadoInfo.NicelLabelColor = BestColor
         On Error Resume Next
-        For nBarNumber = 1 To 3
+        For nBarNumber = 2 To 4
             With CType(CType(p_ExcelChart.SeriesCollection(nBarNumber), Excel.Series).DataLabels(Type.Missing), Excel.DataLabels).Font
                 .Size = 7
                 .Strikethrough = CObj(False)
@@ -695,9 +710,9 @@ Module Risk_5_GraphTornado
         On Error GoTo 0
 
         ' Only series 3 and 4, the visible segments, get the curve fill, and it is taken from the
-        ' first curve.
+        ' selected curve.
         For nBarNumber = 3 To 4
-            SetSeriesToFillOrTheme(CType(p_ExcelChart.SeriesCollection(nBarNumber), Excel.Series), Galvator.DT.Graphing.GraphType.TornadoGraph, 1, p_Curves.Item(0).Color, p_Curves.Item(0).FillStyle, p_Curves.Item(0).HatchStyle, 1)
+            SetSeriesToFillOrTheme(CType(p_ExcelChart.SeriesCollection(nBarNumber), Excel.Series), Galvator.DT.Graphing.GraphType.TornadoGraph, 1, p_Curves.Item(p_SeriesNumber).Color, p_Curves.Item(p_SeriesNumber).FillStyle, p_Curves.Item(p_SeriesNumber).HatchStyle, 1)
         Next nBarNumber
 
         Dim XAxis As Excel.Axis
