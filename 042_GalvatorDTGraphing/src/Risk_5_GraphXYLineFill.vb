@@ -195,7 +195,7 @@ Friend Module Risk_5_GraphXYLineFill
             For MyRow As Integer = 0 To UBound(y_XYZFillFmla, 1) - 1
                 Galvator.DT.XLUtil.XLRange.SetFormulaX( _
                    MainModule.g_Context, _
-                   tsYColCell_Fill.Cells(MyRow, 1), _
+                   tsYColCell_Fill.Cells(MyRow + 1, 1), _
                    y_XYZFillFmla(MyRow, 0))
             Next
 
@@ -269,7 +269,7 @@ Friend Module Risk_5_GraphXYLineFill
 
         Next iThisRow
         x_XYZLine(iNumberOfPoints - 1 + 3, 0) = _
-            tsXColCell.Offset(iThisRow - 1, 0)
+            tsXColCell.Offset(iThisRow - 1, 0).Value
 
         Dim start_val_Line As String = "=" & 1.0E-200
         y_XYZLineFmla(iNumberOfPoints - 1 + 3, 0) = start_val_Line
@@ -282,7 +282,7 @@ Friend Module Risk_5_GraphXYLineFill
         For MyRow As Integer = 0 To UBound(y_XYZLineFmla, 1)
             Galvator.DT.XLUtil.XLRange.SetFormulaX( _
                 MainModule.g_Context, _
-                tsYColCell_Line.Cells(MyRow, 1), _
+                tsYColCell_Line.Cells(MyRow + 1, 1), _
                 y_XYZLineFmla(MyRow, 0))
         Next
 
