@@ -376,9 +376,9 @@ Module Risk_5_Utilities
             End If
             ' With no main text, the title is the description alone, with no leading line
             ' feed.
-            If LenMain > 0 Then
+            If DescriptionExists And LenMain > 0 Then
                 strMain = $"{strMain}{vbLf}{p_PXGTitle.DescriptionText}"
-            Else
+            ElseIf LenMain = 0 Then
                 strMain = p_PXGTitle.DescriptionText
 
             End If
@@ -416,7 +416,7 @@ Module Risk_5_Utilities
                 ' Set characteristics of the description text. Description text is partly in main title and partly
                 '  in axis titles. make description the same of all.
                 If DescriptionExists = True Then
-                    If LenMain < 0 Then LenMain = -1
+                    If LenMain <= 0 Then LenMain = -1
                     With .Characters(LenMain + 2, lenDesc)
                         .Font.Bold = p_PXGTitle.DescriptionFont.Bold
                         .Font.Italic = p_PXGTitle.DescriptionFont.Italic
@@ -477,7 +477,7 @@ Module Risk_5_Utilities
                             .MaximumScale = p_Graph.XAxis.Max
                         End If
                         .MinorUnitIsAuto = True 'No minor tickmarks for category axis
-                        If p_Graph.XAxis.LogScale = False Then
+                        If p_Graph.XAxis.LogScale = False And p_Graph.XAxis.Min < p_Graph.XAxis.Max Then
                             ' The major unit spreads NumberOfTicks marks over the range, so
                             ' NumberOfTicks must be at least 2. For example, 0..100 with 6
                             ' ticks gives a unit of 20.
@@ -705,7 +705,7 @@ Module Risk_5_Utilities
                     .MaximumScale = p_Graph.XAxis.Max
                 End If
                 .MinorUnitIsAuto = True 'No minor tickmarks for category axis
-                If p_Graph.XAxis.LogScale = False Then
+                If p_Graph.XAxis.LogScale = False And p_Graph.XAxis.Min < p_Graph.XAxis.Max Then
                     .MajorUnit = (p_Graph.XAxis.Max - p_Graph.XAxis.Min) / (p_Graph.XAxis.NumberOfTicks - 1)
                 Else
                     .MajorUnitIsAuto = True ' Tick mark marking is automatic
@@ -2306,8 +2306,8 @@ Module Risk_5_Utilities
             ' p_Colors holds COM RGB integers and must have at least p_NumberOfColors entries.
             Using shadeBrush As SolidBrush = New SolidBrush(Core.ColorUtil.COMRGBIntegerToColor(p_Colors(k - 1), False))
                 Using bgPen As Pen = New Pen(backgroundColor, 4)
-                    p_Graphics.FillRectangle(shadeBrush, 1, Y + 1, width - 1, Y + height - 1)
-                    p_Graphics.DrawRectangle(bgPen, 0, Y, width, Y + height)
+                    p_Graphics.FillRectangle(shadeBrush, 1, Y + 1, width - 1, height - 1)
+                    p_Graphics.DrawRectangle(bgPen, 0, Y, width, height)
                 End Using
             End Using
         Next k
