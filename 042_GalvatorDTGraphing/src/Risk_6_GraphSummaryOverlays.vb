@@ -51,7 +51,7 @@ Sub SummaryXYLine(p_ExcelChart As Microsoft.Office.Interop.Excel.Chart, _
     AddYcell = AddYcell.Offset(1)
 
     For LCV = 0 To p_Curves(p_SeriesNumber).NumberOfPoints - 1
-        On Error Resume Next
+        On Error GoTo 0
         ' X values are shifted by (1 - p_GraphMin) so that the graph minimum lands on 1. For
         ' example, with p_GraphMin = -5, an X of -5 is written as 1 and an X of 0 as 6.
         Xcell.Offset(LCV).Value = _
