@@ -241,11 +241,11 @@ Module Risk_6_SummaryTimeSeries
 
             For x = 1 To (ExtraRowsPerSimulation - 1)
                 ' Recomputed for each segment from the written X cells; lXOffset cancels in
-                ' the difference. Offsets x and x - 1 carry no y term, so every simulation
-                ' uses the first simulation's segment widths. CInt rounds halves to even. With
+                ' the difference. Offsets x and x - 1 are shifted by this simulation's block,
+                ' so each simulation uses its own segment widths. CInt rounds halves to even. With
                 ' lDeltaX 0.5, a width of 25 gives CInt(50.5) = 50 rows, but 25.5 gives
                 ' CInt(51.5) = 52.
-                l_NaturalMultiple = CInt((CDbl(velpRange.Offset(x, 0).Value) - CDbl(velpRange.Offset(x - 1, 0).Value)) / lDeltaX + 0.5)
+                l_NaturalMultiple = CInt((CDbl(velpRange.Offset(x + ((y - 1) * ExtraRowsPerSimulation), 0).Value) - CDbl(velpRange.Offset(x - 1 + ((y - 1) * ExtraRowsPerSimulation), 0).Value)) / lDeltaX + 0.5)
                 CurveXCellAddress = velpRange.Offset(x - 1 + ((y - 1) * ExtraRowsPerSimulation), 0).Address(RowAbsolute:=True, ColumnAbsolute:=True, ReferenceStyle:=EXC.XlReferenceStyle.xlA1)
                 CurveYCellAddress = velpRange2.Offset(x - 1 + ((y - 1) * ExtraRowsPerSimulation), 0).Address(RowAbsolute:=True, ColumnAbsolute:=True, ReferenceStyle:=EXC.XlReferenceStyle.xlA1)
                 CurveYCellAddress1 = velpRange2.Offset(x + ((y - 1) * ExtraRowsPerSimulation), 0).Address(RowAbsolute:=True, ColumnAbsolute:=True, ReferenceStyle:=EXC.XlReferenceStyle.xlA1)
@@ -258,7 +258,7 @@ Module Risk_6_SummaryTimeSeries
                 CurveYMinusTwoCellAddress = velpRange2L.Offset(x - 1 + ((y - 1) * ExtraRowsPerSimulation), 0).Address(RowAbsolute:=True, ColumnAbsolute:=True, ReferenceStyle:=EXC.XlReferenceStyle.xlA1)
                 CurveYMinusTwoCellAddress1 = velpRange2L.Offset(x + ((y - 1) * ExtraRowsPerSimulation), 0).Address(RowAbsolute:=True, ColumnAbsolute:=True, ReferenceStyle:=EXC.XlReferenceStyle.xlA1)
 
-                DeltaXPerGraphX = p_Curves.Item(p_SeriesNumber).SummaryX(x) - p_Curves.Item(p_SeriesNumber).SummaryX(x - 1)
+                DeltaXPerGraphX = p_Curves.Item(p_SeriesNumber).SummaryX(x + ((y - 1) * ExtraRowsPerSimulation)) - p_Curves.Item(p_SeriesNumber).SummaryX(x - 1 + ((y - 1) * ExtraRowsPerSimulation))
                 If p_IsLogYScale = False Then
                     For w = 1 To l_NaturalMultiple
                         ' Set up the curve points
@@ -419,7 +419,7 @@ Module Risk_6_SummaryTimeSeries
             AddSeries5(0, velpRangeP, velpRangePX, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
             p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Name = p_Curves.Item(p_SeriesNumber).SummaryName
 
-            p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Border.LineStyle = EXC.XlBorderWeight.xlThick
+            p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Border.Weight = EXC.XlBorderWeight.xlThick
 
             p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Border.LineStyle = EXC.XlLineStyle.xlContinuous
 
