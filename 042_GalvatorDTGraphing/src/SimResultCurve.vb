@@ -361,6 +361,10 @@ Public Class SimResultCurve
 				Throw New ArgumentOutOfRangeException(interp.ToString())
 		End Select
 
+		If (drawing Is Nothing) Then
+			Return Nothing
+		End If
+
 		' Determine a range for the axis:
 		If ((p_RangeLogScale) And (interp = HistogramInterpolationMethod.None)) Then
 			' If applicable, use the lowest positive domain value as a minimum
