@@ -247,8 +247,8 @@ Public Class SimResultDataSource
             ' The level must be strictly between 0 and 1. Both 0 and 1 are rejected.
             If p_ConfLevel <= 0 Or p_ConfLevel >= 1 Then Throw New ArgumentOutOfRangeException("ConfLevel")
             Dim numValues As Integer = Me.NumSamples(SampleDataQueryType.Valid)
-            ' The Student t parameter is the valid sample count.
-            Dim studentT As New Distribution("RiskStudent(" & numValues & ")")
+            ' The Student t parameter is the valid sample count minus one, and at least 1.
+            Dim studentT As New Distribution("RiskStudent(" & Math.Max(1, numValues - 1) & ")")
             ' The lower-tail quantile at (1 - level) / 2 is negative, so negating it gives a
             ' positive half-width. For example, level 0.95 uses p = 0.025; with 100 values and a
             ' standard deviation of 10, t is about 1.98, giving a half-width of about 1.98 * 10 /
