@@ -391,7 +391,7 @@ Public Class StandardLegend
         Next
 
         'total up the space between items
-        height += (m_Items.Count - 1) * m_SeparatorSize
+        height += Math.Max(0, m_Items.Count - 1) * m_SeparatorSize
 
         ' Example: three items 20 pixels high without statistics give 3 × 20 + 2 × 10 = 80
         ' pixels.
