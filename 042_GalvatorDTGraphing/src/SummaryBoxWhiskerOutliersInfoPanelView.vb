@@ -221,8 +221,9 @@ Public Class SummaryBoxWhiskerOutliersInfoPanelView
 #End Region
 
     Public Overloads Overrides Function AssociatedCurve(p_ColIndex As Integer) As GraphCurve
-        ' Only column 0 maps to the source curve; any other index returns Nothing.
-        If p_ColIndex < 0 Or p_ColIndex > 0 Then Return Nothing
+        ' Every column maps to the source curve; an index outside the columns returns Nothing.
+        If m_SourceCurve Is Nothing Then Return Nothing
+        If p_ColIndex < 0 OrElse p_ColIndex >= m_SourceCurve.SummaryDataSource.NumSimulations * m_SourceCurve.SummaryDataSource.NumOutputs Then Return Nothing
 
         Return m_SourceCurve
     End Function
