@@ -232,8 +232,8 @@ Public Class SummaryBoxWhiskerStatsInfoPanelView
                 ' The spread from minimum to maximum is passed to every statistic below.
                 Dim range As Double = stats.Maximum - stats.Minimum
 
-                ' Student t distribution, with the number of values used as its parameter.
-                Dim dist As New Core.Distribution("RiskStudent(" & dadd.NumValuesUsedForStatistics & ")")
+                ' Student t distribution, with one fewer than the number of values used (at least 1) as its parameter.
+                Dim dist As New Core.Distribution("RiskStudent(" & Math.Max(1, dadd.NumValuesUsedForStatistics - 1) & ")")
                 ' This is the half-width of the mean's confidence interval. The t quantile at
                 ' (1 − level) / 2 is negative, so it is negated and then scaled by the
                 ' standard error. Example: level 0.9 uses the 0.05 quantile; with a standard
@@ -430,8 +430,8 @@ Public Class SummaryBoxWhiskerStatsInfoPanelView
 #End Region
 
     Public Overloads Overrides Function AssociatedCurve(p_ColIndex As Integer) As GraphCurve
-        ' Only column 0 maps to the source curve; any other index returns Nothing.
-        If p_ColIndex < 0 Or p_ColIndex > 0 Then Return Nothing
+        ' Every column maps to the source curve; an index outside the columns returns Nothing.
+        If p_ColIndex < 0 Or p_ColIndex >= m_NumColumns Then Return Nothing
         Return m_SourceCurve
     End Function
 
