@@ -47,11 +47,13 @@ Friend Class SummaryDomainAxis
                 m_TickLabelingIncrement = gr.ReadInt32()
             End If
         End If
-        ' From version 1013 on, month and year are stored separately and the legacy value read
-        ' above is ignored.
+        ' From version 1013 on, month and year are stored separately (for manual labeling only)
+        ' and the legacy value read above is ignored.
         If gr.Version >= 1013 Then
-            m_TickLabelStartingMonth = gr.ReadByte()
-            m_TickLabelStartingYear = gr.ReadInt32()
+            If Not m_TickLabelingIsAutomatic Then
+                m_TickLabelStartingMonth = gr.ReadByte()
+                m_TickLabelStartingYear = gr.ReadInt32()
+            End If
         Else
             If m_TickLabelingUnitType = SummaryTickLabelUnit.Month Then
                 ' In older streams with a monthly unit, the legacy value was the month. Year 0
