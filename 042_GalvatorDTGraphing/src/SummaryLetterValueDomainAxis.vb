@@ -50,9 +50,11 @@ Friend Class SummaryLetterValueDomainAxis
             ' From version 1013 the start month and year are separate fields. For older files the
             ' single start value is mapped by unit, and a month start leaves the year at 0.
             If gr.Version >= 1013 Then
-                m_TickLabelStartingMonth = gr.ReadByte()
-                m_TickLabelStartingYear = gr.ReadInt32()
-            Else
+                If Not m_TickLabelingIsAutomatic Then
+                    m_TickLabelStartingMonth = gr.ReadByte()
+                    m_TickLabelStartingYear = gr.ReadInt32()
+                End If
+            ElseIf Not m_TickLabelingIsAutomatic Then
                 If m_TickLabelingUnitType = SummaryTickLabelUnit.Month Then
                     m_TickLabelStartingMonth = CByte(iTempVariable)
                     m_TickLabelStartingYear = 0
@@ -255,13 +257,13 @@ Friend Class SummaryLetterValueDomainAxis
                     Case SummaryTickLabelUnit.Month
                         For iOutputNumber = 0 To theDataSource.NumOutputs - 1
                             ' The month number keeps growing past 12, and the year suffix adds
-                            ' thisMonth \ 12. With start 1 and increment 3, the months are 1, 4,
+                            ' (thisMonth - 1) \ 12. With start 1 and increment 3, the months are 1, 4,
                             ' 7, 10, 13 with year offsets 0, 0, 0, 0, 1.
                             thisMonth = m_TickLabelStartingMonth + iOutputNumber * m_TickLabelingIncrement
                             p_TickLabels(iCurrentTickIndex) = DateSuppoort.MonthString(Graph, thisMonth)
                             ' A starting year of 0 means month labels carry no year.
                             If m_TickLabelStartingYear <> 0 Then
-                                p_TickLabels(iCurrentTickIndex) = p_TickLabels(iCurrentTickIndex) & " " & (m_TickLabelStartingYear + (thisMonth \ 12))
+                                p_TickLabels(iCurrentTickIndex) = p_TickLabels(iCurrentTickIndex) & " " & (m_TickLabelStartingYear + ((thisMonth - 1) \ 12))
                             End If
                             iCurrentTickIndex += 1
                         Next iOutputNumber
