@@ -38,6 +38,10 @@ Friend Structure SummaryLetterValueLayoutDefinition
             AllLetterRectanglesContainCenterY = AllLetterRectanglesContainCenterY And (CenterY <= thisRectangle.Bottom And CenterY >= thisRectangle.Top)
         Next iShade
 
+        ' Draw center line:
+        Dim CenterPen As Pen = If(AllLetterRectanglesContainCenterY, p_InteriorPen, p_ExteriorPen)
+        g.DrawLine(CenterPen, CenterX - CenterLineWidth \ 2, CenterY, CenterX + CenterLineWidth \ 2, CenterY)
+
         ' Draw label:
         If Not LabelRectangle.IsEmpty Then
             ' The label is drawn only when it lies strictly inside the combined vertical
