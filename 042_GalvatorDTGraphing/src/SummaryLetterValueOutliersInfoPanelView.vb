@@ -280,8 +280,8 @@ Public Class SummaryLetterValueOutliersInfoPanelView
     ''' <returns>The letter value curve for which values must be displayed</returns>
     Public Overrides Function AssociatedCurve(ByVal p_ColIndex As Integer) As GraphCurve
 
-        ' Only column 0 maps to the source curve; every other index returns Nothing.
-        If p_ColIndex < 0 Or p_ColIndex > 0 Then
+        ' Every column maps to the source curve; a negative index returns Nothing.
+        If p_ColIndex < 0 Then
             Return Nothing
         Else
             ' Possible null value - when no curves are visible
