@@ -207,8 +207,8 @@ Public Class SummaryLetterValueStatsInfoPanelView
                 Dim range As Double = (letterStats.Maximum - letterStats.Minimum)
 
                 ' The t distribution is rebuilt for each column, with
-                ' NumValuesUsedForStatistics in its definition string.
-                Dim tDist As New Core.Distribution("RiskStudent(" & CStr(letterStats.NumValuesUsedForStatistics) & ")")
+                ' NumValuesUsedForStatistics - 1 degrees of freedom (at least 1) in its definition string.
+                Dim tDist As New Core.Distribution("RiskStudent(" & CStr(Math.Max(1, letterStats.NumValuesUsedForStatistics - 1)) & ")")
                 ' Half-width of the mean's confidence interval: minus the lower (1 - level) /
                 ' 2 quantile, times the standard deviation, over the square root of the count.
                 ' With level 0.9 the quantile is taken at 0.05. With 100 values and a standard
@@ -287,8 +287,8 @@ Public Class SummaryLetterValueStatsInfoPanelView
     End Property
 
     Public Overrides Function AssociatedCurve(ByVal p_ColIndex As Integer) As GraphCurve
-        ' Only column index 0 returns the curve.
-        If (p_ColIndex < 0) Or (p_ColIndex > 0) Then
+        ' Every column belongs to the one source curve.
+        If (p_ColIndex < 0) Or (p_ColIndex >= m_NumColumns) Then
             Return Nothing
         Else
             Return m_SourceCurve
