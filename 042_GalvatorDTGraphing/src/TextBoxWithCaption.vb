@@ -14,6 +14,7 @@ Public Class TextBoxWithCaption
     ' Add any initialization after the InitializeComponent() call.
     m_CaptionFont = lblCaption.Font
     m_CaptionSize = lblCaption.Size
+    UpdateControl()
     SetStyle(ControlStyles.SupportsTransparentBackColor, True)
     ' The designer makes tlpMain White; it is switched to Transparent here so the parent shows
     ' behind the caption and text box.
@@ -31,7 +32,7 @@ Public Class TextBoxWithCaption
 
 #Region "Properties"
 
-  <System.ComponentModel.DesignerSerializationVisibilityAttribute(System.ComponentModel.DesignerSerializationVisibility.Content), _
+  <System.ComponentModel.DesignerSerializationVisibilityAttribute(System.ComponentModel.DesignerSerializationVisibility.Visible), _
   System.ComponentModel.Description("A caption text."), _
   System.ComponentModel.Browsable(True)> _
   Public Property CaptionText() As String
