@@ -258,7 +258,7 @@ Friend Class TornadoDrawing : Inherits GraphDrawing
 	Private Sub DrawNullTornadoBar(ByVal g As System.Drawing.Graphics, ByVal p_Curve As GraphCurve, ByVal p_Index As Integer)
 		' draws a radial dot
 		With m_DataRects(p_Index)
-			Dim DataBarPosition As PointD = Nothing : DataBarPosition.Y = CInt(0.5 * (.Top + .Bottom))
+			Dim DataBarPosition As PointD = Nothing : DataBarPosition.Y = 0.5 * (.Top + .Bottom)
 			DataBarPosition.X = 0.0R
 			Dim LayoutBarPosition As Point = p_Curve.Graph.PlotArea.Transform_DataToLayout(DataBarPosition, False)
 
