@@ -279,7 +279,12 @@ Public Class TornadoMultiGraph
         ' When there is only one DS curve, the position map for the DS
         '   curve is the same as the Barnames list.
 
-        Dim theDataSource As TornadoDataSource = CType(Curves.Item(0), TornadoMultiCurve).TornadoDataSource
+        Dim dsCurveIndex As Integer = 0
+        While dsCurveIndex < Curves.Count - 1 AndAlso Curves.Item(dsCurveIndex).DataSource Is Nothing
+            dsCurveIndex += 1
+        End While
+
+        Dim theDataSource As TornadoDataSource = CType(Curves.Item(dsCurveIndex), TornadoMultiCurve).TornadoDataSource
         If theDataSource Is Nothing Then Return
 
         Dim numBars As Integer = theDataSource.NumBars
@@ -298,6 +303,11 @@ Public Class TornadoMultiGraph
             End If
         Next iBar
 
+        ' Curves before the sourced one get an empty array, so list indexes stay aligned with
+        ' curve indexes.
+        For iCurve As Integer = 0 To dsCurveIndex - 1
+            m_PositionMap.Add(New Integer() {})
+        Next iCurve
         m_PositionMap.Add(dsCurveMap)
     End Sub
     Private Sub ConstructPositionMap_MultipleCurves()
