@@ -193,8 +193,8 @@ Friend NotInheritable Class XYDrawing
             'go clockwise around the clipping path
             'the last data point goes off to the edge of the picture:
             m_DrawingPoints(count).X = lr.Right + 25
-            ' This reads index count - 1, so this branch needs at least one data point.
-            m_DrawingPoints(count).Y = m_DrawingPoints(count - 1).Y
+            ' This reads index count - 1; with no data points the edge point sits at zero.
+            m_DrawingPoints(count).Y = If(count > 0, m_DrawingPoints(count - 1).Y, yAxisLayoutZero)
             m_DrawingPoints(count + 1).X = lr.Right + 25
             ' Both bottom corners sit at the layout position of data value 0 on whichever Y
             ' axis this curve uses, so the fill closes against zero.
