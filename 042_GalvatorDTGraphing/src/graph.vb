@@ -752,7 +752,7 @@ Public MustInherit Class Graph
             If value Is Nothing Then value = ""
             If value <> m_CustomErrorText Then
                 m_CustomErrorText = value
-                AddDirt(DirtyState.Drawing, InfoPanelDirtyState.All)
+                AddDirt(If(value = "", DirtyState.Calculation, DirtyState.Drawing), InfoPanelDirtyState.All)
             End If
         End Set
     End Property
@@ -1180,7 +1180,9 @@ Public MustInherit Class Graph
             If Not m_ControlHostBitmap Is Nothing Then
                 ' Afterwards the layout is pointed back at the host's rectangle so the host
                 ' bitmap and hit testing match the screen.
-                LayoutGraph(Graphics.FromImage(m_ControlHostBitmap), originalLayoutRect, False)
+                Using hostGraphics As Graphics = Graphics.FromImage(m_ControlHostBitmap)
+                    LayoutGraph(hostGraphics, originalLayoutRect, False)
+                End Using
             End If
 
             If Not m_ControlHost Is Nothing Then
@@ -1336,9 +1338,11 @@ Public MustInherit Class Graph
                     tempImage = ConstructBitmap(New Size(p_ImageWidth, p_ImageHeight), p_ThumbnailMode)
                     ' In the combined format the bitmap goes on first, then the metafile.
                     Clipboard.SetImage(tempImage)
+                    tempImage.Dispose()
+                    tempImage = Nothing
                     tempImage = ConstructMetafile(New Size(p_ImageWidth, p_ImageHeight), p_ThumbnailMode)
-                    ' tempImage is reassigned here, and only this metafile is disposed in
-                    ' Finally.
+                    ' The bitmap is disposed above; tempImage now holds the metafile, which is
+                    ' disposed in Finally.
                     MetafileSupport.PutEnhMetafileOnClipboard(IntPtr.Zero, CType(tempImage, Metafile), False)
 
                 Case Else
