@@ -375,7 +375,8 @@ Public Class ScatterStatsInfoPanelView
     Friend Overrides Function DetermineRequiredUpdates(ByVal p_PanelDirt As InfoPanelDirtyState) As InfoPanelRequiredUpdates
 
         ' Every change that touches statistics values only asks for InteriorData. Only a curve
-        ' collection change rebuilds the structure and the row headers.
+        ' collection change or a delimiter visibility change rebuilds the structure and the row
+        ' headers.
         Dim l_RequiredUpdates As InfoPanelRequiredUpdates = InfoPanelRequiredUpdates.None
 
         If (p_PanelDirt And InfoPanelDirtyState.CurveCollectionChange) <> 0 Then
@@ -393,7 +394,7 @@ Public Class ScatterStatsInfoPanelView
         End If
 
         If (p_PanelDirt And InfoPanelDirtyState.DelimiterVisibilityChange) <> 0 Then
-            l_RequiredUpdates = l_RequiredUpdates Or InfoPanelRequiredUpdates.InteriorData
+            l_RequiredUpdates = l_RequiredUpdates Or InfoPanelRequiredUpdates.GridStructure Or InfoPanelRequiredUpdates.ColumnHeaders Or InfoPanelRequiredUpdates.RowHeaders Or InfoPanelRequiredUpdates.InteriorData
         End If
 
         If (p_PanelDirt And InfoPanelDirtyState.InteriorDataChange) <> 0 Then
