@@ -117,12 +117,12 @@ Public Class Test_Evolver_ModelOptimizationResults
                 .IsTrue(mwb.Results.BestValueWithoutPenalties > mwb.Results.OriginalValueWithoutPenalties, "BestValueWithoutPenalties better.")
                 .IsTrue(mwb.Results.BestValueWithPenalties > mwb.Results.OriginalValueWithPenalties, "BestValueWithPenalties better.")
 
-                Dim isAdjustableCellsValueKeptAfterOptimization As Boolean = False
+                Dim isAdjustableCellsValueKeptAfterOptimization As Boolean = True
                 For rowIndex As Integer = 1 To (adjustableCellsArray.Cells.Count)
-                    ' The flag turns True as soon as any single cell still holds its original
-                    ' value. It does not require every cell to match. Shared Equals on boxed
+                    ' The flag stays True only while every cell still holds its original
+                    ' value. A single changed cell turns it False. Shared Equals on boxed
                     ' Doubles compares exactly, with no tolerance.
-                    isAdjustableCellsValueKeptAfterOptimization = isAdjustableCellsValueKeptAfterOptimization Or
+                    isAdjustableCellsValueKeptAfterOptimization = isAdjustableCellsValueKeptAfterOptimization And
                         Equals(originalAdjustableCellValues(rowIndex - 1, 0), Galvator.DT.XLUtil.XLRange.CellToDouble(Galvator.DT.XLUtil.XLRange.Cell(adjustableCellsArray, rowIndex)))
                 Next
                 .EqualBooleans(True, isAdjustableCellsValueKeptAfterOptimization, "Test if original adjustable cell values kept after running an optimization.")
