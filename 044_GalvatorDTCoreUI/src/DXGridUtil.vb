@@ -279,7 +279,7 @@ Public Class DXGridUtil
                 ' path.
                 If Control.ModifierKeys = Keys.Shift Then
                     m_Selection.Clear()
-                    Dim anchorIndex As Integer = m_Anchor
+                    Dim anchorIndex As Integer = If(m_Anchor = Integer.MinValue, m_View.GetVisibleIndex(rowHandle), m_Anchor)
                     Dim currentIndex As Integer = m_View.GetVisibleIndex(rowHandle)
 
                     ' The bounds are swapped so the loop always runs upward. For example,
@@ -311,7 +311,7 @@ Public Class DXGridUtil
                     m_Anchor = m_View.GetVisibleIndex(rowHandle)
                 End If
 
-                If m_View.IsGroupRow(rowHandle) Then
+                If Control.ModifierKeys = Keys.Shift AndAlso m_View.IsGroupRow(rowHandle) Then
                     InvertRowSelection(rowHandle)
                     m_Anchor = m_View.GetVisibleIndex(rowHandle)
                 End If
@@ -747,7 +747,7 @@ Public Class DXGridUtil
             End If
 
             ' Line wrapping of the cells
-            .AppearanceCell.TextOptions.WordWrap = If(p_CellWrap, WordWrap.NoWrap, WordWrap.Wrap)
+            .AppearanceCell.TextOptions.WordWrap = If(p_CellWrap, WordWrap.Wrap, WordWrap.NoWrap)
 
             ' Allows header text options to be set
             .AppearanceHeader.Options.UseTextOptions = True
@@ -765,7 +765,7 @@ Public Class DXGridUtil
             End If
 
             ' Line wrapping of the header
-            .AppearanceHeader.TextOptions.WordWrap = If(p_HeaderWrap, WordWrap.NoWrap, WordWrap.Wrap)
+            .AppearanceHeader.TextOptions.WordWrap = If(p_HeaderWrap, WordWrap.Wrap, WordWrap.NoWrap)
 
 
             If p_IsFixed Then
@@ -801,10 +801,10 @@ Public Class DXGridUtil
             ' positive width is fixed, which also makes ApplyBestFit skip the column.
             If p_Width > 0 Then
                 .OptionsColumn.FixedWidth = True
-                If p_CorrectDPI Then
+                If p_CorrectDPI AndAlso .View IsNot Nothing Then
                     ' For example, 100 at a ScaleFactor.Width of 1.5 gives 150 pixels. This
-                    ' reads the grid through .View, so the column must already belong to a
-                    ' view.
+                    ' reads the grid through .View; a column without a view keeps the
+                    ' unscaled width.
                     .Width = CInt(.View.GridControl.ScaleFactor.Width * p_Width)
                 Else
                     .Width = p_Width
@@ -1466,7 +1466,7 @@ Public Class DXGridUtil
             ' sorting by key gives screen order row by row. For example, row 2, column 7 gives
             ' 300007, which sorts after row 1, column 50 at 200050. This ordering holds only
             ' while visible column indices stay below 100000.
-            Dim index As Integer = (p_GridView.GetVisibleIndex(gc.RowHandle) + 1) * 100000 + gc.Column.VisibleIndex ' Use the address as key, not value (i.e. RowHandle + "-" + Col.FieldName), as this is faster
+            Dim index As Long = (CLng(p_GridView.GetVisibleIndex(gc.RowHandle)) + 1) * 100000 + gc.Column.VisibleIndex ' Use the address as key, not value (i.e. RowHandle + "-" + Col.FieldName), as this is faster
             d.Add(index, gc)
         Next
 
