@@ -701,6 +701,9 @@ Public Class DisplayTextManager
       p_DisplayText = Me.DisplayedText
     End If
 
+    ' A what-if absolute-value minimum clears MinimumExcluded for this call only.
+    Dim configuredMinimumExcluded As Boolean = Me.MinimumExcluded
+
     ' This first pass uses the linked-field texts passed in.
     Dim status As Boolean =
              Me.ValidatePassedText(p_DisplayText, p_ValidationName, p_MinimumFieldText, p_MaximumFieldText,
@@ -720,8 +723,8 @@ Public Class DisplayTextManager
             Dim previousMaximumExcluded As Boolean = Me.MaximumExcluded
             Dim previousMinimumNumericValue As Double = Me.MinimumNumericValue
             Dim previousMaximumNumericValue As Double = Me.MaximumNumericValue
-            Me.MinimumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.LessExcludingBounds) OrElse Me.MinimumExcluded
-            Me.MaximumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.GreaterExcludingBounds) OrElse Me.MaximumExcluded
+            Me.MinimumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.GreaterExcludingBounds) OrElse Me.MinimumExcluded
+            Me.MaximumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.LessExcludingBounds) OrElse Me.MaximumExcluded
             Me.MinimumNumericValue = If(p_ComparisonCriteria = TextManagerComparisonCriteria.Greater Or p_ComparisonCriteria = TextManagerComparisonCriteria.GreaterExcludingBounds, doubleToCompare, Me.MinimumNumericValue)
             Me.MaximumNumericValue = If(p_ComparisonCriteria = TextManagerComparisonCriteria.Less Or p_ComparisonCriteria = TextManagerComparisonCriteria.LessExcludingBounds, doubleToCompare, Me.MaximumNumericValue)
             status = Me.ValidatePassedText(p_DisplayText, p_ValidationName, Nothing, Nothing, p_ErrorMessage)
@@ -738,8 +741,8 @@ Public Class DisplayTextManager
             Dim previousMaximumExcluded As Boolean = Me.MaximumExcluded
             Dim previousMinimumDateValue As Date? = Me.MinimumDate
             Dim previousMaximumDateValue As Date? = Me.MaximumDate
-            Me.MinimumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.LessExcludingBounds) OrElse Me.MinimumExcluded
-            Me.MaximumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.GreaterExcludingBounds) OrElse Me.MaximumExcluded
+            Me.MinimumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.GreaterExcludingBounds) OrElse Me.MinimumExcluded
+            Me.MaximumExcluded = (p_ComparisonCriteria = TextManagerComparisonCriteria.LessExcludingBounds) OrElse Me.MaximumExcluded
             Me.MinimumDate = If(p_ComparisonCriteria = TextManagerComparisonCriteria.Greater Or p_ComparisonCriteria = TextManagerComparisonCriteria.GreaterExcludingBounds, dateToCompare, Me.MinimumDate)
             Me.MaximumDate = If(p_ComparisonCriteria = TextManagerComparisonCriteria.Less Or p_ComparisonCriteria = TextManagerComparisonCriteria.LessExcludingBounds, dateToCompare, Me.MaximumDate)
             status = Me.ValidatePassedText(p_DisplayText, p_ValidationName, Nothing, Nothing, p_ErrorMessage)
@@ -752,6 +755,7 @@ Public Class DisplayTextManager
       End Select
     End If
 
+    Me.MinimumExcluded = configuredMinimumExcluded
     Return status
   End Function
 
@@ -987,8 +991,9 @@ Public Class DisplayTextManager
                   minimumExists = True
                   minNumericValue = Me.MinimumField.ReadDoubleFromControl
                 End If
-                Me.MinimumField.SkipMagnitudeComparisons = False
               Catch
+              Finally
+                Me.MinimumField.SkipMagnitudeComparisons = False
               End Try
             Else
               minNumericValue = Me.MinimumField.DisplayTextToDouble(p_MinimumFieldText)
@@ -1034,8 +1039,9 @@ Public Class DisplayTextManager
                   maximumExists = True
                   maxNumericValue = Me.MaximumField.ReadDoubleFromControl
                 End If
-                Me.MaximumField.SkipMagnitudeComparisons = False
               Catch
+              Finally
+                Me.MaximumField.SkipMagnitudeComparisons = False
               End Try
             Else
               maxNumericValue = Me.MaximumField.DisplayTextToDouble(p_MaximumFieldText)
@@ -1066,10 +1072,10 @@ Public Class DisplayTextManager
         ' One more special case to handle - if a range of possible values is entered
         ' in Evolver as an integer with a column of potential values, and that has been rounded to the nearest thousand.
         If Me.AbsoluteValueSelectedInWhatIf AndAlso Not p_MinimumFieldText Is Nothing Then
-          ' CDbl throws for text that is not a number, and it bypasses the percent handling of
-          ' DisplayTextToDouble. The value replaces any minimum found above, and MinimumExcluded
-          ' is written to the property itself, not to a local.
-          minNumericValue = CDbl(p_MinimumFieldText)
+          ' Text that is not a number leaves no minimum, and the parse bypasses the percent handling
+          ' of DisplayTextToDouble. The value replaces any minimum found above, and MinimumExcluded
+          ' is cleared until Validate restores it at its end.
+          If Not Double.TryParse(p_MinimumFieldText, NumberStyles.Any, CultureInfo.CurrentCulture, minNumericValue) Then minNumericValue = Double.NaN
           minimumExists = Not Double.IsNaN(minNumericValue)
           Me.MinimumExcluded = False
         End If
@@ -1292,8 +1298,9 @@ Public Class DisplayTextManager
                 minimumExists = True
                 minimumDateValue = Me.MinimumField.ReadDateFromControl
               End If
-              Me.MinimumField.SkipMagnitudeComparisons = False
             Catch
+            Finally
+              Me.MinimumField.SkipMagnitudeComparisons = False
             End Try
           Else
             minimumDateValue = Me.MinimumField.DisplayTextToDate(p_MinimumFieldText)
@@ -1338,22 +1345,23 @@ Public Class DisplayTextManager
                 maximumExists = True
                 maximumDateValue = Me.MaximumField.ReadDateFromControl
               End If
-              Me.MaximumField.SkipMagnitudeComparisons = False
             Catch
+            Finally
+              Me.MaximumField.SkipMagnitudeComparisons = False
             End Try
           Else
             maximumDateValue = Me.MaximumField.DisplayTextToDate(p_MaximumFieldText)
             maximumExists = maximumDateValue.HasValue
           End If
 
-          ' Maximum side: the entry is rejected when this date is on or after
-          ' SmallerOfDisallowedDatePair and the maximum field's date is on or before
+          ' Maximum side: the entry is rejected when this date is on or before
+          ' SmallerOfDisallowedDatePair and the maximum field's date is on or after
           ' GreaterOfDisallowedDatePair.
           If maximumExists AndAlso
              Me.SmallerOfDisallowedDatePair IsNot Nothing AndAlso
              Me.GreaterOfDisallowedDatePair IsNot Nothing AndAlso
-             ((dateValue >= Me.SmallerOfDisallowedDatePair) = True) AndAlso
-             ((maximumDateValue.Value <= Me.GreaterOfDisallowedDatePair) = True) Then
+             ((dateValue <= Me.SmallerOfDisallowedDatePair) = True) AndAlso
+             ((maximumDateValue.Value >= Me.GreaterOfDisallowedDatePair) = True) Then
             If String.IsNullOrEmpty(descriptiveName) OrElse
                  String.IsNullOrEmpty(maximumDescriptiveName) Then
               p_ErrorMessage = resourceServer.ResourceString("InvalidPair_WithoutValidationNames", Me.ValueToDisplayString_Date(dateValue), Me.ValueToDisplayString_Date(maximumDateValue.Value))
@@ -1473,10 +1481,10 @@ Public Class DisplayTextManager
         p_OADateValue = Double.NegativeInfinity
         Return True
       Else
-        If String.IsNullOrEmpty(p_ValidationName) Then
+        If String.IsNullOrEmpty(Me.ResolvedValidationName(p_ValidationName)) Then
           p_ErrorMessage = stringServerForNumerics.ResourceString("CannotBeNegativeInfinity_WithoutValidationName")
         Else
-          p_ErrorMessage = stringServerForNumerics.ResourceString("CannotBeNegativeInfinity_WithValidationName", p_ValidationName)
+          p_ErrorMessage = stringServerForNumerics.ResourceString("CannotBeNegativeInfinity_WithValidationName", Me.ResolvedValidationName(p_ValidationName))
         End If
         p_DateValue = Date.FromOADate(61.0)
         p_OADateValue = Double.NaN
@@ -1488,10 +1496,10 @@ Public Class DisplayTextManager
         p_OADateValue = Double.PositiveInfinity
         Return True
       Else
-        If String.IsNullOrEmpty(p_ValidationName) Then
+        If String.IsNullOrEmpty(Me.ResolvedValidationName(p_ValidationName)) Then
           p_ErrorMessage = stringServerForNumerics.ResourceString("CannotBePositiveInfinity_WithoutValidationName")
         Else
-          p_ErrorMessage = stringServerForNumerics.ResourceString("CannotBePositiveInfinity_WithValidationName", p_ValidationName)
+          p_ErrorMessage = stringServerForNumerics.ResourceString("CannotBePositiveInfinity_WithValidationName", Me.ResolvedValidationName(p_ValidationName))
         End If
         p_DateValue = Date.FromOADate(2958465.0)
         p_OADateValue = Double.NaN
