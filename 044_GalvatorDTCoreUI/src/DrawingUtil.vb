@@ -127,12 +127,13 @@ Public Class DrawingUtil
 	End Function
 
 	Public Shared Function GetTextSize(ByVal p_FontName As String, ByVal p_FontSize As Single, ByVal p_Text As String) As SizeF
-		Dim l_Font As Font = New Font(p_FontName, p_FontSize)
+		Using l_Font As Font = New Font(p_FontName, p_FontSize)
 		' A 1x1 bitmap provides a Graphics object just for measuring. The font size is in points.
 		Using l_Bmp As Bitmap = New Bitmap(1, 1)
 			Using l_Graphics = Drawing.Graphics.FromImage(l_Bmp)
 				Return l_Graphics.MeasureString(p_Text, l_Font)
 			End Using
+		End Using
 		End Using
 	End Function
 
