@@ -192,9 +192,9 @@ Public Class EditTableDialog
 
     Private Sub DXGridViewMain_RowDeleted(sender As Object, e As RowDeletedEventArgs) Handles DXGridViewMain.RowDeleted
         ' The row is taken before removal, because the list shifts afterwards.
-        Dim deletedRow As Double() = Me.m_Data.Item(e.RowHandle)
+        Dim deletedRow As Double() = Me.m_Data.Item(e.ListSourceIndex)
         Me.m_Data.RemoveAt(e.ListSourceIndex)
-        RaiseEvent RowDeleted(Me.m_Data, e.RowHandle, deletedRow)
+        RaiseEvent RowDeleted(Me.m_Data, e.ListSourceIndex, deletedRow)
 
         Me.DXGridViewMain.RefreshData()
     End Sub
