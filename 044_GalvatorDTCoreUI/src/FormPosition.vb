@@ -190,7 +190,7 @@ Public Class FormPosition
 
         ' The bounds are set before maximizing. Restoring the window then returns it to these
         ' bounds.
-        p_Form.SetDesktopBounds(l_final_location.X, l_final_location.Y, l_proposed_size.Width, l_proposed_size.Height)
+        p_Form.SetBounds(l_final_location.X, l_final_location.Y, l_proposed_size.Width, l_proposed_size.Height)
 
         ' Also restores the maximized window state
         ' and tags the Form with its bounds
