@@ -274,8 +274,8 @@ Partial Public Class GalvatorForm
                         xtraTabPage.Text = pageText
                     End If
                 Next
-                'Add any keys specified (ie. shortcuts to switch to tabs)
-                If Not p_RemoveAccKey Then
+                'Add any keys specified (ie. shortcuts to switch to tabs) when no keys are being collected
+                If Not p_RemoveAccKey AndAlso p_ReservedAccKeys Is Nothing Then
                     For Each xtraTabPage As DevExpress.XtraTab.XtraTabPage In tabControl.TabPages
                         Dim pageText As String = GetTextWithAcceleratorKey(xtraTabPage.Text, p_ReservedAccKeys)
                         xtraTabPage.Text = pageText
@@ -310,8 +310,8 @@ Partial Public Class GalvatorForm
             For Each ctrl As Control In p_ParentControl.Controls
                 GetAcceleratorKeys(ctrl, p_ReservedAccKeys, p_RemoveAccKey)
             Next
-            p_ParentControl.ResumeLayout()
         End If
+        p_ParentControl.ResumeLayout()
     End Sub
 
     ''' <summary>
@@ -875,7 +875,11 @@ FormatText:
         ExtractFromAllChildUserControls(Me)
 
         'Export to Clipboard, paste into spreadsheet
-        Clipboard.SetText(Me.m_StringBuilder.ToString())
+        If Me.m_StringBuilder.Length > 0 Then
+            Clipboard.SetText(Me.m_StringBuilder.ToString())
+        Else
+            Clipboard.Clear()
+        End If
 
     End Sub
 
