@@ -152,7 +152,7 @@ Public Class PalImageGrid
             Else
                 ' This reads RowHeadersWidth after the block above has set it, so reordering these
                 ' two blocks changes the header height.
-                .ColumnHeadersHeight = CInt(l_ColumnHeaderHeightScaleFactor * .RowHeadersWidth)
+                .ColumnHeadersHeight = .RowHeadersWidth
             End If
 
             ' Virtual mode
