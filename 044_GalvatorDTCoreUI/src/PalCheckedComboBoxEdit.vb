@@ -80,6 +80,8 @@ Public ReadOnly Property Manager() As DisplayTextManager
     ' list is found there, no limits are hooked up.
     Dim list As DevExpress.XtraEditors.CheckedListBoxControl = TryCast(popupControl.Controls(3).Controls(0), DevExpress.XtraEditors.CheckedListBoxControl)
     If list IsNot Nothing Then
+      RemoveHandler list.ItemChecking, AddressOf listBox_ItemChecking
+      RemoveHandler list.ItemCheck, AddressOf listBox_ItemCheck
       AddHandler list.ItemChecking, AddressOf listBox_ItemChecking
       AddHandler list.ItemCheck, AddressOf listBox_ItemCheck
     End If
