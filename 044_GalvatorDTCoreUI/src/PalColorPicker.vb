@@ -124,7 +124,9 @@ Public Class PalColorPicker
 
                     m_RecursiveControlSetLanguageStringsFunction.Invoke(p_ColorPickDialog)
                     'remove the icons to be consisitent
-                    WinFormUtil.RemoveIconsFromTextEditContextMenu(p_ColorPickDialog, New DevExpress.XtraBars.BarManager() With {.Form = p_ColorPickDialog})
+                    Dim t_BarManager As New DevExpress.XtraBars.BarManager() With {.Form = p_ColorPickDialog}
+                    AddHandler p_ColorPickDialog.FormClosed, Sub(p_Sender As Object, p_Args As FormClosedEventArgs) t_BarManager.Dispose()
+                    WinFormUtil.RemoveIconsFromTextEditContextMenu(p_ColorPickDialog, t_BarManager)
                 End If
             End If
         End If
