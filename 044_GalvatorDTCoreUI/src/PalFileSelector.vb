@@ -189,11 +189,14 @@ Public Class PalFileSelector
             End If
         End With
 
+        l_FileDialog.Dispose()
+
         UpdateControls()
 
     End Sub
 
     Private Sub DXTextFileLocation_EditValueChanged(sender As Object, e As EventArgs) Handles DXTextFileLocation.EditValueChanged
+        m_OmitReplaceFilePrompt = False
         If TextChangedEvent IsNot Nothing Then
             RaiseEvent TextChanged(Me, e)
         End If
