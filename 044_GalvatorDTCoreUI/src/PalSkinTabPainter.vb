@@ -32,7 +32,7 @@ Friend Class PalSkinTabPainter : Inherits SkinTabPainter
 
                     ' Take the full width of the tab panel into account when setting the minimal size (See: https://www.devexpress.com/Support/Center/Question/Details/Q642229) //
                     Dim totalWidth As Integer = CInt(textWidth) + owner.Margin.All
-                    For i As Integer = 0 To .VisiblePagesCount - 1
+                    For i As Integer = 0 To .HeaderInfo.AllPages.Count - 1
                         With .HeaderInfo.AllPages(i)
                             ' Pages with a negative VisibleIndex are not shown and add no
                             ' width.
@@ -64,6 +64,7 @@ Friend Class PalSkinTabPainter : Inherits SkinTabPainter
                         Dim warningImage As DevExpress.Utils.Svg.SvgImage = SVGImages.GetButtonImage(SVGButtonImage.Warning)
                         Dim iconImage As Image = New DevExpress.Utils.Svg.SvgBitmap(warningImage).Render(imgSz, Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)
                         e.Graphics.DrawImage(iconImage, iconBounds)
+                        iconImage.Dispose()
                     End If
                 Next
             End If
