@@ -30,6 +30,7 @@ Public Class PalSplitCheckButton
 #Region "Properties"
 
     Private m_Image As Image
+    Private m_ColoredImage As Image
     Public Property Image As Image
         Get
             Return m_Image
@@ -54,7 +55,10 @@ Public Class PalSplitCheckButton
                     g.DrawImage(m_Image, r)
                 End Using
             End Using
+            Dim previousImage As Image = m_ColoredImage
+            m_ColoredImage = coloredImage
             Me.DDButton.ImageOptions.Image = coloredImage
+            If previousImage IsNot Nothing Then previousImage.Dispose()
         End If
     End Sub
 
@@ -96,6 +100,7 @@ Public Class PalSplitCheckButton
     Private Sub DDButton_Click_1(sender As Object, e As EventArgs) Handles DDButton.Click
         ' Clicking the drop-down part toggles the field and always raises CheckedChanged.
         m_Checked = Not m_Checked
+        UpdateImage()
         RaiseEvent CheckedChanged(Me, e)
     End Sub
 
