@@ -72,16 +72,16 @@ Public Class PalTabControl
                 Dim iconSize As System.Drawing.Size = New System.Drawing.Size(16 * Me.ScaleDPI.ScaleDpi \ 96, 16 * Me.ScaleDPI.ScaleDpi \ 96)
                 Dim iconPadding As System.Windows.Forms.Padding = New System.Windows.Forms.Padding(4 * Me.ScaleDPI.ScaleDpi \ 96)
                 ' The icon sits at the header's right edge, inset by the padding. Its top is the
-                ' padding measured from the control's top.
-                Dim iconRect As Rectangle = New Rectangle(pageInfo.Bounds.X + pageInfo.Bounds.Width - iconSize.Width - iconPadding.Right, iconPadding.Top, iconSize.Width, iconSize.Height)
+                ' padding measured from the header's top.
+                Dim iconRect As Rectangle = New Rectangle(pageInfo.Bounds.X + pageInfo.Bounds.Width - iconSize.Width - iconPadding.Right, pageInfo.Bounds.Y + iconPadding.Top, iconSize.Width, iconSize.Height)
                 If iconRect.Contains(hitInfo.HitPoint.X, hitInfo.HitPoint.Y) Then
                     ToolTipController.DefaultController.ShowHint(tooltipInfo.Text, tooltipInfo.Title, tooltipInfo.ToolTipLocation)
                     ' Returning keeps the hint visible while the pointer stays on the icon.
                     Return
                 End If
-                ToolTipController.DefaultController.HideHint()
             End If
         End If
+        ToolTipController.DefaultController.HideHint()
     End Sub
 
     Private Sub PalTabControl_ControlAdded(ByVal sender As Object, ByVal e As ControlEventArgs) Handles Me.ControlAdded
