@@ -50,6 +50,7 @@ Public Class SVGPreviewDialog
         For Each l_SVG As SVGButtonImage In l_AllSVGImages
             DXComboSVGs.Properties.Items.Add(l_SVG.ToString)
         Next
+        DXComboSVGs.SelectedIndex = 0
 
         UpdateWindow()
 
