@@ -62,6 +62,14 @@ Public Class SimpleLoadingWindow
 
     End Sub
 
+    Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
+        If Me.m_NeedToEnableInterfaceOnClose Then
+            Me.m_NeedToEnableInterfaceOnClose = False
+            Me.Context.AppEnabledState = Me.m_OriginalAppEnabledState
+        End If
+        MyBase.OnFormClosed(e)
+    End Sub
+
     Public Property WindowCaption As String Implements ISimpleLoadingWindow.WindowCaption
         Get
             Return Me.Text
