@@ -75,8 +75,12 @@ Public Class SimpleProgressWindow
             Return DXLabelProgressText.Text
         End Get
         Set(value As String)
-            DXLabelProgressText.Text = value
-            Me.Refresh()
+            If (DXLabelProgressText.InvokeRequired) Then
+                DXLabelProgressText.Invoke(New MethodInvoker(Sub() ProgressText = value))
+            Else
+                DXLabelProgressText.Text = value
+                Me.Refresh()
+            End If
         End Set
     End Property
 
