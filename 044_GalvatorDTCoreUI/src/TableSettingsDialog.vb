@@ -371,7 +371,7 @@ Public Class TableSettingsDialog
 
         ' If the row is one that you need to process
         If Me.m_TableFields(index).Name.EndsWith("Percentile") Then
-            e.Appearance.Font = New Font(e.Appearance.Font, FontStyle.Bold)
+            e.Appearance.Font = e.Cache.GetFont(e.Appearance.Font, FontStyle.Bold)
 
             ' Now do the individual percentile edit checks for changes and Range checking
             Dim l_ErrorText As String = Nothing

@@ -463,6 +463,7 @@ namespace DevExpress.Utils.Drawing
     public class GraphicsCache : IDisposable
     {
         readonly Dictionary<Color, SolidBrush> brushes = new Dictionary<Color, SolidBrush>();
+        readonly Dictionary<(Font, FontStyle), Font> fonts = new Dictionary<(Font, FontStyle), Font>();
         public GraphicsCache(Graphics g) { Graphics = g; }
         public GraphicsCache(PaintEventArgs e) { Graphics = e.Graphics; PaintArgs = e; }
         public GraphicsCache(DXPaintEventArgs e) { Graphics = e.Graphics; }
@@ -470,6 +471,8 @@ namespace DevExpress.Utils.Drawing
         public PaintEventArgs PaintArgs { get; }
         public Brush GetSolidBrush(Color c) { if (!brushes.TryGetValue(c, out var b)) brushes[c] = b = new SolidBrush(c); return b; }
         public Pen GetPen(Color c) { return new Pen(c); }
+        /// <summary>The font in another style, kept until the cache is disposed.</summary>
+        public Font GetFont(Font f, FontStyle style) { if (!fonts.TryGetValue((f, style), out var r)) fonts[(f, style)] = r = new Font(f, style); return r; }
         public Brush GetGradientBrush(Rectangle r, Color c1, Color c2, System.Drawing.Drawing2D.LinearGradientMode mode) => new System.Drawing.Drawing2D.LinearGradientBrush(r.Width > 0 && r.Height > 0 ? r : new Rectangle(r.X, r.Y, 1, 1), c1, c2, mode);
         public Pen GetPen(Color c, int width) { return new Pen(c, width); }
         public void FillRectangle(Brush b, Rectangle r) { Graphics.FillRectangle(b, r); }
@@ -502,7 +505,7 @@ namespace DevExpress.Utils.Drawing
         public void DrawString(string s, Font f, Color c, Rectangle r, StringFormat sf) { Graphics.DrawString(s, f, GetSolidBrush(c), r, sf); }
         public void DrawImage(Image img, Rectangle r) { Graphics.DrawImage(img, r); }
         public SizeF CalcTextSize(string s, Font f, StringFormat sf, int maxWidth) { return Graphics.MeasureString(s, f, maxWidth, sf); }
-        public void Dispose() { foreach (var b in brushes.Values) b.Dispose(); brushes.Clear(); }
+        public void Dispose() { foreach (var b in brushes.Values) b.Dispose(); brushes.Clear(); foreach (var f in fonts.Values) f.Dispose(); fonts.Clear(); }
     }
     public class DXPaintEventArgs : EventArgs
     {
