@@ -22,14 +22,22 @@ Public Class WebPaneControl
    End Sub
 
    Private m_Browser As Microsoft.Web.WebView2.WinForms.WebView2
+   Private m_BrowserInit As System.Threading.Tasks.Task
+
+   Private Async Function InitBrowserAsync() As System.Threading.Tasks.Task
+       Dim webViewEnvironment = Await Microsoft.Web.WebView2.Core.CoreWebView2Environment.CreateAsync(Nothing, System.IO.Path.GetTempPath(), Nothing)
+       Await m_Browser.EnsureCoreWebView2Async(webViewEnvironment)
+   End Function
 
    ''' <summary>
    ''' Callers get control back before navigation finishes.
    ''' </summary>
    Public Async Sub Navigate(ByVal p_URI As String)
-       ' Each call creates a browser environment whose user data folder is the temp folder.
-       Dim webViewEnvironment = Await Microsoft.Web.WebView2.Core.CoreWebView2Environment.CreateAsync(Nothing, System.IO.Path.GetTempPath(), Nothing)
-       Await m_Browser.EnsureCoreWebView2Async(webViewEnvironment)
+       ' The first call creates a browser environment whose user data folder is the temp folder.
+       If m_BrowserInit Is Nothing Then
+           m_BrowserInit = InitBrowserAsync()
+       End If
+       Await m_BrowserInit
        m_Browser.CoreWebView2.Navigate(p_URI)
    End Sub
 
