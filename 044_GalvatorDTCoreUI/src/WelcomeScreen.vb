@@ -221,7 +221,7 @@ Public Class WelcomeScreen
                         Dim l_ShowFile As Boolean = (l_HasRecentFiles AndAlso l_Index < p_RecentFiles.Count)
                         ' Past the end this yields Nothing, and Path.GetFileName then also gives
                         ' Nothing. Hidden labels still get their text set.
-                        Dim l_FilePath As String = p_RecentFiles.ElementAtOrDefault(l_Index)
+                        Dim l_FilePath As String = If(l_HasRecentFiles, p_RecentFiles.ElementAtOrDefault(l_Index), Nothing)
                         Dim l_FileName As String = Path.GetFileName(l_FilePath)
                         With DirectCast(l_FileControls(0), HyperlinkLabelControl)
                             .Visible = l_ShowFile
@@ -240,7 +240,7 @@ Public Class WelcomeScreen
                     Dim l_ResControls = TLPMenu.Controls.Find("DXHLabelResource" & (l_Index + 1), True)
                     If l_ResControls IsNot Nothing Then
                         Dim l_ShowRes As Boolean = (l_HasResources AndAlso l_Index < p_Resources.Count)
-                        Dim l_Res As String = p_Resources.ElementAtOrDefault(l_Index)
+                        Dim l_Res As String = If(l_HasResources, p_Resources.ElementAtOrDefault(l_Index), Nothing)
                         With DirectCast(l_ResControls(0), HyperlinkLabelControl)
                             .Visible = l_ShowRes
                             ' The resource string is both the link target and the displayed text.
