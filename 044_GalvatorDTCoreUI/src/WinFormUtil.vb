@@ -292,9 +292,16 @@ Public Class WinFormUtil
 		If cPopupMenu Is Nothing Then
 			Exit Sub
 		End If
-		' Items are rebuilt on every opening, so old links are cleared first to keep them from
-		' piling up. The early exits below leave the menu empty.
+		' Items are rebuilt on every opening, so old links are cleared and their items disposed
+		' first to keep them from piling up. The early exits below leave the menu empty.
+		Dim l_OldItems As New System.Collections.Generic.List(Of BarItem)
+		For Each l_Link As BarItemLink In cPopupMenu.ItemLinks
+			l_OldItems.Add(l_Link.Item)
+		Next
 		cPopupMenu.ClearLinks()
+		For Each l_OldItem As BarItem In l_OldItems
+			l_OldItem.Dispose()
+		Next
 
 		Dim cTextEditor As TextEdit = TryCast(cPopupMenu.Tag, TextEdit)
 		If cTextEditor Is Nothing Then
