@@ -95,7 +95,7 @@ Public Class WinFormsProductContext
                 DXGridUtil.SetFocusOnCell(CType(CType(p_ContextControl, GridControl).FocusedView, GridView), p_DXGridColumnFieldName, p_DXGridRowHandle, True)
             End If
         End If
-        XtraMessageBox.Show(p_Error, p_WindowTitle, MessageBoxButtons.OK)
+        XtraMessageBox.Show(If(p_OwnerForm Is Nothing, Nothing, New HwndWrapper(p_OwnerForm)), p_Error, p_WindowTitle, MessageBoxButtons.OK)
     End Sub
 
     Public Overridable Function DisplayFormOKCancelQuery(p_OwnerForm As Form, p_Message As String, Optional p_ContextControl As Control = Nothing, Optional p_WindowTitle As String = Nothing) As Boolean
