@@ -40,6 +40,7 @@ Public Class DataViewerSummaryFieldInfoCollection
     ''' <param name="p_Collection"></param>
     Public Sub New(ByVal p_Collection As DataViewerSummaryFieldInfoCollection)
         MyBase.New(p_Collection)
+        _Context = p_Collection.Context
     End Sub
 
     ''' <summary>
