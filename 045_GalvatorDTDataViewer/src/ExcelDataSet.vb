@@ -92,7 +92,7 @@ Public Class ExcelDataSet
             End Select
 
             VariableName = ""
-            If p_NamesInFirstCells Then
+            If p_NamesInFirstCells AndAlso namesRow IsNot Nothing Then
                 VariableName = DirectCast(namesRow.Cells.Item(aVariable), Range).Value
             End If
             ' An empty or missing name cell falls back to the relative address, for example
