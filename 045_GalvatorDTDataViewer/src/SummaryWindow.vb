@@ -127,7 +127,7 @@ Public Class SummaryWindow
    		GridSummary.Visible = (m_DisplayMode = DataViewDisplayMode.SummaryView)
    		ImageGridCorrelation.Visible = (m_DisplayMode = DataViewDisplayMode.CorrelationView)
    		Select Case m_DisplayMode
-   			Case DataViewDisplayMode.CorrelationView
+   			Case DataViewDisplayMode.SummaryView, DataViewDisplayMode.CorrelationView
    				GraphCtrl.Graph = Nothing
    			Case DataViewDisplayMode.OverlayView
    				GraphCtrl.Graph = m_OverlayGraph
@@ -138,8 +138,8 @@ Public Class SummaryWindow
    			Case DataViewDisplayMode.LetterValue
    				GraphCtrl.Graph = m_LetterValueGraph
    		End Select
-   		' GraphCtrl is shown only when the current mode has supplied a graph. Correlation mode
-   		' clears it.
+   		' GraphCtrl is shown only when the current mode has supplied a graph. Summary and
+   		' correlation modes clear it.
    		GraphCtrl.Visible = (GraphCtrl.Graph IsNot Nothing)
    		DXDropDownButtonSettings.Enabled = Not (m_DisplayMode = DataViewDisplayMode.CorrelationView)
    		' Correlation view can be chosen only when the data set's variables can be paired.
@@ -881,15 +881,18 @@ Public Class SummaryWindow
    					Next
    				Next
    				addin.ExcelApplication.ScreenUpdating = False
-   				targetRange.Value = values
-   				ApplyStandardTableFormatting(targetRange, True)
-   				' Formatting applies to the coefficient area only, not the headers.
-   				Dim matrixRange As Excel.Range = targetRange.Offset(1, 1).Resize(count, count)
-   				matrixRange.HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
-   				matrixRange.Interior.Color = 13434879
-   				matrixRange.NumberFormat = "0.000"
-   				XLRange.SetAsSelection(targetRange, False)
-   				addin.ExcelApplication.ScreenUpdating = True
+   				Try
+   					targetRange.Value = values
+   					ApplyStandardTableFormatting(targetRange, True)
+   					' Formatting applies to the coefficient area only, not the headers.
+   					Dim matrixRange As Excel.Range = targetRange.Offset(1, 1).Resize(count, count)
+   					matrixRange.HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
+   					matrixRange.Interior.Color = 13434879
+   					matrixRange.NumberFormat = "0.000"
+   					XLRange.SetAsSelection(targetRange, False)
+   				Finally
+   					addin.ExcelApplication.ScreenUpdating = True
+   				End Try
    			End If
    		End If
    	End If
