@@ -76,12 +76,13 @@ Friend Class TestHelper
         ' Saved before the Try so that Finally restores the caller's setting even if Open,
         ' loading or the simulation throws.
         Dim oldAlerts = XDK.Risk.DisplayAlerts
+        Dim wb As Workbook = Nothing
         Try
             ' Do not display irrelevant messages
             XDK.Risk.DisplayAlerts = False
             Dim fullpath = m_TestFilesPath & "\" & p_FileName
             ' Opened read-only, so a test run cannot save over the test file.
-            Dim wb = m_ExcelApplication.Workbooks.Open(fullpath, ReadOnly:=True)
+            wb = m_ExcelApplication.Workbooks.Open(fullpath, ReadOnly:=True)
             ' Automatically load Risk 
             XDK.Risk.Simulation.Settings.LoadFromWorkbook(wb)
             XDK.Risk.RefreshUI()
@@ -93,6 +94,9 @@ Friend Class TestHelper
                 XDK.Risk.Simulation.Start()
             End If
             Return wb
+        Catch
+            If wb IsNot Nothing Then wb.Close(SaveChanges:=False)
+            Throw
         Finally
             XDK.Risk.DisplayAlerts = oldAlerts
         End Try
