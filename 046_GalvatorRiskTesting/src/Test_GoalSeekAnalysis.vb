@@ -54,7 +54,7 @@ Public Class Test_GoalSeekAnalysis
             ' so the Write/Read cycle will detect a modification from default.
             l_GSAnalysis.OutputCell = l_Sheet.Range("A6")
             l_GSAnalysis.OutputStatistic = CType(9, RiskStatisticType)
-            l_GSAnalysis.OutputPercentile = 0.95
+            l_GSAnalysis.OutputPercentile = 0.9
             l_GSAnalysis.OutputTarget = 40.0
 
             l_GSAnalysis.VariationCell = l_Sheet.Range("C1")
@@ -62,7 +62,7 @@ Public Class Test_GoalSeekAnalysis
             l_GSAnalysis.VariationMaximum = 1000.0
 
             l_GSAnalysis.ComparisonMethod = CType(1, RiskGoalSeekComparisonMethod)
-            l_GSAnalysis.ComparisonTolerance = 0.01
+            l_GSAnalysis.ComparisonTolerance = 0.05
             l_GSAnalysis.GenerateCompletedSimulationResults = False
             l_GSAnalysis.MaximumNumSimulations = 123
 
@@ -78,7 +78,7 @@ Public Class Test_GoalSeekAnalysis
             ' Enum values are compared as the same numeric values set above, so the stored form
             ' must read back to that exact number.
             l_Assert.EqualEnums(CType(9, RiskStatisticType), l_GSAnalysisAfter.OutputStatistic, GetType(RiskStatisticType), "OutputStatistic")
-            l_Assert.EqualDoubles(0.95, l_GSAnalysisAfter.OutputPercentile, "OutputPercentile", 0.0)
+            l_Assert.EqualDoubles(0.9, l_GSAnalysisAfter.OutputPercentile, "OutputPercentile", 0.0)
             l_Assert.EqualDoubles(40.0, l_GSAnalysisAfter.OutputTarget, "OutputTarget", 0.0)
 
             l_Assert.EquivalentExcelRanges(l_Sheet.Range("C1"), l_GSAnalysisAfter.VariationCell, "VariationCell")
@@ -86,7 +86,7 @@ Public Class Test_GoalSeekAnalysis
             l_Assert.EqualDoubles(1000.0, l_GSAnalysisAfter.VariationMaximum, "VariationMaximum", 0.0)
 
             l_Assert.EqualEnums(CType(1, RiskGoalSeekComparisonMethod), l_GSAnalysisAfter.ComparisonMethod, GetType(RiskGoalSeekComparisonMethod), "ComparisonMethod")
-            l_Assert.EqualDoubles(0.01, l_GSAnalysisAfter.ComparisonTolerance, "ComparisonTolerance", 0.0)
+            l_Assert.EqualDoubles(0.05, l_GSAnalysisAfter.ComparisonTolerance, "ComparisonTolerance", 0.0)
             l_Assert.EqualBooleans(False, l_GSAnalysisAfter.GenerateCompletedSimulationResults, "GenerateCompletedSimulationResults")
             l_Assert.EqualIntegers(123, l_GSAnalysisAfter.MaximumNumSimulations, "MaximumNumSimulations")
 
