@@ -152,7 +152,7 @@ Public Class Test_RiskAdvSensAnalysis
 			Dim analysisList As String() = inputX.AnalysisNames
 			Dim ExpectedAnalysisList As String() = New String() {"AA", "BB", "CC", "DD", "EE"}
 			asrt.EqualIntegers(5, analysisList.Length, "Input #1, AnalysisNames length")
-			For iLoop As Integer = 0 To Math.Min(4, ExpectedAnalysisList.Length - 1)
+			For iLoop As Integer = 0 To Math.Min(4, analysisList.Length - 1)
 				asrt.EqualStrings(ExpectedAnalysisList(iLoop), analysisList(iLoop), "Input #1, AnalysisName #" & iLoop, True)
 			Next
 			inputX = Nothing
