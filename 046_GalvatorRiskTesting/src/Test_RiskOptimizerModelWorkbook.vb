@@ -792,7 +792,7 @@ Public Class Test_RiskOptimizerModelWorkbook
                     Galvator.DT.XLUtil.XLRange.Cell(CType(mwb.ExcelWorkbook.ActiveSheet, XL.Worksheet), 100, 100), 5, 10, False)
                 assert.EqualIntegers(mwb.AdjustableCellGroups(0).AdjustableCellRanges.Count, origRangeCount + 1, _
                     "Range count after adding range to first group.")
-                mwb.AdjustableCellGroups(0).AdjustableCellRanges.Remove(0)
+                mwb.AdjustableCellGroups(0).AdjustableCellRanges.Remove(mwb.AdjustableCellGroups(0).AdjustableCellRanges.Count - 1)
                 assert.EqualIntegers(mwb.AdjustableCellGroups(0).AdjustableCellRanges.Count, origRangeCount, _
                     "Range count after removing range from the 1st group.")
             End If
@@ -1193,10 +1193,10 @@ Public Class Test_RiskOptimizerModelWorkbook
 
     Public Shared Sub Test_RiskOptModelWorkbook_AdjustableCells_Coloring(ByVal p_TestHelper As ITestHelper)
         Dim wb As XL.Workbook = Nothing
+        Dim colorCellsPreferences As Boolean = XDK.Risk.Preferences.ColorCellsPreferences.Enabled
         Try
             wb = p_TestHelper.OpenTestFile("BlankWBWithSimSettings.xls")
             With p_TestHelper.Assert
-                Dim colorCellsPreferences As Boolean = XDK.Risk.Preferences.ColorCellsPreferences.Enabled
                 ' The color-cells preference must be enabled and applied before ranges are added.
                 ' Otherwise the conditional format checked below is not created. The previous
                 ' value is saved so it can be set back afterwards.
@@ -1205,10 +1205,11 @@ Public Class Test_RiskOptimizerModelWorkbook
 
                 Dim mwb As RiskOptimizerModelWorkbook = XDK.Risk.Optimization.ModelWorkbook(wb)
                 PerformAdjustableCellsColoringTests(p_TestHelper.Assert, mwb, True)
-                ' Restore preferences.
-                XDK.Risk.Preferences.ColorCellsPreferences.Enabled = colorCellsPreferences
             End With
         Finally
+            ' Restore preferences.
+            XDK.Risk.Preferences.ColorCellsPreferences.Enabled = colorCellsPreferences
+            XDK.Risk.Preferences.ColorCellsPreferences.ApplyChanges()
             If wb IsNot Nothing Then wb.Close(False)
         End Try
 
