@@ -1625,11 +1625,11 @@ Public Class Test_RiskSimulationSettings
                                  "A",
                                  0)
 
-            Risk.Simulation.Settings.ConvergenceTolerance = 0.75
+            Risk.Simulation.Settings.ConvergencePercentileToTest = 0.75
 
             assert.EqualDoubles(
                                  0.75,
-                                 Risk.Simulation.Settings.ConvergenceTolerance,
+                                 Risk.Simulation.Settings.ConvergencePercentileToTest,
                                  "B",
                                  0)
 
