@@ -208,7 +208,8 @@ Public Shared Sub Test_RiskStressAnalysis_RunAnalysis(p_TestHelper As ITestHelpe
             ' Any workbook missing from the snapshot was opened during the run, such as the report
             ' workbook that the NewWorkbook placement creates. It is closed without saving. The
             ' HashSet matches on the same Workbook object, not by name.
-            For Each l_TempWorkBook As Excel.Workbook In p_TestHelper.ExcelApplication.Workbooks
+            For l_Index As Integer = p_TestHelper.ExcelApplication.Workbooks.Count To 1 Step -1
+                Dim l_TempWorkBook As Excel.Workbook = p_TestHelper.ExcelApplication.Workbooks(l_Index)
                 If Not l_WorkBooksBefore.Contains(l_TempWorkBook) Then
                     l_TempWorkBook.Close(False)
                 End If
