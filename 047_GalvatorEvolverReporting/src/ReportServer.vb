@@ -125,9 +125,9 @@ Public Class ReportServer
     Private Shared Sub RemoveNonReportSheets(
             p_Workbook As Excel.Workbook)
         For Each worksheet As Excel.Worksheet In p_Workbook.Worksheets
-            ' The test reads a workbook-level name, so it gives the same result for every sheet.
+            ' The test reads each sheet's own names, so only sheets without the marker are removed.
             ' The count check keeps one sheet, since a workbook cannot have none.
-            If Not XLWorkbook.DefinedNameExists(p_Workbook, EVOLVER_REPORTS_INTERNAL_IDENTIFIER) AndAlso p_Workbook.Worksheets.Count > 1 Then
+            If Not XLWorksheet.DefinedNameExists(worksheet, EVOLVER_REPORTS_INTERNAL_IDENTIFIER) AndAlso p_Workbook.Worksheets.Count > 1 Then
                 XLWorksheet.DeleteSilently(worksheet)
             End If
         Next
@@ -457,11 +457,11 @@ Public Class ReportServer
                     excelPages.Add(pagename)
                     summaryReportRequired = True
                 Else 'EF2019 bugreport. PR#26486
-                    ' When the user declines and no merged document exists, the method returns
+                    ' When the user declines and no report has been built, the method returns
                     ' without exporting. The Finally block still restores Excel and closes the
                     ' window.
                     If Not GenerateEFLogReports(p_Context, p_OptModel, p_SimpleProgressWindow, mainReport, excelPages, lookup, summaryReportRequired, mergeRequired) Then
-                        If Not mergeRequired Then Return
+                        If Not summaryReportRequired Then Return
                     End If
                 End If
             End If
