@@ -335,7 +335,7 @@ Class OptionsDialogLauncher
 
 	Friend Sub ShowOptionsDialog()
 
-		Dim dialog As Dialog.OptionsDialog
+		Dim dialog As Dialog.OptionsDialog = Nothing
 
 		Try
 			dialog = New Dialog.OptionsDialog
@@ -353,6 +353,10 @@ Class OptionsDialogLauncher
 			' This runs on success and on failure, so it always ends the modal state that
 			' StartModalDialog began.
 			m_Graph.ControlHost.StopModalDialog()
+
+			If Not dialog Is Nothing Then
+				dialog.Dispose()
+			End If
 
 		End Try
 
