@@ -213,8 +213,8 @@ Friend Class OtherOptionsControl
                 .GraphBackgroundColor = ColorComboBackground.SelectedColor
                 .GraphPlotAreaColor = ColorComboPlotArea.SelectedColor
             End With
+            Me.Dialog.ConfigureDialog()
         End If
-        Me.Dialog.ConfigureDialog()
     End Sub
 
     Public Overrides Sub ConfigureControl()
