@@ -39,12 +39,12 @@ Namespace Dialog
                 With myPrintDialog
                     .Document = m_PrintDocument
                     m_DialogResult = .ShowDialog(m_Owner)
-                    .Dispose()
                 End With
             Catch theEx As System.Exception
-
+                m_DialogResult = DialogResult.Cancel
             Finally
                 ' Placed in Finally so StopModalDialog runs even when showing the dialog throws.
+                myPrintDialog.Dispose()
                 m_Graph.ControlHost.StopModalDialog()
             End Try
         End Sub
