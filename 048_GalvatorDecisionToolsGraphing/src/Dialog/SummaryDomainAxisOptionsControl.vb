@@ -83,7 +83,7 @@ Namespace Dialog
         Friend Overrides Sub PutValuesIntoControl()
             PreventRecursion = True
 
-            CheckBoxDisplayAxis.Checked = m_Axis(True)
+            CheckBoxDisplayAxis.Checked = m_Axis.DisplayAxis
             CheckBoxDisplayGridLines.Checked = m_Axis.DisplayGridLines
 
             AutoComboTitle.SetState(Me.Graph, m_Axis.TitleTextIsAutomatic, m_Axis.TitleText)
