@@ -67,6 +67,7 @@ Public Class SummaryTrendOptionsControl
             If useAutoFormat Then
                 .FormattingIsAutomatic = True
             Else
+                .FormattingIsAutomatic = False
                 .Color = Me.ColorComboCenterline.SelectedColor
                 .LineStyle = Me.LineStyleComboCenterline.SelectedStyle
                 .LineWidth = Me.LineStyleComboCenterline.SelectedWidth
@@ -76,6 +77,7 @@ Public Class SummaryTrendOptionsControl
             If useAutoFormat Then
                 .FormattingIsAutomatic = True
             Else
+                .FormattingIsAutomatic = False
                 .Color = Me.ColorComboInnerBand.SelectedColor
                 ' The properties are passed ByRef. VB copies the values GetState writes back into
                 ' FillStyle and HatchStyle after the call.
@@ -86,6 +88,7 @@ Public Class SummaryTrendOptionsControl
             If useAutoFormat Then
                 .FormattingIsAutomatic = True
             Else
+                .FormattingIsAutomatic = False
                 .Color = Me.ColorComboOuterBand.SelectedColor
                 Me.FillStyleComboOuterBand.GetState(.FillStyle, .HatchStyle)
             End If
