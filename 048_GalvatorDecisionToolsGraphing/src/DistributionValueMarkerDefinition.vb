@@ -128,7 +128,9 @@ Friend Class DistributionValueMarkerDefinition
             ' A string with no tab is ignored, and both fields stay as they were.
             If TabLoc > 0 Then
                 m_MarkerLabel = Left(Value, TabLoc - 1)
-                m_MarkerValue = Val(Mid(Value, TabLoc + 1))
+                Dim ValueText As String = Mid(Value, TabLoc + 1)
+                ' Val reads the NaN text as 0, so it is matched against Str's own output.
+                If Trim(ValueText) = Trim(Str(Double.NaN)) Then m_MarkerValue = Double.NaN Else m_MarkerValue = Val(ValueText)
             End If
         End Set
     End Property
