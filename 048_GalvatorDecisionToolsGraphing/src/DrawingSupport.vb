@@ -544,9 +544,9 @@ Class Ellipse
             If m_A = m_C Then
                 Return 0
             Else
-                ' Atan gives a result within plus or minus 90 degrees. For example, A = 2, B =
-                ' 1, C = 1 gives atan(1), which is 45.
-                Return Math.Atan(m_B / (m_A - m_C)) * (180 / Math.PI)
+                ' Half of Atan gives a result within plus or minus 45 degrees. For example, A = 2,
+                ' B = 1, C = 1 gives half of atan(1), which is 22.5.
+                Return 0.5 * Math.Atan(m_B / (m_A - m_C)) * (180 / Math.PI)
             End If
         End Get
     End Property
@@ -556,7 +556,7 @@ Class Ellipse
     ''' </summary>
     Public ReadOnly Property Axis1() As Double
         Get
-            Dim angle As Double = Me.Theta
+            Dim angle As Double = Me.Theta * (Math.PI / 180)
             ' If the expression under the root is 0 the result is positive infinity, and if it
             ' is negative the result is NaN.
             Return 1 / Math.Sqrt(m_A * Math.Pow(Math.Cos(angle), 2) + _
@@ -570,7 +570,7 @@ Class Ellipse
     ''' </summary>
     Public ReadOnly Property Axis2() As Double
         Get
-            Dim angle As Double = Me.Theta
+            Dim angle As Double = Me.Theta * (Math.PI / 180)
             ' This is the same form with sine and cosine swapped and the sign of the B term
             ' flipped. The same infinity and NaN cases apply.
             Return 1 / Math.Sqrt(m_A * Math.Pow(Math.Sin(angle), 2) - _
