@@ -1257,7 +1257,8 @@ Partial Public MustInherit Class Graph
       CheckDisposed()
 
       'If size is unset (e.g. we're in layout), just exit
-      If p_DestRect.IsEmpty Then Return False
+      If p_DestRect.Height <= 0 Then Return False
+      If p_DestRect.Width <= 0 Then Return False
 
       'Reconstruct bitmap if size has changed
       If m_ControlHostBitmap Is Nothing OrElse Not m_ControlHostBitmap.Size.Equals(p_DestRect.Size) Then
@@ -1338,7 +1339,9 @@ Partial Public MustInherit Class Graph
          Return RenderGraph(g, p_DestRect, True, p_ThumbnailMode)
       Finally
          If Not m_ControlHostBitmap Is Nothing Then
-            LayoutGraph(Graphics.FromImage(m_ControlHostBitmap), l_SaveRect, False)
+            Using l_HostG As Graphics = Graphics.FromImage(m_ControlHostBitmap)
+               LayoutGraph(l_HostG, l_SaveRect, False)
+            End Using
          End If
       End Try
    End Function
@@ -1519,11 +1522,13 @@ Partial Public MustInherit Class Graph
          End If
 
          'Layout the graph for that size
-         l_G = Graphics.FromImage(New Bitmap(l_Width, l_Height))
+         Dim l_LayoutBitmap As New Bitmap(l_Width, l_Height)
+         l_G = Graphics.FromImage(l_LayoutBitmap)
          ' Draws into a throwaway bitmap so layout runs at the enlarged width; the legend is
          ' restored in the Finally.
          Draw(l_G, New Rectangle(New Point(0, 0), New Size(l_Width, l_Height)), False)
          l_G.Dispose()
+         l_LayoutBitmap.Dispose()
 
       Finally
          'Return legend to previous state (see previous comments)
@@ -1572,6 +1577,7 @@ Partial Public MustInherit Class Graph
             Case ImageClipboardFormat.CombinedBitmapAndMetafile
                l_Image = ConstructBitmap(New Size(p_ImageWidth, p_ImageHeight), p_ThumbnailMode)
                Clipboard.SetImage(l_Image)
+               l_Image.Dispose()
 
                l_Image = ConstructMetafile(New Size(p_ImageWidth, p_ImageHeight), p_ThumbnailMode)
                MetafileSupport.PutEnhMetafileOnClipboard(IntPtr.Zero, CType(l_Image, Imaging.Metafile), False)
@@ -1581,10 +1587,10 @@ Partial Public MustInherit Class Graph
                Throw New ArgumentOutOfRangeException("ClipboardFormat")
          End Select
 
+      Finally
          'Return legend to previous state (see previous comments)
          If l_AdjustmentOccured Then m_Legend.UndoAdjustmentForAuxilaryImage()
 
-      Finally
          'Reenable events if paint request events were blocked
          If Not m_ControlHost Is Nothing Then
             m_ControlHost.BlockUpdateEvents = False
@@ -1704,17 +1710,19 @@ Partial Public MustInherit Class Graph
       'Construct a Size object
       l_Size = New Size(p_ImageWidth, p_ImageHeight)
 
-      'Save image using the appropriate class saving method
-      If p_ImageFileFormat = ImageFileFormat.EMF Then
-         SaveImageFile_Metafile(p_DestFileName, l_Size, p_ThumbnailMode)
-      Else
-         SaveImageFile_Bitmap(p_DestFileName, p_ImageFileFormat, l_Size, p_ThumbnailMode)
-      End If
-
-      'Return legend to previous state (see previous comments)
-      If l_AdjustmentOccured Then
-         m_Legend.UndoAdjustmentForAuxilaryImage()
-      End If
+      Try
+         'Save image using the appropriate class saving method
+         If p_ImageFileFormat = ImageFileFormat.EMF Then
+            SaveImageFile_Metafile(p_DestFileName, l_Size, p_ThumbnailMode)
+         Else
+            SaveImageFile_Bitmap(p_DestFileName, p_ImageFileFormat, l_Size, p_ThumbnailMode)
+         End If
+      Finally
+         'Return legend to previous state (see previous comments)
+         If l_AdjustmentOccured Then
+            m_Legend.UndoAdjustmentForAuxilaryImage()
+         End If
+      End Try
    End Sub
 
    ''' <summary>
@@ -1744,32 +1752,34 @@ Partial Public MustInherit Class Graph
       'Construct image
       l_Bitmap = ConstructBitmap(p_Size, p_ThumbnailMode)
 
-      ' The format is chosen after the bitmap is rendered but before anything is written, so an
-      ' unsupported value throws without creating a file.
-      Select Case p_FileFormat
-         Case ImageFileFormat.BMP
-            l_ImageFormat = Imaging.ImageFormat.Bmp
-         Case ImageFileFormat.JPG
-            l_ImageFormat = Imaging.ImageFormat.Jpeg
-         Case ImageFileFormat.PNG
-            l_ImageFormat = Imaging.ImageFormat.Png
-         Case Else
-            Throw New ArgumentOutOfRangeException("FileFormat")
+      Try
+         ' The format is chosen after the bitmap is rendered but before anything is written, so an
+         ' unsupported value throws without creating a file.
+         Select Case p_FileFormat
+            Case ImageFileFormat.BMP
+               l_ImageFormat = Imaging.ImageFormat.Bmp
+            Case ImageFileFormat.JPG
+               l_ImageFormat = Imaging.ImageFormat.Jpeg
+            Case ImageFileFormat.PNG
+               l_ImageFormat = Imaging.ImageFormat.Png
+            Case Else
+               Throw New ArgumentOutOfRangeException("FileFormat")
 
-            'GIF file is not supported because the 
-            'GIF algorithm stores only 256 colors
-            'and the graph is rendered with anti-aliasing,
-            'which produces more than 256 colors.
-      End Select
+               'GIF file is not supported because the 
+               'GIF algorithm stores only 256 colors
+               'and the graph is rendered with anti-aliasing,
+               'which produces more than 256 colors.
+         End Select
 
-      'Special handling for JPEG's
-      If p_FileFormat = ImageFileFormat.JPG Then
-         Support_JPG.SaveJPG(l_Bitmap, p_DestFileName, 100)
-      Else
-         l_Bitmap.Save(p_DestFileName, l_ImageFormat)
-      End If
-
-      l_Bitmap.Dispose()
+         'Special handling for JPEG's
+         If p_FileFormat = ImageFileFormat.JPG Then
+            Support_JPG.SaveJPG(l_Bitmap, p_DestFileName, 100)
+         Else
+            l_Bitmap.Save(p_DestFileName, l_ImageFormat)
+         End If
+      Finally
+         l_Bitmap.Dispose()
+      End Try
    End Sub
 
    ''' <summary>
@@ -1800,24 +1810,26 @@ Partial Public MustInherit Class Graph
       l_Form = New Form
       l_G = l_Form.CreateGraphics
       l_HDC = l_G.GetHdc
-      ' The frame is one pixel wider and taller than the drawn area: a 600x400 request records a
-      ' 601x401 frame, with the graph drawn at 0,0 in 600x400.
-      l_Metafile = New Imaging.Metafile(p_DestFileName, l_HDC, New Rectangle(0, 0, p_Size.Width + 1, p_Size.Height + 1), Imaging.MetafileFrameUnit.Pixel, Imaging.EmfType.EmfPlusDual)
-      l_MetafileG = Graphics.FromImage(l_Metafile)
-      Draw(l_MetafileG, New Rectangle(New Point(0, 0), p_Size), p_ThumbnailMode)
-      l_MetafileG.Dispose()
-      ' The graphics object is disposed before the metafile; disposing the metafile completes the
-      ' file on disk.
-      l_Metafile.Dispose()
-
-      'Release resources
-      If Not l_G Is Nothing Then
-         l_G.ReleaseHdc(l_HDC)
-         l_G.Dispose()
-      End If
-      If Not l_Form Is Nothing Then
-         l_Form.Dispose()
-      End If
+      Try
+         ' The frame is one pixel wider and taller than the drawn area: a 600x400 request records a
+         ' 601x401 frame, with the graph drawn at 0,0 in 600x400.
+         l_Metafile = New Imaging.Metafile(p_DestFileName, l_HDC, New Rectangle(0, 0, p_Size.Width + 1, p_Size.Height + 1), Imaging.MetafileFrameUnit.Pixel, Imaging.EmfType.EmfPlusDual)
+         l_MetafileG = Graphics.FromImage(l_Metafile)
+         Draw(l_MetafileG, New Rectangle(New Point(0, 0), p_Size), p_ThumbnailMode)
+         l_MetafileG.Dispose()
+         ' The graphics object is disposed before the metafile; disposing the metafile completes the
+         ' file on disk.
+         l_Metafile.Dispose()
+      Finally
+         'Release resources
+         If Not l_G Is Nothing Then
+            l_G.ReleaseHdc(l_HDC)
+            l_G.Dispose()
+         End If
+         If Not l_Form Is Nothing Then
+            l_Form.Dispose()
+         End If
+      End Try
    End Sub
 
    '------------------------------------------------------
