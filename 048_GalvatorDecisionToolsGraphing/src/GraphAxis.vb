@@ -323,6 +323,7 @@ Imports Galvator.DecisionTools.Graphing.Layout
         ' Default Tick spacing
         '
         chartMin = dataMin
+        chartMax = dataMax
         If requireMinGap Then chartMin = chartMin - (dataMax - dataMin) / 10
         If requireMaxGap Then chartMax = chartMax + (dataMax - dataMin) / 10
         numTicks = 10
@@ -369,7 +370,7 @@ Imports Galvator.DecisionTools.Graphing.Layout
             'and add up all the digits in those tick labels
             currentDigitCount = 0
             For currentPos = 2 To tickCount - 1
-                currentTick = p_FixedMinimum + currentPos * tickIncrement
+                currentTick = p_FixedMinimum + (currentPos - 1) * tickIncrement
                 currentDigitCount = currentDigitCount + DoubleUtil.FinalDigitOrder(currentTick)
             Next
             currentDigitCount = CInt(currentDigitCount / (tickCount - 2))
@@ -1351,7 +1352,7 @@ Imports Galvator.DecisionTools.Graphing.Layout
         Else
             If Not DoubleUtil.IsFinite(m_Minimum) Then m_Minimum = 0
             If Not DoubleUtil.IsFinite(m_Maximum) Then m_Maximum = 1
-            If m_Minimum >= m_Maximum Then m_Maximum = 2 * m_Minimum + 1
+            If m_Minimum >= m_Maximum Then m_Maximum = m_Minimum + Math.Abs(m_Minimum) + 1
         End If
 
         ' With no ticks, the tick values and labels stay Nothing from ResetCalculationState.
@@ -2035,7 +2036,7 @@ Imports Galvator.DecisionTools.Graphing.Layout
         Dim halfLabelHeight As Integer
         Dim p_MaxLabelLen As Integer
         Dim labelHt As Integer
-        Dim sf As StringFormat = New StringFormat
+        Dim sf As StringFormat
         Dim bsu As Brush
         Dim labelFont As Font
 
