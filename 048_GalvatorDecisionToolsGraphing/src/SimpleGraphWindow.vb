@@ -12,6 +12,7 @@ Imports Galvator.DecisionTools.Core
 Public Class SimpleGraphWindow
 
     Private m_StringServer As StringServer
+    Private m_ReportMenu As ContextMenuStrip
 
 #Region "Construction"
     ''' <summary>Construction default constructor required for design surface support.</summary>
@@ -90,6 +91,10 @@ Public Class SimpleGraphWindow
     Private Sub SimpleGraphWindow_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         ' Pass enabled status to Excel (re-enable toolbar but not menu item)
         If (m_AppContext IsNot Nothing) Then m_AppContext.ModelessFormClosed(CType(Me, Form))
+        If (m_ReportMenu IsNot Nothing) Then
+            m_ReportMenu.Dispose()
+            m_ReportMenu = Nothing
+        End If
     End Sub
 
 #End Region
@@ -145,6 +150,8 @@ Public Class SimpleGraphWindow
 
         ' A new menu is built on every click, so it always reflects the graph's current state.
         Dim theContextMenu As ContextMenuStrip = GraphCtrl.Graph.CreateContextMenu(Nothing, True).ConvertToNETNativeContextMenu()
+        If (m_ReportMenu IsNot Nothing) Then m_ReportMenu.Dispose()
+        m_ReportMenu = theContextMenu
 
         System.Windows.Forms.SendKeys.SendWait("%")
 
