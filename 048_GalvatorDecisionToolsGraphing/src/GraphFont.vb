@@ -71,6 +71,7 @@ Public Class GraphFont
 			' The previous clone is disposed before the new one is taken, so a font returned
 			' earlier by this property or by EffectiveFont is no longer valid after a set. Setting
 			' Nothing just clears it.
+			If value Is m_CustomFont Then Return
 			If m_CustomFont IsNot Nothing Then
 				m_CustomFont.Dispose()
 				m_CustomFont = Nothing
