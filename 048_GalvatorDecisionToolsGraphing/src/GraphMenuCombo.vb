@@ -29,8 +29,10 @@ Public Class GraphMenuCombo : Inherits System.Windows.Forms.ComboBox
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         MyBase.Dispose(disposing)
 
-        m_ContextMenu.Dispose()
-        m_ContextMenu = Nothing
+        If disposing AndAlso m_ContextMenu IsNot Nothing Then
+            m_ContextMenu.Dispose()
+            m_ContextMenu = Nothing
+        End If
 
         m_Graph = Nothing
 
