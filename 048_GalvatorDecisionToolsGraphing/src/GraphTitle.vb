@@ -238,8 +238,8 @@ Public NotInheritable Class GraphTitle
     Set(ByVal value As Boolean)
       ' Marking Calculation dirty lets Calculate refresh the shown text from the automatic text.
       If value <> m_DescriptionIsAutomatic Then
-        If m_DescriptionIsAutomatic Then m_DescriptionText = m_AutomaticDescriptionText
         m_DescriptionIsAutomatic = value
+        If m_DescriptionIsAutomatic Then m_DescriptionText = m_AutomaticDescriptionText
         Graph.AddDirt(DirtyState.Calculation, InfoPanelDirtyState.None)
       End If
     End Set
@@ -408,8 +408,8 @@ Public NotInheritable Class GraphTitle
     Dim layoutRect As Rectangle = m_LayoutRegion.Bounds
     ' The main title is pulled off first and the description from what remains. Any padding
     ' stays in the outer region only.
-    RectangleSupport.PullOffRectangle(layoutRect, RectangleSupport.RectangleSide.Bottom, mainTitleHeight, m_MainLayoutRegion.Bounds)
-    RectangleSupport.PullOffRectangle(layoutRect, RectangleSupport.RectangleSide.Bottom, descriptionHeight, m_DescriptionLayoutRegion.Bounds)
+    RectangleSupport.PullOffRectangle(layoutRect, RectangleSupport.RectangleSide.Top, mainTitleHeight, m_MainLayoutRegion.Bounds)
+    RectangleSupport.PullOffRectangle(layoutRect, RectangleSupport.RectangleSide.Top, descriptionHeight, m_DescriptionLayoutRegion.Bounds)
 
     Return True
   End Function
