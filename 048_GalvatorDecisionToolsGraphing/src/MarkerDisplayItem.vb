@@ -92,7 +92,7 @@ Public MustInherit Class MarkerDisplayItem
 		m_Graph = p_Graph
 		m_AssociatedCurve = p_AssociatedCurve
 		m_XAnchor = p_XAnchor
-		m_YAnchor = System.Double.NaN
+		m_YAnchor = p_YAnchor
 		m_MarkerText = p_MarkerText
 	End Sub
 #End Region
