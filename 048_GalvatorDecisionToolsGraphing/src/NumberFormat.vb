@@ -71,6 +71,7 @@ Friend Class NumberFormat
 				' A non-digit second character such as "-" or "+" leaves the digit count at 0.
 				If IsNumeric(Mid(p_NumberFormattingString, 2, 1)) Then p_NumDigits = CInt(Mid(p_NumberFormattingString, 2, 1))
 		End Select
+		Return True
 	End Function
 
 	''' <summary>
@@ -420,10 +421,10 @@ Friend Class NumberFormat
 
         If m_ExcelCellNumberFormat = "" Then Exit Sub
 
-        'if it contains the backslash character, format it as a date.  We will always
+        'if it contains the backslash character (other than one escaping "$"), format it as a date.  We will always
         'display the full dd/mm/yyyy date and not concern ourselves with the specific excel 
         'date format settings in such cases.
-        If m_ExcelCellNumberFormat.Contains("\") Then Exit Sub
+        If m_ExcelCellNumberFormat.Contains("\") AndAlso Not m_ExcelCellNumberFormat.Contains("\$") Then Exit Sub
 
         'if it contains "<" or ">" assume it is some type of text format
         If m_ExcelCellNumberFormat.Contains(">") Then Exit Sub
