@@ -673,7 +673,7 @@ Partial Public NotInheritable Class PlotArea
     End If
 
     m_ScalingZoomInteractionObject.CaptureInteraction(m_Graph)
-    m_Graph.ControlHost.Cursor = ControlCursor.Crosshair
+    If m_Graph.ControlHost IsNot Nothing Then m_Graph.ControlHost.Cursor = ControlCursor.Crosshair
     m_Graph.AddDirt(DirtyState.Drawing, InfoPanelDirtyState.None)
     If Me.Graph.ControlHost IsNot Nothing Then
       Me.Graph.ControlHost.RaiseScalingZoomEvent(True)
@@ -712,7 +712,7 @@ Partial Public NotInheritable Class PlotArea
     m_ScalingZoomState = ScalingZoomState.Off
     m_ScalingZoomInteractionObject.ReleaseInteraction(m_Graph)
     m_ScalingZoomDisplayRect = Nothing
-    m_Graph.ControlHost.Cursor = ControlCursor.DefaultCursor
+    If m_Graph.ControlHost IsNot Nothing Then m_Graph.ControlHost.Cursor = ControlCursor.DefaultCursor
     m_Graph.AddDirt(DirtyState.Drawing, InfoPanelDirtyState.None)
     If Me.Graph.ControlHost IsNot Nothing Then
       Me.Graph.ControlHost.RaiseScalingZoomEvent(False)
