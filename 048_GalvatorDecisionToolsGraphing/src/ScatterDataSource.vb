@@ -395,10 +395,14 @@ Imports Galvator.DecisionTools.Core
             Next currCalcArrayIndex
         Else 'Standardized XValues desired.
             ' With a zero deviation the row keeps ReDim's zeros, matching the 0 definitional
-            ' extremes.
+            ' extremes, except that missing X values stay NaN.
             If m_XStdDeviation <> 0 Then
                 For currCalcArrayIndex = 0 To m_NumDataPoints - 1
                     CalculateStandardizedDataArray(0, currCalcArrayIndex) = (m_DataArray(0, currCalcArrayIndex) - m_XMean) / m_XStdDeviation
+                Next currCalcArrayIndex
+            Else
+                For currCalcArrayIndex = 0 To m_NumDataPoints - 1
+                    If Double.IsNaN(m_DataArray(0, currCalcArrayIndex)) Then CalculateStandardizedDataArray(0, currCalcArrayIndex) = Double.NaN
                 Next currCalcArrayIndex
             End If
         End If
@@ -412,6 +416,10 @@ Imports Galvator.DecisionTools.Core
             If m_YStdDeviation <> 0 Then
                 For currCalcArrayIndex = 0 To m_NumDataPoints - 1
                     CalculateStandardizedDataArray(1, currCalcArrayIndex) = (m_DataArray(1, currCalcArrayIndex) - m_YMean) / m_YStdDeviation
+                Next currCalcArrayIndex
+            Else
+                For currCalcArrayIndex = 0 To m_NumDataPoints - 1
+                    If Double.IsNaN(m_DataArray(1, currCalcArrayIndex)) Then CalculateStandardizedDataArray(1, currCalcArrayIndex) = Double.NaN
                 Next currCalcArrayIndex
             End If
         End If
