@@ -577,7 +577,7 @@ Imports System.Windows.Forms
 
         If m_YDelimiterIsSelected Then
             g.FillRectangle(highlitBrush, line3.X, m_LayoutY - 1, line4.X - line3.X, 3)
-        ElseIf Not m_XDelimiterIsDocked Then
+        ElseIf Not m_YDelimiterIsDocked Then
             g.DrawLine(primaryPen, line3, line4)
         End If
 
