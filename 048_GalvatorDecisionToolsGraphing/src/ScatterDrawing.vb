@@ -39,7 +39,7 @@ Inherits GraphDrawing
         m_StandardizeYValues = p_StandardizeYValues
         ' The bounds use the same standardization flags as Layout and GetExportableData, so the
         ' bounds, the plotted points and the exported data share one unit system.
-        SetDataBounds(New RectangleD(m_DataSource(p_StandardizeXValues), _
+        SetDataBounds(New RectangleD(m_DataSource.XMinimum(p_StandardizeXValues), _
             m_DataSource.YMaximum(p_StandardizeYValues), _
             m_DataSource.XMaximum(p_StandardizeXValues), _
             m_DataSource.YMinimum(p_StandardizeYValues)))
