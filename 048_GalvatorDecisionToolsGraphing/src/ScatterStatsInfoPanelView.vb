@@ -56,7 +56,9 @@ Public Class ScatterStatsInfoPanelView
         End If
 
         If (p_PanelDirt And InfoPanelDirtyState.DelimiterVisibilityChange) <> 0 Then
-            DetermineRequiredUpdates = DetermineRequiredUpdates Or InfoPanelRequiredUpdates.InteriorData
+            DetermineRequiredUpdates = DetermineRequiredUpdates Or InfoPanelRequiredUpdates.GridStructure _
+                                        Or InfoPanelRequiredUpdates.ColumnHeaders Or InfoPanelRequiredUpdates.RowHeaders _
+                                        Or InfoPanelRequiredUpdates.InteriorData
         End If
 
         If (p_PanelDirt And InfoPanelDirtyState.InteriorDataChange) <> 0 Then
