@@ -130,7 +130,7 @@ Friend NotInheritable Class StaircaseDrawing
     Friend Overrides Sub Layout(ByVal p_Graph As Graph, ByVal p_ThumbnailMode As Boolean, _
                         ByVal g As System.Drawing.Graphics)
         MyBase.Layout(p_Graph, p_ThumbnailMode, g)
-        If (Me.m_DataPoints.Length = 0) Then Return
+        If (Me.m_DataPoints Is Nothing OrElse Me.m_DataPoints.Length = 0) Then Return
 
         Select Case MyBase.DrawingStyle
 
