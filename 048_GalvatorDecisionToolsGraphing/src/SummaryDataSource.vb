@@ -126,6 +126,7 @@ Public Class SummaryDataSource
         ' The caller's array reference is kept, not a copy, so later edits to that array
         ' change the labels shown.
         m_OutputLabels = p_OutputLabels
+        RaiseEvent DataSourceChanged(True)
     End Sub
 
     ''' <summary>
@@ -166,6 +167,7 @@ Public Class SummaryDataSource
             If p_SimulationLabels.Length <> m_NumSimulations Then Throw New ArgumentException("SimulationLabels")
         End If
         m_SimulationLabels = p_SimulationLabels
+        RaiseEvent DataSourceChanged(True)
     End Sub
 
     ''' <summary>
@@ -245,6 +247,7 @@ Public Class SummaryDataSource
                   Core.FitLib.TranslateFromFitLibDouble(m_Data(iSimulation, iOutput).P99)
             Next iOutput
         Next iSimulation
+        RaiseEvent DataSourceChanged(False)
     End Sub
 
 
