@@ -67,8 +67,10 @@ Friend Class SummaryDomainAxis
             ' month and the year is 0. Otherwise it is the starting year with January. If
             ' nothing was read, that value stays 0.
             If gr.Version >= 1013 Then
-                m_TickLabelStartingMonth = gr.ReadByte
-                m_TickLabelStartingYear = gr.ReadInt32
+                If m_TickLabelingIsAutomatic = False Then
+                    m_TickLabelStartingMonth = gr.ReadByte
+                    m_TickLabelStartingYear = gr.ReadInt32
+                End If
             Else
                 If m_TickLabelingUnitType = SummaryTickLabelUnit.Month Then
                     m_TickLabelStartingMonth = CByte(l_IDTickLabelingStartingTickLabel)
@@ -96,7 +98,7 @@ Friend Class SummaryDomainAxis
             Select Case m_TickLabelingUnitType
                 Case SummaryTickLabelUnit.Year : l_IDTickLabelingStartingTickLabel = m_TickLabelStartingYear
                 Case SummaryTickLabelUnit.Month : l_IDTickLabelingStartingTickLabel = m_TickLabelStartingMonth
-                Case Else : Throw New Core.EnumerationException(l_IDTickLabelingStartingTickLabel)
+                Case Else : Throw New Core.EnumerationException(m_TickLabelingUnitType)
             End Select
             gw.Write(l_IDTickLabelingStartingTickLabel)
             gw.Write(m_TickLabelingIncrement)
