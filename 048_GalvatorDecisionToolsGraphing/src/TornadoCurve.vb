@@ -177,7 +177,7 @@ Public Class TornadoCurve
         l_Baseline = m_BaselineValue
         If l_TornadoDataSource.OneSidedTornado = True Then l_Baseline = 0
         ' A NaN baseline adds no baseline drawing.
-        If Double.IsNaN(m_BaselineValue) = False Then Drawings.Add(New TornadoBaselineDrawing(m_BaselineValue))
+        If Double.IsNaN(l_Baseline) = False Then Drawings.Add(New TornadoBaselineDrawing(l_Baseline))
 
         'Set up the tornado node offset and add the tornado drawing
         Dim l_BaselineValue As Double = DirectCast(l_TornadoGraph.Curves(0), TornadoCurve).BaselineValue
