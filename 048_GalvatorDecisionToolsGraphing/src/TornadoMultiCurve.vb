@@ -98,11 +98,12 @@ Public Class TornadoMultiCurve
       Return HitTestType.None
     End If
 
-    If Drawings(0).HitTest(x, y, p_AdditionalContext) = HitTestType.None Then
+    ' The tornado drawing is always the last drawing; a baseline drawing, if any, comes before it.
+    If Drawings(Drawings.Count - 1).HitTest(x, y, p_AdditionalContext) = HitTestType.None Then
       Return HitTestType.None
     End If
 
-    ' The curve is the context item. Whatever Drawings(0).HitTest placed in p_AdditionalContext
+    ' The curve is the context item. Whatever the tornado drawing's HitTest placed in p_AdditionalContext
     ' is passed back unchanged.
     p_ContextItem = Me
     Return HitTestType.TornadoBar
