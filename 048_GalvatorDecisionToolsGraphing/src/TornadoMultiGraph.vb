@@ -333,9 +333,8 @@ Public Class TornadoMultiGraph
             Return False
         End If
 
-        For i_CurveIndex As Integer = 0 To Curves.Count - 1
-            ' Requires one map entry per curve, as built by ConstructPositionMap for the current
-            ' curves.
+        For i_CurveIndex As Integer = 0 To Math.Min(Curves.Count, m_PositionMap.Count) - 1
+            ' Only curves that have a map entry, as built by ConstructPositionMap, are searched.
             Dim f_Positions As Integer() = m_PositionMap(i_CurveIndex)
             For i_BarIndex As Integer = 0 To f_Positions.Length - 1
                 If (f_Positions(i_BarIndex) = p_Position) Then
