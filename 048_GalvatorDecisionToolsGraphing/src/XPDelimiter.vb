@@ -306,12 +306,12 @@ Friend Class XPDelimiter
     ''' ----------------------------------------------------------------------------------------------------
 #Region "Drawing"
     Protected Friend Overridable Sub Draw(ByVal g As Graphics)
-        Dim FillBrush As Brush = m_DelimiterCollection.CreateFillBrush()
-        Dim LinePen As Pen = m_DelimiterCollection.CreateLinePen()
-
         ' Nothing is drawn, text included, when the marker lies outside the plot area, with one
         ' pixel of slack on the left.
         If m_LayoutX < Graph.PlotArea.LayoutRectangle.Left - 1 Or m_LayoutX > Graph.PlotArea.LayoutRectangle.Right Then Exit Sub
+        Dim FillBrush As Brush = m_DelimiterCollection.CreateFillBrush()
+        Dim LinePen As Pen = m_DelimiterCollection.CreateLinePen()
+
         If Graph.DebugLayout Then m_XTextDisplayRegion.FillBoundsRectangle(g, Color.Blue)
         Dim UpperPoint As New Point(m_LayoutX, m_DelimiterCollection.GrabberYPosition)
         Dim LowerPoint As New Point(m_LayoutX, Graph.PlotArea.LayoutRectangle.Bottom)
