@@ -210,9 +210,9 @@ Friend NotInheritable Class XYDrawing
             ' Y.
             m_DrawingPoints = theGraph.PlotArea.Transform_DataToLayout(m_DataPoints, m_UseSecondaryYAxis, False, 0, 4)
 
-            'Next point lies right of the plot area, with the same Y as the last real point
+            'Next point lies right of the plot area, with the same Y as the last real point (Y=0 when there is none)
             m_DrawingPoints(BaseCount).X = LayoutBounds.Right + 25
-            m_DrawingPoints(BaseCount).Y = m_DrawingPoints(BaseCount - 1).Y
+            m_DrawingPoints(BaseCount).Y = If(BaseCount > 0, m_DrawingPoints(BaseCount - 1).Y, YAxisAtXZero)
 
             'Next point lies right of the plot area, at Y=0
             m_DrawingPoints(BaseCount + 1).X = CInt(LayoutBounds.Right + 25)
