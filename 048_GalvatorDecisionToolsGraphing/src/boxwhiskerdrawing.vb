@@ -34,7 +34,7 @@ Friend NotInheritable Class BoxWhiskerDrawing
         MyBase.New(DrawingStyle.Line)
 
         ' More than MAX_NUMBER_BOXES definitions are rejected before any bounds are worked out.
-        If p_BoxWhiskerDefinitions.Length > MAX_NUMBER_BOXES Then
+        If p_BoxWhiskerDefinitions IsNot Nothing AndAlso p_BoxWhiskerDefinitions.Length > MAX_NUMBER_BOXES Then
             Throw New ArgumentException("BoxWhiskerDefinitions")
         End If
 
