@@ -307,14 +307,14 @@ Module Risk_6_SummaryTimeSeries
                 count = count + l_NaturalMultiple
             Next x
 
-            ' Resize needs at least one row, so each simulation must produce a count of 2 or
+            ' Resize needs at least one row, so each simulation must produce a count of 1 or
             ' more. With one point per simulation the x loop never runs, count stays 0, and
-            ' Resize(-1, 1) fails. Count must be read here, before it is reset below.
-            velpRangeP = velpRangeP22.Resize((count * z) - 1, 1)
-            velpRangePU = velpRangeP22U.Resize((count * z) - 1, 1)
-            velpRangePU1 = velpRangeP22U1.Resize((count * z) - 1, 1)
-            velpRangePL = velpRangeP22L.Resize((count * z) - 1, 1)
-            velpRangePL1 = velpRangeP22L1.Resize((count * z) - 1, 1)
+            ' Resize(0, 1) fails. Count must be read here, before it is reset below.
+            velpRangeP = velpRangeP22.Resize(count * z, 1)
+            velpRangePU = velpRangeP22U.Resize(count * z, 1)
+            velpRangePU1 = velpRangeP22U1.Resize(count * z, 1)
+            velpRangePL = velpRangeP22L.Resize(count * z, 1)
+            velpRangePL1 = velpRangeP22L1.Resize(count * z, 1)
             velpRangePX = velpRangeP2.Resize((count * z) - 1 + l_MaxPoints, 1)
             ' Moves each start cell below this simulation's rows so the next simulation's
             ' block follows directly.
