@@ -263,10 +263,10 @@ Public Class SimResultDataSource
             Dim numValid As Integer
             numValid = Me.NumSamples(SampleDataQueryType.Valid)
 
-            Dim t As New Distribution("RiskStudent(" & numValid & ")")
+            Dim t As New Distribution("RiskStudent(" & Math.Max(1, numValid - 1) & ")")
             Dim intervalHalf As Double
             ' Half-width of the interval from the lower tail of a Student t distribution built
-            ' with the valid count. The lower-tail quantile is negative, so it is negated to
+            ' with the valid count minus one (at least 1). The lower-tail quantile is negative, so it is negated to
             ' give a positive half-width. Example: a 0.95 level asks for p = 0.025; with 100
             ' samples and an SD of 4 that is about 1.98 * 4 / 10, roughly 0.79.
             intervalHalf = -t.PToX((1.0 - p_ConfLevel) / 2.0) * m_StdDeviation.Value / Math.Sqrt(numValid)
