@@ -54,7 +54,7 @@ Friend Class SummaryDomainAxis
                 m_TickLabelStartingMonth = gr.ReadByte()
                 m_TickLabelStartingYear = gr.ReadInt32()
             End If
-        Else
+        ElseIf Not m_TickLabelingIsAutomatic Then
             If m_TickLabelingUnitType = SummaryTickLabelUnit.Month Then
                 ' In older streams with a monthly unit, the legacy value was the month. Year 0
                 ' then means the month labels get no year suffix. Values above 255 throw
