@@ -84,7 +84,7 @@ Friend Class SummaryDomainAxis
                 Case SummaryTickLabelUnit.Year
                     tempStartingValue = m_TickLabelStartingYear
                 Case Else
-                    Throw New ArgumentOutOfRangeException(tempStartingValue.ToString)
+                    Throw New ArgumentOutOfRangeException(m_TickLabelingUnitType.ToString)
             End Select
             gw.Write(tempStartingValue)
             gw.Write(m_TickLabelingIncrement)
