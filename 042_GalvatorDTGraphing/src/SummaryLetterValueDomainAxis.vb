@@ -85,7 +85,7 @@ Friend Class SummaryLetterValueDomainAxis
                 Case SummaryTickLabelUnit.Year
                     iOldToWrite = m_TickLabelStartingYear
                 Case Else
-                    Throw New ArgumentOutOfRangeException(iOldToWrite.ToString)
+                    Throw New ArgumentOutOfRangeException(m_TickLabelingUnitType.ToString)
             End Select
             gw.Write(iOldToWrite)
             gw.Write(m_TickLabelingIncrement)
