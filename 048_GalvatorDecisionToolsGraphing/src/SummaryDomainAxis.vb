@@ -65,13 +65,13 @@ Friend Class SummaryDomainAxis
             End If
             ' Before 1013 a single start value was stored. For month units it is the starting
             ' month and the year is 0. Otherwise it is the starting year with January. If
-            ' nothing was read, that value stays 0.
+            ' nothing was read (automatic labeling), the defaults above stay.
             If gr.Version >= 1013 Then
                 If m_TickLabelingIsAutomatic = False Then
                     m_TickLabelStartingMonth = gr.ReadByte
                     m_TickLabelStartingYear = gr.ReadInt32
                 End If
-            Else
+            ElseIf m_TickLabelingIsAutomatic = False Then
                 If m_TickLabelingUnitType = SummaryTickLabelUnit.Month Then
                     m_TickLabelStartingMonth = CByte(l_IDTickLabelingStartingTickLabel)
                     m_TickLabelStartingYear = 0 '--> Keeps the old style MMM
