@@ -96,13 +96,14 @@ static double student_pdf(double x, double nu)
     return exp(lgamma((nu + 1) / 2) - lgamma(nu / 2)) / sqrt(nu * M_PI) * pow(1 + x * x / nu, -(nu + 1) / 2);
 }
 
-/* Student CDF by Simpson integration of the density from 0 (symmetric about 0). */
+/* Student CDF by Simpson integration from 0 (symmetric about 0). With x = sqrt(nu) tan(t) the density becomes
+   c cos(t)^(nu - 1) on 0 <= t < pi/2, so the integral stays accurate however far out x lies. */
 static double student_cdf(double x, double nu)
 {
-    int i, n = 2000; double h = fabs(x) / n, s = 0;
+    int i, n = 2000; double h = atan(fabs(x) / sqrt(nu)) / n, s = 0;
     if (x == 0) return 0.5;
-    for (i = 0; i <= n; i++) s += (i == 0 || i == n ? 1 : (i % 2 ? 4 : 2)) * student_pdf(i * h, nu);
-    s *= h / 3;
+    for (i = 0; i <= n; i++) s += (i == 0 || i == n ? 1 : (i % 2 ? 4 : 2)) * pow(cos(i * h), nu - 1);
+    s *= h / 3 * exp(lgamma((nu + 1) / 2) - lgamma(nu / 2)) / sqrt(M_PI);
     return x > 0 ? 0.5 + s : 0.5 - s;
 }
 
