@@ -59,7 +59,7 @@ Friend Class PalSkinTabPainter : Inherits SkinTabPainter
                         Dim pad As Padding = New Padding(4 * CInt(e.Cache.Graphics.DpiX) \ 96)
                         ' Places the icon at the right end of the page's header, inset by the
                         ' padding.
-                        Dim iconBounds As Rectangle = New Rectangle(vi.Bounds.X + vi.Bounds.Width - imgSz.Width - pad.Right, pad.Top, imgSz.Width, imgSz.Height)
+                        Dim iconBounds As Rectangle = New Rectangle(vi.Bounds.X + vi.Bounds.Width - imgSz.Width - pad.Right, vi.Bounds.Y + pad.Top, imgSz.Width, imgSz.Height)
 
                         Dim warningImage As DevExpress.Utils.Svg.SvgImage = SVGImages.GetButtonImage(SVGButtonImage.Warning)
                         Dim iconImage As Image = New DevExpress.Utils.Svg.SvgBitmap(warningImage).Render(imgSz, Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)
