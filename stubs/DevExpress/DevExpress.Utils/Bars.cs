@@ -62,6 +62,8 @@ namespace DevExpress.XtraBars
             try { ItemClick?.Invoke(this, e); Manager?.RaiseItemClick(e); }
             finally { if (Manager != null) Manager.PressedLink = null; }
         }
+        /// <summary>A disposed item leaves its manager's items.</summary>
+        protected override void Dispose(bool disposing) { if (disposing) Manager?.Items.Remove(this); base.Dispose(disposing); }
         protected internal virtual BarItemLink CreateLink() => new BarItemLink(this);
         /// <summary>Makes the WinForms menu entry that shows a link of this item.</summary>
         protected internal virtual ToolStripItem CreateStripItem(BarItemLink link)
