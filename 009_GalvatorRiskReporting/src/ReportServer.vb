@@ -542,7 +542,7 @@ Public Class ReportServer
     'This function should only remove the non-report sheets left behind due to a potential Master Model sheet at the front of the exported sheets.
     For Each sheet As Excel.Worksheet In p_Workbook.Worksheets
       'check for Risk visual basic flag
-      If Not XLWorkbook.DefinedNameExists(p_Workbook, RISK_REPORTS_INTERNAL_IDENTIFIER) AndAlso p_Workbook.Worksheets.Count > 1 Then
+      If Not XLWorksheet.DefinedNameExists(sheet, RISK_REPORTS_INTERNAL_IDENTIFIER) AndAlso p_Workbook.Worksheets.Count > 1 Then
         ' The last remaining worksheet is never deleted, since a workbook must keep at least one.
         XLWorksheet.DeleteSilently(sheet)
       End If
@@ -833,10 +833,10 @@ Public Class ReportServer
           isMainReportFromHanldedLogDetails = True
         Else
           Dim res As Boolean = GenerateEFLogReports(p_Context, p_OptModel, p_ProgressWindow, rprt, pageNames, sRes, isMainReportFromHanldedLogDetails, isMainReportMergedWithHanldedLogDetails)
-          ' When the user declines the efficient frontier logs, export continues only if pages
-          ' were already merged into rprt. Returning here still runs the Finally block, which
+          ' When the user declines the efficient frontier logs, export continues only if a
+          ' report was already built. Returning here still runs the Finally block, which
           ' closes the progress window.
-          If res = False AndAlso isMainReportMergedWithHanldedLogDetails = False Then
+          If res = False AndAlso isMainReportFromHanldedLogDetails = False Then
             Return
           End If
         End If
