@@ -83,7 +83,7 @@ Public Class ExcelDataSet
 			'Get the variable name, which may be stored in one of two
 			'places depending on how the range was selected.
 			Dim varname As String = ""
-			If p_NamesInFirstCells Then _
+			If p_NamesInFirstCells AndAlso varnamesrange IsNot Nothing Then _
 				varname = varnamesrange.Cells(varindex).Value
 			' A blank or absent name cell falls back to the relative address, such as "B2:B11".
 			If varname = "" Then varname = varrange.Address(False, False)
