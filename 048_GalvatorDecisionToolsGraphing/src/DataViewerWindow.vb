@@ -224,7 +224,7 @@ Public Class DataViewerWindow
         Me.ImageGridCorrelation.Visible = (m_DisplayMode = DataViewDisplayMode.CorrelationView)
 
         Select Case m_DisplayMode
-            Case DataViewDisplayMode.CorrelationView : GraphCtrl.Graph = Nothing
+            Case DataViewDisplayMode.SummaryView, DataViewDisplayMode.CorrelationView : GraphCtrl.Graph = Nothing
             Case DataViewDisplayMode.OverlayView : GraphCtrl.Graph = m_OverlayGraph
             Case DataViewDisplayMode.TrendView : GraphCtrl.Graph = m_TrendGraph
             Case DataViewDisplayMode.BoxplotView : GraphCtrl.Graph = m_BoxWhiskerGraph
@@ -980,26 +980,28 @@ Public Class DataViewerWindow
 
         'turn off display
         m_AppContext.ExcelApplication.ScreenUpdating = False
+        Try
+            ' insert correlation data into range - note Variant implicit conversion 
+            p_TargetRange.Value = DataArray
 
-        ' insert correlation data into range - note Variant implicit conversion 
-        p_TargetRange.Value = DataArray
+            ' Header colour is applied to both the first row and the first column, because both hold
+            ' variable names.
+            ApplyStandardTableFormatting(p_TargetRange, True)
 
-        ' Header colour is applied to both the first row and the first column, because both hold
-        ' variable names.
-        ApplyStandardTableFormatting(p_TargetRange, True)
+            ' format correlation data range
+            Dim p_TargetDataRange As Microsoft.Office.Interop.Excel.Range
+            ' The data range excludes the header row and the name column.
+            p_TargetDataRange = p_TargetRange.Offset(1, 1).Resize(p_UnsuppressedDataSetCount, p_UnsuppressedDataSetCount)
+            p_TargetDataRange.HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignRight
+            p_TargetDataRange.Interior.Color = 13434879
+            p_TargetDataRange.NumberFormat = "0.000"
+            p_TargetDataRange = Nothing
 
-        ' format correlation data range
-        Dim p_TargetDataRange As Microsoft.Office.Interop.Excel.Range
-        ' The data range excludes the header row and the name column.
-        p_TargetDataRange = p_TargetRange.Offset(1, 1).Resize(p_UnsuppressedDataSetCount, p_UnsuppressedDataSetCount)
-        p_TargetDataRange.HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignRight
-        p_TargetDataRange.Interior.Color = 13434879
-        p_TargetDataRange.NumberFormat = "0.000"
-        p_TargetDataRange = Nothing
-
-        'return the screen updating to enabled
-        ExcelUtil.RangeSelect(p_TargetRange)
-        m_AppContext.ExcelApplication.ScreenUpdating = True
+            ExcelUtil.RangeSelect(p_TargetRange)
+        Finally
+            'return the screen updating to enabled
+            m_AppContext.ExcelApplication.ScreenUpdating = True
+        End Try
     End Sub
 
     ''' <summary>
