@@ -108,18 +108,18 @@ Public Class Test_RiskPreferences
 	Public Shared Sub Test_ColorPreferences(ByVal p_TestHelper As ITestHelper)
 		Dim l_ModelWorkbook As Excel.Workbook = Nothing
 		
+		' Back up the current preference values.
+		Dim l_Old_CellFormattingStyle As RiskCellFormattingStyle = XDK.Risk.Preferences.ColorCellsPreferences.CellFormattingStyle
+		Dim l_Old_Enabled As Boolean = XDK.Risk.Preferences.ColorCellsPreferences.Enabled
+		Dim l_Old_InputColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.InputColor
+		Dim l_Old_OutputColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.OutputColor
+		Dim l_Old_StatisticColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.StatisticColor
+		Dim l_Old_OptimizerVariableColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.OptimizerVariableColor
+		Dim l_Old_MaxCells As Integer = XDK.Risk.Preferences.ColorCellsPreferences.MaxCells
+
 		Try
 			' False overrides OpenTestModel's default of True for p_SimulateWhenOpen.
 			l_ModelWorkbook = OpenTestModel(p_TestHelper, False)
-			
-			' Back up the current preference values.
-			Dim l_Old_CellFormattingStyle As RiskCellFormattingStyle = XDK.Risk.Preferences.ColorCellsPreferences.CellFormattingStyle
-			Dim l_Old_Enabled As Boolean = XDK.Risk.Preferences.ColorCellsPreferences.Enabled
-			Dim l_Old_InputColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.InputColor
-			Dim l_Old_OutputColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.OutputColor
-			Dim l_Old_StatisticColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.StatisticColor
-			Dim l_Old_OptimizerVariableColor As Color = XDK.Risk.Preferences.ColorCellsPreferences.OptimizerVariableColor
-			Dim l_Old_MaxCells As Integer = XDK.Risk.Preferences.ColorCellsPreferences.MaxCells
 	
 			' Test how these changes are reflected in *workbook* level formatting conditions.
 			Assert_ChangeRiskFunctionsColors(p_TestHelper.Assert, l_ModelWorkbook, RiskCellFormattingStyle.BackgroundColor)
@@ -133,6 +133,7 @@ Public Class Test_RiskPreferences
 			' because, when the styles are displayed in the Preferences Dialog, these conditions are deleted.
 			' This is an issue that we cannot (easily) test for here.
 				
+		Finally
 			' Reset preference values:
 			XDK.Risk.Preferences.ColorCellsPreferences.CellFormattingStyle = l_Old_CellFormattingStyle
 			XDK.Risk.Preferences.ColorCellsPreferences.Enabled = l_Old_Enabled
@@ -141,7 +142,7 @@ Public Class Test_RiskPreferences
 			XDK.Risk.Preferences.ColorCellsPreferences.StatisticColor = l_Old_StatisticColor
 			XDK.Risk.Preferences.ColorCellsPreferences.OptimizerVariableColor = l_Old_OptimizerVariableColor
 			XDK.Risk.Preferences.ColorCellsPreferences.MaxCells = l_Old_MaxCells
-		Finally
+			XDK.Risk.Preferences.ColorCellsPreferences.ApplyChanges()
 			' Close(False) discards changes, so the sample file on disk is left as it was.
 			If l_ModelWorkbook IsNot Nothing Then l_ModelWorkbook.Close(False)
 		End Try
