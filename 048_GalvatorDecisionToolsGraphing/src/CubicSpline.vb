@@ -27,7 +27,7 @@ Friend Class CubicSpline
         End If
         For l_Index = 1 To l_ElemCount - 1
             If p_DataValues(l_Index).X <= p_DataValues(l_Index - 1).X Then
-                Throw New ArgumentNullException("DataValues must have strictly increasing X-Values.")
+                Throw New ArgumentException("DataValues must have strictly increasing X-Values.")
             End If
         Next l_Index
 
