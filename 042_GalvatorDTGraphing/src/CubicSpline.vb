@@ -50,7 +50,7 @@ Friend Class CubicSpline
         Dim i As Integer
         For i = 1 To n - 1
             If p_DataValues(i).X <= p_DataValues(i - 1).X Then
-                Throw New ArgumentNullException("DataValues must have strictly increasing X-Values.")
+                Throw New ArgumentException("DataValues must have strictly increasing X-Values.")
             End If
         Next
 
