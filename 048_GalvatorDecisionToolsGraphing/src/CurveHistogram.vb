@@ -215,11 +215,11 @@ Friend NotInheritable Class CurveHistogram
         End If
 
         ' If lower > Upper, we must the rendering of the bins. We do this
-        ' by adjusting the lower/upper limits.
+        ' by falling back to the plain shared bins.
         If (lower > upper) Then
             ' An inverted range falls back to every shared bin.
-            lower = 0
-            upper = numBins - 1
+            DetermineBinBoundaries_Matched(hOptions)
+            Return
         End If
 
         ' Assign m_NumBins and ReDim m_BinBoundaries
