@@ -187,10 +187,9 @@ Private Sub DetermineBinBoundaries_Independent(ByVal hOptions As HistogramOption
 
          ' Uses the whole shared grid rather than a zero or negative bin count.
          If (adjBegin > adjEnd) Then
-            ' This should never happen, but 
-            ' there's no sense in dying in a true emergency
-            adjBegin = 0
-            adjEnd = natNumBins - 1
+            ' A source narrower than one shared bin gets the plain shared grid.
+            Me.DetermineBinBoundaries_Matched(hOptions)
+            Return
          End If
 
          ' Example: a grid from 0 to 100 in 10 bins has width 10. For a source from 23 to 61,
