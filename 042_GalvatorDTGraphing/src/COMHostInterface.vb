@@ -433,8 +433,9 @@ Friend Class OptionsDialogLauncher
     End Function
     Friend Sub ShowOptionsDialog()
         Try
-            Dim oo As New Dialog.OptionsDialog(m_Graph.WinFormsProductContext)
-            m_ReturnCode = oo.DisplayDialog(m_Graph, m_Owner, m_ContextObject)
+            Using oo As New Dialog.OptionsDialog(m_Graph.WinFormsProductContext)
+                m_ReturnCode = oo.DisplayDialog(m_Graph, m_Owner, m_ContextObject)
+            End Using
         Catch ex As Exception
             ' Any failure building or showing the dialog is reported to the caller as Abort
             ' rather than propagated.
