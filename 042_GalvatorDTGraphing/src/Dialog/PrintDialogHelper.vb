@@ -26,12 +26,12 @@ Namespace Dialog
                 With d
                     .Document = m_PrintDocument
                     m_DialogResult = .ShowDialog(m_Owner)
-                    .Dispose()
                 End With
             Catch ex As Exception
             Finally
                 ' Runs in Finally so the host leaves modal state even when the dialog throws;
                 ' exceptions are swallowed.
+                d.Dispose()
                 m_Graph.ControlHost.StopModalDialog()
             End Try
         End Sub
