@@ -419,13 +419,13 @@ Public Class DistributionDataSource
         If m_IsDiscrete Then
             Return Double.NaN
         Else
-            Return FitLib.TranslateFromFitLibDouble(FitLib.DistXToY(m_DistPtr, x))
+            Return FitLib.TranslateFromFitLibDouble(FitLib.DistXToY(m_DistPtr, FitLib.TranslateToFitLibDouble(x)))
         End If
     End Function
 
     Friend Overrides Function XtoYDiscrete(x As Double) As Double
         If m_IsDiscrete Then
-            Return FitLib.TranslateFromFitLibDouble(FitLib.DistXToY(m_DistPtr, x))
+            Return FitLib.TranslateFromFitLibDouble(FitLib.DistXToY(m_DistPtr, FitLib.TranslateToFitLibDouble(x)))
         Else
             Return Double.NaN
         End If
