@@ -450,13 +450,13 @@ Public Class DistributionDataSource
     If m_IsDiscrete Then
       Return Double.NaN
     Else
-      Return FitLib.DistXToY(m_DistPtr, CDbl(x), True)
+      Return FitLib.DistXToY(m_DistPtr, FitLib.TranslateToFitLibDouble(x), True)
     End If
   End Function
 
   Friend Overrides Function XtoYDiscrete(ByVal x As Double) As Double
     If m_IsDiscrete Then
-      Return FitLib.DistXToY(m_DistPtr, CDbl(x), True)
+      Return FitLib.DistXToY(m_DistPtr, FitLib.TranslateToFitLibDouble(x), True)
     Else
       Return Double.NaN
     End If
