@@ -694,6 +694,7 @@ Public Class DistributionDelimiterCollection
         ' Rects narrower or shorter than 6 pixels are not shaded. This also covers zero or
         ' negative widths when a delimiter sits at or beyond the plot edge.
         If destRect.Width < shadeStepsMinimum Or destRect.Height < shadeStepsMinimum Then
+            shadingPen.Dispose()
             Exit Sub
         End If
         ' The lead-in runs along the width and then the height, so width + height covers the
