@@ -118,6 +118,7 @@ Public Class GraphControl
 
                 'Set the properties of the Graph Host Interface to reflect the needs of our Host
                 m_HostInterface.ChartInExcelEnabled = m_ChartInExcelEnabled
+                m_HostInterface.HelpFilePath = m_HelpFilePath
                 ' While Redraw is off, the host blocks update events.
                 m_HostInterface.BlockUpdateEvents = (Not (m_Redraw))
             End If
@@ -479,8 +480,8 @@ Public Class GraphControl
         Else
             m_EditTextEvent.Accept(TextEditControl.Text)
         End If
-        If TextEditControl.Visible And (Not p_NewEditEventComing) Then TextEditControl.Visible = False
         m_EditTextEvent = Nothing
+        If TextEditControl.Visible And (Not p_NewEditEventComing) Then TextEditControl.Visible = False
         ' Redraws so the graph shows the accepted or restored text.
         UpdateControl(False)
     End Sub
@@ -575,6 +576,11 @@ Public Class GraphControl
             'Check if we need to update the inner contents of the grid
             If (RequiredUpdates And Graphing.InfoPanelRequiredUpdates.InteriorData) <> 0 Then
                 UpdateInfoPanel_RegularGridInteriorData(InfoPanelGrid, ActiveInfoPanelView)
+            End If
+        Else
+            If (RequiredUpdates And (Graphing.InfoPanelRequiredUpdates.InteriorData Or Graphing.InfoPanelRequiredUpdates.GridStructureAppended)) <> 0 Then
+                m_InfoPanelCacheFirstRowIndex = -1
+                InfoPanelGrid.Invalidate()
             End If
         End If
 
@@ -693,6 +699,8 @@ Public Class GraphControl
             If RowLabel.StartsWith("|") Then
                 RowLabel = RowLabel.Substring(1)
                 p_Grid.Rows(RowIndex).Tag = "Border"
+            Else
+                p_Grid.Rows(RowIndex).Tag = Nothing
             End If
             p_Grid.Rows(RowIndex).Cells(0).Value = RowLabel
         Next
