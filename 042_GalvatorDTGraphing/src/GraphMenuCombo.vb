@@ -30,10 +30,12 @@ Public Class GraphMenuCombo
   End Sub
   Protected Overrides Sub Dispose(ByVal disposing As Boolean)
     MyBase.Dispose(disposing)
-    m_ContextMenu.Dispose()
-    m_ContextMenu = Nothing
-    m_Tooltip_Info.Dispose()
-    m_Tooltip_Info = Nothing
+    If disposing AndAlso m_ContextMenu IsNot Nothing Then
+      m_ContextMenu.Dispose()
+      m_ContextMenu = Nothing
+      m_Tooltip_Info.Dispose()
+      m_Tooltip_Info = Nothing
+    End If
     m_Graph = Nothing
   End Sub
 #End Region
