@@ -304,7 +304,7 @@ Public MustInherit Class Legend
 			Return m_Color
 		End Get
 		Set(ByVal Value As System.Drawing.Color)
-			If Me.m_Color.IsEmpty = False Then Me.m_FormattingIsAutomatic = False
+			If Value.IsEmpty = False Then Me.m_FormattingIsAutomatic = False
 
 			If Not Value.Equals(Me.m_Color) Then
 				Me.m_Color = Value
