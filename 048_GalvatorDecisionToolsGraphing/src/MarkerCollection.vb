@@ -665,7 +665,7 @@ Public Class MarkerCollection
 			Value = Value.TrimEnd(New Char(0) {"}"c})
 
 			' The first line is the curve count; Val ignores the leading space that Str added.
-			m_NumMarkedCurves = CInt(Val(StringUtilities.NextSubString(Value, vbLf)))
+			Me.NumMarkedCurves = CInt(Val(StringUtilities.NextSubString(Value, vbLf)))
 
 			Dim thisMarkerDefinition As MarkerDefinition
 			For Each thisMarkerDefinition In Me
