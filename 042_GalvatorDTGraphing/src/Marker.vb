@@ -414,7 +414,7 @@ Public Class MarkerCollection
             value = value.TrimEnd(New Char() {"}"c})
 
             ' Pick off the number of marked curves from the header line.
-            m_NumMarkedCurves = CInt(Val(StringUtilities.NextSubString(value, ControlChars.Lf)))
+            Me.NumMarkedCurves = CInt(Val(StringUtilities.NextSubString(value, ControlChars.Lf)))
 
             ' Pick off each marker's info.
             Dim x_Definition As MarkerDefinition
