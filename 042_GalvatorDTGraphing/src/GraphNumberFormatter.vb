@@ -344,9 +344,9 @@ Friend Class NumberFormat
 
         If m_ExcelCellNumberFormat = "" Then Return
 
-        ' Formats containing "\", or a condition such as "[>100]", are not interpreted and keep
-        ' the reset defaults.
-        If m_ExcelCellNumberFormat.Contains("\") OrElse _
+        ' Formats containing "\" (other than one escaping "$"), or a condition such as "[>100]",
+        ' are not interpreted and keep the reset defaults.
+        If (m_ExcelCellNumberFormat.Contains("\") AndAlso Not m_ExcelCellNumberFormat.Contains("\$")) OrElse _
                 m_ExcelCellNumberFormat.Contains(">") OrElse _
                     m_ExcelCellNumberFormat.Contains("<") Then
             'Bail.
