@@ -696,7 +696,7 @@ ContinueForLoop:
         End If
 
         m_ScalingZoomInteractionObject.CaptureInteraction(m_Graph)
-        m_Graph.ControlHost.Cursor = ControlCursor.Crosshair
+        If m_Graph.ControlHost IsNot Nothing Then m_Graph.ControlHost.Cursor = ControlCursor.Crosshair
         m_Graph.AddDirt(DirtyState.Drawing, InfoPanelDirtyState.None)
         If Me.Graph.ControlHost IsNot Nothing Then
             ' let our control know there was a zooming event
@@ -717,7 +717,7 @@ ContinueForLoop:
         ' The Finally restores the saved BlockControlHostUpdating value whether or not the axis
         ' assignments throw.
         Try
-            m_Graph.ControlHost.BlockUpdateEvents = True
+            m_Graph.BlockControlHostUpdating = True
             If Not p_Cancelled Then
                 Dim rectD As RectangleD = Translate_LayoutToData(m_ScalingZoomDisplayRect)
                 With m_Graph.XAxis
@@ -742,7 +742,7 @@ ContinueForLoop:
             m_ScalingZoomState = ScalingZoomState.Off
             m_ScalingZoomInteractionObject.ReleaseInteraction(m_Graph)
             m_ScalingZoomDisplayRect = Rectangle.Empty
-            m_Graph.ControlHost.Cursor = ControlCursor.DefaultCursor
+            If m_Graph.ControlHost IsNot Nothing Then m_Graph.ControlHost.Cursor = ControlCursor.DefaultCursor
             m_Graph.AddDirt(DirtyState.Drawing, InfoPanelDirtyState.None)
             If Me.Graph.ControlHost IsNot Nothing Then
                 ' let our control know we have completed zooming
