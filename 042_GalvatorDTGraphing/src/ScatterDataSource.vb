@@ -355,9 +355,9 @@ Public Class ScatterDataSource
     End Property
 
     Private Function CalculateStandardizedDataArray(ByVal p_StandardizeXValues As Boolean, ByVal p_StandardizeYValues As Boolean) As Double(,)
-        ' A new Double array starts filled with 0, so an axis with zero deviation stays all 0.
-        ' This matches the 0 standardized minimum and maximum. NaN points stay NaN under
-        ' standardization.
+        ' A new Double array starts filled with 0, so an axis with zero deviation stays 0 except
+        ' at missing values. This matches the 0 standardized minimum and maximum. NaN points stay
+        ' NaN under standardization.
         Dim l_Result As Double(,) = New Double(1, m_NumDataPoints - 1) {}
         Dim Index As Integer
         If p_StandardizeXValues = False Then
@@ -368,6 +368,10 @@ Public Class ScatterDataSource
             For Index = 0 To m_NumDataPoints - 1
                 l_Result(0, Index) = (m_DataArray(0, Index) - m_XMean) / m_XStdDeviation
             Next Index
+        Else
+            For Index = 0 To m_NumDataPoints - 1
+                If Double.IsNaN(m_DataArray(0, Index)) Then l_Result(0, Index) = Double.NaN
+            Next Index
         End If
         If p_StandardizeYValues = False Then
             For Index = 0 To m_NumDataPoints - 1
@@ -376,6 +380,10 @@ Public Class ScatterDataSource
         ElseIf m_YStdDeviation <> 0 Then
             For Index = 0 To m_NumDataPoints - 1
                 l_Result(1, Index) = (m_DataArray(1, Index) - m_YMean) / m_YStdDeviation
+            Next Index
+        Else
+            For Index = 0 To m_NumDataPoints - 1
+                If Double.IsNaN(m_DataArray(1, Index)) Then l_Result(1, Index) = Double.NaN
             Next Index
         End If
         Return l_Result
