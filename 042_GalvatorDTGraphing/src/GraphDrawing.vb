@@ -709,7 +709,7 @@ Friend NotInheritable Class StaircaseDrawing
 
     Friend Overloads Overrides Sub Layout(ByVal p_Graph As Graph, ByVal p_ThumbnailMode As Boolean, ByVal g As Graphics)
         MyBase.Layout(p_Graph, p_ThumbnailMode, g) 'base class remembers thumbnail mode.
-        If m_DataPoints.Length = 0 Then Return 'No layout if nothing to do
+        If m_DataPoints Is Nothing OrElse m_DataPoints.Length = 0 Then Return 'No layout if nothing to do
 
         Select Case (DrawingStyle)
             Case DrawingStyle.Points
