@@ -31,7 +31,7 @@ Friend NotInheritable Class BoxWhiskerDrawing : Inherits GraphDrawing
    Friend Sub New(ByRef p_BoxWhiskerDefinitions() As BoxWhiskerDefinition)
       MyBase.New(DrawingStyle.BoxAndWhisker)
 
-      If p_BoxWhiskerDefinitions.Length > MAX_NUMBER_BOXES Then
+      If p_BoxWhiskerDefinitions IsNot Nothing AndAlso p_BoxWhiskerDefinitions.Length > MAX_NUMBER_BOXES Then
          Throw New ArgumentException("BoxWhiskerDefinitions")
       End If
 
