@@ -272,6 +272,7 @@ Public MustInherit Class GraphAxis
         End If
         ' if came here, something went wrong (like chartRange was zero)
         chartMin = dataMin
+        chartMax = dataMax
         ' The fallback pads by a tenth of the range and uses 10 ticks.
         If requireMinGap Then _
                             chartMin -= (dataMax - dataMin) / 10.0
@@ -313,7 +314,7 @@ Public MustInherit Class GraphAxis
 
             testTickRangeFinalDigitOrderTotal = 0
             For testAxisMax = 2 To testNumTicks - 1
-                testAxisMin = p_FixedMinimum + testAxisMax * testTickRangeFinalDigitOrder
+                testAxisMin = p_FixedMinimum + (testAxisMax - 1) * testTickRangeFinalDigitOrder
                 testTickRangeFinalDigitOrderTotal +=
                     DoubleUtil.FinalDigitOrder(testAxisMin)
             Next
@@ -1491,7 +1492,7 @@ Public MustInherit Class GraphAxis
             If Not DoubleUtil.IsFinite(m_Minimum) Then m_Minimum = 0
             If Not DoubleUtil.IsFinite(m_Maximum) Then m_Maximum = 1
             ' For example, min 5 with max 5 gives max 11.
-            If m_Minimum >= m_Maximum Then m_Maximum = 2 * m_Minimum + 1
+            If m_Minimum >= m_Maximum Then m_Maximum = m_Minimum + Math.Abs(m_Minimum) + 1
         End If
 
         ' Labels are built from the tick values, so the values must come first. With zero ticks,
