@@ -558,10 +558,10 @@ Public Class GraphControl
         ' accepted.
         If Not TextEditControl.Visible Then Cancel = True
         If Cancel Then m_EditTextEvent.Cancel() Else m_EditTextEvent.Accept(TextEditControl.Text)
+        m_EditTextEvent = Nothing
         ' When another edit follows at once, the box stays visible because the caller repositions
         ' it and refills it right away.
         If TextEditControl.Visible And Not p_NewEditEventComing Then TextEditControl.Visible = False
-        m_EditTextEvent = Nothing
         UpdateControl(False)
     End Sub
 
