@@ -324,7 +324,7 @@ Public MustInherit Class Legend
 	End Property
 
 	Friend Overridable Function DefaultMainFontSize() As Double
-		Return 6.75
+		Return 8.25
 	End Function
 
 	''' <summary>
