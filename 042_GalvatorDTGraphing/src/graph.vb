@@ -1066,9 +1066,9 @@ Public MustInherit Class Graph
         ' Don't draw to control if the Rectangle is empty
         CheckDisposed()
 
-        ' An empty rectangle returns False before the bitmap is touched or the file is
-        ' written.
-        If p_DestRect.IsEmpty Then
+        ' A rectangle without width or height returns False before the bitmap is touched or the
+        ' file is written.
+        If p_DestRect.Width <= 0 OrElse p_DestRect.Height <= 0 Then
 
             Return False
 
