@@ -47,8 +47,8 @@ Partial Public Class StressAnalysisDialog
     Private m_GridRecords As List(Of GridInputRecord)
     Private m_Groups As List(Of StressAnalysisSetup.InputGroup)
 
-    Private Event AddInputGroup(ByRef obj As StressAnalysisSetup.InputGroup) Implements IStressAnalysisDialog.AddInputGroup
-    Private Event EditInputGroup(ByRef obj As StressAnalysisSetup.InputGroup) Implements IStressAnalysisDialog.EditInputGroup
+    Private Event AddInputGroup(ByRef p_InputGroup As StressAnalysisSetup.InputGroup) Implements IStressAnalysisDialog.AddInputGroup
+    Private Event EditInputGroup(ByRef p_InputGroup As StressAnalysisSetup.InputGroup) Implements IStressAnalysisDialog.EditInputGroup
 
     Private Event DisplayExcelRangeSelector(e As ExcelRangeSelectorEventArgs) Implements IStressAnalysisDialog.DisplayExcelRangeSelector
 

@@ -160,7 +160,7 @@ Partial Public Class StressInputDialog
         ' The caller's flag is saved and restored rather than forced to False, so a call made
         ' while events are already suppressed stays suppressed. UpdateDialog then runs once, at
         ' the end, and only if events are allowed.
-        Dim m_OldPreventEvents = m_PreventEvents
+        Dim oldPreventEvents = m_PreventEvents
         m_PreventEvents = True
 
         Try
@@ -181,21 +181,21 @@ Partial Public Class StressInputDialog
 
                     Case VariationMethodEnum.SubstituteFunction
                         If .UseIndividualSubstitutionFunctions Then
-                            Dim temp1 As Boolean
-                            Dim temp2 As Boolean
-                            ' temp2 is the found-distributions flag. Individual mode is restored
+                            Dim hasArray As Boolean
+                            Dim inputsFound As Boolean
+                            ' inputsFound is the found-distributions flag. Individual mode is restored
                             ' only when the range still holds distributions.
-                            If Me.ValidateLocationFields(True, temp1, temp2) AndAlso temp2 Then
-                                Dim temp3() As AnalysisInput = Me.PrepareListOfInputs().ToArray()
+                            If Me.ValidateLocationFields(True, hasArray, inputsFound) AndAlso inputsFound Then
+                                Dim inputs() As AnalysisInput = Me.PrepareListOfInputs().ToArray()
 
                                 ' Individual mode needs at least two inputs. With exactly one, the
                                 ' dialog falls back to the single function and uses that input's
                                 ' individual function as its text. With none, the text is left
                                 ' unchanged.
-                                If temp3.Count >= 2 Then
-                                    StoreInputsInDictionary(temp3)
+                                If inputs.Count >= 2 Then
+                                    StoreInputsInDictionary(inputs)
 
-                                    Me.m_GridRecords = temp3
+                                    Me.m_GridRecords = inputs
 
                                     ' The data source is the UnboundSource attached in
                                     ' ApplyDefaultsGridValues. Its row count must follow
@@ -205,9 +205,9 @@ Partial Public Class StressInputDialog
                                     Me.DXGridIndividualSubstitutionFunctions.RefreshDataSource()
 
                                     Me.m_UseIndividualSubstitutionFunctions = True
-                                ElseIf temp3.Count = 1 Then
+                                ElseIf inputs.Count = 1 Then
                                     Me.m_UseIndividualSubstitutionFunctions = False
-                                    Me.PalTextSubstitutionFunction.Text = temp3(0).SubstitutionFunctionIndividualLocal
+                                    Me.PalTextSubstitutionFunction.Text = inputs(0).SubstitutionFunctionIndividualLocal
                                 Else
                                     Me.m_UseIndividualSubstitutionFunctions = False
                                 End If
@@ -226,7 +226,7 @@ Partial Public Class StressInputDialog
                 End Select
             End With
         Finally
-            Me.m_PreventEvents = m_OldPreventEvents
+            Me.m_PreventEvents = oldPreventEvents
             If Not Me.m_PreventEvents Then
                 Me.UpdateDialog()
             End If
@@ -341,15 +341,15 @@ Partial Public Class StressInputDialog
                                     input.Cell?.Address(External:=True),
                                     input.DistributionPosition)
 
-                Dim tempInput As AnalysisInput = Nothing
+                Dim storedInput As AnalysisInput = Nothing
 
                 ' Only Enabled and a non-blank individual function are restored. A blank stored
                 ' function leaves the freshly scanned text in place.
-                If m_InputDetails.TryGetValue(key, tempInput) Then
-                    input.Enabled = tempInput.Enabled
+                If m_InputDetails.TryGetValue(key, storedInput) Then
+                    input.Enabled = storedInput.Enabled
 
-                    If Not String.IsNullOrWhiteSpace(tempInput.SubstitutionFunctionIndividualLocal) Then
-                        input.SubstitutionFunctionIndividualLocal = tempInput.SubstitutionFunctionIndividualLocal
+                    If Not String.IsNullOrWhiteSpace(storedInput.SubstitutionFunctionIndividualLocal) Then
+                        input.SubstitutionFunctionIndividualLocal = storedInput.SubstitutionFunctionIndividualLocal
                     End If
                 End If
             Next
@@ -533,12 +533,12 @@ Partial Public Class StressInputDialog
             Return False
         End If
 
-        Dim flag As Boolean = False
+        Dim tooManyCells As Boolean = False
         ' The cell limit 20 also appears in the TooManyCellsInRange message, so the two must
         ' change together.
-        selectedRanges = XLRange.RemoveDuplicatedCells(Me.Context, selectedRanges, 20, flag)
+        selectedRanges = XLRange.RemoveDuplicatedCells(Me.Context, selectedRanges, 20, tooManyCells)
 
-        If flag Then
+        If tooManyCells Then
             If p_Interactive Then
                 Context.DisplayFormError(Me,
                                              Me.Localizer.Message("TooManyCellsInRange",
