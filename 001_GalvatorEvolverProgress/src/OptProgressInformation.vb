@@ -604,22 +604,22 @@ Friend Class OptProgressInformation
   ' Refactored code here so we don't need to act on the status string elsewhere.  We also
   '  can associate a specific name to the string construction methods so that debugging is easier.
   Friend Function GetStatusString() As String
-    Dim text As String
+    Dim statusText As String
 
     ' Efficient Frontier takes precedence over ConstraintSolverMode.
     If m_Configuration.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
-      text = GetStatusString_EfficientFrontier()
+      statusText = GetStatusString_EfficientFrontier()
 
     Else
       If m_Configuration.ConstraintSolverMode Then
-        text = GetStatusString_ConstraintSolver()
+        statusText = GetStatusString_ConstraintSolver()
 
       Else
-        text = GetStatusString_RegularMode()
+        statusText = GetStatusString_RegularMode()
       End If
     End If
 
-    Return text
+    Return statusText
   End Function
 
   Private Function GetStatusString_EfficientFrontier() As String
@@ -798,7 +798,7 @@ ErrorHandler:
                                           Optional ByVal p_Index As Integer = -1,
                                           Optional ByVal p_DisallowDecimalPointIntegers As Boolean = False) As String
 
-    Dim text As String = ""
+    Dim resultString As String = ""
     Dim formatter As DT.XLUtil.OptimizationNumberFormatter
 
     Select Case p_QuantityType
@@ -808,7 +808,7 @@ ErrorHandler:
 
       Case OptQuantityType.AdjustableCell
         If m_AdjustableCellFormatter Is Nothing Then
-          Return text  ' Nothing
+          Return resultString  ' Nothing
         End If
         ' p_Index must be a valid adjustable-cell index, because the default of -1 would fail
         ' here.
@@ -816,19 +816,19 @@ ErrorHandler:
 
       Case OptQuantityType.ConstrainedCell
         ' Constraints have no formatter and always format to an empty string.
-        Return text ' Nothing
+        Return resultString ' Nothing
 
       Case Else
         Throw New ArgumentOutOfRangeException(System.Reflection.MethodBase.GetCurrentMethod.GetParameters(1).Name)
     End Select
 
     If formatter Is Nothing Then
-      Return text  ' Nothing
+      Return resultString  ' Nothing
     End If
 
-    text = formatter.FormatValue(p_Value, True, p_DisallowDecimalPointIntegers)
+    resultString = formatter.FormatValue(p_Value, True, p_DisallowDecimalPointIntegers)
 
-    Return text
+    Return resultString
   End Function
 
   Private Function GetWatcherLocalizedString(ByVal p_ResourceString As String,
