@@ -393,8 +393,8 @@ Public Class DetailedStatisticsWindow
             ' The list position is used both as the 1-based number in the description and as the
             ' index raised on click.
             Dim index As Integer = scenarioSettings.Scenarios.IndexOf(scenario)
-            Dim Text As String = scenario.Description(Context, (index + 1), True)
-            DXPopupMenuUtil.AddBarButtonItem(scenarioSubMenu, Text, _
+            Dim description As String = scenario.Description(Context, (index + 1), True)
+            DXPopupMenuUtil.AddBarButtonItem(scenarioSubMenu, description, _
                                   Sub(sender As Object, e As ItemClickEventArgs)
                                       RaiseEvent DisplayScenarioGraph(index)
                                   End Sub, True, False, Nothing, Nothing)
