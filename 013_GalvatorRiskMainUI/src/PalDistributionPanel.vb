@@ -73,7 +73,7 @@ Public Partial Class PalDistributionPanel
     Private WithEvents m_VaryRangeTypeComboItem As RepositoryItemComboBox
     Private WithEvents m_VaryFunctionComboItem As RepositoryItemComboBox
 
-    'Workaround for DevEx bug TFS/13976
+    'Workaround for a DevEx bug
     Private m_HiddenButtonsDisabled_EndTime As Date?
 
 #End Region
@@ -337,7 +337,7 @@ Public Partial Class PalDistributionPanel
 
     Private Sub DXGridMain_Initialize()
 
-        'BUG# 12833 (our workaround is actually part of the fix...
+        'Our workaround is actually part of the fix...
         Dim l_UnboundSource As New UnboundSource
         ' A single unbound record gives the single-record view one set of cells, whose values come
         ' from CustomUnboundData.
@@ -1271,7 +1271,7 @@ Public Partial Class PalDistributionPanel
             ' RepositoryItemButtonEdit_ButtonPressed reads that window.
             e.RepositoryItem = DetermineRepositoryItem(e.Row, True)
 
-            'Workaround for DevEx bug TFS/13976
+            'Workaround for a DevEx bug
             m_HiddenButtonsDisabled_EndTime = Date.Now.AddMilliseconds(25)
         Catch ex As Exception
         End Try
@@ -1346,7 +1346,7 @@ Public Partial Class PalDistributionPanel
 
     Private Sub RepositoryItemButtonEdit_ButtonPressed(sender As Object, e As ButtonPressedEventArgs)
 
-        'Workaround for DevEx bug TFS/13976
+        'Workaround for a DevEx bug
         Dim l_Now As DateTime = DateTime.Now
         ' A button not marked always-visible that is pressed within 25 ms of the active editor
         ' being assigned does not act; the editor closes and reopens instead. While the end time
