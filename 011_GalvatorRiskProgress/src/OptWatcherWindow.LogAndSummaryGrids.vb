@@ -29,8 +29,8 @@ Partial Friend Class OptWatcherWindow
     End If
     ' The record is read from the log for every cell request, using the trial filter chosen in
     ' the combo box. A missing record leaves the cell empty.
-    Dim m_OptimizationRecord As OptTrialInfo = GetOptimizationRecord(e.ListSourceRowIndex, m_IDForEvLogReadRecordVB)
-    If (m_OptimizationRecord Is Nothing) Then
+    Dim lOptimizationRecord As OptTrialInfo = GetOptimizationRecord(e.ListSourceRowIndex, m_IDForEvLogReadRecordVB)
+    If (lOptimizationRecord Is Nothing) Then
       Return
     End If
     ' Gene columns are located by their offset from the column literally named
@@ -39,32 +39,32 @@ Partial Friend Class OptWatcherWindow
     Dim lFirstInputIndex As Integer = DXGridViewLog.Columns("LOGColumnKeyGenesPrefix_0").AbsoluteIndex
     Select Case e.Column.FieldName
       Case LOGColumnKeyTrial
-        e.Value = m_OptimizationRecord.Trial
+        e.Value = lOptimizationRecord.Trial
       Case LOGColumnKeyElapsedTime
-        e.Value = m_OptimizationRecord.ElapsedTime
+        e.Value = lOptimizationRecord.ElapsedTime
       Case LOGColumnKeyIterations
-        e.Value = m_OptimizationRecord.Iterations
+        e.Value = lOptimizationRecord.Iterations
       Case LOGColumnKeyResult
-        e.Value = m_OptimizationRecord.ValueWithPenalties
+        e.Value = lOptimizationRecord.ValueWithPenalties
       Case LOGColumnKeyOutputMean
-        e.Value = m_OptimizationRecord.OutputMean
+        e.Value = lOptimizationRecord.OutputMean
       Case LOGColumnKeyOutputStdDev
-        e.Value = m_OptimizationRecord.OutputStdDev
+        e.Value = lOptimizationRecord.OutputStdDev
       Case LOGColumnKeyOutputMin
-        e.Value = m_OptimizationRecord.OutputMin
+        e.Value = lOptimizationRecord.OutputMin
       Case LOGColumnKeyOutputMax
-        e.Value = m_OptimizationRecord.OutputMax
+        e.Value = lOptimizationRecord.OutputMax
       Case LOGColumnKeyEFFormula
         ' A value of 1 means the frontier constraint was met for some constraining value.
         ' Otherwise the value is prefixed with "*" and stored as a string.
-        If m_OptimizationRecord.EFConstraintMetForSomeConstrainingValue = 1 Then
-          e.Value = m_OptimizationRecord.EFConstrainedValue
+        If lOptimizationRecord.EFConstraintMetForSomeConstrainingValue = 1 Then
+          e.Value = lOptimizationRecord.EFConstrainedValue
         Else
-          e.Value = String.Format("*{0}", m_OptimizationRecord.EFConstrainedValue)
+          e.Value = String.Format("*{0}", lOptimizationRecord.EFConstrainedValue)
         End If
       Case Else
         If e.Column.FieldName.StartsWith(LOGColumnKeyGenesPrefix) Then
-          e.Value = m_OptimizationRecord.GeneValues(e.Column.AbsoluteIndex - lFirstInputIndex)
+          e.Value = lOptimizationRecord.GeneValues(e.Column.AbsoluteIndex - lFirstInputIndex)
         End If
         If e.Column.FieldName.StartsWith(LOGColumnKeyHardConstraintPrefix) Then
           ' The column field name must equal the constraint's NameOrExcelAddress, and type 0
@@ -77,15 +77,15 @@ Partial Friend Class OptWatcherWindow
           If m_Configuration.ConstraintSolverMode Then
             ' In constraint solver mode only met/not-met text is shown, even for constraints
             ' reported as numbers. A ConstrainValues entry of 0 means not met.
-            e.Value = If(m_OptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex) = 0D, Localizer.MiscText("ConstraintNotMet", Nothing, Nothing, Nothing), Localizer.MiscText("ConstraintMet", Nothing, Nothing, Nothing))
+            e.Value = If(lOptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex) = 0D, Localizer.MiscText("ConstraintNotMet", Nothing, Nothing, Nothing), Localizer.MiscText("ConstraintMet", Nothing, Nothing, Nothing))
           Else
             If lOPTConstraintInfo.ReportAsNumber Then
               ' A NaN cell value is shown as the localized error text rather than as a number.
-              If Double.IsNaN(m_OptimizationRecord.ConstrainedCellsValues(lOPTConstraintInfo.CollectionIndex)) Then
+              If Double.IsNaN(lOptimizationRecord.ConstrainedCellsValues(lOPTConstraintInfo.CollectionIndex)) Then
                 e.Value = Localizer.MiscText("LogEntry_Error", Nothing, Nothing, Nothing)
               Else
-                e.Value = m_OptimizationRecord.ConstrainedCellsValues(lOPTConstraintInfo.CollectionIndex)
-                If m_OptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex) = 0D Then
+                e.Value = lOptimizationRecord.ConstrainedCellsValues(lOPTConstraintInfo.CollectionIndex)
+                If lOptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex) = 0D Then
                   ' The unmet marker turns the value into text. FormatConstraintValue parses it
                   ' back, so the number-to-string conversion here and Double.TryParse there both
                   ' use the current culture.
@@ -93,7 +93,7 @@ Partial Friend Class OptWatcherWindow
                 End If
               End If
             Else
-              e.Value = If(m_OptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex) = 0D, Localizer.MiscText("ConstraintNotMet", Nothing, Nothing, Nothing), Localizer.MiscText("ConstraintMet", Nothing, Nothing, Nothing))
+              e.Value = If(lOptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex) = 0D, Localizer.MiscText("ConstraintNotMet", Nothing, Nothing, Nothing), Localizer.MiscText("ConstraintMet", Nothing, Nothing, Nothing))
             End If
           End If
         End If
@@ -104,7 +104,7 @@ Partial Friend Class OptWatcherWindow
                                                End Function)
           ' Type 1 selects soft constraints. The raw ConstrainValues entry is stored, and the
           ' display handler shows it through ToString.
-          e.Value = m_OptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex)
+          e.Value = lOptimizationRecord.ConstrainValues(lOPTConstraintInfo.CollectionIndex)
         End If
     End Select
   End Sub

@@ -231,20 +231,20 @@ Finally_Exit:
                 CurrentCombo.ConfigureEnumItems(
                     Function(p_value As Integer) Utilities.WatcherLogTrialsToDisplayString(p_value, Me.ProductContext),
                     New Integer() {0})
-                Dim strTemp As String
+                Dim constraintText As String
                 ' These entries follow the single enum item and are added in optimization
                 ' order, one for each constraining value.
                 For n As Integer = 0 To m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count - 1
-                    strTemp = String.Format("{0} {1} {2}",
+                    constraintText = String.Format("{0} {1} {2}",
                                             m_Configuration.EFConstraintDisplayFormula_LHSide,
                                             Main.OptUtilsGeneral.ConstraintOperatorToString(m_Configuration.EFOperator_Cached),
                                             CStr(m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final(n)).Trim)
-                    CurrentCombo.Properties.Items.Add(Me.Localizer.MiscText("EFLogProgressStepsOption", strTemp))
+                    CurrentCombo.Properties.Items.Add(Me.Localizer.MiscText("EFLogProgressStepsOption", constraintText))
                 Next
             End If
 
             'set the default value
-            CurrentCombo.SelectedEnum = 0 'WatcherLogTrials.AllTrials
+            CurrentCombo.SelectedEnum = WatcherLogTrials.AllTrials
             CurrentCombo = Nothing
 
             'next, with one column per trial, we need to begin enumerating columns to display in the work sheet
@@ -257,11 +257,11 @@ Finally_Exit:
                 Dim LogConstraintType As Integer
                 Dim LogConstraintReportAsNumber As Boolean
 
-                Dim zReturn As Integer
-                zReturn = Galvator.DT.Core.EvLib.EvLogGetConstraintInfoWVB(Me.Context, m_Configuration.LogPath, n, LogConstraintName, LogConstraintType, LogConstraintReportAsNumber)
+                Dim errorCode As Integer
+                errorCode = Galvator.DT.Core.EvLib.EvLogGetConstraintInfoWVB(Me.Context, m_Configuration.LogPath, n, LogConstraintName, LogConstraintType, LogConstraintReportAsNumber)
                 ' A non-zero return is logged, but the constraint is still added with whatever
                 ' values came back.
-                If zReturn <> 0 Then Galvator.DT.Core.EvLib.LogEvLibError(Me.Context, System.Reflection.MethodBase.GetCurrentMethod().Name, "EvLogGetConstraintInforWVB", zReturn, True)
+                If errorCode <> 0 Then Galvator.DT.Core.EvLib.LogEvLibError(Me.Context, System.Reflection.MethodBase.GetCurrentMethod().Name, "EvLogGetConstraintInforWVB", errorCode, True)
 
                 'add constraint information and properties
                 thisConstraintInfo = New OptProgressConstraintInfo(Me.Context, m_Configuration.AllConstraints_IsDate_Item(n), m_Configuration.AllConstraints_NumberFormat_Item(n),

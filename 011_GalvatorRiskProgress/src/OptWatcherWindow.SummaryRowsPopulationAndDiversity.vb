@@ -30,25 +30,25 @@ Partial Friend Class OptWatcherWindow
 
         description = OptSharedXLWatcherUtils.WhichSolutionToDisplayString(p_WhichSolution, ProductContext)
 
-        Dim convergenceTrialCount As Integer = 0
-        Dim feasibleTrialCount As Integer = 0
-        Dim correctedInfeasibleTrialCount As Integer = 0
-        Dim totalProcessingSeconds As Double = 0.0
-        Dim historyX() As Double = New Double() {}
-        Dim history1() As Double = New Double() {}
-        Dim history2() As Double = New Double() {}
-        Dim searchTimeHistory9 As ExtraLogDataType = Nothing
+        Dim trialCount As Integer = 0
+        Dim progressStep As Integer = 0
+        Dim elapsedTime As Integer = 0
+        Dim valueWithPenalties As Double = 0.0
+        Dim constraintArray1() As Double = New Double() {}
+        Dim constraintArray2() As Double = New Double() {}
+        Dim constraintArray3() As Double = New Double() {}
+        Dim extraData As ExtraLogDataType = Nothing
 
         OptSharedXLWatcherUtils.GetOptimizationResult(
                                 Context, p_WhichSolution, m_Configuration.LogPath,
-                                convergenceTrialCount,
-                                feasibleTrialCount,
-                                correctedInfeasibleTrialCount,
+                                trialCount,
+                                progressStep,
+                                elapsedTime,
                                 solutionFitness,
-                                totalProcessingSeconds,
+                                valueWithPenalties,
                                 trial,
-                                historyX, history1, history2, adjustableCellValues,
-                                searchTimeHistory9)
+                                constraintArray1, constraintArray2, constraintArray3, adjustableCellValues,
+                                extraData)
         ' VB array bounds are inclusive, so this gives 3 + N slots: description, one-based trial,
         ' fitness, then N cell values.
         Dim rowData(2 + adjustableCellValues.Length) As Object
@@ -354,14 +354,14 @@ Veryerr:
         Dim whichOrg As Integer
         Dim dblarray() As Double = {}
         Dim dOrgValues(,) As Double
-        Dim tempvalue As Double
+        Dim geneValue As Double
         Dim cellWidth As Single
         Dim cellHeight As Single
         Dim min As Double
         Dim max As Double
         Dim coloraddr As Integer
-        Dim mytimer As Long
-        Dim temptimer As Long
+        Dim startTickCount As Long
+        Dim endTickCount As Long
         Dim x As Single
         Dim y As Single
         Dim lognum As Integer
@@ -369,7 +369,7 @@ Veryerr:
         Try
 
             'Update the Diversity grid
-            mytimer = GetTickCount()
+            startTickCount = GetTickCount()
             ' With drawOnly set, the colours from the last collection are repainted without
             ' querying the population.
             If Not drawOnly Then
@@ -391,7 +391,7 @@ Veryerr:
                                 LogEvLibError(ProductContext, "colorgraph_update", "evgenegetrange", lognum, False)
                             End If
                             For whichOrg = 0 To m_NumOrgsInColorGraph - 1
-                                lognum = EvGeneGetValue(ProductContext, m_Configuration.PopHandle, adjustableGroupIndex, whichOrg, groupGeneIndex, tempvalue)
+                                lognum = EvGeneGetValue(ProductContext, m_Configuration.PopHandle, adjustableGroupIndex, whichOrg, groupGeneIndex, geneValue)
                                 If lognum <> 0 Then
                                     LogEvLibError(ProductContext, "colorgraph_update", "evgenegetvalue", lognum, False)
                                 End If
@@ -399,22 +399,22 @@ Veryerr:
                                 ' With min 0 and max 10, a value of 5 gives bin 8 and a value of
                                 ' 10 gives 16, which the clamp below turns into 15. When max
                                 ' equals min every value gets bin 0.
-                                m_ColorArray(whichOrg, whichGene) = If(max = min, 0, CInt((tempvalue - min) * 16 / (max - min)))
+                                m_ColorArray(whichOrg, whichGene) = If(max = min, 0, CInt((geneValue - min) * 16 / (max - min)))
                             Next
                         Else
                             'Must be a real-valued parameter
                             'gather up values of this gene for all the orgs
                             'this is needed for color graph
                             For whichOrg = 0 To m_NumOrgsInColorGraph - 1
-                                lognum = EvGeneGetValue(ProductContext, m_Configuration.PopHandle, adjustableGroupIndex, whichOrg, groupGeneIndex, tempvalue)
+                                lognum = EvGeneGetValue(ProductContext, m_Configuration.PopHandle, adjustableGroupIndex, whichOrg, groupGeneIndex, geneValue)
                                 If lognum <> 0 Then
                                     LogEvLibError(ProductContext, "colorgraph_update", "evgenegetvalue", lognum, False)
                                 End If
-                                ColorGraph_AddToSortedDoubleArray(dblarray, tempvalue, 256)
+                                ColorGraph_AddToSortedDoubleArray(dblarray, geneValue, 256)
                                 ' -16384 marks a real-valued cell whose colour can only be set
                                 ' after every org's value has been gathered into dblarray.
                                 m_ColorArray(whichOrg, whichGene) = -16384
-                                dOrgValues(whichOrg, whichGene) = tempvalue
+                                dOrgValues(whichOrg, whichGene) = geneValue
                             Next
                         End If
                         whichGene += 1
@@ -470,11 +470,11 @@ GenesCollected:
                     Next
                 Next
             End Using
-            temptimer = GetTickCount()
-            DebugLog.WriteText(String.Format("color table update time: {0} milliseconds.", temptimer - mytimer), False)
+            endTickCount = GetTickCount()
+            DebugLog.WriteText(String.Format("color table update time: {0} milliseconds.", endTickCount - startTickCount), False)
             ' Elapsed milliseconds from GetTickCount are added to the running total spent updating
             ' population information.
-            m_TimeSpentUpdatingPopulationInfo = m_TimeSpentUpdatingPopulationInfo + (temptimer - mytimer)
+            m_TimeSpentUpdatingPopulationInfo = m_TimeSpentUpdatingPopulationInfo + (endTickCount - startTickCount)
             Exit Sub
 
         Catch ex As Exception
