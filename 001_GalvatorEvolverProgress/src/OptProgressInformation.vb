@@ -121,7 +121,7 @@ Friend Class OptProgressInformation
     Static iter As Integer = 0
 
     Dim optNumber As Integer
-    Dim optTemp As Integer
+    Dim originalTrialNumber As Integer
     Dim optCurrentTrialNumber As Integer
 
     iter += 1
@@ -154,7 +154,7 @@ Friend Class OptProgressInformation
         ' on every Update until one read succeeds. The last and best solutions are only read on
         ' the calls after that.
         If Not m_OriginalValuesInitialized Then
-          Dim tempExtraData As New ExtraLogDataType
+          Dim originalExtraData As New ExtraLogDataType
 
           ' The problem with calling OptGetOptimizationResult is that it requires you to pass
           ' all arrays with the correct sizes.  Modified to now return the sizes.
@@ -162,20 +162,20 @@ Friend Class OptProgressInformation
                                     m_NumAdjustableCells, m_NumGenesPerOrganism, m_NumConstraints,
                                     m_ExtraDataSize)
 
-          ' optNumber and optTemp are discarded. m_EVTimerValue is replaced from the population
+          ' optNumber and originalTrialNumber are discarded. m_EVTimerValue is replaced from the population
           ' below, and m_ProgressStep may be replaced from the record counts in
           ' DetermineDisplayableRuntimeVariables.
           m_OriginalValuesInitialized = GetOptimizationResult(m_Context, OptimizerWhichSolution.Original, m_Configuration.LogPath,
                                                               optNumber, m_ProgressStep, m_EVTimerValue,
                                                               m_OriginalValueWithoutPenalties,
                                                               m_OriginalValueWithPenalties,
-                                                              optTemp,
+                                                              originalTrialNumber,
                                                               m_OriginalConstraintArray1, m_OriginalConstraintArray2,
                                                               m_OriginalConstraintArray3,
                                                               m_OriginalAdjustableCellValues,
-                                                              tempExtraData)
+                                                              originalExtraData)
 
-          m_ExtraLogData = tempExtraData
+          m_ExtraLogData = originalExtraData
 
         Else
           ' If downloaded while running or after paused
