@@ -205,23 +205,23 @@ Public Class FitCopulaDialog
         End If
 
         'Create a CopulaFitInput object
-        Dim m_VariableNames(l_VariableCount - 1) As String
+        Dim l_VariableNames(l_VariableCount - 1) As String
         ' Header names replace the placeholder array. Any that come back Nothing fall back to
         ' column addresses below.
         If l_VarNameExcelRange IsNot Nothing Then
-            m_VariableNames = XLRange.Get1DStringArrayFromRow(l_VarNameExcelRange)
+            l_VariableNames = XLRange.Get1DStringArrayFromRow(l_VarNameExcelRange)
         End If
         For i As Integer = 0 To l_VariableCount - 1
-            If m_VariableNames(i) Is Nothing Then
+            If l_VariableNames(i) Is Nothing Then
                 ' Relative A1 address of the data column. For data A2:C20, column 2 is named
                 ' "B2:B20".
-                m_VariableNames(i) = l_DataExcelRange.Columns(i + 1).Address(False, False, XlReferenceStyle.xlA1)
+                l_VariableNames(i) = l_DataExcelRange.Columns(i + 1).Address(False, False, XlReferenceStyle.xlA1)
             End If
         Next
 
         Try
 
-            m_CopulaFitInput = New CopulaFitInput(l_Data, m_VariableNames, _
+            m_CopulaFitInput = New CopulaFitInput(l_Data, l_VariableNames, _
                                                   CheckBoxDataAlreadyDemarginalized.Checked)
 
         Catch ex As Exception

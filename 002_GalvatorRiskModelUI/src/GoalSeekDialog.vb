@@ -226,7 +226,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
 
         ' The flag is saved and restored, not forced to False. When this is called before
         ' construction has cleared the flag, UpdateDialog is not run here.
-        Dim m_PreventEventsSave As Boolean = m_PreventEvents
+        Dim l_PreventEventsSave As Boolean = m_PreventEvents
 
         'Write data into dialog controls and the attendant localized labels as necessary
         m_PreventEvents = True
@@ -306,7 +306,7 @@ Partial Public Class GoalSeekDialog : Inherits Galvator.DT.CoreUI.GalvatorDialog
 
         Finally
 
-            m_PreventEvents = m_PreventEventsSave
+            m_PreventEvents = l_PreventEventsSave
             If Not m_PreventEvents Then
                 Me.UpdateDialog()
             End If
