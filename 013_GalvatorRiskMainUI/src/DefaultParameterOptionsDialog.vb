@@ -109,11 +109,11 @@ Public Class DefaultParameterOptionsDialog
         PalTLPCheckTruncation.Enabled = Not m_DisableTruncationOption
         ' The sub-choices are enabled only while truncation is checked and the option is allowed,
         ' so disabled mode stays disabled after each update.
-        Dim dummybool = PalTLPCheckTruncation.Checked And Not m_DisableTruncationOption
+        Dim truncationOptionsEnabled = PalTLPCheckTruncation.Checked And Not m_DisableTruncationOption
 
-        PalTLPCheckValues.Enabled = dummybool
-        PalTLPCheckValuesPS.Enabled = dummybool
-        PalTLPCheckPercentiles.Enabled = dummybool
+        PalTLPCheckValues.Enabled = truncationOptionsEnabled
+        PalTLPCheckValuesPS.Enabled = truncationOptionsEnabled
+        PalTLPCheckPercentiles.Enabled = truncationOptionsEnabled
 
         m_PreventEvents = False
     End Sub

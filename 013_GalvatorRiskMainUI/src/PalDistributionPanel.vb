@@ -1080,10 +1080,10 @@ Public Partial Class PalDistributionPanel
                 If l_ChangedToBetaPertFunctions Then
                     ' Lock, seed and multi-way are cleared on the stored definition for the same
                     ' reason, so the change reaches the slot itself.
-                    Dim m_DistributionDef As RiskDistributionDefinition = m_Distributions(m_DistributionBeingEdited)
-                    m_DistributionDef.Lock = False
-                    m_DistributionDef.Seed = Nothing
-                    m_DistributionDef.IsMultiWay = False
+                    Dim l_DistributionDef As RiskDistributionDefinition = m_Distributions(m_DistributionBeingEdited)
+                    l_DistributionDef.Lock = False
+                    l_DistributionDef.Seed = Nothing
+                    l_DistributionDef.IsMultiWay = False
                 End If
 
 

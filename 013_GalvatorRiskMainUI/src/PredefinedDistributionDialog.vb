@@ -91,31 +91,31 @@ Public Class PredefinedDistributionDialog
         End If
 
         ' Check that name is not same as ar@RISK function.
-        Dim m_Name As String = PalTextName.Text.Trim()
-        Dim m_AlternateParameterMode As AlternateParameterMode
+        Dim distributionName As String = PalTextName.Text.Trim()
+        Dim alternateParameterMode As AlternateParameterMode
         ' Any result except DistributionType.None means the name is a built-in type name.
-        If (PDFGetIDAndParameterization(m_Name, m_AlternateParameterMode) <>
+        If (PDFGetIDAndParameterization(distributionName, alternateParameterMode) <>
                     DistributionType.None) Then
             PalTextName.Manager.DisplayError(Localizer.Message("YouCannotUseNameThatMatchesAtRISKDistributionType"))
             Return False
         End If
 
         ' Check that name is not same as pre existing Name.
-        Dim m_PredefDist As PredefinedDistribution = m_Context.PredefinedDistributions(m_Name)
+        Dim existingDistribution As PredefinedDistribution = m_Context.PredefinedDistributions(distributionName)
         ' Finding the item being edited is not a clash, so saving under its unchanged name is
         ' allowed.
-        If Not m_PredefDist Is Nothing AndAlso Not m_PredefDist Is m_Item Then
+        If Not existingDistribution Is Nothing AndAlso Not existingDistribution Is m_Item Then
             PalTextName.Manager.DisplayError(Localizer.Message("ThisNameIsAlreadyInUse"))
             Return False
         End If
 
         ' Does the Function parse?
         Try
-            Dim m_Definition As String = PalTextDefinition.Text.Trim()
+            Dim definition As String = PalTextDefinition.Text.Trim()
             ' The object is built only to test parsing and is then discarded. The text still has
             ' any leading "=" here.
-            Dim m_Dist As RiskDistributionDefinition = New RiskDistributionDefinition(m_Context,
-                        m_Context.ExcelApplication.ActiveCell, m_Definition, False, Nothing, True)
+            Dim parsedDistribution As RiskDistributionDefinition = New RiskDistributionDefinition(m_Context,
+                        m_Context.ExcelApplication.ActiveCell, definition, False, Nothing, True)
         Catch ex As FunctionParsingException
             PalTextDefinition.Manager.DisplayError(ex.Message)
             Return False
