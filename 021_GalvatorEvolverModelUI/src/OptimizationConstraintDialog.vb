@@ -527,17 +527,17 @@ Public Class OptimizationConstraintDialog
         ' Defaults the sweep to 90% and 110% of the right value, e.g. 200 gives 180 and 220. This
         ' runs only in min/max mode while the flag is set.
         If m_EFValuesRequireUpdate And PalEnumComboEFConstrainingValues.SelectedEnum = OptimizerLocationOfEfficientFrontierConstrainingValues.BetweenMinAndMax Then
-            Dim p_TempDoubleVal As Double = Double.NaN
+            Dim p_RightValue As Double = Double.NaN
             Dim p_RightExcelRange As Excel.Range = ExcelTextEditRightValue.Manager.ReadRangeFromControl()
             If p_RightExcelRange Is Nothing Then
-                p_TempDoubleVal = ExcelTextEditRightValue.Manager.ReadDoubleFromControl()
+                p_RightValue = ExcelTextEditRightValue.Manager.ReadDoubleFromControl()
             Else
                 Try
                     ' For a range, only the first visible cell is used. A date or any non-number
                     ' leaves the value NaN, so no defaults are written.
                     Dim p_CellVal As Object = XLRange.CellToDateOrDouble(XLRange.GetFirstVisibleCellInRange(p_RightExcelRange))
                     If TypeOf p_CellVal Is Double Then
-                        p_TempDoubleVal = p_CellVal
+                        p_RightValue = p_CellVal
                     End If
                 Catch ex As Exception
                     Context.DebugLog.WriteText($"Error defining default values for EF constraints: {ex.Message}")
@@ -546,9 +546,9 @@ Public Class OptimizationConstraintDialog
                     GCUtil.CollectAndRunFinalizers()
                 End Try
             End If
-            If Not Double.IsNaN(p_TempDoubleVal) Then
-                PalTextEditEFMinimumValue.Manager.WriteDoubleToControl(Math.Min(p_TempDoubleVal * 0.9, p_TempDoubleVal * 1.1))
-                PalTextEditEFMaximumValue.Manager.WriteDoubleToControl(Math.Max(p_TempDoubleVal * 0.9, p_TempDoubleVal * 1.1))
+            If Not Double.IsNaN(p_RightValue) Then
+                PalTextEditEFMinimumValue.Manager.WriteDoubleToControl(Math.Min(p_RightValue * 0.9, p_RightValue * 1.1))
+                PalTextEditEFMaximumValue.Manager.WriteDoubleToControl(Math.Max(p_RightValue * 0.9, p_RightValue * 1.1))
             End If
             ' Cleared even when no number was found, so seeding is tried only once per switch into
             ' the efficient frontier format.
