@@ -71,9 +71,9 @@ Public Class SummaryGraphManagerDialog
     Public Sub SetDialogState(ByRef p_CurveSources As List(Of SimulatedResultReference)) Implements ISummaryGraphManagerDialog.SetDialogState
         m_PreventEvents = True
         m_CurveSources = New List(Of SimulatedResultReference)
-        For Each objectreference As SimulatedResultReference In p_CurveSources
+        For Each curveSource As SimulatedResultReference In p_CurveSources
             If m_CurveSources.Count >= m_MaxNumCurves Then Exit For
-            m_CurveSources.Add(objectreference)
+            m_CurveSources.Add(curveSource)
         Next
         ' The grid is built after the list exists, because its unbound columns read
         ' m_CurveSources.
@@ -151,8 +151,8 @@ Public Class SummaryGraphManagerDialog
         Dim newCollection As New List(Of SimulatedResultReference)
         For i As Integer = 0 To DXGridViewCurves.DataRowCount - 1
             Dim sourceRowIndex As Integer = DXGridViewCurves.GetDataSourceRowIndex(i)
-            Dim objReference As SimulatedResultReference = m_CurveSources.Item(sourceRowIndex)
-            newCollection.Add(objReference)
+            Dim curveSource As SimulatedResultReference = m_CurveSources.Item(sourceRowIndex)
+            newCollection.Add(curveSource)
         Next
         Return newCollection
     End Function
@@ -308,12 +308,12 @@ Public Class SummaryGraphManagerDialog
             Dim additions As New List(Of SimulatedResultReference)
             Dim newFocusedRow As Integer
             Dim selectedRows As New List(Of Integer)
-            For Each objectreference As SimulatedResultReference In newReferences
+            For Each curveSource As SimulatedResultReference In newReferences
                 ' The cap counts pending additions too. References that Contains already finds in
                 ' the list are skipped.
                 If m_CurveSources.Count + additions.Count >= m_MaxNumCurves Then Exit For
-                If Not m_CurveSources.Contains(objectreference) Then
-                    additions.Add(objectreference)
+                If Not m_CurveSources.Contains(curveSource) Then
+                    additions.Add(curveSource)
                 End If
             Next
 
@@ -389,10 +389,10 @@ Public Class SummaryGraphManagerDialog
             ' clicking headers. So the neighbour in the list is also the neighbour on screen.
             Dim newSelectedIndex As Integer = oldSelectedIndex + p_NumSteps
 
-            Dim objReference As SimulatedResultReference = m_CurveSources.Item(oldSelectedIndex)
-            Dim objReference2 As SimulatedResultReference = m_CurveSources.Item(newSelectedIndex)
-            m_CurveSources(oldSelectedIndex) = objReference2
-            m_CurveSources(newSelectedIndex) = objReference
+            Dim movedSource As SimulatedResultReference = m_CurveSources.Item(oldSelectedIndex)
+            Dim neighbourSource As SimulatedResultReference = m_CurveSources.Item(newSelectedIndex)
+            m_CurveSources(oldSelectedIndex) = neighbourSource
+            m_CurveSources(newSelectedIndex) = movedSource
 
             newSelectedRows(i) = selectedRow + p_NumSteps
         Next
