@@ -114,8 +114,8 @@ Public Class PalFitResultSelector
             ' order.
             For r As Integer = 0 To DXGridViewMain.RowCount - 1
                 ' get index of data source row and corresponding item in source list 
-                Dim datasrcrand As Integer = DXGridViewMain.GetDataSourceRowIndex(r)
-                Dim item As FitResultSelectorDisplayItem = m_DisplayItems.Item(datasrcrand)
+                Dim dataSourceIndex As Integer = DXGridViewMain.GetDataSourceRowIndex(r)
+                Dim item As FitResultSelectorDisplayItem = m_DisplayItems.Item(dataSourceIndex)
                 If (item.Selected) Then
                     selectedFits_.Add(item.FitResult)
                 End If
@@ -318,8 +318,8 @@ Public Class PalFitResultSelector
         ' color the text gray if the FITRESULT has no valid fit
         Try
             ' get index of data source row and corresponding item in source list 
-            Dim datasrcrind As Integer = DXGridViewMain.GetDataSourceRowIndex(e.RowHandle)
-            Dim fititem As FitResultSelectorDisplayItem = m_DisplayItems.Item(datasrcrind)
+            Dim dataSourceIndex As Integer = DXGridViewMain.GetDataSourceRowIndex(e.RowHandle)
+            Dim fititem As FitResultSelectorDisplayItem = m_DisplayItems.Item(dataSourceIndex)
             If Not (fititem.FitResult.ValidFit) Then
                 e.Appearance.ForeColor = Color.Gray
             End If
@@ -337,22 +337,22 @@ Public Class PalFitResultSelector
 
             If Not m_AllowMultipleSelections Then
                 ' get index of data source row which has been edited and corresponding item in source list 
-                Dim datasrcrind As Integer = DXGridViewMain.GetDataSourceRowIndex(DXGridViewMain.FocusedRowHandle)
+                Dim dataSourceIndex As Integer = DXGridViewMain.GetDataSourceRowIndex(DXGridViewMain.FocusedRowHandle)
                 ' Unchecking the focused row leaves nothing selected, and the event is still
                 ' raised.
-                If Not (m_AllowMultipleSelections) AndAlso m_DisplayItems.Item(datasrcrind).Selected Then
+                If Not (m_AllowMultipleSelections) AndAlso m_DisplayItems.Item(dataSourceIndex).Selected Then
                     ' only one can be selected , so uncheck all others...
-                    Dim changedsomethingheredoiqalert As Boolean = False
-                    For ardin As Integer = 0 To m_DisplayItems.Count - 1
-                        If (ardin <> datasrcrind) Then
-                            If (m_DisplayItems.Item(ardin).Selected) Then
-                                m_DisplayItems.Item(ardin).Selected = False
-                                changedsomethingheredoiqalert = True
+                    Dim clearedOtherRow As Boolean = False
+                    For itemIndex As Integer = 0 To m_DisplayItems.Count - 1
+                        If (itemIndex <> dataSourceIndex) Then
+                            If (m_DisplayItems.Item(itemIndex).Selected) Then
+                                m_DisplayItems.Item(itemIndex).Selected = False
+                                clearedOtherRow = True
                             End If
                         End If
                     Next
                     ' Rebinds only when another row was actually cleared.
-                    If (changedsomethingheredoiqalert) Then
+                    If (clearedOtherRow) Then
                         Me.DXGridMain.RefreshDataSource()
                     End If
                 End If
@@ -368,8 +368,8 @@ Public Class PalFitResultSelector
                 Dim info As DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo = Me.DXGridViewMain.CalcHitInfo(e.ControlMousePosition)
                 ' A point outside any data row gives an index with no item. The exception is
                 ' swallowed and no tooltip is shown.
-                Dim datasrcrind As Integer = DXGridViewMain.GetDataSourceRowIndex(info.RowHandle)
-                Dim tooltip As DevExpress.Utils.ToolTipControlInfo = m_DisplayItems.Item(datasrcrind).CreateTooltip()
+                Dim dataSourceIndex As Integer = DXGridViewMain.GetDataSourceRowIndex(info.RowHandle)
+                Dim tooltip As DevExpress.Utils.ToolTipControlInfo = m_DisplayItems.Item(dataSourceIndex).CreateTooltip()
                 ' A Nothing tooltip leaves the controller's default behaviour in place.
                 If (tooltip IsNot Nothing) Then e.Info = tooltip
             End If
