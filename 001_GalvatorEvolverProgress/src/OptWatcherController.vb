@@ -105,7 +105,7 @@ Public Class OptWatcherController
         ' Zero constraining values gives 0 instead of dividing by zero. Otherwise CType rounds to
         ' the nearest integer with ties going to even: 250 trials over 4 values gives 62.5, which
         ' becomes 62, and 70 over 4 gives 17.5, which becomes 18.
-        l_WatcherStoppingInformation.EFNumTrialsDone = If(m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count = 0, 0, CType(CType(m_ProgressInfo.LastTrial, Double) / CType((m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count), Double), Integer))
+        l_WatcherStoppingInformation.EFNumTrialsDone = If(m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count = 0, 0, CType(m_ProgressInfo.LastTrial / m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Count, Integer))
         m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.Best, l_WatcherStoppingInformation.BestConstraintArray)
         m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.Original, l_WatcherStoppingInformation.OriginalConstraintArray)
         m_ProgressInfo.GetConstraintValues(OptimizerWhichSolution.Last, l_WatcherStoppingInformation.LastConstraintArray)
