@@ -254,7 +254,7 @@ Partial Friend Class OptWatcherWindow
 
 		Dim numberFormatYAxis As String
 		Dim lastTrialsDataSource As LineDataSource
-		Dim npc As Integer
+		Dim trialsDone As Integer
 
 		'Check that stopping information has the necessary collections before updating either graph
 		If (Me.m_StoppingInformation.AllTrialsGraphData IsNot Nothing) AndAlso (Me.m_StoppingInformation.LastTrialsGraphData IsNot Nothing) Then
@@ -289,13 +289,13 @@ Partial Friend Class OptWatcherWindow
 			If Me.m_Configuration.Runtime_TrialCount > 0 And Not Me.m_Configuration.ConstraintSolverMode Then
 				Call Me.PalGraphAllTrials_EfficientFrontier.Graph.XAxis.DefineCustomAutoscaling(0, (Me.m_StoppingInformation.NumTrialsShown), -1, ScaleFactor.None)
 			Else
-				npc = Me.m_StoppingInformation.NumTrialsDone
+				trialsDone = Me.m_StoppingInformation.NumTrialsDone
 				' Rounds the axis end up at the first significant digit. For example, 3,456 trials
 				' gives factor 10 ^ (Ceiling(3.54) - 1) = 1,000 and an axis end of 4,000, while
 				' exactly 1,000 trials gives factor 100 and an end of 1,000.
 				Dim factor As Double = 10 ^ (Math.Ceiling(Math.Log(Me.m_StoppingInformation.NumTrialsDone, 10) - 1))
 				Dim roundedMaxTrial As Integer
-				roundedMaxTrial = Math.Ceiling(npc / factor) * factor
+				roundedMaxTrial = Math.Ceiling(trialsDone / factor) * factor
 				Call Me.PalGraphAllTrials_EfficientFrontier.Graph.XAxis.DefineCustomAutoscaling(0, roundedMaxTrial, -1, ScaleFactor.None)
 			End If
 
@@ -316,7 +316,7 @@ Partial Friend Class OptWatcherWindow
 	Private Sub UpdateGraphsForStoppedOptimization_EF()
 
 		Dim numberFormatYAxis As String
-		Dim leg As String
+		Dim curveDescription As String
 
 		If (Me.m_StoppingInformation.EFAllTrialsGraphDataArrays IsNot Nothing) AndAlso (Me.m_StoppingInformation.EFGraphData IsNot Nothing) Then
 
@@ -380,8 +380,8 @@ Partial Friend Class OptWatcherWindow
 					End If
 					Dim AugmentedMatrix As Double(,) = AddDummyPointsEFSerie(matrix)
 					Dim efAllTrialsDatasource = New LineDataSource(AugmentedMatrix)
-					leg = Me.m_Configuration.EFConstrainedCellNumberFormatter(Me.Context).FormatValue(Me.m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Item(counterMatrix), True, False)
-					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, efAllTrialsDatasource, "", -1).Description = leg
+					curveDescription = Me.m_Configuration.EFConstrainedCellNumberFormatter(Me.Context).FormatValue(Me.m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Item(counterMatrix), True, False)
+					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, efAllTrialsDatasource, "", -1).Description = curveDescription
 					counterMatrix -= 1
 
 				Next
@@ -407,8 +407,8 @@ Partial Friend Class OptWatcherWindow
 				For Each index As Integer In indexListmatricesToRetireve
 					Dim AugmentedMatrix As Double(,) = AddDummyPointsEFSerie(PartialEfTrialsMatrices.Item(index))
 					Dim efAllTrialsDatasource = New LineDataSource(AugmentedMatrix)
-					leg = Me.m_Configuration.EFConstrainedCellNumberFormatter(Me.Context).FormatValue(Me.m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Item(index), True, False)
-					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, efAllTrialsDatasource, "", -1).Description = leg
+					curveDescription = Me.m_Configuration.EFConstrainedCellNumberFormatter(Me.Context).FormatValue(Me.m_Configuration.EFCollectionOfConstrainingValues_OptimizationOrder_Final.Item(index), True, False)
+					Me.PalGraphLastTrials_ProgressConstrainingValues.Graph.Curves.Add(CurveType.LineCurve, efAllTrialsDatasource, "", -1).Description = curveDescription
 				Next
 			End If
 			' Ends at NumTrialsDone, the same X as the end point added by AddDummyPointsEFSerie,
