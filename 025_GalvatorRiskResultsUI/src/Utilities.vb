@@ -322,24 +322,24 @@ Friend Module Utilities
 			' are left unchanged.
 			If (GetType(SensitivityAnalysisWindow).IsInstanceOfType(frm)) Then
 				' insert call to the form specific column customization here
-				Dim saw As SensitivityAnalysisWindow = CType(frm, SensitivityAnalysisWindow)
+				Dim window As SensitivityAnalysisWindow = CType(frm, SensitivityAnalysisWindow)
 				For Each column In columns
-					saw.ApplyCustomizationsToGridColumn(column, Nothing)
+					window.ApplyCustomizationsToGridColumn(column, Nothing)
 				Next
 			ElseIf (GetType(ScenarioAnalysisWindow).IsInstanceOfType(frm)) Then
-				Dim saw As ScenarioAnalysisWindow = CType(frm, ScenarioAnalysisWindow)
+				Dim window As ScenarioAnalysisWindow = CType(frm, ScenarioAnalysisWindow)
 				For Each column In columns
-					saw.ApplyCustomizationsToGridColumn(column, Nothing)
+					window.ApplyCustomizationsToGridColumn(column, Nothing)
 				Next
 			ElseIf (GetType(DataWindow).IsInstanceOfType(frm)) Then
-				Dim saw As DataWindow = CType(frm, DataWindow)
+				Dim window As DataWindow = CType(frm, DataWindow)
 				For Each column In columns
-					saw.ApplyCustomizationsToGridColumn(column, Nothing)
+					window.ApplyCustomizationsToGridColumn(column, Nothing)
 				Next
 			ElseIf (GetType(DetailedStatisticsWindow).IsInstanceOfType(frm)) Then
-				Dim saw As DetailedStatisticsWindow = CType(frm, DetailedStatisticsWindow)
+				Dim window As DetailedStatisticsWindow = CType(frm, DetailedStatisticsWindow)
 				For Each column In columns
-					saw.ApplyCustomizationsToGridColumn(column, Nothing)
+					window.ApplyCustomizationsToGridColumn(column, Nothing)
 				Next
 			End If
 
