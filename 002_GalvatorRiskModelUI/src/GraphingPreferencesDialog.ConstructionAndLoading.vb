@@ -490,12 +490,12 @@ Partial Public Class GraphingPreferencesDialog
         If Not String.IsNullOrWhiteSpace(DefaultTabName) Then
             ' When two pages share a caption, FirstOrDefault takes the first one in TabPages
             ' order. When none matches it returns Nothing, and the selection is left alone.
-            Dim d_tab As DevExpress.XtraTab.XtraTabPage = DXTabMain.TabPages.FirstOrDefault(Function(t) t.Text = DefaultTabName)
+            Dim defaultTab As DevExpress.XtraTab.XtraTabPage = DXTabMain.TabPages.FirstOrDefault(Function(t) t.Text = DefaultTabName)
             ' The lookup matches the displayed caption, which SetTabCaptions has already
             ' localized, so DefaultTabName must be the caption in the current UI language. The
             ' comparison is exact and case-sensitive. If no page matches, the tab the designer
             ' left selected stays selected.
-            If d_tab IsNot Nothing Then DXTabMain.SelectedTabPage = d_tab
+            If defaultTab IsNot Nothing Then DXTabMain.SelectedTabPage = defaultTab
         End If
 
     End Sub
