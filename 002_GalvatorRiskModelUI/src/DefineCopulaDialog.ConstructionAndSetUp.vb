@@ -283,7 +283,7 @@ Partial Public Class DefineCopulaDialog
         ' normally. The True/False argument tells the main matrix apart from the weights matrix.
         CheckAndFixMatrix_FromMainLocation(m_MatrixValues, True)
 
-        'PAD-3383 Save Adjustment Weights check box should only be available for Correlation Definitions
+        'Save Adjustment Weights check box should only be available for Correlation Definitions
         If m_DialogCorrelationMethod = CorrelationMethod.Matrix AndAlso
            Not m_SourceDefinition.ExcelRangeWithWeights Is Nothing Then
             ' Weights are checked only for correlations that have a weights range. Copulas never

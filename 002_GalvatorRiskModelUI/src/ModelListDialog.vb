@@ -298,7 +298,7 @@ Partial Public Class ModelListDialog
 	End Sub
 
 	Public Sub GenerateReport(p_Report As DT.Reporting.Report, p_ExportActiveTableOnly As Boolean) Implements IModelListDialog.GenerateReport
-		' PM-11783: Prior to DX 20.2.7, conditional formatting was restricted to the visible 
+		' Prior to DX 20.2.7, conditional formatting was restricted to the visible 
 		' columns of the grid, meaning if certain columns were hidden, the color logic wasn't
 		' applied to the cells. With DX 20.2.7, conditional formatting now displays colors in a
 		' cell regardless if its column is visible or not. We didn't want this change introduced

@@ -69,7 +69,7 @@ Partial Public Class OptimizationModelDialog
             End If
         End If
 
-        'Controls the fact that min and max must be the same type as the range. AdjustableRange, MODEL-584
+        'Controls the fact that min and max must be the same type as the range. AdjustableRange
         'OVERLAPING DETECTION: the overlapping itself is reduntant and should be deleted at some point.
         'Boolean overlap is checked with the conflict (with same name) propagated by excel
         'Number numbers is not checked.

@@ -465,7 +465,7 @@ Public Class ResultsDBDataSelectorDialog
                 If kvp.Value Then
                     Dim kvpRowHandle As Integer = gridView.GetRowHandle(kvp.Key)
                     If kvpRowHandle <> Integer.MinValue Then
-                        'Bug 64293, restore a selection only if it is in the updated grid (otherwise
+                        'Restore a selection only if it is in the updated grid (otherwise
                         'an exception will be thrown).
                         gridView.SelectRow(kvpRowHandle)
                     End If
@@ -497,7 +497,7 @@ Public Class ResultsDBDataSelectorDialog
                                                  displayMode As ResultsSummaryWindowDisplayMode) As Integer
 
         If gridView.IsGroupRow(rowHandle) Then
-            'Bug 64239, rows in the group item should always be shown as unchecked.  
+            'Rows in the group item should always be shown as unchecked.  
             Return -1
         Else
             Return gridView.GetDataSourceRowIndex(rowHandle)
@@ -517,7 +517,7 @@ Public Class ResultsDBDataSelectorDialog
         For Each rowHandle In gridViewSelectedRows
 
             If Not gridView.IsGroupRow(rowHandle) Then
-                'Bug 64239, only add rows if they resolve to a data row in the gridview.
+                'Only add rows if they resolve to a data row in the gridview.
                 Dim dataIndex = gridView.GetDataSourceRowIndex(rowHandle)
                 selectionDictionary(dataIndex) = True
             End If
@@ -816,19 +816,19 @@ Public Class ResultsDBDataSelectorDialog
 
     Private Sub DXGridViewStatisticFunctions_CustomDrawColumnHeader(sender As Object, e As ColumnHeaderCustomDrawEventArgs) Handles DXGridViewStatisticFunctions.CustomDrawColumnHeader
         If e.Column IsNot Nothing AndAlso e.Column.FieldName = "DX$CheckboxSelectorColumn" Then
-            'Bug 61725, remove text associated with checkbox selector column
+            'Remove text associated with checkbox selector column
             e.Info.Caption = String.Empty
         End If
     End Sub
     Private Sub DXGridViewInputs_CustomDrawColumnHeader(sender As Object, e As ColumnHeaderCustomDrawEventArgs) Handles DXGridViewInputs.CustomDrawColumnHeader, DXGridViewStatisticFunctions.CustomDrawColumnHeader
         If e.Column IsNot Nothing AndAlso e.Column.FieldName = "DX$CheckboxSelectorColumn" Then
-            'Bug 61725, remove text associated with checkbox selector column
+            'Remove text associated with checkbox selector column
             e.Info.Caption = String.Empty
         End If
     End Sub
     Private Sub DXGridViewOutputs_CustomDrawColumnHeader(sender As Object, e As ColumnHeaderCustomDrawEventArgs) Handles DXGridViewOutputs.CustomDrawColumnHeader, DXGridViewStatisticFunctions.CustomDrawColumnHeader
         If e.Column IsNot Nothing AndAlso e.Column.FieldName = "DX$CheckboxSelectorColumn" Then
-            'Bug 61725, remove text associated with checkbox selector column
+            'Remove text associated with checkbox selector column
             e.Info.Caption = String.Empty
         End If
     End Sub
@@ -1290,7 +1290,6 @@ Public Class ResultsDBDataSelectorDialog
             Dim selectedSimulation As Integer
             Dim vectorIndex As Integer
 
-            'Bug 52441
             'Need to add a layer of error checking in the override routine to 
             'prevent an exception from being thrown when outside the bounds of the 
             'simulated results outputs.
