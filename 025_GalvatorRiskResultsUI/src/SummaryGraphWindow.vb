@@ -130,7 +130,7 @@ Public Class SummaryGraphWindow
             configuration = Nothing
 
         Finally
-            'RT-25129 - Don't super like about this code but other fix introduced 
+            'Don't super like about this code but other fix introduced 
             'race condition. This will make logic sound if rarely used.
             m_PreventEvents = False
         End Try
