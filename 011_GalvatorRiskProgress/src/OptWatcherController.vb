@@ -121,7 +121,7 @@ Public Class OptWatcherController
         ' Any failure while saving the 650x400 PNG is swallowed so the watcher is still closed. A
         ' failed save also skips GoToStoppingConfig.
         Try
-            'Graph as an image (bug 7528)
+            'Graph as an image
             m_Watcher.PalGraphAllTrials_EfficientFrontier.Graph.SaveImageFile(m_Configuration.ProgressGraphPath,
                                                                               Galvator.DT.Graphing.ImageFileFormat.PNG,
                                                                               650, 400, False)
@@ -181,7 +181,7 @@ Public Class OptWatcherController
                 l_TimersStopped = True
                 l_Response = MainConstants.WatcherChannel_NoResponseUseDefault
 
-                ' Display message about one constraint for one trial versus multiple constraints for more than one trial GA bug 4982
+                ' Display message about one constraint for one trial versus multiple constraints for more than one trial GA
                 Dim inputPrompt As String = If(l_RequestNum = 1, g_ProductContext.ResourceString(Galvator.DT.Core.LocalizedStringCategory.Optimizer, "RiskOptimizer_Message_OneConstraintNotMetOnFirstTrialGA", Nothing, Nothing, Nothing, Nothing),
                      g_ProductContext.ResourceString(Galvator.DT.Core.LocalizedStringCategory.Optimizer, "RiskOptimizer_Message_ConstraintsNotMetOnFirstTrialGA", Nothing, Nothing, Nothing, Nothing))
 
@@ -302,7 +302,7 @@ Public Class OptWatcherController
             ' This is set before the optimizer confirms the pause, so a second pause click is
             ' ignored meanwhile.
             m_IsPaused = True
-            'the message is not shown until after the optimizer has paused (bug 3796)
+            'the message is not shown until after the optimizer has paused
             'no need to reset the timer - the timer is turned off by the optimizer during the pause
             'XL's response is to call OptWatcherServer_PauseOptimizer, which puts up the "paused" message after hitting the pause in the optimizer
         End If
