@@ -275,8 +275,7 @@ Partial Public Class StressAnalysisDialog
     Private Function GroupIndex(p_Group As StressAnalysisSetup.InputGroup) As Integer
         Try
             ' Groups are matched by reference, not by value.
-            Dim l_Index As Integer = m_Groups.FindIndex(Function(x) x Is p_Group)
-            Return l_Index
+            Return m_Groups.FindIndex(Function(x) x Is p_Group)
         Catch ex As Exception
 
             Return -1
