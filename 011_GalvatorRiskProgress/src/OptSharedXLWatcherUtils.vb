@@ -297,7 +297,7 @@ Public Class OptSharedXLWatcherUtils
 
     Friend Shared Sub SetRunningState(ByVal p_Pophandle As Integer, ByVal p_RunStatus As EvRunStatus)
         ' The library call always uses g_ProductContext, not a context passed in by the caller.
-        EvLib.EvPopSetRunStatus(g_ProductContext, CInt(p_Pophandle), CType(p_RunStatus, EvRunStatus))
+        EvLib.EvPopSetRunStatus(g_ProductContext, p_Pophandle, p_RunStatus)
     End Sub
 
 

@@ -248,7 +248,7 @@ Partial Friend Class OptWatcherWindow
                     ' Either of the two low bits of isInvalid marks the result unusable, and the
                     ' cell then shows NaN instead of the returned value.
                     If (isInvalid And 3) = 0 Then
-                        e.Value = CDbl(objFuncValue)
+                        e.Value = objFuncValue
                     Else
                         e.Value = Double.NaN
                     End If
@@ -508,7 +508,7 @@ GenesCollected:
         'If the number is already in array then return the size of the array (ourloop ends at arraysize)
         For iNext = 0 To arraysize
             If theArray(iNext) = TheValue Then
-                ColorGraph_AddToSortedDoubleArray = CInt(arraysize)
+                ColorGraph_AddToSortedDoubleArray = arraysize
                 Exit Function
             ElseIf theArray(iNext) > TheValue Then
                 Exit For
@@ -532,7 +532,7 @@ GenesCollected:
         If iNext <= arraysize Then
             theArray(iNext) = TheValue
         End If
-        ColorGraph_AddToSortedDoubleArray = CInt(arraysize)
+        ColorGraph_AddToSortedDoubleArray = arraysize
 
     End Function
 
