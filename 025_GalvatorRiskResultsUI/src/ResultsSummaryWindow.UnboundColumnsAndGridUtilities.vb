@@ -52,14 +52,13 @@ Partial Public Class ResultsSummaryWindow
         With targetResult
           Select Case e.Column.FieldName
             Case "Status"
-              Dim list As New RiskTableStatusItemCollection
+              Dim statusItems As New RiskTableStatusItemCollection
               If Context.SimulationResults.ErrorScanningEnabled AndAlso targetResult.HasErrors Then
-                Dim text As String = Localizer.MiscText("FunctionReturnsError")
-                list.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.ErrorExclude, text))
+                statusItems.Add(New RiskTableStatusItem(Context, RiskTableStatusItemType.ErrorExclude, Localizer.MiscText("FunctionReturnsError")))
               End If
               ' An empty list is turned into Nothing so the status cell stays blank instead of
               ' holding an empty collection.
-              e.Value = If(list.Count = 0, Nothing, list)
+              e.Value = If(statusItems.Count = 0, Nothing, statusItems)
             Case "Workbook"
               e.Value = targetResult.ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook)
             Case "Category"

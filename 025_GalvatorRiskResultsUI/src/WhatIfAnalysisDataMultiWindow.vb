@@ -404,8 +404,8 @@ Public Class WhatIfAnalysisDataMultiWindow
                 r.Inflate(-1, -1)
                 e.Graphics.FillRectangle(b, r)
                 e.Appearance.DrawString(e.Cache, DirectCast(e.Info, HeaderObjectInfoArgs).Caption, DirectCast(e.Info, HeaderObjectInfoArgs).CaptionRect)
-                For Each obj As DrawElementInfo In DirectCast(e.Info, HeaderObjectInfoArgs).InnerElements
-                    ObjectPainter.DrawObject(e.Cache, obj.ElementPainter, obj.ElementInfo)
+                For Each element As DrawElementInfo In DirectCast(e.Info, HeaderObjectInfoArgs).InnerElements
+                    ObjectPainter.DrawObject(e.Cache, element.ElementPainter, element.ElementInfo)
                 Next
                 ' Stops the grid from painting this header again over the custom drawing.
                 e.Handled = True
