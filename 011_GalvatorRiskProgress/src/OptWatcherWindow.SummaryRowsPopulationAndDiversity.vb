@@ -327,14 +327,14 @@ Partial Friend Class OptWatcherWindow
         On Error GoTo Veryerr
 
         'Size the array that stores color info (which org is what color)
-        If m_AdjustableCellsInfo.Count > 256 Then
-            m_NumGenesInColorGraph = 256
+        If m_AdjustableCellsInfo.Count > MAXGENESINCOLORTABLE Then
+            m_NumGenesInColorGraph = MAXGENESINCOLORTABLE
         Else
             m_NumGenesInColorGraph = m_AdjustableCellsInfo.Count
         End If
 
-        If m_Configuration.PopulationSize > 256 Then
-            m_NumOrgsInColorGraph = 256
+        If m_Configuration.PopulationSize > MAXORGSINCOLORTABLE Then
+            m_NumOrgsInColorGraph = MAXORGSINCOLORTABLE
         Else
             m_NumOrgsInColorGraph = m_Configuration.PopulationSize
         End If
