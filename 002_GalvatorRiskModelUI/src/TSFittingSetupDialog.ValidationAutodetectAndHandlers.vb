@@ -280,7 +280,7 @@ Partial Public Class TSFittingSetupDialog
 
         ' The checks stop early if the user declines the large-range prompt. In that case the
         ' error message is empty, so no error is shown.
-        If Not ValidateDialogControls(lErrorMessage, lControl) OrElse Not UserConfirmationBigDataRange(100000, "ConfirmLargeDataRangeAutoDetect") OrElse
+        If Not ValidateDialogControls(lErrorMessage, lControl) OrElse Not UserConfirmationBigDataRange(WARNING_DATA_THRESHOLD_AUTODETECT, "ConfirmLargeDataRangeAutoDetect") OrElse
            Not TSUtil.GetInputDataFromRange(m_CacheInputDataRange, lData, lErrorMessage, Context) Then
             If Not String.IsNullOrWhiteSpace(lErrorMessage) Then
                 DirectCast(Context, WinFormsProductContext).DisplayFormError(Me, lErrorMessage, lControl)
@@ -464,7 +464,7 @@ Partial Public Class TSFittingSetupDialog
         Dim lControl As System.Windows.Forms.Control = Nothing
         If m_DialogMode = TSFittingSetup.FittingModeEnum.Batch Then
             ' Batch fitting skips the stationarity check and counts rows against the 100000 limit.
-            If ValidateDialogControls(lErrorMessage, lControl) AndAlso UserConfirmationBigDataRange(100000, "ConfirmLargeDataRangeBatchFitting", True) Then
+            If ValidateDialogControls(lErrorMessage, lControl) AndAlso UserConfirmationBigDataRange(WARNING_DATA_THRESHOLD_FITTING, "ConfirmLargeDataRangeBatchFitting", True) Then
                 Context.Telemetry.RecordEvent_TimeSeriesFit_RunBatch()
             Else
                 If Not String.IsNullOrWhiteSpace(lErrorMessage) Then
@@ -476,7 +476,7 @@ Partial Public Class TSFittingSetupDialog
             'Single fitto
             Dim lData() As Double = Nothing
             Dim lTransformedData() As Double = Nothing
-            If Not ValidateDialogControls(lErrorMessage, lControl) OrElse Not UserConfirmationBigDataRange(100000, "ConfirmLargeDataRangeFitting") OrElse
+            If Not ValidateDialogControls(lErrorMessage, lControl) OrElse Not UserConfirmationBigDataRange(WARNING_DATA_THRESHOLD_FITTING, "ConfirmLargeDataRangeFitting") OrElse
                      Not ValidateInputData(lErrorMessage, lData, lTransformedData) Then
                 If Not String.IsNullOrWhiteSpace(lErrorMessage) Then
                     DirectCast(Context, WinFormsProductContext).DisplayFormError(Me, lErrorMessage, lControl)
