@@ -116,9 +116,9 @@ Public Class OptimizationEfficientFrontierSolutionsDialog
             ' The record of the last logged step supplies both the best-value label and the match
             ' against the opening values. If it is Nothing, the label stays empty.
             Dim t_LogRecord As OptTrialInfo = OptUtilsGeneral.Log_GetRecordFromIndex(m_Context, m_Context.OptRunInfo.CurrentOptModel.Results.ReportInformation.LogPath, t_NoOfSteps - 1, t_ConstrainingValueIndex)
-            Dim t_ConstrainedCalue As String = Galvator.DT.Core.FormatUtil.FormatSimpleValue(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Final(t_ConstrainingValueIndex), t_EFConstrainedCellValuesTreatedAsDates, m_Context, t_CNFormat, False, False)
+            Dim t_ConstrainingValueText As String = Galvator.DT.Core.FormatUtil.FormatSimpleValue(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Final(t_ConstrainingValueIndex), t_EFConstrainedCellValuesTreatedAsDates, m_Context, t_CNFormat, False, False)
             ' If the operator text is "<=" and the formatted value is "10", this gives "X<=10".
-            t_ConstrainedValue = String.Format("X{0}{1}", t_OperatorString, t_ConstrainedCalue)
+            t_ConstrainedValue = String.Format("X{0}{1}", t_OperatorString, t_ConstrainingValueText)
             If (Not (t_LogRecord Is Nothing)) Then
                 t_XLabel = Galvator.DT.Core.FormatUtil.FormatSimpleValue(t_LogRecord.ValueWithPenalties, t_EFConstrainedCellValuesTreatedAsDates, m_Context, t_CNFormat, False, False)
                 ' The check m_InitialIndex < 0 lets a solution override an earlier match with the
