@@ -46,14 +46,14 @@ Public Class FitCopulaDialog
 
     ' The controller shows the dialog between SetDialogState and GetDialogState, and calls this only on OK.
     Public Function GetDialogState() As MainUI.FitCopulaDialogResults Implements MainUI.IFitCopulaDialog.GetDialogState
-            Dim p_FitDefinition As CopulaFitDefinition = m_FitDefinition
+            Dim l_FitDefinition As CopulaFitDefinition = m_FitDefinition
             Dim l_Results As New MainUI.FitCopulaDialogResults
                 ' Load Fit and OK both close with DialogResult.OK, so m_SavedFitInformation is
                 ' what tells them apart. It is set only by a successful file load.
                 If m_SavedFitInformation Is Nothing Then
                     ' The caller's definition is overwritten only on an OK that did not load a
                     ' file. Cancel and Load Fit leave it untouched.
-                    GetValuesFromDialog(p_FitDefinition)
+                    GetValuesFromDialog(l_FitDefinition)
                     ' m_CopulaFitInput was built by ValidateDialog in ButtonOK_Click. The dialog
                     ' only closes with OK after that validation succeeds.
                     l_Results.FitInput = m_CopulaFitInput

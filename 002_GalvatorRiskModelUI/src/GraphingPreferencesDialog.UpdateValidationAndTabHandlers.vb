@@ -140,16 +140,16 @@ Partial Public Class GraphingPreferencesDialog
         If PalEnumComboDistributionNumHistogramBins.SelectedIndex <> 0 AndAlso Not PalEnumComboDistributionNumHistogramBins.Manager.ValidateInteractive() Then
             Return False
         End If
-        Dim p_InnerBandSetting As SummaryGraphRange = CType(PalEnumComboTrendInnerBandStatistic.SelectedEnum, SummaryGraphRange)
-        Dim p_OuterBandSetting As SummaryGraphRange = CType(PalEnumComboTrendOuterBandStatistic.SelectedEnum, SummaryGraphRange)
+        Dim innerBandSetting As SummaryGraphRange = CType(PalEnumComboTrendInnerBandStatistic.SelectedEnum, SummaryGraphRange)
+        Dim outerBandSetting As SummaryGraphRange = CType(PalEnumComboTrendOuterBandStatistic.SelectedEnum, SummaryGraphRange)
         ' Inner and outer trend bands are compared only when both lie on the same side of TEN.
         ' When one is below TEN and the other is at or above it, no ordering is enforced.
-        If (p_InnerBandSetting >= SummaryGraphRange.SD1 _
-            And p_OuterBandSetting >= SummaryGraphRange.SD1) _
-            Or (p_InnerBandSetting < SummaryGraphRange.SD1 _
-            And p_OuterBandSetting < SummaryGraphRange.SD1) Then
+        If (innerBandSetting >= SummaryGraphRange.SD1 _
+            And outerBandSetting >= SummaryGraphRange.SD1) _
+            Or (innerBandSetting < SummaryGraphRange.SD1 _
+            And outerBandSetting < SummaryGraphRange.SD1) Then
             ' Equal inner and outer bands are rejected as well as reversed ones.
-            If (p_InnerBandSetting >= p_OuterBandSetting) Then
+            If (innerBandSetting >= outerBandSetting) Then
                 m_Context.DisplayFormError(Me, Localizer.Message("OuterBandMustBeLargerThanInnerBand"), PalEnumComboTrendOuterBandStatistic)
                 Return False
             End If
@@ -167,9 +167,9 @@ Partial Public Class GraphingPreferencesDialog
         ' The box plot bands are always compared directly, with no TEN split, and only while the
         ' box plot page is enabled.
         If DXTabPageBoxplot.PageEnabled Then
-            Dim p_Boxplot_InnerBandSetting As Int32 = PalEnumComboBoxplotInnerBandStatistic.SelectedEnum
-            Dim p_Boxplot_OuterBandSetting As SummaryGraphRange = CType(PalEnumComboBoxplotOuterBandStatistic.SelectedEnum, SummaryGraphRange)
-            If p_Boxplot_InnerBandSetting >= p_Boxplot_OuterBandSetting Then
+            Dim boxplotInnerBandSetting As Int32 = PalEnumComboBoxplotInnerBandStatistic.SelectedEnum
+            Dim boxplotOuterBandSetting As SummaryGraphRange = CType(PalEnumComboBoxplotOuterBandStatistic.SelectedEnum, SummaryGraphRange)
+            If boxplotInnerBandSetting >= boxplotOuterBandSetting Then
                 m_Context.DisplayFormError(Me, Localizer.Message("OuterBandMustBeLargerThanInnerBand"), PalEnumComboBoxplotOuterBandStatistic)
                 Return False
             End If
@@ -233,14 +233,14 @@ Partial Public Class GraphingPreferencesDialog
         UpdateDialog()
     End Sub
     ''' <summary>
-    ''' The handler receives the settings object and reports cancellation through p_Cancelled. On
+    ''' The handler receives the settings object and reports cancellation through a ByRef flag. On
     ''' cancel nothing is refreshed. Otherwise UpdateDialog re-reads the settings so the combo and
     ''' warning reflect the result.
     ''' </summary>
     Private Sub DXButtonSensitivityDetails_Click(sender As System.Object, e As System.EventArgs) Handles DXButtonTornadoSensitivityDetails.Click
-        Dim p_Cancelled As Boolean
-        RaiseEvent ShowSensitivitySettingsDialog(m_DefaultSensitivitySettings, p_Cancelled)
-        If p_Cancelled Then Return
+        Dim cancelled As Boolean
+        RaiseEvent ShowSensitivitySettingsDialog(m_DefaultSensitivitySettings, cancelled)
+        If cancelled Then Return
         UpdateDialog()
     End Sub
     ''' <summary>
@@ -248,9 +248,9 @@ Partial Public Class GraphingPreferencesDialog
     ''' unless it cancelled.
     ''' </summary>
     Private Sub DXButtonEditScenarios_Click(sender As System.Object, e As System.EventArgs) Handles DXButtonTornadoEditScenarios.Click
-        Dim p_Cancelled As Boolean
-        RaiseEvent ShowScenarioSettingsDialog(m_DefaultScenarioSettings, p_Cancelled)
-        If p_Cancelled Then Return
+        Dim cancelled As Boolean
+        RaiseEvent ShowScenarioSettingsDialog(m_DefaultScenarioSettings, cancelled)
+        If cancelled Then Return
         UpdateDialog()
     End Sub
 

@@ -30,22 +30,22 @@ Public Class TemplateSheetDialog
         Localizer.AddComboBoxItems(DXComboExcelWorkbookType, {"ActiveWorkbook", "NewWorkbook"})
 
         'Add the "Set as Defaults" Dropdown MenuItem
-        Dim p_DropDownMenu As DXPopupMenu = New DXPopupMenu
-        With p_DropDownMenu
+        Dim dropDownMenu As DXPopupMenu = New DXPopupMenu
+        With dropDownMenu
             .Items.Clear()
 
-            Dim p_GetText As Func(Of String, String) = Function(p_Key As String) Localizer.MenuItemText(Me.DXDropDownButtonDefaults, p_Key)
+            Dim getText As Func(Of String, String) = Function(p_Key As String) Localizer.MenuItemText(Me.DXDropDownButtonDefaults, p_Key)
 
             .Items.Add(
             New DXMenuItem(
-                p_GetText("SetAsDefaults"),
+                getText("SetAsDefaults"),
                 AddressOf Me.DXMenuItemSetDefaults_Click
             )
         )
 
             .Items.Add(
             New DXMenuItem(
-                p_GetText("ResetToDefaults"),
+                getText("ResetToDefaults"),
                 AddressOf Me.DXMenuItemResetDefaults_Click
             )
         )
@@ -55,7 +55,7 @@ Public Class TemplateSheetDialog
         InitializeStandardDropDownButton(
             Me.DXDropDownButtonDefaults,
             StandardDropDownButton.Settings,
-            p_DropDownMenu
+            dropDownMenu
         )
     End Sub
 
