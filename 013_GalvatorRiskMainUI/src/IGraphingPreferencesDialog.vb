@@ -10,8 +10,8 @@ Public Interface IGraphingPreferencesDialog
     ''' p_Canceled is ByRef so the handler can report whether the user cancelled the settings
     ''' dialog.
     ''' </summary>
-    Event ShowSensitivitySettingsDialog(ByVal m_Settings As SensitivitySettings, ByRef p_Canceled As Boolean)
-    Event ShowScenarioSettingsDialog(ByVal m_Settings As ScenarioSettings, ByRef p_Canceled As Boolean)
+    Event ShowSensitivitySettingsDialog(ByVal p_Settings As SensitivitySettings, ByRef p_Canceled As Boolean)
+    Event ShowScenarioSettingsDialog(ByVal p_Settings As ScenarioSettings, ByRef p_Canceled As Boolean)
 #End Region
 
 #Region "Public Methods"
