@@ -430,28 +430,28 @@ Partial Public Class OptimizationModelDialog
     Private Function ACGGetFocusedRange() As OptAdjustableCellRange
         ' The focused handle is turned into a data-source index first, because grouping makes the
         ' two differ. That index counts ranges across all groups in order.
-        Dim p_GridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(Me.DXGridViewAdjustableCells.FocusedRowHandle)
-        Dim p_GlobalChromosomeIndex As Integer
-        Dim p_GlobalChromosomeRangeIndex As Integer
-        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(p_GridRowIndex, p_GlobalChromosomeIndex, p_GlobalChromosomeRangeIndex)
-        Return m_AdjustableCellGroups(p_GlobalChromosomeIndex).AdjustableCellRanges(p_GlobalChromosomeRangeIndex)
+        Dim gridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(Me.DXGridViewAdjustableCells.FocusedRowHandle)
+        Dim globalChromosomeIndex As Integer
+        Dim globalChromosomeRangeIndex As Integer
+        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(gridRowIndex, globalChromosomeIndex, globalChromosomeRangeIndex)
+        Return m_AdjustableCellGroups(globalChromosomeIndex).AdjustableCellRanges(globalChromosomeRangeIndex)
     End Function
 
     Private Function ACGGetFocusedGroup() As OptAdjustableCellGroup
-        Dim p_GlobalChromosomeIndex As Integer
-        Dim p_GlobalChromosomeRangeIndex As Integer
+        Dim globalChromosomeIndex As Integer
+        Dim globalChromosomeRangeIndex As Integer
 
         'Return the group containing the focused cell
         If m_AdjustableCellGroups.Count = 0 Then
             Return Nothing
         End If
         Try
-            Dim p_GridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(Me.DXGridViewAdjustableCells.FocusedRowHandle)
-            m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(p_GridRowIndex, p_GlobalChromosomeIndex, p_GlobalChromosomeRangeIndex)
+            Dim gridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(Me.DXGridViewAdjustableCells.FocusedRowHandle)
+            m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(gridRowIndex, globalChromosomeIndex, globalChromosomeRangeIndex)
         Catch ex As Exception
         End Try
 
-        Return m_AdjustableCellGroups(p_GlobalChromosomeIndex)
+        Return m_AdjustableCellGroups(globalChromosomeIndex)
     End Function
 
     ''' <summary>
@@ -749,11 +749,11 @@ Partial Public Class OptimizationModelDialog
         m_NameOfColumnForWhichExcelRangeIsBeingSelected = p_ColumnName
 
         'Read the range from the currently focused row
-        Dim p_GlobalChromosomeIndex As Integer
-        Dim p_GlobalChromosomeRangeIndex As Integer
+        Dim globalChromosomeIndex As Integer
+        Dim globalChromosomeRangeIndex As Integer
         Dim gridRowIndex As Integer = Me.DXGridViewAdjustableCells.ViewRowHandleToDataSourceIndex(Me.DXGridViewAdjustableCells.FocusedRowHandle)
-        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(gridRowIndex, p_GlobalChromosomeIndex, p_GlobalChromosomeRangeIndex)
-        m_RangeForWhichExcelRangeIsBeingSelected = DirectCast(m_AdjustableCellGroups(p_GlobalChromosomeIndex).AdjustableCellRanges(p_GlobalChromosomeRangeIndex), OptAdjustableCellRangeInMemory)
+        m_AdjustableCellGroups.GlobalAdjustableRangeIndex_Resolve(gridRowIndex, globalChromosomeIndex, globalChromosomeRangeIndex)
+        m_RangeForWhichExcelRangeIsBeingSelected = DirectCast(m_AdjustableCellGroups(globalChromosomeIndex).AdjustableCellRanges(globalChromosomeRangeIndex), OptAdjustableCellRangeInMemory)
 
         Dim rangeAsText As String = ""
         Select Case p_ColumnName
