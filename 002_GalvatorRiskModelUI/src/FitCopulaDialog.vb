@@ -290,9 +290,9 @@ Public Class FitCopulaDialog
                                            GetWindowString("QueryPrompt_SelectExcelRangeForCopulaData")))
     End Sub
 
-    Private Sub ExcelSelector_Callback(ByVal l_Range As Microsoft.Office.Interop.Excel.Range)
+    Private Sub ExcelSelector_Callback(ByVal p_Range As Microsoft.Office.Interop.Excel.Range)
         ' Setting Text raises TextChanged, which refreshes list visibility.
-        ExcelSelector.Text = XLRange.ToDialogDisplayString(l_Range)
+        ExcelSelector.Text = XLRange.ToDialogDisplayString(p_Range)
     End Sub
 
     Private Sub ExcelSelector_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ExcelSelector.TextChanged
