@@ -379,8 +379,8 @@ Module Risk_5_Entry
             Else
                 SetTickLabels(l_oChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary), l_PXGGraph.YAxis.TickLabelFont, l_PXGGraph.YAxis)
 
-                Dim zznope As String = IIf(l_PXGGraph.YAxis.DateScaling = False, l_PXGGraph.YAxis.ExcelNumberFormat, l_PXGGraph.YAxis.DateFormat)
-                CType(l_oChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary), Excel.Axis).TickLabels.NumberFormat = zznope
+                Dim l_YAxisNumberFormat As String = IIf(l_PXGGraph.YAxis.DateScaling = False, l_PXGGraph.YAxis.ExcelNumberFormat, l_PXGGraph.YAxis.DateFormat)
+                CType(l_oChart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary), Excel.Axis).TickLabels.NumberFormat = l_YAxisNumberFormat
             End If
 
             'right
@@ -520,17 +520,17 @@ Module Risk_5_Entry
                 ' On a log axis the shares are ratios of decades. For axis 1..1000 with delimiters
                 ' at 10 and 100 each share is 1/3.
                 If l_PXGGraph.XAxis.LogScale Then
-                    Dim zz As Double
-                    Dim zzz As Double
-                    zz = Math.Log10(CDbl(l_XRange.Offset(1, 0).Value) / l_PXGGraph.XAxis.Min)
-                    zzz = Math.Log10(l_PXGGraph.XAxis.Max / l_PXGGraph.XAxis.Min)
-                    l_DelimeterWidthLeft = zz / zzz
+                    Dim l_SegmentDecades As Double
+                    Dim l_AxisDecades As Double
+                    l_SegmentDecades = Math.Log10(CDbl(l_XRange.Offset(1, 0).Value) / l_PXGGraph.XAxis.Min)
+                    l_AxisDecades = Math.Log10(l_PXGGraph.XAxis.Max / l_PXGGraph.XAxis.Min)
+                    l_DelimeterWidthLeft = l_SegmentDecades / l_AxisDecades
 
-                    zz = Math.Log10(CDbl(l_XRange.Offset(2, 0).Value) / CDbl(l_XRange.Offset(1, 0).Value))
-                    l_DelimeterWidthMid = zz / zzz
+                    l_SegmentDecades = Math.Log10(CDbl(l_XRange.Offset(2, 0).Value) / CDbl(l_XRange.Offset(1, 0).Value))
+                    l_DelimeterWidthMid = l_SegmentDecades / l_AxisDecades
 
-                    zz = Math.Log10(l_PXGGraph.XAxis.Max / CDbl(l_XRange.Offset(2, 0).Value))
-                    l_DelimeterWidthRight = zz / zzz
+                    l_SegmentDecades = Math.Log10(l_PXGGraph.XAxis.Max / CDbl(l_XRange.Offset(2, 0).Value))
+                    l_DelimeterWidthRight = l_SegmentDecades / l_AxisDecades
                 End If
             End If
 
@@ -943,7 +943,7 @@ ErrorHandler:
         Dim z As Integer
         Dim q As Integer
         Dim sTickLabels As String() = Nothing
-        Dim zln As Integer
+        Dim NumTickLabels As Integer
         Dim zlbl() As String = Nothing
         Dim numZones As Integer
         Dim j As Integer
@@ -951,13 +951,13 @@ ErrorHandler:
         Dim zlbldot() As String = Nothing
         Dim zlblmin() As Double = Nothing
         Dim zlblmax() As Double = Nothing
-        Dim zp() As Double = Nothing
+        Dim QuadrantPercentages() As Double = Nothing
         Dim GraphMin As Double
         Dim GraphMax As Double
         Dim sLargestX As String = String.Empty
         Dim sLargestY As String = String.Empty
 
-        Dim zNumber As Integer
+        Dim NumMarkers As Integer
         Dim r As Integer
         Dim sIsHorizontal As Boolean
 
@@ -1113,9 +1113,9 @@ ErrorHandler:
                             rV.XAxis.PutTickLabels(sTickLabels)
                         Else
                             'auto labels
-                            zln = CInt(p_GraphObject.XAxis.Maximum - p_GraphObject.XAxis.Minimum) + 1
-                            ReDim sTickLabels(zln - 1)
-                            For q = 0 To zln - 1
+                            NumTickLabels = CInt(p_GraphObject.XAxis.Maximum - p_GraphObject.XAxis.Minimum) + 1
+                            ReDim sTickLabels(NumTickLabels - 1)
+                            For q = 0 To NumTickLabels - 1
                                 sTickLabels(q) = CStr(q)
                             Next
                             rV.XAxis.PutTickLabels(sTickLabels)
@@ -1188,13 +1188,13 @@ ErrorHandler:
                     Dim numOfQuads As Integer = Math.Min(p_GraphObject.Curves.CountWithDataSource, 4)
 
                     For z = 0 To numOfQuads - 1
-                        ' zp holds the percentages in the order top-right, top-left, bottom-left,
+                        ' QuadrantPercentages holds the percentages in the order top-right, top-left, bottom-left,
                         ' bottom-right.
-                        scatterDelimiters.GetQuadrantPercentages(z, zp)
-                        rV.ScatterDelimiter.AddPValueTopRight(zp(0))
-                        rV.ScatterDelimiter.AddPValueTopLeft(zp(1))
-                        rV.ScatterDelimiter.AddPValueBottomLeft(zp(2))
-                        rV.ScatterDelimiter.AddPValueBottomRight(zp(3))
+                        scatterDelimiters.GetQuadrantPercentages(z, QuadrantPercentages)
+                        rV.ScatterDelimiter.AddPValueTopRight(QuadrantPercentages(0))
+                        rV.ScatterDelimiter.AddPValueTopLeft(QuadrantPercentages(1))
+                        rV.ScatterDelimiter.AddPValueBottomLeft(QuadrantPercentages(2))
+                        rV.ScatterDelimiter.AddPValueBottomRight(QuadrantPercentages(3))
                         rV.ScatterDelimiter.SetColorOfDisplayedPerc(z, Core.ColorUtil.ColorToCOMRGBInteger(p_GraphObject.Curves(z).Color, False))
                     Next z
 
@@ -1268,16 +1268,16 @@ ErrorHandler:
                     ' Plot height is cut by 5% each for date scaling, an X title and a scaling
                     ' label; with all three it is about 0.857 of the original. Plot width is 68%
                     ' of the chart width.
-                    Dim zxp As Single = IIf(p_GraphObject.XAxis.DateScaling, 0.95, 1)
+                    Dim PlotHeightFactor As Single = IIf(p_GraphObject.XAxis.DateScaling, 0.95, 1)
                     If p_GraphObject.XAxis.TitleText.Length > 0 Then
-                        zxp *= 0.95F
+                        PlotHeightFactor *= 0.95F
                     End If
 
                     If p_GraphObject.XAxis.ScalingLabelText.Length > 0 Then
-                        zxp *= 0.95F
+                        PlotHeightFactor *= 0.95F
                     End If
 
-                    rV.PlotAreaHeight = p_GraphObject.PlotArea.LayoutRectangle.Height * zxp
+                    rV.PlotAreaHeight = p_GraphObject.PlotArea.LayoutRectangle.Height * PlotHeightFactor
                     rV.PlotAreaWidth = rV.ChartAreaWidth * 0.68
                     rV.PlotAreaTop = p_GraphObject.PlotArea.LayoutRectangle.Top
                     rV.PlotAreaLeft = p_GraphObject.PlotArea.LayoutRectangle.Left
@@ -1363,19 +1363,19 @@ ErrorHandler:
             If rV.GraphType = GraphType.DistributionGraph Then
                 If rV.Delimiters.Display Then
                     Dim sDelimiters As DistributionDelimiterCollection = CType(p_GraphObject.Delimiters, DistributionDelimiterCollection)
-                    Dim xvl As Double
-                    Dim xvr As Double
+                    Dim LeftValue As Double
+                    Dim RightValue As Double
 
                     rV.Delimiters.Font.SetExcelFont(sDelimiters.Font, Core.ColorUtil.ColorToCOMRGBInteger(p_GraphObject.ForegroundColor, False))
                     rV.Delimiters.Color = sDelimiters.Color
                     rV.Delimiters.Display = sDelimiters.Visible
 
-                    sDelimiters.GetXValues(xvl, xvr)
-                    rV.Delimiters.XValueLeft = xvl
-                    rV.Delimiters.XValueRight = xvr
+                    sDelimiters.GetXValues(LeftValue, RightValue)
+                    rV.Delimiters.XValueLeft = LeftValue
+                    rV.Delimiters.XValueRight = RightValue
 
                     Dim NumLines As Integer = sDelimiters.NumDelimitedCurves
-                    Dim zy As Integer
+                    Dim DrawnCurveCount As Integer
 
                     ' Displayed delimiters are limited by the curve count, by whether the last
                     ' candidate curve has drawings, and by how many curves are drawn. At least one
@@ -1388,55 +1388,55 @@ ErrorHandler:
                         NumLines -= 1
                     End If
 
-                    zy = 0
+                    DrawnCurveCount = 0
                     For i = 0 To p_GraphObject.Curves.Count - 1
                         If p_GraphObject.Curves(i).DrawingCount >= 1 Then
-                            zy += 1
+                            DrawnCurveCount += 1
                         End If
                     Next
 
-                    If NumLines > zy Then
-                        NumLines = zy
+                    If NumLines > DrawnCurveCount Then
+                        NumLines = DrawnCurveCount
                     End If
 
                     rV.Delimiters.NumberOfDisplayedDelimiters = NumLines
                     For i = 0 To NumLines - 1
                         If p_GraphObject.Curves(i).DrawingCount >= 1 Then
-                            sDelimiters.GetPValues(xvl, xvr, CType(p_GraphObject.Curves(i), DistributedCurve))
+                            sDelimiters.GetPValues(LeftValue, RightValue, CType(p_GraphObject.Curves(i), DistributedCurve))
 
-                            rV.Delimiters.AddPValueLeft(xvl)
-                            rV.Delimiters.AddPValueRight(xvr)
+                            rV.Delimiters.AddPValueLeft(LeftValue)
+                            rV.Delimiters.AddPValueRight(RightValue)
                             rV.Delimiters.SetColorOfDisplayedDelimiters(i, p_GraphObject.Curves(i).Color)
                         End If
                     Next i
 
-                    Dim zvl As String = String.Empty
-                    Dim zvr As String = String.Empty
+                    Dim LeftText As String = String.Empty
+                    Dim RightText As String = String.Empty
 
-                    sDelimiters.GetXValueText(zvl, zvr)
+                    sDelimiters.GetXValueText(LeftText, RightText)
 
-                    rV.Delimiters.TextStringLeft = zvl
-                    rV.Delimiters.TextStringRight = zvr
+                    rV.Delimiters.TextStringLeft = LeftText
+                    rV.Delimiters.TextStringRight = RightText
                 End If
             End If
 
             If rV.GraphType = GraphType.DistributionGraph Then
                 If p_GraphObject.Markers.Visible Then
-                    zNumber = p_GraphObject.Markers.DisplayedItemCount
-                    If zNumber > 0 Then
+                    NumMarkers = p_GraphObject.Markers.DisplayedItemCount
+                    If NumMarkers > 0 Then
                         'a display item must be a graph marker
                         'then set those fields
                         rV.Marker.Display = True
                         rV.Marker.Font.SetExcelFont(p_GraphObject.Markers.Font, Core.ColorUtil.ColorToCOMRGBInteger(p_GraphObject.Markers.TextColor, False))
                         rV.Marker.Color = p_GraphObject.Markers.BackgroundColor
                         rV.Marker.Orientation = p_GraphObject.Markers.Orientation
-                        zNumber = p_GraphObject.Markers.DisplayedItemCount
+                        NumMarkers = p_GraphObject.Markers.DisplayedItemCount
 
-                        Dim vX(zNumber) As Double
-                        Dim vY(zNumber) As Double
-                        Dim SLabel(zNumber) As String
+                        Dim vX(NumMarkers) As Double
+                        Dim vY(NumMarkers) As Double
+                        Dim SLabel(NumMarkers) As String
 
-                        For i = 0 To zNumber - 1
+                        For i = 0 To NumMarkers - 1
                             rV.Marker.Xin(i, p_GraphObject.Markers.DisplayedItem(i).XAnchor)
                             rV.Marker.Yin(i, p_GraphObject.Markers.DisplayedItem(i).YAnchor)
                             rV.Marker.LabelsIn(i, p_GraphObject.Markers.DisplayedItem(i).MarkerText)
@@ -1456,20 +1456,20 @@ ErrorHandler:
 
             If rV.GraphType = GraphType.TornadoGraph Or rV.GraphType = GraphType.TornadoMultiGraph Then
                 If p_GraphObject.Markers.Visible Then
-                    zNumber = p_GraphObject.Markers.DisplayedItemCount
-                    If zNumber > 0 Then
+                    NumMarkers = p_GraphObject.Markers.DisplayedItemCount
+                    If NumMarkers > 0 Then
                         'a display item must be a graph marker
                         'then set those fields
                         rV.Marker.Display = True
                         rV.Marker.Font.SetExcelFont(p_GraphObject.Markers.Font, Core.ColorUtil.ColorToCOMRGBInteger(p_GraphObject.Markers.TextColor, False))
                         rV.Marker.Color = p_GraphObject.Markers.BackgroundColor
-                        zNumber = p_GraphObject.Markers.DisplayedItemCount
+                        NumMarkers = p_GraphObject.Markers.DisplayedItemCount
 
-                        Dim vX(zNumber) As Double
-                        Dim vY(zNumber) As Double
-                        Dim SLabel(zNumber) As String
+                        Dim vX(NumMarkers) As Double
+                        Dim vY(NumMarkers) As Double
+                        Dim SLabel(NumMarkers) As String
 
-                        For i = 0 To zNumber - 1
+                        For i = 0 To NumMarkers - 1
                             rV.Marker.Xin(i, p_GraphObject.Markers.DisplayedItem(i).XAnchor)
                             rV.Marker.Yin(i, p_GraphObject.Markers.DisplayedItem(i).YAnchor)
                             rV.Marker.LabelsIn(i, p_GraphObject.Markers.DisplayedItem(i).MarkerText)

@@ -1987,7 +1987,7 @@ Module Risk_5_Utilities
     '===========================================================================
 
     Sub AddWatermarkToChart(p_ExcelChart As Chart, p_WatermarkText As String)
-        Dim zz As Short
+        Dim SecondBoxPass As Short
         Dim BType As Short
         Dim strPostfix As String = String.Empty
         Dim ILetterCode As Integer
@@ -2053,7 +2053,7 @@ Module Risk_5_Utilities
             End With
         Next
 
-        For zz = 1 To 1
+        For SecondBoxPass = 1 To 1
             MyTextbox = p_ExcelChart.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, CSng(XLUtil.XLChartInExcelHelper.PlotArea_GetLeft(p_ExcelChart) + 20), CSng(XLUtil.XLChartInExcelHelper.PlotArea_GetTop(p_ExcelChart) + 0.5 * XLUtil.XLChartInExcelHelper.PlotArea_GetHeight(p_ExcelChart) - 25), CSng(XLUtil.XLChartInExcelHelper.PlotArea_GetWidth(p_ExcelChart) - 40), 50)
             With MyTextbox
                 .TextFrame.Characters.Text = p_WatermarkText
