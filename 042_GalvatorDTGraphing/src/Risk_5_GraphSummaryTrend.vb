@@ -569,7 +569,7 @@ Module Risk_5_GraphSummaryTrend
 
         ' Put in the zones
         Dim pointIndex As Double
-        Dim tenK As Double
+        Dim labelTop As Double
 
         ' Any failing zone label is skipped silently, because errors stay suppressed through this
         ' block.
@@ -594,18 +594,18 @@ Module Risk_5_GraphSummaryTrend
                 ' The label is selected because its vertical position is set through
                 ' Selection.Top.
                 p_ExcelChart.SeriesCollection(1).Points(pointIndex).DataLabel.Select()
-                tenK = 0
+                labelTop = 0
                 ' Label top, in points, below the title block. For example, a main title font of
                 ' 16 gives 45 + 17.6 = 62.6. Adding a description font of 12 raises it to 75.8.
                 If p_Graph.Title.DisplayMainText = True Then
-                    tenK = 45
-                    tenK = tenK + p_Graph.Title.MainFont.Size * 4.4 / 4
+                    labelTop = 45
+                    labelTop = labelTop + p_Graph.Title.MainFont.Size * 4.4 / 4
                 End If
                 If p_Graph.Title.DisplayDescriptionText = True Then
-                    tenK = tenK + 0
-                    tenK = tenK + p_Graph.Title.DescriptionFont.Size * 4.4 / 4
+                    labelTop = labelTop + 0
+                    labelTop = labelTop + p_Graph.Title.DescriptionFont.Size * 4.4 / 4
                 End If
-                g_ExcelApplication.Selection.Top = tenK
+                g_ExcelApplication.Selection.Top = labelTop
                 If hasMoreThanEightZones = True Then
                     p_ExcelChart.SeriesCollection(1).Points(pointIndex).DataLabel.Text = p_Graph.XAxis.ZoneLabelSmall(thisSimItem)
                 Else

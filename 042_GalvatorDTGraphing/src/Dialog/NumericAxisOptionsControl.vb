@@ -401,26 +401,26 @@ Namespace Dialog
 
 
             Dim isLogScale As Boolean = PalGroupScaling.CustomHeaderButtons.Item(0).IsChecked.Value
-            Dim flag As Boolean
+            Dim controlsEnabled As Boolean
             'Controls that depend on "Display Axis" state
-            flag = CheckBoxDisplayAxis.Checked
-            CheckBoxDisplayTitle.Enabled = flag
-            AutoComboTitle.Enabled = flag And CheckBoxDisplayTitle.Checked
-            CheckBoxDisplayTickLabels.Enabled = flag
-            CheckBoxDisplayScaleFactor.Enabled = flag And m_HasScaleFactor
+            controlsEnabled = CheckBoxDisplayAxis.Checked
+            CheckBoxDisplayTitle.Enabled = controlsEnabled
+            AutoComboTitle.Enabled = controlsEnabled And CheckBoxDisplayTitle.Checked
+            CheckBoxDisplayTickLabels.Enabled = controlsEnabled
+            CheckBoxDisplayScaleFactor.Enabled = controlsEnabled And m_HasScaleFactor
             PalGroupScaling.CustomHeaderButtons.Item(0).Properties.Enabled = m_Axis.LogScalingAllowed
             PalGroupScaling.CustomHeaderButtons.Item(2).Properties.Enabled = m_Axis.ManualScalingAllowed
 
-            flag = Not (PalGroupScaling.CustomHeaderButtons.Item(2).IsChecked.Value)
-            LabelMinimum.Enabled = flag
-            TextBoxMinimum.Enabled = flag
-            LabelMaximum.Enabled = flag
-            TextBoxMaximum.Enabled = flag
-            LabelNumTicks.Enabled = flag
+            controlsEnabled = Not (PalGroupScaling.CustomHeaderButtons.Item(2).IsChecked.Value)
+            LabelMinimum.Enabled = controlsEnabled
+            TextBoxMinimum.Enabled = controlsEnabled
+            LabelMaximum.Enabled = controlsEnabled
+            TextBoxMaximum.Enabled = controlsEnabled
+            LabelNumTicks.Enabled = controlsEnabled
             ' Log scaling forces the tick count to automatic and locks that combo.
-            AutoComboNumTicks.Enabled = flag And Not isLogScale
-            LabelScaleFactor.Enabled = flag
-            ComboBoxScaleFactor.Enabled = flag And m_HasScaleFactor
+            AutoComboNumTicks.Enabled = controlsEnabled And Not isLogScale
+            LabelScaleFactor.Enabled = controlsEnabled
+            ComboBoxScaleFactor.Enabled = controlsEnabled And m_HasScaleFactor
             ' An editable text style lets a numeric factor be typed as well as picked from the
             ' list.
             ComboBoxScaleFactor.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.Standard
@@ -433,18 +433,18 @@ Namespace Dialog
                 TextBoxMinimum.Manager.MinimumNumericValue = If(isLogScale, 0, Double.NegativeInfinity)
                 TextBoxMaximum.Manager.MinimumNumericValue = If(isLogScale, 0, Double.NegativeInfinity)
             End If
-            flag = CheckBoxDisplayAxis.Checked
-            PalGroupFormatting.Enabled = flag
-            PalGroupFormatting.CustomHeaderButtons.Item(0).Properties.Enabled = flag
-            flag = flag And Not (PalGroupFormatting.CustomHeaderButtons.Item(0).IsChecked.Value)
-            LabelAxisColor.Enabled = flag
-            ColorComboAxisColor.Enabled = flag
-            LabelTickLabelFont.Enabled = flag
-            FontSelectorTickLabel.Enabled = flag
-            LabelTitleFont.Enabled = flag
-            FontSelectorTitle.Enabled = flag
-            LabelScaleFactorFont.Enabled = flag And m_HasScaleFactor
-            FontSelectorScaleFactor.Enabled = flag And m_HasScaleFactor
+            controlsEnabled = CheckBoxDisplayAxis.Checked
+            PalGroupFormatting.Enabled = controlsEnabled
+            PalGroupFormatting.CustomHeaderButtons.Item(0).Properties.Enabled = controlsEnabled
+            controlsEnabled = controlsEnabled And Not (PalGroupFormatting.CustomHeaderButtons.Item(0).IsChecked.Value)
+            LabelAxisColor.Enabled = controlsEnabled
+            ColorComboAxisColor.Enabled = controlsEnabled
+            LabelTickLabelFont.Enabled = controlsEnabled
+            FontSelectorTickLabel.Enabled = controlsEnabled
+            LabelTitleFont.Enabled = controlsEnabled
+            FontSelectorTitle.Enabled = controlsEnabled
+            LabelScaleFactorFont.Enabled = controlsEnabled And m_HasScaleFactor
+            FontSelectorScaleFactor.Enabled = controlsEnabled And m_HasScaleFactor
 
             'X Axis only: the Tick Label Orientation combo 
             LabelTickLabelOrientation.Visible = m_Axis.AxisPosition = Galvator.DT.Graphing.AxisPosition.XAxis

@@ -110,12 +110,12 @@ Friend Class TornadoOptionsControl
 
     Public Overrides Sub ConfigureControl()
         ' Colour and style controls are enabled only when Automatic is unchecked.
-        Dim blt As Boolean = Not PalGroupFormatting.CustomHeaderButtons(0).Properties.Checked
+        Dim fillControlsEnabled As Boolean = Not PalGroupFormatting.CustomHeaderButtons(0).Properties.Checked
 
-        Me.LabelFillColor.Enabled = blt
-        Me.CComboFillColor.Enabled = blt
-        Me.LabelFillStyle.Enabled = blt
-        Me.FSComboFillStyle.Enabled = blt
+        Me.LabelFillColor.Enabled = fillControlsEnabled
+        Me.CComboFillColor.Enabled = fillControlsEnabled
+        Me.LabelFillStyle.Enabled = fillControlsEnabled
+        Me.FSComboFillStyle.Enabled = fillControlsEnabled
 
         With FSComboFillStyle
             ' The style preview draws with the chosen colour over the dialog's plot-area colours.
