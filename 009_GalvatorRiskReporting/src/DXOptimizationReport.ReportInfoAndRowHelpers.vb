@@ -383,7 +383,7 @@ Partial Public Class DXOptimizationReport
                                          'set number display format for different value
                                          Select Case p_BindField
                                              Case "OriginalValue"
-                                                 'replace double with NaN by "" for OriginalValue (Ticket #1290)
+                                                 'replace double with NaN by "" for OriginalValue
                                                  If currentsummaryrow.HasEmptyOriginalValue Then
                                                      .Text = ""
                                                  Else
@@ -393,7 +393,7 @@ Partial Public Class DXOptimizationReport
                                                  End If
 
                                              Case "BestValue"
-                                                 'replace double with NaN by "?" for Value (Ticket #1186)
+                                                 'replace double with NaN by "?" for Value
                                                  If currentsummaryrow.HasValidTrials Then
                                                      .XlsxFormatString = currentsummaryrow.Formatter.ExcelNumberFormatEquivalent(currentsummaryrow.BestValue)
                                                  Else

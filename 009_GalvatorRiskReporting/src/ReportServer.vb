@@ -188,7 +188,7 @@ Public Class ReportServer
     Dim ctx As RiskContext = p_SimulationResults.Context
 
     Try
-      'bug 7558 The default reportsetup that gets returned from GetReportSettings does not make any calls to the Main project routines to get ranges so there is no need to open a workbook silently and wrap
+      'The default reportsetup that gets returned from GetReportSettings does not make any calls to the Main project routines to get ranges so there is no need to open a workbook silently and wrap
       'it with specific application states. The default report setup can be called either in Silent mode or Application error-free mode.
       Dim reportSetup As New ReportSetup(ctx, "Automatic report", ReportType.MultipleV8, p_SimulationResults.Context.ExcelApplication.ActiveWorkbook, False)
       Settings.GetReportSettings(ctx, reportSetup, ctx.ExcelApplication.ActiveWorkbook)
@@ -380,7 +380,7 @@ Public Class ReportServer
         End If
 
       Finally
-        'BUG 8958 Display output reports in view state. 
+        'Display output reports in view state. 
         If p_InterfaceState IsNot Nothing Then
           p_InterfaceState.Restore(p_Context.ExcelApplication, True)
         End If
@@ -389,7 +389,6 @@ Public Class ReportServer
     End If
 
 
-    'Bug 8543
     'We are not sure about this utility for Printing or generate PDf files
     If p_ReportSetup.ReportType = ReportType.MultipleV8 AndAlso (p_ReportSetup.MultiTemplate And p_ReportSetup.ReportDestination = ReportDestinationType.Excel) Then
       ' When no workbook came from the copy step and an existing workbook was requested, the
@@ -494,7 +493,7 @@ Public Class ReportServer
       ' Only the first p_ExcelSheetNames.Count copied sheets are renamed, marked and given page
       ' setup. Extra sheets are copied unchanged. Source sheet y pairs with page entry y - 1.
       If y <= p_ExcelSheetNames.Count Then
-        'Bug 8422 Cannot generate reports for a Multi Output after a simulation without a Current Master Model in Excel. 
+        'Cannot generate reports for a Multi Output after a simulation without a Current Master Model in Excel. 
         'Looking for the next Excel worksheet visible if exits. 
         'Because when the simulation does not contain models with template sheet, the copied sheet is invisible.
         Do
@@ -594,7 +593,7 @@ Public Class ReportServer
 
     Dim tempWorkbook As Excel.Workbook = Nothing
 
-    'Bug 669 - Check to see if each worksheet contains risk objects/references - then copy to result report.
+    'Check to see if each worksheet contains risk objects/references - then copy to result report.
     'This solves the problem of reports from multi models that do not include a result master model.
     Try
       ' Progress from the print engine stops here, so the copy step reports its own progress.
@@ -621,7 +620,7 @@ Public Class ReportServer
         Loop
         CopyWorkSheets(p_Context, tempWorkbook, destinationWorkbook, p_ExcelPages, p_SimpleProgressWindow, currentWorksheet, warningReportWorksheet)
 
-        'BUG 8495 When running a Simulation, the current master model does not become the master sheet of a Multi-Report. 
+        'When running a Simulation, the current master model does not become the master sheet of a Multi-Report. 
         'Set the current worksheet back to the sheet with highest index.
         currentWorksheet = CType(destinationWorkbook.Worksheets(XLd + 1), Excel.Worksheet)
       Else
@@ -645,7 +644,7 @@ Public Class ReportServer
       ' sheets and selecting the first sheet.
       If reportWhichExcelWorkbook = ReportExcelWorkbookType.NewWorkbook AndAlso destinationWorkbook IsNot Nothing Then
         RemoveNonReportSheets(destinationWorkbook)
-        'BUG 8495 When running a Simulation, the current master model does not become the master sheet of a Multi-Report. 
+        'When running a Simulation, the current master model does not become the master sheet of a Multi-Report. 
         'Set the current worksheet back to the first sheet.
         currentWorksheet = CType(destinationWorkbook.Worksheets(1), Excel.Worksheet)
       End If

@@ -50,8 +50,8 @@ Friend Class TablePercentilesCompact
 		Select Case p_TableFormat
 
 			Case ReportTableFormat.Wide
-				DataColumnWidths = m_ColumnWidthsWide 'TFS 22747 Need per item widths so they can be adjusted when the columns are sized for labels
-				SubheaderColumnWidths = m_SubheaderColumnWidthsWide 'TFS 22747 Need per item widths so they can be adjusted when the columns are sized for labels
+				DataColumnWidths = m_ColumnWidthsWide 'Need per item widths so they can be adjusted when the columns are sized for labels
+				SubheaderColumnWidths = m_SubheaderColumnWidthsWide 'Need per item widths so they can be adjusted when the columns are sized for labels
 				Initialize( _
 				  c_DataRows, c_DataColumns, c_HeaderRows, c_SubHeaderRows, c_SubHeaderRowColumns, _
 				  c_WideTableWidth, c_StandardTableHeight, m_ColumnTypeTable, m_ColumnTypeSubheader)
@@ -75,8 +75,8 @@ Friend Class TablePercentilesCompact
 				' curves switch to c_DataRowsTall rows, c_TallTableHeight and one column more
 				' than the number of curves.
 				If p_NumCurves <= 1 Then
-					DataColumnWidths = m_ColumnWidthsWide 'TFS 22747
-					SubheaderColumnWidths = m_SubheaderColumnWidthsWide 'TFS 22747
+					DataColumnWidths = m_ColumnWidthsWide
+					SubheaderColumnWidths = m_SubheaderColumnWidthsWide
 					Initialize( _
 					  c_DataRows, c_DataColumns, c_HeaderRows, c_SubHeaderRows, c_SubHeaderRowColumns, _
 					  c_WideTableWidth, c_StandardTableHeight, m_ColumnTypeTable, m_ColumnTypeSubheader)
@@ -84,8 +84,8 @@ Friend Class TablePercentilesCompact
 					' Visual Basic copies the new array back into the property passed ByRef
 					' once the call returns, so both width arrays are in place before
 					' Initialize runs.
-					GetColumnWidthsForOverlays(p_NumCurves, c_WideTableWidth, DataColumnWidths) 'TFS 22747
-					GetColumnWidthsForOverlays(p_NumCurves, c_WideTableWidth, SubheaderColumnWidths) 'TFS 22747
+					GetColumnWidthsForOverlays(p_NumCurves, c_WideTableWidth, DataColumnWidths)
+					GetColumnWidthsForOverlays(p_NumCurves, c_WideTableWidth, SubheaderColumnWidths)
 					Initialize( _
 					  c_DataRowsTall, p_NumCurves + 1, c_HeaderRows, c_SubHeaderRows, p_NumCurves + 1, _
 					  c_WideTableWidth, c_TallTableHeight, m_ColumnTypeTable, m_ColumnTypeSubheader)

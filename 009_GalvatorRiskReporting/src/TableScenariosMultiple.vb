@@ -109,7 +109,7 @@ Friend Class TableScenariosMultiple
      ' with 2 extra columns give 9 data columns.
      numberOfDataColumns = p_NumberOfScenarios * (p_NumberOfExtraColumns + 1)
 
-     'TFS 33968 Make sure all columns are listed in the column array
+     'Make sure all columns are listed in the column array
      If p_NumberOfExtraColumns = 0 Then
        ' ReDim takes an upper bound, so each array holds numberOfDataColumns + 5 entries. With 9
        ' data columns that is 14 entries; indices 0 to 11 are filled below and the rest stay 0.
@@ -123,7 +123,6 @@ Friend Class TableScenariosMultiple
        ReDim columnTypeTable(numberOfDataColumns + 4)
        ReDim columnTypeSubheader(numberOfDataColumns + 4)
      End If
-     ' End TFS 33968
 
 
 

@@ -105,7 +105,7 @@ Friend Class TableSensitivityMultiple
     ' ReDim takes an upper bound, so each array holds numberOfDataColumns + 6 entries. With 4
     ' data columns that is 10 entries; indices 0 to 7 are filled and the rest stay 0.
     If p_NumberOfExtraColumns = 0 Then
-      'TFS 33968 Expand column array to cover all columnns
+      'Expand column array to cover all columnns
       ReDim dataColumnsWide(numberOfDataColumns + 5)
       ReDim subheaderColumnsWide(numberOfDataColumns + 5)
       ReDim columnTypeTable(numberOfDataColumns + 5)
@@ -134,7 +134,7 @@ Friend Class TableSensitivityMultiple
         columnTypeSubheader(index + 4) = CellSubType.Data
       Next
     Else
-      'TFS 33968 Pad array for all columns
+      'Pad array for all columns
       ReDim dataColumnsWide(numberOfDataColumns + 5)
       ReDim subheaderColumnsWide(numberOfDataColumns + 5)
       ReDim columnTypeTable(numberOfDataColumns + 5)

@@ -768,7 +768,7 @@ Partial Public Class Utilities
         ' True at the first time series input found.
         Dim l_TimeSeriesFound As Boolean = False
 
-        'Updated for Test Issue #E106902, if this value is null means that there is no simulation results
+        'If this value is null means that there is no simulation results
         If p_SimulatedResults IsNot Nothing Then
             'Loop through the inputs and see if any of them are time series inputs
             For l_InputLoop As Integer = 0 To p_SimulatedResults.NumInputsWithSavedSamples - 1

@@ -223,7 +223,7 @@ Partial Public Class Utilities
                 ' The template row's formats are pasted before the values are written. This
                 ' way each written value takes the template formatting.
                 DestinationRangeTemplateRow.Copy()
-                'This won't achieve anything, does not prevent/resolve the crash described in bug 9943
+                'This won't achieve anything, does not prevent/resolve the crash
                 'It still crashes at the Pasting special below.
                 'The simualtion collection (in theory) does get disposed and release heap allocation
                 'by calling SimulationListViewModel.CancelSimulation(.ClearSimulations)
