@@ -456,7 +456,7 @@ Public Class ReportServer
 
                     excelPages.Add(pagename)
                     summaryReportRequired = True
-                Else 'EF2019 bugreport. PR#26486
+                Else
                     ' When the user declines and no report has been built, the method returns
                     ' without exporting. The Finally block still restores Excel and closes the
                     ' window.
