@@ -261,7 +261,6 @@ Namespace Dialog
             ' errControl is set before each check so that the caller knows which control failed.
             sValue = "" : errControl = AutoComboTitle
             If Trim(AutoComboTitle.Text) = "" And CheckBoxDisplayTitle.Checked And AutoComboTitle.Enabled Then
-                'BUGFIX for #4647
                 errMsg = Me.Graph.GetString("OptionsDialog_AxisTitleMissingError") : Return False
 
             End If
