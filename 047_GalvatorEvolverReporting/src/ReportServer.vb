@@ -409,7 +409,7 @@ Public Class ReportServer
         Dim report = New Report(mainReport)
         ' The saved interface state is restored in the Finally block whether or not the export
         ' succeeds.
-        Dim ies = XLApplication.SetInterfaceState(p_Context.ExcelApplication, lookup.ResourceString("StatusBar_GeneratingResults"), True)
+        Dim interfaceState = XLApplication.SetInterfaceState(p_Context.ExcelApplication, lookup.ResourceString("StatusBar_GeneratingResults"), True)
         Try
             ' OptimizationReport is tested as flags, so several reports can be built in one call,
             ' in the order summary, log trials, then sensitivity or efficient-frontier logs.
@@ -491,9 +491,9 @@ Public Class ReportServer
             CopyWorkbookSheets(p_Context, report, p_ReportExcelWorkbookType, tempExcelFilepath, excelPages, p_SimpleProgressWindow, Nothing, Nothing, Nothing)
         Finally
             GCUtil.CollectAndRunFinalizers()
-            If ies IsNot Nothing Then
-                ies.ClearStatusBarOnRestore = True
-                ies.Restore(p_Context.ExcelApplication, True)
+            If interfaceState IsNot Nothing Then
+                interfaceState.ClearStatusBarOnRestore = True
+                interfaceState.Restore(p_Context.ExcelApplication, True)
             End If
             p_SimpleProgressWindow.Close()
         End Try
@@ -534,7 +534,7 @@ Public Class ReportServer
             logTrialsReport.BuildEfficientFrontierLog(p_SimpleProgressWindow, p_Index)
 
             Dim report = New Report(logTrialsReport)
-            Dim ies = XLApplication.SetInterfaceState(context.ExcelApplication, lookup.ResourceString("StatusBar_GeneratingResults"), True)
+            Dim interfaceState = XLApplication.SetInterfaceState(context.ExcelApplication, lookup.ResourceString("StatusBar_GeneratingResults"), True)
             Try
                 Dim excelPages As New List(Of ExcelPage)
                 Dim logNames As New List(Of String) From {lookup.ResourceString("ReportSheetName_LogReports")}
@@ -556,9 +556,9 @@ Public Class ReportServer
                 CopyWorkbookSheets(context, report, p_ReportExcelWorkbookType, tempExcelFilepath, excelPages, p_SimpleProgressWindow, Nothing, Nothing, Nothing)
             Finally
                 GCUtil.CollectAndRunFinalizers()
-                If ies IsNot Nothing Then
-                    ies.ClearStatusBarOnRestore = True
-                    ies.Restore(context.ExcelApplication, True)
+                If interfaceState IsNot Nothing Then
+                    interfaceState.ClearStatusBarOnRestore = True
+                    interfaceState.Restore(context.ExcelApplication, True)
                 End If
                 p_SimpleProgressWindow.Close()
             End Try

@@ -211,19 +211,19 @@ Public Class Utilities
             ' of 120 with 5 passes gives (100 / 5) / 4 = 5 per step.
             l_ProgressIncreaseFactor = ((p_ProgressIncreaseFactor - 20) / l_PasteEventIterations) / 4
             Dim l_TrialsCountCopied As Integer = 0
-            Dim ld_l_RowCountToPasteCurrently As Integer
+            Dim l_RowCountToPasteCurrently As Integer
             Do
                 'copy data by increasing ranges of count l_MaxExcelCellsToCopyAtATime (it will loop a few times if "big" data)
                 Dim l_Paste As Microsoft.Office.Interop.Excel.Range
                 ' The last pass takes whatever rows remain, so it can be shorter than a full
                 ' chunk.
                 If l_TrialsCountCopied + l_MaxExcelCellsToCopyAtATime > l_OptTrialsInfo.Count Then
-                    ld_l_RowCountToPasteCurrently = l_OptTrialsInfo.Count - l_TrialsCountCopied
+                    l_RowCountToPasteCurrently = l_OptTrialsInfo.Count - l_TrialsCountCopied
                 Else
-                    ld_l_RowCountToPasteCurrently = l_MaxExcelCellsToCopyAtATime
+                    l_RowCountToPasteCurrently = l_MaxExcelCellsToCopyAtATime
                 End If
                 DT.Reporting.Utilities.IncreaseProgressWindowCountIfExist(p_SimpleProgressWindow, CInt(l_ProgressIncreaseFactor))
-                l_Paste = DT.XLUtil.XLRange.Resize(l_ExportRange.Offset(l_TrialsCountCopied, 0), ld_l_RowCountToPasteCurrently, l_Offset_FixedDataColumnCount)
+                l_Paste = DT.XLUtil.XLRange.Resize(l_ExportRange.Offset(l_TrialsCountCopied, 0), l_RowCountToPasteCurrently, l_Offset_FixedDataColumnCount)
                 ' Only formats are pasted, and they go in before the values and the font colors;
                 ' pasting formats after the colors would reset them to the template row's look.
                 l_CopyRange.Copy()
@@ -291,9 +291,9 @@ Public Class Utilities
 
                 ' Inclusive bounds give one row more than the chunk. Excel fills only the paste
                 ' range's own size from the array, so the extra row is not written.
-                Dim l_SourceArray(ld_l_RowCountToPasteCurrently, l_EndOfColumnCount) As Object
+                Dim l_SourceArray(l_RowCountToPasteCurrently, l_EndOfColumnCount) As Object
 
-                For x = 0 To ld_l_RowCountToPasteCurrently - 1
+                For x = 0 To l_RowCountToPasteCurrently - 1
                     For y = 0 To l_EndOfColumnCount
                         l_SourceArray(x, y) = l_DataToExportArray(x + l_TrialsCountCopied, y)
                     Next
@@ -305,7 +305,7 @@ Public Class Utilities
                 If DT.Reporting.Utilities.CheckReportGenerationCancel(p_SimpleProgressWindow) Then
                     Throw New OperationCanceledException
                 End If
-                l_TrialsCountCopied = l_TrialsCountCopied + ld_l_RowCountToPasteCurrently
+                l_TrialsCountCopied = l_TrialsCountCopied + l_RowCountToPasteCurrently
                 DT.Reporting.Utilities.IncreaseProgressWindowCountIfExist(p_SimpleProgressWindow, CInt(l_ProgressIncreaseFactor))
             Loop While l_TrialsCountCopied < l_OptTrialsInfo.Count
             DT.Reporting.Utilities.IncreaseProgressWindowCountIfExist(p_SimpleProgressWindow, 1)
