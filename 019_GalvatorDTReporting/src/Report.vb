@@ -537,16 +537,16 @@ Public Class Report
                                 'Only if select mode
                                 If l_gv.RowCount > MAX_NUM_EXPORTABLE_ROWS_PDF_AND_PRINT Then
                                     'Only do this for large grids, so incase some hidden rows, it won't exceed 1000.
-                                    Dim lrh1 As Integer = l_gv.GetVisibleRowHandle(0)
+                                    Dim l_FirstRowHandle As Integer = l_gv.GetVisibleRowHandle(0)
                                     ' Handle of the 1,000th visible row. Selecting rows 0 to
                                     ' 999 with PrintSelectedRowsOnly caps PDF and print output
                                     ' at 1,000 rows. The Finally below undoes this under the
                                     ' same condition.
-                                    Dim lrh2 As Integer = l_gv.GetVisibleRowHandle(MAX_NUM_EXPORTABLE_ROWS_PDF_AND_PRINT - 1)
+                                    Dim l_LastRowHandle As Integer = l_gv.GetVisibleRowHandle(MAX_NUM_EXPORTABLE_ROWS_PDF_AND_PRINT - 1)
                                     l_gv.OptionsPrint.PrintSelectedRowsOnly = True
                                     l_gv.BeginSelection()
                                     l_gv.ClearSelection()
-                                    l_gv.SelectRows(lrh1, lrh2)
+                                    l_gv.SelectRows(l_FirstRowHandle, l_LastRowHandle)
                                 End If
                             End If
 
@@ -762,18 +762,18 @@ Public Class Report
                                                p_GridView.RowCount > MAX_NUM_EXPORTABLE_ROWS_EXCEL)
         Try
 
-            '8/7/2019 N2226-Work Package 0 - Test Case 3 MR12: Export-to-Excel File Size Larger than for Original Grid
+            '8/7/2019: Export-to-Excel File Size Larger than for Original Grid
             'Limit the row constraints to the first 10,000 rows
             If l_ApplyRowRestriction Then
-                Dim lrh1 = l_gridView.GetVisibleRowHandle(0)
+                Dim l_FirstRowHandle = l_gridView.GetVisibleRowHandle(0)
                 ' Handle of the 10,000th visible row. Selecting rows 0 to 9,999 together with
                 ' PrintSelectedRowsOnly limits the export to those rows.
-                Dim lrh2 = l_gridView.GetVisibleRowHandle(MAX_NUM_EXPORTABLE_ROWS_EXCEL - 1)
+                Dim l_LastRowHandle = l_gridView.GetVisibleRowHandle(MAX_NUM_EXPORTABLE_ROWS_EXCEL - 1)
 
                 l_gridView.OptionsPrint.PrintSelectedRowsOnly = True
                 l_gridView.BeginSelection()
                 l_gridView.ClearSelection()
-                l_gridView.SelectRows(lrh1, lrh2)
+                l_gridView.SelectRows(l_FirstRowHandle, l_LastRowHandle)
             End If
 
             Select Case p_ExcelFileFormat
