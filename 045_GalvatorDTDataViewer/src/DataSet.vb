@@ -311,16 +311,16 @@ Public Class DataVariable
     Public Overridable Function FormatDistributedValue(ByVal p_Context As Core.ProductContext, ByVal p_Value As Double, Optional ByVal p_IsDifferenceValue As Boolean = False) As String
         Dim s As String
         Dim ds As DataSnapshot = Me.DataSnapshot
-        Dim vr As Double = ds.Statistics.Maximum - ds.Statistics.Minimum
+        Dim valueRange As Double = ds.Statistics.Maximum - ds.Statistics.Minimum
         'If this variable's range of sampled values is zero, no number formatter is really appropriate,
         '  but we must fall back on something that is guaranteed to give us something sensible in those cases.
         If Me.ExcelNumberFormat = "" Then
             ' Differences are formatted with the date flag off, even when the samples are
             ' dates.
             If p_IsDifferenceValue Then
-                s = Core.FormatUtil.FormatDistributedValue(p_Value, vr, False, Language.English)
+                s = Core.FormatUtil.FormatDistributedValue(p_Value, valueRange, False, Language.English)
             Else
-                s = Core.FormatUtil.FormatDistributedValue(p_Value, vr, ds.ValuesAreDates, Language.English)
+                s = Core.FormatUtil.FormatDistributedValue(p_Value, valueRange, ds.ValuesAreDates, Language.English)
             End If
         Else
             ' This uses the default indexed property DistributionNumberFormatter, which keeps

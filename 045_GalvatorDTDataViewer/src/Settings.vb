@@ -368,8 +368,8 @@ Public Class Settings
         If (p_Serialization = "") Then Return Nothing
         '-----------------------------------------------------------------------------------------------
         Try
-            Dim lth As Integer = StringUtil.GetNextSubString(p_Serialization, ",")
-            Dim result As List(Of DataVariable) = New List(Of DataVariable)(capacity:=lth)
+            Dim variableCount As Integer = StringUtil.GetNextSubString(p_Serialization, ",")
+            Dim result As List(Of DataVariable) = New List(Of DataVariable)(capacity:=variableCount)
             Do
                 Dim varid As String = StringUtil.GetNextSubString(p_Serialization, ",")
                 ' The first empty ID ends the list.
