@@ -887,18 +887,18 @@ Public Class GraphControl
 
     Private Sub DXDropButtonExport_Action(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If m_Graph Is Nothing Then Exit Sub
-        Dim magicNumber As GraphExportAction
+        Dim exportAction As GraphExportAction
         ' Menu actions come either from a DXMenuItem or from a BarManager's pressed link. In both
         ' cases the GraphExportAction is taken from the item's Tag; any other sender is ignored.
         If GetType(DXMenuItem).IsInstanceOfType(sender) Then
-            magicNumber = CType(CType(sender, DXMenuItem).Tag, GraphExportAction)
+            exportAction = CType(CType(sender, DXMenuItem).Tag, GraphExportAction)
         ElseIf GetType(BarManager).IsInstanceOfType(sender) Then
-            magicNumber = CType(CType(CType(CType(sender, BarManager).PressedLink, BarButtonItemLink).Item, BarItem).Tag, GraphExportAction)
+            exportAction = CType(CType(CType(CType(sender, BarManager).PressedLink, BarButtonItemLink).Item, BarItem).Tag, GraphExportAction)
         Else
             Exit Sub
         End If
 
-        Select Case magicNumber
+        Select Case exportAction
             Case GraphExportAction.CopyGraph
                 ' Copy and save both use the graph's current layout size in pixels.
                 m_Graph.CopyToClipoard(ImageClipboardFormat.ClipboardFormatNativeGraphObject, False, m_Graph.LayoutRect.Width, m_Graph.LayoutRect.Height, True)
