@@ -339,7 +339,7 @@ Friend NotInheritable Class DistributionOptionsControl
             AutoComboHistogramNumBins.GetState(autoState, textValue)
             ' A manual bin count must lie between 2 and 200; ValidateValue fills errMsg on
             ' failure.
-            If Not autoState AndAlso Validation.ValidateValue(Graph, textValue, True, 2, 200, False, errMsg) = False Then
+            If Not autoState AndAlso Validation.ValidateValue(Graph, textValue, True, CurveHistogram.MIN_NUM_HISTOGRAM_BINS, CurveHistogram.MAX_NUM_HISTOGRAM_BINS, False, errMsg) = False Then
                 hasValidated = False
                 Exit Function
             End If

@@ -41,8 +41,8 @@ Namespace Dialog
             AutoComboNumTicks.Manager.ConfigureIntegerField(
                 Graph.WinFormsProductContext,
                 LabelNumTicks.Text,
-                2,
-                21)
+                NumericAxis.MIN_NUM_TICKS,
+                NumericAxis.MAX_NUM_TICKS)
 
             ' Date axes parse the limits as dates. Numeric axes parse them as doubles with no
             ' bound, and accept a percent form only when the axis formats values as percentages.

@@ -15,7 +15,7 @@ Friend Class TornadoOptionsControl
         InitializeComponent()
         LocalizeComponent()
         ' The 2 to 16 range here must match the items listed in PutValuesIntoControl.
-        ComboMaximumNumBarsToDisplay.Manager.ConfigureIntegerField(Me.Graph.WinFormsProductContext, LabelMaximumNumBarsToDisplay.Text, 2, 16)
+        ComboMaximumNumBarsToDisplay.Manager.ConfigureIntegerField(Me.Graph.WinFormsProductContext, LabelMaximumNumBarsToDisplay.Text, 2, TornadoDataSource.MAX_NUM_TORNADO_BARS)
         PreventRecursion = False
 
     End Sub
