@@ -196,8 +196,7 @@ Public Class DistributionDelimiterCollection
 
 	Public Property NumDelimitedCurves() As Byte
 		Get
-			Dim res As Byte = m_NumDelimitedCurves
-			Return res
+			Return m_NumDelimitedCurves
 		End Get
 
 		Set(value As Byte)

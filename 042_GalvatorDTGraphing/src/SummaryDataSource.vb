@@ -55,8 +55,7 @@ Public Class SummaryDataSource
   ''' source performs.
   ''' </summary>
   Friend Overrides Function IsValid() As Boolean
-    Dim valid As Boolean = True
-    Return valid
+    Return True
   End Function
 
   Friend Overrides Function ErrorText(ByVal p_Graph As Galvator.DT.Graphing.Graph) As String

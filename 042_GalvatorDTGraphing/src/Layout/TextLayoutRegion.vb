@@ -100,8 +100,7 @@ Namespace Layout
         ''' </summary>
         Friend ReadOnly Property Text() As String
             Get
-                Dim tempString As String = m_Text
-                Return tempString
+                Return m_Text
             End Get
         End Property
 
