@@ -230,8 +230,7 @@ Public Class DataVariable
 
     Public ReadOnly Property ID() As String
         Get
-            Dim result As String = m_ID
-            Return result
+            Return m_ID
         End Get
     End Property
 

@@ -53,8 +53,7 @@ Public Class DataViewerSummaryFieldInfoCollection
             Dim query = From field In Me.OfType(Of DataViewerSummaryFieldInfo)() Where field.SummaryColumn = p_SummaryColumn
             ' This returns Nothing when no field has the column. P1Value and P2Value would
             ' then fail on .Caption.
-            Dim _Field As DataViewerSummaryFieldInfo = query.FirstOrDefault()
-            Return _Field
+            Return query.FirstOrDefault()
         End Get
     End Property
 
