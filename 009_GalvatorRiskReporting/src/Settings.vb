@@ -398,26 +398,22 @@ Public Class Settings
 
         ' The length prefix tells the reader how many characters follow "DAT:". For example,
         ' "Report.pdf" becomes "10DAT:Report.pdf".
-        Dim result As String = "" & CStr(l_name.Length) & "DAT:" & l_name
-        Return result
+        Return "" & CStr(l_name.Length) & "DAT:" & l_name
     End Function
 
     Friend Shared Function ReportScenarioSettingsToSerialString(ByRef p_ReportSetup As ReportSetup) As String
         Dim l_settingsString As String = p_ReportSetup.ScenariosAnalysisSetting.PersistenceString
-        Dim result As String = "" & CStr(l_settingsString.Length) & "DAT:" & l_settingsString
-        Return result
+        Return "" & CStr(l_settingsString.Length) & "DAT:" & l_settingsString
     End Function
 
     Friend Shared Function ReportSensitivitySettingsToSerialString(ByRef p_ReportSetup As ReportSetup) As String
         Dim l_settingsString As String = p_ReportSetup.SensitivitySettings.SerializeToString()
-        Dim result As String = "" & CStr(l_settingsString.Length) & "DAT:" & l_settingsString
-        Return result
+        Return "" & CStr(l_settingsString.Length) & "DAT:" & l_settingsString
     End Function
 
     Friend Shared Function ReportSensitivityOutputSettingsToSerialString(ByRef p_ReportSetup As ReportSetup) As String
         Dim l_settingsString As String = p_ReportSetup.SensitivitySettingsOutputs.SerializeToString()
-        Dim result As String = "" & CStr(l_settingsString.Length) & "DAT:" & l_settingsString
-        Return result
+        Return "" & CStr(l_settingsString.Length) & "DAT:" & l_settingsString
     End Function
 
     Friend Shared Function ReportGraphOptionsFromSerialString(p_Context As RiskContext, ByVal p_SerialString As String, ByRef p_ReportSetup As ReportSetup) As Boolean
