@@ -608,21 +608,21 @@ Public Class ReportServer
       If reportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
         destinationWorkbook.Activate()
         System.Windows.Forms.Application.DoEvents()
-        Dim XLd As Integer = destinationWorkbook.Worksheets.Count
+        Dim sheetIndex As Integer = destinationWorkbook.Worksheets.Count
         ' Searches from the last worksheet back to the last visible one. Excel keeps at least one
         ' sheet visible, so the loop ends.
         Do
-          currentWorksheet = CType(destinationWorkbook.Worksheets(XLd), Excel.Worksheet)
+          currentWorksheet = CType(destinationWorkbook.Worksheets(sheetIndex), Excel.Worksheet)
           If currentWorksheet.Visible = Excel.XlSheetVisibility.xlSheetVisible Then
             Exit Do
           End If
-          XLd -= 1
+          sheetIndex -= 1
         Loop
         CopyWorkSheets(p_Context, tempWorkbook, destinationWorkbook, p_ExcelPages, p_SimpleProgressWindow, currentWorksheet, warningReportWorksheet)
 
         'When running a Simulation, the current master model does not become the master sheet of a Multi-Report. 
         'Set the current worksheet back to the sheet with highest index.
-        currentWorksheet = CType(destinationWorkbook.Worksheets(XLd + 1), Excel.Worksheet)
+        currentWorksheet = CType(destinationWorkbook.Worksheets(sheetIndex + 1), Excel.Worksheet)
       Else
         ' A fresh workbook gets the copies after its own sheets. Those original sheets are removed
         ' in the Finally block.
