@@ -63,8 +63,7 @@ Partial Public Class DXOutputReport
         ' Each subband after the first starts on a new page.
         sb.PageBreak = DevExpress.XtraReports.UI.PageBreak.BeforeBandExceptFirstEntry
         AddDetailsTablesReportSubBands(sb)
-        Dim l_OutputResult2 As SimulatedResult = l_OutputResult
-        l_NumberOfInputs = SensitivityDataMultipleNumberOfInputs(l_OutputResult2, p_SensitivitySettings)
+        l_NumberOfInputs = SensitivityDataMultipleNumberOfInputs(l_OutputResult, p_SensitivitySettings)
         Dim tsensmu As New TableSensitivityMultiple(1, l_NumberOfInputs, l_Unused, False, True)
         tsensmu.LocationFloat = New PointFloat(0.0F, c_VerticalBandOffset)
 
@@ -210,7 +209,6 @@ Partial Public Class DXOutputReport
         Dim l_Unused As Integer = 0
         Dim rih As New DXPageHeader(Context)
         Dim l_OutputResult As SimulatedResult = ReportSetup.OutputResultByIndexAndSimNumber(m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
-        Dim l_OutputResult2 As SimulatedResult = l_OutputResult
 
         Dim ScenarioNumInputs As New List(Of Integer)
         BeginInit()
@@ -231,7 +229,7 @@ Partial Public Class DXOutputReport
         ' scenarioResultsList holds one result per scenario, in the same order as Scenarios.
         For i As Integer = 0 To ReportSetup.ScenariosAnalysisSetting.Scenarios.Count - 1
             Dim scen = ReportSetup.ScenariosAnalysisSetting.Scenarios(i)
-            scenarioResultsList.Add(l_OutputResult2.GetScenarioResults(scen.IsPercentile, scen.LowerBound, scen.UpperBound))
+            scenarioResultsList.Add(l_OutputResult.GetScenarioResults(scen.IsPercentile, scen.LowerBound, scen.UpperBound))
 
             ' A VB For counter stays at the index where Exit For fires, or at Coeffs.Count if
             ' the loop runs out. The count is the leading run of coefficients with
@@ -281,7 +279,6 @@ Partial Public Class DXOutputReport
         Dim rih As New DXPageHeader(Context)
 
         Dim l_OutputResult As SimulatedResult = ReportSetup.OutputResultByIndexAndSimNumber(m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
-        Dim l_OutputResult2 As SimulatedResult = l_OutputResult
 
         BeginInit()
 
@@ -298,7 +295,7 @@ Partial Public Class DXOutputReport
             Dim scen = ReportSetup.ScenariosAnalysisSetting.Scenarios(i)
 
             Dim scResult As DT.Simulation.OutputSimResults.ScenarioResults =
-                l_OutputResult2.GetScenarioResults(scen.IsPercentile, scen.LowerBound, scen.UpperBound)
+                l_OutputResult.GetScenarioResults(scen.IsPercentile, scen.LowerBound, scen.UpperBound)
 
             ' The same leading-significance count as the scenario table report, capped at
             ' MAX_NUMBER_CURVES.
@@ -338,7 +335,6 @@ Partial Public Class DXOutputReport
     Friend Sub MakeScenarioScattersTablePage(ByVal p_OutputIndex As Integer, ByVal p_SimulationIndeX As Integer, ByVal p_NumberOfOutputs As Integer, ByVal p_NumberOfInputs As Integer, ByVal p_SimulationResults As SimulationResults, ByVal p_ScenarioIndex As Integer)
         Dim rih As New DXPageHeader(Context)
         Dim l_OutputResult As SimulatedResult = ReportSetup.OutputResultByIndexAndSimNumber(m_SimulationResults, p_OutputIndex, p_SimulationIndeX)
-        Dim l_OutputResult2 As SimulatedResult = l_OutputResult
 
         Dim l_NumberOfInputs As Integer = 0
 
@@ -351,7 +347,7 @@ Partial Public Class DXOutputReport
         BeginInit()
 
         ' Scenario numbers are shown one-based, so index 0 reads as scenario 1.
-        Dim l_ScenarioText As String = l_OutputResult2.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell) & " - " &
+        Dim l_ScenarioText As String = l_OutputResult.ExcelCellAddressDisplayText(DT.XLUtil.ExcelCellAddressQualification.Cell) & " - " &
             m_StringServer.ResourceString("ReportSheetName_Scenarios_OneScenario", (p_ScenarioIndex + 1).ToString, Nothing, Nothing)
         AddWorksheetName(ScenariosScatter, ReportSetup.ReportDestination = DT.Reporting.ReportDestinationType.PrintOrPDF _
             AndAlso ReportSetup.ReportWhichExcelWorkbook = DT.Reporting.ReportExcelWorkbookType.NewWorkbook,
@@ -360,7 +356,7 @@ Partial Public Class DXOutputReport
 
         ' p_ScenarioIndex must be a valid index into Scenarios.
         scen = ReportSetup.ScenariosAnalysisSetting.Scenarios(p_ScenarioIndex)
-        scResult = l_OutputResult2.GetScenarioResults(scen.IsPercentile, scen.LowerBound, scen.UpperBound)
+        scResult = l_OutputResult.GetScenarioResults(scen.IsPercentile, scen.LowerBound, scen.UpperBound)
         ' The leading-significance count for this one scenario, capped at MAX_NUMBER_CURVES.
         ' The maximum here covers only this scenario.
         For l_NumberOfInputs = 0 To scResult.Coeffs.Count - 1
