@@ -1259,17 +1259,17 @@ Public MustInherit Class GraphCurve
         ' pens built with the effective colour before then use that default.
         m_EffectiveColor = Me.Graph.PlotArea.EffectiveColor(Me.Color)
         m_ConstrastColor = Me.Graph.ConstrastColor(Me.Color)
-        Dim p1 As Color = Color
-        Dim p2 As Color
+        Dim curveColor As Color = Color
+        Dim blendColor As Color
         If ColorUtil.ColorContrast(Color, System.Drawing.Color.Black) > 0.2 Then
-            p2 = System.Drawing.Color.Black
+            blendColor = System.Drawing.Color.Black
         Else
-            p2 = System.Drawing.Color.White
+            blendColor = System.Drawing.Color.White
         End If
         ' Each channel lies halfway between the curve colour and black or white. For example,
         ' (200,100,0) with black gives (100,50,0). The result is opaque regardless of the curve's
         ' alpha.
-        m_OverlayColor = System.Drawing.Color.FromArgb(CInt(0.5 * p1.R + 0.5 * p2.R), CInt(0.5 * p1.G + 0.5 * p2.G), CInt(0.5 * p1.B + 0.5 * p2.B))
+        m_OverlayColor = System.Drawing.Color.FromArgb(CInt(0.5 * curveColor.R + 0.5 * blendColor.R), CInt(0.5 * curveColor.G + 0.5 * blendColor.G), CInt(0.5 * curveColor.B + 0.5 * blendColor.B))
 
         m_Drawings.Layout(g, p_ThumbnailMode)
     End Sub
