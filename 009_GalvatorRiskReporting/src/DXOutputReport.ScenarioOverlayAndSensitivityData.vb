@@ -255,10 +255,10 @@ Partial Public Class DXOutputReport
         Dim l As Integer
         Dim i As Integer
         Dim iCaptured As Galvator.DT.Core.FitLib.Statistic 'can't use lower case because of string "statistic"
-        Dim m_ReportPercentileList As New List(Of Double)
+        Dim l_ReportPercentileList As New List(Of Double)
         Dim theoreticalDist As Galvator.DT.Core.Distribution
         Dim tableCellOutput As XRTableCell
-        Dim m_SimulationResult As Main.SimulatedResult
+        Dim l_SimulationResult As Main.SimulatedResult
 
         Dim numberFormatter As DistributionNumberFormatter
         Dim columnPosition As Integer
@@ -267,16 +267,16 @@ Partial Public Class DXOutputReport
         Dim percentileValue As Double
 
         ' The length of this list sets how many percentile rows are filled in both columns.
-        Utilities.GetReportPercentileList(Context, m_ReportPercentileList)
+        Utilities.GetReportPercentileList(Context, l_ReportPercentileList)
 
-        Dim m_ReportPercentiles() As Double = m_ReportPercentileList.ToArray()
+        Dim l_ReportPercentiles() As Double = l_ReportPercentileList.ToArray()
 
-        m_SimulationResult = m_SimulationResults.SimulatedResult(p_OutputResults(p_InputIndex), -1)
-        numberFormatter = m_SimulationResult.NumberFormatter
+        l_SimulationResult = m_SimulationResults.SimulatedResult(p_OutputResults(p_InputIndex), -1)
+        numberFormatter = l_SimulationResult.NumberFormatter
 
         columnPosition = 1
 
-        theoreticalDist = GetInputTheoreticalDistribution(m_SimulationResult.PDFFormula(False))
+        theoreticalDist = GetInputTheoreticalDistribution(l_SimulationResult.PDFFormula(False))
         ' Column 1 holds the fitted (theoretical) values and column 2 the simulated ones.
         ' Column 2 is filled whether or not a theoretical distribution exists.
         If Not theoreticalDist Is Nothing Then
@@ -350,9 +350,9 @@ Partial Public Class DXOutputReport
                 ' Percentile k, counting from zero, goes to row k + 11, directly under the
                 ' Mode row. For example, with five report percentiles, rows 11 to 15 are
                 ' filled.
-                For i = 2 To m_ReportPercentiles.Count() + 1
+                For i = 2 To l_ReportPercentiles.Count() + 1
                     tableCellOutput = .Rows(i + 9).Cells(columnPosition)
-                    percentileValue = theoreticalDist.PToX(m_ReportPercentiles(i - 2))
+                    percentileValue = theoreticalDist.PToX(l_ReportPercentiles(i - 2))
                     PutValuesInTableCell(tableCellOutput, _
                     percentileValue, _
                     DistributionStatistic.Percentile, _
@@ -374,7 +374,7 @@ Partial Public Class DXOutputReport
         columnPosition = columnPosition + 1
 
 
-        statistics = m_SimulationResult.Statistics
+        statistics = l_SimulationResult.Statistics
 
         With p_TableStatistics
             tableCellOutput = .Rows(2).Cells(columnPosition)
@@ -421,7 +421,7 @@ Partial Public Class DXOutputReport
 
             tableCellOutput = .Rows(9).Cells(columnPosition)
             PutValuesInTableCell(tableCellOutput, _
-                   m_SimulationResult.PtoX(0.5), _
+                   l_SimulationResult.PtoX(0.5), _
                    DistributionStatistic.Median, _
                    numberFormatter, "", "")
 
@@ -433,9 +433,9 @@ Partial Public Class DXOutputReport
 
 
             ' All percentiles are computed in one PtoX call. The results come back in the same
-            ' order as m_ReportPercentiles, so index i - 2 matches the theoretical column's
+            ' order as l_ReportPercentiles, so index i - 2 matches the theoretical column's
             ' rows.
-            percentiles = m_SimulationResult.PtoX(m_ReportPercentiles)
+            percentiles = l_SimulationResult.PtoX(l_ReportPercentiles)
             For i = 2 To percentiles.Count() + 1
                 tableCellOutput = .Rows(i + 9).Cells(columnPosition)
                 PutValuesInTableCell(tableCellOutput, _
@@ -459,7 +459,7 @@ Partial Public Class DXOutputReport
     ByVal p_ReportPercentiles As List(Of Double), _
     ByVal p_SimulationIndex As Integer, l_OutputIndex As Integer, ByVal l_ColumnPosition As Integer)
 
-        Dim m_ReportPercentiles() As Double
+        Dim l_PercentileValues() As Double
         Dim i As Integer
         Dim tableCellOutput As XRTableCell
         Dim finalResult As Main.SimulatedResult
@@ -474,11 +474,11 @@ Partial Public Class DXOutputReport
 
         ' Percentiles are converted before any cells are written, so a failure here leaves the
         ' whole column unfilled rather than half filled.
-        m_ReportPercentiles = finalResult.PtoX(p_ReportPercentiles.ToArray)
+        l_PercentileValues = finalResult.PtoX(p_ReportPercentiles.ToArray)
 
         statistics = finalResult.Statistics()
 
-        'BAS 13309 better to do this here instead of calling for each percentile
+        'Better to do this here instead of calling for each percentile
         'in the Statistics function
         'from PercentileValue(percentile) to PtoX(percentile) 
         For i = 2 To p_ReportPercentiles.Count + 1
@@ -487,7 +487,7 @@ Partial Public Class DXOutputReport
             ' block without the other misaligns values and headings.
             tableCellOutput = p_TableStatistics.Rows(i + 10).Cells(columnPosition + 1)
             PutValuesInTableCell(tableCellOutput, _
-            m_ReportPercentiles(i - 2), _
+            l_PercentileValues(i - 2), _
             DistributionStatistic.Percentile, _
             numberFormatter, "", "")
         Next
@@ -571,7 +571,7 @@ Partial Public Class DXOutputReport
     ByVal l_ColumnPosition As Integer, l_SimulationIndex As Integer)
 
 
-        Dim m_ReportPercentiles() As Double
+        Dim l_PercentileValues() As Double
         Dim i As Integer
 
         Dim tableCellOutput As XRTableCell
@@ -593,16 +593,16 @@ Partial Public Class DXOutputReport
         numberFormatter = finalResult.NumberFormatter
 
         'From PercentileValue(percentile) to PtoX(percentile)
-        'BAS 13309 better to do this here instead of calling for each percentile
+        'Better to do this here instead of calling for each percentile
         'in the Statistics function
-        m_ReportPercentiles = finalResult.PtoX(p_ReportPercentiles.ToArray)
+        l_PercentileValues = finalResult.PtoX(p_ReportPercentiles.ToArray)
 
         ' Here percentile k goes to row k + 11, and the statistics below use rows 2 to 10.
         ' This matches the StatisticsDataTheoretical layout, not StatisticsDataOverlayOutputs.
         For i = 2 To p_ReportPercentiles.Count + 1
             tableCellOutput = p_TableStatistics.Rows(i + 9).Cells(columnPosition + 1)
             PutValuesInTableCell(tableCellOutput, _
-            m_ReportPercentiles(i - 2), _
+            l_PercentileValues(i - 2), _
             DistributionStatistic.Percentile, _
             numberFormatter, "", "")
         Next
