@@ -531,7 +531,6 @@ Partial Public Class DXOutputReport
            ' header.
            p_DataTable.LocationFloat = New DevExpress.Utils.PointFloat(0, 0)
 
-           'MC-6243
            'Only the first 15 artifacts need to be considered as the next 15 artifacts are getting cut off
            For j = 0 To i - 1
                ' In preview, i is already at most 15 from the cap above, so this exit only

@@ -430,10 +430,10 @@ p_ThumbnailText As String, graphOptions As ScatterGraphHighlightOptions) As XRPi
         Dim dfmt As DistributionNumberFormatter = p_OutputResult.NumberFormatter
         Dim numberOfInputs As Integer = p_NumberOfInputs
         Dim scenariosDisplayMode As ScenarioDisplayMode = p_ScenariosAnalysisSettings.DisplayMode
-        ' TP 8510 filter Scenarios by Scenario Group/Category
+        ' Filter Scenarios by Scenario Group/Category
         Dim scenario As ScenarioDefinition = p_ScenariosAnalysisSettings.Scenarios(p_ScenarioIndex)
 
-        ' TP 8510 filter Scenarios by Scenario Group/Category
+        ' Filter Scenarios by Scenario Group/Category
         Dim scenariosResult As OutputSimResults.ScenarioResults = p_OutputResult.GetScenarioResults(scenario.IsPercentile, scenario.LowerBound, scenario.UpperBound)
         Dim scenarioIndex As Integer = 0
 

@@ -207,7 +207,7 @@ Public Class ReportServer
       ' The checked name is the one the report is written to.
       reportSetup.ReportFileName = filename
 
-      'ED-10629 - Reports from Multi Model Simulations Merged - Added complex case when multiple simulations
+      'Reports from Multi Model Simulations Merged - Added complex case when multiple simulations
       Settings.ValidateMultipleExcelRanges(reportSetup, p_SimulationResults, ctx)
 
       ctx.DebugLog.WriteText("Creating automatic report.")
@@ -396,7 +396,7 @@ Public Class ReportServer
       If workbookCreated Is Nothing And p_ReportSetup.ReportWhichExcelWorkbook = ReportExcelWorkbookType.ActiveWorkbook Then
         workbookCreated = p_Context.ExcelApplication.ActiveWorkbook
       End If
-      'ED-16506-Incorrect naming of sheets
+      'Incorrect naming of sheets
       GenerateTemplateReports(p_ReportSetup, workbookCreated, p_AfterSimulationAutomatic, p_SimpleProgressWindow)
       If destSheet IsNot Nothing Then
         destSheet.Select()
