@@ -83,7 +83,7 @@ Public Class Utilities
             Dim l_DataToExportArray(l_OptTrialsInfo.Count, l_EndOfColumnCount) As Object
             Dim l_ExtraColumn_CurrentIndex As Integer = 1
 
-            ' added additional check to see if in constraint solver mode: ITI-4251
+            ' added additional check to see if in constraint solver mode
             Dim l_ConstraintSolverMode As Boolean = CType(p_Context, Evolver.Main.EvolverContext).OptRunInfo.ConstraintSolverMode
             Dim l_StringServer As DT.Core.StringServer = p_Context.CreateStringServer(DT.Core.LocalizedStringCategory.OptimizationReports, "OptimizationReports")
 
@@ -100,7 +100,7 @@ Public Class Utilities
                 l_DataToExportArray(l_Index_CurrentLine, l_Index_CurrentColumn) = l_CurrentOptTrialInfo.ElapsedTime.TotalDays
                 l_Index_CurrentColumn = l_Index_CurrentColumn + 1
 
-                ' only convert objective to number if not in constraint solver mode: ITI-4251
+                ' only convert objective to number if not in constraint solver mode
                 If l_ConstraintSolverMode Then
                     ' if in constraint solver mode, want the sum of the constraint function values
                     ' need to parse out the value in case it is not a number
