@@ -1508,7 +1508,7 @@ Module Risk_5_GraphTornado
             With CType(CType(p_ExcelChart.SeriesCollection(nBarNumber), Excel.Series).DataLabels(Type.Missing), Excel.DataLabels).Font
 
                 ' Fewer than 16 bars get 8 pt labels; 16 or more get 6 pt.
-                If p_TornadoInfo.NumBars < 16 Then 'FR-4694
+                If p_TornadoInfo.NumBars < 16 Then
                     .Size = 8
                 Else
                     .Size = 6
