@@ -16,21 +16,21 @@ Module Risk_5_GraphDiscreteLine
 		'
 		' Draw LimitLines as series in spreadsheet
 		'
-		Dim m_Excel_Range As Excel.Range
-		Dim m_Ranges_XLine, m_Ranges_YLine As Excel.Range
-		Dim m_Ranges_XFill, m_Ranges_YFill As Excel.Range
+		Dim l_Excel_Range As Excel.Range
+		Dim l_Ranges_XLine, l_Ranges_YLine As Excel.Range
+		Dim l_Ranges_XFill, l_Ranges_YFill As Excel.Range
 
 		Dim KKK, l_ThisSeries As Integer
 		Dim l_dX As Double
 		Dim l_L1 As Double
 
-		Const m_StartColumn As Integer = 4
+		Const StartColumn As Integer = 4
 		' The upper table has its header at row offset 32 and data from 33. A curve with more than
 		' 2467 points would therefore reach row offset 2500, where the helper block uses
 		' overlapping columns.
-		Const m_StartRow As Integer = 32
-		Const m_FirstXColumn As Integer = 0
-		Const m_FirstXRow As Integer = 2500
+		Const StartRow As Integer = 32
+		Const FirstXColumn As Integer = 0
+		Const FirstXRow As Integer = 2500
 		Const arraysize As Integer = 250 + 1
 		Dim l_XValue As Double
 		Dim l_XLow, l_XHigh, l_YLow, l_YHigh, l_dXFill, l_XMin, l_XMax, l_YMin, l_YMax, l_dLogX, l_dLogY As Double
@@ -39,32 +39,32 @@ Module Risk_5_GraphDiscreteLine
 		Dim l_LogXMin, l_LogXMax, l_LogYMin, l_LogYMax, l_LogXFill, l_LogYFill As Double
 		Dim l_SeriesMode As Integer
 
-		m_Excel_Range = p_DataRange.Resize(1, 1)
+		l_Excel_Range = p_DataRange.Resize(1, 1)
 
 		'************************************************************
 		'* Begin printing first time series (upper #)
 		'************************************************************
-		m_Ranges_XLine = m_Excel_Range.Offset(m_StartRow, m_StartColumn + 2 * p_SeriesNumber + 0) : m_Ranges_YLine = m_Excel_Range.Offset(m_StartRow, m_StartColumn + 2 * p_SeriesNumber + 1)
-		m_Ranges_XLine.Value = String.Format("X{0}", p_SeriesNumber) : m_Ranges_YLine.Value = String.Format("Y{0}", p_SeriesNumber)
-		m_Ranges_XLine = m_Excel_Range.Offset(m_StartRow + 1, m_StartColumn + 2 * p_SeriesNumber + 0)
-		m_Ranges_YLine = m_Excel_Range.Offset(m_StartRow + 1, m_StartColumn + 2 * p_SeriesNumber + 1)
+		l_Ranges_XLine = l_Excel_Range.Offset(StartRow, StartColumn + 2 * p_SeriesNumber + 0) : l_Ranges_YLine = l_Excel_Range.Offset(StartRow, StartColumn + 2 * p_SeriesNumber + 1)
+		l_Ranges_XLine.Value = String.Format("X{0}", p_SeriesNumber) : l_Ranges_YLine.Value = String.Format("Y{0}", p_SeriesNumber)
+		l_Ranges_XLine = l_Excel_Range.Offset(StartRow + 1, StartColumn + 2 * p_SeriesNumber + 0)
+		l_Ranges_YLine = l_Excel_Range.Offset(StartRow + 1, StartColumn + 2 * p_SeriesNumber + 1)
 
 		Dim dX_Fill_plus, dX_Fill_minus As Double
 		For KKK = 1 To p_Curves(p_SeriesNumber).NumberOfPoints
 			If Not p_IsLogXScale Then
-				m_Ranges_XLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).X(KKK - 1)
+				l_Ranges_XLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).X(KKK - 1)
 			Else
 				' A log axis cannot plot zero or negative values, so these are written as 1.0E-200
 				' instead. The same substitution applies to Y below.
-				m_Ranges_XLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).X(KKK - 1) > 0, p_Curves(p_SeriesNumber).X(KKK - 1), 1.0E-200)
+				l_Ranges_XLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).X(KKK - 1) > 0, p_Curves(p_SeriesNumber).X(KKK - 1), 1.0E-200)
 			End If
 			If Not p_IsLogYScale Then
-				m_Ranges_YLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).Y(KKK - 1)
+				l_Ranges_YLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).Y(KKK - 1)
 			Else
-				m_Ranges_YLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).Y(KKK - 1) > 0, p_Curves(p_SeriesNumber).Y(KKK - 1), 1.0E-200)
+				l_Ranges_YLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).Y(KKK - 1) > 0, p_Curves(p_SeriesNumber).Y(KKK - 1), 1.0E-200)
 			End If
 		Next KKK
-		SimpleTableFormat(m_Ranges_XLine.Offset(-1), p_Curves(p_SeriesNumber).NumberOfPoints + 1, 2, 1)
+		SimpleTableFormat(l_Ranges_XLine.Offset(-1), p_Curves(p_SeriesNumber).NumberOfPoints + 1, 2, 1)
 
 		l_XMin = p_Curves(p_SeriesNumber).X(p_Curves(p_SeriesNumber).NumberOfPoints - 1)
 		l_XMax = p_Curves(p_SeriesNumber).X(0)
@@ -87,16 +87,16 @@ Module Risk_5_GraphDiscreteLine
 
 		l_ThisSeries = 0
 
-		m_Ranges_XFill = m_Excel_Range.Offset(m_FirstXRow, m_FirstXColumn + p_SeriesNumber * 4 + 1)
-		m_Ranges_YFill = m_Excel_Range.Offset(m_FirstXRow, m_FirstXColumn + p_SeriesNumber * 4 + 2)
-		m_Ranges_XFill.Value = String.Format("XFill{0}", p_SeriesNumber)
-		m_Ranges_YFill.Value = p_Curves(p_SeriesNumber).CurveName
-		m_Ranges_XFill = m_Excel_Range.Offset(m_FirstXRow + 1, m_FirstXColumn + p_SeriesNumber * 4 + 1)
-		m_Ranges_YFill = m_Excel_Range.Offset(m_FirstXRow + 1, m_FirstXColumn + p_SeriesNumber * 4 + 2)
+		l_Ranges_XFill = l_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 1)
+		l_Ranges_YFill = l_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 2)
+		l_Ranges_XFill.Value = String.Format("XFill{0}", p_SeriesNumber)
+		l_Ranges_YFill.Value = p_Curves(p_SeriesNumber).CurveName
+		l_Ranges_XFill = l_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 1)
+		l_Ranges_YFill = l_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 2)
 
 		For KKK = 1 To p_Curves(p_SeriesNumber).NumberOfPoints
 
-			l_XValue = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value)
+			l_XValue = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value)
 
 			If Not p_IsLogXScale Then
 				' start with LimitLine
@@ -112,53 +112,53 @@ Module Risk_5_GraphDiscreteLine
 			' DrawingStyle is read from the same curve on every pass, so l_SeriesMode is the same
 			' for all points; its final value sets the error-bar weight below.
 			If p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Line Then
-				l_XValue = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) : dX_Fill_minus = l_XValue : dX_Fill_plus = l_XValue : l_SeriesMode = 3
+				l_XValue = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) : dX_Fill_minus = l_XValue : dX_Fill_plus = l_XValue : l_SeriesMode = 3
 			Else
-				l_XValue = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) : l_SeriesMode = 5
+				l_XValue = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) : l_SeriesMode = 5
 			End If
 			' Line mode writes three rows per point (base, top, base) for a vertical spike. Mode 5
 			' writes base, left top, centre, right top and base for a bar.
 			If l_SeriesMode = 3 Then
 				'Step 1
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode, 0).Value = l_XValue : SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode, 0), String.Format("={0}", 1.0E-200))
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode, 0).Value = l_XValue : SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode, 0), String.Format("={0}", 1.0E-200))
 				'Step 2
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 1, 0).Value = l_XValue
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 1, 0).Value = l_XValue
 				' The Y cells hold formulas pointing at the upper table, so editing a Y value
 				' there moves the chart without a redraw.
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 1, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 1, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				'Step 3
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 2, 0).Value = l_XValue
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 2, 0), String.Format("={0}", 1.0E-200))
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 2, 0).Value = l_XValue
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 2, 0), String.Format("={0}", 1.0E-200))
 			End If
 			If l_SeriesMode = 5 Then
 				'Step 1
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode, 0).Value = dX_Fill_minus
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode, 0).Value = dX_Fill_minus
 				' The baseline is 1.0E-200 rather than 0 so the row stays plottable on a log Y
 				' axis.
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode, 0), String.Format("={0}", 1.0E-200))
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode, 0), String.Format("={0}", 1.0E-200))
 				'Step 2
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 1, 0).Value = dX_Fill_minus
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 1, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 1, 0).Value = dX_Fill_minus
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 1, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				'Step 3
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 2, 0).Value = l_XValue
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 2, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 2, 0).Value = l_XValue
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 2, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				'Step 4
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 3, 0).Value = dX_Fill_plus
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 3, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 3, 0).Value = dX_Fill_plus
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 3, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				'Step 5
-				m_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 4, 0).Value = dX_Fill_plus
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 4, 0), String.Format("={0}", 1.0E-200))
+				l_Ranges_XFill.Offset((KKK - 1) * l_SeriesMode + 4, 0).Value = dX_Fill_plus
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset((KKK - 1) * l_SeriesMode + 4, 0), String.Format("={0}", 1.0E-200))
 			End If
 			l_ThisSeries = l_ThisSeries + l_SeriesMode
 		Next KKK
 
-		Dim m_Ranges_YFill2 As Excel.Range
-		Dim m_Ranges_XFill2 As Excel.Range
+		Dim l_Ranges_YFill2 As Excel.Range
+		Dim l_Ranges_XFill2 As Excel.Range
 
 		' l_ThisSeries here equals NumberOfPoints * l_SeriesMode; for example, 4 points in Line
 		' mode give 12 - 1 + 4 = 15 rows.
-		m_Ranges_YFill2 = m_Ranges_YFill.Resize(l_ThisSeries - 1 + p_Curves(p_SeriesNumber).NumberOfPoints, 1)
-		m_Ranges_XFill2 = m_Ranges_XFill.Resize(l_ThisSeries - 1 + p_Curves(p_SeriesNumber).NumberOfPoints, 1)
+		l_Ranges_YFill2 = l_Ranges_YFill.Resize(l_ThisSeries - 1 + p_Curves(p_SeriesNumber).NumberOfPoints, 1)
+		l_Ranges_XFill2 = l_Ranges_XFill.Resize(l_ThisSeries - 1 + p_Curves(p_SeriesNumber).NumberOfPoints, 1)
 
 		'Assume the default color before overwritting it.
 
@@ -167,7 +167,7 @@ Module Risk_5_GraphDiscreteLine
 
 		' SeriesCollection(Count) below is taken to be the series just added, so nothing may add a
 		' series between this call and the formatting.
-		AddSeries5(0, m_Ranges_YFill2, m_Ranges_XFill2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
+		AddSeries5(0, l_Ranges_YFill2, l_Ranges_XFill2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
 		' The minus bar at 99.9% of each Y reaches down to a thousandth of the value. A 100% bar
 		' would end at zero, which a log axis cannot show.
 		p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).ErrorBar(Excel.XlErrorBarDirection.xlY, Excel.XlErrorBarInclude.xlErrorBarIncludeMinusValues, Excel.XlErrorBarType.xlErrorBarTypePercent, 99.9)
@@ -198,7 +198,7 @@ Module Risk_5_GraphDiscreteLine
 		' Draw LimitLines as series in spreadsheet
 		'
 		Dim l_NumberOfBins As Integer
-		Dim m_Excel_Range, m_Ranges_Bars, m_Ranges_XLine, m_Ranges_YLine, m_Ranges_XFill, m_Ranges_YFill As Excel.Range
+		Dim l_Excel_Range, l_Ranges_Bars, l_Ranges_XLine, l_Ranges_YLine, l_Ranges_XFill, l_Ranges_YFill As Excel.Range
 
 		' **************************************************************************************
 		' * ...Calculate Constants
@@ -221,30 +221,30 @@ Module Risk_5_GraphDiscreteLine
 		Dim l_LX As Integer
 		Dim l_LegendType As PXGLegendEntryStatusType
 
-		m_Excel_Range = p_DataRange.Resize(1, 1)
+		l_Excel_Range = p_DataRange.Resize(1, 1)
 
 		'************************************************************
 		'* Begin printing first time series (upper X,Y)
 		'************************************************************
-		m_Ranges_XLine = m_Excel_Range.Offset(StartRow, StartColumn + 2 * p_SeriesNumber + 0)
-		m_Ranges_YLine = m_Excel_Range.Offset(StartRow, StartColumn + 2 * p_SeriesNumber + 1)
-		m_Ranges_XLine.Value = String.Format("X{0}", p_SeriesNumber) : m_Ranges_YLine.Value = String.Format("Y{0}", p_SeriesNumber)
-		m_Ranges_XLine = m_Excel_Range.Offset(StartRow + 1, StartColumn + 2 * p_SeriesNumber + 0)
-		m_Ranges_YLine = m_Excel_Range.Offset(StartRow + 1, StartColumn + 2 * p_SeriesNumber + 1)
+		l_Ranges_XLine = l_Excel_Range.Offset(StartRow, StartColumn + 2 * p_SeriesNumber + 0)
+		l_Ranges_YLine = l_Excel_Range.Offset(StartRow, StartColumn + 2 * p_SeriesNumber + 1)
+		l_Ranges_XLine.Value = String.Format("X{0}", p_SeriesNumber) : l_Ranges_YLine.Value = String.Format("Y{0}", p_SeriesNumber)
+		l_Ranges_XLine = l_Excel_Range.Offset(StartRow + 1, StartColumn + 2 * p_SeriesNumber + 0)
+		l_Ranges_YLine = l_Excel_Range.Offset(StartRow + 1, StartColumn + 2 * p_SeriesNumber + 1)
 
 		For KKK = 1 To p_Curves(p_SeriesNumber).NumberOfPoints
 			If Not p_IsLogXScale Then
-				m_Ranges_XLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).X(KKK - 1)
+				l_Ranges_XLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).X(KKK - 1)
 			Else
-				m_Ranges_XLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).X(KKK - 1) > 0, p_Curves(p_SeriesNumber).X(KKK - 1), 1.0E-200)
+				l_Ranges_XLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).X(KKK - 1) > 0, p_Curves(p_SeriesNumber).X(KKK - 1), 1.0E-200)
 			End If
 			If Not p_IsLogYScale Then
-				m_Ranges_YLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).Y(KKK - 1)
+				l_Ranges_YLine.Offset(KKK - 1).Value = p_Curves(p_SeriesNumber).Y(KKK - 1)
 			Else
-				m_Ranges_YLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).Y(KKK - 1) > 0, p_Curves(p_SeriesNumber).Y(KKK - 1), 1.0E-200)
+				l_Ranges_YLine.Offset(KKK - 1).Value = If(p_Curves(p_SeriesNumber).Y(KKK - 1) > 0, p_Curves(p_SeriesNumber).Y(KKK - 1), 1.0E-200)
 			End If
 		Next KKK
-		SimpleTableFormat(m_Ranges_XLine.Offset(-1), p_Curves(p_SeriesNumber).NumberOfPoints + 1, 2, 1)
+		SimpleTableFormat(l_Ranges_XLine.Offset(-1), p_Curves(p_SeriesNumber).NumberOfPoints + 1, 2, 1)
 
 		l_NumberOfBins = p_Curves(p_SeriesNumber).NumberOfPoints
 		Const arraysize As Integer = 250 + 1
@@ -279,8 +279,8 @@ Module Risk_5_GraphDiscreteLine
 		' l_dX = 10 / 250 = 0.04 and l_dXBar = 1, so N1 = CInt(25.5) = 26.
 		Dim N1 As Integer = CInt((l_dXBar / l_dX) + 0.5)
 		Dim KK As Integer
-		Dim m_Ranges_YLine2 As Excel.Range
-		Dim m_Ranges_XLine2 As Excel.Range
+		Dim l_Ranges_YLine2 As Excel.Range
+		Dim l_Ranges_XLine2 As Excel.Range
 		Dim Loop2 As Integer
 		Dim l_ThisSeries2 As Integer
 		l_ThisSeries = 0
@@ -290,12 +290,12 @@ Module Risk_5_GraphDiscreteLine
 			' Each series owns four columns starting at 4 * p_SeriesNumber + 1, from row offset
 			' 2500. XFill and YFill sit here, and XLine with its Y sits in the next two, so no two
 			' series share a column in this block.
-			m_Ranges_XFill = m_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 1)
-			m_Ranges_YFill = m_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 2)
-			m_Ranges_XFill.Value = String.Format("XFill{0}", p_SeriesNumber)
-			m_Ranges_YFill.Value = p_Curves(p_SeriesNumber).CurveName
-			m_Ranges_XFill = m_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 1)
-			m_Ranges_YFill = m_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 2)
+			l_Ranges_XFill = l_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 1)
+			l_Ranges_YFill = l_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 2)
+			l_Ranges_XFill.Value = String.Format("XFill{0}", p_SeriesNumber)
+			l_Ranges_YFill.Value = p_Curves(p_SeriesNumber).CurveName
+			l_Ranges_XFill = l_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 1)
+			l_Ranges_YFill = l_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 2)
 			Dim dLoops As Integer
 			If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
 				dLoops = p_Curves(p_SeriesNumber).NumberOfPoints
@@ -313,7 +313,7 @@ Module Risk_5_GraphDiscreteLine
 				Else
 					' Non-discrete types size N1 from each interval's own width, read back from
 					' the upper table.
-					N1 = CInt(((CDbl(m_Ranges_XLine.Offset(KKK, 0).Value) - CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value)) / l_dX) + 0.5)
+					N1 = CInt(((CDbl(l_Ranges_XLine.Offset(KKK, 0).Value) - CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value)) / l_dX) + 0.5)
 				End If
 				LastN1 = N1
 				' The N1 rows are spaced l_dX apart and each carries the bar height. The 100
@@ -322,42 +322,42 @@ Module Risk_5_GraphDiscreteLine
 				For Loop2 = 1 To N1
 					If Loop2 = 1 Then
 						If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
-							m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX) - (l_dXFill)
-							SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0), String.Format("={0}", 0))
+							l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX) - (l_dXFill)
+							SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0), String.Format("={0}", 0))
 						Else
-							m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX)
-							SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0), String.Format("={0}", 0))
+							l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX)
+							SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + (KKK - 1), 0), String.Format("={0}", 0))
 						End If
 					End If
 					If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
-						m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX) - (l_dXFill)
-						SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+						l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX) - (l_dXFill)
+						SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 					Else
-						m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX)
+						l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + ((Loop2 - 1) * l_dX)
 						If p_Curves(p_SeriesNumber).DrawingType = DrawingType.Histogram Or p_Curves(p_SeriesNumber).DrawingType = DrawingType.Staircase Then
-							SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+							SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 						ElseIf p_Curves(p_SeriesNumber).DrawingType = DrawingType.HorizontalBarChart Then
 							' The interpolation fraction is baked into the formula as a number
 							' when the cell is written. Changes to the Y cells flow through to the
 							' chart; changes to X need a redraw.
-							SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}+ ({1} - {2}) * {3}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), m_Ranges_YLine.Offset(KKK, 0).Address(, , Excel.XlReferenceStyle.xlA1), m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), (((Loop2 - 1) * l_dX) / (p_Curves(p_SeriesNumber).X(KKK) - p_Curves(p_SeriesNumber).X(KKK - 1)))))
+							SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}+ ({1} - {2}) * {3}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), l_Ranges_YLine.Offset(KKK, 0).Address(, , Excel.XlReferenceStyle.xlA1), l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1), (((Loop2 - 1) * l_dX) / (p_Curves(p_SeriesNumber).X(KKK) - p_Curves(p_SeriesNumber).X(KKK - 1)))))
 						End If
 					End If
 				Next Loop2
 				If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
-					m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 0 + KKK, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
-					m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 1 + KKK, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
+					l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 0 + KKK, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
+					l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 1 + KKK, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
 					' After the For loop Loop2 is N1 + 1, so (Loop2 - 1) equals N1 here and these
 					' Y cells land on the same rows as the two X cells just above. This holds even
 					' when N1 is 0 and the loop body never ran.
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-					m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 1 + KKK, 0).Value = 0
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 1 + KKK, 0).Value = 0
 					l_ThisSeries = l_ThisSeries + 2
 				Else
-					m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 0 + KKK, 0).Value = m_Ranges_XLine.Offset(KKK, 0)
-					m_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 1 + KKK, 0).Value = m_Ranges_XLine.Offset(KKK, 0)
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-					m_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 1 + KKK, 0).Value = 0
+					l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 0 + KKK, 0).Value = l_Ranges_XLine.Offset(KKK, 0)
+					l_Ranges_XFill.Offset(l_ThisSeries * Loop1 + (N1 * Loop1) + 1 + KKK, 0).Value = l_Ranges_XLine.Offset(KKK, 0)
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 0 + KKK, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					l_Ranges_YFill.Offset(l_ThisSeries * Loop1 + ((Loop2 - 1) * Loop1) + 1 + KKK, 0).Value = 0
 					l_ThisSeries = l_ThisSeries + 2
 				End If
 				' Each pass writes N1 + 3 rows (one baseline row, N1 rows at height, two closing
@@ -366,11 +366,11 @@ Module Risk_5_GraphDiscreteLine
 				l_ThisSeries = l_ThisSeries + N1
 			Next KKK
 
-			m_Ranges_YLine2 = m_Ranges_YFill.Resize(l_ThisSeries * Loop1 + dLoops, 1)
-			m_Ranges_XLine2 = m_Ranges_XFill.Resize(l_ThisSeries * Loop1 + dLoops, 1)
+			l_Ranges_YLine2 = l_Ranges_YFill.Resize(l_ThisSeries * Loop1 + dLoops, 1)
+			l_Ranges_XLine2 = l_Ranges_XFill.Resize(l_ThisSeries * Loop1 + dLoops, 1)
 
 			'Assume the default color before overwritting it.
-			AddSeries5(0, m_Ranges_YLine2, m_Ranges_XLine2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
+			AddSeries5(0, l_Ranges_YLine2, l_Ranges_XLine2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
 			' Find the index of the new series: use p_ExcelChart.SeriesCollection.Count.
 			p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).ErrorBar(Excel.XlErrorBarDirection.xlY, Excel.XlErrorBarInclude.xlErrorBarIncludeMinusValues, Excel.XlErrorBarType.xlErrorBarTypePercent, 100)
 			p_ExcelChart.SeriesCollection(p_ExcelChart.SeriesCollection.Count).Name = p_Curves(p_SeriesNumber).CurveName
@@ -408,62 +408,62 @@ Module Risk_5_GraphDiscreteLine
 		If p_Curves(p_SeriesNumber).DrawingType = DrawingType.HorizontalBarChart Then l_LX = 1
 
 		'COL 4 - Setup Series Value X Value
-		m_Ranges_XFill = m_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 3)
-		m_Ranges_YFill = m_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 4)
-		m_Ranges_XFill.Value = String.Format("XLine{0}", p_SeriesNumber) : m_Ranges_YFill.Value = p_Curves(p_SeriesNumber).CurveName
-		m_Ranges_XFill = m_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 3)
-		m_Ranges_YFill = m_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 4)
+		l_Ranges_XFill = l_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 3)
+		l_Ranges_YFill = l_Excel_Range.Offset(FirstXRow, FirstXColumn + p_SeriesNumber * 4 + 4)
+		l_Ranges_XFill.Value = String.Format("XLine{0}", p_SeriesNumber) : l_Ranges_YFill.Value = p_Curves(p_SeriesNumber).CurveName
+		l_Ranges_XFill = l_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 3)
+		l_Ranges_YFill = l_Excel_Range.Offset(FirstXRow + 1, FirstXColumn + p_SeriesNumber * 4 + 4)
 
 		' The outline starts at the first X on the zero baseline.
-		m_Ranges_XFill.Value = m_Ranges_XLine.Offset(0, 0)
-		m_Ranges_YFill.Value = 0
+		l_Ranges_XFill.Value = l_Ranges_XLine.Offset(0, 0)
+		l_Ranges_YFill.Value = 0
 
 		For KKK = 1 To p_Curves(p_SeriesNumber).NumberOfPoints
 			If p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Bars Then
 				If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
-					m_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) - (l_dXFill)
-					m_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 2, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) - (l_dXFill)
-					m_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 3, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
-					m_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 4, 0).Value = CDbl(m_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
+					l_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) - (l_dXFill)
+					l_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 2, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) - (l_dXFill)
+					l_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 3, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
+					l_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 4, 0).Value = CDbl(l_Ranges_XLine.Offset(KKK - 1, 0).Value) + (l_dXFill)
 				Else
-					m_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
-					m_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 2, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
-					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 3, 0).Value = m_Ranges_XLine.Offset(KKK, 0)
+					l_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
+					l_Ranges_XFill.Offset(((KKK - 1) * l_LX) + 2, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
+					l_Ranges_XFill.Offset((KKK - 1) * l_LX + 3, 0).Value = l_Ranges_XLine.Offset(KKK, 0)
 				End If
 			ElseIf p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine And p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Line Then
-				m_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
-				m_Ranges_XFill.Offset((KKK - 1) * l_LX + 2, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
-				m_Ranges_XFill.Offset((KKK - 1) * l_LX + 3, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
+				l_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
+				l_Ranges_XFill.Offset((KKK - 1) * l_LX + 2, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
+				l_Ranges_XFill.Offset((KKK - 1) * l_LX + 3, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
 			Else
 				If l_LX = 1 Then
-					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
+					l_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
 				Else
-					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = m_Ranges_XLine.Offset(KKK - 1, 0)
-					m_Ranges_XFill.Offset((KKK - 1) * l_LX + 2, 0).Value = m_Ranges_XLine.Offset(System.Math.Min(KKK, l_Points - 1), 0)
+					l_Ranges_XFill.Offset((KKK - 1) * l_LX + 1, 0).Value = l_Ranges_XLine.Offset(KKK - 1, 0)
+					l_Ranges_XFill.Offset((KKK - 1) * l_LX + 2, 0).Value = l_Ranges_XLine.Offset(System.Math.Min(KKK, l_Points - 1), 0)
 				End If
 			End If
 
 			If p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Bars Then
 				If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
-					m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = 0
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 3, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-					m_Ranges_YFill.Offset((KKK - 1) * l_LX + 4, 0).Value = 0
+					l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = 0
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 3, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					l_Ranges_YFill.Offset((KKK - 1) * l_LX + 4, 0).Value = 0
 				Else
-					m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = 0
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 3, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = 0
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 3, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				End If
 			ElseIf p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine And p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Line Then
-				m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = 0
-				SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-				m_Ranges_YFill.Offset((KKK - 1) * l_LX + 3, 0).Value = 0
+				l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0).Value = 0
+				SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+				l_Ranges_YFill.Offset((KKK - 1) * l_LX + 3, 0).Value = 0
 			Else
 				If l_LX = 1 Then
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				Else
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
-					SetFormulaXLocal(g_Context, m_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", m_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 1, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
+					SetFormulaXLocal(g_Context, l_Ranges_YFill.Offset(((KKK - 1) * l_LX) + 2, 0), String.Format("={0}", l_Ranges_YLine.Offset(KKK - 1, 0).Address(, , Excel.XlReferenceStyle.xlA1)))
 				End If
 			End If
 
@@ -473,21 +473,21 @@ Module Risk_5_GraphDiscreteLine
 		If p_Curves(p_SeriesNumber).DrawingStyle = DrawingStyle.Bars Then
 			' The closing row returns the outline to zero at the right edge of the last point.
 			If p_Curves(p_SeriesNumber).DrawingType = DrawingType.DiscreteLine Then
-				m_Ranges_XFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = CDbl(m_Ranges_XLine.Offset(l_Points - 1, 0).Value) + (l_dXFill)
+				l_Ranges_XFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = CDbl(l_Ranges_XLine.Offset(l_Points - 1, 0).Value) + (l_dXFill)
 			Else
-				m_Ranges_XFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = m_Ranges_XLine.Offset(l_Points, 0)
+				l_Ranges_XFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = l_Ranges_XLine.Offset(l_Points, 0)
 			End If
-			m_Ranges_YFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = 0
+			l_Ranges_YFill.Offset((l_Points - 1) * l_LX + 4, 0).Value = 0
 		Else
-			m_Ranges_XFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = m_Ranges_XLine.Offset(l_Points - 1, 0)
-			m_Ranges_YFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = 0
+			l_Ranges_XFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = l_Ranges_XLine.Offset(l_Points - 1, 0)
+			l_Ranges_YFill.Offset((l_Points - 1) * l_LX + 3, 0).Value = 0
 		End If
 
 		' The range covers the start row, l_LX rows per point and the closing rows; 5 points with
 		' l_LX = 3 give 17 rows.
-		m_Ranges_YLine2 = m_Ranges_YFill.Resize((l_Points * l_LX) + 2, 1)
-		m_Ranges_XLine2 = m_Ranges_XFill.Resize((l_Points * l_LX) + 2, 1)
-		AddSeries5(1, m_Ranges_YLine2, m_Ranges_XLine2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
+		l_Ranges_YLine2 = l_Ranges_YFill.Resize((l_Points * l_LX) + 2, 1)
+		l_Ranges_XLine2 = l_Ranges_XFill.Resize((l_Points * l_LX) + 2, 1)
+		AddSeries5(1, l_Ranges_YLine2, l_Ranges_XLine2, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
 
 		'Assume the default color before overwritting it.
 
