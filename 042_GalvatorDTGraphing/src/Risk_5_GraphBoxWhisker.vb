@@ -31,7 +31,7 @@ Friend Module Risk_5_GraphBoxWhisker
 
         ' Height of the center marker, 1/500 of the Y-axis span; an axis from 0 to 1000 gives 2.
         ' It is zero when the minimum equals the maximum.
-        Dim m_Bottom As Double = (p_Graph.YAxis.Max - p_Graph.YAxis.Min) / 500
+        Dim CenterMarkerHeight As Double = (p_Graph.YAxis.Max - p_Graph.YAxis.Min) / 500
         Dim z As Integer
         Dim NumberOfPoints As Integer = p_Curves(p_SeriesNumber).NumberOfPoints
         Dim NumberOfSeries As Integer = p_Curves.Count
@@ -170,12 +170,12 @@ Friend Module Risk_5_GraphBoxWhisker
             XLRange.SetFormulaXLocal(g_Context, rMeanSizeRange.Offset(z - 1), "=0")
             XLRange.SetFormulaXLocal(g_Context, rTopMeanSizeRange.Offset(z - 1), "=0")
             ' Center below the box: the box becomes one undivided fill from bottom to top. Series
-            ' 1 is an invisible spacer up to the center, and series 2 places a slab m_Bottom high
+            ' 1 is an invisible spacer up to the center, and series 2 places a slab CenterMarkerHeight high
             ' with a dashed outline on top of it as the center marker.
             If CDbl(rCenterRange.Offset(z - 1).Value) < CDbl(rBottomBoxRange.Offset(z - 1)._Default) Then
 
                 XLRange.SetFormulaXLocal(g_Context, rMeanRange.Offset(z - 1), String.Format("={0}+{1}", rCenterRange.Offset(z - 1).Address, Math.Abs(dYAxisMin)))
-                XLRange.SetFormulaXLocal(g_Context, rMeanSizeRange.Offset(z - 1), String.Format("={0}", m_Bottom))
+                XLRange.SetFormulaXLocal(g_Context, rMeanSizeRange.Offset(z - 1), String.Format("={0}", CenterMarkerHeight))
                 XLRange.SetFormulaXLocal(g_Context, rBaseRange.Offset(z - 1), String.Format("={0}-{1}-{2}+{3}", rBottomBoxRange.Offset(z - 1).Address, rMeanSizeRange.Offset(z - 1).Address, rMeanRange.Offset(z - 1).Address, Math.Abs(dYAxisMin)))
                 XLRange.SetFormulaXLocal(g_Context, rLowerBoxRange.Offset(z - 1), "=0")
                 XLRange.SetFormulaXLocal(g_Context, rUpperBoxRange.Offset(z - 1), String.Format("={0}-{1}", rTopBoxRange.Offset(z - 1).Address, rBottomBoxRange.Offset(z - 1).Address))
@@ -187,7 +187,7 @@ Friend Module Risk_5_GraphBoxWhisker
             If CDbl(rCenterRange.Offset(z - 1).Value) > CDbl(rTopBoxRange.Offset(z - 1)._Default) Then
 
                 XLRange.SetFormulaXLocal(g_Context, rTopMeanRange.Offset(z - 1), String.Format("={0}-{1}", rCenterRange.Offset(z - 1).Address, rTopBoxRange.Offset(z - 1).Address))
-                XLRange.SetFormulaXLocal(g_Context, rTopMeanSizeRange.Offset(z - 1), String.Format("={0}", m_Bottom))
+                XLRange.SetFormulaXLocal(g_Context, rTopMeanSizeRange.Offset(z - 1), String.Format("={0}", CenterMarkerHeight))
                 XLRange.SetFormulaXLocal(g_Context, rLowerBoxRange.Offset(z - 1), "=0")
                 XLRange.SetFormulaXLocal(g_Context, rUpperBoxRange.Offset(z - 1), String.Format("={0}-{1}", rTopBoxRange.Offset(z - 1).Address, rBottomBoxRange.Offset(z - 1).Address))
             End If
