@@ -164,7 +164,7 @@ Friend NotInheritable Class DistributionDelimitersOptionsControl
         Dim displayFormat As DistributionDisplayFormat
         ' A zero dialog value falls back to the graph's resolved format. The cast throws if Graph
         ' is not a DistributionGraph.
-        If Dialog.DistributionDisplayFormat = 0 Then
+        If Dialog.DistributionDisplayFormat = DistributionDisplayFormat.Automatic Then
             displayFormat = CType(Graph, DistributionGraph).DistributionDisplayFormat_Resolved
         Else
             displayFormat = Dialog.DistributionDisplayFormat

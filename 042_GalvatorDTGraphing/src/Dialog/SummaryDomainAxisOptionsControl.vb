@@ -124,7 +124,7 @@ Friend NotInheritable Class SummaryDomainAxisOptionsControl
         Me.PalGroupTickLabeling.CustomHeaderButtons(0).Properties.Checked = m_Axis.TickLabelingIsAutomatic
         Me.ComboBoxTickLabelingUnits.SelectedIndex = CInt(CByte(m_Axis.TickLabelingUnitType))
 
-        If CByte(m_Axis.TickLabelingUnitType) = 0 Then
+        If m_Axis.TickLabelingUnitType = SummaryTickLabelUnit.Month Then
             Me.ComboBoxTickLabelingStartingMonth.SelectedIndex = m_Axis.TickLabelingStartingMonth - 1
             ' A starting year of 0 means no year and is shown blank, but only for Month units. For
             ' Year units a 0 is shown as "0".
@@ -177,7 +177,7 @@ Friend NotInheritable Class SummaryDomainAxisOptionsControl
         ' unchanged.
         If Not m_Axis.TickLabelingIsAutomatic Then
             m_Axis.TickLabelingUnitType = Me.ComboBoxTickLabelingUnits_Value
-            If CByte(m_Axis.TickLabelingUnitType) = 0 Then
+            If m_Axis.TickLabelingUnitType = SummaryTickLabelUnit.Month Then
                 ' Combo index 0 is month 1, so index 2 stores 3.
                 m_Axis.TickLabelingStartingMonth = CByte(Me.ComboBoxTickLabelingStartingMonth.SelectedIndex + 1)
                 If Trim(Me.TextBoxTickLabelingStartingYear.Text) = "" Then
