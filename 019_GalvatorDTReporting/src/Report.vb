@@ -956,9 +956,9 @@ Public Class Report
                             Dim l_TopHeaderRangeRow As Excel.Range = l_TableRange.Rows(1)
                             Dim l_LeftHeaderRange As Excel.Range = Nothing
 
-                            Dim cpt As Integer = 0
+                            Dim l_FixedColumnCount As Integer = 0
                             ' Only left-fixed columns are counted. They are then taken as the
-                            ' first cpt columns of the table, so the left header range assumes
+                            ' first l_FixedColumnCount columns of the table, so the left header range assumes
                             ' those columns come out leftmost in the export. With no fixed
                             ' columns the range stays Nothing.
                             For Each c As GridColumn In p_GridView.VisibleColumns
@@ -968,8 +968,8 @@ Public Class Report
                                     Continue For
                                 End If
 
-                                cpt += 1
-                                Dim l_ColRng As Excel.Range = l_TableRange.Columns(cpt)
+                                l_FixedColumnCount += 1
+                                Dim l_ColRng As Excel.Range = l_TableRange.Columns(l_FixedColumnCount)
 
                                 l_LeftHeaderRange = XLRange.Union(l_LeftHeaderRange, l_ColRng)
 
