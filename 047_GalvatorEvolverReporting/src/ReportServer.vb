@@ -594,9 +594,9 @@ Public Class ReportServer
         ReportSheet.CurrentCell = XLRange.Cell(p_DestinationSheet, 1, 1)
 
         ' A tab separates the parameter label from the model name.
-        Dim combinedS As String = p_Context.ResourceString(LocalizedStringCategory.StringDefinitionReports, "OptimizationReports_HeaderParameter_Model") &
+        Dim modelHeaderText As String = p_Context.ResourceString(LocalizedStringCategory.StringDefinitionReports, "OptimizationReports_HeaderParameter_Model") &
                                         Chr(9) & p_ExcelSheetNames(p_WorkSheetIndex - 1).ModelName
-        ReportSheet.AddHeaderRange(reportTitle, SVGButtonImage.MainlineExcel, {combinedS})
+        ReportSheet.AddHeaderRange(reportTitle, SVGButtonImage.MainlineExcel, {modelHeaderText})
 
         If p_ExcelSheetNames(p_WorkSheetIndex - 1).OptIsLogReport Then
             Dim IDForEvLogReadRecordVB As Integer = p_ExcelSheetNames(p_WorkSheetIndex - 1).OptIDForEvLogReadRecordVB
