@@ -489,10 +489,10 @@ Public Class MarkerCollection
 
                     ' Only the first curve decides whether distribution markers use the cumulative
                     ' layout.
-                    Dim x_DistributedCurve As GraphCurve = x_DistributionMarkerDefinition.Graph.Curves(0)
-                    If TypeOf (x_DistributedCurve) Is DistributedCurve _
+                    Dim x_FirstCurve As GraphCurve = x_DistributionMarkerDefinition.Graph.Curves(0)
+                    If TypeOf (x_FirstCurve) Is DistributedCurve _
                       Then
-                        Dim x_DistributionCurve As DistributedCurve = CType(x_DistributedCurve, DistributedCurve)
+                        Dim x_DistributionCurve As DistributedCurve = CType(x_FirstCurve, DistributedCurve)
                         If (x_DistributionCurve.DistributionDisplayFormat = DistributionDisplayFormat.CumulativeAscending _
                           ) Or (x_DistributionCurve.DistributionDisplayFormat = DistributionDisplayFormat.CumulativeDescending _
                           ) Then
