@@ -274,13 +274,13 @@ Public NotInheritable Class CurveCollection
             Case CurveType.TornadoMultiCurve
                 newCurve = New TornadoMultiCurve(Me, AFI, CType(p_DataSource, TornadoDataSource), Nothing)
             Case CurveType.ScatterCurve
-                newCurve = New ScatterCurve(Me, AFI, CType(p_DataSource, ScatterDataSource), CType(p_Classification, CurveClassification), Nothing)
+                newCurve = New ScatterCurve(Me, AFI, CType(p_DataSource, ScatterDataSource), p_Classification, Nothing)
             Case CurveType.SummaryTrendCurve
                 newCurve = New SummaryTrendCurve(Me, AFI, p_InsertionIndex, Nothing)
             Case CurveType.SummaryBoxWhiskerCurve
                 newCurve = New SummaryBoxWhiskerCurve(Me, AFI, Nothing)
             Case CurveType.LineCurve
-                newCurve = New LineCurve(Me, AFI, CType(p_DataSource, LineDataSource), CType(p_Classification, CurveClassification), Nothing)
+                newCurve = New LineCurve(Me, AFI, CType(p_DataSource, LineDataSource), p_Classification, Nothing)
             Case CurveType.SummaryLetterValueCurve
                 newCurve = New SummaryLetterValueCurve(Me, AFI, Nothing)
             Case Else

@@ -49,7 +49,7 @@ Friend Class GraphWriter
   ''' better than it really is (and thus crash).  Fortunately this rarely happens.</param>
   Public Sub StartWritingGraph(p_GraphMagicNumber As Integer)
     ' We serialize a header
-    Write(CType(p_GraphMagicNumber, Integer))
+    Write(p_GraphMagicNumber)
 
     ' The version number of the current format.
     Write(CType(1, Short))

@@ -496,7 +496,7 @@ Public MustInherit Class Legend
 					End If
 					If v Is Nothing Then
 						'move on to options down the line...
-						For Each f In CType(m_InfoPanelViews, Collection)
+						For Each f In m_InfoPanelViews
 							If f.GetEnabledState Then
 								v = f
 								Exit For
@@ -549,7 +549,7 @@ Public MustInherit Class Legend
 
 			s.AddDivider(m_Graph)
 
-			For Each thisView In CType(m_InfoPanelViews, Collection)
+			For Each thisView In m_InfoPanelViews
 				If thisView.GetEnabledState Then
 					' The view's internal name is both the menu item's associated object and
 					' the value that Command_InfoPanelSelectView passes back to the setter.
@@ -580,7 +580,7 @@ Public MustInherit Class Legend
 		m_InfoPanelWidth = p_InfoPanelWidth
 
 		'bring ALL of our info panel views up to date.
-		For Each f As InfoPanelView In CType(m_InfoPanelViews, Collection)
+		For Each f As InfoPanelView In m_InfoPanelViews
 			' Every view is updated with the same accumulated dirt, not only the active one,
 			' so the dirt can be cleared once after the loop.
 			Dim fNeedsUpdate As Boolean = (f.HostControlUpdate(m_InfoPanelDirtyState) <> InfoPanelRequiredUpdates.None)

@@ -303,7 +303,7 @@ Namespace Dialog
                 Dim l_Ctrl As PalComboEdit
                 l_Ctrl = DirectCast(sender, PalComboEdit)
 
-                ApplyFillStyle(CType(l_Ctrl, PalComboEdit), e.Index, e.Cache,
+                ApplyFillStyle(l_Ctrl, e.Index, e.Cache,
                      e.Bounds, True)
 
                 ' Marks the row as drawn so the item's own text is not painted over the swatch. A

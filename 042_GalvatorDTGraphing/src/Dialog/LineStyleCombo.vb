@@ -229,7 +229,7 @@ Namespace Dialog
                 Dim l_Ctrl As PalComboEdit
                 l_Ctrl = DirectCast(sender, PalComboEdit)
 
-                ApplyFillStyle(CType(l_Ctrl, PalComboEdit), e.Index,
+                ApplyFillStyle(l_Ctrl, e.Index,
                           e.Cache, e.Bounds)
 
                 e.Handled = True
