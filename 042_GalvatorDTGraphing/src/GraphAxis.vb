@@ -1768,7 +1768,7 @@ Public MustInherit Class GraphAxis
             m_TickMarksVisible = m_DisplayAxis And Not noTicks
             m_ScaleFactorVisible = m_DisplayScaleFactor And
                                    Not noTickLabels And
-                                   CStr(m_ScalingLabelText) <> ""
+                                   m_ScalingLabelText <> ""
 
             ' axisWidth is the least depth the axis needs. fullAxisWidth adds labels, title, scale
             ' factor and zone labels on top of it.
@@ -1809,7 +1809,7 @@ Public MustInherit Class GraphAxis
                         fullAxisWidth += m_TickLabelMaxLength
 
                     ' include height of titletext
-                    If CStr(m_TitleText) <> "" Then _
+                    If m_TitleText <> "" Then _
                         fullAxisWidth += DrawingSupport.FontHeight(TitleFont, g, True)
 
                     If m_ScaleFactorVisible Then _
@@ -1962,7 +1962,7 @@ Public MustInherit Class GraphAxis
                     theSide = RectangleSupport.RectangleSide.Right
             End Select
 
-            If CStr(m_TitleText) <> "" Then _
+            If m_TitleText <> "" Then _
                 m_TitleTextRegion.LayoutText(
                 g, m_TitleText, axisRect, theSide)
 

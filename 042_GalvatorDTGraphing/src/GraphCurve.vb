@@ -1299,7 +1299,7 @@ Public MustInherit Class GraphCurve
         ' Valid indexes are 0 to DrawingCount-1. The count can be zero after
         ' ResetCalculationState.
         If p_DrawingIndex < 0 Or p_DrawingIndex > m_Drawings.Count - 1 Then Throw New ArgumentOutOfRangeException("DrawingIndex")
-        Return New DrawingInfo(m_Drawings.Item(CInt(p_DrawingIndex)))
+        Return New DrawingInfo(m_Drawings.Item(p_DrawingIndex))
     End Function
     Public ReadOnly Property DrawingCount() As Integer
         Get

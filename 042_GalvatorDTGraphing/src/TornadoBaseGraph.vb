@@ -47,7 +47,7 @@ Public MustInherit Class TornadoBaseGraph
         gw.Write(CByte(m_SuppressedBars.Count))
 
         For Each sName As String In m_SuppressedBars
-            gw.Write(CStr(sName))
+            gw.Write(sName)
         Next sName
 
         gw.Write(m_BarSplittingEnabled)
