@@ -225,7 +225,7 @@ Partial Public Class DXOutputReport
 		' The huge page width keeps that wide table from being split.
 		If Me.ReportSetup.ReportDestination = ReportDestinationType.Media And Me.ReportSetup.PreviewMode = False Then
 			'This portion of code deals with printing outputs overlaid reports, which includes statistics and SA graph of the output cells.
-			Call AddStatisticsTableSubBand(CInt(p_SimulationIndex), l_ReportPercentiles, 0, l_Count - 1, Me.ReportSetup.OutputResultsRef, True)
+			Call AddStatisticsTableSubBand(p_SimulationIndex, l_ReportPercentiles, 0, l_Count - 1, Me.ReportSetup.OutputResultsRef, True)
 
 			'Page width is set arbitrarily high to prevent spanning problems when printing multiple tables
 			Me.PageWidth = 8000000
@@ -240,7 +240,7 @@ Partial Public Class DXOutputReport
 				End If
 				'This portion of code deals with The subsequent pages for the outputs overlaid reports, which includes statistics and SA graph of the output cells.
 
-				Call AddStatisticsTableSubBand(CInt(p_SimulationIndex), l_ReportPercentiles, l_SimValueStart, l_SimValueEnd, Me.ReportSetup.OutputResultsRef, True)
+				Call AddStatisticsTableSubBand(p_SimulationIndex, l_ReportPercentiles, l_SimValueStart, l_SimValueEnd, Me.ReportSetup.OutputResultsRef, True)
 				' Preview shows only the first six-column page. Printing to a non-Media
 				' destination adds every page.
 				If Me.ReportSetup.PreviewMode Then
@@ -349,7 +349,7 @@ Partial Public Class DXOutputReport
 		' case pages six at a time.
 		If Me.ReportSetup.ReportDestination = ReportDestinationType.Media And Me.ReportSetup.PreviewMode = False Then
 			'This portion of code deals with printing inputs overlaid reports, which includes statistics and SA graph of the input cells.
-			Call AddStatisticsTableSubBand(CInt(p_SimulationIndex), l_ReportPercentiles, 0, l_Count - 1, Me.ReportSetup.InputResultsRef, False)
+			Call AddStatisticsTableSubBand(p_SimulationIndex, l_ReportPercentiles, 0, l_Count - 1, Me.ReportSetup.InputResultsRef, False)
 
 			'Page width is set arbitrarily high to prevent spanning problems when printing multiple tables
 			Me.PageWidth = 8000000
@@ -363,7 +363,7 @@ Partial Public Class DXOutputReport
 				End If
 				'This portion of code deals with The subsequent pages for the inputs overlaid reports, which includes statistics and SA graph of the input cells.
 
-				Call AddStatisticsTableSubBand(CInt(p_SimulationIndex), l_ReportPercentiles, l_SimValueStart, l_SimValueEnd, Me.ReportSetup.InputResultsRef, False)
+				Call AddStatisticsTableSubBand(p_SimulationIndex, l_ReportPercentiles, l_SimValueStart, l_SimValueEnd, Me.ReportSetup.InputResultsRef, False)
 				If Me.ReportSetup.PreviewMode Then
 					Exit For
 				End If
