@@ -61,10 +61,8 @@ Partial Public Class DXOutputReport
         ' a "#n" label and a value; the rest get "-" and "N/A".
         correlationThreshold = 0.5
 
-        Dim tempScatterHeight As Single = 50
-        scatterHeight = tempScatterHeight
-        Dim scatterWidtTemp As Single = 100
-        scatterWidth = scatterWidtTemp
+        scatterHeight = 50
+        scatterWidth = 100
         ' The control starts as an empty picture box. It is replaced with a scatter only for
         ' inputs that pass the mode check.
         currentGraphCtrl = New XRPictureBox()
