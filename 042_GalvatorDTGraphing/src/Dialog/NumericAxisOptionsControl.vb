@@ -299,8 +299,8 @@ Namespace Dialog
         Friend Overrides Sub GetValuesFromControl()
 
             Dim NewNumTicks As String = ""
-            Dim TempVal As Double
-            Dim TempMax As Double
+            Dim NewMinimum As Double
+            Dim NewMaximum As Double
 
             m_Axis.Visible = CheckBoxDisplayAxis.Checked
             m_Axis.DisplayGridLines = CheckBoxDisplayGridLines.Checked
@@ -326,30 +326,30 @@ Namespace Dialog
             End If
             If Not m_Axis.ScalingIsAutomatic Then
                 If m_Axis.DateScaling Then
-                    TempVal = DateSuppoort.DateStringToDouble(TextBoxMinimum.Text)
-                    TempMax = DateSuppoort.DateStringToDouble(TextBoxMaximum.Text)
-                    m_Axis.Minimum = TempVal
-                    m_Axis.Maximum = TempMax
+                    NewMinimum = DateSuppoort.DateStringToDouble(TextBoxMinimum.Text)
+                    NewMaximum = DateSuppoort.DateStringToDouble(TextBoxMaximum.Text)
+                    m_Axis.Minimum = NewMinimum
+                    m_Axis.Maximum = NewMaximum
                 Else
-                    TempVal = StringUtilities.ParseDouble(TextBoxMinimum.Text, True)
-                    TempMax = StringUtilities.ParseDouble(TextBoxMaximum.Text, True)
+                    NewMinimum = StringUtilities.ParseDouble(TextBoxMinimum.Text, True)
+                    NewMaximum = StringUtilities.ParseDouble(TextBoxMaximum.Text, True)
                     If m_HasScaleFactor Then
                         ' GetScalingInfo writes the chosen factor into m_Axis.ScaleFactor through
                         ' ByRef. It has to run before RemoveScaleFactor so the limits are unscaled
                         ' by the new factor. The Boolean result is not checked here;
                         ' DoControlValidation rejects an invalid factor first.
                         GetScalingInfo(ComboBoxScaleFactor.Text, m_Axis.ScaleFactor)
-                        TempVal = m_Axis.RemoveScaleFactor(TempVal)
-                        TempMax = m_Axis.RemoveScaleFactor(TempMax)
+                        NewMinimum = m_Axis.RemoveScaleFactor(NewMinimum)
+                        NewMaximum = m_Axis.RemoveScaleFactor(NewMaximum)
                     End If
                     ' On a log axis the limits widen outward to whole powers of ten, e.g. a
                     ' minimum of 3 becomes 1 and a maximum of 450 becomes 1000.
                     If m_Axis.LogScale Then
-                        TempVal = DoubleUtil.RoundDownToNearestPowerOfTen(TempVal)
-                        TempMax = DoubleUtil.RoundUpToNearestPowerOfTen(TempMax)
+                        NewMinimum = DoubleUtil.RoundDownToNearestPowerOfTen(NewMinimum)
+                        NewMaximum = DoubleUtil.RoundUpToNearestPowerOfTen(NewMaximum)
                     End If
-                    m_Axis.Minimum = TempVal
-                    m_Axis.Maximum = TempMax
+                    m_Axis.Minimum = NewMinimum
+                    m_Axis.Maximum = NewMaximum
                 End If
                 AutoComboNumTicks.GetState(m_Axis.NumTicksIsAutomatic, _
                                           NewNumTicks)
