@@ -572,8 +572,8 @@ Public NotInheritable Class PlotArea
         Dim rectsS() As Rectangle
         Dim nCount As Integer
         '
-        Dim tempxAxis As GraphAxis
-        tempxAxis = Graph.XAxis
+        Dim xAxis As GraphAxis
+        xAxis = Graph.XAxis
         If p_UseSecondaryYAxis Then
             yAxis = Graph.SecondaryYAxis
         Else
@@ -596,12 +596,12 @@ Public NotInheritable Class PlotArea
                     GoTo ContinueForLoop
                 End If
                 '
-                rectsS(nIndex).X = tempxAxis.Transform_DataToLayout(.Left)
+                rectsS(nIndex).X = xAxis.Transform_DataToLayout(.Left)
                 rectsS(nIndex).Y = yAxis.Transform_DataToLayout(.Top)
                 If .Right = .Left Then
                     rectsS(nIndex).Width = 0
                 Else
-                    rectsS(nIndex).Width = tempxAxis.Transform_DataToLayout(.Right) - rectsS(nIndex).X
+                    rectsS(nIndex).Width = xAxis.Transform_DataToLayout(.Right) - rectsS(nIndex).X
                 End If
                 If .Top = .Bottom Then
                     rectsS(nIndex).Height = 0
