@@ -224,9 +224,7 @@ Public Class LineDataSource
 
  Friend Overrides Function IsValid() As Boolean
 
-   Dim isValidReturn As Boolean = True
-
-   Return isValidReturn
+   Return True
 
  End Function ' IsValid
 

@@ -131,8 +131,7 @@ Public Class NETHostInterface
       Try
         ' Returns 0 when there is no parent form or its handle cannot be read. OwnerWindow treats
         ' 0 as having no owner.
-        Dim pRetVal As IntPtr = m_GraphControl.ParentForm.Handle
-        Return pRetVal.ToInt32
+        Return m_GraphControl.ParentForm.Handle.ToInt32
       Catch ex As Exception
         Return 0
       End Try

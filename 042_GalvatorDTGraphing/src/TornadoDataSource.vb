@@ -63,9 +63,7 @@ Public Class TornadoDataSource
     Friend Overrides Function IsValid() As Boolean
         ' This source is always valid, and ErrorText correspondingly always returns an empty
         ' string.
-        Dim vRetVal As Boolean = True
-
-        Return vRetVal
+        Return True
     End Function
 
     ''' <summary>

@@ -44,8 +44,7 @@ Friend NotInheritable Class XYDrawing
         m_CloseCurveAroundAxis = p_CloseCurveAroundAxis
 
         'calculate our bounds
-        Dim tmpDataBounds As RectangleD = DetermineDataBounds(m_SmallestPositiveYValue)
-        SetDataBounds(tmpDataBounds)
+        SetDataBounds(DetermineDataBounds(m_SmallestPositiveYValue))
     End Sub
 
     ''' <summary>
