@@ -574,16 +574,16 @@ Module Risk_5_GraphSummaryTrend
         ' Any failing zone label is skipped silently, because errors stay suppressed through this
         ' block.
         On Error Resume Next
-        Dim hasMoreThanEightZones As Boolean
+        Dim useShortZoneLabels As Boolean
 
         ' Zone labels are drawn only when there is more than one simulation.
         If NumberOfSimulations > 1 Then
             ' Set from the total label characters, not the zone count. Over 60 characters, the
             ' short labels are used.
             If p_Graph.XAxis.ZoneLabelsTotalCharacters > 60 Then
-                hasMoreThanEightZones = True
+                useShortZoneLabels = True
             Else
-                hasMoreThanEightZones = False
+                useShortZoneLabels = False
             End If
             For thisSimItem = 0 To NumberOfSimulations - 1
                 pointIndex = p_Graph.XAxis.ZoneLabelsMin(thisSimItem) + 2
@@ -606,7 +606,7 @@ Module Risk_5_GraphSummaryTrend
                     labelTop = labelTop + p_Graph.Title.DescriptionFont.Size * 4.4 / 4
                 End If
                 g_ExcelApplication.Selection.Top = labelTop
-                If hasMoreThanEightZones = True Then
+                If useShortZoneLabels = True Then
                     p_ExcelChart.SeriesCollection(1).Points(pointIndex).DataLabel.Text = p_Graph.XAxis.ZoneLabelSmall(thisSimItem)
                 Else
                     p_ExcelChart.SeriesCollection(1).Points(pointIndex).DataLabel.Text = p_Graph.XAxis.ZoneLabel(thisSimItem)
