@@ -619,14 +619,14 @@ Public Class ReportServer
             End If
         End If
 
-        Dim hasDataInA1 As Boolean = False
-        ' If evaluation fails, hasDataInA1 stays False and no column is inserted.
+        Dim hasDataInColumnA As Boolean = False
+        ' If evaluation fails, hasDataInColumnA stays False and no column is inserted.
         Try
             ExportedReportSheet?.ExcelWorkbook.Activate()
-            hasDataInA1 = CBool(ReportSheet?.ExcelWorksheet.Evaluate("=COUNTA(A:A)>0"))
+            hasDataInColumnA = CBool(ReportSheet?.ExcelWorksheet.Evaluate("=COUNTA(A:A)>0"))
         Catch
         End Try
-        If hasDataInA1 Then
+        If hasDataInColumnA Then
             ' Shifts all content right and turns the new column A into a 0.2-wide margin.
             ReportSheet?.ExcelWorksheet.Range("A:A").Insert(Excel.XlInsertShiftDirection.xlShiftToRight)
             If ReportSheet IsNot Nothing Then
