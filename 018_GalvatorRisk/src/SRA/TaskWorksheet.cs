@@ -345,7 +345,7 @@ namespace Galvator.Risk.SRA
 							{
 								// Forcing ShowParamInfoChanged makes UpdateTemplateCells rewrite
 								// the Distribution cells, so the labels follow the new language.
-								templateSettings.DistributionTypeChanged = false;//#3271 Update the distribution type reflect changes of language
+								templateSettings.DistributionTypeChanged = false;// Update the distribution type reflect changes of language
 								templateSettings.ShowParamInfoChanged = true;
 								p_NewSchedule.UpdateTemplateCells(false, task.GetXLRange(ws));
 							}
@@ -807,7 +807,7 @@ namespace Galvator.Risk.SRA
 							case CustomTaskColumnNames.Param1:
 								bandRange.Value2 = Utility.LocalizeMiscTex(p_Context, "ColumnGroup_Parameters");
 								break;
-							//Case 5601: Truncation
+							//Truncation
 							case CustomTaskColumnNames.TruncationMin:
 								bandRange.Value2 = Utility.LocalizeMiscTex(p_Context, "ColumnGroup_Truncation");
 								break;
@@ -862,7 +862,7 @@ namespace Galvator.Risk.SRA
 			p_Header.Range[colOptimistic + 1, colPessimistic + 1].Merge();
 			p_Header.Range[colParam1 + 1, colParam5 + 1].Merge();
 
-			//Case 5601: Truncation renaming
+			//Truncation renaming
 			p_Header.Range[colTruncationMin + 1, colTruncationMax + 1].Merge();
 
 			// Merge against the header version of the Statistic/Target Date columns

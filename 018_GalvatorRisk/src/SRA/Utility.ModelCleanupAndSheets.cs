@@ -465,7 +465,7 @@ namespace Galvator.Risk.SRA {
             // identified later.
             result.Name = XLWorksheet.GenerateUniqueName(p_Workbook, publicSheetName);
             result.Visible = p_Visible;
-            // SRA-2619 - Don't set NotStored = true as it may prevent Excel recalculating this
+            // Don't set NotStored = true as it may prevent Excel recalculating this
             // reference name and may cause incorrect results.
             XLWorksheet.DefinedNameSetStringValue(result, "__SRA_Sheet", p_InternalSheetName);
             return result;
