@@ -122,7 +122,7 @@ namespace Galvator.Risk.SRA
 			for (int i = 0; i < m_SraSchedule.Count; i++)
 			{
 				bool keep = false;
-				foreach (RiskWorkbook known in ((RiskContext)Context).KnownWorkbooks)
+				foreach (RiskWorkbook known in Context.KnownWorkbooks)
 				{
 					if (IsSRAWorkbook(known.Workbook) && m_SraSchedule[i].UniqueKey == RetrieveUniqueKey(known.Workbook))
 					{
@@ -150,7 +150,7 @@ namespace Galvator.Risk.SRA
 
 		public void Test_Unprotect()
 		{
-			foreach (Workbook workbook in ((AddinContext)Context).ExcelApplication.Workbooks)
+			foreach (Workbook workbook in Context.ExcelApplication.Workbooks)
 			{
 				SRASchedule schedule = GetSRASchedule(workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				if (schedule != null)
@@ -162,7 +162,7 @@ namespace Galvator.Risk.SRA
 
 		public void Test_GetProbabilisticReportData()
 		{
-			SRASchedule schedule = GetSRASchedule(((AddinContext) Context).ExcelApplication.ActiveWorkbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
+			SRASchedule schedule = GetSRASchedule(Context.ExcelApplication.ActiveWorkbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 			bool selOut = false;
 			schedule?.Schedule.GanttTasksReport(0, out selOut, .5, .95, DistributionStatistic.Mean, DistributionStatistic.Mean);
 		}
@@ -187,7 +187,7 @@ namespace Galvator.Risk.SRA
 
 			const string newLine = "\n";
 
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -228,7 +228,7 @@ namespace Galvator.Risk.SRA
 		{
 			string tempLocation;
 
-			Workbook workbook = ((AddinContext)Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -289,7 +289,7 @@ namespace Galvator.Risk.SRA
 
 		public void DisplayScheduleAuditDialog()
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -320,7 +320,7 @@ namespace Galvator.Risk.SRA
 
 		public void StandardGantt()
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -348,7 +348,7 @@ namespace Galvator.Risk.SRA
 
 		public void ProbabilisticGantt()
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -376,7 +376,7 @@ namespace Galvator.Risk.SRA
 
 		public bool IsProbabilisticDataAvailable()
 		{
-			Workbook workbook = ((AddinContext)Context).ExcelApplication?.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication?.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -442,7 +442,7 @@ namespace Galvator.Risk.SRA
 
 		public bool DisplaySettingsDialog(SRASettingsDialogTab p_ActiveTab = SRASettingsDialogTab.General)
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -537,7 +537,7 @@ namespace Galvator.Risk.SRA
 			stopwatcher.Start();
 
 			InterfaceState interfaceState = null;
-			Workbook wb = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook wb = Context.ExcelApplication.ActiveWorkbook;
 
 			bool success = false;
 			string uniqueKey = null;
@@ -545,7 +545,7 @@ namespace Galvator.Risk.SRA
 			try
 			{
 				// Turn off UI events
-				interfaceState = XLApplication.SetInterfaceState(((AddinContext) Context).ExcelApplication, "", true, true, true, true, true);
+				interfaceState = XLApplication.SetInterfaceState(Context.ExcelApplication, "", true, true, true, true, true);
 
 				m_OperationState = OperationState.ImportInProgress;
 
@@ -593,7 +593,7 @@ namespace Galvator.Risk.SRA
 							case SchedulePlacement.NewWorkbook:
 								// The new workbook becomes the active one because later steps such
 								// as ClearSchedule and reimport act on the active workbook.
-								wb = XLWorkbook.Create(((AddinContext) Context).ExcelApplication);
+								wb = XLWorkbook.Create(Context.ExcelApplication);
 								wb.Activate();
 								break;
 							default:
@@ -605,7 +605,7 @@ namespace Galvator.Risk.SRA
 							break;
 						}
 
-						XLApplication.SetStatusBar(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "OpeningScheduleFile"));
+						XLApplication.SetStatusBar(Context.ExcelApplication, Utility.LocalizeExcelStatus(Context, "OpeningScheduleFile"));
 						// NewScheduleObject adds the schedule to the in-memory list, so every
 						// later abort path must call RemoveSchedule with the same key or a stale
 						// entry stays behind.
@@ -613,12 +613,12 @@ namespace Galvator.Risk.SRA
 						schedule.Settings = settings;
 						uniqueKey = schedule.UniqueKey;
 
-						XLApplication.ClearStatusBar(((AddinContext) Context).ExcelApplication);
+						XLApplication.ClearStatusBar(Context.ExcelApplication);
 
 						if (importSettings.PerformAuditScan)
 						{
 							stopwatcher.Stop();
-							XLApplication.SetStatusBar(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "BuildingScheduleAudit"));
+							XLApplication.SetStatusBar(Context.ExcelApplication, Utility.LocalizeExcelStatus(Context, "BuildingScheduleAudit"));
 							if (!SRAScheduleAuditDialogController.Display(Context, schedule, true, Utility.EvaluateAuditSettings, Utility.RetrieveLagThresholds, Utility.TimeUnitLocalizerWrapper, Utility.LocalizePredecessorDisplayWrapper))
 							{
 								RemoveSchedule(uniqueKey);
@@ -786,7 +786,7 @@ namespace Galvator.Risk.SRA
 			}
 			finally
 			{
-				interfaceState?.Restore(((AddinContext) Context).ExcelApplication, true);
+				interfaceState?.Restore(Context.ExcelApplication, true);
 				if (m_ProgressWindow != null)
 				{
 					m_ProgressWindow.Close();
@@ -812,7 +812,7 @@ namespace Galvator.Risk.SRA
 			SRAImportSettings importSettings = null;
 			SRASettings settings = null;
 
-			Workbook wb = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook wb = Context.ExcelApplication.ActiveWorkbook;
 
 			bool success = false;
 			string uniqueKey = null;
@@ -820,7 +820,7 @@ namespace Galvator.Risk.SRA
 			try
 			{
 				// Turn off UI events
-				interfaceState = XLApplication.SetInterfaceState(((AddinContext) Context).ExcelApplication, "", true, true, true, true, true);
+				interfaceState = XLApplication.SetInterfaceState(Context.ExcelApplication, "", true, true, true, true, true);
 
 				m_OperationState = OperationState.ImportInProgress;
 
@@ -857,13 +857,13 @@ namespace Galvator.Risk.SRA
 					stopwatcher.Start();
 				}
 
-				XLApplication.SetStatusBar(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "OpeningScheduleFile"));
+				XLApplication.SetStatusBar(Context.ExcelApplication, Utility.LocalizeExcelStatus(Context, "OpeningScheduleFile"));
 
 				SRASchedule newSchedule = NewScheduleObject(importSettings, settings);
 				m_SraSchedule.Remove(newSchedule);
 				newSchedule.Settings = settings;
 
-				XLApplication.ClearStatusBar(((AddinContext) Context).ExcelApplication);
+				XLApplication.ClearStatusBar(Context.ExcelApplication);
 
 				m_ProgressWindow = ShowComplexProgressWindow(Utility.LocalizeMessage(Context, "Reading_Schedule"), Utility.LocalizeMessage(Context, "ImportSchedule_Reading"), p_Cancelable: true);
 				UpdateProgress(4, 1, Utility.LocalizeMessage(Context, "Reading_Schedule"));
@@ -899,7 +899,7 @@ namespace Galvator.Risk.SRA
 				if (!p_Silent && importSettings.PerformAuditScan)
 				{
 					stopwatcher.Stop();
-					XLApplication.SetStatusBar(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "BuildingScheduleAudit"));
+					XLApplication.SetStatusBar(Context.ExcelApplication, Utility.LocalizeExcelStatus(Context, "BuildingScheduleAudit"));
 					if (!SRAScheduleAuditDialogController.Display(Context, newSchedule, true, Utility.EvaluateAuditSettings, Utility.RetrieveLagThresholds, Utility.TimeUnitLocalizerWrapper, Utility.LocalizePredecessorDisplayWrapper))
 					{
 						throw new OperationCanceledException();
@@ -961,7 +961,7 @@ namespace Galvator.Risk.SRA
 				if (reviewModelChanges)
 				{
 					stopwatcher.Stop();
-					XLApplication.SetStatusBar(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "ReviewingModelChanges"));
+					XLApplication.SetStatusBar(Context.ExcelApplication, Utility.LocalizeExcelStatus(Context, "ReviewingModelChanges"));
 					if (!SRAImportChangesPreviewDialogController.Display(Context, schedule, newSchedule, changeInfo))
 					{
 						throw new OperationCanceledException();
@@ -1035,7 +1035,7 @@ namespace Galvator.Risk.SRA
 			}
 			finally
 			{
-				interfaceState?.Restore(((AddinContext) Context).ExcelApplication, true);
+				interfaceState?.Restore(Context.ExcelApplication, true);
 				if (m_ProgressWindow != null)
 				{
 					m_ProgressWindow.Close();
@@ -1054,7 +1054,7 @@ namespace Galvator.Risk.SRA
 		{
 			Context.DebugLog.WriteText($"SRA - {System.Reflection.MethodBase.GetCurrentMethod().Name} entered.");
 			InterfaceState interfaceState = null;
-			Workbook wb = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook wb = Context.ExcelApplication.ActiveWorkbook;
 
 			bool success = false;
 			string uniqueKey = null;
@@ -1083,13 +1083,13 @@ namespace Galvator.Risk.SRA
 				uniqueKey = schedule.UniqueKey;
 
 				// Turn off UI events
-				interfaceState = XLApplication.SetInterfaceState(((AddinContext) Context).ExcelApplication, "", true, true, true, true, true);
+				interfaceState = XLApplication.SetInterfaceState(Context.ExcelApplication, "", true, true, true, true, true);
 				bool protectedStatus;
 				// Only sheets protected from code changes are unprotected; protectionStateChanged
 				// makes the finally block restore protection only when this method removed it.
 				if (templateWS.IsProtectedFromChangesViaCode())
 				{
-					protectedStatus = ((AddinContext)Context).ProtectedSheetManager.UnprotectSheet(templateWS);
+					protectedStatus = Context.ProtectedSheetManager.UnprotectSheet(templateWS);
 				}
 				else
 				{
@@ -1130,9 +1130,9 @@ namespace Galvator.Risk.SRA
 			{
 				if (protectionStateChanged)
 				{
-					((AddinContext)Context).ProtectedSheetManager.RestoreSheetProtection();
+					Context.ProtectedSheetManager.RestoreSheetProtection();
 				}
-				interfaceState?.Restore(((AddinContext) Context).ExcelApplication, true);
+				interfaceState?.Restore(Context.ExcelApplication, true);
 				GCUtil.CollectAndRunFinalizers();
 			}
 
@@ -1160,7 +1160,7 @@ namespace Galvator.Risk.SRA
 			string[] calcInputs = new string[sraSchedule.Settings.ScheduleColumnList.Inputs().Count()];
 			foreach (ColumnAttribute att in sraSchedule.Settings.ScheduleColumnList.Inputs())
 			{
-				calcInputs[count] = Utility.GetCalculationFormulaParameter(att.InputName, att.WorksheetName, att.NamedRange, ((AddinContext) Context).ExcelLocalization.ListSeparator);
+				calcInputs[count] = Utility.GetCalculationFormulaParameter(att.InputName, att.WorksheetName, att.NamedRange, Context.ExcelLocalization.ListSeparator);
 				count++;
 			}
 			// write schedule output column count
@@ -1174,7 +1174,7 @@ namespace Galvator.Risk.SRA
 
 			Range calcResultRange = statisticsWS.DefinedNameGetRange("__SRA_CalcResults");
 			// Assume passed Localized Formula => Don't Localize
-			XLRange.SetFormulaXLocal((AddinContext) Context, calcResultRange, $"=RiskCalculateScheduleResults({string.Join(((AddinContext) Context).ExcelLocalization.ListSeparator, calcInputs)})");
+			XLRange.SetFormulaXLocal(Context, calcResultRange, $"=RiskCalculateScheduleResults({string.Join(Context.ExcelLocalization.ListSeparator, calcInputs)})");
 		}
 
 		private void CreateWorkSheets(Workbook p_Workbook, SRASchedule p_sraSchedule)
@@ -1256,7 +1256,7 @@ namespace Galvator.Risk.SRA
 			// list; ReconstituteSchedule does the same check.
 			if (m_SraSchedule.Count == 0)
 			{
-				((AddinContext) Context).ExcelApplication.Run("Risk.xlam!SetupSRACalculatorMacroName");
+				Context.ExcelApplication.Run("Risk.xlam!SetupSRACalculatorMacroName");
 			}
 			SRASchedule newSchedule = new SRASchedule(this, p_SRASettings, p_SRAImportSettings);
 			// Reading UniqueKey forces the key to be generated before the schedule is stored, so
@@ -1386,7 +1386,7 @@ namespace Galvator.Risk.SRA
 			bool isActiveWorkbook = false;
 			UserDisplayProgressData userDisplayProgressData =
 				new UserDisplayProgressData(new LibContext(Context.HVars));
-			Workbook workbook = XLWorkbook.FromName(((AddinContext) Context).ExcelApplication, p_CallingLocation.ToString());
+			Workbook workbook = XLWorkbook.FromName(Context.ExcelApplication, p_CallingLocation.ToString());
 
 			// Reconstitution from the workbook is only allowed when standard recalc is AutoRecalc,
 			// so a manual-recalc workbook whose schedule is not yet loaded returns null here and
@@ -1500,7 +1500,7 @@ namespace Galvator.Risk.SRA
 		{
 			bool criticalIndexCalculating = false;
 
-			foreach (Workbook p_Workbook in ((AddinContext) Context).ExcelApplication.Workbooks)
+			foreach (Workbook p_Workbook in Context.ExcelApplication.Workbooks)
 			{
 				SRASchedule schedule = GetSRASchedule(p_Workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				if (schedule != null)
@@ -1555,7 +1555,7 @@ namespace Galvator.Risk.SRA
 
 		public void CleanupGanttSimulationData()
 		{
-			foreach (Workbook p_Workbook in ((AddinContext) Context).ExcelApplication.Workbooks)
+			foreach (Workbook p_Workbook in Context.ExcelApplication.Workbooks)
 			{
 				SRASchedule schedule = GetSRASchedule(p_Workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				schedule?.CleanupGanttSimulationData();
@@ -1805,7 +1805,7 @@ namespace Galvator.Risk.SRA
 				}
 				if (m_SraSchedule.Count == 0)
 				{
-					((AddinContext) Context).ExcelApplication.Run("Risk.xlam!SetupSRACalculatorMacroName");
+					Context.ExcelApplication.Run("Risk.xlam!SetupSRACalculatorMacroName");
 				}
 
 				// An existing in-memory entry with the same key is reused, so calling this twice
@@ -1867,7 +1867,7 @@ namespace Galvator.Risk.SRA
 
 		public static bool SRAModelExists(RiskContext p_Context)
 		{
-			Workbook activeWorkbook = ((AddinContext) p_Context).ExcelApplication.ActiveWorkbook;
+			Workbook activeWorkbook = p_Context.ExcelApplication.ActiveWorkbook;
 			if (activeWorkbook != null && IsSRAWorkbook(activeWorkbook))
 			{
 				return true;
@@ -2048,7 +2048,7 @@ namespace Galvator.Risk.SRA
 
 		public bool DisplayModelDefinitionDialog()
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -2082,7 +2082,7 @@ namespace Galvator.Risk.SRA
 
 		public bool DisplayClearModelDialog()
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{
@@ -2136,7 +2136,7 @@ namespace Galvator.Risk.SRA
 
 		public void PrepareForFunctionSwap(FunctionSwapState p_SwapState)
 		{
-			foreach (Workbook p_Workbook in ((AddinContext) Context).ExcelApplication.Workbooks)
+			foreach (Workbook p_Workbook in Context.ExcelApplication.Workbooks)
 			{
 				SRASchedule schedule = GetSRASchedule(p_Workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				if (schedule != null)
@@ -2154,7 +2154,7 @@ namespace Galvator.Risk.SRA
 
 						if (templateWS.IsProtectedFromChangesViaCode())
 						{
-							protectedStatus = ((AddinContext)Context).ProtectedSheetManager.UnprotectSheet(templateWS);
+							protectedStatus = Context.ProtectedSheetManager.UnprotectSheet(templateWS);
 						}
 
 						Microsoft.Office.Interop.Excel.Range rs = null;
@@ -2199,7 +2199,7 @@ namespace Galvator.Risk.SRA
 								// Only the listed columns are collected, since only they can
 								// contain swappable functions; Union merges them into one range
 								// for a single lock or update call.
-								rs = rs == null ? r : ((AddinContext) Context).ExcelApplication.Union(rs, r, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+								rs = rs == null ? r : Context.ExcelApplication.Union(rs, r, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 							}
 						}
 
@@ -2228,7 +2228,7 @@ namespace Galvator.Risk.SRA
 						// restore from outer finally block
 						if (protectedStatus)
 						{
-							((AddinContext) Context).ProtectedSheetManager.RestoreSheetProtection();
+							Context.ProtectedSheetManager.RestoreSheetProtection();
 						}
 					}
 				}
@@ -2322,7 +2322,7 @@ namespace Galvator.Risk.SRA
 							{
 								throw (new PalDisplayableException(Utility.LocalizeMessage(Context, "OutputNotSupportedInCell", cell.ToDialogDisplayString())));
 							}
-							XLRange.CheckFormulaIsProtected((AddinContext)Context, cell);
+							XLRange.CheckFormulaIsProtected(Context, cell);
 							break;
 
 						case ColumnNames.OutputRangesCount:
@@ -2345,7 +2345,7 @@ namespace Galvator.Risk.SRA
 						case ColumnNames.RelationshipType:
 						case ColumnNames.Lag:
 						default:
-							XLRange.CheckFormulaIsProtected((AddinContext) Context, cell);
+							XLRange.CheckFormulaIsProtected(Context, cell);
 							break;
 					}
 					validCount++;
@@ -2451,11 +2451,11 @@ namespace Galvator.Risk.SRA
 							{
 								throw (new PalDisplayableException(Utility.LocalizeMessage(Context, "InputNotSupportedInCell", cell.ToDialogDisplayString())));
 							}
-							XLRange.CheckFormulaIsProtected((AddinContext)Context, cell);
+							XLRange.CheckFormulaIsProtected(Context, cell);
 							break;
 						default:
 							// not an input column - must be protected
-							XLRange.CheckFormulaIsProtected((AddinContext)Context, cell);
+							XLRange.CheckFormulaIsProtected(Context, cell);
 							break;
 					}
 
@@ -2528,7 +2528,7 @@ namespace Galvator.Risk.SRA
 		public bool UnprotectAllSRAModelWS()
 		{
 			bool needsReprotection = false;
-			foreach (Workbook p_Workbook in ((AddinContext) Context).ExcelApplication.Workbooks)
+			foreach (Workbook p_Workbook in Context.ExcelApplication.Workbooks)
 			{
 				SRASchedule schedule = GetSRASchedule(p_Workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				if (schedule != null)
@@ -2536,7 +2536,7 @@ namespace Galvator.Risk.SRA
 					Worksheet templateWS = schedule.Settings?.TaskTemplateWS?.ws;
 					// Reprotection is reported as needed only when this call actually removed
 					// protection from at least one template sheet.
-					if (templateWS != null && templateWS.IsProtectedFromChangesViaCode() && ((AddinContext)Context).ProtectedSheetManager.UnprotectSheet(templateWS))
+					if (templateWS != null && templateWS.IsProtectedFromChangesViaCode() && Context.ProtectedSheetManager.UnprotectSheet(templateWS))
 					{
 						needsReprotection = true;
 					}
@@ -2677,10 +2677,10 @@ namespace Galvator.Risk.SRA
 				}
 				#endregion
 
-				interfaceState = XLApplication.SetInterfaceState(((AddinContext) Context).ExcelApplication, Utility.LocalizeExcelStatus(Context, "PastingTasks"), true, true, true, true, true);
+				interfaceState = XLApplication.SetInterfaceState(Context.ExcelApplication, Utility.LocalizeExcelStatus(Context, "PastingTasks"), true, true, true, true, true);
 
 				// temporarily unprotect Excel template Worksheet //
-				protectedStatus = worksheetDst.IsProtectedFromChangesViaCode() && ((AddinContext)Context).ProtectedSheetManager.UnprotectSheet(worksheetDst);
+				protectedStatus = worksheetDst.IsProtectedFromChangesViaCode() && Context.ProtectedSheetManager.UnprotectSheet(worksheetDst);
 				// END -  temporarily unprotect Excel template Worksheet //
 
 				// cycle through columns
@@ -2696,7 +2696,7 @@ namespace Galvator.Risk.SRA
 					{
 						continue;
 					}
-					Microsoft.Office.Interop.Excel.Range iRange = ((AddinContext) Context).ExcelApplication.Intersect(srcRange, m_CopiedRange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+					Microsoft.Office.Interop.Excel.Range iRange = Context.ExcelApplication.Intersect(srcRange, m_CopiedRange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 					if (iRange == null)
 					{
 						continue;
@@ -2716,14 +2716,14 @@ namespace Galvator.Risk.SRA
 					}
 					// The destination formulas are read before pasting so cells whose pasted
 					// content does not fit the target task can be reset to what they held.
-					System.Array sourceFormulas = (System.Array) XLRange.GetFormulaXObjectLocal((AddinContext) Context, dstRange);
+					System.Array sourceFormulas = (System.Array) XLRange.GetFormulaXObjectLocal(Context, dstRange);
 
 					// this block copies the tasks
 					int sourceStartRow = srcRange.Rows[1].Row;
 					int destinationStartRow = dstRange.Rows[1].Row;
 					foreach (Microsoft.Office.Interop.Excel.Range ar in selRange.Areas)
 					{
-						Microsoft.Office.Interop.Excel.Range arv = ((AddinContext) Context).ExcelApplication.Intersect(ar, dstRange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+						Microsoft.Office.Interop.Excel.Range arv = Context.ExcelApplication.Intersect(ar, dstRange, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 						if (arv == null)
 						{
 							continue;
@@ -2752,7 +2752,7 @@ namespace Galvator.Risk.SRA
 						}
 						else
 						{
-							returnRange = ((AddinContext) Context).ExcelApplication.Union(returnRange, arv, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
+							returnRange = Context.ExcelApplication.Union(returnRange, arv, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing, Type.Missing);
 						}
 
 						// this block replaces complement resource cell values that are not 
@@ -2791,19 +2791,19 @@ namespace Galvator.Risk.SRA
 
 									if (taskSrc.IsSummary)
 									{
-										XLRange.SetFormulaXLocal((AddinContext) Context, rangeDst, desiredFormula);
+										XLRange.SetFormulaXLocal(Context, rangeDst, desiredFormula);
 										rangeDst.get_Offset(0, 1).Value2 = null;
 									}
 									else
 									{
 										// check if the cell matches
-										if (!XLRange.GetFormulaXLocal((AddinContext)Context, rangeDst, true).Equals(desiredFormula))
+										if (!XLRange.GetFormulaXLocal(Context, rangeDst, true).Equals(desiredFormula))
 										{
 											// GetValue uses one-based indices into the 2D formula
 											// array, so task index 0 reads element (1, 1).
 											string tempValue = sourceFormulas.GetValue(indexDestination + 1, 1)?.ToString();
 											// currently pasted content is invalid
-											XLRange.SetFormulaXLocal((AddinContext) Context, rangeDst, tempValue);
+											XLRange.SetFormulaXLocal(Context, rangeDst, tempValue);
 										}
 									}
 								}
@@ -2817,7 +2817,7 @@ namespace Galvator.Risk.SRA
 									// summary mismatch
 									string tempValue = sourceFormulas.GetValue(indexDestination + 1, 1)?.ToString();
 									// currently pasted content is invalid
-									XLRange.SetFormulaXLocal((AddinContext) Context, rangeDst, tempValue);
+									XLRange.SetFormulaXLocal(Context, rangeDst, tempValue);
 								}
 							}
 						}
@@ -2845,10 +2845,10 @@ namespace Galvator.Risk.SRA
 				// restore from outer finally block
 				if (protectedStatus)
 				{
-					((AddinContext)Context).ProtectedSheetManager.RestoreSheetProtection();
+					Context.ProtectedSheetManager.RestoreSheetProtection();
 				}
 
-				interfaceState?.Restore(((AddinContext) Context).ExcelApplication, true);
+				interfaceState?.Restore(Context.ExcelApplication, true);
 
 				// clear saved user copy
 				m_CopiedRange.Copy();
@@ -2857,7 +2857,7 @@ namespace Galvator.Risk.SRA
 
 		public void CleanupSRAFunctionality()
 		{
-			foreach (Workbook p_Workbook in ((AddinContext) Context).ExcelApplication.Workbooks)
+			foreach (Workbook p_Workbook in Context.ExcelApplication.Workbooks)
 			{
 				SRASchedule schedule = GetSRASchedule(p_Workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				if (schedule != null)
@@ -3077,7 +3077,7 @@ namespace Galvator.Risk.SRA
 				{
 					return;
 				}
-				var wb = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+				var wb = Context.ExcelApplication.ActiveWorkbook;
 				if (wb == null)
 				{
 					return;
@@ -3094,7 +3094,7 @@ namespace Galvator.Risk.SRA
 
 		public void DisplayProbabilisticGanttReportOptions()
 		{
-			Workbook workbook = ((AddinContext) Context).ExcelApplication.ActiveWorkbook;
+			Workbook workbook = Context.ExcelApplication.ActiveWorkbook;
 
 			if (workbook == null)
 			{

@@ -161,9 +161,9 @@ namespace Galvator.Risk.SRA
         /// settings.
         /// </summary>
         public void SaveToWorkbook()
-        { this.SaveToWorkbook(((AddinContext)m_SRAMain.Context).ExcelApplication.ActiveWorkbook, false, false, false); }
+        { this.SaveToWorkbook(m_SRAMain.Context.ExcelApplication.ActiveWorkbook, false, false, false); }
         public void ReadFromWorkbook()
-        { this.ReadFromWorkbook(((AddinContext)m_SRAMain.Context).ExcelApplication.ActiveWorkbook, false, false, false); }
+        { this.ReadFromWorkbook(m_SRAMain.Context.ExcelApplication.ActiveWorkbook, false, false, false); }
         /// <summary>
         /// Needs a "ro_SRA_Main" sheet in p_Workbook and throws a displayable error without it.
         /// OperationState and the Excel interface state are restored in finally even when a write
@@ -185,7 +185,7 @@ namespace Galvator.Risk.SRA
                 if (ws == null)
                 { throw new PalDisplayableException("Serialization worksheet was not found in the active workbook."); }
 
-                AddinPersistenceStore store = new AddinPersistenceStore((AddinContext)m_SRAMain.Context, ws, XLNAME_ROOT);
+                AddinPersistenceStore store = new AddinPersistenceStore(m_SRAMain.Context, ws, XLNAME_ROOT);
                 this.WriteProperties(store);
                 this.ScheduleAuditSettings.SaveToWorkbook(p_Workbook);
                 this.TaskTableSettings.SaveToWorkbook(p_Workbook);
@@ -209,7 +209,7 @@ namespace Galvator.Risk.SRA
             Excel.Worksheet ws = Utility.GetSRASheetByName(p_Workbook, "ro_SRA_Main", false);
             if (ws == null) throw new PalDisplayableException("Serialization worksheet was not found in the active workbook.");
 
-            AddinPersistenceStore store = new AddinPersistenceStore((AddinContext)m_SRAMain.Context, ws, XLNAME_ROOT);
+            AddinPersistenceStore store = new AddinPersistenceStore(m_SRAMain.Context, ws, XLNAME_ROOT);
             this.ReadProperties(store);
 
             // Switching workbooks rebuilds all three sheet references so none still points into
