@@ -101,7 +101,7 @@ namespace Galvator.Risk.SRA
                 }
                 catch (Exception p_Ex)
                 {
-                    ((WinFormsProductContext)Context).DisplayAppException(p_Ex, null);
+                    Context.DisplayAppException(p_Ex, null);
                 }
             });
         }

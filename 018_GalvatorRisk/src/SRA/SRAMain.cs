@@ -198,7 +198,7 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook")); 
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook")); 
 				return;
 			}
 
@@ -221,7 +221,7 @@ namespace Galvator.Risk.SRA
 			outputString += $"NonFlatWorkContourInProgressCount={stats.NonFlatWorkContourInProgressCount.ToString() + newLine}";
 			outputString += $"InProgressTaskCount={stats.InProgressTaskCount.ToString() + newLine}";
 
-			((WinFormsProductContext) Context).DisplayAppMessage(outputString);
+			Context.DisplayAppMessage(outputString);
 		}
 
 		public void SRARecreateSourceFile()
@@ -239,13 +239,13 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext)Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return;
 			}
 
 			tempLocation = ReconstituteScheduleFile(workbook, schedule.UniqueKey);
 
-			((WinFormsProductContext)Context).DisplayAppMessage("Schedule File location = " + tempLocation);
+			Context.DisplayAppMessage("Schedule File location = " + tempLocation);
 		}
 
 		internal SRASchedule GetSRASchedule(Workbook p_wb, bool p_ReconstituteIfNotFound, string p_CallingLocation)
@@ -300,7 +300,7 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return;
 			}
 
@@ -310,7 +310,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 			}
 		}
 
@@ -331,7 +331,7 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return;
 			}
 
@@ -342,7 +342,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 			}
 		}
 
@@ -359,7 +359,7 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return;
 			}
 
@@ -370,7 +370,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 			}
 		}
 
@@ -497,7 +497,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 				return false;
 			}
 			finally
@@ -577,7 +577,7 @@ namespace Galvator.Risk.SRA
 								// import stops and nothing is created.
 								if (GetSRASchedule(wb, true, System.Reflection.MethodBase.GetCurrentMethod().Name) != null)
 								{
-									if (!((WinFormsProductContext) Context).DisplayAppYesNoQuery(Utility.LocalizeMessage(Context, "ConfirmToReplaceSchedule")))
+									if (!Context.DisplayAppYesNoQuery(Utility.LocalizeMessage(Context, "ConfirmToReplaceSchedule")))
 									{
 										replaceDeclined = true;
 										break;
@@ -782,7 +782,7 @@ namespace Galvator.Risk.SRA
 			{
 				string errorString = $"SRA - {System.Reflection.MethodBase.GetCurrentMethod().Name} failed due to error: {e.Message}";
 				Context.DebugLog.WriteText(errorString, false);
-				((WinFormsProductContext) Context).DisplayAppException(e, "Unable to import schedule.");
+				Context.DisplayAppException(e, "Unable to import schedule.");
 			}
 			finally
 			{
@@ -921,7 +921,7 @@ namespace Galvator.Risk.SRA
 				// whenever the caller asked to prompt on any changes.
 				if (!changesExist && !p_Silent | p_PromptOnAnyChanges)
 				{
-					if (!((WinFormsProductContext) Context).DisplayAppYesNoQuery(Utility.LocalizeMessage(Context, "ConfirmReimportIfNoChangesFound")))
+					if (!Context.DisplayAppYesNoQuery(Utility.LocalizeMessage(Context, "ConfirmReimportIfNoChangesFound")))
 					{
 						throw new OperationCanceledException();
 					}
@@ -937,7 +937,7 @@ namespace Galvator.Risk.SRA
 					if (newTasksExistInModel || deletedTasksExistInModel || (changesExist && p_PromptOnAnyChanges))
 					{
 						// ask user if needs to review 
-						DialogResult response = ((WinFormsProductContext) Context).DisplayAppYesNoCancelQuery(Utility.LocalizeMessage(Context, "ConfirmReimportIfChangesFound"));
+						DialogResult response = Context.DisplayAppYesNoCancelQuery(Utility.LocalizeMessage(Context, "ConfirmReimportIfChangesFound"));
 
 						switch (response)
 						{
@@ -1031,7 +1031,7 @@ namespace Galvator.Risk.SRA
 			{
 				string errorString = $"SRA - {System.Reflection.MethodBase.GetCurrentMethod().Name} failed due to error: {e.Message}";
 				Context.DebugLog.WriteText(errorString, false);
-				((WinFormsProductContext) Context).DisplayAppException(e, "Unable to import schedule.");
+				Context.DisplayAppException(e, "Unable to import schedule.");
 			}
 			finally
 			{
@@ -1124,7 +1124,7 @@ namespace Galvator.Risk.SRA
 			{
 				string errorString = $"SRA - {System.Reflection.MethodBase.GetCurrentMethod().Name} failed due to error: {e.Message}";
 				Context.DebugLog.WriteText(errorString, false);
-				((WinFormsProductContext) Context).DisplayAppException(e, "Unable to clear schedule.");
+				Context.DisplayAppException(e, "Unable to clear schedule.");
 			}
 			finally
 			{
@@ -1534,7 +1534,7 @@ namespace Galvator.Risk.SRA
 			// warn the user that the calculation is about to happen and confirm
 			if (criticalIndexCalculating)
 			{
-				if (!((WinFormsProductContext) Context).DisplayAppOKCancelQuery(Utility.LocalizeMessage(Context, "CriticalCalculationWarning")))
+				if (!Context.DisplayAppOKCancelQuery(Utility.LocalizeMessage(Context, "CriticalCalculationWarning")))
 				{
 					// Cancelling here leaves OperationState and BypassSettingsCheck unchanged,
 					// because they are only set after the user confirms.
@@ -1919,7 +1919,7 @@ namespace Galvator.Risk.SRA
 				p_Position = new FormPosition(p_ParentForm.Handle, 1d);
 			}
 
-			((WinFormsProductContext) Context).DisplayModelessWindow(progressForm, p_ParentForm, p_Position);
+			Context.DisplayModelessWindow(progressForm, p_ParentForm, p_Position);
 			return progressWindow;
 		}
 
@@ -2059,7 +2059,7 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return false;
 			}
 
@@ -2075,7 +2075,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 				return false;
 			}
 		}
@@ -2093,7 +2093,7 @@ namespace Galvator.Risk.SRA
 
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return false;
 			}
 
@@ -2111,7 +2111,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 				return false;
 			}
 		}
@@ -2603,7 +2603,7 @@ namespace Galvator.Risk.SRA
 			SRASchedule schedule = GetSRASchedule(wb, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 			if (schedule == null)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return;
 			}
 			try
@@ -2627,7 +2627,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 			}
 		}
 
@@ -3107,7 +3107,7 @@ namespace Galvator.Risk.SRA
 
 			if (!exists)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
+				Context.DisplayAppMessage(Utility.LocalizeMessage(Context, "NoSRAModelInTheWorkbook"));
 				return;
 			}
 			// exists is always true here because the missing-schedule case returned above.
@@ -3139,7 +3139,7 @@ namespace Galvator.Risk.SRA
 			}
 			catch (PalDisplayableException e)
 			{
-				((WinFormsProductContext) Context).DisplayAppMessage(e.Message);
+				Context.DisplayAppMessage(e.Message);
 			}
 			finally
 			{
