@@ -28,105 +28,105 @@ namespace Galvator.Risk.SRA
                     m_EffectiveTaskInputColumns = new List<string>();
                     // Every slot comes from a defined name on the ro_SRA_Main sheet, read in slot
                     // order 1 to 16, so list order follows slot number.
-                    var xl = Utility.GetSRASheetByName(Workbook, "ro_SRA_Main", false);
+                    var mainSheet = Utility.GetSRASheetByName(Workbook, "ro_SRA_Main", false);
                     // An empty cell gives a null Value2 and that slot is skipped, so the list has
                     // no gaps. A number in the cell makes the string cast throw
                     // InvalidCastException.
-                    string _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput1")).Value2;
-                    if (_calc != null)
+                    string calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput1")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput2")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput2")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput3")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput3")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput4")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput4")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput5")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput5")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput6")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput6")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput7")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput7")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
                     // Same pattern as the other slots; a duplicate column name in two slots is
                     // added twice.
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput8")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput8")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput9")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput9")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput10")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput10")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput11")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput11")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput12")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput12")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput13")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput13")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput14")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput14")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput15")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput15")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
 
-                    _calc = (string)(xl.DefinedNameGetRange("__SRA_CalcInput16")).Value2;
-                    if (_calc != null)
+                    calcInputColumn = (string)(mainSheet.DefinedNameGetRange("__SRA_CalcInput16")).Value2;
+                    if (calcInputColumn != null)
                     {
-                        m_EffectiveTaskInputColumns.Add(_calc);
+                        m_EffectiveTaskInputColumns.Add(calcInputColumn);
                     }
                 }
 

@@ -102,7 +102,7 @@ namespace Galvator.Risk.SRA
                 // that array, and it is written back in a single call after all columns are done.
                 // An Excel array is 1-based, so the SetValue calls below use 1-based row and
                 // column positions.
-                var taskTemplateModelRangeM = (Array)XLRange.GetFormulaXObjectLocal(Context, taskTemplateModelRange);
+                var taskTemplateModelFormulas = (Array)XLRange.GetFormulaXObjectLocal(Context, taskTemplateModelRange);
                 // Keeps track of the current template index.
                 int templateIndex = 0;
                 // Calculate top row bounds.
@@ -508,7 +508,7 @@ namespace Galvator.Risk.SRA
                                     // apply calculated values
                                     if (columnValue != null)
                                     {
-                                        taskTemplateModelRangeM.SetValue(columnValue, currentTaskNumber, templateIndex);
+                                        taskTemplateModelFormulas.SetValue(columnValue, currentTaskNumber, templateIndex);
                                     }
                                     // apply locked status
                                     if (lockedStatus.HasValue)
@@ -535,7 +535,7 @@ namespace Galvator.Risk.SRA
 
                 // The write-back happens only when every column succeeded. After an exception, the
                 // sheet keeps its previous formulas.
-                XLRange.SetFormulaXObjectLocal(Context, taskTemplateModelRange, taskTemplateModelRangeM);
+                XLRange.SetFormulaXObjectLocal(Context, taskTemplateModelRange, taskTemplateModelFormulas);
             }
             catch (Exception ex)
             {

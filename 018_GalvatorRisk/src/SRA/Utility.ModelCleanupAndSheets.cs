@@ -339,35 +339,35 @@ namespace Galvator.Risk.SRA {
             if (p_Schedule == null) {
                 throw new ArgumentNullException("p_Schedule");
             }
-            string ccc = p_Schedule.CurrencySymbol;
+            string currencyCode = p_Schedule.CurrencySymbol;
             // Known symbols get a locale tag appended to form an Excel currency code such as
             // $-en-US. Any other symbol is used bare inside the brackets.
-            switch (ccc) {
+            switch (currencyCode) {
                 case "$":
-                    ccc += "-en-US";
+                    currencyCode += "-en-US";
                     break;
                 case "£":
-                    ccc += "-en-GB";
+                    currencyCode += "-en-GB";
                     break;
                 case "€":
-                    ccc += "-x-euro1";
+                    currencyCode += "-x-euro1";
                     break;
                 case "¥":
-                    ccc += "-zh-CN";
+                    currencyCode += "-zh-CN";
                     break;
                 case "₩":
-                    ccc += "-ko-KR";
+                    currencyCode += "-ko-KR";
                     break;
                 case "₹":
-                    ccc += "-en-IN";
+                    currencyCode += "-en-IN";
                     break;
                 case "₽":
-                    ccc += "-ru-RU";
+                    currencyCode += "-ru-RU";
                     break;
             }
             // The four sections of the format cover positive values, negative values in
             // parentheses, zero shown as a dash, and text.
-            return string.Format("_([${0}]* #,##0.00_);_([${0}]* (#,##0.00);_([${0}]* \"-\"??_);_(@_)", ccc);
+            return string.Format("_([${0}]* #,##0.00_);_([${0}]* (#,##0.00);_([${0}]* \"-\"??_);_(@_)", currencyCode);
         }
 
         internal static void SetFormulaScheduleResults(Range p_Column, string p_OutputField) {
