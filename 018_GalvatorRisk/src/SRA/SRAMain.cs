@@ -399,7 +399,7 @@ namespace Galvator.Risk.SRA
 				SRASchedule schedule = GetSRASchedule(p_Workbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
 				// Any failure, including no results or a missing schedule, means no probabilistic
 				// results exist.
-				exists = ((ExcelModelData) Context.SimulationResults.NativeResults).Workbooks[schedule.Settings.WorkbookName].Worksheets[schedule.Settings.TaskStatisticsWS.Name] != null;
+				exists = Context.SimulationResults.NativeResults.Workbooks[schedule.Settings.WorkbookName].Worksheets[schedule.Settings.TaskStatisticsWS.Name] != null;
 			}
 			catch
 			{

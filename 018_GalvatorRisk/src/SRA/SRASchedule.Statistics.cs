@@ -93,7 +93,7 @@ namespace Galvator.Risk.SRA
             if (p_SimIndex != null)
             {
                 // First for date type results
-                Galvator.DT.Simulation.Excel.Worksheet excelSimWS = ((ExcelModelData)Context.SimulationResults.NativeResults).Workbooks[Settings.WorkbookName].Worksheets[Settings.TaskStatisticsWS.Name];
+                Galvator.DT.Simulation.Excel.Worksheet excelSimWS = Context.SimulationResults.NativeResults.Workbooks[Settings.WorkbookName].Worksheets[Settings.TaskStatisticsWS.Name];
                 // Each statistics cell is assumed to hold at least one CellRef function; its first
                 // target index selects the simulation results for that cell, so an empty
                 // CellRefFuncs list throws.
@@ -224,7 +224,7 @@ namespace Galvator.Risk.SRA
             // workbook.
             int workbookTsIndex = Context[Galvator.DT.XLUtil.
                 XLWorkbook.FromName(Context.ExcelApplication, Settings.WorkbookName)].SimModelWorkbookNativeIndex;
-            var excelSimWS = (Galvator.DT.Simulation.Excel.Worksheet)((ExcelModelData)Context.SimulationResults.NativeResults)
+            var excelSimWS = Context.SimulationResults.NativeResults
                 .Workbooks[workbookTsIndex].Worksheets[Settings.TaskStatisticsWS.Name];
 
             // j is the running write position across all tasks, not a per-task offset.

@@ -474,7 +474,7 @@ namespace Galvator.Risk.SRA
                 case ColumnNames.CriticalityIndex:
                     // Returned as double so this column has a numeric type like the other
                     // fractional values.
-                    return (double)p_Task.CriticalIndex;
+                    return p_Task.CriticalIndex;
 
                 case ColumnNames.CriticalPath:
                     // Boolean fields are returned as integers through Convert.ToInt32, with true

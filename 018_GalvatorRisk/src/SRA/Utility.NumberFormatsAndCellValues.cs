@@ -341,7 +341,7 @@ namespace Galvator.Risk.SRA
             {
                 // Intersect returns null when the two ranges do not overlap, and in that case no
                 // cell is touched.
-                dataRange = ((Microsoft.Office.Interop.Excel._Application)p_sraSchedule.Context.ExcelApplication).Intersect(dataRange, p_Range);
+                dataRange = p_sraSchedule.Context.ExcelApplication.Intersect(dataRange, p_Range);
                 if (dataRange == null)
                     return;
             }
@@ -351,7 +351,7 @@ namespace Galvator.Risk.SRA
                 // Each row maps to one task by its offset from the column's first row. The task
                 // list is expected to have an entry for every row of the column.
                 int taskIndex = cell.Row - minRow;
-                var task = (Galvator.Risk.Schedule.ITask)p_sraSchedule.Schedule.Tasks[taskIndex];
+                var task = p_sraSchedule.Schedule.Tasks[taskIndex];
                 SetFormatByCell(p_sraSchedule, p_TaskField, task, cell);
             }
         }
@@ -375,7 +375,7 @@ namespace Galvator.Risk.SRA
             {
                 // Intersect returns null when the range passed in does not overlap the field
                 // column; the method then returns without writing anything.
-                dataRange = ((Microsoft.Office.Interop.Excel._Application)p_sraSchedule.Context.ExcelApplication).Intersect(dataRange, p_Range);
+                dataRange = p_sraSchedule.Context.ExcelApplication.Intersect(dataRange, p_Range);
                 if (dataRange == null)
                     return;
             }

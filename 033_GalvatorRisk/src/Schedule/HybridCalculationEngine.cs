@@ -622,7 +622,7 @@ namespace Galvator.Risk.Schedule
                         // to the project format when the task unit is Null. For example, 40
                         // working hours on an 8-hour-day calendar comes back as 5 days.
                         m_TaskNodeList.GetByIndex(0).DurationInternal = m_CalcProject.GetDuration(m_CalcProject.Calendars.GetByUid(m_TaskNodeList.GetByIndex(0).CalendarUid).GetWorkingHours(m_TaskNodeList.GetByIndex(0).StartDate, m_TaskNodeList.GetByIndex(0).FinishDate).WorkingHours.TotalHours, TimeUnitType.Hour);
-                        m_TaskNodeList.GetByIndex(0).DurationInternal = m_TaskNodeList.GetByIndex(0).DurationInternal.Convert(m_TaskNodeList.GetByIndex(0).DurationTimeUnitType == TimeUnitType.Null ? m_ProjectDurationFormat : (TimeUnitType)m_TaskNodeList.GetByIndex(0).DurationTimeUnitType);
+                        m_TaskNodeList.GetByIndex(0).DurationInternal = m_TaskNodeList.GetByIndex(0).DurationInternal.Convert(m_TaskNodeList.GetByIndex(0).DurationTimeUnitType == TimeUnitType.Null ? m_ProjectDurationFormat : m_TaskNodeList.GetByIndex(0).DurationTimeUnitType);
                     }
 
                     if (m_SettingsDelegate(SettingsAttribute.CalculateCriticalPath))
@@ -674,11 +674,11 @@ namespace Galvator.Risk.Schedule
                                     // report the sampled figure as given, in their own unit.
                                     if (t.IsSummary)
                                     {
-                                        p_OutputTaskData.SetValue((double)t.Duration, i, col.OutputSourceIndex);
+                                        p_OutputTaskData.SetValue(t.Duration, i, col.OutputSourceIndex);
                                     }
                                     else
                                     {
-                                        p_OutputTaskData.SetValue((double)t.SimulatedDuration, i, col.OutputSourceIndex);
+                                        p_OutputTaskData.SetValue(t.SimulatedDuration, i, col.OutputSourceIndex);
                                     }
                                     break;
                                 case ColumnNames.StartDate:

@@ -642,7 +642,7 @@ namespace Galvator.Risk.SRA.Controls
               // Despite its name, this value is used as the Y coordinate of the midpoint
               // triangles' tip: 4 scaled pixels above the baseline's bottom. It is passed as
               // DrawMidPoint's p_YCoordinate.
-              float taskShapeHeight = (((RectangleF) baselineBounds).Bottom - AdjustForDPIScaleFactor(4));
+              float taskShapeHeight = (baselineBounds.Bottom - AdjustForDPIScaleFactor(4));
 
               // In probabilistic mode the baseline shows the P range with tails and midpoint
               // triangles. Otherwise the plain baseline is drawn.
@@ -708,7 +708,7 @@ namespace Galvator.Risk.SRA.Controls
             {
               RectangleF baselineBounds = e.Info.BaselineBounds;
               baselineBounds.Y += AdjustForDPIScaleFactor(8);
-              float taskShapeHeight = (((RectangleF) baselineBounds).Bottom - AdjustForDPIScaleFactor(4));
+              float taskShapeHeight = (baselineBounds.Bottom - AdjustForDPIScaleFactor(4));
               // The horizontal extent is recomputed from the baseline dates, so the bar spans
               // exactly from the baseline start to the baseline finish.
               baselineBounds.X = (float) e.GetPosition(e.Info.BaselineStartDate.Value);
@@ -1600,8 +1600,8 @@ namespace Galvator.Risk.SRA.Controls
       switch (p_Icon)
       {
         case GanttChartWindow.StatsGridRecord.LegendIcon.MidPoint:
-          float markHeight = (float) p_Bounds.Height*.66f;
-          float halfWidth = (float) p_Bounds.Height*.33f;
+          float markHeight = p_Bounds.Height*.66f;
+          float halfWidth = p_Bounds.Height*.33f;
           float midXCoordinate = (float) p_Bounds.X + (float) (p_Bounds.Width/2);
           int midYCoordinate = p_Bounds.Bottom;
           var myMarkPoints = new PointF[]

@@ -35,24 +35,24 @@ namespace Galvator.Risk.SRA.Forms {
             PalComboEditStartPercentile.Properties.Items.AddRange(new object[] { "1%", "5%", "10%", "25%", "50%"});
             // Percent fields hold fractions in the range 0 to 1, so the "5%" item corresponds to
             // the 0.05 written below.
-            PalComboEditStartPercentile.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXLabelControlStartPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
+            PalComboEditStartPercentile.Manager().ConfigureDoubleField(Context, DXLabelControlStartPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
             PalComboEditStartPercentile.Manager().WriteDoubleToControl(0.05);
 
-            PalEnumStartMid.ConfigureLocalizedEnumItems((WinFormsProductContext)Context, DistributionStatistic.Median, DistributionStatistic.Mean);
+            PalEnumStartMid.ConfigureLocalizedEnumItems(Context, DistributionStatistic.Median, DistributionStatistic.Mean);
             // Convert.ToInt32 yields the enum's underlying value, the same form that
             // SetDialogState writes with an int cast.
             PalEnumStartMid.SelectedEnum = Convert.ToInt32(DistributionStatistic.Median);
 
             PalComboEditFinishPercentile.Properties.Items.AddRange(new object[] { "50%", "75%", "90%", "95%", "99%" });
-            PalComboEditFinishPercentile.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXLabelControlStartPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
+            PalComboEditFinishPercentile.Manager().ConfigureDoubleField(Context, DXLabelControlStartPercentile, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
             PalComboEditFinishPercentile.Manager().WriteDoubleToControl(0.95);
-            PalEnumFinishMid.ConfigureLocalizedEnumItems((WinFormsProductContext)Context, DistributionStatistic.Median, DistributionStatistic.Mean);
+            PalEnumFinishMid.ConfigureLocalizedEnumItems(Context, DistributionStatistic.Median, DistributionStatistic.Mean);
             PalEnumFinishMid.SelectedEnum = Convert.ToInt32(DistributionStatistic.Median);
 
             DXCheckEditDisplayCriticalIndex.Checked = true;
             DXCheckEditHighlightTask.Checked = true;
             PalComboEditCriticalIndexLimit.Properties.Items.AddRange(new object[] { "50%", "75%", "90%", "95%", "99%" });
-            PalComboEditCriticalIndexLimit.Manager().ConfigureDoubleField((WinFormsProductContext)Context, DXCheckEditHighlightTask, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
+            PalComboEditCriticalIndexLimit.Manager().ConfigureDoubleField(Context, DXCheckEditHighlightTask, TextManagerPercentSupport.AllowPercentDefaultNonPercent, 0, 1, false, false, Double.NaN, Double.NaN);
             PalComboEditCriticalIndexLimit.Manager().WriteDoubleToControl(0.95);       
             
             int completedSimulationCount = Context.SimulationResults.NumCompletedSimulations;
@@ -60,7 +60,7 @@ namespace Galvator.Risk.SRA.Forms {
             // completed simulations the list is empty.
             PalComboEditSimulationResult.Properties.Items.AddRange(Enumerable.Range(1, completedSimulationCount).ToArray());
             PalComboEditSimulationResult.SelectedIndex = 0;
-            PalComboEditSimulationResult.Manager().ConfigureIntegerField((WinFormsProductContext)Context, DXLabelControlReportResultsSimulation, 1, completedSimulationCount);
+            PalComboEditSimulationResult.Manager().ConfigureIntegerField(Context, DXLabelControlReportResultsSimulation, 1, completedSimulationCount);
             // With one completed simulation the only choice is 1, so the field is disabled.
             PalComboEditSimulationResult.Enabled = completedSimulationCount > 1;
 

@@ -81,7 +81,7 @@ namespace Galvator.Risk.SRA.Forms
         // Asks the parent control to generate a report based on the current state of the dialog...
         public void GenerateReport( Report p_Report )
         {
-            var lErrorDescriptionColumn = (RiskFieldInfo)this.DialogConfiguration.Fields[ "ErrorDescription" ];
+            var lErrorDescriptionColumn = this.DialogConfiguration.Fields[ "ErrorDescription" ];
             try
             {
                 // Ensure that the error description is visible in the grid before generating the report...
