@@ -74,9 +74,9 @@ namespace Galvator.Risk.SRA
 		{
 			try
 			{
-				var sheetVar = p_Worksheet.Cells;
+				var sheetCells = p_Worksheet.Cells;
                 // COUNTA over every cell of the sheet counts non-blank cells. Zero means empty.
-                var count = p_Context.ExcelApplication.WorksheetFunction.CountA(sheetVar);
+                var count = p_Context.ExcelApplication.WorksheetFunction.CountA(sheetCells);
 				if (!(count == 0))
 				{
 					return false;
