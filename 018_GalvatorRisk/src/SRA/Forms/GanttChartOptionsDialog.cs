@@ -120,9 +120,9 @@ namespace Galvator.Risk.SRA.Forms
 				//Critical Path
 				DXGroupCriticalPath.CustomHeaderButtons[0].Properties.Checked = p_GanttOptions.CriticalPathOptionsAreAutomatic;
 				//standard mode colors
-				PalColorCriticalPathOriginalTasks.DefaultColor = Color.FromArgb(255, p_GanttOptions.CriticalPathOriginalTasksColor);
+				PalColorCriticalPathOriginalTasks.DefaultColor = Color.FromArgb(GanttOptions.OPAQUE_ALPHA, p_GanttOptions.CriticalPathOriginalTasksColor);
 				PalColorCriticalPathOriginalTasks.Color = p_GanttOptions.CriticalPathOriginalTasksColor;
-				PalColorCriticalPathIterationTasks.DefaultColor = Color.FromArgb(255, p_GanttOptions.CriticalPathIterationTasksColor);
+				PalColorCriticalPathIterationTasks.DefaultColor = Color.FromArgb(GanttOptions.OPAQUE_ALPHA, p_GanttOptions.CriticalPathIterationTasksColor);
 				PalColorCriticalPathIterationTasks.Color = p_GanttOptions.CriticalPathIterationTasksColor;
 
 				DXFillStyleComboOriginalTasks.SelectedItem = p_GanttOptions.CriticalPathOriginalTasksPattern;
@@ -162,7 +162,7 @@ namespace Galvator.Risk.SRA.Forms
 			// Same opaque-default rule as the critical-path pickers. The automatic value comes
 			// from the graphing preferences, not from the options object, so it is the same for
 			// every chart.
-			p_ColorPicker.DefaultColor = Color.FromArgb(255, Context.Preferences.Graphing[p_Color, false]);
+			p_ColorPicker.DefaultColor = Color.FromArgb(GanttOptions.OPAQUE_ALPHA, Context.Preferences.Graphing[p_Color, false]);
 			p_ColorPicker.Color = p_GanttOptions.GetColor(p_Color);
 		}
 
