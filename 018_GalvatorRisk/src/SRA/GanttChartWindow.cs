@@ -532,10 +532,10 @@ namespace Galvator.Risk.SRA
                 // and then released.
                 if (e.TaskId != null)
                 {
-                    GetTaskStatisticsEventArgs ga = new GetTaskStatisticsEventArgs((int)e.TaskId);
-                    GetTaskStatistics?.Invoke(this, ga);
+                    GetTaskStatisticsEventArgs statisticsArgs = new GetTaskStatisticsEventArgs((int)e.TaskId);
+                    GetTaskStatistics?.Invoke(this, statisticsArgs);
 
-                    TaskStatistics statistics = ga.Statistics;
+                    TaskStatistics statistics = statisticsArgs.Statistics;
                     // Returns before the grid is touched when no handler supplied statistics. The
                     // finally block still ends the update, so the previous rows stay visible.
                     if (statistics == null)
@@ -565,13 +565,13 @@ namespace Galvator.Risk.SRA
                     }
                     // The two iteration states show a second set of start, finish and duration
                     // values, taken from the selected iteration, beside the original ones.
-                    bool iterationGantt = (ga.GanttChartState == GanttChartState.StandardIteration || ga.GanttChartState == GanttChartState.ProbabilisticIteration);
+                    bool iterationGantt = (statisticsArgs.GanttChartState == GanttChartState.StandardIteration || statisticsArgs.GanttChartState == GanttChartState.ProbabilisticIteration);
                     StatsGridRecord.LegendIcon originalLegendIcon = StatsGridRecord.LegendIcon.None;
                     StatsGridRecord.LegendIcon iterationLegendIcon = StatsGridRecord.LegendIcon.None;
 
                     if (iterationGantt)
                     {
-                        if (ga.IsSummary)
+                        if (statisticsArgs.IsSummary)
                         {
                             iterationLegendIcon = StatsGridRecord.LegendIcon.SummaryTask;
                         }
@@ -586,7 +586,7 @@ namespace Galvator.Risk.SRA
                         // Only the standard iteration view gives the original dates a baseline
                         // icon. In the probabilistic iteration view, originalLegendIcon stays
                         // None.
-                        if (ga.GanttChartState == GanttChartState.StandardIteration)
+                        if (statisticsArgs.GanttChartState == GanttChartState.StandardIteration)
                         {
                             if (statistics.IsMilestone || statistics.StartDateOriginal == statistics.FinishDateOriginal)
                             {
@@ -600,7 +600,7 @@ namespace Galvator.Risk.SRA
                     }
                     else
                     {
-                        if (ga.IsSummary)
+                        if (statisticsArgs.IsSummary)
                         {
                             originalLegendIcon = StatsGridRecord.LegendIcon.SummaryTask;
                         }
@@ -653,7 +653,7 @@ namespace Galvator.Risk.SRA
                         insertRow(p_Key, (p_Error || double.IsNaN(p_Value) ? Context.CommonString(CommonString.Error) : p_Value >= 0 ? FormatUtil.FormatDistributedValue(p_Value, 1.0, NumberFormatCategory.Percentage, Context.Language, true) : null));
                     }
 
-                    if (ga.GanttChartState == GanttChartState.StandardOriginal || ga.GanttChartState == GanttChartState.StandardIteration)
+                    if (statisticsArgs.GanttChartState == GanttChartState.StandardOriginal || statisticsArgs.GanttChartState == GanttChartState.StandardIteration)
                     {
                         // The absolute original duration is the range handed to the formatter for
                         // every value in this view. It is the same for dates and durations. For
@@ -681,7 +681,7 @@ namespace Galvator.Risk.SRA
                             insertRow(rowHeader("CriticalPathOriginal"), flagYesNo(statistics.IsCritical));
                             if (m_DisplayCriticalPathInfo)
                             {
-                                insertRow(rowHeader("CriticalPathIteration"), ga.InvalidIterationData ? Context.CommonString(CommonString.Error) : flagYesNo(statistics.IsCriticalIteration));
+                                insertRow(rowHeader("CriticalPathIteration"), statisticsArgs.InvalidIterationData ? Context.CommonString(CommonString.Error) : flagYesNo(statistics.IsCriticalIteration));
                             }
                         }
 
@@ -690,7 +690,7 @@ namespace Galvator.Risk.SRA
                         insertDateRowWithIcon(rowHeader("StartDateOriginal"), statistics.StartDateOriginal, originalRange, false, originalLegendIcon);
                         if (iterationGantt)
                         {
-                            insertDateRowWithIcon(rowHeader("StartDateIteration"), statistics.StartDateIteration, originalRange, ga.InvalidIterationData, iterationLegendIcon);
+                            insertDateRowWithIcon(rowHeader("StartDateIteration"), statistics.StartDateIteration, originalRange, statisticsArgs.InvalidIterationData, iterationLegendIcon);
                         }
 
                         currentGroup = StatsGridRecord.StatsGridGroup.FinishDate;
@@ -698,7 +698,7 @@ namespace Galvator.Risk.SRA
                         insertDateRowWithIcon(rowHeader("FinishDateOriginal"), statistics.FinishDateOriginal, originalRange, false, originalLegendIcon);
                         if (iterationGantt)
                         {
-                            insertDateRowWithIcon(rowHeader("FinishDateIteration"), statistics.FinishDateIteration, originalRange, ga.InvalidIterationData, iterationLegendIcon);
+                            insertDateRowWithIcon(rowHeader("FinishDateIteration"), statistics.FinishDateIteration, originalRange, statisticsArgs.InvalidIterationData, iterationLegendIcon);
                         }
 
                         currentGroup = StatsGridRecord.StatsGridGroup.Duration;
@@ -706,7 +706,7 @@ namespace Galvator.Risk.SRA
                         insertNumericRow(rowHeader("DurationOriginal"), statistics.DurationOriginal, statistics.DurationUnit, originalRange, false);
                         if (iterationGantt)
                         {
-                            insertNumericRow(rowHeader("DurationIteration"), statistics.DurationIteration, statistics.DurationUnit, originalRange, ga.InvalidIterationData);
+                            insertNumericRow(rowHeader("DurationIteration"), statistics.DurationIteration, statistics.DurationUnit, originalRange, statisticsArgs.InvalidIterationData);
                         }
                     }
                     else
@@ -717,7 +717,7 @@ namespace Galvator.Risk.SRA
                         StatsGridRecord.LegendIcon probE95LegendIcon = StatsGridRecord.LegendIcon.ProbabilisticTailRight;
 
                         Context.Telemetry.RecordEvent_SRA_Probabilistic_Gantt_Display_Statistics();
-                        if (ga.InvalidSimulationData)
+                        if (statisticsArgs.InvalidSimulationData)
                         {
                             middlePointLegendIcon = StatsGridRecord.LegendIcon.None;
                             probE5LegendIcon = StatsGridRecord.LegendIcon.None;
@@ -744,65 +744,65 @@ namespace Galvator.Risk.SRA
                         {
                             if (iterationGantt)
                             {
-                                insertRow(rowHeader("CriticalPathIteration"), ga.InvalidIterationData ? Context.CommonString(CommonString.Error) : flagYesNo(statistics.IsCriticalIteration));
+                                insertRow(rowHeader("CriticalPathIteration"), statisticsArgs.InvalidIterationData ? Context.CommonString(CommonString.Error) : flagYesNo(statistics.IsCriticalIteration));
                             }
-                            insertPercentageRow(rowHeader("CriticalIndex"), statistics.CriticalIndex, ga.InvalidSimulationData);
+                            insertPercentageRow(rowHeader("CriticalIndex"), statistics.CriticalIndex, statisticsArgs.InvalidSimulationData);
                         }
 
                         currentGroup = StatsGridRecord.StatsGridGroup.StartDate;
                         insertRow(rowHeader("Cell"), statistics.StartDateCellRef);
-                        insertDateRow(Context.EnumString(DistributionStatistic.Minimum), statistics.StartDateMinimum, probError, ga.InvalidSimulationData);
-                        insertDateRow(Context.EnumString(DistributionStatistic.Maximum), statistics.StartDateMaximum, probError, ga.InvalidSimulationData);
+                        insertDateRow(Context.EnumString(DistributionStatistic.Minimum), statistics.StartDateMinimum, probError, statisticsArgs.InvalidSimulationData);
+                        insertDateRow(Context.EnumString(DistributionStatistic.Maximum), statistics.StartDateMaximum, probError, statisticsArgs.InvalidSimulationData);
                         // Only the statistic chosen as the middle-point marker in the chart
                         // options carries the midpoint icon. The other one shows no icon.
-                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Mean), statistics.StartDateMean, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Mean ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
-                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Median), statistics.StartDateMedian, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Median ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
+                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Mean), statistics.StartDateMean, probError, statisticsArgs.InvalidSimulationData, (statisticsArgs.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Mean ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
+                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Median), statistics.StartDateMedian, probError, statisticsArgs.InvalidSimulationData, (statisticsArgs.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Median ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
                         // Standard deviations pass a range of 0 rather than probError. They are
                         // spreads, not positions on the date scale.
-                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.StartDateStdDev, 0, ga.InvalidSimulationData);
+                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.StartDateStdDev, 0, statisticsArgs.InvalidSimulationData);
                         // The left-tail icon goes on the start date's lower percentile, and the
                         // right-tail icon goes on the finish date's upper percentile (line 679).
                         // Each icon marks the outer end of the probabilistic bar.
-                        insertDateRowWithIcon(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.LowerPTail), statistics.StartDateLowerP, probError, ga.InvalidSimulationData, probE5LegendIcon);
-                        insertDateRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.UpperPTail), statistics.StartDateUpperP, probError, ga.InvalidSimulationData);
+                        insertDateRowWithIcon(FormatUtil.FormatPercentileLabel(statisticsArgs.GanttChartOptions.LowerPTail), statistics.StartDateLowerP, probError, statisticsArgs.InvalidSimulationData, probE5LegendIcon);
+                        insertDateRow(FormatUtil.FormatPercentileLabel(statisticsArgs.GanttChartOptions.UpperPTail), statistics.StartDateUpperP, probError, statisticsArgs.InvalidSimulationData);
                         insertDateRowWithIcon(rowHeader("StartDateOriginal"), statistics.StartDateOriginal, probError, false, originalLegendIcon);                       
                         if (iterationGantt)
                         {
-                            insertDateRowWithIcon(rowHeader("StartDateIteration"), statistics.StartDateIteration, probError, ga.InvalidIterationData, iterationLegendIcon);
+                            insertDateRowWithIcon(rowHeader("StartDateIteration"), statistics.StartDateIteration, probError, statisticsArgs.InvalidIterationData, iterationLegendIcon);
                         }
-                        insertPercentageRow(rowHeader("ProbOriginalValue"), statistics.StartDateOriginalXtoP, ga.InvalidSimulationData);
+                        insertPercentageRow(rowHeader("ProbOriginalValue"), statistics.StartDateOriginalXtoP, statisticsArgs.InvalidSimulationData);
 
                         currentGroup = StatsGridRecord.StatsGridGroup.FinishDate;
                         insertRow(rowHeader("Cell"), statistics.FinishDateCellRef);
-                        insertDateRow(Context.EnumString(DistributionStatistic.Minimum), statistics.FinishDateMinimum, probError, ga.InvalidSimulationData);
-                        insertDateRow(Context.EnumString(DistributionStatistic.Maximum), statistics.FinishDateMaximum, probError, ga.InvalidSimulationData);
-                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Mean), statistics.FinishDateMean, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Mean ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
-                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Median), statistics.FinishDateMedian, probError, ga.InvalidSimulationData, (ga.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Median ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
-                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.FinishDateStdDev, 0, ga.InvalidSimulationData);
-                        insertDateRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.LowerPTail), statistics.FinishDateLowerP, probError, ga.InvalidSimulationData);
-                        insertDateRowWithIcon(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.UpperPTail), statistics.FinishDateUpperP, probError, ga.InvalidSimulationData, probE95LegendIcon);
+                        insertDateRow(Context.EnumString(DistributionStatistic.Minimum), statistics.FinishDateMinimum, probError, statisticsArgs.InvalidSimulationData);
+                        insertDateRow(Context.EnumString(DistributionStatistic.Maximum), statistics.FinishDateMaximum, probError, statisticsArgs.InvalidSimulationData);
+                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Mean), statistics.FinishDateMean, probError, statisticsArgs.InvalidSimulationData, (statisticsArgs.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Mean ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
+                        insertDateRowWithIcon(Context.EnumString(DistributionStatistic.Median), statistics.FinishDateMedian, probError, statisticsArgs.InvalidSimulationData, (statisticsArgs.GanttChartOptions.MiddlePointMarker == DistributionStatistic.Median ? middlePointLegendIcon : StatsGridRecord.LegendIcon.None));
+                        insertNumDaysRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.FinishDateStdDev, 0, statisticsArgs.InvalidSimulationData);
+                        insertDateRow(FormatUtil.FormatPercentileLabel(statisticsArgs.GanttChartOptions.LowerPTail), statistics.FinishDateLowerP, probError, statisticsArgs.InvalidSimulationData);
+                        insertDateRowWithIcon(FormatUtil.FormatPercentileLabel(statisticsArgs.GanttChartOptions.UpperPTail), statistics.FinishDateUpperP, probError, statisticsArgs.InvalidSimulationData, probE95LegendIcon);
                         insertDateRowWithIcon(rowHeader("FinishDateOriginal"), statistics.FinishDateOriginal, probError, false, originalLegendIcon);                       
                         if (iterationGantt)
                         {
-                            insertDateRowWithIcon(rowHeader("FinishDateIteration"), statistics.FinishDateIteration, probError, ga.InvalidIterationData, iterationLegendIcon);
+                            insertDateRowWithIcon(rowHeader("FinishDateIteration"), statistics.FinishDateIteration, probError, statisticsArgs.InvalidIterationData, iterationLegendIcon);
                         }
-                        insertPercentageRow(rowHeader("ProbOriginalValue"), statistics.FinishDateOriginalXtoP, ga.InvalidSimulationData);
+                        insertPercentageRow(rowHeader("ProbOriginalValue"), statistics.FinishDateOriginalXtoP, statisticsArgs.InvalidSimulationData);
 
                         currentGroup = StatsGridRecord.StatsGridGroup.Duration;
                         insertRow(rowHeader("Cell"), statistics.DurationCellRef);
-                        insertNumericRow(Context.EnumString(DistributionStatistic.Minimum), statistics.DurationMinimum, statistics.DurationUnit, probError, ga.InvalidSimulationData);
-                        insertNumericRow(Context.EnumString(DistributionStatistic.Maximum), statistics.DurationMaximum, statistics.DurationUnit, probError, ga.InvalidSimulationData);
-                        insertNumericRow(Context.EnumString(DistributionStatistic.Mean), statistics.DurationMean, statistics.DurationUnit, probError, ga.InvalidSimulationData);
-                        insertNumericRow(Context.EnumString(DistributionStatistic.Median), statistics.DurationMedian, statistics.DurationUnit, probError, ga.InvalidSimulationData);
-                        insertNumericRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.DurationStdDev, statistics.DurationUnit, 0, ga.InvalidSimulationData);
-                        insertNumericRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.LowerPTail), statistics.DurationLowerP, statistics.DurationUnit, probError, ga.InvalidSimulationData);
-                        insertNumericRow(FormatUtil.FormatPercentileLabel(ga.GanttChartOptions.UpperPTail), statistics.DurationUpperP, statistics.DurationUnit, probError, ga.InvalidSimulationData);
+                        insertNumericRow(Context.EnumString(DistributionStatistic.Minimum), statistics.DurationMinimum, statistics.DurationUnit, probError, statisticsArgs.InvalidSimulationData);
+                        insertNumericRow(Context.EnumString(DistributionStatistic.Maximum), statistics.DurationMaximum, statistics.DurationUnit, probError, statisticsArgs.InvalidSimulationData);
+                        insertNumericRow(Context.EnumString(DistributionStatistic.Mean), statistics.DurationMean, statistics.DurationUnit, probError, statisticsArgs.InvalidSimulationData);
+                        insertNumericRow(Context.EnumString(DistributionStatistic.Median), statistics.DurationMedian, statistics.DurationUnit, probError, statisticsArgs.InvalidSimulationData);
+                        insertNumericRow(Context.EnumString(DistributionStatistic.StdDeviation), statistics.DurationStdDev, statistics.DurationUnit, 0, statisticsArgs.InvalidSimulationData);
+                        insertNumericRow(FormatUtil.FormatPercentileLabel(statisticsArgs.GanttChartOptions.LowerPTail), statistics.DurationLowerP, statistics.DurationUnit, probError, statisticsArgs.InvalidSimulationData);
+                        insertNumericRow(FormatUtil.FormatPercentileLabel(statisticsArgs.GanttChartOptions.UpperPTail), statistics.DurationUpperP, statistics.DurationUnit, probError, statisticsArgs.InvalidSimulationData);
                         insertNumericRow(rowHeader("DurationOriginal"), statistics.DurationOriginal, statistics.DurationUnit, probError, false);
                         if (iterationGantt)
                         {
-                            insertNumericRow(rowHeader("DurationIteration"), statistics.DurationIteration, statistics.DurationUnit, probError, ga.InvalidIterationData);
+                            insertNumericRow(rowHeader("DurationIteration"), statistics.DurationIteration, statistics.DurationUnit, probError, statisticsArgs.InvalidIterationData);
                         }
-                        insertPercentageRow(rowHeader("ProbOriginalValue"), statistics.DurationOriginalXtoP, ga.InvalidSimulationData);
+                        insertPercentageRow(rowHeader("ProbOriginalValue"), statistics.DurationOriginalXtoP, statisticsArgs.InvalidSimulationData);
                     }
 
                     e.DXGridViewStats.GridControl.DataSource = sourceList;

@@ -384,23 +384,23 @@ namespace Galvator.Risk.SRA.Controls
       }
 
       // show the columns of the current chart state in place of the columns of the other state
-      string MeasureToDFP;  //the prefix of the columns to hide
+      string MeasureToHide;  //the prefix of the columns to hide
       string MeasureToInsert; //the prefix of the columns to show in their place
       if (m_ChartState == GanttChartState.StandardOriginal || m_ChartState == GanttChartState.ProbabilisticOriginal)
       {
-        MeasureToDFP = "Iteration";
+        MeasureToHide = "Iteration";
         MeasureToInsert = "Original";
       }
       else
       {
-        MeasureToDFP = "Original";
+        MeasureToHide = "Original";
         MeasureToInsert = "Iteration";
       }
 
       //swap the columns for the distinct names that follow the prefix 
       foreach (string s in new string[] { "StartDate", "FinishDate", "DisplayDuration", "CriticalYN" })
       {
-        DevExpress.XtraTreeList.Columns.TreeListColumn gridColumnOld = DXGantt.Columns[MeasureToDFP + s];
+        DevExpress.XtraTreeList.Columns.TreeListColumn gridColumnOld = DXGantt.Columns[MeasureToHide + s];
         if (gridColumnOld.Visible)
         {
           int gridLocationIndex = gridColumnOld.VisibleIndex;
@@ -429,13 +429,13 @@ namespace Galvator.Risk.SRA.Controls
       DXGantt.CustomPrintTaskDependency += DXGantt_CustomDrawTaskDependency;
 
       // Add a style condition that sets the style of the task name for inactive tasks
-      StyleFormatCondition condition1 = new StyleFormatCondition(DevExpress.XtraGrid.FormatConditionEnum.Expression);
-      condition1.Appearance.ForeColor = Color.LightGray;
-      condition1.Appearance.Font = new Font(condition1.Appearance.Font, FontStyle.Strikeout);
+      StyleFormatCondition inactiveTaskCondition = new StyleFormatCondition(DevExpress.XtraGrid.FormatConditionEnum.Expression);
+      inactiveTaskCondition.Appearance.ForeColor = Color.LightGray;
+      inactiveTaskCondition.Appearance.Font = new Font(inactiveTaskCondition.Appearance.Font, FontStyle.Strikeout);
       // Inactive tasks are greyed and struck through in the tree list. The chart bars for these
       // tasks are greyed separately in CustomDrawTask.
-      condition1.Expression = "![IsActive]";
-      DXGantt.FormatConditions.Add(condition1);
+      inactiveTaskCondition.Expression = "![IsActive]";
+      DXGantt.FormatConditions.Add(inactiveTaskCondition);
 
       DXGantt.ExpandAll();
     }
@@ -622,11 +622,11 @@ namespace Galvator.Risk.SRA.Controls
             {
               // Draw an enclosing rectangle around the diamond so that it looks better
               RectangleF milestoneBaselineBounds = e.Info.BaselineBounds;
-              var milestoneBaselineB = AdjustForDPIScaleFactor(5);
-              milestoneBaselineBounds.X -= milestoneBaselineB;
-              milestoneBaselineBounds.Width = (2*milestoneBaselineB);
-              milestoneBaselineBounds.Y = e.Info.RowBounds.Y + e.Info.RowBounds.Height/2 - milestoneBaselineB;
-              milestoneBaselineBounds.Height = (2*milestoneBaselineB);
+              var milestoneBoxHalfSide = AdjustForDPIScaleFactor(5);
+              milestoneBaselineBounds.X -= milestoneBoxHalfSide;
+              milestoneBaselineBounds.Width = (2*milestoneBoxHalfSide);
+              milestoneBaselineBounds.Y = e.Info.RowBounds.Y + e.Info.RowBounds.Height/2 - milestoneBoxHalfSide;
+              milestoneBaselineBounds.Height = (2*milestoneBoxHalfSide);
               DrawSkinElement(e.Cache, GanttControlSkins.SkinMilestoneBaseline, milestoneBaselineBounds, e.Appearance.BaselineColor);
             }
             else
