@@ -163,8 +163,8 @@ namespace Galvator.Risk.SRA
 		public void Test_GetProbabilisticReportData()
 		{
 			SRASchedule schedule = GetSRASchedule(Context.ExcelApplication.ActiveWorkbook, true, System.Reflection.MethodBase.GetCurrentMethod().Name);
-			bool selOut = false;
-			schedule?.Schedule.GanttTasksReport(0, out selOut, .5, .95, DistributionStatistic.Mean, DistributionStatistic.Mean);
+			bool invalidSimulationData = false;
+			schedule?.Schedule.GanttTasksReport(0, out invalidSimulationData, .5, .95, DistributionStatistic.Mean, DistributionStatistic.Mean);
 		}
 
 		public static void ToggleMultiThreadCalc(RiskContext p_Context)
