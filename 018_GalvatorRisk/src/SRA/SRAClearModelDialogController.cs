@@ -20,8 +20,8 @@ namespace Galvator.Risk.SRA
         {
             using (SRAClearModelDialog l_View = new SRAClearModelDialog(p_Context))
             {
-                SRAClearModelDialogController l_NewResultsDialog = new SRAClearModelDialogController(p_Context, l_View, p_TableSettings);
-                return l_NewResultsDialog.DisplayDialog(p_Settings);
+                SRAClearModelDialogController l_Controller = new SRAClearModelDialogController(p_Context, l_View, p_TableSettings);
+                return l_Controller.DisplayDialog(p_Settings);
             }
         }
 

@@ -23,8 +23,8 @@ namespace Galvator.Risk.SRA
         {
             using (SRAImportChangesPreviewDialog l_View = new SRAImportChangesPreviewDialog(p_Context))
             {
-                SRAImportChangesPreviewDialogController l_NewResultsDialog = new SRAImportChangesPreviewDialogController(p_Context, l_View, p_OldSRASchedule, p_NewSRASchedule, p_ChangeLog);
-                return l_NewResultsDialog.DisplayDialog(p_ChangeLog);
+                SRAImportChangesPreviewDialogController l_Controller = new SRAImportChangesPreviewDialogController(p_Context, l_View, p_OldSRASchedule, p_NewSRASchedule, p_ChangeLog);
+                return l_Controller.DisplayDialog(p_ChangeLog);
             }
         }
 

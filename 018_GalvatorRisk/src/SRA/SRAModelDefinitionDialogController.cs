@@ -19,8 +19,8 @@ namespace Galvator.Risk.SRA
         {
             using (SRAModelDefinitionDialog l_View = new SRAModelDefinitionDialog(p_Context, p_DisplayMode))
             {
-                SRAModelDefinitionDialogController l_NewResultsDialog = new SRAModelDefinitionDialogController(p_Context, l_View, p_Settings, p_TableSettings);
-                return l_NewResultsDialog.DisplayDialog(p_Settings);
+                SRAModelDefinitionDialogController l_Controller = new SRAModelDefinitionDialogController(p_Context, l_View, p_Settings, p_TableSettings);
+                return l_Controller.DisplayDialog(p_Settings);
             }
         }
 

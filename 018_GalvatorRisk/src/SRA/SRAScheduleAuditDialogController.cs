@@ -24,10 +24,10 @@ namespace Galvator.Risk.SRA
         {
             using (SRAScheduleAuditDialog l_View = new SRAScheduleAuditDialog(p_Context, p_IsNewModel))
             {
-                SRAScheduleAuditDialogController l_NewResultsDialog = new SRAScheduleAuditDialogController(p_Context, l_View);
+                SRAScheduleAuditDialogController l_Controller = new SRAScheduleAuditDialogController(p_Context, l_View);
                 var dataSource = p_SRASchedule.Schedule.GetScheduleAuditResults(p_SRASchedule.Settings.ScheduleAuditSettings, p_EvaluateAuditSettingsDelegate, p_RetrieveLagThresholdDelegate, p_TimeUnitLocalizationDelegate, p_PredecessorLocalizationDelegate);
 
-                var result = l_NewResultsDialog.DisplayDialog(dataSource, p_IsNewModel);
+                var result = l_Controller.DisplayDialog(dataSource, p_IsNewModel);
 
                 if (p_IsNewModel)
                 {
