@@ -145,7 +145,7 @@ namespace Galvator.Launcher
                 }
 
                 // versions older than 2010 are not supported; an unknown version is allowed to go on
-                if ((int)l_ExcelVersion < 14 && l_ExcelVersion != 0)
+                if (l_ExcelVersion < Utilities.ExcelMajorVersion.Excel2010 && l_ExcelVersion != 0)
                 {
                     p_ErrorMessage = MainModule.g_LauncherContext.ResourceString(LocalizedStringCategory.Launcher, PartialResourceKey.RequiredExcelVersion.ToString(), "StatTools", "2010");
                     return launchResult;
@@ -220,7 +220,7 @@ namespace Galvator.Launcher
 
         public static dynamic GetExcelApplicationObject(int p_xlHwnd, int p_TimeOutInMilliseconds, string p_ProgramName, bool p_64BitVersionAllowed, ref string p_ErrMsg)
         {
-            dynamic o = null;
+            dynamic l_ExcelApp = null;
             int l_StartTime;
             Guid l_IIDguid = new Guid(IID_IDISPATCH);
             dynamic l_Window = null;
@@ -240,18 +240,18 @@ namespace Galvator.Launcher
                         // Get the Application interface from the EXCEL7 window under xlDesk.
                         AccessibleObjectFromWindow(WindowAPI.GetChildWindow(WindowAPI.GetChildWindow(new IntPtr(p_xlHwnd), "XLDESK"), "EXCEL7"), OBJID_NATIVEOM, ref l_IIDguid, ref l_Window);
                         if (l_Window != null)
-                            o = l_Window.Application;
+                            l_ExcelApp = l_Window.Application;
                     }
                     catch (Exception ex)
                     {
-                        o = null;
+                        l_ExcelApp = null;
                         MainModule.g_LauncherContext.DebugLog.WriteText("GetExcelApplicationObject Exception: " + ex.Message);
                     }
                 }
 
                 // Exits on success or after the timeout; the timeout is checked after an attempt,
                 // so one try can still happen right at the limit.
-                if (o != null || Environment.TickCount - l_StartTime >= p_TimeOutInMilliseconds)
+                if (l_ExcelApp != null || Environment.TickCount - l_StartTime >= p_TimeOutInMilliseconds)
                     break;
                 Application.DoEvents();
                 System.Threading.Thread.Sleep(500);
@@ -259,7 +259,7 @@ namespace Galvator.Launcher
             } while (true);
 
             // did we connect?
-            if (o == null)
+            if (l_ExcelApp == null)
             {
                 p_ErrMsg = MainModule.g_LauncherContext.ResourceString(LocalizedStringCategory.Launcher, PartialResourceKey.ApplicationCouldNotBeContacted.ToString(), "Microsoft Excel");
                 // but we should still exit here, because the process may open again if local admin policies allow it, and it's the fastest way back to doing a registration check ... 
@@ -271,25 +271,25 @@ namespace Galvator.Launcher
             else
             {
                 // Don't attach to an Excel instance that is not visible
-                if (!o.Visible)
+                if (!l_ExcelApp.Visible)
                 {
-                    o = null;
+                    l_ExcelApp = null;
                     p_ErrMsg = MainModule.g_LauncherContext.ResourceString(LocalizedStringCategory.Launcher, PartialResourceKey.CouldNotAttachToExcel.ToString());
                 }
                 else
                 {
                     try
                     {
-                        if (Utilities.ApplicationVersion(o) < Utilities.ExcelMajorVersion.Excel2007)
+                        if (Utilities.ApplicationVersion(l_ExcelApp) < Utilities.ExcelMajorVersion.Excel2007)
                         {
-                            o = null;
+                            l_ExcelApp = null;
                             p_ErrMsg = MainModule.g_LauncherContext.ResourceString(LocalizedStringCategory.Launcher, PartialResourceKey.RequiredExcelVersion.ToString(), "StatTools", "2007");
                         }
                         else if (p_64BitVersionAllowed == false)
                         {
-                            if (Utilities.ApplicationIs64Bit(o))
+                            if (Utilities.ApplicationIs64Bit(l_ExcelApp))
                             {
-                                o = null;
+                                l_ExcelApp = null;
                                 p_ErrMsg = MainModule.g_LauncherContext.ResourceString(LocalizedStringCategory.Launcher, PartialResourceKey.Requires32BitExcel.ToString(), p_ProgramName);
                             }
                         }
@@ -298,19 +298,19 @@ namespace Galvator.Launcher
                     { }
 
                     // If the window is minimized, restore it to normal
-                    if (o != null)
+                    if (l_ExcelApp != null)
                     {
                         // WindowState is compared through the interop enum's integer value because
-                        // o is dynamic.
-                        if (o.WindowState == (int)Excel.XlWindowState.xlMinimized)
+                        // l_ExcelApp is dynamic.
+                        if (l_ExcelApp.WindowState == (int)Excel.XlWindowState.xlMinimized)
                         {
-                            o.WindowState = (int)Excel.XlWindowState.xlNormal;
+                            l_ExcelApp.WindowState = (int)Excel.XlWindowState.xlNormal;
                         }
                     }
                 }
             }
             MainModule.g_FormController.ClearProgressText();
-            return o;
+            return l_ExcelApp;
         }
 
         public static bool LoadXLAIntoExcel(dynamic p_XlApp, string p_AddInName, ref string p_ErrMsg)

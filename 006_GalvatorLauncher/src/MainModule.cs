@@ -69,7 +69,7 @@ namespace Galvator.Launcher
             var errorMessage = string.Empty;
             dynamic oXL = null;
 
-            int excelPid = 0;
+            int foundExcelHwnd = 0;
             // After an upgrade the user is asked first; a No answer skips straight to cleanup
             // without starting anything.
             if (cmdline.Contains("/AFTERUPGRADE") && !g_LauncherContext.DisplayAppYesNoQuery(
@@ -89,7 +89,7 @@ namespace Galvator.Launcher
                 }
 
                 LaunchExcelAddIn.TryToKillUnresponsiveExcel();
-                if (LaunchExcelAddIn.ExcelWindowExists(WrappedAddinName(), out excelPid))
+                if (LaunchExcelAddIn.ExcelWindowExists(WrappedAddinName(), out foundExcelHwnd))
                 {
                     errorMessage = g_LauncherContext.ResourceString(LocalizedStringCategory.MessageBox, PartialResourceKey.ProgramIsAlreadyRunning.ToString(), PROGRAM_NAME);
                     goto FInishedLauncher;
@@ -97,7 +97,7 @@ namespace Galvator.Launcher
 
                 // A second search uses the add-in name with ".xlam" replaced by two spaces and a
                 // dash, so either window title form counts as the program already running.
-                if (LaunchExcelAddIn.ExcelWindowExists(WrappedAddinName().Replace(".xlam", "  -"), out excelPid))
+                if (LaunchExcelAddIn.ExcelWindowExists(WrappedAddinName().Replace(".xlam", "  -"), out foundExcelHwnd))
                 {
                     errorMessage = g_LauncherContext.ResourceString(LocalizedStringCategory.MessageBox, PartialResourceKey.ProgramIsAlreadyRunning.ToString(), PROGRAM_NAME);
                     goto FInishedLauncher;
@@ -106,17 +106,17 @@ namespace Galvator.Launcher
 
                 try
                 {
-                    var Pid = LaunchExcelAddIn.StartExcelIfNotRunning(ref errorMessage);
-                    if (Pid == 0) goto FInishedLauncher; // finished if there is an error
+                    var excelHwnd = LaunchExcelAddIn.StartExcelIfNotRunning(ref errorMessage);
+                    if (excelHwnd == 0) goto FInishedLauncher; // finished if there is an error
 
 
-                    g_FormController.ShowProgressWindow(Pid);
+                    g_FormController.ShowProgressWindow(excelHwnd);
                     // Lets the started process bring its window to the front over the launcher.
-                    WindowAPI.AllowSetForegroundWindow(windowsPID: WindowAPI.GetProcessID(new IntPtr(Pid)));
+                    WindowAPI.AllowSetForegroundWindow(windowsPID: WindowAPI.GetProcessID(new IntPtr(excelHwnd)));
 
                     // Waits up to 60000 ms for the application object; a null result means the
                     // message has already been set.
-                    oXL = LaunchExcelAddIn.GetExcelApplicationObject(Pid, 60000, PROGRAM_NAME, true, ref errorMessage);
+                    oXL = LaunchExcelAddIn.GetExcelApplicationObject(excelHwnd, 60000, PROGRAM_NAME, true, ref errorMessage);
                     if (oXL == null)
                         goto FInishedLauncher; // finished if there is an error
 
@@ -126,7 +126,7 @@ namespace Galvator.Launcher
                         // Version zero means the version could not be read and is let through;
                         // only a known version below 14 is refused, reported to the user as the
                         // 2010 requirement.
-                        if ((int)excelVersion < 14 && excelVersion != 0)
+                        if (excelVersion < Utilities.ExcelMajorVersion.Excel2010 && excelVersion != 0)
                         {
                             errorMessage = g_LauncherContext.ResourceString(LocalizedStringCategory.MessageBox,
                                 PartialResourceKey.RequiredExcelVersion.ToString(), PROGRAM_NAME, "2010");
@@ -155,8 +155,8 @@ namespace Galvator.Launcher
                         case 0:
                         case DTS_MAJOR_VERSION:
                             {
-                                if (Pid != 0)
-                                    WindowAPI.Enable(new IntPtr(Pid));
+                                if (excelHwnd != 0)
+                                    WindowAPI.Enable(new IntPtr(excelHwnd));
                                 if (!LaunchExcelAddIn.LoadXLAIntoExcel(oXL, WrappedAddinName(), ref errorMessage))
                                 {
                                     goto FInishedLauncher;
@@ -227,7 +227,7 @@ namespace Galvator.Launcher
             // The COM reference is dropped and the collections run twice, finalizers between them,
             // so the runtime wrappers release the spreadsheet program before exit.
             oXL = null;
-            g_FormController.KillLauncher(errorMessage, excelPid);
+            g_FormController.KillLauncher(errorMessage, foundExcelHwnd);
             Library.Free();
 
             GC.Collect();
