@@ -5,6 +5,7 @@ using Cydavio.Telemetry.Client.CSharp.Models;
 using Cydavio.Telemetry.Client.CSharp.Services;
 using Cydavio.Telemetry.DataContracts;
 using Cydavio.Telemetry.DataContracts.Events;
+using Cydavio.Telemetry.DataContracts.KnownValues;
 
 namespace Cydavio.Telemetry.Client.CSharp
 {
@@ -103,7 +104,7 @@ namespace Cydavio.Telemetry.Client.CSharp
           {
             SessionId = SessionId,
             OccurredAt = DateTimeOffset.Now,
-            Type = string.IsNullOrEmpty(type) ? "Generic" : type,
+            Type = string.IsNullOrEmpty(type) ? ErrorTypes.Generic : type,
             Code = code,
             Message = message,
             DiagnosticData = stackTrace

@@ -20,8 +20,8 @@ namespace Cydavio.Telemetry.Client.CSharp.Extensions
         var val = prop.GetValue(@this);
         // Null values are skipped, so their nested properties need no scrubbing.
         if (val == null) continue;
-        var requiredConsentAttribute = prop.GetCustomAttributes(false).OfType<ConsentRequiredAttribute>().FirstOrDefault()?.Consent;
-        if (requiredConsentAttribute != null && !consent.HasFlag(requiredConsentAttribute))
+        var requiredConsent = prop.GetCustomAttributes(false).OfType<ConsentRequiredAttribute>().FirstOrDefault()?.Consent;
+        if (requiredConsent != null && !consent.HasFlag(requiredConsent))
           prop.SetValue(@this, null);
         else if (prop.PropertyType.IsClass && prop.PropertyType.Namespace.StartsWith("Cydavio"))
           ApplyConsent(val, consent);

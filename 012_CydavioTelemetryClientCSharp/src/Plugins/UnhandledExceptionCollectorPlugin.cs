@@ -1,5 +1,6 @@
 using System;
 using Cydavio.Telemetry.DataContracts;
+using Cydavio.Telemetry.DataContracts.KnownValues;
 
 namespace Cydavio.Telemetry.Client.CSharp.Plugins
 {
@@ -21,7 +22,7 @@ namespace Cydavio.Telemetry.Client.CSharp.Plugins
       _handler = (sender, args) =>
       {
         // Non-Exception objects yield null code, message and stack trace.
-        session.Error("UnhandledException", (args.ExceptionObject as Exception)?.HResult.ToString(),
+        session.Error(ErrorTypes.UnhandledException, (args.ExceptionObject as Exception)?.HResult.ToString(),
           (args.ExceptionObject as Exception)?.Message, (args.ExceptionObject as Exception)?.StackTrace);
         // On a terminating exception the session is ended at once, since the process will not
         // reach a normal shutdown.
