@@ -17,7 +17,7 @@ namespace EvvoVik
         /// </summary>
         public static string RunDiagnostics()
         {
-            string p_ErrorMessage = "";
+            string lErrorMessage = "";
             try
             {
                 // A new log is created on every run. All tests write through this shared field, so
@@ -32,8 +32,8 @@ namespace EvvoVik
                     //We have to use a try/catch because these tests can cause the program to crash on some Windows installations
                     //But I want to continue on even if those fail, to get the maximum benefit of the tests
 
-                    string p_AppVersion = Utilities.GetFileVersion(System.Windows.Forms.Application.ExecutablePath);
-                    Program.g_Log.WriteToLogFile("Diagnostic Utility Version: " + p_AppVersion, false);
+                    string lAppVersion = Utilities.GetFileVersion(System.Windows.Forms.Application.ExecutablePath);
+                    Program.g_Log.WriteToLogFile("Diagnostic Utility Version: " + lAppVersion, false);
                     Program.g_Log.WriteToLogFile("Log File Path = " + Program.g_Log.LogFilePath, false);
 
                     SoftwareInfo.WriteWindowsOSInformationToLog();
@@ -47,7 +47,7 @@ namespace EvvoVik
 
                     WindowsTests.RunWindowsTests();
                     VB6Tests.RunVB6Tests();
-                    VCTests.RunVC2013Tests();
+                    VCTests.RunVC2015To2019Tests();
 
                     PDExcelInfo pdei = new PDExcelInfo();
                     pdei.WriteToLog(Program.g_Log);
@@ -83,14 +83,14 @@ namespace EvvoVik
             }
             catch (Exception ex)
             {
-                p_ErrorMessage = "Diagnostics Failed: " + ex.Message;
+                lErrorMessage = "Diagnostics Failed: " + ex.Message;
             }
             finally
             {
-                Program.g_Log?.CloseLogFile(p_ErrorMessage == "");
+                Program.g_Log?.CloseLogFile(lErrorMessage == "");
             }
                 
-            return p_ErrorMessage;
+            return lErrorMessage;
         }
 
         /// <summary>
@@ -120,9 +120,9 @@ namespace EvvoVik
 
             // Read from the 32-bit view. A missing value reads as 0, so it is logged as 0 with no
             // warning.
-            int p_Value = Utilities.ReadRegistryLong(Microsoft.Win32.RegistryHive.LocalMachine, @"System\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy", "Enabled", 0, Microsoft.Win32.RegistryView.Registry32);
-            Program.g_Log.WriteToLogFile(@"HKLM\System\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy Enabled Setting = " + p_Value.ToString(), false);
-            if (p_Value != 0)
+            int lValue = Utilities.ReadRegistryLong(Microsoft.Win32.RegistryHive.LocalMachine, @"System\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy", "Enabled", 0, Microsoft.Win32.RegistryView.Registry32);
+            Program.g_Log.WriteToLogFile(@"HKLM\System\CurrentControlSet\Control\Lsa\FipsAlgorithmPolicy Enabled Setting = " + lValue.ToString(), false);
+            if (lValue != 0)
                 Program.g_Log.WriteToLogFile("  - A non-zero value here was the source of a problem that has been addressed since DTS 5.7.1", false);
         }
 
@@ -132,34 +132,34 @@ namespace EvvoVik
         /// </summary>
         internal static void NET40FrameworkTests(bool p_64Bit)
         {
-            string p_Status = "";
-            string p_FrameworkDirectory = "";
-            string p_Filename = "";
+            string lStatus = "";
+            string lFrameworkDirectory = "";
+            string lFilename = "";
 
             Diagnostics.StartTestingBlock(".NET 4.0 Framework" + (p_64Bit ? " x64" : " x86"));
 
             try
             {
-                p_FrameworkDirectory = Utilities.WindowsDirectory + "\\Microsoft.NET\\Framework" + (p_64Bit ? "64" : "") + "\\v4.0.30319";
-                Program.g_Log.WriteToLogFile("Framework Directory = " + p_FrameworkDirectory, false);
-                if (!Directory.Exists(p_FrameworkDirectory))
+                lFrameworkDirectory = Utilities.WindowsDirectory + "\\Microsoft.NET\\Framework" + (p_64Bit ? "64" : "") + "\\v4.0.30319";
+                Program.g_Log.WriteToLogFile("Framework Directory = " + lFrameworkDirectory, false);
+                if (!Directory.Exists(lFrameworkDirectory))
                 {
-                    p_Status = "Directory does not exist.";
+                    lStatus = "Directory does not exist.";
                 }
                 else
                 {
-                    p_Filename = "mscorlib.dll";
-                    if (!File.Exists(p_FrameworkDirectory + "\\" + p_Filename))
+                    lFilename = "mscorlib.dll";
+                    if (!File.Exists(lFrameworkDirectory + "\\" + lFilename))
                     {
-                        p_Status = "File " + p_Filename + " not found.";
+                        lStatus = "File " + lFilename + " not found.";
                     }
                     else
                     {
-                        p_Filename = "RegAsm.exe";
-                        if (!File.Exists(p_FrameworkDirectory + "\\" + p_Filename))
-                            p_Status = "File " + p_Filename + " not found.";
+                        lFilename = "RegAsm.exe";
+                        if (!File.Exists(lFrameworkDirectory + "\\" + lFilename))
+                            lStatus = "File " + lFilename + " not found.";
                         else
-                            p_Status = "Passed";
+                            lStatus = "Passed";
                     }
                 }
             }
@@ -167,10 +167,10 @@ namespace EvvoVik
             {
                 // Appended to any status already set, so an exception before the first check logs
                 // only " (Exception: ...)".
-                p_Status = p_Status + " (Exception: " + ex.ToString() + ")";
+                lStatus = lStatus + " (Exception: " + ex.ToString() + ")";
             }
 
-            Program.g_Log.WriteToLogFile("Status: " + p_Status, false);
+            Program.g_Log.WriteToLogFile("Status: " + lStatus, false);
         }
 
         public static void WriteGalvatorDirectoryLocationsToLog()

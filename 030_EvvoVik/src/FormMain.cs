@@ -29,11 +29,11 @@ namespace EvvoVik
 
         protected void buttonRunTests_Click(Object sender, EventArgs e)
         {
-            string p_ErrorMessage = Diagnostics.RunDiagnostics();
-            if (p_ErrorMessage == "")
+            string lErrorMessage = Diagnostics.RunDiagnostics();
+            if (lErrorMessage == "")
                 labelStatus.Text = "Diagnostics Completed\r\nThe log file can be found at " + Program.g_Log.LogFilePath;
             else
-                labelStatus.Text = p_ErrorMessage;
+                labelStatus.Text = lErrorMessage;
         }
 
         protected void checkBoxLogging_CheckedChanged(Object sender, EventArgs e)

@@ -307,17 +307,17 @@ namespace EvvoVik
         }
 
         // For version string in registry only
-        public static void ParseVersionString(string p_Text, ref int a, ref int b, ref int c, ref int d)
+        public static void ParseVersionString(string p_Text, ref int p_Major, ref int p_Minor, ref int p_Build, ref int p_Revision)
         {
             // A null p_Text throws here before the out values are reset.
             p_Text = p_Text.Trim();
-            a = 0;
-            b = 0;
-            c = 0;
-            d = 0;
+            p_Major = 0;
+            p_Minor = 0;
+            p_Build = 0;
+            p_Revision = 0;
 
-            // A bare integer such as "1033" fills only a; b, c and d stay 0.
-            if (Int32.TryParse(p_Text, out a))
+            // A bare integer such as "1033" fills only p_Major; p_Minor, p_Build and p_Revision stay 0.
+            if (Int32.TryParse(p_Text, out p_Major))
             {
                 // VList has "1033" in it, not backwards compatible, keep going
                 return;
@@ -325,24 +325,24 @@ namespace EvvoVik
 
             try
             {
-                // Version.Parse needs 2 to 4 parts. For example, "16.0" gives a=16 and b=0, with c
-                // and d at -1 before clamping. An unparsable string leaves everything 0, or partly
+                // Version.Parse needs 2 to 4 parts. For example, "16.0" gives p_Major=16 and p_Minor=0, with p_Build
+                // and p_Revision at -1 before clamping. An unparsable string leaves everything 0, or partly
                 // set if the parse fails midway.
                 Version theVersion = Version.Parse(p_Text);
-                a = theVersion.Major;
-                b = theVersion.Minor;
-                c = theVersion.Build;
-                d = theVersion.Revision;
+                p_Major = theVersion.Major;
+                p_Minor = theVersion.Minor;
+                p_Build = theVersion.Build;
+                p_Revision = theVersion.Revision;
 
                 // .Net can return -1 if it's not set
-                if (a < 0)
-                    a = 0;
-                if (b < 0)
-                    b = 0;
-                if (c < 0)
-                    c = 0;
-                if (d < 0)
-                    d = 0;
+                if (p_Major < 0)
+                    p_Major = 0;
+                if (p_Minor < 0)
+                    p_Minor = 0;
+                if (p_Build < 0)
+                    p_Build = 0;
+                if (p_Revision < 0)
+                    p_Revision = 0;
             }
             catch { }
         }

@@ -6,7 +6,7 @@ namespace EvvoVik
     internal class VCTests
     {
         // Tests VC2015-2019 runtime to assist in startup-latency issues
-        public static void RunVC2013Tests()
+        public static void RunVC2015To2019Tests()
         {
             // Any exception while opening the block or running the check is swallowed, leaving no
             // result line.
@@ -23,7 +23,6 @@ namespace EvvoVik
         {
             // This test checks the existence of Visual C++ 2015-2019 Runtimes. Users without this runtime experience
             // high-latency (30 seconds) on loading some DLLs, making our product appear slow and/or defective.
-            // More info can be found under CSEVA#260638.
             // Since this has the potential to cause several Calls every month, it's better (faster) to run these tests
             // at installation and cache the results.
 

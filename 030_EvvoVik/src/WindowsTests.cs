@@ -61,7 +61,7 @@ namespace EvvoVik
         }
 
         // Tests whether WMS is responding, but more importantly, is the WMI Provider Host service running for our DLLs.
-        // If this test fails, WindowSR can't run: PDA change #168/#260754 (EventID 5090).
+        // If this test fails, WindowSR can't run (EventID 5090).
         public static void TestWindowsManagementInstrumentationService()
         {
             bool TestResult = false;
