@@ -156,18 +156,18 @@ namespace EvvoVik
 			// Any failure returns the directories found so far, never null.
 			List<string> lResult = new List<string>();
 			string lPath = "";					// General purpose path string
-			string lStr1 = "";
-			string lDrive = "";
+			string lFolder = "";
+			string lFileName = "";
 			string lCommonPath = "";
 			string lApplicationDataPath = "";
 
 			try
 			{
 				// Determine the three PATHs we're interested in.  
-				Utilities.SplitPathAndFile(p_ExcelPath, ref lStr1, ref lDrive);
-                // lStr1 holds the folder part of the Excel path; with an empty path this becomes
+				Utilities.SplitPathAndFile(p_ExcelPath, ref lFolder, ref lFileName);
+                // lFolder holds the folder part of the Excel path; with an empty path this becomes
                 // "\XLSTART", which the Exists check filters out.
-                lCommonPath = lStr1 + @"\XLSTART";					// Excel Install\XLSTART
+                lCommonPath = lFolder + @"\XLSTART";					// Excel Install\XLSTART
 
                 lPath = lCommonPath;
                 if (Directory.Exists(lPath))
@@ -184,10 +184,10 @@ namespace EvvoVik
 					lResult.Add(lPath);
 
 				// Alternative XLSTART path, if set
-				lStr1 = GetExcelAltStartupPath(p_VersionString);
-				if (lStr1 != "")
+				lFolder = GetExcelAltStartupPath(p_VersionString);
+				if (lFolder != "")
 				{
-					lPath = lStr1;
+					lPath = lFolder;
 					if (Directory.Exists(lPath))
 						lResult.Add(lPath);
 				}
