@@ -176,8 +176,7 @@ Public Class DownloadProgressDialogController
             m_DownloadProgressMode = DownloadProgressMode.InProgress
             UpdateDialog()
 
-            Dim myStringWebResource As New Uri(address)
-            m_WebClient.DownloadFileAsync(myStringWebResource, g_TempDownloadFullPath)
+            m_WebClient.DownloadFileAsync(New Uri(address), g_TempDownloadFullPath)
         Catch e As Exception
             m_WebClient.CancelAsync()
         End Try

@@ -144,8 +144,8 @@ Friend Class InstallDialogController
 
         Try
 
-            Dim ProcessStartInfo1 As New ProcessStartInfo, Process1 As New Process
-            With ProcessStartInfo1
+            Dim l_StartInfo As New ProcessStartInfo, l_UnusedProcess As New Process
+            With l_StartInfo
                 ' Shell execution is needed for the runas verb, which asks for administrator
                 ' rights. A declined prompt throws and returns 0.
                 .UseShellExecute = True
@@ -154,8 +154,8 @@ Friend Class InstallDialogController
                 .Arguments = EXEParameters
                 .Verb = "runas"
             End With
-            Process1.Dispose()
-            Using l_Process As Process = Process.Start(ProcessStartInfo1)
+            l_UnusedProcess.Dispose()
+            Using l_Process As Process = Process.Start(l_StartInfo)
                 Return l_Process.Id
             End Using
         Catch ex As Exception
