@@ -144,14 +144,14 @@ namespace Galvator.DT.TimeSeries
             if (P == null)
             {
                 // Stationary covariance of the state, in units of the innovation variance. It is
-                // finite only for |a1| < 1. For example, a1 = 0.5 gives factor 1.333 and stub
+                // finite only for |a1| < 1. For example, a1 = 0.5 gives factor 1.333 and crossCovariance
                 // 0.667.
                 double factor = 1 / (1 - m_A1 * m_A1);
-                double stub = m_A1 * factor;
+                double crossCovariance = m_A1 * factor;
                 P = new double[,]
                 {
-                    { factor, stub },
-                    { stub, factor }
+                    { factor, crossCovariance },
+                    { crossCovariance, factor }
                 };
             }
             double sum1, sum2;

@@ -147,20 +147,20 @@ namespace Galvator.DT.TimeSeries
                     // Internal parameters are Y(0)...Y(Period-1), but order need to be corrected, as 'startIndex' is seasonality of the first '_Y' value transformed by this transformation - same as in Native!
                     // 'start_index' is an offset, and in this object it points to seasonality of X(-1)
                     
-                    int temp = trNative.SeasonalityStartIndex - 1 + trNative.YValues.Length;
+                    int rotation = trNative.SeasonalityStartIndex - 1 + trNative.YValues.Length;
 
                     // C# '%' keeps the sign of the dividend, so a negative index is first lifted
-                    // by whole periods. For example, with temp -5 and period 4, it adds 4*(1+1)=8
+                    // by whole periods. For example, with rotation -5 and period 4, it adds 4*(1+1)=8
                     // to get 3.
-                    if (temp < 0)
+                    if (rotation < 0)
                     {
-                        temp += seasonalityPeriod * ((-temp / seasonalityPeriod) + 1);
+                        rotation += seasonalityPeriod * ((-rotation / seasonalityPeriod) + 1);
                     }
-                    temp = temp % seasonalityPeriod;
+                    rotation = rotation % seasonalityPeriod;
 
-                    // This rotates the adjustments left by 'temp'. For example, with [a,b,c,d] and
-                    // temp 1, the result is [b,c,d,a].
-                    var balancedInternalParameters = trNative.SeasonalityAdjustments.Skip(temp).Concat(trNative.SeasonalityAdjustments.Take(temp));
+                    // This rotates the adjustments left by 'rotation'. For example, with [a,b,c,d] and
+                    // rotation 1, the result is [b,c,d,a].
+                    var balancedInternalParameters = trNative.SeasonalityAdjustments.Skip(rotation).Concat(trNative.SeasonalityAdjustments.Take(rotation));
 
                     deseasonalize.InternalParameters = balancedInternalParameters.ToArray();
                     
