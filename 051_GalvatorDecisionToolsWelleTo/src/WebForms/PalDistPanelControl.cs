@@ -53,7 +53,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
             // Until a value is stored in ViewState, the getter falls back to all distributions.
             get
             {
-                object v = (object)this.ViewState["DistributionSupportedCategory"];
+                object v = this.ViewState["DistributionSupportedCategory"];
                 if (null != v)
                 {
                     return (PDPDistributionCategory)v;
@@ -90,7 +90,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
         {
             get
             {
-                object v = (object)this.ViewState["FunctionType"];
+                object v = this.ViewState["FunctionType"];
                 if (null != v)
                 {
                     return (String)v;
@@ -136,7 +136,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
             get
             {
                 // A missing entry reads as false.
-                object v = (object)this.ViewState["ShowSymbolsAsArgumentNames"];
+                object v = this.ViewState["ShowSymbolsAsArgumentNames"];
                 return (null != v && (bool)v);
             }
             set
@@ -163,7 +163,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
         {
             get
             {
-                object v = (object)this.ViewState["ShowFormulaBar"];
+                object v = this.ViewState["ShowFormulaBar"];
                 return (null != v && (bool)v);
             }
             set
@@ -191,7 +191,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
         {
             get
             {
-                object v = (object)this.ViewState["IsDate"];
+                object v = this.ViewState["IsDate"];
                 return (null != v && (bool)v);
             }
             set
@@ -564,7 +564,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                 short parameterIndex = -1;
                 // short.MinValue marks that no argument index has been resolved yet.
                 // PDFGetArgIndexWrapper overwrites it later.
-                short unusedInXlArguments = short.MinValue;
+                short altParameterArgIndex = short.MinValue;
 
                 // Get the distribution type from the distribution.
                 FitLibDistributionID distributionType;
@@ -649,10 +649,10 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                             parameterIndex++;
                             this.tblSettings.Rows[parameterIndex + 3].Visible = true;
                             FitLibArgumentDateUsage argumentUsage = (this.IsDate) ?
-                                RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.AlternateParameter, unusedInXlArguments) :
+                                RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.AlternateParameter, altParameterArgIndex) :
                                 FitLibArgumentDateUsage.Standard;
                             Utilities.SetNameFormatToLabel(this.FindControl("lblP" + parameterIndex) as Label, valueString,
-                                distributionType, unusedInXlArguments, this.ShowSymbolsAsArgumentNames, argumentUsage);
+                                distributionType, altParameterArgIndex, this.ShowSymbolsAsArgumentNames, argumentUsage);
                             
                             int intvalue =0;
                             // Only integers that are defined in
@@ -666,14 +666,14 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                                 valueString = valueString.Substring(valueString.IndexOf("_") + 1);
                                 valueString = valueString.Replace("most_", "m. ");
                                 // This resolves the argument index for the following ParamValue's
-                                // date check, by updating unusedInXlArguments through ref.
-                                RiskCustomRuntime.FitLib.PDFGetArgIndexWrapper(distributionType, valueString, ref unusedInXlArguments);
+                                // date check, by updating altParameterArgIndex through ref.
+                                RiskCustomRuntime.FitLib.PDFGetArgIndexWrapper(distributionType, valueString, ref altParameterArgIndex);
                             }
                             else
                             {
                                 // -2 stays in effect until the next ParamType resolves a new
                                 // index.
-                                unusedInXlArguments = -2;   // Special value that will show as "(None)"
+                                altParameterArgIndex = -2;   // Special value that will show as "(None)"
                             }
                         }
                         else if (property.Name.StartsWith("ParamValue")) // Value parameters
@@ -681,7 +681,7 @@ namespace Galvator.DecisionTools.WelleTo.WebForms
                             // The argument index resolved from the preceding ParamType decides
                             // whether this value is shown as a date.
                             var dateUsage = (this.IsDate) ?
-                                (int)RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.AlternateParameter, unusedInXlArguments) :
+                                (int)RiskCustomRuntime.Utilities.DetermineDateUsage(distributionType, parameterMode, RiskDistributionParameterType.AlternateParameter, altParameterArgIndex) :
                                 (int)FitLibArgumentDateUsage.Standard;
                             TextBox txtParameter = this.FindControl("txtP" + parameterIndex) as TextBox;
                             if (dateUsage == (int)FitLibArgumentDateUsage.Date)

@@ -304,7 +304,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                 // Carries the argument index found for a ParamType property over to the ParamValue
                 // property that follows it. This relies on reflection listing each ParamType
                 // before its ParamValue.
-                short argumentIndexArgIndexW = short.MinValue;
+                short altParameterArgIndex = short.MinValue;
 
                 FitLibDistributionID functionType;
                 // Alternate forms of a type differ only by "Alt" in the name. Stripping it maps
@@ -401,31 +401,31 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                             argumentIndex++;
 
                             var argumentDateFormat = distribution.IsDate ? 
-                                RiskCustomRuntime.Utilities.DetermineDateUsage(functionType, altParameterMode, RiskDistributionParameterType.AlternateParameter, argumentIndexArgIndexW) : 
+                                RiskCustomRuntime.Utilities.DetermineDateUsage(functionType, altParameterMode, RiskDistributionParameterType.AlternateParameter, altParameterArgIndex) : 
                                 FitLibArgumentDateUsage.Standard;
-                            Label label = Utilities.SetNameFormatToLabel(propValue, functionType, argumentIndexArgIndexW, this.ShowSymbolsAsArgumentNames, argumentDateFormat);
+                            Label label = Utilities.SetNameFormatToLabel(propValue, functionType, altParameterArgIndex, this.ShowSymbolsAsArgumentNames, argumentDateFormat);
                             label.Name = "lblP" + argumentIndex;
 
-                            int blankCheck = 0;
+                            int altParameterTypeValue = 0;
                             // A ParamType value that is a defined
                             // RiskDistributionAltParamParameterType code is turned into its name.
                             // The part up to the first underscore is dropped and "most_" is
                             // shortened to "m. ", and the result is used to look up the argument
                             // index. Any other value leaves the index at -2.
-                            if (int.TryParse(propValue, out blankCheck) &&
-                                Enum.IsDefined(typeof(RiskDistributionAltParamParameterType), blankCheck))
+                            if (int.TryParse(propValue, out altParameterTypeValue) &&
+                                Enum.IsDefined(typeof(RiskDistributionAltParamParameterType), altParameterTypeValue))
                             {
-                                propValue = ((RiskDistributionAltParamParameterType)blankCheck).ToString();
+                                propValue = ((RiskDistributionAltParamParameterType)altParameterTypeValue).ToString();
                                 propValue = propValue.Substring(propValue.IndexOf("_") + 1);
                                 propValue = propValue.Replace("most_", "m. ");
 
                                 //Get the argument index of the parameter in string form to make sure we get the right
                                 //range for the parameters
-                                FitLib.PDFGetArgIndexWrapper(functionType, propValue, ref argumentIndexArgIndexW);
+                                FitLib.PDFGetArgIndexWrapper(functionType, propValue, ref altParameterArgIndex);
                             }
                             else
                             {
-                                argumentIndexArgIndexW = -2;
+                                altParameterArgIndex = -2;
                             }
 
                             this.tlpSettings.Controls.Add(label, 0, argumentIndex + PalDistPanelControl.NumberOfFixedRows);
@@ -433,7 +433,7 @@ namespace Galvator.DecisionTools.WelleTo.WinForms
                         else if (p.Name.StartsWith("ParamValue"))
                         {
                             int argumentDateFormat = distribution.IsDate ? 
-                                (int)RiskCustomRuntime.Utilities.DetermineDateUsage(functionType, altParameterMode, RiskDistributionParameterType.AlternateParameter, argumentIndexArgIndexW) : 
+                                (int)RiskCustomRuntime.Utilities.DetermineDateUsage(functionType, altParameterMode, RiskDistributionParameterType.AlternateParameter, altParameterArgIndex) : 
                                 (int)FitLibArgumentDateUsage.Standard;
 
                             Control valueControl = null;
