@@ -207,9 +207,9 @@ internal unsafe partial class Module1
         // to zero runs bfk.
         if ((initialized != 0) && (Interlocked.Exchange(ref unloadEntered, 1) == 0))
         {
-            bool flag = (Interlocked.Decrement(ref atj) == 0);
+            bool lastUser = (Interlocked.Decrement(ref atj) == 0);
             UninitializeAppDomain();
-            if (flag)
+            if (lastUser)
             {
                 bfk();
             }
@@ -225,9 +225,9 @@ internal unsafe partial class Module1
         // original one.
         try
         {
-            bool flag = Interlocked.Decrement(ref atj) == 0;
+            bool lastUser = Interlocked.Decrement(ref atj) == 0;
             UninitializeAppDomain();
-            if (flag)
+            if (lastUser)
             {
                 bfk();
             }
@@ -260,13 +260,13 @@ internal unsafe partial class Module1
     [SecurityCritical]
     static internal unsafe void Initialize(d.LanguageSupport* support)
     {
-        bool flag = false;
+        bool counted = false;
         RuntimeHelpers.PrepareConstrainedRegions();
         try
         {
             SetErrorMessage((dg*)support, "The C++ module failed to load.\n");
-            // Incrementing inside an empty try's finally keeps the counter and the flag from being
-            // split by a thread abort. flag tells the handlers whether Cleanup must undo the
+            // Incrementing inside an empty try's finally keeps the counter and the counted flag from being
+            // split by a thread abort. counted tells the handlers whether Cleanup must undo the
             // increment.
             RuntimeHelpers.PrepareConstrainedRegions();
             try
@@ -275,13 +275,13 @@ internal unsafe partial class Module1
             finally
             {
                 Interlocked.Increment(ref atj);
-                flag = true;
+                counted = true;
             }
             bfh(support);
         }
         catch (System.Exception primaryException)
         {
-            if (flag)
+            if (counted)
             {
                 Cleanup(support, primaryException);
             }
@@ -289,7 +289,7 @@ internal unsafe partial class Module1
         }
         catch
         {
-            if (flag)
+            if (counted)
             {
                 Cleanup(support, null);
             }

@@ -350,13 +350,13 @@ internal unsafe partial class Module1
         return _R;
     }
     /// <summary>
-    /// Bit 0 of A_0 decides whether the storage is freed after aup. With the bit clear only aup
+    /// Bit 0 of deleteFlags decides whether the storage is freed after aup. With the bit clear only aup
     /// runs and the caller keeps the storage. The pointer is returned in either case.
     /// </summary>
-    internal static void* DestroyArma(ARMA* arma, uint A_0)
+    internal static void* DestroyArma(ARMA* arma, uint deleteFlags)
     {
         aup(arma);
-        if ((A_0 & 1) != 0)
+        if ((deleteFlags & 1) != 0)
         {
             delete(arma);
         }
@@ -475,12 +475,12 @@ internal unsafe partial class Module1
             *ptr = (sbyte)(toupper((int)*ptr));
     }
     /// <summary>
-    /// Bit 0 of A_0 also frees the object after bea. The pointer is returned either way.
+    /// Bit 0 of deleteFlags also frees the object after bea. The pointer is returned either way.
     /// </summary>
-    internal static void* DestroyTrainingSet(TrainingSet* tset, uint A_0)
+    internal static void* DestroyTrainingSet(TrainingSet* tset, uint deleteFlags)
     {
         bea(tset);
-        if ((A_0 & 1) != 0)
+        if ((deleteFlags & 1) != 0)
         {
             delete(tset);
         }
@@ -1827,12 +1827,12 @@ internal unsafe partial class Module1
         return -1.0;
     }
     /// <summary>
-    /// Bit 0 of A_0 also frees the object after azd. The pointer is returned either way.
+    /// Bit 0 of deleteFlags also frees the object after azd. The pointer is returned either way.
     /// </summary>
-    internal static void* DestroyOrthog(Orthog* orthog, uint A_0)
+    internal static void* DestroyOrthog(Orthog* orthog, uint deleteFlags)
     {
         azd(orthog);
-        if ((A_0 & 1) != 0)
+        if ((deleteFlags & 1) != 0)
         {
             delete(orthog);
         }
@@ -1843,12 +1843,12 @@ internal unsafe partial class Module1
         return azy(net, tptr, 0);
     }
     /// <summary>
-    /// Bit 0 of A_0 also frees the object after bdh.
+    /// Bit 0 of deleteFlags also frees the object after bdh.
     /// </summary>
-    internal static void* DestroyStrings(Strings* strings, uint A_0)
+    internal static void* DestroyStrings(Strings* strings, uint deleteFlags)
     {
         bdh(strings);
-        if ((A_0 & 1) != 0)
+        if ((deleteFlags & 1) != 0)
         {
             delete(strings);
         }
