@@ -105,14 +105,14 @@ namespace Galvator.DecisionTools.NeuralNets
             if (_data == null ^ theVariable._data == null) return false; // one null while one isn't
             if (_data != null && theVariable._data != null)
             {
-                Array array1 = _data;
-                Array array2 = theVariable._data;
+                Array thisData = _data;
+                Array otherData = theVariable._data;
                 // Both arrays must have the same bounds; elements are then compared with Equals,
                 // after boxing, and a null element throws.
-                if (array1.GetLowerBound(0) != array2.GetLowerBound(0)) return false;
-                if (array1.GetUpperBound(0) != array2.GetUpperBound(0)) return false;
-                for (int i = array1.GetLowerBound(0); i <= array1.GetUpperBound(0); i++)
-                    if (!array1.GetValue(i).Equals(array2.GetValue(i))) return false;                
+                if (thisData.GetLowerBound(0) != otherData.GetLowerBound(0)) return false;
+                if (thisData.GetUpperBound(0) != otherData.GetUpperBound(0)) return false;
+                for (int i = thisData.GetLowerBound(0); i <= thisData.GetUpperBound(0); i++)
+                    if (!thisData.GetValue(i).Equals(otherData.GetValue(i))) return false;                
             }
 
             return true;
