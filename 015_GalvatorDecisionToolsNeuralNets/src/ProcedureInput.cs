@@ -493,9 +493,9 @@ namespace Galvator.DecisionTools.NeuralNets {
 			nEngine.GetType().GetMethod("SignalOut").Invoke(nEngine, param);
 			
 			double [] outVals = new double[RealVariableLength];
-			int nncsi = 0;
+			int processedCaseIndex = 0;
 
-			// Engine results cover only the processed cases, in order, so nncsi advances only on
+			// Engine results cover only the processed cases, in order, so processedCaseIndex advances only on
 			// those. Skipped cases get the missing-data value, keeping the output aligned with the
 			// input rows.
 			for(int vi = 0; vi < RealVariableLength; vi++) {
@@ -504,11 +504,11 @@ namespace Galvator.DecisionTools.NeuralNets {
 						// The engine result is undone from standardization with the training mean
 						// and standard deviation. For example, a value of 0.5 with mean 10 and
 						// standard deviation 4 becomes 12.
-						outVals[vi] = res[nncsi]*nv.StandardizationStdDeviation + nv.StandardizationMean;
+						outVals[vi] = res[processedCaseIndex]*nv.StandardizationStdDeviation + nv.StandardizationMean;
 					} else {
-						outVals[vi] = res[nncsi];
+						outVals[vi] = res[processedCaseIndex];
 					}
-					nncsi++;
+					processedCaseIndex++;
 				} else {
 					outVals[vi] = NumericVariable.MissingDataValue;
 				}

@@ -282,13 +282,13 @@ namespace Galvator.DecisionTools.NeuralNets
         
         public static string DependentVariableCategoriesToCommaDelimitedString(VariableCategories categories)
         {
-            string ccs = "";
+            string categoryList = "";
             for (int i = 0; i < categories.Count - 1; i++)
             {
-                ccs += DependentVariableCategoryIndexToString(i) + ",";
+                categoryList += DependentVariableCategoryIndexToString(i) + ",";
             }
-            ccs += DependentVariableCategoryIndexToString(categories.Count - 1);
-            return ccs;
+            categoryList += DependentVariableCategoryIndexToString(categories.Count - 1);
+            return categoryList;
         } // Utilities.DependentVariableCategoriesToCommaDelimitedString
 
         
@@ -337,10 +337,10 @@ namespace Galvator.DecisionTools.NeuralNets
                 finallyCount = 2;
                 if (!(net == null))
                 {
-                    string fileName2;
-                    fileName2 = Environment.GetEnvironmentVariable("TEMP") + "\\" + "NTLS_" + Guid.NewGuid().ToString();
-                    fi2 = new FileInfo(fileName2);
-                    net._nEngine.GetType().GetMethod("ExecuteCommand").Invoke(net._nEngine, new Object[] { "SAVE NETWORK = " + Utilities.NameForNeuralEngine + " TO " + fileName2 });
+                    string engineFileName;
+                    engineFileName = Environment.GetEnvironmentVariable("TEMP") + "\\" + "NTLS_" + Guid.NewGuid().ToString();
+                    fi2 = new FileInfo(engineFileName);
+                    net._nEngine.GetType().GetMethod("ExecuteCommand").Invoke(net._nEngine, new Object[] { "SAVE NETWORK = " + Utilities.NameForNeuralEngine + " TO " + engineFileName });
                 }
                 finallyCount = 3;
                 if (!(net == null))
@@ -367,10 +367,10 @@ namespace Galvator.DecisionTools.NeuralNets
                 formatter.Serialize(fs1, info);
                 if (!(net == null))
                 {
-                    byte[] tempBytes;
-                    tempBytes = new byte[fs2.Length];
-                    fs2.Read(tempBytes, 0, (int)(fs2.Length));
-                    fs1.Write(tempBytes, 0, (int)(fs2.Length));
+                    byte[] engineBytes;
+                    engineBytes = new byte[fs2.Length];
+                    fs2.Read(engineBytes, 0, (int)(fs2.Length));
+                    fs1.Write(engineBytes, 0, (int)(fs2.Length));
                 }
                 return;
             }
@@ -429,10 +429,10 @@ namespace Galvator.DecisionTools.NeuralNets
                 MStructure mEngine = null;
                 if ((!(net == null)) && info.NetType != NetType.NumericPredictorLinearRegression)
                 {
-                    string fileName2;
-                    fileName2 = Environment.GetEnvironmentVariable("TEMP") + "\\" + "NTLS_" + Guid.NewGuid().ToString();
-                    fi = new FileInfo(fileName2);
-                    net._nEngine.GetType().GetMethod("ExecuteCommand").Invoke(net._nEngine, new Object[] { "SAVE NETWORK = " + Utilities.NameForNeuralEngine + " TO " + fileName2 });
+                    string engineFileName;
+                    engineFileName = Environment.GetEnvironmentVariable("TEMP") + "\\" + "NTLS_" + Guid.NewGuid().ToString();
+                    fi = new FileInfo(engineFileName);
+                    net._nEngine.GetType().GetMethod("ExecuteCommand").Invoke(net._nEngine, new Object[] { "SAVE NETWORK = " + Utilities.NameForNeuralEngine + " TO " + engineFileName });
                     finallyCount = 1;
                     fs = fi.Open(FileMode.Open, FileAccess.Read, FileShare.Read);
                     finallyCount = 2;
