@@ -559,18 +559,18 @@ namespace Galvator.DecisionTools.NeuralNets
                 {
                     throw new IOException("Failed attempt to load neural net/ neural net information from file that is too short to be a neural net file");
                 }
-                int tempInt;
-                tempInt = br.ReadInt32();
+                int fileIdentifier;
+                fileIdentifier = br.ReadInt32();
                 if (loadNN)
                 {
-                    if (tempInt != NEURAL_NET_FILE_IDENTIFIER)
+                    if (fileIdentifier != NEURAL_NET_FILE_IDENTIFIER)
                     {
                         throw new IOException("Failed attempt to load neural net from file that does not contain one");
                     }
                 }
                 else
                 {
-                    if (!(tempInt == NEURAL_NET_FILE_IDENTIFIER || tempInt == NEURAL_NET_INFO_FILE_IDENTIFIER)) throw new IOException("Failed attempt to load neural net information from file that does not contain it");
+                    if (!(fileIdentifier == NEURAL_NET_FILE_IDENTIFIER || fileIdentifier == NEURAL_NET_INFO_FILE_IDENTIFIER)) throw new IOException("Failed attempt to load neural net information from file that does not contain it");
                 }
                 finallyCount = 3;
                 BinaryFormatter formatter;
@@ -656,18 +656,18 @@ namespace Galvator.DecisionTools.NeuralNets
                 {
                     return CheckFileMessage.FileInWrongFormat;
                 }
-                int tempInt;
-                tempInt = br.ReadInt32();
+                int fileIdentifier;
+                fileIdentifier = br.ReadInt32();
                 if (lookingForNeuralNetFile)
                 {
-                    if (tempInt != Utilities.NEURAL_NET_FILE_IDENTIFIER)
+                    if (fileIdentifier != Utilities.NEURAL_NET_FILE_IDENTIFIER)
                     {
                         return CheckFileMessage.FileInWrongFormat;
                     }
                 }
                 else
                 {
-                    if (!(tempInt == Utilities.NEURAL_NET_FILE_IDENTIFIER || tempInt == Utilities.NEURAL_NET_INFO_FILE_IDENTIFIER))
+                    if (!(fileIdentifier == Utilities.NEURAL_NET_FILE_IDENTIFIER || fileIdentifier == Utilities.NEURAL_NET_INFO_FILE_IDENTIFIER))
                     {
                         return CheckFileMessage.FileInWrongFormat;
                     }
@@ -741,14 +741,14 @@ namespace Galvator.DecisionTools.NeuralNets
                     errorMessage = "File is to short to be a valid neural net file.";
                     return CheckFileMessage.FileInWrongFormat;
                 }
-                int tempInt;
-                tempInt = br.ReadInt32();
-                if (tempInt == Utilities.NEURAL_NET_FILE_IDENTIFIER || tempInt == Utilities.NEURAL_NET_INFO_FILE_IDENTIFIER)
+                int fileIdentifier;
+                fileIdentifier = br.ReadInt32();
+                if (fileIdentifier == Utilities.NEURAL_NET_FILE_IDENTIFIER || fileIdentifier == Utilities.NEURAL_NET_INFO_FILE_IDENTIFIER)
                 {
                     errorMessage = "File is saved on original format used by NeuralTools 1.0.0.  It cannot be read by NeuralToold Developer's Kit.";
                     return CheckFileMessage.OriginalFormat;
                 }
-                if (tempInt != 225522)
+                if (fileIdentifier != MStructures.MFORMAT_CODE)
                 {
                     errorMessage = "File does not appear to be in the format used by NeuralTools.";
                     return CheckFileMessage.FileInWrongFormat;

@@ -65,7 +65,7 @@ namespace Galvator.DecisionTools.NeuralNets.ComInterop
 
 			double []NumericData = null;
 			string []CategoryData = null;
-			string TempString = null;
+			string probabilityCategory = null;
 
 			for (int i = 0; i < Length; i++)
 			{
@@ -127,15 +127,15 @@ namespace Galvator.DecisionTools.NeuralNets.ComInterop
 			{
 				if (p_TheCategory.Length == 0)
 				{
-					TempString = p_PredictionString;
+					probabilityCategory = p_PredictionString;
 				}
 				else
 				{
-					TempString = p_TheCategory;
+					probabilityCategory = p_TheCategory;
 				}
 				// The lookup is by category name, so the name must be one of the dependent
 				// variable's categories.
-				p_Probability = PredOut.ProbabilitiesOfCategories[TempString].Data[0];
+				p_Probability = PredOut.ProbabilitiesOfCategories[probabilityCategory].Data[0];
 			}
 		}
 
