@@ -590,8 +590,8 @@ if (Utilities.NameExists(info, "_tagPrediction")) {this._tagPrediction = info.Ge
 			// gives the 1-based position and the 0-based index.
 			for (int i = this.RealIndexStart; i <= this.RealIndexStop; i++)
 			{
-				string tmpString = (string) this._data.GetValue(i);
-				if (tmpString == null)
+				string tagValue = (string) this._data.GetValue(i);
+				if (tagValue == null)
 				{
 					errorReport = "The data array in tag variable " + this._name + " contains no value at position " + (i + 1).ToString() + " (array index " + i.ToString() + ")";
 					return false;

@@ -1473,13 +1473,13 @@ namespace Galvator.DecisionTools.NeuralNets
                          NumericVariables numericEquivalentOfDependentVariable = new NumericVariables();
                          // Every category signal is assumed to have the length of category 0's
                          // signal, which is one value per processed case.
-                         int tempVectorLength = this._nEngine.SignalSize(Utilities.DependentVariableCategoryIndexToString(0));
-                         double[] tempVector = null;
+                         int categorySignalLength = this._nEngine.SignalSize(Utilities.DependentVariableCategoryIndexToString(0));
+                         double[] categorySignal = null;
                          for (int i = 0; i < categories.ValidCategories.Count; i++)
                          {
-                             tempVector = new double[tempVectorLength];
-                             this._nEngine.SignalOut(Utilities.DependentVariableCategoryIndexToString(i), ref tempVector, 0);
-                             numericEquivalentOfDependentVariable.Add(categories.ValidCategories[i].Name).Data = tempVector;
+                             categorySignal = new double[categorySignalLength];
+                             this._nEngine.SignalOut(Utilities.DependentVariableCategoryIndexToString(i), ref categorySignal, 0);
+                             numericEquivalentOfDependentVariable.Add(categories.ValidCategories[i].Name).Data = categorySignal;
                          }
 
 
