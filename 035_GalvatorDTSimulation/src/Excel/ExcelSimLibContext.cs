@@ -106,13 +106,13 @@ namespace Galvator.DT.Simulation.Excel
 			Tuple<string, SwapAttemptResult, string>[] results = new Tuple<string, SwapAttemptResult, string>[numResults];
 			for (int ndx = 0; ndx < numResults; ++ndx)
 			{
-				string string1 = Serializer.deserialize_string(serializedResults, ref offset);
+				string workbookName = Serializer.deserialize_string(serializedResults, ref offset);
 				SwapAttemptResult swapAttemptResult = (SwapAttemptResult)Serializer.deserialize_short(serializedResults, ref offset);
-				bool string2_flag = Serializer.deserialize_bool(serializedResults, ref offset);
+				bool hasErrorMessage = Serializer.deserialize_bool(serializedResults, ref offset);
 				// When the flag is false, nothing for the second string is in the buffer, so no
 				// read is made and the entry gets null.
-				string string2 = string2_flag == true ? Serializer.deserialize_string(serializedResults, ref offset) : null;
-				results[ndx] = new Tuple<string, SwapAttemptResult, string>(string1, swapAttemptResult, string2);
+				string errorMessage = hasErrorMessage == true ? Serializer.deserialize_string(serializedResults, ref offset) : null;
+				results[ndx] = new Tuple<string, SwapAttemptResult, string>(workbookName, swapAttemptResult, errorMessage);
 			}
 			return results;
 		}
@@ -143,11 +143,11 @@ namespace Galvator.DT.Simulation.Excel
 			Tuple<string, SwapAttemptResult, string>[] results = new Tuple<string, SwapAttemptResult, string>[numResults];
 			for (int ndx = 0; ndx < numResults; ++ndx)
 			{
-				string string1 = Serializer.deserialize_string(serializedResults, ref offset);
+				string workbookName = Serializer.deserialize_string(serializedResults, ref offset);
 				SwapAttemptResult swapAttemptResult = (SwapAttemptResult)Serializer.deserialize_short(serializedResults, ref offset);
-				bool string2_flag = Serializer.deserialize_bool(serializedResults, ref offset);
-				string string2 = string2_flag == true ? Serializer.deserialize_string(serializedResults, ref offset) : null;
-				results[ndx] = new Tuple<string, SwapAttemptResult, string>(string1, swapAttemptResult, string2);
+				bool hasErrorMessage = Serializer.deserialize_bool(serializedResults, ref offset);
+				string errorMessage = hasErrorMessage == true ? Serializer.deserialize_string(serializedResults, ref offset) : null;
+				results[ndx] = new Tuple<string, SwapAttemptResult, string>(workbookName, swapAttemptResult, errorMessage);
 			}
 			return results;
 		}
