@@ -8,7 +8,7 @@ namespace Galvator.DT.Simulation {
         /// </summary>
         public void WriteFileIntoStorage(object Workbook, string FullyQualifiedFileName, string DataName, bool DeleteAfterCopying) {
             // Copy data into DataName
-            DTOOLS_Funcs.ExcelInternalDataStorageNet((object)Workbook, FullyQualifiedFileName, DataName,
+            DTOOLS_Funcs.ExcelInternalDataStorageNet(Workbook, FullyQualifiedFileName, DataName,
                                                      (short)ExcelInternalStorageOperation.Write);
 
             if (DeleteAfterCopying) {
@@ -23,7 +23,7 @@ namespace Galvator.DT.Simulation {
         /// </summary>
         public void CreateFileFromStorage(object Workbook, string FullyQualifiedFileName, string DataName, bool DeleteAfterReading) {
             // Copy data into FullyQualifiedFileName
-            DTOOLS_Funcs.ExcelInternalDataStorageNet((object)Workbook, FullyQualifiedFileName, DataName,
+            DTOOLS_Funcs.ExcelInternalDataStorageNet(Workbook, FullyQualifiedFileName, DataName,
                                                      (short)ExcelInternalStorageOperation.Read);
 
             if (DeleteAfterReading) {
@@ -35,7 +35,7 @@ namespace Galvator.DT.Simulation {
         /// Delete needs no file name, so null is passed for the path.
         /// </summary>
         public void DeleteStorage(object Workbook, string DataName) {
-            DTOOLS_Funcs.ExcelInternalDataStorageNet((object)Workbook, null, DataName,
+            DTOOLS_Funcs.ExcelInternalDataStorageNet(Workbook, null, DataName,
                                                      (short)ExcelInternalStorageOperation.Delete);
         }
 

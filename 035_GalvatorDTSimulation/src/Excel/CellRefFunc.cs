@@ -45,7 +45,7 @@ namespace Galvator.DT.Simulation.Excel
         /// Resolved on each access through the model's workbook, sheet and cell indexers, so the
         /// position indices must stay valid for the model's lifetime.
         /// </summary>
-        public Cell Cell { get { return OwnerModelData.Workbooks[WorkbookIndex].Worksheets[(int)WorksheetIndex].Cells[(int)CellIndex]; } }
+        public Cell Cell { get { return OwnerModelData.Workbooks[WorkbookIndex].Worksheets[WorksheetIndex].Cells[CellIndex]; } }
         public string FormulaLocal { get { return Cell.FormulaLocal.Substring(LocationInFormula.Start, LocationInFormula.Length); } }
         public string Units { get { return null; } }
         public ParsedExcelFormula.Token.TokenTypes TokenType { get { return tokenType; } }
@@ -126,20 +126,18 @@ namespace Galvator.DT.Simulation.Excel
         public CellRefFuncWithRunResults(RunResults ownerRunResults, int workbookIndex, int sheetIndex, int cellIndex, int cellRefFuncIndexInCell) : base (ownerRunResults, workbookIndex, sheetIndex, cellIndex, cellRefFuncIndexInCell)
         {
             OwnerRunResults = ownerRunResults;
-            rsklibw.SingleSimResults[] temp = OwnerRunResults.Sims;
             // The indexer is keyed by this function's model-wide Index, which the base constructor
             // sets before this line runs.
-            sims = new ResultsIndexer<CellRefFuncSimResults>(temp, Index, (singleSimResults, index) => new CellRefFuncSimResults((SingleSimResults)singleSimResults, index));
+            sims = new ResultsIndexer<CellRefFuncSimResults>(OwnerRunResults.Sims, Index, (singleSimResults, index) => new CellRefFuncSimResults((SingleSimResults)singleSimResults, index));
         }
 
         // Overall index
         public CellRefFuncWithRunResults(RunResults ownerRunResults, int cellRefFuncIndex) : base(ownerRunResults, cellRefFuncIndex)
         {
             OwnerRunResults = ownerRunResults;
-            rsklibw.SingleSimResults[] temp = OwnerRunResults.Sims;
             // Same wiring as the position-based constructor; Index is already filled in by the
             // model-order base constructor.
-            sims = new ResultsIndexer<CellRefFuncSimResults>(temp, Index, (singleSimResults, index) => new CellRefFuncSimResults((SingleSimResults)singleSimResults, index));
+            sims = new ResultsIndexer<CellRefFuncSimResults>(OwnerRunResults.Sims, Index, (singleSimResults, index) => new CellRefFuncSimResults((SingleSimResults)singleSimResults, index));
         }
     }
 }

@@ -51,7 +51,7 @@ namespace Galvator.DT.Simulation.Excel
             /// Names are lower-cased before lookup, so the lookup table must be keyed by lower-case
             /// names.
             /// </summary>
-            public CellRefFuncSimResults this[string name] { get { return this[(int)IndexFromName[name.ToLower()]]; } }
+            public CellRefFuncSimResults this[string name] { get { return this[IndexFromName[name.ToLower()]]; } }
             /// <summary>
             /// An out-of-range index is sent into an empty array of the right length, so it throws
             /// the standard IndexOutOfRangeException.
@@ -93,7 +93,7 @@ namespace Galvator.DT.Simulation.Excel
                 OwnerSimResults = ownerSimResults;
                 IndexFromName = indexFromName;
             }
-            public StatisticFuncSimResults this[string name] { get { return this[(int)IndexFromName[name.ToLower()]]; } }
+            public StatisticFuncSimResults this[string name] { get { return this[IndexFromName[name.ToLower()]]; } }
             /// <summary>
             /// Here the index is type-specific, bounded by the statistic count and not the total
             /// number of functions.
@@ -135,7 +135,7 @@ namespace Galvator.DT.Simulation.Excel
                 OwnerSimResults = ownerSimResults;
                 IndexFromName = indexFromName;
             }
-            public SixSigmaFuncSimResults this[string name] { get { return this[(int)IndexFromName[name.ToLower()]]; } }
+            public SixSigmaFuncSimResults this[string name] { get { return this[IndexFromName[name.ToLower()]]; } }
             /// <summary>
             /// Bounded by the six-sigma count; out-of-range indices throw through the empty-array
             /// access.

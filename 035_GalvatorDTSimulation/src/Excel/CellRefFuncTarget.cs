@@ -42,12 +42,10 @@ namespace Galvator.DT.Simulation.Excel
         public CellRefFuncTargetWithRunResults(RunResults ownerRunResults, int cellRefFuncTargetIndex) : base(ownerRunResults, cellRefFuncTargetIndex)
         {
             OwnerRunResults = ownerRunResults;
-            var temp = OwnerRunResults.Sims;
-            sims = new ResultsIndexer<CellRefFuncTargetSimResults>(temp, Index, (singleSimResults, index) => new CellRefFuncTargetSimResults((SingleSimResults)singleSimResults, index));
-            temp = OwnerRunResults.Sims;
+            sims = new ResultsIndexer<CellRefFuncTargetSimResults>(OwnerRunResults.Sims, Index, (singleSimResults, index) => new CellRefFuncTargetSimResults((SingleSimResults)singleSimResults, index));
             // The same results are also exposed through the base SampleSimResults type for the
             // generic input and output interface.
-            inputOrOutputSims = new ResultsIndexer<SampleSimResults>(temp, Index, (singleSimResults, index) => new CellRefFuncTargetSimResults((SingleSimResults)singleSimResults, index));
+            inputOrOutputSims = new ResultsIndexer<SampleSimResults>(OwnerRunResults.Sims, Index, (singleSimResults, index) => new CellRefFuncTargetSimResults((SingleSimResults)singleSimResults, index));
         }
     }
 }

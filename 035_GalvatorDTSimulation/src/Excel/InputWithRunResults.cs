@@ -41,7 +41,7 @@ namespace Galvator.DT.Simulation.Excel
 		/////////////////////////////// Constructor: //////////////////////////////
 
 		public InputWithRunResults(RunResults ownerRunResults, int workbookIndex, int sheetIndex, int cellIndex,
-			int inputIndex) : base((ExcelModelData)ownerRunResults, workbookIndex, sheetIndex, cellIndex, inputIndex)
+			int inputIndex) : base(ownerRunResults, workbookIndex, sheetIndex, cellIndex, inputIndex)
 		{
 			// Sims is read from the owner's run results at construction, so the indexers cover the
 			// simulations that existed at that time.
@@ -56,7 +56,7 @@ namespace Galvator.DT.Simulation.Excel
 		} ////////// constructor-1 //////////
 
 		/////////////////////////////////////////////////////////////////////////////////////////////
-		public InputWithRunResults(RunResults ownerRunResults, int inputIndex) : base((ExcelModelData)ownerRunResults, inputIndex)
+		public InputWithRunResults(RunResults ownerRunResults, int inputIndex) : base(ownerRunResults, inputIndex)
 		{
 			this.OwnerRunResults = ownerRunResults;
 			Galvator.DT.Simulation.SingleSimResults[] simResults = OwnerRunResults.Sims;

@@ -39,7 +39,7 @@ namespace Galvator.DT.Simulation.Excel
 		/////////////////////////////// Constructor: //////////////////////////////
 
 		public OutputWithRunResults(RunResults ownerRunResults, int workbookIndex, int sheetIndex, int cellIndex,
-			int outputIndex) : base((ExcelModelData)ownerRunResults, workbookIndex, sheetIndex, cellIndex, outputIndex)
+			int outputIndex) : base(ownerRunResults, workbookIndex, sheetIndex, cellIndex, outputIndex)
 		{
 			// The owner's Sims array is captured at construction. Simulations added later are not
 			// seen by these indexers.
@@ -54,7 +54,7 @@ namespace Galvator.DT.Simulation.Excel
 		} ////////// constructor-1 //////////
 
 		/////////////////////////////////////////////////////////////////////////////////////////////
-		public OutputWithRunResults(RunResults ownerRunResults, int outputIndex) : base((ExcelModelData)ownerRunResults, outputIndex)
+		public OutputWithRunResults(RunResults ownerRunResults, int outputIndex) : base(ownerRunResults, outputIndex)
 		{
 			this.OwnerRunResults = ownerRunResults;
 			Galvator.DT.Simulation.SingleSimResults[] simResults = OwnerRunResults.Sims;
