@@ -43,18 +43,18 @@ namespace Galvator.DT.ParseExcelFormula
             Tokens = UnpackTokenArray(Native.RSKLIB_Funcs.RSK8_GetParsedExcelFormulaTokenPositionsArrayNet(safeHandle, -1, true)); //all tokens, including reference subtokens
 
             //find categorical indicators
-            Token.TokenTypes tokens = 0;
+            Token.TokenTypes typesPresent = 0;
             // The union of all token type bits feeds the Has flags below, so each flag is true
             // when at least one token carries that bit.
-            foreach (Token t in Tokens) { tokens |= t.Types; }
-            HasFunction = (tokens & Token.TokenTypes.Function) != 0;
+            foreach (Token t in Tokens) { typesPresent |= t.Types; }
+            HasFunction = (typesPresent & Token.TokenTypes.Function) != 0;
             // RiskFunction is a composite mask, so this is true if any risk function kind is
             // present.
-            HasRiskFunction = (tokens & Token.TokenTypes.RiskFunction) != 0;
-            HasDistributionFunction = (tokens & Token.TokenTypes.RiskDistributionFunction) != 0;
-            HasTimeSeriesFunction = (tokens & Token.TokenTypes.RiskTimeSeriesFunction) != 0;
-            HasMakeInputFunction = (tokens & Token.TokenTypes.RiskMakeInputFunction) != 0;
-            HasRiskOutputFunction = (tokens & Token.TokenTypes.RiskOutputFunction) != 0;
+            HasRiskFunction = (typesPresent & Token.TokenTypes.RiskFunction) != 0;
+            HasDistributionFunction = (typesPresent & Token.TokenTypes.RiskDistributionFunction) != 0;
+            HasTimeSeriesFunction = (typesPresent & Token.TokenTypes.RiskTimeSeriesFunction) != 0;
+            HasMakeInputFunction = (typesPresent & Token.TokenTypes.RiskMakeInputFunction) != 0;
+            HasRiskOutputFunction = (typesPresent & Token.TokenTypes.RiskOutputFunction) != 0;
         }
 
         /// <summary>
@@ -396,11 +396,11 @@ namespace Galvator.DT.ParseExcelFormula
                     {
                         // The extracted text spans the whole call including its parentheses, so
                         // the name is everything before the first '('.
-                        String fs = pef.ExtractSubstring(functionToken); //text of function including arguments in parentheses
-                        int parenIdx = fs.IndexOf('(');
+                        String functionText = pef.ExtractSubstring(functionToken); //text of function including arguments in parentheses
+                        int parenIdx = functionText.IndexOf('(');
                         // When the text has no '(' the name stays null, and it is computed again
                         // on each read.
-                        if (parenIdx != -1) { name = fs.Substring(0, parenIdx); }
+                        if (parenIdx != -1) { name = functionText.Substring(0, parenIdx); }
                     }
                     return name;
                 }
@@ -414,9 +414,9 @@ namespace Galvator.DT.ParseExcelFormula
                     {
                         // The native side finds the function by its start position; -1 asks for
                         // every argument type.
-                        Token[] sts = UnpackTokenArray(Native.RSKLIB_Funcs.RSK8_GetParsedExcelFormulaFunctionArgumentPositionsArrayNet(pef.safeHandle, this.functionToken.Position.Start, -1)); 
-                        arguments = new Argument[sts.Length];
-                        for (int i = 0; i < sts.Length; i++) { Arguments[i] = new Argument(this, sts[i]); }
+                        Token[] argumentTokens = UnpackTokenArray(Native.RSKLIB_Funcs.RSK8_GetParsedExcelFormulaFunctionArgumentPositionsArrayNet(pef.safeHandle, this.functionToken.Position.Start, -1)); 
+                        arguments = new Argument[argumentTokens.Length];
+                        for (int i = 0; i < argumentTokens.Length; i++) { Arguments[i] = new Argument(this, argumentTokens[i]); }
                     }
                     return arguments;
                 }
@@ -438,10 +438,10 @@ namespace Galvator.DT.ParseExcelFormula
             {
                 get
                 {
-                    int md = -1;
+                    int index = -1;
                     Function[] all = pef.Functions;
-                    for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
-                    return md;
+                    for (int i = 0; i < all.Length && index == -1; i++) { if (all[i] == this) { index = i; } }
+                    return index;
                 }
             }
 
@@ -537,10 +537,10 @@ namespace Galvator.DT.ParseExcelFormula
             {
                 get
                 {
-                    int md = -1;
+                    int index = -1;
                     RiskFunction[] all = pef.RiskFunctions;
-                    for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
-                    return md;
+                    for (int i = 0; i < all.Length && index == -1; i++) { if (all[i] == this) { index = i; } }
+                    return index;
                 }
             }
         }; // class RiskFunction
@@ -585,10 +585,10 @@ namespace Galvator.DT.ParseExcelFormula
             {
                 get
                 {
-                    int md = -1;
+                    int index = -1;
                     RiskDistributionFunction[] all = pef.RiskDistributionFunctions;
-                    for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
-                    return md;
+                    for (int i = 0; i < all.Length && index == -1; i++) { if (all[i] == this) { index = i; } }
+                    return index;
                 }
             }
 
@@ -648,10 +648,10 @@ namespace Galvator.DT.ParseExcelFormula
             {
                 get
                 {
-                    int md = -1;
+                    int index = -1;
                     RiskTimeSeriesFunction[] all = pef.RiskTimeSeriesFunctions;
-                    for (int i = 0; i < all.Length && md == -1; i++) { if (all[i] == this) { md = i; } }
-                    return md;
+                    for (int i = 0; i < all.Length && index == -1; i++) { if (all[i] == this) { index = i; } }
+                    return index;
                 }
             }
         }; // class RiskTimeSeriesFunction
