@@ -21,11 +21,11 @@ namespace Galvator.DT.Native
             List<byte> ret = new List<byte>(0);
             // UTF-16 gives two bytes per char, so the prefix below is the character count, not the
             // byte count. For "abc" the stream is 3 as an int, then 6 bytes.
-            byte[] b1 = System.Text.Encoding.Unicode.GetBytes(v);
+            byte[] utf16Bytes = System.Text.Encoding.Unicode.GetBytes(v);
             // The high bit of this prefix stays clear here, which the reader takes as UTF-16. A
             // null string throws before anything is written.
-            ret.AddRange(BitConverter.GetBytes(b1.Length / 2));
-            ret.AddRange(b1);
+            ret.AddRange(BitConverter.GetBytes(utf16Bytes.Length / 2));
+            ret.AddRange(utf16Bytes);
             return ret;
         }
         #endregion

@@ -213,16 +213,16 @@ namespace Galvator.DT.Native
             /// </summary>
             internal List<byte> serialize()
             {
-                List<byte> interest = new List<byte>(0);
+                List<byte> serialized = new List<byte>(0);
                 // Enums are cast to int so each takes four bytes whatever their backing type.
-                interest.AddRange(Serializer.serialize((int)FunctionalType));
-                interest.AddRange(Serializer.serialize(FunctionalShift));
-                interest.AddRange(Serializer.serialize(YValues));
-                interest.AddRange(Serializer.serialize((int)SeasonalityType));
-                interest.AddRange(Serializer.serialize(SeasonalityStartIndex));
-                interest.AddRange(Serializer.serialize(SeasonalityAdjustments));
+                serialized.AddRange(Serializer.serialize((int)FunctionalType));
+                serialized.AddRange(Serializer.serialize(FunctionalShift));
+                serialized.AddRange(Serializer.serialize(YValues));
+                serialized.AddRange(Serializer.serialize((int)SeasonalityType));
+                serialized.AddRange(Serializer.serialize(SeasonalityStartIndex));
+                serialized.AddRange(Serializer.serialize(SeasonalityAdjustments));
 
-                return interest;
+                return serialized;
             }
         }
         #endregion
