@@ -1041,17 +1041,17 @@ FormatText:
         End If
 
         'special case user controls
-        Dim bplem As Object = Nothing
+        Dim manager As Object = Nothing
         Try
             ' A control without a callable Manager method, or one whose call throws, leaves
-            ' bplem Nothing.
-            bplem = CallByName(p_ParentControl, "Manager", CallType.Method) 'user control can have this
+            ' manager Nothing.
+            manager = CallByName(p_ParentControl, "Manager", CallType.Method) 'user control can have this
         Catch
         End Try
-        If bplem IsNot Nothing Then
-            Dim validationNameProp As PropertyInfo = bplem.GetType.GetProperty("DefaultValidationName")
+        If manager IsNot Nothing Then
+            Dim validationNameProp As PropertyInfo = manager.GetType.GetProperty("DefaultValidationName")
             If validationNameProp IsNot Nothing Then
-                Dim n As String = validationNameProp.GetValue(bplem, Nothing)
+                Dim n As String = validationNameProp.GetValue(manager, Nothing)
                 If Not String.IsNullOrWhiteSpace(n) Then
                     m_StringBuilder.Append(m_SharedResourceTablePrefix & p_ParentControl.Name & "_ValidationName" & vbTab & n & vbCrLf)
                 End If
@@ -1180,9 +1180,9 @@ FormatText:
 
         'DevX control null text props
         If TypeOf p_ParentControl Is DevExpress.XtraEditors.TextEdit Then
-            Dim pgc As DevExpress.XtraEditors.TextEdit = DirectCast(p_ParentControl, DevExpress.XtraEditors.TextEdit)
-            If Not String.IsNullOrWhiteSpace(pgc?.Properties?.NullValuePrompt) Then
-                m_StringBuilder.Append(m_SharedResourceTablePrefix & pgc.Name & "_NullValuePrompt" & vbTab & pgc.Properties.NullValuePrompt & vbCrLf)
+            Dim textEditControl As DevExpress.XtraEditors.TextEdit = DirectCast(p_ParentControl, DevExpress.XtraEditors.TextEdit)
+            If Not String.IsNullOrWhiteSpace(textEditControl?.Properties?.NullValuePrompt) Then
+                m_StringBuilder.Append(m_SharedResourceTablePrefix & textEditControl.Name & "_NullValuePrompt" & vbTab & textEditControl.Properties.NullValuePrompt & vbCrLf)
             End If
         End If
 
