@@ -327,19 +327,19 @@ Public Class Dtools
 	End Function
 
 	Public Shared Sub PerformModelScan()
-		Dim rkret As Integer
+		Dim returnCode As Integer
 		Dim canceled As Integer
 		If Environment.Is64BitProcess Then
 			' The scan runs with the starting-simulation flag at 0 and the input save mode at 0.
-			rkret = RiskFindInputsAndOutputs64(CShort(0), 0, canceled)
+			returnCode = RiskFindInputsAndOutputs64(CShort(0), 0, canceled)
 		Else
-			rkret = RiskFindInputsAndOutputs86(CShort(0), 0, canceled)
+			returnCode = RiskFindInputsAndOutputs86(CShort(0), 0, canceled)
 		End If
 		' Cancellation is checked first, so a canceled scan raises OperationCanceledException
 		' whatever the return code.
 		If canceled <> 0 Then _
 			Throw New OperationCanceledException
-		If rkret <> 0 Then _
+		If returnCode <> 0 Then _
 			Throw New OperationFailedException("ModelScan")
 	End Sub
 
