@@ -748,7 +748,7 @@ Public Class XLWorkbook
     End Function
 
     ''' <summary>
-    ''' Bug 7587: Whenever Excel creates a new workbook, it is treated as though it had been
+    ''' Whenever Excel creates a new workbook, it is treated as though it had been
     ''' modified, and if the user tries to close Excel without doing anything further, a dialog
     ''' appears asking if s/he wants to save the changes. Or possibly it doesn't appear, but the
     ''' interface is disabled.
