@@ -340,21 +340,21 @@ Private Shared Sub RemoveUncheckedAddin(p_FileName As String, P_ExcelVersion As 
                                      & "Software\Microsoft\Office\" & CInt(ExcelVersion) & ".0\Excel\Options"
 
         If Not RegistryUtil.KeyExists(addinKeyPath) Then Return
-        Dim versionMax As Long = CountCheckedXLAddins(ExcelVersion)
+        Dim checkedAddinCount As Long = CountCheckedXLAddins(ExcelVersion)
         ' CountCheckedXLAddins stops at the first missing name, so entries beyond a gap are
         ' never examined.
-        If versionMax = 0 Then Return
+        If checkedAddinCount = 0 Then Return
         'read values (from OPEN, OPEN1, OPEN2, ... OPENn  until we find a match))
         Dim locationFound As Long = -1
-        Dim ilup As Long
+        Dim openIndex As Long
         Dim name As String
         Dim value As String
         'first find if there is a register that needs to be removed
-        For ilup = 0 To (versionMax - 1)
+        For openIndex = 0 To (checkedAddinCount - 1)
             ' The first value whose text contains fileName, ignoring case, is the one removed.
             ' Later matches stay.
-            If Core.StringUtil.CountSubString(Core.RegistryUtil.ReadValue(addinKeyPath, If(ilup = 0, "OPEN", "OPEN" & ilup), String.Empty), fileName, 1, CompareMethod.Text) > 0 Then
-                locationFound = ilup
+            If Core.StringUtil.CountSubString(Core.RegistryUtil.ReadValue(addinKeyPath, If(openIndex = 0, "OPEN", "OPEN" & openIndex), String.Empty), fileName, 1, CompareMethod.Text) > 0 Then
+                locationFound = openIndex
                 Exit For
             End If
         Next
@@ -368,15 +368,15 @@ Private Shared Sub RemoveUncheckedAddin(p_FileName As String, P_ExcelVersion As 
         ' Later entries move down one slot to keep the names contiguous. With OPEN, OPEN1 and
         ' OPEN2 and a match in OPEN1: OPEN1 is deleted, OPEN2's value is read, OPEN2 is
         ' deleted, and the value is written to OPEN1.
-        For ilup = (locationFound + 1) To (versionMax - 1)
-            value = RegistryUtil.ReadValue(addinKeyPath, "OPEN" & ilup, String.Empty)
+        For openIndex = (locationFound + 1) To (checkedAddinCount - 1)
+            value = RegistryUtil.ReadValue(addinKeyPath, "OPEN" & openIndex, String.Empty)
             'first delete the current value
-            RegistryUtil.DeleteValue(addinKeyPath, "OPEN" & ilup)
-            If RegistryUtil.ValueExists(addinKeyPath, "OPEN" & ilup) Then _
+            RegistryUtil.DeleteValue(addinKeyPath, "OPEN" & openIndex)
+            If RegistryUtil.ValueExists(addinKeyPath, "OPEN" & openIndex) Then _
                 Throw New PalException("Failure to delete registry value while removing checked add-in.")
-            ' if that worked then write value to "OPEN" & (ilup-1)
-            RegistryUtil.WriteValue(addinKeyPath, If(ilup - 1 = 0, "OPEN", "OPEN" & (ilup - 1)), value)
-        Next ilup
+            ' if that worked then write value to "OPEN" & (openIndex-1)
+            RegistryUtil.WriteValue(addinKeyPath, If(openIndex - 1 = 0, "OPEN", "OPEN" & (openIndex - 1)), value)
+        Next openIndex
     End Sub
 
     Private Shared Function CountCheckedXLAddins(ByVal ExcelVersion As Utilities.ExcelMajorVersion) As Long

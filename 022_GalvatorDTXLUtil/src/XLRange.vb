@@ -2748,11 +2748,11 @@ Public Class XLRange
 
             ' Progress is shown every 1000 cells.
             If i Mod 1000 = 0 Then
-                Dim escThing As String = If(xlApp.EnableCancelKey = XlEnableCancelKey.xlErrorHandler,
+                Dim cancelHint As String = If(xlApp.EnableCancelKey = XlEnableCancelKey.xlErrorHandler,
                         stringServer.ResourceString("PressEscapeToCancel"), "")
-                Dim doingThing As String = stringServer.ResourceString("FormattingCellsProgress", i.ToString("N0"), maxI.ToString("N0")) & " " & escThing
+                Dim progressText As String = stringServer.ResourceString("FormattingCellsProgress", i.ToString("N0"), maxI.ToString("N0")) & " " & cancelHint
 
-                XLApplication.SetStatusBar(xlApp, doingThing)
+                XLApplication.SetStatusBar(xlApp, progressText)
             End If
         Next
 
