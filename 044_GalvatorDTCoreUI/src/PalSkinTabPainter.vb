@@ -30,8 +30,8 @@ Friend Class PalSkinTabPainter : Inherits SkinTabPainter
                     e.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
                     e.Graphics.DrawString(headerText, .PaintAppearance.Font, .PaintAppearance.GetForeBrush(e.Cache), pointF)
 
-                    ' Take the full width of the tab panel into account when setting the minimal size (See: https://www.devexpress.com/Support/Center/Question/Details/Q642229) //
-                    Dim totalWidth As Integer = CInt(textWidth) + owner.Margin.All
+                    ' Take the full width of the tab panel into account when setting the minimal size
+                    Dim totalWidth As Integer = textWidth + owner.Margin.All
                     For i As Integer = 0 To .HeaderInfo.AllPages.Count - 1
                         With .HeaderInfo.AllPages(i)
                             ' Pages with a negative VisibleIndex are not shown and add no
