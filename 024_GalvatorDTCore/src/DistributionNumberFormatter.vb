@@ -70,12 +70,12 @@ Public Class DistributionNumberFormatter
 
                 ' Produces the same .NET format string the on-screen text uses, which is then
                 ' mapped to Excel syntax.
-                Dim p_Formatting As String = FormatUtil.DistributedRangeFormatString(p_Value, m_DistributedRange, m_Category, True)
+                Dim l_Formatting As String = FormatUtil.DistributedRangeFormatString(p_Value, m_DistributedRange, m_Category, True)
 
                 If m_Category = NumberFormatCategory.DateValue Then
                     ' Each .NET date pattern maps to its Excel counterpart; anything unknown
                     ' becomes "General".
-                    Select Case p_Formatting
+                    Select Case l_Formatting
                         Case "yyyy"
                             Return "yyyy"
                         Case "d"
@@ -89,35 +89,35 @@ Public Class DistributionNumberFormatter
                     End Select
                 End If
 
-                Dim p_PostDecimalDigits As Integer = 0
+                Dim l_PostDecimalDigits As Integer = 0
                 ' Only "N" and "P" carry a digit count; "E3" and anything else fall back to
                 ' "General".
-                If p_Formatting.StartsWith("N") Then
-                    p_PostDecimalDigits = CInt(StringUtil.RemoveLeadingString(p_Formatting, "N"))
-                ElseIf p_Formatting.StartsWith("P") Then
-                    p_PostDecimalDigits = CInt(StringUtil.RemoveLeadingString(p_Formatting, "P"))
+                If l_Formatting.StartsWith("N") Then
+                    l_PostDecimalDigits = CInt(StringUtil.RemoveLeadingString(l_Formatting, "N"))
+                ElseIf l_Formatting.StartsWith("P") Then
+                    l_PostDecimalDigits = CInt(StringUtil.RemoveLeadingString(l_Formatting, "P"))
                 Else
                     Return "General"
                 End If
 
                 ' For example, N3 gives "#,##0.000" and P1 gives "#,##0.0%"; Excel's "%" scales by
                 ' 100 just as .NET "P" does.
-                Dim p_BasicFormatText As String = If(p_PostDecimalDigits <= 0, "#,##0", "#,##0." & StrDup(p_PostDecimalDigits, "0"))
+                Dim l_BasicFormatText As String = If(l_PostDecimalDigits <= 0, "#,##0", "#,##0." & StrDup(l_PostDecimalDigits, "0"))
 
                 Select Case m_Category
                     Case NumberFormatCategory.Number
-                        Return p_BasicFormatText
+                        Return l_BasicFormatText
                     Case NumberFormatCategory.Currency
                         ' "$" gets locale tag 409 (US English); other symbols are written
                         ' literally with an empty locale tag.
-                        Dim p_CurrencySymbolExcelFormat As String = If(m_CurrencySymbol = "$", "[$$-409]", "[$" & m_CurrencySymbol & "-]")
+                        Dim l_CurrencySymbolExcelFormat As String = If(m_CurrencySymbol = "$", "[$$-409]", "[$" & m_CurrencySymbol & "-]")
                         If m_CurrencySymbolAfterText Then
-                            Return p_BasicFormatText & " " & p_CurrencySymbolExcelFormat
+                            Return l_BasicFormatText & " " & l_CurrencySymbolExcelFormat
                         Else
-                            Return p_CurrencySymbolExcelFormat & " " & p_BasicFormatText
+                            Return l_CurrencySymbolExcelFormat & " " & l_BasicFormatText
                         End If
                     Case NumberFormatCategory.Percentage
-                        Return p_BasicFormatText & "%"
+                        Return l_BasicFormatText & "%"
                     Case Else
                         Throw New System.ArgumentOutOfRangeException("Category")
                 End Select
@@ -131,33 +131,33 @@ Public Class DistributionNumberFormatter
 
     Public ReadOnly Property ExcelNumberFormatEquivalent(ByVal p_Value As Double, ByVal p_Statistic As DistributionStatistic) As String
         Get
-            Dim p_FormatText As String = ""
+            Dim l_FormatText As String = ""
 
 
             Select Case p_Statistic
                 ' Shape statistics are unitless, so they get a fixed 4 decimals regardless of the
                 ' range.
                 Case DistributionStatistic.Kurtosis, DistributionStatistic.Skewness
-                    p_FormatText = "0.0000"
+                    l_FormatText = "0.0000"
                 Case DistributionStatistic.Variance
-                    p_FormatText = SpecialCaseNumberFormat(p_Value)
+                    l_FormatText = SpecialCaseNumberFormat(p_Value)
                 Case DistributionStatistic.StdDeviation, DistributionStatistic.Range
                     ' Spreads of dates are durations in days, so they take a number format with a
                     ' localized days suffix rather than a date format.
                     If m_Category = NumberFormatCategory.DateValue Then
-                        p_FormatText = SpecialCaseNumberFormat(p_Value)
-                        p_FormatText = m_Context.ResourceString(LocalizedStringCategory.NumberFormatting, "ExcelFormat_Suffix_Days", p_FormatText)
+                        l_FormatText = SpecialCaseNumberFormat(p_Value)
+                        l_FormatText = m_Context.ResourceString(LocalizedStringCategory.NumberFormatting, "ExcelFormat_Suffix_Days", l_FormatText)
                     Else
-                        p_FormatText = ExcelNumberFormatEquivalent(p_Value)
+                        l_FormatText = ExcelNumberFormatEquivalent(p_Value)
                     End If
                 Case DistributionStatistic.Mode, DistributionStatistic.Mean, DistributionStatistic.Median, _
                     DistributionStatistic.Percentile, DistributionStatistic.Minimum, DistributionStatistic.Maximum
-                    p_FormatText = ExcelNumberFormatEquivalent(p_Value)
+                    l_FormatText = ExcelNumberFormatEquivalent(p_Value)
                 Case Else
-                    p_FormatText = "General"
+                    l_FormatText = "General"
             End Select
 
-            Return p_FormatText
+            Return l_FormatText
 
         End Get
     End Property
@@ -168,34 +168,34 @@ Public Class DistributionNumberFormatter
     ''' order 1 gives "#,##0.00".
     ''' </summary>
     Private Function SpecialCaseNumberFormat(ByVal p_Value As Double) As String
-        Dim p_FormattedText As String = ""
-        If FormatUtil.IsNonFinite(p_Value, m_Context.Language, False, p_FormattedText) Then
-            Return p_FormattedText
+        Dim l_FormattedText As String = ""
+        If FormatUtil.IsNonFinite(p_Value, m_Context.Language, False, l_FormattedText) Then
+            Return l_FormattedText
         ElseIf (p_Value <> 0) AndAlso _
                   ((Math.Abs(p_Value) < FormatUtil.EXPONENTIAL_THRESHHOLD_MINIMUM) OrElse _
                   (Math.Abs(p_Value) >= FormatUtil.EXPONENTIAL_THRESHHOLD_MAXIMUM)) Then
             Return "0.000E+000"
         Else
-            Dim p_Digits As Integer = Math.Max((-(DoubleUtil.OrderOfMagnitude(p_Value) - 3)), 0)
-            If p_Digits <= 0 Then
+            Dim l_Digits As Integer = Math.Max((-(DoubleUtil.OrderOfMagnitude(p_Value) - 3)), 0)
+            If l_Digits <= 0 Then
                 ' if no decimal digits, then it is an integer. Specify no fractional digits.
                 Return "#,##0"
             Else
-                Dim p_Fmt As String = "#,##0." & StrDup(p_Digits, "0")
-                Return p_Fmt
+                Dim l_Fmt As String = "#,##0." & StrDup(l_Digits, "0")
+                Return l_Fmt
             End If
         End If
 
     End Function
 
     Public Function FormatStatistic(p_Stat As FitLib.Statistic, p_Statistic As DistributionStatistic) As String
-        Dim p_Result As String = FormatStatistic(p_Stat.Value, p_Statistic)
+        Dim l_Result As String = FormatStatistic(p_Stat.Value, p_Statistic)
         ' The estimated suffix wraps the already formatted value, so it applies after the category
         ' and digit rules.
         If p_Stat.Flags.HasFlag(FitLib.StatisticFlags.Estimated) Then
-            p_Result = m_Context.ResourceString(LocalizedStringCategory.NumberFormatting, "Suffix_Estimated", p_Result)
+            l_Result = m_Context.ResourceString(LocalizedStringCategory.NumberFormatting, "Suffix_Estimated", l_Result)
         End If
-        Return p_Result
+        Return l_Result
     End Function
 
     Public Function FormatStatistic(ByVal p_Value As Double, ByVal p_Statistic As DistributionStatistic, _
@@ -235,9 +235,9 @@ Public Class DistributionNumberFormatter
                 ' the same range and given a localized days suffix. Date paths always allow a
                 ' decimal part, whatever p_SupportedDecimalPart says.
                 If p_IsDifferenceBetweenTwoValues Then
-                    Dim p_BaseResult As String = FormatUtil.FormatDistributedValue(p_Value, m_DistributedRange, _
+                    Dim l_BaseResult As String = FormatUtil.FormatDistributedValue(p_Value, m_DistributedRange, _
                             NumberFormatCategory.Number, m_Context.Language, True, "$")
-                    Return m_Context.ResourceString(LocalizedStringCategory.NumberFormatting, "Suffix_Days", p_BaseResult)
+                    Return m_Context.ResourceString(LocalizedStringCategory.NumberFormatting, "Suffix_Days", l_BaseResult)
                 Else
                     Return FormatUtil.FormatDistributedValue(p_Value, m_DistributedRange, _
                             NumberFormatCategory.DateValue, m_Context.Language, True, "$")

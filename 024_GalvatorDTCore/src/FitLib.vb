@@ -216,20 +216,20 @@ Public Class FitLib
         ''' instead.
         ''' </summary>
         Public Shared Function Invalid() As StatisticCollection
-            Dim p_RC = New StatisticCollection()
-            p_RC.Mean = Statistic.Invalid()
-            p_RC.Variance = Statistic.Invalid()
-            p_RC.Skewness = Statistic.Invalid()
-            p_RC.Kurtosis = Statistic.Invalid()
-            p_RC.Mode = Statistic.Invalid()
-            p_RC.Median = Statistic.Invalid()
-            p_RC.IntegerMean = Statistic.Invalid()
-            p_RC.StandardDeviation = Statistic.Invalid()
-            p_RC.Min = Statistic.Invalid()
-            p_RC.Max = Statistic.Invalid()
-            p_RC.Asymptotic_Min = Statistic.Invalid()
-            p_RC.Asymptotic_Max = Statistic.Invalid()
-            Return p_RC
+            Dim l_RC = New StatisticCollection()
+            l_RC.Mean = Statistic.Invalid()
+            l_RC.Variance = Statistic.Invalid()
+            l_RC.Skewness = Statistic.Invalid()
+            l_RC.Kurtosis = Statistic.Invalid()
+            l_RC.Mode = Statistic.Invalid()
+            l_RC.Median = Statistic.Invalid()
+            l_RC.IntegerMean = Statistic.Invalid()
+            l_RC.StandardDeviation = Statistic.Invalid()
+            l_RC.Min = Statistic.Invalid()
+            l_RC.Max = Statistic.Invalid()
+            l_RC.Asymptotic_Min = Statistic.Invalid()
+            l_RC.Asymptotic_Max = Statistic.Invalid()
+            Return l_RC
         End Function
 
         ''' <summary>
@@ -846,13 +846,13 @@ Public Class FitLib
     ''' The library returns sentinels, and the result is translated to IEEE special values.
     ''' </summary>
     Public Shared Function DistGetArg(ByVal DistPtr As IntPtr, ByVal argIndex As Integer) As Double
-        Dim p_RC As Double
+        Dim l_RC As Double
         If System.Environment.Is64BitProcess Then
-            p_RC = DistGetArg64(DistPtr, argIndex)
+            l_RC = DistGetArg64(DistPtr, argIndex)
         Else
-            p_RC = DistGetArg86(DistPtr, argIndex)
+            l_RC = DistGetArg86(DistPtr, argIndex)
         End If
-        Return TranslateFromFitLibDouble(p_RC)
+        Return TranslateFromFitLibDouble(l_RC)
     End Function
 
     ''' <summary>
@@ -916,13 +916,13 @@ Public Class FitLib
     ''' library encoding, so read StdValue for IEEE values.
     ''' </summary>
     Public Shared Sub DistGetSummaryStatsEx(ByVal DistPtr As IntPtr, ByRef Mean As Statistic, ByRef Variance As Statistic, ByRef Skewness As Statistic, ByRef Kurtosis As Statistic, ByRef mode As Statistic, ByRef Minimum As Statistic, ByRef Maximum As Statistic)
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = DistGetSummaryStatsEx64(DistPtr, Mean, Variance, Skewness, Kurtosis, mode, Minimum, Maximum)
+            l_RC = DistGetSummaryStatsEx64(DistPtr, Mean, Variance, Skewness, Kurtosis, mode, Minimum, Maximum)
         Else
-            p_RC = DistGetSummaryStatsEx86(DistPtr, Mean, Variance, Skewness, Kurtosis, mode, Minimum, Maximum)
+            l_RC = DistGetSummaryStatsEx86(DistPtr, Mean, Variance, Skewness, Kurtosis, mode, Minimum, Maximum)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
     End Sub
 
     Public Shared Function DistIsDiscrete(ByVal DistPtr As IntPtr) As Boolean
@@ -947,13 +947,13 @@ Public Class FitLib
     ''' </summary>
     Public Shared Function DistNew() As IntPtr
         Dim DistPtr As IntPtr = Nothing
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = DistNew64(DistPtr)
+            l_RC = DistNew64(DistPtr)
         Else
-            p_RC = DistNew86(DistPtr)
+            l_RC = DistNew86(DistPtr)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
         Return DistPtr
     End Function
 
@@ -961,25 +961,25 @@ Public Class FitLib
     ''' AllowXValues is sent as -1 for True and 0 for False. A nonzero code throws.
     ''' </summary>
     Public Shared Sub DistSetRiskFunction(ByVal DistPtr As IntPtr, ByVal FuncString As String, Optional ByVal p_AllowXValues As Boolean = False)
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = DistSetRiskFunctionEx64(DistPtr, FuncString, If(p_AllowXValues, -1S, 0S))
+            l_RC = DistSetRiskFunctionEx64(DistPtr, FuncString, If(p_AllowXValues, -1S, 0S))
         Else
-            p_RC = DistSetRiskFunctionEx86(DistPtr, FuncString, If(p_AllowXValues, -1S, 0S))
+            l_RC = DistSetRiskFunctionEx86(DistPtr, FuncString, If(p_AllowXValues, -1S, 0S))
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
     End Sub
     ''' <summary>
     ''' The library fills the string by reference. A nonzero code throws before it is returned.
     ''' </summary>
     Public Shared Function DistGetRiskFunction(ByVal DistPtr As IntPtr) As String
-        Dim p_RC As Short, p_Function As String = Nothing
+        Dim l_RC As Short, p_Function As String = Nothing
         If Environment.Is64BitProcess Then
-            p_RC = DistGetRiskFunction64(DistPtr, p_Function)
+            l_RC = DistGetRiskFunction64(DistPtr, p_Function)
         Else
-            p_RC = DistGetRiskFunction86(DistPtr, p_Function)
+            l_RC = DistGetRiskFunction86(DistPtr, p_Function)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
         Return p_Function
     End Function
 
@@ -1024,13 +1024,13 @@ Public Class FitLib
     ''' handle comes back through fResultsPtr.
     ''' </summary>
     Public Shared Function FitDistribution(ByVal fInputPtr As IntPtr, ByVal distPtr As IntPtr, ByRef fResultsPtr As IntPtr, p_SuppressQuestionableFits As Boolean) As Short
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = FitDistribution64(fInputPtr, distPtr, fResultsPtr, If(p_SuppressQuestionableFits, -1S, 0S))
+            l_RC = FitDistribution64(fInputPtr, distPtr, fResultsPtr, If(p_SuppressQuestionableFits, -1S, 0S))
         Else
-            p_RC = FitDistribution86(fInputPtr, distPtr, fResultsPtr, If(p_SuppressQuestionableFits, -1S, 0S))
+            l_RC = FitDistribution86(fInputPtr, distPtr, fResultsPtr, If(p_SuppressQuestionableFits, -1S, 0S))
         End If
-        Return p_RC
+        Return l_RC
     End Function
 
     ''' <summary>
@@ -1038,13 +1038,13 @@ Public Class FitLib
     ''' distribution handle. The raw code is returned.
     ''' </summary>
     Public Shared Function FitDistribution2(ByVal fInputPtr As IntPtr, ByVal distType As FitLib.DistributionType, ByVal fixedParamArray As Double(), ByRef fResultPtr As IntPtr, ByVal p_SuppressQuestionableFits As Boolean) As Short
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = FitDistribution264(fInputPtr, distType, fixedParamArray, fResultPtr, If(p_SuppressQuestionableFits, -1S, 0S))
+            l_RC = FitDistribution264(fInputPtr, distType, fixedParamArray, fResultPtr, If(p_SuppressQuestionableFits, -1S, 0S))
         Else
-            p_RC = FitDistribution286(fInputPtr, distType, fixedParamArray, fResultPtr, If(p_SuppressQuestionableFits, -1S, 0S))
+            l_RC = FitDistribution286(fInputPtr, distType, fixedParamArray, fResultPtr, If(p_SuppressQuestionableFits, -1S, 0S))
         End If
-        Return p_RC
+        Return l_RC
     End Function
 
 
@@ -1220,12 +1220,12 @@ Public Class FitLib
         Dim RC As Short
         ' The array holds bin edges, so the bin count is one less than the length. Example: 5
         ' edges give 4 bins. An empty array gives -1.
-        Dim p_NumBins As Integer = CustomBinArray.Length - 1
+        Dim l_NumBins As Integer = CustomBinArray.Length - 1
 
         If System.Environment.Is64BitProcess Then
-            RC = InputDefineCustomChiSqBins64(fInputPtr, p_NumBins, CustomBinArray)
+            RC = InputDefineCustomChiSqBins64(fInputPtr, l_NumBins, CustomBinArray)
         Else
-            RC = InputDefineCustomChiSqBins86(fInputPtr, p_NumBins, CustomBinArray)
+            RC = InputDefineCustomChiSqBins86(fInputPtr, l_NumBins, CustomBinArray)
         End If
         HandleException(RC)
     End Sub
@@ -1470,11 +1470,11 @@ Public Class FitLib
         If p_AltParamMode <> FitLib.AlternateParameterMode.NotUsed Then Return False
         If PDFUsesTable(p_DistributionType, FitLib.TableParameterType.XTable) Then Return False
 
-        Dim p_ArgIndex As Integer = PDFFindArgumentOfType(p_DistributionType, FitLib.ArgumentType.CentralLocation)
-        If p_ArgIndex < 0 Then p_ArgIndex = PDFFindArgumentOfType(p_DistributionType, FitLib.ArgumentType.LowerLocation)
-        If p_ArgIndex < 0 Then Return True
+        Dim l_ArgIndex As Integer = PDFFindArgumentOfType(p_DistributionType, FitLib.ArgumentType.CentralLocation)
+        If l_ArgIndex < 0 Then l_ArgIndex = PDFFindArgumentOfType(p_DistributionType, FitLib.ArgumentType.LowerLocation)
+        If l_ArgIndex < 0 Then Return True
 
-        Return PDFGetArgDateUsage(p_DistributionType, p_ArgIndex) <> FitLib.ArgumentDateUsage.DateValue
+        Return PDFGetArgDateUsage(p_DistributionType, l_ArgIndex) <> FitLib.ArgumentDateUsage.DateValue
     End Function
 
     Public Shared Function PDFDistIsDiscrete(ByVal p_DistType As DistributionType) As Boolean
@@ -1528,17 +1528,17 @@ Public Class FitLib
     ''' 1.0E+300 becomes an exclusive or inclusive +Infinity, as the library reports it.
     ''' </summary>
     Public Shared Sub PDFGetArgDomain(ByVal p_DistType As DistributionType, ByVal p_ArgIndex As Integer, ByRef p_Minimum As DomainLimit, ByRef p_Maximum As DomainLimit)
-        Dim p_RC As Short
+        Dim l_RC As Short
         Dim minValue As Double
         Dim minInclusive As Short
         Dim maxValue As Double
         Dim maxInclusive As Short
         If Environment.Is64BitProcess Then
-            p_RC = PDFGetArgDomain64(p_DistType, p_ArgIndex, minValue, minInclusive, maxValue, maxInclusive)
+            l_RC = PDFGetArgDomain64(p_DistType, p_ArgIndex, minValue, minInclusive, maxValue, maxInclusive)
         Else
-            p_RC = PDFGetArgDomain86(p_DistType, p_ArgIndex, minValue, minInclusive, maxValue, maxInclusive)
+            l_RC = PDFGetArgDomain86(p_DistType, p_ArgIndex, minValue, minInclusive, maxValue, maxInclusive)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
 
         minValue = TranslateFromFitLibDouble(minValue)
         maxValue = TranslateFromFitLibDouble(maxValue)
@@ -1560,13 +1560,13 @@ Public Class FitLib
     ''' </summary>
     Public Shared Function PDFGetArgName(ByVal p_DistType As DistributionType, ByVal p_ArgIndex As Integer, ByVal p_SymbolFormat As Boolean, Optional ByVal p_LanguageID As Language = Language.English) As String
         Dim displayText As String = Nothing
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = PDFGetArgNameLocalW64(p_DistType, p_ArgIndex, If(p_SymbolFormat, -1S, 0S), p_LanguageID, displayText)
+            l_RC = PDFGetArgNameLocalW64(p_DistType, p_ArgIndex, If(p_SymbolFormat, -1S, 0S), p_LanguageID, displayText)
         Else
-            p_RC = PDFGetArgNameLocalW86(p_DistType, p_ArgIndex, If(p_SymbolFormat, -1S, 0S), p_LanguageID, displayText)
+            l_RC = PDFGetArgNameLocalW86(p_DistType, p_ArgIndex, If(p_SymbolFormat, -1S, 0S), p_LanguageID, displayText)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
         ' A leading backslash followed by a letter code stands for a Greek symbol: a, b, g, q,
         ' l, m, n and s map to alpha, beta, gamma, theta, lambda, mu, nu and sigma. Any other
         ' letter becomes "?". The rest of the text is kept. Example: "\s1" becomes "σ1". At
@@ -1589,13 +1589,13 @@ Public Class FitLib
     End Function
 
     Public Shared Function PDFGetArgIndex(ByVal p_DistType As DistributionType, ByVal p_ArgName As String) As FitLib.AlternateParameterType
-        Dim p_RC As Short, p_ArgIndex As Short
+        Dim l_RC As Short, p_ArgIndex As Short
         If Environment.Is64BitProcess Then
-            p_RC = PDFGetArgIndex64(p_DistType, p_ArgName, p_ArgIndex)
+            l_RC = PDFGetArgIndex64(p_DistType, p_ArgName, p_ArgIndex)
         Else
-            p_RC = PDFGetArgIndex86(p_DistType, p_ArgName, p_ArgIndex)
+            l_RC = PDFGetArgIndex86(p_DistType, p_ArgName, p_ArgIndex)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
+        If l_RC <> 0 Then HandleException(l_RC)
         Return p_ArgIndex
     End Function
 
@@ -1603,13 +1603,13 @@ Public Class FitLib
     ''' The library's return is taken directly as the rounding mode, with no error check.
     ''' </summary>
     Public Shared Function PDFGetArgRoundingMode(ByVal p_DistType As DistributionType, ByVal p_ArgIndex As Integer) As ArgumentRoundingMode
-        Dim p_RC As Short
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = PDFGetArgRoundingMode64(p_DistType, p_ArgIndex)
+            l_RC = PDFGetArgRoundingMode64(p_DistType, p_ArgIndex)
         Else
-            p_RC = PDFGetArgRoundingMode86(p_DistType, p_ArgIndex)
+            l_RC = PDFGetArgRoundingMode86(p_DistType, p_ArgIndex)
         End If
-        Return p_RC
+        Return l_RC
     End Function
 
     Public Shared Function PDFGetArgType(ByVal p_DistType As DistributionType, ByVal p_ArgIndex As Integer) As ArgumentType
@@ -1669,20 +1669,20 @@ Public Class FitLib
     ''' options becomes "Risk" &amp; N &amp; "AltD". The NotUsed mode adds nothing.
     ''' </summary>
     Public Shared Function PDFGetName(ByVal p_DistType As DistributionType, Optional ByVal p_IncludeRiskPrefix As Boolean = False, Optional p_AltParameterMode As FitLib.AlternateParameterMode = FitLib.AlternateParameterMode.NotUsed) As String
-        Dim p_RC As Short
-        Dim p_Name As String = Nothing
+        Dim l_RC As Short
+        Dim l_Name As String = Nothing
         If Environment.Is64BitProcess Then
-            p_RC = PDFGetName64(p_DistType, p_Name)
+            l_RC = PDFGetName64(p_DistType, l_Name)
         Else
-            p_RC = PDFGetName86(p_DistType, p_Name)
+            l_RC = PDFGetName86(p_DistType, l_Name)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
-        If p_IncludeRiskPrefix Then p_Name = "Risk" & p_Name
+        If l_RC <> 0 Then HandleException(l_RC)
+        If p_IncludeRiskPrefix Then l_Name = "Risk" & l_Name
         Select Case p_AltParameterMode
-            Case FitLib.AlternateParameterMode.CumAscPercentiles : p_Name = p_Name & "Alt"
-            Case FitLib.AlternateParameterMode.CumDesPercentiles : p_Name = p_Name & "AltD"
+            Case FitLib.AlternateParameterMode.CumAscPercentiles : l_Name = l_Name & "Alt"
+            Case FitLib.AlternateParameterMode.CumDesPercentiles : l_Name = l_Name & "AltD"
         End Select
-        Return p_Name
+        Return l_Name
     End Function
 
     ''' <summary>
@@ -1784,15 +1784,15 @@ Public Class FitLib
     End Function
 
     Public Shared Function ResultGetFitMask(ByVal fResultHandle As IntPtr) As IntPtr
-        Dim p_FitMaskDistribution As IntPtr
-        Dim p_RC As Short
+        Dim l_FitMaskDistribution As IntPtr
+        Dim l_RC As Short
         If Environment.Is64BitProcess Then
-            p_RC = ResultGetFitMask64(fResultHandle, p_FitMaskDistribution)
+            l_RC = ResultGetFitMask64(fResultHandle, l_FitMaskDistribution)
         Else
-            p_RC = ResultGetFitMask86(fResultHandle, p_FitMaskDistribution)
+            l_RC = ResultGetFitMask86(fResultHandle, l_FitMaskDistribution)
         End If
-        If p_RC <> 0 Then HandleException(p_RC)
-        Return p_FitMaskDistribution
+        If l_RC <> 0 Then HandleException(l_RC)
+        Return l_FitMaskDistribution
     End Function
 
     ''' <summary>
@@ -1898,13 +1898,13 @@ Public Class FitLib
     ''' here.
     ''' </summary>
     Public Shared Function ExceptionText(ByVal p_DllRC As Integer, Optional p_Language As Language = Language.English) As String
-        Dim p_ExceptionText As String = ""
+        Dim l_ExceptionText As String = ""
         If Environment.Is64BitProcess Then
-            FitLibExceptionText64(p_DllRC, p_Language, p_ExceptionText)
+            FitLibExceptionText64(p_DllRC, p_Language, l_ExceptionText)
         Else
-            FitLibExceptionText86(p_DllRC, p_Language, p_ExceptionText)
+            FitLibExceptionText86(p_DllRC, p_Language, l_ExceptionText)
         End If
-        Return p_ExceptionText
+        Return l_ExceptionText
     End Function
 
     ''' <summary>
@@ -1915,11 +1915,11 @@ Public Class FitLib
     ''' </summary>
     Public Shared Sub HandleException(ByVal p_DllRC As Integer, Optional p_ExtraInformation As String = Nothing)
         If p_DllRC <> 0 Then
-            Dim p_Language As Language = If(s_Context Is Nothing, Language.English, s_Context.Language)
-            Dim p_ExceptionText = ExceptionText(p_DllRC, p_Language)
-            If Not String.IsNullOrWhiteSpace(p_ExtraInformation) Then p_ExceptionText &= ControlChars.NewLine & p_ExtraInformation
+            Dim l_Language As Language = If(s_Context Is Nothing, Language.English, s_Context.Language)
+            Dim l_ExceptionText = ExceptionText(p_DllRC, l_Language)
+            If Not String.IsNullOrWhiteSpace(p_ExtraInformation) Then l_ExceptionText &= ControlChars.NewLine & p_ExtraInformation
 
-            Throw New PalDisplayableException(p_ExceptionText)
+            Throw New PalDisplayableException(l_ExceptionText)
         End If
     End Sub
 
@@ -1929,7 +1929,7 @@ Public Class FitLib
     ''' with Language.Custom returns 19.
     ''' </summary>
     Public Shared Function ExceptionIsUserCancel(ByVal p_DllRC As Integer) As Boolean
-        Dim p_ExceptionText As String = ""
+        Dim l_ExceptionText As String = ""
 
         If p_DllRC = -3077 Then
             Return True
@@ -1937,13 +1937,13 @@ Public Class FitLib
             Return False
         End If
 
-        Dim p_Return As Integer
+        Dim l_Return As Integer
         If Environment.Is64BitProcess Then
-            p_Return = FitLibExceptionText64(p_DllRC, Language.Custom, p_ExceptionText)
+            l_Return = FitLibExceptionText64(p_DllRC, Language.Custom, l_ExceptionText)
         Else
-            p_Return = FitLibExceptionText86(p_DllRC, Language.Custom, p_ExceptionText)
+            l_Return = FitLibExceptionText86(p_DllRC, Language.Custom, l_ExceptionText)
         End If
-        Return p_Return = 19
+        Return l_Return = 19
     End Function
 #End Region
 

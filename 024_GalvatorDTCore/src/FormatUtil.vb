@@ -22,12 +22,12 @@ Public Class FormatUtil
                     Optional p_WriteOutInfinityAsText As Boolean = False, _
                     Optional p_DisallowDecimalPointInIntegers As Boolean = False) As String
 
-        Dim p_NonFiniteValueText As String = Nothing
+        Dim l_NonFiniteValueText As String = Nothing
 
         ' Non-finite and sentinel values return their display text before any date or number
         ' formatting is tried.
-        If IsNonFinite(p_Value, p_Language, False, p_NonFiniteValueText, p_WriteOutInfinityAsText) Then
-            Return p_NonFiniteValueText
+        If IsNonFinite(p_Value, p_Language, False, l_NonFiniteValueText, p_WriteOutInfinityAsText) Then
+            Return l_NonFiniteValueText
         End If
 
         If p_DateFormat Then
@@ -75,42 +75,42 @@ Public Class FormatUtil
                Optional ByVal p_Language As Language = Language.English, Optional p_DecimalPartSupported As Boolean = True, _
                Optional p_CurrencySymbol As String = "$", Optional p_CurrencySymbolAfterText As Boolean = False) As String
 
-        Dim p_NonFiniteValueText As String = ""
+        Dim l_NonFiniteValueText As String = ""
 
-        If IsNonFinite(p_Value, p_Language, False, p_NonFiniteValueText) Then
-            Return p_NonFiniteValueText
+        If IsNonFinite(p_Value, p_Language, False, l_NonFiniteValueText) Then
+            Return l_NonFiniteValueText
         End If
 
         ' Computed before the Select so every category shares the same digit rules.
-        Dim p_FormattingParam As String = DistributedRangeFormatString(p_Value, p_DistributedRange, p_Category, p_DecimalPartSupported)
+        Dim l_FormattingParam As String = DistributedRangeFormatString(p_Value, p_DistributedRange, p_Category, p_DecimalPartSupported)
 
         Select Case p_Category
             Case NumberFormatCategory.Number, NumberFormatCategory.Automatic
-                Return p_Value.ToString(p_FormattingParam)
+                Return p_Value.ToString(l_FormattingParam)
             Case NumberFormatCategory.Percentage
-                If p_FormattingParam = "E3" Then Return (p_Value * 100).ToString("E3") & "%"
-                Return p_Value.ToString(p_FormattingParam)
+                If l_FormattingParam = "E3" Then Return (p_Value * 100).ToString("E3") & "%"
+                Return p_Value.ToString(l_FormattingParam)
             Case NumberFormatCategory.DateValue
                 ' FromOADate throws for values outside the OLE Automation date range; such values
                 ' fall back to plain number text.
                 Try
-                    Return System.DateTime.FromOADate(p_Value).ToString(p_FormattingParam)
+                    Return System.DateTime.FromOADate(p_Value).ToString(l_FormattingParam)
                 Catch p_Ex As System.Exception
                     Return CStr(p_Value)
                 End Try
             Case NumberFormatCategory.Currency
                 ' The sign stays outside the symbol: -1234.5 with "$" and N2 gives "-$1,234.50",
                 ' or "-1,234.50$" with the symbol after the text.
-                p_NonFiniteValueText = System.Math.Abs(p_Value).ToString(p_FormattingParam)
+                l_NonFiniteValueText = System.Math.Abs(p_Value).ToString(l_FormattingParam)
                 If p_CurrencySymbolAfterText Then
-                    p_NonFiniteValueText &= p_CurrencySymbol
+                    l_NonFiniteValueText &= p_CurrencySymbol
                 Else
-                    p_NonFiniteValueText = p_CurrencySymbol & p_NonFiniteValueText
+                    l_NonFiniteValueText = p_CurrencySymbol & l_NonFiniteValueText
                 End If
                 If p_Value < 0 Then
-                    p_NonFiniteValueText = "-" & p_NonFiniteValueText
+                    l_NonFiniteValueText = "-" & l_NonFiniteValueText
                 End If
-                Return p_NonFiniteValueText
+                Return l_NonFiniteValueText
             Case Else
                 Throw New System.ArgumentOutOfRangeException("FormatMode")
         End Select
@@ -120,9 +120,9 @@ Public Class FormatUtil
     Public Shared Function FormatVarianceValue(ByVal p_Value As Double, Optional p_Language As Language = Language.English) _
                         As String
 
-        Dim p_NonFiniteValueText As String = ""
-        If IsNonFinite(p_Value, p_Language, False, p_NonFiniteValueText) Then
-            Return p_NonFiniteValueText
+        Dim l_NonFiniteValueText As String = ""
+        If IsNonFinite(p_Value, p_Language, False, l_NonFiniteValueText) Then
+            Return l_NonFiniteValueText
         End If
 
         ' Non-zero values below 0.0001 or at or above 1e9 go to exponent form; zero stays in fixed
@@ -159,51 +159,51 @@ Public Class FormatUtil
             End If
         End If
 
-        Dim p_ValueOutOfExponentialFormattingRange As Boolean = ((Math.Abs(p_Value) < EXPONENTIAL_THRESHHOLD_MINIMUM) Or (Math.Abs(p_Value) >= EXPONENTIAL_THRESHHOLD_MAXIMUM))
+        Dim l_ValueOutOfExponentialFormattingRange As Boolean = ((Math.Abs(p_Value) < EXPONENTIAL_THRESHHOLD_MINIMUM) Or (Math.Abs(p_Value) >= EXPONENTIAL_THRESHHOLD_MAXIMUM))
 
         ' Currency is exempt, so large or tiny amounts keep grouped fixed-point form.
-        If (p_Value <> 0) And p_ValueOutOfExponentialFormattingRange _
+        If (p_Value <> 0) And l_ValueOutOfExponentialFormattingRange _
                     And Not (p_FormatCategory = NumberFormatCategory.Currency) Then
             Return "E3"
         End If
 
-        Dim p_FloatDigits As Integer
+        Dim l_FloatDigits As Integer
         If p_DecimalPartSupported Then
             ' Decimals follow whichever needs more, the value's own size or the range's. For
             ' example, value order 2 and range order 1 give max(0, 3) = 3, so N3.
-            p_FloatDigits = Math.Max(2 - DoubleUtil.OrderOfMagnitude(Math.Abs(p_Value)), _
+            l_FloatDigits = Math.Max(2 - DoubleUtil.OrderOfMagnitude(Math.Abs(p_Value)), _
                                 4 - DoubleUtil.OrderOfMagnitude(p_DistributedRange))
         Else
-            p_FloatDigits = 0
+            l_FloatDigits = 0
         End If
 
         If (p_FormatCategory = NumberFormatCategory.Percentage) Then
             ' "P" multiplies by 100, which uses up two decimals, so 3 becomes P1. A value like
             ' 0.25 that is whole in percent gives P0.
-            p_FloatDigits = p_FloatDigits - 2
-            If (p_FloatDigits < 0) OrElse (DoubleUtil.IsIntegerDoubleValue(p_Value * 100)) Then p_FloatDigits = 0
-            Return "P" & p_FloatDigits
+            l_FloatDigits = l_FloatDigits - 2
+            If (l_FloatDigits < 0) OrElse (DoubleUtil.IsIntegerDoubleValue(p_Value * 100)) Then l_FloatDigits = 0
+            Return "P" & l_FloatDigits
         End If
 
         ' Plain numbers keep at least 2 decimals when a decimal part is allowed, but integer
         ' values drop to N0.
-        If p_FloatDigits < 2 Then
-            If p_DecimalPartSupported Then p_FloatDigits = 2
+        If l_FloatDigits < 2 Then
+            If p_DecimalPartSupported Then l_FloatDigits = 2
         End If
-        If (p_FloatDigits > 0) AndAlso (DoubleUtil.IsIntegerDoubleValue(p_Value)) Then p_FloatDigits = 0
-        Return "N" & p_FloatDigits
+        If (l_FloatDigits > 0) AndAlso (DoubleUtil.IsIntegerDoubleValue(p_Value)) Then l_FloatDigits = 0
+        Return "N" & l_FloatDigits
 
     End Function
 
     Public Shared Function FormatSampledDataValue(ByVal p_Value As Double, _
                ByVal p_IsDate As Boolean, Optional p_Language As Language = Language.English) As String
 
-        Dim p_NonFiniteValueText As String = Nothing
+        Dim l_NonFiniteValueText As String = Nothing
 
         ' Sampled data is the only caller here that maps special NaN bit patterns to their own
         ' text.
-        If IsNonFinite(p_Value, p_Language, True, p_NonFiniteValueText) Then
-            Return p_NonFiniteValueText
+        If IsNonFinite(p_Value, p_Language, True, l_NonFiniteValueText) Then
+            Return l_NonFiniteValueText
         End If
 
         If p_IsDate Then
@@ -232,9 +232,9 @@ Public Class FormatUtil
         ' Only trailing percent symbols are stripped; text that still isn't numeric gives NaN.
         p_FormattedPercentile = p_FormattedPercentile.TrimEnd(Globalization.CultureInfo.CurrentCulture.NumberFormat.PercentSymbol.ToCharArray())
         If IsNumeric(p_FormattedPercentile) Then
-            Dim p_Ret As Double = CDbl(p_FormattedPercentile) / 100.0
-            If p_CumulativeDescendingPercentiles Then p_Ret = 1.0 - p_Ret
-            Return p_Ret
+            Dim l_Ret As Double = CDbl(p_FormattedPercentile) / 100.0
+            If p_CumulativeDescendingPercentiles Then l_Ret = 1.0 - l_Ret
+            Return l_Ret
         Else
             Return Double.NaN
         End If
@@ -252,10 +252,10 @@ Public Class FormatUtil
         ' text.
         If Double.IsNaN(p_Value) Then
             If p_UseSpecialDataNaNValues Then
-                Dim p_Bytes() As Byte = BitConverter.GetBytes(p_Value)
-                Dim p_Int64 As Int64 = BitConverter.DoubleToInt64Bits(p_Value)
+                Dim l_Bytes() As Byte = BitConverter.GetBytes(p_Value)
+                Dim l_Int64 As Int64 = BitConverter.DoubleToInt64Bits(p_Value)
 
-                Select Case p_Int64
+                Select Case l_Int64
                     Case -16
                         p_FormattedText = LocalizationInternal.GetResourceString(LocalizedStringCategory.InvalidValueDescription, "Filtered", p_Language)
                     Case -1

@@ -26,30 +26,30 @@ Friend Module LocalizationInternal
             Optional ByVal arg1 As Object = Nothing, Optional ByVal arg2 As Object = Nothing, _
             Optional ByVal arg3 As Object = Nothing) As String
 
-        Dim p_EnumType As Type = p_EnumValue.GetType()
+        Dim l_EnumType As Type = p_EnumValue.GetType()
 
         ' The key is the enum's full type name without a leading "Galvator.", with nested-type "+"
         ' turned into ".", then "_" and the value name. For example, Galvator.DT.Core.Outer+Inner
         ' with value Item gives "DT.Core.Outer.Inner_Item". A Nothing value throws on GetType.
-        Dim p_EnumValueKey As String = _
-            Replace(StringUtil.RemoveLeadingString(p_EnumType.ToString(), "Galvator."), "+", ".") _
-            & "_" & p_EnumType.GetEnumName(p_EnumValue)
+        Dim l_EnumValueKey As String = _
+            Replace(StringUtil.RemoveLeadingString(l_EnumType.ToString(), "Galvator."), "+", ".") _
+            & "_" & l_EnumType.GetEnumName(p_EnumValue)
 
         If Not String.IsNullOrEmpty(p_ExtraContext) Then
-            p_EnumValueKey &= "_" & p_ExtraContext
+            l_EnumValueKey &= "_" & p_ExtraContext
         End If
 
-        Dim p_Str As String = GetResourceString(LocalizedStringCategory.EnumText, p_EnumValueKey, p_Language, arg0, arg1, arg2, arg3)
+        Dim l_Str As String = GetResourceString(LocalizedStringCategory.EnumText, l_EnumValueKey, p_Language, arg0, arg1, arg2, arg3)
         If Not p_IncludeAcceleratorKeysIfAvailable Then
             ' "&&" is a literal ampersand. It is parked as ChrW(7) while single "&" markers are
             ' removed, so "&Save && Exit" becomes "Save & Exit". Resource text must not contain
             ' ChrW(7).
-            p_Str = Replace(p_Str, "&&", ChrW(7))
-            p_Str = Replace(p_Str, "&", "")
-            p_Str = Replace(p_Str, ChrW(7), "&")
+            l_Str = Replace(l_Str, "&&", ChrW(7))
+            l_Str = Replace(l_Str, "&", "")
+            l_Str = Replace(l_Str, ChrW(7), "&")
         End If
 
-        Return p_Str
+        Return l_Str
 
     End Function
 
@@ -58,43 +58,43 @@ Friend Module LocalizationInternal
             Optional ByVal arg1 As Object = Nothing, _
             Optional ByVal arg2 As Object = Nothing, Optional ByVal arg3 As Object = Nothing) As String
 
-        Dim p_StringServer As OldStringServer
+        Dim l_StringServer As OldStringServer
 
-        Dim p_CategoryPrefix As String = LocalizedStringCategoryKeyPrefix(p_Category)
+        Dim l_CategoryPrefix As String = LocalizedStringCategoryKeyPrefix(p_Category)
 
         ' With no prefix (category None) the key is used unchanged; otherwise it becomes
         ' "Prefix_Key".
-        Dim p_KeyWithCategoryPrefix As String = If(p_CategoryPrefix Is Nothing, p_Key, _
-                p_CategoryPrefix & "_" & p_Key)
+        Dim l_KeyWithCategoryPrefix As String = If(l_CategoryPrefix Is Nothing, p_Key, _
+                l_CategoryPrefix & "_" & p_Key)
 
-        p_StringServer = GetCoreLibraryStringServerForLanguage(p_Language)
+        l_StringServer = GetCoreLibraryStringServerForLanguage(p_Language)
 
-        Dim p_PrimaryResult As String = p_StringServer.GetString(p_KeyWithCategoryPrefix, arg0, arg1, arg2, arg3)
+        Dim l_PrimaryResult As String = l_StringServer.GetString(l_KeyWithCategoryPrefix, arg0, arg1, arg2, arg3)
 
         ' In development mode only, Spanish text lacking an accelerator borrows the English one:
         ' the first case-insensitive match of the English key character is wrapped in "&" on both
         ' sides. With no English accelerator or no match, the Spanish text is returned unchanged.
         If p_Language = Language.Spanish AndAlso ProductContext.s_DevelopmentMode Then
-            Dim p_Result As String = p_PrimaryResult
-            Dim p_AcceleratorKeyPosition As Integer = StringUtil.GetAcceleratorKeyPosition(p_Result, 0)
-            If p_AcceleratorKeyPosition < 0 Then
+            Dim l_Result As String = l_PrimaryResult
+            Dim l_AcceleratorKeyPosition As Integer = StringUtil.GetAcceleratorKeyPosition(l_Result, 0)
+            If l_AcceleratorKeyPosition < 0 Then
                 ' Takes the same arguments as the Spanish lookup, so both texts are formatted
                 ' alike.
-                Dim p_English As String = GetCoreLibraryStringServerForLanguage(Language.English).GetString(p_KeyWithCategoryPrefix, arg0, arg1, arg2, arg3)
-                Dim p_EnglishKey As Integer = StringUtil.GetAcceleratorKeyPosition(p_English, 0)
-                If p_EnglishKey >= 0 Then
-                    Dim p_KeyChar As Char = p_English.Chars(p_EnglishKey)
-                    Dim p_KeyIx As Integer = p_Result.IndexOf(p_KeyChar.ToString, System.StringComparison.OrdinalIgnoreCase)
-                    If p_KeyIx >= 0 Then
-                        Dim p_NewChar As Char = p_Result.Chars(p_KeyIx)
-                        Dim p_Replace As String = "&" & p_NewChar & "&"
-                        Return p_Result.Remove(p_KeyIx, 1).Insert(p_KeyIx, p_Replace)
+                Dim l_English As String = GetCoreLibraryStringServerForLanguage(Language.English).GetString(l_KeyWithCategoryPrefix, arg0, arg1, arg2, arg3)
+                Dim l_EnglishKey As Integer = StringUtil.GetAcceleratorKeyPosition(l_English, 0)
+                If l_EnglishKey >= 0 Then
+                    Dim l_KeyChar As Char = l_English.Chars(l_EnglishKey)
+                    Dim l_KeyIx As Integer = l_Result.IndexOf(l_KeyChar.ToString, System.StringComparison.OrdinalIgnoreCase)
+                    If l_KeyIx >= 0 Then
+                        Dim l_NewChar As Char = l_Result.Chars(l_KeyIx)
+                        Dim l_Replace As String = "&" & l_NewChar & "&"
+                        Return l_Result.Remove(l_KeyIx, 1).Insert(l_KeyIx, l_Replace)
                     End If
                 End If
             End If
         End If
 
-        Return p_PrimaryResult
+        Return l_PrimaryResult
 
     End Function
 
@@ -211,26 +211,26 @@ Friend Module LocalizationInternal
 
     Private Function GetCoreLibraryStringServerForLanguage(ByVal p_Language As Language) As OldStringServer
 
-        Dim p_SSIndex As Integer
-        Dim p_StringServer As OldStringServer
+        Dim l_SSIndex As Integer
+        Dim l_StringServer As OldStringServer
 
         ' Only English and Spanish have a slot; any other language throws ArgumentException.
         Select Case p_Language
             Case Language.English
-                p_SSIndex = 0
+                l_SSIndex = 0
             Case Language.Spanish
-                p_SSIndex = 1
+                l_SSIndex = 1
             Case Else
                 Throw New System.ArgumentException("Language")
         End Select
 
-        p_StringServer = s_StringServers(p_SSIndex)
-        If p_StringServer Is Nothing Then
-            p_StringServer = New OldStringServer("Galvator.DT.Core.StringResources", p_Language, _
+        l_StringServer = s_StringServers(l_SSIndex)
+        If l_StringServer Is Nothing Then
+            l_StringServer = New OldStringServer("Galvator.DT.Core.StringResources", p_Language, _
                                               GetType(OldStringServer).Assembly, "", "", False)
-            s_StringServers(p_SSIndex) = p_StringServer
+            s_StringServers(l_SSIndex) = l_StringServer
         End If
-        Return p_StringServer
+        Return l_StringServer
 
     End Function
 

@@ -11,17 +11,17 @@ Public Class OptionStringReader
     End Sub
 
     Public Function GetNextString() As String
-        Dim p_Result = m_Pieces(m_CurrentIndex)
+        Dim l_Result = m_Pieces(m_CurrentIndex)
         m_CurrentIndex += 1
-        Return p_Result
+        Return l_Result
     End Function
 
     Public Function GetNextBoolean() As Boolean
-        Dim p_TempNumber As String = GetNextString()
-        If IsNumeric(p_TempNumber) Then
-            Return CInt(p_TempNumber) <> 0
+        Dim l_TempNumber As String = GetNextString()
+        If IsNumeric(l_TempNumber) Then
+            Return CInt(l_TempNumber) <> 0
         Else
-            Return StringUtil.BoolFromSerializedString(p_TempNumber)
+            Return StringUtil.BoolFromSerializedString(l_TempNumber)
         End If
     End Function
 
@@ -30,11 +30,11 @@ Public Class OptionStringReader
     End Function
 
     Public Function GetNextDouble() As Double
-        Dim p_Result As Double = StringUtil.InvariantTextToDouble(GetNextString)
+        Dim l_Result As Double = StringUtil.InvariantTextToDouble(GetNextString)
         If m_TranslateVB6StyleSpecialDoubleValues Then
-            p_Result = FitLib.TranslateFromFitLibDouble(p_Result)
+            l_Result = FitLib.TranslateFromFitLibDouble(l_Result)
         End If
-        Return p_Result
+        Return l_Result
     End Function
 
     Public ReadOnly Property CurrentIndex() As Integer

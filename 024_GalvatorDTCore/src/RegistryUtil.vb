@@ -4,50 +4,50 @@ Public Class RegistryUtil
 
     Public Shared Function GalvatorRootKey(ByVal p_Branch As RegistryBranch) As String
 
-        Dim p_RegKey As String = String.Empty
+        Dim l_RegKey As String = String.Empty
 
         Select Case p_Branch
             Case RegistryBranch.LocalMachine
-                p_RegKey = "HKEY_LOCAL_MACHINE\"
+                l_RegKey = "HKEY_LOCAL_MACHINE\"
             Case RegistryBranch.CurrentUser
-                p_RegKey = "HKEY_CURRENT_USER\"
+                l_RegKey = "HKEY_CURRENT_USER\"
             Case RegistryBranch.CurrentUserNoHeader
-                p_RegKey = String.Empty
+                l_RegKey = String.Empty
         End Select
 
-        p_RegKey &= "Software"
+        l_RegKey &= "Software"
 
         If Environment.Is64BitProcess And p_Branch = RegistryBranch.LocalMachine Then
-            p_RegKey &= "\Wow6432Node"
+            l_RegKey &= "\Wow6432Node"
         End If
 
-        p_RegKey &= "\Galvator"
+        l_RegKey &= "\Galvator"
 
-        Return p_RegKey
+        Return l_RegKey
 
     End Function 'GalvatorRootKey
 
 
     Public Shared Function RootKey(ByVal p_Branch As RegistryBranch, Optional AppendWow6432NodeForLocalMachine As Boolean = False) As String
 
-        Dim p_RegKey As String = String.Empty
+        Dim l_RegKey As String = String.Empty
 
         Select Case p_Branch
 
             Case RegistryBranch.LocalMachine
-                p_RegKey = "HKEY_LOCAL_MACHINE\"
+                l_RegKey = "HKEY_LOCAL_MACHINE\"
             Case RegistryBranch.CurrentUser
-                p_RegKey = "HKEY_CURRENT_USER\"
+                l_RegKey = "HKEY_CURRENT_USER\"
             Case RegistryBranch.CurrentUserNoHeader
-                p_RegKey = String.Empty
+                l_RegKey = String.Empty
 
         End Select
 
         If AppendWow6432NodeForLocalMachine AndAlso Environment.Is64BitProcess And p_Branch = RegistryBranch.LocalMachine Then
-            p_RegKey &= "SOFTWARE\Wow6432Node"
+            l_RegKey &= "SOFTWARE\Wow6432Node"
         End If
 
-        Return p_RegKey
+        Return l_RegKey
 
     End Function
 
@@ -81,11 +81,11 @@ Public Class RegistryUtil
 
     Public Shared Function ReadValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As Boolean) As Boolean
         Try
-            Dim p_TempValue As Object = Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, Nothing)
-            If p_TempValue Is Nothing Then
+            Dim l_TempValue As Object = Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, Nothing)
+            If l_TempValue Is Nothing Then
                 Return p_DefaultValue
             End If
-            Select Case CStr(p_TempValue).ToUpper
+            Select Case CStr(l_TempValue).ToUpper
                 Case "TRUE"
                     Return True
                 Case "FALSE"
@@ -100,11 +100,11 @@ Public Class RegistryUtil
 
     Public Shared Function ReadValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As Int32) As Int32
         Try
-            Dim p_TempValue As Object = Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, p_DefaultValue)
-            If p_TempValue Is Nothing Then
+            Dim l_TempValue As Object = Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, p_DefaultValue)
+            If l_TempValue Is Nothing Then
                 Return p_DefaultValue
             Else
-                Return CInt(p_TempValue)
+                Return CInt(l_TempValue)
             End If
         Catch
             Return p_DefaultValue
@@ -113,11 +113,11 @@ Public Class RegistryUtil
 
     Public Shared Function ReadValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As String) As String
         Try
-            Dim p_TempValue As Object = Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, p_DefaultValue)
-            If p_TempValue Is Nothing Then
+            Dim l_TempValue As Object = Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, p_DefaultValue)
+            If l_TempValue Is Nothing Then
                 Return p_DefaultValue
             Else
-                Return CStr(p_TempValue)
+                Return CStr(l_TempValue)
             End If
         Catch
             Return p_DefaultValue
@@ -127,17 +127,17 @@ Public Class RegistryUtil
     Public Shared Function ReadValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_DefaultValue As Double) As Double
         Try
 #Disable Warning BC42016
-            Dim p_TempValue As String = CStr(Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, Nothing))
+            Dim l_TempValue As String = CStr(Microsoft.Win32.Registry.GetValue(p_Key, p_ItemName, Nothing))
 #Enable Warning BC42016
 
-            Dim p_Result As Double
+            Dim l_Result As Double
 
-            If String.IsNullOrWhiteSpace(p_TempValue) Then
+            If String.IsNullOrWhiteSpace(l_TempValue) Then
                 Return p_DefaultValue
             End If
 
-            If Double.TryParse(p_TempValue, Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, p_Result) Then
-                Return p_Result
+            If Double.TryParse(l_TempValue, Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, l_Result) Then
+                Return l_Result
             End If
 
             Return p_DefaultValue
@@ -178,8 +178,8 @@ Public Class RegistryUtil
     End Sub
 
     Public Shared Sub WriteValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_Value As Double)
-        Dim p_TempValue As String = p_Value.ToString(Globalization.CultureInfo.InvariantCulture)
-        Microsoft.Win32.Registry.SetValue(p_Key, p_ItemName, p_TempValue)
+        Dim l_TempValue As String = p_Value.ToString(Globalization.CultureInfo.InvariantCulture)
+        Microsoft.Win32.Registry.SetValue(p_Key, p_ItemName, l_TempValue)
     End Sub
 
     Public Shared Sub WriteValue(ByVal p_Key As String, ByVal p_ItemName As String, ByVal p_Value As String)
@@ -213,21 +213,21 @@ Public Class RegistryUtil
 
     Public Shared Function OpenKey(ByVal p_KeyPath As String) As Microsoft.Win32.RegistryKey
 
-        Dim p_KeyPathParts As String() = p_KeyPath.Split("\"c)
-        Dim p_ParentPath As String = String.Join("\", p_KeyPathParts.Skip(1))
-        Dim p_RootKeyDesc As String = p_KeyPathParts.FirstOrDefault()
+        Dim l_KeyPathParts As String() = p_KeyPath.Split("\"c)
+        Dim l_ParentPath As String = String.Join("\", l_KeyPathParts.Skip(1))
+        Dim l_RootKeyDesc As String = l_KeyPathParts.FirstOrDefault()
 
-        Select Case p_RootKeyDesc
+        Select Case l_RootKeyDesc
             Case "HKEY_CURRENT_USER"
-                Return Microsoft.Win32.Registry.CurrentUser.OpenSubKey(p_ParentPath)
+                Return Microsoft.Win32.Registry.CurrentUser.OpenSubKey(l_ParentPath)
             Case "HKEY_LOCAL_MACHINE"
-                Return Microsoft.Win32.Registry.LocalMachine.OpenSubKey(p_ParentPath)
+                Return Microsoft.Win32.Registry.LocalMachine.OpenSubKey(l_ParentPath)
             Case "HKEY_CLASSES_ROOT"
-                Return Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(p_ParentPath)
+                Return Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(l_ParentPath)
             Case "HKEY_USERS"
-                Return Microsoft.Win32.Registry.Users.OpenSubKey(p_ParentPath)
+                Return Microsoft.Win32.Registry.Users.OpenSubKey(l_ParentPath)
             Case "HKEY_CURRENT_CONFIG"
-                Return Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(p_ParentPath)
+                Return Microsoft.Win32.Registry.CurrentConfig.OpenSubKey(l_ParentPath)
             Case Else
                 Throw New ArgumentException("KeyPath")
         End Select
@@ -235,8 +235,8 @@ Public Class RegistryUtil
     End Function
 
     Public Shared Function KeyExists(ByVal p_KeyPath As String) As Boolean
-        Using p_RegKey As Microsoft.Win32.RegistryKey = OpenKey(p_KeyPath)
-            If p_RegKey Is Nothing Then
+        Using l_RegKey As Microsoft.Win32.RegistryKey = OpenKey(p_KeyPath)
+            If l_RegKey Is Nothing Then
                 Return False
             Else
                 Return True
@@ -253,8 +253,8 @@ Public Class RegistryUtil
             Throw New ArgumentNullException("itemName")
         End If
 
-        Dim p_Value As Object = Microsoft.Win32.Registry.GetValue(p_KeyPath, p_ItemName, NOT_FOUND)
-        If p_Value Is Nothing OrElse TryCast(p_Value, String) = NOT_FOUND Then
+        Dim l_Value As Object = Microsoft.Win32.Registry.GetValue(p_KeyPath, p_ItemName, NOT_FOUND)
+        If l_Value Is Nothing OrElse TryCast(l_Value, String) = NOT_FOUND Then
             Return False
         Else
             Return True
@@ -263,7 +263,7 @@ Public Class RegistryUtil
     End Function
 
     Public Shared Function GetValueNameWithSubstring(ByVal p_KeyPath As String, ByVal p_TheSubstring As String) As String
-        Dim p_ReturnValue As String = Nothing
+        Dim l_ReturnValue As String = Nothing
 
         If String.IsNullOrEmpty(p_KeyPath) OrElse Not IsValidRegistryRootKey(p_KeyPath) Then
             Throw New ArgumentNullException("KeyPath")
@@ -272,24 +272,24 @@ Public Class RegistryUtil
             Throw New ArgumentNullException("TheSubstring")
         End If
 
-        Using p_RegKey As Microsoft.Win32.RegistryKey = OpenKey(p_KeyPath)
-            If Not p_RegKey Is Nothing Then
-                For Each p_ItemName As String In p_RegKey.GetValueNames
-                    If p_ItemName.IndexOf(p_TheSubstring, StringComparison.OrdinalIgnoreCase) > -1 Then
-                        p_ReturnValue = p_ItemName
+        Using l_RegKey As Microsoft.Win32.RegistryKey = OpenKey(p_KeyPath)
+            If Not l_RegKey Is Nothing Then
+                For Each l_ItemName As String In l_RegKey.GetValueNames
+                    If l_ItemName.IndexOf(p_TheSubstring, StringComparison.OrdinalIgnoreCase) > -1 Then
+                        l_ReturnValue = l_ItemName
                         Exit For
                     End If
                 Next
             End If
         End Using
-        Return p_ReturnValue
+        Return l_ReturnValue
     End Function
 
     Public Shared Function IsValidRegistryRootKey(p_KeyPath As String) As Boolean
-        Dim p_KeyPathParts As String() = p_KeyPath.Split("\"c)
-        Dim p_RootKeyDesc As String = p_KeyPathParts.FirstOrDefault()
+        Dim l_KeyPathParts As String() = p_KeyPath.Split("\"c)
+        Dim l_RootKeyDesc As String = l_KeyPathParts.FirstOrDefault()
 
-        Select Case p_RootKeyDesc
+        Select Case l_RootKeyDesc
             Case "HKEY_CURRENT_USER", "HKEY_LOCAL_MACHINE", "HKEY_CLASSES_ROOT", "HKEY_USERS", "HKEY_CURRENT_CONFIG"
                 Return True
             Case Else
@@ -300,9 +300,9 @@ Public Class RegistryUtil
 
     Public Shared Function ReadValueEx(p_Key As String, p_ItemName As String, p_DefaultValue As String) As String
         Try
-            Dim p_Result As String = PalCrypt.PCT8_ReadStringFromRegistry(Language.English, p_Key, p_ItemName)
-            If p_Result Is Nothing Then Return p_DefaultValue
-            Return p_Result
+            Dim l_Result As String = PalCrypt.PCT8_ReadStringFromRegistry(Language.English, p_Key, p_ItemName)
+            If l_Result Is Nothing Then Return p_DefaultValue
+            Return l_Result
         Catch ex As Exception
             Return p_DefaultValue
         End Try

@@ -4,24 +4,24 @@ Public Class SerializationUtil
 
     Public Shared Sub SerializeObjectToTempFile(ByVal p_Object As Object)
 
-        Dim p_TempFileName As String = StringUtil.AddTrailingString(Path.GetTempPath, "\") &
+        Dim l_TempFileName As String = StringUtil.AddTrailingString(Path.GetTempPath, "\") &
                                        System.ComponentModel.TypeDescriptor.GetClassName(p_Object) & ".dat"
 
         'Make sure target file doesn't exist already. 
-        FileUtil.TryToDeleteFile(p_TempFileName)
+        FileUtil.TryToDeleteFile(l_TempFileName)
 
         'write the object out to the temp file
-        Dim p_FileStream As System.IO.FileStream = Nothing
+        Dim l_FileStream As System.IO.FileStream = Nothing
         Try
-            p_FileStream = File.Create(p_TempFileName)
-            Dim p_BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            p_BinaryFormatter.Serialize(p_FileStream, p_Object)
+            l_FileStream = File.Create(l_TempFileName)
+            Dim l_BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            l_BinaryFormatter.Serialize(l_FileStream, p_Object)
         Catch ex As Exception
-            FileUtil.TryToDeleteFile(p_TempFileName)
+            FileUtil.TryToDeleteFile(l_TempFileName)
         Finally
-            If p_FileStream IsNot Nothing Then
-                p_FileStream.Close()
-                p_FileStream.Dispose()
+            If l_FileStream IsNot Nothing Then
+                l_FileStream.Close()
+                l_FileStream.Dispose()
             End If
         End Try
 
@@ -29,29 +29,29 @@ Public Class SerializationUtil
 
     Public Shared Function DeserializeObjectFromTempFile(ByVal p_Type As Type, Optional ByVal p_DeleteFile As Boolean = True) As Object
 
-        Dim p_Object As Object = Nothing
+        Dim l_Object As Object = Nothing
 
-        Dim p_TempFileName As String = StringUtil.AddTrailingString(Path.GetTempPath, "\") &
+        Dim l_TempFileName As String = StringUtil.AddTrailingString(Path.GetTempPath, "\") &
                                        System.ComponentModel.TypeDescriptor.GetClassName(p_Type) & ".dat"
         'Get the object out of the temp file and deserialize it
 
-        Dim p_FileStream As System.IO.FileStream = Nothing
+        Dim l_FileStream As System.IO.FileStream = Nothing
         Try
-            p_FileStream = File.OpenRead(p_TempFileName)
-            Dim p_BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            p_BinaryFormatter.Binder = New TypeConverter
-            p_Object = p_BinaryFormatter.Deserialize(p_FileStream)
+            l_FileStream = File.OpenRead(l_TempFileName)
+            Dim l_BinaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            l_BinaryFormatter.Binder = New TypeConverter
+            l_Object = l_BinaryFormatter.Deserialize(l_FileStream)
         Catch ex As Exception
         Finally
-            If p_FileStream IsNot Nothing Then
-                p_FileStream.Close()
-                p_FileStream.Dispose()
+            If l_FileStream IsNot Nothing Then
+                l_FileStream.Close()
+                l_FileStream.Dispose()
             End If
         End Try
 
-        If p_DeleteFile Then FileUtil.TryToDeleteFile(p_TempFileName)
+        If p_DeleteFile Then FileUtil.TryToDeleteFile(l_TempFileName)
 
-        Return p_Object
+        Return l_Object
 
     End Function
 

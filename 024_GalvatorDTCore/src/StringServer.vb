@@ -41,11 +41,11 @@ Public Class StringServer
             Optional ByVal arg0 As String = Nothing, Optional ByVal arg1 As String = Nothing, _
             Optional ByVal arg2 As String = Nothing) As String
 
-        Dim p_ResourceKey As String = m_ResourceKeyPrefix & "_" & p_PartialResourceKey
+        Dim l_ResourceKey As String = m_ResourceKeyPrefix & "_" & p_PartialResourceKey
 
         ' Category None here stops GetResourceString from prefixing the already complete key a
         ' second time.
-        Return LocalizationInternal.GetResourceString(LocalizedStringCategory.None, p_ResourceKey, _
+        Return LocalizationInternal.GetResourceString(LocalizedStringCategory.None, l_ResourceKey, _
                         m_Language, arg0, arg1, arg2)
 
     End Function

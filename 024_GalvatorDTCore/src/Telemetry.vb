@@ -283,16 +283,16 @@ Public Class Telemetry
     Public Sub RecordEvent_Graphing_ChartInExcel(ByVal p_CallingSource As String, ByVal p_GraphType As String, ByVal p_ChartInExcelType As String, ByVal p_Placement As String)
         ' Null parts become empty text. For example, "Ribbon", "Histogram", "Picture",
         ' "NewSheet" gives "Ribbon, Histogram, Picture, NewSheet".
-        Dim p_CustomValue = $"{p_CallingSource}, {p_GraphType}, {p_ChartInExcelType}, {p_Placement}"
-        RecordEventCustom(Me.TelemetryCategoryToText(TelemetryCategory.Graphing), "ChartInExcel", p_CustomValue)
+        Dim l_CustomValue = $"{p_CallingSource}, {p_GraphType}, {p_ChartInExcelType}, {p_Placement}"
+        RecordEventCustom(Me.TelemetryCategoryToText(TelemetryCategory.Graphing), "ChartInExcel", l_CustomValue)
     End Sub
     Public Sub RecordEvent_Graphing_DragAndDrop(ByVal p_SourceWindow As String, ByVal p_DestinationWindow As String)
         ' Null windows become "None", so the value always has two named fields.
         If p_SourceWindow Is Nothing Then p_SourceWindow = "None"
         If p_DestinationWindow Is Nothing Then p_DestinationWindow = "None"
 
-        Dim p_CustomValue = $"{p_SourceWindow}, {p_DestinationWindow}"
-        RecordEventCustom(Me.TelemetryCategoryToText(TelemetryCategory.Graphing), "DragAndDrop", p_CustomValue)
+        Dim l_CustomValue = $"{p_SourceWindow}, {p_DestinationWindow}"
+        RecordEventCustom(Me.TelemetryCategoryToText(TelemetryCategory.Graphing), "DragAndDrop", l_CustomValue)
     End Sub
 #End Region
 
