@@ -1595,21 +1595,21 @@ Public Class DisplayTextManager
   Private m_PreventEvents As Boolean
 
   Protected Sub HandleTextChange()
-    Dim p_DisplayText As String = Nothing
-    Dim p_ErrorMessage As String = Nothing
+    Dim l_DisplayText As String = Nothing
+    Dim l_ErrorMessage As String = Nothing
     ' m_PreventEvents stops the DisplayedText assignment below from re-entering through the
     ' text-change event it raises.
     If Not Me.m_PreventEvents AndAlso Me.PercentSupport = TextManagerPercentSupport.RequirePercent Then
       Try
         Me.m_PreventEvents = True
-        p_DisplayText = Me.DisplayedText
+        l_DisplayText = Me.DisplayedText
         ' For example, "12" becomes "12%". Text already ending in the symbol, unparsable text and
         ' infinity are left alone. TrimEnd with an empty array removes trailing white space.
-        If Not p_DisplayText.Trim.EndsWith(CultureInfo.CurrentCulture.NumberFormat.PercentSymbol) Then
+        If Not l_DisplayText.Trim.EndsWith(CultureInfo.CurrentCulture.NumberFormat.PercentSymbol) Then
           Dim doubleValue As Double =
-                     Me.DisplayText_TryConversionToDouble(p_DisplayText, "the field", p_ErrorMessage)
+                     Me.DisplayText_TryConversionToDouble(l_DisplayText, "the field", l_ErrorMessage)
           If (Not Double.IsNaN(doubleValue)) AndAlso (Not Double.IsInfinity(doubleValue)) Then
-            Me.DisplayedText = p_DisplayText.TrimEnd(New Char() {}) & CultureInfo.CurrentCulture.NumberFormat.PercentSymbol
+            Me.DisplayedText = l_DisplayText.TrimEnd(New Char() {}) & CultureInfo.CurrentCulture.NumberFormat.PercentSymbol
           End If
         End If
       Finally

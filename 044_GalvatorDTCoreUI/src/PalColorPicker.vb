@@ -98,15 +98,15 @@ Public Class PalColorPicker
                 Dim t_Context As WinFormsProductContext = DirectCast(t_Form, GalvatorForm).Context
                 If (t_Context IsNot Nothing) Then
                     ' DirectCast throws if the dialog is not a FrmColorPicker.
-                    Dim p_ColorPickDialog As FrmColorPicker = DirectCast(e.Form, FrmColorPicker)
-                    Dim t_Localizer As New FormLocalizer(t_Context, p_ColorPickDialog, Nothing)
+                    Dim t_ColorPickDialog As FrmColorPicker = DirectCast(e.Form, FrmColorPicker)
+                    Dim t_Localizer As New FormLocalizer(t_Context, t_ColorPickDialog, Nothing)
 
                     ' The whole control tree is visited depth first. The form itself gets the
                     ' title "ProductName - caption".
-                    Dim m_RecursiveControlSetLanguageStringsFunction As Action(Of Control) =
+                    Dim t_RecursiveControlSetLanguageStringsFunction As Action(Of Control) =
                         Sub(p_Control As Control)
                             If (TypeOf (p_Control) Is Form) Then
-                                p_ColorPickDialog.Text = String.Format("{0} - {1}", t_Context.ProductName, t_Localizer.WindowCaption(Nothing, Nothing, Nothing, Nothing))
+                                t_ColorPickDialog.Text = String.Format("{0} - {1}", t_Context.ProductName, t_Localizer.WindowCaption(Nothing, Nothing, Nothing, Nothing))
                             ElseIf (TypeOf (p_Control) Is SimpleButton) Or (TypeOf (p_Control) Is LabelControl) Then
                                 'get tools to set alphabetically, labels also need this
                                 t_Localizer.SetControlText(p_Control, Nothing, Nothing, Nothing, Nothing, Nothing)
@@ -118,15 +118,15 @@ Public Class PalColorPicker
                             End If
 
                             For Each t_Child As Control In p_Control.Controls
-                                m_RecursiveControlSetLanguageStringsFunction.Invoke(t_Child)
+                                t_RecursiveControlSetLanguageStringsFunction.Invoke(t_Child)
                             Next
                         End Sub
 
-                    m_RecursiveControlSetLanguageStringsFunction.Invoke(p_ColorPickDialog)
+                    t_RecursiveControlSetLanguageStringsFunction.Invoke(t_ColorPickDialog)
                     'remove the icons to be consisitent
-                    Dim t_BarManager As New DevExpress.XtraBars.BarManager() With {.Form = p_ColorPickDialog}
-                    AddHandler p_ColorPickDialog.FormClosed, Sub(p_Sender As Object, p_Args As FormClosedEventArgs) t_BarManager.Dispose()
-                    WinFormUtil.RemoveIconsFromTextEditContextMenu(p_ColorPickDialog, t_BarManager)
+                    Dim t_BarManager As New DevExpress.XtraBars.BarManager() With {.Form = t_ColorPickDialog}
+                    AddHandler t_ColorPickDialog.FormClosed, Sub(p_Sender As Object, p_Args As FormClosedEventArgs) t_BarManager.Dispose()
+                    WinFormUtil.RemoveIconsFromTextEditContextMenu(t_ColorPickDialog, t_BarManager)
                 End If
             End If
         End If

@@ -43,9 +43,9 @@ Public Class PalGroupControl : Inherits GroupControl
 
     Public Function AddCustomHeaderButton(ByVal p_Caption As String, Optional p_UseCaption As Boolean = True, Optional p_Tooltip As String = Nothing, Optional p_Image As Image = Nothing, Optional p_ButtonStyle As ButtonStyle = ButtonStyle.Default, Optional p_Visible As Boolean = True) As DevExpress.XtraEditors.ButtonPanel.IBaseButton
 
-        Dim m_ImageOptions As New ButtonsPanelControl.ButtonImageOptions With {.Image = p_Image}
+        Dim l_ImageOptions As New ButtonsPanelControl.ButtonImageOptions With {.Image = p_Image}
 
-        Dim m_GroupBoxButton As New ButtonsPanelControl.GroupBoxButton(p_Caption, p_UseCaption, m_ImageOptions, p_ButtonStyle,
+        Dim l_GroupBoxButton As New ButtonsPanelControl.GroupBoxButton(p_Caption, p_UseCaption, l_ImageOptions, p_ButtonStyle,
                                                                        p_Tooltip, -1,
                                                                        True, Nothing, True, False,
                                                                        p_Visible, Nothing, -1)
@@ -53,7 +53,7 @@ Public Class PalGroupControl : Inherits GroupControl
 
         ' Returns the last button in the collection only when Add reports success, otherwise
         ' Nothing.
-        Return If(Me.CustomHeaderButtons.Add(m_GroupBoxButton), Me.CustomHeaderButtons.Item(Me.CustomHeaderButtons.Count - 1), Nothing)
+        Return If(Me.CustomHeaderButtons.Add(l_GroupBoxButton), Me.CustomHeaderButtons.Item(Me.CustomHeaderButtons.Count - 1), Nothing)
     End Function
 
     Private Sub PalGroupControl_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
