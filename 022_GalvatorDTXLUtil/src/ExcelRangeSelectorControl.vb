@@ -202,13 +202,13 @@ Public Class ExcelRangeSelectorControl
             ' Check if the pop up window is not currently open
             If Not DXMainPopup.IsPopupOpen Then
                 ' Parse the current value of the control to the popup
-                Dim m_CurrentValue As String = String.Empty
+                Dim l_CurrentValue As String = String.Empty
                 If Not DXMainPopup.EditValue Is Nothing Then
-                    m_CurrentValue = DXMainPopup.EditValue.ToString
+                    l_CurrentValue = DXMainPopup.EditValue.ToString
                 End If
 
                 ' Add addresses to the Popup control
-                m_CustomPopupControl.SetState(m_CurrentValue, MaximumAllowedRanges, m_ContextWorksheet)
+                m_CustomPopupControl.SetState(l_CurrentValue, MaximumAllowedRanges, m_ContextWorksheet)
 
                 ' Display the popup
                 DXMainPopup.ShowPopup()
@@ -217,10 +217,10 @@ Public Class ExcelRangeSelectorControl
     End Sub
     Private Sub DXMainPopup_QueryResultValue(ByVal sender As Object, ByVal e As QueryResultValueEventArgs)
         ' Call the popup control to return the corresponding value
-        Dim m_CurrentValue As String = m_CustomPopupControl.GetState
+        Dim l_CurrentValue As String = m_CustomPopupControl.GetState
         ' Closing the popup takes the editor value from the grid state, not from the text typed
         ' before opening.
-        e.Value = m_CurrentValue
+        e.Value = l_CurrentValue
     End Sub
     ''' <summary>
     ''' Handles an add or edit request from the popup grid: the popup is cancelled, the range
@@ -372,29 +372,29 @@ Public Class ExcelRangeSelectorControl
     ''' </summary>
     Private Sub DefaultExcelSelection()
 
-        Dim m_ArrayOfComp() As String
-        Dim m_ParsedAddress As String
+        Dim l_ArrayOfComp() As String
+        Dim l_ParsedAddress As String
         Dim strMessage As String = String.Empty
 
         ' Split by commas
         If Not DXMainPopup.EditValue Is Nothing Then
-            m_ParsedAddress = DXMainPopup.EditValue.ToString()
+            l_ParsedAddress = DXMainPopup.EditValue.ToString()
         Else
-            m_ParsedAddress = String.Empty
+            l_ParsedAddress = String.Empty
         End If
-        m_ArrayOfComp = m_ParsedAddress.Split(CChar(","))
+        l_ArrayOfComp = l_ParsedAddress.Split(CChar(","))
 
-        Dim m_ArrayRanges() As Excel.Range = FormulaUtil.ParseStringToRangeOfArray(m_AddinContext, m_ParsedAddress)
+        Dim l_ArrayRanges() As Excel.Range = FormulaUtil.ParseStringToRangeOfArray(m_AddinContext, l_ParsedAddress)
 
         If Not m_AllowMultipleRangesSelection Then
             ' UBound > 0 means at least two ranges; with exactly one, the typed text is passed
             ' unchanged.
-            If Not m_ArrayRanges Is Nothing AndAlso UBound(m_ArrayRanges) > 0 Then
-                m_ParsedAddress = XLRange.GetWorkbookDequalifiedAddress(m_ArrayRanges(0), m_AddinContext.ExcelApplication.ActiveWorkbook, False, False, False)
+            If Not l_ArrayRanges Is Nothing AndAlso UBound(l_ArrayRanges) > 0 Then
+                l_ParsedAddress = XLRange.GetWorkbookDequalifiedAddress(l_ArrayRanges(0), m_AddinContext.ExcelApplication.ActiveWorkbook, False, False, False)
             End If
             strMessage = m_SingleRangeSelectionMessage
         Else
-            m_ParsedAddress = FormulaUtil.ParseRangeOfArrayToString(m_AddinContext, m_ArrayRanges, True, True)
+            l_ParsedAddress = FormulaUtil.ParseRangeOfArrayToString(m_AddinContext, l_ArrayRanges, True, True)
         End If
         '120606:Turn flag which rajes if a range selection dialog is open 
         m_RangeDefinitionOn = True
@@ -403,7 +403,7 @@ Public Class ExcelRangeSelectorControl
         m_SimpleSelectorCall = True
 
         ' Invoke the ExcelRangeSelector
-        Dim args As ExcelRangeSelectorEventArgs = New ExcelRangeSelectorEventArgs(m_AddinContext, AddressOf DefaultExcelSelectionCallback, m_ParsedAddress, strMessage, m_ExceRangeSelectorControlValidationCallback)
+        Dim args As ExcelRangeSelectorEventArgs = New ExcelRangeSelectorEventArgs(m_AddinContext, AddressOf DefaultExcelSelectionCallback, l_ParsedAddress, strMessage, m_ExceRangeSelectorControlValidationCallback)
 
         ' Fire the event
         args.Invoke()
@@ -449,18 +449,18 @@ Public Class ExcelRangeSelectorControl
 
             ' The total considered for the range count comprise the Grid Count 
             ' plus the number of ares in the selected range.
-            Dim m_CountComponents As Integer = 0
+            Dim l_CountComponents As Integer = 0
             If Not m_SimpleSelectorCall Then
-                m_CountComponents = m_CustomPopupControl.CountRanges
+                l_CountComponents = m_CustomPopupControl.CountRanges
             End If
             ' Editing replaces one grid entry, so it is not counted twice.
             If m_RangeRequestMode = ExcelRangeSelector.RangeRequestMode.EditRange Then
-                m_CountComponents -= 1
+                l_CountComponents -= 1
             End If
 
             ' Example: limit 5, four ranges in the grid, editing one of them. 4 - 1 + 2 areas = 5
             ' passes, while 3 areas gives 6 and is rejected.
-            If m_CountComponents + p_Range.Areas.Count > m_MaximumAllowedRanges Then
+            If l_CountComponents + p_Range.Areas.Count > m_MaximumAllowedRanges Then
                 m_AddinContext.DisplayFormError(Me.ParentForm, m_Localizer.Message("RangesLimitError", m_MaximumAllowedRanges.ToString), , , )
                 Return False
             End If
@@ -584,10 +584,10 @@ Public Class ExcelRangeSelectorControl
 
         m_SelectedRanges = FormulaUtil.ParseStringToRangeOfArray(m_AddinContext, DXMainPopup.EditValue.ToString())
         If Not m_SelectedRanges Is Nothing AndAlso m_SelectedRanges.Length <> 0 Then
-            Dim m_ArrayaSingleRange(0) As Excel.Range
-            m_ArrayaSingleRange(0) = m_SelectedRanges(0)
+            Dim l_ArrayaSingleRange(0) As Excel.Range
+            l_ArrayaSingleRange(0) = m_SelectedRanges(0)
 
-            UpgradeControlValuesFromArray(m_ArrayaSingleRange)
+            UpgradeControlValuesFromArray(l_ArrayaSingleRange)
         End If
     End Sub
 

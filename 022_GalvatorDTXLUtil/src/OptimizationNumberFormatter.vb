@@ -171,9 +171,9 @@ Public Class OptimizationNumberFormatter
                 ' A decimal point is requested only when the quantity is not an integer type, the
                 ' value is not integral, and either the known format contains "." or the order of
                 ' magnitude is below 2.
-                Dim p_AddDecimalPoint As Boolean = (Not Me.IsInteger) AndAlso ((Not DoubleUtil.IsIntegerDoubleValue(p_Value, True)) _
+                Dim l_AddDecimalPoint As Boolean = (Not Me.IsInteger) AndAlso ((Not DoubleUtil.IsIntegerDoubleValue(p_Value, True)) _
                     AndAlso ((Me.KnownCellNumberFormat IsNot Nothing AndAlso Me.KnownCellNumberFormat.Contains(".")) OrElse DoubleUtil.OrderOfMagnitude(p_Value) < 2))
-                Return Me.m_DistributionNumberFormatter.FormatStatistic(p_Value, Me.OptimizerStatisticToDistributionStatistic(Me.m_Statistic), p_AddDecimalPoint)
+                Return Me.m_DistributionNumberFormatter.FormatStatistic(p_Value, Me.OptimizerStatisticToDistributionStatistic(Me.m_Statistic), l_AddDecimalPoint)
             End If
         Else
             ' This is Nothing after

@@ -87,11 +87,11 @@ Public Class XLWorkbook
 
         Dim xlApp As Microsoft.Office.Interop.Excel.Application = wb.Application
 
-        Dim p_DisplayAlerts As Boolean       ' A placeholder for the user's Application.DisplayAlerts setting
+        Dim l_DisplayAlerts As Boolean       ' A placeholder for the user's Application.DisplayAlerts setting
 
         ' This is read before alerts are turned off, so the restore puts back the user's own
         ' value.
-        p_DisplayAlerts = xlApp.DisplayAlerts
+        l_DisplayAlerts = xlApp.DisplayAlerts
 
         ' With alerts off, Close does not prompt to save.
         xlApp.Application.DisplayAlerts = False
@@ -100,7 +100,7 @@ Public Class XLWorkbook
             wb.Close()
         Finally
             ' Restoring in Finally keeps the user's DisplayAlerts setting even if Close throws.
-            xlApp.DisplayAlerts = p_DisplayAlerts
+            xlApp.DisplayAlerts = l_DisplayAlerts
         End Try
     End Sub
 
@@ -640,7 +640,7 @@ Public Class XLWorkbook
 
         ' Don't permit Excel's 'new' event for the workbook which is going to be deleted to fire
 
-        Dim p_EnableEvents As Boolean = p_ExcelApplication.EnableEvents
+        Dim l_EnableEvents As Boolean = p_ExcelApplication.EnableEvents
 
         Try
             If p_BlockExcelEvents Then
@@ -651,7 +651,7 @@ Public Class XLWorkbook
             Return p_ExcelApplication.Workbooks.Open(p_FilePath)
         Finally
             If p_BlockExcelEvents Then
-                p_ExcelApplication.EnableEvents = p_EnableEvents
+                p_ExcelApplication.EnableEvents = l_EnableEvents
             End If
         End Try
     End Function
