@@ -181,8 +181,7 @@ Public Class DistributionNumberFormatter
                 ' if no decimal digits, then it is an integer. Specify no fractional digits.
                 Return "#,##0"
             Else
-                Dim l_Fmt As String = "#,##0." & StrDup(l_Digits, "0")
-                Return l_Fmt
+                Return "#,##0." & StrDup(l_Digits, "0")
             End If
         End If
 
