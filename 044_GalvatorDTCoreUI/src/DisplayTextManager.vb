@@ -146,8 +146,7 @@ Public Class DisplayTextManager
       If Me.m_RepositoryItem Is Nothing Then
         Throw New PalException("m_RepositoryItem Is Nothing")
       End If
-      Dim edText As String = Me.m_BaseEdit.Text
-      Return edText
+      Return Me.m_BaseEdit.Text
     End Get
     Set(p_DisplayedText As String)
       If Me.m_RepositoryItem Is Nothing Then

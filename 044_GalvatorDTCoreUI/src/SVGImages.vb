@@ -57,8 +57,7 @@ Public Class SVGImages
   Public Shared Function ConvertToImage(p_SvgImage As SvgImage, p_Size As Size) As Image
     Dim bmp As SvgBitmap = New SvgBitmap(p_SvgImage)
     ' The caller owns the returned Image and should dispose it, as SaveAsImage does.
-    Dim img As Image = bmp.Render(p_Size, Nothing, DefaultBoolean.Default, DefaultBoolean.Default)
-    Return img
+    Return bmp.Render(p_Size, Nothing, DefaultBoolean.Default, DefaultBoolean.Default)
   End Function
 
   Public Shared Function ConvertToImage(p_Item As SVGButtonImage, p_Size As Size) As Image
