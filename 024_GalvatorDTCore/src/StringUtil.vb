@@ -820,9 +820,9 @@ Public Class StringUtil
         Dim v As Double
         ' Special words are matched after upper-casing, so "infinity", "-Infinity" and "nan"
         ' are accepted in any case; p_Text must not be Nothing.
-        Dim vv As String = p_Text.ToUpperInvariant
+        Dim upperText As String = p_Text.ToUpperInvariant
 
-        Select Case vv
+        Select Case upperText
             Case "+INFINITY", "INFINITY", "∞", "+∞"
                 Return Double.PositiveInfinity
 
