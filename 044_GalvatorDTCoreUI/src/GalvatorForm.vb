@@ -424,12 +424,12 @@ Partial Public Class GalvatorForm
 
         'Accelerator key not already assigned to control. Add accelerator according to priority logic.
         'This is not the most efficient way to do logic but the form is small - can be optimized later if need be.
-        Dim bw As Comparison(Of KeyValuePair(Of Integer, Char))
+        Dim keyPriorityComparison As Comparison(Of KeyValuePair(Of Integer, Char))
         ' The comparer ranks digits above uppercase letters above everything else. Within a
         ' class it ranks the lower index higher. Sorted descending below, this puts the
         ' leftmost character first inside each class: "Save As" yields S, A, a, v, e, s, and
         ' "Top 10" yields 1, 0, T, o, p.
-        bw = Function(x As KeyValuePair(Of Integer, Char), y As KeyValuePair(Of Integer, Char))
+        keyPriorityComparison = Function(x As KeyValuePair(Of Integer, Char), y As KeyValuePair(Of Integer, Char))
                  ' 1. Numbers (going backward; right to left)
                  ' 2. UC characters (going backward; right to left)
                  ' 3. Anything else (going backward; right to left)
@@ -458,11 +458,11 @@ Partial Public Class GalvatorForm
 
                  Return comp
              End Function
-        Dim keyComparer As IComparer(Of KeyValuePair(Of Integer, Char)) = Comparer(Of KeyValuePair(Of Integer, Char)).Create(bw)
+        Dim keyComparer As IComparer(Of KeyValuePair(Of Integer, Char)) = Comparer(Of KeyValuePair(Of Integer, Char)).Create(keyPriorityComparison)
         ' Letters that decompose under FormD into a base letter plus only non-spacing marks,
         ' such as "é", are refused as keys. Non-letters are refused here too, but digits are
         ' let back in below.
-        Dim q = Function(c As Char) As Boolean
+        Dim isAllowedKeyLetter = Function(c As Char) As Boolean
                     'If char is non-letter or if character can be formed with NormalizationForm.FormD by adding one non-spacing mark.
                     If Not Char.IsLetter(c) Then Return False
                     Dim cd As String = c.ToString.Normalize(NormalizationForm.FormD)
@@ -478,7 +478,7 @@ Partial Public Class GalvatorForm
                                                                                                                         Function(pair) pair.c).Distinct
 
         'narrow to Letters
-        Dim letters = From pair As KeyValuePair(Of Int32, Char) In query Where q(pair.Value) OrElse Char.IsDigit(pair.Value)
+        Dim letters = From pair As KeyValuePair(Of Int32, Char) In query Where isAllowedKeyLetter(pair.Value) OrElse Char.IsDigit(pair.Value)
         ' Candidates are tried in this order. The first one not already reserved becomes the
         ' key. The check ignores case, so 's' is refused when 'S' is taken.
         Dim r As IOrderedEnumerable(Of KeyValuePair(Of Int32, Char)) = letters.OrderByDescending(Function(pair) pair, keyComparer)
