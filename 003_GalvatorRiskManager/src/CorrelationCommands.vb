@@ -461,7 +461,7 @@ Public Class CorrelationCommands
         Dim l_ShowRunTime As Boolean = (DateDiff(DateInterval.Minute, l_RunStartTime, l_RunEndTime) >= 1)
 
         ' display the results window
-        If Not (p_CopulaFitDefinition.FitResults Is Nothing) Then   'Prevent bug 81854, done timed out before results were available
+        If Not (p_CopulaFitDefinition.FitResults Is Nothing) Then   'In case done timed out before results were available
             ' The results window opens only when FitResults is set. If the progress dialog closes
             ' before the worker has produced results, no window appears and the command ends
             ' quietly.

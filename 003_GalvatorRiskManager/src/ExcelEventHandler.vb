@@ -202,7 +202,6 @@ Friend Class ExcelEventHandler : Implements IDisposable
                 Globals.g_Application.ProcessWorkbooksOpenAtProductShutdown()
             End If
 
-            ' Issues #1937, #2140.
             Globals.g_RISKOptimizer?.HandleWorkbookBeforeCloseEvent(wb, Cancel)
 
             If SRAMain.IsSRAWorkbook(wb) Then
@@ -232,10 +231,9 @@ Friend Class ExcelEventHandler : Implements IDisposable
             Cancel = False
             If Not CanProcessWorkbookEvent(Wb) Then Exit Sub
 
-            ' Issue #1278 - add to end of WorkbookBeforeSave.
+            ' Add to end of WorkbookBeforeSave.
             l_IState = XLApplication.SetInterfaceState(Wb.Application, "", False, False, False, True, False, False)
 
-            ' Testing for Issue #2373.
             Dim l_FirstSheet As Excel.Worksheet = CType(Manager.Globals.g_Context.AddinWorkbook.Worksheets(1), Excel.Worksheet)
             ' The add-in's first sheet is renamed to a probe value and read back to test whether
             ' the workbook can be changed at all. If the rename does not take effect, the name
@@ -251,7 +249,7 @@ Friend Class ExcelEventHandler : Implements IDisposable
             ' Put the name back the way it was.
             l_FirstSheet.Name = l_OldName
 
-            ' Are shadow state changes disallowed (Issue #2373)?
+            ' Are shadow state changes disallowed?
             If Not l_Allowed Then
                 ' Yes --> get outta Dodge — nothing to save, here.
                 Globals.g_DebugLog.WriteText("Issue #2373 in effect --> Event aborted.", False)

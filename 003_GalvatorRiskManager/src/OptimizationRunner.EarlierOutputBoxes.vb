@@ -45,7 +45,7 @@ Friend Class OptimizationRunner
 
         g_RISKOptimizer.SetupOptimizationPhase2()
 
-        'G115682 - Switch on/off screen updating
+        'Switch on/off screen updating
         Dim optRunScreenUpdating As Boolean = g_ExcelApplication.ScreenUpdating
         ' Screen updating is turned back on below only if it was on before. CleanupRun2 also
         ' turns it on whenever it is off, including after an exception.
@@ -56,12 +56,12 @@ Friend Class OptimizationRunner
         Dim retVal As Integer = g_RISKOptimizer.RunOptimization(m_OptimizationReportsRequested,
                                                                 m_UserSelectedToKeepBestSolution)
 
-        'G115682 - Switch back...
+        'Switch back...
         If optRunScreenUpdating Then g_ExcelApplication.ScreenUpdating = True
 
         'If we are using the Esoasis solver and return value is zero it means that the user has chosen to cancel the solver.
         If (retVal = 0) Then
-            'RMNDEV-2027 - If user has requested that optimization reports should be generated at the end of a cancelled optimization
+            'If user has requested that optimization reports should be generated at the end of a cancelled optimization
             'We'll still generate the reports
             If m_OptimizationReportsRequested Then
                 ' Reports requested for a cancelled run are still produced.
@@ -147,7 +147,7 @@ Friend Class OptimizationRunner
     ''' automatic display is chosen, the mode is FindSolution, and a main output cell exists.
     ''' </summary>
     Public Overrides Sub UpdateLiveWindows()
-        'RMNDEV - 2700 'Work around for results not appearing when runtime limit is exceeded.
+        'Work around for results not appearing when runtime limit is exceeded.
         'makes the results window available for viewing.
         If Not SimulationSettings.MinimizeExcel AndAlso SimulationSettings.LiveUpdate AndAlso SimulationSettings.AutomaticResultsDisplay <> AutomaticResultsDisplay.None AndAlso
                                              m_OptimizationMode = OptimizationMode.FindSolution AndAlso m_MainOutputCell IsNot Nothing Then
@@ -155,14 +155,13 @@ Friend Class OptimizationRunner
             ' qualifying tick selects the cell and opens windows.
             Static firstInTic As Boolean = True
             UpdateResults(False)
-            'RMNDEV-7808
             If (firstInTic) Then
                 firstInTic = False
                 'Select the main output of the optimization.  This is done so that, when the data at risk window and summary is updated 
                 'during UpdateResults, it displays the data for this cell.
                 XLRange.SetAsSelection(m_MainOutputCell)
                 m_MainOutputCellSelected = True
-                CreateAutomaticResultWindows(True, False, True) 'N39948 add distibutions // RMNDEV-4743 tp RMNDEV-2700
+                CreateAutomaticResultWindows(True, False, True) 'add distibutions
             Else
                 ' Later ticks only refresh the interface.
                 g_ExcelInterface.Update()

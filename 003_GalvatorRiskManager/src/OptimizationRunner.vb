@@ -155,7 +155,7 @@ Friend Class OptimizationRunner
 
          ' A Static local keeps its value between calls. Only the first live update selects the
          ' output cell and creates the result windows; later updates just refresh them.
-         Static s_FirstUpdate As Boolean = True  ' AS 91252
+         Static s_FirstUpdate As Boolean = True
          UpdateResults(False)
          If s_FirstUpdate Then
             s_FirstUpdate = False
@@ -220,7 +220,7 @@ Friend Class OptimizationRunner
          Dim l_SimResults As New RunResults(g_Context.NativeContext)
          g_Context.ChangeSimulationResults(New SimulationResults(g_Context, l_SimResults, l_RunStatus, Nothing, False))
 
-         ' AS1409 Mark the results item that points to the output cell as the Optimizer output
+         ' Mark the results item that points to the output cell as the Optimizer output
          If Not m_MainOutputCell Is Nothing Then
             Dim l_SimulatedResultReference As Nullable(Of SimulatedResultReference)
             l_SimulatedResultReference = _
@@ -232,8 +232,7 @@ Friend Class OptimizationRunner
             End If
          End If
       Else
-         ' AS1409
-         g_Context.SimulationResults.RefreshForNewSimulationDuringOptimization()           'AS 91252
+         g_Context.SimulationResults.RefreshForNewSimulationDuringOptimization()
       End If
 
       ' The snapshot is taken only once, when the output item was found and no snapshot exists

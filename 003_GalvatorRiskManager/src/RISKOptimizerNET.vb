@@ -439,7 +439,7 @@ Public Class RISKOptimizerNET
 
         ' If we got an error or cancel during optimization, make sure we clear the simulation data from the workbook
         If Not Globals.g_Context.OptStoppingOptions.SolutionToKeep = OptimizerWhichSolution.Undefined Or analysisTypeBeforeCleanup = OptimizerAnalysisType.Sequential Then
-            ' Bug# 5869. Setting to clear all simulation data.
+            ' Setting to clear all simulation data.
             Globals.g_Application.Simulation.ClearResults(False, True)
         End If
 

@@ -64,7 +64,7 @@ Friend Class ReportSetupDialogController
     ' ***************************************************************************************************************
     Private Function DisplayDialog(ByVal p_settings As ReportSetup, ByVal p_Parent As Form, ByRef p_ExcelSelectedRange As String) As Boolean
 
-        ' JIRA Bug 1027 - to ensure settings not to display scatter plots are used
+        ' To ensure settings not to display scatter plots are used
         If Not m_View.DialogConfiguration.SupportsScatterPlots() Then
             ' The >= comparison downgrades every subtype ordered at or after
             ' TornadoScatterPlots, so a new enum member placed after it would also fall back
@@ -77,7 +77,7 @@ Friend Class ReportSetupDialogController
                 p_settings.SubTypeScenarios = ReportScenariosSubType.ScenariosAndGraph
             End If
         End If
-        ' JIRA 1109 -- some licence holders have access to scatter plots but not scenario analysis graphs
+        ' Some licence holders have access to scatter plots but not scenario analysis graphs
         If Not m_View.DialogConfiguration.SupportsScenarioGraphs() Then
             ' This runs after the scatter-plot check. With neither feature licensed,
             ' GraphsScatterPlots first becomes GraphsCharts and then Summary here.
@@ -87,7 +87,7 @@ Friend Class ReportSetupDialogController
             End If
         End If
 
-        ' JIRA Bug 1833 - to ensure settings with time series enabled  are not used without a valid license
+        ' To ensure settings with time series enabled  are not used without a valid license
         If Not m_View.DialogConfiguration.SupportsTimeSeries AndAlso
            (p_settings.ReportType = ReportType.InputsV8) And
            (p_settings.SubTypeInputs.HasFlag(ReportInputsSubType.TimeSeries)) Then

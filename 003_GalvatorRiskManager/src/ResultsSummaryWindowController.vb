@@ -120,7 +120,7 @@ Friend Class ResultsSummaryWindowController
       Dim tableFields As New RiskFieldInfoCollection("Outputs", Localizer.ControlText("DXGridOutputs", "Report"))
       With tableFields
         'Make sure all filds present in input table should be present in output table.
-        'This is required because we  placed input table fields above the output table fields when saved to Storage for ticket-1641
+        'This is required because we  placed input table fields above the output table fields when saved to Storage
         For Each fld In s_InputTableSettings.TableFields
           .Add(fld)
         Next

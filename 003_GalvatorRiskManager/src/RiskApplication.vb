@@ -262,7 +262,7 @@ Public Class RiskApplication
         Dim l_ExcelDisplayAlerts = g_ExcelApplication.DisplayAlerts
         ' Alerts stay off through the full recalculation and workbook processing. The saved
         ' value is put back at the end of this callback.
-        g_ExcelApplication.DisplayAlerts = False    '#13202
+        g_ExcelApplication.DisplayAlerts = False
 
         g_ExcelApplication.CalculateFull()
         g_DebugLog.WriteText("CalculateFull", False)
@@ -349,7 +349,7 @@ Public Class RiskApplication
     ''' <remarks></remarks>
     Public Sub Shutdown()
 
-        '#13488 check out any success data
+        'check out any success data
         Try
             'Since this is executed at the beginning of shutodown, this will get initialized with the current shutdown 
             'event pending; this same information is in the shutdown event, that necessarily comes at the completion of 

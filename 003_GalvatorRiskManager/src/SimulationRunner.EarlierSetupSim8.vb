@@ -285,7 +285,7 @@ l_CancelSetup}))
 			'Do not use threads if we are doing an Advanced Analysis (backend issue)
 			Return 0
 		ElseIf (MacroMode.Evolver = SimulationSettings.MacroMode) Then
-			'Currently we are unable to support multi-core simulations using Evolver. JIRA issue #2176
+			'Currently we are unable to support multi-core simulations using Evolver.
 			Return 0
 		End If
 

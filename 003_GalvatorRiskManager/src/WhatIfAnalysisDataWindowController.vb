@@ -92,7 +92,7 @@ Friend Class WhatIfAnalysisDataWindowController
             SimulatedResultReferenceType.SimulatedOutput,
             SimulatedResultReferenceType.SimulatedInput), 0, 0)
         m_View.FocusedIteration = 0
-        ' make the form wider since there are so many columns (CC-1155)
+        ' make the form wider since there are so many columns
         Form.Width = CInt(1.3 * Form.Width)
     End Sub
 
