@@ -385,7 +385,7 @@ Public Class FitDefinition
     ''' </summary>
     Public Sub New(ByVal p_Context As RiskContext, ByVal p_PersistenceRow As Excel.Range)
 
-        ' R7.0SP2 M725 throughout the constructor, we're identifying what field we're being added
+        ' R7.0SP2 throughout the constructor, we're identifying what field we're being added
 
         p_Context.DebugLog.WriteText("Constructing FitDefinition from " + p_PersistenceRow.Address(External:=True), True)
         ' The Finally closes the debug log indent opened above, even when a column fails to read.
@@ -1076,8 +1076,8 @@ Public Class FitDefinition
     ''' </summary>
     Private ReadOnly Property RecommendedFitsDefaultsString() As String
         Get
-            '---- CHANGED IN BUG FIX M619
-            '     R7.0SP1 BUG FIX M619 Ambiguous function name error occurs when accessing fit distribution defaults.
+            '---- CHANGED IN BUG FIX
+            '     R7.0SP1 BUG FIX Ambiguous function name error occurs when accessing fit distribution defaults.
             '          Enclosed in Namespace Galvator.Risk.Main
 
             '     This code is hit the first time a query is attempted on the defined names collection.
@@ -1169,7 +1169,7 @@ Public Class FitDefinition
         End Get
     End Property
 
-    ' R7.0SP2 M725 Throughout the property Name, only one field is specified, and it's always specified through the altered private member
+    ' R7.0SP2 Throughout the property Name, only one field is specified, and it's always specified through the altered private member
     Public Property Name() As String
         Get
 
@@ -1236,7 +1236,7 @@ Public Class FitDefinition
     End Property
 
 
-    ' R7.0SP2 M756 Fit Dialog: Toggle between ordered samples and counted samples.
+    ' R7.0SP2 Fit Dialog: Toggle between ordered samples and counted samples.
     '   DataType property is modifed to return appropriate DataType
     Public Property DataType() As FitDataType
         Get
@@ -2805,7 +2805,7 @@ Public Class FitDefinition
                 ' Accepts 1 to 6 only, matching the one-based value written by
                 ' ConstructRiskFitDistributionFunction.
                 If (Not StringUtil.IsInteger(l_Arg, 1, 6)) Then Throw New Exception()
-                ' R7.0SP2 M756 Fit Dialog: Toggle between ordered samples and counted samples.
+                ' R7.0SP2 Fit Dialog: Toggle between ordered samples and counted samples.
                 m_DataType = CType((CInt(l_Arg) - 1), FitDataType)
             End If
 

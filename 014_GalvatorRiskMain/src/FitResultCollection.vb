@@ -27,7 +27,6 @@ Partial Public Class FitResultCollection
         'If the input data is samples, then we read bootstrap params from the fit definition.
         'Otherwise (meaning the input data is density), then bootstrap is never enabled,
         'and we return NaN for the various confidence levels and zero for num resamples.
-        'Defect 6894.
         m_BootstrapEnabled = False
         m_BootstrapConfidenceLevel = Double.NaN
         m_BootstrapNumResamples = 0
@@ -49,7 +48,7 @@ Partial Public Class FitResultCollection
             ' Linked functions need only a data range, on top of the licensed feature.
             m_LinkedFunctionsAllowed = p_FitDefinition.DataRange IsNot Nothing
 
-            'Defect 7852: updated such that Excel Fit (Live) permitted for FitAsDistributions fits.
+            'Updated such that Excel Fit (Live) permitted for FitAsDistributions fits.
             m_LiveFunctionsAllowed = _
                 (p_FitDefinition.DataRange IsNot Nothing) And _
                 (p_FitDefinition.ChiSqBinArrangement = ChiSqBinArrangement.EqualProbabilities) And _

@@ -114,7 +114,7 @@ Partial Public Class OptAdjustableCellRangeInMemory : Inherits OptAdjustableCell
     ''' <summary>
     ''' 0 means continuous. Unlike the workbook setter, the in-memory one accepts any value.
     ''' </summary>
-    Private m_DiscreteStepSize As Double = 0 'HK-89
+    Private m_DiscreteStepSize As Double = 0
     Private m_Enabled As Boolean = True
     Private m_ExcludeMinValue As Boolean = False
     Private m_ExcludeMaxValue As Boolean = False

@@ -242,9 +242,8 @@ Partial Public Class OptHiddenSheet
             xcell.NumberFormatLocal = l_ReferenceFormat
         End If
 
-        'bug #18483 / 100078 Autocomplete is wrong
+        'Autocomplete is wrong
         Dim l_Result As String = RemoveLongSequenceOfSpaces(CStr(xcell.Text), 3)
-        'end 18483
 
         xcell = Nothing 'release any reference left to the COM object wrapper.
 
@@ -351,7 +350,7 @@ Partial Public Class OptHiddenSheet
             If tmp_KeyCode <> "" Then
                 Return CInt(tmp_KeyCode)
             Else
-                'If bug 6165 occurs, said cell is blank
+                'Said cell may be blank
                 Return 0
             End If
 
@@ -513,7 +512,7 @@ Partial Public Class OptHiddenSheet
 
             ' In compatibility-0 models, C4 may hold a constraint range formula instead of a
             ' description, so blank is returned.
-            If ModelOldAppVersionsCompatibility = 0 Then 'bug #80588
+            If ModelOldAppVersionsCompatibility = 0 Then
                 result = ""
             Else
                 result = XLRange.CellToString(m_ExcelWorksheet, m_ChromosomeStartingRows(ChromIndex - 1), C4)
@@ -566,7 +565,7 @@ Partial Public Class OptHiddenSheet
             ' External:=True puts the workbook and sheet names into the address, so the
             ' formula points at the user's cells rather than at this hidden sheet.
             XLRange.Cell(m_ExcelWorksheet, m_ChromosomeStartingRows(ChromIndex - 1), C6).Formula = "=" & p_Range.Address(ReferenceStyle:=Excel.XlReferenceStyle.xlA1, External:=True)
-            'may NOT be R1C1 - bug # 114435
+            'may NOT be R1C1
         End If
     End Sub
 

@@ -192,7 +192,7 @@ Partial Public Class RiskWorkbook
     End Sub
 
     Public Sub SimulationDataWriteToWorkbook(p_Results As SimulationResults)
-        'Prior to PAL-4620, we long grappled with what to do with our historical execution order weirdness. 
+        'We long grappled with what to do with our historical execution order weirdness. 
         'For reference:
         '       SimulationResults
         '           Read method still only canonically represent the most recent run
