@@ -190,7 +190,6 @@ Public Class Test_CreatingReports
         End Try
     End Sub
 
-    'This tests support is added for test case SMF0295647.
     Public Shared Sub Test_CreateInputsTimeSeriesReport(p_TestHelper As ITestHelper)
         Dim xllWorkbook As Excel.Workbook = Nothing
         Dim assert As IAssert = p_TestHelper.Assert
