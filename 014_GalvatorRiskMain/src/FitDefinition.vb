@@ -432,16 +432,16 @@ Public Class FitDefinition
             BootstrapOptions_ParseSerializationText(CStr(XLRange.Cell(p_PersistenceRow, 11).Value))
             BatchFitOptions_ParseSerializationText(CStr(XLRange.Cell(p_PersistenceRow, 13).Value))
 
-            Dim temp As Object
+            Dim cellValue As Object
 
-            temp = XLRange.Cell(p_PersistenceRow, 15).Value
+            cellValue = XLRange.Cell(p_PersistenceRow, 15).Value
             ' An empty cell leaves the statistic at its default.
-            If (temp IsNot Nothing) Then m_BestFitSelectorStatistic = CType(CInt(temp), FitStatistic)
+            If (cellValue IsNot Nothing) Then m_BestFitSelectorStatistic = CType(CInt(cellValue), FitStatistic)
 
-            temp = XLRange.Cell(p_PersistenceRow, 16).Value
+            cellValue = XLRange.Cell(p_PersistenceRow, 16).Value
             ' An empty cell gives False here, not the True default of ReadOptions.
-            If (temp IsNot Nothing) Then
-                m_SuppressQuestionableFits = CBool(temp)
+            If (cellValue IsNot Nothing) Then
+                m_SuppressQuestionableFits = CBool(cellValue)
             Else
                 m_SuppressQuestionableFits = False
             End If

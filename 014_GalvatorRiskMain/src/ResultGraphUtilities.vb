@@ -495,11 +495,11 @@ Friend Class ResultGraphUtilities
             Next
         End If
 
-        Dim result2 As New SummaryDataSource(numSims, numOutputColumns)
-        result2.SetData(stats, addStats)
-        result2.SetOutputLabels(outputLabels)
-        result2.SetSimulationLabels(simulationLabels)
-        Return result2
+        Dim dataSource As New SummaryDataSource(numSims, numOutputColumns)
+        dataSource.SetData(stats, addStats)
+        dataSource.SetOutputLabels(outputLabels)
+        dataSource.SetSimulationLabels(simulationLabels)
+        Return dataSource
     End Function
 
     ''' <summary>
@@ -607,11 +607,11 @@ Friend Class ResultGraphUtilities
             Next
         End If
 
-        Dim result2 As New SummaryLetterValueDataSource(numSims, numOutputColumns)
-        result2.SetData(stats)
-        result2.SetOutputLabels(outputLabels)
-        result2.SetSimulationLabels(simulationLabels)
-        Return result2
+        Dim dataSource As New SummaryLetterValueDataSource(numSims, numOutputColumns)
+        dataSource.SetData(stats)
+        dataSource.SetOutputLabels(outputLabels)
+        dataSource.SetSimulationLabels(simulationLabels)
+        Return dataSource
     End Function
 
     ''' <summary>
@@ -660,45 +660,45 @@ Friend Class ResultGraphUtilities
         ' This is the depth of the median, counted from either end of the samples. Each later
         ' depth is Floor(depth + 1) / 2. For 1000 samples the depths are 500.5, 250.5, 125.5, 63,
         ' 32 and so on. A depth never falls below 1, so the indexes stay in range.
-        Dim velue As Double = (numValues + 1) / 2.0
+        Dim letterDepth As Double = (numValues + 1) / 2.0
 
         If numValues > 3 Then
-            For index1 As Integer = 0 To k - 1
-                If index1 > 0 Then
-                    velue = (Math.Floor(velue + 1)) / 2.0
+            For boxIndex As Integer = 0 To k - 1
+                If boxIndex > 0 Then
+                    letterDepth = (Math.Floor(letterDepth + 1)) / 2.0
                 End If
                 ' A whole depth picks one sample, and a half depth averages the two samples around
                 ' it. The lower bound counts from the start of p_Samples and the upper bound from
                 ' the end, so the bounds are letter values only if p_Samples is in ascending
                 ' order.
-                If DoubleUtil.IsIntegerDoubleValue(velue, True) Then
-                    boxData(index1).LowerBound = p_Samples(CInt(velue) - 1)
-                    boxData(index1).UpperBound = p_Samples(numValues - CInt(velue))
+                If DoubleUtil.IsIntegerDoubleValue(letterDepth, True) Then
+                    boxData(boxIndex).LowerBound = p_Samples(CInt(letterDepth) - 1)
+                    boxData(boxIndex).UpperBound = p_Samples(numValues - CInt(letterDepth))
                 Else
-                    ' Else velue = loor + .5
-                    Dim temp1 As Integer = CInt(Math.Floor(velue)) - 1
-                    Dim s1 As Double = p_Samples(temp1)
-                    Dim s2 As Double = p_Samples(temp1 + 1)
-                    boxData(index1).LowerBound = (s1 + s2) / 2.0
+                    ' Else letterDepth = loor + .5
+                    Dim lowerIndex As Integer = CInt(Math.Floor(letterDepth)) - 1
+                    Dim s1 As Double = p_Samples(lowerIndex)
+                    Dim s2 As Double = p_Samples(lowerIndex + 1)
+                    boxData(boxIndex).LowerBound = (s1 + s2) / 2.0
 
                     ' This mirrors the lower pair. For depth 500.5 with 1000 samples, both bounds
                     ' average samples 499 and 500, so the median box has zero width.
-                    s2 = p_Samples(numValues - temp1 - 2)
-                    s1 = p_Samples(numValues - temp1 - 1)
-                    boxData(index1).UpperBound = (s1 + s2) / 2.0
+                    s2 = p_Samples(numValues - lowerIndex - 2)
+                    s1 = p_Samples(numValues - lowerIndex - 1)
+                    boxData(boxIndex).UpperBound = (s1 + s2) / 2.0
                 End If
                 ' Keep track of where the edges of the inside box are.
-                minXLow = Math.Min(minXLow, boxData(index1).LowerBound)
-                minXLow = Math.Min(minXLow, boxData(index1).UpperBound)
-                maxXLow = Math.Max(maxXLow, boxData(index1).LowerBound)
-                maxXLow = Math.Max(maxXLow, boxData(index1).UpperBound)
+                minXLow = Math.Min(minXLow, boxData(boxIndex).LowerBound)
+                minXLow = Math.Min(minXLow, boxData(boxIndex).UpperBound)
+                maxXLow = Math.Max(maxXLow, boxData(boxIndex).LowerBound)
+                maxXLow = Math.Max(maxXLow, boxData(boxIndex).UpperBound)
             Next
         Else
             ' We don't have enough data to compute outer edge of the box. Set its
             ' edges arbitrarily to zero.
-            For index1 As Integer = 0 To k - 1
-                boxData(index1).LowerBound = 0
-                boxData(index1).UpperBound = 0
+            For boxIndex As Integer = 0 To k - 1
+                boxData(boxIndex).LowerBound = 0
+                boxData(boxIndex).UpperBound = 0
             Next
         End If
 

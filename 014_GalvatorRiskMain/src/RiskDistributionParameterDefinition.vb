@@ -484,8 +484,8 @@ Public Class RiskDistributionShiftParameterDefinition
     Dim propFunc = ParsedExcelFormulaHelper.GetPropertyFunction(
       Parameterization.Context, p_RiskFunction,
       ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Shift)
-    Dim text = If(propFunc Is Nothing OrElse propFunc.Arguments.Count < 1, Nothing, propFunc.Arguments(0).Text)
-    Return New RiskDistributionParameter(Me, p_MakeReadOnly, text)
+    Dim shiftText = If(propFunc Is Nothing OrElse propFunc.Arguments.Count < 1, Nothing, propFunc.Arguments(0).Text)
+    Return New RiskDistributionParameter(Me, p_MakeReadOnly, shiftText)
   End Function
 
 End Class

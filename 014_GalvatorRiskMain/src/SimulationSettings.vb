@@ -103,12 +103,12 @@ Partial Public Class SimulationSettings
 		resultVersion = 0
 
 		Try
-			Dim temp As Object
+			Dim hasSettingsValue As Object
 			' Apostrophes in the book name are doubled inside the quoted reference, so "Q1's
 			' Model.xlsx" becomes 'Q1''s Model.xlsx'!RiskHasSettings.
-			temp = p_Workbook.Application.Evaluate("'" & Replace(p_Workbook.Name, "'", "''") & "'!RiskHasSettings")
-			If Not XLApplication.IsExcelErrorValue(temp) Then
-				resultVersion = CInt(temp)
+			hasSettingsValue = p_Workbook.Application.Evaluate("'" & Replace(p_Workbook.Name, "'", "''") & "'!RiskHasSettings")
+			If Not XLApplication.IsExcelErrorValue(hasSettingsValue) Then
+				resultVersion = CInt(hasSettingsValue)
 			End If
 		Catch ex As Exception
 			' this error is to be expected - The RiskHasSettings name won't have been defined:
