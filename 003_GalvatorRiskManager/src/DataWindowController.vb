@@ -524,12 +524,12 @@ Friend Class DataWindowController
 
     Private Sub OnFormDragDrop(ByVal sender As Object, ByVal e As DragEventArgs)
 
-        Dim obj As Object = e.Data.GetData("BrowseWindowDrag")
+        Dim l_DraggedController As Object = e.Data.GetData("BrowseWindowDrag")
 
-        If obj IsNot Nothing Then
+        If l_DraggedController IsNot Nothing Then
             ' The controller placed in the DataObject by GraphDragStart opens its graph where
             ' the drop happened.
-            DirectCast(obj, BrowseResultsWindowController).Display(New FormPosition(Cursor.Position, True, InflationFactorFromCurrentUserPreference))
+            DirectCast(l_DraggedController, BrowseResultsWindowController).Display(New FormPosition(Cursor.Position, True, InflationFactorFromCurrentUserPreference))
         End If
 
     End Sub

@@ -1444,24 +1444,24 @@ Friend Class ModelListDialogController
                     'Change Collection setting to selected Function(s)
                     l_SelectedIndices = m_View.SelectedInputIndices
                     If Not ValidateSelection(p_DisplayMode, l_SelectedIndices, l_ExcelRange) Then Exit Sub
-                    Dim l_IsSRAWorkbook2 As Boolean
+                    Dim l_IsSRAWorkbook As Boolean
                     ' Whether the first selected range lies in an SRA model decides the last
                     ' UpdateFunctions argument for inputs and outputs.
-                    CheckIfRangeIsInSRAModel(l_ExcelRange, l_IsSRAWorkbook2)
+                    CheckIfRangeIsInSRAModel(l_ExcelRange, l_IsSRAWorkbook)
 
                     Dim l_SelectedInputIndicesCleaned As IEnumerable(Of Integer)
                     ' Embedded items are dropped from the selection before deletion. Only the
                     ' cleaned indices are passed on.
                     l_SelectedInputIndicesCleaned = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectedIndices, RiskFunctionType.Input)
-                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndicesCleaned, FunctionUpdateType.RemoveInput, Nothing, Nothing, Not l_IsSRAWorkbook2)
+                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelectedInputIndicesCleaned, FunctionUpdateType.RemoveInput, Nothing, Nothing, Not l_IsSRAWorkbook)
                 Case ModelListDialogDisplayMode.Outputs
                     l_SelectedIndices = m_View.SelectedOutputIndices
                     If Not ValidateSelection(p_DisplayMode, l_SelectedIndices, l_ExcelRange) Then Exit Sub
-                    Dim l_IsSRAWorkbook2 As Boolean
-                    CheckIfRangeIsInSRAModel(l_ExcelRange, l_IsSRAWorkbook2)
+                    Dim l_IsSRAWorkbook As Boolean
+                    CheckIfRangeIsInSRAModel(l_ExcelRange, l_IsSRAWorkbook)
 
                     Dim l_SelctdIndicesOutputsCleaned As IEnumerable(Of Integer) = g_Context.ModelScan.RemoveEmbeddedItems(l_SelectedIndices, RiskFunctionType.Output)
-                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelctdIndicesOutputsCleaned, FunctionUpdateType.RemoveOutput, Nothing, Nothing, Not l_IsSRAWorkbook2)
+                    l_IsUpdated = g_Context.ModelScan.UpdateFunctions(l_SelctdIndicesOutputsCleaned, FunctionUpdateType.RemoveOutput, Nothing, Nothing, Not l_IsSRAWorkbook)
                 Case ModelListDialogDisplayMode.StatisticFunctions
                     Dim l_SelectdIndicesFunctions = m_View.SelectedStatFunctionIndices
                     If Not ValidateSelection(p_DisplayMode, l_SelectdIndicesFunctions, l_ExcelRange) Then Exit Sub
