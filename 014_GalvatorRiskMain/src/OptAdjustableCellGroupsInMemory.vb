@@ -29,7 +29,7 @@ Partial Public Class OptAdjustableCellGroupsInMemory
     ''' Total number of <see cref="OptAdjustableCellGroupInMemory"/> objects in the collection.
     ''' </summary>
     ''' <returns>An Integer</returns>
-    Private ReadOnly Property Count_OfcOAMIMIROC As Integer _
+    Private ReadOnly Property ICount As Integer _
         Implements IReadOnlyCollection(Of OptAdjustableCellGroupInMemory).Count
         Get
             Return m_Collection.Count()
