@@ -23,9 +23,9 @@ Public Class ModelCommands
   ''' </summary>
   Public Shared Sub DisplayDistributionArtist()
     g_ExcelInterface.StopBrowsingResults(False)
-    Dim psar As New ModelUI.DistributionArtistWindow(g_Context)
-    Dim psac As New DistributionArtistWindowController(psar, g_ExcelApplication.ActiveCell)
-    psac.Display(Nothing)
+    Dim artistWindow As New ModelUI.DistributionArtistWindow(g_Context)
+    Dim artistController As New DistributionArtistWindowController(artistWindow, g_ExcelApplication.ActiveCell)
+    artistController.Display(Nothing)
   End Sub
 
   ''' <summary>

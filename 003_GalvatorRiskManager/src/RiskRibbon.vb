@@ -290,8 +290,7 @@ Friend Class RiskRibbon
     ''' </summary>
     Public ReadOnly Property NotificationBadgeVisible As Boolean
         Get
-            Dim nax As Boolean = g_ExcelInterface.Ribbon.ControlLastVisibleStateReturned("RiskMenu_AtRisk_Notifications")
-            Return nax
+            Return g_ExcelInterface.Ribbon.ControlLastVisibleStateReturned("RiskMenu_AtRisk_Notifications")
         End Get
     End Property
 
