@@ -75,7 +75,7 @@ Class ColorCellsPreferencesDialogController
         ' initialize the state of the dialog based on the parameters passed in
         m_View.SetDialogState(p_Preferences)
         ' invoke the dialog
-        If CType(g_Context, AddinContext).DisplayModalDialog(Me, Nothing, Nothing) = Windows.Forms.DialogResult.OK Then
+        If g_Context.DisplayModalDialog(Me, Nothing, Nothing) = Windows.Forms.DialogResult.OK Then
 
             ' The state is read from the view first and then persisted, so the saved values
             ' are the ones the user accepted.

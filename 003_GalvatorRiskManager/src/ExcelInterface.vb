@@ -464,7 +464,7 @@ Public Class ExcelInterface
 		'--- to (e.g. we're just calculating)
 		Dim rng As Excel.Range = initialResult.ExcelCell
 		If rng IsNot Nothing Then
-			Dim check As AppEnabledState = CType(g_Context, AddinContext).AppEnabledState
+			Dim check As AppEnabledState = g_Context.AppEnabledState
 
 			' Switch to the correct Excel window if necessary
 			Dim changedAppEnabledState As Boolean = False
@@ -474,12 +474,12 @@ Public Class ExcelInterface
 			If Not XLWorkbook.Equivalent(XLRange.ParentWorkbook(rng), g_ExcelApplication.ActiveWorkbook) AndAlso
 			   (check = AppEnabledState.WindowOpen Or check = AppEnabledState.WizardOpen) Then
 				changedAppEnabledState = True
-				CType(g_Context, AddinContext).AppEnabledState = AppEnabledState.FullyEnabled
+				g_Context.AppEnabledState = AppEnabledState.FullyEnabled
 			End If
 
 			XLRange.SetAsSelection(rng, False)
 
-			If changedAppEnabledState Then CType(g_Context, AddinContext).AppEnabledState = check
+			If changedAppEnabledState Then g_Context.AppEnabledState = check
 		End If
 
 		'--- Create new Browse window

@@ -159,7 +159,7 @@ Partial Class FitManagerDialogController
         ' location is the expected cause.
         Try
             Dim _DataRange = m_View.SelectedFit.DataRange
-            Dim _App = CType(g_Context, AddinContext).ExcelApplication
+            Dim _App = g_Context.ExcelApplication
             Dim _ActiveWorkbook = _App.ActiveWorkbook
             Dim _TSWorkbook = XLRange.ParentWorkbook(_DataRange)
 

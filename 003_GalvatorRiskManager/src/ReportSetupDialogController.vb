@@ -55,9 +55,9 @@ Friend Class ReportSetupDialogController
     Private Function DisplayDialog(ByVal p_Settings As ReportSetup) As Boolean
         ' On Cancel nothing is saved, but p_Settings still holds the values loaded from the
         ' workbook and any licence downgrades.
-        Settings.GetReportSettings(Globals.g_Context, p_Settings, CType(Globals.g_Context, AddinContext).ExcelApplication.ActiveWorkbook)
+        Settings.GetReportSettings(Globals.g_Context, p_Settings, Globals.g_Context.ExcelApplication.ActiveWorkbook)
         If Not DisplayDialog(p_Settings, Nothing, Nothing) Then Return False
-        Settings.SaveReportSettings(Globals.g_Context, p_Settings, CType(Globals.g_Context, AddinContext).ExcelApplication.ActiveWorkbook)
+        Settings.SaveReportSettings(Globals.g_Context, p_Settings, Globals.g_Context.ExcelApplication.ActiveWorkbook)
         Return True
     End Function
 
@@ -100,7 +100,7 @@ Friend Class ReportSetupDialogController
 
         ' On any result other than OK, p_settings keeps the downgrades applied above but none
         ' of the edits made in the view.
-        If CType(Globals.g_Context, AddinContext).DisplayModalDialog(Me, p_Parent, Nothing) <> DialogResult.OK Then Return False
+        If Globals.g_Context.DisplayModalDialog(Me, p_Parent, Nothing) <> DialogResult.OK Then Return False
 
         ' When called through Display, p_ExcelSelectedRange is Nothing.
         m_View.GetDialogState(p_settings, p_ExcelSelectedRange)

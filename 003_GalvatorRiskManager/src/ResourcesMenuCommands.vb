@@ -66,7 +66,7 @@ Public Class ResourcesMenuCommands
     Public Shared Sub OpenXDKExampleFromCommand(p_CommandParameter As String)
         ' A non-numeric command parameter makes CInt throw, and the cast requires the context to
         ' be an AddinContext.
-        Dim l_XDKExample = CType(g_Context, AddinContext).XDKExamples.ExampleFromID(CInt(p_CommandParameter))
+        Dim l_XDKExample = g_Context.XDKExamples.ExampleFromID(CInt(p_CommandParameter))
         Dim l_XDKExampleFullPath As String = g_Context.ProgramDirectory + "\XDK\Examples\" + l_XDKExample.FileName
         g_ExcelApplication.Workbooks.Open(l_XDKExampleFullPath)
         ' Recorded only after Workbooks.Open returns, so a failed open logs no event.

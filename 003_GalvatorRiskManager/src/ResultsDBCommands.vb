@@ -24,7 +24,7 @@ Public Class ResultsDBCommands
 
                 ' Actually export
                 If ResultsDBExportDialogController.Display(settings) Then
-                    Dim exportProgressWindow As ISimpleProgressWindow = CType(g_Context, AddinContext).ShowSimpleProgressWindow(GetMessageString("Exporting"), Nothing, Nothing, Nothing, True)
+                    Dim exportProgressWindow As ISimpleProgressWindow = g_Context.ShowSimpleProgressWindow(GetMessageString("Exporting"), Nothing, Nothing, Nothing, True)
 
                     Try
                         ' Send progress information to the status window:
@@ -61,13 +61,13 @@ Public Class ResultsDBCommands
                     End Try
 
                     If success Then
-                        CType(g_Context, AddinContext).DisplayAppMessage(GetMessageString("ExportedSuccessfully"), False, Nothing)
+                        g_Context.DisplayAppMessage(GetMessageString("ExportedSuccessfully"), False, Nothing)
                         Return
                     End If
                 End If
             End If
         Else
-            CType(g_Context, AddinContext).DisplayAppMessage(GetMessageString("NoInputsOrOutputsCollectedNoFilters"), False, Nothing)
+            g_Context.DisplayAppMessage(GetMessageString("NoInputsOrOutputsCollectedNoFilters"), False, Nothing)
         End If
     End Sub
 

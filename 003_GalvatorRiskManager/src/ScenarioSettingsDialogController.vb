@@ -47,7 +47,7 @@ Friend Class ScenarioSettingsDialogController
         m_View.SetDialogState(p_Settings)
 
         ' On Cancel, p_Settings is left unchanged and the Excel update below is skipped.
-        If CType(Globals.g_Context, AddinContext).DisplayModalDialog(Me, p_Parent, Nothing) <> DialogResult.OK Then Return False
+        If Globals.g_Context.DisplayModalDialog(Me, p_Parent, Nothing) <> DialogResult.OK Then Return False
 
         m_View.GetDialogState(p_Settings)
         ' The Excel update runs only after the edited settings have been copied back.

@@ -95,7 +95,7 @@ Class TemplateSheetDialogController
         ' gives Nothing, the user gets a message and the dialog is never shown.
         m_RiskWB = DirectCast(g_Context, RiskContext).KnownWorkbooks.Item(g_Context.ExcelApplication.ActiveWorkbook)
         If m_RiskWB Is Nothing Then
-            CType(g_Context, AddinContext).DisplayAppMessage(Localizer.Message("UnableToGenerateReportWorkbookDoesntContainAtRiskFunctions", Nothing, Nothing, Nothing), False, Nothing)
+            g_Context.DisplayAppMessage(Localizer.Message("UnableToGenerateReportWorkbookDoesntContainAtRiskFunctions", Nothing, Nothing, Nothing), False, Nothing)
             Return False
         End If
 
