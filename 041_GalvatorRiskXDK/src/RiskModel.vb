@@ -211,10 +211,10 @@ Public Class RiskModel
             'User has supplied a string, try to resolve it as a formula and 
             'use the result to define the new definition.
             Try
-                Dim _formulaString = DirectCast(Globals.g_Context, AddinContext).ExcelLocalization.TranslateFormula(CStr(p_CurvesToGraph), TranslateFormulaMode.LocalToUS)
+                Dim _formulaString = Globals.g_Context.ExcelLocalization.TranslateFormula(CStr(p_CurvesToGraph), TranslateFormulaMode.LocalToUS)
                 ' The formula is built against the active cell, and only its first input is
                 ' graphed. A formula holding several distributions yields the first.
-                Dim _modelFormula = New ModelFormula(Globals.g_Context, DirectCast(Globals.g_Context, AddinContext).ExcelApplication.ActiveCell, _formulaString).Inputs(0)
+                Dim _modelFormula = New ModelFormula(Globals.g_Context, Globals.g_Context.ExcelApplication.ActiveCell, _formulaString).Inputs(0)
                 If _modelFormula Is Nothing Then Throw New Exception
                 Return _modelFormula
             Catch ex As Exception
