@@ -46,8 +46,7 @@ Public Class FormMain
 			'Create the ProgressWindowController object, which in turn creates the
 			'Progress window defined in the cfgx file.  
 			'The Progress Window is a PARTICULAR window DEFINED in the .CFGX file
-			Dim progressWindowController = g_ProgressLibrary.CreateProgressWindowController()
-			g_ProgressWindowController = progressWindowController
+			g_ProgressWindowController = g_ProgressLibrary.CreateProgressWindowController()
 		End If
 
 		' Handle the case where the parent process is asking us to close a progress window.
