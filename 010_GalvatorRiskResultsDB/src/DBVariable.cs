@@ -25,15 +25,15 @@ namespace Galvator.Risk.ResultsDB
                 // gives null.
                 if (this.m_NativeResults is SimulatedInput)
                 {
-                    SimulatedInput v = (SimulatedInput)this.m_NativeResults;
+                    SimulatedInput input = (SimulatedInput)this.m_NativeResults;
 
-                    return v.get_InputCategoryName(HeadingType.UserDefined);
+                    return input.get_InputCategoryName(HeadingType.UserDefined);
                 }
                 else if (this.m_NativeResults is SimulatedOutput)
                 {
-                    SimulatedOutput v = (SimulatedOutput)this.m_NativeResults;
+                    SimulatedOutput output = (SimulatedOutput)this.m_NativeResults;
 
-                    return v.get_OutputRangeName(HeadingType.UserDefined);
+                    return output.get_OutputRangeName(HeadingType.UserDefined);
                 }
                 else
                 {
@@ -90,13 +90,13 @@ namespace Galvator.Risk.ResultsDB
                 }
                 else if (this.m_NativeResults is SimulatedInput)
                 {
-                    SimulatedInput u = (SimulatedInput)this.m_NativeResults;
+                    SimulatedInput input = (SimulatedInput)this.m_NativeResults;
 
                     // Time-series inputs have no single distribution formula, so the cell formula
                     // is used as it stands.
-                    if (u.IsTimeSeriesInput == true)
+                    if (input.IsTimeSeriesInput == true)
                     {
-                        return u.FormulaLocal;
+                        return input.FormulaLocal;
                     }
                     else
                     {
@@ -108,7 +108,7 @@ namespace Galvator.Risk.ResultsDB
                             // Uses the distribution formula for the current simulation when the
                             // native input has one, and falls back to the cell formula when
                             // NativeInput or its result is null.
-                            return u.NativeInput?.PdfFormulaLocal(u.SimulationIndex) ?? u.FormulaLocal;
+                            return input.NativeInput?.PdfFormulaLocal(input.SimulationIndex) ?? input.FormulaLocal;
                         }
                         catch
                         {
@@ -116,7 +116,7 @@ namespace Galvator.Risk.ResultsDB
                             // is returned, so this getter never throws.
                             try
                             {
-                                return u.FormulaLocal ?? string.Empty;
+                                return input.FormulaLocal ?? string.Empty;
                             }
                             catch
                             {
@@ -190,11 +190,11 @@ namespace Galvator.Risk.ResultsDB
             {
                 // The address must include the workbook name so the range resolves in the right
                 // workbook when several are open in the same Excel instance.
-                dynamic l_Cell = XLRange.ParentWorksheet(XLRange.FromFullyQualifiedString(this.m_NativeResults.get_ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook), XLApplication));
+                dynamic l_Worksheet = XLRange.ParentWorksheet(XLRange.FromFullyQualifiedString(this.m_NativeResults.get_ExcelCellAddressDisplayText(ExcelCellAddressQualification.Workbook), XLApplication));
                 // A range that cannot be resolved gives an empty worksheet name rather than null.
-                if (l_Cell != null)
+                if (l_Worksheet != null)
                 {
-                    return l_Cell.Name;
+                    return l_Worksheet.Name;
                 }
                 else
                 {

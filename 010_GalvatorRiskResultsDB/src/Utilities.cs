@@ -218,8 +218,8 @@ namespace Galvator.Risk.ResultsDB
         {
             // This maps the statistic to its group name first and then localizes that group, not
             // the statistic itself.
-            var lv_StatName = GetStatGroup(p_StatID);
-            return p_Context.ResourceString(LocalizedStringCategory.ResultsDatabase, "ResultsDB_StatGroup_" + lv_StatName);
+            var lv_StatGroup = GetStatGroup(p_StatID);
+            return p_Context.ResourceString(LocalizedStringCategory.ResultsDatabase, "ResultsDB_StatGroup_" + lv_StatGroup);
         }
     }
 }

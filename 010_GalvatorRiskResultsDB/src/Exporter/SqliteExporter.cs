@@ -244,7 +244,7 @@ namespace Galvator.Risk.ResultsDB.Exporter
 		/// </summary>
 		private int GetPercentileID(int p_PercentileIndex)
 		{
-			return p_PercentileIndex + 111 - 1;
+			return p_PercentileIndex + (int)RiskStatisticType.Percentiles - 1;
 		}
 
 		/// <summary>
@@ -328,9 +328,9 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				// The percentile position here must follow the same order as in
 				// FillupStatisticsMainTable, so each value lands on the StatID created for it.
 				int percentilePosition = 1;
-				foreach (double p_Percentile in base.ExportSettings.SelectedPercentiles)
+				foreach (double percentile in base.ExportSettings.SelectedPercentiles)
 				{
-					this.InsertStatistic(p_Command, p_Item, DistributionStatistic.Percentile, RiskStatisticType.Percentiles, p_Percentile, percentilePosition);
+					this.InsertStatistic(p_Command, p_Item, DistributionStatistic.Percentile, RiskStatisticType.Percentiles, percentile, percentilePosition);
 					percentilePosition++;
 				}
 			}
@@ -387,17 +387,17 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				statId = SqliteExporter.GetStatId(p_Command, statName);
 			}
 			double statValue = (p_Item.m_NativeResults as SimulatedResult).get_Statistic(p_CalculationStat, p_Percentile);
-			string p_Variable = (p_Item.GetType() == typeof(DBInput)) ? "Input" : "Output";
+			string variableKind = (p_Item.GetType() == typeof(DBInput)) ? "Input" : "Output";
 			// INSERT OR REPLACE lets a repeated (simulation, variable, statistic) overwrite the
 			// earlier value instead of failing.
 			p_Command.CommandText = string.Concat(new string[]
 			{
 				"INSERT OR REPLACE INTO ",
-				p_Variable,
+				variableKind,
 				"Statistics (SimID, ",
-				p_Variable,
+				variableKind,
 				"ID, StatID,  ",
-				p_Variable,
+				variableKind,
 				"StatValue)\r\n\t\t\t\t\t\t\t\t\t\t\tVALUES (\r\n\t\t\t\t\t\t\t\t\t\t\t\t@SimID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@IdVariable,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@StatID,\r\n\t\t\t\t\t\t\t\t\t\t\t\t@Value\r\n\t\t\t\t\t\t\t\t\t\t\t);"
 			});
 			p_Command.Parameters.Clear();
@@ -451,21 +451,21 @@ namespace Galvator.Risk.ResultsDB.Exporter
 			select stat;
 			// One settings object is shared across kinds. Only CalculationMethod changes before
 			// each call.
-			SensitivitySettings p_SensitivitySettings = new SensitivitySettings(this.m_Context, false);
+			SensitivitySettings sensitivitySettings = new SensitivitySettings(this.m_Context, false);
 			foreach (CustomStatisticModel selectedStat in selectedSensitivityStats)
 			{
 				switch (selectedStat.Id)
 				{
 				case RiskStatisticType.ChangeInOutStat:
-					p_SensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ChangeInOutputStatistic;
-					this.FillupdSimSensitivity_ChangeInOutputStat(p_Command, p_ModelOutput, p_SensitivitySettings);
+					sensitivitySettings.CalculationMethod = SensitivityTornadoFormat.ChangeInOutputStatistic;
+					this.FillupdSimSensitivity_ChangeInOutputStat(p_Command, p_ModelOutput, sensitivitySettings);
 					break;
 				case RiskStatisticType.RegressionCoefficients:
 				case RiskStatisticType.RegressionMappedValues:
 				case RiskStatisticType.ContributionToVariance:
 				case RiskStatisticType.CorrelationsCoefficients:
-					p_SensitivitySettings.CalculationMethod = this.GetParsedSensitivity(selectedStat.Id);
-					this.FillupdSimSensitivity_StandardCoefficients(p_Command, p_ModelOutput, p_SensitivitySettings, selectedStat.Id);
+					sensitivitySettings.CalculationMethod = this.GetParsedSensitivity(selectedStat.Id);
+					this.FillupdSimSensitivity_StandardCoefficients(p_Command, p_ModelOutput, sensitivitySettings, selectedStat.Id);
 					break;
 				}
 			}
@@ -536,8 +536,8 @@ namespace Galvator.Risk.ResultsDB.Exporter
 				{
 					dbparent = p_ModelOutput.m_Parent;
 				}
-				DBInput p_ModelVariable = new DBInput(this.m_Context.SimulationResults?.get_SimulatedInputResult(p_InputIndex, 0), dbparent);
-				SqliteExporter.DefineModelInputQueryParameters(p_Command, p_ModelVariable);
+				DBInput modelInput = new DBInput(this.m_Context.SimulationResults?.get_SimulatedInputResult(p_InputIndex, 0), dbparent);
+				SqliteExporter.DefineModelInputQueryParameters(p_Command, modelInput);
 			}
 			return true;
 		}
