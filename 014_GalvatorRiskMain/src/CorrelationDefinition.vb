@@ -616,9 +616,7 @@ Partial Public Class CorrelationDefinition
         If StrComp(ThisFunction.Name, "RiskEmpiricalCopulaData") <> 0 Then Return Nothing
 
         ' A reference without a sheet resolves against the sheet that holds the definition cell.
-        Dim ThisRange As Excel.Range = XLRange.FromUSEnglishString(ThisFunction.Arguments(0).Text, p_DefinitionCell.Worksheet)
-
-        Return ThisRange
+        Return XLRange.FromUSEnglishString(ThisFunction.Arguments(0).Text, p_DefinitionCell.Worksheet)
 
     End Function
 

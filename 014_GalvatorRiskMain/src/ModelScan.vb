@@ -1390,8 +1390,7 @@ Public Class ModelScan
     Catch l_Exception As Exception
       Return Nothing
     End Try
-    Dim l_Definition As CorrelationDefinition = CorrelationDefinition.CreateUnattachedDefinitionFromScan(Context, p_Name, l_RefersTo, p_CorrelationMethod)
-    Return l_Definition
+    Return CorrelationDefinition.CreateUnattachedDefinitionFromScan(Context, p_Name, l_RefersTo, p_CorrelationMethod)
   End Function
 
   Private m_CachedInputs As New Dictionary(Of Integer, ScannedModelInput)

@@ -336,8 +336,7 @@ Public MustInherit Class ModelStatFunction
 
 	Public Overrides Function ToString() As String
 		' Gives the cell address and the local formula joined by ": ".
-		Dim m_String As String = ExcelCellAddressDisplayText(ExcelCellAddressQualification.AutoWorkbook) & ": " & LocalFunction
-		Return m_String
+		Return ExcelCellAddressDisplayText(ExcelCellAddressQualification.AutoWorkbook) & ": " & LocalFunction
 	End Function
 
 	''' <summary>

@@ -1355,8 +1355,7 @@ Partial Public Class StressAnalysisSetup
         Public Function Summary() As String
             Dim strRange As String = LocationDisplayString(True)
 
-            Dim s = m_StringServer.ResourceString("InputsInCell", strRange, Nothing, Nothing)
-            Return s
+            Return m_StringServer.ResourceString("InputsInCell", strRange, Nothing, Nothing)
         End Function
 
         Public Function LocationDisplayString(ByVal p_CutOffAfterCoupleOfRanges As Boolean) As String
