@@ -44,7 +44,7 @@ Class ColorCellsPreferencesDialogController
 
             ' Enabled is captured before the dialog so that a toggle can be detected. The
             ' later check reads g_Context.Preferences, not p_Preferences.
-            Dim p_previouslyEnabled As Boolean = g_Context.Preferences.CellFormatting.Enabled
+            Dim previouslyEnabled As Boolean = g_Context.Preferences.CellFormatting.Enabled
             ' wrap the view with the controller and have it invoke the view on our behalf
             Dim _Controller As New ColorCellsPreferencesDialogController(_Form)
             Dim result As Boolean = _Controller.DisplayDialog(p_Preferences)
@@ -54,7 +54,7 @@ Class ColorCellsPreferencesDialogController
                 g_ExcelInterface.Update(True, True, False)
                 g_Context.Telemetry.RecordEvent_Preferences_ColorPreferences()
                 'record telemetry if user enabled/disabled formatting
-                If p_previouslyEnabled <> g_Context.Preferences.CellFormatting.Enabled Then
+                If previouslyEnabled <> g_Context.Preferences.CellFormatting.Enabled Then
                     ' The toggle event fires only when Enabled on the context preferences
                     ' differs from its value before the dialog.
                     g_Context.Telemetry.RecordEvent_Preferences_ColorToggle()

@@ -37,12 +37,12 @@ Friend Class DeprecatedFunctionalityNotification
   Public Overrides Sub Invoke()
     ' With no features listed, or the list being Nothing, Invoke shows nothing.
     If (m_DeprecatedFunctionalities IsNot Nothing AndAlso m_DeprecatedFunctionalities.Count <> 0) Then
-      Dim p_StringServer = g_Context.CreateStringServer(LocalizedStringCategory.RiskNotification, "Notification_DeprecatedFunctionality")
+      Dim l_StringServer = g_Context.CreateStringServer(LocalizedStringCategory.RiskNotification, "Notification_DeprecatedFunctionality")
       ' The header is chosen by count. Each feature's text is looked up by its enum name, so
       ' OfflineHelp uses the resource key "OfflineHelp".
-      Dim p_Message As String = If(m_DeprecatedFunctionalities.Count = 1, p_StringServer.ResourceString("HeaderSingular", Nothing, Nothing, Nothing), p_StringServer.ResourceString("HeaderPlural", Nothing, Nothing, Nothing)) + vbCrLf + vbCrLf
+      Dim l_Message As String = If(m_DeprecatedFunctionalities.Count = 1, l_StringServer.ResourceString("HeaderSingular", Nothing, Nothing, Nothing), l_StringServer.ResourceString("HeaderPlural", Nothing, Nothing, Nothing)) + vbCrLf + vbCrLf
       For Each curFunctionality As DeprecatedFuntionality In m_DeprecatedFunctionalities
-        p_Message += vbCrLf + p_StringServer.ResourceString(curFunctionality.ToString(), Nothing, Nothing, Nothing) + vbCrLf + vbCrLf
+        l_Message += vbCrLf + l_StringServer.ResourceString(curFunctionality.ToString(), Nothing, Nothing, Nothing) + vbCrLf + vbCrLf
       Next
 
       ' A Static local keeps its value across calls and instances for the life of the process.
@@ -50,35 +50,35 @@ Friend Class DeprecatedFunctionalityNotification
       Static p_DisableAllMessages As Boolean = False
 
       If p_DisableAllMessages Then
-        g_Context.DisplayAppMessage(p_Message, False, Nothing)
+        g_Context.DisplayAppMessage(l_Message, False, Nothing)
       Else
 
-        p_Message += vbCrLf + p_StringServer.ResourceString("ConfirmHideNotification", Nothing, Nothing, Nothing)
-        p_DisableAllMessages = g_Context.DisplayAppYesNoQuery(p_Message, DisplayAlertsOffQueryAction.ReturnCancel, Nothing)
+        l_Message += vbCrLf + l_StringServer.ResourceString("ConfirmHideNotification", Nothing, Nothing, Nothing)
+        p_DisableAllMessages = g_Context.DisplayAppYesNoQuery(l_Message, DisplayAlertsOffQueryAction.ReturnCancel, Nothing)
 
         If p_DisableAllMessages Then
-          Dim p_BlockList As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.UserPreferences),
+          Dim l_BlockList As String = RegistryUtil.ReadValue(g_Context.RootRegistryKey(RegistryBranch.UserPreferences),
                                                           "Blocked Notifications", "")
           ' "All" means every notification is already blocked, so the list is left as it is.
-          Dim p_AllBlocked As Boolean = p_BlockList.Equals("All", StringComparison.InvariantCultureIgnoreCase)
+          Dim l_AllBlocked As Boolean = l_BlockList.Equals("All", StringComparison.InvariantCultureIgnoreCase)
 
-          If (Not p_AllBlocked) Then
-            Dim p_Revised As String = p_BlockList
-            Dim p_IDlist() As String = p_BlockList.Split(","c)
+          If (Not l_AllBlocked) Then
+            Dim l_Revised As String = l_BlockList
+            Dim l_IDlist() As String = l_BlockList.Split(","c)
 
-            For Each p_Func As DeprecatedFuntionality In m_DeprecatedFunctionalities
+            For Each l_Func As DeprecatedFuntionality In m_DeprecatedFunctionalities
               ' The stored key is "Deprecated" plus the enum name, for example
               ' "DeprecatedOfflineHelp". The match ignores case, so existing entries are not
               ' added twice.
-              Dim p_FuncKey As String = "Deprecated" & p_Func.ToString()
+              Dim l_FuncKey As String = "Deprecated" & l_Func.ToString()
 
-              If Not p_IDlist.Any(Function(x) x.Equals(p_FuncKey, StringComparison.InvariantCultureIgnoreCase)) Then
+              If Not l_IDlist.Any(Function(x) x.Equals(l_FuncKey, StringComparison.InvariantCultureIgnoreCase)) Then
 
                 ' Not already on suppression list, so add it
-                If String.IsNullOrWhiteSpace(p_Revised) Then
-                  p_Revised = p_FuncKey ' List is empty so initialize it
+                If String.IsNullOrWhiteSpace(l_Revised) Then
+                  l_Revised = l_FuncKey ' List is empty so initialize it
                 Else
-                  p_Revised &= "," & p_FuncKey ' List is not empty, so just append to it
+                  l_Revised &= "," & l_FuncKey ' List is not empty, so just append to it
                 End If
               End If
 
@@ -86,9 +86,9 @@ Friend Class DeprecatedFunctionalityNotification
 
             ' Writes only when a key was appended, so there is no registry write when every key
             ' is already listed.
-            If p_BlockList <> p_Revised Then
+            If l_BlockList <> l_Revised Then
               ' Notifications have been disabled, so save it in preferences
-              RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.UserPreferences), "Blocked Notifications", p_Revised)
+              RegistryUtil.WriteValue(g_Context.RootRegistryKey(RegistryBranch.UserPreferences), "Blocked Notifications", l_Revised)
             End If
           End If
         End If

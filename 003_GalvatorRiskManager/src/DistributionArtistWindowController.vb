@@ -1380,10 +1380,10 @@ Friend Class DistributionArtistWindowController
 
     Private Sub DrawingPane_PaintXYCurve()
         Dim pData(,) As Double = Nothing
-        Dim p_NumPoints As Integer
+        Dim l_NumPoints As Integer
         Dim l_Color As Color = Color.Blue
 
-        p_NumPoints = DrawingPane_GetDrawingPoints(pData, True)
+        l_NumPoints = DrawingPane_GetDrawingPoints(pData, True)
 
         Using l_Graphic As Drawing.Graphics = Drawing.Graphics.FromImage(m_BackgroundImage)
             Using l_Pen As New Drawing.Pen(Drawing.Color.Black)
@@ -1392,7 +1392,7 @@ Friend Class DistributionArtistWindowController
                 l_Pen.Width = 2
                 ' Includes the boundary end points, so the polyline runs from the minimum dot to
                 ' the maximum dot.
-                For index As Integer = 1 To p_NumPoints - 1
+                For index As Integer = 1 To l_NumPoints - 1
                     l_Graphic.DrawLine(l_Pen, Convert.ToSingle(pData(0, index - 1)), Convert.ToSingle(pData(1, index - 1)), Convert.ToSingle(pData(0, index)), Convert.ToSingle(pData(1, index)))
                 Next
                 l_Pen.Width = 1
@@ -1400,7 +1400,7 @@ Friend Class DistributionArtistWindowController
                 Using l_BrushSelected As New SolidBrush(Color.Blue)
                     ' Markers are drawn only for the inner points 1..n; the end points are drawn
                     ' as boundary dots elsewhere.
-                    For index As Integer = 1 To p_NumPoints - 2
+                    For index As Integer = 1 To l_NumPoints - 2
                         Using l_GPth As New Drawing.Drawing2D.GraphicsPath
                             If m_View.SelectionMode = DistributionArtistDialogConfiguration.SelectionMode.CurvePoint And m_SelectionIndex = index Then
                                 l_Color = m_SelectionColor
@@ -1741,7 +1741,7 @@ Friend Class DistributionArtistWindowController
     End Sub
 
     Private Sub DrawingPane_PaintBoundaryLines()
-        Dim p_Color As Color = Color.Black
+        Dim l_Color As Color = Color.Black
         ' Draw dashed vertical lines to show boundaries
         '----------------------------------------------
         Dim l_Min As Double = m_View.DialogConfiguration.Minimum
@@ -1753,7 +1753,7 @@ Friend Class DistributionArtistWindowController
         Dim l_MaxY As Double = IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)
 
         Using l_SysBrush As New SolidBrush(Drawing.Color.Gray)
-            Using l_Brush As New SolidBrush(p_Color)
+            Using l_Brush As New SolidBrush(l_Color)
                 Using l_Graphic As Drawing.Graphics = Drawing.Graphics.FromImage(m_BackgroundImage)
                     ' Draw the minimum and maximum boundary lines
                     '--------------------------------------------
@@ -1924,7 +1924,7 @@ Friend Class DistributionArtistWindowController
 
     Private Sub DoDrag(x As Single, y As Single)
         Dim l_DragX, l_DragY As Double
-        Dim p_KeyShiftDown As Boolean = False
+        Dim l_KeyShiftDown As Boolean = False
 
         ' Don't start aligning x until we do it twice in a row, so that we don't jump when making 
         ' the initial change.
@@ -1932,7 +1932,7 @@ Friend Class DistributionArtistWindowController
             ' Within 15 px of the press X the point keeps its X, so a mostly vertical drag does
             ' not nudge it sideways.
             If Math.Abs(x - m_DragStickyX) < 15 Then
-                p_KeyShiftDown = True
+                l_KeyShiftDown = True
             Else
                 m_DragStickyX = DBL_NO_VALUE
             End If
@@ -2019,7 +2019,7 @@ Friend Class DistributionArtistWindowController
                     If l_DragX > m_View.DialogConfiguration.Maximum Then l_DragX = m_View.DialogConfiguration.Maximum
                 End If
                 ' Inside the sticky zone the point keeps its X and only Y changes.
-                If p_KeyShiftDown Then
+                If l_KeyShiftDown Then
                     l_DragX = m_DataValues(0, m_SelectionIndex - 1)
                 Else
                     m_DataValues(0, m_SelectionIndex - 1) = l_DragX
@@ -2039,7 +2039,7 @@ Friend Class DistributionArtistWindowController
             Case DistributionArtistDialogConfiguration.SelectionMode.DiscreteBarPoint
                 ' A discrete point may be dragged past the bounds; the range then grows to include
                 ' it.
-                If Not p_KeyShiftDown Then
+                If Not l_KeyShiftDown Then
                     ' Extend min/max if needed.
                     '----------------------------------------------------------------------
                     m_DataValues(0, m_SelectionIndex - 1) = l_DragX

@@ -13,8 +13,8 @@ Friend Class ExcelAutoSaveNotification
   Friend Overrides Function UpdateState(p_UpdateSource As NotificationCollection.UpdateSource) As Boolean
     Try
       g_DebugLog.WriteText(ClassString & "." & NameOf(UpdateState), False)
-      For Each p_Workbook As Object In g_ExcelApplication.Workbooks
-        If CBool(CallByName(p_Workbook, "AutoSaveOn", CallType.Get)) Then
+      For Each l_Workbook As Object In g_ExcelApplication.Workbooks
+        If CBool(CallByName(l_Workbook, "AutoSaveOn", CallType.Get)) Then
           Return True
         End If
       Next

@@ -818,16 +818,16 @@ Public Class RiskApplication
 
                     'Clear simulation settings if we don't have any more risk models open any more
 
-                    Dim p_ResultsUserDidntWant As Boolean = False
+                    Dim l_ResultsUserDidntWant As Boolean = False
                     For Each l_KnownWorkbook As RiskWorkbook In l_closedWBs
                         ' Any closed workbook with a non-negative native index triggers the
                         ' results check below.
                         If l_KnownWorkbook.SimModelWorkbookNativeIndex >= 0 Then
-                            p_ResultsUserDidntWant = True
+                            l_ResultsUserDidntWant = True
 
                         End If
                     Next
-                    If p_ResultsUserDidntWant Then
+                    If l_ResultsUserDidntWant Then
 
                         Dim l_OtherResults As Boolean = False
 

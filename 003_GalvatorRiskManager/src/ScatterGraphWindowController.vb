@@ -496,8 +496,8 @@ Friend Class ScatterGraphWindowController
     End Sub
 
     Private Sub DisplayOverlayManager() Handles m_View.DisplayOverlayManager
-        Dim p_Exception As New NotImplementedException("Scatter Plot Overylay Manager is not yet implemented.")
-        CType(Globals.g_Context, WinFormsProductContext).DisplayAppException(p_Exception, CType(Globals.g_Context, ProductContext).CommonString(CommonString.OverlayManager, "Overlay Manager", Nothing, Nothing), False)
+        Dim overlayException As New NotImplementedException("Scatter Plot Overylay Manager is not yet implemented.")
+        CType(Globals.g_Context, WinFormsProductContext).DisplayAppException(overlayException, CType(Globals.g_Context, ProductContext).CommonString(CommonString.OverlayManager, "Overlay Manager", Nothing, Nothing), False)
     End Sub
 
     Private Sub ResetSettingsToDefaults() Handles m_View.ResetSettingsToDefaults
