@@ -122,16 +122,16 @@ Public Class Copula
     Public ReadOnly Property DebugDescription As String
         Get
             Dim l_Ex As Integer
-            Dim p_RiskFunction As String = ""
+            Dim l_RiskFunction As String = ""
 
             If Environment.Is64BitProcess Then
-                l_Ex = CopulaDebugDescription64(m_Handle, 0, 6, p_RiskFunction)
+                l_Ex = CopulaDebugDescription64(m_Handle, 0, 6, l_RiskFunction)
             Else
-                l_Ex = CopulaDebugDescription86(m_Handle, 0, 6, p_RiskFunction)
+                l_Ex = CopulaDebugDescription86(m_Handle, 0, 6, l_RiskFunction)
             End If
             FitLib.HandleException(l_Ex, Nothing)
 
-            Return p_RiskFunction.ToString
+            Return l_RiskFunction.ToString
         End Get
     End Property
 

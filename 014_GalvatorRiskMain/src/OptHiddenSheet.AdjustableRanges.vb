@@ -409,18 +409,18 @@ Partial Public Class OptHiddenSheet
         Get
             ValidateChromAndRangeIndices(ChromIndex, RangeIndex)
 
-            Dim p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue As Boolean
-            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
-            Return p_IsInteger
+            Dim IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag As Boolean
+            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
+            Return IsIntegerFlag
 
         End Get
         Set(ByVal NewValue As Boolean)
             ValidateChromAndRangeIndices(ChromIndex, RangeIndex)
 
-            Dim p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue As Boolean
-            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
-            p_IsInteger = NewValue
-            AdjustableRange_FlagsWrite(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
+            Dim IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag As Boolean
+            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
+            IsIntegerFlag = NewValue
+            AdjustableRange_FlagsWrite(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
         End Set
     End Property
 
@@ -428,17 +428,17 @@ Partial Public Class OptHiddenSheet
         Get
             ValidateChromAndRangeIndices(ChromIndex, RangeIndex)
 
-            Dim p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue As Boolean
-            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
-            Return p_ExcludeMinValue
+            Dim IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag As Boolean
+            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
+            Return ExcludeMinValueFlag
         End Get
         Set(ByVal NewValue As Boolean)
             ValidateChromAndRangeIndices(ChromIndex, RangeIndex)
 
-            Dim p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue As Boolean
-            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
-            p_ExcludeMinValue = NewValue
-            AdjustableRange_FlagsWrite(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
+            Dim IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag As Boolean
+            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
+            ExcludeMinValueFlag = NewValue
+            AdjustableRange_FlagsWrite(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
         End Set
     End Property
 
@@ -446,18 +446,18 @@ Partial Public Class OptHiddenSheet
         Get
             ValidateChromAndRangeIndices(ChromIndex, RangeIndex)
 
-            Dim p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue As Boolean
-            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
-            Return p_ExcludeMaxValue
+            Dim IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag As Boolean
+            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
+            Return ExcludeMaxValueFlag
         End Get
         Set(ByVal NewValue As Boolean)
 
             ValidateChromAndRangeIndices(ChromIndex, RangeIndex)
 
-            Dim p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue As Boolean
-            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
-            p_ExcludeMaxValue = NewValue
-            AdjustableRange_FlagsWrite(ChromIndex, RangeIndex, p_IsInteger, p_ExcludeMinValue, p_ExcludeMaxValue)
+            Dim IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag As Boolean
+            AdjustableRange_FlagsRead(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
+            ExcludeMaxValueFlag = NewValue
+            AdjustableRange_FlagsWrite(ChromIndex, RangeIndex, IsIntegerFlag, ExcludeMinValueFlag, ExcludeMaxValueFlag)
         End Set
     End Property
 
@@ -467,33 +467,33 @@ Partial Public Class OptHiddenSheet
                                           ByRef p_ExcludeMinValue As Boolean, _
                                           ByRef p_ExcludeMaxValue As Boolean)
         Dim AdjustableCellsRowIndex As Integer
-        Dim p_Flags As String
+        Dim FlagsText As String
 
 
         AdjustableCellsRowIndex = AdjustableRange_RowIndex(ChromIndex, RangeIndex)
-        p_Flags = XLRange.CellToString(XLRange.Cell(m_ExcelWorksheet, AdjustableCellsRowIndex, ADJ_RANGE_FLAGS_COLUMN), "", False)
+        FlagsText = XLRange.CellToString(XLRange.Cell(m_ExcelWorksheet, AdjustableCellsRowIndex, ADJ_RANGE_FLAGS_COLUMN), "", False)
 
         Dim Cell_IsDiscrete As String = ""
         Dim Cell_ExcludeMinValue As String = ""
         Dim Cell_ExcludeMaxValue As String = ""
 
         ' An empty cell means all three flags are False.
-        If p_Flags = "" Then
+        If FlagsText = "" Then
             p_IsInteger = False
             p_ExcludeMinValue = False
             p_ExcludeMaxValue = False
             Exit Sub
 
         ElseIf ModelOldAppVersionsCompatibility < 3 Then 'the original file format (<v6.0)
-            p_IsInteger = OptUtilsGeneral.StringInUnknownLanguageToBoolean(StringUtil.GetNextSubString(p_Flags, ","))
+            p_IsInteger = OptUtilsGeneral.StringInUnknownLanguageToBoolean(StringUtil.GetNextSubString(FlagsText, ","))
             p_ExcludeMinValue = False
             p_ExcludeMaxValue = False
         Else
-            Cell_IsDiscrete = StringUtil.GetNextSubString(p_Flags, ",")
+            Cell_IsDiscrete = StringUtil.GetNextSubString(FlagsText, ",")
             p_IsInteger = OptUtilsGeneral.StringInUnknownLanguageToBoolean(Cell_IsDiscrete)
-            Cell_ExcludeMinValue = StringUtil.GetNextSubString(p_Flags, ",")
+            Cell_ExcludeMinValue = StringUtil.GetNextSubString(FlagsText, ",")
             p_ExcludeMinValue = OptUtilsGeneral.StringInUnknownLanguageToBoolean(Cell_ExcludeMinValue)
-            Cell_ExcludeMaxValue = StringUtil.GetNextSubString(p_Flags, ",")
+            Cell_ExcludeMaxValue = StringUtil.GetNextSubString(FlagsText, ",")
             p_ExcludeMaxValue = OptUtilsGeneral.StringInUnknownLanguageToBoolean(Cell_ExcludeMaxValue)
         End If
     End Sub
