@@ -77,7 +77,7 @@ Partial Public Class AdvSensitivityAnalysis
 
         ' A NumIterations of -1 is rejected, as the message key's automatic iteration count
         ' indicates. InitialUserPrompt multiplies this value by the number of simulations.
-        If m_Context.SimulationSettings.NumIterations = -1 Then
+        If m_Context.SimulationSettings.NumIterations = SimulationSettings.AUTO_NUM_ITERATIONS Then
             Throw New PalDisplayableException(m_StringServer.ResourceString("Message_CannotRunWithNumIterationsAuto"))
         End If
 

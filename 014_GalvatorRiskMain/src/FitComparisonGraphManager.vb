@@ -70,7 +70,7 @@ Public Class FitComparisonGraphManager
         Dim distGraph As DistributionGraph = DistributionGraph
         ' A bin count of -1 in the preferences means automatic binning. CShort and CByte below
         ' throw OverflowException for values outside the Short and Byte ranges.
-        If prefs.DistNumHistogramBins = -1 Then
+        If prefs.DistNumHistogramBins = GraphingPreferences.AUTO_NUM_HISTOGRAM_BINS Then
             distGraph.HistogramOptions.NumBinsIsAutomatic = True
         Else
             distGraph.HistogramOptions.NumBins = CShort(prefs.DistNumHistogramBins)

@@ -45,7 +45,7 @@ Partial Public Class GoalSeekAnalysis
         m_Settings.Validate()
 
         Dim l_StringServer As DT.Core.StringServer = m_Context.CreateStringServer(DT.Core.LocalizedStringCategory.Analysis, "GoalSeekAnalysis_Message")
-        If m_Context.SimulationSettings.NumIterations = -1 Then
+        If m_Context.SimulationSettings.NumIterations = SimulationSettings.AUTO_NUM_ITERATIONS Then
             Throw New DT.Core.PalDisplayableException(l_StringServer.ResourceString("CannotRunWithNumIterationsAuto_" & If(m_CalledFromXDK, "XDK", "GUI")))
         End If
 
@@ -212,7 +212,7 @@ Partial Public Class GoalSeekAnalysis
                     If m_Settings.GenerateSimulationForSolution Then
                         'additional simulation is a separate simulation using the same random numbers
                         'to avoid changing the randoms after the additional simulation
-                        If m_Context.SimulationSettings.RandomSeed = -1 Then
+                        If m_Context.SimulationSettings.RandomSeed = SimulationSettings.AUTO_SEED Then
                             ' Setting Seed makes RestoreData put -1 back after the fixed seed
                             ' is used for the extra simulation.
                             l_Backup.Seed = -1

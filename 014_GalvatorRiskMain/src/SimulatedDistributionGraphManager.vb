@@ -204,7 +204,7 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
     With Me.DistributionGraph
       .SecondaryAxisDisplay = CType(l_Prefs.DistSecondaryAxisOverlay, DistributionSecondaryAxisDisplay)
       ' A preference of -1 means an automatic bin count. Any other value is narrowed to Short.
-      If l_Prefs.DistNumHistogramBins = -1 Then
+      If l_Prefs.DistNumHistogramBins = GraphingPreferences.AUTO_NUM_HISTOGRAM_BINS Then
         .HistogramOptions.NumBinsIsAutomatic = True
       Else
         .HistogramOptions.NumBins = CType(l_Prefs.DistNumHistogramBins, Short)
