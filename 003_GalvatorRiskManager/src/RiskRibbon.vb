@@ -105,7 +105,7 @@ Friend Class RiskRibbon
             .Add("RiskCommand_DefineTimeSeriesCorrelation", enabledInIdlePaused AndAlso isTimeSeriesLicensed, False, True)
             ' A NumIterations of -1 means an infinite run. The combo then shows the localized
             ' Infinite text, and the simulations combo is disabled.
-            Dim infinteSim As Boolean = loSimSettings.NumIterations = -1
+            Dim infinteSim As Boolean = loSimSettings.NumIterations = SimulationSettings.AUTO_NUM_ITERATIONS
             Dim numIterationText As String = If(infinteSim, g_Context.CommonString(DT.Core.CommonString.Infinite), CStr(loSimSettings.NumIterations))
             Dim numSimulationsText As String = CStr(loSimSettings.NumSimulations)
             Dim multicpuMode As MultipleCPUMode = loSimSettings.MultipleCPUMode

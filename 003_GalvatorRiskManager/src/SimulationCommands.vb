@@ -23,7 +23,7 @@ Public Class SimulationCommands
             ' "0", empty text or "abc", stores -1; "500" stores 500.
             g_Simulation.Settings.NumIterations = CInt(p_NewValue)
         Else
-            g_Simulation.Settings.NumIterations = -1
+            g_Simulation.Settings.NumIterations = SimulationSettings.AUTO_NUM_ITERATIONS
         End If
 
         ' Undo any suppression that may have been put in place in preparation
@@ -65,7 +65,7 @@ Public Class SimulationCommands
             ' Same rule as iterations: any invalid text stores -1.
             g_Simulation.Settings.RandomSeed = CInt(p_NewValue)
         Else
-            g_Simulation.Settings.RandomSeed = -1
+            g_Simulation.Settings.RandomSeed = SimulationSettings.AUTO_SEED
         End If
 
         ' Undo any suppression that may have been put in place in preparation

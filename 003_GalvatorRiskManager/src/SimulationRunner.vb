@@ -130,7 +130,7 @@ Partial Friend Class SimulationRunner
 		Dim l_SimIterations As Integer = Me.SimulationSettings.NumIterations
 		' -1 means run until converged. The native call gets the negated maximum instead, e.g.
 		' MaxAutoIterations 50000 is passed as -50000.
-		If l_SimIterations = -1 Then
+		If l_SimIterations = Galvator.Risk.Main.SimulationSettings.AUTO_NUM_ITERATIONS Then
 			' converge is just number of iterations, but use negative max for calculations
 			l_SimIterations = -Me.SimulationSettings.MaxAutoIterations
 		End If
@@ -146,7 +146,7 @@ Partial Friend Class SimulationRunner
 			l_DisableConvergence = False
 		Else
 			l_DisableConvergence = l_Settings.ConvergenceTestingEnabled
-			If l_Settings.NumIterations = -1 Then
+			If l_Settings.NumIterations = Galvator.Risk.Main.SimulationSettings.AUTO_NUM_ITERATIONS Then
 				l_DisableConvergence = True
 			End If
 		End If
@@ -193,7 +193,7 @@ Partial Friend Class SimulationRunner
                                     If(pauseOnOutputErrors, 1, 0),
                                     If((l_Settings.ShowExcelRecalculations = True) And (l_Settings.MinimizeExcel = False), 1, 0),
                                     l_Settings.RandomNumberGenerator,
-                                    If(l_Settings.RandomSeed = -1, 0, l_Settings.RandomSeed),
+                                    If(l_Settings.RandomSeed = Galvator.Risk.Main.SimulationSettings.AUTO_SEED, 0, l_Settings.RandomSeed),
                                     If(resetAllRandomSeeds, 1, 0),
                                     l_Settings.SamplingType,
                                     collectDistributionSamples,
@@ -293,7 +293,7 @@ Partial Friend Class SimulationRunner
                 ' The startup configuration is written before the cross-process show flag is
                 ' raised. The first argument is True when iterations are automatic, and the window
                 ' is flagged as advanced for advanced analysis or while SRA phase reports run.
-                SerializationUtil.SerializeObjectToTempFile(New ProgressWindowStartupConfiguration(SimulationSettings.NumIterations = -1, g_Context.ExcelHwnd, Localization.DebugMode, m_IsAdvancedAnalysis Or isSRA, False))
+                SerializationUtil.SerializeObjectToTempFile(New ProgressWindowStartupConfiguration(SimulationSettings.NumIterations = Galvator.Risk.Main.SimulationSettings.AUTO_NUM_ITERATIONS, g_Context.ExcelHwnd, Localization.DebugMode, m_IsAdvancedAnalysis Or isSRA, False))
                 ChannelUtil.CrossProcessChannel_BooleanValue(CrossProcessChannels.CreateProgressWindowInProgressProcessRequested) = True
             End If
 
@@ -447,7 +447,7 @@ Partial Friend Class SimulationRunner
         Return If(SimulationSettings.AutomaticResultsDisplay = AutomaticResultsDisplay.DuringSimulation, 0, If(m_IsAdvancedAnalysis, 0,
                If(SimulationSettings.MacroMode = MacroMode.EvolverTool, 0, If(SRAMain.SRAModelExists(g_Context), 0,
                If(SimulationSettings.MultipleCPUMode = MultipleCPUMode.Automatic, -1, If(SimulationSettings.MultipleCPUMode = MultipleCPUMode.Enabled,
-               If(SimulationSettings.MultipleCPUCount = 1, 0, If(SimulationSettings.MultipleCPUCount = -1, -2, SimulationSettings.MultipleCPUCount)), 0))))))
+               If(SimulationSettings.MultipleCPUCount = 1, 0, If(SimulationSettings.MultipleCPUCount = Galvator.Risk.Main.SimulationSettings.AUTO_NUM_CPUS, -2, SimulationSettings.MultipleCPUCount)), 0))))))
     End Function
 
     ''' <summary>
