@@ -510,7 +510,7 @@ Public Class FitDefinition
 
         XLRange.Cell(p_PersistenceRow, 15).Value = CInt(m_BestFitSelectorStatistic)
 
-        XLRange.Cell(p_PersistenceRow, 16).Value = CBool(m_SuppressQuestionableFits)
+        XLRange.Cell(p_PersistenceRow, 16).Value = m_SuppressQuestionableFits
 
     End Sub
 

@@ -1406,7 +1406,7 @@ Public Class ModelScan
 
     End If
 
-    Dim l_CacheKey As Integer = CInt(p_ItemIndex)
+    Dim l_CacheKey As Integer = p_ItemIndex
     Dim l_ScannedInput As ScannedModelInput = Nothing
 
     ' Check if we already have the item cached away.
@@ -1440,7 +1440,7 @@ Public Class ModelScan
 
     End If
 
-    Dim l_CacheKey As Integer = CInt(p_ItemIndex)
+    Dim l_CacheKey As Integer = p_ItemIndex
     Dim l_ScannedOutput As ScannedModelOutput = Nothing
 
     ' Check if we already have the item cached away.
@@ -1474,7 +1474,7 @@ Public Class ModelScan
       Throw New ArgumentOutOfRangeException("ItemIndex")
     End If
 
-    Dim l_CacheKey As Integer = CInt(p_ItemIndex)
+    Dim l_CacheKey As Integer = p_ItemIndex
     Dim l_ScannedStatFunc As ScannedModelStatFunction = Nothing
 
     ' Check if we already have the item cached away.

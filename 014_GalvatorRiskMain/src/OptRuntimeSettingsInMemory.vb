@@ -7,7 +7,7 @@ Partial Public Class OptRuntimeSettingsInMemory
     ''' called only by the workbook form.
     ''' </summary>
     Sub New(p_Model As OptModelInMemory)
-        MyBase.New(CType(p_Model, OptModelInMemory))
+        MyBase.New(p_Model)
     End Sub
 
     Overrides Property MultiCPUMode As OptimizerMultiCPUMode

@@ -7,7 +7,7 @@ Partial Public Class OptRuntimeSettingsInWorkbook
     ''' no sheet creates one with defaults.
     ''' </summary>
     Sub New(p_Model As OptModelInWorkbook)
-        MyBase.New(CType(p_Model, OptModelInWorkbook))
+        MyBase.New(p_Model)
         m_ModelInWorkbook = p_Model
     End Sub
 
