@@ -356,12 +356,12 @@ Friend Class Assert_Excel
 		'next row has number failed
 		'-------------------------
 		m_ValueArray(m_PerformedTests + 4, 0) = "Tests failed:"
-		m_ValueArray(m_PerformedTests + 4, 1) = CInt(m_FailedTests)
+		m_ValueArray(m_PerformedTests + 4, 1) = m_FailedTests
 		'--------------------------
 		'next row has number performed
 		'--------------------------
 		m_ValueArray(m_PerformedTests + 5, 0) = "Tests performed:"
-		m_ValueArray(m_PerformedTests + 5, 1) = CInt(m_PerformedTests)
+		m_ValueArray(m_PerformedTests + 5, 1) = m_PerformedTests
 		'-----------------
 		'last row has date
 		'-----------------
