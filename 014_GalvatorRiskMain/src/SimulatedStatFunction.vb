@@ -151,21 +151,20 @@ Public Class SimulatedStatFunction
 
     Public ReadOnly Property TargetName(Optional ByVal p_ReplaceBlankNamesWithCellAddress As Boolean = True) As String
         Get
-            ' This local shadows the cached field of the same name; the field is left
-            ' untouched.
-            Dim m_Name As String = m_NativeItem.Name
+            ' This local is not the cached m_Name field; the field is left untouched.
+            Dim l_Name As String = m_NativeItem.Name
             ' A blank name is replaced by the target's cell address only when requested; if
             ' the address cannot be found the blank name is returned as is.
-            If p_ReplaceBlankNamesWithCellAddress AndAlso String.IsNullOrWhiteSpace(m_Name) Then
-                Dim m_CellAddress As String = TargetCellAddressDisplayText(ExcelCellAddressQualification.Cell)
-                If Not (m_CellAddress Is Nothing) Then
-                    m_Name = Context.ResourceString(LocalizedStringCategory.Results, "SimulatedStatFunction_DisplayedCellAddress", m_CellAddress)
+            If p_ReplaceBlankNamesWithCellAddress AndAlso String.IsNullOrWhiteSpace(l_Name) Then
+                Dim l_CellAddress As String = TargetCellAddressDisplayText(ExcelCellAddressQualification.Cell)
+                If Not (l_CellAddress Is Nothing) Then
+                    l_Name = Context.ResourceString(LocalizedStringCategory.Results, "SimulatedStatFunction_DisplayedCellAddress", l_CellAddress)
                 End If
             End If
             ' A trailing ellipsis marks a function that refers to more than one target.
-            If Me.TargetIsMultiple AndAlso Not (m_Name Is Nothing) Then m_Name &= "..."
+            If Me.TargetIsMultiple AndAlso Not (l_Name Is Nothing) Then l_Name &= "..."
 
-            Return m_Name
+            Return l_Name
         End Get
     End Property
 
@@ -183,9 +182,9 @@ Public Class SimulatedStatFunction
 
     Public ReadOnly Property TargetCellAddressDisplayText(ByVal p_Qualification As ExcelCellAddressQualification) As String
         Get
-            Dim m_NativeCell As Cell = Me.TargetNativeCell
-            If Not (m_NativeCell Is Nothing) Then
-                Return m_Parent.NativeCellAddressDisplayText(m_NativeCell, p_Qualification)
+            Dim l_NativeCell As Cell = Me.TargetNativeCell
+            If Not (l_NativeCell Is Nothing) Then
+                Return m_Parent.NativeCellAddressDisplayText(l_NativeCell, p_Qualification)
             End If
             Return Nothing
         End Get
@@ -232,10 +231,10 @@ Public Class SimulatedStatFunction
         Get
             Try
                 Dim f_Result As String
-                Dim m_Value As Double = Me.Value
+                Dim l_Value As Double = Me.Value
                 ' A NaN statistic means no value was simulated, so it is shown as N/A without
                 ' consulting the formatting class.
-                If Double.IsNaN(m_Value) Then
+                If Double.IsNaN(l_Value) Then
                     Return Context.CommonString(CommonString.NA)
                 End If
 
@@ -246,38 +245,38 @@ Public Class SimulatedStatFunction
 
                         ' The spread of the target's distribution is passed to the formatter;
                         ' it is NaN when the target cannot be resolved.
-                        Dim m_Range As Double = Me.DetermineDistributedRange()
-                        Dim m_Formatter As DistributionNumberFormatter
+                        Dim l_Range As Double = Me.DetermineDistributedRange()
+                        Dim l_Formatter As DistributionNumberFormatter
                         If m_NativeItem.DateFlag = TriBool.yes Then
                             ' Date values always display numeric or localized, numeric formats and never ordinal, when shown as statfunction values
-                            m_Formatter = New DistributionNumberFormatter(Context, m_Range, NumberFormatCategory.Number, "", False)
+                            l_Formatter = New DistributionNumberFormatter(Context, l_Range, NumberFormatCategory.Number, "", False)
                         Else
                             ' Non-date targets borrow the category and currency symbol from
                             ' the target cell's own number format, so the statistic reads in
                             ' the same units as the cell it describes.
-                            Dim m_ParsedFmt As New ParsedExcelNumberFormat(Me.TargetNativeCell.NumberFormat)
-                            m_Formatter = New DistributionNumberFormatter(Context, m_Range, m_ParsedFmt.Category, m_ParsedFmt.CurrencySymbol, m_ParsedFmt.CurrencySymbolAfterText)
+                            Dim l_ParsedFmt As New ParsedExcelNumberFormat(Me.TargetNativeCell.NumberFormat)
+                            l_Formatter = New DistributionNumberFormatter(Context, l_Range, l_ParsedFmt.Category, l_ParsedFmt.CurrencySymbol, l_ParsedFmt.CurrencySymbolAfterText)
                         End If
 
                         ' Distances such as standard deviation or range are flagged so they
                         ' are formatted as differences rather than as positions on the
                         ' distribution.
-                        f_Result = m_Formatter.FormatDistributedValue(m_Value, DetermineFormattingClass() = StatFormattingClass.DistributedDistance, True)
+                        f_Result = l_Formatter.FormatDistributedValue(l_Value, DetermineFormattingClass() = StatFormattingClass.DistributedDistance, True)
 
                     Case StatFormattingClass.DistributedVariance
-                        f_Result = FormatVarianceValue(m_Value, Context.Language)
+                        f_Result = FormatVarianceValue(l_Value, Context.Language)
 
                     Case StatFormattingClass.PercentageValue
-                        f_Result = FormatDistributedValue(m_Value, 0, NumberFormatCategory.Percentage, Context.Language, True, "$", False)
+                        f_Result = FormatDistributedValue(l_Value, 0, NumberFormatCategory.Percentage, Context.Language, True, "$", False)
 
                     Case StatFormattingClass.PercentileValue
-                        f_Result = FormatPercentileLabel(m_Value)
+                        f_Result = FormatPercentileLabel(l_Value)
 
                     Case StatFormattingClass.UnitlessValue
                         ' Whole numbers show without decimals and others with four, e.g. 3.0
                         ' gives "3" and 0.12345 gives "0.1235".
-                        Dim m_DataFormat As String = If(IsIntegerDoubleValue(m_Value), "N0", "N4")
-                        f_Result = FormatSimpleValue(m_Value, False, Context.Language, m_DataFormat)
+                        Dim l_DataFormat As String = If(IsIntegerDoubleValue(l_Value), "N0", "N4")
+                        f_Result = FormatSimpleValue(l_Value, False, Context.Language, l_DataFormat)
 
                     Case Else
                         ' For formats Risk doesn't apply reliably, simply use the formatting from Excel itself
@@ -285,7 +284,7 @@ Public Class SimulatedStatFunction
                             f_Result = ModelScan.EvaluateFormula(Context, ExcelCell, LocalFunction, True)
                         Else
                             ' The Double is converted implicitly to text here.
-                            f_Result = m_Value
+                            f_Result = l_Value
                         End If
 
                 End Select
@@ -309,20 +308,20 @@ Public Class SimulatedStatFunction
     ''' </summary>
     Private Function DetermineDistributedRange() As Double
         Try
-            Dim m_Value As SampleSimResults = Nothing
+            Dim l_Value As SampleSimResults = Nothing
             Select Case m_NativeItem.TargetType
                 Case SampleDataType.Output
-                    m_Value = m_Parent.NativeResults.Outputs(m_NativeItem.TargetIndex).Sims(m_SimIndex)
+                    l_Value = m_Parent.NativeResults.Outputs(m_NativeItem.TargetIndex).Sims(m_SimIndex)
                 Case SampleDataType.Input
-                    m_Value = m_Parent.NativeResults.Inputs(m_NativeItem.TargetIndex).Sims(m_SimIndex)
+                    l_Value = m_Parent.NativeResults.Inputs(m_NativeItem.TargetIndex).Sims(m_SimIndex)
                 Case SampleDataType.CellRefFuncTarget
-                    m_Value = m_Parent.NativeResults.CellRefFuncTargets(m_NativeItem.TargetIndex).Sims(m_SimIndex)
+                    l_Value = m_Parent.NativeResults.CellRefFuncTargets(m_NativeItem.TargetIndex).Sims(m_SimIndex)
             End Select
 
-            If m_Value Is Nothing Then Return Double.NaN
+            If l_Value Is Nothing Then Return Double.NaN
 
             ' Range is based on 98% worthwhile spread
-            Return m_Value.PtoX(PercentileMethod.ObservationNumberedClosestToNP, 0.99) - m_Value.PtoX(PercentileMethod.ObservationNumberedClosestToNP, 0.01)
+            Return l_Value.PtoX(PercentileMethod.ObservationNumberedClosestToNP, 0.99) - l_Value.PtoX(PercentileMethod.ObservationNumberedClosestToNP, 0.01)
         Catch ex As Exception
             Return Double.NaN
         End Try
