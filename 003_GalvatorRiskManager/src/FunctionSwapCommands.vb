@@ -609,17 +609,17 @@ Public Class FunctionSwapCommands
                                 l_WindowHandle.ProgressText = GetResourceString("ProgressText_WorkingOnWorksheet", XLWorksheet.ToDialogDisplayString(l_ExcelWorksheet))
 
                                 For l_C As Integer = 0 To l_CellCount - 1
-                                    Dim l_WSWSWS As Cell = l_WSWS.Cells(l_C)
+                                    Dim l_NativeCell As Cell = l_WSWS.Cells(l_C)
                                     ' Try Graph for static output
-                                    Dim l_CommentSpecified As Boolean = CreateThumbnailComment(l_WSWSWS, RiskFunctionType.Output, p_ThumbnailSettings)
+                                    Dim l_CommentSpecified As Boolean = CreateThumbnailComment(l_NativeCell, RiskFunctionType.Output, p_ThumbnailSettings)
                                     ' Try Graph for distributions
                                     If Not l_CommentSpecified Then
                                         If p_ThumbnailSettings.FunctionType = FunctionSwapThumbnailFunctionType.OutputsAndInputs Then
-                                            l_CommentSpecified = CreateThumbnailComment(l_WSWSWS, RiskFunctionType.Input, p_ThumbnailSettings)
+                                            l_CommentSpecified = CreateThumbnailComment(l_NativeCell, RiskFunctionType.Input, p_ThumbnailSettings)
                                         End If
                                     End If
                                     ' Try Stat function
-                                    If Not l_CommentSpecified Then l_CommentSpecified = CreateThumbnailComment(l_WSWSWS, RiskFunctionType.Statistic, p_ThumbnailSettings)
+                                    If Not l_CommentSpecified Then l_CommentSpecified = CreateThumbnailComment(l_NativeCell, RiskFunctionType.Statistic, p_ThumbnailSettings)
 
                                     ' This shows progress per cell within the current sheet.
                                     ' For example, cell 3 of 8 gives CInt(37.5) = 38. The loop
