@@ -812,15 +812,15 @@ Public Class RiskDistributionDefinition
 
                 ' If the last params are not set then remove them from the user defined parameters
                 ' BUT only do this with arguments flagged as optional
-                For l_lpctr As Integer = l_ExcelFuncArgs.Count - 1 To 0 Step -1
+                For l_ArgIndex As Integer = l_ExcelFuncArgs.Count - 1 To 0 Step -1
                     ' Only trailing optional arguments that render empty are dropped. The loop
                     ' stops at the first required or non-empty argument from the end, so an
                     ' empty optional argument in the middle stays as an empty slot and later
                     ' arguments keep their positions. Example: {"1","","",""} with only the
                     ' last two optional becomes {"1",""}.
-                    If Parameterization.BasicParameterDefinitions(l_lpctr).IsOptional AndAlso
-                            String.IsNullOrEmpty(l_ExcelFuncArgs(l_lpctr)) Then
-                        l_ExcelFuncArgs.RemoveAt(l_lpctr)
+                    If Parameterization.BasicParameterDefinitions(l_ArgIndex).IsOptional AndAlso
+                            String.IsNullOrEmpty(l_ExcelFuncArgs(l_ArgIndex)) Then
+                        l_ExcelFuncArgs.RemoveAt(l_ArgIndex)
                     Else
                         Exit For
                     End If
