@@ -326,14 +326,14 @@ Public Class OptUtilsGeneral
         End If
 
         Dim value As Boolean
-        Dim error1 As Boolean
+        Dim conversionFailed As Boolean
         'SEE IF WE CAN CONVERT AS IS
         Try
             value = CType(s, Boolean)
         Catch ex As Exception
-            error1 = True
+            conversionFailed = True
         End Try
-        If Not error1 Then
+        If Not conversionFailed Then
             Return value
         End If
 
