@@ -461,22 +461,22 @@ Partial Friend Class DefineDistributionDialogController
                        RiskDistributionDefaults.ReplacementForDate(g_Context, p_FunctionName, value, True)
         ElseIf IsNumeric(replacementValue) Then
             Dim value As Double = CDbl(replacementValue)
-            Dim replacementValue2 As Object = Nothing
+            Dim staticValueArgument As Object = Nothing
 
             ' The extra static-value argument is the defined name if there is one, otherwise
             ' the number. It is only passed when the preference is on and the formula is not
             ' the "=0" placeholder for a blank cell.
             If m_ExcelNameInCell IsNot Nothing Then
                 If g_Context.Preferences.InsertRiskStaticValues And Not (m_FormulaInModifiedInitialBlankState) Then
-                    replacementValue2 = m_ExcelNameInCell
+                    staticValueArgument = m_ExcelNameInCell
                 End If
             ElseIf g_Context.Preferences.InsertRiskStaticValues And Not (m_FormulaInModifiedInitialBlankState) Then
-                replacementValue2 = value
+                staticValueArgument = value
             End If
 
             replacementText =
                     RiskDistributionDefaults.ReplacementForNumber(g_Context, p_FunctionName, value, True,
-                                                                  replacementValue2)
+                                                                  staticValueArgument)
         Else
             replacementText =
                     RiskDistributionDefaults.ReplacementForNumber(g_Context, p_FunctionName, 1.0, True)
