@@ -102,7 +102,7 @@ Friend Class ExcelEventHandler : Implements IDisposable
                 Exit Sub
             End If
 
-            If (XLWorkbook.CheckIfBug7587Applies(wb, Globals.g_Context)) Then
+            If (XLWorkbook.CheckIfPropertyAccessMarksWorkbookModified(wb, Globals.g_Context)) Then
                 Globals.g_DebugLog.WriteText("Bug 7587 applies.  Cannot process event.", False)
                 Exit Sub
             End If

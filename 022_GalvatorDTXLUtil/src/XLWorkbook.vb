@@ -768,7 +768,7 @@ Public Class XLWorkbook
     ''' <param name="p_Context"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function CheckIfBug7587Applies(ByVal wb As Microsoft.Office.Interop.Excel.Workbook, ByVal p_Context As AddinContext) As Boolean
+    Public Shared Function CheckIfPropertyAccessMarksWorkbookModified(ByVal wb As Microsoft.Office.Interop.Excel.Workbook, ByVal p_Context As AddinContext) As Boolean
         Dim bBugApplies As Boolean
         Dim bWasSaved As Boolean = wb.Saved
         ' Versions below Excel2010 match no Case and return False.

@@ -101,7 +101,7 @@ Friend Class ExcelEventHandler
                 Return
             End If
 
-            If XLWorkbook.CheckIfBug7587Applies(wb, g_Context) Then
+            If XLWorkbook.CheckIfPropertyAccessMarksWorkbookModified(wb, g_Context) Then
                 g_DebugLog.WriteText("Bug 7587 applies.  Cannot process event.", False)
                 Return
             End If
