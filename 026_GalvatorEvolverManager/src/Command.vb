@@ -53,11 +53,11 @@ Friend Class Command
             ' Workbook closing events are not reliable, and for workbooks that are not explicitly referenced
             ' the Risk objects are considered out of scope (and therefore subject to the whims of finalization (e.g., .Net)
             '. So to guard against this, update the know workbooks to
-            ' check for closed workbooks before executing each command (Bug 9359).
+            ' check for closed workbooks before executing each command.
             g_Application.UpdateKnownWorkbooks(False, False)
 
             ' Run finalizers to handle cleanup of closed workbooks that may have objects still alive in .Net that need to be
-            ' released (Bug 9359)
+            ' released
             GCUtil.CollectAndRunFinalizers()
 
             Dim commandName = ""
@@ -69,7 +69,7 @@ Friend Class Command
             If (p_Command = "RiskEvent_AsyncCommandCallback") Then
                 commandName = s_AsyncCommand
                 parameter = s_AsyncParameter
-                classification = CommandUIClassification.Job ' Bug 10303..  These are Jobs, executed asynchronously and we don't want to display UI restrictively disabled.
+                classification = CommandUIClassification.Job ' These are Jobs, executed asynchronously and we don't want to display UI restrictively disabled.
 
                 ' Cleared so that each scheduled command runs once.
                 s_AsyncCommand = Nothing
@@ -78,7 +78,7 @@ Friend Class Command
                 ParseCommandString(p_Command, p_CommandSource, commandName, parameter, classification)
             End If
 
-            ' Bug 10303 - We need to do a mix of checks on whether or not the UI is in a state to actually execute a command.
+            ' We need to do a mix of checks on whether or not the UI is in a state to actually execute a command.
             ' They can't execute directly from the ribbon, but they can execute most commands from the result.
 
             ' To ensure consistency, the UI should have already cared of most logic to control whether or not the corresponding command
