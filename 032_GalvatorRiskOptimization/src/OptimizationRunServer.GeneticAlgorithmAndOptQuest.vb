@@ -447,7 +447,7 @@ Partial Public Class OptimizationRunServer
         If l_ExceptionThrown Then
             'At this point there was an exception at a later stage of optimization than the first trial.
             If l_OptQuestExceptionCode = -14000 OrElse l_OptQuestExceptionCode = -14001 Then
-                'Issue #51601: OptQuest is unable to find any solution given the adjustable cells.  No exception needs to be thrown, and this
+                'OptQuest is unable to find any solution given the adjustable cells.  No exception needs to be thrown, and this
                 'is not an error situation, so do not throw the exception
                 If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("OptQuest EXCEPT_CANNOTGENERATE or EXCEPT_CANNOTENUMERATE exception.")
             Else

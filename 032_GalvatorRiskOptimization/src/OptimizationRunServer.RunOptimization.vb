@@ -239,7 +239,7 @@ Partial Public Class OptimizationRunServer
 
             End If
 
-            'Reseting seed value - JIRA RP-1556
+            'Reseting seed value
             If (m_Context.OptStoppingOptions.StopConstraintSolver_FixedSeed) Then
 
                 If (m_Context.DebugLog.Enabled) Then
