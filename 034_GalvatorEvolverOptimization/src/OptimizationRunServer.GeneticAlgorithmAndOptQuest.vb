@@ -175,7 +175,7 @@ Partial Public Class OptimizationRunServer
             If (macroInfo.AfterStorageMacroEnabled) Then
 
                 'update simulation results to date before we run afterstoragemacro, 
-                'just in case the macro expects the results to be available. refs #6820
+                'just in case the macro expects the results to be available.
                 RaiseEvent RequestUpdateOfSimulationResults(False)
 
                 OptimizationUtils.RunUserMacro(m_Context, XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, macroInfo.AfterStorageMacro))
