@@ -14,7 +14,7 @@ Public Class GAUtils
     ''' <param name="p_Context"></param>
     ''' <remarks></remarks>
     Public Shared Sub AddConstraintsToEvLib(ByVal p_Context As EvolverContext)
-        Dim plcedef As Short
+        Dim hardOrSoft As Short
         Dim rcode As Integer
 
         Dim x As Integer
@@ -26,16 +26,16 @@ Public Class GAUtils
                 If (.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard) Then
                     ' Hard constraints are registered with 0. Every other type, soft included,
                     ' gets 1.
-                    plcedef = 0
+                    hardOrSoft = 0
                 Else
-                    plcedef = 1
+                    hardOrSoft = 1
                 End If
 
                 ' Add constraints to population
                 If p_Context.DebugLog.Enabled Then
-                    p_Context.DebugLog.WriteText("EvConstraintAdd(" & p_Context.OptRunInfo.PopHandle & ", " & .AtomicFormula & ", " & plcedef & ")", False)
+                    p_Context.DebugLog.WriteText("EvConstraintAdd(" & p_Context.OptRunInfo.PopHandle & ", " & .AtomicFormula & ", " & hardOrSoft & ")", False)
                 End If
-                rcode = EvLib.EvConstraintAddWVB(p_Context, p_Context.OptRunInfo.PopHandle, .AtomicFormula, plcedef)
+                rcode = EvLib.EvConstraintAddWVB(p_Context, p_Context.OptRunInfo.PopHandle, .AtomicFormula, hardOrSoft)
                 ' Only negative return codes count as failure. Zero and positive codes pass.
                 If rcode < 0 Then
                     EvLib.ThrowEvLibException(p_Context, "AddConstraintsToEvLib", "EvConstraintAdd", rcode, False)
@@ -56,11 +56,11 @@ Public Class GAUtils
         Dim Formula As String = ""
         Dim I As Integer
         Dim CacheManager As ConstraintWriterGA
-        Dim plcShtHidden As OptHiddenSheet
+        Dim shtHidden As OptHiddenSheet
         Dim sSingleConAddr As String = ""
-        Dim sLeftSifgtemp As String = ""
+        Dim sLeftSideTemp As String = ""
         Dim sRightSideTemp As String = ""
-        Dim sDevColSifgtemp As String = ""
+        Dim sDevColTemp As String = ""
         Dim sSoftConsFormula As String = ""
         Dim sPenaltyFormula As String = ""
         ' With no atomic constraints, the hidden sheet is neither fetched nor written.
@@ -68,7 +68,7 @@ Public Class GAUtils
 
         ' The writer is sized to the constraint count. Rows 1 to Count are cached.
         CacheManager = New ConstraintWriterGA(p_Context.OptRunInfo.AtomicConstraintObjects.Count)
-        plcShtHidden = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True)
+        shtHidden = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True)
         ' Parse each constraint
         For I = 1 To p_Context.OptRunInfo.AtomicConstraintObjects.Count
             Dim pcons As OptAtomicConstraint = p_Context.OptRunInfo.AtomicConstraintObjects(I - 1)
@@ -78,7 +78,7 @@ Public Class GAUtils
                     ' This address is read only by the function-column and penalty formulas, which
                     ' are built only under these same conditions. It is never read while stale
                     ' from an earlier row.
-                    sDevColSifgtemp = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.Deviation).AddressLocal
+                    sDevColTemp = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True).AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.Deviation).AddressLocal
                 End If
 
                 ' Converts the parent's 0-based collection index to the 1-based numbering used on
@@ -94,14 +94,14 @@ Public Class GAUtils
                     CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SimpleFormatRightValue, pcons.SimpleEntry_RightValue)
                     ' The left and right side addresses are set only for simple entries, and only
                     ' the simple branches below read them.
-                    sLeftSifgtemp = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatLeftValue).AddressLocal
-                    sRightSideTemp = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatRightValue).AddressLocal
+                    sLeftSideTemp = shtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatLeftValue).AddressLocal
+                    sRightSideTemp = shtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatRightValue).AddressLocal
 
                     ' External:=True qualifies the address with workbook and sheet, so the
                     ' hidden-sheet formula still reaches the model cell.
                     Formula = "=" & pcons.SimpleEntry_ConstrainedCell.AddressLocal(ReferenceStyle:=Excel.XlReferenceStyle.xlA1, External:=True)
                     CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue, Formula)
-                    sSingleConAddr = plcShtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue).Address
+                    sSingleConAddr = shtHidden.AtomicConstraintSection_GA_GetCell(I, OptimizerGAConstraintTempColumn.SimpleFormatConstrainedValue).Address
                 End If
 
                 ' Types other than hard and soft fall through with only the index, text and
@@ -112,7 +112,7 @@ Public Class GAUtils
                     Case OptimizerConstraintType.Hard
                         ' Format constraint and write to sheet
                         If pcons.RuntimeMode = OptimizerConstraintEntryMode.Simple Then
-                            Formula = "=EvConstSHAtomic(" & sLeftSifgtemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
+                            Formula = "=EvConstSHAtomic(" & sLeftSideTemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
                                 & "," & sSingleConAddr & "," & pcons.ParentConstraint.SimpleEntry_RightOperator & "," &
                                 sRightSideTemp & ")"
                             OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
@@ -120,7 +120,7 @@ Public Class GAUtils
 
                             ' Prepare devbord cell
                             If p_Context.OptRunInfo.ConstraintSolverMode Then
-                                Formula = "=EvDevSSAtomic(" & sLeftSifgtemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
+                                Formula = "=EvDevSSAtomic(" & sLeftSideTemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
                                             & "," & sSingleConAddr & "," & pcons.ParentConstraint.SimpleEntry_RightOperator _
                                             & "," & sRightSideTemp & ")"
                                 OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
@@ -130,7 +130,7 @@ Public Class GAUtils
                             If pcons.ParentConstraint.EntryMode = OptimizerConstraintEntryMode.Formula Then
                                 ' Formula-entry parents reference the parent's formula cell, so
                                 ' all atomic rows of one parent share it.
-                                Formula = "=" & plcShtHidden.Constraints_FormulaCell(pcons.ParentConstraint.CollectionIndex + 1).Address
+                                Formula = "=" & shtHidden.Constraints_FormulaCell(pcons.ParentConstraint.CollectionIndex + 1).Address
                             Else
                                 ' "=" is added only when missing, e.g. "A1<=B1" becomes "=A1<=B1",
                                 ' while "=A1<=B1" stays as is.
@@ -147,7 +147,7 @@ Public Class GAUtils
                                 Else
                                     ' Fallback deviation when the formula cannot be split: 0 while
                                     ' the parent's formula cell is TRUE, 1 otherwise.
-                                    Formula = "=IF(" & plcShtHidden.Constraints_FormulaCell(pcons.ParentConstraint.CollectionIndex + 1).Address & ",0,1)"
+                                    Formula = "=IF(" & shtHidden.Constraints_FormulaCell(pcons.ParentConstraint.CollectionIndex + 1).Address & ",0,1)"
                                 End If
                                 CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.Deviation, Formula)
                             End If
@@ -155,7 +155,7 @@ Public Class GAUtils
 
                         ' Prepare functioncol cell
                         If p_Context.OptRunInfo.ConstraintSolverMode Then
-                            Formula = "=" & sDevColSifgtemp
+                            Formula = "=" & sDevColTemp
                             CacheManager.CacheValue(I, OptimizerGAConstraintTempColumn.ConstraintSolverValue, Formula)
                         End If
 
@@ -163,7 +163,7 @@ Public Class GAUtils
                         ' Soft constraints 
                     Case OptimizerConstraintType.Soft
                         If pcons.RuntimeMode = OptimizerConstraintEntryMode.Simple Then
-                            Formula = "=EvDevSSAtomic(" & sLeftSifgtemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
+                            Formula = "=EvDevSSAtomic(" & sLeftSideTemp & "," & pcons.ParentConstraint.SimpleEntry_LeftOperator _
                                             & "," & sSingleConAddr & "," & pcons.ParentConstraint.SimpleEntry_RightOperator _
                                             & "," & sRightSideTemp & ")"
                             OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
@@ -187,7 +187,7 @@ Public Class GAUtils
                         ' The penalty text is upper-cased first so every "deviation" token matches
                         ' regardless of how it was typed, e.g. "=100*deviation" becomes
                         ' "=100*$F$5". The whole penalty formula comes out upper-case.
-                        sPenaltyFormula = Replace(sPenaltyFormula, "DEVIATION", sDevColSifgtemp)
+                        sPenaltyFormula = Replace(sPenaltyFormula, "DEVIATION", sDevColTemp)
                         ' Remove leading = if necessary and add it back on
                         Formula = "=EvConstSoft(" & DT.Core.StringUtil.RemoveLeadingString(sPenaltyFormula, "=") & ")"
                         OptUtilsGeneral.QualifyFunctionCallWithXLAName(p_Context, Formula)
