@@ -726,7 +726,7 @@ Public Class OptQuestServer
                 ' error value.
                 ReDim m_Context.OptRunInfo.OQRequirementValuesToSendToLog(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
 
-                ' LB12-915, 3/3/2014:  This now actually gets return values
+                ' This now actually gets return values
                 OptQuestUtils.ReadTempConstraintColumnFromHiddenSheet(m_Context, OptimizerOQConstraintTempColumn.RequirementValueFinal, l_RequirementValues)
 
                 m_Context.DebugLog.WriteEnumerable(l_RequirementValues, "l_RequirementValues (final values of constraints)", 100)
@@ -772,10 +772,8 @@ Public Class OptQuestServer
                     ' for MonitorStatus and
                     ' NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine.
                     If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Or m_Context.OptRunInfo.OQRunningLinearProgrammingInInterface Then
-                        ' TDEVO-139
                         l_Constraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_Constraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(l_ConstraintValue)
                     Else
-                        ' LB10-46
                         If l_Constraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             ' Only hard constraints reach the engine as requirement values.
                             ' Soft constraints act only through the penalties added to the
@@ -817,7 +815,6 @@ Public Class OptQuestServer
             Else
                 If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("m_Context.OptRunInfo.OptimizeCell.value=" & CStr(m_Context.OptRunInfo.PreliminaryObjectiveValueWithoutPenalties) & " (trial #" & CStr(m_Context.OptRunInfo.NumTrialUnderWay) & ")", False)
 
-                ' TDEVO-1112, TDEVO-1118, TDEVO-1119
                 m_Context.OptRunInfo.LastValueWithoutPenalties = m_Context.OptRunInfo.PreliminaryObjectiveValueWithoutPenalties
 
                 ' This is designed so that if we are running constraint solver, we won't get penalties
@@ -826,7 +823,7 @@ Public Class OptQuestServer
                     ' The constraint solver adds no penalties.
                     m_Context.OptRunInfo.LastValueWithPenalties = m_Context.OptRunInfo.LastValueWithoutPenalties
                 Else
-                    ' Penalties are based on the soft constraint penalties read for this trial; TDEVO-1112
+                    ' Penalties are based on the soft constraint penalties read for this trial
                     m_Context.OptRunInfo.LastValueWithPenalties = m_Context.OptRunInfo.LastValueWithoutPenalties
                     m_Context.OptRunInfo.LastValueWithPenalties = OptQuestUtils.GetObjectiveFunctionValueWithPenalties(m_Context, m_SoftConstraintPenalties, m_Context.OptRunInfo.LastValueWithoutPenalties, Nothing)
                 End If
@@ -998,7 +995,6 @@ Public Class OptQuestServer
                     If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                         l_LocationReached = 70
                         If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial OrElse m_Context.OptRunInfo.OQRunningLinearProgrammingInInterface Then
-                            ' TDEVO-139
                             l_LocationReached = 80
                             ' Hard constraints are logged as -1 when met and 0 when not. Soft
                             ' constraints are logged as their penalty, where 0 means met. The
@@ -1101,13 +1097,11 @@ Public Class OptQuestServer
             With (m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Macro)
                 l_LocationReached = 280
 
-                ' TDEVO-1378
                 If .AfterStorageMacroEnabled Then
                     ' Results are refreshed before the after-storage macro so the macro sees
                     ' this trial stored.
                     RaiseEvent RequestUpdateOfSimulationResults(False)
 
-                    'LB14-809
                     l_LocationReached = 285
                     OptimizationUtils.RunUserMacro(m_Context, QualifyMacroName(m_Context.OptRunInfo.Wb, .AfterStorageMacro))
 
@@ -1135,7 +1129,6 @@ Public Class OptQuestServer
                 EvLib.ThrowEvLibException(m_Context, "Optimize_OptQuest_MonitorStatus", "EvLogWriteRecordWVB", l_EvLogError, True)
             End If
 
-            ' LB13859
             If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 1 AndAlso Not m_Context.OptRunInfo.SuppressProgressWindowDuringAutomatedOptimizations Then
                 l_LocationReached = 320
                 ' this was set up so we could initialize the worst objective function value 
@@ -1242,7 +1235,6 @@ Public Class OptQuestServer
             End If
 
             If lL1.EFTimeSpanStoppingConditionEnabled AndAlso m_Context.OptRunInfo.ElapsedTicks >= lL1.EFTimeSpanInMilliseconds Then
-                ' LB11-913
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
             End If
 
@@ -1260,7 +1252,7 @@ Public Class OptQuestServer
         Else
             Dim lL1 As OptRunTimeSettings = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime
 
-            ' LB13845:  Automatically Stop Optimization if the last valid solution is the target value
+            ' Automatically Stop Optimization if the last valid solution is the target value
             If (m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.TargetValue AndAlso m_Context.OptRunInfo.LastSolutionIsValid) Then
 
                 ' Stops only on an exact match with the target.
@@ -1277,7 +1269,6 @@ Public Class OptQuestServer
             End If
 
             If lL1.TimeSpanStoppingCondition AndAlso m_Context.OptRunInfo.ElapsedTicks >= lL1.TimeSpanInMilliseconds Then
-                ' LB11-913
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
             End If
 
@@ -1336,7 +1327,6 @@ Public Class OptQuestServer
 
                 l_LocationReached = 10
 
-                'LB12-908
                 ' find which atomic constraints are met on the current trial and
                 ' store this in l_AtomicConstraintEvaluationResults
                 If .AtomicConstraintObjects.Count > 0 Then
@@ -1443,13 +1433,11 @@ Public Class OptQuestServer
 
                     l_LocationReached = 280
 
-                    ' TDEVO-1378
                     If .AfterStorageMacroEnabled Then
                         ' Same ordering as in the non-frontier handler: results are refreshed
                         ' before the macro.
                         RaiseEvent RequestUpdateOfSimulationResults(False)
 
-                        'LB14-809
                         l_LocationReached = 285
                         OptimizationUtils.RunUserMacro(m_Context, QualifyMacroName(m_Context.OptRunInfo.Wb, .AfterStorageMacro))
 
@@ -1487,7 +1475,6 @@ Public Class OptQuestServer
                 End If
 
 
-                ' LB13859
                 If (.CurrentOptModel.Results.NumTrials = 1) Then
                     l_LocationReached = 320
                     ' this was set up so we could initialize the worst objective function value 
@@ -1541,7 +1528,7 @@ Public Class OptQuestServer
     End Function
 
 
-    ' LB13500:  EF Automatically stops once you get a certain number of trials for the current constraining value
+    ' EF Automatically stops once you get a certain number of trials for the current constraining value
     Private Sub Optimize_OptQuest_Stopping_EFCheckIfTimeToMoveOnToNextConstrainingValue()
 
 
@@ -1562,7 +1549,7 @@ Public Class OptQuestServer
     End Function
 
 
-    ' this routine was written in TDEVO-1580, we have placed it to be used at a point
+    ' this routine is placed to be used at a point
     ' in the code where we have not yet incremented the trial under way
     Public Function OptQuestSolutionVariableValuesAreTheSameAsTheOriginalSuggestedValues(ByVal p_Solution As COptQuestSolution) As Boolean
         Dim l_adjustableCelldValues() As Double
@@ -1602,7 +1589,6 @@ Public Class OptQuestServer
             ' A frontier run keeps its own stop reason instead of taking OptimalSolutionFound.
             If (Not m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier) OrElse (m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.None) Then
                 If l_OptQuestStatus = 5 Then
-                    ' LB12-862
                     m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.OptimalSolutionFound
                 End If
             End If
@@ -1676,7 +1662,6 @@ Public Class OptQuestServer
             With m_Context.OptRunInfo
                 For lL1 = 0 To .AtomicConstraintObjects.Count - 1
                     l_AtomicConstraint = .AtomicConstraintObjects(lL1)
-                    ' TDEVO-139
                     If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso Not l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine Then
                         ' The function name is the counter, starting at 0. Any exception
                         ' returns 0.
