@@ -75,7 +75,7 @@ Partial Public Class OptimizationRunServer
             End If
         End With
 
-        ' T830 - add telemetry tracing
+        ' add telemetry tracing
         Dim optimizationTelemetryData As New Dictionary(Of String, String)
         ' The key is added now so the trace starts with a stop_reason entry. CollectTelemetryData
         ' later overwrites it through the indexer, because a second Add would throw on the
@@ -264,7 +264,7 @@ Partial Public Class OptimizationRunServer
             ' This is read after the end-of-run dialog, which receives these same stopping
             ' options.
             p_ReportsWillBeGenerated = .AtEndGenerateOptimizationSummary Or .AtEndWriteLogOfAllTrials Or .AtEndWriteLogOfProgressSteps
-            ' Removed as part of EP-11670 - allow simulation results to be run after optimize in constraint solver mode
+            ' Removed to allow simulation results to be run after optimize in constraint solver mode
             p_AfterOptimizationShowSimulationResults = False
             ' If the solution was put into the model, then return True. E.g., if the final solution was very bad,
             ' the "don't keep" might have been selected (optDontKeepBecauseInfeasible or
@@ -285,7 +285,7 @@ Partial Public Class OptimizationRunServer
             RunOptimization = 0
         End If
 
-        ' T830 collect the optimization data in the telemetry data collection
+        ' collect the optimization data in the telemetry data collection
         With m_Context.OptRunInfo.CurrentOptModel
             If (.AnalysisType = Main.OptimizerAnalysisType.efficientFrontier) Then
 
@@ -374,7 +374,6 @@ Partial Public Class OptimizationRunServer
     ''' Collect Optimization telemetry data
     ''' </summary>
     ''' <param name="p_optimizationTelemetryData">input telemetry data collection</param>
-    ''' <remarks>T830</remarks>
     Private Sub CollectTelemetryData(ByVal p_optimizationTelemetryData As Dictionary(Of String, String))
 
         Dim totalContinuousAdjCells As Integer = 0
