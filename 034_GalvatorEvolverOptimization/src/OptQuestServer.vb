@@ -1227,18 +1227,18 @@ Public Class OptQuestServer
         ElseIf m_Context.OptRunInfo.StoppedThroughAutomation Then
             m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.StoppedByAnotherProcess
         ElseIf m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
-            Dim lL1 As OptEFRuntimeSettings = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime
+            Dim l_EFRuntime As OptEFRuntimeSettings = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime
 
-            If lL1.EFTrialCountStoppingConditionEnabled AndAlso
-                (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= (lL1.EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count)) Then
+            If l_EFRuntime.EFTrialCountStoppingConditionEnabled AndAlso
+                (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= (l_EFRuntime.EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count)) Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
             End If
 
-            If lL1.EFTimeSpanStoppingConditionEnabled AndAlso m_Context.OptRunInfo.ElapsedTicks >= lL1.EFTimeSpanInMilliseconds Then
+            If l_EFRuntime.EFTimeSpanStoppingConditionEnabled AndAlso m_Context.OptRunInfo.ElapsedTicks >= l_EFRuntime.EFTimeSpanInMilliseconds Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
             End If
 
-            If lL1.EFProgressStoppingConditionEnabled Then
+            If l_EFRuntime.EFProgressStoppingConditionEnabled Then
                 If m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.UpdateProgressCheckersWithBestValuesAndTellIfProgressStoppingConditionMet() Then
                     m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
                 End If
@@ -1250,7 +1250,7 @@ Public Class OptQuestServer
                 Optimize_OptQuest_Stopping_EFCheckIfTimeToMoveOnToNextConstrainingValue()
             End If
         Else
-            Dim lL1 As OptRunTimeSettings = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime
+            Dim l_Runtime As OptRunTimeSettings = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime
 
             ' Automatically Stop Optimization if the last valid solution is the target value
             If (m_Context.OptRunInfo.RuntimeGoalType = OptimizerGoalType.TargetValue AndAlso m_Context.OptRunInfo.LastSolutionIsValid) Then
@@ -1263,28 +1263,28 @@ Public Class OptQuestServer
             End If
 
             ' The count includes every completed trial, valid or not.
-            If lL1.TrialCountStoppingCondition AndAlso
-                (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= lL1.TrialCount) Then
+            If l_Runtime.TrialCountStoppingCondition AndAlso
+                (m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials >= l_Runtime.TrialCount) Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Trials
             End If
 
-            If lL1.TimeSpanStoppingCondition AndAlso m_Context.OptRunInfo.ElapsedTicks >= lL1.TimeSpanInMilliseconds Then
+            If l_Runtime.TimeSpanStoppingCondition AndAlso m_Context.OptRunInfo.ElapsedTicks >= l_Runtime.TimeSpanInMilliseconds Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Time
             End If
 
             ' The stop formula cell is read as a Boolean. If it cannot be read, the default is
             ' False.
-            If lL1.FormulaStoppingCondition AndAlso XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell, False) Then
+            If l_Runtime.FormulaStoppingCondition AndAlso XLRange.CellToBoolean(m_Context.OptRunInfo.StopFormulaCell, False) Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Formula
             End If
 
             ' note that the progress checker is updated with the current best solution
-            If lL1.ProgressStoppingCondition AndAlso IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then
+            If l_Runtime.ProgressStoppingCondition AndAlso IsChangeConditionMet(m_Context.OptRunInfo.CurrentOptModel.Results.BestValueWithPenalties) Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.Progress
             End If
 
             ' Checks the optimize cell as it stands after this trial's recalculation.
-            If lL1.StopOnErrors AndAlso Not XLRange.CellIsConvertibleToDouble(m_Context.OptRunInfo.OptimizeCell) Then
+            If l_Runtime.StopOnErrors AndAlso Not XLRange.CellIsConvertibleToDouble(m_Context.OptRunInfo.OptimizeCell) Then
                 m_Context.OptRunInfo.CurrentOptModel.Results.StopReason = OptimizerStopReason.AnError
             End If
 

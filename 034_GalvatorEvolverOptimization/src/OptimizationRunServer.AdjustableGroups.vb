@@ -39,9 +39,9 @@ Partial Public Class OptimizationRunServer
         'The number of cells in the cell range. 
         Dim TotalCellsInGroup As Integer
         Dim AdjustableCellRangeNum As Integer
-        ' temprangenum is the 1-based position of a cell within its own range. It is reset for
+        ' CellNumInRange is the 1-based position of a cell within its own range. It is reset for
         ' each range and passed to GetRangeEffectiveMinMax.
-        Dim temprangenum As Integer
+        Dim CellNumInRange As Integer
         Dim RowNum As Integer  'running total of rows scanned in parent cells for group 
         ' ColNum is not reset between ranges. It starts at 0 and indexes AllRanges and
         ' AdjustableCellAddresses across the whole group. This works only because every later loop
@@ -230,17 +230,17 @@ Partial Public Class OptimizationRunServer
                         If Not .AdjustableCellRanges(AdjustableCellRangeNum).Enabled Then
                             Continue For
                         End If
-                        temprangenum = 0
+                        CellNumInRange = 0
 
                         CellRange = .AdjustableCellRanges(AdjustableCellRangeNum).AdjustableCells
 
                         'Set up the storage for this cell range group.
                         For RowNum = 0 To CInt(CellRange.Cells.CountLarge) - 1
                             ColNum = ColNum + 1
-                            temprangenum = temprangenum + 1
+                            CellNumInRange = CellNumInRange + 1
                             OneCellRange = AllRanges(ColNum - 1)
                             'passing in offset cell number
-                            GetRangeEffectiveMinMax(.AdjustableCellRanges(AdjustableCellRangeNum), temprangenum, OneCellRange, CurrentRoundedMin, CurrentRoundedMax, CellRangeRange, AllCellRangeRange)
+                            GetRangeEffectiveMinMax(.AdjustableCellRanges(AdjustableCellRangeNum), CellNumInRange, OneCellRange, CurrentRoundedMin, CurrentRoundedMax, CellRangeRange, AllCellRangeRange)
                             If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                                 'Register in budget optimization cells (non-cell range min/max values, cannot be formulas, etc.).
                                 m_Context.OptRunInfo.OQRecipeBudgetCellCount += 1

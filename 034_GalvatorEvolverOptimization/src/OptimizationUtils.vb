@@ -76,14 +76,14 @@ Public Class OptimizationUtils
             Dim l_TotalDeviationEffortMetrics As Integer
             Dim l_Ratio As Double
             Dim l_TotalDeviation As Double
-            Dim false_atomicConstraintCount As Integer
+            Dim metEffortConstraintCount As Integer
             Dim iCRC As Integer
 
             For iCRC = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count() - 1
                 With p_Context.OptRunInfo.AtomicConstraintObjects(iCRC)
                     If .ParentConstraint.ConstraintType = OptimizerConstraintType.Effort Then
                         If .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
-                            false_atomicConstraintCount += 1
+                            metEffortConstraintCount += 1
                         End If
                     End If
                 End With
@@ -91,14 +91,14 @@ Public Class OptimizationUtils
             ' The hard count minus the met effort constraints is taken as the number of
             ' failing constraints. It is used as the yardstick for the summed deviation
             ' ratios.
-            l_TotalDeviationEffortMetrics = p_Context.OptRunInfo.AtomicConstraintHardCount - false_atomicConstraintCount
+            l_TotalDeviationEffortMetrics = p_Context.OptRunInfo.AtomicConstraintHardCount - metEffortConstraintCount
             If p_Context.DebugLog.Enabled Then p_Context.DebugLog.WriteText("l_NumConstraintsFailed=" & l_TotalDeviationEffortMetrics)
-            ' false_atomicConstraintCount counts effort constraints that are met on this
-            ' trial, despite its name. That count becomes the integer part of the metric.
-            l_ConstraintSolverMetric = false_atomicConstraintCount
+            ' metEffortConstraintCount counts effort constraints that are met on this
+            ' trial. That count becomes the integer part of the metric.
+            l_ConstraintSolverMetric = metEffortConstraintCount
             ' Skipped when nothing is failing, so the metric is exactly the met count. This
             ' also keeps a zero from reaching SafeDivide, which throws on a zero divisor.
-            If p_Context.OptRunInfo.AtomicConstraintHardCount > false_atomicConstraintCount Then
+            If p_Context.OptRunInfo.AtomicConstraintHardCount > metEffortConstraintCount Then
                 For iCRC = 0 To p_Context.OptRunInfo.AtomicConstraintObjects.Count() - 1
                     With p_Context.OptRunInfo.AtomicConstraintObjects(iCRC)
                         If .ParentConstraint.ConstraintType = OptimizerConstraintType.Effort Then
@@ -641,8 +641,8 @@ Public Class OptimizationUtils
     ''' </summary>
     Private Shared Function ProgressTab_FigureOutInitialNumTrialsToShow(ByVal p_Context As EvolverContext, ByVal durationOfFirstTrialInMilliseconds As Integer) As Integer
         Dim rVal As Integer
-        Dim rValType_countTrials As Boolean
-        rValType_countTrials = True
+        Dim roundToNiceNumber As Boolean
+        roundToNiceNumber = True
 
         Try
 
@@ -669,7 +669,7 @@ Public Class OptimizationUtils
                             ' the number of constraining values. Example: 50 × 8 = 400.
                             If (.EFTrialCountPerConstrainingValue * p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count()) < rVal Then
                                 rVal = CInt(.EFTrialCountPerConstrainingValue) * p_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count()
-                                rValType_countTrials = False
+                                roundToNiceNumber = False
                             End If
                         End If
                     End With
@@ -688,7 +688,7 @@ Public Class OptimizationUtils
                                 ' A trial-count limit is an exact number of trials, so the
                                 ' nice-number rounding below is skipped. It replaces a
                                 ' time-based value only when it is lower.
-                                rValType_countTrials = False
+                                roundToNiceNumber = False
                             End If
                         End If
                     End With
@@ -704,7 +704,7 @@ Public Class OptimizationUtils
             End If
 
             ' For "nice" numbers, round up to next multiple of 10, 100, 1000, 10000, etc.
-            If rValType_countTrials Then
+            If roundToNiceNumber Then
                 rVal = CInt(DoubleUtil.RoundUpToGetSingleNonZeroDigit(rVal))
             End If
 
