@@ -37,7 +37,7 @@ Partial Public Class OptimizationRunServer
 
     Dim c As Excel.Range
     Dim cnt As Integer, i As Integer
-    Dim Val_Renamed As Double
+    Dim entryValue As Double
     Dim ScheduleCodeTranslated As Boolean = False
     Dim StringScheduleEntry As String
 
@@ -66,37 +66,37 @@ Partial Public Class OptimizationRunServer
           ' either spelling is accepted.
           Select Case StringScheduleEntry
             Case "with"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.With_Renamed
+              entryValue = OptConstant.ScheduleConstraintTerm.With_Renamed
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2445_ScheduleConstraintTerm_With")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.With_Renamed
+              entryValue = OptConstant.ScheduleConstraintTerm.With_Renamed
             Case "not with"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotWith_Renamed
+              entryValue = OptConstant.ScheduleConstraintTerm.NotWith_Renamed
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2446_ScheduleConstraintTerm_NotWith")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotWith_Renamed
+              entryValue = OptConstant.ScheduleConstraintTerm.NotWith_Renamed
             Case "before"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.Before
+              entryValue = OptConstant.ScheduleConstraintTerm.Before
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2447_ScheduleConstraintTerm_Before")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.Before
+              entryValue = OptConstant.ScheduleConstraintTerm.Before
             Case "at"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.At_Renamed
+              entryValue = OptConstant.ScheduleConstraintTerm.At_Renamed
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2448_ScheduleConstraintTerm_At")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.At_Renamed
+              entryValue = OptConstant.ScheduleConstraintTerm.At_Renamed
             Case "not after"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotAfter
+              entryValue = OptConstant.ScheduleConstraintTerm.NotAfter
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2449_ScheduleConstraintTerm_NotAfter")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotAfter
+              entryValue = OptConstant.ScheduleConstraintTerm.NotAfter
             Case "not before"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotBefore
+              entryValue = OptConstant.ScheduleConstraintTerm.NotBefore
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2450_ScheduleConstraintTerm_NotBefore")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotBefore
+              entryValue = OptConstant.ScheduleConstraintTerm.NotBefore
             Case "not at"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotAt
+              entryValue = OptConstant.ScheduleConstraintTerm.NotAt
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2451_ScheduleConstraintTerm_NotAt")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.NotAt
+              entryValue = OptConstant.ScheduleConstraintTerm.NotAt
             Case "after"
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.After
+              entryValue = OptConstant.ScheduleConstraintTerm.After
             Case m_Context.ResourceString(LocalizedStringCategory.Risk, "RISKOptimizer_S2452_ScheduleConstraintTerm_After")
-              Val_Renamed = OptConstant.ScheduleConstraintTerm.After
+              entryValue = OptConstant.ScheduleConstraintTerm.After
             Case Else
               ScheduleCodeTranslated = False
           End Select
@@ -106,10 +106,10 @@ Partial Public Class OptimizationRunServer
           If XLUtil.XLRange.IsEmpty(c) Then
             ' An empty cell still takes a slot, holding -1.0E+300, so the positions of the
             ' remaining values do not shift.
-            Val_Renamed = -1.0E+300
+            entryValue = -1.0E+300
           Else
             If XLUtil.XLRange.CellIsConvertibleToDouble(c) Then
-              Val_Renamed = XLUtil.XLRange.CellToDouble(c)
+              entryValue = XLUtil.XLRange.CellToDouble(c)
             Else
               'Something went wrong.  It's not convertible to a double.
               '   We know it's not empty.  It's not a recognized schedule constraint "term".
@@ -119,7 +119,7 @@ Partial Public Class OptimizationRunServer
           End If
         End If
 
-        a(i) = Val_Renamed
+        a(i) = entryValue
         i = i + 1
       Next c
 

@@ -52,16 +52,16 @@ Partial Public Class OptimizationRunServer
         Dim tempCalcString As String = ""
         ' Bit 1 marks the before-recalc macro and bit 2 the after-recalc macro, so both enabled
         ' gives 3. These bits must agree with the fields filled in the command string.
-        Dim userRecalcMacro3 As Integer = 0
+        Dim userRecalcMacroFlags As Integer = 0
         If m_Context.SimulationSettings.MacroBeforeRecalculationEnabled Then
-            userRecalcMacro3 = userRecalcMacro3 Or 1 'BeforeRecalc FLAG
+            userRecalcMacroFlags = userRecalcMacroFlags Or 1 'BeforeRecalc FLAG
             tempCalcString &= XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, m_Context.SimulationSettings.MacroBeforeRecalculation)
         End If
         ' This is appended even when the before macro is disabled, so the after macro always lands
         ' in the second field.
         tempCalcString &= vbCr
         If m_Context.SimulationSettings.MacroAfterRecalculationEnabled Then
-            userRecalcMacro3 = userRecalcMacro3 Or 2 'AfterRecalc FLAG
+            userRecalcMacroFlags = userRecalcMacroFlags Or 2 'AfterRecalc FLAG
             tempCalcString &= XLWorkbook.QualifyMacroName(m_Context.OptRunInfo.Wb, m_Context.SimulationSettings.MacroAfterRecalculation)
         End If
         tempCalcString &= vbCr
@@ -179,7 +179,7 @@ Partial Public Class OptimizationRunServer
             End If
 
             iRC = Dtools.RiskOptMultiCoreRunSetupVB(m_Context, dllOptRunBuf, ConstraintSolverMode, NumIterAuto, NumDigits, _
-                numIterations, userRecalcMacro3, tempCalcString, randomNumberGenerator, optimizationSeed, _
+                numIterations, userRecalcMacroFlags, tempCalcString, randomNumberGenerator, optimizationSeed, _
                 randomSeedChanges, samplingType, collectDistributionSamples, convergenceTestingEnabled, _
                 convergenceTestingPeriod, convergenceTestAllOutputs, convergenceTolerance, _
                 convergenceConfidenceLevel, bConvergencePerformMeanTest, _
@@ -192,7 +192,7 @@ Partial Public Class OptimizationRunServer
 
             If (m_Context.DebugLog.Enabled) Then m_Context.DebugLog.WriteText("About to call Dtools_RiskOptRunSetup", False)
             iRC = Dtools.RiskOptRunSetupVB(m_Context, dllOptRunBuf, m_Context.OptRunInfo.ConstraintSolverMode, ConstraintSolverMode, NumIterAuto, GoalType, GoalValue, NumGenes, NumDigits, _
-                numIterations, userRecalcMacro3, tempCalcString, keepFirstSeed, randomNumberGenerator, optimizationSeed, _
+                numIterations, userRecalcMacroFlags, tempCalcString, keepFirstSeed, randomNumberGenerator, optimizationSeed, _
                 randomSeedChanges, samplingType, collectDistributionSamples, convergenceTestingEnabled, _
                 convergenceTestingPeriod, convergenceTestAllOutputs, convergenceTolerance, _
                 convergenceConfidenceLevel, bConvergencePerformMeanTest, _

@@ -28,8 +28,8 @@ Partial Public Class OptimizationRunServer
             Dim index As Integer
             ' Only enabled ranges contribute number formats, so this list has one entry per
             ' cell of an enabled range.
-            For Each o As OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
-                For Each myrg As OptAdjustableCellRange In o.AdjustableCellRanges
+            For Each adjGroup As OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
+                For Each myrg As OptAdjustableCellRange In adjGroup.AdjustableCellRanges
                     If myrg.Enabled Then
                         For Each c As Range In myrg.AdjustableCells.Cells
                             index += 1
@@ -39,15 +39,15 @@ Partial Public Class OptimizationRunServer
                 Next
             Next
             ' This loop visits the same enabled ranges and adds one flag per cell.
-            For Each o As OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
-                For Each rng As OptAdjustableCellRange In o.AdjustableCellRanges
+            For Each adjGroup As OptAdjustableCellGroup In m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups
+                For Each rng As OptAdjustableCellRange In adjGroup.AdjustableCellRanges
                     If Not rng.Enabled Then Continue For
                     For Each c As Object In rng.AdjustableCells
                         Dim b As Boolean
                         Try
                             ' A cell is flagged integer only when its group uses one of the
                             ' two evolutionary methods and its range is marked integer.
-                            b = ((o.SolvingMethod = OptimizerSolvingMethod.StandardEvolutionaryMethod OrElse o.SolvingMethod = OptimizerSolvingMethod.EvolutionaryMethodWithWarmStart) AndAlso rng.IsInteger)
+                            b = ((adjGroup.SolvingMethod = OptimizerSolvingMethod.StandardEvolutionaryMethod OrElse adjGroup.SolvingMethod = OptimizerSolvingMethod.EvolutionaryMethodWithWarmStart) AndAlso rng.IsInteger)
                         Catch ex As Exception
 
                         End Try
@@ -56,11 +56,11 @@ Partial Public Class OptimizationRunServer
                 Next
             Next
             ' The date flags are taken by position, one per entry of AllAdjustableCellNames.
-            For ww = 0 To .AllAdjustableCellNames.Count - 1
+            For cellIndex = 0 To .AllAdjustableCellNames.Count - 1
                 .AllAdjustableCells_IsDate.Add(
-                    m_Context.OptRunInfo.AllAdjustableCells_FormatAsDate(ww)
+                    m_Context.OptRunInfo.AllAdjustableCells_FormatAsDate(cellIndex)
                     )
-            Next ww
+            Next cellIndex
             ' The group count and the solving method list both come from the same
             ' AdjustableCellGroups collection, so they agree.
             .AdjustableGroupCount = m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups.Count
@@ -120,8 +120,8 @@ Partial Public Class OptimizationRunServer
             ' The five AllConstraints_ lists must stay aligned by index with
             ' AtomicConstraintObjects. A constraint without a NumberFormatter still adds one
             ' placeholder to each list: an empty format, not distributed, Mean and NaN.
-            For wwl = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
-                Dim cv As OptAtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(wwl)
+            For constraintIndex = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
+                Dim cv As OptAtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(constraintIndex)
                 .AllConstraints_IsDate.Add(cv.FormatAsDate)
                 If cv.NumberFormatter IsNot Nothing Then
                     .AllConstraints_NumberFormat.Add(cv.SimpleEntry_ConstrainedCell_NumberFormat)
