@@ -438,7 +438,7 @@ Partial Public Class OptConstraintInMemory
 
         ' All these arrays are indexed by position within the constrained range, so cell N of the
         ' left or right range is paired with cell N of the constrained range.
-        Dim p_ConstrainIntoD(CInt(SimpleEntry_ConstrainedRange.Cells.CountLarge) - 1) As Range
+        Dim p_ConstrainedCells(CInt(SimpleEntry_ConstrainedRange.Cells.CountLarge) - 1) As Range
         Dim p_FormulasOrAdjustablesInLeft(CInt(SimpleEntry_ConstrainedRange.Cells.CountLarge) - 1) As Boolean, p_FormulasOrAdjustablesInRight(CInt(SimpleEntry_ConstrainedRange.Cells.CountLarge) - 1) As Boolean,
             p_DoDateCheck As Boolean
 
@@ -446,7 +446,7 @@ Partial Public Class OptConstraintInMemory
         ' Cells are taken in the range's own enumeration order, which fixes the position used for
         ' pairing and numbering.
         For Each p_CurrentCell In SimpleEntry_ConstrainedRange.Cells
-            p_ConstrainIntoD(p_CurrentIndex) = p_CurrentCell
+            p_ConstrainedCells(p_CurrentIndex) = p_CurrentCell
             p_CurrentIndex += 1
         Next
 
@@ -500,7 +500,7 @@ Partial Public Class OptConstraintInMemory
                     End If
                     ' The left side is written as "bound operator cell", with the right side left
                     ' empty.
-                    p_AtomicConstraint.RuntimeFormulaUS = OptUtilsGeneral.SimpleConstraintToFormula(p_Context, p_LeftFormula, p_LeftValue, SimpleEntry_LeftOperator, p_ConstrainIntoD(p_CurrentIndex).Address(True, True, XlReferenceStyle.xlA1, True), OptimizerConstraintOperator.None, 0, "", False, False)
+                    p_AtomicConstraint.RuntimeFormulaUS = OptUtilsGeneral.SimpleConstraintToFormula(p_Context, p_LeftFormula, p_LeftValue, SimpleEntry_LeftOperator, p_ConstrainedCells(p_CurrentIndex).Address(True, True, XlReferenceStyle.xlA1, True), OptimizerConstraintOperator.None, 0, "", False, False)
 
                     p_AtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, p_AtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), False), "=")
                     p_AtomicConstraint.AtomicDescription = p_AtomicConstraint.AtomicFormula
@@ -517,7 +517,7 @@ Partial Public Class OptConstraintInMemory
                     End If
                     ' The right side is written as "cell operator bound", with the left side left
                     ' empty.
-                    p_AtomicConstraint.RuntimeFormulaUS = OptUtilsGeneral.SimpleConstraintToFormula(p_Context, "", 0, OptimizerConstraintOperator.None, p_ConstrainIntoD(p_CurrentIndex).Address(True, True, XlReferenceStyle.xlA1, True), SimpleEntry_RightOperator, p_RightValue, p_RightFormula, False, False)
+                    p_AtomicConstraint.RuntimeFormulaUS = OptUtilsGeneral.SimpleConstraintToFormula(p_Context, "", 0, OptimizerConstraintOperator.None, p_ConstrainedCells(p_CurrentIndex).Address(True, True, XlReferenceStyle.xlA1, True), SimpleEntry_RightOperator, p_RightValue, p_RightFormula, False, False)
                     p_AtomicConstraint.AtomicFormula = StringUtil.RemoveLeadingString(FormulaUtil.PrepareStoredFormulaForDisplay(p_Context, p_AtomicConstraint.RuntimeFormulaUS, True, CType(p_Context.OptRunInfo.ModelInWorkbook.ExcelWorkbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet), False), "=")
                     p_AtomicConstraint.AtomicDescription = p_AtomicConstraint.AtomicFormula
                 End If
@@ -527,7 +527,7 @@ Partial Public Class OptConstraintInMemory
                 ' Just work directly with left value and right value.
                 p_AtomicConstraint = AddAndInitializeAtomicConstraint(p_Context)
                 p_AtomicConstraint.RuntimeMode = OptimizerConstraintEntryMode.Simple
-                p_AtomicConstraint.SimpleEntry_ConstrainedCell = p_ConstrainIntoD(p_CurrentIndex)
+                p_AtomicConstraint.SimpleEntry_ConstrainedCell = p_ConstrainedCells(p_CurrentIndex)
                 If SimpleEntry_LeftRange Is Nothing Then
                     p_AtomicConstraint.SimpleEntry_LeftValue = SimpleEntry_LeftValue
                 Else

@@ -201,7 +201,7 @@ Public Class OptUtilsConstraints
 		' Parenthesis depth. A comparison splits the formula only at depth 0, so "IF(A1>0,1,2)=3"
 		' splits at the final "=".
 		Dim inParentheses As Integer = 0
-		Dim o As Integer
+		Dim charPos As Integer
 		Dim thisChar = ""
 		Try
 			' A cell formula's leading "=" is dropped first so it is not taken as the comparison
@@ -216,16 +216,16 @@ Public Class OptUtilsConstraints
 
 			theOperator = OptimizerConstraintOperator.None
 			' Mid is 1-based. The last character is never examined, since an operator there would
-			' have no right side. After Exit For, o keeps the operator's position and is used to
+			' have no right side. After Exit For, charPos keeps the operator's position and is used to
 			' cut the parts.
-			For o = 1 To inputFormula.Length - 1
+			For charPos = 1 To inputFormula.Length - 1
 
-				thisChar = Mid(inputFormula, o, 1)
+				thisChar = Mid(inputFormula, charPos, 1)
 
 				If thisChar = "<" AndAlso Not inQuotes And inParentheses = 0 Then
 					' Mid beyond the end returns an empty string, so no bounds check is needed
 					' here.
-					If Mid(inputFormula, o + 1, 1) = "=" Then
+					If Mid(inputFormula, charPos + 1, 1) = "=" Then
 						theOperator = OptimizerConstraintOperator.LessOrEqual
 					Else
 						theOperator = OptimizerConstraintOperator.Less
@@ -233,7 +233,7 @@ Public Class OptUtilsConstraints
 					Exit For
 
 				ElseIf thisChar = ">" AndAlso Not inQuotes And inParentheses = 0 Then
-					If Mid(inputFormula, o + 1, 1) = "=" Then
+					If Mid(inputFormula, charPos + 1, 1) = "=" Then
 						theOperator = OptimizerConstraintOperator.GreaterOrEqual
 					Else
 						theOperator = OptimizerConstraintOperator.Greater
@@ -263,11 +263,11 @@ Public Class OptUtilsConstraints
 
 			If theOperator = OptimizerConstraintOperator.None Then Return False
 
-			' Example: "A1<=5" stops at o = 3, giving the left part "A1". The right side starts at
+			' Example: "A1<=5" stops at charPos = 3, giving the left part "A1". The right side starts at
 			' position 4 as "=5", and the leading "=" of a two-character operator is removed to
 			' give "5".
-			leftPart = StringUtil.RemoveLeadingString(Left(inputFormula, o - 1), "=")
-			rightPart = StringUtil.RemoveLeadingString(Mid(inputFormula, o + 1), "=")
+			leftPart = StringUtil.RemoveLeadingString(Left(inputFormula, charPos - 1), "=")
+			rightPart = StringUtil.RemoveLeadingString(Mid(inputFormula, charPos + 1), "=")
 		Catch ex As Exception
 			' Any exception is reported as not separable instead of being raised.
 			Return False
