@@ -31,18 +31,18 @@ Partial Public Class OptAdjustableCellRanges
     Private Sub UpdateCollection()
         Dim NewCollection As New Collection(Of OptAdjustableCellRange)
         Dim RangeInWorkbook As Main.OptAdjustableCellRangeInWorkbook
-        Dim WorksheetWrapper As OptAdjustableCellRange
+        Dim RangeWrapper As OptAdjustableCellRange
         For Each RangeInWorkbook In Me.m_InnerObject
-            WorksheetWrapper = Me.FindWrapperForItem(RangeInWorkbook)
-            If WorksheetWrapper IsNot Nothing Then
-                NewCollection.Add(WorksheetWrapper)
-                Me.m_Ranges.Remove(WorksheetWrapper)
+            RangeWrapper = Me.FindWrapperForItem(RangeInWorkbook)
+            If RangeWrapper IsNot Nothing Then
+                NewCollection.Add(RangeWrapper)
+                Me.m_Ranges.Remove(RangeWrapper)
             Else
                 NewCollection.Add(New OptAdjustableCellRange(RangeInWorkbook))
             End If
         Next
-        For Each WS As OptAdjustableCellRange In Me.m_Ranges
-            WS.Dispose()
+        For Each StaleWrapper As OptAdjustableCellRange In Me.m_Ranges
+            StaleWrapper.Dispose()
         Next
         Me.m_Ranges = NewCollection
     End Sub
@@ -52,10 +52,10 @@ Partial Public Class OptAdjustableCellRanges
     ''' makes up to 2,500 comparisons.
     ''' </summary>
     Private Function FindWrapperForItem(ByVal InnerItem As Main.OptAdjustableCellRangeInWorkbook) As OptAdjustableCellRange
-        Dim GroupWrapper As OptAdjustableCellRange
-        For Each GroupWrapper In Me.m_Ranges
-            If Object.ReferenceEquals(GroupWrapper.InnerObject, InnerItem) Then
-                Return GroupWrapper
+        Dim RangeWrapper As OptAdjustableCellRange
+        For Each RangeWrapper In Me.m_Ranges
+            If Object.ReferenceEquals(RangeWrapper.InnerObject, InnerItem) Then
+                Return RangeWrapper
             End If
         Next
         Return Nothing

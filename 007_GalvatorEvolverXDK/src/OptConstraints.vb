@@ -41,8 +41,8 @@ Partial Public Class OptConstraints
         Next
         ' A wrapper disposed here throws ObjectDisposedException on later property and method
         ' calls.
-        For Each GG As OptConstraint In Me.m_Constraints
-            GG.Dispose()
+        For Each StaleWrapper As OptConstraint In Me.m_Constraints
+            StaleWrapper.Dispose()
         Next
         Me.m_Constraints = NewCollection
     End Sub
