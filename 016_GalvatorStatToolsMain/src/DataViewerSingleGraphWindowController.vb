@@ -18,7 +18,7 @@ Friend Class DataViewerSingleGraphWindowController
 
   Public Sub New(p_Graph As Graph)
 
-    MyBase.New(New SingleGraphWindow(DirectCast(g_Context, AddinContext), p_Graph, True), False, True)
+    MyBase.New(New SingleGraphWindow(g_Context, p_Graph, True), False, True)
     m_View = DirectCast(Me.Form, ISingleGraphWindow)
 
   End Sub
@@ -48,7 +48,7 @@ Friend Class DataViewerSingleGraphWindowController
       p_Graph.ChartInExcelInteractive(MyBase.Form)
     Catch ex As Exception
       ' The error is shown to the user instead of being thrown out of the event handler.
-      DirectCast(g_Context, WinFormsProductContext).DisplayAppException(ex, "Chart in Excel failed.", False)
+      g_Context.DisplayAppException(ex, "Chart in Excel failed.", False)
     End Try
 
   End Sub

@@ -201,7 +201,7 @@ Public Class Library
 
     ' Allowed maps to 1, Disallowed to 0 and NotAnswered to -1. An unexpected value asserts in
     ' debug builds and returns 0.
-    Dim pref = CType(g_Context.Telemetry, PrisalinTelemetry).Permission
+    Dim pref = g_Context.Telemetry.Permission
 
     Select Case pref
       Case PrisalinTelemetryPermission.Granted

@@ -205,13 +205,9 @@ Public Class StatToolsDataSet
     ''' </summary>
     Private Function dblExcelErrNullCode() As Double
 
-        Dim dbl As Double
-
         Dim bytes() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &HF8, &H7F}
 
-        dbl = BitConverter.ToDouble(bytes, 0)
-
-        Return dbl
+        Return BitConverter.ToDouble(bytes, 0)
 
     End Function
 
