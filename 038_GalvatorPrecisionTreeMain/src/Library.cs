@@ -160,7 +160,7 @@ namespace Galvator.PrecisionTree.Main
         /// </summary>
         public int GetSendUsageInfoState()
         {
-            PrisalinTelemetry temp_Telemetry = (PrisalinTelemetry)Globals.g_Context.Telemetry;
+            PrisalinTelemetry temp_Telemetry = Globals.g_Context.Telemetry;
 
             switch (temp_Telemetry.Permission)
             {
@@ -177,7 +177,7 @@ namespace Galvator.PrecisionTree.Main
 
         public void SetSendUsageInfoState(int p_State)
         {
-            PrisalinTelemetry temp_Telemetry = (PrisalinTelemetry)Globals.g_Context.Telemetry;
+            PrisalinTelemetry temp_Telemetry = Globals.g_Context.Telemetry;
             // Any state other than 0 or 1, including -1, is treated as Disabled, so pending can
             // never be set here.
             PrisalinTelemetryPermission temp_Permission = PrisalinTelemetryPermission.Refused;
@@ -216,17 +216,17 @@ namespace Galvator.PrecisionTree.Main
         {
             // The status bar message is shown only when telemetry is not disabled, including while
             // the permission is still pending.
-            if (((PrisalinTelemetry)Globals.g_Context.Telemetry).Permission != PrisalinTelemetryPermission.Refused)
+            if (Globals.g_Context.Telemetry.Permission != PrisalinTelemetryPermission.Refused)
             {
                 XLApplication.SetStatusBar(Globals.g_ExcelApplication, Globals.g_Context.CommonString(CommonString.INITIALIZING_PROD, Globals.g_Context.ProductName));
             }
-            ((PrisalinTelemetry)Globals.g_Context.Telemetry).StartTelemetryAtProductBootup();
+            Globals.g_Context.Telemetry.StartTelemetryAtProductBootup();
             XLApplication.ClearStatusBar(Globals.g_ExcelApplication);
         }
 
         public void DisplayTelemetryDialog()
         {
-            ((PrisalinTelemetry)Globals.g_Context.Telemetry).DisplayTelemetryDialog();
+            Globals.g_Context.Telemetry.DisplayTelemetryDialog();
         }
 
         [SuppressMessage("Microsoft.Usage", "CA1806")]

@@ -47,8 +47,7 @@ namespace Galvator.PrecisionTree.Main
 
         protected override PrisalinTelemetry MakeTelemetryObject()
         {
-            // The base class gets this product's telemetry subclass, which Library casts to
-            // PrisalinTelemetry.
+            // The base class gets this product's telemetry subclass.
             return new PrecisionTreeTelemetry(this);
         }
 
