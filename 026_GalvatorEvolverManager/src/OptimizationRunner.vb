@@ -140,7 +140,7 @@ Public Class OptimizationRunner
             ' First pass with p_FirstPassInEvolverPro True. The outcome is reported through
             ' the exception message, not a return value. A normal return leaves ReturnCode
             ' Nothing.
-            Optimize(False, Nothing, False, False, False, CType(-1, Main.OptimizerWhichSolution), False, True)
+            Optimize(False, Nothing, False, False, False, Main.OptimizerWhichSolution.Best, False, True)
         Catch ex As Exception
             'need to handle each on separately
             If String.Compare(ex.Message, "LinearConstraintsDetectedInEvolverPro", True) = 0 Then
@@ -164,13 +164,13 @@ Public Class OptimizationRunner
         Const SuppressMessageRangeName As String = "SuppressLinearityMessagesInEvolverPro" 'hides messages about linear constraint
 
         Dim TypeOfDetectedLinearityOfOptProblem As Optimization.OptimizationWarningDialog.WhichWarning
-        Dim OptimizationWarningDialog1 As Optimization.OptimizationWarningDialog = Nothing
+        Dim WarningDialog As Optimization.OptimizationWarningDialog = Nothing
 
         Try
-            If CType(g_Context, DT.XLUtil.AddinContext).ExcelApplication.ActiveWorkbook Is Nothing Then Exit Sub
+            If g_Context.ExcelApplication.ActiveWorkbook Is Nothing Then Exit Sub
             ' The opt-out is checked before the first pass, so a suppressed workbook is not
             ' optimized twice.
-            If DT.XLUtil.XLWorkbook.DefinedNameExists(CType(g_Context, DT.XLUtil.AddinContext).ExcelApplication.ActiveWorkbook, SuppressMessageRangeName, False) Then
+            If DT.XLUtil.XLWorkbook.DefinedNameExists(g_Context.ExcelApplication.ActiveWorkbook, SuppressMessageRangeName, False) Then
                 Exit Sub
             End If
 
@@ -190,21 +190,21 @@ Public Class OptimizationRunner
 
                 ' ReturnCode can only be one of the two messages above, so one of the branches
                 ' has always assigned the warning type.
-                OptimizationWarningDialog1 = New Optimization.OptimizationWarningDialog(g_Context, TypeOfDetectedLinearityOfOptProblem)
+                WarningDialog = New Optimization.OptimizationWarningDialog(g_Context, TypeOfDetectedLinearityOfOptProblem)
             End If
 
-            Dim l_ModalDialogController = New DT.XLUtil.AddinModalDialogController(g_Context, OptimizationWarningDialog1)
+            Dim l_ModalDialogController = New DT.XLUtil.AddinModalDialogController(g_Context, WarningDialog)
             g_Context.DisplayModalDialog(l_ModalDialogController, Nothing, Nothing)
 
             ' The "don't show again" checkbox is honoured only when the dialog closes with OK.
-            If OptimizationWarningDialog1.DialogResult = DialogResult.OK Then
+            If WarningDialog.DialogResult = DialogResult.OK Then
                 Dim CheckBoxStatus As Boolean = False
-                OptimizationWarningDialog1.GetDialogState(CheckBoxStatus)
+                WarningDialog.GetDialogState(CheckBoxStatus)
                 If CheckBoxStatus = True Then
                     ' Checked again so Names.Add is not called for a name that already exists.
                     ' "=1" is just a marker value.
-                    If Not DT.XLUtil.XLWorkbook.DefinedNameExists(CType(g_Context, DT.XLUtil.AddinContext).ExcelApplication.ActiveWorkbook, SuppressMessageRangeName, False) Then
-                        CType(g_Context, DT.XLUtil.AddinContext).ExcelApplication.ActiveWorkbook.Names.Add(SuppressMessageRangeName, "=1", False)
+                    If Not DT.XLUtil.XLWorkbook.DefinedNameExists(g_Context.ExcelApplication.ActiveWorkbook, SuppressMessageRangeName, False) Then
+                        g_Context.ExcelApplication.ActiveWorkbook.Names.Add(SuppressMessageRangeName, "=1", False)
                     End If
                 End If
             End If
@@ -235,7 +235,7 @@ Public Class OptimizationRunner
                         Optional ByVal AtEndGenerateOptimizationSummary As Boolean = False, _
                         Optional ByVal AtEndWriteLogOfAllTrials As Boolean = False, _
                         Optional ByVal AtEndWriteLogOfProgressSteps As Boolean = False, _
-                        Optional ByVal SolutionToKeep As Main.OptimizerWhichSolution = -1, _
+                        Optional ByVal SolutionToKeep As Main.OptimizerWhichSolution = Main.OptimizerWhichSolution.Best, _
                         Optional ByVal p_ConstraintSolverMode As Boolean = False, _
                         Optional ByVal p_FirstPassInEvolverPro As Boolean = False)
 
@@ -297,10 +297,10 @@ Public Class OptimizationRunner
             'Track recently run workbooks
             For Each lwb As Main.EvolverWorkbook In g_Context.KnownWorkbooks
                 If lwb.HasOptimizationResults Then
-                    CType(g_Context, DT.XLUtil.AddinContext).RecentlyRunWorkbooks.AddWorkbook(lwb.Workbook)
+                    g_Context.RecentlyRunWorkbooks.AddWorkbook(lwb.Workbook)
                 End If
             Next
-            CType(g_Context, DT.XLUtil.AddinContext).RecentlyRunWorkbooks.PersistToRegistry()
+            g_Context.RecentlyRunWorkbooks.PersistToRegistry()
         End Try
 
     End Sub
