@@ -261,19 +261,19 @@ Public Class OptimizationUtils
     ByVal p_PopHandle As Integer) As Boolean
 
         Dim l_runStatus As Galvator.DT.Core.EvLib.EvRunStatus
-        Dim l_in As Integer = 0
+        Dim l_PassCount As Integer = 0
         Do
             Thread.Sleep(100)
             ' A watcher repaint request restarts the count, so a forced repaint comes only after
             ' six quiet passes, roughly 600 ms.
-            If OptSharedXLWatcherUtils.WatcherXLChannel_UpdateScreen Then l_in = 0
+            If OptSharedXLWatcherUtils.WatcherXLChannel_UpdateScreen Then l_PassCount = 0
             UpdateScreenIfWatcherSaysSo(p_Context)
             l_runStatus = EvLib.EvPopGetRunStatus(p_Context, p_PopHandle)
-            If l_in >= 5 Then
-                l_in = 0
+            If l_PassCount >= 5 Then
+                l_PassCount = 0
                 QuickScreenUpdate(p_Context)
             Else
-                l_in = l_in + 1
+                l_PassCount = l_PassCount + 1
             End If
         Loop While l_runStatus = EvLib.EvRunStatus.Paused
         Return l_runStatus <> EvLib.EvRunStatus.Stopped And l_runStatus <> EvLib.EvRunStatus.EvRunStatus_Aborted
@@ -299,15 +299,15 @@ Public Class OptimizationUtils
     ''' Passing CheckTime as False forces an update.
     ''' </summary>
     Public Shared Sub UpdateStatusBar(ByVal p_Context As RiskContext, ByVal CheckTime As Boolean, ByVal SimulationInProgress As Boolean, ByVal forceUpdateAllTabs As Boolean, Optional ByVal numIterations As Integer = 0)
-        Dim nt As Integer = Environment.TickCount
+        Dim l_TickCount As Integer = Environment.TickCount
         Dim l_OneSecondHasPassed As Boolean
         If CheckTime Then
-            l_OneSecondHasPassed = (nt - s_LastStatusBarUpdateTime) > 1000
+            l_OneSecondHasPassed = (l_TickCount - s_LastStatusBarUpdateTime) > 1000
         Else
             l_OneSecondHasPassed = True
         End If
         If l_OneSecondHasPassed Then
-            s_LastStatusBarUpdateTime = nt
+            s_LastStatusBarUpdateTime = l_TickCount
             UpdateScreenIfWatcherSaysSo(p_Context)
 
             ' The status bar is written only once a trial exists and only when the progress window
