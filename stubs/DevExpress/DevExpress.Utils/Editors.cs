@@ -817,12 +817,12 @@ namespace DevExpress.XtraEditors
             if (Properties.GlyphVerticalAlignment == VertAlignment.Top) glyph.Y = 2;
             if (Properties.IsRadio) ControlPaint.DrawRadioButton(e.Graphics, glyph, (Checked ? ButtonState.Checked : ButtonState.Normal) | (Enabled ? 0 : ButtonState.Inactive));
             else ControlPaint.DrawCheckBox(e.Graphics, glyph, (CheckState == CheckState.Checked ? ButtonState.Checked : CheckState == CheckState.Indeterminate ? ButtonState.Checked | ButtonState.Inactive : ButtonState.Normal) | (Enabled ? 0 : ButtonState.Inactive) | ButtonState.Flat);
-            var text = new Rectangle(glyph.Right + 4, 0, Width - glyph.Right - 4, Height);
+            var textBounds = new Rectangle(glyph.Right + 4, 0, Width - glyph.Right - 4, Height);
             var a = Properties.Appearance;
             var flags = TextFormatFlags.VerticalCenter | (a.TextOptions.WordWrap == WordWrap.Wrap ? TextFormatFlags.WordBreak : TextFormatFlags.SingleLine | TextFormatFlags.EndEllipsis);
             if (a.TextOptions.VAlignment == VertAlignment.Top) flags = (flags & ~TextFormatFlags.VerticalCenter) | TextFormatFlags.Top;
-            TextRenderer.DrawText(e.Graphics, Properties.Caption, Font, text, Enabled ? ForeColor : SystemColors.GrayText, flags);
-            if (Focused && ShowFocusCues) ControlPaint.DrawFocusRectangle(e.Graphics, new Rectangle(text.X - 1, 1, Math.Min(text.Width, TextRenderer.MeasureText(Properties.Caption, Font).Width + 2), Height - 2));
+            TextRenderer.DrawText(e.Graphics, Properties.Caption, Font, textBounds, Enabled ? ForeColor : SystemColors.GrayText, flags);
+            if (Focused && ShowFocusCues) ControlPaint.DrawFocusRectangle(e.Graphics, new Rectangle(textBounds.X - 1, 1, Math.Min(textBounds.Width, TextRenderer.MeasureText(Properties.Caption, Font).Width + 2), Height - 2));
         }
         protected override Size DefaultSize => new Size(75, 19);
     }
