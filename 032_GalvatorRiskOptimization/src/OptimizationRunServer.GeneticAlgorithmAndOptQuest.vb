@@ -24,7 +24,7 @@ Partial Public Class OptimizationRunServer
     ''' paused mid-simulation is re-run with the same genes instead of drawing a new organism.
     ''' </summary>
     Private Sub Optimize_GeneticAlgorithm()
-        Dim row As Integer
+        Dim firstTrialStartTickCount As Integer
         Dim EvOrgFlags As Short
         Dim EvPopFlags As Integer
         Dim result As Integer
@@ -46,10 +46,10 @@ Partial Public Class OptimizationRunServer
             OptSharedXLWatcherUtils.WatcherXLChannel_NumTrialUnderWay = m_Context.OptRunInfo.NumTrialUnderWay
 
             If m_Context.OptRunInfo.CurrentOptModel.Results.NumTrials = 0 Then
-                ' Despite its name, row holds a tick count taken before the first trial. It is
+                ' firstTrialStartTickCount holds a tick count taken before the first trial. It is
                 ' read once the first trial completes to pass that trial's duration to
                 ' InitializeAfterFirstTrial.
-                row = Environment.TickCount
+                firstTrialStartTickCount = Environment.TickCount
             End If
 
             ' After a pause, CurrentGenes still hold the interrupted trial's values. Skipping
@@ -224,7 +224,7 @@ Partial Public Class OptimizationRunServer
 
                         If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText("Optimize method, about to call Watcher.InitializeAfterFirstTrial")
                         ' Passes the first trial's duration in milliseconds.
-                        OptimizationUtils.InitializeAfterFirstTrial(m_Context, Environment.TickCount - row)
+                        OptimizationUtils.InitializeAfterFirstTrial(m_Context, Environment.TickCount - firstTrialStartTickCount)
                     End If
                 End If
 
