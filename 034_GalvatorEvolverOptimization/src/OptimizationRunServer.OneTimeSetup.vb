@@ -38,14 +38,14 @@ Partial Public Class OptimizationRunServer
                If translateScheduleCodes Then
                    ' Translate "at" into the integer value 4; the term may or may not be localized
                    ' to the current language
-                   Dim u As String = XLRange.CellToString(r)
+                   Dim cellText As String = XLRange.CellToString(r)
                    ' Reset on every cell so that only a recognised schedule term skips numeric
                    ' parsing. When translation is off, success stays False and every cell is
                    ' parsed as a number.
                    success = True
                    ' Each term matches either its English form or its localized resource string,
                    ' so a sheet written in either language gives the same code.
-                   Select Case u
+                   Select Case cellText
                        Case "with"
                            cellValue = 1 ' SCH_WITH
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2445_ScheduleConstraintTerm_With")
@@ -110,7 +110,7 @@ Partial Public Class OptimizationRunServer
 			ReDim m_Context.OptRunInfo.ConstraintInfo(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
 		End If
 		For i As Int32 = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
-			Dim opc As OptAtomicConstraint = CType(m_Context.OptRunInfo.AtomicConstraintObjects(i), OptAtomicConstraint)
+			Dim opc As OptAtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(i)
 			' The log records hard constraints as 0 and any other type as 1.
 			If opc.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
 				myConstraintType = 0

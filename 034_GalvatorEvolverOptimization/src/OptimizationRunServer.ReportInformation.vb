@@ -96,7 +96,7 @@ Partial Public Class OptimizationRunServer
 
             ' initialize atomic constraint properties...
             For objCtr As Integer = 0 To (m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
-                Dim ac As OptAtomicConstraint = CType(m_Context.OptRunInfo.AtomicConstraintObjects(objCtr), OptAtomicConstraint)
+                Dim ac As OptAtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(objCtr)
 
                 ' description and definition...
                 .AtomicConstraintDescriptions.Add(ac.AtomicDescription)

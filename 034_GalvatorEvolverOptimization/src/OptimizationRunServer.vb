@@ -164,7 +164,7 @@ Partial Public Class OptimizationRunServer
 
                 ' The linearity tester runs only when there are no groups besides budget or
                 ' recipe, and at least one constraint or function may still be linear.
-                If Not CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).AdjustableCellGroups.ThereAreGroupsOtherThanBudgetOrRecipe() Then
+                If Not m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups.ThereAreGroupsOtherThanBudgetOrRecipe() Then
                     Dim EFConstrainedFunctionMayBeLinear As Boolean
 
                     ' Outside Efficient Frontier this stays False.
@@ -201,7 +201,7 @@ Partial Public Class OptimizationRunServer
                 ' cell value. No date handling or cell format is passed.
                 m_Context.OptRunInfo.TargetCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.TargetCell, False, False, Nothing)
             Else
-                m_Context.OptRunInfo.TargetCellValuesTreatedAsDates = XLRange.IsDateType(CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).Goal.CellToOptimize)
+                m_Context.OptRunInfo.TargetCellValuesTreatedAsDates = XLRange.IsDateType(m_Context.OptRunInfo.CurrentOptModel.Goal.CellToOptimize)
 
                 If m_Context.OptRunInfo.CurrentOptModel.AnalysisType = OptimizerAnalysisType.EfficientFrontier Then
                     m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellValuesTreatedAsDates = XLRange.IsDateType(m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.TheEFConstraint.SimpleEntry_ConstrainedRange)
@@ -210,7 +210,7 @@ Partial Public Class OptimizationRunServer
                     m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.ConstrainedCell, m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFConstrainedCellValuesTreatedAsDates, False, EFConstrainedCellNumberFormat)
                 End If
 
-                Dim TargetCellNumberFormat As String = CType(CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).Goal.CellToOptimize.NumberFormat, String)
+                Dim TargetCellNumberFormat As String = CType(m_Context.OptRunInfo.CurrentOptModel.Goal.CellToOptimize.NumberFormat, String)
                 m_Context.OptRunInfo.TargetCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(m_Context, OptQuantityType.TargetCell, m_Context.OptRunInfo.TargetCellValuesTreatedAsDates, False, TargetCellNumberFormat)
             End If
 
@@ -250,7 +250,7 @@ Partial Public Class OptimizationRunServer
         End With
 
         ' Must run before the goal setup below, which reads AtomicConstraintHardCount.
-        CType(CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).Constraints, OptConstraintsInMemory).StoreAtomicConstraintInformation(m_Context)
+        CType(m_Context.OptRunInfo.CurrentOptModel.Constraints, OptConstraintsInMemory).StoreAtomicConstraintInformation(m_Context)
         m_Context.DebugLog.WriteText("StoreAtomicConstraintInformation returned, number of atomic constraints:" & m_Context.OptRunInfo.AtomicConstraintObjects.Count, False)
 
         With m_Context.OptRunInfo
@@ -281,7 +281,7 @@ Partial Public Class OptimizationRunServer
                             OptModelInMemory).AdjustableCellGroups.CountEnabled - 1)
         If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest _
         Then m_Context.OptRunInfo.GroupingManager = New OptGroupingManager(m_Context,
-                  CType(m_Context.OptRunInfo.CurrentOptModel, OptModelInMemory).AdjustableCellGroups.CountEnabled)
+                  m_Context.OptRunInfo.CurrentOptModel.AdjustableCellGroups.CountEnabled)
 
         theOptimizerModelInMemory = m_Context.OptRunInfo.CurrentOptModel
         With theOptimizerModelInMemory
@@ -335,16 +335,16 @@ Partial Public Class OptimizationRunServer
         End If
 
         If m_Context.OptRunInfo.ConstraintSolverMode Then
-            ' Despite its name, this flag ends True only when every hard constraint is already
+            ' This flag ends True only when every hard constraint is already
             ' met. It starts True and drops to False at the first unmet one. With no atomic
             ' constraints it stays True, so the run also stops with the message below.
-            Dim FoundAtLeastOneAtomicConstraintNotMetInHiddenSheet As Boolean = True
+            Dim AllHardConstraintsMetInHiddenSheet As Boolean = True
             Dim AtomicConstraintCtr As Integer
             For AtomicConstraintCtr = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 If Not m_Context.OptRunInfo.AtomicConstraintObjects(AtomicConstraintCtr).ConstraintSolver_HardConstraintIsMetBaseOnHiddenSheet _
-                Then FoundAtLeastOneAtomicConstraintNotMetInHiddenSheet = False : Exit For
+                Then AllHardConstraintsMetInHiddenSheet = False : Exit For
             Next
-            If FoundAtLeastOneAtomicConstraintNotMetInHiddenSheet _
+            If AllHardConstraintsMetInHiddenSheet _
             Then Throw New PalDisplayableException(m_Context.ResourceString(LocalizedStringCategory.Manual2, "EvolverApplication_Message_ConstraintsSolver_AllHardConstraintsMet", Nothing, Nothing, Nothing, Nothing))
         End If
 
