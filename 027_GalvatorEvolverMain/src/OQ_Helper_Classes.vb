@@ -140,15 +140,15 @@ Error_Handler:
     End Property
 
     Friend Function OQ_CalculateLinearFunction(ByRef p_RecipeBudgetCellValues() As Double) As Double
-        Dim p_InCellCondition As Integer
+        Dim l_CellIndex As Integer
 
         OQ_CalculateLinearFunction = 0.0#
 
-        For p_InCellCondition = 0 To m_Context.OptRunInfo.OQRecipeBudgetCellCount - 1
+        For l_CellIndex = 0 To m_Context.OptRunInfo.OQRecipeBudgetCellCount - 1
             ' Example: coefficients [2, 3], cell values [1, 4] and intercept 5 give 2 + 12 + 5 =
             ' 19. The array must hold at least OQRecipeBudgetCellCount values.
-            OQ_CalculateLinearFunction = OQ_CalculateLinearFunction + m_OQ_LinearCoefficients(p_InCellCondition) * p_RecipeBudgetCellValues(p_InCellCondition)
-        Next p_InCellCondition
+            OQ_CalculateLinearFunction = OQ_CalculateLinearFunction + m_OQ_LinearCoefficients(l_CellIndex) * p_RecipeBudgetCellValues(l_CellIndex)
+        Next l_CellIndex
 
         OQ_CalculateLinearFunction = OQ_CalculateLinearFunction + m_OQ_LinearIntercept
     End Function
@@ -267,14 +267,14 @@ Error_Handler:
         Else
             l_ReturnString = "Intercept: " & m_OQ_LinearIntercept & ", Coefficients: "
 
-            Dim p_InCellCondition As Integer
+            Dim l_CellIndex As Integer
 
-            For p_InCellCondition = 0 To m_Context.OptRunInfo.OQRecipeBudgetCellCount - 1
-                l_ReturnString = l_ReturnString & m_OQ_LinearCoefficients(p_InCellCondition)
-                If p_InCellCondition < m_Context.OptRunInfo.OQRecipeBudgetCellCount - 1 Then
+            For l_CellIndex = 0 To m_Context.OptRunInfo.OQRecipeBudgetCellCount - 1
+                l_ReturnString = l_ReturnString & m_OQ_LinearCoefficients(l_CellIndex)
+                If l_CellIndex < m_Context.OptRunInfo.OQRecipeBudgetCellCount - 1 Then
                     l_ReturnString = l_ReturnString & ", "
                 End If
-            Next p_InCellCondition
+            Next l_CellIndex
 
             If m_Context.DebugLog.Enabled Then m_Context.DebugLog.WriteText(l_ReturnString)
         End If
@@ -310,17 +310,17 @@ Error_Handler:
             ' values.
             If OQValuesCollectedForRoundingErrorEstimate.Count = 0 Then Exit Sub
 
-            Dim p_ValuesArray() As Double
-            ReDim p_ValuesArray(OQValuesCollectedForRoundingErrorEstimate.Count - 1)
-            Dim p_Index As Integer
+            Dim l_ValuesArray() As Double
+            ReDim l_ValuesArray(OQValuesCollectedForRoundingErrorEstimate.Count - 1)
+            Dim l_Index As Integer
 
-            For p_Index = 0 To OQValuesCollectedForRoundingErrorEstimate.Count - 1
-                p_ValuesArray(p_Index) = OQValuesCollectedForRoundingErrorEstimate(p_Index)
-            Next p_Index
+            For l_Index = 0 To OQValuesCollectedForRoundingErrorEstimate.Count - 1
+                l_ValuesArray(l_Index) = OQValuesCollectedForRoundingErrorEstimate(l_Index)
+            Next l_Index
 
             ' This uses Excel's MEDIAN worksheet function. Any exception is swallowed, which
             ' leaves the previous estimate in place.
-            Median = m_Context.ExcelApplication.WorksheetFunction.Median(p_ValuesArray)
+            Median = m_Context.ExcelApplication.WorksheetFunction.Median(l_ValuesArray)
             ' 2.22E-16 is about the spacing of doubles near 1 (machine epsilon), so this scales it
             ' to the typical magnitude of the collected values.
             RoundingErrorEstimate = Median * 2.22E-16
@@ -362,10 +362,10 @@ Public Partial Class OptGroupingManager
             ReDim m_StartingIndices(p_AdjustableCellGroupCount - 1)
             ReDim m_GroupCounts(p_AdjustableCellGroupCount - 1)
 
-            For p_GroupID As Integer = 0 To p_AdjustableCellGroupCount - 1
+            For l_GroupIndex As Integer = 0 To p_AdjustableCellGroupCount - 1
                 ' A value of -1 marks a group that has no interface ID yet.
-                m_StartingIndices(p_GroupID) = -1
-            Next p_GroupID
+                m_StartingIndices(l_GroupIndex) = -1
+            Next l_GroupIndex
         End If
     End Sub
 
