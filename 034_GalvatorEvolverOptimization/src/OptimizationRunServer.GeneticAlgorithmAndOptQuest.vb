@@ -73,7 +73,7 @@ Partial Public Class OptimizationRunServer
                 m_Context.OptRunInfo.CurrentGenes)
             ' This specific code gets its localized message. It must be tested before the generic
             ' nonzero check below, or the generic exception would hide it.
-            If evErr = -32 Then
+            If evErr = EvLib.EV_SCHEDULE_GENE_INVALID Then
                 Throw New PalDisplayableException( _
                     m_Context.ResourceString(LocalizedStringCategory.EvLibError, _
                     "EvolverApplication_S3411_ErrorMessage_ForScheduleWantIntegersUpToNumberOfBlocks", Nothing, Nothing, Nothing, Nothing))

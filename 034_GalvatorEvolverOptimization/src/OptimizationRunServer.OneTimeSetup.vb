@@ -47,37 +47,37 @@ Partial Public Class OptimizationRunServer
                    ' so a sheet written in either language gives the same code.
                    Select Case cellText
                        Case "with"
-                           cellValue = 1 ' SCH_WITH
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_SAME_TIME_AS_B ' SCH_WITH
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2445_ScheduleConstraintTerm_With")
-                           cellValue = 1 ' SCH_WITH
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_SAME_TIME_AS_B ' SCH_WITH
                        Case "not with"
-                           cellValue = 2 ' SCH_NOTWITH
+                           cellValue = EvLib.EV_SCHEDULE_A_NOT_AT_SAME_TIME_AS_B ' SCH_NOTWITH
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2446_ScheduleConstraintTerm_NotWith")
-                           cellValue = 2 ' SCH_NOTWITH
+                           cellValue = EvLib.EV_SCHEDULE_A_NOT_AT_SAME_TIME_AS_B ' SCH_NOTWITH
                        Case "before"
-                           cellValue = 3 ' SCH_BEFORE
+                           cellValue = EvLib.EV_SCHEDULE_A_BEFORE_B ' SCH_BEFORE
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2447_ScheduleConstraintTerm_Before")
-                           cellValue = 3 ' SCH_BEFORE
+                           cellValue = EvLib.EV_SCHEDULE_A_BEFORE_B ' SCH_BEFORE
                        Case "at"
-                           cellValue = 4 ' SCH_AT
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_TIME_B ' SCH_AT
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2448_ScheduleConstraintTerm_At")
-                           cellValue = 4 ' SCH_AT
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_TIME_B ' SCH_AT
                        Case "not after"
-                           cellValue = 5 ' SCH_NOTAFTER
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_SAME_TIME_OR_BEFORE_B ' SCH_NOTAFTER
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2449_ScheduleConstraintTerm_NotAfter")
-                           cellValue = 5 ' SCH_NOTAFTER
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_SAME_TIME_OR_BEFORE_B ' SCH_NOTAFTER
                        Case "not before"
-                           cellValue = 6 ' SCH_NOTBEFORE
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_SAME_TIME_OR_AFTER_B ' SCH_NOTBEFORE
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2450_ScheduleConstraintTerm_NotBefore")
-                           cellValue = 6 ' SCH_NOTBEFORE
+                           cellValue = EvLib.EV_SCHEDULE_A_AT_SAME_TIME_OR_AFTER_B ' SCH_NOTBEFORE
                        Case "not at"
-                           cellValue = 7 ' SCH_NOTAT
+                           cellValue = EvLib.EV_SCHEDULE_A_NOT_AT_TIME_B ' SCH_NOTAT
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2451_ScheduleConstraintTerm_NotAt")
-                           cellValue = 7 ' SCH_NOTAT
+                           cellValue = EvLib.EV_SCHEDULE_A_NOT_AT_TIME_B ' SCH_NOTAT
                        Case "after"
-                           cellValue = 8 ' SCH_AFTER
+                           cellValue = EvLib.EV_SCHEDULE_A_AFTER_B ' SCH_AFTER
                        Case m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2452_ScheduleConstraintTerm_After")
-                           cellValue = 8 ' SCH_AFTER
+                           cellValue = EvLib.EV_SCHEDULE_A_AFTER_B ' SCH_AFTER
                        Case Else
                            success = False
                    End Select
@@ -86,7 +86,7 @@ Partial Public Class OptimizationRunServer
                ' not a term and not numeric aborts the whole table.
                If Not success Then
                    If XLRange.IsEmpty(r) Then
-                       cellValue = -1.0E+300 ' SCH_UNDEFINED
+                       cellValue = EvLib.EV_TABLE_ENTRY_EMPTY ' SCH_UNDEFINED
                    Else
                        If Not XLRange.CellIsConvertibleToDouble(r) Then
                            Throw New PalDisplayableException(m_Context.ResourceString(LocalizedStringCategory.EvolverStrings, "EvolverApplication_S2101_ErrorMessage_InvalidConstraints"))
