@@ -61,7 +61,7 @@ Partial Public Class OptimizationRunServer
                 result = Galvator.DT.Core.EvLib.EvPopConstructEvalOrg(m_Context, m_Context.OptRunInfo.PopHandle, m_Context.OptRunInfo.CurrentGenes)
                 ' This code has its own user-facing message. Every other nonzero code goes through
                 ' ThrowEvLibException.
-                If result = -32 Then
+                If result = EvLib.EV_SCHEDULE_GENE_INVALID Then
                     Throw New PalDisplayableException(m_Context.ResourceString(LocalizedStringCategory.OptimizationExceptions, "RISKOptimizer_S3411_ErrorMessage_ForScheduleWantIntegersUpToNumberOfBlocks"))
                 End If
                 If result <> 0 Then

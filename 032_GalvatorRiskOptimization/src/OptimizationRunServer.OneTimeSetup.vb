@@ -104,9 +104,9 @@ Partial Public Class OptimizationRunServer
 
         If Not ScheduleCodeTranslated Then
           If XLUtil.XLRange.IsEmpty(c) Then
-            ' An empty cell still takes a slot, holding -1.0E+300, so the positions of the
-            ' remaining values do not shift.
-            entryValue = -1.0E+300
+            ' An empty cell still takes a slot, holding EV_TABLE_ENTRY_EMPTY (-1.0E+300), so the
+            ' positions of the remaining values do not shift.
+            entryValue = EvLib.EV_TABLE_ENTRY_EMPTY
           Else
             If XLUtil.XLRange.CellIsConvertibleToDouble(c) Then
               entryValue = XLUtil.XLRange.CellToDouble(c)
