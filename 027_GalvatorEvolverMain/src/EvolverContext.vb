@@ -181,9 +181,7 @@ Public Class EvolverContext
     End Sub
 
     Private Sub DisplayHelp_Online(ByVal p_HelpContext As Integer)
-        Dim lo_URL As String = HelpOnlinePath
-
-        HelpUtil.DisplayHelp_Online(p_HelpContext, lo_URL)
+        HelpUtil.DisplayHelp_Online(p_HelpContext, HelpOnlinePath)
     End Sub
 
     '***********************************
