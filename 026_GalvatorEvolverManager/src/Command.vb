@@ -122,8 +122,7 @@ Friend Class Command
         Dim delimiherIndex As Integer = input.IndexOf(delimiter)
 
         If delimiherIndex <> -1 Then
-            Dim result As String = input.Substring(delimiherIndex)
-            Return replacement & result
+            Return replacement & input.Substring(delimiherIndex)
         Else
             ' Return the input string unchanged if the substring is not found
             Return input
