@@ -12,11 +12,11 @@ Friend Class AtRiskMenu
 
         ' Holding Alt and Shift while the menu is built toggles development mode. If it is
         ' already on, it turns off with no prompt; otherwise it turns on only when the typed
-        ' password matches.
+        ' password matches. Only the password's SHA-256 hash is kept here.
         If My.Computer.Keyboard.AltKeyDown And My.Computer.Keyboard.ShiftKeyDown Then
             If g_Context.InDevelopmentMode Then
                 g_Context.InDevelopmentMode = False
-            ElseIf InputBox("Enter Development Mode Password", "Galvator", "") = "DEV_MODE_PASSWORD" Then
+            ElseIf StringUtil.ComputeHash_SHA256(InputBox("Enter Development Mode Password", "Galvator", "")) = "cce0d0a90b9eb5ca93089d70aa50cd2f2e82efa4e92aa7286211c6cc9c104bfe" Then
                 g_Context.InDevelopmentMode = True
             End If
         End If

@@ -145,14 +145,14 @@ Public MustInherit Class ApplicationMenu(Of T As {AddinContext})
 
     ''' <summary>
     ''' Toggles development mode only while Alt and Shift are both held. Leaving development mode
-    ''' needs no input. Entering it needs the InputBox text to match exactly; a cancelled box
-    ''' returns an empty string and leaves the mode unchanged.
+    ''' needs no input. Entering it needs the SHA-256 hash of the InputBox text to match the kept
+    ''' hash; a cancelled box returns an empty string and leaves the mode unchanged.
     ''' </summary>
     Protected Sub CheckIfDevModeEnabled()
         If My.Computer.Keyboard.AltKeyDown And My.Computer.Keyboard.ShiftKeyDown Then
             If Context.InDevelopmentMode Then
                 Context.InDevelopmentMode = False
-            ElseIf InputBox("Enter Development Mode Password", "Cydavio", Nothing) = "DEV_MODE_PASSWORD_PLACEHOLDER" Then
+            ElseIf StringUtil.ComputeHash_SHA256(InputBox("Enter Development Mode Password", "Cydavio", Nothing)) = "fe127cabc1cb1e46f83be249cb23f0a85c739234852a43607dee44792aec9997" Then
                 Context.InDevelopmentMode = True
             End If
         End If
