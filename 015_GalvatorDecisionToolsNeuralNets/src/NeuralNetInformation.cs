@@ -517,10 +517,19 @@ namespace Galvator.DecisionTools.NeuralNets
 
 	/// <summary>
 	/// This allows v2.0 and above to fix assembly versions in messed up and unmessed up
-	/// cases.
+	/// cases. Only the library's own types and the framework types its saved objects hold are
+	/// admitted; any other type a file names is refused.
 	/// </summary>
 	internal class NTSerializationBinder: SerializationBinder
 	{
+		// Version stamps, the hashtables and lists of the named-object lists, and the hashtables'
+		// culture-aware key comparer with what it holds.
+		private static readonly Type[] _frameworkTypesInFiles = new Type[] {
+			typeof(Version), typeof(System.Collections.Hashtable), typeof(System.Collections.ArrayList),
+			StringComparer.Create(System.Globalization.CultureInfo.InvariantCulture, true).GetType(),
+			typeof(System.Globalization.CompareInfo), typeof(System.Globalization.CompareOptions),
+			typeof(System.Globalization.SortVersion), typeof(Guid) };
+
 		public override System.Type BindToType(string assemblyName, string typeName)
 		{
 			System.Reflection.Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
@@ -541,7 +550,12 @@ namespace Galvator.DecisionTools.NeuralNets
 					+ publicKeyToken;
 			}
 
-			return Type.GetType(typeName + ", " + assemblyName);
+			System.Type type = Type.GetType(typeName + ", " + assemblyName);
+			if (type == null || !(type.Assembly == assembly || Array.IndexOf(_frameworkTypesInFiles, type) >= 0))
+			{
+				throw new SerializationException("Type not allowed in a neural net file: " + typeName + ", " + assemblyName);
+			}
+			return type;
 		}
 	}
 }

@@ -163,6 +163,30 @@ namespace NeuralNets.Tests
             finally { File.Delete(file); }
         }
 
+        // A file in the original format reads back what the program wrote; a file naming any other type is refused.
+        [Fact]
+        public void OriginalFormatFileLoadsOnlyTheTypesTheProgramWrites()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "nn-" + Guid.NewGuid().ToString("N") + ".xlnet");
+            var rows = NewRows(new[] { 0.3 }, new[] { 0.6 }, new[] { "B" });
+            try
+            {
+                using (var net = TrainedMlfn(MakeInput(false)))
+                {
+                    Utilities.SaveNeuralNetOrInformationOriginalFormat(file, net, net.Information);
+                    using (var loaded = NeuralNet.LoadOriginalFormat(file))
+                        Assert.Equal(net.PredictInternal(rows).DependentNumericVariable.Data[0], loaded.PredictInternal(rows).DependentNumericVariable.Data[0], 10);
+                }
+                using (var stream = File.Create(file))
+                {
+                    new BinaryWriter(stream).Write(Utilities.NEURAL_NET_INFO_FILE_IDENTIFIER);
+                    new BinaryFormatter().Serialize(stream, new System.Text.StringBuilder("not a net"));
+                }
+                Assert.Throws<SerializationException>(() => NeuralNetInformation.LoadOriginalFormat(file));
+            }
+            finally { File.Delete(file); }
+        }
+
         static T RoundTrip<T>(T value, SurrogateSelector selector = null)
         {
             using (var stream = new MemoryStream())
