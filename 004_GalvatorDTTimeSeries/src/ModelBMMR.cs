@@ -397,11 +397,11 @@ namespace Galvator.DT.TimeSeries
             }
 
             var = Math.Max(4E-323, (w * 2 * alpha / (1 - a1 * a1)));
-            // The log term uses var, the continuous σ², not the step variance w, unlike the exact
-            // version above.
+            // The log term uses the step variance w, as the exact version above does; var is only
+            // its continuous σ² for the caller.
             return -0.5
                    * (N - 1)
-                   * ((Math.Log(2 * Math.PI * var)) + 1);
+                   * ((Math.Log(2 * Math.PI * w)) + 1);
         }
 
         /// <summary>

@@ -42,9 +42,9 @@ namespace Galvator.DT.TimeSeries.Tests
             return p;
         }
 
-        private static FitResult Fit(Model model, double[] data, Transformation transformation = null)
+        private static FitResult Fit(Model model, double[] data, Transformation transformation = null, FitDefinition.FitMethod method = FitDefinition.FitMethod.MLE)
         {
-            return new FitDefinition(new FitInput(data, transformation), FitDefinition.FitMethod.MLE, model).FitSingleModel();
+            return new FitDefinition(new FitInput(data, transformation), method, model).FitSingleModel();
         }
 
         // Job: fit a price series (as log returns) with each model family.
@@ -76,6 +76,19 @@ namespace Galvator.DT.TimeSeries.Tests
             Assert.InRange(values[1], 0.9, 1.1);    // σ
             Assert.InRange(values[2], 0.5, 0.7);    // a1
             Assert.Equal(data.Last(), values[3], 10);   // Y0
+        }
+
+        // Job: a mean-reverting series fitted by conditional sums of squares gives back its α, μ and σ.
+        [Fact]
+        public void ConditionalMeanRevertingFitFindsItsParameters()
+        {
+            // α = 0.5 and σ = 1 sample as an AR(1) with a1 = e^(-0.5) and step variance 1 - e^(-1).
+            FitResult result = Fit(new ModelBMMR(), AR1Series(1000, Math.Exp(-0.5), Math.Sqrt(1 - Math.Exp(-1))), null, FitDefinition.FitMethod.CSS);
+
+            var p = result.Series.Parameters.ToDictionary(x => x.Name, x => x.Value);
+            Assert.InRange(p["α"], 0.4, 0.6);
+            Assert.InRange(p["μ"], 9.8, 10.2);
+            Assert.InRange(p["σ"], 0.9, 1.1);
         }
 
         // Job: the transformation that makes a series stationary is detected.
