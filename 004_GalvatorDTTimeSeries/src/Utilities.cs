@@ -527,9 +527,8 @@ namespace Galvator.DT.TimeSeries
                 // caller.
                 sumLog += Math.Log(divisor);
                 sumSq += x * x / divisor;
-                // The residual is the innovation divided by its variance, not by its standard
-                // deviation.
-                residuals[i] = x / divisor;
+                // The residual is the innovation standardized by its standard deviation.
+                residuals[i] = x / Math.Sqrt(divisor);
             }
         }
 

@@ -91,6 +91,18 @@ namespace Galvator.DT.TimeSeries.Tests
             Assert.InRange(p["σ"], 0.9, 1.1);
         }
 
+        [Fact]
+        public void KalmanResidualsAreStandardizedInnovations()
+        {
+            // White noise of variance 4: every innovation has variance 4, so the residuals are the unit shocks.
+            double[] z = Shocks(50, 5);
+            Utilities.KalmanFilter(z.Select(x => 2 * x).ToArray(), 1, new[] { 1.0 }, new double[,] { { 0 } }, new double[,] { { 4 } },
+                new[] { 0.0 }, new double[,] { { 4 } }, out double sumLog, out double sumSq, out double[] residuals);
+
+            Assert.Equal(z, residuals, new Func<double, double, bool>((a, b) => Math.Abs(a - b) < 1e-12));
+            Assert.Equal(sumSq, residuals.Sum(r => r * r), 10);
+        }
+
         // Job: the transformation that makes a series stationary is detected.
         [Fact]
         public void AutoDetectsDifferencingOfARandomWalk()
