@@ -153,10 +153,10 @@ namespace Galvator.DT.TimeSeries
             int N = m_Data.Length;
             double[] residuals = new double[N];
 
-            // The first residual is scaled by 1/(1−a1^2), the stationary variance factor, because
-            // it has no predecessor; an empty series yields an empty array.
+            // The first residual is scaled by the square root of 1/(1−a1^2), the stationary variance
+            // factor, because it has no predecessor; an empty series yields an empty array.
             if (N >= 1)
-                residuals[0] = (m_Data[0] - m_Mu) / VarianceFactor();
+                residuals[0] = (m_Data[0] - m_Mu) / Math.Sqrt(VarianceFactor());
 
             for (int t = 1; t < N; t++)
                 residuals[t] = m_Data[t] - m_Mu - m_A1 * (m_Data[t - 1] - m_Mu);

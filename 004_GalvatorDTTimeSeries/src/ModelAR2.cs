@@ -101,9 +101,9 @@ namespace Galvator.DT.TimeSeries
             double[] res = new double[length];
             if(length >= 1)
             {
-                // The first residual is standardized by the stationary variance factor instead of
-                // a one-step prediction error.
-                res[0] = (m_Data[0] - m_Mu) / VarianceFactor();
+                // The first residual is standardized by the square root of the stationary variance
+                // factor instead of a one-step prediction error.
+                res[0] = (m_Data[0] - m_Mu) / Math.Sqrt(VarianceFactor());
             }
             if (length >= 2)
             {
@@ -112,7 +112,7 @@ namespace Galvator.DT.TimeSeries
                 double u2 = (m_Data[0] - m_Mu) * m_A1 / (1 - m_A2);
                 double u3 = m_A1 / (1 - m_A2);
                 u3 = (1 - u3 * u3) * m_A2 * m_A2 * VarianceFactor();
-                res[1] = (m_Data[1] - m_Mu - u2) / (1 + u3);
+                res[1] = (m_Data[1] - m_Mu - u2) / Math.Sqrt(1 + u3);
             }
             // From the third point on, the residual is the plain one-step innovation.
             for(int t = 2; t < length; ++t)

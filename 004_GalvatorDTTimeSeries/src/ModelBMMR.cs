@@ -160,8 +160,8 @@ namespace Galvator.DT.TimeSeries
         }
 
         /// <summary>
-        /// The first residual is scaled by 1 − a1², which is not the √(1 − a1²) weight used in the
-        /// exact likelihood; later residuals are one-step AR(1) errors.
+        /// The first residual is scaled by √(1 − a1²), the weight used in the exact likelihood;
+        /// later residuals are one-step AR(1) errors.
         /// </summary>
         private double[] Residuals()
         {
@@ -172,7 +172,7 @@ namespace Galvator.DT.TimeSeries
             // Guards empty data, for which an empty array is returned.
             if (N >= 1)
             {
-                residuals[0] = (m_Data[0] - m_Mu) * (1 - a1 * a1);
+                residuals[0] = (m_Data[0] - m_Mu) * Math.Sqrt(1 - a1 * a1);
             }
 
             for (int t = 1; t < N; ++t)

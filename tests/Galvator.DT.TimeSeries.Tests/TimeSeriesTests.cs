@@ -103,6 +103,23 @@ namespace Galvator.DT.TimeSeries.Tests
             Assert.Equal(sumSq, residuals.Sum(r => r * r), 10);
         }
 
+        // The exact autoregressive fits standardize their first residuals as the Kalman filter of the fitted model does.
+        [Theory]
+        [InlineData("AR1")] [InlineData("AR2")] [InlineData("BMMR")]
+        public void FirstResidualsMatchTheKalmanFilterOfTheFittedModel(string name)
+        {
+            double[] data = AR1Series(200, 0.6, 1.0);
+            FitResult result = Fit(Model.ModelByFunctionName(name), data);
+
+            var p = result.Series.Parameters.ToDictionary(x => x.Name, x => x.Value);
+            double a1 = name == "BMMR" ? Math.Exp(-p["α"]) : p["a1"], a2 = name == "AR2" ? p["a2"] : 0;
+            // Stationary variance and lag-one covariance in units of the step variance.
+            double g0 = (1 - a2) / ((1 + a2) * ((1 - a2) * (1 - a2) - a1 * a1)), g1 = a1 / (1 - a2) * g0;
+            Utilities.KalmanFilter(data.Select(y => y - p["μ"]).ToArray(), 2, new[] { 1.0, 0 }, new double[,] { { a1, a2 }, { 1, 0 } },
+                new double[,] { { 1, 0 }, { 0, 0 } }, new double[2], new double[,] { { g0, g1 }, { g1, g0 } }, out _, out _, out double[] expected);
+            Assert.Equal(expected.Take(3), result.Residuals.Take(3), new Func<double, double, bool>((a, b) => Math.Abs(a - b) < 1e-9));
+        }
+
         // Job: the transformation that makes a series stationary is detected.
         [Fact]
         public void AutoDetectsDifferencingOfARandomWalk()
