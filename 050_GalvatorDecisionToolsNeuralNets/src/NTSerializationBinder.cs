@@ -4,8 +4,20 @@ using System.Runtime.Serialization;
 
 namespace Galvator.DecisionTools.NeuralNets
 {
+  /// <summary>
+  /// Only the library's own types and the framework types its saved objects hold are admitted;
+  /// any other type a file names is refused.
+  /// </summary>
   internal class NTSerializationBinder : SerializationBinder
   {
+		// Version stamps, the hashtables and lists of the named-object lists, and the hashtables'
+		// culture-aware key comparer with what it holds.
+		private static readonly Type[] frameworkTypesInFiles = new Type[] {
+			typeof(Version), typeof(System.Collections.Hashtable), typeof(System.Collections.ArrayList),
+			StringComparer.Create(System.Globalization.CultureInfo.InvariantCulture, true).GetType(),
+			typeof(System.Globalization.CompareInfo), typeof(System.Globalization.CompareOptions),
+			typeof(System.Globalization.SortVersion), typeof(Guid) };
+
 		public override Type BindToType(string assemblyName, string typeName) 
 		{
 			Assembly currentAssembly = Assembly.GetExecutingAssembly();
@@ -20,7 +32,10 @@ namespace Galvator.DecisionTools.NeuralNets
 				  assemblyName.StartsWith("Galvator.DecisionTools.NTDK"))
 				assemblyName = currentAssemblyName + ", Version=" + currentAssemblyVersion + ", Culture=" + currentCulture + ", PublicKeyToken=" + currentPKT;
 
-			return Type.GetType(typeName  + ", " + assemblyName);
+			Type type = Type.GetType(typeName  + ", " + assemblyName);
+			if (type == null || !(type.Assembly == currentAssembly || Array.IndexOf(frameworkTypesInFiles, type) >= 0))
+				throw new SerializationException("Type not allowed in a neural net file: " + typeName + ", " + assemblyName);
+			return type;
 		}
   } 
 }
