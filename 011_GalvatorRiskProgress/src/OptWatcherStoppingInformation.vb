@@ -325,6 +325,13 @@ Public Class OptWatcherStoppingInformation
                                                                     p_Configuration.AllAdjustableCells_IsInteger_Item(i), p_Configuration.AllAdjustableCellNumberFormat_Item(i))
             Next
 
+            ' Each constraint gets the formatter the watcher's constraint columns use.
+            ReDim Me.m_ConstrainedCellFormatter(p_Configuration.AllConstraints_Count - 1)
+            For i As Integer = 0 To Me.m_ConstrainedCellFormatter.Length - 1
+                Me.m_ConstrainedCellFormatter(i) = New OptProgressConstraintInfo(p_Context, p_Configuration.AllConstraints_IsDate_Item(i), p_Configuration.AllConstraints_NumberFormat_Item(i),
+                                                                    p_Configuration.AllConstraints_IsDistributed_Item(i), p_Configuration.AllConstraints_DistributionStatistic_Item(i), p_Configuration.AllConstraints_DistributedRange_Item(i)).NumberFormatter
+            Next
+
             Me.m_FormattersInitialized = True
         End If
     End Sub

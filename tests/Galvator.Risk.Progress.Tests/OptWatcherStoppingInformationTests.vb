@@ -1,0 +1,27 @@
+Imports Galvator.Risk.Progress
+
+''' <summary>The stopped watcher formats the optimization's values through its stopping information.</summary>
+Public Class OptWatcherStoppingInformationTests
+
+    Private Class EnglishContext
+        Inherits ProductContext
+        Public Sub New()
+            MyBase.New(Language.English)
+        End Sub
+    End Class
+
+    ' A constraint's statistic is formatted by the constraint's own number format, as in the watcher's constraint columns.
+    <Fact>
+    Public Sub ConstraintValuesAreFormattedByTheirNumberFormat()
+        Dim l_Configuration As New OptWatcherConfiguration With {
+            .AllConstraints_IsDate = New List(Of Boolean) From {False},
+            .AllConstraints_NumberFormat = New List(Of String) From {"0.00"},
+            .AllConstraints_IsDistributed = New List(Of Boolean) From {True},
+            .AllConstraints_DistributionStatistic = New List(Of OptimizerStatistic) From {OptimizerStatistic.Mean},
+            .AllConstraints_DistributedRange = New List(Of Double) From {100.0}}
+        Dim l_Stopping As New OptWatcherStoppingInformation()
+        l_Stopping.InitializeOptimizationFormatters(New EnglishContext(), l_Configuration)
+        Assert.Equal("1.50", l_Stopping.FormatOptimizationValue(1.5, OptQuantityType.ConstrainedCell, 0))
+    End Sub
+
+End Class
