@@ -217,7 +217,8 @@ Partial Public Class ModelListDialog
 
         AddMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.Find, Nothing, Nothing, Nothing), Sub() ToggleFind(), l_Fields.AllowGroup)
         AddMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.LayoutEditor, Nothing, Nothing, Nothing), Sub() DisplayLayoutEditor(), l_Fields.AllowGroup)
-        AddCheckMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.PercentValues, Nothing, Nothing, Nothing), Sub() TogglePercentileValues(), GetActiveGridView.IsFindPanelVisible, GetActiveGridView.OptionsFind.AllowFindPanel, True)
+        ' The percentile item is checked while the percentile columns show, and enabled only where the table has them.
+        AddCheckMenuItem(l_Menu, RiskTable.SettingsMenu(Context, RiskTableSettingsMenu.PercentValues, Nothing, Nothing, Nothing), Sub() TogglePercentileValues(), l_Fields.Any(Function(x) x.Name.EndsWith("Percentile") AndAlso x.Visible), l_Fields.Any(Function(x) x.Name.EndsWith("Percentile")), True)
 
     End Sub
 

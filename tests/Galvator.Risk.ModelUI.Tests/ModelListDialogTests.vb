@@ -122,4 +122,35 @@ Public Class ModelListDialogTests
         End Using
     End Sub
 
+    ' The settings menu's percentile item is checked while the percentile columns show, and enabled only where the table has them.
+    <Fact>
+    Public Sub SettingsMenuPercentileItemFollowsThePercentileColumns()
+        Dim l_Context = NewRiskContext()
+        Using l_Dialog As New ModelListDialog(l_Context)
+            Dim l_Fields = Function(p_Types As RiskFieldCommonType())
+                               Dim l_Collection As New RiskFieldInfoCollection("Fields", "Fields")
+                               For Each t In p_Types
+                                   l_Collection.Add(New RiskFieldInfo(l_Context, t))
+                               Next
+                               Return l_Collection
+                           End Function
+            l_Dialog.DialogConfiguration.InputFields = l_Fields({RiskFieldCommonType.Category, RiskFieldCommonType.LPercentile, RiskFieldCommonType.UPercentile})
+            l_Dialog.DialogConfiguration.OutputFields = l_Fields({RiskFieldCommonType.Category})
+            Dim l_Settings = CType(l_Dialog.Controls.Find("DXDropDownButtonSettings", True).Single(), DevExpress.XtraEditors.DropDownButton)
+            Dim l_Item = Function()
+                             l_Settings.ShowDropDown()
+                             Dim l_Items = CType(l_Settings.DropDownControl, DevExpress.Utils.Menu.DXPopupMenu).Items
+                             Return CType(l_Items(l_Items.Count - 1), DevExpress.Utils.Menu.DXMenuCheckItem)
+                         End Function
+            Assert.True(l_Item().Checked)
+            Assert.True(l_Item().Enabled)
+            For Each l_Field As RiskFieldInfo In l_Dialog.DialogConfiguration.InputFields
+                l_Field.Visible = False
+            Next
+            Assert.False(l_Item().Checked)
+            l_Dialog.DialogConfiguration.DisplayMode = ModelListDialogDisplayMode.Outputs
+            Assert.False(l_Item().Enabled)
+        End Using
+    End Sub
+
 End Class
