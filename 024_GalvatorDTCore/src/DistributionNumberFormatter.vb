@@ -201,9 +201,10 @@ Public Class DistributionNumberFormatter
                   Optional ByVal p_SupportedDecimalPart As Boolean = True) As String
         Select Case p_Statistic
             Case DistributionStatistic.Mode, DistributionStatistic.Mean, DistributionStatistic.Median, _
-                DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.Percentile
-                ' Location statistics are points in the distribution, while spreads are
-                ' differences, which for dates become day counts.
+                DistributionStatistic.Minimum, DistributionStatistic.Maximum, DistributionStatistic.Percentile, _
+                DistributionStatistic.XValueOrVariableValue
+                ' Location statistics and plain values are points in the distribution, while spreads
+                ' are differences, which for dates become day counts.
                 Return FormatDistributedValue(p_Value, False, p_SupportedDecimalPart)
             Case DistributionStatistic.StdDeviation, DistributionStatistic.Range
                 Return FormatDistributedValue(p_Value, True, p_SupportedDecimalPart)
