@@ -99,9 +99,7 @@ Public Class CorrelationCommands
                         (g_Context, currentSelection, p_CorrelationMethod, p_TypeOfCorrelatedFunctions, True, _
                          l_NewAttachmentSpecificationList, l_CorrDef) Then Return (False)
 
-            If l_CorrDef Is Nothing Then
-                l_NewAttachmentSpecificationList = Nothing
-            Else
+            If Not (l_CorrDef Is Nothing) Then
                 If p_CorrelationMethod = CorrelationMethod.Matrix AndAlso l_CorrDef.CorrelationMethod = CorrelationMethod.Copula Then
                     '' confirm with user, switch from Copula to 
                     If g_Context.DisplayAppYesNoQuery(sr.ResourceString("ConfirmSwitchToUseMatrix")) Then
