@@ -831,22 +831,22 @@ Friend Class DistributionArtistWindowController
                 ' maximum of zero or less leaves the values unchanged. With
                 ' p_OnlyIfMaxBiggerThanOne, values are only ever scaled down.
                 l_SumY = m_DataValues(1, 0)
-                For l_Index = 1 To m_DistributionArtistConfiguration.NumberOfPoints - 1
+                For l_Index = 1 To m_View.DialogConfiguration.NumberOfPoints - 1
                     If m_DataValues(1, l_Index) > l_SumY Then l_SumY = m_DataValues(1, l_Index)
                 Next
                 If l_SumY > 0.0 And (Not p_OnlyIfMaxBiggerThanOne Or l_SumY > 1.0) Then
-                    For l_Index = 0 To m_DistributionArtistConfiguration.NumberOfPoints - 1
+                    For l_Index = 0 To m_View.DialogConfiguration.NumberOfPoints - 1
                         m_DataValues(1, l_Index) = m_DataValues(1, l_Index) / l_SumY
                     Next
                 End If
             Case ArtistCurveFormat.Histogram
 
                 l_SumY = m_DataValues(0, 0)
-                For l_Index = 1 To m_DistributionArtistConfiguration.NumberOfPoints - 1
+                For l_Index = 1 To m_View.DialogConfiguration.NumberOfPoints - 1
                     If m_DataValues(0, l_Index) > l_SumY Then l_SumY = m_DataValues(0, l_Index)
                 Next
                 If l_SumY > 0.0 And (Not p_OnlyIfMaxBiggerThanOne Or l_SumY > 1.0) Then
-                    For l_Index = 0 To m_DistributionArtistConfiguration.NumberOfPoints - 1
+                    For l_Index = 0 To m_View.DialogConfiguration.NumberOfPoints - 1
                         m_DataValues(0, l_Index) = m_DataValues(0, l_Index) / l_SumY
                     Next
                 End If

@@ -92,4 +92,28 @@ Partial Public Class CommandTests
         l_Forms(1).Close()
     End Sub
 
+    ' A CDF drawn, then a point added or removed: changed to a density curve, all the points it now has are scaled so that
+    ' the largest is 1.
+    <Fact>
+    Public Sub DistributionArtistScalesEveryPointAfterAPointIsAddedOrRemoved()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("F6").Select()
+        Dim l_Forms = OpenedArtist(Sub(f) Control(f, "PalEnumDistributionFormat").SelectedEnum = CInt(ArtistCurveFormat.Cumul))
+        DrawStroke(CType(Control(l_Forms(1), "BackgroundPictureBox"), PictureBox))
+        Dim l_Format = CType(l_Forms(1).GetType().GetField("ChangeDistributionFormatEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(l_Forms(1)), [Delegate])
+        Dim l_Artist = l_Format.Target
+        Dim l_Call = Function(p_Name As String, p_Args As Object()) l_Artist.GetType().GetMethod(p_Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Artist, p_Args)
+        Dim l_Points = Function() CType(l_Artist.GetType().GetField("m_DataValues", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(l_Artist), Double(,))
+        Dim l_Count = Function() CType(l_Forms(1), Galvator.Risk.MainUI.IDistributionArtistWindow).DialogConfiguration.NumberOfPoints
+        For Each l_Edit In New Action() {Sub() l_Call("AddDataPoint", New Object() {(l_Points()(0, 0) + l_Points()(0, 1)) / 2, (l_Points()(1, 0) + l_Points()(1, 1)) / 2}), Sub() l_Call("RemoveDataPoint", New Object() {1})}
+            l_Format.DynamicInvoke(ArtistCurveFormat.Cumul)
+            l_Edit()
+            Dim l_Cumulative = l_Points()
+            l_Format.DynamicInvoke(ArtistCurveFormat.General)
+            Dim l_Largest = Enumerable.Range(0, l_Count()).Max(Function(i) l_Cumulative(1, i))
+            Assert.Equal(Enumerable.Range(0, l_Count()).Select(Function(i) l_Cumulative(1, i) / l_Largest), Enumerable.Range(0, l_Count()).Select(Function(i) l_Points()(1, i)))
+        Next
+        l_Forms(1).Close()
+    End Sub
+
 End Class
