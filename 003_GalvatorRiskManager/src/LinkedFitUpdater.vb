@@ -54,7 +54,7 @@ Friend Partial Class LinkedFitUpdater
     ''' </summary>
     Public Sub PeformUpdate()
         Try
-            g_ExcelApplication.ScreenUpdating = True
+            g_ExcelApplication.ScreenUpdating = False
 
             ' Update the fits.
             For Each update In m_UpdateList
@@ -72,7 +72,7 @@ Friend Partial Class LinkedFitUpdater
                 m_ProgressWindow = Nothing
             End If
 
-            g_ExcelApplication.ScreenUpdating = False
+            g_ExcelApplication.ScreenUpdating = True
         End Try
     End Sub
 

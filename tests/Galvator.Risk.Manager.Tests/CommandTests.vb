@@ -538,4 +538,17 @@ Public Class CommandTests
         Assert.True(New Interop().UnprotectWorkbook(l_Book))
     End Sub
 
+    ' The host's update of linked fits (alerts off): a link to a fit the workbook lacks is kept, and Excel redraws again after.
+    <Fact>
+    Public Sub UpdatingLinkedFitsLeavesExcelRedrawing()
+        Started()
+        g_Context.DisplayAlerts = False
+        Dim l_Links(6, 1) As String
+        l_Links(1, 1) = "Sheet1!$A$1" : l_Links(2, 1) = """Fit1""" : l_Links(3, 1) = """Best""" : l_Links(4, 1) = "" : l_Links(5, 1) = "RiskNormal(10,1)"
+        Dim l_Info As Object = l_Links
+        Assert.True(New Interop().UpdateLinkedFits(l_Info))
+        Assert.Equal("F", l_Links(6, 1))
+        Assert.True(g_ExcelApplication.ScreenUpdating)
+    End Sub
+
 End Class
