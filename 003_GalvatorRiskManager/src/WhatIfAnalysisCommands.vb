@@ -265,7 +265,7 @@ Public Class WhatIfAnalysisCommands
             Case VaryArgsUpdate.AllVarys
                 retVal = Dtools.RiskProcessVaryFuncs2(Dtools.Channel.All, Dtools.FunctionFlag.All)
             Case VaryArgsUpdate.AutoVarysOnly
-                retVal = Dtools.RiskProcessVaryFuncs2(Dtools.Channel.All, Dtools.FunctionFlag.VaryFuncsOnly)
+                retVal = Dtools.RiskProcessVaryFuncs2(Dtools.Channel.All, Dtools.FunctionFlag.UpdateRiskAutoVary)
         End Select
         Return (retVal = 0)
     End Function

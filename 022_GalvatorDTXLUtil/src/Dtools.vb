@@ -43,7 +43,6 @@ Partial Public Class Dtools
         RemoveRiskAutoVaryTemp = 4
         UpdateRiskAutoVary = 5
         All = 6
-        VaryFuncsOnly = 7
     End Enum
 
 #End Region
