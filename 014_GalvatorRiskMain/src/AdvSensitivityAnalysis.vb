@@ -316,10 +316,10 @@ Partial Public Class AdvSensitivityAnalysis
                     End If
                     If (Double.IsNaN(resolvedBaseValue)) Then
                         ' The base value is evaluated only when something needs it: fixing
-                        ' distributions outside their steps, no variation, actual change from
-                        ' base, or the inputs-rank report. In those cases a base that still
-                        ' can't be obtained is an error.
-                        If group.FixDistributionsWhenNotStepping OrElse group.VariationMethod = AdvSensitivityAnalysisSetup.VariationMethodEnum.NoVariation OrElse group.VariationMethod = AdvSensitivityAnalysisSetup.VariationMethodEnum.ActualChangeFromBaseValue OrElse m_Settings.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.InputsRank Then
+                        ' distributions outside their steps, no variation, percent or actual
+                        ' change from base, or the inputs-rank report. In those cases a base
+                        ' that still can't be obtained is an error.
+                        If group.FixDistributionsWhenNotStepping OrElse group.VariationMethod = AdvSensitivityAnalysisSetup.VariationMethodEnum.NoVariation OrElse group.VariationMethod = AdvSensitivityAnalysisSetup.VariationMethodEnum.PercentChangeFromBaseValue OrElse group.VariationMethod = AdvSensitivityAnalysisSetup.VariationMethodEnum.ActualChangeFromBaseValue OrElse m_Settings.IncludedReports And AdvSensitivityAnalysisSetup.ReportType.InputsRank Then
                             If group.InputType = AdvSensitivityAnalysisSetup.InputTypeEnum.CellBasedInput Then
                                 resolvedBaseValue = helper.BaseValueForCell()
                             Else
