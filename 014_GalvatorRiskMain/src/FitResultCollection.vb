@@ -226,17 +226,17 @@ Partial Public Class FitResultCollection
                     'Item x eq item y due to both NaN
                     Return 0
                 ElseIf Double.IsNaN(tTestValueX) Then
-                    'Item x is "greater than" item y because x is NaN
-                    Return If(tAscending, 1, -1)
+                    'Item x goes after item y because x is NaN
+                    Return 1
                 ElseIf Double.IsNaN(tTestValueY) Then
-                    'Item y is "greater than" item x because y is NaN
-                    Return If(tAscending, -1, 1)
+                    'Item y goes after item x because y is NaN
+                    Return -1
                 ElseIf tTestValueX > tTestValueY Then
                     'Item x is "greater than" item y because x is larger (more positive) value
-                    Return 1
+                    Return If(tAscending, 1, -1)
                 ElseIf tTestValueX < tTestValueY Then
                     'Item y is "greater than" item x because y is larger (more positive) value
-                    Return -1
+                    Return If(tAscending, -1, 1)
                 Else
                     'Item x (numerically) equals item y.
                     Return 0
