@@ -73,7 +73,7 @@ Public Class FunctionUtilities
 		If Not formula.Inputs.Count = 0 Then
 			Dim editedSomething As Boolean = False
 			For Each inpt As ModelInput In formula.Inputs
-				editedSomething = editedSomething OrElse EditDistribution(p_Context, inpt, p_PropertyToEdit, p_PropertyValue)
+				editedSomething = EditDistribution(p_Context, inpt, p_PropertyToEdit, p_PropertyValue) OrElse editedSomething
 			Next
 		End If
 
