@@ -28,6 +28,18 @@ Public Class OptimizerModelTests
         Assert.Equal("$B$4", l_Model.Goal.CellToOptimize.Address)
     End Sub
 
+    ' A model whose compatibility cell is blank is read as the oldest format, whose problems keep no description.
+    <Fact>
+    Public Sub ProblemDescriptionOfAModelWithBlankCompatibilityReadsEmpty()
+        Dim l_Context As RiskContext = NewRiskContext()
+        Dim l_Workbook = l_Context.ExcelApplication.Workbooks.Add()
+        Dim l_Group = New OptModelInWorkbook(l_Context, l_Workbook).AdjustableCellGroupsInWorkbook.AddWithRecipeSolvingMethod()
+        l_Group.Description = "Prices"
+        Assert.Equal("Prices", l_Group.Description)
+        l_Workbook.Worksheets("ro_HiddenInfo").Range("J1").Value2 = Nothing
+        Assert.Equal("", l_Group.Description)
+    End Sub
+
     ' A two-sided bound is checked by its own pair of operators: a valid pair is taken, an inverted LessOrEqual pair is refused.
     <Fact>
     Public Sub TwoSidedHardConstraintBoundsAreCheckedByTheirOperators()
