@@ -78,10 +78,10 @@ Partial Public Class DXOptimizationReport
             ' An empty format code is passed here, unlike the "#,##0" used for the trial
             ' counts.
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_BestTrialNumber"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.BestTrialNumber, False, Context, "", False, False)}, {CellType.Header, CellType.Value}, 1))
-            ' TimeSpan's "hh" is the hours component only, so days are dropped. For example,
-            ' 90,000 seconds (1 day 1 hour) shows as 01:00:00. The same applies to every other
-            ' elapsed-time row built with this format.
-            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeBestValue"), (TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet)).ToString("hh\:mm\:ss")}, {CellType.Header, CellType.Value}, 1))
+            ' The hours are the total hours, whole days included, as TimeSpan's "hh" would drop
+            ' the days. For example, 90,000 seconds (1 day 1 hour) shows as 25:00:00. The same
+            ' applies to every other elapsed-time row built this way.
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeBestValue"), String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet).TotalHours), TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet))}, {CellType.Header, CellType.Value}, 1))
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ReasonOptimizationStopped"), OptUtilsGeneral.StopReasonToDisplayString(Context, ModelInMemory.Results.StopReason)}, {CellType.Header, CellType.Value}))
             ' Timestamps are passed as OLE Automation dates and formatted with
             ' Language.English rather than Context, so they render the same whatever the
@@ -91,7 +91,7 @@ Partial Public Class DXOptimizationReport
             ' The total time comes from OptimizationTimeInSeconds, not from FinishTime minus
             ' StartTime, so the two timestamp rows above need not differ by exactly this
             ' amount.
-            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), (TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds)).ToString("hh\:mm\:ss")}, {CellType.Header, CellType.Value}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds).TotalHours), TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds))}, {CellType.Header, CellType.Value}))
             .EndInit()
         End With
         Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
@@ -125,11 +125,11 @@ Partial Public Class DXOptimizationReport
             .Rows.Add(GenerateGenericRowVerticalTable(New Object() {GetReportLocalizedString("TableItem_BestValueFound"), OptUtilsGeneral.ConstraintSolver_ObjFuncValToDisplayString(Context, ModelInMemory.Results.BestValueWithoutPenalties, True)}, {Nothing, lDefaultNumberFormatter}, {CellType.Header, CellType.Value}))
 
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_BestTrialNumber"), FormatUtil.FormatSimpleValue(ModelInMemory.Results.BestTrialNumber, False, Context, "", False, False)}, {CellType.Header, CellType.Value}, 1))
-            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeBestValue"), (TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet)).ToString("hh\:mm\:ss")}, {CellType.Header, CellType.Value}, 1))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeBestValue"), String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet).TotalHours), TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet))}, {CellType.Header, CellType.Value}, 1))
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ReasonOptimizationStopped"), OptUtilsGeneral.StopReasonToDisplayString(Context, ModelInMemory.Results.StopReason)}, {CellType.Header, CellType.Value}))
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationStarted"), FormatUtil.FormatSimpleValue(lOptResults.StartTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.Header, CellType.Value}))
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationFinished"), FormatUtil.FormatSimpleValue(lOptResults.FinishTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.Header, CellType.Value}))
-            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), (TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds)).ToString("hh\:mm\:ss")}, {CellType.Header, CellType.Value}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds).TotalHours), TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds))}, {CellType.Header, CellType.Value}))
             ' This is the first of this method's two progress steps. It happens before
             ' EndInit, unlike the optimization table where the final step follows EndInit.
             Utilities.IncreaseProgressWindowCountIfExist(p_ProgressWindow)
@@ -161,7 +161,7 @@ Partial Public Class DXOptimizationReport
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_ReasonOptimizationStopped"), OptUtilsGeneral.StopReasonToDisplayString(Context, ModelInMemory.Results.StopReason)}, {CellType.Header, CellType.Value}))
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationStarted"), FormatUtil.FormatSimpleValue(lOptResults.StartTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.Header, CellType.Value}))
             .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TimeOptimizationFinished"), FormatUtil.FormatSimpleValue(lOptResults.FinishTime.ToOADate(), True, Language.English, "", False, False)}, {CellType.Header, CellType.Value}))
-            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), (TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds)).ToString("hh\:mm\:ss")}, {CellType.Header, CellType.Value}))
+            .Rows.Add(GenerateGenericRowVerticalTable(New String() {GetReportLocalizedString("TableItem_TotalOptimizationTime"), String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds).TotalHours), TimeSpan.FromSeconds(lOptResults.OptimizationTimeInSeconds))}, {CellType.Header, CellType.Value}))
             .EndInit()
         End With
         Return lTable
