@@ -289,6 +289,7 @@ Partial Public Class DXOptimizationReport
                         l_Cells.Add(SetRowCellWithFormat(l_ResultWithoutPenalties, CellType.Label, l_ResultFormatter))
                         l_NextCell += 1
                         l_Cells.Add(SetRowCellWithFormat(l_TrialNumber, CellType.Label, Nothing, "#,##0"))
+                        l_NextCell += 1
                         ' These four cells line up with the Mean, StdDev, Min and Max headers,
                         ' which exist only when the statistic is not Expected.
                         If l_AddStatisticsColumns Then
@@ -320,15 +321,17 @@ Partial Public Class DXOptimizationReport
                         If ((Not l_ConstrainedCellValues Is Nothing)) Then
                             ' Types and formatters are looked up by position in the log array,
                             ' so the log order must match the order of AtomicConstraintTypes.
-                            ' Cells are appended in that same log order.
+                            ' Hard cells are inserted after the hard cells before them and soft
+                            ' cells appended, so all hard values come before all soft values, as
+                            ' the headers do.
                             For l_ChanceConstraintIndex As Integer = 0 To l_ConstrainedCellValues.Count - 1
                                 If (ModelResults.ReportInformation.AtomicConstraintTypes(l_ChanceConstraintIndex) = OptimizerConstraintType.Hard) Then
                                     If ModelResults.ReportInformation.AtomicConstraintReportedAsNumber(l_ChanceConstraintIndex) Then
                                         If Double.IsNaN(l_ConstrainedCellValues(l_ChanceConstraintIndex)) Then
                                             ' The evaluation of this constraint generated an error, so it is reported as "Error"
-                                            l_Cells.Add(New DXCell(CellType.Label) With {.Value = GetReportLocalizedString("LogEntryError"), .XlsxFormatString = "General"})
+                                            l_Cells.Insert(l_FirstHardConstraintCell, New DXCell(CellType.Label) With {.Value = GetReportLocalizedString("LogEntryError"), .XlsxFormatString = "General"})
                                         Else
-                                            l_Cells.Add(SetRowCellWithFormat(l_ConstrainedCellValues(l_ChanceConstraintIndex), CellType.Label, ModelInMemory.Results.ReportInformation.AtomicConstraintNumberFormatters.Item(l_ChanceConstraintIndex)))
+                                            l_Cells.Insert(l_FirstHardConstraintCell, SetRowCellWithFormat(l_ConstrainedCellValues(l_ChanceConstraintIndex), CellType.Label, ModelInMemory.Results.ReportInformation.AtomicConstraintNumberFormatters.Item(l_ChanceConstraintIndex)))
                                         End If
                                     Else
                                         Dim l_ConstraintEvaluation As String
@@ -338,7 +341,7 @@ Partial Public Class DXOptimizationReport
                                         Else
                                             l_ConstraintEvaluation = GetReportLocalizedString("ConstraintEvaluation_Met")
                                         End If
-                                        l_Cells.Add(New DXCell(CellType.Label) With {.Value = l_ConstraintEvaluation, .XlsxFormatString = "General"})
+                                        l_Cells.Insert(l_FirstHardConstraintCell, New DXCell(CellType.Label) With {.Value = l_ConstraintEvaluation, .XlsxFormatString = "General"})
                                     End If
                                     l_FirstHardConstraintCell += 1
                                 Else
