@@ -265,7 +265,7 @@ Partial Public Class DXOutputReport
             Else
                 ' cases: no dot (.) found previously, search reversely to find the last "#", "?" or "0", then insert "." and number of "0"
                 For i = Len(l_format) - 1 To 0 Step -1
-                    If l_format(i) = "#" Or l_format(i) = "?" Or l_format(i) = "0" Then
+                    If l_numDecimalThisFormat > 0 AndAlso (l_format(i) = "#" Or l_format(i) = "?" Or l_format(i) = "0") Then
                         ' A section with no point gets "." and the zeros right after its last
                         ' digit placeholder. For example, "(#,##0)" with 2 decimals becomes
                         ' "(#,##0.00)".
@@ -276,8 +276,8 @@ Partial Public Class DXOutputReport
 
                 ' in case cell has integer value and format has "0" only,  then correctedFormat is empty
                 If Len(l_correctedFormat) = 0 Then
-                    ' This is reached only when a section holds no #, ? or 0 at all, such as
-                    ' "@". That section passes through unchanged.
+                    ' This is reached when a section holds no #, ? or 0 at all, such as "@",
+                    ' or when no decimals are wanted. That section passes through unchanged.
                     l_correctedFormat = l_format
                 End If
 

@@ -20,4 +20,17 @@ Public Class OutputReportTests
         Assert.Equal("%PDF", File.ReadAllText(l_Pdf).Substring(0, 4))
     End Sub
 
+    ''' <summary>An exported statistic keeps the report text's decimals in each section of its cell's Excel format.</summary>
+    <Fact>
+    Public Sub ExcelFormatOfAStatisticTakesTheDecimalsItsTextShows()
+        Dim l_Context As RiskContext = NewRiskContext()
+        Dim l_Model = l_Context.ExcelApplication.Workbooks.Add()
+        l_Context.SimulationSettings = New SimulationSettings(l_Context, l_Model)
+        Dim l_Report As New DXOutputReport(New ReportSetup(l_Context, "Outputs", ReportType.OutputsV8, l_Model), l_Context)
+        Dim l_Formatter As New DistributionNumberFormatter(l_Context, 10)
+        ' 42.5 shows three decimals; a whole 42 shows none, so no point is added.
+        Assert.Equal("#,##0.000;(#,##0.000)", l_Report.XLFormatStringBasedOnStatistics(DistributionStatistic.Mean, l_Formatter, 42.5, "#,##0;(#,##0)"))
+        Assert.Equal("#,##0;(#,##0)", l_Report.XLFormatStringBasedOnStatistics(DistributionStatistic.Mean, l_Formatter, 42, "#,##0;(#,##0)"))
+    End Sub
+
 End Class
