@@ -793,7 +793,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeBestValue"),
-                                TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet).ToString("hh\:mm\:ss")
+                                String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet).TotalHours), TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet))
                             },
                             {CellType.Descriptive, CellType.XlUsValue}, 1))
 
@@ -830,7 +830,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TotalOptimizationTime"),
-                                TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds).ToString("hh\:mm\:ss")
+                                String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds).TotalHours), TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds))
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -920,7 +920,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TimeBestValue"),
-                                TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet).ToString("hh\:mm\:ss")
+                                String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet).TotalHours), TimeSpan.FromSeconds(ModelInMemory.Results.BestTrialSecondsToGet))
                             },
                             {CellType.Descriptive, CellType.XlUsValue}, 1))
 
@@ -957,7 +957,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TotalOptimizationTime"),
-                                TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds).ToString("hh\:mm\:ss")
+                                String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds).TotalHours), TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds))
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 
@@ -1053,7 +1053,7 @@ Public Class DXOptimizationReport
                         GenerateGenericRowVerticalTable(
                             {
                                 GetReportLocalizedString("TableItem_TotalOptimizationTime"),
-                                TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds).ToString("hh\:mm\:ss")
+                                String.Format("{0:00}:{1:mm\:ss}", Math.Floor(TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds).TotalHours), TimeSpan.FromSeconds(ModelResults.OptimizationTimeInSeconds))
                             },
                             {CellType.Descriptive, CellType.XlUsValue}))
 

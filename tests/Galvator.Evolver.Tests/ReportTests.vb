@@ -4,7 +4,7 @@ Imports Galvator.Evolver.Reporting
 
 Public Class ReportTests
 
-    ''' <summary>A workbook model whose last run (maximize B1 = 2 * A1 over A1 in 0..10) found A1 = 10.</summary>
+    ''' <summary>A workbook model whose last run (maximize B1 = 2 * A1 over A1 in 0..10, a day and an hour long) found A1 = 10.</summary>
     Private Function CompletedRun(p_Context As EvolverContext) As OptModelInWorkbook
         Dim l_Workbook = NewUserWorkbook(p_Context)
         Dim l_Sheet As Excel.Worksheet = l_Workbook.Worksheets(1)
@@ -19,7 +19,7 @@ Public Class ReportTests
         l_Model.CurrentOptModel = l_Run
         p_Context.OptRunInfo.ModelInWorkbook = l_Model
         With l_Run.Results
-            .StartTime = New Date(2024, 1, 2, 10, 0, 0) : .FinishTime = .StartTime.AddSeconds(5) : .OptimizationTimeInSeconds = 5
+            .StartTime = New Date(2024, 1, 2, 10, 0, 0) : .FinishTime = .StartTime.AddSeconds(90005) : .OptimizationTimeInSeconds = 90005
             .NumTrials = 40 : .NumValidTrials = 1 : .BestTrialNumber = 17 : .StopReason = OptimizerStopReason.Trials
             With .ReportInformation
                 .AdjustableCellAddressStringsCol.Add("A1") : .AdjustableCellNumberFormatCol.Add("General")
@@ -45,10 +45,11 @@ Public Class ReportTests
                 If l_Cell.Value IsNot Nothing Then l_Texts.Add(CStr(l_Cell.Value))
             Next
         Next
-        ' The summary names the goal cell and gives the run's trial counts and best trial.
+        ' The summary names the goal cell and gives the run's trial counts, best trial and total time (25 hours and 5 seconds).
         Assert.Contains("Sheet1!B1", l_Texts)
         Assert.Contains("40", l_Texts)
         Assert.Contains("17", l_Texts)
+        Assert.Contains("25:00:05", l_Texts)
     End Sub
 
 End Class
