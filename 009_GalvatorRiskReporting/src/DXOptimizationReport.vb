@@ -522,7 +522,7 @@ Partial Public Class DXOptimizationReport
                         GetReportLocalizedString("TableItem_StatisticParameter", Nothing, Nothing, Nothing, Nothing),
                         ModelInMemory.Goal.StatisticParameter
                     }, {Nothing, percentileDisplayFormatter}, {CellType.Label, CellType.Value}, 0))
-                ElseIf ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.Percentile Then
+                ElseIf ModelInMemory.Goal.StatisticToOptimize = OptimizerStatistic.CVaR Then
                     ' The CVaR parameter is formatted with the Mean-statistic formatter
                     ' constructor, using the target cell's number format.
                     Dim cVaRPercentileDisplayFormatter As DT.XLUtil.OptimizationNumberFormatter =
