@@ -38,6 +38,9 @@ namespace DevExpress.XtraEditors
     public class LabelControl : BaseStyleControl
     {
         LabelAutoSizeMode autoSizeMode;
+        // The width the height was last fitted to: a size change that keeps it (a parent's layout or the
+        // window system reporting a height) fits nothing again, so the two cannot keep resizing each other.
+        int fittedWidth = -1;
         public LabelControl()
         {
             SetStyle(ControlStyles.Selectable, false);
@@ -84,11 +87,11 @@ namespace DevExpress.XtraEditors
         {
             if (!AutoSizing || IsLoading) return;
             var p = GetPreferredSize(Size.Empty);
-            if (autoSizeMode == LabelAutoSizeMode.Vertical) { if (Height != p.Height && Dock != DockStyle.Fill && Dock != DockStyle.Left && Dock != DockStyle.Right) Height = p.Height; }
+            if (autoSizeMode == LabelAutoSizeMode.Vertical) { fittedWidth = Width; if (Height != p.Height && Dock != DockStyle.Fill && Dock != DockStyle.Left && Dock != DockStyle.Right) Height = p.Height; }
             else if (Dock == DockStyle.None || autoSizeMode == LabelAutoSizeMode.Default) Size = p;
         }
         protected override void OnEndInit() { AdjustSize(); base.OnEndInit(); }
-        protected override void OnSizeChanged(EventArgs e) { base.OnSizeChanged(e); if (autoSizeMode == LabelAutoSizeMode.Vertical) AdjustSize(); }
+        protected override void OnSizeChanged(EventArgs e) { base.OnSizeChanged(e); if (autoSizeMode == LabelAutoSizeMode.Vertical && Width != fittedWidth) AdjustSize(); }
         protected override void OnPaddingChanged(EventArgs e) { base.OnPaddingChanged(e); AdjustSize(); }
         protected override void OnPaint(PaintEventArgs e)
         {
