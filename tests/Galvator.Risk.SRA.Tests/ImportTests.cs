@@ -4,6 +4,7 @@ using System.Linq;
 using System;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
+using DevExpress.XtraGantt;
 using DevExpress.XtraGrid;
 using DevExpress.XtraGrid.Views.Grid;
 using Galvator.DT.Core;
@@ -90,6 +91,23 @@ public class ImportTests
         });
         // Param 2 is the most likely duration (duration plus the most likely offset) times the standard deviation, 0.1.
         Assert.Equal("=(Duration+H3)*0.1", TestSupport.Sheet(context, "Model").Range["K3"].Formula);
+    }
+
+    [Fact]
+    public void ImportedLinksKeepTheirTypeInTheGantt()
+    {
+        // Build follows Design start-to-start, Docs follows it finish-to-finish and Test follows Build start-to-finish
+        // (the file's link codes 3, 0 and 2).
+        string file = Path.Combine(Path.GetTempPath(), "sra-link-types.xml");
+        string text = File.ReadAllText(TestSupport.SmallProject);
+        int build = text.IndexOf("<Name>Build</Name>"), docs = text.IndexOf("<Name>Docs</Name>"), test = text.IndexOf("<Name>Test</Name>");
+        Func<int, int, string, string> type = (from, to, code) => text.Substring(from, to - from).Replace("<Type>1</Type>", "<Type>" + code + "</Type>");
+        File.WriteAllText(file, text.Substring(0, build) + type(build, docs, "3") + type(docs, test, "0") + type(test, text.Length, "2"));
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        TestSupport.Import(sra, context, file);
+        var links = sra.GetSRASchedule(context.ExcelApplication.ActiveWorkbook, false, "test").DependencySource.Rows.Cast<System.Data.DataRow>();
+        Assert.Equal(new[] { "1 2 StartToStart", "1 3 FinishToFinish", "2 4 StartToFinish" },
+            links.Select(r => r[0] + " " + r[1] + " " + (DependencyType)Convert.ToInt32(r[2])).OrderBy(x => x));
     }
 
     [Fact]

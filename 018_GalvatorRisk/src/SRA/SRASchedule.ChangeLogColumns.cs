@@ -794,8 +794,8 @@ namespace Galvator.Risk.SRA
 
         /// <summary>
         /// Maps an integer link-type code to the XtraGantt DependencyType. Only 0 to 3 are
-        /// recognised: 0 is StartToStart, 1 is FinishToStart, 2 is FinishToFinish and 3 is
-        /// StartToFinish. Every other value, including negatives, returns null, so callers must
+        /// recognised: 0 is FinishToFinish, 1 is FinishToStart, 2 is StartToFinish and 3 is
+        /// StartToStart. Every other value, including negatives, returns null, so callers must
         /// handle a null result rather than assume a valid dependency type.
         /// </summary>
         private DependencyType? ConvertDependencyType(int p_AsposeDependencyType)
@@ -806,20 +806,20 @@ namespace Galvator.Risk.SRA
             switch (p_AsposeDependencyType)
             {
                 case 0:
-                    return DependencyType.StartToStart;
+                    return DependencyType.FinishToFinish;
 
                 case 1:
                     return DependencyType.FinishToStart;
 
                 case 2:
-                    return DependencyType.FinishToFinish;
+                    return DependencyType.StartToFinish;
 
                 case 3:
-                    return DependencyType.StartToFinish;
+                    return DependencyType.StartToStart;
             }
 
             // A null result for an unrecognised code, rather than a default enum value, lets the
-            // caller tell an unknown link type apart from a genuine StartToStart.
+            // caller tell an unknown link type apart from a genuine FinishToStart.
             return default(DependencyType?);
         }
         #endregion private methods
