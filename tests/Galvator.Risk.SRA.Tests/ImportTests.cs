@@ -147,6 +147,35 @@ public class ImportTests
     }
 
     [Fact]
+    public void ReimportPreviewListsCreatedAndDeletedTasks()
+    {
+        string file = Path.Combine(Path.GetTempPath(), "sra-reimport-add-delete.xml");
+        File.Copy(TestSupport.SmallProject, file, true);
+        SRAMain sra = TestSupport.NewSRAMain(out RiskContext context);
+        TestSupport.Import(sra, context, file);
+        // Docs (unique ID 3) is gone from the file, and a new task Ship (unique ID 5) follows Test.
+        string text = File.ReadAllText(file);
+        int docs = text.IndexOf("  <Task><UID>3</UID>"), test = text.IndexOf("  <Task><UID>4</UID>");
+        File.WriteAllText(file, text.Remove(docs, test - docs).Replace(" </Tasks>",
+            "  <Task><UID>5</UID><ID>5</ID><Name>Ship</Name><OutlineLevel>1</OutlineLevel><Start>2024-01-10T08:00:00</Start><Finish>2024-01-10T17:00:00</Finish>"
+            + "<Duration>PT8H0M0S</Duration><DurationFormat>7</DurationFormat>"
+            + "<PredecessorLink><PredecessorUID>4</PredecessorUID><Type>1</Type><LinkLag>0</LinkLag><LagFormat>7</LagFormat></PredecessorLink></Task>\n </Tasks>"));
+        var rows = new List<object>();
+        Assert.Null(TestSupport.AnsweringDialogs(() => sra.ReimportSchedule(false, false), new List<string>(), d =>
+        {
+            if (d == "SRAImportChangesPreviewDialog")
+                foreach (string grid in new[] { "DXGridCreated", "DXGridDeleted" })
+                {
+                    // The grids bind lists alone: each tab's list holds its tasks.
+                    var source = ((GridControl)Application.OpenForms.Cast<Form>().Last(f => f.GetType().Name == d).Controls.Find(grid, true).Single()).DataSource;
+                    rows.Add(source is System.Collections.IList list ? string.Join(",", list.Cast<Galvator.Risk.Schedule.ReimportChangeLog>().Select(c => c.Action + " " + c.UniqueIDOld + " " + c.UniqueIDNew)) : source);
+                }
+            return true;
+        }));
+        Assert.Equal(new object[] { "Add -1 5", "Delete 3 -1" }, rows);
+    }
+
+    [Fact]
     public void WorksheetFunctionGivesBackTooShortInput()
     {
         // SRACalculate with fewer than three values has nothing to calculate: the cell keeps what it passed in.

@@ -93,11 +93,10 @@ namespace Galvator.Risk.SRA.Forms
             sourceTask.UniqueIDOld, sourceTask.UniqueIDNew, updatedColumn));
         }
       }
-      // The Updated grid gets a materialized list. The Created and Deleted grids get deferred
-      // queries over p_ChangeLog, so those are re-enumerated whenever the grid reads its source.
+      // Each grid gets a materialized list, as the grid binds only to lists.
       this.DXGridUpdated.DataSource = updateDetailList;
-      this.DXGridCreated.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Add);
-      this.DXGridDeleted.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Delete);
+      this.DXGridCreated.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Add).ToList();
+      this.DXGridDeleted.DataSource = p_ChangeLog.Where(x => x.Action == ReimportAction.Delete).ToList();
       // The tabs' counts: tasks updated, created and deleted.
       this.DialogConfiguration.NumUpdatedTasks = sourceChanges.Count();
       this.DialogConfiguration.NumCreatedTasks = p_ChangeLog.Count(x => x.Action == ReimportAction.Add);
