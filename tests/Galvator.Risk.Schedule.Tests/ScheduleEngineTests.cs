@@ -130,6 +130,16 @@ public class ScheduleEngineTests
     }
 
     [Fact]
+    public void AllLinksOfATaskKeepAnInactiveSuccessor()
+    {
+        // Test, Build's only successor, is inactive: Build's links list it all the same, as Test's list Build.
+        var tasks = Tasks(Open(Variant("<Name>Test</Name>", "<Name>Test</Name><Active>0</Active>")));
+        TaskNode build = tasks.Single(t => t.Name == "Build"), test = tasks.Single(t => t.Name == "Test");
+        Assert.Equal(new[] { 4 }, build.SuccessorInfoList.Select(r => r.UniqueID));
+        Assert.Equal(new[] { 2 }, test.PredecessorInfoList.Select(r => r.UniqueID));
+    }
+
+    [Fact]
     public void CriticalPathOfAnIterationStartsAtTheEarliestTask()
     {
         // Two new tasks without predecessors: Permit from 1 January, and Tidy as late as possible. Design starts two days late.

@@ -799,15 +799,12 @@ namespace Galvator.Risk.Schedule
             }
             else
             {
-                // This branch also compares the successor's IsActive flag inside the link match,
-                // so successors that fail that test are left out here as well.
                 l_TaskLinkList.AddRange(p_CurrentTask.Successors.Cast<Aspose.Tasks.Task>().Select(
                         succTask => new
                     {
                         succTask,
                         tasklink = p_TaskLinkCollection.FirstOrDefault(
                             x =>
-                                x.SuccTask.Get(Tsk.IsActive).Value &&
                                 x.PredTask.Get(Aspose.Tasks.Tsk.Uid) ==
                                 p_CurrentTask.Get(Aspose.Tasks.Tsk.Uid) &&
                                 x.SuccTask.Get(Aspose.Tasks.Tsk.Uid) == succTask.Get(Aspose.Tasks.Tsk.Uid))
