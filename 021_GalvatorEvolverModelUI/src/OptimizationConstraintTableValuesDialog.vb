@@ -20,7 +20,7 @@ Public Class OptimizationConstraintTableValuesDialog
     ''' Only UpdateGridOptions uses this. Validate and DeleteRows use the literal 2 as their lower
     ''' bound.
     ''' </summary>
-    Private Const MIN_NUM_TABLE_ITEMS As Integer = 3
+    Private Const MIN_NUM_TABLE_ITEMS As Integer = 2
 
     'Events that we want this class to raise.  The Owner of this instance will
     ' subscribe to these events and will perform others' bidding here.
@@ -261,8 +261,8 @@ Public Class OptimizationConstraintTableValuesDialog
     Private Sub DeleteRows(sender As Object, e As EventArgs)
         With DXGridViewTableValues
             If .IsNewItemRow(.FocusedRowHandle) Then
-                ' On the new-item row, the last value in the list is removed.
-                m_TempValues.RemoveAt(m_TempValues.Count - 1)
+                ' On the new-item row, the last value in the list is removed, down to 2 values.
+                If m_TempValues.Count > 2 Then m_TempValues.RemoveAt(m_TempValues.Count - 1)
             Else
                 ' Removing in reverse selection order means that, for a top-down selection, each
                 ' removal leaves the lower indices still to be removed unchanged.

@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports Microsoft.Office.Interop
 Imports Galvator.Evolver.ModelUI
 
@@ -43,6 +44,26 @@ Public Class ConstraintDialogTests
             ' The dialog of a constraint already in the model is then confirmed.
             l_State.ConstraintsDialogClosed(False)
             Assert.Equal(0, l_Model.Constraints.Count)
+        End Using
+    End Sub
+
+    ' Delete rows from the grid menu goes down to two table values, the least the dialog accepts.
+    <Fact>
+    Public Sub DeleteRowsTakesThreeTableValuesDownToTwo()
+        Using l_Dialog As New OptimizationConstraintTableValuesDialog(NewContext())
+            Dim l_State As MainUI.IOptimizationConstraintTableValuesDialog = l_Dialog
+            l_State.SetDialogState(New List(Of Double) From {1.0, 2.0, 3.0})
+            l_Dialog.Show()
+            Dim l_DeleteRows = GetType(OptimizationConstraintTableValuesDialog).GetMethod("DeleteRows", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Dim l_Grid = CType(GetType(OptimizationConstraintTableValuesDialog).GetProperty("DXGridViewTableValues", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(l_Dialog), DevExpress.XtraGrid.Views.Grid.GridView)
+            l_Grid.FocusedRowHandle = 0
+            l_DeleteRows.Invoke(l_Dialog, {l_Dialog, EventArgs.Empty})
+            ' On the new-item row, the last value goes, but not below two.
+            l_Grid.FocusedRowHandle = DevExpress.XtraGrid.GridControl.NewItemRowHandle
+            l_DeleteRows.Invoke(l_Dialog, {l_Dialog, EventArgs.Empty})
+            Dim l_Back As List(Of Double) = Nothing
+            l_State.GetDialogState(l_Back)
+            Assert.Equal({2.0, 3.0}, l_Back)
         End Using
     End Sub
 
