@@ -92,6 +92,7 @@ Public Class OptModelInWorkbook
     ' Repeated calls keep an existing sheet.
     If m_HiddenSheet Is Nothing Then
       m_HiddenSheet = New OptHiddenSheet(Me, ExcelWorkbook)
+      SetToDefaults(p_DefaultsType)
     End If
   End Sub
 

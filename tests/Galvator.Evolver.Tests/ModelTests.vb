@@ -51,4 +51,15 @@ Public Class ModelTests
         Assert.Equal(WindowSize.Medium, New Preferences(l_Context).WindowDefaultSize)
     End Sub
 
+    ' The first settings read on a workbook makes its hidden sheet with the defaults in it.
+    <Fact>
+    Public Sub NewHiddenSheetHoldsTheDefaultSettings()
+        Dim l_Context = NewContext()
+        Dim l_Model As New OptModelInWorkbook(l_Context, NewUserWorkbook(l_Context))
+        Assert.False(l_Model.HiddenSheetExists)
+        Assert.True(l_Model.OptimizationSettings.Runtime.ProgressStoppingCondition)
+        Assert.Equal(20000.0, l_Model.OptimizationSettings.Runtime.ProgressTrialCount)
+        Assert.True(l_Model.HiddenSheetExists)
+    End Sub
+
 End Class
