@@ -17,11 +17,10 @@ namespace Galvator.DT.Simulation.Excel
 
         /// <summary>
         /// Converts the position among statistic functions within one cell to the general position
-        /// within that cell. Then it chains to the model-index constructor, so that constructor
-        /// must accept what SpecificToGeneralIndex on a cell returns.
+        /// within that cell, which the base position constructor takes.
         /// </summary>
         internal StatisticFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, statFuncIndexInCell))
+            base(ownerModelData, workbookIndex, worksheetIndex, cellIndex, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskStatisticFunction, statFuncIndexInCell))
         {
         }
 
@@ -181,7 +180,7 @@ namespace Galvator.DT.Simulation.Excel
         /// six-sigma functions in the cell.
         /// </summary>
         internal SixSigmaFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, statFuncIndexInCell))
+            base(ownerModelData, workbookIndex, worksheetIndex, cellIndex, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskSixSigmaFunction, statFuncIndexInCell))
         {
         }
 
@@ -316,7 +315,7 @@ namespace Galvator.DT.Simulation.Excel
         #region Constructors
 
         internal RiskResultsGraphFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction, statFuncIndexInCell))
+            base(ownerModelData, workbookIndex, worksheetIndex, cellIndex, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskResultsGraphFunction, statFuncIndexInCell))
         {
         }
 
@@ -369,7 +368,7 @@ namespace Galvator.DT.Simulation.Excel
         #region Constructors
 
         internal TheoStatisticFunc(ExcelModelData ownerModelData, int workbookIndex, int worksheetIndex, int cellIndex, int statFuncIndexInCell) :
-            this(ownerModelData, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, statFuncIndexInCell))
+            base(ownerModelData, workbookIndex, worksheetIndex, cellIndex, ownerModelData.Workbooks[workbookIndex].Worksheets[worksheetIndex].Cells[cellIndex].SpecificToGeneralIndex(ParseExcelFormula.ParsedExcelFormula.Token.TokenTypes.RiskTheoStatisticFunction, statFuncIndexInCell))
         {
         }
 
