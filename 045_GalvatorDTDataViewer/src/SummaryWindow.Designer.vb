@@ -299,7 +299,7 @@ Partial Class SummaryWindow
    	Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
    	Me.ClientSize = New System.Drawing.Size(784, 511)
    	Me.Location = New System.Drawing.Point(0, 0)
-   	Me.MinimumSize = New System.Drawing.Size(320, SUMMARYVIEW_IMAGE_CACHE_SIZE)
+   	Me.MinimumSize = New System.Drawing.Size(320, 100)
    	Me.Name = "SummaryWindow"
    	Me.Text = "Galvator - Multivariate Data Viewer"
    	Me.Controls.SetChildIndex(Me.DXPanelRoot, 0)
