@@ -85,13 +85,14 @@ Module Risk_5_Entry
         l_DataWorksheet = p_DataRange.Worksheet
 
         ' Errors while building the properties are turned into an error message here and are not
-        ' raised.
+        ' raised. Bare properties then stand in, and the chart becomes the error placeholder.
         On Error Resume Next
 
         l_PXGGraph = GraphInExcelGraphProperties(p_GraphObject)
 
         If Err.Number <> 0 Then
             l_ErrorString = "Error in Graph."
+            l_PXGGraph = New PXGGraph(p_GraphObject)
         End If
 
         On Error GoTo 0
@@ -143,9 +144,9 @@ Module Risk_5_Entry
         l_Curves = New PXGCurves
         p_TrendProfileCurves = New PXGCurves
 
-        l_ErrorString = p_GraphObject.ErrorText
+        If l_ErrorString = String.Empty Then l_ErrorString = p_GraphObject.ErrorText
 
-        If p_GraphObject.ErrorText = String.Empty Then
+        If l_ErrorString = String.Empty Then
             If l_PXGGraph.GraphType <> GraphType.SummaryTrendGraph Then 'non-summary trend charts
                 Dim l_Count As Integer = p_GraphObject.Curves.Count - 1
                 For l_CurveCount = 0 To l_Count

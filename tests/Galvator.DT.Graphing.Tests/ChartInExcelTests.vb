@@ -32,6 +32,19 @@ Public Class ChartInExcelTests
         Assert.True(CType(l_Chart.SeriesCollection(), Excel.SeriesCollection).Count > 0)
     End Sub
 
+    ' A graph with no curves has no delimited curve to read, so building its chart properties
+    ' fails; the native chart is then the error placeholder.
+    <Fact>
+    Public Sub GraphWithNoCurvesIsChartedAsTheErrorPlaceholder()
+        Dim l_Init = Factory
+        Dim l_Context As New TestAddinContext()
+        Using g As New DistributionGraph(GraphUsage.Normal, "", l_Context)
+            Dim l_Options As New ChartInExcelOptions(l_Context, True) With {.DisplayFormat = ChartInExcelDisplayFormat.ExcelNativeChart, .Placement = ChartInExcelPlacement.NewWorkbook}
+            Dim l_Chart As Excel.Chart = CType(g.ChartInExcel(l_Options), Excel.Chart)
+            Assert.Equal("Error in graph", l_Chart.ChartTitle.Text)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub GraphIsChartedInExcelAsBitmap()
         Dim l_Context As TestAddinContext = Nothing
