@@ -42,8 +42,8 @@ namespace Galvator.DT.Simulation.Excel
                 // The position in each type's list is the type-specific index, and the value
                 // stored there is the model-wide index.
                 specificToGeneralTable[tokType].Add(iCell);
-                // Stores the count after the add, so a first entry maps to 1, not 0; for example
-                // general index 4 as the first of its type gives 1.
+                // The count is read before the entry is added, so a first entry maps to 0; for
+                // example general index 4 as the first of its type gives 0.
                 generalToSpecificTable[tokType][iCell] = generalToSpecificTable[tokType].Count;
             }
         }
