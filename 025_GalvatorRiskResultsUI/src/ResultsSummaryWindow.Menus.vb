@@ -59,11 +59,11 @@ Partial Public Class ResultsSummaryWindow
     End Sub
 
     Private Sub OnSensitivityTornadoRankPlot(sender As Object, e As ItemClickEventArgs)
-        ShowRegressionMappedValuesGraph()
+        ShowCorrelationCoefficientsGraph()
     End Sub
 
     Private Sub OnSensitivityTornadoRegressionValue(sender As Object, e As ItemClickEventArgs)
-        ShowRegressionCoefficientsGraph()
+        ShowRegressionMappedValuesGraph()
     End Sub
 
     Private Sub OnSensitivityTornadoContributiontoVariance(sender As Object, e As ItemClickEventArgs)

@@ -82,6 +82,29 @@ Public Class ViewTests
         Assert.Equal(l_Books + 1, l_Excel.Workbooks.Count)
     End Sub
 
+    ' Without regression mapped values, the explore menu's Rank Plot tornado (rank correlations) stays enabled, Regression Value does not;
+    ' the menu shows its English text.
+    <Fact>
+    Public Sub ResultsSummaryExploreMenuGatesRegressionValueNotRankPlot()
+        Using l_Window As New ResultsSummaryWindow(Context())
+            Dim l_View As IResultsSummaryWindow = l_Window
+            l_View.WindowConfiguration.DisplayMode = ResultsSummaryWindowDisplayMode.Outputs
+            l_View.WindowConfiguration.SupportsRegressionMappedValues = False
+            Dim l_Shown As New List(Of SensitivityGraphType)
+            AddHandler l_View.DisplaySensitivityGraph, Sub(p_Type, p_IsOverlay) l_Shown.Add(p_Type)
+            Dim l_Explore = CType(l_Window.Controls.Find("DXDropDownButtonExplore", True).Single(), DevExpress.XtraEditors.DropDownButton)
+            l_Explore.ShowDropDown()
+            l_Explore.HideDropDown()
+            Dim l_Sensitivity = CType(l_Explore.DropDownControl, DevExpress.XtraBars.PopupMenu).ItemLinks.Select(Function(l) l.Item).OfType(Of DevExpress.XtraBars.BarSubItem)().Single(Function(i) i.Caption = "Sensitivity")
+            Dim l_Items = l_Sensitivity.ItemLinks.Select(Function(l) l.Item).ToDictionary(Function(i) i.Caption)
+            Dim l_RankPlot = l_Items("Tornado Graph (Rank Plot)")
+            Assert.True(l_RankPlot.Enabled)
+            Assert.False(l_Items("Tornado Graph (Regression Value)").Enabled)
+            l_RankPlot.PerformClick()
+            Assert.Equal(SensitivityGraphType.TornadoCorrelationCoefficients, l_Shown.Single())
+        End Using
+    End Sub
+
     ' The fit results' parameter confidence table, before a bootstrap has given its confidence level: every column
     ' header is English, neither a raw key nor a text that only repeats its key.
     <Fact>
