@@ -28,6 +28,8 @@ Partial Public Class RiskOptimizerAdjustableCellGroups
     ' follows the model's enumeration order. Item and Remove rely on position n here being item
     ' n in the model.
     Dim NewCollection As New Collection(Of RiskOptimizerAdjustableCellGroup)
+    ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+    Me.m_Groups = New Collection(Of RiskOptimizerAdjustableCellGroup)(Me.m_Groups.ToList())
     Dim InnerItem As OptAdjustableCellGroupInWorkbook
     Dim WrappedItem As RiskOptimizerAdjustableCellGroup
 
@@ -418,6 +420,8 @@ Partial Public Class RiskOptimizerAdjustableCellRanges
     ' Same rebuild as for groups: order follows the model, existing wrappers keep their
     ' identity, and wrappers for removed ranges are disposed.
     Dim NewCollection As New Collection(Of RiskOptimizerAdjustableCellRange)
+    ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+    Me.m_Ranges = New Collection(Of RiskOptimizerAdjustableCellRange)(Me.m_Ranges.ToList())
     Dim InnerItem As OptAdjustableCellRangeInWorkbook
     Dim WrappedItem As RiskOptimizerAdjustableCellRange
 

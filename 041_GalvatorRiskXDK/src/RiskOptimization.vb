@@ -24,6 +24,8 @@ Partial Public Class RiskOptimizerConstraints
     Private Sub UpdateCollection()
         Dim NewSummaryItems As Collection(Of RiskOptimizerConstraint) = _
             New Collection(Of RiskOptimizerConstraint)
+        ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+        m_Constraints = New Collection(Of RiskOptimizerConstraint)(m_Constraints.ToList())
         For Each InnerItem As Main.OptConstraintInWorkbook In m_InnerObject
             Dim Wrapper As RiskOptimizerConstraint
             Wrapper = FindWrapperForItem(InnerItem)

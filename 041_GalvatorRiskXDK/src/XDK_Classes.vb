@@ -801,6 +801,8 @@ Public Class RiskFitDefinitions
         'This routine builds our local collection by getting references to the fit definitions knownWorkbooks.FitDefinitions
         'This implies that deleted fit definitions will automatically get removed because they will no longer be in the knownWorkbooks.FitDefinitions collection.
         Dim NewCollection As New System.Collections.ObjectModel.Collection(Of RiskFitDefinition)
+        ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+        m_Fits = New System.Collections.ObjectModel.Collection(Of RiskFitDefinition)(m_Fits.ToList())
 
         'Add any new items to NewCollection and set NewCollection(x).InnerFitDefinition to point to the appropriate one
         Dim InnerItem As FitDefinition
@@ -877,9 +879,7 @@ Public Class RiskFitDefinitions
     Private Function GetEnumerator1() As System.Collections.Generic.IEnumerator(Of RiskFitDefinition) Implements System.Collections.Generic.IEnumerable(Of RiskFitDefinition).GetEnumerator
         UpdateCollection()
         ' Reading Count or Item, or calling Add, inside a For Each over this collection runs
-        ' UpdateCollection. That removes reused wrappers from the collection being enumerated,
-        ' so once any fit definition exists, the next step of the loop throws
-        ' InvalidOperationException.
+        ' UpdateCollection, which swaps in a new list and leaves the one being enumerated as it was.
         Return m_Fits.GetEnumerator
     End Function
 

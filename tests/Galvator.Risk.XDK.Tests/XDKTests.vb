@@ -120,6 +120,22 @@ Public Class XDKTests
         Assert.IsType(Of ArgumentOutOfRangeException)(Record.Exception(Function() l_Fits(1)))
     End Sub
 
+    ' A script may read the constraints' Count inside a For Each over the same constraints.
+    <Fact>
+    Public Sub ConstraintsReadInsideAForEachOverThemKeepTheLoopGoing()
+        AddinTestLicense.Attach(Addin.g_Context, ProductEdition.Professional, ProductPermissions.DeveloperPack)
+        Dim l_Constraints = New XDK.RiskOptimization().ModelWorkbook(m_Workbook, True).Constraints
+        For Each l_Address In {"B1", "B2"}
+            l_Constraints.AddHardInSimpleMode_OneSided(XDK.RiskOptimizerConstraintEvaluationTime.EachSimulation, Sheet().Range(l_Address),
+                                                       XDK.RiskOptimizerStatistic.Mean, 0, XDK.RiskOptimizerConstraintOperator.LessOrEqual, 5)
+        Next
+        Dim l_Seen As New List(Of Object)
+        For Each l_Constraint In l_Constraints
+            l_Seen.Add(l_Constraints(l_Constraints.Count))
+        Next
+        Assert.Equal(2, l_Seen.Count)
+    End Sub
+
     <Fact>
     Public Sub TheModelDefinitionScansTheWorkbooksThroughTheDistributionToolsLibrary()
         Sheet().Range("A1").Formula = "=RiskNormal(10,2)"
