@@ -21,6 +21,8 @@ Public Class OptAdjustableCellGroups
 
     Private Sub UpdateCollection()
         Dim NewCollection As New Collection(Of OptAdjustableCellGroup)
+        ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+        m_Groups = New Collection(Of OptAdjustableCellGroup)(m_Groups.ToList())
         For Each InnerItem As Main.OptAdjustableCellGroupInWorkbook In m_InnerObject
             Dim Wrapper As OptAdjustableCellGroup = m_Groups.FirstOrDefault(Function(g) g.InnerObject Is InnerItem)
             If Wrapper IsNot Nothing Then

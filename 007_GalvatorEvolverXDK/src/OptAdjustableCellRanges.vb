@@ -30,6 +30,8 @@ Partial Public Class OptAdjustableCellRanges
     ''' </summary>
     Private Sub UpdateCollection()
         Dim NewCollection As New Collection(Of OptAdjustableCellRange)
+        ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+        Me.m_Ranges = New Collection(Of OptAdjustableCellRange)(Me.m_Ranges.ToList())
         Dim RangeInWorkbook As Main.OptAdjustableCellRangeInWorkbook
         Dim RangeWrapper As OptAdjustableCellRange
         For Each RangeInWorkbook In Me.m_InnerObject

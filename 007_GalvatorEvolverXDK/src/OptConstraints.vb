@@ -28,6 +28,8 @@ Partial Public Class OptConstraints
     ''' </summary>
     Private Sub UpdateCollection()
         Dim NewCollection As New Collection(Of OptConstraint)
+        ' The removals below work on a copy: a For Each over the list handed out earlier may still be running.
+        Me.m_Constraints = New Collection(Of OptConstraint)(Me.m_Constraints.ToList())
         Dim ConstraintInWorkbook As Main.OptConstraintInWorkbook
         Dim ConstraintWrapper As OptConstraint
         For Each ConstraintInWorkbook In Me.m_InnerObject

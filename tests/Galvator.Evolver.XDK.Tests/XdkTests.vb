@@ -96,6 +96,28 @@ Public Class XdkTests
         Assert.Throws(Of ObjectDisposedException)(Function() l_First.Description)
     End Sub
 
+    ' A script may read a collection's Count or items inside a For Each over the same collection.
+    <Fact>
+    Public Sub CollectionsReadInsideAForEachOverThemKeepTheLoopGoing()
+        Dim l_Workbook = NewUserWorkbook(m_Context)
+        Dim l_Sheet As Excel.Worksheet = l_Workbook.Worksheets(1)
+        Dim l_Model = m_Root.ModelWorkbook(l_Workbook, True)
+        Dim l_Ranges = l_Model.AdjustableCellGroups.AddWithRecipeSolvingMethod().AdjustableCellRanges
+        For Each l_Address In {"B1", "B2"}
+            l_Model.Constraints.AddHardInSimpleMode_OneSided(l_Sheet.Range(l_Address), OptConstraintOperator.soLessOrEqualOperator, 5)
+            l_Ranges.AddForRecipeSolvingMethod(l_Sheet.Range("C" & l_Address.Substring(1)), 0, 10)
+        Next
+        l_Model.AdjustableCellGroups.AddWithRecipeSolvingMethod()
+        For Each l_Collection In {l_Model.Constraints, l_Ranges, l_Model.AdjustableCellGroups}
+            Dim l_Seen = 0
+            For Each l_Item In l_Collection
+                l_Seen += 1
+                Assert.NotNull(l_Collection(l_Collection.Count))
+            Next
+            Assert.Equal(2, l_Seen)
+        Next
+    End Sub
+
     <Fact>
     Public Sub ConstraintsTheModelCannotUseAreRefused()
         Dim l_Workbook = NewUserWorkbook(m_Context)
