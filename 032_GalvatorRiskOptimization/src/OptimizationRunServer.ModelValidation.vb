@@ -88,7 +88,7 @@ Partial Public Class OptimizationRunServer
                         If aCR.Enabled Then
                             ' 8.0.18 [10012] Validate that the Step option is used appropriately with discrete adjustable cells [Q11KC3]
                             If (aCG.SolvingMethod = Global.Galvator.Risk.Main.OptimizerSolvingMethod.Project _
-                                Or aCG.SolvingMethod = Global.Galvator.Risk.Main.OptimizerSolvingMethod.Project) AndAlso aCR.DiscreteStepSize > 0.0# Then
+                                Or aCG.SolvingMethod = Global.Galvator.Risk.Main.OptimizerSolvingMethod.Schedule) AndAlso aCR.DiscreteStepSize > 0.0# Then
                                 ' With a step size above zero the values are discrete, so the
                                 ' minimum must be included.
                                 If aCR.ExcludeMinValue Then

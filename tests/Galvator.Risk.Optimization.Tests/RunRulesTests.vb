@@ -90,6 +90,25 @@ Public Class RunRulesTests
         Assert.Equal(12.5, OptQuestUtils.GetObjectiveFunctionValueWithPenalties(l_Context, New Double() {}, 12.5))
     End Sub
 
+    ' Project and Schedule groups alike take discrete steps only with the minimum included.
+    <Fact>
+    Public Sub AScheduleGroupWithAStepCannotExcludeItsMinimum()
+        Dim l_Context = NewRunContext()
+        Dim l_Sheet As Excel.Worksheet = CType(l_Context.OptRunInfo.Wb.Worksheets(1), Excel.Worksheet)
+        l_Sheet.Range("A1:A2").Value = 1
+        With l_Context.OptRunInfo.ModelInWorkbook
+            .Goal.CellToOptimize = l_Sheet.Range("D1")
+            Dim l_Group = CType(.AdjustableCellGroupsInWorkbook.AddWithScheduleSolvingMethod(2, Nothing), OptAdjustableCellGroupInWorkbook)
+            Dim l_Range = l_Group.AdjustableCellRangesInWorkbook.AddForScheduleSolvingMethod(l_Sheet.Range("A1:A2"))
+            l_Range.MaxValue = 10
+            l_Range.DiscreteStepSize = 1
+            l_Range.ExcludeMinValue = True
+        End With
+        Dim l_Validate = GetType(OptimizationRunServer).GetMethod("PreOptimizationValidationWithOptModelInWorkbook", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim l_Error = Record.Exception(Sub() l_Validate.Invoke(New OptimizationRunServer(l_Context, False, False), Nothing))
+        Assert.Contains("minimum value cannot be excluded", l_Error?.InnerException.Message)
+    End Sub
+
     <Fact>
     Public Sub EfficientFrontierPassesGrowUntilTheFourthThenByAHundred()
         Assert.Equal({20, 80, 150, 250, 400}, Enumerable.Range(1, 5).Select(Function(p) EfficientFrontierUtils.EF_DefaultTrialCountInPass(p)).ToArray())
