@@ -372,7 +372,7 @@ Partial Public Class OptimizationRunServer
                 WatcherConfiguration.Runtime_TrialCount = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime.EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count
             End If
 
-            If (m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime.TimeSpanStoppingCondition = True) Then
+            If (m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanStoppingConditionEnabled = True) Then
                 ' In time mode
                 WatcherConfiguration.Runtime_Milliseconds = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanInMilliseconds
             End If

@@ -110,6 +110,33 @@ Public Class RunServerTests
         Assert.Equal(1.0, CDbl(l_Cell(3, OptimizerOQConstraintTempColumn.RequirementLowerLimit).Value))
     End Sub
 
+    ' An efficient frontier run stops on the frontier's own time condition, not on the standard run's.
+    <Theory>
+    <InlineData(True, False, 0.0)>
+    <InlineData(False, True, 120000.0)>
+    Public Sub EfficientFrontierWatcherTakesTheFrontiersTimeLimit(p_StandardTime As Boolean, p_FrontierTime As Boolean, p_Expected As Double)
+        Dim l_Context = NewContext()
+        AddinTestLicense.Attach(l_Context, ProductEdition.Professional)
+        Dim l_Sheet As Excel.Worksheet = Nothing
+        Dim l_Run = PreparedRun(l_Context, l_Sheet)
+        l_Context.OptRunInfo.ModelInWorkbook.ConstraintsInWorkbook.AddForEfficientFrontier_ConstrainingValuesListed(l_Sheet.Range("B1"), OptimizerConstraintOperator.LessOrEqual, New List(Of Double) From {5, 10})
+        l_Run.CopyFrom(l_Context.OptRunInfo.ModelInWorkbook)
+        l_Run.AnalysisType = OptimizerAnalysisType.EfficientFrontier
+        l_Run.EFRunInfo = New OptEFRunInfo(l_Run, l_Context.OptRunInfo.ModelInWorkbook)
+        l_Run.EFRunInfo.EFConstrainedCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(l_Context, OptQuantityType.ConstrainedCell, False, False, "General")
+        l_Context.OptRunInfo.AllAdjustableCellNames = New List(Of String)
+        With l_Run.OptimizationSettings
+            .Runtime.TimeSpanStoppingCondition = p_StandardTime
+            .EfficientFrontierRuntime.EFTimeSpanStoppingConditionEnabled = p_FrontierTime
+            .EfficientFrontierRuntime.EFTimeSpan = 2
+            .EfficientFrontierRuntime.EFTimeSpanUnit = OptimizerTimeSpanUnit.Minutes
+        End With
+        Dim l_Set = GetType(OptimizationRunServer).GetMethod("SetWatcherConfiguration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim l_Configuration As Object = Activator.CreateInstance(l_Set.GetParameters()(0).ParameterType)
+        l_Set.Invoke(New OptimizationRunServer(l_Context, True, False, False), {l_Configuration})
+        Assert.Equal(p_Expected, CDbl(l_Configuration.Runtime_Milliseconds))
+    End Sub
+
     <Fact>
     Public Sub LinearityTestWithoutBudgetCellsLeavesTheAdjustableCellsAsTheyWere()
         Dim l_Context = NewContext()
