@@ -94,7 +94,7 @@ Partial Public Class OptimizationRunServer
                     .Runtime_TrialCount = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime.EFTrialCountPerConstrainingValue * m_Context.OptRunInfo.CurrentOptModel.EFRunInfo.EFCollectionOfConstrainingValues_OptimizationOrder_Initial.Count
                 End If
 
-                If (m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.Runtime.TimeSpanStoppingCondition) Then
+                If (m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanStoppingConditionEnabled) Then
                     .Runtime_Milliseconds = m_Context.OptRunInfo.CurrentOptModel.OptimizationSettings.EfficientFrontierRuntime.EFTimeSpanInMilliseconds
                 End If
             End If

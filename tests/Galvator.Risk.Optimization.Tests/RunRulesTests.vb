@@ -109,6 +109,40 @@ Public Class RunRulesTests
         Assert.Contains("minimum value cannot be excluded", l_Error?.InnerException.Message)
     End Sub
 
+    ' An efficient frontier run stops on the frontier's own time condition, not on the standard run's.
+    <Theory>
+    <InlineData(True, False, 0.0)>
+    <InlineData(False, True, 120000.0)>
+    Public Sub EfficientFrontierWatcherTakesTheFrontiersTimeLimit(p_StandardTime As Boolean, p_FrontierTime As Boolean, p_Expected As Double)
+        Dim l_Context = NewRunContext()
+        AddinTestLicense.Attach(l_Context, ProductEdition.Professional)
+        l_Context.ConfigureExcel4UtilityMacroSheet(l_Context.AddinWorkbook)
+        Dim l_Sheet As Excel.Worksheet = CType(l_Context.OptRunInfo.Wb.Worksheets(1), Excel.Worksheet)
+        Dim l_Model = l_Context.OptRunInfo.ModelInWorkbook
+        l_Model.Goal.CellToOptimize = l_Sheet.Range("D1")
+        l_Model.ConstraintsInWorkbook.AddHardInSimpleMode_OneSided(OptimizerConstraintEvaluationTime.Automatic, l_Sheet.Range("B1"), OptimizerStatistic.Mean, 0, OptimizerConstraintOperator.LessOrEqual, 5)
+        With l_Model.Constraints(0)
+            .UseForEfficientFrontier = True
+            .EF_LocationOfConstrainingValues = OptimizerLocationOfEfficientFrontierConstrainingValues.Listed
+            .EF_ConstrainingValuesFromList = New List(Of Double) From {5, 10}
+        End With
+        Dim l_Run = l_Model.CurrentOptModel
+        l_Run.CopyFrom(l_Model)
+        l_Run.AnalysisType = OptimizerAnalysisType.EfficientFrontier
+        l_Run.EFRunInfo = New OptEFRunInfo(l_Run, l_Model)
+        l_Context.OptRunInfo.TargetCellNumberFormatter = New DT.XLUtil.OptimizationNumberFormatter(l_Context, OptQuantityType.TargetCell, False, False, "General")
+        With l_Run.OptimizationSettings
+            .Runtime.TimeSpanStoppingCondition = p_StandardTime
+            .EfficientFrontierRuntime.EFTimeSpanStoppingConditionEnabled = p_FrontierTime
+            .EfficientFrontierRuntime.EFTimeSpan = 2
+            .EfficientFrontierRuntime.EFTimeSpanUnit = OptimizerTimeSpanUnit.Minutes
+        End With
+        Dim l_Set = GetType(OptimizationRunServer).GetMethod("SetWatcherConfiguration", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim l_Configuration As Object = Activator.CreateInstance(l_Set.GetParameters()(0).ParameterType)
+        l_Set.Invoke(New OptimizationRunServer(l_Context, True, False), {l_Configuration})
+        Assert.Equal(p_Expected, CDbl(l_Configuration.Runtime_Milliseconds))
+    End Sub
+
     <Fact>
     Public Sub EfficientFrontierPassesGrowUntilTheFourthThenByAHundred()
         Assert.Equal({20, 80, 150, 250, 400}, Enumerable.Range(1, 5).Select(Function(p) EfficientFrontierUtils.EF_DefaultTrialCountInPass(p)).ToArray())
