@@ -143,8 +143,8 @@ Partial Public Class ConstraintWriterOQ
             CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.OriginalValueOfEqualityConstraint, p_OriginalValueOfEqualityConstraint)
         End If
 
-        'if equality requirement
-        If p_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.optEquality Then
+        'if soft constraint
+        If p_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
 
             'get reference to the hidden sheet
             Dim l_HiddenExcelSheet As OptHiddenSheet = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True)
@@ -177,7 +177,7 @@ Partial Public Class ConstraintWriterOQ
 
             '--- penalty function formula -----
             ' the Max function takes into account any floating point fuzziness around zero
-            If p_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.optEquality Then
+            If p_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Soft Then
                 ' The whole penalty formula is upper-cased, so any text literals inside it are
                 ' upper-cased too. Every occurrence of DEVIATION is replaced by the column N
                 ' address, including occurrences inside longer names. For example,
@@ -185,8 +185,8 @@ Partial Public Class ConstraintWriterOQ
                 l_PenaltyFunctionFormula = Replace(UCase(p_AtomicConstraint.ParentConstraint.PenaltyFunctionFormula(False)), "DEVIATION", xlr_ColN.Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1))
                 l_PenaltyFunctionFormula = FormulaUtil.AddEqual(l_PenaltyFunctionFormula)
 
-                ' Only equality constraints get a penalty formula in column O. For other
-                ' constraint types, columns I, J, N and O are not cached by this method.
+                ' Only soft constraints get a penalty formula in column O. For hard
+                ' constraints, columns I, J, N and O are not cached by this method.
                 CacheValue(l_AtomicConstraintIndex, OptimizerOQConstraintTempColumn.SoftConstraintPenalty, l_PenaltyFunctionFormula)
             End If
 

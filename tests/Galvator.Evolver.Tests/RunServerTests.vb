@@ -110,6 +110,22 @@ Public Class RunServerTests
         Assert.Equal(1.0, CDbl(l_Cell(3, OptimizerOQConstraintTempColumn.RequirementLowerLimit).Value))
     End Sub
 
+    ' OptQuest takes only hard constraints as requirements; a soft one counts through its penalty on the hidden sheet.
+    <Fact>
+    Public Sub OptQuestSoftConstraintGetsAPenaltyOfItsDeviation()
+        Dim l_Context = NewContext()
+        Dim l_Sheet As Excel.Worksheet = Nothing
+        Dim l_Run = PreparedRun(l_Context, l_Sheet)
+        AddConstraint(l_Run, OptimizerConstraintType.Soft, "=B1<=15", "=100*deviation")
+        CType(l_Run.Constraints, OptConstraintsInMemory).StoreAtomicConstraintInformation(l_Context)
+        l_Context.OptRunInfo.OptQuestObjectiveFunction = New OptObjectiveFunction(l_Context)
+        OptQuestUtils.SetUpConstraints_OptQuest(l_Context)
+        Dim l_Hidden = l_Context.OptRunInfo.ModelInWorkbook.HiddenSheet(True)
+        Dim l_Deviation = l_Hidden.AtomicConstraintSection_OptQuest_GetCell(1, OptimizerOQConstraintTempColumn.Deviation)
+        Assert.Equal("=100*" & l_Deviation.Address, CStr(l_Hidden.AtomicConstraintSection_OptQuest_GetCell(1, OptimizerOQConstraintTempColumn.SoftConstraintPenalty).Formula))
+        Assert.StartsWith("=MAX(", CStr(l_Deviation.Formula))
+    End Sub
+
     ' An efficient frontier run stops on the frontier's own time condition, not on the standard run's.
     <Theory>
     <InlineData(True, False, 0.0)>
