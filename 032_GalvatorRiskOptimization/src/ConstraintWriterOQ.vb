@@ -119,7 +119,7 @@ Partial Public Class ConstraintWriterOQ
             CacheValue(l_AtomicConstraintIndex, Main.OptimizerOQConstraintTempColumn.OriginalValueOfEqualityConstraint, p_OriginalValueOfEqualityConstraint) 'No formula, just value
         End If
 
-        If p_AtomicConstraint.ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Objective Or p_AtomicConstraint.TreatAsStochasticIterationConstraint Then
+        If p_AtomicConstraint.ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Soft Or p_AtomicConstraint.TreatAsStochasticIterationConstraint Then
 
             Dim l_HiddenSheet2 As Main.OptHiddenSheet
             l_HiddenSheet2 = p_Context.OptRunInfo.ModelInWorkbook.HiddenSheet
@@ -158,13 +158,13 @@ Partial Public Class ConstraintWriterOQ
                 l_Result = "=MAX(" & l_MomentCacheRange_SimMean_LowerDeviation.Address(, , Excel.XlReferenceStyle.xlA1) & "," & l_MomentCacheRange_SimMean_UpperDeviation.Address(, , Excel.XlReferenceStyle.xlA1) & ")"
                 CacheValue(l_AtomicConstraintIndex, Main.OptimizerOQConstraintTempColumn.Deviation, l_Result)
             Else
-                ' An objective that isn't stochastic gets its penalty from the per-trial
+                ' A soft constraint that isn't stochastic gets its penalty from the per-trial
                 ' deviations, with no mean taken.
                 l_Result = "=MAX(" & l_MomentCacheRange_Original_LowerDeviation.Address(, , Excel.XlReferenceStyle.xlA1) & "," & l_MomentCacheRange_Original_UpperDeviation.Address(, , Excel.XlReferenceStyle.xlA1) & ")"
                 CacheValue(l_AtomicConstraintIndex, Main.OptimizerOQConstraintTempColumn.Deviation, l_Result)
             End If
 
-            If p_AtomicConstraint.ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Objective Then
+            If p_AtomicConstraint.ParentConstraint.ConstraintType = Main.OptimizerConstraintType.Soft Then
                 'deviation calc used to write a "PenaltyFunction" that included an actual deviation calculation for the sim value and the constraint 
                 '(e.g deviation=RiskMean(B2)-80: PenaltyFunction=-deviation*NegativePenaltyFunctionResult.
                 'For OQ there is no "PenaltyFunction". That's replaced instead by OQPenalty and it only handles the penalty business, not the Deviation business.

@@ -9,6 +9,8 @@ Public Class RunRulesTests
     ''' <summary>A Risk context whose run is set on a fresh model workbook, as SetUpOptimization leaves it.</summary>
     Private Shared Function NewRunContext() As RiskContext
         Dim l_Context As RiskContext = NewRiskContext()
+        ' As the add-in's start does: the utility macro sheet that formula translation runs on.
+        l_Context.ConfigureExcel4UtilityMacroSheet(l_Context.AddinWorkbook)
         Dim l_Workbook = l_Context.ExcelApplication.Workbooks.Add()
         l_Context.SimulationSettings = New SimulationSettings(l_Context, l_Workbook)
         l_Context.OptRunInfo = New OptRunInfo()
@@ -109,6 +111,22 @@ Public Class RunRulesTests
         Assert.Contains("minimum value cannot be excluded", l_Error?.InnerException.Message)
     End Sub
 
+    ' OptQuest takes only hard constraints as requirements; a soft one counts through its penalty on the hidden sheet.
+    <Fact>
+    Public Sub OptQuestSoftConstraintGetsAPenaltyOfItsDeviation()
+        Dim l_Context = NewRunContext()
+        Dim l_Model = l_Context.OptRunInfo.ModelInWorkbook
+        Dim l_Constraint = CType(l_Model.CurrentOptModel.Constraints, OptConstraintsInMemory).AddNewConstraint()
+        l_Constraint.ConstraintType = OptimizerConstraintType.Soft
+        l_Constraint.PenaltyFunctionFormula(False) = "=100*deviation"
+        Dim l_Writer As New ConstraintWriterOQ(1)
+        l_Writer.CacheConstraint(l_Context, New OptAtomicConstraint(l_Context, 1, l_Constraint), Double.NaN, 15, "=B1", Double.NaN)
+        l_Writer.WriteToHiddenSheet(l_Context)
+        Dim l_Deviation = l_Model.HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(1, OptimizerOQConstraintTempColumn.Deviation)
+        Assert.Equal("=100*" & l_Deviation.Address, CStr(l_Model.HiddenSheet.AtomicConstraintSection_OptQuest_GetCell(1, OptimizerOQConstraintTempColumn.SoftConstraintPenalty).Formula))
+        Assert.StartsWith("=MAX(", CStr(l_Deviation.Formula))
+    End Sub
+
     ' An efficient frontier run stops on the frontier's own time condition, not on the standard run's.
     <Theory>
     <InlineData(True, False, 0.0)>
@@ -116,7 +134,6 @@ Public Class RunRulesTests
     Public Sub EfficientFrontierWatcherTakesTheFrontiersTimeLimit(p_StandardTime As Boolean, p_FrontierTime As Boolean, p_Expected As Double)
         Dim l_Context = NewRunContext()
         AddinTestLicense.Attach(l_Context, ProductEdition.Professional)
-        l_Context.ConfigureExcel4UtilityMacroSheet(l_Context.AddinWorkbook)
         Dim l_Sheet As Excel.Worksheet = CType(l_Context.OptRunInfo.Wb.Worksheets(1), Excel.Worksheet)
         Dim l_Model = l_Context.OptRunInfo.ModelInWorkbook
         l_Model.Goal.CellToOptimize = l_Sheet.Range("D1")
