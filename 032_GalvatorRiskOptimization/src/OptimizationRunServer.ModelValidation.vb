@@ -23,10 +23,10 @@ Partial Public Class OptimizationRunServer
 
         With m_Context.OptRunInfo.ModelInWorkbook
             If m_Context.OptRunInfo.ConstraintSolverMode Then
-                ' In constraint solver mode, at least one enabled constraint of the Simple
+                ' In constraint solver mode, at least one enabled constraint of the Hard
                 ' type must exist. Disabled constraints and constraints of other types do not
                 ' count.
-                If (From x As OptConstraint In .Constraints Where x.Enabled AndAlso x.ConstraintType = Global.Galvator.Risk.Main.OptimizerConstraintType.Simple).Count = 0 Then
+                If (From x As OptConstraint In .Constraints Where x.Enabled AndAlso x.ConstraintType = Global.Galvator.Risk.Main.OptimizerConstraintType.Hard).Count = 0 Then
                     ' This throws at once and skips end_of_sub, so it is always a displayable
                     ' exception, even when the run was not started from the GUI.
                     Throw New PalDisplayableException(m_Context.ResourceString(Global.Galvator.DT.Core.LocalizedStringCategory.RISKOptimizer, "RISKOptimizer_S4502_Message_NoConstraints"))

@@ -106,9 +106,26 @@ Public Class RunRulesTests
             l_Range.DiscreteStepSize = 1
             l_Range.ExcludeMinValue = True
         End With
-        Dim l_Validate = GetType(OptimizationRunServer).GetMethod("PreOptimizationValidationWithOptModelInWorkbook", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Dim l_Error = Record.Exception(Sub() l_Validate.Invoke(New OptimizationRunServer(l_Context, False, False), Nothing))
+        Dim l_Error = Record.Exception(Sub() Validate(l_Context))
         Assert.Contains("minimum value cannot be excluded", l_Error?.InnerException.Message)
+    End Sub
+
+    <Fact>
+    Public Sub TheConstraintSolverTakesAModelWithAnEnabledHardConstraint()
+        Dim l_Context = NewRunContext()
+        Dim l_Sheet As Excel.Worksheet = CType(l_Context.OptRunInfo.Wb.Worksheets(1), Excel.Worksheet)
+        l_Sheet.Range("A1").Value = 1
+        l_Context.OptRunInfo.ConstraintSolverMode = True
+        With l_Context.OptRunInfo.ModelInWorkbook
+            .Goal.CellToOptimize = l_Sheet.Range("D1")
+            CType(.AdjustableCellGroupsInWorkbook.AddWithRecipeSolvingMethod(), OptAdjustableCellGroupInWorkbook).AdjustableCellRangesInWorkbook.AddForRecipeSolvingMethod(l_Sheet.Range("A1"), 0, 10)
+            .ConstraintsInWorkbook.AddHardInSimpleMode_OneSided(OptimizerConstraintEvaluationTime.Automatic, l_Sheet.Range("B1"), OptimizerStatistic.Mean, 0, OptimizerConstraintOperator.LessOrEqual, 5)
+        End With
+        Validate(l_Context)
+    End Sub
+
+    Private Shared Sub Validate(p_Context As RiskContext)
+        GetType(OptimizationRunServer).GetMethod("PreOptimizationValidationWithOptModelInWorkbook", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New OptimizationRunServer(p_Context, False, False), Nothing)
     End Sub
 
     ' OptQuest takes only hard constraints as requirements; a soft one counts through its penalty on the hidden sheet.
