@@ -270,16 +270,16 @@ Public Class OptQuestServer
     ''' </summary>
     Public Sub OptQuest_AddRequirementsToEngine()
         Dim l_AtomicConstraint As OptAtomicConstraint
-        ' OptQuestRequirements is indexed by atomic-constraint position, but only side constraints
+        ' OptQuestRequirements is indexed by atomic-constraint position, but only hard constraints
         ' get an entry. The other slots stay Nothing, so every reader checks ConstraintType =
-        ' SideConstraint before indexing. With no atomic constraints the array is left as it was
+        ' Hard before indexing. With no atomic constraints the array is left as it was
         ' and the loop does nothing.
         If m_Context.OptRunInfo.AtomicConstraintObjects.Count > 0 Then
             m_Context.OptRunInfo.OptQuestRequirements = New com.opttek.optquest.COptQuestRequirement(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1) {}
         End If
         For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
             l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                 AddAtomicConstraintToOptQuest(lAtomicConstraintIndex, l_AtomicConstraint.OQ_LowerRequirementLimit, l_AtomicConstraint.OQ_UpperRequirementLimit)
             End If
         Next
@@ -310,7 +310,7 @@ Public Class OptQuestServer
         If m_Context.OptRunInfo.AtomicConstraints_NumPotentialLinear <> 0 Then
             'Add Atomic constraints
             For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
-                If m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint AndAlso _
+                If m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso _
                         Not m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).TheFunction.OQ_DecidedToNotTreatAsLinear Then
                     m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex).OQ_AddLinearConstraintsToOptQuest(Me, m_Variables, p_TightenSharpLinearConstraintsPassedToOptQuest, p_TightenNonSharpLinearConstraintsPassedToOptQuest, p_UseLinearProgramming, p_MILPTighteningDegreeForSharpConstraints, p_MILPTighteningDegreeForNonsharpConstraints)
                     m_Context.OptRunInfo.OQLinearConstraintsAddedBasedOnLinearityTesting = True
@@ -854,7 +854,7 @@ Public Class OptQuestServer
                     If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                         l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_AtomicConstraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(lConf)
                     Else
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             p_Solution.SetRequirementValue(m_Context.OptRunInfo.OptQuestRequirements(lAtomicConstraintIndex), lConf)
                         End If
                     End If
@@ -1007,7 +1007,7 @@ Public Class OptQuestServer
                 ' exactly 0.
                 For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                     l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                         l_LocationReached = 70
                         If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                             l_LocationReached = 80
@@ -1378,7 +1378,7 @@ Public Class OptQuestServer
                                     l_AtomicConstraint.IsMetOnCurrentTrial_DeterminedOutsideEngine = l_AtomicConstraint.OQ_DetermineOutsideEngineIfMetOnCurrentTrial(l_EvaluatedSolution.GetRequirementValueToPassToOptQuest(lAtomicConstraintIndex))
 
                                 Else
-                                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                                    If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                                         l_EvaluatedSolution.OptQuestSolution.SetRequirementValue(m_Context.OptRunInfo.OptQuestRequirements(lAtomicConstraintIndex), l_EvaluatedSolution.GetRequirementValueToPassToOptQuest(lAtomicConstraintIndex))
                                     End If
                                 End If
@@ -1649,7 +1649,7 @@ Public Class OptQuestServer
                     ReDim l_AtomicConstraintEvaluationResults(m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1)
                     For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                         l_AtomicConstraint = m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             l_LocationReached = 70
                             If m_Context.OptRunInfo.OQForcingOriginalValuesOnFirstTrial Then
                                 l_LocationReached = 80
@@ -1872,7 +1872,7 @@ Public Class OptQuestServer
 
                     For lAtomicConstraintIndex As Integer = 0 To .AtomicConstraintObjects.Count - 1
                         l_AtomicConstraint = .AtomicConstraintObjects(lAtomicConstraintIndex)
-                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                        If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                             l_LocationReached = 100
                             l_AtomicConstraintEvaluationResults(lAtomicConstraintIndex) = IIf(p_Solution.IsFeasible(.OptQuestRequirements(lAtomicConstraintIndex)), -1, 0)
                             l_LocationReached = 110
@@ -2072,7 +2072,7 @@ Public Class OptQuestServer
                         ReDim l_AtomicConstraintEvaluationResults(.AtomicConstraintObjects.Count - 1)
                         For lAtomicConstraintIndex As Integer = 0 To .AtomicConstraintObjects.Count - 1
                             l_AtomicConstraint = .AtomicConstraintObjects(lAtomicConstraintIndex)
-                            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint Then
+                            If l_AtomicConstraint.ParentConstraint.ConstraintType = OptimizerConstraintType.Hard Then
                                 l_LocationReached = 100
                                 l_AtomicConstraintEvaluationResults(lAtomicConstraintIndex) = IIf(p_Solution.IsFeasible(.OptQuestRequirements(lAtomicConstraintIndex)), -1, 0)
                                 l_LocationReached = 110
@@ -2325,7 +2325,7 @@ Public Class OptQuestServer
             Dim l_NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine As Integer
             For lAtomicConstraintIndex As Integer = 0 To m_Context.OptRunInfo.AtomicConstraintObjects.Count - 1
                 With m_Context.OptRunInfo.AtomicConstraintObjects(lAtomicConstraintIndex)
-                    If .ParentConstraint.ConstraintType = OptimizerConstraintType.SideConstraint AndAlso Not .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
+                    If .ParentConstraint.ConstraintType = OptimizerConstraintType.Hard AndAlso Not .IsMetOnCurrentTrial_DeterminedOutsideEngine Then
                         l_NumHardConstraintsThatAreNotMetOnCurrentTrial_DeterminedOutsideEngine += 1
                     End If
                 End With
