@@ -610,9 +610,6 @@ Public Enum OptimizerConstraintType
   ''' </summary>
   Hard = 2
   Soft
-  Objective
-  SideConstraint
-  Simple
 
 End Enum
 

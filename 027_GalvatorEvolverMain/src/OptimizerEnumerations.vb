@@ -51,7 +51,6 @@ Public Enum OptimizerConstraintType
 	Hard = 2
 	Soft
 	Effort
-	optEquality
 End Enum
 
 Public Enum OptimizerDefaultsType
