@@ -144,6 +144,24 @@ Public Class RunRulesTests
         Assert.StartsWith("=MAX(", CStr(l_Deviation.Formula))
     End Sub
 
+    ' A hard constraint reaches the engine as a requirement, at its atomic constraint's position.
+    <Fact>
+    Public Sub OptQuestTakesAHardConstraintAsARequirement()
+        Dim l_Context = NewRunContext()
+        Dim l_Constraint = CType(l_Context.OptRunInfo.ModelInWorkbook.CurrentOptModel.Constraints, OptConstraintsInMemory).AddNewConstraint()
+        l_Constraint.ConstraintType = OptimizerConstraintType.Hard
+        ' As the run stores it: B1 <= 5, an upper limit only.
+        Dim l_Atomic As New OptAtomicConstraint(l_Context, 1, l_Constraint) With {.AtomicFormula = "=B1"}
+        l_Atomic.OQ_Initialize(True, Double.NaN, 5, Double.NaN, False, False)
+        l_Context.OptRunInfo.AtomicConstraintObjects.Add(l_Atomic)
+        ' The native stand-in has no OptQuest usage count for the constructor: the engine part is built with a count of 0.
+        Dim l_Server = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(OptQuestServer)), OptQuestServer)
+        GetType(com.opttek.optquest.COptQuestOptimization).GetConstructors(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)(0).Invoke(l_Server, {0})
+        GetType(OptQuestServer).GetField("m_Context", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(l_Server, l_Context)
+        l_Server.OptQuest_AddRequirementsToEngine()
+        Assert.IsType(Of com.opttek.optquest.COptQuestUpperRequirement)(l_Context.OptRunInfo.OptQuestRequirements(0))
+    End Sub
+
     ' An efficient frontier run stops on the frontier's own time condition, not on the standard run's.
     <Theory>
     <InlineData(True, False, 0.0)>
