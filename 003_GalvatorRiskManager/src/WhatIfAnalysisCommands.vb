@@ -374,10 +374,10 @@ Public Class WhatIfAnalysisCommands
         Dim numInputs As Integer, numAutoVary As Integer
         For i As Integer = 0 To g_Context.ModelScan.NumInputs - 1
             Dim modelInput As ModelInput = g_Context.ModelScan.GetModelInput(i)
-            ' An allowed Compound input nets zero here, while a Compound input that is not allowed
-            ' lowers the count by one. With three allowed inputs, one of them Compound, the count
-            ' is 2.
-            If modelInput.FunctionName.Equals("Compound", StringComparison.InvariantCultureIgnoreCase) Then _
+            ' An allowed Compound input nets zero here, and a Compound input that is not allowed
+            ' is not counted below either. With three allowed inputs, one of them Compound, the
+            ' count is 2.
+            If modelInput.IsWhatIfAnalysisAllowed AndAlso modelInput.FunctionName.Equals("Compound", StringComparison.InvariantCultureIgnoreCase) Then _
                 numInputs = numInputs - 1
             ' The colon-joined statements, including the nested AutoVary check, all belong to this
             ' Then, so only allowed inputs are counted as inputs or as AutoVary inputs.
