@@ -82,7 +82,7 @@ Partial Public Class AdvSensitivityAnalysis
         End If
 
         Dim activeBook As Excel.Workbook = m_Context.ExcelApplication.ActiveWorkbook
-        If m_Settings.ReportDestination = ReportExcelWorkbookType.NewWorkbook AndAlso m_Settings.IncludedReports <> AdvSensitivityAnalysisSetup.ReportType.NoReports Then
+        If m_Settings.ReportDestination = ReportExcelWorkbookType.ActiveWorkbook AndAlso m_Settings.IncludedReports <> AdvSensitivityAnalysisSetup.ReportType.NoReports Then
             If If(activeBook Is Nothing, False, activeBook.ProtectStructure) Then
                 Throw New PalDisplayableException(m_StringServer.ResourceString("Message_CannotCreateReportWorkbookProtected"))
             End If
