@@ -1808,7 +1808,7 @@ Public Class ModelScan
           p_Qualification = ExcelCellAddressQualification.Workbook
         Else
           ' Otherwise, display no workbook...
-          p_Qualification = ExcelCellAddressQualification.OnlyWorksheet
+          p_Qualification = ExcelCellAddressQualification.AutoWorksheet
         End If
       End If
       If (p_Qualification = ExcelCellAddressQualification.AutoWorksheet) Then
