@@ -84,6 +84,8 @@ Public Class ScenarioTornadoGraphManager
 				End If
 			End If
 		Next
+		' With none left there is no primary result; the constructor then builds a new graph of its result.
+		If m_CurveSources.Count = 0 Then Throw New ArgumentException("Bad Serialization Curve References")
 		Return New TornadoMultiGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, Context)
 	End Function
 

@@ -103,6 +103,8 @@ Public Class SensitivityTornadoGraphManager
                 Me.m_CurveSources.Add(x.Value)
             End If
         Next
+        ' With none left there is no primary result; the constructor then builds a new graph of its output.
+        If Me.m_CurveSources.Count = 0 Then Throw New ArgumentException("SerializedGraph.CurveReferences")
 
         ' deserialize the underlying Graph object
         Return New TornadoMultiGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, Context)

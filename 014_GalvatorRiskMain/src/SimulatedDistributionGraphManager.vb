@@ -125,6 +125,8 @@ Public Class SimulatedDistributionGraphManager : Inherits GraphManager
       End If
 
     Next
+    ' With none left there is no primary result; the constructor then builds a new graph of its result.
+    If Me.m_CurveSources.Count = 0 Then Throw New ArgumentException("SerializedGraph.CurveReferences")
 
     ' construct graph
     Return New DistributionGraph(GraphUsage.Normal, p_SerializedGraph.GraphSerializationString, Me.Context)
