@@ -163,7 +163,8 @@ Public Class FunctionUtilities
 		Else
 			' Other distributions are rebuilt from an editable definition, and the whole
 			' function text is regenerated from it.
-			With p_Input.ConstructEditableDefinition()
+			Dim editableDefinition As RiskDistributionDefinition = p_Input.ConstructEditableDefinition()
+			With editableDefinition
 				Select Case p_PropertyToEdit
 					Case DistributionProperty.Lock
 						If .Lock <> newBool Then
@@ -179,7 +180,14 @@ Public Class FunctionUtilities
 						End If
 					Case DistributionProperty.Seed
 						If .Seed Is Nothing Or newVal Is Nothing OrElse Not .Seed.SeedValue.DefiningText = newVal.DefiningText Then
-							.Seed.SeedValue = newVal
+							' RiskSeed needs both its arguments: Nothing removes it, and a distribution
+							' without one gets one with the seed dialog's first generator.
+							If newVal Is Nothing Then
+								.Seed = Nothing
+							Else
+								If .Seed Is Nothing Then .Seed = New RiskSeedDefinition(editableDefinition, RandomNumberGenerator.MersenneTwister, 1, False)
+								.Seed.SeedValue = newVal
+							End If
 							XLRange.SetFormulaXLocal(p_Context, c, currentFormula.Replace(p_Input.LocalFunction, .ExcelFunction))
 							Return True
 						End If
