@@ -193,7 +193,13 @@ Public Class FunctionUtilities
 						End If
 					Case DistributionProperty.Generator
 						If .Seed Is Nothing Or newVal Is Nothing OrElse Not .Seed.Generator.DefiningText = newVal.DefiningText Then
-							.Seed.Generator = newVal
+							' As for the seed value, with the seed dialog's seed value 1 for a new RiskSeed.
+							If newVal Is Nothing Then
+								.Seed = Nothing
+							Else
+								If .Seed Is Nothing Then .Seed = New RiskSeedDefinition(editableDefinition, RandomNumberGenerator.MersenneTwister, 1, False)
+								.Seed.Generator = newVal
+							End If
 							XLRange.SetFormulaXLocal(p_Context, c, currentFormula.Replace(p_Input.LocalFunction, .ExcelFunction))
 							Return True
 						End If
