@@ -20,7 +20,7 @@ Public Class OptQuestSettings
   ''' These lists run in parallel with one entry per budget group, except VariablePositions, which
   ''' is one flat list covering all groups.
   ''' </summary>
-  Public BudgetGroups_CellSums As New List(Of Integer)
+  Public BudgetGroups_CellSums As New List(Of Double)
   Public BudgetGroups_AdjustableGroupNumbers As New List(Of Double)
   Public BudgetGroups_VariablePositions As New List(Of Double)
 

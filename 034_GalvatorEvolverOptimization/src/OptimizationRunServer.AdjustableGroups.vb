@@ -144,9 +144,7 @@ Partial Public Class OptimizationRunServer
             If m_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest Then
                 If IsSumSolving Then
                     OptQuestSettings.BudgetGroups_AdjustableGroupNumbers.Add(p_AdjustableGroupNum - 1)
-                    ' CInt rounds half to even, so sums of 12.5 and 13.5 are stored as 12 and 14.
-                    ' A sum outside the Integer range raises OverflowException.
-                    OptQuestSettings.BudgetGroups_CellSums.Add(CInt(CurrentGroupSum))
+                    OptQuestSettings.BudgetGroups_CellSums.Add(CurrentGroupSum)
                 End If
             End If
 

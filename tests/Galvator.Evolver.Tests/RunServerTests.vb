@@ -170,6 +170,23 @@ Public Class RunServerTests
         Assert.Equal(4.0, CDbl(l_Sheet.Range("A1").Value))
     End Sub
 
+    ' An OptQuest budget group must keep the cells' own total, fractions included.
+    <Fact>
+    Public Sub OptQuestBudgetGroupKeepsAFractionalSum()
+        Dim l_Context = NewContext()
+        Dim l_Sheet As Excel.Worksheet = Nothing
+        Dim l_Run = PreparedRun(l_Context, l_Sheet)
+        l_Sheet.Range("C1:C2").Value = 0.25
+        l_Run.AdjustableCellGroups.Add(OptimizerSolvingMethod.Budget).AdjustableCellRanges.Add(l_Sheet.Range("C1:C2"), 0, Nothing, 1, Nothing)
+        l_Context.OptRunInfo.RuntimeEngine = OptimizerEngine.OptQuest
+        l_Context.OptRunInfo.AllAdjustableCellNames = New List(Of String)
+        ReDim l_Context.OptRunInfo.GroupSolvingMethods(0), l_Context.OptRunInfo.GroupCellCounts(0), l_Context.OptRunInfo.GroupStartingIndices(0)
+        Dim l_Server As New OptimizationRunServer(l_Context, True, False, False)
+        l_Server.OptQuestSettings = New OptQuestSettings(l_Context)
+        GetType(OptimizationRunServer).GetMethod("AddOneAdjustableGroup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Server, {1, l_Run.AdjustableCellGroups(1), l_Sheet})
+        Assert.Equal(0.5, CDbl(l_Server.OptQuestSettings.BudgetGroups_CellSums(0)))
+    End Sub
+
     <Fact>
     Public Sub StopsFollowTheWatcherAndTheEngineChoice()
         Dim l_Context = NewContext()

@@ -162,6 +162,27 @@ Public Class RunRulesTests
         Assert.IsType(Of com.opttek.optquest.COptQuestUpperRequirement)(l_Context.OptRunInfo.OptQuestRequirements(0))
     End Sub
 
+    ' An OptQuest budget group must keep the cells' own total, fractions included.
+    <Fact>
+    Public Sub OptQuestBudgetGroupKeepsAFractionalSum()
+        Dim l_Context = NewRunContext()
+        Dim l_Sheet As Excel.Worksheet = CType(l_Context.OptRunInfo.Wb.Worksheets(1), Excel.Worksheet)
+        l_Sheet.Range("A1:A2").Value = 0.25
+        Dim l_Model = l_Context.OptRunInfo.ModelInWorkbook
+        l_Model.Goal.CellToOptimize = l_Sheet.Range("D1")
+        CType(l_Model.AdjustableCellGroupsInWorkbook.AddWithBudgetSolvingMethod(), OptAdjustableCellGroupInWorkbook).AdjustableCellRangesInWorkbook.AddForBudgetSolvingMethod(l_Sheet.Range("A1:A2"), 0, 1)
+        l_Model.CurrentOptModel.CopyFrom(l_Model)
+        With l_Context.OptRunInfo
+            .RuntimeEngine = OptimizerEngine.OptQuest
+            .AllAdjustableCellNames = New List(Of String)
+            ReDim .GroupSolvingMethods(0), .GroupCellCounts(0), .GroupStartingIndices(0)
+        End With
+        Dim l_Server As New OptimizationRunServer(l_Context, False, False)
+        l_Server.OptQuestSettings = New OptQuestSettings(l_Context)
+        GetType(OptimizationRunServer).GetMethod("AddOneAdjustableGroup", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Server, {1, l_Model.CurrentOptModel.AdjustableCellGroups(0), l_Sheet})
+        Assert.Equal(0.5, CDbl(l_Server.OptQuestSettings.BudgetGroups_CellSums(0)))
+    End Sub
+
     ' An efficient frontier run stops on the frontier's own time condition, not on the standard run's.
     <Theory>
     <InlineData(True, False, 0.0)>
