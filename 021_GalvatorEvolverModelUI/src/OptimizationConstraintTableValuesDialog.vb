@@ -264,9 +264,9 @@ Public Class OptimizationConstraintTableValuesDialog
                 ' On the new-item row, the last value in the list is removed, down to 2 values.
                 If m_TempValues.Count > 2 Then m_TempValues.RemoveAt(m_TempValues.Count - 1)
             Else
-                ' Removing in reverse selection order means that, for a top-down selection, each
-                ' removal leaves the lower indices still to be removed unchanged.
-                For Each viewRowIndex As Integer In DXGridViewTableValues.GetSelectedRows.Reverse
+                ' Removing from the bottom row up, in whatever order the rows were selected, means
+                ' each removal leaves the lower indices still to be removed unchanged.
+                For Each viewRowIndex As Integer In DXGridViewTableValues.GetSelectedRows.OrderByDescending(Function(selectedRow) selectedRow)
                     'Ensure no data is deleted if the specified rows would result in less than the minimum.
                     If m_TempValues.Count <= 2 Then Exit For
                     If .IsDataRow(viewRowIndex) Then
