@@ -691,7 +691,8 @@ Public Class WhatIfAnalysisDataWindow
 
     Private Function GetFocusedResultReference(p_FocusedColumn As GridColumn) As SimulatedResultReference
         Dim l_SimulatedResultReference As SimulatedResultReference
-        If p_FocusedColumn IsNot Nothing Then
+        ' A focused group row has no data index, so it gives no reference, as no focused column does.
+        If p_FocusedColumn IsNot Nothing AndAlso p_FocusedColumn.View.IsDataRow(p_FocusedColumn.View.FocusedRowHandle) Then
             Dim l_FieldName As String = p_FocusedColumn.FieldName
             Dim l_FieldNameTokens As String() = l_FieldName.Split(FIELD_NAME_SEPARATOR)
             Dim l_DataSourceRowIndex As Integer = p_FocusedColumn.View.GetFocusedDataSourceRowIndex

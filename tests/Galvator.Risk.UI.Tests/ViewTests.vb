@@ -117,6 +117,38 @@ Public Class ViewTests
         End Using
     End Sub
 
+    ' The what-if data window with its rows grouped by input name: focusing the group row gives no focused result, not the
+    ' first input of the first run, which the group row does not stand for. Each data row gives its own input.
+    <Fact>
+    Public Sub WhatIfDataWindowFocusedGroupRowGivesNoResult()
+        Using l_Window As New WhatIfAnalysisDataWindow(Context())
+            Dim l_View As IWhatIfAnalysisDataWindow = l_Window
+            l_View.WindowConfiguration.DataIndices = {New WhatIfAnalysisDataIndex With {.InputIndex = 2, .IterationIndex = 0},
+                                                      New WhatIfAnalysisDataIndex With {.InputIndex = 2, .IterationIndex = 1}}
+            Dim l_Reported As New List(Of SimulatedResultReference)
+            AddHandler l_View.FocusedResultChanged, Sub(p_Result) l_Reported.Add(p_Result)
+            l_Window.Show()
+            Dim l_Grid = CType(CType(l_Window.Controls.Find("DXGridData", True).Single(), DevExpress.XtraGrid.GridControl).MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+            Dim l_Name = Galvator.DT.CoreUI.DXGridUtil.AddUnboundGridColumn(l_Grid, New RiskFieldInfo(Context(), RiskFieldCommonType.Name))
+            Dim l_Value = Galvator.DT.CoreUI.DXGridUtil.AddUnboundGridColumn(l_Grid, New RiskFieldInfo("InputValue", "Value"))
+            Galvator.DT.CoreUI.DXGridUtil.AttachUnboundSource(l_Grid, 2)
+            l_Name.GroupIndex = 0
+            l_Grid.ExpandAllGroups()
+            l_Grid.FocusedColumn = l_Value
+            l_Grid.FocusedRowHandle = l_Grid.GetVisibleRowHandle(1)
+            Application.DoEvents()
+            l_Grid.FocusedRowHandle = l_Grid.GetVisibleRowHandle(0)
+            Application.DoEvents()
+            Assert.True(l_Grid.IsGroupRow(l_Grid.FocusedRowHandle))
+            l_Grid.FocusedColumn = l_Name
+            Application.DoEvents()
+            Assert.Equal(SimulatedResultReferenceType.SimulatedInput, l_Reported.First().Type)
+            Assert.Equal(SimulatedResultReferenceType.Unspecified, l_Reported.Last().Type)
+            Assert.Empty(l_Reported.Where(Function(r) r.Type <> SimulatedResultReferenceType.Unspecified AndAlso r.ItemIndex <> 2))
+            l_Window.Close()
+        End Using
+    End Sub
+
     Friend Shared Function GalleryItems(p_Selector As PalDistributionSelector) As List(Of KeyValuePair(Of String, String))
         Dim l_View = p_Selector.DXWEViewDistributionGallery
         ' The item text is marked up: the function's name is the bold part.
