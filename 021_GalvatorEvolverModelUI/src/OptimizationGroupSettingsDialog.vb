@@ -178,7 +178,9 @@ Public Class OptimizationGroupSettingsDialog
     Public Function ValidateDialog() As Boolean
         If Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Project _
                OrElse
-               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule Then
+               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Schedule _
+               OrElse
+               Me.PalComboSolvingMethod_Value = OptimizerSolvingMethod.Grouping Then
             If Not ExcelTextConstraintRange.Manager().ValidateInteractive("", Nothing, TextManagerComparisonCriteria.None, Nothing, Nothing, False) Then Return False
         End If
 
