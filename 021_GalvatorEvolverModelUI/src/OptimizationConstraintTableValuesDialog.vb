@@ -218,12 +218,13 @@ Public Class OptimizationConstraintTableValuesDialog
     Private Sub DXGridViewTableValues_PopupMenuShowing(s As Object, e As PopupMenuShowingEventArgs) Handles DXGridViewTableValues.PopupMenuShowing
         If e.Menu IsNot Nothing Then
             With e.Menu.Items
-                ' All four items, including delete and clear, are enabled only while AllowNew is
-                ' set, that is, while there are fewer than 50 values.
+                ' Add and insert are enabled while AllowNew is set, that is, while there are fewer
+                ' than 50 values. Delete is enabled while AllowRemove is set, that is, while there are
+                ' more than 2 values. Clear is always enabled.
                 .Insert(0, New DevExpress.Utils.Menu.DXMenuItem(Me.Localizer.MenuItemText("DXGridViewTableValues_PopupMenu", "AddRow", Nothing, Nothing, Nothing), AddressOf AddRow) With {.Enabled = m_TempValues.AllowNew})
                 .Insert(1, New DevExpress.Utils.Menu.DXMenuItem(Me.Localizer.MenuItemText("DXGridViewTableValues_PopupMenu", "InsertRow", Nothing, Nothing, Nothing), AddressOf InsertRow) With {.Enabled = m_TempValues.AllowNew})
-                .Insert(2, New DevExpress.Utils.Menu.DXMenuItem(Me.Localizer.MenuItemText("DXGridViewTableValues_PopupMenu", "DeleteRows", Nothing, Nothing, Nothing), AddressOf DeleteRows) With {.Enabled = m_TempValues.AllowNew})
-                .Insert(3, New DevExpress.Utils.Menu.DXMenuItem(Me.Localizer.MenuItemText("DXGridViewTableValues_PopupMenu", "ClearContents", Nothing, Nothing, Nothing), AddressOf ClearContents) With {.Enabled = m_TempValues.AllowNew})
+                .Insert(2, New DevExpress.Utils.Menu.DXMenuItem(Me.Localizer.MenuItemText("DXGridViewTableValues_PopupMenu", "DeleteRows", Nothing, Nothing, Nothing), AddressOf DeleteRows) With {.Enabled = m_TempValues.AllowRemove})
+                .Insert(3, New DevExpress.Utils.Menu.DXMenuItem(Me.Localizer.MenuItemText("DXGridViewTableValues_PopupMenu", "ClearContents", Nothing, Nothing, Nothing), AddressOf ClearContents))
                 'NOTE: Breaking Group cannot be first item
                 If .VisibleItemCount > 4 Then .Item(4).BeginGroup = True
             End With

@@ -67,4 +67,31 @@ Public Class ConstraintDialogTests
         End Using
     End Sub
 
+    ' A full table of fifty values can be made smaller from the grid menu: its delete and clear items stay enabled.
+    <Fact>
+    Public Sub FullTableOfFiftyValuesCanBeMadeSmallerFromTheGridMenu()
+        Using l_Dialog As New OptimizationConstraintTableValuesDialog(NewContext())
+            Dim l_State As MainUI.IOptimizationConstraintTableValuesDialog = l_Dialog
+            l_State.SetDialogState(Enumerable.Range(1, 50).Select(Function(i) CDbl(i)).ToList())
+            l_Dialog.Show()
+            Dim l_Grid = CType(GetType(OptimizationConstraintTableValuesDialog).GetProperty("DXGridViewTableValues", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(l_Dialog), DevExpress.XtraGrid.Views.Grid.GridView)
+            l_Grid.FocusedRowHandle = 49
+            l_Grid.ClearSelection()
+            l_Grid.SelectRow(49)
+            Dim l_Args As New DevExpress.XtraGrid.Views.Grid.PopupMenuShowingEventArgs(DevExpress.XtraGrid.Views.Grid.GridMenuType.Row, New DevExpress.XtraGrid.Views.Grid.GridViewMenu(l_Grid), Nothing, Drawing.Point.Empty)
+            GetType(OptimizationConstraintTableValuesDialog).GetMethod("DXGridViewTableValues_PopupMenuShowing", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(l_Dialog, {l_Grid, l_Args})
+            Dim l_Items = l_Args.Menu.Items
+            ' Add and insert, then delete and clear.
+            Assert.False(l_Items(0).Enabled)
+            Assert.False(l_Items(1).Enabled)
+            Assert.True(l_Items(2).Enabled)
+            Assert.True(l_Items(3).Enabled)
+            l_Items(2).GenerateClickEvent()
+            Dim l_Back As List(Of Double) = Nothing
+            l_State.GetDialogState(l_Back)
+            Assert.Equal(49, l_Back.Count)
+            Assert.Equal(49.0, l_Back.Last())
+        End Using
+    End Sub
+
 End Class
