@@ -638,7 +638,7 @@ Public Class DataViewerWindow
 
         Dim l_HitInfo As DataGridView.HitTestInfo
         l_HitInfo = Me.GridSummary.HitTest(e.Location.X, e.Location.Y)
-        If l_HitInfo.ColumnIndex <> 0 Then Return
+        If l_HitInfo.ColumnIndex <> 0 Or l_HitInfo.RowIndex < 0 Then Return
 
         Dim l_DataVariable As DataVariable = m_DataSet(l_HitInfo.RowIndex)
         l_HitInfo = Nothing
