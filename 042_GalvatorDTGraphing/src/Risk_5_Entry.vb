@@ -496,8 +496,8 @@ Module Risk_5_Entry
                 ' For min 1 and left delimiter 10 the first anchor is sqrt(10/1)*1, about 3.16.
                 If l_PXGGraph.XAxis.LogScale Then
                     l_XRange.Offset(3, 0).Value = Math.Sqrt(CDbl(l_XRange.Offset(1, 0).Value) / l_PXGGraph.XAxis.Min) * l_PXGGraph.XAxis.Min
-                    l_XRange.Offset(4, 0).Value = Math.Sqrt(CDbl(l_XRange.Offset(2, 0).Value) / CDbl(l_XRange.Offset(1, 0).Value)) * CDbl(l_XRange.Offset(1, 0).Value)
-                    l_XRange.Offset(5, 0).Value = Math.Sqrt(CDbl(l_XRange.Offset(2, 0).Value) / l_PXGGraph.XAxis.Max) * l_PXGGraph.XAxis.Max
+                    l_XRange.Offset(5, 0).Value = Math.Sqrt(CDbl(l_XRange.Offset(2, 0).Value) / CDbl(l_XRange.Offset(1, 0).Value)) * CDbl(l_XRange.Offset(1, 0).Value)
+                    l_XRange.Offset(4, 0).Value = Math.Sqrt(CDbl(l_XRange.Offset(2, 0).Value) / l_PXGGraph.XAxis.Max) * l_PXGGraph.XAxis.Max
                 End If
 
                 ' All label anchors sit at the Y axis maximum, so delimiter labels line up along

@@ -52,4 +52,26 @@ Public Class ChartInExcelTests
         Assert.NotNull(l_Picture)
         Assert.True(l_Picture.Width > 0 AndAlso l_Picture.Height > 0)
     End Sub
+
+    ' The delimiter labels of a native chart hang on the rows under "Del X" (A33): the left and
+    ' right delimiters in A34 and A35, then the anchors of the left, right and centre texts in
+    ' A36 to A38. On a log axis each anchor sits halfway in log space within its own segment.
+    <Fact>
+    Public Sub DelimiterLabelsOnALogAxisSitInTheirOwnSegments()
+        Dim l_Init = Factory
+        Dim l_Context As New TestAddinContext()
+        Using g As New DistributionGraph(GraphUsage.Normal, "", l_Context)
+            g.Curves.Add(CurveType.DistributionCurve, Factory.CreateDistributionDataSource_FromString("RiskUniform(10,1000)"), "Sales")
+            g.XAxis.LogScale = True
+            Dim l_Options As New ChartInExcelOptions(l_Context, True) With {.DisplayFormat = ChartInExcelDisplayFormat.ExcelNativeChart, .Placement = ChartInExcelPlacement.NewWorkbook}
+            Dim l_Chart As Excel.Chart = CType(g.ChartInExcel(l_Options), Excel.Chart)
+            Dim l_Sheet As Excel.Worksheet = CType(CType(l_Chart.Parent, Excel.ChartObject).Parent, Excel.Worksheet)
+            Dim l_Cell = Function(r As Integer) CDbl(CType(l_Sheet.Cells(r, 1), Excel.Range).Value)
+
+            Assert.Equal("Del X", CStr(CType(l_Sheet.Cells(33, 1), Excel.Range).Value))
+            Assert.Equal(Math.Sqrt(l_Cell(34) * g.XAxis.Minimum), l_Cell(36), 6)
+            Assert.Equal(Math.Sqrt(l_Cell(35) * g.XAxis.Maximum), l_Cell(37), 6)
+            Assert.Equal(Math.Sqrt(l_Cell(34) * l_Cell(35)), l_Cell(38), 6)
+        End Using
+    End Sub
 End Class
