@@ -337,10 +337,14 @@ Partial Module Risk_5_GraphHistogram
         l_XColumnCells_XLine.Value = l_XColumnCells.Offset(0, 0)
         l_YColumnCells_CurveName.Value = 0
 
+        ' A non-discrete outline with more than one row per point draws one step per gap
+        ' between neighbours, like the fill, so it ends on the last real X2.
+        Dim l_OutlinePoints As Integer = p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints
+        If (p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary <> DrawingType.DiscreteLine) And (l_NumberOfPoints > 1) Then l_OutlinePoints -= 1
 
         ' Point p fills rows (p-1)*l_NumberOfPoints+1 through p*l_NumberOfPoints, below the
         ' baseline row.
-        For l_Point = 1 To p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints
+        For l_Point = 1 To l_OutlinePoints
             If p_Curves.Item(p_SeriesNumber).DrawingStyleSecondary = DrawingStyle.Bars Then
                 If p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary = DrawingType.DiscreteLine Then
                     l_XColumnCells_XLine.Offset((l_Point - 1) * l_NumberOfPoints + 1, 0).Value = CDbl(l_XColumnCells.Offset(-1 + l_Point, 0).Value) - l_DiscreteHistogramBarWidth
@@ -412,23 +416,23 @@ Partial Module Risk_5_GraphHistogram
             If p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary = DrawingType.DiscreteLine Then
                 l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = CDbl(l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1, 0).Value) + l_DiscreteHistogramBarWidth
             Else
-                l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints, 0)
+                l_XColumnCells_XLine.Offset((l_OutlinePoints - 1) * l_NumberOfPoints + 4, 0).Value = l_XColumnCells.Offset(l_OutlinePoints, 0)
             End If
-            l_YColumnCells_CurveName.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = 0
+            l_YColumnCells_CurveName.Offset((l_OutlinePoints - 1) * l_NumberOfPoints + 4, 0).Value = 0
         ElseIf p_Curves.Item(p_SeriesNumber).DrawingStyleSecondary() = DrawingStyle.Line And _
                     p_Curves.Item(p_SeriesNumber).DrawingTypeSecondary() = DrawingType.DiscreteLine Then
             l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1, 0)
             l_YColumnCells_CurveName.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 4, 0).Value = 0
         Else
-            l_XColumnCells_XLine.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 3, 0).Value = l_XColumnCells.Offset(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints, 0)
-            l_YColumnCells_CurveName.Offset((p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints - 1) * l_NumberOfPoints + 3, 0).Value = 0
+            l_XColumnCells_XLine.Offset((l_OutlinePoints - 1) * l_NumberOfPoints + 3, 0).Value = l_XColumnCells.Offset(l_OutlinePoints, 0)
+            l_YColumnCells_CurveName.Offset((l_OutlinePoints - 1) * l_NumberOfPoints + 3, 0).Value = 0
         End If
 
 
         ' Place all the X values with the desired offset into a column range
-        p_YCol = l_YColumnCells_CurveName.Resize(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints * l_NumberOfPoints + 2, 1)
+        p_YCol = l_YColumnCells_CurveName.Resize(l_OutlinePoints * l_NumberOfPoints + 2, 1)
         ' Don't think need to set value before adding series, didn't have to for other PrimaryOnly series
-        p_XCol = l_XColumnCells_XLine.Resize(p_Curves.Item(p_SeriesNumber).NumberOfSecondaryPoints * l_NumberOfPoints + 2, 1)
+        p_XCol = l_XColumnCells_XLine.Resize(l_OutlinePoints * l_NumberOfPoints + 2, 1)
 
         AddSeries5(1, p_YCol, p_XCol, p_Graph, p_Curves, p_SeriesNumber, p_ExcelChart, "")
         ' The outline moves to the secondary axis only after it has been added as a series.
