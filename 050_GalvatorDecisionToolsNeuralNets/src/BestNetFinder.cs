@@ -6,11 +6,6 @@ using Galvator.DecisionTools.NeuralEngine;
 namespace Galvator.DecisionTools.NeuralNets
 {
 // -----------------------------------------------------------------------------
-public delegate void BNSProgressEventHandler(
-    object sender
-   ,BNSProgressEventArgs e
-   );
-// -----------------------------------------------------------------------------
 
 [ClassInterface(ClassInterfaceType.None)]
 [ComSourceInterfaces("Galvator.DecisionTools.NeuralNets.BestNetFinderEvents")]
