@@ -945,11 +945,11 @@ Friend Class DistributionArtistWindowController
                 ' Is the cursor at the ends of the curve? (boundary line or boundary point)
                 '------------------------------------------------------------------------------------
                 If Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Minimum)) <= closestSelectionMargin Then
-                    ' Near a boundary line: if also near the end dot (Y = 1 for CDF, 0 otherwise),
+                    ' Near a boundary line: if also near the end dot (Y = 1 for CCDF, 0 otherwise),
                     ' BoundaryPoint, which moves only the bound. Otherwise BoundaryLine, which
                     ' stretches all points with the bound.
                     p_SelectionIndex = 1
-                    p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.Cumul, 1, 0)))) <= closestSelectionMargin,
+                    p_SelectionMode = CInt(IIf(Math.Abs(Y - Me.DataYtoDrawingY(CDbl(IIf(m_View.DialogConfiguration.DistributionFormat = ArtistCurveFormat.CumulD, 1, 0)))) <= closestSelectionMargin,
                                         DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint, DistributionArtistDialogConfiguration.SelectionMode.BoundaryLine))
                     Return (CInt(p_SelectionMode) <> 0)
                 ElseIf Math.Abs(X - Me.DataXToDrawingX(m_View.DialogConfiguration.Maximum)) <= closestSelectionMargin Then

@@ -116,4 +116,25 @@ Partial Public Class CommandTests
         l_Forms(1).Close()
     End Sub
 
+    ' A CDF's curve starts from its minimum end dot at 0 (a CCDF's at 1): a click on that dot picks the dot, which moves
+    ' the bound alone, not the boundary line, which stretches every point with it.
+    <Fact>
+    Public Sub DistributionArtistClickOnTheMinimumEndDotOfACumulativeCurvePicksTheDot()
+        Started()
+        g_ExcelApplication.ActiveSheet.Range("G7").Select()
+        Dim l_Forms = OpenedArtist(Sub(f) Control(f, "PalEnumDistributionFormat").SelectedEnum = CInt(ArtistCurveFormat.Cumul))
+        DrawStroke(CType(Control(l_Forms(1), "BackgroundPictureBox"), PictureBox))
+        Dim l_Format = CType(l_Forms(1).GetType().GetField("ChangeDistributionFormatEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(l_Forms(1)), [Delegate])
+        Dim l_Artist = l_Format.Target
+        Dim l_Call = Function(p_Name As String, p_Args As Object()) l_Artist.GetType().GetMethod(p_Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Artist, p_Args)
+        Dim l_Configuration = CType(l_Forms(1), Galvator.Risk.MainUI.IDistributionArtistWindow).DialogConfiguration
+        For Each l_Curve In {ArtistCurveFormat.Cumul, ArtistCurveFormat.CumulD}
+            l_Format.DynamicInvoke(l_Curve)
+            Dim l_Args As Object() = {CSng(l_Call("DataXToDrawingX", {l_Configuration.Minimum})), CSng(l_Call("DataYtoDrawingY", {If(l_Curve = ArtistCurveFormat.CumulD, 1.0, 0.0)})), False, Galvator.Risk.MainUI.DistributionArtistDialogConfiguration.SelectionMode.None, 0, 0}
+            l_Call("Selection_Query", l_Args)
+            Assert.Equal(Galvator.Risk.MainUI.DistributionArtistDialogConfiguration.SelectionMode.BoundaryPoint, CType(l_Args(3), Galvator.Risk.MainUI.DistributionArtistDialogConfiguration.SelectionMode))
+        Next
+        l_Forms(1).Close()
+    End Sub
+
 End Class
