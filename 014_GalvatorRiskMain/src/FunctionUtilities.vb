@@ -125,17 +125,17 @@ Public Class FunctionUtilities
 							XLRange.SetFormulaXLocal(p_Context, c, currentFormula.Replace(.LocalFunction, newFunctionText))
 							Return True
 						End If
-					' Unlike Lock, this case rewrites the formula even when the flag already
-					' matches.
 					Case DistributionProperty.Collect
-						Dim newFunctionText As String
-						If newBool Then
-							newFunctionText = AppendPropertyFunction(p_Context, .LocalFunction, "RiskCollect()")
-						Else
-							newFunctionText = FunctionUtilities.RemovePropertyFunction(p_Context, .LocalFunction, Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Collect)
+						If .HasCollect <> newBool Then
+							Dim newFunctionText As String
+							If newBool Then
+								newFunctionText = AppendPropertyFunction(p_Context, .LocalFunction, "RiskCollect()")
+							Else
+								newFunctionText = FunctionUtilities.RemovePropertyFunction(p_Context, .LocalFunction, Galvator.DT.ParseExcelFormula.ParsedExcelFormula.RiskPropertyFunction.PropertyFunctionType.Collect)
+							End If
+							XLRange.SetFormulaXLocal(p_Context, c, currentFormula.Replace(.LocalFunction, newFunctionText))
+							Return True
 						End If
-						XLRange.SetFormulaXLocal(p_Context, c, currentFormula.Replace(.LocalFunction, newFunctionText))
-						Return True
 					Case DistributionProperty.Category
 						' Any existing category is removed before a new one is appended, so
 						' the function keeps at most one. A Nothing value leaves the category
