@@ -375,7 +375,7 @@ Public Class FunctionUtilities
 						If Not tokens.Any(getDPFunc) Then
 							Dim prevCharPos As Integer = CInt(token.Token.Position.Start - 1)
 							If prevCharPos >= 0 AndAlso cleanedFormula(prevCharPos) = ","c Then
-								cleanedFormula = removeTextFunction(cleanedFormula, CInt(token.Token.Position.Start - 1), functionLength, "")
+								cleanedFormula = removeTextFunction(cleanedFormula, CInt(token.Token.Position.Start - 1), functionLength + 1, "")
 							Else
 								cleanedFormula = removeTextFunction(cleanedFormula, startPos, functionLength, tokenName)
 							End If
