@@ -1885,8 +1885,8 @@ Public Class ModelScan
       ElseIf IsNumeric(l_Result) Then
         l_EvaluatedStringValue = CStr(l_Result)
       ElseIf IsArray(l_Result) Then
-        Dim l_Values As Array() = DirectCast(l_Result, Array())
-        l_EvaluatedStringValue = l_Values.GetValue(1).ToString()
+        Dim l_Values As Array = DirectCast(l_Result, Array)
+        l_EvaluatedStringValue = l_Values.Cast(Of Object)().First().ToString()
       Else
         l_EvaluatedStringValue = StringUtil.FormatExcelTextArgument(CStr(l_Result))
       End If

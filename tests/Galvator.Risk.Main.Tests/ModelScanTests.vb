@@ -70,4 +70,15 @@ Public Class ModelScanTests
         Public Overrides ReadOnly Property HasErrors As Boolean
     End Class
 
+    ' Excel gives an array result as a 1-based two-dimensional array; the evaluation gives its first value.
+    <Fact>
+    Public Sub EvaluateFormulaOfAnArrayResultGivesItsFirstValue()
+        Dim l_Context As RiskContext = NewRiskContext()
+        Dim l_Cell = l_Context.ExcelApplication.Workbooks.Add().Worksheets(1).Range("A1")
+        Dim l_Values(,) As Object = DirectCast(Array.CreateInstance(GetType(Object), {2, 2}, {1, 1}), Object(,))
+        l_Values(1, 1) = 7.0 : l_Values(1, 2) = 8.0 : l_Values(2, 1) = 9.0 : l_Values(2, 2) = 10.0
+        DirectCast(l_Context.ExcelApplication, Microsoft.Office.Interop.Excel.ApplicationClass).RegisterFunction("TESTARRAY", Function(args) l_Values)
+        Assert.Equal("7", ModelScan.EvaluateFormula(l_Context, l_Cell, "=TESTARRAY()", False))
+    End Sub
+
 End Class

@@ -10,6 +10,15 @@ int32_t RiskCellTokenTestingState(int32_t newState)
     return __sync_lock_test_and_set(&s_TokenTesting, newState != 0);
 }
 
+/* Whether the add-in is evaluating a formula through Excel (its functions then give static values); gives back the
+   state it replaces. VB Declare Shorts are 2-byte. */
+static int16_t s_DoingEvaluate;
+
+int16_t RiskDoingEvaluate(int16_t evaluating)
+{
+    return __sync_lock_test_and_set(&s_DoingEvaluate, evaluating != 0);
+}
+
 /* Calls handed an Excel Range. Mono passes the Range as an interface pointer (IDispatch*); the stand-in does not call
    through it (Mono's callable wrapper of the managed Excel stand-in's Range crashes when called), so it answers as an
    XLL that cannot read the cell's number format or its neighbours would. */
