@@ -79,6 +79,9 @@ Public Class ModelScan
       If Not ErrorScanningEnabled Then
         Return -1
       End If
+      If IsReadOnly Then
+        Return Enumerable.Range(0, NumInputs).Count(Function(l_Index) GetScannedModelInput(l_Index).HasErrors)
+      End If
       Return m_Inputs.Where(Function(x) x.HasErrors).Count()
     End Get
   End Property
