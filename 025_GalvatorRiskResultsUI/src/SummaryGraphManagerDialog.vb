@@ -251,8 +251,8 @@ Public Class SummaryGraphManagerDialog
         ' itself.
         If col IsNot Nothing AndAlso col.FieldName <> "Index" Then
             Dim popupMenu_Reorder As DXSubMenuItem = DXPopupMenuUtil.AddSubMenu(e.Menu, Localizer.MenuItemText(popupAppendPrefix, "ReorderByX", col.Caption), canReorder)
-            DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderAscending"), AddressOf Menu_ReorderAscending)
-            DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderDescending"), AddressOf Menu_ReorderDescending)
+            DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderAscending"), AddressOf Menu_ReorderAscending, True, False, col)
+            DXPopupMenuUtil.AddMenuItem(popupMenu_Reorder, Localizer.MenuItemText(popupAppendPrefix, "ReorderDescending"), AddressOf Menu_ReorderDescending, True, False, col)
         End If
         DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.SelectAll), Sub() gridView.SelectAll(), True, True)
         DXPopupMenuUtil.AddMenuItem(e.Menu, RiskTable.PopUpMenu(Context, RiskTablePopUpMenu.CopySelection), Sub() Galvator.DT.CoreUI.DXGridUtil.CopyGridView(gridView, False))
@@ -285,11 +285,11 @@ Public Class SummaryGraphManagerDialog
     End Sub
 
     Private Sub Menu_ReorderAscending(sender As Object, e As EventArgs)
-        ReorderCurves(ColumnSortOrder.Ascending)
+        ReorderCurves(CType(sender, DXMenuItem).Tag, ColumnSortOrder.Ascending)
     End Sub
 
     Private Sub Menu_ReorderDescending(sender As Object, e As EventArgs)
-        ReorderCurves(ColumnSortOrder.Descending)
+        ReorderCurves(CType(sender, DXMenuItem).Tag, ColumnSortOrder.Descending)
     End Sub
 
     Private Sub Menu_Delete(sender As Object, e As EventArgs) Handles DXButtonDelete.Click
@@ -405,12 +405,12 @@ Public Class SummaryGraphManagerDialog
         gridView = Nothing
     End Sub
 
-    Private Sub ReorderCurves(p_SortOrder As ColumnSortOrder)
+    Private Sub ReorderCurves(p_Column As GridColumn, p_SortOrder As ColumnSortOrder)
         Dim gridView As GridView = DXGridViewCurves
         ' Sorts through the grid, then copies the displayed order back into the list. Clearing the
         ' sort afterwards makes display order equal list order again. Swapping these steps would
         ' read back the unsorted order.
-        gridView.FocusedColumn.SortOrder = p_SortOrder
+        p_Column.SortOrder = p_SortOrder
         m_CurveSources = GetCurvesAsDisplayed()
         gridView.ClearSorting()
     End Sub

@@ -149,6 +149,29 @@ Public Class ViewTests
         End Using
     End Sub
 
+    ' The summary graph manager's grid menu, shown over a Type cell while focus is in the Index column: its "Reorder by Type"
+    ' entry sorts the list by type, the column the menu names, not by the focused column.
+    <Fact>
+    Public Sub SummaryGraphManagerReordersByTheColumnTheMenuNames()
+        Using l_Dialog As New SummaryGraphManagerDialog(Context(), 10)
+            Dim l_State As ISummaryGraphManagerDialog = l_Dialog
+            Dim l_Curves = Enumerable.Range(0, 4).Select(Function(i) New SimulatedResultReference(If(i Mod 2 = 0, SimulatedResultReferenceType.SimulatedOutput, SimulatedResultReferenceType.SimulatedInput), i, 0)).ToList()
+            l_State.SetDialogState(l_Curves)
+            Dim l_Grid = CType(CType(l_Dialog.Controls.Find("DXGridCurves", True).Single(), DevExpress.XtraGrid.GridControl).MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+            l_Grid.FocusedColumn = l_Grid.Columns("Index")
+            Dim l_Type = l_Grid.Columns("Type")
+            Dim l_Args As New DevExpress.XtraGrid.Views.Grid.PopupMenuShowingEventArgs(DevExpress.XtraGrid.Views.Grid.GridMenuType.User, New DevExpress.XtraGrid.Views.Grid.GridViewMenu(l_Grid),
+                New DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo With {.View = l_Grid, .Column = l_Type, .RowHandle = 1, .HitTest = DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitTest.RowCell}, Drawing.Point.Empty)
+            GetType(SummaryGraphManagerDialog).GetMethod("DXGridViewCurves_PopupMenuShowing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l_Dialog, {l_Grid, l_Args})
+            ' The submenus are Append, Insert and Reorder.
+            Dim l_Reorder = l_Args.Menu.Items.OfType(Of DevExpress.Utils.Menu.DXSubMenuItem)().Last()
+            l_Reorder.Items(0).GenerateClickEvent()
+            l_State.GetDialogState(l_Curves)
+            Assert.Equal({SimulatedResultReferenceType.SimulatedInput, SimulatedResultReferenceType.SimulatedInput, SimulatedResultReferenceType.SimulatedOutput, SimulatedResultReferenceType.SimulatedOutput},
+                         l_Curves.Select(Function(r) r.Type).ToArray())
+        End Using
+    End Sub
+
     Friend Shared Function GalleryItems(p_Selector As PalDistributionSelector) As List(Of KeyValuePair(Of String, String))
         Dim l_View = p_Selector.DXWEViewDistributionGallery
         ' The item text is marked up: the function's name is the bold part.
