@@ -1048,14 +1048,14 @@ Module Risk_5_GraphTornado
         On Error Resume Next
         Select Case p_TornadoBarRangeTypeShading
             Case TornadoBarRangeTypeShading.TornadoBarRangeNegativeShading
-                ' T1(p_BarIndex) hidden(noFill), T2(p_BarIndex) hidden(noFill), T3(p_BarIndex) hidden(noFill), T4(p_BarIndex) hidden(noFill)
+                ' T1(p_BarIndex) hidden(noFill), T2(p_BarIndex) hidden(noFill), T3(p_BarIndex) displayed in input color, T4(p_BarIndex) hidden(noFill)
                 ' T5(p_BarIndex) hidden(noFill), T6(p_BarIndex) hidden(noFill)
                 CType(p_ExcelSeriesCollection.Item("T1").Points(p_BarIndex), Excel.Point).Format.Fill.Visible = MsoTriState.msoFalse  'set series Background to NoFill
 
                 'Make leader line invisible.
                 p_ExcelSeriesCollection.Item("T1").LeaderLines.Format.Line.Visible = MsoTriState.msoFalse
                 CType(p_ExcelSeriesCollection.Item("T2").Points(p_BarIndex), Excel.Point).Format.Fill.Visible = MsoTriState.msoFalse  'set series Background to NoFill
-                CType(p_ExcelSeriesCollection.Item("T3").Points(p_BarIndex), Excel.Point).Format.Fill.Visible = MsoTriState.msoFalse  'set series Background to NoFill
+                CType(p_ExcelSeriesCollection.Item("T3").Points(p_BarIndex), Excel.Point).Format.Fill.Visible = MsoTriState.msoTrue  'set series Background to SolidFill
                 CType(p_ExcelSeriesCollection.Item("T3").Points(p_BarIndex), Excel.Point).Format.Fill.ForeColor.RGB = DT.Core.ColorUtil.ColorToCOMRGBInteger(p_Color, False)
                 CType(p_ExcelSeriesCollection.Item("T4").Points(p_BarIndex), Excel.Point).Format.Fill.Visible = MsoTriState.msoFalse  'set series Background to NoFill
                 CType(p_ExcelSeriesCollection.Item("T5").Points(p_BarIndex), Excel.Point).Format.Fill.Visible = MsoTriState.msoFalse  'set series Background to NoFill

@@ -74,4 +74,21 @@ Public Class ChartInExcelTests
             Assert.Equal(Math.Sqrt(l_Cell(34) * l_Cell(35)), l_Cell(38), 6)
         End Using
     End Sub
+
+    ' A shaded tornado's bar from -8 to -2 that does not reach the baseline lies wholly in segment
+    ' T3 (T1 runs from 0 to -2 unfilled), so T3 is the segment filled, as T6 is for a positive bar.
+    <Fact>
+    Public Sub ShadedTornadoFillsAnAllNegativeBarAwayFromTheBaseline()
+        Dim l_Sheet As Excel.Worksheet = CType(NewAddinWorkbook().Worksheets(1), Excel.Worksheet)
+        Dim l_Series = CType(l_Sheet.Shapes.AddChart(Excel.XlChartType.xlBarStacked, 0, 0, 400, 300).Chart.SeriesCollection(), Excel.SeriesCollection)
+        For Each t In {"T1", "T2", "T3", "T4", "T5", "T6"}
+            With CType(l_Series.NewSeries(), Excel.Series)
+                .Name = t
+                .Values = New Double() {If(t = "T1", -2.0, If(t = "T3", -6.0, 0.0))}
+            End With
+        Next
+        GetType(Graph).Assembly.GetType("Galvator.DT.Graphing.Risk_5_GraphTornado").GetMethod("SetSeriesColorVisibilityBySeriesAndBarType").Invoke(Nothing,
+            {l_Series, 1, TornadoBarRangeTypeShading.TornadoBarRangeNegativeShading, TornadoBarShadingType.TornadoBarShadeNone, Color.Red})
+        Assert.Equal(Microsoft.Office.Core.MsoTriState.msoTrue, CType(CType(l_Series.Item("T3"), Excel.Series).Points(1), Excel.Point).Format.Fill.Visible)
+    End Sub
 End Class
