@@ -85,8 +85,10 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Return ws.ActiveCellRange
             End Get
         End Property
+        ''' <summary>The chart element last selected while its chart is active, else the sheet's selected range.</summary>
         Public ReadOnly Property Selection As Object Implements _Application.Selection
             Get
+                If ActiveChartValue?.Selection IsNot Nothing Then Return ActiveChartValue.Selection
                 Return TryCast(ActiveSheet, WorksheetClass)?.SelectionRange
             End Get
         End Property

@@ -393,7 +393,20 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Property TickLabelSpacing As Integer = 1 Implements Axis.TickLabelSpacing
         Public Property TickMarkSpacing As Integer = 1 Implements Axis.TickMarkSpacing
         Public Property Type As Object Implements Axis.Type, Series.Type
-        Public Property AxisGroup As XlAxisGroup = XlAxisGroup.xlPrimary Implements Axis.AxisGroup, Series.AxisGroup
+        ''' <summary>A series put on the secondary group gives the chart secondary axes, as in Excel.</summary>
+        Public Property AxisGroup As XlAxisGroup Implements Axis.AxisGroup, Series.AxisGroup
+            Get
+                Return m_AxisGroup
+            End Get
+            Set(value As XlAxisGroup)
+                m_AxisGroup = value
+                If Kind = "Series" AndAlso value = XlAxisGroup.xlSecondary Then
+                    Chart.HasAxis(XlAxisType.xlCategory, XlAxisGroup.xlSecondary) = True
+                    Chart.HasAxis(XlAxisType.xlValue, XlAxisGroup.xlSecondary) = True
+                End If
+            End Set
+        End Property
+        Private m_AxisGroup As XlAxisGroup = XlAxisGroup.xlPrimary
         Public Property GapWidth As Integer = 150 Implements ChartGroup.GapWidth
         Public Property Overlap As Integer Implements ChartGroup.Overlap
         Public Property AutoText As Boolean = True Implements DataLabel.AutoText, DataLabels.AutoText
@@ -494,6 +507,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return True
         End Function
         Public Function [Select](Optional Replace As Object = Nothing) As Object Implements AxisTitle.Select, ChartTitle.Select, TickLabels.Select, Axis.Select, DataLabel.Select, DataLabels.Select, ErrorBars.Select, LeaderLines.Select, Legend.Select, LegendEntry.Select, PlotArea.Select, ChartArea.Select, Point.Select, Series.Select
+            Chart.Activate()
             Chart.Selection = Me
             Return True
         End Function
@@ -509,7 +523,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Return series.Part(Of ChartPart)("DataLabels", Function() New ChartPart(Chart, "DataLabels") With {.OwnerSeries = series})
         End Function
         Public Function LegendEntries(Optional Index As Object = Nothing) As Object Implements Legend.LegendEntries
-            Dim entries = New PartList(Chart.SeriesList.Where(Function(x) x.Visible).Select(Function(x) x.Part(Of ChartPart)("LegendEntry", Function() New ChartPart(Chart, "LegendEntry") With {.OwnerSeries = x})).ToList())
+            Dim entries = New PartList(Chart.SeriesList.Where(Function(x) x.Visible).Select(Function(x) x.Part(Of ChartPart)("LegendEntry", Function() New ChartPart(Chart, "LegendEntry") With {.OwnerSeries = x})).Where(Function(e) e.Visible).ToList())
             Return If(RefParser.Given(Index), entries.Item(Index), CObj(entries))
         End Function
         Public Function ClearFormats() As Object Implements PlotArea.ClearFormats, ChartArea.ClearFormats

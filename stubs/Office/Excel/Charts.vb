@@ -102,7 +102,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
         Public Property HasLegend As Boolean = True Implements Chart.HasLegend
         Public Property HasTitle As Boolean Implements Chart.HasTitle
         Private Function FindAxis(type As Integer, group As XlAxisGroup) As ChartPart
-            Return AxisList.FirstOrDefault(Function(a) CInt(a.Type) = type AndAlso a.AxisGroup = group)
+            Return PrimaryAxesAdded().FirstOrDefault(Function(a) CInt(a.Type) = type AndAlso a.AxisGroup = group)
+        End Function
+        ''' <summary>The axes, with the primary category and value axes a new chart has.</summary>
+        Private Function PrimaryAxesAdded() As List(Of ChartPart)
+            If AxisList.Count = 0 Then
+                AxisList.Add(New ChartPart(Me, "Axis") With {.Type = CInt(XlAxisType.xlCategory)})
+                AxisList.Add(New ChartPart(Me, "Axis") With {.Type = CInt(XlAxisType.xlValue)})
+            End If
+            Return AxisList
         End Function
         Public Property HasAxis(Optional Index1 As Object = Nothing, Optional Index2 As Object = Nothing) As Object Implements Chart.HasAxis
             Get
@@ -117,11 +125,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
         ''' <summary>An axis by type and group (a new chart has primary category and value axes); all axes when no type is given.</summary>
         Public Function Axes(Optional Type As Object = Nothing, Optional AxisGroup As XlAxisGroup = XlAxisGroup.xlPrimary) As Object Implements Chart.Axes
-            If AxisList.Count = 0 Then
-                AxisList.Add(New ChartPart(Me, "Axis") With {.Type = CInt(XlAxisType.xlCategory)})
-                AxisList.Add(New ChartPart(Me, "Axis") With {.Type = CInt(XlAxisType.xlValue)})
-            End If
-            If Not RefParser.Given(Type) Then Return New PartList(AxisList.ToList())
+            If Not RefParser.Given(Type) Then Return New PartList(PrimaryAxesAdded().ToList())
             Dim axis = FindAxis(CInt(Type), AxisGroup)
             If axis Is Nothing Then Throw New COMException("Unable to get the Axes property of the Chart class", &H800A03EC)
             Return axis

@@ -231,6 +231,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
         Friend Sub SelectRange(r As RangeClass, active As RangeClass)
             Activate()
+            Book.App.ActiveChartValue = Nothing
             Selected = r
             ActiveCellRange = active
             If Book.EventsOn Then RaiseEvent SelectionChange(r)
