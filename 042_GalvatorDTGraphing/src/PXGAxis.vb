@@ -19,7 +19,7 @@ Friend Class PXGAxis
     Public Property Max As Double
     Public Property NumberOfTicks As Integer
     Public Property LogScale As Boolean
-    Public Property Display As Boolean = True
+    Public Property Display As Boolean
     Public Property DisplayTickLabels As Boolean = True
     Public Property DisplayGridlines As Boolean
     Public Property DisplayScaleFactor As Boolean

@@ -91,4 +91,22 @@ Public Class ChartInExcelTests
             {l_Series, 1, TornadoBarRangeTypeShading.TornadoBarRangeNegativeShading, TornadoBarShadingType.TornadoBarShadeNone, Color.Red})
         Assert.Equal(Microsoft.Office.Core.MsoTriState.msoTrue, CType(CType(l_Series.Item("T3"), Excel.Series).Points(1), Excel.Point).Format.Fill.Visible)
     End Sub
+
+    ' A line graph has no secondary Y axis, so its chart asks Excel for none and is drawn.
+    <Fact>
+    Public Sub LineGraphWithoutASecondaryAxisIsChartedInExcel()
+        Dim l_Init = Factory
+        Dim l_Context As New TestAddinContext()
+        Dim l_Data(1, 9) As Double
+        For i As Integer = 0 To 9
+            l_Data(0, i) = i + 1
+            l_Data(1, i) = 2 * (i + 1)
+        Next
+        Using g As New LineGraph(GraphUsage.Normal, "", l_Context)
+            g.Curves.Add(CurveType.LineCurve, Factory.CreateLineDataSource(l_Data), "Sales")
+            Dim l_Options As New ChartInExcelOptions(l_Context, True) With {.DisplayFormat = ChartInExcelDisplayFormat.ExcelNativeChart, .Placement = ChartInExcelPlacement.NewWorkbook}
+            Dim l_Chart As Excel.Chart = CType(g.ChartInExcel(l_Options), Excel.Chart)
+            Assert.Contains("Sales", CType(l_Chart.SeriesCollection(1), Excel.Series).Name)
+        End Using
+    End Sub
 End Class
