@@ -166,8 +166,8 @@ Module Risk_5_Curves
 
                         x_Data = x_DrawingInfoObject.Data
                         ' Here the count is the column count, not the upper bound. Data rows are
-                        ' tick, left value, a third row, right value and shading; DataLabels needs
-                        ' two rows and at least as many columns.
+                        ' tick, left value, right value and shading; DataLabels needs two rows and
+                        ' at least as many columns.
                         ub_points = x_Data.GetUpperBound(1) + 1
                         x_DataInfo = x_DrawingInfoObject.DataLabels
                         Dim x_UB_DataInfo As Integer = x_DataInfo.GetUpperBound(1) + 1
@@ -185,8 +185,8 @@ Module Risk_5_Curves
                                 x_Tick(x_Index1) = x_Data(0, x_Index1)
                                 x_Y(x_Index1) = x_Data(1, x_Index1)
                                 x_LeftData(x_Index1) = x_Data(2, x_Index1)
-                                x_RightData(x_Index1) = x_Data(3, x_Index1)
-                                x_Shading(x_Index1) = x_Data(4, x_Index1)
+                                x_RightData(x_Index1) = x_Data(2, x_Index1)
+                                x_Shading(x_Index1) = x_Data(3, x_Index1)
                             Next
                             p_Curve.PutTornadoTickPositionArray(x_Tick)
                             p_Curve.PutTornadoDataLeftArray(x_Y)

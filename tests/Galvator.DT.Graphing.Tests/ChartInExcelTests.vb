@@ -23,6 +23,25 @@ Public Class ChartInExcelTests
         End Using
     End Function
 
+    Private Shared Function Bar(p_Name As String, p_Low As Double, p_High As Double) As TornadoBarDefinition
+        Return Factory.CreateTornadoBarDefinition(p_Name, p_Low, p_High, "", "", TornadoBarShadingStyle.Positive)
+    End Function
+
+    ' A tornado graph of p_Bars (set up further by p_Setup) charted as a native chart.
+    Private Shared Function TornadoChartOf(p_Bars() As TornadoBarDefinition, p_Setup As Action(Of TornadoGraph)) As Excel.Chart
+        Dim l_Init = Factory
+        Dim l_Context As New TestAddinContext()
+        Using g As New TornadoGraph(GraphUsage.Normal, "", l_Context)
+            g.GlobalDataSource = Factory.CreateTornadoDataSource(p_Bars, False, False)
+            p_Setup?.Invoke(g)
+            Return CType(g.ChartInExcel(New ChartInExcelOptions(l_Context, True) With {.DisplayFormat = ChartInExcelDisplayFormat.ExcelNativeChart, .Placement = ChartInExcelPlacement.NewWorkbook}), Excel.Chart)
+        End Using
+    End Function
+
+    Private Shared Function ValuesOf(p_Chart As Excel.Chart, p_Series As String) As Double()
+        Return CType(CType(p_Chart.SeriesCollection(p_Series), Excel.Series).Values, IEnumerable).Cast(Of Object).Select(Function(v) CDbl(v)).ToArray()
+    End Function
+
     <Fact>
     Public Sub GraphIsChartedInExcelAsNativeChart()
         Dim l_Context As TestAddinContext = Nothing
@@ -108,5 +127,14 @@ Public Class ChartInExcelTests
             Dim l_Chart As Excel.Chart = CType(g.ChartInExcel(l_Options), Excel.Chart)
             Assert.Contains("Sales", CType(l_Chart.SeriesCollection(1), Excel.Series).Name)
         End Using
+    End Sub
+
+    ' Each bar of a shaded tornado stacks T4 (unfilled, up to the bar's low end) and T6 (filled,
+    ' the bar itself), from the bar minima and maxima the tornado curve exports.
+    <Fact>
+    Public Sub ShadedTornadoIsChartedWithItsBars()
+        Dim l_Chart = TornadoChartOf({Bar("Price", 70, 140), Bar("Volume", 80, 120), Bar("Cost", 92, 106), Bar("Rate", 95, 101)}, Nothing)
+        Assert.Equal({70.0, 80.0, 92.0, 95.0}, ValuesOf(l_Chart, "T4"))
+        Assert.Equal({70.0, 40.0, 14.0, 6.0}, ValuesOf(l_Chart, "T6"))
     End Sub
 End Class
