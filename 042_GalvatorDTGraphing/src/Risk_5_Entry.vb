@@ -831,6 +831,9 @@ Module Risk_5_Entry
                     l_oChart.Refresh()
                     Call l_TornadoInfo.UpdateTornadoDataLabelPositions2(l_oChart, l_oSeries1, l_oSeries2, l_oSeries3, l_oSeries4, l_oSeries5, l_oSeries6)
                 End If
+                ' The label sizing further down is for the delimiter and scatter series these
+                ' variables hold on other charts, not for the tornado's bars.
+                l_oSeries1 = Nothing : l_oSeries2 = Nothing : l_oSeries3 = Nothing
             End If
 
             'Shift category axis title down to bottom

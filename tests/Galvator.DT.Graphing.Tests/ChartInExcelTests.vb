@@ -137,4 +137,12 @@ Public Class ChartInExcelTests
         Assert.Equal({70.0, 80.0, 92.0, 95.0}, ValuesOf(l_Chart, "T4"))
         Assert.Equal({70.0, 40.0, 14.0, 6.0}, ValuesOf(l_Chart, "T6"))
     End Sub
+
+    ' The label sizing after a tornado is for delimiter and scatter series; a tornado of two bars
+    ' has no fourth point to size and is charted.
+    <Fact>
+    Public Sub TornadoOfTwoInputsIsChartedInExcel()
+        Dim l_Chart = TornadoChartOf({Bar("Price", 70, 140), Bar("Cost", 92, 106)}, Nothing)
+        Assert.Equal({70.0, 14.0}, ValuesOf(l_Chart, "T6"))
+    End Sub
 End Class
