@@ -767,7 +767,7 @@ Module Risk_5_GraphTornado
 
         ' The baseline that splits each bar comes from the first marker's X value, not from the
         ' axis range.
-        Dim GraphMin As Double = p_Graph.Marker.X(1)
+        Dim GraphMin As Double = p_Graph.Marker.X(0)
         Dim XGraphMin As Double
         Dim XGraphMax As Double
         Dim TotalGraphWidth As Double

@@ -145,4 +145,13 @@ Public Class ChartInExcelTests
         Dim l_Chart = TornadoChartOf({Bar("Price", 70, 140), Bar("Cost", 92, 106)}, Nothing)
         Assert.Equal({70.0, 14.0}, ValuesOf(l_Chart, "T6"))
     End Sub
+
+    ' The base case (the first marker) splits each shaded bar: 70 to 140 around 100 is T5 from 70
+    ' to the base case and T6 from there to 140.
+    <Fact>
+    Public Sub ShadedTornadoSplitsItsBarsAtTheBaseCase()
+        Dim l_Chart = TornadoChartOf({Bar("Price", 70, 140), Bar("Cost", 92, 106)}, Sub(g) CType(g.Curves(0), TornadoCurve).BaselineValue = 100)
+        Assert.Equal({30.0, 8.0}, ValuesOf(l_Chart, "T5"))
+        Assert.Equal({40.0, 6.0}, ValuesOf(l_Chart, "T6"))
+    End Sub
 End Class
