@@ -605,7 +605,7 @@ Module Risk_5_Entry
                         If l_PXGGraph.PXGLegend.Display Then
                             ' With shaded tornado bars the last legend entry is removed and the
                             ' legend font is set to 8 pt.
-                            Call XLUtil.XLChartInExcelHelper.Legend_DeleteLegendEntry(l_oChart, XLUtil.XLChartInExcelHelper.Legend_CountLegendEntries(l_oChart) - 1)
+                            Call XLUtil.XLChartInExcelHelper.Legend_DeleteLegendEntry(l_oChart, XLUtil.XLChartInExcelHelper.Legend_CountLegendEntries(l_oChart))
                             Call XLUtil.XLChartInExcelHelper.Legend_SetLegend_TextFrame_FontSize(l_oChart, 8.0F)
                         Else
                             l_oChart.HasLegend = False

@@ -263,12 +263,12 @@ Module Risk_5_GraphTornado
                 ' Entries are removed from the highest index down, so each deletion leaves the
                 ' lower indices in place. Six entries go, one per T series, which leaves the two
                 ' series added above.
+                DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 6)
                 DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 5)
                 DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 4)
                 DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 3)
                 DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 2)
                 DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 1)
-                DTXMgr.Legend_DeleteLegendEntry(p_ExcelChart, 0)
 
                 On Error GoTo 0
             End If

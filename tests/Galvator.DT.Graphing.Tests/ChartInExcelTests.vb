@@ -154,4 +154,18 @@ Public Class ChartInExcelTests
         Assert.Equal({30.0, 8.0}, ValuesOf(l_Chart, "T5"))
         Assert.Equal({40.0, 6.0}, ValuesOf(l_Chart, "T6"))
     End Sub
+
+    ' As on screen, the legend of a shaded tornado holds Input high and Input low: the six segment
+    ' series and the base case line go (the stand-in ties each entry to its series).
+    <Fact>
+    Public Sub ShadedTornadoLegendHoldsInputHighAndLow()
+        Dim l_Chart = TornadoChartOf({Bar("Price", 70, 140), Bar("Cost", 92, 106)},
+                                     Sub(g)
+                                         CType(g.Curves(0), TornadoCurve).BaselineValue = 100
+                                         g.BarSplittingAllowed = True
+                                     End Sub)
+        Dim l_Series = CType(l_Chart.Legend.LegendEntries(), IEnumerable).Cast(Of Object).Select(
+            Function(e) CType(e.GetType().GetField("OwnerSeries", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(e), Excel.Series).Name)
+        Assert.Equal({"Input high", "Input low"}, l_Series)
+    End Sub
 End Class
